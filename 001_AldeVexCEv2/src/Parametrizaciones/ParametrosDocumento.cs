@@ -1,0 +1,116 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using iTextSharp.text.xml.xmp;
+using System.IO;
+using System.Xml.Serialization;
+
+namespace AldeVex.CEv2.Parametrizaciones
+{
+    /// <summary>
+    /// Permite almacenar los datos de los metadatos para insertarlos en el fichero selado.
+    /// </summary>
+    public class ParametrosDocumento
+    {
+        # region Atributtes
+
+        /// <summary>
+        /// Each key is written once by its property setter, and this dictionary is the only thing
+        /// passed to the XMP writer.
+        /// </summary>
+        private Dictionary<string, string> _data = new Dictionary<string, string>();
+
+        /// <summary>
+        /// Exposes the live dictionary rather than a copy, so changes through it also change the
+        /// packet.
+        /// </summary>
+        internal Dictionary<string, string> Data
+        {
+            get { return _data; }
+        }
+
+        public string Author
+        {
+            // Reading a property that was never set throws KeyNotFoundException.
+            get { return _data["Author"]; }
+            // Dictionary.Add throws ArgumentException if the key already exists, so each property
+            // can be set only once per instance.
+            set { _data.Add("Author", value); }
+        }
+
+        public string Title
+        {
+            get { return _data["Title"]; }
+            set { _data.Add("Title", value); }
+        }
+
+        public string Subject
+        {
+            get { return _data["Subject"]; }
+            set { _data.Add("Subject", value); }
+        }
+
+        public string Keywords
+        {
+            get { return _data["Keywords"]; }
+            set { _data.Add("Keywords", value); }
+        }
+
+        public string Producer
+        {
+            get { return _data["Producer"]; }
+            set { _data.Add("Producer", value); }
+        }
+
+        public string Creator
+        {
+            get { return _data["Creator"]; }
+            set { _data.Add("Creator", value); }
+        }
+                
+        #endregion
+
+        #region Constructors
+
+        public ParametrosDocumento() { }
+
+        public ParametrosDocumento(string author, string title, string subject, string keywords, string producer, string creator)
+        {
+            // Every property is set exactly once here, so a later assignment to any of them
+            // throws.
+            this.Author = author;
+            this.Title = title;
+            this.Subject = subject;
+            this.Keywords = keywords;
+            this.Producer = producer;
+            this.Creator = creator;
+        }
+
+        #endregion
+
+        #region Methods
+
+        /// <summary>
+        /// Obtiene los Metadatos en un buffer.
+        /// </summary>
+        /// <returns>Buffer con los datos ya organizados.</returns>
+        public byte[] GetStreamedMetaData()
+        {
+            byte[] fileData;
+            using (MemoryStream ms = new MemoryStream())
+            {
+                // Only the keys already set are passed to the writer, so a property left unset
+                // adds nothing.
+                XmpWriter m_Writer = new XmpWriter(ms, this._data);
+                // The writer must be closed before ToArray so that the whole packet has been
+                // written into the stream.
+                m_Writer.Close();
+
+                fileData = ms.ToArray();
+            }
+            return fileData;
+        }
+
+        #endregion
+    }
+}

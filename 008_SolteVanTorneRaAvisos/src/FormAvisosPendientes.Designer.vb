@@ -1,0 +1,4 @@
+Partial Class FormAvisosPendientes
+	Inherits EvlaRex.Avisos.FormAvisosPendientes
+
+End Class

@@ -1,0 +1,4 @@
+Partial Class FormConfirmacionAvisado
+    Inherits EvlaRex.Avisos.FormConfirmacionAvisado
+
+End Class

@@ -1,0 +1,6 @@
+Public Interface IToolTipable
+    ''' <summary>
+    ''' Holds a resource key used to look up the tooltip text, not the text itself.
+    ''' </summary>
+    Property ResourceKeyForTooltip() As String
+End Interface

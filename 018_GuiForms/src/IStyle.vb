@@ -1,0 +1,6 @@
+''' <summary>
+''' Controls implementing this take their appearance from a WinStyle.
+''' </summary>
+Public Interface IStyle
+    Sub ApplyStyle(ByVal oStyle As WinStyle)
+End Interface

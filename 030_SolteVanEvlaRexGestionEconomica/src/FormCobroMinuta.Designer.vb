@@ -1,0 +1,412 @@
+Partial Class FormCobroMinuta
+
+#Region " Windows Form Designer generated code "
+
+    Friend WithEvents labelEntidad As Gui.Forms.WinLabel
+    Friend WithEvents textboxEntidad As Gui.Forms.WinTextBox
+    Friend WithEvents GridLineasCobro As Gui.Forms.WinDataGrid
+    Friend WithEvents TextBoxImporteCobro As Gui.Forms.WinTextBox
+    Friend WithEvents GridResumenes As Gui.Forms.WinDataGrid
+    Friend WithEvents textBoxImporteTotal As Gui.Forms.WinTextBox
+    Friend WithEvents textboxPendiente As Gui.Forms.WinTextBox
+    Friend WithEvents labelImportePendiente As Gui.Forms.WinLabel
+    Friend WithEvents labelImporteCobro As Gui.Forms.WinLabel
+    Friend WithEvents LabelImporteResumenesSeleccionados As Gui.Forms.WinLabel
+    Friend WithEvents groupboxResumenesPendientes As Gui.Forms.WinGroupBox
+    Friend WithEvents labelNombre As Gui.Forms.WinLabel
+    Friend WithEvents textboxNombre As Gui.Forms.WinTextBox
+    Friend WithEvents labelImporteAnticipos As Gui.Forms.WinLabel
+    Friend WithEvents textboxImporteAnticipos As Gui.Forms.WinTextBox
+    Friend WithEvents PrintPreviewDialogResumenes As System.Windows.Forms.PrintPreviewDialog
+    Friend WithEvents dtPickerFechaFactura As Gui.Forms.WinDateTimePicker
+    Friend WithEvents LabelFechaFactura As Gui.Forms.WinLabel
+    Friend WithEvents WinLabelLineasCobro As Gui.Forms.WinLabel
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    Private Sub InitializeComponent()
+
+        Dim GridStyleInfo1 As Syncfusion.Windows.Forms.Grid.GridStyleInfo = New Syncfusion.Windows.Forms.Grid.GridStyleInfo
+        Dim GridStyleInfo2 As Syncfusion.Windows.Forms.Grid.GridStyleInfo = New Syncfusion.Windows.Forms.Grid.GridStyleInfo
+        Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(FormCobroMinuta))
+        Me.labelEntidad = New Gui.Forms.WinLabel
+        Me.textboxEntidad = New Gui.Forms.WinTextBox
+        Me.labelImportePendiente = New Gui.Forms.WinLabel
+        Me.textboxPendiente = New Gui.Forms.WinTextBox
+        Me.labelImporteCobro = New Gui.Forms.WinLabel
+        Me.TextBoxImporteCobro = New Gui.Forms.WinTextBox
+        Me.GridLineasCobro = New Gui.Forms.WinDataGrid
+        Me.LabelFechaFactura = New Gui.Forms.WinLabel
+        Me.dtPickerFechaFactura = New Gui.Forms.WinDateTimePicker
+        Me.groupboxResumenesPendientes = New Gui.Forms.WinGroupBox
+        Me.WinLabelLineasCobro = New Gui.Forms.WinLabel
+        Me.textboxImporteAnticipos = New Gui.Forms.WinTextBox
+        Me.LabelImporteResumenesSeleccionados = New Gui.Forms.WinLabel
+        Me.textBoxImporteTotal = New Gui.Forms.WinTextBox
+        Me.GridResumenes = New Gui.Forms.WinDataGrid
+        Me.labelImporteAnticipos = New Gui.Forms.WinLabel
+        Me.labelNombre = New Gui.Forms.WinLabel
+        Me.textboxNombre = New Gui.Forms.WinTextBox
+        Me.PrintPreviewDialogResumenes = New System.Windows.Forms.PrintPreviewDialog
+        CType(Me.GridLineasCobro, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.groupboxResumenesPendientes.SuspendLayout()
+        CType(Me.GridResumenes, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'labelEntidad
+        '
+        Me.labelEntidad.BackColor = System.Drawing.Color.FromArgb(CType(251, Byte), CType(251, Byte), CType(253, Byte))
+        Me.labelEntidad.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.labelEntidad.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.labelEntidad.ForeColor = System.Drawing.Color.FromArgb(CType(0, Byte), CType(0, Byte), CType(0, Byte))
+        Me.labelEntidad.Location = New System.Drawing.Point(16, 8)
+        Me.labelEntidad.Multiline = True
+        Me.labelEntidad.Name = "labelEntidad"
+        Me.labelEntidad.ReadOnly = True
+        Me.labelEntidad.ResourceKeyForTooltip = Nothing
+        Me.labelEntidad.Size = New System.Drawing.Size(112, 24)
+        Me.labelEntidad.TabIndex = 252
+        Me.labelEntidad.TabStop = False
+        Me.labelEntidad.Text = "Colegiado:"
+        '
+        'textboxEntidad
+        '
+        Me.textboxEntidad.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
+        Me.textboxEntidad.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.textboxEntidad.DecimalNumber = 0
+        Me.textboxEntidad.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.textboxEntidad.Location = New System.Drawing.Point(128, 8)
+        Me.textboxEntidad.Name = "textboxEntidad"
+        Me.textboxEntidad.NumberOfDecimalDigits = 2
+        Me.textboxEntidad.ResourceKeyForTooltip = Nothing
+        Me.textboxEntidad.Size = New System.Drawing.Size(80, 24)
+        Me.textboxEntidad.StoreDecimalNumber = False
+        Me.textboxEntidad.TabIndex = 251
+        Me.textboxEntidad.Text = ""
+        '
+        'labelImportePendiente
+        '
+        Me.labelImportePendiente.BackColor = System.Drawing.Color.FromArgb(CType(251, Byte), CType(251, Byte), CType(253, Byte))
+        Me.labelImportePendiente.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.labelImportePendiente.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.labelImportePendiente.ForeColor = System.Drawing.Color.FromArgb(CType(0, Byte), CType(0, Byte), CType(0, Byte))
+        Me.labelImportePendiente.Location = New System.Drawing.Point(464, 296)
+        Me.labelImportePendiente.Multiline = True
+        Me.labelImportePendiente.Name = "labelImportePendiente"
+        Me.labelImportePendiente.ReadOnly = True
+        Me.labelImportePendiente.ResourceKeyForTooltip = Nothing
+        Me.labelImportePendiente.Size = New System.Drawing.Size(120, 24)
+        Me.labelImportePendiente.TabIndex = 274
+        Me.labelImportePendiente.TabStop = False
+        Me.labelImportePendiente.Text = "Importe pendiente:"
+        '
+        'textboxPendiente
+        '
+        Me.textboxPendiente.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
+        Me.textboxPendiente.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.textboxPendiente.DecimalNumber = 0
+        Me.textboxPendiente.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.textboxPendiente.Location = New System.Drawing.Point(584, 296)
+        Me.textboxPendiente.Name = "textboxPendiente"
+        Me.textboxPendiente.NumberOfDecimalDigits = 2
+        Me.textboxPendiente.ReadOnly = True
+        Me.textboxPendiente.ResourceKeyForTooltip = Nothing
+        Me.textboxPendiente.Size = New System.Drawing.Size(96, 24)
+        Me.textboxPendiente.StoreDecimalNumber = True
+        Me.textboxPendiente.TabIndex = 273
+        Me.textboxPendiente.Text = ""
+        '
+        'labelImporteCobro
+        '
+        Me.labelImporteCobro.BackColor = System.Drawing.Color.FromArgb(CType(251, Byte), CType(251, Byte), CType(253, Byte))
+        Me.labelImporteCobro.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.labelImporteCobro.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.labelImporteCobro.ForeColor = System.Drawing.Color.FromArgb(CType(0, Byte), CType(0, Byte), CType(0, Byte))
+        Me.labelImporteCobro.Location = New System.Drawing.Point(488, 256)
+        Me.labelImporteCobro.Multiline = True
+        Me.labelImporteCobro.Name = "labelImporteCobro"
+        Me.labelImporteCobro.ReadOnly = True
+        Me.labelImporteCobro.ResourceKeyForTooltip = Nothing
+        Me.labelImporteCobro.Size = New System.Drawing.Size(96, 24)
+        Me.labelImporteCobro.TabIndex = 272
+        Me.labelImporteCobro.TabStop = False
+        Me.labelImporteCobro.Text = "Importe cobro"
+        '
+        'TextBoxImporteCobro
+        '
+        Me.TextBoxImporteCobro.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
+        Me.TextBoxImporteCobro.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.TextBoxImporteCobro.DecimalNumber = 0
+        Me.TextBoxImporteCobro.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.TextBoxImporteCobro.Location = New System.Drawing.Point(584, 256)
+        Me.TextBoxImporteCobro.Name = "TextBoxImporteCobro"
+        Me.TextBoxImporteCobro.NumberOfDecimalDigits = 2
+        Me.TextBoxImporteCobro.ReadOnly = True
+        Me.TextBoxImporteCobro.ResourceKeyForTooltip = Nothing
+        Me.TextBoxImporteCobro.Size = New System.Drawing.Size(96, 24)
+        Me.TextBoxImporteCobro.StoreDecimalNumber = True
+        Me.TextBoxImporteCobro.TabIndex = 271
+        Me.TextBoxImporteCobro.Text = ""
+        '
+        'GridLineasCobro
+        '
+        Me.GridLineasCobro.AllowDragSelectedCols = True
+        Me.GridLineasCobro.AllowResizeToFit = False
+        Me.GridLineasCobro.AlphaBlendSelectionColor = System.Drawing.Color.FromArgb(CType(64, Byte), CType(250, Byte), CType(188, Byte), CType(108, Byte))
+        Me.GridLineasCobro.BackColor = System.Drawing.Color.FromArgb(CType(244, Byte), CType(245, Byte), CType(240, Byte))
+        Me.GridLineasCobro.ExtendedTextColumns = Nothing
+        Me.GridLineasCobro.Font = New System.Drawing.Font("Tahoma", 8.0!)
+        Me.GridLineasCobro.ForeColor = System.Drawing.Color.FromArgb(CType(0, Byte), CType(0, Byte), CType(0, Byte))
+        Me.GridLineasCobro.Location = New System.Drawing.Point(16, 256)
+        Me.GridLineasCobro.Name = "GridLineasCobro"
+        Me.GridLineasCobro.Properties.BackgroundColor = System.Drawing.Color.FromArgb(CType(244, Byte), CType(245, Byte), CType(240, Byte))
+        Me.GridLineasCobro.ResourceKeyForTooltip = Nothing
+        Me.GridLineasCobro.ShowCurrentCellBorderBehavior = CType(4, Syncfusion.Windows.Forms.Grid.GridShowCurrentCellBorder)
+        Me.GridLineasCobro.ShowHandCursor = False
+        Me.GridLineasCobro.ShowPopUpForText = False
+        Me.GridLineasCobro.Size = New System.Drawing.Size(424, 90)
+        Me.GridLineasCobro.SortBehavior = Syncfusion.Windows.Forms.Grid.GridSortBehavior.DoubleClick
+        Me.GridLineasCobro.TabIndex = 267
+        GridStyleInfo1.CheckBoxOptions.CheckedValue = "1"
+        GridStyleInfo1.CheckBoxOptions.UncheckedValue = "0"
+        GridStyleInfo1.Font.Bold = False
+        GridStyleInfo1.Font.Facename = "Tahoma"
+        GridStyleInfo1.Font.Italic = False
+        GridStyleInfo1.Font.Size = 8.0!
+        GridStyleInfo1.Font.Strikeout = False
+        GridStyleInfo1.Font.Underline = False
+        Me.GridLineasCobro.TableStyle = GridStyleInfo1
+        Me.GridLineasCobro.ThemesEnabled = True
+        '
+        'LabelFechaFactura
+        '
+        Me.LabelFechaFactura.BackColor = System.Drawing.Color.FromArgb(CType(251, Byte), CType(251, Byte), CType(253, Byte))
+        Me.LabelFechaFactura.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.LabelFechaFactura.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.LabelFechaFactura.ForeColor = System.Drawing.Color.FromArgb(CType(0, Byte), CType(0, Byte), CType(0, Byte))
+        Me.LabelFechaFactura.Location = New System.Drawing.Point(16, 192)
+        Me.LabelFechaFactura.Multiline = True
+        Me.LabelFechaFactura.Name = "LabelFechaFactura"
+        Me.LabelFechaFactura.ReadOnly = True
+        Me.LabelFechaFactura.ResourceKeyForTooltip = Nothing
+        Me.LabelFechaFactura.Size = New System.Drawing.Size(120, 24)
+        Me.LabelFechaFactura.TabIndex = 276
+        Me.LabelFechaFactura.TabStop = False
+        Me.LabelFechaFactura.Text = "Fecha Factura"
+        '
+        'dtPickerFechaFactura
+        '
+        Me.dtPickerFechaFactura.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
+        Me.dtPickerFechaFactura.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.dtPickerFechaFactura.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.dtPickerFechaFactura.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
+        Me.dtPickerFechaFactura.Location = New System.Drawing.Point(136, 192)
+        Me.dtPickerFechaFactura.Name = "dtPickerFechaFactura"
+        Me.dtPickerFechaFactura.Size = New System.Drawing.Size(96, 24)
+        Me.dtPickerFechaFactura.TabIndex = 275
+        '
+        'groupboxResumenesPendientes
+        '
+        Me.groupboxResumenesPendientes.BackColor = System.Drawing.Color.FromArgb(CType(251, Byte), CType(251, Byte), CType(253, Byte))
+        Me.groupboxResumenesPendientes.Controls.Add(Me.WinLabelLineasCobro)
+        Me.groupboxResumenesPendientes.Controls.Add(Me.textboxImporteAnticipos)
+        Me.groupboxResumenesPendientes.Controls.Add(Me.LabelImporteResumenesSeleccionados)
+        Me.groupboxResumenesPendientes.Controls.Add(Me.textBoxImporteTotal)
+        Me.groupboxResumenesPendientes.Controls.Add(Me.GridResumenes)
+        Me.groupboxResumenesPendientes.Controls.Add(Me.LabelFechaFactura)
+        Me.groupboxResumenesPendientes.Controls.Add(Me.dtPickerFechaFactura)
+        Me.groupboxResumenesPendientes.Controls.Add(Me.labelImporteAnticipos)
+        Me.groupboxResumenesPendientes.Controls.Add(Me.TextBoxImporteCobro)
+        Me.groupboxResumenesPendientes.Controls.Add(Me.labelImporteCobro)
+        Me.groupboxResumenesPendientes.Controls.Add(Me.textboxPendiente)
+        Me.groupboxResumenesPendientes.Controls.Add(Me.labelImportePendiente)
+        Me.groupboxResumenesPendientes.Controls.Add(Me.GridLineasCobro)
+        Me.groupboxResumenesPendientes.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.groupboxResumenesPendientes.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.groupboxResumenesPendientes.Location = New System.Drawing.Point(16, 32)
+        Me.groupboxResumenesPendientes.Name = "groupboxResumenesPendientes"
+        Me.groupboxResumenesPendientes.Size = New System.Drawing.Size(696, 360)
+        Me.groupboxResumenesPendientes.TabIndex = 265
+        Me.groupboxResumenesPendientes.TabStop = False
+        Me.groupboxResumenesPendientes.text = "Cobro"
+        '
+        'WinLabelLineasCobro
+        '
+        Me.WinLabelLineasCobro.BackColor = System.Drawing.Color.FromArgb(CType(251, Byte), CType(251, Byte), CType(253, Byte))
+        Me.WinLabelLineasCobro.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.WinLabelLineasCobro.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.WinLabelLineasCobro.ForeColor = System.Drawing.Color.FromArgb(CType(0, Byte), CType(0, Byte), CType(0, Byte))
+        Me.WinLabelLineasCobro.Location = New System.Drawing.Point(16, 232)
+        Me.WinLabelLineasCobro.Multiline = True
+        Me.WinLabelLineasCobro.Name = "WinLabelLineasCobro"
+        Me.WinLabelLineasCobro.ReadOnly = True
+        Me.WinLabelLineasCobro.ResourceKeyForTooltip = Nothing
+        Me.WinLabelLineasCobro.Size = New System.Drawing.Size(120, 24)
+        Me.WinLabelLineasCobro.TabIndex = 278
+        Me.WinLabelLineasCobro.TabStop = False
+        Me.WinLabelLineasCobro.Text = "Lineas del Cobro"
+        '
+        'textboxImporteAnticipos
+        '
+        Me.textboxImporteAnticipos.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
+        Me.textboxImporteAnticipos.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.textboxImporteAnticipos.DecimalNumber = 0
+        Me.textboxImporteAnticipos.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.textboxImporteAnticipos.Location = New System.Drawing.Point(352, 192)
+        Me.textboxImporteAnticipos.Name = "textboxImporteAnticipos"
+        Me.textboxImporteAnticipos.NumberOfDecimalDigits = 2
+        Me.textboxImporteAnticipos.ReadOnly = True
+        Me.textboxImporteAnticipos.ResourceKeyForTooltip = Nothing
+        Me.textboxImporteAnticipos.Size = New System.Drawing.Size(88, 24)
+        Me.textboxImporteAnticipos.StoreDecimalNumber = True
+        Me.textboxImporteAnticipos.TabIndex = 265
+        Me.textboxImporteAnticipos.Text = ""
+        '
+        'LabelImporteResumenesSeleccionados
+        '
+        Me.LabelImporteResumenesSeleccionados.BackColor = System.Drawing.Color.FromArgb(CType(251, Byte), CType(251, Byte), CType(253, Byte))
+        Me.LabelImporteResumenesSeleccionados.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.LabelImporteResumenesSeleccionados.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.LabelImporteResumenesSeleccionados.ForeColor = System.Drawing.Color.FromArgb(CType(0, Byte), CType(0, Byte), CType(0, Byte))
+        Me.LabelImporteResumenesSeleccionados.Location = New System.Drawing.Point(448, 192)
+        Me.LabelImporteResumenesSeleccionados.Multiline = True
+        Me.LabelImporteResumenesSeleccionados.Name = "LabelImporteResumenesSeleccionados"
+        Me.LabelImporteResumenesSeleccionados.ReadOnly = True
+        Me.LabelImporteResumenesSeleccionados.ResourceKeyForTooltip = Nothing
+        Me.LabelImporteResumenesSeleccionados.Size = New System.Drawing.Size(136, 24)
+        Me.LabelImporteResumenesSeleccionados.TabIndex = 261
+        Me.LabelImporteResumenesSeleccionados.TabStop = False
+        Me.LabelImporteResumenesSeleccionados.Text = "Importe Liquidaciones:"
+        '
+        'textBoxImporteTotal
+        '
+        Me.textBoxImporteTotal.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
+        Me.textBoxImporteTotal.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.textBoxImporteTotal.DecimalNumber = 0
+        Me.textBoxImporteTotal.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.textBoxImporteTotal.Location = New System.Drawing.Point(584, 192)
+        Me.textBoxImporteTotal.Name = "textBoxImporteTotal"
+        Me.textBoxImporteTotal.NumberOfDecimalDigits = 2
+        Me.textBoxImporteTotal.ReadOnly = True
+        Me.textBoxImporteTotal.ResourceKeyForTooltip = Nothing
+        Me.textBoxImporteTotal.Size = New System.Drawing.Size(96, 24)
+        Me.textBoxImporteTotal.StoreDecimalNumber = True
+        Me.textBoxImporteTotal.TabIndex = 260
+        Me.textBoxImporteTotal.Text = ""
+        '
+        'GridResumenes
+        '
+        Me.GridResumenes.AllowDragSelectedCols = True
+        Me.GridResumenes.AllowResizeToFit = False
+        Me.GridResumenes.AlphaBlendSelectionColor = System.Drawing.Color.FromArgb(CType(64, Byte), CType(250, Byte), CType(188, Byte), CType(108, Byte))
+        Me.GridResumenes.BackColor = System.Drawing.Color.FromArgb(CType(244, Byte), CType(245, Byte), CType(240, Byte))
+        Me.GridResumenes.ExtendedTextColumns = Nothing
+        Me.GridResumenes.Font = New System.Drawing.Font("Tahoma", 8.0!)
+        Me.GridResumenes.ForeColor = System.Drawing.Color.FromArgb(CType(0, Byte), CType(0, Byte), CType(0, Byte))
+        Me.GridResumenes.Location = New System.Drawing.Point(16, 24)
+        Me.GridResumenes.Name = "GridResumenes"
+        Me.GridResumenes.Properties.BackgroundColor = System.Drawing.Color.FromArgb(CType(244, Byte), CType(245, Byte), CType(240, Byte))
+        Me.GridResumenes.ResourceKeyForTooltip = Nothing
+        Me.GridResumenes.ShowCurrentCellBorderBehavior = CType(4, Syncfusion.Windows.Forms.Grid.GridShowCurrentCellBorder)
+        Me.GridResumenes.ShowHandCursor = False
+        Me.GridResumenes.ShowPopUpForText = False
+        Me.GridResumenes.Size = New System.Drawing.Size(664, 160)
+        Me.GridResumenes.SortBehavior = Syncfusion.Windows.Forms.Grid.GridSortBehavior.DoubleClick
+        Me.GridResumenes.TabIndex = 16
+        GridStyleInfo2.CheckBoxOptions.CheckedValue = "1"
+        GridStyleInfo2.CheckBoxOptions.UncheckedValue = "0"
+        GridStyleInfo2.Font.Bold = False
+        GridStyleInfo2.Font.Facename = "Tahoma"
+        GridStyleInfo2.Font.Italic = False
+        GridStyleInfo2.Font.Size = 8.0!
+        GridStyleInfo2.Font.Strikeout = False
+        GridStyleInfo2.Font.Underline = False
+        Me.GridResumenes.TableStyle = GridStyleInfo2
+        Me.GridResumenes.ThemesEnabled = True
+        '
+        'labelImporteAnticipos
+        '
+        Me.labelImporteAnticipos.BackColor = System.Drawing.Color.FromArgb(CType(251, Byte), CType(251, Byte), CType(253, Byte))
+        Me.labelImporteAnticipos.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.labelImporteAnticipos.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.labelImporteAnticipos.ForeColor = System.Drawing.Color.FromArgb(CType(0, Byte), CType(0, Byte), CType(0, Byte))
+        Me.labelImporteAnticipos.Location = New System.Drawing.Point(240, 192)
+        Me.labelImporteAnticipos.Multiline = True
+        Me.labelImporteAnticipos.Name = "labelImporteAnticipos"
+        Me.labelImporteAnticipos.ReadOnly = True
+        Me.labelImporteAnticipos.ResourceKeyForTooltip = Nothing
+        Me.labelImporteAnticipos.Size = New System.Drawing.Size(112, 24)
+        Me.labelImporteAnticipos.TabIndex = 263
+        Me.labelImporteAnticipos.TabStop = False
+        Me.labelImporteAnticipos.Text = "Importe Anticipos:"
+        '
+        'labelNombre
+        '
+        Me.labelNombre.BackColor = System.Drawing.Color.FromArgb(CType(251, Byte), CType(251, Byte), CType(253, Byte))
+        Me.labelNombre.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.labelNombre.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.labelNombre.ForeColor = System.Drawing.Color.FromArgb(CType(0, Byte), CType(0, Byte), CType(0, Byte))
+        Me.labelNombre.Location = New System.Drawing.Point(216, 8)
+        Me.labelNombre.Multiline = True
+        Me.labelNombre.Name = "labelNombre"
+        Me.labelNombre.ReadOnly = True
+        Me.labelNombre.ResourceKeyForTooltip = Nothing
+        Me.labelNombre.Size = New System.Drawing.Size(64, 24)
+        Me.labelNombre.TabIndex = 267
+        Me.labelNombre.TabStop = False
+        Me.labelNombre.Text = "Nombre:"
+        '
+        'textboxNombre
+        '
+        Me.textboxNombre.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
+        Me.textboxNombre.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.textboxNombre.DecimalNumber = 0
+        Me.textboxNombre.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.textboxNombre.Location = New System.Drawing.Point(280, 8)
+        Me.textboxNombre.Name = "textboxNombre"
+        Me.textboxNombre.NumberOfDecimalDigits = 2
+        Me.textboxNombre.ResourceKeyForTooltip = Nothing
+        Me.textboxNombre.Size = New System.Drawing.Size(432, 24)
+        Me.textboxNombre.StoreDecimalNumber = False
+        Me.textboxNombre.TabIndex = 266
+        Me.textboxNombre.Text = ""
+        '
+        'PrintPreviewDialogResumenes
+        '
+        Me.PrintPreviewDialogResumenes.AutoScrollMargin = New System.Drawing.Size(0, 0)
+        Me.PrintPreviewDialogResumenes.AutoScrollMinSize = New System.Drawing.Size(0, 0)
+        Me.PrintPreviewDialogResumenes.ClientSize = New System.Drawing.Size(400, 300)
+        Me.PrintPreviewDialogResumenes.Enabled = True
+        Me.PrintPreviewDialogResumenes.Icon = CType(resources.GetObject("PrintPreviewDialogResumenes.Icon"), System.Drawing.Icon)
+        Me.PrintPreviewDialogResumenes.Location = New System.Drawing.Point(88, 116)
+        Me.PrintPreviewDialogResumenes.MinimumSize = New System.Drawing.Size(375, 250)
+        Me.PrintPreviewDialogResumenes.Name = "PrintPreviewDialogResumenes"
+        Me.PrintPreviewDialogResumenes.TransparencyKey = System.Drawing.Color.Empty
+        Me.PrintPreviewDialogResumenes.Visible = False
+        '
+        'FormCobroMinuta
+        '
+        Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
+        Me.ClientSize = New System.Drawing.Size(760, 662)
+        Me.Controls.Add(Me.labelNombre)
+        Me.Controls.Add(Me.textboxNombre)
+        Me.Controls.Add(Me.labelEntidad)
+        Me.Controls.Add(Me.textboxEntidad)
+        Me.Controls.Add(Me.groupboxResumenesPendientes)
+        Me.KeyPreview = True
+        Me.Name = "FormCobroMinuta"
+        Me.Controls.SetChildIndex(Me.groupboxResumenesPendientes, 0)
+        Me.Controls.SetChildIndex(Me.textboxEntidad, 0)
+        Me.Controls.SetChildIndex(Me.labelEntidad, 0)
+        Me.Controls.SetChildIndex(Me.textboxNombre, 0)
+        Me.Controls.SetChildIndex(Me.labelNombre, 0)
+        CType(Me.GridLineasCobro, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.groupboxResumenesPendientes.ResumeLayout(False)
+        CType(Me.GridResumenes, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+
+#End Region
+
+End Class

@@ -1,0 +1,266 @@
+Partial Public Class FormABMDepartamentosSecre
+    Inherits Gui.Forms.WinForm
+
+    'Form reemplaza a Dispose para limpiar la lista de componentes.
+    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            If Not (components Is Nothing) Then
+                components.Dispose()
+            End If
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    Friend WithEvents butonCancelar As Gui.Forms.WinButton
+    Friend WithEvents butonGuardar As Gui.Forms.WinButton
+    Friend WithEvents butonBuscarColegiado As Gui.Forms.WinButton
+    Friend WithEvents butonAgregar As Gui.Forms.WinButton
+    Friend WithEvents Panel1 As Gui.Forms.WinPanel
+    Friend WithEvents radioShowCurrent As Gui.Forms.WinRadioButton
+    Friend WithEvents radioShowDeleted As Gui.Forms.WinRadioButton
+    Friend WithEvents btExpand As Gui.Forms.WinImageButton
+    Friend WithEvents WinRoundPanel1 As PanelRedondo
+    Friend WithEvents btCancel As Gui.Forms.WinButton
+    Friend WithEvents btRestore As Gui.Forms.WinButton
+    Friend WithEvents btDelete As Gui.Forms.WinButton
+    Friend WithEvents btCollapse As Gui.Forms.WinImageButton
+    Friend WithEvents btRejectChanges As Gui.Forms.WinButton
+    Friend WithEvents btAceptar As Gui.Forms.WinButton
+    Friend WithEvents GridDepartamento As Gui.Forms.WinDataGrid
+
+    'Requerido por el Diseñador de Windows Forms
+    Private components As System.ComponentModel.IContainer
+
+    'NOTA: el Diseñador de Windows Forms requiere el siguiente procedimiento
+    'Puede modificarse utilizando el Diseñador de Windows Forms. 
+    'No lo modifique con el editor de código.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        Dim GridStyleInfo1 As Syncfusion.Windows.Forms.Grid.GridStyleInfo = New Syncfusion.Windows.Forms.Grid.GridStyleInfo
+        Me.GridDepartamento = New Gui.Forms.WinDataGrid
+        Me.Panel1 = New Gui.Forms.WinPanel
+        Me.radioShowCurrent = New Gui.Forms.WinRadioButton
+        Me.radioShowDeleted = New Gui.Forms.WinRadioButton
+        Me.btExpand = New Gui.Forms.WinImageButton
+        Me.WinRoundPanel1 = New PanelRedondo
+        Me.btCancel = New Gui.Forms.WinButton
+        Me.btAceptar = New Gui.Forms.WinButton
+        Me.btRestore = New Gui.Forms.WinButton
+        Me.btDelete = New Gui.Forms.WinButton
+        Me.btRejectChanges = New Gui.Forms.WinButton
+        Me.btCollapse = New Gui.Forms.WinImageButton
+        CType(Me.GridDepartamento, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.Panel1.SuspendLayout()
+        Me.WinRoundPanel1.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'GridDepartamento
+        '
+        Me.GridDepartamento.AllowDragSelectedCols = True
+        Me.GridDepartamento.AllowResizeToFit = False
+        Me.GridDepartamento.AlphaBlendSelectionColor = System.Drawing.Color.FromArgb(CType(CType(64, Byte), Integer), CType(CType(250, Byte), Integer), CType(CType(188, Byte), Integer), CType(CType(108, Byte), Integer))
+        Me.GridDepartamento.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.GridDepartamento.BackColor = System.Drawing.Color.FromArgb(CType(CType(244, Byte), Integer), CType(CType(245, Byte), Integer), CType(CType(240, Byte), Integer))
+        Me.GridDepartamento.ExtendedTextColumns = Nothing
+        Me.GridDepartamento.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.GridDepartamento.ForeColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(0, Byte), Integer))
+        Me.GridDepartamento.Location = New System.Drawing.Point(16, 32)
+        Me.GridDepartamento.Name = "GridDepartamento"
+        Me.GridDepartamento.Properties.BackgroundColor = System.Drawing.Color.FromArgb(CType(CType(244, Byte), Integer), CType(CType(245, Byte), Integer), CType(CType(240, Byte), Integer))
+        Me.GridDepartamento.ResourceKeyForTooltip = Nothing
+        Me.GridDepartamento.ShowCurrentCellBorderBehavior = Syncfusion.Windows.Forms.Grid.GridShowCurrentCellBorder.GridSkinStyle
+        Me.GridDepartamento.ShowHandCursor = False
+        Me.GridDepartamento.ShowPopUpForText = False
+        Me.GridDepartamento.Size = New System.Drawing.Size(712, 160)
+        Me.GridDepartamento.SortBehavior = Syncfusion.Windows.Forms.Grid.GridSortBehavior.DoubleClick
+        Me.GridDepartamento.TabIndex = 1
+        GridStyleInfo1.CheckBoxOptions.CheckedValue = "1"
+        GridStyleInfo1.CheckBoxOptions.UncheckedValue = "0"
+        GridStyleInfo1.Font.Bold = False
+        GridStyleInfo1.Font.Facename = "Tahoma"
+        GridStyleInfo1.Font.Italic = False
+        GridStyleInfo1.Font.Size = 10.0!
+        GridStyleInfo1.Font.Strikeout = False
+        GridStyleInfo1.Font.Underline = False
+        Me.GridDepartamento.TableStyle = GridStyleInfo1
+        Me.GridDepartamento.Text = "Remitentes/Destinos"
+        Me.GridDepartamento.ThemesEnabled = True
+        '
+        'Panel1
+        '
+        Me.Panel1.BackColor = System.Drawing.Color.FromArgb(CType(CType(251, Byte), Integer), CType(CType(251, Byte), Integer), CType(CType(253, Byte), Integer))
+        Me.Panel1.Controls.Add(Me.radioShowCurrent)
+        Me.Panel1.Controls.Add(Me.radioShowDeleted)
+        Me.Panel1.Controls.Add(Me.btExpand)
+        Me.Panel1.Controls.Add(Me.WinRoundPanel1)
+        Me.Panel1.Controls.Add(Me.btCollapse)
+        Me.Panel1.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.Panel1.Location = New System.Drawing.Point(16, 200)
+        Me.Panel1.Name = "Panel1"
+        Me.Panel1.Size = New System.Drawing.Size(728, 72)
+        Me.Panel1.TabIndex = 23
+        '
+        'radioShowCurrent
+        '
+        Me.radioShowCurrent.Checked = True
+        Me.radioShowCurrent.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.radioShowCurrent.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.radioShowCurrent.Location = New System.Drawing.Point(8, 8)
+        Me.radioShowCurrent.Name = "radioShowCurrent"
+        Me.radioShowCurrent.ResourceKeyForTooltip = Nothing
+        Me.radioShowCurrent.Size = New System.Drawing.Size(256, 24)
+        Me.radioShowCurrent.TabIndex = 15
+        Me.radioShowCurrent.TabStop = True
+        Me.radioShowCurrent.Text = "Muestra Filas Vigentes"
+        '
+        'radioShowDeleted
+        '
+        Me.radioShowDeleted.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.radioShowDeleted.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.radioShowDeleted.Location = New System.Drawing.Point(272, 8)
+        Me.radioShowDeleted.Name = "radioShowDeleted"
+        Me.radioShowDeleted.ResourceKeyForTooltip = Nothing
+        Me.radioShowDeleted.Size = New System.Drawing.Size(256, 24)
+        Me.radioShowDeleted.TabIndex = 14
+        Me.radioShowDeleted.Text = "Muestra Filas Borradas"
+        '
+        'btExpand
+        '
+        Me.btExpand.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btExpand.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.btExpand.DialogResult = System.Windows.Forms.DialogResult.None
+        Me.btExpand.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.btExpand.Location = New System.Drawing.Point(624, 8)
+        Me.btExpand.Name = "btExpand"
+        Me.btExpand.ResourceKeyForImage = Nothing
+        Me.btExpand.ResourceKeyForImageDown = Nothing
+        Me.btExpand.ResourceKeyForImageOver = Nothing
+        Me.btExpand.ResourceKeyForText = Nothing
+        Me.btExpand.ResourceKeyForTooltip = Nothing
+        Me.btExpand.Size = New System.Drawing.Size(64, 24)
+        Me.btExpand.TabIndex = 0
+        Me.btExpand.TabStop = False
+        '
+        'WinRoundPanel1
+        '
+        Me.WinRoundPanel1.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.WinRoundPanel1.BackColor = System.Drawing.Color.Transparent
+        Me.WinRoundPanel1.Controls.Add(Me.btCancel)
+        Me.WinRoundPanel1.Controls.Add(Me.btAceptar)
+        Me.WinRoundPanel1.Controls.Add(Me.btRestore)
+        Me.WinRoundPanel1.Controls.Add(Me.btDelete)
+        Me.WinRoundPanel1.Controls.Add(Me.btRejectChanges)
+        Me.WinRoundPanel1.Font = New System.Drawing.Font("Tahoma", 10.0!)
+        Me.WinRoundPanel1.Location = New System.Drawing.Point(200, 32)
+        Me.WinRoundPanel1.Name = "WinRoundPanel1"
+        Me.WinRoundPanel1.Size = New System.Drawing.Size(536, 40)
+        Me.WinRoundPanel1.TabIndex = 13
+        '
+        'btCancel
+        '
+        Me.btCancel.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.btCancel.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.btCancel.Font = New System.Drawing.Font("Tahoma", 8.0!)
+        Me.btCancel.Location = New System.Drawing.Point(376, 8)
+        Me.btCancel.Name = "btCancel"
+        Me.btCancel.ResourceKeyForBgImage = Nothing
+        Me.btCancel.ResourceKeyForTooltip = Nothing
+        Me.btCancel.Size = New System.Drawing.Size(112, 21)
+        Me.btCancel.TabIndex = 13
+        Me.btCancel.Text = "Cancelar"
+        '
+        'btAceptar
+        '
+        Me.btAceptar.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btAceptar.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.btAceptar.Font = New System.Drawing.Font("Tahoma", 8.0!)
+        Me.btAceptar.Location = New System.Drawing.Point(256, 8)
+        Me.btAceptar.Name = "btAceptar"
+        Me.btAceptar.ResourceKeyForBgImage = Nothing
+        Me.btAceptar.ResourceKeyForTooltip = Nothing
+        Me.btAceptar.Size = New System.Drawing.Size(112, 21)
+        Me.btAceptar.TabIndex = 6
+        Me.btAceptar.Text = "Salvar"
+        '
+        'btRestore
+        '
+        Me.btRestore.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btRestore.BackColor = System.Drawing.Color.Aqua
+        Me.btRestore.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.btRestore.Font = New System.Drawing.Font("Tahoma", 8.0!)
+        Me.btRestore.Location = New System.Drawing.Point(136, 8)
+        Me.btRestore.Name = "btRestore"
+        Me.btRestore.ResourceKeyForBgImage = Nothing
+        Me.btRestore.ResourceKeyForTooltip = Nothing
+        Me.btRestore.Size = New System.Drawing.Size(112, 21)
+        Me.btRestore.TabIndex = 12
+        Me.btRestore.Text = "Restaurar Fila"
+        Me.btRestore.Visible = False
+        '
+        'btDelete
+        '
+        Me.btDelete.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btDelete.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.btDelete.Font = New System.Drawing.Font("Tahoma", 8.0!)
+        Me.btDelete.Location = New System.Drawing.Point(136, 8)
+        Me.btDelete.Name = "btDelete"
+        Me.btDelete.ResourceKeyForBgImage = Nothing
+        Me.btDelete.ResourceKeyForTooltip = Nothing
+        Me.btDelete.Size = New System.Drawing.Size(112, 21)
+        Me.btDelete.TabIndex = 11
+        Me.btDelete.Text = "Delete Row"
+        '
+        'btRejectChanges
+        '
+        Me.btRejectChanges.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btRejectChanges.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.btRejectChanges.Font = New System.Drawing.Font("Tahoma", 8.0!)
+        Me.btRejectChanges.Location = New System.Drawing.Point(16, 8)
+        Me.btRejectChanges.Name = "btRejectChanges"
+        Me.btRejectChanges.ResourceKeyForBgImage = Nothing
+        Me.btRejectChanges.ResourceKeyForTooltip = Nothing
+        Me.btRejectChanges.Size = New System.Drawing.Size(112, 21)
+        Me.btRejectChanges.TabIndex = 2
+        Me.btRejectChanges.Text = "Deshacer Cambios"
+        '
+        'btCollapse
+        '
+        Me.btCollapse.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btCollapse.BackColor = System.Drawing.Color.FromArgb(CType(CType(244, Byte), Integer), CType(CType(245, Byte), Integer), CType(CType(240, Byte), Integer))
+        Me.btCollapse.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.btCollapse.DialogResult = System.Windows.Forms.DialogResult.None
+        Me.btCollapse.Font = New System.Drawing.Font("Tahoma", 8.0!)
+        Me.btCollapse.Location = New System.Drawing.Point(624, 8)
+        Me.btCollapse.Name = "btCollapse"
+        Me.btCollapse.ResourceKeyForImage = Nothing
+        Me.btCollapse.ResourceKeyForImageDown = Nothing
+        Me.btCollapse.ResourceKeyForImageOver = Nothing
+        Me.btCollapse.ResourceKeyForText = Nothing
+        Me.btCollapse.ResourceKeyForTooltip = Nothing
+        Me.btCollapse.Size = New System.Drawing.Size(64, 21)
+        Me.btCollapse.TabIndex = 0
+        Me.btCollapse.TabStop = False
+        Me.btCollapse.Text = "Collapse"
+        Me.btCollapse.Visible = False
+        '
+        'FormABMDepartamentosSecre
+        '
+        Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
+        Me.ClientSize = New System.Drawing.Size(776, 277)
+        Me.Controls.Add(Me.Panel1)
+        Me.Controls.Add(Me.GridDepartamento)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
+        Me.Name = "FormABMDepartamentosSecre"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.Text = "ABM Departamentos Secre_Registro"
+        Me.Controls.SetChildIndex(Me.GridDepartamento, 0)
+        Me.Controls.SetChildIndex(Me.Panel1, 0)
+        CType(Me.GridDepartamento, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.Panel1.ResumeLayout(False)
+        Me.WinRoundPanel1.ResumeLayout(False)
+        Me.ResumeLayout(False)
+
+    End Sub
+
+End Class

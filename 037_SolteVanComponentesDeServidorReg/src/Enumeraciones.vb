@@ -1,0 +1,36 @@
+Public Enum TiposArchivos As Integer
+    Pdf = 0
+End Enum
+
+''' <summary>
+''' Numbering starts at 1, so a default-initialized value of 0 matches no destination.
+''' </summary>
+Public Enum TiposDestinosArchivos As Integer
+    Tortafen = 1
+    Consorcio = 2
+End Enum
+
+Public Enum TiposEstadoVerificado As Integer
+    Pendiente = 0
+    Reservado = 1
+    Revisado = 2
+End Enum
+
+Public Enum TiposEstadosInformaticos As Integer
+    Disponible = 0
+    Consulta = 1
+    Bloqueado = 2
+    Corrupto = 3
+    NoSubido = 4
+End Enum
+
+''' <summary>
+''' Also starts at 1; 0 is not a valid structure type.
+''' </summary>
+Public Enum TiposEstructuras As Integer
+    DirectorioBasico = 1
+    Directorio = 2
+    FicheroBasico = 3
+    Fichero = 4
+    Entrega = 5
+End Enum
