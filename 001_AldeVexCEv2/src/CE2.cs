@@ -13,6 +13,7 @@ using AldeVex.CEv2.Misc;
 using System.Security.Cryptography.X509Certificates;
 using AldeVex.CEv2.Parametrizaciones;
 using AldeVex.CEv2.Trazados;
+using X509Certificate = System.Security.Cryptography.X509Certificates.X509Certificate;
 
 /// <summary>
 /// Negocio de certificación. Clase principal.
@@ -1406,7 +1407,7 @@ namespace AldeVex.CEv2
                         // rotation already there. It does not add to it. Calling with 90 and then
                         // with 180 leaves every page at 180, not 270. PDF only accepts multiples
                         // of 90 here.
-                        oReader.GetPageN(i).Put(iTextSharp.text.pdf.PdfName.ROTATE, new iTextSharp.text.pdf.PdfNumber(iGrados));
+                        oReader.GetPageN(i).Put(iTextSharp.text.pdf.PdfName.Rotate, new iTextSharp.text.pdf.PdfNumber(iGrados));
                     }
 
                     // Closing the stamper writes the rotated document over the original path. It

@@ -932,6 +932,14 @@ Public Module Constantes
     End Enum
 
     ''' <summary>
+    ''' Format of a predefined text (id_formato): 1 plain body text, 2 HTML.
+    ''' </summary>
+    Public Enum TiposFormatoTexto
+        Texto = 1
+        Html = 2
+    End Enum
+
+    ''' <summary>
     ''' Shares 1 and 2 with TiposFormatos. Digital_IXMEVIO (3) has no counterpart there.
     ''' </summary>
     Public Enum TiposFormatosLO

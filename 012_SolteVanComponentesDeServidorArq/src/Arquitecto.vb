@@ -2752,7 +2752,7 @@ Public Class Arquitecto
         Dim dsSincro As DataSet
         Dim dtTable As DataTable
         Dim oArqcon As New Arquitecto()
-        Dim nav2009ws As COAGWSNav2009.COAGWSNav2009
+        Dim nav2009ws As TORTAFENWsNav2009.COAGWSNav2009
         Dim sCooMsg As String
         Dim iId As Integer
 
@@ -2811,7 +2811,7 @@ Public Class Arquitecto
                 ' Every "é" in the message, including inside data values, is sent as "#e".
                 ' Other accented letters go through unchanged.
                 sMsg = sMsg.Replace("é", "#e")
-                nav2009ws = New COAGWSNav2009.COAGWSNav2009
+                nav2009ws = New TORTAFENWsNav2009.COAGWSNav2009
                 sCooMsg = ""
                 Try
 

@@ -36,7 +36,7 @@ Partial Class FormMessage
         'WinTextBoxAviso
         '
         Me.WinTextBoxAviso.AllowChangeColor = False
-        Me.WinTextBoxAviso.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.WinTextBoxAviso.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxAviso.DecimalNumber = 0
         Me.WinTextBoxAviso.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxAviso.Location = New System.Drawing.Point(16, 80)

@@ -85,7 +85,7 @@ Partial Class FormPrintPreview
             '
             Me.numericUpDownPage.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
             Me.numericUpDownPage.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-            Me.numericUpDownPage.CurrentEditionMode = Gui.EditionModes.Edition
+            Me.numericUpDownPage.CurrentEditionMode = Gui.EditionModes.NotMandatory
             Me.numericUpDownPage.Font = New System.Drawing.Font("Tahoma", 10.0!)
             Me.numericUpDownPage.Location = New System.Drawing.Point(592, 8)
             Me.numericUpDownPage.Name = "numericUpDownPage"

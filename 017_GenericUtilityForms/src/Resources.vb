@@ -1,3 +1,5 @@
+Namespace My
+
 '''<summary>
 '''  A strongly-typed resource class, for looking up localized strings, etc.
 '''</summary>
@@ -60,3 +62,5 @@ Friend Class Resources
         End Get
     End Property
 End Class
+
+End Namespace

@@ -35,7 +35,7 @@ Public Class WinCheckBox
             Me.Font = New Font("Tahoma", 10)
             ' Starts in Edition, so GetCurrentState can report Focus before ChangeDisplayMode has
             ' ever been called.
-            m_iDisplayMode = DisplayModes.Edition
+            m_iDisplayMode = DisplayModes.Edit
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
@@ -137,18 +137,18 @@ Public Class WinCheckBox
 #End Region
 
 #Region "METODOS IMULTIMODEDISPLAYABLE"
-    Public Sub ChangeDisplayMode(ByVal iMode As DisplayModes) Implements Gui.Forms.IMultiModeDisplayable.ChangeDisplayMode
+    Public Sub ChangeDisplayMode(ByVal iMode As DisplayModes) Implements Gui.IMultiModeDisplayable.ChangeDisplayMode
         Try
             ' Any mode other than the two handled here only updates the stored mode; Enabled is
             ' left as it was.
             Select Case iMode
-                Case DisplayModes.Edition
+                Case DisplayModes.Edit
                     ' Me.Visible resolves to the shadowed property below. A hidden checkbox stays
                     ' hidden, and consultation mode disables the control rather than hiding it.
                     If Me.Visible Then Me.Show()
                     Me.Enabled = True
 
-                Case DisplayModes.Consultation
+                Case DisplayModes.View
                     If Me.Visible Then Me.Show()
                     Me.Enabled = False
             End Select
@@ -160,7 +160,7 @@ Public Class WinCheckBox
             Throw New LogSavedException()
         End Try
     End Sub
-    Public Sub ChangeEditionMode(ByVal iMode As Gui.Forms.EditionModes) Implements Gui.Forms.IMultiModeDisplayable.ChangeEditionMode
+    Public Sub ChangeEditionMode(ByVal iMode As Gui.EditionModes)
         Try
             ' Only stores the mode. It does not touch Enabled or visibility.
             m_iEditionMode = iMode
@@ -171,17 +171,17 @@ Public Class WinCheckBox
             Throw New LogSavedException()
         End Try
     End Sub
-    Public Function GetCurrentState() As Gui.Forms.ControlStates Implements Gui.Forms.IMultiModeDisplayable.GetCurrentState
+    Public Function GetCurrentState() As Gui.ControlStates
         Try
             ' Outside Edition mode the result is always NotFocus, even when the control has focus.
-            If m_iDisplayMode = DisplayModes.Edition Then
+            If m_iDisplayMode = DisplayModes.Edit Then
                 If Me.Focused Then
-                    Return ControlStates.Focus
+                    Return ControlStates.Focused
                 Else
-                    Return ControlStates.NotFocus
+                    Return ControlStates.Empty
                 End If
             Else
-                Return ControlStates.NotFocus
+                Return ControlStates.Empty
             End If
 
         Catch ex As LogSavedException
@@ -272,7 +272,7 @@ Public Class WinCheckBox
                 ' Both branches set True, so the display mode currently has no effect on showing
                 ' the control.
                 If sValue Then
-                    If m_iDisplayMode = DisplayModes.Edition Then
+                    If m_iDisplayMode = DisplayModes.Edit Then
                         MyBase.Visible = True
                     Else
                         MyBase.Visible = True

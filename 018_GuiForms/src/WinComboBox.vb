@@ -51,7 +51,7 @@ Public Class WinComboBox
 		Try
 			m_labelReadOnlyMode = New WinLabel
 			m_labelReadOnlyMode.Visible = False
-			m_iDisplayMode = DisplayModes.DisplayWriting
+			m_iDisplayMode = DisplayModes.Edit
 			' The label copies this font, so both widgets render the same text the same way.
 			Me.Font = New Font("Tahoma", 10)
 			Me.DropDownStyle = ComboBoxStyle.DropDownList
@@ -94,9 +94,9 @@ Public Class WinComboBox
 			Try
 				' Other edition modes keep the current BackColor.
 				Select Case value
-					Case EditionModes.ModeMandatory
+					Case EditionModes.Mandatory
 						Me.BackColor = ColorStringToRGB(ColoresDeUsuario.ColorTextboxMandatory)
-					Case EditionModes.ModeNotMandatory
+					Case EditionModes.NotMandatory
 						Me.BackColor = ColorStringToRGB(ColoresDeUsuario.ColorTextboxNotMandatory)
 				End Select
 				m_iEditionMode = value
@@ -182,14 +182,14 @@ Public Class WinComboBox
 		m_iDisplayMode = iMode
 		Try
 			Select Case iMode
-				Case DisplayModes.DisplayView 'Modo lectura
+				Case DisplayModes.View 'Modo lectura
 					' The label is rebuilt on every switch so that it matches the combo's
 					' current position, size and text.
 					BuildLabel()
 					m_labelReadOnlyMode.Visible = True
 					Me.Hide()
 
-				Case DisplayModes.DisplayWriting 'Modo Escritura
+				Case DisplayModes.Edit 'Modo Escritura
 					m_labelReadOnlyMode.Visible = False
 					Me.Show()
 
@@ -208,7 +208,7 @@ Public Class WinComboBox
 	'* control multimodal, establece el modo de edición del 
 	'* control
 	'**************************************************************
-	Public Sub ChangeEditionMode(ByVal iMode As EditionModes) Implements IMultiModeDisplayable.ChangeEditionMode
+	Public Sub ChangeEditionMode(ByVal iMode As EditionModes)
 		Try
 			Me.CurrentEditionMode = iMode
 		Catch ex As LogSavedException
@@ -289,17 +289,17 @@ Public Class WinComboBox
 			' In table mode the blank entry counts as no selection and is reported as
 			' WithError.
 			If Me.SelectedIndex > -1 Then
-				If m_iDisplayMode = DisplayModes.DisplayWriting Then
+				If m_iDisplayMode = DisplayModes.Edit Then
 					If Me.Focused Then
-						Return ControlStates.WithMenuAndData
+						Return ControlStates.Focused
 					Else
-						Return ControlStates.WithOutError
+						Return ControlStates.ContentOK
 					End If
 				Else
-					Return ControlStates.WithOutError
+					Return ControlStates.ContentOK
 				End If
 			Else
-				Return ControlStates.WithError
+				Return ControlStates.ContentKO
 			End If
 		Catch ex As LogSavedException
 			Throw ex
@@ -730,7 +730,7 @@ Public Class WinComboBox
 		Get
 			Try
 				' Reports the visibility of whichever widget the current display mode shows.
-				If m_iDisplayMode = DisplayModes.DisplayWriting Then
+				If m_iDisplayMode = DisplayModes.Edit Then
 					Return MyBase.Visible
 				Else
 					Return m_labelReadOnlyMode.Visible
@@ -745,7 +745,7 @@ Public Class WinComboBox
 		Set(ByVal value As Boolean)
 			Try
 				If value Then
-					If m_iDisplayMode = DisplayModes.DisplayWriting Then
+					If m_iDisplayMode = DisplayModes.Edit Then
 						MyBase.Visible = True
 						If Not m_labelReadOnlyMode Is Nothing Then
 							m_labelReadOnlyMode.Visible = False
@@ -811,9 +811,9 @@ Public Class WinComboBox
 	'**************************************************************
 	Public Overridable Sub ChangeColor() Implements IColorChanged.ChangeColor
 		Try
-			If m_iEditionMode = EditionModes.ModeMandatory Then
+			If m_iEditionMode = EditionModes.Mandatory Then
 				Me.BackColor = ColorStringToRGB(ColoresDeUsuario.ColorTextboxMandatory)
-			ElseIf m_iEditionMode = EditionModes.ModeNotMandatory Then
+			ElseIf m_iEditionMode = EditionModes.NotMandatory Then
 				Me.BackColor = ColorStringToRGB(ColoresDeUsuario.ColorTextboxNotMandatory)
 			End If
 			' The label's back colour is not changed here; it was taken from the parent in

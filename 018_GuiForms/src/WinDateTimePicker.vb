@@ -8,7 +8,7 @@ Imports Generic.Log
 Public Class WinDateTimePicker
    Inherits System.Windows.Forms.DateTimePicker
    Implements Generic.Resources.IMultiLanguage
-   Implements Gui.Forms.IMultiModeDisplayable
+   Implements Gui.IMultiModeDisplayable
    Implements Gui.Forms.IColorChanged
    Sub New()
       MyBase.New()
@@ -22,8 +22,8 @@ Public Class WinDateTimePicker
          m_labelReadOnly = New WinLabel
          ' This goes through the property setter so the editable white background is applied at
          ' construction.
-         Me.CurrentEditionMode = EditionModes.Edition
-         m_iDisplayMode = DisplayModes.Edition
+         Me.CurrentEditionMode = EditionModes.NotMandatory
+         m_iDisplayMode = DisplayModes.Edit
       Catch objException As Generic.Log.LogSavedException
          Throw objException
       Catch objException As Exception
@@ -51,11 +51,11 @@ Public Class WinDateTimePicker
       Set(ByVal value As EditionModes)
          Try
             Select Case value
-               Case EditionModes.Locked
+               Case EditionModes.Mandatory
                   ' Only Locked and Edition change the colour; any other value keeps the
                   ' current BackColor but is still stored below.
                   Me.BackColor = System.Drawing.Color.FromArgb(252, 221, 180)
-               Case EditionModes.Edition
+               Case EditionModes.NotMandatory
                   Me.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
             End Select
 
@@ -78,11 +78,11 @@ Public Class WinDateTimePicker
    Public Sub ChangeDisplayMode(ByVal iMode As DisplayModes) Implements IMultiModeDisplayable.ChangeDisplayMode
       Try
          Select Case iMode
-            Case DisplayModes.Edition
+            Case DisplayModes.Edit
                Me.Show()
                m_labelReadOnly.Visible = False
 
-            Case DisplayModes.Query
+            Case DisplayModes.View
                BuildLabel()
 
                ' In Query mode the label is shown only while Checked is True, so the screen
@@ -192,7 +192,7 @@ Public Class WinDateTimePicker
    Public Overloads Property Visible() As Boolean
       Get
          Try
-            If m_iDisplayMode = DisplayModes.Edition Then
+            If m_iDisplayMode = DisplayModes.Edit Then
                Return MyBase.Visible
             Else
                ' Outside Edition mode, visibility means the label's visibility, because the
@@ -209,7 +209,7 @@ Public Class WinDateTimePicker
       Set(ByVal bVisible As Boolean)
          Try
             If bVisible = True Then
-               If Me.m_iDisplayMode = DisplayModes.Edition Then
+               If Me.m_iDisplayMode = DisplayModes.Edit Then
                   MyBase.Visible = True
                   If Not Me.m_labelReadOnly Is Nothing Then
                      Me.m_labelReadOnly.Visible = False

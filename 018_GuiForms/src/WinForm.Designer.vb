@@ -2,7 +2,7 @@ Partial Class WinForm
 
     Friend WithEvents WinPanel1 As WinPanel
     Friend WithEvents buttonWinFormClose As WinImageButton
-    Friend WithEvents m_ToolTipInner As Gui.WinToolTip
+    Friend WithEvents m_ToolTipInner As Gui.Forms.WinToolTip
 
     'NOTA: el Diseñador de Windows Forms requiere el siguiente procedimiento
     'Se puede modificar usando el Diseñador de Windows Forms. 

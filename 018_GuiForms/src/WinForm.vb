@@ -110,7 +110,7 @@ Partial Public Class WinForm : Inherits Form : Implements IMultiLanguage, IMulti
     End Property
 
 #Region "IMultiModeDisplayable"
-    Public ReadOnly Property DisplayMode() As DisplayModes Implements IMultiModeDisplayable.DisplayMode
+    Public ReadOnly Property DisplayMode() As DisplayModes
         Get
             Return oWinFormCode.DisplayMode
         End Get
@@ -222,7 +222,7 @@ Partial Public Class WinForm : Inherits Form : Implements IMultiLanguage, IMulti
     'MÉTODOS PARA MODIFICAR EL ESTILO
     'Son virtuales para que las formas hijas 
     'puedan utilizarlos.
-    Public Overridable Sub ApplyStyle(ByVal oStyle As Gui.WinStyle) Implements IStyle.ApplyStyle
+    Public Overridable Sub ApplyStyle(ByVal oStyle As Gui.Forms.WinStyle) Implements IStyle.ApplyStyle
         Try
             oWinFormCode.ApplyStyle(oStyle)
         Catch ex As LogSavedException
@@ -448,7 +448,7 @@ Friend Class WinFormCode
         End Get
     End Property
 
-    Public Sub ApplyStyle(ByVal oStyle As Gui.WinStyle)
+    Public Sub ApplyStyle(ByVal oStyle As Gui.Forms.WinStyle)
         Try
             ' Only direct children that implement IStyle get the style. The form itself is not
             ' restyled here.

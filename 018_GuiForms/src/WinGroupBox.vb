@@ -98,8 +98,7 @@ Public Class WinGroupBox
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property DisplayMode() As DisplayModes _
-        Implements IMultiModeDisplayable.DisplayMode
+    Public ReadOnly Property DisplayMode() As DisplayModes
         Get
             Return m_iDisplayMode
         End Get
@@ -113,8 +112,7 @@ Public Class WinGroupBox
     ''' </summary>
     ''' <value></value>
     ''' <remarks></remarks>
-    Public WriteOnly Property ResourceKeyForText() As String _
-                            Implements Generic.Resources.IMultiLanguage.ResourceKeyForText
+    Public WriteOnly Property ResourceKeyForText() As String
         Set(ByVal value As String)
             Try
                 m_sResourceKeyForText = value

@@ -197,7 +197,7 @@ Public Class WinImageButton
     ' IsDefault
     ' ReadOnly
     '----------------------------------------------------------------------------
-    Public ReadOnly Property IsDefault() As Boolean Implements System.Windows.Forms.IButtonControl.IsDefault
+    Public ReadOnly Property IsDefault() As Boolean
         Get
             Return m_bIsDefault
         End Get

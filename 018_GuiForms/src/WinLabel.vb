@@ -143,11 +143,11 @@ Public Class WinLabel
             ' unchanged.
             Select Case m
 
-                Case DisplayModes.Alta
+                Case DisplayModes.Edit
                     If Not m_bEmbeddedInControl Then
                         ForeColor = Generic.ServiceComponents.Utilities.ColorStringToRGB(ColoresDeUsuario.ColorLabel)
                     End If
-                Case DisplayModes.Modificacion
+                Case DisplayModes.EditSelection
                     If Not m_bEmbeddedInControl Then
                         ForeColor = Generic.ServiceComponents.Utilities.ColorStringToRGB(ColoresDeUsuario.ColorLabel)
                     End If

@@ -6,7 +6,7 @@ Imports System.Text
 Public Class WinListView
     Inherits System.Windows.Forms.ListView
     Implements Generic.Resources.IMultiLanguage
-    Implements Gui.Forms.IToolTipable
+    Implements Gui.IToolTipable
 
 
 
@@ -97,7 +97,7 @@ Public Class WinListView
         End Set
     End Property
 
-    Public Property ResourceKeyForTooltip() As String Implements Gui.Forms.IToolTipable.ResourceKeyForTooltip
+    Public Property ResourceKeyForTooltip() As String Implements Gui.IToolTipable.ResourceKeyForTooltip
         Get
             Try
                 Return CStr(Me.m_sResourceKeyForToolTip)

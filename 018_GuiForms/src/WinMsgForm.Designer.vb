@@ -11,7 +11,7 @@ Partial Public Class WinMsgForm
         MyBase.Dispose(disposing)
     End Sub
 
-    Friend WithEvents labelMessage As Gui.WinLabel
+    Friend WithEvents labelMessage As Gui.Forms.WinLabel
 
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
@@ -21,7 +21,7 @@ Partial Public Class WinMsgForm
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.labelMessage = New Gui.WinLabel
+        Me.labelMessage = New Gui.Forms.WinLabel
         Me.SuspendLayout()
         '
         'labelMessage

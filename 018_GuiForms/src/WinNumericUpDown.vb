@@ -24,7 +24,7 @@ Public Class WinNumericUpDown
         Try
             m_labelReadOnlyMode = New WinLabel
             m_labelReadOnlyMode.Visible = False
-            m_iDisplayMode = DisplayModes.Edition
+            m_iDisplayMode = DisplayModes.Edit
             ' La police utilisée par le sélectionneur est celle utilisée par Windows
             Me.Font = New System.Drawing.Font("Tahoma", 10)
             ' The font is assigned first so that the label copies the final font. BuildLabel
@@ -85,9 +85,9 @@ Public Class WinNumericUpDown
                 ' Only these two modes set a colour. Any other value is stored and leaves
                 ' BackColor unchanged.
                 Select Case Value
-                    Case EditionModes.Constrained
+                    Case EditionModes.Mandatory
                         BackColor = System.Drawing.Color.FromArgb(252, 221, 180)
-                    Case EditionModes.NotConstrained
+                    Case EditionModes.NotMandatory
                         Me.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
                 End Select
                 m_iEditionMode = Value
@@ -107,14 +107,14 @@ Public Class WinNumericUpDown
         Try
             m_iDisplayMode = iMode
             Select Case iMode
-                Case DisplayModes.ReadOnly
+                Case DisplayModes.View
                     ' The label is rebuilt on each switch so that it shows the current text,
                     ' position and colours.
                     BuildLabel()
                     m_labelReadOnlyMode.Visible = True
                     ' Me.Hide() indispensable sous Windows Vista et Seven : Problème de rafraichissement
                     Me.Hide()
-                Case DisplayModes.Edition
+                Case DisplayModes.Edit
                     m_labelReadOnlyMode.Visible = False
                     Me.Show()
             End Select
@@ -126,8 +126,7 @@ Public Class WinNumericUpDown
         End Try
     End Sub
 
-    Public Overloads Sub ChangeEditionMode(ByVal iMode As EditionModes) _
-    Implements IMultiModeDisplayable.ChangeEditionMode
+    Public Overloads Sub ChangeEditionMode(ByVal iMode As EditionModes)
         Try
             ' Unlike CurrentEditionMode, this stores the mode without changing BackColor.
             m_iEditionMode = iMode
@@ -221,7 +220,7 @@ Public Class WinNumericUpDown
     Public Shadows Property Visible() As Boolean
         Get
             Try
-                If m_iDisplayMode = DisplayModes.Edition Then
+                If m_iDisplayMode = DisplayModes.Edit Then
                     Return MyBase.Visible
                 Else
                     Return m_labelReadOnlyMode.Visible
@@ -236,7 +235,7 @@ Public Class WinNumericUpDown
         Set(ByVal bValue As Boolean)
             Try
                 If bValue Then
-                    If m_iDisplayMode = DisplayModes.Edition Then
+                    If m_iDisplayMode = DisplayModes.Edit Then
                         MyBase.Visible = True
                         If Not (m_labelReadOnlyMode Is Nothing) Then
                             m_labelReadOnlyMode.Visible = False

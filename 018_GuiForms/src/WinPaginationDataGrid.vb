@@ -130,7 +130,7 @@ Public Class WinPaginationDataGrid
         Grid.ChangeDisplayMode(iMode)
     End Sub
 
-    Public Property ShowHandCursor() As Boolean Implements IMultiModeDisplayable.ShowHandCursor
+    Public Property ShowHandCursor() As Boolean
         Get
             Return Grid.ShowHandCursor
         End Get

@@ -40,7 +40,7 @@ Public Class WinRadioButton
         End Try
     End Sub
 
-    Public WriteOnly Property ResourceKeyForText() As String Implements IMultiLanguage.ResourceKeyForText
+    Public WriteOnly Property ResourceKeyForText() As String
         Set(ByVal sKeyForText As String)
             Try
                 m_sKeyForText = sKeyForText
@@ -54,7 +54,7 @@ Public Class WinRadioButton
         End Set
     End Property
 
-    Public Property ResourceKeyForTooltip() As String Implements Gui.Forms.IToolTipable.ResourceKeyForTooltip
+    Public Property ResourceKeyForTooltip() As String Implements Gui.IToolTipable.ResourceKeyForTooltip
         Get
             Try
                 Return m_sKeyForTooltip
@@ -102,17 +102,17 @@ Public Class WinRadioButton
     End Sub
 
 
-    Public Sub ChangeDisplayMode(ByVal iMode As DisplayModes) Implements Gui.Forms.IMultiModeDisplayable.ChangeDisplayMode
+    Public Sub ChangeDisplayMode(ByVal iMode As DisplayModes) Implements Gui.IMultiModeDisplayable.ChangeDisplayMode
 
         Try
             Select Case iMode
-                Case DisplayModes.Editable
+                Case DisplayModes.Edit
                     Me.Show()
                     Me.Enabled = True
 
                 ' Read-only keeps the button visible but disabled, so the choice can be seen
                 ' but not changed.
-                Case DisplayModes.ReadOnly
+                Case DisplayModes.View
 
                     Me.Show()
                     Me.Visible = True
@@ -220,7 +220,7 @@ Public Class WinRadioButton
     Public Shadows Property Visible() As Boolean
         Get
             Try
-                If m_iDisplayMode = DisplayModes.Editable Then
+                If m_iDisplayMode = DisplayModes.Edit Then
                     Return MyBase.Visible
                 Else
                     Return m_labelReadOnly.Visible
@@ -236,7 +236,7 @@ Public Class WinRadioButton
         Set(ByVal value As Boolean)
             Try
                 If value Then
-                    If m_iDisplayMode = DisplayModes.Editable Then
+                    If m_iDisplayMode = DisplayModes.Edit Then
                         MyBase.Visible = True
                     Else
                         MyBase.Visible = True

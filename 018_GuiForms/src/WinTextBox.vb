@@ -47,7 +47,7 @@ Public Class WinTextBox
         Try
             Font = New Font("Tahoma", 10)
             m_oMyCursor = Cursor
-            m_iDisplayMode = DisplayModes.Normal
+            m_iDisplayMode = DisplayModes.Edit
             m_labelReadOnly = New WinLabel
             m_labelReadOnly.ReadOnly = True
             m_bEmbeddedInControl = False
@@ -89,7 +89,7 @@ Public Class WinTextBox
         End Set
     End Property
     ''' <summary>
-    ''' Fore color for the label when the TextBox is in DisplayModes.ReadOnly
+    ''' Fore color for the label when the TextBox is in DisplayModes.View
     ''' </summary>
     Public WriteOnly Property LabelDisplaymodeViewForeColor() As String
         Set(ByVal Value As String)
@@ -149,7 +149,7 @@ Public Class WinTextBox
                     Case EditionModes.NotMandatory
                         BackColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorTextboxNotMandatory)
                     ' Blocked keeps the current back colour; only the stored mode changes.
-                    Case EditionModes.Blocked
+                    Case EditionModes.None
                         Exit Select
                 End Select
                 m_iEditionMode = Value
@@ -170,12 +170,12 @@ Public Class WinTextBox
             ' stays as it was.
             If Not m_bEmbeddedInControl Then
                 Select Case iMode
-                    Case DisplayModes.Normal
+                    Case DisplayModes.Edit
                         If Visible Then
                             Show()
                             m_labelReadOnly.Visible = False
                         End If
-                    Case DisplayModes.ReadOnly
+                    Case DisplayModes.View
                         BuildLabel()
                         m_labelReadOnly.Visible = True
                         m_labelReadOnly.TextAlign = HorizontalAlignment.Left
@@ -222,7 +222,7 @@ Public Class WinTextBox
         Try
             ' The label colour is refreshed only while the label is displayed, and always from
             ' the user's view colour, not from LabelDisplaymodeViewForeColor.
-            If m_iDisplayMode = DisplayModes.ReadOnly And Not m_labelReadOnly Is Nothing Then
+            If m_iDisplayMode = DisplayModes.View And Not m_labelReadOnly Is Nothing Then
                 m_labelReadOnly.ForeColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorTextboxView)
             End If
             ' Any mode other than Mandatory, including Blocked, gets the not-mandatory colour
@@ -578,7 +578,7 @@ Public Class WinTextBox
     Public Overloads Property Visible() As Boolean
         Get
             Try
-                If m_iDisplayMode = DisplayModes.Normal Then
+                If m_iDisplayMode = DisplayModes.Edit Then
                     Return MyBase.Visible
                 Else
                     ' In ReadOnly mode the text box itself is hidden, so visibility is taken
@@ -597,7 +597,7 @@ Public Class WinTextBox
                 ' Showing makes visible only the control that matches the display mode; hiding
                 ' always hides both.
                 If Value Then
-                    If m_iDisplayMode = DisplayModes.Normal Then
+                    If m_iDisplayMode = DisplayModes.Edit Then
                         MyBase.Visible = True
                         If Not m_labelReadOnly Is Nothing Then
                             m_labelReadOnly.Visible = False

@@ -26,7 +26,7 @@ Public Class WinTreeView
     Private m_sErrorMissingKey As String = "Falta ResourceKeyForText de "
     Private m_sKeyForText As String     'tiene la clave con la cual buscar el texto correcto en el ResourcePool.
 
-    Public WriteOnly Property ResourceKeyForText() As String Implements IMultiLanguage.ResourceKeyForText
+    Public WriteOnly Property ResourceKeyForText() As String
         Set(ByVal sKey As String)
             ' This pattern is used throughout. An exception already logged (LogSavedException)
             ' passes up unchanged, and any other is sent to the remote log once and replaced
@@ -122,7 +122,7 @@ Public Class WinTreeView
             Try
 
                 'SI LO ESTOY MOSTRANDO EN NORMAL, DEVUELVO EL VISIBLE DEL CONTROL ORIGINAL SI NO EL VISIBLE DEL CONTROL EMBEBIDO
-                If m_iDisplayMode = DisplayModes.Normal Then Return MyBase.Visible
+                If m_iDisplayMode = DisplayModes.Edit Then Return MyBase.Visible
                 ' In any mode other than Normal, the label's visibility is reported, not the
                 ' tree's.
                 Return m_labelReadOnly.Visible
@@ -140,7 +140,7 @@ Public Class WinTreeView
                 ' used is the one last passed to ChangeDisplayMode.
                 If value = True Then
                     'SI PONE QUE ES VISIBLE 
-                    If m_iDisplayMode = DisplayModes.Normal Then
+                    If m_iDisplayMode = DisplayModes.Edit Then
                         MyBase.Visible = True
                         If Not m_labelReadOnly Is Nothing Then
                             m_labelReadOnly.Visible = False
@@ -970,10 +970,10 @@ Public Class WinTreeView
         ' after the switch, and modes other than Normal and ReadOnly are stored but change
         ' nothing on screen.
         Select Case iMode
-            Case DisplayModes.Normal
+            Case DisplayModes.Edit
                 Me.Show()
                 m_labelReadOnly.Visible = False
-            Case DisplayModes.ReadOnly
+            Case DisplayModes.View
                 ' BuildLabel runs first, so the label takes the tree's current place, size and
                 ' selected path before it appears.
                 BuildLabel()

@@ -4,7 +4,7 @@ Imports Generic.Log.Client
 Public Class WinUserControl
     Inherits System.Windows.Forms.UserControl
     Implements Generic.Resources.IMultiLanguage
-    Implements Gui.Forms.IMultiModeDisplayable
+    Implements Gui.IMultiModeDisplayable
 
     Public ResourceKeyForText As String
 
@@ -26,7 +26,7 @@ Public Class WinUserControl
 
     End Sub
 
-    ReadOnly Property DisplayMode() As DisplayModes Implements IMultiModeDisplayable.DisplayMode
+    ReadOnly Property DisplayMode() As DisplayModes
         Get
             Return oWinUserControlCode.DisplayMode
         End Get

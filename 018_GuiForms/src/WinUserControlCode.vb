@@ -6,7 +6,7 @@ Friend Class WinUserControlCode
 
     Private m_form As Gui.Forms.WinUserControl
     Private m_bTabbedForm As Boolean
-    Private m_iDisplayMode As Gui.Forms.DisplayModes
+    Private m_iDisplayMode As Gui.DisplayModes
 
     Friend Sub New(ByVal frm As Gui.Forms.WinUserControl)
         MyBase.New()
@@ -88,7 +88,7 @@ Friend Class WinUserControlCode
         End Try
     End Sub
 
-    Public ReadOnly Property DisplayMode() As Gui.Forms.DisplayModes
+    Public ReadOnly Property DisplayMode() As Gui.DisplayModes
         Get
             Return m_iDisplayMode
         End Get

@@ -11,6 +11,7 @@ using Org.BouncyCastle.Crypto;
 using Org.BouncyCastle.Crypto.Parameters;
 using Org.BouncyCastle.Ocsp;
 using System.IO;
+using PdfPKCS7 = iTextSharp.text.pdf.PdfPkcs7;
 
 
 namespace AldeVex.CEv2.Certificaciones
@@ -212,7 +213,7 @@ namespace AldeVex.CEv2.Certificaciones
             {
                 PdfReader reader = new PdfReader(sRutaDocumento);
                 AcroFields af = reader.AcroFields;
-                List<string> names = af.GetSignatureNames();
+                IList<string> names = af.GetSignatureNames();
                 System.Collections.ArrayList certificados = new System.Collections.ArrayList();
 
                 foreach (string name in names)
@@ -271,7 +272,7 @@ namespace AldeVex.CEv2.Certificaciones
             {
                 PdfReader reader = new PdfReader(sRutaDocumento);
                 AcroFields af = reader.AcroFields;
-                List<string> names = af.GetSignatureNames();
+                IList<string> names = af.GetSignatureNames();
                 // The caller's lists are replaced, not appended to.
                 certificados = new System.Collections.ArrayList();
                 fechasFirmas = new System.Collections.ArrayList();
@@ -370,7 +371,7 @@ namespace AldeVex.CEv2.Certificaciones
                 // The stamper writes the modified document into fos, the output file stream.
                 stamper = new PdfStamper(reader, fos);
                 AcroFields af = stamper.AcroFields;
-                List<string> names = af.GetSignatureNames();
+                IList<string> names = af.GetSignatureNames();
                 System.Collections.ArrayList certificados = new System.Collections.ArrayList();
 
                 foreach (string name in names)
@@ -1123,10 +1124,10 @@ namespace AldeVex.CEv2.Certificaciones
                     // This throws if the responder certificate was not signed by the issuer. The
                     // catch below then moves on to the next embedded certificate.
                     responder.Verify(issuerKey);
-                    System.Collections.IList eku = responder.GetExtendedKeyUsage();
+                    IList<Org.BouncyCastle.Asn1.DerObjectIdentifier> eku = responder.GetExtendedKeyUsage();
                     // A delegated responder is accepted only if its certificate carries the OCSP
                     // signing extended key usage.
-                    if (eku == null || !eku.Contains(Org.BouncyCastle.Asn1.X509.KeyPurposeID.IdKPOcspSigning.Id)) continue;
+                    if (eku == null || !eku.Contains(Org.BouncyCastle.Asn1.X509.KeyPurposeID.IdKPOcspSigning)) continue;
                     if (basic.Verify(responder.GetPublicKey())) return true;
                 }
                 catch (Exception) { }
@@ -1141,7 +1142,7 @@ namespace AldeVex.CEv2.Certificaciones
         /// Método para comprobar coherencia de OCSP como no se tiene constancia di plataforma servidora de 
         /// donde es correcto este método o no, se deja en la reserva
         /// </summary>
-        private static bool CheckTimeValidity(DateTime thisUpate, DateTimeObject nextUpdate, int skew, int maxage)
+        private static bool CheckTimeValidity(DateTime thisUpate, DateTime? nextUpdate, int skew, int maxage)
         {
             DateTime dt;
 

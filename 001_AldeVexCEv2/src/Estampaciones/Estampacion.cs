@@ -5,6 +5,7 @@ using System.Text;
 using iTextSharp.text;
 using iTextSharp.text.pdf;
 using iTextSharp.text.pdf.parser;
+using BarcodePDF417 = iTextSharp.text.pdf.BarcodePdf417;
 using System.Collections.Generic;
 
 using AldeVex.CEv2.Parametrizaciones;
@@ -82,7 +83,7 @@ namespace AldeVex.CEv2.Estampaciones
                     selloImagen.ScaleToFit(oCE2Config.EstampadoSelloAncho, oCE2Config.EstampadoSelloAlto);
 
                     pT.AddImage(selloImagen);
-                    selloImagen.BackgroundColor = BaseColor.RED;
+                    selloImagen.BackgroundColor = BaseColor.Red;
 
                     // insertamos el texto del expediente
                     pT.BeginText();
@@ -191,7 +192,7 @@ namespace AldeVex.CEv2.Estampaciones
                     PdfContentByte pCB = null;
                     // Integrado always goes on the over content, whatever organisation is
                     // requested.
-                    if (iTipoSellado == (Int32)TipoSellado.Integrado)
+                    if (iTipoSellado == (Int32)TipoSellado.Enlace)
                     {
                         pCB = stamper.GetOverContent(i);
                     }
@@ -219,7 +220,7 @@ namespace AldeVex.CEv2.Estampaciones
                     selloImagen.ScaleToFit(oCE2Config.EstampadoSelloAncho, oCE2Config.EstampadoSelloAlto);
 
                     pT.AddImage(selloImagen);
-                    selloImagen.BackgroundColor = BaseColor.RED;
+                    selloImagen.BackgroundColor = BaseColor.Red;
 
                     // obtener la imagen a insertar en la plantilla
                     Image selloImagen2 = Image.GetInstance(oCE2Config.EstampadoSelloRutaLogoAenor);
@@ -228,13 +229,13 @@ namespace AldeVex.CEv2.Estampaciones
                     selloImagen2.ScaleToFit(oCE2Config.EstampadoSelloAncho, oCE2Config.EstampadoSelloAlto);
 
                     pT.AddImage(selloImagen2);
-                    selloImagen2.BackgroundColor = BaseColor.RED;
+                    selloImagen2.BackgroundColor = BaseColor.Red;
 
                     // insertamos el código de barras
                     pT.AddImage(this.GetBarCodeCVE(sCVE, dFechaCVE.ToShortDateString()));
 
                     // líneas separadoras
-                    pT.SetRGBColorStroke(33, 64, 154);
+                    pT.SetRgbColorStroke(33, 64, 154);
                     pT.SetLineWidth(0.25f);
 
                     // Vertical separators, 22 units high, divide the stamp into columns. Text x
@@ -276,7 +277,7 @@ namespace AldeVex.CEv2.Estampaciones
                         pT.SetFontAndSize(baseFontBook, 3.5f);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "conforme ao certificado anexo", 86.1f, 7f, 0);
                     }
-                    else if (iTipoSellado == (Int32)TipoSellado.Soporte_Original)
+                    else if (iTipoSellado == (Int32)TipoSellado.Borrador)
                     {
                         // The grey set here stays in effect for the rest of the template for
                         // Soporte_Original, because the later colour changes are skipped for that
@@ -287,7 +288,7 @@ namespace AldeVex.CEv2.Estampaciones
                         pT.SetFontAndSize(baseFontBook, 3.5f);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "xxxxxxxx xx xxxxxxxxxxx xxxxx", 86.1f, 7f, 0);
                     }
-                    else if (iTipoSellado == (Int32)TipoSellado.Registro)
+                    else if (iTipoSellado == (Int32)TipoSellado.RegistroCustodia)
                     {
                         pT.SetFontAndSize(baseFontDemi, 11f);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "rexistro", 86.1f, 16.2f, 0);
@@ -295,7 +296,7 @@ namespace AldeVex.CEv2.Estampaciones
                         pT.SetFontAndSize(baseFontBook, 3.5f);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "conforme ao certificado anexo", 86.1f, 3.2f, 0);
                     }
-                    else if (iTipoSellado == (Int32)TipoSellado.Integrado)
+                    else if (iTipoSellado == (Int32)TipoSellado.Enlace)
                     {
                         pT.SetFontAndSize(baseFontDemi, 11f);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "integrado", 86.1f, 15.6f, 0);
@@ -305,7 +306,7 @@ namespace AldeVex.CEv2.Estampaciones
                         pT.SetFontAndSize(baseFontDemi, 5.5f);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "VISADO", 122f, 2.3f, 0);
                     }
-                    else if (iTipoSellado == (Int32)TipoSellado.RegistroAT)
+                    else if (iTipoSellado == (Int32)TipoSellado.EnlaceDocParcial)
                     {
                         pT.SetFontAndSize(baseFontDemi, 11f);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "integrado", 86.1f, 15.6f, 0);
@@ -320,7 +321,7 @@ namespace AldeVex.CEv2.Estampaciones
                     pT.SetFontAndSize(baseFontMed, 7f);
                     // Soporte_Original prints format placeholders instead of real record, date and
                     // CVE values.
-                    if (iTipoSellado == (Int32)TipoSellado.Soporte_Original)
+                    if (iTipoSellado == (Int32)TipoSellado.Borrador)
                     {
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "XXXXXXX,x", 146f, 17.2f, 0);
                         pT.SetFontAndSize(baseFontBook, 7f);
@@ -353,30 +354,30 @@ namespace AldeVex.CEv2.Estampaciones
 
                     // Soporte_Original keeps the current grey. Other types switch to the light
                     // tint for the large name.
-                    if (iTipoSellado == (Int32)TipoSellado.Soporte_Original)
+                    if (iTipoSellado == (Int32)TipoSellado.Borrador)
                     {
                     }
                     else
                     {
-                        pT.SetRGBColorFill(189, 198, 225);
+                        pT.SetRgbColorFill(189, 198, 225);
                     }
                     pT.SetFontAndSize(baseFontDemi, 8f);
                     pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "TORTAFEN", 378.8f, 9.5f, 0);
 
                     // Soporte_Original keeps the grey. Other types return to the dark blue used
                     // for the small texts.
-                    if (iTipoSellado == (Int32)TipoSellado.Soporte_Original)
+                    if (iTipoSellado == (Int32)TipoSellado.Borrador)
                     {
                     }
                     else
                     {
-                        pT.SetRGBColorFill(33, 64, 154);
+                        pT.SetRgbColorFill(33, 64, 154);
                     }
 
                     pT.SetFontAndSize(baseFontBook, 3.5f);
                     pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "Digital signed by:", 360.7f, 19.6f, 0);
                     pT.SetFontAndSize(baseFontMed, 3.5f);
-                    if (iTipoSellado == (Int32)TipoSellado.Soporte_Original)
+                    if (iTipoSellado == (Int32)TipoSellado.Borrador)
                     {
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "xxxxxxx xxxxxxx xx xxxxxxxxxxx xx xxxxxxx", 360.7f, 15.4f, 0);
                     }
@@ -385,7 +386,7 @@ namespace AldeVex.CEv2.Estampaciones
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "Cámara Técnica Proyectistas Unidos", 360.7f, 15.4f, 0);
                     }
                     pT.SetFontAndSize(baseFontBook, 3.5f);
-                    if (iTipoSellado == (Int32)TipoSellado.Soporte_Original)
+                    if (iTipoSellado == (Int32)TipoSellado.Borrador)
                     {
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "Date: dd.MM.yyyy", 360.7f, 11.2f, 0);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "Reason: xxxxxx xxxxxxxx xx xxxxxxxxxxx xxxxx", 360.7f, 7f, 0);
@@ -481,7 +482,7 @@ namespace AldeVex.CEv2.Estampaciones
                     PdfContentByte pCB = null;
                     // Integrado always goes on the over content, whatever organisation is
                     // requested.
-                    if (iTipoSellado == (Int32)TipoSellado.Integrado)
+                    if (iTipoSellado == (Int32)TipoSellado.Enlace)
                     {
                         pCB = stamper.GetOverContent(i);
                     }
@@ -507,7 +508,7 @@ namespace AldeVex.CEv2.Estampaciones
                     selloImagen.SetAbsolutePosition(4, 0);
                     selloImagen.ScaleToFit(oCE2Config.EstampadoSelloAncho, oCE2Config.EstampadoSelloAlto);
                     pT.AddImage(selloImagen);
-                    selloImagen.BackgroundColor = BaseColor.RED;
+                    selloImagen.BackgroundColor = BaseColor.Red;
 
                     // aenor
                     DateTime dHoy = System.DateTime.Now;
@@ -530,7 +531,7 @@ namespace AldeVex.CEv2.Estampaciones
                         selloImagen2.SetAbsolutePosition(450.5f, 0);
                         selloImagen2.ScaleToFit(oCE2Config.EstampadoSelloAncho, oCE2Config.EstampadoSelloAlto);
                         pT.AddImage(selloImagen2);
-                        selloImagen2.BackgroundColor = BaseColor.RED;
+                        selloImagen2.BackgroundColor = BaseColor.Red;
                     }
 
                     // insertamos el código de barras
@@ -538,7 +539,7 @@ namespace AldeVex.CEv2.Estampaciones
 
 
                     // líneas separadoras
-                    pT.SetRGBColorStroke(33, 64, 154);
+                    pT.SetRgbColorStroke(33, 64, 154);
                     pT.SetLineWidth(0.25f);
                     pT.MoveTo(0f, 0f); pT.LineTo(0, 22f);
                     pT.MoveTo(80.7f, 0f); pT.LineTo(80.7f, 22f);
@@ -621,7 +622,7 @@ namespace AldeVex.CEv2.Estampaciones
                         pT.SetFontAndSize(baseFontBook, 3.5f);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "conforme ao certificado anexo", 86.1f, 7f, 0);
                     }
-                    else if (iTipoSellado == (Int32)TipoSellado.Soporte_Original)
+                    else if (iTipoSellado == (Int32)TipoSellado.Borrador)
                     {
                         pT.SetColorFill(new BaseColor(Utils.ColorFromHexadecimal("#C9C9C9")));
                         pT.SetFontAndSize(baseFontDemi, 15f);
@@ -629,7 +630,7 @@ namespace AldeVex.CEv2.Estampaciones
                         pT.SetFontAndSize(baseFontBook, 3.5f);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "xxxxxxxx xx xxxxxxxxxxx xxxxx", 86.1f, 7f, 0);
                     }
-                    else if (iTipoSellado == (Int32)TipoSellado.Registro)
+                    else if (iTipoSellado == (Int32)TipoSellado.RegistroCustodia)
                     {
                         // Before the second limit, Registro uses the two-line title. From it on,
                         // it uses a single larger word.
@@ -649,7 +650,7 @@ namespace AldeVex.CEv2.Estampaciones
                             pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "conforme ao certificado anexo", 86.1f, 7f, 0);
                         }
                     }
-                    else if (iTipoSellado == (Int32)TipoSellado.Integrado)
+                    else if (iTipoSellado == (Int32)TipoSellado.Enlace)
                     {
                         pT.SetFontAndSize(baseFontDemi, 11f);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "integrado", 86.1f, 15.6f, 0);
@@ -659,7 +660,7 @@ namespace AldeVex.CEv2.Estampaciones
                         pT.SetFontAndSize(baseFontDemi, 5.5f);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "VISADO", 122f, 2.3f, 0);
                     }
-                    else if (iTipoSellado == (Int32)TipoSellado.RegistroAT)
+                    else if (iTipoSellado == (Int32)TipoSellado.EnlaceDocParcial)
                     {
                         pT.SetFontAndSize(baseFontDemi, 11f);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "integrado", 86.1f, 15.6f, 0);
@@ -673,7 +674,7 @@ namespace AldeVex.CEv2.Estampaciones
                     // CVE
                     pT.SetFontAndSize(baseFontMed, 7f);
                     // Soporte_Original prints format placeholders instead of real values.
-                    if (iTipoSellado == (Int32)TipoSellado.Soporte_Original)
+                    if (iTipoSellado == (Int32)TipoSellado.Borrador)
                     {
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "XXXXXXX,x", 146f, 17.2f, 0);
                         pT.SetFontAndSize(baseFontBook, 7f);
@@ -703,29 +704,29 @@ namespace AldeVex.CEv2.Estampaciones
                     }
 
                     // Soporte_Original keeps the grey fill. Other types use the light tint.
-                    if (iTipoSellado == (Int32)TipoSellado.Soporte_Original)
+                    if (iTipoSellado == (Int32)TipoSellado.Borrador)
                     {
                     }
                     else
                     {
-                        pT.SetRGBColorFill(189, 198, 225);
+                        pT.SetRgbColorFill(189, 198, 225);
                     }
                     pT.SetFontAndSize(baseFontDemi, 8f);
                     pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "TORTAFEN", 378.8f, 9.5f, 0);
 
                     // Soporte_Original keeps the grey. Other types return to dark blue.
-                    if (iTipoSellado == (Int32)TipoSellado.Soporte_Original)
+                    if (iTipoSellado == (Int32)TipoSellado.Borrador)
                     {
                     }
                     else
                     {
-                        pT.SetRGBColorFill(33, 64, 154);
+                        pT.SetRgbColorFill(33, 64, 154);
                     }
 
                     pT.SetFontAndSize(baseFontBook, 3.5f);
                     pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "Digital signed by:", 360.7f, 19.6f, 0);
                     pT.SetFontAndSize(baseFontMed, 3.5f);
-                    if (iTipoSellado == (Int32)TipoSellado.Soporte_Original)
+                    if (iTipoSellado == (Int32)TipoSellado.Borrador)
                     {
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "xxxxxxx xxxxxxx xx xxxxxxxxxxx xx xxxxxxx", 360.7f, 15.4f, 0);
                     }
@@ -735,7 +736,7 @@ namespace AldeVex.CEv2.Estampaciones
                     }
 
                     pT.SetFontAndSize(baseFontBook, 3.5f);
-                    if (iTipoSellado == (Int32)TipoSellado.Soporte_Original)
+                    if (iTipoSellado == (Int32)TipoSellado.Borrador)
                     {
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "Date: dd.MM.yyyy", 360.7f, 11.2f, 0);
                         pT.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "Reason: xxxxxx xxxxxxxx xx xxxxxxxxxxx xxxxx", 360.7f, 7f, 0);
@@ -903,13 +904,13 @@ namespace AldeVex.CEv2.Estampaciones
                     // Scaling is bounded by the template width of 800 and the configured height.
                     selloImagen.ScaleToFit(800, oCE2Config.EstampadoSelloAlto);
                     pT.AddImage(selloImagen);
-                    selloImagen.BackgroundColor = BaseColor.RED;
+                    selloImagen.BackgroundColor = BaseColor.Red;
 
                     // código QR
                     pT.AddImage(this.GetCodigoQR(sTextoCodigoQR, fTORTAFEN_X_OFFSET + 183f, -3.2f));
 
                     // línea separadora
-                    pT.SetRGBColorStroke(33, 64, 154);
+                    pT.SetRgbColorStroke(33, 64, 154);
                     pT.SetLineWidth(0.25f);
                     pT.MoveTo(fTORTAFEN_X_OFFSET + 74f, 0f); pT.LineTo(fTORTAFEN_X_OFFSET + 74f, 22f);
                     pT.Stroke();
@@ -1010,11 +1011,11 @@ namespace AldeVex.CEv2.Estampaciones
 
                 }
                 // Asks viewers to default to three printed copies.
-                stamper.AddViewerPreference(PdfName.NUMCOPIES, new PdfNumber(3));
+                stamper.AddViewerPreference(PdfName.Numcopies, new PdfNumber(3));
                 // The print page range starts at the cover page count and ends at the last page
                 // index minus one. With 2 cover pages and 10 pages, the range is [2, 9].
                 int[] prange = { iNumPaginasPortada, stamper.Reader.NumberOfPages - 1 };
-                stamper.Writer.AddViewerPreference(PdfName.PRINTPAGERANGE, new PdfArray(prange));
+                stamper.Writer.AddViewerPreference(PdfName.Printpagerange, new PdfArray(prange));
 
                 return true;
             }
@@ -1091,13 +1092,13 @@ namespace AldeVex.CEv2.Estampaciones
                     selloImagen.SetAbsolutePosition(fTORTAFEN_X_OFFSET + 6f, 0);
                     selloImagen.ScaleToFit(800, oCE2Config.EstampadoSelloAlto);
                     pT.AddImage(selloImagen);
-                    selloImagen.BackgroundColor = BaseColor.RED;
+                    selloImagen.BackgroundColor = BaseColor.Red;
 
                     // código QR
                     pT.AddImage(this.GetCodigoQR(sTextoCodigoQR, fTORTAFEN_X_OFFSET + 183f, -3.2f));
 
                     // línea separadora
-                    pT.SetRGBColorStroke(33, 64, 154);
+                    pT.SetRgbColorStroke(33, 64, 154);
                     pT.SetLineWidth(0.25f);
                     pT.MoveTo(fTORTAFEN_X_OFFSET + 74f, 0f); pT.LineTo(fTORTAFEN_X_OFFSET + 74f, 22f);
                     pT.Stroke();
@@ -1260,11 +1261,11 @@ namespace AldeVex.CEv2.Estampaciones
                     campos.Add("CVE_" + iPagina.ToString(), sCVE);
                     InsertarCampos(stamper, i, campos);
                 }
-                stamper.AddViewerPreference(PdfName.NUMCOPIES, new PdfNumber(3));
+                stamper.AddViewerPreference(PdfName.Numcopies, new PdfNumber(3));
                 // The same print range rule applies as in EstamparSelloSoporteOriginal: from the
                 // cover page count to the page count minus one.
                 int[] prange = { iNumPaginasPortada, stamper.Reader.NumberOfPages - 1 };
-                stamper.Writer.AddViewerPreference(PdfName.PRINTPAGERANGE, new PdfArray(prange));
+                stamper.Writer.AddViewerPreference(PdfName.Printpagerange, new PdfArray(prange));
 
                 return true;
             }

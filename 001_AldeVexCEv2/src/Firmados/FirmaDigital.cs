@@ -20,6 +20,7 @@ using AldeVex.CEv2.Trazados;
 using System.Xml.Serialization;
 using AldeVex.CEv2.Properties;
 using X509Certificate = Org.BouncyCastle.X509.X509Certificate;
+using PdfPKCS7 = iTextSharp.text.pdf.PdfPkcs7;
 
 namespace AldeVex.CEv2.Firmados
 {
@@ -507,7 +508,7 @@ namespace AldeVex.CEv2.Firmados
 
 				PdfSignatureAppearance sap = stamper.SignatureAppearance;
 				sap.SignDate = DateTime.Now;
-				sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.WINCER_SIGNED);
+				sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.WincerSigned);
 				sap.Reason = "";
 				sap.Contact = oCE2Config.FirmaContacto;
 				sap.Location = oCE2Config.FirmaLocalizacion;
@@ -577,7 +578,7 @@ namespace AldeVex.CEv2.Firmados
 
                 PdfSignatureAppearance sap = stamper.SignatureAppearance;
                 sap.SignDate = DateTime.Now;
-                sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.WINCER_SIGNED);
+                sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.WincerSigned);
                 sap.Reason = "";
                 sap.Contact = oCE2Config.FirmaContacto;
                 sap.Location = oCE2Config.FirmaLocalizacion;
@@ -648,7 +649,7 @@ namespace AldeVex.CEv2.Firmados
 
 				PdfSignatureAppearance sap = stamper.SignatureAppearance;
 				sap.SignDate = DateTime.Now;
-				sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.WINCER_SIGNED);
+				sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.WincerSigned);
 				sap.Reason = "";
 				sap.Contact = oCE2Config.FirmaContacto;
 				sap.Location = oCE2Config.FirmaLocalizacion;
@@ -719,7 +720,7 @@ namespace AldeVex.CEv2.Firmados
 
 				PdfSignatureAppearance sap = stamper.SignatureAppearance;
 				sap.SignDate = DateTime.Now;
-				sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.WINCER_SIGNED);
+				sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.WincerSigned);
 				sap.Reason = oCE2Config.FirmaRazon;
 				sap.Contact = oCE2Config.FirmaContacto;
 				sap.Location = oCE2Config.FirmaLocalizacion;
@@ -788,7 +789,7 @@ namespace AldeVex.CEv2.Firmados
 
 				PdfSignatureAppearance sap = stamper.SignatureAppearance;
 				sap.SignDate = DateTime.Now;
-				sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.WINCER_SIGNED);
+				sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.WincerSigned);
 				// Texto del motivo
 				if (sRazonFirma.Length > 0)
 				{
@@ -950,7 +951,7 @@ namespace AldeVex.CEv2.Firmados
 
 				PdfSignatureAppearance sap = stamper.SignatureAppearance;
 				sap.SignDate = DateTime.Now;
-				sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.SELF_SIGNED);
+				sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.SelfSigned);
 				sap.Reason = oCE2Config.FirmaRazon;
 				sap.Contact = oCE2Config.FirmaContacto;
 				sap.Location = oCE2Config.FirmaLocalizacion;
@@ -1020,7 +1021,7 @@ namespace AldeVex.CEv2.Firmados
 
 				PdfSignatureAppearance sap = stamper.SignatureAppearance;
 				sap.SignDate = DateTime.Now;
-				sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.WINCER_SIGNED);
+				sap.SetCrypto(null, oCert, null, PdfSignatureAppearance.WincerSigned);
 				// Texto del motivo
 				if (sRazonFirma.Length > 0)
 				{
@@ -1099,9 +1100,11 @@ namespace AldeVex.CEv2.Firmados
 				// Copiar en el array la firma resultante
 				Array.Copy(oHashSigned, 0, ba, 0, oHashSigned.Length);
 				// Guardar la firma en el Stamper
-				dic2.Put(PdfName.CONTENTS, new PdfString(ba).SetHexWriting(true));
+				dic2.Put(PdfName.Contents, new PdfString(ba).SetHexWriting(true));
 				// Cerrar paso de firma
 				sap.Close(dic2);
+				// iTextSharp.LGPLv2.Core leaves the output stream open; free the temporary for the commit.
+				oElementoEncolado.CerrarTemporal();
 
 				return true;
 			}
@@ -1197,7 +1200,7 @@ namespace AldeVex.CEv2.Firmados
 			{
 				int iFirmaDigitalSize = 8192;
 			
-				PdfSignature dic = new PdfSignature(PdfName.ADOBE_PPKLITE, PdfName.ADBE_PKCS7_DETACHED);
+				PdfSignature dic = new PdfSignature(PdfName.AdobePpklite, PdfName.AdbePkcs7Detached);
 
                 dic.Date = new PdfDate(sap.SignDate);
                 dic.Name = PdfPKCS7.GetSubjectFields(oCert[0]).GetField("CN");
@@ -1206,9 +1209,9 @@ namespace AldeVex.CEv2.Firmados
 				if (sap.Location != null)
 					dic.Location = sap.Location;
 				sap.CryptoDictionary = dic;
-				Dictionary<PdfName, int> exc = new Dictionary<PdfName, int>();
+				System.util.INullValueDictionary<PdfName, int> exc = new System.util.NullValueDictionary<PdfName, int>();
 				//reserve room for the signature
-				exc[PdfName.CONTENTS] = iFirmaDigitalSize * 2 + 2;
+				exc[PdfName.Contents] = iFirmaDigitalSize * 2 + 2;
 				sap.PreClose(exc);
 
 				Stream messageStream = sap.RangeStream;
@@ -1249,7 +1252,7 @@ namespace AldeVex.CEv2.Firmados
 			{
 				int iFirmaDigitalSize = 8192;
 			
-				PdfSignature dic = new PdfSignature(PdfName.ADOBE_PPKLITE, PdfName.ADBE_PKCS7_DETACHED);
+				PdfSignature dic = new PdfSignature(PdfName.AdobePpklite, PdfName.AdbePkcs7Detached);
 
                 dic.Date = new PdfDate(sap.SignDate);
                 dic.Name = cn;
@@ -1258,9 +1261,9 @@ namespace AldeVex.CEv2.Firmados
 				if (sap.Location != null)
 					dic.Location = sap.Location;
 				sap.CryptoDictionary = dic;
-				Dictionary<PdfName, int> exc = new Dictionary<PdfName, int>();
+				System.util.INullValueDictionary<PdfName, int> exc = new System.util.NullValueDictionary<PdfName, int>();
 				//reserve room for the signature
-				exc[PdfName.CONTENTS] = iFirmaDigitalSize * 2 + 2;
+				exc[PdfName.Contents] = iFirmaDigitalSize * 2 + 2;
 				sap.PreClose(exc);
 
 				Stream messageStream = sap.RangeStream;
@@ -1302,7 +1305,7 @@ namespace AldeVex.CEv2.Firmados
 			{
 				int iSize = 8192;
 			
-				PdfSignature dic = new PdfSignature(PdfName.ADOBE_PPKLITE, new PdfName("adbe.pkcs7.detached"));
+				PdfSignature dic = new PdfSignature(PdfName.AdobePpklite, new PdfName("adbe.pkcs7.detached"));
 
                 dic.Date = new PdfDate(sap.SignDate);
                 dic.Name = PdfPKCS7.GetSubjectFields(oCert[0]).GetField("CN");
@@ -1311,9 +1314,9 @@ namespace AldeVex.CEv2.Firmados
 				if (sap.Location != null)
 					dic.Location = sap.Location;
 				sap.CryptoDictionary = dic;
-				Dictionary<PdfName, int> exc = new Dictionary<PdfName, int>();
+				System.util.INullValueDictionary<PdfName, int> exc = new System.util.NullValueDictionary<PdfName, int>();
 				//reserve room for the signature
-				exc[PdfName.CONTENTS] = iSize * 2 + 2;
+				exc[PdfName.Contents] = iSize * 2 + 2;
 				sap.PreClose(exc);
 
 				Stream messageStream = sap.RangeStream;

@@ -135,9 +135,9 @@ namespace AldeVex.CEv2.Parametrizaciones
         /// Devuelve los metadatos que deben de ir embebidos dentro del documento
         /// </summary>
         /// <returns></returns>
-        internal Dictionary<string, string> getMetaData()
+        internal System.util.INullValueDictionary<string, string> getMetaData()
         {
-            return this.documento.Data;
+            return new System.util.NullValueDictionary<string, string>(this.documento.Data);
         }
 
         /// <summary>

@@ -101,7 +101,7 @@ namespace AldeVex.CEv2.Parametrizaciones
             {
                 // Only the keys already set are passed to the writer, so a property left unset
                 // adds nothing.
-                XmpWriter m_Writer = new XmpWriter(ms, this._data);
+                XmpWriter m_Writer = new XmpWriter(ms, new System.util.NullValueDictionary<string, string>(this._data));
                 // The writer must be closed before ToArray so that the whole packet has been
                 // written into the stream.
                 m_Writer.Close();

@@ -56,8 +56,8 @@ namespace AldeVex.CEv2.Protecciones
 
                 // Instanciando las condiciones del cifrado
                 stamper.SetEncryption(
-                    DocWriter.GetISOBytes(oCE2Config.ProtegidoUserPassword)
-                    , DocWriter.GetISOBytes(sOwnerPassword)
+                    DocWriter.GetIsoBytes(oCE2Config.ProtegidoUserPassword)
+                    , DocWriter.GetIsoBytes(sOwnerPassword)
                     , iPermisos
                     , 8);
             }

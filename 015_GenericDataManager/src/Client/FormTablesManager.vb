@@ -86,10 +86,10 @@ Namespace Client
           SetResourceKeys()
           ' Without modify rights the grid is view-only. Otherwise it opens in Restricted mode.
           If Not m_oTablesManager.CanModify Then
-            oDataGrid.ChangeDisplayMode(Gui.DisplayModes.ViewOnly)
+            oDataGrid.ChangeDisplayMode(Gui.DisplayModes.View)
           Else
 
-            oDataGrid.ChangeDisplayMode(Gui.DisplayModes.Restricted)
+            oDataGrid.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
           End If
 

@@ -532,12 +532,12 @@ Friend Class FormTablesManagerCode
                     oDoSaveForm.ApplyStyle(m_form.m_oStyle)
                 End If
                 oDoSaveForm.ShowDialog()
-                If oDoSaveForm.ReturnValue = FormDoUndoCancel.ReturnType.DoIt Then
+                If oDoSaveForm.ReturnValue = FormDoUndoCancel.ReturnType.Accept Then
                     ' Goes through the form, so the save is the same one the Save button uses.
                     If Not m_form.DoSave() Then
                         HasPendingChanges = True
                     End If
-                ElseIf oDoSaveForm.ReturnValue = FormDoUndoCancel.ReturnType.Undo Then
+                ElseIf oDoSaveForm.ReturnValue = FormDoUndoCancel.ReturnType.Reject Then
                     m_form.btRejectChanges_Click(Me, Nothing)
                     HasPendingChanges = False
                 ElseIf oDoSaveForm.ReturnValue = FormDoUndoCancel.ReturnType.Cancel Then

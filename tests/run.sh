@@ -1,0 +1,14 @@
+#!/bin/bash
+# Builds every part in the build (TorneRa.slnx) and runs the tests under Mono and Xvfb.
+# Installs what it needs from Debian's packages first (Mono and Xvfb); the dotnet SDK builds.
+set -euo pipefail
+cd "$(dirname "$0")/.."
+need=""
+command -v mono >/dev/null || need="$need mono-complete"
+command -v xvfb-run >/dev/null || need="$need xvfb xauth"
+if [ -n "$need" ]; then
+    export DEBIAN_FRONTEND=noninteractive
+    apt-get update -q && apt-get install -y -q $need
+fi
+dotnet build TorneRa.slnx -nologo -v q -clp:ErrorsOnly
+MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono tests/bin/Debug/TorneRa.Tests.exe "$@"
