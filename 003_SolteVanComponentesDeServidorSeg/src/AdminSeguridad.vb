@@ -228,7 +228,7 @@ Public Class AdminSeguridad
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
-            If Database("DBCentral").CheckErrorNumber(ex, DBProvider.ErrorTypes.KeyDuplicate) = True Then
+            If Database("DBCentral").CheckErrorNumber(ex, DBProvider.ErrorTypes.UniqueKeyViolated) = True Then
                 Log.Server.LogServer.SaveErrorInLogFile(ex, sUsuario, iNumeroCambios, sUsuarioModificacion)
                 Throw New LogSavedException("Se esta intentando añadir un permiso que ya existe.")
             Else
@@ -314,7 +314,7 @@ Public Class AdminSeguridad
             '' Si la variable de constantes de tornera esta activada
             '' obviamos el control dentro de la logica del servidor.
             'Activamos estas comprobaciones si estamos fuera del entorno estudio porque requiere el acceso al AD y a sus bases de datos.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 bResultadoValidacion = ValidateActiveDirectoryLogin(DOMINIO, sUsuario, sContrasena)
                 If bResultadoValidacion = False Then
                     'Para el segundo dominio
@@ -324,7 +324,7 @@ Public Class AdminSeguridad
 
             'Después de la validacion del usuario en el AD, comprobamos el password en la base de datos.
             'Si estamos en el entorno de TorneRa no hay que obviar este paso.
-            If Constantes.TORNERA Or ioError = 0 Then
+            If ComponentesDeServidor.Constantes.TORNERA Or ioError = 0 Then
                 dbCmd = Consultas.dbCmdSelectUsuarioAValidar(sUsuario)
                 sHashContrasenaUsuario = Database("DBCentral").GetScalarFromQuery(dbCmd)
                 If sHashContrasenaUsuario IsNot Nothing Then

@@ -179,7 +179,7 @@ Public Class CertificadoTORTAFENServidor
                                 End If
 
                                 Select Case iCA
-                                    Case Constantes.TiposEntidadesCertificadorasReconocidas.ACCV
+                                    Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.ACCV
                                         Dim oCertificadoX509 As New Security.Cryptography.X509Certificates.X509Certificate(oCertificado.GetEncoded())
 
                                         oDrCertificado("NumeroSerie") = oCertificadoX509.GetSerialNumberString()
@@ -197,7 +197,7 @@ Public Class CertificadoTORTAFENServidor
                                         oDrCertificado("IdEntidad") = iIdEntidad
 
 
-                                    Case Constantes.TiposEntidadesCertificadorasReconocidas.ACA_Colegios_Profesionales, Constantes.TiposEntidadesCertificadorasReconocidas.CAMERFIRMA_AA_PP, Constantes.TiposEntidadesCertificadorasReconocidas.CERES, Constantes.TiposEntidadesCertificadorasReconocidas.FNMT
+                                    Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.ACA_Colegios_Profesionales, ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.CAMERFIRMA_AA_PP, ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.CERES, ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.FNMT
                                         Dim oCertificadoX509 As New Security.Cryptography.X509Certificates.X509Certificate(oCertificado.GetEncoded())
 
                                         oDrCertificado("NumeroSerie") = oCertificadoX509.GetSerialNumberString()
@@ -215,7 +215,7 @@ Public Class CertificadoTORTAFENServidor
                                             oDrCertificado("IdEntidad") = -1
                                         End If
 
-                                    Case Constantes.TiposEntidadesCertificadorasReconocidas.ZENITH
+                                    Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.ZENITH
                                         Dim oCertificadoX509 As New Security.Cryptography.X509Certificates.X509Certificate(oCertificado.GetEncoded())
 
                                         oDrCertificado("NumeroSerie") = oCertificadoX509.GetSerialNumberString()
@@ -311,7 +311,7 @@ Public Class CertificadoTORTAFENServidor
                         oDrCertificado("CA") = iCA
 
                         Select Case iCA
-                            Case Constantes.TiposEntidadesCertificadorasReconocidas.ACCV
+                            Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.ACCV
                                 Dim oCertificadoX509 As New Security.Cryptography.X509Certificates.X509Certificate(oCertificado.GetEncoded())
 
                                 oDrCertificado("NumeroSerie") = oCertificadoX509.GetSerialNumberString()
@@ -323,7 +323,7 @@ Public Class CertificadoTORTAFENServidor
                                     oDrCertificado("IdEntidad") = -1
                                 End If
 
-                            Case Constantes.TiposEntidadesCertificadorasReconocidas.ACA_Colegios_Profesionales, Constantes.TiposEntidadesCertificadorasReconocidas.CAMERFIRMA_AA_PP, Constantes.TiposEntidadesCertificadorasReconocidas.CERES, Constantes.TiposEntidadesCertificadorasReconocidas.FNMT
+                            Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.ACA_Colegios_Profesionales, ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.CAMERFIRMA_AA_PP, ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.CERES, ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.FNMT
                                 oDrCertificado("NumeroSerie") = BuscarDNI(oCertificado.SubjectDN.ToString())(0)
                                 oArquitecto = New Arquitecto()
 
@@ -596,23 +596,23 @@ End Function
         End Try
     End Function
 
-    Public Function ComprobarOCSP(ByVal sNumeroSerie As String, ByVal sNombreClaveCN As String, ByVal dtFechaFinValidezCertificado As Date, ByVal dFechaFirma As Date, ByRef oRespuestaOCSP As Byte(), ByRef bRespuestaValidada As Boolean, ByVal bComprobarCaducidad As Boolean, ByVal sNif As String) As Constantes.TipoRespuestaOCSP
-        Dim resultadoRespuesta As Constantes.TipoRespuestaOCSP
+    Public Function ComprobarOCSP(ByVal sNumeroSerie As String, ByVal sNombreClaveCN As String, ByVal dtFechaFinValidezCertificado As Date, ByVal dFechaFirma As Date, ByRef oRespuestaOCSP As Byte(), ByRef bRespuestaValidada As Boolean, ByVal bComprobarCaducidad As Boolean, ByVal sNif As String) As ComponentesDeServidor.Constantes.TipoRespuestaOCSP
+        Dim resultadoRespuesta As ComponentesDeServidor.Constantes.TipoRespuestaOCSP
         Try
             If sNombreClaveCN = "CERES" Then sNombreClaveCN = "CERES_"
             If sNombreClaveCN = "AC Representación CERES" Then sNombreClaveCN = "CERES_"
             If sNombreClaveCN = "AC Sector Público Ceres" Then sNombreClaveCN = "AC Administración Pública Ceres"
 
             resultadoRespuesta = ObtenerRespuestaOCSP(sNumeroSerie, sNombreClaveCN, dtFechaFinValidezCertificado, dFechaFirma, oRespuestaOCSP, bRespuestaValidada, bComprobarCaducidad, sNif)
-            If sNombreClaveCN = "Ceres" And resultadoRespuesta <> Constantes.TipoRespuestaOCSP.Valido Then
+            If sNombreClaveCN = "Ceres" And resultadoRespuesta <> ComponentesDeServidor.Constantes.TipoRespuestaOCSP.Valido Then
                 sNombreClaveCN = "AC Administración Pública Ceres" ''Ceres cambió la entidad generadora de las firmas en 2011
-                Dim resultadoRespuestaAcSectorPublicoCeres As Constantes.TipoRespuestaOCSP = ObtenerRespuestaOCSP(sNumeroSerie, sNombreClaveCN, dtFechaFinValidezCertificado, dFechaFirma, oRespuestaOCSP, bRespuestaValidada, bComprobarCaducidad, sNif)
-                If resultadoRespuestaAcSectorPublicoCeres = Constantes.TipoRespuestaOCSP.Valido Then 'Solo si valida con este último se devuelve como válida
+                Dim resultadoRespuestaAcSectorPublicoCeres As ComponentesDeServidor.Constantes.TipoRespuestaOCSP = ObtenerRespuestaOCSP(sNumeroSerie, sNombreClaveCN, dtFechaFinValidezCertificado, dFechaFirma, oRespuestaOCSP, bRespuestaValidada, bComprobarCaducidad, sNif)
+                If resultadoRespuestaAcSectorPublicoCeres = ComponentesDeServidor.Constantes.TipoRespuestaOCSP.Valido Then 'Solo si valida con este último se devuelve como válida
                     resultadoRespuesta = resultadoRespuestaAcSectorPublicoCeres
                 End If
             End If
             If bComprobarCaducidad = False Then
-                If resultadoRespuesta = Constantes.TipoRespuestaOCSP.Caducado Then resultadoRespuesta = Constantes.TipoRespuestaOCSP.Valido
+                If resultadoRespuesta = ComponentesDeServidor.Constantes.TipoRespuestaOCSP.Caducado Then resultadoRespuesta = ComponentesDeServidor.Constantes.TipoRespuestaOCSP.Valido
             End If
 
             Return resultadoRespuesta
@@ -625,14 +625,14 @@ End Function
         End Try
     End Function
 
-    Private Function ObtenerRespuestaOCSP(ByVal sNumeroSerie As String, ByVal sNombreClaveCN As String, ByVal dtFechaFinValidezCertificado As Date, ByVal dFechaFirma As Date, ByRef oRespuestaOCSP As Byte(), ByRef bRespuestaValidada As Boolean, ByVal bComprobarCaducidad As Boolean, ByVal sNif As String) As Constantes.TipoRespuestaOCSP
+    Private Function ObtenerRespuestaOCSP(ByVal sNumeroSerie As String, ByVal sNombreClaveCN As String, ByVal dtFechaFinValidezCertificado As Date, ByVal dFechaFirma As Date, ByRef oRespuestaOCSP As Byte(), ByRef bRespuestaValidada As Boolean, ByVal bComprobarCaducidad As Boolean, ByVal sNif As String) As ComponentesDeServidor.Constantes.TipoRespuestaOCSP
         Try
-            Dim resultadoRespuesta As Constantes.TipoRespuestaOCSP = Constantes.TipoRespuestaOCSP.ErrorDesconocido
+            Dim resultadoRespuesta As ComponentesDeServidor.Constantes.TipoRespuestaOCSP = ComponentesDeServidor.Constantes.TipoRespuestaOCSP.ErrorDesconocido
             Dim sUrlOCSP As String = String.Empty
             Dim sCertificadoEntidadIntermediaORaiz As String = String.Empty
-            Dim iIdEntidadCertificadora As Constantes.TiposEntidadesCertificadorasReconocidas = CInt(Utilidades.DameValorCampoEnTabla("TIPOS_Entidades_Certificadoras_OCSP", "Id_entidad_certificadora", "ClaveCa", sNombreClaveCN))
+            Dim iIdEntidadCertificadora As ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas = CInt(Utilidades.DameValorCampoEnTabla("TIPOS_Entidades_Certificadoras_OCSP", "Id_entidad_certificadora", "ClaveCa", sNombreClaveCN))
             Dim sRutaDatosValidacionRespuestaOcsp As String
-            If iIdEntidadCertificadora = Constantes.TiposEntidadesCertificadorasReconocidas.CERES_UAE Or iIdEntidadCertificadora = Constantes.TiposEntidadesCertificadorasReconocidas.CERES_CAMERFIRMA Then
+            If iIdEntidadCertificadora = ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.CERES_UAE Or iIdEntidadCertificadora = ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.CERES_CAMERFIRMA Then
                 sCertificadoEntidadIntermediaORaiz = Utilidades.DameValorCampoEnTabla("TIPOS_Entidades_Certificadoras_OCSP", "ClaveCaIntermediaORaiz", "ClaveCa", sNombreClaveCN)
                 sUrlOCSP = Utilidades.DameValorCampoEnTabla("TIPOS_Entidades_Certificadoras_OCSP", "UrlOcsp", "ClaveCa", sNombreClaveCN)
                 sRutaDatosValidacionRespuestaOcsp = Utilidades.DameValorCampoEnTabla("TIPOS_Entidades_Certificadoras_OCSP", "RutaArchivoCertComprobacionRespuestaFirmada", "ClaveCa", sNombreClaveCN)
@@ -643,7 +643,7 @@ End Function
             Else
                 If Not sNif = "" And Not sNif = "1575005B" Then   ' En este caso no hacemos esa comprobación cuando es el nif de Camerfirma o coresponda aun certificado de firma de servidor de la aplicación  OCSP
                     If dtFechaFinValidezCertificado < dFechaFirma Then
-                        resultadoRespuesta = Constantes.TipoRespuestaOCSP.Caducado
+                        resultadoRespuesta = ComponentesDeServidor.Constantes.TipoRespuestaOCSP.Caducado
                     End If
                 End If
             End If
@@ -733,16 +733,16 @@ End Function
         End Try
     End Function
 
-    Private Function ComprobacionOCSP_TORTAFEN(ByVal oCert As Security.Cryptography.X509Certificates.X509Certificate2) As Constantes.TipoRespuestaOCSP
+    Private Function ComprobacionOCSP_TORTAFEN(ByVal oCert As Security.Cryptography.X509Certificates.X509Certificate2) As ComponentesDeServidor.Constantes.TipoRespuestaOCSP
         Try
 
             Dim sNumeroSerie As String = oCert.GetSerialNumberString()
             Dim oFirma As New FirmaDigital()
 
             If oFirma.ExisteCertificadoConEsteNumSerie(sNumeroSerie) Then
-                Return Constantes.TipoRespuestaOCSP.Valido
+                Return ComponentesDeServidor.Constantes.TipoRespuestaOCSP.Valido
             Else
-                Return Constantes.TipoRespuestaOCSP.Caducado
+                Return ComponentesDeServidor.Constantes.TipoRespuestaOCSP.Caducado
             End If
         Catch ex As LogSavedException
             Throw ex
@@ -802,7 +802,7 @@ End Function
         End Try
     End Sub
 
-    Private Function bEsCertificadoIntermedio(ByVal cert As Security.Cryptography.X509Certificates.X509Certificate2, ByVal iTipoCertificado As Constantes.TiposEntidadesCertificadorasReconocidas) As Boolean
+    Private Function bEsCertificadoIntermedio(ByVal cert As Security.Cryptography.X509Certificates.X509Certificate2, ByVal iTipoCertificado As ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas) As Boolean
         Dim sNombreEntidadCertificadora As String
 
         Try
@@ -818,7 +818,7 @@ End Function
         End Try
     End Function
 
-    Public Function getNombreCertificado(ByVal cert As Security.Cryptography.X509Certificates.X509Certificate2, ByVal iTipoCertificado As Constantes.TiposEntidadesCertificadorasReconocidas) As String
+    Public Function getNombreCertificado(ByVal cert As Security.Cryptography.X509Certificates.X509Certificate2, ByVal iTipoCertificado As ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas) As String
 
         Dim DataCertificado() As String = Nothing
         Dim sDataCertificado As String = Nothing
@@ -834,10 +834,10 @@ End Function
                 If sDataCertificado.Contains("CN=") Then
                     sNombreCertificado = sDataCertificado.Replace("CN=", "").Trim
                     Select Case iTipoCertificado
-                        Case Constantes.TiposEntidadesCertificadorasReconocidas.ACA_Colegios_Profesionales 'CISA
+                        Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.ACA_Colegios_Profesionales 'CISA
                             sNombreCertificado = sNombreCertificado & ", " & DataCertificado(i + 1)
                             sNombreCertificado = sNombreCertificado.Replace("""", "")
-                        Case Constantes.TiposEntidadesCertificadorasReconocidas.FNMT 'FNMT
+                        Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.FNMT 'FNMT
                             DataNombreApellidos = sDataCertificado.Split(" ")
                             sDataNombreApellidos = DataNombreApellidos(0)
                             sNombreCertificado = sDataNombreApellidos.Replace("CN=", "").Trim
@@ -855,7 +855,7 @@ End Function
         Return sNombreCertificado
     End Function
 
-    Public Function getCACertificado(ByVal cert As Security.Cryptography.X509Certificates.X509Certificate2, ByVal iTipoCertificado As Constantes.TiposEntidadesCertificadorasReconocidas) As String
+    Public Function getCACertificado(ByVal cert As Security.Cryptography.X509Certificates.X509Certificate2, ByVal iTipoCertificado As ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas) As String
 
         Dim DataCertificado() As String = Nothing
         Dim sDataCertificado As String = Nothing
@@ -865,7 +865,7 @@ End Function
 
             DataCertificado = cert.IssuerName.Name.Split(",")
             For Each sDataCertificado In DataCertificado
-                If (iTipoCertificado) = Constantes.TiposEntidadesCertificadorasReconocidas.FNMT Then 'FNMT
+                If (iTipoCertificado) = ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.FNMT Then 'FNMT
                     If sDataCertificado.Contains("OU=") Then
                         sNombreCa = sDataCertificado.Replace("OU=", "").Trim
                         Exit For
@@ -916,7 +916,7 @@ End Function
 
         Dim sDescripcion As String = String.Empty
         Dim drCa As DataRow
-        Dim iCa As Integer = Constantes.TiposEntidadesCertificadorasReconocidas.OtrosCertificados
+        Dim iCa As Integer = ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.OtrosCertificados
 
         Try
             For Each drCa In m_dtEntidadesCertificadoras.Rows
@@ -936,13 +936,13 @@ End Function
         End Try
     End Function
 
-    Private Function getDNICertificado(ByVal cert As Security.Cryptography.X509Certificates.X509Certificate2, ByVal iTipoCertificado As Constantes.TiposEntidadesCertificadorasReconocidas) As String
+    Private Function getDNICertificado(ByVal cert As Security.Cryptography.X509Certificates.X509Certificate2, ByVal iTipoCertificado As ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas) As String
         Dim sNombreCertificado As String = String.Empty
         Try
             Select Case iTipoCertificado
-                Case Constantes.TiposEntidadesCertificadorasReconocidas.ACCV 'ACCV
+                Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.ACCV 'ACCV
                     sNombreCertificado = ""
-                Case Constantes.TiposEntidadesCertificadorasReconocidas.ACA_Colegios_Profesionales, Constantes.TiposEntidadesCertificadorasReconocidas.CAMERFIRMA_AA_PP, Constantes.TiposEntidadesCertificadorasReconocidas.CERES, Constantes.TiposEntidadesCertificadorasReconocidas.FNMT 'CISA, Camerfirma, Ceres y FNMT
+                Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.ACA_Colegios_Profesionales, ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.CAMERFIRMA_AA_PP, ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.CERES, ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.FNMT 'CISA, Camerfirma, Ceres y FNMT
                     sNombreCertificado = BuscarDNI(cert.Subject)(0)
             End Select
         Catch ex As LogSavedException
@@ -1035,10 +1035,10 @@ If iCA > -1 Then
 		sNif = ""
 	End If
 	Select Case iCA
-		Case Constantes.TiposEntidadesCertificadorasReconocidas.ACCV
+		Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.ACCV
 			sNif = ""
 
-		Case Constantes.TiposEntidadesCertificadorasReconocidas.ACA_Colegios_Profesionales, Constantes.TiposEntidadesCertificadorasReconocidas.CAMERFIRMA_AA_PP, Constantes.TiposEntidadesCertificadorasReconocidas.CERES, Constantes.TiposEntidadesCertificadorasReconocidas.FNMT
+		Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.ACA_Colegios_Profesionales, ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.CAMERFIRMA_AA_PP, ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.CERES, ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.FNMT
 			Dim oCertificadoX509 As New Security.Cryptography.X509Certificates.X509Certificate(oCert.GetEncoded())
 
 			oCertDN = BuscarDNI(oCert.SubjectDN.ToString())

@@ -68,7 +68,7 @@ Partial Public Module Consultas
         Try
             ' SqlClient databases keep users in SEG_Usuarios. Every other provider uses
             ' Usuarios, so the two builders differ only in the table name.
-            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlClient Then
+            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectUsuarioByNombreSqlServer(sUsuario)
             Else
                 Return dbCmdSelectUsuarioByNombreOleDB(sUsuario)
@@ -264,7 +264,7 @@ Partial Public Module Consultas
         Try
             ' Same provider split as dbCmdSelectUsuarioByNombre. SqlClient reads SEG_Usuarios
             ' and the rest read Usuarios.
-            If Database("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlClient Then
+            If Database("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 dbCmdSelectIdEntidadFromNombreUsuario = dbCmdSelectIdEntidadFromNombreUsuarioSqlServer(sNombreUsuario)
             Else
                 dbCmdSelectIdEntidadFromNombreUsuario = dbCmdSelectIdEntidadFromNombreUsuarioOleDb(sNombreUsuario)

@@ -65,7 +65,7 @@ Partial Public Module Consultas
             ' delegation code, while any other provider reads the usuarios table and returns
             ' only id_entidad, so callers must not expect delegation columns from the second
             ' form.
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.DBProviderSQLServer Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectDatosUsuarioSqlServer(sUsuario)
             Else
                 Return dbCmdSelectDatosUsuarioOleDB(sUsuario)
@@ -654,7 +654,7 @@ Partial Public Module Consultas
     ''' </summary>
     Friend Function dbCmdSelectUsuarioAValidar(ByVal sUsuario As String) As IDbCommand
         Try
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.DBProviderSQLServer Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectUsuarioAValidarSqlServer(sUsuario)
             Else
                 Return dbCmdSelectUsuarioAValidarOleDB(sUsuario)

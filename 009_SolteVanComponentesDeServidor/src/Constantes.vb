@@ -286,6 +286,7 @@ Public Module Constantes
         CatastroNoDisponible = 101
         OperacionProhibida = 403
         RequisitosEconomicosNoSatisfechos = 5
+        Informacion = 6
     End Enum
 
 #Region "Libros"
@@ -607,6 +608,18 @@ Public Module Constantes
         FirmaProfesional = 5
         Generica = 6
         FNMTUsuarios = 7
+        ''' <summary>
+        ''' The authorities the server's certificate checks name (ids of TIPOS_Entidades_Certificadoras).
+        ''' OtrosCertificados (-1) is an issuer that matches none of them.
+        ''' </summary>
+        ACCV = 8
+        ACA_Colegios_Profesionales = 9
+        CAMERFIRMA_AA_PP = 10
+        CERES = 11
+        ZENITH = 12
+        CERES_UAE = 13
+        CERES_CAMERFIRMA = 14
+        OtrosCertificados = -1
     End Enum
 
     Public Enum TiposPermisoSincronizacion
@@ -663,6 +676,8 @@ Public Module Constantes
         Caducado = 1
         Revocado = 2
         Desconocido = 3
+        ''' <summary>No answer could be had from the OCSP server.</summary>
+        ErrorDesconocido = 4
     End Enum
 
     Public Enum TiposArchivosRenuncias
@@ -860,6 +875,21 @@ Public Module Constantes
         ''' </summary>
         ColegiosAparejadores = 18
         otros = 15
+        ''' <summary>
+        ''' The organisms the persons-and-organisms search leaves out. TORTAFEN is the college
+        ''' itself (Colegios); no file gives the other three ids, so they take free numbers.
+        ''' </summary>
+        TORTAFEN = 5
+        Notaria = 12
+        Europrofesionales = 13
+        ColegioArquitectosOtraProvincia = 14
+    End Enum
+
+    ''' <summary>
+    ''' Role of a promoter in Encargantes; the web registration writes 3 as id_tipo_encargante.
+    ''' </summary>
+    Public Enum TiposEncargantes
+        representantelegal = 3
     End Enum
 
 #Region "Delegaciones"
@@ -1038,6 +1068,14 @@ Public Module Constantes
         Visado = 0
         VisadoUrgente = 1
         Registro = 2
+    End Enum
+
+    ''' <summary>
+    ''' Documentos.id_visado_tramite of a visado that comes back in (its title is shown with "(Re)").
+    ''' No file gives the id; it follows tiposTramite's.
+    ''' </summary>
+    Public Enum Visados
+        VisadoDeReentrada = 3
     End Enum
 
 

@@ -425,7 +425,7 @@ Partial Public Module Consultas
 		Try
 			' Any provider other than SQL Server gets the OLE DB syntax. Changes to the address
 			' query must be made in both builders.
-			If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SQLDB_Provider Then
+			If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
 				dbCmdSelectDomicilios = dbCmdSelectDomiciliosSqlServer(iIdEntidad, iIdioma)
 			Else
 				dbCmdSelectDomicilios = dbCmdSelectDomiciliosOleDB(iIdEntidad, iIdioma)

@@ -29,7 +29,7 @@ Partial Public Class Entidad
         Dim dbTrans As IDbTransaction = Nothing
         Dim dbConn As IDbConnection = Nothing
         Dim command As IDbCommand = Nothing
-        Dim dSecuencias As SequencesManager
+        Dim dSecuencias As Sequences
         Dim iCont As Integer
         Dim iIdCuenta As Integer
         Dim iIdOficina As Integer
@@ -63,7 +63,7 @@ Partial Public Class Entidad
                 dbConn = dbTrans.Connection
 
                 ' Recorremos todos los registros de la grid
-                dSecuencias = New SequencesManager("DBCentral")
+                dSecuencias = Database.Item("DBCentral").Sequences
                 For iCont = 0 To dTableCuentas.Rows.Count - 1
 
                     ' Rows are walked by index and never removed, so deleted rows stay in place

@@ -306,7 +306,7 @@ Partial Public Class Entidad
         Dim sCodDomicilio As String
 
         Try
-            sCodDomicilio = (Database.Item("DBCentral").Sequences.GetNextSequence(SolteVan.Tablas.eSecuencia.DomiciliosEntidades)).ToString
+            sCodDomicilio = (Database.Item("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.Domicilios)).ToString
 
             oDBCmd = Consultas.dbCmdInsertDatosDomicilios(sCodDomicilio, sCalle, sNumero, sPiso _
                                                               , sCp, iIdMunicipio, New Number(iIdLocalidad), dtFechaInicial _

@@ -496,7 +496,7 @@ Partial Public Class Entidad
                     ' A duplicate-key error means the row was inserted between the count and this
                     ' insert. It is ignored so the call still ends with the row present. Other
                     ' errors are passed to the outer handler and logged.
-                    If Not Database.Item("DBCentral").CheckErrorNumber(ex, Generic.Databases.DBProvider.ErrorTypes.Duplicate) Then
+                    If Not Database.Item("DBCentral").CheckErrorNumber(ex, Generic.Databases.DBProvider.ErrorTypes.UniqueKeyViolated) Then
                         Throw ex
                     End If
                 End Try
@@ -728,7 +728,7 @@ Partial Public Class Entidad
                 Catch ex As Exception
                     ' A duplicate-key error means the row appeared after the count check. It is
                     ' ignored so the call is idempotent. Any other error is rethrown and logged.
-                    If Not Database.Item("DBCentral").CheckErrorNumber(ex, Generic.Databases.DBProvider.ErrorTypes.Duplicate) Then
+                    If Not Database.Item("DBCentral").CheckErrorNumber(ex, Generic.Databases.DBProvider.ErrorTypes.UniqueKeyViolated) Then
                         Throw ex
                     End If
                 End Try

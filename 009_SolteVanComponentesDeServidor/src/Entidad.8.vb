@@ -35,7 +35,7 @@ Partial Public Class Entidad
                 Case Constantes.TiposEntidades.Personas
                     UpdatePersona(dbtrans, iIdEntidad, "", sNombre, sApellido1, sApellido2, Nothing, Nothing, False, False, True,
                                   sObservaciones, sUsuario)
-                Case Constantes.TiposEntidades.Organismos
+                Case Constantes.TiposEntidades.Organismo
                     'Paso la actividad principal del organismo ( id = 15 )
                     UpdateOrganismo(dbtrans, iIdEntidad, 15, sNombre, sObservaciones, sUsuario)
             End Select
@@ -61,7 +61,7 @@ Partial Public Class Entidad
                         iIdDomicilioEntidadUsuario = CInt(dSetDomicilio.Tables("Domicilios").Rows(0) _
                             ("id_domicilio"))
                         ActualizarDomicilioEntidad(dbtrans, iIdEntidad, iIdDomicilioEntidadUsuario,
-                                                   Constantes.TiposDomicilios.Postal, True, _
+                                                   Constantes.TiposDomicilios.Particular, True, _
                                                    CStr(IsNullValue(rwInfoContacto("Calle"))), CStr(IsNullValue(rwInfoContacto("Numero"))), _
                                                    CStr(IsNullValue(rwInfoContacto("Piso"))), CStr(IsNullValue(rwInfoContacto("Codigo_postal"))), _
                                                    CInt(IsNullValue(rwInfoContacto("Id_concello"))), 50000, _
@@ -112,7 +112,7 @@ Partial Public Class Entidad
                 Case Constantes.TiposEntidades.Personas
                     UpdatePersona(dbtrans, iIdEntidad, "", sNombre, sApellido1, sApellido2, Nothing, Nothing, False, False, False,
                                   sObservaciones, sUsuario)
-                Case Constantes.TiposEntidades.Organismos
+                Case Constantes.TiposEntidades.Organismo
                     'Paso la actividad principal del organismo ( id = 15 )
                     UpdateOrganismo(dbtrans, iIdEntidad, 15, sNombre, sObservaciones, sUsuario)
             End Select
@@ -160,7 +160,7 @@ Partial Public Class Entidad
                     ' A null, zero or negative id inserts a new address; a positive one updates
                     ' that address.
                     If rwInfoContacto("id_domicilio") Is DBNull.Value OrElse rwInfoContacto("id_domicilio") <= 0 Then
-                        InsertDomicilioConRefCatastral(iIdEntidad, Constantes.TiposDomicilios.Postal, False,
+                        InsertDomicilioConRefCatastral(iIdEntidad, Constantes.TiposDomicilios.Particular, False,
                                                        Now, CStr(rwInfoContacto("Calle")),
                                                        CStr(IIf(rwInfoContacto("numero") Is DBNull.Value, "",
                                                                 rwInfoContacto("numero"))),
@@ -169,17 +169,17 @@ Partial Public Class Entidad
                                                        CStr(IIf(rwInfoContacto("codigo_postal") Is DBNull.Value, "",
                                                                 rwInfoContacto("codigo_postal"))),
                                                        CInt(rwInfoContacto("id_concello")), New Number(50000),
-                                                       New Object() {sUsuario})
+                                                       New Object() {sUsuario}, "")
                     Else
                         ' On this path, numero, piso and Codigo_postal must be non-null, since
                         ' CStr of DBNull throws and surfaces as LogSavedException. Calle and
                         ' id_concello must be non-null on both paths.
                         UpdateDomicilioConRefCatastral(CInt(rwInfoContacto("id_domicilio")), iIdEntidad,
-                                                       Constantes.TiposDomicilios.Postal, CStr(rwInfoContacto("Calle")),
+                                                       Constantes.TiposDomicilios.Particular, CStr(rwInfoContacto("Calle")),
                                                        CStr(rwInfoContacto("numero")),
                                                        CStr(rwInfoContacto("piso")),
                                                        CStr(rwInfoContacto("Codigo_postal")), CInt(rwInfoContacto("id_concello")), 50000,
-                                                       False, New Object() {sUsuario})
+                                                       False, New Object() {sUsuario}, "")
                     End If
                 Next
             End If
@@ -326,7 +326,7 @@ Partial Public Class Entidad
         Dim ClEntidad As New Entidad()
         Try
             ClEntidad.UpdateDomicilio(dbTrans, iIdDomicilio, iIdEntidad, iIdTipoDomicilio, sCalle, sNumero, sPiso, sCp,
-                                      iIdMunicipio, New Number(iIdLocalidad), True, sParameters)
+                                      iIdMunicipio, New Number(iIdLocalidad), True, sParameters, Nothing)
         Catch Ex As LogSavedException
             Throw Ex
         Catch Ex As Exception
@@ -515,7 +515,7 @@ Partial Public Class Entidad
                 dSetDatos.Tables("DatosIdentificativos").Columns.Remove("esempleado")
                 dSetDatos.Tables("DatosIdentificativos").Columns.Remove("esencargante")
             Else
-                dSetDatos = GetOrganismo(dbtrans, iIdEntidad)
+                dSetDatos = GetOrganismo(dbtrans, iIdEntidad, False)
                 dSetDatos.Tables("organismo").TableName = "DatosIdentificativos"
             End If
             'Si son unos datos completados por un empleado, se sacan tb los datos de contacto

@@ -87,9 +87,9 @@ Public Class EnvioCorreoHtml
                 ' Languages other than ES and GA get no prompt text, only the image and the
                 ' URL.
                 Select Case iIdiomaEnElQueVieneElMensaje
-                    Case Generic.Resources.LanguagesClass.Languages.ES
+                    Case Generic.Resources.LanguagesClass.Languages.Spanish
                         oStringReturn.Append("Por favor, pulse aquí para confirmar la lectura de este correo")
-                    Case Generic.Resources.LanguagesClass.Languages.GA
+                    Case Generic.Resources.LanguagesClass.Languages.Galician
                         oStringReturn.Append("(GALLEGO) Por favor, pulse aquí para confirmar la lectura de este correo")
                 End Select
 

@@ -667,50 +667,50 @@ Public Class FiltrosPredefinidosServidor
             Select Case iEntidad
                 Case TiposEntidadesBuscables.Arquitectos
                     iOrderingColumn = 5
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
                 Case TiposEntidadesBuscables.Expedientes
                     iOrderingColumn = 4
-                    iOrderingDirection = DataOrdering.Desc
+                    iOrderingDirection = DataOrdering.Descending
                 Case TiposEntidadesBuscables.Documentos
                     iOrderingColumn = 3
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
                 Case TiposEntidadesBuscables.Minutas
                     iOrderingColumn = 1
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
                 Case TiposEntidadesBuscables.Liquidaciones
                     iOrderingColumn = 1
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
                 Case TiposEntidadesBuscables.Encargantes
                     iOrderingColumn = 2
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
                 Case TiposEntidadesBuscables.Dietas
                     iOrderingColumn = 1
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
                 Case TiposEntidadesBuscables.Bancos
                     iOrderingColumn = 3
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
                 Case TiposEntidadesBuscables.Oficinas
                     iOrderingColumn = 1
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
                 Case TiposEntidadesBuscables.Personas
                     iOrderingColumn = 1
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
                 Case TiposEntidadesBuscables.Organismos
                     iOrderingColumn = 1
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
                 Case TiposEntidadesBuscables.Colegios
                     iOrderingColumn = 1
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
                 Case TiposEntidadesBuscables.Sociedades
                     iOrderingColumn = 3
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
 
                 Case TiposEntidadesBuscables.Registros
                     iOrderingColumn = 1
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
                 Case TiposEntidadesBuscables.PersonasYOrganismos
                     iOrderingColumn = 2
-                    iOrderingDirection = DataOrdering.Asc
+                    iOrderingDirection = DataOrdering.Ascending
                 Case TiposEntidadesBuscables.Profesionales
             End Select
 
@@ -1165,7 +1165,7 @@ Public Class FiltrosPredefinidosServidor
             sbConsulta.Append("WHERE ( arq_estatus_laboral.fecha_final IS NULL ) AND ( arq_estatus_colegial.fecha_final IS NULL ) AND ( arq_estatus_pagos.fecha_final IS NULL ) ")
             ' Soloar los domicilios de ejercicio 
             sbConsulta.Append(" AND  (DATOS_Objetos_Domicilios.Fecha_Final IS NULL) ")
-            sbConsulta.Append(" AND  (DATOS_Objetos_Domicilios.id_tipo_domicilio) =" & CType(ETiposDomiciliosObjetosConDomicilio.DomicilioEnEjercicio, String) & "")
+            sbConsulta.Append(" AND  (DATOS_Objetos_Domicilios.id_tipo_domicilio) =" & CType(TiposDomicilios.Estudio, String) & "")
 
             sbConsulta.Append(" " & sordenar & " ")
 
@@ -2348,7 +2348,7 @@ Public Class FiltrosPredefinidosServidor
                 iNumeroIteraciones += 1
 
                 sbArquitectos_Atributos.Remove(0, sbArquitectos_Atributos.Length)
-                sbArquitectos_Atributos.Append(CreaConsultaReemplazoARQ_Atributos(AmbitosAtributosColegiados.DatosPublicosWeb, CType(ETiposARQAtributosPublicosDocumentosElectronicosDatosPublicosWeb.MailPublicoColegiado, Integer), sValor))
+                sbArquitectos_Atributos.Append(CreaConsultaReemplazoARQ_Atributos(AmbitosAtributosColegiados.DatosPublicosWeb, CType(TiposDatosPublicosWeb.CorreoElectronico, Integer), sValor))
                 sConsulta = sConsulta.Replace("ARQ_Atributos_$" & Trim(sTipo) & " " & sValor, sbArquitectos_Atributos.ToString)
 
             Loop

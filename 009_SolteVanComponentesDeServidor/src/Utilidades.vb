@@ -246,7 +246,7 @@ Public Module Utilidades
     Public Sub ActualizaValorConfiguracionServidor(ByVal sValor As String, ByVal iIdClave As Byte, ByVal sUsuario As String)
         Dim oCmd As IDbCommand
         Try
-            oCmd = dbCmdUpdateValorConfiguracionServidor(iIdClave, sValor, sUsuario)
+            oCmd = dbCmdUpdateValorConfiguracionServidor(iIdClave, sValor, New Object() {sUsuario})
             Database("DBCentral").ExecuteQuery(oCmd)
         Catch ex1 As LogSavedException
             Throw ex1

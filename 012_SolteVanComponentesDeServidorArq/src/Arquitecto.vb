@@ -1090,7 +1090,7 @@ Public Class Arquitecto
 
             ' The provider decides how the first two ranges are numbered. The last three
             ' ranges are computed the same way for both providers.
-            If Database("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.ODBCProvider Then
+            If Database("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.OleDB Then
                 sqlQuery = "Select Max(col.Id_Colegiado) " & _
                 "from arq_colegiados as col " & _
                 "where col.id_tipo_colegiado= " + CStr(TiposColegiados.Colegiados) + _
@@ -1168,7 +1168,7 @@ Public Class Arquitecto
                     aColegiadoId(4) = aColegiadoId(4) + 1
                 End If
 
-            ElseIf Database("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SQLProvider Then
+            ElseIf Database("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
 
                 ' With the SQL provider, personal and firm codes are looked up among negative
                 ' numbers and count downwards. The result is the lowest existing code minus

@@ -31,7 +31,10 @@ Namespace Generic.Databases
             m_oSequences = New Sequences(Me)
         End Sub
 
-        ''' <summary>The dialect of a provider's invariant name: OleDb is the Access file, Oracle Oracle, any other SQL Server.</summary>
+        ''' <summary>
+        ''' The dialect a provider's invariant name names: one holding OleDb (System.Data.OleDb) is the
+        ''' Access file's, one holding Oracle Oracle's, any other (System.Data.SqlClient) SQL Server's.
+        ''' </summary>
         Private Shared Function DialectOf(ByVal sProviderName As String) As Database.SupportedDBProviders
             If sProviderName.IndexOf("OleDb", StringComparison.OrdinalIgnoreCase) >= 0 Then Return Database.SupportedDBProviders.OleDB
             If sProviderName.IndexOf("Oracle", StringComparison.OrdinalIgnoreCase) >= 0 Then Return Database.SupportedDBProviders.Oracle
@@ -167,6 +170,23 @@ Namespace Generic.Databases
             Try
                 Dim dbAdapter As DbDataAdapter = m_oFactory.CreateDataAdapter()
                 dbAdapter.SelectCommand = CType(dbCmd, DbCommand)
+                dbAdapter.Fill(dsData, sTableName)
+            Finally
+                Disconnect(dbCmd, bOwn)
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' As above for a long select: the command waits up to iTimeout milliseconds, and with
+        ''' bAddWithKey the table also takes the select's primary key.
+        ''' </summary>
+        Public Sub GetDataSetFromQuery(ByVal dbCmd As IDbCommand, ByVal dsData As DataSet, ByVal sTableName As String, ByVal bAddWithKey As Boolean, ByVal iTimeout As Integer)
+            dbCmd.CommandTimeout = Math.Max(1, iTimeout \ 1000)
+            Dim bOwn As Boolean = Connect(dbCmd)
+            Try
+                Dim dbAdapter As DbDataAdapter = m_oFactory.CreateDataAdapter()
+                dbAdapter.SelectCommand = CType(dbCmd, DbCommand)
+                If bAddWithKey Then dbAdapter.MissingSchemaAction = MissingSchemaAction.AddWithKey
                 dbAdapter.Fill(dsData, sTableName)
             Finally
                 Disconnect(dbCmd, bOwn)

@@ -28,6 +28,16 @@ Namespace Generic.Databases
         Private Sub New()
         End Sub
 
+        ''' <summary>The one instance that the global Database property hands out (see DatabaseAccess.vb).</summary>
+        Friend Shared ReadOnly Instance As New Database()
+
+        ''' <summary>Database("DBCentral"): the logical database configured under this name, as Item.</summary>
+        Default Public ReadOnly Property LogicalDB(ByVal sName As String) As DBProvider
+            Get
+                Return Item(sName)
+            End Get
+        End Property
+
         ''' <summary>The logical database configured under this name.</summary>
         Public Shared ReadOnly Property Item(ByVal sName As String) As DBProvider
             Get

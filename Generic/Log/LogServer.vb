@@ -19,7 +19,7 @@ Namespace Generic.Log.Server
         Private Shared ReadOnly m_oBloqueo As New Object()
 
         ''' <summary>Folder that holds the log files; it is created when missing.</summary>
-        Public Shared ReadOnly Property LogDirectory() As String
+        Friend Shared ReadOnly Property LogDirectory() As String
             Get
                 Dim sRuta As String = Nothing
                 Try
@@ -37,7 +37,7 @@ Namespace Generic.Log.Server
         End Property
 
         ''' <summary>Today's log file.</summary>
-        Public Shared ReadOnly Property LogFileName() As String
+        Friend Shared ReadOnly Property LogFileName() As String
             Get
                 Return Path.Combine(LogDirectory, PREFIJO_FICHERO & Now.ToString("yyyy_dd_MM") & EXTENSION_FICHERO)
             End Get

@@ -13,6 +13,32 @@ Namespace Generic.Resources
         Private Shared m_sDefaultErrorKey As String
         Private Shared m_oManager As ResourcesPool
 
+        ''' <summary>Kinds of resource files.</summary>
+        Public Enum TypeOfResourcesFile
+            Text
+            Images
+        End Enum
+
+        Private ReadOnly m_sResourceName As String
+        Private ReadOnly m_iTypeOfResources As TypeOfResourcesFile
+
+        Private Sub New()
+        End Sub
+
+        ''' <summary>A pool for the resources of one assembly, to hand to ChangeLanguage; the texts come from the registered items.</summary>
+        Public Sub New(ByVal sResourceName As String, ByVal iTypeOfResources As TypeOfResourcesFile)
+            m_sResourceName = sResourceName
+            m_iTypeOfResources = iTypeOfResources
+        End Sub
+
+        ''' <summary>Gives its texts to the control and to every control inside it that is IMultiLanguage.</summary>
+        Public Sub LightLoad(ByVal oControl As Windows.Forms.Control)
+            If TypeOf oControl Is IMultiLanguage Then DirectCast(oControl, IMultiLanguage).ChangeLanguage(Me)
+            For Each oHijo As Windows.Forms.Control In oControl.Controls
+                LightLoad(oHijo)
+            Next
+        End Sub
+
         ''' <summary>The pool handed to IMultiLanguage.ChangeLanguage.</summary>
         Public Shared ReadOnly Property Manager() As ResourcesPool
             Get

@@ -1,6 +1,6 @@
+' Stand-in for CAPICOM's Certificate, Certificates and Store: certificates and stores of the framework (X509Certificate2, X509Store).
 Imports System.Security.Cryptography.X509Certificates
 
-' Stand-in for CAPICOM's Certificate, Certificates and Store: certificates and stores of the framework (X509Certificate2, X509Store).
 Namespace CAPICOM
 
     ''' <summary>One certificate, loaded from a file (.cer, or .pfx with its private key) or taken from a store.</summary>

@@ -1,7 +1,7 @@
-Imports System.Security.Cryptography
-
 ' Stand-in for CAPICOM's EncryptedData: password-based encryption of a text with RC2, RC4, DES, 3DES or AES
 ' (System.Security.Cryptography; RC4 written here, as the framework has none).
+Imports System.Security.Cryptography
+
 Namespace CAPICOM
 
     Public Class Algorithm

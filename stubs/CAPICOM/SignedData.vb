@@ -1,7 +1,7 @@
+' Stand-in for CAPICOM's SignedData and Signer: PKCS#7 signatures made and checked with SignedCms (System.Security).
 Imports System.Security.Cryptography.Pkcs
 Imports System.Security.Cryptography.X509Certificates
 
-' Stand-in for CAPICOM's SignedData and Signer: PKCS#7 signatures made and checked with SignedCms (System.Security).
 Namespace CAPICOM
 
     ''' <summary>Who signs: a certificate that holds its private key.</summary>

@@ -1,8 +1,8 @@
-Imports System.Security.Cryptography.X509Certificates
-
 ' Stand-in for the CryptoWrapper component's Authentication class. The token (a PKCS#11 session) is not to be had here:
 ' the PFX goes, with its private key, into the current user's personal store, where CAPICOM's store finds it
 ' (label and container name belong to the token and are not kept).
+Imports System.Security.Cryptography.X509Certificates
+
 Namespace CryptoWrapper
 
     Public Class Authentication

@@ -1,10 +1,10 @@
+' Stand-in for the DHTML Editing Control (AxDHTMLEDLib.AxDHTMLEdit, DHTMLEDLib.DHTMLEDITCMDID, mshtml's document body).
+' Mono has no HTML engine: the control shows and edits the HTML source; commands wrap the selection in markup.
 Imports System.ComponentModel
 Imports System.Drawing
 Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 
-' Stand-in for the DHTML Editing Control (AxDHTMLEDLib.AxDHTMLEdit, DHTMLEDLib.DHTMLEDITCMDID, mshtml's document body).
-' Mono has no HTML engine: the control shows and edits the HTML source; commands wrap the selection in markup.
 Namespace DHTMLEDLib
 
     Public Enum DHTMLEDITCMDID

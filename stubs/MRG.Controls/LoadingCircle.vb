@@ -1,8 +1,8 @@
+' Stand-in for MRG.Controls.UI.LoadingCircle: a ring of spokes that turns while Active.
 Imports System.Drawing
 Imports System.Drawing.Drawing2D
 Imports System.Windows.Forms
 
-' Stand-in for MRG.Controls.UI.LoadingCircle: a ring of spokes that turns while Active.
 Namespace MRG.Controls.UI
 
     Public Class LoadingCircle

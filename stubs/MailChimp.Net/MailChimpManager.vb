@@ -1,11 +1,11 @@
+' Stand-in for MailChimp.Net: MailChimpManager.Members reads a list's members page by page and adds or updates one,
+' over the MailChimp 3.0 REST API, at the address of the MailChimpApiUrl setting (default http://localhost/3.0).
 Imports System.Net.Http
 Imports System.Threading.Tasks
 Imports System.Web.Script.Serialization
 Imports MailChimp.Net.Core
 Imports MailChimp.Net.Models
 
-' Stand-in for MailChimp.Net: MailChimpManager.Members reads a list's members page by page and adds or updates one,
-' over the MailChimp 3.0 REST API, at the address of the MailChimpApiUrl setting (default http://localhost/3.0).
 Namespace MailChimp.Net.Models
 
     Public Enum Status

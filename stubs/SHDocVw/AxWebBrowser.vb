@@ -1,7 +1,7 @@
-Imports System.Windows.Forms
-
 ' Stand-in for the web browser ActiveX (AxSHDocVw.AxWebBrowser). Mono has no HTML engine: the control fetches
 ' the page (http, https or file) and shows its HTML as text.
+Imports System.Windows.Forms
+
 Namespace AxSHDocVw
 
     Public Class AxWebBrowser

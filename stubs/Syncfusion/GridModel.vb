@@ -162,6 +162,22 @@ Namespace Syncfusion.Windows.Forms.Grid
             Return False
         End Function
 
+        ''' <summary>True when the other range lies wholly inside this one.</summary>
+        Public Function Contains(ByVal range As GridRangeInfo) As Boolean
+            If range Is Nothing OrElse range.IsEmpty OrElse IsEmpty Then Return False
+            If IsTable Then Return True
+            Select Case range.RangeType
+                Case GridRangeInfoType.Table
+                    Return False
+                Case GridRangeInfoType.Rows
+                    Return IsRows AndAlso range.Top >= m_iTop AndAlso range.Bottom <= m_iBottom
+                Case GridRangeInfoType.Cols
+                    Return IsCols AndAlso range.Left >= m_iLeft AndAlso range.Right <= m_iRight
+                Case Else
+                    Return Contains(range.Top, range.Left) AndAlso Contains(range.Bottom, range.Right)
+            End Select
+        End Function
+
         Public Overrides Function Equals(ByVal obj As Object) As Boolean
             Dim oOther As GridRangeInfo = TryCast(obj, GridRangeInfo)
             If oOther Is Nothing Then Return False

@@ -1,7 +1,7 @@
+' Stand-in for TX Text Control's TextControl, Image, Tables and Images, built on the Windows Forms RichTextBox.
 Imports System.Drawing
 Imports System.Windows.Forms
 
-' Stand-in for TX Text Control's TextControl, Image, Tables and Images, built on the Windows Forms RichTextBox.
 Namespace TXTextControl
 
     Public Enum StringStreamType

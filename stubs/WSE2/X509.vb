@@ -1,7 +1,7 @@
+' Stand-in for WSE 2.0's Microsoft.Web.Services2.Security.X509 (certificate with its keys, certificate store) on X509Certificate2 and X509Store.
 Imports System.Security.Cryptography
 Imports System.Security.Cryptography.X509Certificates
 
-' Stand-in for WSE 2.0's Microsoft.Web.Services2.Security.X509 (certificate with its keys, certificate store) on X509Certificate2 and X509Store.
 Namespace Microsoft.Web.Services2.Security.X509
 
     ''' <summary>A certificate that gives its RSA public key and, when it has one, its private key.</summary>

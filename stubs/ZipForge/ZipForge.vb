@@ -1,7 +1,7 @@
+' Stand-in for ComponentAce ZipForge.NET: writes zip archives with System.IO.Compression.
 Imports System.IO
 Imports System.IO.Compression
 
-' Stand-in for ComponentAce ZipForge.NET: writes zip archives with System.IO.Compression.
 Namespace ComponentAce.Compression.Archiver
 
     Public Enum CompressionLevel
