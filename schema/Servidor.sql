@@ -104,3 +104,132 @@ CREATE TABLE WORKFLOW_Transiciones_Caminos_Deshacer (
     Orden int NOT NULL,
     PRIMARY KEY (Id_Camino, Orden)
 );
+
+-- Entities (SolteVan.ComponentesDeServidor.Entidad): persons and organisms, their NIF history, banks,
+-- bank offices and accounts; counters 3 (entities) and Cuentas (bank accounts).
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (3, 'EntidadesExpedientes', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (60, 'Cuentas', 0);
+CREATE TABLE DATOS_ENTIDADES_Entidades (
+    Id_Entidad int NOT NULL PRIMARY KEY,
+    Id_Tipo_Entidad int NOT NULL,
+    NIF nvarchar(20) NULL,
+    Observaciones nvarchar(1000) NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE DATOS_ENTIDADES_Personas (
+    Id_Entidad int NOT NULL PRIMARY KEY REFERENCES DATOS_ENTIDADES_Entidades (Id_Entidad),
+    Nombre nvarchar(100) NULL,
+    Apellido1 nvarchar(100) NULL,
+    Apellido2 nvarchar(100) NULL,
+    Fecha_Nacimiento datetime NULL,
+    Sexo nvarchar(1) NULL,
+    EsEmpleado bit NULL,
+    EsArquitecto bit NULL,
+    EsEncargante bit NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE DATOS_ENTIDADES_Organismos (
+    Id_Entidad int NOT NULL PRIMARY KEY REFERENCES DATOS_ENTIDADES_Entidades (Id_Entidad),
+    Nombre nvarchar(200) NULL,
+    Id_Tipo_Organismo int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE HISTO_NIF (
+    Id_Entidad int NOT NULL REFERENCES DATOS_ENTIDADES_Entidades (Id_Entidad),
+    NIF nvarchar(20) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Fecha_Cambio datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE DATOS_ENTIDADES_Bancos (
+    Id_Entidad_Banco int NOT NULL PRIMARY KEY REFERENCES DATOS_ENTIDADES_Organismos (Id_Entidad),
+    Numero_Entidad nvarchar(4) NULL
+);
+CREATE TABLE DATOS_ENTIDADES_Bancos_Oficinas (
+    Id_Entidad_Oficina int NOT NULL PRIMARY KEY REFERENCES DATOS_ENTIDADES_Organismos (Id_Entidad),
+    Id_Entidad_Banco int NOT NULL REFERENCES DATOS_ENTIDADES_Bancos (Id_Entidad_Banco),
+    Numero_Oficina nvarchar(4) NULL
+);
+CREATE TABLE DATOS_ENTIDADES_Cuentas_Bancarias (
+    Id_Cuenta int NOT NULL PRIMARY KEY,
+    Id_Entidad_Oficina int NOT NULL REFERENCES DATOS_ENTIDADES_Bancos_Oficinas (Id_Entidad_Oficina),
+    Numero_Dc nvarchar(2) NULL,
+    Numero_Cuenta nvarchar(20) NULL,
+    Cuenta_Completa nvarchar(30) NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE DATOS_ENTIDADES_Entidades_Cuentas_Bancarias (
+    Id_Entidad int NOT NULL REFERENCES DATOS_ENTIDADES_Entidades (Id_Entidad),
+    Id_Cuenta int NOT NULL REFERENCES DATOS_ENTIDADES_Cuentas_Bancarias (Id_Cuenta),
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Entidad, Id_Cuenta)
+);
+-- Settings by name (SolteVan.ComponentesDeServidor.Utilidades.DameValorDeAtributo).
+CREATE TABLE Preferencias (
+    Atributo nvarchar(100) NOT NULL PRIMARY KEY,
+    Valor nvarchar(255) NULL
+);
+-- Predefined texts (SolteVan.ComponentesDeServidor.TextosPredefinidos), counter 5; written by position.
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (5, 'TextosPredefinidos', 0);
+CREATE TABLE Textos_Predefinidos (
+    Id_Texto int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL,
+    Texto ntext NULL,
+    Id_Formato int NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL
+);
+CREATE TABLE Textos_Tipos_Textos (
+    Id_Texto int NOT NULL REFERENCES Textos_Predefinidos (Id_Texto),
+    Id_Tipo_Texto int NOT NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    PRIMARY KEY (Id_Texto, Id_Tipo_Texto)
+);
+-- The log of TorneRa's synchronisations with the server (SolteVan.ComponentesDeServidor.LogSincronizacion).
+CREATE TABLE LogSincronizacion (
+    Id_Entidad int NULL,
+    Descripcion nvarchar(500) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Datos float NULL
+);
+-- Type tables with their names per language (closed once Fecha_Final is set), and the date each table
+-- was last changed, which the clients' caches compare (SolteVan.ComponentesDeServidor.CacheBDServidor).
+CREATE TABLE Tipos_Ultimas_Modificaciones (
+    Id_Nombre_Tabla nvarchar(100) NOT NULL PRIMARY KEY,
+    Ultima_Modificacion datetime NOT NULL
+);
+CREATE TABLE TIPOS_Mail (
+    Id_Tipo_Mail int NOT NULL PRIMARY KEY,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_Mail_Idiomas (
+    Id_Tipo_Mail int NOT NULL REFERENCES TIPOS_Mail (Id_Tipo_Mail),
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL,
+    PRIMARY KEY (Id_Tipo_Mail, Id_Idioma)
+);
+-- The searches users keep (SolteVan.ComponentesDeServidor.FiltrosPredefinidosServidor), counter 1.
+CREATE TABLE Filtros_Predefinidos (
+    Id_Entidad_A_Buscar int NOT NULL,
+    Id_Filtro int NOT NULL PRIMARY KEY,
+    Id_Usuario nvarchar(50) NULL,
+    Descripcion_Filtro nvarchar(255) NULL,
+    Consulta ntext NULL,
+    Consulta_Vista_Usuario ntext NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL
+);

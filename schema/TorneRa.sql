@@ -105,3 +105,132 @@ CREATE TABLE WORKFLOW_Transiciones_Caminos_Deshacer (
     Orden INTEGER NOT NULL,
     CONSTRAINT PK_WORKFLOW_Transiciones_Caminos_Deshacer PRIMARY KEY (Id_Camino, Orden)
 );
+
+-- Entities (SolteVan.ComponentesDeServidor.Entidad): persons and organisms, their NIF history, banks,
+-- bank offices and accounts; counters 3 (entities) and Cuentas (bank accounts).
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (3, 'EntidadesExpedientes', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (60, 'Cuentas', 0);
+CREATE TABLE DATOS_ENTIDADES_Entidades (
+    Id_Entidad INTEGER NOT NULL PRIMARY KEY,
+    Id_Tipo_Entidad INTEGER NOT NULL,
+    NIF VARCHAR(20),
+    Observaciones VARCHAR(255),
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE DATOS_ENTIDADES_Personas (
+    Id_Entidad INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(100),
+    Apellido1 VARCHAR(100),
+    Apellido2 VARCHAR(100),
+    Fecha_Nacimiento DATETIME,
+    Sexo VARCHAR(1),
+    EsEmpleado BIT,
+    EsArquitecto BIT,
+    EsEncargante BIT,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE DATOS_ENTIDADES_Organismos (
+    Id_Entidad INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(200),
+    Id_Tipo_Organismo INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE HISTO_NIF (
+    Id_Entidad INTEGER NOT NULL,
+    NIF VARCHAR(20),
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME,
+    Fecha_Cambio DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE DATOS_ENTIDADES_Bancos (
+    Id_Entidad_Banco INTEGER NOT NULL PRIMARY KEY,
+    Numero_Entidad VARCHAR(4)
+);
+CREATE TABLE DATOS_ENTIDADES_Bancos_Oficinas (
+    Id_Entidad_Oficina INTEGER NOT NULL PRIMARY KEY,
+    Id_Entidad_Banco INTEGER NOT NULL,
+    Numero_Oficina VARCHAR(4)
+);
+CREATE TABLE DATOS_ENTIDADES_Cuentas_Bancarias (
+    Id_Cuenta INTEGER NOT NULL PRIMARY KEY,
+    Id_Entidad_Oficina INTEGER NOT NULL,
+    Numero_Dc VARCHAR(2),
+    Numero_Cuenta VARCHAR(20),
+    Cuenta_Completa VARCHAR(30),
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE DATOS_ENTIDADES_Entidades_Cuentas_Bancarias (
+    Id_Entidad INTEGER NOT NULL,
+    Id_Cuenta INTEGER NOT NULL,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    CONSTRAINT PK_DATOS_ENTIDADES_Entidades_Cuentas_Bancarias PRIMARY KEY (Id_Entidad, Id_Cuenta)
+);
+-- Settings by name (SolteVan.ComponentesDeServidor.Utilidades.DameValorDeAtributo): TorneRa's start reads them here.
+CREATE TABLE Preferencias (
+    Atributo VARCHAR(100) NOT NULL PRIMARY KEY,
+    Valor VARCHAR(255)
+);
+-- Predefined texts (SolteVan.ComponentesDeServidor.TextosPredefinidos), counter 5; written by position.
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (5, 'TextosPredefinidos', 0);
+CREATE TABLE Textos_Predefinidos (
+    Id_Texto INTEGER NOT NULL PRIMARY KEY,
+    Descripcion VARCHAR(100),
+    Texto MEMO,
+    Id_Formato INTEGER,
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50)
+);
+CREATE TABLE Textos_Tipos_Textos (
+    Id_Texto INTEGER NOT NULL,
+    Id_Tipo_Texto INTEGER NOT NULL,
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    CONSTRAINT PK_Textos_Tipos_Textos PRIMARY KEY (Id_Texto, Id_Tipo_Texto)
+);
+-- The log of synchronisations with the server (SolteVan.ComponentesDeServidor.LogSincronizacion).
+CREATE TABLE LogSincronizacion (
+    Id_Entidad INTEGER,
+    Descripcion VARCHAR(255),
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Datos DOUBLE
+);
+-- Type tables with their names per language (closed once Fecha_Final is set), and the date each table
+-- was last changed, which the caches compare (SolteVan.ComponentesDeServidor.CacheBDServidor).
+CREATE TABLE Tipos_Ultimas_Modificaciones (
+    Id_Nombre_Tabla VARCHAR(100) NOT NULL PRIMARY KEY,
+    Ultima_Modificacion DATETIME NOT NULL
+);
+CREATE TABLE TIPOS_Mail (
+    Id_Tipo_Mail INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE TIPOS_Mail_Idiomas (
+    Id_Tipo_Mail INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Mail_Idiomas PRIMARY KEY (Id_Tipo_Mail, Id_Idioma)
+);
+-- The searches users keep (SolteVan.ComponentesDeServidor.FiltrosPredefinidosServidor), counter 1.
+CREATE TABLE Filtros_Predefinidos (
+    Id_Entidad_A_Buscar INTEGER NOT NULL,
+    Id_Filtro INTEGER NOT NULL PRIMARY KEY,
+    Id_Usuario VARCHAR(50),
+    Descripcion_Filtro VARCHAR(255),
+    Consulta MEMO,
+    Consulta_Vista_Usuario MEMO,
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50)
+);

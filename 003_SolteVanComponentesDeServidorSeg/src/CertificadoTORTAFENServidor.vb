@@ -638,7 +638,7 @@ End Function
                 sRutaDatosValidacionRespuestaOcsp = Utilidades.DameValorCampoEnTabla("TIPOS_Entidades_Certificadoras_OCSP", "RutaArchivoCertComprobacionRespuestaFirmada", "ClaveCa", sNombreClaveCN)
                 LogServer.SaveEventInLogFile("Comprobando ocsp " & sNumeroSerie & " " & sNombreClaveCN & " " & sCertificadoEntidadIntermediaORaiz)
                 If Not sCertificadoEntidadIntermediaORaiz Is Nothing And Not sUrlOCSP Is Nothing Then
-                    resultadoRespuesta = oFirmador.ComprobarCertificadosOCSP(sNumeroSerie, sCertificadoEntidadIntermediaORaiz, sUrlOCSP, dtFechaFinValidezCertificado, dFechaFirma, oRespuestaOCSP, sRutaDatosValidacionRespuestaOcsp, bRespuestaValidada)
+                    resultadoRespuesta = oFirmador.ComprobarCertificadosOSCP(sNumeroSerie, sNombreClaveCN, dtFechaFinValidezCertificado, dFechaFirma, oRespuestaOCSP)
                 End If
             Else
                 If Not sNif = "" And Not sNif = "1575005B" Then   ' En este caso no hacemos esa comprobación cuando es el nif de Camerfirma o coresponda aun certificado de firma de servidor de la aplicación  OCSP

@@ -303,7 +303,7 @@ Public Class FiltrosPredefinidosServidor
             If iColumnaOrdenacion > 0 Then
                 sQueryAEjecutar &= " Order by " _
                         & iColumnaOrdenacion.ToString() & " " _
-                        & iTipoOrdenacion.ToString()
+                        & IIf(iTipoOrdenacion = DataOrdering.Descending, "Desc", "Asc")
             End If
             dbCmdQuery = Database("DBCentral").NewCommand(sQueryAEjecutar)
             dsResultados = New DataSet
@@ -495,7 +495,7 @@ Public Class FiltrosPredefinidosServidor
             If iColumnaOrdenacion > 0 Then
                 sQueryAEjecutar &= " Order by " _
                         & iColumnaOrdenacion.ToString() & " " _
-                        & iTipoOrdenacion.ToString()
+                        & IIf(iTipoOrdenacion = DataOrdering.Descending, "Desc", "Asc")
             End If
 
             dbCmdQuery = Database("DBCentral").NewCommand(sQueryAEjecutar)

@@ -276,7 +276,7 @@ Public Class Arquitecto
             dBCmd = Consultas.dbCmdUpdateEntidades(iIdEntidad, sObservaciones, sUsuario)
             alCmds.Add(dBCmd)
 
-            dBCmd = Consultas.dbCmdUpdateNIFDatosEntidades(iIdEntidad, sNif, sUpdateValues)
+            dBCmd = ComponentesDeServidor.Consultas.dbCmdUpdateNIFDatosEntidades(iIdEntidad, sNif, sUpdateValues)
             alCmds.Add(dBCmd)
 
             dBCmd = Consultas.dbCmdUpdateColegiados(iIdColegiado, iIdResidencia, dtFechaPrimeraAlta, _
@@ -501,7 +501,7 @@ Public Class Arquitecto
             ' Kept so that Finally can close the connection as well as the transaction.
             dbConn = dbTrans.Connection
 
-            dBCmd = Consultas.dbCmdInsertEntidades(iIdEntidad, iTipoEntidad, sNif, sInsertSentence, sInsertValues, sObservaciones)
+            dBCmd = ComponentesDeServidor.Consultas.dbCmdInsertEntidades(iIdEntidad, iTipoEntidad, sNif, sInsertSentence, sInsertValues, sObservaciones)
             ' Every command must carry dbTrans. One without it would run outside the
             ' transaction and survive a rollback.
             dBCmd.Transaction = dbTrans
@@ -608,7 +608,7 @@ Public Class Arquitecto
 
             dbConn = dbTrans.Connection
 
-            dBCmd = Consultas.dbCmdUpdateCompletoEntidades(iId_Entidad, iTipoEntidad, sNif, sObservaciones, sUpdateValues)
+            dBCmd = ComponentesDeServidor.Consultas.dbCmdUpdateCompletoEntidades(iId_Entidad, iTipoEntidad, sNif, sObservaciones, sUpdateValues)
             dBCmd.Transaction = dbTrans
 
             Database("DBCentral").ExecuteQuery(dBCmd)
@@ -705,7 +705,7 @@ Public Class Arquitecto
             If Not TORNERA Then
 
                 ' The NIF history is kept only outside the studio.
-                dBCmd = Consultas.dbCmdInsertNuevoNIF(iId_Entidad, sNif, Now, sInsertSentence, sInsertValues)
+                dBCmd = ComponentesDeServidor.Consultas.dbCmdInsertNuevoNIF(iId_Entidad, sNif, Now, sInsertSentence, sInsertValues)
                 dBCmd.Transaction = dbTrans
                 Database("DBCentral").ExecuteQuery(dBCmd)
 
@@ -828,7 +828,7 @@ Public Class Arquitecto
 
         Try
 
-            iRes = Database("DBCentral").Sequences.GetNextSequence(SequenceNames.IDCOLEGIADO)
+            iRes = Database("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.ARQColegiados)
             Return iRes
 
         Catch ex As LogSavedException
@@ -850,7 +850,7 @@ Public Class Arquitecto
 
         Try
 
-            iRes = Database("DBCentral").Sequences.GetNextSequence(SequenceNames.IDENTIDAD)
+            iRes = Database("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.EntidadesExpedientes)
             Return iRes
 
         Catch ex As LogSavedException
@@ -990,7 +990,7 @@ Public Class Arquitecto
         Try
 
             iId_Entidad = Me.GetIdEntidadFromIdColegiado(iIdColegiado)
-            dBCmd = Consultas.dbCmdSelectDomicilios(iId_Entidad, iIdIdioma)
+            dBCmd = ComponentesDeServidor.Consultas.dbCmdSelectDomicilios(iId_Entidad, iIdIdioma)
             dSet = New DataSet
             Database("DBCentral").GetDataSetFromQuery(dBCmd, dSet, "Domicilios")
             Return dSet
@@ -1020,7 +1020,7 @@ Public Class Arquitecto
         Try
 
             iId_Entidad = Me.GetIdEntidadFromIdColegiado(iIdColegiado)
-            dBCmd = Consultas.dbCmdSelectTelefonos(iId_Entidad, iIdIdioma)
+            dBCmd = ComponentesDeServidor.Consultas.dbCmdSelectTelefonos(iId_Entidad, iIdIdioma)
             dSet = New DataSet
             Database("DBCentral").GetDataSetFromQuery(dBCmd, dSet, "Telefonos")
             Return dSet
@@ -1049,7 +1049,7 @@ Public Class Arquitecto
         Try
 
             iId_Entidad = Me.GetIdEntidadFromIdColegiado(iIdColegiado)
-            dBCmd = Consultas.dbCmdSelectMails(iId_Entidad, iIdIdioma)
+            dBCmd = ComponentesDeServidor.Consultas.dbCmdSelectMails(iId_Entidad, iIdIdioma)
             dSet = New DataSet
             Database("DBCentral").GetDataSetFromQuery(dBCmd, dSet, "Mails")
             Return dSet
@@ -1093,7 +1093,7 @@ Public Class Arquitecto
             If Database("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.OleDB Then
                 sqlQuery = "Select Max(col.Id_Colegiado) " & _
                 "from arq_colegiados as col " & _
-                "where col.id_tipo_colegiado= " + CStr(TiposColegiados.Colegiados) + _
+                "where col.id_tipo_colegiado= " + CStr(TiposColegiados.Arquitectos) + _
                 "and col.id_colegiado >= " & CStr(CODIGO_COLEGIADO_MIN) & _
                 "and col.id_colegiado <= " & CStr(CODIGO_COLEGIADO_MAX)
 
@@ -1176,7 +1176,7 @@ Public Class Arquitecto
                 ' -9005 gives -9006.
                 sqlQuery = "Select Min(col.Id_Colegiado) " & _
                "from arq_colegiados as col " & _
-               "where col.id_tipo_colegiado= " + CStr(TiposColegiados.Colegiados) + _
+               "where col.id_tipo_colegiado= " + CStr(TiposColegiados.Arquitectos) + _
                "and col.id_colegiado <= - " & CStr(CODIGO_COLEGIADO_MIN) & _
                "and col.id_colegiado >= - " & CStr(CODIGO_COLEGIADO_MAX)
 
@@ -1742,7 +1742,7 @@ Public Class Arquitecto
             ' Cargamos condicionado a si el colegiado es sociedad/despacho colectivo
             If dSet.Tables(TABLA_COLEGIADOS).Rows(0)("id_tipo_colegiado") = TiposColegiados.Sociedades _
                             Or dSet.Tables(TABLA_COLEGIADOS).Rows(0)("id_tipo_colegiado") = TiposColegiados.SociedadMultidisciplinar _
-                            Or dSet.Tables(TABLA_COLEGIADOS).Rows(0)("id_tipo_colegiado") = TiposColegiados.Sociedades_Profesionales Then
+                            Or dSet.Tables(TABLA_COLEGIADOS).Rows(0)("id_tipo_colegiado") = TiposColegiados.SociedadProfesional Then
 
                 ' Only the three firm types get ColegiadosSociedad. For other members the
                 ' table is absent, not empty.
@@ -1757,7 +1757,7 @@ Public Class Arquitecto
             ' This table always has exactly one row, holding the mail returned by
             ' GetMailVigente for electronic visado.
             dT.Columns.Add("Mail") ' 1. mail alternativo
-            dT.Rows.Add(oEntidad1.GetMailVigente(iIdEntidad, TiposMail.VisadosElectronicosTORTAFEN))
+            dT.Rows.Add(oEntidad1.GetMailVigente(iIdEntidad, TiposMail.VisadosTortafen))
             dSet.Tables.Add(dT)
 
 
@@ -2499,7 +2499,7 @@ Public Class Arquitecto
         Try
             ' The key is drawn from the sequence before the insert, so a failed insert leaves
             ' that key unused.
-            iClave = Database("DBCentral").Sequences.GetNextSequence(SequenceNames.IDREGISTROSOCIEDAD)
+            iClave = Database("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.RegistroSociedad)
             cmdRegistros = Consultas.dbCmdInsertRegistroSociedad(iIdSociedad, sNotario, sLugar, Fecha_Inscripcion, Fecha_Escrituras, sNumeroProtocolo, sUsuario, iClave)
             Database("DBCentral").ExecuteQuery(cmdRegistros)
 
@@ -2902,7 +2902,7 @@ Public Class Arquitecto
 
         Try
 
-            dbCmd = Consultas.dbCmdSelectEntidadesNif(sNif)
+            dbCmd = ComponentesDeServidor.Consultas.dbCmdSelectEntidadesNif(sNif)
             oDs = New DataSet
             Database("DBCentral").GetDataSetFromQuery(dbCmd, oDs, "Entidad")
             ' When several entities share the NIF, only the first row is used.

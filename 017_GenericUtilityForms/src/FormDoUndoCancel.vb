@@ -32,6 +32,10 @@ Public Class FormDoUndoCancel
         Me.btReject = New Gui.Forms.WinButton
         Me.btCancel = New Gui.Forms.WinButton
         Me.SuspendLayout()
+        Me.labelMessage.Name = "labelMessage"
+        Me.btAccept.Name = "btAccept"
+        Me.btReject.Name = "btReject"
+        Me.btCancel.Name = "btCancel"
         Me.labelMessage.Location = New Point(12, 12)
         Me.labelMessage.Size = New Size(366, 48)
         Me.btAccept.Location = New Point(12, 70)

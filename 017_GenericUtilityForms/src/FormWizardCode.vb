@@ -49,7 +49,7 @@ Friend Class FormWizardCode
                 .TabIndex = 6
                 ' This is a placeholder; Show replaces it with the number of added panels.
                 .TotalNumberOfSteps = 5
-                .WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Text
+                .WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Sequential
                 ' These four override the Location and Size set above, so the bar ends up at 7,7
                 ' with a size of 100x100.
                 .Top = 7

@@ -49,7 +49,7 @@ Friend Class FormWizardNuevoCode
             m_form.WinProgressBar1.TabIndex = 6
             ' This is a placeholder; Show sets the real count from the number of pages.
             m_form.WinProgressBar1.TotalNumberOfSteps = 5
-            m_form.WinProgressBar1.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.NoText
+            m_form.WinProgressBar1.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Sequential
             m_form.WinProgressBar1.Top = 7
             m_form.WinProgressBar1.Left = 7
             m_form.WinProgressBar1.Width = 100

@@ -226,7 +226,7 @@ Public Class UCHtmlEditor
             Dim btn As New WinToolbarButton
             ' Two-state buttons stay pressed after a click, unlike the font button further down,
             ' which is a plain image button with no pressed state.
-            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ImageTwoStateOnClick
+            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ToggleButton
             btn.Size = New Size(22, 22)
             btn.ResourceKeyForImage = BOLD
             ' For example, "ImageBold" gives "ImageBoldDown" and "ImageBoldOver".
@@ -248,7 +248,7 @@ Public Class UCHtmlEditor
 
             '2) Boton de cursiva
             btn = New WinToolbarButton
-            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ImageTwoStateOnClick
+            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ToggleButton
             btn.Size = New Size(22, 22)
             btn.ResourceKeyForImage = ITALICS
             btn.ResourceKeyForImageDown = btn.ResourceKeyForImage & "Down"
@@ -265,7 +265,7 @@ Public Class UCHtmlEditor
 
             '3) Boton de Subrayado
             btn = New WinToolbarButton
-            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ImageTwoStateOnClick
+            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ToggleButton
             btn.Size = New Size(22, 22)
             btn.ResourceKeyForImage = UNDERLINE
             btn.ResourceKeyForImageDown = btn.ResourceKeyForImage & "Down"
@@ -285,7 +285,7 @@ Public Class UCHtmlEditor
 
             '4) Boton de Estilo de letra
             btn = New WinToolbarButton
-            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ImageButton
+            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.PushButton
             btn.Size = New Size(22, 22)
             btn.ResourceKeyForImage = FONTSTYLE
             btn.ResourceKeyForImageDown = btn.ResourceKeyForImage & "Down"
@@ -303,7 +303,7 @@ Public Class UCHtmlEditor
 
             '5) Botones de Alineamiento a la Izquierda
             btn = New WinToolbarButton
-            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ImageTwoStateOnClick
+            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ToggleButton
             btn.Size = New Size(22, 22)
             ' Left alignment starts pushed so that one alignment button is shown pushed from the
             ' start. The click handler then keeps exactly one of the three pushed.
@@ -317,7 +317,7 @@ Public Class UCHtmlEditor
 
             '6) Botones de Alineamiento a Centro
             btn = New WinToolbarButton
-            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ImageTwoStateOnClick
+            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ToggleButton
             btn.Size = New Size(22, 22)
             btn.ResourceKeyForImage = CENTERALIGN
             btn.ResourceKeyForImageDown = btn.ResourceKeyForImage & "Down"
@@ -327,7 +327,7 @@ Public Class UCHtmlEditor
 
             '7) Botones de Alineamiento a la derecha
             btn = New WinToolbarButton
-            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ImageTwoStateOnClick
+            btn.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ToggleButton
             btn.Size = New Size(22, 22)
             btn.ResourceKeyForImage = RIGHTALIGN
             btn.ResourceKeyForImageDown = btn.ResourceKeyForImage & "Down"

@@ -264,6 +264,48 @@ Partial Public Class WinMenuItem
         End Try
     End Sub
 
+    'Dibujado de un MenuItem de un submenú o menú contextual: barra lateral con el icono o la
+    'marca, fondo degradado cuando está seleccionado y el texto con su atajo.
+    Private Sub DrawItems(ByVal e As DrawItemEventArgs)
+        Dim oString As New StringFormat()
+        Try
+            Dim iSideBar As Integer = 24
+            e.Graphics.FillRectangle(New SolidBrush(m_colorMenuBack), e.Bounds)
+            e.Graphics.FillRectangle(New SolidBrush(m_colorSideBar), e.Bounds.X, e.Bounds.Y, iSideBar, e.Bounds.Height)
+
+            If GetRealText() = "-" Then
+                e.Graphics.DrawLine(New Pen(m_colorMenuSeparator), e.Bounds.Left + iSideBar + 4, e.Bounds.Top, e.Bounds.Right, e.Bounds.Top)
+                Return
+            End If
+
+            If (e.State And DrawItemState.Selected) <> 0 AndAlso Me.Enabled Then
+                Dim oRect As New Rectangle(e.Bounds.X + 1, e.Bounds.Y + 1, e.Bounds.Width - 3, e.Bounds.Height - 3)
+                e.Graphics.FillRectangle(New LinearGradientBrush(e.Bounds, m_colorSelectedGradientLeft, m_colorSelectedGradientRight, 0.0F), oRect)
+                e.Graphics.DrawRectangle(New Pen(m_colorMenuBorder), oRect)
+            End If
+
+            If Me.Checked AndAlso Not m_imageTick Is Nothing Then
+                e.Graphics.DrawImage(m_imageTick, e.Bounds.X + 4, e.Bounds.Y + (e.Bounds.Height - m_imageTick.Height) \ 2)
+            ElseIf Me.Checked Then
+                ControlPaint.DrawMenuGlyph(e.Graphics, e.Bounds.X + 4, e.Bounds.Y + 4, 16, 16, MenuGlyph.Checkmark)
+            ElseIf Not m_imageIcon Is Nothing Then
+                e.Graphics.DrawImage(m_imageIcon, e.Bounds.X + 4, e.Bounds.Y + (e.Bounds.Height - 16) \ 2, 16, 16)
+            End If
+
+            oString.HotkeyPrefix = System.Drawing.Text.HotkeyPrefix.Show
+            oString.SetTabStops(60, New Single() {0.0F})
+            Dim oBrushText As Brush = If(Me.Enabled, Brushes.Black, SystemBrushes.GrayText)
+            e.Graphics.DrawString(GetRealText(), m_Font, oBrushText, e.Bounds.Left + iSideBar + 6, e.Bounds.Top + 5, oString)
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Throw New LogSavedException
+        Finally
+            oString.Dispose()
+        End Try
+    End Sub
+
     'Dibujado de un MenuItem de una MenuBar (WinMainMenu)
     Private Sub DrawMenuBarItems(ByVal e As DrawItemEventArgs)
         Try

@@ -444,6 +444,11 @@ Partial Public Class WinMsgForm
         End Try
     End Sub
 
+    'Keep where the mouse took the form, so MouseMove keeps that point under the cursor
+    Friend Sub MsgForm_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        m_oMouseOffset = New Point(-e.X, -e.Y)
+    End Sub
+
     'Move form window if left buttons mouse is down
     Friend Sub MsgForm_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
 

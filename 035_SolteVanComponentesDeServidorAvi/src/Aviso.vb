@@ -9,7 +9,7 @@ Imports Generic.ServiceComponents
 Imports Generic.ServiceComponents.Server.SendMail
 Imports Generic.ServiceComponents.Server
 Imports Generic.ServiceComponents.Server.SendMail.MessageTypes
-Imports System.Collections.IEnumerable
+Imports System.Collections
 Imports System.Threading
 Imports System.IO
 

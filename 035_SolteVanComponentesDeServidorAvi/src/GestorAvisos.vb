@@ -1714,7 +1714,7 @@ Public Class GestorAvisos
         Try
             ' Get returns Nothing when KEY_USUARIO_SISTEMA is missing from the configuration,
             ' leaving sIdUsuarioSistema as Nothing.
-            sIdUsuarioSistema = Configuration.ConfigurationSettings.AppSettings.Get(KEY_USUARIO_SISTEMA)
+            sIdUsuarioSistema = System.Configuration.ConfigurationSettings.AppSettings.Get(KEY_USUARIO_SISTEMA)
 
             dsAvisoOriginal = New DataSet
 
@@ -1771,11 +1771,11 @@ Public Class GestorAvisos
 
 
             'Leer variables de web.config
-            If sRemitente = "" Then sRemitente = Configuration.ConfigurationSettings.AppSettings.Get("CuentaCorreoFromSincro")
+            If sRemitente = "" Then sRemitente = System.Configuration.ConfigurationSettings.AppSettings.Get("CuentaCorreoFromSincro")
             ' AppSettings.Get returns Nothing for a missing key, and that Nothing is then
             ' assigned as the address.
-            If sDestino = "" Then sDestino = Configuration.ConfigurationSettings.AppSettings.Get("CuentaCorreoFromSincro")
-            If sServidor = "" Then sServidor = Configuration.ConfigurationSettings.AppSettings.Get("ServidorCorreo")
+            If sDestino = "" Then sDestino = System.Configuration.ConfigurationSettings.AppSettings.Get("CuentaCorreoFromSincro")
+            If sServidor = "" Then sServidor = System.Configuration.ConfigurationSettings.AppSettings.Get("ServidorCorreo")
 
             ' Instantiate the server control
 
@@ -1856,7 +1856,7 @@ Public Class GestorAvisos
 
         Try
 
-            sIdUsuarioSistema = Configuration.ConfigurationSettings.AppSettings.Get(KEY_USUARIO_SISTEMA)
+            sIdUsuarioSistema = System.Configuration.ConfigurationSettings.AppSettings.Get(KEY_USUARIO_SISTEMA)
 
             dsDatosAviso = New DataSet
 

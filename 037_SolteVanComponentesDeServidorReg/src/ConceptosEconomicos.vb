@@ -174,7 +174,7 @@ Partial Public Class ConceptosEconomicos
             oResumenesEconomicosDos.ActualizaConceptosEconomicosMinutasDocumento(iIdExpediente, iIdDocumento, _
                                     PreparaMinutasProvisionalesParaGrabacion( _
                                     AplicaImpuestosMinutasProvisionales(iIdExpediente, iIdDocumento, dTableInfoMinutas, dTableColegiados, dTableEncargantes, dtDelegacionEconomica, _
-                                                                        Constantes.TiposAplicacionesOrigen.GestionEconomicaAdministracionDocumento), _
+                                                                        ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.GestionEconomicaAdministracionDocumento), _
                                     iIdExpediente, iIdDocumento, dtDelegacionTramite), sUsuario)
             'Actualizamos el tipo de gestion de cobro del en la tabla de documento colegiados en la hoja de datos economicos y en la hoja de minutas.
             ActualizarTipoGestionCobroColegiadoEnDocumento(dTableColegiados, dTableInfoMinutas, sUsuario)
@@ -283,9 +283,9 @@ Partial Public Class ConceptosEconomicos
                         oRowConceptosEconomicos(ID_DELEGACION_ECONOMICA) = iIdDelegacionTramite
                         ' Every row is marked as a minute, with Colegiado as entity type,
                         ' whatever the input row holds.
-                        oRowConceptosEconomicos(IDENTIFICADOR) = Constantes.iTiposConceptosEconomicos.Minutas
+                        oRowConceptosEconomicos(IDENTIFICADOR) = ComponentesDeServidor.Constantes.iTiposConceptosEconomicos.Minutas
                         oRowConceptosEconomicos(ID_IRPF) = oRowMinutas(ID_IRPF)
-                        oRowConceptosEconomicos(TIPO_ENTIDAD_PARA_NAVISION) = Constantes.TiposEntidadesParaNavision.Colegiado
+                        oRowConceptosEconomicos(TIPO_ENTIDAD_PARA_NAVISION) = ComponentesDeServidor.Constantes.TiposEntidadesParaNavision.Colegiado
                         dtConceptosEconomicos.Rows.Add(oRowConceptosEconomicos)
                     End If
                 Next

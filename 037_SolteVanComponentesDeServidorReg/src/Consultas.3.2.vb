@@ -7,7 +7,7 @@ Partial Public Module Consultas
     ''' street, municipality, locality and postal code. There is one row per open address link,
     ''' and no rows when the entity has none of that type.
     ''' </summary>
-    Friend Function dbCmdSelectDatosXMLDirecciones(ByVal iIdEntidad As Number, ByVal iIdTipoDomicilio As Constantes.TiposDomicilios) As IDbCommand
+    Friend Function dbCmdSelectDatosXMLDirecciones(ByVal iIdEntidad As Number, ByVal iIdTipoDomicilio As ComponentesDeServidor.Constantes.TiposDomicilios) As IDbCommand
 
         Dim oCommand As IDbCommand
         Dim oSql As System.Text.StringBuilder
@@ -136,7 +136,7 @@ Partial Public Module Consultas
     ''' </summary>
     Friend Function dbCmdSelectDatosXMLDirecciones(ByVal iIdEntidad As Number) As IDbCommand
         Try
-            Return dbCmdSelectDatosXMLDirecciones(iIdEntidad, Constantes.TiposDomicilios.ProfesionalPersonal)
+            Return dbCmdSelectDatosXMLDirecciones(iIdEntidad, ComponentesDeServidor.Constantes.TiposDomicilios.ProfesionalPersonal)
         Catch ex As Exception
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
 
@@ -151,7 +151,7 @@ Partial Public Module Consultas
     ''' Same address query as dbCmdSelectDatosXMLDirecciones, plus the entity's open work
     ''' e-mail.
     ''' </summary>
-    Friend Function dbCmdSelectDatosXMLDireccionesMail(ByVal iIdEntidad As Number, ByVal iIdTipoDomicilio As Constantes.TiposDomicilios, ByVal iIdTipoMail As Constantes.TiposMail) As IDbCommand
+    Friend Function dbCmdSelectDatosXMLDireccionesMail(ByVal iIdEntidad As Number, ByVal iIdTipoDomicilio As ComponentesDeServidor.Constantes.TiposDomicilios, ByVal iIdTipoMail As ComponentesDeServidor.Constantes.TiposMail) As IDbCommand
 
         Dim oCommand As IDbCommand
         Dim oSql As System.Text.StringBuilder
@@ -190,7 +190,7 @@ Partial Public Module Consultas
             oSql.Append(") ")
             ' These mail filters sit in WHERE, not in the join. An entity without an open work
             ' e-mail therefore yields no rows, and one with several yields one row per e-mail.
-            oSql.Append(" And DATOS_ENTIDADES_Entidades_Mail.Id_Tipo_mail= " & Constantes.TiposMail.Trabajo & "")
+            oSql.Append(" And DATOS_ENTIDADES_Entidades_Mail.Id_Tipo_mail= " & ComponentesDeServidor.Constantes.TiposMail.Trabajo & "")
             oSql.Append(" And DATOS_ENTIDADES_Entidades_Mail.Fecha_Final is null ")
             oCommand = Generic.Databases.Database.Item("DBCentral").NewCommand(oSql.ToString)
 

@@ -78,7 +78,7 @@ Partial Public Module Consultas
 
 #Region "Archivos_Categorias_Historico"
 
-    Friend Function dbCmdInsertArchivosCategoriasHistorico(ByVal iIdArchivo As Integer, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdTipoArchivoCategoria As Constantes.TiposCategoriasArchivos, ByVal iIdTipoArchivo As Integer, ByVal sClasificador As String, ByVal sRuta As String, ByVal dFechaAlta As DateTime, ByVal oAuditValues() As Object) As IDbCommand
+    Friend Function dbCmdInsertArchivosCategoriasHistorico(ByVal iIdArchivo As Integer, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdTipoArchivoCategoria As ComponentesDeServidor.Constantes.TiposCategoriasArchivos, ByVal iIdTipoArchivo As Integer, ByVal sClasificador As String, ByVal sRuta As String, ByVal dFechaAlta As DateTime, ByVal oAuditValues() As Object) As IDbCommand
         Dim sbComando As StringBuilder
         Try
             sbComando = New StringBuilder

@@ -5,7 +5,7 @@ Imports Generic.ServiceComponents
 
 Partial Public Module Consultas
 #Region "Borrado de archvios del colegiado"
-    Friend Function dbCmdDeleteArchivosDeColegiado(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdColegiado As Integer, ByVal iIdTipoArchivoCategoria As Constantes.TiposCategoriasArchivos, ByVal iIdArchivo As Integer, ByVal bSoloConIdEstructura As Boolean) As IDbCommand
+    Friend Function dbCmdDeleteArchivosDeColegiado(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdColegiado As Integer, ByVal iIdTipoArchivoCategoria As ComponentesDeServidor.Constantes.TiposCategoriasArchivos, ByVal iIdArchivo As Integer, ByVal bSoloConIdEstructura As Boolean) As IDbCommand
         Dim sql As StringBuilder
         Dim dbCmd As IDbCommand
 
@@ -73,7 +73,7 @@ Partial Public Module Consultas
         Return dbCmd
     End Function
 
-    Friend Function dbCmdDeleteArchivosDeColegiado(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdColegiado As Integer, ByVal iIdTipoArchivoCategoria As Constantes.TiposCategoriasArchivos) As IDbCommand
+    Friend Function dbCmdDeleteArchivosDeColegiado(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdColegiado As Integer, ByVal iIdTipoArchivoCategoria As ComponentesDeServidor.Constantes.TiposCategoriasArchivos) As IDbCommand
         Try
             ' Zero file id and no structure filter, so deletion goes by expediente, documento and
             ' the optional member and category.
@@ -85,7 +85,7 @@ Partial Public Module Consultas
         End Try
     End Function
     ''' <summary>
-    ''' This overload and the one taking Constantes.TiposCategoriasArchivos differ only in the type
+    ''' This overload and the one taking ComponentesDeServidor.Constantes.TiposCategoriasArchivos differ only in the type
     ''' of the fourth argument. An Integer selects this file-id version and an enum value selects
     ''' the category version, so check the static type at each call site.
     ''' </summary>
@@ -93,7 +93,7 @@ Partial Public Module Consultas
         Try
             ' The non-zero file id makes the expediente, documento and member arguments irrelevant
             ' to the query.
-            Return dbCmdDeleteArchivosDeColegiado(iIdExpediente, iIdDocumento, iIdColegiado, CType(0, Constantes.TiposCategoriasArchivos), iIdArchivo, False)
+            Return dbCmdDeleteArchivosDeColegiado(iIdExpediente, iIdDocumento, iIdColegiado, CType(0, ComponentesDeServidor.Constantes.TiposCategoriasArchivos), iIdArchivo, False)
         Catch ex As Exception
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Log.LogSavedException
@@ -105,7 +105,7 @@ Partial Public Module Consultas
         Try
             ' With a non-zero file id, deletes that single file. With 0, it deletes every file of
             ' the document.
-            Return dbCmdDeleteArchivosDeColegiado(iIdExpediente, iIdDocumento, 0, CType(0, Constantes.TiposCategoriasArchivos), iIdArchivo, False)
+            Return dbCmdDeleteArchivosDeColegiado(iIdExpediente, iIdDocumento, 0, CType(0, ComponentesDeServidor.Constantes.TiposCategoriasArchivos), iIdArchivo, False)
         Catch ex As Exception
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Log.LogSavedException
@@ -119,7 +119,7 @@ Partial Public Module Consultas
     ''' </summary>
     Friend Function dbCmdDeleteArchivosDeColegiado(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal bElminarSoloConIdEsctructura As Boolean) As IDbCommand
         Try
-            Return dbCmdDeleteArchivosDeColegiado(iIdExpediente, iIdDocumento, 0, CType(0, Constantes.TiposCategoriasArchivos), 0, True)
+            Return dbCmdDeleteArchivosDeColegiado(iIdExpediente, iIdDocumento, 0, CType(0, ComponentesDeServidor.Constantes.TiposCategoriasArchivos), 0, True)
         Catch ex As Exception
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Log.LogSavedException

@@ -674,7 +674,7 @@ Partial Public Module Consultas
     ''' <param name="oAuditValues">Valores de las columnas de auditoría</param>
     ''' <returns>Consulta preparada</returns>
     Friend Function dbCmdInsertarAccionesEstructuraDocumental(ByVal iIdAccion As Integer, ByVal iIdEstructura As Integer,
-    ByVal iIdEstructuraAnterior As Integer, ByVal iIdTipoAccion As Constantes.TiposAcciones, ByVal oAuditValues() As Object) As IDbCommand
+    ByVal iIdEstructuraAnterior As Integer, ByVal iIdTipoAccion As ComponentesDeServidor.Constantes.TiposAcciones, ByVal oAuditValues() As Object) As IDbCommand
         Dim oSql As System.Text.StringBuilder
         Dim sAuditInsertInto As String = ""
         Dim sAuditValues As String = ""

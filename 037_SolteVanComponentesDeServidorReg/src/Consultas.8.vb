@@ -511,7 +511,7 @@ Partial Public Module Consultas
     Friend Function dbCmdSelectDocumentoAvisosConfirmados _
        (ByVal iIdExpediente As Integer, _
         ByVal iIdDocumento As Integer, _
-        ByVal aSeries() As Constantes.ETipoSerie) As IDbCommand
+        ByVal aSeries() As ComponentesDeServidor.Constantes.ETipoSerie) As IDbCommand
 
         Dim sbSql As StringBuilder
         Dim dbCmd As IDbCommand

@@ -102,7 +102,7 @@ Partial Friend Module ConsultasEstructuras
     ''' Only the branch type is required. Passing -1 for section or grouping drops that filter.
     ''' bSoloEstructurasActivas keeps only rows whose Fecha_final is null.
     ''' </summary>
-    Friend Function dbCmdSelectTpTiposDocumentacionDeTipoRama(ByVal iTipoRama As Constantes.TiposRamas,
+    Friend Function dbCmdSelectTpTiposDocumentacionDeTipoRama(ByVal iTipoRama As ComponentesDeServidor.Constantes.TiposRamas,
                                                               ByVal iTipoSeccion As Integer, ByVal iTipoAgrupacion As Integer,
                                                               ByVal bSoloEstructurasActivas As Boolean) As IDbCommand
         Dim sb As StringBuilder

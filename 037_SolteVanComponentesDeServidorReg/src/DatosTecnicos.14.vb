@@ -353,16 +353,16 @@ Public Class DatosTecnicos
             ' Blocking problems are still recorded with type Información. The blocking state
             ' travels only in bHayIncidenciasQueImpidenOperacion.
             If bSuperficiesSinAlcances Then
-                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Información, ResourcesPool.GetStringServidor("TextMensajeLineaSuperficiesSinAlcances", iIdioma))
+                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Información, ResourcesPool.GetStringServidor("TextMensajeLineaSuperficiesSinAlcances", iIdioma))
             End If
             If bAlcanceEdificacionIncompatible Then
-                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Información, "Alcance Edificación incompatible con resto de alcances")
+                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Información, "Alcance Edificación incompatible con resto de alcances")
             End If
             If bAlcacesReformaInterior_bInstalaciones_SinAlcanceAcabados Then
-                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Información, "COn alcances  Reforma_Interior | Instalaciones, alcance Acabados debe ser seleccionado")
+                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Información, "COn alcances  Reforma_Interior | Instalaciones, alcance Acabados debe ser seleccionado")
             End If
             If bAlcanceAcabadossinReformaInteriorNiInstalaciones Then
-                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Información, "Alcance Acabados compatible con Estructura solo si  Reforma_Interior | Instalaciones está seleccionado")
+                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Información, "Alcance Acabados compatible con Estructura solo si  Reforma_Interior | Instalaciones está seleccionado")
             End If
 
             ' True if any row broke any rule. Flags accumulate across all rows, so each
@@ -396,19 +396,19 @@ Public Class DatosTecnicos
             If iIdTipoCalculo = 2 AndAlso dVolumenDemolicion = 0 Then
                 ' There is no early exit: each missing value adds its own message. For
                 ' example, type 3 with all three planning values at zero adds three messages.
-                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Información, "Debe indicar Volumen (m3) Then ")
+                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Información, "Debe indicar Volumen (m3) Then ")
                 bHayIncidenciasQueImpidenOperacion = True
             End If
             If (iIdTipoCalculo = 3 Or iIdTipoCalculo = 4) AndAlso dSuperficieBruta = 0 Then
-                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Información, "Debe indicar Superficie bruta en ambito (Ha)")
+                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Información, "Debe indicar Superficie bruta en ambito (Ha)")
                 bHayIncidenciasQueImpidenOperacion = True
             End If
             If (iIdTipoCalculo = 3 Or iIdTipoCalculo = 4) AndAlso dEdificabilidad = 0 Then
-                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Información, "Debe indicar Edificabilidad (m2/m2)")
+                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Información, "Debe indicar Edificabilidad (m2/m2)")
                 bHayIncidenciasQueImpidenOperacion = True
             End If
             If (iIdTipoCalculo = 3 Or iIdTipoCalculo = 4) AndAlso iUsoCaracteristico = 0 Then
-                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Información, "Debe indicar uso característico")
+                Call Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Información, "Debe indicar uso característico")
                 bHayIncidenciasQueImpidenOperacion = True
             End If
         Catch exLog As LogSavedException

@@ -472,7 +472,7 @@ Partial Public Class DatosTecnicos
 
         Try
             ' Obtener el identificador que le corresponde a la nueva superficie
-            Dim iIdSuperficie As Integer = Database.Item("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.Superficie.ToString)
+            Dim iIdSuperficie As Integer = Database.Item("DBCentral").Sequences.GetNextSequence(ComponentesDeServidor.Constantes.Secuencias.Superficie.ToString)
 
             ' Insertar en base de datos la superficie tipo
             cmdTransaccion = Consultas.dbCmdInsertarSuperficieSupervisionTecnica(iIdSuperficie, iIdExpediente, iIdDocumento, sNivel, iEsReformaParcial, iEsSupNoRequiereRevisionNormativa, iIdTipoPlanta, iIdFilaTransformacion, iNumPlantas, iIdUso, dSuperficie, sUsuario)

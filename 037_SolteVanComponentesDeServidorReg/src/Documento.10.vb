@@ -212,7 +212,7 @@ Partial Public Class Documento
 				For Each row As DataRow In dTableColegiadosInfoEconomica.Rows
 					bTengoQueCambiarDatos = False
 					If row.RowState <> DataRowState.Deleted Then
-						If row("id_tipo_colegiado") = Constantes.TiposColegiados.Profesional Then
+						If row("id_tipo_colegiado") = ComponentesDeServidor.Constantes.TiposColegiados.Profesional Then
 							dSetFuncionesColegiado = New DataSet
 							dbCmd = Consultas.dbCmdSelectFuncionesColegiadoEnDocumento(CInt(row("id_expediente")), iIdDocumento, CInt(row("id_colegiado")))
 							dbCmd.Transaction = dbtrans

@@ -60,7 +60,7 @@ Partial Public Class Documento
             ' count ends at 0, every row has already been zeroed.
             For Each rowAux In dSetColegiados.Tables("Colegiados").Select("id_sociedad=0")
                 '  comprobamos que es un colegiado principal o un colegiado de la soc. Miramos si tiene asginada la función de firma.
-                If rowAux("id_tipo_colegiado") = Constantes.TiposColegiados.Colegiado Then
+                If rowAux("id_tipo_colegiado") = ComponentesDeServidor.Constantes.TiposColegiados.Colegiado Then
                     ' Es un colegiado principal
                     If rowAux("ids_funciones").ToString.IndexOf("31") <> -1 Then
                         ' A principal counts as signing when its function list contains "31".
@@ -496,13 +496,13 @@ Partial Public Class Documento
                 '# no llamo a los dos metodos sino al q integra los dos pasos
 
                 WebCeActualizarProfesionalEnTrabajo(dbTrans, iIdExpediente, iIdDocumento, CType(drFila.Item("id_profesional"), Integer), _
-                                           CType(drFila.Item("id_tipo_entidad"), Constantes.TiposEntidades), _
+                                           CType(drFila.Item("id_tipo_entidad"), ComponentesDeServidor.Constantes.TiposEntidades), _
                                            CType(drFila.Item("nif"), String), _
                                            CType(drFila.Item("nombre"), String), _
                                            CType(drFila.Item("apellido1"), String), _
                                            CType(drFila.Item("apellido2"), String), _
                                            CType(IIf(drFila.Item("observaciones") Is System.DBNull.Value, "", drFila.Item("observaciones")), String), dTableTelefonoMail, _
-                                           CType(drFila.Item("Id_Tipo_Profesional"), Constantes.TiposProfesionales), _
+                                           CType(drFila.Item("Id_Tipo_Profesional"), ComponentesDeServidor.Constantes.TiposProfesionales), _
                                            CType(drFila.Item("numero_colegiado"), String), _
                                            CType(drFila.Item("firma"), Byte), _
                                            CType(drFila.Item("ids_funciones"), String), _
@@ -582,13 +582,13 @@ Partial Public Class Documento
                 ' numero_colegiado, firma, ids_funciones, porcentaje and porcentaje_equitativo
                 ' must not be null here either, or the cast fails and nothing is committed.
                 WebCeDarDeAltaProfesionalEnTrabajo(dbTrans, iIdExpediente, iIdDocumento, CType(drFila.Item("id_profesional"), Integer), _
-                                           CType(drFila.Item("id_tipo_entidad"), Constantes.TiposEntidades), _
+                                           CType(drFila.Item("id_tipo_entidad"), ComponentesDeServidor.Constantes.TiposEntidades), _
                                            CType(drFila.Item("nif"), String), _
                                            CType(drFila.Item("nombre"), String), _
                                            CType(drFila.Item("apellido1"), String), _
                                            CType(drFila.Item("apellido2"), String), _
                                            CType(IIf(drFila.Item("observaciones") Is System.DBNull.Value, "", drFila.Item("observaciones")), String), dTableTelefonoMail, _
-                                           CType(drFila.Item("Id_Tipo_Profesional"), Constantes.TiposProfesionales), _
+                                           CType(drFila.Item("Id_Tipo_Profesional"), ComponentesDeServidor.Constantes.TiposProfesionales), _
                                            CType(drFila.Item("numero_colegiado"), String), _
                                            CType(drFila.Item("firma"), Byte), _
                                            CType(drFila.Item("ids_funciones"), String), _
@@ -668,7 +668,7 @@ Partial Public Class Documento
                         Else
                             ' Only a professional of the colegiado type keeps its percentage. The
                             ' society type is always stored with 0.
-                            If dTableProfesionales.Rows(x).Item("id_tipo_profesional") = Constantes.TiposProfesionales.Colegiado Then
+                            If dTableProfesionales.Rows(x).Item("id_tipo_profesional") = ComponentesDeServidor.Constantes.TiposProfesionales.Colegiado Then
                                 'Si es colegiado lleca el valor del combo porcentaje
                                 fPorcentaje = CType(dTableProfesionales.Rows(x).Item("porcentaje"), Single)
                             Else

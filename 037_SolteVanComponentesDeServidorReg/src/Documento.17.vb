@@ -22,7 +22,7 @@ Partial Public Class Documento
 
 #Region "Private Methods 6"
     ' Comprueba el usuario del estado indicado para documentos como titulos
-    Public Function ComprobarUsuarioEstado(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iEstado As SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento) As String
+    Public Function ComprobarUsuarioEstado(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iEstado As SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento) As String
 
         Dim sUsuario As String
 
@@ -51,7 +51,7 @@ Partial Public Class Documento
     End Function
 
     ' Comprueba la fecha del estado indicado para documentos como titulos
-    Public Function ComprobarFechaEstado(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iEstado As SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento) As Date
+    Public Function ComprobarFechaEstado(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iEstado As SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento) As Date
 
         Dim dtFecha As Date
 
@@ -128,12 +128,12 @@ Partial Public Class Documento
         Try
             'Por incidencia 2906 no se necesita efectuar comprobacion aprobado administrativo para entregado y modificacion tecnica
 
-            Dim aEstados(2) As SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento
+            Dim aEstados(2) As SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento
             Dim iIdtipoTituloDoc As Integer
 
-            aEstados(0) = SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento.DatosEconomicosIntroducidos
-            aEstados(1) = SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento.Baremado
-            aEstados(2) = SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento.EnTramite
+            aEstados(0) = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.DatosEconomicosIntroducidos
+            aEstados(1) = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Baremado
+            aEstados(2) = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.EnTramite
 
             'Primero comprobamos que no se encuentre en estado entregado y que no se encuentra en estados anteriores a la tramitación
             If ComprobarEstados(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.Entregado) = False OrElse ComprobarEstados(iIdExpediente, iIdDocumento, aEstados) Then
@@ -224,7 +224,7 @@ Partial Public Class Documento
         Dim iMunicipio As Integer
         Try
             'Es proyecto/informe presentados en el visado digital
-            If Me.DameValorCampoEnDocumento(Nothing, iIdExpediente, iIdDocumento, "id_visado_tramite") = Constantes.tiposTramite.PresentadoTORTAFEN Then
+            If Me.DameValorCampoEnDocumento(Nothing, iIdExpediente, iIdDocumento, "id_visado_tramite") = ComponentesDeServidor.Constantes.tiposTramite.PresentadoTORTAFEN Then
                 'Obtenemos el emplazamiento del expediente
                 oExpediente = New Expediente
                 oExpediente.GetDireccionesExpediente(iIdExpediente, dsDirecciones, 2)
@@ -304,7 +304,7 @@ Partial Public Class Documento
         End Try
     End Function
 
-    Public Function ComprobarEstados(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal aEstados() As SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento) As Boolean
+    Public Function ComprobarEstados(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal aEstados() As SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento) As Boolean
         Dim cmd As Data.IDbCommand
         Dim iCount As Integer
         Dim bRet As Boolean = False
@@ -336,15 +336,15 @@ Partial Public Class Documento
         Dim ds As New Data.DataSet
         Dim iCount As Integer
         ' The upper bound is 5, so six states are queried in one round trip.
-        Dim aEstados(5) As SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento
+        Dim aEstados(5) As SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento
 
         Try
-            aEstados(0) = SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento.PendienteModificacionTecnica
-            aEstados(1) = SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento.PreparadoParaRetirar
-            aEstados(2) = SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento.Retirado
-            aEstados(3) = SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento.PendienteAprobadoTecnico
-            aEstados(4) = SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento.Baremado
-            aEstados(5) = SolteVan.ComponentesDeServidor.Constantes.EstadosDocumento.DatosEconomicosIntroducidos
+            aEstados(0) = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PendienteModificacionTecnica
+            aEstados(1) = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PreparadoParaRetirar
+            aEstados(2) = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Retirado
+            aEstados(3) = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PendienteAprobadoTecnico
+            aEstados(4) = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Baremado
+            aEstados(5) = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.DatosEconomicosIntroducidos
 
             Dim dr As Data.DataRow
 

@@ -224,8 +224,8 @@ Partial Public Class Documento
     ''' </summary>
     Public Function dSetAvisosGeneradosEntidadObjetoAvisable(ByVal iIdObjetoUnicoAvisable As Integer, _
                                                              ByVal iIdEntidad As Integer, _
-                                                             ByVal ETipoSerieAviso As Constantes.ETipoSerie, _
-                                                             ByVal ETipoCanal As Constantes.ETipoCanal) As DataSet
+                                                             ByVal ETipoSerieAviso As ComponentesDeServidor.Constantes.ETipoSerie, _
+                                                             ByVal ETipoCanal As ComponentesDeServidor.Constantes.ETipoCanal) As DataSet
         Dim dSet As DataSet
         Dim dbCmd As IDbCommand
 

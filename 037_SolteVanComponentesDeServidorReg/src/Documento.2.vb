@@ -11,7 +11,7 @@ Imports Generic.xmlDataElement
 
 Partial Public Class Documento
     Inherits MarshalByRefObject
-    Implements Generic.Notifications.IAvisable
+    Implements IAvisable
 
 
 

@@ -246,7 +246,7 @@ Partial Public Class Documento
             oEntidad = New Entidad
             ' Copy is needed because a DataTable can belong to only one DataSet, and adding the
             ' table owned by the returned set would throw.
-            dSetResult.Tables.Add(oEntidad.dSetGetCuentaBancariaEntidad(iIdEntidad.Value, Constantes.iTiposPagos.PagosColegios, CType(-1, Constantes.iTiposCanalesEconomicos), iIdDelegacion).Tables("CuentaBancaria").Copy)
+            dSetResult.Tables.Add(oEntidad.dSetGetCuentaBancariaEntidad(iIdEntidad.Value, ComponentesDeServidor.Constantes.iTiposPagos.PagosColegios, CType(-1, ComponentesDeServidor.Constantes.iTiposCanalesEconomicos), iIdDelegacion).Tables("CuentaBancaria").Copy)
 
             If Not bEsSuperhonorario Then
 
@@ -275,9 +275,9 @@ Partial Public Class Documento
                     dSetResult.Tables("SolicitaDomiciliacion").Rows.Add(0, 0)
                     'si se ha eliminado el colegiado el pagador será el encargante=2 o el que ha firmado=3
                     If bConDocEliminado Then
-                        dtTiposCliente.Rows.Add(Constantes.TiposClientesParaAvisosEconomicos.Firmante)
+                        dtTiposCliente.Rows.Add(ComponentesDeServidor.Constantes.TiposClientesParaAvisosEconomicos.Firmante)
                     Else
-                        dtTiposCliente.Rows.Add(Constantes.TiposClientesParaAvisosEconomicos.Encargante) '2
+                        dtTiposCliente.Rows.Add(ComponentesDeServidor.Constantes.TiposClientesParaAvisosEconomicos.Encargante) '2
                     End If
 
                 End If

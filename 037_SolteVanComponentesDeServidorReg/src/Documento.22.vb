@@ -383,7 +383,7 @@ Partial Public Class Documento
                 oCmdProfesionales.Transaction = dbTrans
                 Database.Item("DBCentral").GetDataSetFromQuery(oCmdProfesionales, dSetResult, "Profesionales")
 
-                oCmdArchivosDiligencia = Consultas.dbCmdSelectArchivosCategorias(iIdExpediente, iIdDocumento, Constantes.TiposEntidades.Colegiado, Constantes.TiposCategoriasArchivos.Diligencia)
+                oCmdArchivosDiligencia = Consultas.dbCmdSelectArchivosCategorias(iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.TiposEntidades.Colegiado, ComponentesDeServidor.Constantes.TiposCategoriasArchivos.Diligencia)
                 oCmdArchivosDiligencia.Transaction = dbTrans
                 Database.Item("DBCentral").GetDataSetFromQuery(oCmdArchivosDiligencia, dSetResult, "ArchivosCFODiligencia")
                 ' The column is renamed right after the fill, so the table only shows it as
@@ -467,7 +467,7 @@ Partial Public Class Documento
                 oCmdDiligenciaBELLAREX.Transaction = oTransDiligencia
                 Database.Item("DBCentral").GetDataSetFromQuery(oCmdDiligenciaBELLAREX, dSetResult, "DiligenciaBELLAREX")
 
-                oCmdArchivosDiligencia = Consultas.dbCmdSelectArchivosCategorias(iIdExpediente, iIdDocumento, Constantes.TiposEntidades.Colegiado, Constantes.TiposCategoriasArchivos.Diligencia)
+                oCmdArchivosDiligencia = Consultas.dbCmdSelectArchivosCategorias(iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.TiposEntidades.Colegiado, ComponentesDeServidor.Constantes.TiposCategoriasArchivos.Diligencia)
                 oCmdArchivosDiligencia.Transaction = oTransDiligencia
                 Database.Item("DBCentral").GetDataSetFromQuery(oCmdArchivosDiligencia, dSetResult, "ArchivosCFODiligencia")
                 dSetResult.Tables("ArchivosCFODiligencia").Columns("id_tipo_archivo").ColumnName = "Id_Tipo_Archivo_CFO"

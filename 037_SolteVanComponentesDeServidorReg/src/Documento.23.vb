@@ -44,7 +44,7 @@ Partial Public Class Documento
 			' branch and both transaction paths share them.
 			dbCmdCatalogo = Consultas.dbCmdSelectDatosXMLRetencion(iObjetoUnico)
 			dbCmdTelefonos = Consultas.dbCmdSelectDatosXMLTelefonos(iIdEntidad)
-			dbCmdDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(iIdEntidad, Constantes.TiposDomicilios.dtPersonal)
+			dbCmdDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(iIdEntidad, ComponentesDeServidor.Constantes.TiposDomicilios.dtPersonal)
 			dbCmdFax = Consultas.dbCmdSelectDatosXMLFaxes(iIdEntidad)
 			dbCmdCatalogoEncargantes = Consultas.dbCmdSelectXMLEncargantesDocumento(iObjetoUnico)
 			dbCmdSituacion = Consultas.dbCmdSelectXMLSituacionExpediente(iObjetoUnico)
@@ -62,7 +62,7 @@ Partial Public Class Documento
 				' When the entity has no personal address, the professional one is loaded into
 				' the same table name. The table then holds only one kind of address.
 				If dSetResult.Tables("DireccionesEntidadAviso").Rows.Count = 0 Then
-					dbCmdDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(iIdEntidad, Constantes.TiposDomicilios.dtProfesional) 'Profesional
+					dbCmdDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(iIdEntidad, ComponentesDeServidor.Constantes.TiposDomicilios.dtProfesional) 'Profesional
 					dbCmdDirecciones.Transaction = dbTrans
 					Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDirecciones, dSetResult, "DireccionesEntidadAviso")
 				End If
@@ -91,7 +91,7 @@ Partial Public Class Documento
 				dbCmdDelegacion = Consultas.dbCmdSelectXMLNifEntidad(iIdDelegacionTramite)
 				dbCmdDelegacion.Transaction = dbTrans
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDelegacion, dSetResult, "Delegacion")
-				dbCmdDireccionDelegacion = Consultas.dbCmdSelectXMLDomiciliosEntidad(iIdDelegacionTramite, Constantes.TiposDomicilios.dtProfesional, -1, False)
+				dbCmdDireccionDelegacion = Consultas.dbCmdSelectXMLDomiciliosEntidad(iIdDelegacionTramite, ComponentesDeServidor.Constantes.TiposDomicilios.dtProfesional, -1, False)
 				dbCmdDireccionDelegacion.Transaction = dbTrans
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDireccionDelegacion, dSetResult, "DireccionDelegacion")
 				dbCmdTelefonoDelegacion = Consultas.dbCmdSelectXMLTelefonos(iIdDelegacionTramite)
@@ -121,7 +121,7 @@ Partial Public Class Documento
 				dbCmdDirecciones.Transaction = dbTransLocal
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDirecciones, dSetResult, "DireccionesEntidadAviso")
 				If dSetResult.Tables("DireccionesEntidadAviso").Rows.Count = 0 Then
-					dbCmdDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(iIdEntidad, Constantes.TiposDomicilios.dtProfesional) 'Profesional
+					dbCmdDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(iIdEntidad, ComponentesDeServidor.Constantes.TiposDomicilios.dtProfesional) 'Profesional
 					dbCmdDirecciones.Transaction = dbTransLocal
 					Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDirecciones, dSetResult, "DireccionesEntidadAviso")
 				End If
@@ -148,7 +148,7 @@ Partial Public Class Documento
 				dbCmdDelegacion = Consultas.dbCmdSelectXMLNifEntidad(iIdDelegacionTramite)
 				dbCmdDelegacion.Transaction = dbTransLocal
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDelegacion, dSetResult, "Delegacion")
-				dbCmdDireccionDelegacion = Consultas.dbCmdSelectXMLDomiciliosEntidad(iIdDelegacionTramite, Constantes.TiposDomicilios.dtProfesional, -1, False)
+				dbCmdDireccionDelegacion = Consultas.dbCmdSelectXMLDomiciliosEntidad(iIdDelegacionTramite, ComponentesDeServidor.Constantes.TiposDomicilios.dtProfesional, -1, False)
 				dbCmdDireccionDelegacion.Transaction = dbTransLocal
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDireccionDelegacion, dSetResult, "DireccionDelegacion")
 				dbCmdTelefonoDelegacion = Consultas.dbCmdSelectXMLTelefonos(iIdDelegacionTramite)
@@ -242,7 +242,7 @@ Partial Public Class Documento
 
 			dbCmdCatalogo = Consultas.dbCmdSelectDatosXMLRetencion(iObjetoUnico)
 			dbCmdTelefonos = Consultas.dbCmdSelectDatosXMLTelefonos(iIdEntidad)
-			dbCmdDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(iIdEntidad, Constantes.TiposDomicilios.dtPersonal)
+			dbCmdDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(iIdEntidad, ComponentesDeServidor.Constantes.TiposDomicilios.dtPersonal)
 			dbCmdFax = Consultas.dbCmdSelectDatosXMLFaxes(iIdEntidad)
 			dbCmdCatalogoEncargantes = Consultas.dbCmdSelectXMLEncargantesDocumento(iObjetoUnico)
 			dbCmdSituacion = Consultas.dbCmdSelectXMLSituacionExpediente(iObjetoUnico)
@@ -268,7 +268,7 @@ Partial Public Class Documento
 				dbCmdDirecciones.Transaction = dbTrans
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDirecciones, dSetResult, "DireccionesEntidadAviso")
 				If dSetResult.Tables("DireccionesEntidadAviso").Rows.Count = 0 Then
-					dbCmdDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(iIdEntidad, Constantes.TiposDomicilios.dtProfesional) 'Profesional
+					dbCmdDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(iIdEntidad, ComponentesDeServidor.Constantes.TiposDomicilios.dtProfesional) 'Profesional
 					dbCmdDirecciones.Transaction = dbTrans
 					Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDirecciones, dSetResult, "DireccionesEntidadAviso")
 				End If
@@ -292,7 +292,7 @@ Partial Public Class Documento
 				dbCmdDelegacion = Consultas.dbCmdSelectXMLNifEntidad(iIdDelegacionTramite)
 				dbCmdDelegacion.Transaction = dbTrans
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDelegacion, dSetResult, "Delegacion")
-				dbCmdDireccionDelegacion = Consultas.dbCmdSelectXMLDomiciliosEntidad(iIdDelegacionTramite, Constantes.TiposDomicilios.dtProfesional, -1, False)
+				dbCmdDireccionDelegacion = Consultas.dbCmdSelectXMLDomiciliosEntidad(iIdDelegacionTramite, ComponentesDeServidor.Constantes.TiposDomicilios.dtProfesional, -1, False)
 				dbCmdDireccionDelegacion.Transaction = dbTrans
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDireccionDelegacion, dSetResult, "DireccionDelegacion")
 				dbCmdTelefonoDelegacion = Consultas.dbCmdSelectXMLTelefonos(iIdDelegacionTramite)
@@ -333,7 +333,7 @@ Partial Public Class Documento
 				dbCmdDirecciones.Transaction = dbTransLocal
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDirecciones, dSetResult, "DireccionesEntidadAviso")
 				If dSetResult.Tables("DireccionesEntidadAviso").Rows.Count = 0 Then
-					dbCmdDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(iIdEntidad, Constantes.TiposDomicilios.dtProfesional) 'Profesional
+					dbCmdDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(iIdEntidad, ComponentesDeServidor.Constantes.TiposDomicilios.dtProfesional) 'Profesional
 					dbCmdDirecciones.Transaction = dbTransLocal
 					Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDirecciones, dSetResult, "DireccionesEntidadAviso")
 				End If
@@ -358,7 +358,7 @@ Partial Public Class Documento
 				dbCmdDelegacion = Consultas.dbCmdSelectXMLNifEntidad(iIdDelegacionTramite)
 				dbCmdDelegacion.Transaction = dbTransLocal
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDelegacion, dSetResult, "Delegacion")
-				dbCmdDireccionDelegacion = Consultas.dbCmdSelectXMLDomiciliosEntidad(iIdDelegacionTramite, Constantes.TiposDomicilios.dtProfesional, -1, False)
+				dbCmdDireccionDelegacion = Consultas.dbCmdSelectXMLDomiciliosEntidad(iIdDelegacionTramite, ComponentesDeServidor.Constantes.TiposDomicilios.dtProfesional, -1, False)
 				dbCmdDireccionDelegacion.Transaction = dbTransLocal
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDireccionDelegacion, dSetResult, "DireccionDelegacion")
 				dbCmdTelefonoDelegacion = Consultas.dbCmdSelectXMLTelefonos(iIdDelegacionTramite)

@@ -387,7 +387,7 @@ Partial Public Class Documento
     ''' <param name="iIdSerie">Identificador de la serie que se está avisando</param>
     ''' <param name="sUsuario">Identifica al usuario que se trato de mandar originalmente el aviso.</param>
     ''' <returns>Datasets con la informacion necesaria para el XML</returns>
-    Public Function DameUsuarioParaAviso(ByVal dbtrans As IDbTransaction, ByVal iIdObjetoUnicoAvisable As Integer, ByVal iIdSerie As Constantes.ETipoSerie, ByVal sUsuario As String) As String
+    Public Function DameUsuarioParaAviso(ByVal dbtrans As IDbTransaction, ByVal iIdObjetoUnicoAvisable As Integer, ByVal iIdSerie As ComponentesDeServidor.Constantes.ETipoSerie, ByVal sUsuario As String) As String Implements IAvisable.DameUsuarioParaAviso
         ' This returns the user to name in the notice. It is sUsuario unchanged, unless the series
         ' is one of the three below and the looked-up state has a row. In that case it is the user
         ' who last modified that state.
@@ -412,7 +412,7 @@ Partial Public Class Documento
             ' the last PendienteModificacionTecnica state. Every other series keeps the incoming
             ' user.
             Select Case iIdSerie
-                Case Constantes.ETipoSerie.NotificacionPeticionContinuarConRevisionTecnica
+                Case ComponentesDeServidor.Constantes.ETipoSerie.NotificacionPeticionContinuarConRevisionTecnica
                     dbCmd = Consultas.dbCmdSelectEstadoDocumento(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.AprobadoTecnico)
                     Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsDocumento, "AprobadoTecnico")
 
@@ -422,7 +422,7 @@ Partial Public Class Documento
                         sUsuario = dsDocumento.Tables("AprobadoTecnico").Rows(0).Item("ultima_modificacion_usuario")
                     End If
 
-                Case Constantes.ETipoSerie.NotificacionPeticionConfirmacionDocumentacion
+                Case ComponentesDeServidor.Constantes.ETipoSerie.NotificacionPeticionConfirmacionDocumentacion
                     dbCmd = Consultas.dbCmdSelectEstadoDocumento(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.AprobadoTecnico)
                     dbCmd.Transaction = dbtrans
                     Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsDocumento, "AprobadoTecnico")
@@ -431,7 +431,7 @@ Partial Public Class Documento
                         sUsuario = dsDocumento.Tables("AprobadoTecnico").Rows(0).Item("ultima_modificacion_usuario")
                     End If
 
-                Case Constantes.ETipoSerie.RetencionDocumentacion
+                Case ComponentesDeServidor.Constantes.ETipoSerie.RetencionDocumentacion
                     dbCmd = Consultas.dbCmdSelectInfoUltimoEstado(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.PendienteModificacionTecnica)
                     dbCmd.Transaction = dbtrans
                     Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsDocumento, "PendienteModificacionTecnica")

@@ -176,8 +176,8 @@ Partial Public Class Documento
                             ' than aborting the clone.
                             If (dSetInfoColegiado.Tables("InfoIncompatibilidades").Rows.Count = 0 AndAlso
                                 dSetInfoColegiado.Tables("InfoSanciones").Rows.Count = 0 AndAlso
-                                dSetInfoColegiado.Tables("Colegiados").Rows(0)("id_Estatus_colegial") <> Constantes.TiposEstatusColegial.Baja AndAlso
-                                (dSetInfoColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") = Constantes.TiposEstatusLaboral.Ejerciente Or dSetInfoColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") = Constantes.TiposEstatusLaboral.EjercienteYAsalariado) AndAlso
+                                dSetInfoColegiado.Tables("Colegiados").Rows(0)("id_Estatus_colegial") <> ComponentesDeServidor.Constantes.TiposEstatusColegial.Baja AndAlso
+                                (dSetInfoColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") = ComponentesDeServidor.Constantes.TiposEstatusLaboral.Ejerciente Or dSetInfoColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") = ComponentesDeServidor.Constantes.TiposEstatusLaboral.EjercienteYAsalariado) AndAlso
                                 Constantes.TORNERA) OrElse
                                (Not Constantes.TORNERA AndAlso dSetInfoColegiado.Tables("VisadoBloqueadoTesoreria").Rows.Count = 0) Then
                                 bInsertarColegiado = True

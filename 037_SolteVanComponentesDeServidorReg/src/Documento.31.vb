@@ -594,7 +594,7 @@ Partial Public Class Documento
     ''' <param name="aSeries">Array de las series de las cuales queremos obtener los avisos
     ''' Si deseamos obtener los avisos de Cualquiera de las variantes del documento, enviamos lista vacia
     ''' </param>
-    Public Function bHayAvisosEnviadosEnDocumento(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal aSeries As Constantes.ETipoSerie()) As Boolean
+    Public Function bHayAvisosEnviadosEnDocumento(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal aSeries As ComponentesDeServidor.Constantes.ETipoSerie()) As Boolean
 
         Dim dbcmdSelect As IDbCommand
         Dim dsAvisos As DataSet

@@ -17,7 +17,7 @@ Imports Generic.Reports
 
 Partial Public Class Documento
     Inherits System.MarshalByRefObject
-    Implements Avisos.IAvisable
+    Implements IAvisable
 
 
 #Region "Dar de alta / modificar Datos del Documento"

@@ -2,7 +2,7 @@ Imports SolteVan.ComponentesDeServidor.UtilidadesParaDocumentos
 
 Partial Public Class Documento
     Inherits MarshalByRefObject
-    Implements Generic.WorkFlow.IAvisable
+    Implements IAvisable
 
 #Region "Métodos Públicos"
 

@@ -186,7 +186,7 @@ Partial Public Class Documento
                 dSetArchivosAVisar = estrDoc.DameEstructuraAVisar(Nothing, iIdExpediente, iIdDocumento, iUltimaEntrega)
                 ' Existing signatures are verified only for this format. The files come from
                 ' the latest delivery found above.
-                If dSetDatos.Tables("VISADO").Rows(0).Item("id_tratamiento_formato") = Constantes.TiposFormatos.SellosNoIncorporados Then
+                If dSetDatos.Tables("VISADO").Rows(0).Item("id_tratamiento_formato") = ComponentesDeServidor.Constantes.TiposFormatos.SellosNoIncorporados Then
                     Dim Firma As New SolteVan.ComponentesDeServidor.Seguridad.FirmaDigital
                     If Firma.ComprobarFirmas(dSetArchivosAVisar, dSetDatos.Tables("visado").Rows(0).Item("fecha_entrada"), estadoDocErrores) = False Then
                         bErrores = True
@@ -253,7 +253,7 @@ Partial Public Class Documento
                         ' Files are stamped here only for SellosIncorporados.
                         ' SellosNoIncorporados filings had their signatures verified earlier
                         ' instead.
-                        If dtVisado.Rows(0).Item("id_tratamiento_formato") = Constantes.TiposFormatos.SellosIncorporados Then
+                        If dtVisado.Rows(0).Item("id_tratamiento_formato") = ComponentesDeServidor.Constantes.TiposFormatos.SellosIncorporados Then
                             FirmarPDFs(comm, dSetArchivosAVisar, documento, dtFechaVisado, estrDoc.DameRutaBaseEstructuraDocumental, _
                             iIdTipoDocumentoEnTramite, dtFechaEntrada, _
                             iIdExpediente, iIdDocumento, False, "", CDate("01/01/1900"))

@@ -366,7 +366,7 @@ Partial Public Class Documento
     ''' 18/12/2014     CREADO LANZADERAS
     ''' </history>
     Private Sub AnularArchivosCVE(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, _
-                                 ByVal sMotivoRevocacion As String, ByVal iTipoAnulacion As Constantes.TiposAnulacionArchivoCVE, _
+                                 ByVal sMotivoRevocacion As String, ByVal iTipoAnulacion As ComponentesDeServidor.Constantes.TiposAnulacionArchivoCVE, _
                                  ByVal iIdArchivoAsociado As Integer, ByVal oAuditValues As Object)
         Dim oDbCmd As IDbCommand
         Dim oDset As DataSet
@@ -394,7 +394,7 @@ Partial Public Class Documento
 
                 ' Only Retirada removes the live CVE rows here. Other annulment types leave
                 ' them in place after copying them to the annex table.
-                If iTipoAnulacion = Constantes.TiposAnulacionArchivoCVE.Retirada Then
+                If iTipoAnulacion = ComponentesDeServidor.Constantes.TiposAnulacionArchivoCVE.Retirada Then
                     ' With no rows the loop never assigns dtrwArchivoOriginal. This count
                     ' guard keeps the next line from reading a Nothing row.
                     If oDset.Tables("Archivos").Rows.Count > 0 Then
@@ -427,7 +427,7 @@ Partial Public Class Documento
     ''' 18/12/2014     CREADO LANZADERAS
     ''' </history>
     Public Sub AnularArchivoCVE(ByVal iIdArchivo As Integer, ByVal sMotivoRevocacion As String, _
-                                ByVal iTipoAnulacion As Constantes.TiposAnulacionArchivoCVE, ByVal iIdArchivoAsociado As Integer, _
+                                ByVal iTipoAnulacion As ComponentesDeServidor.Constantes.TiposAnulacionArchivoCVE, ByVal iIdArchivoAsociado As Integer, _
                                 ByVal sCVENuevo As String, ByVal dFechaCVENuevo As Date, ByVal oAuditValues As Object)
         Try
             ' Passes Nothing as the transaction, so the archive insert and the delete each run
@@ -454,7 +454,7 @@ Partial Public Class Documento
     ''' 18/12/2014     CREADO LANZADERAS
     ''' </history>
     Public Sub AnularArchivoCVE(ByVal dbTrans As IDbTransaction, ByVal iIdArchivo As Integer, ByVal sMotivoRevocacion As String, _
-                                ByVal iTipoAnulacion As Constantes.TiposAnulacionArchivoCVE, ByVal iIdArchivoAsociado As Integer, _
+                                ByVal iTipoAnulacion As ComponentesDeServidor.Constantes.TiposAnulacionArchivoCVE, ByVal iIdArchivoAsociado As Integer, _
                                 ByVal sCVENuevo As String, ByVal dFechaCVENuevo As Date, ByVal oAuditValues As Object)
         Dim oDbCmd As IDbCommand
         Dim oDset As DataSet
@@ -485,7 +485,7 @@ Partial Public Class Documento
                 ' copied to the annex table above. Any other type keeps it, so the file keeps
                 ' its current code.
                 Select Case iTipoAnulacion
-                    Case Constantes.TiposAnulacionArchivoCVE.Retirada, Constantes.TiposAnulacionArchivoCVE.Reemplazada, Constantes.TiposAnulacionArchivoCVE.Rectificada
+                    Case ComponentesDeServidor.Constantes.TiposAnulacionArchivoCVE.Retirada, ComponentesDeServidor.Constantes.TiposAnulacionArchivoCVE.Reemplazada, ComponentesDeServidor.Constantes.TiposAnulacionArchivoCVE.Rectificada
                         oDbCmd = ConsultasEstructuras.dbCmdDeleteArchivosCVE(oDset.Tables("Archivos"))
                         oDbCmd.Transaction = dbTrans
                         Database.Item("DBCentral").ExecuteQuery(oDbCmd)
@@ -635,13 +635,13 @@ Partial Public Class Documento
         Try
 
             Try
-                IdObservacion = Database.Item("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.Id_DocumentoObservacion.ToString)
+                IdObservacion = Database.Item("DBCentral").Sequences.GetNextSequence(ComponentesDeServidor.Constantes.Secuencias.Id_DocumentoObservacion.ToString)
             Catch ex As Exception
                 ' Si falla (porque no está inicializada la secuencia) la inicializamos
-                Database.Item("DBCentral").Sequences.InitializeSequence(Constantes.Secuencias.Id_DocumentoObservacion.ToString)
+                Database.Item("DBCentral").Sequences.InitializeSequence(ComponentesDeServidor.Constantes.Secuencias.Id_DocumentoObservacion.ToString)
                 ' If the retry also fails, the outer handler logs the error and throws
                 ' LogSavedException.
-                IdObservacion = Database.Item("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.Id_DocumentoObservacion.ToString)
+                IdObservacion = Database.Item("DBCentral").Sequences.GetNextSequence(ComponentesDeServidor.Constantes.Secuencias.Id_DocumentoObservacion.ToString)
             End Try
 
             ' These inserts run without a transaction. A failure while inserting motives

@@ -256,14 +256,14 @@ Partial Public Class Documento
                     'Cambiamos el estado del trámite a Pendiente Revisar Tecnico
 
                     'Actualiza estado del document a "Pendiente revision del técnico"
-                    ActualizarEstadoCFODiligencia(dbtrans, iIdExpediente, iIdDocumento, Constantes.TiposEstadosCFODiligencia.PendienteRevisarTecnico, _
+                    ActualizarEstadoCFODiligencia(dbtrans, iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.PendienteRevisarTecnico, _
                                                         -1, -1, "", -1, -1, sUsuario)
                     ActualizarCFOTramite(dbtrans, iIdExpediente, iIdDocumento, -1, -1, sCodigoBELLAREX, sUsuario)
 
                     ' Failures deleting the earlier CFO files are logged and swallowed, so a
                     ' correction still commits with those files left attached.
                     Try
-                        EliminarArchivosCategoriaEnDocumento(dbtrans, iIdExpediente, iIdDocumento, Constantes.TiposCategoriasArchivos.ArchivosCFO, "", sUsuario)
+                        EliminarArchivosCategoriaEnDocumento(dbtrans, iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.TiposCategoriasArchivos.ArchivosCFO, "", sUsuario)
                     Catch ex As Exception
                         LogServer.SaveErrorInLogFile(ex)
                     End Try
@@ -271,7 +271,7 @@ Partial Public Class Documento
                     InsertarEstadoDocumento(dbtrans, iIdDocumento, iIdExpediente, Constantes.EstadosDocumento.PendienteAprobadoTecnico, New Object() {sUsuario})
                 Else
                     'CFO desde cero. enla revision tecnica apartir de este momento se trabaja sobre el documento de diligencia
-                    InsertarCFODiligencia(dbtrans, iIdExpediente, iIdDocumento, 0, Constantes.TiposEstadosCFODiligencia.PendienteRevisarTecnico, sUsuario)
+                    InsertarCFODiligencia(dbtrans, iIdExpediente, iIdDocumento, 0, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.PendienteRevisarTecnico, sUsuario)
                 End If
 
             End If
@@ -380,12 +380,12 @@ Partial Public Class Documento
                     'Cambiamos el estado del trámite a Pendiente Revisar Tecnico
 
                     'Actualiza estado del document a "Pendiente revision del técnico"
-                    ActualizarEstadoCFODiligencia(dbtrans, iIdExpediente, iIdDocumento, Constantes.TiposEstadosCFODiligencia.PendienteRevisarTecnico, -1, -1, "", -1, -1, sUsuario)
+                    ActualizarEstadoCFODiligencia(dbtrans, iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.PendienteRevisarTecnico, -1, -1, "", -1, -1, sUsuario)
 
                     InsertarEstadoDocumento(dbtrans, iIdDocumento, iIdExpediente, Constantes.EstadosDocumento.PendienteAprobadoTecnico, New Object() {sUsuario})
                 Else
                     'CFO desde cero. enla revision tecnica apartir de este momento se trabaja sobre el documento de diligencia
-                    InsertarCFODiligencia(dbtrans, iIdExpediente, iIdDocumento, 0, Constantes.TiposEstadosCFODiligencia.PendienteRevisarTecnico, sUsuario)
+                    InsertarCFODiligencia(dbtrans, iIdExpediente, iIdDocumento, 0, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.PendienteRevisarTecnico, sUsuario)
                 End If
 
             End If
@@ -663,7 +663,7 @@ Partial Public Class Documento
 
             ' The file is stored in the CFO file category inside its own transaction, so a failed
             ' insert is rolled back.
-            Dim iIDArchivo As Integer = AsociarArchivoCategoria(dbtrans, iIdExpediente, iIdDocumento, Constantes.TiposCategoriasArchivos.ArchivosCFO, _
+            Dim iIDArchivo As Integer = AsociarArchivoCategoria(dbtrans, iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.TiposCategoriasArchivos.ArchivosCFO, _
                                                         iIdTipoArchivoCFO, oArchivo, sNombreArchivo, sUsuario, 0, 0)
 
             dbtrans.Commit()

@@ -337,7 +337,7 @@ Partial Public Class Documento
 
 
             ' Joins the caller's transaction; nothing is committed here.
-            EliminarArchivoCategoria(dbTrans, iIdArchivo, Constantes.TiposCategoriasArchivos.TiposCFOArchivos, sUsuario)
+            EliminarArchivoCategoria(dbTrans, iIdArchivo, ComponentesDeServidor.Constantes.TiposCategoriasArchivos.TiposCFOArchivos, sUsuario)
 
 
         Catch ex As LogSavedException
@@ -367,7 +367,7 @@ Partial Public Class Documento
     ''' <param name="sUsuario">Usuario que realiza la operación</param>
     Public Sub EliminarArchivoDeColegiado(ByVal dbTrans As IDbTransaction, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, _
                                          ByVal iIdArchivo As Integer, _
-                                         ByVal iIdTipoTramitacion As Constantes.TiposCategoriasArchivos, ByVal iIdColegiado As Integer, _
+                                         ByVal iIdTipoTramitacion As ComponentesDeServidor.Constantes.TiposCategoriasArchivos, ByVal iIdColegiado As Integer, _
                                          ByVal sUsuario As String)
         Dim dbTransLocal As IDbTransaction
         Dim dbConn As IDbConnection
@@ -516,7 +516,7 @@ Partial Public Class Documento
     ''' <param name="iIdTipoArchivoCategoria">Identificador de tipo de categoría de archivo</param>
     ''' <param name="sClasificador">Clasificador</param>
     ''' <param name="sUsuario">Usuario que realiza la operación</param>
-    Public Sub EliminarArchivosCategoriaEnDocumento(ByVal dbTrans As IDbTransaction, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdTipoArchivoCategoria As Constantes.TiposCategoriasArchivos, ByVal sClasificador As String, ByVal sUsuario As String)
+    Public Sub EliminarArchivosCategoriaEnDocumento(ByVal dbTrans As IDbTransaction, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdTipoArchivoCategoria As ComponentesDeServidor.Constantes.TiposCategoriasArchivos, ByVal sClasificador As String, ByVal sUsuario As String)
         Dim command As IDbCommand
         Dim dsArchivos As New DataSet
         Dim drArchivo As DataRow
@@ -562,7 +562,7 @@ Partial Public Class Documento
     ''' <param name="iIdTipoArchivoCategoria">Identificador de tipo de archivo</param>
     ''' <param name="sClasificador">Clasificador</param>
     ''' <param name="sUsuario">Usuario que realiza la operación</param>
-    Public Sub EliminarArchivoCategoria(ByVal dbTrans As IDbTransaction, ByVal iIdArchivo As Integer, ByVal iIdTipoArchivoCategoria As Constantes.TiposCategoriasArchivos, ByVal sClasificador As String, ByVal sUsuario As String)
+    Public Sub EliminarArchivoCategoria(ByVal dbTrans As IDbTransaction, ByVal iIdArchivo As Integer, ByVal iIdTipoArchivoCategoria As ComponentesDeServidor.Constantes.TiposCategoriasArchivos, ByVal sClasificador As String, ByVal sUsuario As String)
 
         Dim dsArchivo As DataSet
         Dim drArchivo As DataRow
@@ -624,7 +624,7 @@ Partial Public Class Documento
                 Dim iIdDocumentoComprobar As Integer
                 ' For Biblioteca files, the sibling search and the history row use -1 as the
                 ' document id instead of the row's Id_Documento.
-                If iIdTipoArchivoCategoria = Constantes.TiposCategoriasArchivos.Biblioteca Then
+                If iIdTipoArchivoCategoria = ComponentesDeServidor.Constantes.TiposCategoriasArchivos.Biblioteca Then
                     iIdDocumentoComprobar = -1
                 Else
                     iIdDocumentoComprobar = drArchivo("Id_Documento")
@@ -689,7 +689,7 @@ Partial Public Class Documento
     ''' <param name="iIdArchivo">Identificador de archivo</param>
     ''' <param name="iIdTipoArchivoCategoria">Identificador de tipo de archivo</param>
     ''' <param name="sUsuario">Usuario que realiza la operación</param>
-    Public Sub EliminarArchivoCategoria(ByVal dbTrans As IDbTransaction, ByVal iIdArchivo As Integer, ByVal iIdTipoArchivoCategoria As Constantes.TiposCategoriasArchivos, ByVal sUsuario As String)
+    Public Sub EliminarArchivoCategoria(ByVal dbTrans As IDbTransaction, ByVal iIdArchivo As Integer, ByVal iIdTipoArchivoCategoria As ComponentesDeServidor.Constantes.TiposCategoriasArchivos, ByVal sUsuario As String)
 
         Try
 

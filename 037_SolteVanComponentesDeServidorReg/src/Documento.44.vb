@@ -65,10 +65,10 @@ Partial Public Class Documento
                             'Si la diligencia no existe o ya está denegado no actualizamos el expediente.
                             If (Not (oDts Is Nothing)) AndAlso Not (oDts.Tables("CFO_Diligencia") Is Nothing) AndAlso _
                                 oDts.Tables("CFO_Diligencia").Rows.Count > 0 AndAlso _
-                                (oDts.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> CType(2, Constantes.TiposEstadosCFODiligencia)) Then
+                                (oDts.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> CType(2, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia)) Then
 
                                 'Se actualiza el estado de las diligencias
-                                ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, Constantes.TiposEstadosCFODiligencia), _
+                                ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia), _
                                                               -1, -1, "", 1, -1, sUsuario)
 
                             End If
@@ -77,7 +77,7 @@ Partial Public Class Documento
                         ' even when the current status is 2.
                         Case Constantes.EstadosDocumento.AprobadoTecnico
                             'Se actualiza el estado de las diligencias
-                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, Constantes.TiposEstadosCFODiligencia), _
+                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia), _
                                                           -1, -1, "", 1, -1, sUsuario)
                     End Select
 
@@ -105,17 +105,17 @@ Partial Public Class Documento
                             'Si la diligencia no existe o ya está denegado no actualizamos el expediente.
                             If (Not (oDts Is Nothing)) AndAlso Not (oDts.Tables("CFO_Diligencia") Is Nothing) AndAlso _
                                 oDts.Tables("CFO_Diligencia").Rows.Count > 0 AndAlso _
-                                (oDts.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> CType(2, Constantes.TiposEstadosCFODiligencia)) Then
+                                (oDts.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> CType(2, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia)) Then
 
                                 'Se actualiza el estado de las diligencias
-                                ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, Constantes.TiposEstadosCFODiligencia), _
+                                ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia), _
                                                               -1, -1, "", 1, -1, sUsuario)
 
                             End If
 
                         Case Constantes.EstadosDocumento.AprobadoTecnico
                             'Se actualiza el estado de las diligencias
-                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, Constantes.TiposEstadosCFODiligencia), _
+                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia), _
                                                           -1, -1, "", 1, -1, sUsuario)
                     End Select
 
@@ -141,17 +141,17 @@ Partial Public Class Documento
                             'Si la diligencia no existe o ya está denegado no actualizamos el expediente.
                             If (Not (oDts Is Nothing)) AndAlso Not (oDts.Tables("CFO_Diligencia") Is Nothing) AndAlso _
                                 oDts.Tables("CFO_Diligencia").Rows.Count > 0 AndAlso _
-                                (oDts.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> CType(2, Constantes.TiposEstadosCFODiligencia)) Then
+                                (oDts.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> CType(2, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia)) Then
 
                                 'Se actualiza el estado de las diligencias
-                                ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, Constantes.TiposEstadosCFODiligencia), _
+                                ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia), _
                                                               -1, -1, "", 1, -1, sUsuario)
 
                             End If
 
                         Case Constantes.EstadosDocumento.AprobadoTecnico
                             'Se actualiza el estado de las diligencias
-                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, Constantes.TiposEstadosCFODiligencia), _
+                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia), _
                                                           -1, -1, "", 1, -1, sUsuario)
                     End Select
 
@@ -175,17 +175,17 @@ Partial Public Class Documento
                             'Si la diligencia no existe o ya está denegado no actualizamos el expediente.
                             If (Not (oDts Is Nothing)) AndAlso Not (oDts.Tables("CFO_Diligencia") Is Nothing) AndAlso _
                                 oDts.Tables("CFO_Diligencia").Rows.Count > 0 AndAlso _
-                                (oDts.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> CType(2, Constantes.TiposEstadosCFODiligencia)) Then
+                                (oDts.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> CType(2, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia)) Then
 
                                 'Se actualiza el estado de las diligencias
-                                ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, Constantes.TiposEstadosCFODiligencia), _
+                                ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia), _
                                                               -1, -1, "", 1, -1, sUsuario)
 
                             End If
 
                         Case Constantes.EstadosDocumento.AprobadoTecnico
                             'Se actualiza el estado de las diligencias
-                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, Constantes.TiposEstadosCFODiligencia), _
+                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia), _
                                                           -1, -1, "", 1, -1, sUsuario)
                     End Select
 
@@ -208,17 +208,17 @@ Partial Public Class Documento
                             'Si la diligencia no existe o ya está denegado no actualizamos el expediente.
                             If (Not (oDts Is Nothing)) AndAlso Not (oDts.Tables("CFO_Diligencia") Is Nothing) AndAlso _
                                 oDts.Tables("CFO_Diligencia").Rows.Count > 0 AndAlso _
-                                (oDts.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> CType(2, Constantes.TiposEstadosCFODiligencia)) Then
+                                (oDts.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> CType(2, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia)) Then
 
                                 'Se actualiza el estado de las diligencias
-                                ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, Constantes.TiposEstadosCFODiligencia), _
+                                ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia), _
                                                               -1, -1, "", 1, -1, sUsuario)
 
                             End If
 
                         Case Constantes.EstadosDocumento.AprobadoTecnico
                             'Se actualiza el estado de las diligencias
-                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, Constantes.TiposEstadosCFODiligencia), _
+                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia), _
                                                           -1, -1, "", 1, -1, sUsuario)
                     End Select
 
@@ -243,17 +243,17 @@ Partial Public Class Documento
                             'Si la diligencia no existe o ya está denegado no actualizamos el expediente.
                             If (Not (oDts Is Nothing)) AndAlso Not (oDts.Tables("CFO_Diligencia") Is Nothing) AndAlso _
                                 oDts.Tables("CFO_Diligencia").Rows.Count > 0 AndAlso _
-                                (oDts.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> CType(2, Constantes.TiposEstadosCFODiligencia)) Then
+                                (oDts.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> CType(2, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia)) Then
 
                                 'Se actualiza el estado de las diligencias
-                                ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, Constantes.TiposEstadosCFODiligencia), _
+                                ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia), _
                                                               -1, -1, "", 1, -1, sUsuario)
 
                             End If
 
                         Case Constantes.EstadosDocumento.AprobadoTecnico
                             'Se actualiza el estado de las diligencias
-                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, Constantes.TiposEstadosCFODiligencia), _
+                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, CType(4, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia), _
                                                           -1, -1, "", 1, -1, sUsuario)
                     End Select
 
@@ -276,7 +276,7 @@ Partial Public Class Documento
                         Case Constantes.EstadosDocumento.PendienteModificacionTecnica
 
                             'ACTUALIZAMOS EL ESTADO DEL  CFO DILIGENCIA (EnRevisiónVisadoCFOCOAG95 con el  Identificador MODIFICACIÓN TéCNICA)
-                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, Constantes.TiposEstadosCFODiligencia.EnRevisionVisadoCFOCOAG95, _
+                            ActualizarEstadoCFODiligencia(Nothing, iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.EnRevisionVisadoCFOCOAG95, _
                                                           -1, -1, "", -1, 1, sUsuario)
 
                         ' On approval a new diligence is generated with type 2 instead of
@@ -320,8 +320,8 @@ Partial Public Class Documento
                                 'Al actualizar un estado del libro de órdenes a ENVIADO, sólo realizamos la emisión del documento si
                                 'ANTES no estaba PENDIENTE_FIRMA, para evitar que cada vez que se firme se genere
                                 'una nueva versión.
-                                If odsDatosLibroOrdenes.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Estado") = Constantes.TiposEstadosLibroOrdenes.PendienteFirma OrElse _
-                                   odsDatosLibroOrdenes.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Estado") = Constantes.TiposEstadosLibroOrdenes.Instado Then
+                                If odsDatosLibroOrdenes.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Estado") = ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.PendienteFirma OrElse _
+                                   odsDatosLibroOrdenes.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Estado") = ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Instado Then
 
                                     'reemitimos los libros de órdenes pendientes a enviar cuyo documento se acaba de aprobar
                                     oExpedientes.EmitirLibroOrdenes(iIdExpediente, iIdDocumento, odsDatosLibroOrdenes.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Id_Orden"), _
@@ -363,10 +363,10 @@ Partial Public Class Documento
                                 'Al actualizar un estado del libro de órdenes a ENVIADO, sólo realizamos la emisión del documento si
                                 'ANTES no estaba PENDIENTE_FIRMA y y si la originaria no es ixmevio para firmar, para evitar que cada vez que se firme se genere
                                 'una nueva versión.
-                                If odsDatosLibroOrdenes.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Estado") = Constantes.TiposEstadosLibroOrdenes.PendienteFirma OrElse _
-                                   odsDatosLibroOrdenes.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Estado") = Constantes.TiposEstadosLibroOrdenes.Instado Then
+                                If odsDatosLibroOrdenes.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Estado") = ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.PendienteFirma OrElse _
+                                   odsDatosLibroOrdenes.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Estado") = ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Instado Then
                                     'Si el documento Originario no es IXMEVIO para firma, lo ejecuto igualmente.
-                                    If odsDatosLibroOrdenes.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Id_Tipo_Formato") <> Constantes.TiposFormatosLO.IXMEVIO_FirmaColegio Then
+                                    If odsDatosLibroOrdenes.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Id_Tipo_Formato") <> ComponentesDeServidor.Constantes.TiposFormatosLO.IXMEVIO_FirmaColegio Then
                                         'reemitimos los libros de órdenes pendientes a enviar cuyo documento se acaba de aprobar
                                         oExpedientes.EmitirLibroOrdenes(iIdExpediente, iIdDocumento, odsDatosLibroOrdenes.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Id_Orden"), _
                                                                        odsDatosLibroOrdenes.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Id_Tipo_Formato"), _
@@ -469,8 +469,8 @@ Partial Public Class Documento
                 'Al actualizar un estado del libro de incidencias a ENVIADO, sólo realizamos la emisión del documento si
                 'ANTES no estaba PENDIENTE_FIRMA, para evitar que cada vez que se firme se genere
                 'una nueva versión.
-                If odsDatosLibroIncidencias.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Estado") = Constantes.TiposEstadosLibroOrdenes.PendienteFirma OrElse _
-                   odsDatosLibroIncidencias.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Estado") = Constantes.TiposEstadosLibroOrdenes.Instado Then
+                If odsDatosLibroIncidencias.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Estado") = ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.PendienteFirma OrElse _
+                   odsDatosLibroIncidencias.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Estado") = ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Instado Then
 
                     'reemitimos el libro de incidencias
                     oExpedientes.EmitirLibroIncidencias(iIdExpediente, iIdDocumento, odsDatosLibroIncidencias.Tables(0).Select("Id_Documento = " & iIdDocumento)(0).Item("Id_incidencia"), _
@@ -730,7 +730,7 @@ Partial Public Class Documento
 
             ' With no diligence row bEsML stays False. Only status 2 sets it.
             If odsDil.Tables("CFO_Diligencias").Rows.Count > 0 Then
-                If odsDil.Tables("CFO_Diligencias").Rows(0)("Id_Estatus_Diligencia") = CType(2, Constantes.TiposEstadosCFODiligencia) Then
+                If odsDil.Tables("CFO_Diligencias").Rows(0)("Id_Estatus_Diligencia") = CType(2, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia) Then
                     bEsML = True
                 End If
             End If

@@ -124,7 +124,7 @@ Partial Public Class Documento
                         ' This runs after the range check on purpose. For the VenBas origin the
                         ' flag is forced True, overriding both the evaluation above and the range
                         ' rule.
-                        If iAplicacionOrigen = Constantes.TiposAplicacionesOrigen.AplicacionVenBas Then
+                        If iAplicacionOrigen = ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.AplicacionVenBas Then
                             'Como colegiados de estudio se le permite estar firmado en el colegio
                             bPuedeEstarFirmadoPorDigital = True
                         End If

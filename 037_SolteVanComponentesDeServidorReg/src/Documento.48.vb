@@ -113,9 +113,9 @@ Partial Public Class Documento
                     ' reads the treasury table only when it was added.
                     If (dSet_Visados.Tables("InfoIncompatibilidades").Rows.Count = 0) AndAlso
                        (dSet_Visados.Tables("InfoSanciones").Rows.Count = 0) AndAlso
-                       (dSet_Visados.Tables("Colegiados").Rows(0).Item("id_Estatus_colegial") <> Constantes.TiposEstatusColegial.Baja) AndAlso
-                        ((dSet_Visados.Tables("Colegiados").Rows(0).Item("id_Estatus_laboral") = Constantes.TiposEstatusLaboral.Activo) Or
-                         (dSet_Visados.Tables("Colegiados").Rows(0).Item("id_Estatus_laboral") = Constantes.TiposEstatusLaboral.Eventual)) AndAlso
+                       (dSet_Visados.Tables("Colegiados").Rows(0).Item("id_Estatus_colegial") <> ComponentesDeServidor.Constantes.TiposEstatusColegial.Baja) AndAlso
+                        ((dSet_Visados.Tables("Colegiados").Rows(0).Item("id_Estatus_laboral") = ComponentesDeServidor.Constantes.TiposEstatusLaboral.Activo) Or
+                         (dSet_Visados.Tables("Colegiados").Rows(0).Item("id_Estatus_laboral") = ComponentesDeServidor.Constantes.TiposEstatusLaboral.Eventual)) AndAlso
                       (Constantes.TORNERA OrElse (Not Constantes.TORNERA AndAlso (dSet_Visados.Tables("VisadoBloqueadoTesoreria").Rows.Count = 0))) Then
                         'no borramos
                     Else
@@ -333,7 +333,7 @@ Partial Public Class Documento
     ''' Documentos_Expediente is absent.
     ''' </summary>
     Public Function GetVersionAntesVisadoPrimerDocumentoConEjecucion(ByVal dSetDatos As DataSet, _
-    ByVal iIdGrupoTematico As Constantes.tiposGrupostematicos, ByVal iIdFase As Constantes.tiposFases) As Integer
+    ByVal iIdGrupoTematico As ComponentesDeServidor.Constantes.tiposGrupostematicos, ByVal iIdFase As ComponentesDeServidor.Constantes.tiposFases) As Integer
 
         Dim oWizDoc As TablasTipos
         Dim dSet As DataSet

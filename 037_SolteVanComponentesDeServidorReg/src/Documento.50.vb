@@ -18,7 +18,7 @@ Partial Public Class Documento
     ''' Devuelve los documentos de un expediente
     ''' </summary>
     Public Function GetDocumentosFiltradoRelacion(ByVal dtDocumentos As DataTable,
-                                                  ByVal iIdRelacion As Constantes.tiposRestriccionesRelaciones,
+                                                  ByVal iIdRelacion As ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones,
                                                   Optional ByVal iIdTipoDocumento As Integer = CType(-1, Integer)) As DataRow()
         ' Filters rows that are already loaded, newest entry first, or newest approval first
         ' for Historicos. An iIdTipoDocumento of -1 means all types. When no type is given and
@@ -34,10 +34,10 @@ Partial Public Class Documento
         Try
             sOrden = "Fecha_Entrada DESC"
             Select Case iIdRelacion
-                Case Constantes.tiposRestriccionesRelaciones.Ninguno
+                Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.Ninguno
                     'no se muestra ningún documento
                     sFiltroSelect = "Id_Objeto_Unico_Workflow < 0"
-                Case Constantes.tiposRestriccionesRelaciones.Pendientes
+                Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.Pendientes
                     'se muestra los documentos que no han sido visados y no están en ciertos estados
                     If iIdTipoDocumento <> -1 Then
                         sFiltroSelect = "Id_Tipo_Documento_Titulo = " & iIdTipoDocumento
@@ -65,7 +65,7 @@ Partial Public Class Documento
                     ' loop above is therefore dropped here, and it is added again after the
                     ' Select Case.
                     sFiltroSelect = "Id_Objeto_Unico_Workflow IN " & sPendientesVisadoTecnico
-                Case Constantes.tiposRestriccionesRelaciones.NecesitanModificacion
+                Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.NecesitanModificacion
                     If iIdTipoDocumento <> -1 Then
                         sFiltroSelect = "Id_Tipo_Documento_Titulo = " & iIdTipoDocumento
                     Else
@@ -84,7 +84,7 @@ Partial Public Class Documento
                         sPendientesModificacionTecnica = sPendientesModificacionTecnica.Substring(0, sPendientesModificacionTecnica.LastIndexOf(",")) & ")"
                     End If
                     sFiltroSelect = "Id_Objeto_Unico_Workflow IN " & sPendientesModificacionTecnica
-                Case Constantes.tiposRestriccionesRelaciones.Historicos
+                Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.Historicos
                     'se muestra los documentos que estan visados
                     sFiltroSelect = "Fecha_Visado NOT IS NULL"
                     sOrden = "Fecha_Visado DESC"
@@ -114,9 +114,9 @@ Partial Public Class Documento
     ''' </summary>
     Public Function GetDocumentosFiltrado(ByVal dtDocumentos As DataTable,
                                           ByVal dSetTipos As DataSet,
-                                          ByVal iIdGrupoTematico As Constantes.tiposGrupostematicos,
-                                          ByVal iIdFase As Constantes.tiposFases,
-                                          ByVal iIdRelacion As Constantes.tiposRestriccionesRelaciones,
+                                          ByVal iIdGrupoTematico As ComponentesDeServidor.Constantes.tiposGrupostematicos,
+                                          ByVal iIdFase As ComponentesDeServidor.Constantes.tiposFases,
+                                          ByVal iIdRelacion As ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones,
                                           iIdioma As Integer,
                                           Optional ByVal iIdTipoDocumento As Integer = CType(-1, Integer)) As DataRow()
         ' Restricts the result to the types listed for the topic group and phase. Returns
@@ -158,16 +158,16 @@ Partial Public Class Documento
                 sFiltroSelect = "Id_Tipo_Documento_Titulo IN " & sTiposDocumentosTitulos
 
                 Select Case iIdRelacion
-                    Case Constantes.tiposRestriccionesRelaciones.Ninguno
+                    Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.Ninguno
                         'no se muestra ningún documento
                         sFiltroSelect = sFiltroSelect & " AND " & "Id_Objeto_Unico_Workflow < 0"
                     ' Unlike GetDocumentosFiltradoRelacion, Pendientes here has no
                     ' per-document state check. It keeps every unapproved row that has a
                     ' workflow object.
-                    Case Constantes.tiposRestriccionesRelaciones.Pendientes
+                    Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.Pendientes
                         'se muestra los documentos que no han sido visados y no están en ciertos estados
                         sFiltroSelect = sFiltroSelect & " AND " & "Id_Objeto_Unico_Workflow > 0 AND Fecha_Visado IS NULL"
-                    Case Constantes.tiposRestriccionesRelaciones.NecesitanModificacion
+                    Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.NecesitanModificacion
                         'se muestra los documentos que estan devueltos en avalista o rechazados
                         For Each oDocumento In dtDocumentos.Select(sFiltroSelect & " AND " & "Id_Objeto_Unico_Workflow > 0 AND Fecha_Visado IS NULL")
                             'PendienteModificacionTecnica
@@ -181,7 +181,7 @@ Partial Public Class Documento
                             sPendientesModificacionTecnica = sPendientesModificacionTecnica.Substring(0, sPendientesModificacionTecnica.LastIndexOf(",")) & ")"
                         End If
                         sFiltroSelect = sFiltroSelect & " AND " & "Id_Objeto_Unico_Workflow IN " & sPendientesModificacionTecnica
-                    Case Constantes.tiposRestriccionesRelaciones.Historicos
+                    Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.Historicos
                         'se muestra los documentos que estan visados
                         sFiltroSelect = sFiltroSelect & " AND " & "Fecha_Visado NOT IS NULL"
                         sOrden = "Fecha_Visado DESC"
@@ -205,9 +205,9 @@ Partial Public Class Documento
     ''' Devuelve los documentos de un expediente
     ''' </summary>
     Public Function GetDocumentos(ByVal iIdExpediente As Integer,
-                                  ByVal iIdGrupoTematico As Constantes.tiposGrupostematicos,
-                                  ByVal iIdFase As Constantes.tiposFases,
-                                  ByVal iIdRelacion As Constantes.tiposRestriccionesRelaciones,
+                                  ByVal iIdGrupoTematico As ComponentesDeServidor.Constantes.tiposGrupostematicos,
+                                  ByVal iIdFase As ComponentesDeServidor.Constantes.tiposFases,
+                                  ByVal iIdRelacion As ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones,
                                   Optional ByVal iIdTipoDocumento As Integer = CType(-1, Integer)) As DataRow()
         ' Merges the case file's documents with those of its prior case file, then filters by
         ' the group and phase types. Only Ninguno, Pendientes and Historicos add a condition;
@@ -283,13 +283,13 @@ Partial Public Class Documento
                 sFiltroSelect = "Id_Tipo_Documento_Titulo IN " & sTiposDocumentosTitulos
 
                 Select Case iIdRelacion
-                    Case Constantes.tiposRestriccionesRelaciones.Ninguno
+                    Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.Ninguno
                         'no se muestra ningún documento
                         sFiltroSelect = sFiltroSelect & " AND Id_Objeto_Unico_Workflow < 0"
-                    Case Constantes.tiposRestriccionesRelaciones.Pendientes
+                    Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.Pendientes
                         'se muestra los documentos que no han sido visados y no están en ciertos estados
                         sFiltroSelect = sFiltroSelect & " AND Id_Objeto_Unico_Workflow > 0 AND Fecha_Visado IS NULL"
-                    Case Constantes.tiposRestriccionesRelaciones.Historicos
+                    Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.Historicos
                         'se muestra los documentos que estan visados
                         sFiltroSelect = sFiltroSelect & " AND Fecha_Visado NOT IS NULL"
                         sOrden = "Fecha_Visado DESC"

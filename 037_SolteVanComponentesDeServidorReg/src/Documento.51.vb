@@ -19,7 +19,7 @@ Imports SolteVan.ComponentesDeServidor.Seguridad
 
 Partial Public Class Documento
     Inherits MarshalByRefObject
-    Implements ComponentesDeServidor.Aviso.IAvisable
+    Implements IAvisable
 
 #Region " Documentos "
 
@@ -334,14 +334,14 @@ Partial Public Class Documento
                         ' needs no cleanup.
                         If bExpedienteRecienCreado = False Then
                             'Se borran los archivos de categoria FuncionesEncargado que haya en el documento
-                            EliminarArchivosDocumentacionDeDocumento(dbTrans, drExpediente.Item("id_expediente"), iIdDocumento, Constantes.TiposCategoriasArchivos.FuncionesEncargado, TiposArchivosDocumentos.IdentificadorDeRenunciadelEncargado, "", sUsuario, iIdColegiado)
+                            EliminarArchivosDocumentacionDeDocumento(dbTrans, drExpediente.Item("id_expediente"), iIdDocumento, ComponentesDeServidor.Constantes.TiposCategoriasArchivos.FuncionesEncargado, TiposArchivosDocumentos.IdentificadorDeRenunciadelEncargado, "", sUsuario, iIdColegiado)
                         End If
 
                         drs = dtArchivos.Select(("id_expediente=" & drExpediente.Item("id_expediente")) & "")
 
                         For i As Integer = 0 To drs.GetLength(0) - 1
                             'Se inserta el archivo (no los actualizamos si no que cada vez creamos uno nuevo y borramos los anteriores)
-                            Dim iResult As Integer = AsociarArchivoCategoria(dbTrans, drs(i).Item("id_expediente"), iIdDocumento, Constantes.TiposCategoriasArchivos.FuncionesEncargado, drs(i).Item("tipo_archivo"), drs(i).Item("obytesarchivo"), drs(i).Item("Nombre_Archivo"), sUsuario, iIdColegiado, 0)
+                            Dim iResult As Integer = AsociarArchivoCategoria(dbTrans, drs(i).Item("id_expediente"), iIdDocumento, ComponentesDeServidor.Constantes.TiposCategoriasArchivos.FuncionesEncargado, drs(i).Item("tipo_archivo"), drs(i).Item("obytesarchivo"), drs(i).Item("Nombre_Archivo"), sUsuario, iIdColegiado, 0)
                         Next
 
                     End If

@@ -63,12 +63,12 @@ Partial Public Class Documento
                     barrCopiaAutenticya = objEstructuraDocumental.GetBytesFileAlmacenArchivos(System.IO.Path.Combine(sDirectorioCopias, sNombreArchivoCopiaAutenticada))
                     ' Only the first audit value is passed here, so oAuditValues must hold at
                     ' least one element for RA and CP copies.
-                    obrDocumento.AsociarArchivoCategoria(Nothing, drowExpedienteCopia("id_expediente"), iIdDocumento, Constantes.TiposCategoriasArchivos._Sin_categoria, 1, barrCopiaAutenticya, sNombreArchivoCopiaAutenticada, oAuditValues(0), 0, 0)
+                    obrDocumento.AsociarArchivoCategoria(Nothing, drowExpedienteCopia("id_expediente"), iIdDocumento, ComponentesDeServidor.Constantes.TiposCategoriasArchivos._Sin_categoria, 1, barrCopiaAutenticya, sNombreArchivoCopiaAutenticada, oAuditValues(0), 0, 0)
 
                 Case Constantes.CopiaAutenticadaTipos.CP.ToString.ToLower
                     Dim barrCopiaAutenticya() As Byte
                     barrCopiaAutenticya = objEstructuraDocumental.GetBytesFileAlmacenArchivos(System.IO.Path.Combine(sDirectorioCopias, sNombreArchivoCopiaAutenticada))
-                    obrDocumento.AsociarArchivoCategoria(Nothing, drowExpedienteCopia("id_expediente"), iIdDocumento, Constantes.TiposCategoriasArchivos._Sin_categoria, 1, barrCopiaAutenticya, sNombreArchivoCopiaAutenticada, oAuditValues(0), 0, 0)
+                    obrDocumento.AsociarArchivoCategoria(Nothing, drowExpedienteCopia("id_expediente"), iIdDocumento, ComponentesDeServidor.Constantes.TiposCategoriasArchivos._Sin_categoria, 1, barrCopiaAutenticya, sNombreArchivoCopiaAutenticada, oAuditValues(0), 0, 0)
 
             End Select
 
@@ -346,7 +346,7 @@ Partial Public Class Documento
                 ' Before this line a True flag means a check failed. From here it holds the write
                 ' result, and True means the commission was stored, which is what allows the works
                 ' below to be inserted.
-                bEncomendaModificada = WebCeOperacionesAltaModificacionEncomenda(dTableMensajesProcesado, iIdExpediente, dtFechaEntrada, IdTipoGrupoObra, IdTipoTramiteMunicipal, IdTipoFase, IdTipoTramite, Constantes.TiposTrabajos.Constantes.I_TipoTrabajoEntregaTasas, iEnvioAdministracion, dTableColegiados, dTablePromotores, dTableProfesionales, sEstadoEncomenda, dSet, iIdioma, iIdEntidadPropietario, sUsuario)
+                bEncomendaModificada = WebCeOperacionesAltaModificacionEncomenda(dTableMensajesProcesado, iIdExpediente, dtFechaEntrada, IdTipoGrupoObra, IdTipoTramiteMunicipal, IdTipoFase, IdTipoTramite, ComponentesDeServidor.Constantes.TiposTrabajos.Constantes.I_TipoTrabajoEntregaTasas, iEnvioAdministracion, dTableColegiados, dTablePromotores, dTableProfesionales, sEstadoEncomenda, dSet, iIdioma, iIdEntidadPropietario, sUsuario)
                 '********* Va a haber Enter de Expediente y ni Duplicarse ni Cancelarse
                 If bEncomendaModificada Then
 
@@ -376,7 +376,7 @@ Partial Public Class Documento
                 ' The state can be "30" here only if the failure came from the modification check
                 ' at 281.
                 If sEstadoEncomenda = "30" Then
-                    WebCeOperacionesAltaModificacionEncomenda(dTableMensajesProcesado, iIdExpediente, dtFechaEntrada, IdTipoGrupoObra, IdTipoTramiteMunicipal, IdTipoFase, IdTipoTramite, Constantes.TiposTrabajos.Constantes.I_TipoTrabajoEntregaTasas, iEnvioAdministracion, dTableColegiados, dTablePromotores, dTableProfesionales, sEstadoEncomenda, dSet, iIdioma, iIdEntidadPropietario, sUsuario)
+                    WebCeOperacionesAltaModificacionEncomenda(dTableMensajesProcesado, iIdExpediente, dtFechaEntrada, IdTipoGrupoObra, IdTipoTramiteMunicipal, IdTipoFase, IdTipoTramite, ComponentesDeServidor.Constantes.TiposTrabajos.Constantes.I_TipoTrabajoEntregaTasas, iEnvioAdministracion, dTableColegiados, dTablePromotores, dTableProfesionales, sEstadoEncomenda, dSet, iIdioma, iIdEntidadPropietario, sUsuario)
                 End If
 
             End If

@@ -63,8 +63,8 @@ Partial Public Class Documento
     ''' </summary>
     Private Function WebCeActualizarPromotorEnDocumento(ByVal dbtransGlobal As IDbTransaction, _
                     ByVal iIdExpediente As Int32, ByVal iIdDocumento As Int32, ByVal iIdEntidadEncarganteEnTrabajo As Int32, ByVal dtPorcentaje As Single, _
-                    ByVal sNif As String, ByVal iTipoEntidad As Constantes.TiposEntidades, ByVal sNombre As String, _
-                    ByVal sApellido1 As String, ByVal sApellido2 As String, ByVal iTipoOrganismo As Constantes.TiposOrganismos, ByVal sObservaciones As String, _
+                    ByVal sNif As String, ByVal iTipoEntidad As ComponentesDeServidor.Constantes.TiposEntidades, ByVal sNombre As String, _
+                    ByVal sApellido1 As String, ByVal sApellido2 As String, ByVal iTipoOrganismo As ComponentesDeServidor.Constantes.TiposOrganismos, ByVal sObservaciones As String, _
                     ByVal dTableInfoContacto As DataTable, ByVal sMail As String, ByVal sTelefono As String, _
                     ByVal bPorcentajeEquitativo As Boolean, ByVal sNifRepresentado As String, _
                     ByVal dtColegiados As DataTable, _
@@ -118,8 +118,8 @@ Partial Public Class Documento
             iIdEntidadEncarganteEnTrabajo = ent.WebCeActualizaEntidadActualYCreaoActualizaCopia(dbtrLocal, True, _
                     iIdEntidadPropietarioEnTrabajo, iIdEntidadEncarganteEnTrabajo, _
                     iTipoEntidad, sNif, sNombre, sApellido1, sApellido2, _
-                    Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dTableInfoContacto, _
-                    Constantes.TiposProfesionales.SinCualificar, "", _
+                    ComponentesDeServidor.Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dTableInfoContacto, _
+                    ComponentesDeServidor.Constantes.TiposProfesionales.SinCualificar, "", _
                     iIdEntidadPropietario, sUsuario, sSerieYCodTrabajoEncargante, sCausa & " " & _
                     "Asigna promotor con nif " & sNif & " en trabajo a " & "Col." & iIdColegiado.ToString & " con id_entidad " & iIdEntidadPropietario.ToString())
 
@@ -133,7 +133,7 @@ Partial Public Class Documento
                     iIdEntidadPropietarioEnTrabajo, iIdEntidadEncarganteEnTrabajo, _
                     sNif, iTipoEntidad, sNombre, sApellido1, sApellido2, _
                     iTipoOrganismo, sObservaciones, dTableInfoContacto, _
-                    Constantes.TiposProfesionales.SinCualificar, "", dtColegiados, iIdEntidadPropietario, "sa", _
+                    ComponentesDeServidor.Constantes.TiposProfesionales.SinCualificar, "", dtColegiados, iIdEntidadPropietario, "sa", _
                      sSerieYCodTrabajoEncargante, sCausa)
 
             Me.ActualizarEncarganteDeDocumento(dbtrLocal, iIdExpediente, iIdDocumento, iIdEntidadEncarganteEnTrabajo, dtPorcentaje, sUsuario, "", "", "", "", Nothing)
@@ -202,9 +202,9 @@ Partial Public Class Documento
     ''' </summary>
     Private Function WebCeActualizarProfesionalEnTrabajo(ByVal dbtransGlobal As IDbTransaction, _
                 ByVal iIdExpediente As Int32, ByVal iIdDocumento As Int32, ByVal iIdEntidadProfesionalEnTrabajo As Int32, _
-                ByVal iTipoEntidad As Constantes.TiposEntidades, ByVal sNif As String, ByVal sNombre As String, _
+                ByVal iTipoEntidad As ComponentesDeServidor.Constantes.TiposEntidades, ByVal sNif As String, ByVal sNombre As String, _
                 ByVal sApellido1 As String, ByVal sApellido2 As String, ByVal sObservaciones As String, _
-                ByVal dtableInfoContacto As DataTable, ByVal iTipoProfesional As Constantes.TiposProfesionales, ByVal sNumeroColegiado As String, _
+                ByVal dtableInfoContacto As DataTable, ByVal iTipoProfesional As ComponentesDeServidor.Constantes.TiposProfesionales, ByVal sNumeroColegiado As String, _
                 ByVal iFirma As Byte, ByVal sFunciones As String, ByVal dtPorcentaje As Single, ByVal bPorcentajeEquitativo As Boolean, _
                 ByVal dtColegiados As DataTable, _
                 ByVal iIdEntidadPropietario As Integer, _
@@ -248,7 +248,7 @@ Partial Public Class Documento
             iIdEntidadProfesionalEnTrabajo = ent.WebCeActualizaEntidadActualYCreaoActualizaCopia(dbtrLocal, False, _
                     iIdEntidadPropietarioEnTrabajo, iIdEntidadProfesionalEnTrabajo, _
                     iTipoEntidad, sNif, sNombre, sApellido1, sApellido2, _
-                    Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
+                    ComponentesDeServidor.Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
                     iTipoProfesional, sNumeroColegiado, _
                     iIdEntidadPropietario, sUsuario, sSerieYCodTrabajoEncargante, sCausa & " " & _
                     "Asigna promotor con nif " & sNif & " en trabajo a " & "Col." & iIdColegiado.ToString & " con id_entidad " & iIdEntidadPropietario.ToString())
@@ -257,12 +257,12 @@ Partial Public Class Documento
             ent.WebCeCrearOActualizarEntidadActualAOtrosColegiadosEnTrabajo(dbtrLocal, False, _
                     iIdEntidadPropietarioEnTrabajo, iIdEntidadProfesionalEnTrabajo, _
                     sNif, iTipoEntidad, sNombre, sApellido1, sApellido2, _
-                    Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
+                    ComponentesDeServidor.Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
                     iTipoProfesional, sNumeroColegiado, dtColegiados, iIdEntidadPropietario, "sa", _
                     sSerieYCodTrabajoEncargante, sCausa)
 
             ent.WebCeInsertaActualizaEntidadActualColegio(dbtrLocal, False, _
-                iIdEntidadPropietarioEnTrabajo, sNif, iTipoEntidad, sNombre, sApellido1, sApellido2, Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
+                iIdEntidadPropietarioEnTrabajo, sNif, iTipoEntidad, sNombre, sApellido1, sApellido2, ComponentesDeServidor.Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
                 iIdEntidadPropietario, sUsuario, sSerieYCodTrabajoEncargante, " Inserta-actualiza Entidad profesional copia para TORTAFEN " & sNif)
 
             Me.ActualizarProfesionalDeDocumento(dbtrLocal, iIdExpediente, iIdDocumento, iIdEntidadProfesionalEnTrabajo, dtPorcentaje, iFirma, sFunciones, sUsuario)
@@ -407,9 +407,9 @@ Partial Public Class Documento
     ''' </summary>
     Private Function WebCeDarDeAltaProfesionalEnTrabajo(ByVal dbtransGlobal As IDbTransaction, _
             ByVal iIdExpediente As Int32, ByVal iIdDocumento As Int32, ByVal iIdProfesional As Int32, _
-            ByVal iTipoEntidad As Constantes.TiposEntidades, ByVal sNif As String, ByVal sNombre As String, _
+            ByVal iTipoEntidad As ComponentesDeServidor.Constantes.TiposEntidades, ByVal sNif As String, ByVal sNombre As String, _
             ByVal sApellido1 As String, ByVal sApellido2 As String, ByVal sObservaciones As String, _
-            ByVal dtableInfoContacto As DataTable, ByVal iTipoProfesional As Constantes.TiposProfesionales, _
+            ByVal dtableInfoContacto As DataTable, ByVal iTipoProfesional As ComponentesDeServidor.Constantes.TiposProfesionales, _
             ByVal sNumColegiado As String, ByVal iFirma As Byte, ByVal sFunciones As String, ByVal dtPorcentaje As Single, _
             ByVal bPorcentajeEquitativo As Boolean, ByVal dtColegiados As DataTable, ByVal iIdEntidadPropietario As Integer, _
             ByVal sUsuario As String) As Int32
@@ -460,7 +460,7 @@ Partial Public Class Documento
                 'Añadimos valores por defecto  para los últimos parámetros.
                 If iIdEntidadProfesionalEnTrabajo = -1 Then
                     iIdEntidadProfesionalMaster = ent.WebCeInsertaEntidadActualYCopia(dbtr, False, iIdEntidadProfesionalEnTrabajo, _
-                        sNif, iTipoEntidad, sNombre, sApellido1, sApellido2, Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
+                        sNif, iTipoEntidad, sNombre, sApellido1, sApellido2, ComponentesDeServidor.Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
                         iTipoProfesional, sNumColegiado, iIdEntidadPropietario, sUsuario, sSerieYCodTrabajoEncargante, sCausa)
                 Else
                     'Indicamos el id_entidad_profesional a asociar al documento.
@@ -475,7 +475,7 @@ Partial Public Class Documento
                 ' The id in the work goes in as the current entity and -1 as the copy. The
                 ' result is the master id used for the link.
                 iIdEntidadProfesionalMaster = ent.WebCeActualizaEntidadActualYCreaoActualizaCopia(dbtr, False, iIdEntidadProfesionalEnTrabajo, _
-                    -1, iTipoEntidad, sNif, sNombre, sApellido1, sApellido2, Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
+                    -1, iTipoEntidad, sNif, sNombre, sApellido1, sApellido2, ComponentesDeServidor.Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
                     iTipoProfesional, sNumColegiado, iIdEntidadPropietario, sUsuario, sSerieYCodTrabajoEncargante, _
                     sCausa & " Inserta Entidad Profesional copia con nif " & sNif & " para trabajo a partir de entidad actual existente  " & iIdEntidadProfesionalEnTrabajo.ToString() & ".")
             End If
@@ -483,13 +483,13 @@ Partial Public Class Documento
             'En esta copia se sobreentiende que se actualiza sin el colegio.
             ent.WebCeCrearOActualizarEntidadActualAOtrosColegiadosEnTrabajo(dbtr, False, iIdEntidadProfesionalEnTrabajo, _
                     iIdEntidadProfesionalMaster, sNif, iTipoEntidad, sNombre, sApellido1, sApellido2, _
-                    Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
+                    ComponentesDeServidor.Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
                     iTipoProfesional, sNumColegiado, dtColegiados, iIdEntidadPropietario, "sa", _
                     sSerieYCodTrabajoEncargante, sCausa)
 
 
             ' The colegio copy is keyed by the master id, not by the id in the work.
-            ent.WebCeInsertaActualizaEntidadActualColegio(dbtr, False, iIdEntidadProfesionalMaster, sNif, iTipoEntidad, sNombre, sApellido1, sApellido2, Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
+            ent.WebCeInsertaActualizaEntidadActualColegio(dbtr, False, iIdEntidadProfesionalMaster, sNif, iTipoEntidad, sNombre, sApellido1, sApellido2, ComponentesDeServidor.Constantes.TiposOrganismos.GrupoPromotorSinADefinir, sObservaciones, dtableInfoContacto, _
                 iIdEntidadPropietario, sUsuario, sSerieYCodTrabajoEncargante, " Inserta-actualiza Entidad profesional copia para TORTAFEN " & sNif)
 
             ' The document link and its contact data are written only for a positive master

@@ -211,7 +211,7 @@ Partial Public Class Documento
                                         bLimpiaColegiadosYPromotores, _
                                         dTableColegiados, _
                                         dTablePromotores, _
-                                        Constantes.TiposAplicacionesOrigen.WebCe, _
+                                        ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.WebCe, _
                                         iIdEntidadPropietario, _
                                         oAuditValues)
 
@@ -412,7 +412,7 @@ Partial Public Class Documento
                                       ByVal bClonarColegiadosEncargantes As Boolean, _
                                       ByVal dtColegiados As DataTable, _
                                       ByVal dtPromotores As DataTable, _
-                                      ByVal iAplicacionOrigen As Constantes.TiposAplicacionesOrigen, _
+                                      ByVal iAplicacionOrigen As ComponentesDeServidor.Constantes.TiposAplicacionesOrigen, _
                                       ByVal iIdEntidadPropietario As Integer, _
                                       ByVal oAuditValues() As Object) As Integer
 
@@ -436,10 +436,10 @@ Partial Public Class Documento
 
         Try
 
-            Dim oFormatoOrigen As Constantes.TiposFormatos
+            Dim oFormatoOrigen As ComponentesDeServidor.Constantes.TiposFormatos
             Dim iIdEstadoOrigen As Byte
 
-            oFormatoOrigen = Constantes.TiposFormatos.Electronico
+            oFormatoOrigen = ComponentesDeServidor.Constantes.TiposFormatos.Electronico
             iIdEstadoOrigen = Constantes.EstadosDocumento.Pendiente
 
 
@@ -453,7 +453,7 @@ Partial Public Class Documento
 
 
             dFechaPresentacionDestino = DateTime.MinValue
-            If Not iAplicacionOrigen = Constantes.TiposAplicacionesOrigen.WebCe Then
+            If Not iAplicacionOrigen = ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.WebCe Then
                 'Si el documento se a creado desde webce  su fecha de presentacion debe ser null , hasta que se den de alta los datos del trabajo nuevo
                 dFechaPresentacionDestino = Now
             End If
@@ -474,7 +474,7 @@ Partial Public Class Documento
                     bTramitacionExclusivaFisica = CInt(oDsetTipoDocumentoTitulo.Tables("Tipo_Documento").Rows(0)("Tramitacion_Exclusiva_Fisica")) = 1
                     'En el caso de TORTAFEN para licencias los dejamos como documentación electrónica
                     If bTramitacionExclusivaFisica And Not Utilidades.esTorneRa Then
-                        oFormatoOrigen = Constantes.TiposFormatos.Papel
+                        oFormatoOrigen = ComponentesDeServidor.Constantes.TiposFormatos.Papel
                     End If
                 Case Constantes.TiposDocumentosTiposImpresos.autorizacionLicenciasObras
                     'Para obtener el idsequence para el nuevo documento vamos a copiar el formulario de licencia
@@ -483,7 +483,7 @@ Partial Public Class Documento
                     bTramitacionExclusivaFisica = CInt(oDsetTipoDocumentoTitulo.Tables("Tipo_Documento").Rows(0)("Tramitacion_Exclusiva_Fisica")) = 1
                     'En el caso de TORTAFEN para licencias los dejamos como documentación electrónica
                     If bTramitacionExclusivaFisica And Not Utilidades.esTorneRa Then
-                        oFormatoOrigen = Constantes.TiposFormatos.Papel
+                        oFormatoOrigen = ComponentesDeServidor.Constantes.TiposFormatos.Papel
                     End If
             End Select
 
@@ -491,10 +491,10 @@ Partial Public Class Documento
             'Si es TORTAFEN estudio el formulario de licencias no tiene formulario papel
             If Not Constantes.TORNERA Then
                 'Si la licencia de obras es exclusivamente táctil la insertamos como documento electrónco sin papel
-                If (iAplicacionOrigen = Constantes.TiposAplicacionesOrigen.WebCe) Or _
-                    (iAplicacionOrigen = Constantes.TiposAplicacionesOrigen.CanalDocumentalWeb And _
+                If (iAplicacionOrigen = ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.WebCe) Or _
+                    (iAplicacionOrigen = ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.CanalDocumentalWeb And _
                     iIdEstadoOrigen = Constantes.EstadosDocumento.Pendiente And _
-                    oFormatoOrigen = Constantes.TiposFormatos.Electronico) Then
+                    oFormatoOrigen = ComponentesDeServidor.Constantes.TiposFormatos.Electronico) Then
 
                     ' iIdEstadoOrigen is always Pendiente at this point, so the test reduces to
                     ' WebCe, or CanalDocumentalWeb with an electronic format. When it passes, this
@@ -533,7 +533,7 @@ Partial Public Class Documento
 
 #Region "Estado"
 
-            If Utilidades.esTorneRa Or oFormatoOrigen = Constantes.TiposFormatos.Electronico Then
+            If Utilidades.esTorneRa Or oFormatoOrigen = ComponentesDeServidor.Constantes.TiposFormatos.Electronico Then
                 ' Under Utilidades.esTorneRa, or for electronic documents, the warning
                 ' flag is always 0. Only paper documents outside that mode get 1.
                 iEnvioAdministracionAdvertencia = 0
@@ -601,12 +601,12 @@ Partial Public Class Documento
 
 
             Dim oAdm As AdminSeguridad
-            If oFormatoOrigen = Constantes.TiposFormatos.Electronico Then
+            If oFormatoOrigen = ComponentesDeServidor.Constantes.TiposFormatos.Electronico Then
                 'Para guardarlo en auditoría comprobamos que tenga que ir
                 If bCompruebaDocumentoConvenioAdministracion(iIdExpediente) Then
                     oAdm = New AdminSeguridad()
                     'Lo guardamos si está parametrizado
-                    If iAplicacionOrigen = Constantes.TiposAplicacionesOrigen.WebCe Then
+                    If iAplicacionOrigen = ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.WebCe Then
 
                         ' Reads Rows(0), so a missing configuration for iIdEntidadPropietario
                         ' throws. The setting can only raise iEnvioAdministracion to 1; it never
@@ -734,7 +734,7 @@ Partial Public Class Documento
 
                 If iIdTipoTrabajo = Constantes.TiposDocumentosTiposImpresos.EstudiosTecnicosyProyectos Then
                     'Compruebo y guardo las cosas de la Encomenda
-                    IdTipoTramite = Constantes.tiposTramite.Encomenda
+                    IdTipoTramite = ComponentesDeServidor.Constantes.tiposTramite.Encomenda
                     'En el caso de una encomenda los valores fase y grupo son fijos
                     If IdTipoGrupoObra < 5 Then
                         ' Fase follows grupo: below 5 gives ObraMayorNueva, 5 gives ObraMenor, 6

@@ -155,7 +155,7 @@ Partial Public Class Documento
     ''' <param name="EsRequeridoAdministracion"></param>
     Private Sub WebCeComprobacionesUpdateTrabajo(ByRef dTableMensajesProcesado As DataTable, ByRef bHayIncidenciasQueImpidenOperacion As Boolean, ByVal bIgnorarObservaciones As Boolean, _
                                    ByVal iIdioma As Byte, ByVal iIdEntidadPropietario As Integer, ByVal iIdExpediente As Integer, ByVal iIdTrabajo As Integer, _
-                                   ByVal IdTipoTramite As Constantes.tiposTramite, ByVal EsNuevo As Byte, ByVal EsModificado As Byte, ByVal EsModificadoSustancial As Byte, ByVal EsRequeridoAdministracion As Byte)
+                                   ByVal IdTipoTramite As ComponentesDeServidor.Constantes.tiposTramite, ByVal EsNuevo As Byte, ByVal EsModificado As Byte, ByVal EsModificadoSustancial As Byte, ByVal EsRequeridoAdministracion As Byte)
 
         ' These are checks before updating a document. As in the other checks, the ByRef flag is
         ' only ever set to True, and messages accumulate in dTableMensajesProcesado.
@@ -212,7 +212,7 @@ Partial Public Class Documento
     ''' <param name="iIdTipoTrabajo"></param>
     ''' <param name="iIdTipoTramite"></param>
     Friend Sub WebCeComprobacionesInsertarTrabajoValoresGuia(ByRef dTableMensajesProcesado As DataTable, ByRef bHayIncidenciasQueImpidenOperacion As Boolean, ByVal iIdioma As Integer, ByVal IdTipoGrupoObra As Integer, ByVal IdTipoTramiteMunicipal As Integer, ByVal IdTipoFase As Integer, _
-                                        ByVal iIdTipoTrabajo As Integer, ByVal iIdTipoTramite As Constantes.tiposTramite)
+                                        ByVal iIdTipoTrabajo As Integer, ByVal iIdTipoTramite As ComponentesDeServidor.Constantes.tiposTramite)
 
         ' This validates that the guide allows the group, municipal authorisation, phase and work
         ' type together for the given trámite. All lookups run on the in-memory

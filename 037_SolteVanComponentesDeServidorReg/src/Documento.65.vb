@@ -24,7 +24,7 @@ Partial Public Class Documento
     Friend Sub WebCeComprobacionesTrabajoTramitado(ByRef dTableMensajesProcesado As DataTable, ByRef bHayIncidenciasQueImpidenOperacion As Boolean, bIgnorarObservaciones As Boolean, iIdioma As Byte, iIdEntidadPropietario As Integer, iIdExpediente As Integer, iIdTrabajo As Integer)
         Try
             If DameValorCampoEnDocumento(iIdExpediente, iIdTrabajo, "Fecha_Visado") IsNot Nothing Then
-                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajoTramitado", iIdioma))
+                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajoTramitado", iIdioma))
                 bHayIncidenciasQueImpidenOperacion = True
             End If
         Catch ex As LogSavedException
@@ -62,7 +62,7 @@ Partial Public Class Documento
     Friend Sub WebCeComprobacionesTrabajoEnTramitacion(ByRef dTableMensajesProcesado As DataTable, ByRef bHayIncidenciasQueImpidenOperacion As Boolean, bIgnorarObservaciones As Boolean, iIdioma As Byte, iIdEntidadPropietario As Integer, iIdExpediente As Integer, iIdTrabajo As Integer)
         Try
             If DameValorCampoEnDocumento(iIdExpediente, iIdTrabajo, "enviocompleto") = 1 Then
-                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajoEnTramitacionEntregado", iIdioma))
+                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajoEnTramitacionEntregado", iIdioma))
                 bHayIncidenciasQueImpidenOperacion = True
             End If
         Catch ex As LogSavedException
@@ -80,7 +80,7 @@ Partial Public Class Documento
             ' This check covers the whole expediente, not a single work, so any presented work
             ' in it blocks the operation.
             If WebCeComprobarHayTrabajosPresentadosEnExpediente(Nothing, iIdExpediente) Then
-                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajoEnTramitacion", iIdioma))
+                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajoEnTramitacion", iIdioma))
                 bHayIncidenciasQueImpidenOperacion = True
             End If
         Catch ex As LogSavedException
@@ -97,7 +97,7 @@ Partial Public Class Documento
     Friend Sub WebCeComprobacionesTrabajoPresentado(ByRef dTableMensajesProcesado As DataTable, ByRef bHayIncidenciasQueImpidenOperacion As Boolean, bIgnorarObservaciones As Boolean, iIdioma As Byte, iIdEntidadPropietario As Integer, iIdExpediente As Integer, iIdTrabajo As Integer)
         Try
             If DameValorCampoEnDocumento(iIdExpediente, iIdTrabajo, "enviocompleto") = 1 Then
-                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajoEnTramitacion", iIdioma))
+                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajoEnTramitacion", iIdioma))
                 bHayIncidenciasQueImpidenOperacion = True
             End If
         Catch ex As LogSavedException
@@ -115,7 +115,7 @@ Partial Public Class Documento
         Try
             If DameValorCampoEnDocumento(iIdExpediente, iIdTrabajo, "en_revision") = 1 Then
                 ' The suffix is fixed Spanish text and does not follow iIdioma.
-                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajo", iIdioma) & " en revisión")
+                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajo", iIdioma) & " en revisión")
                 bHayIncidenciasQueImpidenOperacion = True
             End If
         Catch ex As LogSavedException
@@ -134,7 +134,7 @@ Partial Public Class Documento
             ' If the lookup returns Nothing, the late-bound comparison treats it as 0 and
             ' blocks too.
             If DameValorCampoEnDocumento(iIdExpediente, iIdTrabajo, "enviocompleto") = 0 Then
-                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajo", iIdioma) & " en revisión")
+                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajo", iIdioma) & " en revisión")
                 bHayIncidenciasQueImpidenOperacion = True
             End If
         Catch ex As LogSavedException
@@ -159,7 +159,7 @@ Partial Public Class Documento
                 ' The work must be delivered (enviocompleto not 0) before it can be held back.
                 ' A Nothing value compares equal to 0 under late binding, so it also blocks.
                 If DameValorCampoEnDocumento(iIdExpediente, iIdTrabajo, "enviocompleto") = 0 Then
-                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Error, "Para abrir " & ResourcesPool.GetStringServidor("TextTrabajo", iIdioma) & " estado debe ser En Tramitación - Entregado")
+                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Error, "Para abrir " & ResourcesPool.GetStringServidor("TextTrabajo", iIdioma) & " estado debe ser En Tramitación - Entregado")
                     bHayIncidenciasQueImpidenOperacion = True
                 End If
             End If
@@ -169,7 +169,7 @@ Partial Public Class Documento
                 ' Work under review cannot be held back, even when it is delivered and not
                 ' approved.
                 If DameValorCampoEnDocumento(iIdExpediente, iIdTrabajo, "en_revision") = 1 Then
-                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextMensajeAutoRetencionNoPosible", iIdioma))
+                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextMensajeAutoRetencionNoPosible", iIdioma))
                     bHayIncidenciasQueImpidenOperacion = True
                 End If
             End If
@@ -196,7 +196,7 @@ Partial Public Class Documento
             For Each promotor In dTablePromotores.Rows
                 If promotor("id_entidad") = -1 Then
                     If oEntidad.ExisteEntidadPropietario(Nothing, promotor("nif"), iIdEntidadPropietario) Then
-                        Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextYaExiste", iIdioma) & "un promotor con nif " & promotor("nif"))
+                        Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextYaExiste", iIdioma) & "un promotor con nif " & promotor("nif"))
                         bHayIncidenciasQueImpidenOperacion = True
                     End If
                 End If
@@ -223,7 +223,7 @@ Partial Public Class Documento
                 ' through the same owner-entity tax ID check as promoters.
                 If Profesional("id_profesional") = -1 Then
                     If oEntidad.ExisteEntidadPropietario(Nothing, Profesional("nif"), iIdEntidadPropietario) Then
-                        Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextYaExiste", iIdioma) & "un profesional con nif " & Profesional("nif"))
+                        Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextYaExiste", iIdioma) & "un profesional con nif " & Profesional("nif"))
                         bHayIncidenciasQueImpidenOperacion = True
                     End If
                 End If

@@ -22,7 +22,7 @@ Partial Public Class Documento
         Try
             'comprobacion 1: porcentajes de participaicon mal (>100,<0)
             If dTableColegiados.Select("porcentaje>100").Length > 0 Or dTableColegiados.Select("porcentaje<0").Length > 0 Then
-                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextPorcentajeParticipacionColegiadoComprendidoEntre", iIdioma))
+                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextPorcentajeParticipacionColegiadoComprendidoEntre", iIdioma))
                 bHayIncidenciasQueImpidenOperacion = True
             End If
 
@@ -31,7 +31,7 @@ Partial Public Class Documento
                 ' The sum is only checked when no incidence is already flagged. The flag is ByRef,
                 ' so an incidence set by the caller also skips it.
                 If Not ComprobarPorcentajesAgentes(dTableColegiados) Then
-                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextSumaPorcentajeParticipacionIncorrecta", iIdioma))
+                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextSumaPorcentajeParticipacionIncorrecta", iIdioma))
                     bHayIncidenciasQueImpidenOperacion = True
                 End If
             End If
@@ -78,7 +78,7 @@ Partial Public Class Documento
                 doc.ComprobarEstados(iIdExpediente, iIdTrabajo, Constantes.EstadosDocumento.PendienteModificacionTecnica) Then
                 'Verificar que tiene como mínimo una comunicación de visado
                 If ed.DameComunicacionesVisado(Nothing, iIdExpediente, iIdTrabajo).Tables("ObservacionesDocumento").Rows.Count = 0 Then
-                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextIntroducirComunicacionVisado", iIdioma))
+                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextIntroducirComunicacionVisado", iIdioma))
                     bHayIncidenciasQueImpidenOperacion = True
                 End If
             End If
@@ -109,7 +109,7 @@ Partial Public Class Documento
             ' An empty author list blocks the close, and the user check is then skipped.
             If dTableColegiados.Rows.Count = 0 Then
                 'txt: ?El trabajo debe tener al menos un técnico redactor.!
-                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextDebeTenerColegiados", iIdioma))
+                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextDebeTenerColegiados", iIdioma))
                 bHayIncidenciasQueImpidenOperacion = True
             Else
                 'El solicitante del cierre debe ser uno de los colegiados del trabajo
@@ -120,7 +120,7 @@ Partial Public Class Documento
                 ' refused before any membership test.
                 If dTableDatos.Rows(0)("Es_Usuario_Delegado") = 1 Then
                     'El usuario no puede ser un delegado
-                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextDebeSerUsuarioColegiadoNoDelegado", iIdioma))
+                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextDebeSerUsuarioColegiadoNoDelegado", iIdioma))
                     bHayIncidenciasQueImpidenOperacion = True
                 Else
                     idEntidadUsuarioLoggeado = CInt(dTableDatos.Rows(0)("id_entidad"))
@@ -159,7 +159,7 @@ Partial Public Class Documento
             ' At least one client (encargante) is required.
             If dTableEncargantes.Rows.Count = 0 Then
                 'txt: ?El trabajo debe tener al menos un encargante!
-                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextDebeTenerEncargantes", iIdioma))
+                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextDebeTenerEncargantes", iIdioma))
                 bHayIncidenciasQueImpidenOperacion = True
             End If
 
@@ -187,7 +187,7 @@ Partial Public Class Documento
             ' pending-data column blocks the close.
             If ds.Tables("caracteristicas").Rows(0)("Datos_Tecnicos_Precio_Pendientes") = 1 Then
                 'txt:?Documento con escrituras/datos tecnicos incompletos. Para el cierre estos datos son obligatorios!
-                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextDocumentoRequiereSuperficies", iIdioma))
+                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextDocumentoRequiereSuperficies", iIdioma))
                 bHayIncidenciasQueImpidenOperacion = True
             End If
         Catch ex As Generic.Log.LogSavedException
@@ -225,7 +225,7 @@ Partial Public Class Documento
                 End If
             Else
                 'txt: TRABAJO  inexistente
-                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextEncargo", iIdioma) & " inexistente.")
+                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Aviso, ResourcesPool.GetStringServidor("TextEncargo", iIdioma) & " inexistente.")
                 bHayIncidenciasQueImpidenOperacion = True
                 ' Tells the caller that no commission row exists for this work; it is distinct
                 ' from 0, which means there is no earlier commission to close.
@@ -255,7 +255,7 @@ Partial Public Class Documento
             ' Blocks when any non-annulled Encargo with a higher id exists in the same expediente.
             ' Example: closing work 4 while document 6 is an Encargo with anulado null is refused.
             If dSet.Tables(0).Select("id_documento>" & iIdTrabajo.ToString() & " and anulado is null and id_tipo_documento_titulo=" & SolteVan.ComponentesDeServidor.Constantes.TiposDeDocumento.Encargo).Length > 0 Then
-                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Aviso, "Existe " & ResourcesPool.GetStringServidor("TextEncargo", iIdioma) & " posterior.")
+                Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Aviso, "Existe " & ResourcesPool.GetStringServidor("TextEncargo", iIdioma) & " posterior.")
                 bHayIncidenciasQueImpidenOperacion = True
             End If
 
@@ -289,7 +289,7 @@ Partial Public Class Documento
 
                 If esDoc.WebCeDameEstructuras(iIdExpediente, iIdTrabajo, idAutorizacionCSS, iIdEntidadPropietario, iIdioma).Tables("EstructuraDocumental").Rows.Count <> 0 Then
 
-                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Pregunta, "Autorizacion CSS " & vbNewLine & " " & ResourcesPool.GetStringServidor("TextMensajeCfoParcialultimo", iIdioma) & vbNewLine & " ¿Continuar? ")
+                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Pregunta, "Autorizacion CSS " & vbNewLine & " " & ResourcesPool.GetStringServidor("TextMensajeCfoParcialultimo", iIdioma) & vbNewLine & " ¿Continuar? ")
                     bHayIncidenciasQueImpidenOperacion = True
 
                 End If
@@ -434,7 +434,7 @@ Partial Public Class Documento
                     WebCeDatosTrabajo(iIdExpediente, iIdTrabajo, iIdioma, iIdEntidadPropietario, dsResultado, False, False, False)
                     daExp = New Expediente
                     'instanciamos la regla de negocio para poder utilizar el metodo dameexpedientecodigo
-                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesados, Constantes.TiposProcesadoMensajes.Informacion, ResourcesPool.GetStringServidor("TextMensajePresentadoTrabajo", iIdioma) & " " & daExp.DameExpedienteCodigo(iIdExpediente) & "," & iIdTrabajo.ToString)
+                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesados, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Informacion, ResourcesPool.GetStringServidor("TextMensajePresentadoTrabajo", iIdioma) & " " & daExp.DameExpedienteCodigo(iIdExpediente) & "," & iIdTrabajo.ToString)
                 End If
             End If
 

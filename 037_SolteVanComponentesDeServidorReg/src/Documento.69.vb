@@ -375,13 +375,13 @@ Partial Public Class Documento
                         ' This only adds an observation, so editing is not blocked when a
                         ' processed job exists.
                         If DameUltimoDocumentoVisadoDeExpediente(iIdExpediente) > 0 Then
-                            Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Observación, Generic.Resources.ResourcesPool.GetStringServidor("TextExpedientesExisteTrabajoTramitado", iIdioma))
+                            Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Observación, Generic.Resources.ResourcesPool.GetStringServidor("TextExpedientesExisteTrabajoTramitado", iIdioma))
                         End If
                     Case "eliminar"
                         ' Nothing is passed as the transaction, so the check runs outside any
                         ' transaction.
                         If WebCeComprobarHayTrabajosPresentadosEnExpediente(Nothing, iIdExpediente) Then
-                            Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.Observación, Generic.Resources.ResourcesPool.GetStringServidor("TextExpedientesExisteTrabajoEntregado", iIdioma))
+                            Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Observación, Generic.Resources.ResourcesPool.GetStringServidor("TextExpedientesExisteTrabajoEntregado", iIdioma))
                         End If
                     ' Editing only the study data needs no checks beyond the base ones.
                     Case "editarsolodatosestudio"

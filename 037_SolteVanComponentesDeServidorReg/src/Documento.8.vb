@@ -468,7 +468,7 @@ Partial Public Class Documento
             
             ' Cloning runs before CrearEntrega within the same transaction, so it is committed
             ' together with the document.
-            ClonarColegiados(dbTrans, iIdExpediente, iIdDocumentoTitulo, 2, oAuditValues, iIdEncomenda, Constantes.TiposAplicacionesOrigen.NINGUNO)
+            ClonarColegiados(dbTrans, iIdExpediente, iIdDocumentoTitulo, 2, oAuditValues, iIdEncomenda, ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.NINGUNO)
             ClonarEncargantes(dbTrans, iIdExpediente, iIdDocumentoTitulo, 2, oAuditValues, iIdEncomenda)
             'Una vez insertado el documento, creamos la entrega!!!!!!!!!!!!!!!!!!!!!!!!!!!!
             estrucDocumental = New EstructuraDocumental

@@ -203,7 +203,7 @@ Partial Public Class Documento
 
                     ' -1 is passed as given to AnularArchivosCVE, together with the
                     ' cancelled-processing type.
-                    AnularArchivosCVE(iIdExpediente, iIdDocumento, "Tramitación anulada", Constantes.TiposAnulacionArchivoCVE.TramitacionAnulada, -1, oAuditValues)
+                    AnularArchivosCVE(iIdExpediente, iIdDocumento, "Tramitación anulada", ComponentesDeServidor.Constantes.TiposAnulacionArchivoCVE.TramitacionAnulada, -1, oAuditValues)
 
                     ' The setting is compared as a number, so a non-numeric value throws and
                     ' surfaces as LogSavedException.

@@ -99,7 +99,7 @@ Partial Public Class Documento
             If iNumArch > 0 Then
                 ' This is reached only when at least one row had content. The zip path is
                 ' passed in, and the record is always named Cfovisado.zip.
-                iIdArchivoCategoria = AsociarArchivoCategoria(dbTrans, iIdExpediente, iIdDocumento, Constantes.TiposCategoriasArchivos.CFO, iIdTipoArchivoCFO, GetBytesFromPdf(sFileZip), "Cfovisado.zip", sUsuario)
+                iIdArchivoCategoria = AsociarArchivoCategoria(dbTrans, iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.TiposCategoriasArchivos.CFO, iIdTipoArchivoCFO, GetBytesFromPdf(sFileZip), "Cfovisado.zip", sUsuario)
 
                 ' Elimino el archivo zip original y el temporal
                 Try
@@ -171,7 +171,7 @@ Partial Public Class Documento
             ' This uses the caller's transaction and never commits or rolls back; the caller
             ' owns both.
             Dim iIdArchivoCategoria As Integer = AsociarArchivoCategoria(dbTrans, iIdExpediente, iIdDocumento, _
-                                              Constantes.TiposCategoriasArchivos.CFO, iIdTipoArchivoCFO, _
+                                              ComponentesDeServidor.Constantes.TiposCategoriasArchivos.CFO, iIdTipoArchivoCFO, _
                                               oArchivo, sNombreArchivo, sUsuario)
             Return iIdArchivoCategoria
 
@@ -224,13 +224,13 @@ Partial Public Class Documento
 
             ' Grabamos los datos de la base de datos.
             iIdArchivoCategoria = AsociarArchivoCFOTramite(dbTrans, iIdExpediente, iIdDocumento, _
-                                                           Constantes.TiposArchivosCFO.VisadoRiesgo, _
+                                                           ComponentesDeServidor.Constantes.TiposArchivosCFO.VisadoRiesgo, _
                                                            oArchivo, sNombreArchivo, sUsuario)
 
             ' This records the file id just returned, so the diligence row points at the
             ' stored file. The observations are stored here even when empty.
             ActualizarEstadoCFODiligencia( _
-                dbTrans, iIdExpediente, iIdDocumento, Constantes.TiposEstadosCFODiligencia.Diligenciado, -1, _
+                dbTrans, iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Diligenciado, -1, _
                 iIdArchivoCategoria, sObservaciones, -1, -1, sUsuario)
 
             ' An empty or Nothing code selects the overload that writes price and revision
@@ -374,7 +374,7 @@ Partial Public Class Documento
 
             ' Grabamos los datos de la base de datos.
             ActualizarEstadoCFODiligencia( _
-                dbTrans, iIdExpediente, iIdDocumento, Constantes.TiposEstadosCFODiligencia.Denegado, -1, _
+                dbTrans, iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Denegado, -1, _
                 -1, sObservaciones, -1, -1, sUsuario)
 
             ' Price and revision are -1, so only the code is given; with an empty code the
@@ -478,7 +478,7 @@ Partial Public Class Documento
     ''' Devuelve las diligencias CFO diligenciadas sin fecha de aviso, pendientes de enviar
     ''' </summary>
     ''' <returns>DataSet con los datos de las diligencias</returns>
-    Public Function GetDiligenciasPendientesAviso() As DataSet Implements IAvisable.GetDocumentosAviso
+    Public Function GetDiligenciasPendientesAviso() As DataSet
 
         ' This returns diligences with Id_Entidad_Diligencia = 0 that are Diligenciado, have a
         ' diligence date, have no notice yet and have a VisadoRiesgo file, minus the rows the
@@ -494,10 +494,10 @@ Partial Public Class Documento
             'tramitador
             dbCommand = Consultas.dbCmdSelectCFOTramiteCFODiligenciaCFOArchivos("Id_Entidad_Diligencia=0 And" & _
                                    " fecha_diligenciada is not null" & _
-                                   " and Id_Estatus_diligencia=" & Constantes.TiposEstadosCFODiligencia.Diligenciado & " And" & _
+                                   " and Id_Estatus_diligencia=" & ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Diligenciado & " And" & _
                                    " id_Aviso Is null" & _
                                    " And Id_Tipo_Archivo= " & _
-                                   Constantes.TiposArchivosCFO.VisadoRiesgo)
+                                   ComponentesDeServidor.Constantes.TiposArchivosCFO.VisadoRiesgo)
 
             Database.Item("DBCentral").GetDataSetFromQuery(dbCommand, dsDocumentosOpinionNotificados, "CFO_Diligencia")
 

@@ -37,11 +37,11 @@ Partial Public Class Documento
     ''' on whether a concurrency level applies. Language 1 gives Spanish and any other value
     ''' gives Galician. A relation type not listed here returns an empty string.
     ''' </summary>
-    Private Function GetTextoMensajeNivelConcurrencia(ByVal iTipoRelacion As Constantes.tiposRestriccionesRelaciones, ByVal iIdTipoRama As Constantes.TiposRamas, ByVal sDescripcionNivelConcurrencia As String, ByVal iNivelConcurrencia As Integer, ByVal sNombreRama As String, ByVal sNombreTipoDocumento As String, ByVal iIdioma As Integer) As String
+    Private Function GetTextoMensajeNivelConcurrencia(ByVal iTipoRelacion As ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones, ByVal iIdTipoRama As ComponentesDeServidor.Constantes.TiposRamas, ByVal sDescripcionNivelConcurrencia As String, ByVal iNivelConcurrencia As Integer, ByVal sNombreRama As String, ByVal sNombreTipoDocumento As String, ByVal iIdioma As Integer) As String
         Dim sMensaje As String = ""
         Try
             Select Case iTipoRelacion
-                Case Constantes.tiposRestriccionesRelaciones.Redactar
+                Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.Redactar
                     ' A level of -1 names the document type. Any other level names the
                     ' concurrency description and branch instead.
                     Select Case iNivelConcurrencia
@@ -79,7 +79,7 @@ Partial Public Class Documento
                             End Select
 
                     End Select
-                Case Constantes.tiposRestriccionesRelaciones.VisadoContenido
+                Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.VisadoContenido
                     Select Case iNivelConcurrencia
                         Case -1 '//No es necesario sentencia específica de la rama
                             Select Case iIdioma
@@ -131,7 +131,7 @@ Partial Public Class Documento
                                     sMensaje += "Non obstante, no caso de que desexe xerar igualmente o documento seleccionado, confírmeo a continuación."
                             End Select
                     End Select
-                Case Constantes.tiposRestriccionesRelaciones.RetencionSubsanacion
+                Case ComponentesDeServidor.Constantes.tiposRestriccionesRelaciones.RetencionSubsanacion
                     Select Case iNivelConcurrencia
                         Case -1 '//No es necesario sentencia específica de la rama
                             Select Case iIdioma
@@ -491,8 +491,8 @@ Partial Public Class Documento
     ''' table must be in dSetTipos.
     ''' </summary>
     Public Function GetDocumentosExpediente(ByVal iIdExpediente As Integer, _
-                                     ByVal iIdGrupoTematico As Constantes.tiposGrupostematicos, _
-                                     ByVal iIdFase As Constantes.tiposFases, _
+                                     ByVal iIdGrupoTematico As ComponentesDeServidor.Constantes.tiposGrupostematicos, _
+                                     ByVal iIdFase As ComponentesDeServidor.Constantes.tiposFases, _
                                      ByVal dSetTipos As DataSet, _
                                      ByVal iIdioma As Integer) As DataTable
         Dim oExpdiente As Expediente

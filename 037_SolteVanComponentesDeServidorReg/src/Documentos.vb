@@ -425,7 +425,7 @@ Partial Public Class Documento
     ''' clasificador "planos" give "E1\7\CFO\planos". Document -1 omits the document level, giving
     ''' "E1\CFO\planos".
     ''' </summary>
-    Public Function DameDocumentoDocumentacion(ByVal sCodExpediente As String, ByVal iIdDocumento As Integer, ByVal iIdTipoArchivoCategoria As Constantes.TiposCategoriasArchivos, ByVal sClasificador As String) As DataSet
+    Public Function DameDocumentoDocumentacion(ByVal sCodExpediente As String, ByVal iIdDocumento As Integer, ByVal iIdTipoArchivoCategoria As ComponentesDeServidor.Constantes.TiposCategoriasArchivos, ByVal sClasificador As String) As DataSet
 
         Dim oEntidad As Entidad
         Dim sNombreDirectorioDocumentale As String
@@ -439,13 +439,13 @@ Partial Public Class Documento
             oEntidad = New Entidad
 
             Select Case iIdTipoArchivoCategoria
-                Case Constantes.TiposCategoriasArchivos.CFO
+                Case ComponentesDeServidor.Constantes.TiposCategoriasArchivos.CFO
                     sNombreDirectorioDocumentale = ConfigurationSettings.AppSettings.Get("DirectorioDocumentacionCFO")
-                Case Constantes.TiposCategoriasArchivos.Renuncias
+                Case ComponentesDeServidor.Constantes.TiposCategoriasArchivos.Renuncias
                     sNombreDirectorioDocumentale = ConfigurationSettings.AppSettings.Get("DirectorioDocumentacionRenuncias")
-                Case Constantes.TiposCategoriasArchivos.Recepcion
+                Case ComponentesDeServidor.Constantes.TiposCategoriasArchivos.Recepcion
                     sNombreDirectorioDocumentale = ConfigurationSettings.AppSettings.Get("DirectorioDocumentacionAcusesRecibo")
-                Case Constantes.TiposCategoriasArchivos.LibroIncidencias
+                Case ComponentesDeServidor.Constantes.TiposCategoriasArchivos.LibroIncidencias
                     sNombreDirectorioDocumentale = ConfigurationSettings.AppSettings.Get("DirectorioDocumentacionLibroIncidencias")
                 ' Categories without a directory leave it empty, and Path.Combine then skips that
                 ' level.

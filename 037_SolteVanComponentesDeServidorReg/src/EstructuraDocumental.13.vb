@@ -167,7 +167,7 @@ Inherits MarshalByRefObject
             Dim iIdAccion As Integer
             ' Each action row takes a new id from the tp_acciones_por_estructura sequence before
             ' the insert.
-            iIdAccion = Databases.Database.Item("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.tp_acciones_por_estructura.ToString())
+            iIdAccion = Databases.Database.Item("DBCentral").Sequences.GetNextSequence(ComponentesDeServidor.Constantes.Secuencias.tp_acciones_por_estructura.ToString())
             dbCmd = Consultas.dbCmdInsertarAccionesEstructuraDocumental(iIdAccion, iIdEstructura, iIdEstructurasAnterior, iIdTipoAccion, oAuditValues)
             dbCmd.Transaction = dbTrans
             Databases.Database.Item("DBCentral").ExecuteQuery(dbCmd)

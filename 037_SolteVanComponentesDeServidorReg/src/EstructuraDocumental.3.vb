@@ -325,7 +325,7 @@ Partial Public Class EstructuraDocumental
 						' A file node without an id gets a new row only for the
 						' start-working-with-file or add-document actions. Every other
 						' structure type is always inserted.
-						If iIdTipoEstructura <> TiposEstructuras.Fichero OrElse (iIdTipoEstructura = TiposEstructuras.Fichero AndAlso ((iIdTipoAccion = Constantes.TiposAcciones.Accion_IniciarTrabajoConFichero) Or (iIdTipoAccion = Constantes.TiposAcciones.Annadir_Documento))) Then
+						If iIdTipoEstructura <> TiposEstructuras.Fichero OrElse (iIdTipoEstructura = TiposEstructuras.Fichero AndAlso ((iIdTipoAccion = ComponentesDeServidor.Constantes.TiposAcciones.Accion_IniciarTrabajoConFichero) Or (iIdTipoAccion = ComponentesDeServidor.Constantes.TiposAcciones.Annadir_Documento))) Then
 							'Vemos si es un fichero y crea documento es true
 
 							iIdPadreSiguiente = m_oEstructuraDocBBDD.InsertarUnaEstructura(dbTrans, iIdExpediente, iIdDocumento, iIdPadre, sIdDocumentacion, sIdDocumentacionGrupoDocumental, iIdTipoEstructura, sTitulo, iEnvioCompleto, oAuditValues)
@@ -342,7 +342,7 @@ Partial Public Class EstructuraDocumental
 								' Trace data is written only for file structures.
 								m_oEstructuraDocBBDD.ActualizarInformacionTrazaEstructura(dbTrans, iIdPadreSiguiente, iOrden, iIdEstructuraAnterior, iIdEstructuraAnteriorEnEntregaActual, iIdFase, sSqlUpdateValues)
 
-								If iIdTipoAccion = Constantes.TiposAcciones.Annadir_Documento Then
+								If iIdTipoAccion = ComponentesDeServidor.Constantes.TiposAcciones.Annadir_Documento Then
 									' The add-document action also records links to the
 									' previous structures read above.
 									InsertarAccionesDeEstructura(dbTrans, iIdTipoAccion, iIdPadreSiguiente, asidEstructuraAnterior, oAuditValues)
@@ -368,7 +368,7 @@ Partial Public Class EstructuraDocumental
 
 							'Vemos si es un fichero y tiene eliminar true
 
-							If iIdTipoEstructura = TiposEstructuras.Fichero AndAlso iIdTipoAccion = Constantes.TiposAcciones.Eliminar Then
+							If iIdTipoEstructura = TiposEstructuras.Fichero AndAlso iIdTipoAccion = ComponentesDeServidor.Constantes.TiposAcciones.Eliminar Then
 								' An existing file node carrying the Eliminar action is
 								' restored as Annadir_Documento.
 								RestaurarEstructura(dbTrans, iIdPadreSiguiente, SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Annadir_Documento, sSqlUpdateValues)

@@ -315,11 +315,11 @@ Partial Public Class EstructuraDocumental
                         ' Only the first diligence row is used. Statuses other than the three
                         ' below leave Dilix_Infor as the query returned it.
                         Select Case CInt(drDiligencias(0).Item("Id_Estatus_Diligencia"))
-                            Case Constantes.TiposEstadosCFODiligencia.Emitida
+                            Case ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Emitida
                                 dRowDoc.Item("Dilix_Infor") = "Emi."
-                            Case Constantes.TiposEstadosCFODiligencia.Solicitada
+                            Case ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Solicitada
                                 dRowDoc.Item("Dilix_Infor") = "Sol."
-                            Case Constantes.TiposEstadosCFODiligencia.Denegada
+                            Case ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Denegada
                                 dRowDoc.Item("Dilix_Infor") = "Den."
                         End Select
                     End If

@@ -231,7 +231,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                  ByVal TipoTramite As SolteVan.ComponentesDeServidor.Constantes.tiposTramite)
 
         Try
-            If TipoTramite = Constantes.tiposTramite.Colegiacion Then
+            If TipoTramite = ComponentesDeServidor.Constantes.tiposTramite.Colegiacion Then
                 Dim asSeg As New SolteVan.ComponentesDeServidor.Seguridad.AdminSeguridad
                 Dim drColegiado As DataRow, drColegiadosExcepciones() As DataRow
                 Dim sFunciones As String = ""
@@ -424,7 +424,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                 Next
             End If
 
-            If iTipoTramite = Constantes.tiposTramite.Colegiacion OrElse bEsModificado Then
+            If iTipoTramite = ComponentesDeServidor.Constantes.tiposTramite.Colegiacion OrElse bEsModificado Then
                 For Each drowEstructura In dTableEstructuras.Rows
                     If drowEstructura("id_tipo_estructura") = TiposEstructuras.Directorio Or drowEstructura("id_tipo_estructura") = TiposEstructuras.DirectorioBasico Then
                         drowEstructura("archivo_requerido") = 0

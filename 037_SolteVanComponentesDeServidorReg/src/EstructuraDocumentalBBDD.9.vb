@@ -521,7 +521,7 @@ Partial Friend Class EstructuraDocumentalBBDD
         Dim dsTablasTemp As New DataSet
         Dim dtFuncionesRequeridas As DataTable
         Dim drArchivo As DataRow
-        Dim tipo As constantes.tiposTramite
+        Dim tipo As ComponentesDeServidor.Constantes.tiposTramite
         Dim dsAgentes As New DataSet
         Dim bEsModificado As Boolean
         Dim iRequisitosCompletos As Boolean

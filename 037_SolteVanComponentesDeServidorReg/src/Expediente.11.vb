@@ -10,7 +10,7 @@ Imports SolteVan.ComponentesDeServidor.Seguridad
 Imports SolteVan.ComponentesDeServidor.GestionEconomica
 Partial Public Class Expediente
     Inherits MarshalByRefObject
-    Implements Generic.ComponentesDeServidor.IAvisable
+    Implements IAvisable
 
 #Region "Funciones generadoras de archivos"
 

@@ -22,7 +22,7 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
  ''' <param name="sUsuario">Identificador del usuario</param>
  ''' <param name="iIdArchivoCreado">Devueclve el id del archivo creado</param>
  ''' <returns>Array de bytes</returns>
- Public Function EmitirLibroOrdenes(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdOrden As Integer, ByVal iIdFormato As Constantes.TiposFormatos, ByVal dSetDatos As DataSet, ByVal bBorrador As Boolean, ByVal sUsuario As String, Optional ByRef iIdArchivoCreado As Integer = -1) As Byte()
+ Public Function EmitirLibroOrdenes(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdOrden As Integer, ByVal iIdFormato As ComponentesDeServidor.Constantes.TiposFormatos, ByVal dSetDatos As DataSet, ByVal bBorrador As Boolean, ByVal sUsuario As String, Optional ByRef iIdArchivoCreado As Integer = -1) As Byte()
    Dim oTrans As IDbTransaction
    Dim oCmd As IDbCommand
    Dim clientews As New TortafenWSEstampadorSelloNuevo.Service
@@ -31,7 +31,7 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
    Dim adArchivo As Byte() = Nothing
 
    Try
-     If iIdFormato = Constantes.TiposFormatos.Pdf Then
+     If iIdFormato = ComponentesDeServidor.Constantes.TiposFormatos.Pdf Then
        If Not bBorrador Then
          adArchivo = GenerarArchivoLibroOrdenes(iIdExpediente, iIdDocumento, iIdOrden, dSetDatos, False)
          ' If no PDF could be generated, the method returns Nothing before any document, order or
@@ -76,7 +76,7 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
      Dim sCve As String = Nothing
      Dim sNombreArchivo As String = Nothing
      Dim dFechaAux As Date
-     If iIdFormato = Constantes.TiposFormatos.Pdf Then
+     If iIdFormato = ComponentesDeServidor.Constantes.TiposFormatos.Pdf Then
        If Not bBorrador Then
          If iIdOrden <> -1 Then
            ' When an existing order is re-issued, its stored number replaces the next free one,
@@ -125,14 +125,14 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
      Dim iTipoCategoria As Integer
      If iIdOrden <> -1 Then
        '-- Modificacion
-       ModificarDatosLibroOrdenes(iIdExpediente, iIdOrden, Date.MinValue, Constantes.TiposEstadosLibroOrdenes.Vigente, Constantes.TiposEstadosLibroOrdenes.Borrador, False, "", Nothing, sUsuario)
+       ModificarDatosLibroOrdenes(iIdExpediente, iIdOrden, Date.MinValue, ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Vigente, ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Borrador, False, "", Nothing, sUsuario)
        iIdDoc = 1
        iIdFormatoArchivo = 1
        iTipoCategoria = 50
      Else
        '-- Insercion
-       Dim iEstado As Constantes.TiposEstadosLibroOrdenes
-       If bBorrador Then iEstado = Constantes.TiposEstadosLibroOrdenes.Borrador Else iEstado = Constantes.TiposEstadosLibroOrdenes.Vigente
+       Dim iEstado As ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes
+       If bBorrador Then iEstado = ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Borrador Else iEstado = ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Vigente
        iIdOrden = InsertarLibroOrdenes(oTrans, iIdExpediente, iIdDocumento, iNumOrden, iNumSerie, sCodigo, dSetDatos, iEstado, CInt(iIdFormato), sUsuario)
        iIdDoc = 1
        iIdFormatoArchivo = 1
@@ -141,12 +141,12 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
 
      '--Solo si se genera archivo
      Dim IdArchivo As Integer
-     If iIdFormato = Constantes.TiposFormatos.Pdf Then
+     If iIdFormato = ComponentesDeServidor.Constantes.TiposFormatos.Pdf Then
        If Not bBorrador Then
          oDoc = New Documento()
          ' The file link, the order link and the code record are written in this one transaction,
          ' so they are committed together or not at all.
-         IdArchivo = oDoc.AsociarArchivoCategoria(oTrans, iIdExpediente, iIdDocumento, Constantes.TiposCategoriasArchivos.SoporteModificado, 1, adArchivo, sNombreArchivo, sUsuario, 0, 0)
+         IdArchivo = oDoc.AsociarArchivoCategoria(oTrans, iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.TiposCategoriasArchivos.SoporteModificado, 1, adArchivo, sNombreArchivo, sUsuario, 0, 0)
          iIdArchivoCreado = IdArchivo
          oCmd = Consultas.dbCmdInsertArchivosCategoriasLibroOrdenes(IdArchivo, iIdOrden, iIdDoc, iIdFormatoArchivo, iTipoCategoria, sUsuario)
          oCmd.Transaction = oTrans
@@ -235,7 +235,7 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
      If iIdOrden <> -1 Then
        ' An existing order is moved to the CargadaPedidoCSAE state. When iIdOrden is -1, nothing
        ' is written.
-       ModificarDatosLibroOrdenes(iIdExpediente, iIdOrden, Date.MinValue, Constantes.TiposEstadosLibroOrdenes.CargadaPedidoCSAE, Constantes.TiposEstadosLibroOrdenes.Borrador, False, "", Nothing, sUsuario)
+       ModificarDatosLibroOrdenes(iIdExpediente, iIdOrden, Date.MinValue, ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.CargadaPedidoCSAE, ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Borrador, False, "", Nothing, sUsuario)
      End If
 
 
@@ -272,7 +272,7 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
    Dim sRes As String
    Try
 
-     Dim dsetDatosLo As DataSet = GetDatosLibroOrdenes(iIdExpediente, -1, Constantes.TiposFormatos.Pdf)
+     Dim dsetDatosLo As DataSet = GetDatosLibroOrdenes(iIdExpediente, -1, ComponentesDeServidor.Constantes.TiposFormatos.Pdf)
      Dim iNumeroLibroanual As Integer = GetNumeroLibroOrdenes(iIdExpediente, iIdDocumento)
      Dim sFechaExpedicion As String
      ' The table name comes from SECUENCIA_LIBRO_ORDENES. The value is parsed with CDate below

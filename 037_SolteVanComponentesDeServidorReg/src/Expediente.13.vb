@@ -6,7 +6,7 @@ Imports Generic.Databases
 
 Partial Public Class Expediente
     Inherits MarshalByRefObject
-    Implements Generic.WorkFlow.IAvisable
+    Implements IAvisable
     'LIBROS DE ORDENES
     Public Function CrearDocumentoLI(ByVal iIdExpediente As Integer, ByVal dSetDatos As DataSet, ByVal bBorrador As Boolean, ByVal sUsuario As String) As Integer
         Dim idDoc As Integer

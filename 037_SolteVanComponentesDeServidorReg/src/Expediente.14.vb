@@ -44,8 +44,8 @@ Partial Public Class Expediente
     Public Function ModificarDatosLibroOrdenes(ByVal iIdExpediente As Integer, _
                                    ByVal iIdOrden As Integer, _
                                    ByVal dFechaRecepcion As DateTime, _
-                                   ByVal iEstadoNuevo As Constantes.TiposEstadosLibroOrdenes, _
-                                   ByVal iEstadoAnterior As Constantes.TiposEstadosLibroOrdenes, _
+                                   ByVal iEstadoNuevo As ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes, _
+                                   ByVal iEstadoAnterior As ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes, _
                                    ByVal bImpreso As Boolean, _
                                    ByVal sMotivoAnulacion As String, _
                                    ByVal dSetDatos As DataSet, _
@@ -60,21 +60,21 @@ Partial Public Class Expediente
             ' reception date and the motive, Anulada clears the date, and Recibida clears the
             ' motive. Any other state passes both values through unchanged.
             Select Case iEstadoNuevo
-                Case Constantes.TiposEstadosLibroOrdenes.Obsoleta
+                Case ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Obsoleta
                     ' DateTime.MinValue is what the update below receives instead of a reception
                     ' date.
                     dFechaRecepcion = DateTime.MinValue
                     sMotivoAnulacion = ""
 
-                Case Constantes.TiposEstadosLibroOrdenes.Pendiente
+                Case ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Pendiente
                     dFechaRecepcion = DateTime.MinValue
                     sMotivoAnulacion = ""
 
-                Case Constantes.TiposEstadosLibroOrdenes.Anulada
+                Case ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Anulada
                     dFechaRecepcion = DateTime.MinValue
                     ' If the order was already annulled, the code falls through to the general
                     ' update and keeps the motive passed in.
-                    If Not (iEstadoAnterior = Constantes.TiposEstadosLibroOrdenes.Anulada) Then
+                    If Not (iEstadoAnterior = ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Anulada) Then
                         ' An order that was not already annulled is passed to AnularLibroOrdenes
                         ' and the method returns at once. The update below never runs on this
                         ' path, so the print flag, dSetDatos and the cleared reception date are
@@ -83,7 +83,7 @@ Partial Public Class Expediente
                         Return True
                     End If
 
-                Case Constantes.TiposEstadosLibroOrdenes.Recibida
+                Case ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Recibida
                     sMotivoAnulacion = ""
             End Select
 
@@ -392,7 +392,7 @@ Partial Public Class Expediente
                                            ByVal iNumOrdenLOActivos As Integer, _
                                            ByVal sCodigoBase As String, _
                                            ByVal dSetDatos As DataSet, _
-                                           ByVal iEstado As Constantes.TiposEstadosLibroOrdenes, _
+                                           ByVal iEstado As ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes, _
                                            ByVal iIdTipoFormato As Integer, _
                                            ByVal sUsuario As String) As Integer
 

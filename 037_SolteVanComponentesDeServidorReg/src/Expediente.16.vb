@@ -446,7 +446,7 @@ Partial Public Class Expediente
     ''' Permite sacar el documento pdf del libro de incidencias
     ''' </summary>
     Function EmitirLibroIncidencias(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdIncidencia As Integer, _
-    ByVal iIdFormato As Constantes.TiposFormatos, _
+    ByVal iIdFormato As ComponentesDeServidor.Constantes.TiposFormatos, _
     ByVal dSetDatos As DataSet, _
     ByVal bBorrador As Boolean, _
     ByVal sUsuario As String, Optional ByRef iIdArchivoCreado As Integer = -1) As Byte()
@@ -477,7 +477,7 @@ Partial Public Class Expediente
 
             ' Only a final (non-draft) PDF is generated and stamped. If generation returns
             ' Nothing, the method returns before anything is written to the database.
-            If iIdFormato = Constantes.TiposFormatos.archivoPDF AndAlso Not bBorrador Then
+            If iIdFormato = ComponentesDeServidor.Constantes.TiposFormatos.archivoPDF AndAlso Not bBorrador Then
 
                 yPdf = GenerarArchivoLibroIncidencias(iIdExpediente, iIdDocumento, iIdIncidencia, dSetDatos, False)
 
@@ -523,7 +523,7 @@ Partial Public Class Expediente
 
             End If
 
-            If iIdFormato = Constantes.TiposFormatos.archivoPDF AndAlso Not bBorrador Then
+            If iIdFormato = ComponentesDeServidor.Constantes.TiposFormatos.archivoPDF AndAlso Not bBorrador Then
 
                 ' Reissuing an existing book takes that book's own OrdenLi, so its verification
                 ' code matches the one issued before.
@@ -566,7 +566,7 @@ Partial Public Class Expediente
                 ' Reissuing an existing book resets it to SinDefinir, which clears its reception
                 ' date and cancellation reason. The call does not use oTrans, so the commit and
                 ' rollback below do not cover it.
-                ModificarDatosLibroIncidencias(iIdExpediente, iIdIncidencia, Date.MinValue, Constantes.TiposEstadosLibroIncidencias.SinDefinir, Constantes.TiposEstadosLibroIncidencias.NoDefinido, False, "", Nothing, New Object() {sUsuario})
+                ModificarDatosLibroIncidencias(iIdExpediente, iIdIncidencia, Date.MinValue, ComponentesDeServidor.Constantes.TiposEstadosLibroIncidencias.SinDefinir, ComponentesDeServidor.Constantes.TiposEstadosLibroIncidencias.NoDefinido, False, "", Nothing, New Object() {sUsuario})
 
                 iIdGrupo = 1
                 iIdOrden = 1
@@ -574,12 +574,12 @@ Partial Public Class Expediente
 
             Else
 
-                Dim iEstado As Constantes.TiposEstadosLibroIncidencias
+                Dim iEstado As ComponentesDeServidor.Constantes.TiposEstadosLibroIncidencias
                 ' A draft is recorded as NoDefinido and a final issue as SinDefinir.
                 If bBorrador Then
-                    iEstado = Constantes.TiposEstadosLibroIncidencias.NoDefinido
+                    iEstado = ComponentesDeServidor.Constantes.TiposEstadosLibroIncidencias.NoDefinido
                 Else
-                    iEstado = Constantes.TiposEstadosLibroIncidencias.SinDefinir
+                    iEstado = ComponentesDeServidor.Constantes.TiposEstadosLibroIncidencias.SinDefinir
                 End If
 
                 iIdIncidencia = InsertarLibroIncidencias(oTrans, iIdExpediente, iIdDocumento, iOrdenLi, _
@@ -594,11 +594,11 @@ Partial Public Class Expediente
 
             ' The file, its link to the book and its CVE are written in oTrans, so they commit or
             ' roll back together.
-            If iIdFormato = Constantes.TiposFormatos.archivoPDF AndAlso Not bBorrador Then
+            If iIdFormato = ComponentesDeServidor.Constantes.TiposFormatos.archivoPDF AndAlso Not bBorrador Then
 
                 oDoc = New Documento
 
-                iIdArchivoCreado = oDoc.AsociarArchivoCategoria(oTrans, iIdExpediente, iIdDocumento, Constantes.TiposCategoriasArchivos.LibroIncidencias1, 1, yPdf, sNombreArchivo, sUsuario, 0, 0)
+                iIdArchivoCreado = oDoc.AsociarArchivoCategoria(oTrans, iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.TiposCategoriasArchivos.LibroIncidencias1, 1, yPdf, sNombreArchivo, sUsuario, 0, 0)
 
                 oCmd = Consultas.dbCmdInsertArchivosCategoriasLibroIncidencias(iIdArchivoCreado, iIdIncidencia, iIdGrupo, iIdOrden, iNumLinea, New Object() {sUsuario})
                 ' Each command is enlisted explicitly, so it is covered by the commit or rollback.
@@ -654,8 +654,8 @@ Partial Public Class Expediente
     Function ModificarDatosLibroIncidencias(ByVal iIdExpediente As Integer, _
     ByVal iIdOrden As Integer, _
     ByVal dFechaRecepcion As Date, _
-    ByVal iEstadoNuevo As Constantes.TiposEstadosLibroIncidencias, _
-    ByVal iEstadoAnterior As Constantes.TiposEstadosLibroIncidencias, _
+    ByVal iEstadoNuevo As ComponentesDeServidor.Constantes.TiposEstadosLibroIncidencias, _
+    ByVal iEstadoAnterior As ComponentesDeServidor.Constantes.TiposEstadosLibroIncidencias, _
     ByVal bImpreso As Boolean, _
     ByVal sMotivoAnulacion As String, _
     ByVal dSetDatos As DataSet, _
@@ -671,16 +671,16 @@ Partial Public Class Expediente
             ' reason. Anulado clears the date. SOE clears only the reason and keeps the date. Any
             ' other state keeps both values as passed.
             Select Case iEstadoNuevo
-                Case Constantes.TiposEstadosLibroIncidencias.Pendientefirmar
+                Case ComponentesDeServidor.Constantes.TiposEstadosLibroIncidencias.Pendientefirmar
                     dFechaRecepcion = Date.MinValue
                     sMotivoAnulacion = ""
-                Case Constantes.TiposEstadosLibroIncidencias.SinDefinir
+                Case ComponentesDeServidor.Constantes.TiposEstadosLibroIncidencias.SinDefinir
                     dFechaRecepcion = Date.MinValue
                     sMotivoAnulacion = ""
-                Case Constantes.TiposEstadosLibroIncidencias.Anulado
+                Case ComponentesDeServidor.Constantes.TiposEstadosLibroIncidencias.Anulado
                     dFechaRecepcion = Date.MinValue
 
-                    If Not iEstadoAnterior = Constantes.TiposEstadosLibroIncidencias.Anulado Then
+                    If Not iEstadoAnterior = ComponentesDeServidor.Constantes.TiposEstadosLibroIncidencias.Anulado Then
                         ' Cancelling a book that is not already cancelled is handed entirely to
                         ' AnularLibroIncidencias. The method returns True here, so neither the
                         ' update below nor ActualizarLibroIncidencias runs. oAuditValues must have
@@ -690,7 +690,7 @@ Partial Public Class Expediente
                     End If
 
 
-                Case Constantes.TiposEstadosLibroIncidencias.SOE
+                Case ComponentesDeServidor.Constantes.TiposEstadosLibroIncidencias.SOE
                     sMotivoAnulacion = ""
             End Select
 

@@ -244,7 +244,7 @@ Partial Public Class Expediente
                                               ByVal iNumOrdenLOActivos As Integer, _
                                               ByVal sCodigoBase As String, _
                                               ByVal dSetDatos As DataSet, _
-                                              ByVal iEstado As Constantes.TiposEstadosLibroIncidencias, _
+                                              ByVal iEstado As ComponentesDeServidor.Constantes.TiposEstadosLibroIncidencias, _
                                               ByVal iIdTipoFormato As Integer, _
                                               ByVal sUsuario As String) As Integer
 

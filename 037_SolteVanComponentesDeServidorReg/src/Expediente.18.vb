@@ -393,8 +393,8 @@ Partial Public Class Expediente
                     oDoc = New Documento
                     ' The category file is removed and the CVE file annulled on the same
                     ' transaction, so a commit here keeps both changes or a rollback drops both.
-                    oDoc.EliminarArchivoCategoria(dbTrans, iIdArchivo, Constantes.TiposCategoriasArchivos.LibroIncidencias, sUsuario)
-                    oDoc.AnularArchivoCVE(dbTrans, iIdArchivo, sMotivo, Constantes.TiposAnulacionArchivoCVE.ModificacionExpediente, -1, "", Nothing, sUsuario)
+                    oDoc.EliminarArchivoCategoria(dbTrans, iIdArchivo, ComponentesDeServidor.Constantes.TiposCategoriasArchivos.LibroIncidencias, sUsuario)
+                    oDoc.AnularArchivoCVE(dbTrans, iIdArchivo, sMotivo, ComponentesDeServidor.Constantes.TiposAnulacionArchivoCVE.ModificacionExpediente, -1, "", Nothing, sUsuario)
 
                     If bCommit Then
                         dbTrans.Commit()

@@ -210,7 +210,7 @@ Partial Public Class Expediente
                 idTipoDocVisado = m_DocsExpediente.DameUltimoDocumentoVisadoDeExpediente(iIdExpediente)
                 If idTipoDocVisado > 0 Then
                     idTipoTextoRespuesta = ResourcesPool.GetStringServidor("TextExisteTrabajoTramitadoEnExpediente", CType(iIdioma, Generic.Resources.LanguagesClass.Languages))
-                    WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
+                    WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
                     bHayIncidenciasQueImpidenGrabacion = True
                     ' This leaves the method at once, so this message is the only one reported.
                     Exit Sub
@@ -222,7 +222,7 @@ Partial Public Class Expediente
             'Si no existe expediente (a nivel de edición no existe aún), aviso que hay que poner como minimo una dirección
             If iIdExpediente = 0 And Not dTableDirecciones Is Nothing AndAlso dTableDirecciones.Rows.Count = 0 Then
                 idTipoTextoRespuesta = ResourcesPool.GetStringServidor("TextNoSeindicoEmplazamiento", CType(iIdioma, Generic.Resources.LanguagesClass.Languages))
-                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
+                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
                 bHayIncidenciasQueImpidenGrabacion = True
             End If
             '******************************************************************
@@ -236,7 +236,7 @@ Partial Public Class Expediente
                     If drDirectionFromClient("id_domicilio") IsNot DBNull.Value AndAlso drDirectionFromClient("id_domicilio") > 0 Then
                         bExist = IIf(ExisteIdEmplazamiento(iIdExpediente, drDirectionFromClient("id_domicilio")) = 0, False, True)
                         If bExist = False Then
-                            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorIncidencia, ResourcesPool.GetStringServidor("TextExpedientesNoExisteIdEmplazamiento", CType(iIdioma, Generic.Resources.LanguagesClass.Languages)) & " " & drDirectionFromClient("id_domicilio").ToString)
+                            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorIncidencia, ResourcesPool.GetStringServidor("TextExpedientesNoExisteIdEmplazamiento", CType(iIdioma, Generic.Resources.LanguagesClass.Languages)) & " " & drDirectionFromClient("id_domicilio").ToString)
                             bHayIncidenciasQueImpidenGrabacion = True
                         End If
                     End If
@@ -249,7 +249,7 @@ Partial Public Class Expediente
                     ' Only the first row without a street is reported.
                     If drDirectionFromClient("calle") Is DBNull.Value OrElse drDirectionFromClient("calle") = "" Then
                         idTipoTextoRespuesta = ResourcesPool.GetStringServidor("TextNoSeindicoCalle", CType(iIdioma, Generic.Resources.LanguagesClass.Languages))
-                        WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
+                        WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
                         bHayIncidenciasQueImpidenGrabacion = True
                         Exit For
                     End If
@@ -281,7 +281,7 @@ Partial Public Class Expediente
                     For Each drDirectionFromClient In dTableDirecciones.Rows
                         If drDirectionFromClient("id_municipio") Is DBNull.Value Then
                             idTipoTextoRespuesta = ResourcesPool.GetStringServidor("TextNoSeindicoMunicipio", CType(iIdioma, Generic.Resources.LanguagesClass.Languages))
-                            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
+                            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
                             bHayIncidenciasQueImpidenGrabacion = True
                         End If
                         If drDirectionFromClient("id_domicilio") IsNot DBNull.Value AndAlso drDirectionFromClient("id_domicilio") > 0 Then
@@ -306,7 +306,7 @@ Partial Public Class Expediente
                     For Each drDomEnBBDD In dTableDirEnBBDD.Rows
                         If Not drDomEnBBDD("id_concello") Is DBNull.Value AndAlso drDomEnBBDD("id_concello") <> iIdMunSeleccionado Then
                             idTipoTextoRespuesta = ResourcesPool.GetStringServidor("TextNoSepermitenDosMunicipiosEnExpediente", CType(iIdioma, Generic.Resources.LanguagesClass.Languages))
-                            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
+                            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
                             bHayIncidenciasQueImpidenGrabacion = True
                             Exit For
                         End If
@@ -325,7 +325,7 @@ Partial Public Class Expediente
                         If drDirectionFromClient("longitud") IsNot DBNull.Value AndAlso Not drDirectionFromClient("longitud") = "" AndAlso Not IsNumeric(drDirectionFromClient("longitud")) Then
                             ' The suffix after the resource text is fixed text, not taken from the
                             ' language resources.
-                            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorIncidencia, ResourcesPool.GetStringServidor("TextLongitud", CType(iIdioma, Generic.Resources.LanguagesClass.Languages)) & " debe ser numérica")
+                            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorIncidencia, ResourcesPool.GetStringServidor("TextLongitud", CType(iIdioma, Generic.Resources.LanguagesClass.Languages)) & " debe ser numérica")
                             Exit For
                         End If
                     Next
@@ -336,7 +336,7 @@ Partial Public Class Expediente
                     If Not bHayIncidenciasQueImpidenGrabacion Then
                         For Each drDirectionFromClient In dTableDirecciones.Rows
                             If drDirectionFromClient("latitud") IsNot DBNull.Value AndAlso Not drDirectionFromClient("latitud") = "" AndAlso Not IsNumeric(drDirectionFromClient("latitud")) Then
-                                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorIncidencia, ResourcesPool.GetStringServidor("TextLatitud", CType(iIdioma, Generic.Resources.LanguagesClass.Languages)) & " debe ser numérica")
+                                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorIncidencia, ResourcesPool.GetStringServidor("TextLatitud", CType(iIdioma, Generic.Resources.LanguagesClass.Languages)) & " debe ser numérica")
                                 bHayIncidenciasQueImpidenGrabacion = True
                                 Exit For
                             End If
@@ -366,7 +366,7 @@ Partial Public Class Expediente
                                 ' This is recorded as AvisoModificable rather than
                                 ' ErrorIncidencia, but it still sets the incidence flag like the
                                 ' errors above. Only the first row that fails produces a message.
-                                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.AvisoModificable, idTipoTextoRespuesta)
+                                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.AvisoModificable, idTipoTextoRespuesta)
                                 bHayIncidenciasQueImpidenGrabacion = True
                                 Exit For
                             End If
@@ -416,7 +416,7 @@ Partial Public Class Expediente
             idTipoDocVisado = m_DocsExpediente.DameUltimoDocumentoVisadoDeExpediente(iIdExpediente)
             If idTipoDocVisado > 0 Then
                 idTipoTextoRespuesta = ResourcesPool.GetStringServidor("TextExisteTrabajoTramitadoEnExpediente", CType(iIdioma, Generic.Resources.LanguagesClass.Languages))
-                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
+                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
                 bHayIncidenciasQueImpidenGrabacion = True
                 Exit Sub
             End If
@@ -428,7 +428,7 @@ Partial Public Class Expediente
             ' one is allowed. With 0 stored addresses, nothing here stops the call.
             If dsDirecciones.Tables(0).Rows.Count = 1 Then
                 idTipoTextoRespuesta = ResourcesPool.GetStringServidor("TextDebeExistirEmplazamiento", CType(iIdioma, Generic.Resources.LanguagesClass.Languages))
-                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
+                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
                 bHayIncidenciasQueImpidenGrabacion = True
             End If
             '******************************************************************
@@ -436,10 +436,10 @@ Partial Public Class Expediente
         Catch exLog As Generic.Log.LogSavedException
             ' Failures inside the delete checks are recorded as ErrorNoModificable, not as the
             ' generic error used by the insert/update check.
-            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorNoModificable, exLog.Message)
+            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorNoModificable, exLog.Message)
             Throw exLog
         Catch ex As Exception
-            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorNoModificable, ex.Message)
+            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorNoModificable, ex.Message)
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException()
         Finally
@@ -471,7 +471,7 @@ Partial Public Class Expediente
                 idTipoDocVisado = m_DocsExpediente.DameUltimoDocumentoVisadoDeExpediente(iIdExpediente)
                 If idTipoDocVisado > 0 Then
                     idTipoTextoRespuesta = ResourcesPool.GetStringServidor("TextExisteTrabajoTramitadoEnExpediente", CType(iIdioma, Generic.Resources.LanguagesClass.Languages))
-                    WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
+                    WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
                     bHayIncidenciasQueImpidenGrabacion = True
                     Exit Sub
                 End If
@@ -488,17 +488,17 @@ Partial Public Class Expediente
             If dsDirecciones.Tables(0).Rows.Count >= 0 And dTableDirecciones.Rows.Count >= 0 Then
                 If dsDirecciones.Tables(0).Rows.Count = dTableDirecciones.Rows.Count Then
                     idTipoTextoRespuesta = ResourcesPool.GetStringServidor("TextDebeExistirEmplazamiento", CType(iIdioma, Generic.Resources.LanguagesClass.Languages))
-                    WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
+                    WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
                     bHayIncidenciasQueImpidenGrabacion = True
                 End If
             End If
             '******************************************************************
 
         Catch exLog As Generic.Log.LogSavedException
-            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorNoModificable, exLog.Message)
+            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorNoModificable, exLog.Message)
             Throw exLog
         Catch ex As Exception
-            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorNoModificable, ex.Message)
+            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorNoModificable, ex.Message)
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException()
         Finally
@@ -529,7 +529,7 @@ Partial Public Class Expediente
                 idUlimoDocVisado = m_DocsExpediente.DameValorCampoEnDocumento(iIdExpediente, 0, "id_documento")
                 If idUlimoDocVisado > 0 Then
                     idTipoTextoRespuesta = ResourcesPool.GetStringServidor("TextExisteTrabajoEnExpedienteQueImpidesueliminacion", CType(iIdioma, Generic.Resources.LanguagesClass.Languages))
-                    WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
+                    WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorIncidencia, idTipoTextoRespuesta)
                     bHayIncidenciasQueImpidenGrabacion = True
                     Exit Sub
                 End If
@@ -537,10 +537,10 @@ Partial Public Class Expediente
             '******************************************************************
 
         Catch exLog As Generic.Log.LogSavedException
-            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorNoModificable, exLog.Message)
+            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorNoModificable, exLog.Message)
             Throw exLog
         Catch ex As Exception
-            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, Constantes.TiposProcesadoMensajes.ErrorNoModificable, ex.Message)
+            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.ErrorNoModificable, ex.Message)
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException()
         Finally

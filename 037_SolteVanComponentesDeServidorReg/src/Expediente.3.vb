@@ -429,7 +429,7 @@ Partial Public Class Expediente
 
     End Function
 
-    Public Function DameDatosParaAviso(ByVal dbTrans As IDbTransaction, ByVal iIdObjetoUnicoAvisable As Integer, ByVal iIdSerie As Number, ByVal iIdEntidad As Number) As System.Data.DataSet
+    Public Function DameDatosParaAviso(ByVal dbTrans As IDbTransaction, ByVal iIdObjetoUnicoAvisable As Integer, ByVal iIdSerie As Number, ByVal iIdEntidad As Number) As System.Data.DataSet Implements IAvisable.DameDatosParaAviso
         Try
             ' oValues is always Nothing here, so series 31 uses the default date range and
             ' series 42 comes back empty.
@@ -443,7 +443,7 @@ Partial Public Class Expediente
         End Try
     End Function
 
-    Public Function DameDatosParaAviso(ByVal iIdObjetoUnicoAvisable As Integer, ByVal iIdSerie As Number, ByVal iIdEntidad As Number) As System.Data.DataSet
+    Public Function DameDatosParaAviso(ByVal iIdObjetoUnicoAvisable As Integer, ByVal iIdSerie As Number, ByVal iIdEntidad As Number) As System.Data.DataSet Implements IAvisable.DameDatosParaAviso
         Try
             ' oValues is always Nothing here, so series 31 uses the default date range and
             ' series 42 comes back empty.
@@ -456,7 +456,7 @@ Partial Public Class Expediente
             Throw New LogSavedException
         End Try
     End Function
-    Public Function DameDatosParaAviso(ByVal iIdObjetoUnicoAvisable As Integer, ByVal iIdSerie As Number, ByVal iIdEntidad As Number, ByVal oValues() As Object) As System.Data.DataSet
+    Public Function DameDatosParaAviso(ByVal iIdObjetoUnicoAvisable As Integer, ByVal iIdSerie As Number, ByVal iIdEntidad As Number, ByVal oValues() As Object) As System.Data.DataSet Implements IAvisable.DameDatosParaAviso
         Try
             Return DameDatosParaAviso(Nothing, iIdObjetoUnicoAvisable, iIdSerie, iIdEntidad, oValues)
 

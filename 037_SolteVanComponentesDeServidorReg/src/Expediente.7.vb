@@ -12,7 +12,7 @@ Imports SolteVan.ComponentesDeServidor.Arquitectos
 
 Partial Public Class Expediente
     Inherits MarshalByRefObject
-    Implements Avisos.IAvisable
+    Implements IAvisable
 
 
 #Region " Métodos Públicos "

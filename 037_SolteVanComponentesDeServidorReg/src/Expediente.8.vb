@@ -79,7 +79,7 @@ Partial Public Class Expediente
         ' fills slots 0 to NUM_RAMAS - 1. VB sizes the arrays with an upper bound of NUM_RAMAS, so
         ' they hold one slot more than that. With three branch types, types 1, 2 and 3 use slots
         ' 0, 1 and 2.
-        Dim NUM_RAMAS As Integer = System.Enum.GetValues(GetType(Constantes.TiposRamas)).Length
+        Dim NUM_RAMAS As Integer = System.Enum.GetValues(GetType(ComponentesDeServidor.Constantes.TiposRamas)).Length
         Dim documentosRamas(NUM_RAMAS) As String
         Dim listaHash As ArrayList
         Dim hashRama(NUM_RAMAS) As ArrayList
@@ -300,11 +300,11 @@ Partial Public Class Expediente
                             oNodoDocumento.Identificador_Tipo_Rama = CInt(drDocumento.Item("Id_Tipo_Rama"))
                             Select Case drDocumento.Item("Id_Tipo_Rama")
                                 Case 1
-                                    oNodoDocumento.Tipo_Rama = Constantes.TiposRamas.Arquitectura.ToString()
+                                    oNodoDocumento.Tipo_Rama = ComponentesDeServidor.Constantes.TiposRamas.Arquitectura.ToString()
                                 Case 2
-                                    oNodoDocumento.Tipo_Rama = Constantes.TiposRamas.Urbanismo.ToString()
+                                    oNodoDocumento.Tipo_Rama = ComponentesDeServidor.Constantes.TiposRamas.Urbanismo.ToString()
                                 Case 3
-                                    oNodoDocumento.Tipo_Rama = Constantes.TiposRamas.Instalaciones.ToString()
+                                    oNodoDocumento.Tipo_Rama = ComponentesDeServidor.Constantes.TiposRamas.Instalaciones.ToString()
                             End Select
                             oNodoDocumento.Descripcion_Tipo_Rama_Castellano = dsExpedientes.Tables("Tipos_Ramas").Select("Id_Tipo_Rama = " & drDocumento.Item("Id_Tipo_Rama") & " And Id_Idioma = 1")(0)(NOMBRE)
                             oNodoDocumento.Descripcion_Tipo_Rama_Gallego = dsExpedientes.Tables("Tipos_Ramas").Select("Id_Tipo_Rama = " & drDocumento.Item("Id_Tipo_Rama") & " And Id_Idioma = 2")(0)(NOMBRE)
@@ -332,11 +332,11 @@ Partial Public Class Expediente
                             ' unset.
                             Select Case adrDocumentosRama(0).Item("Id_Tipo_Rama")
                                 Case 1
-                                    oNodoDocumento.Tipo_Rama = Constantes.TiposRamas.Arquitectura.ToString()
+                                    oNodoDocumento.Tipo_Rama = ComponentesDeServidor.Constantes.TiposRamas.Arquitectura.ToString()
                                 Case 2
-                                    oNodoDocumento.Tipo_Rama = Constantes.TiposRamas.Urbanismo.ToString()
+                                    oNodoDocumento.Tipo_Rama = ComponentesDeServidor.Constantes.TiposRamas.Urbanismo.ToString()
                                 Case 3
-                                    oNodoDocumento.Tipo_Rama = Constantes.TiposRamas.Instalaciones.ToString()
+                                    oNodoDocumento.Tipo_Rama = ComponentesDeServidor.Constantes.TiposRamas.Instalaciones.ToString()
                             End Select
                             oNodoDocumento.Descripcion_Tipo_Rama_Castellano = dsExpedientes.Tables("Tipos_Ramas").Select("Id_Tipo_Rama = " & drDocumento.Item("Id_Tipo_Rama") & " And Id_Idioma = 1")(0)(NOMBRE)
                             oNodoDocumento.Descripcion_Tipo_Rama_Gallego = dsExpedientes.Tables("Tipos_Ramas").Select("Id_Tipo_Rama = " & drDocumento.Item("Id_Tipo_Rama") & " And Id_Idioma = 2")(0)(NOMBRE)

@@ -280,7 +280,7 @@ Partial Public Class Expediente
     ''' Returns "" when iIdTipoGrupoObra is 0 or less, even if an authorization type is given. With
     ''' both set the result joins the two names with "&gt;", so names "X" and "Y" give "X&gt;Y".
     ''' </summary>
-    Public Function GetDescripcionTipoEncomenda(ByVal iIdTipoGrupoObra As Constantes.tiposGrupostematicos, ByVal iIdTipoAutorizacionMunicipal As Constantes.tiposAutorizacionMunicipal, ByVal iIdioma As Byte) As String
+    Public Function GetDescripcionTipoEncomenda(ByVal iIdTipoGrupoObra As ComponentesDeServidor.Constantes.tiposGrupostematicos, ByVal iIdTipoAutorizacionMunicipal As ComponentesDeServidor.Constantes.tiposAutorizacionMunicipal, ByVal iIdioma As Byte) As String
 
         Dim strGrupoTematico As [String] = ""
         Dim strAutorizacionMunicipal As [String] = ""

@@ -138,11 +138,11 @@ Partial Public Class PdfManager
                                 ' switches the file date to Fecha_Entrada.
                                 If Not trEstrFiles("Id_Tipo_Sello") Is System.DBNull.Value Then
                                     CrearElementoXML(xml, subarchivo, "TipoSello", trEstrFiles("Id_Tipo_Sello"))
-                                    If trEstrFiles("Id_Tipo_Sello") <> Constantes.TiposSelloEnEstampador.ConSello Then
+                                    If trEstrFiles("Id_Tipo_Sello") <> ComponentesDeServidor.Constantes.TiposSelloEnEstampador.ConSello Then
                                         bEntra = False
                                     End If
                                 Else
-                                    CrearElementoXML(xml, subarchivo, "TipoSello", Constantes.TiposSelloEnEstampador.ConSello)
+                                    CrearElementoXML(xml, subarchivo, "TipoSello", ComponentesDeServidor.Constantes.TiposSelloEnEstampador.ConSello)
                                 End If
                                 'Si no está visado hay que coger los datos de entrada, porque no está en documentación oficial
                                 If trFiles("Importada_Version_Procedencia") Is System.DBNull.Value OrElse trFiles("Importada_Version_Procedencia") = 0 Then
@@ -201,11 +201,11 @@ Partial Public Class PdfManager
                         ' row itself.
                         If Not trEstr("Id_Tipo_Sello") Is System.DBNull.Value Then
                             CrearElementoXML(xml, archivo, "TipoSello", trEstr("Id_Tipo_Sello"))
-                            If trEstr("Id_Tipo_Sello") <> Constantes.TiposSelloEnEstampador.ConSello Then
+                            If trEstr("Id_Tipo_Sello") <> ComponentesDeServidor.Constantes.TiposSelloEnEstampador.ConSello Then
                                 bEntra = False
                             End If
                         Else
-                            CrearElementoXML(xml, archivo, "TipoSello", Constantes.TiposSelloEnEstampador.ConSello)
+                            CrearElementoXML(xml, archivo, "TipoSello", ComponentesDeServidor.Constantes.TiposSelloEnEstampador.ConSello)
                         End If
                         'Si no está visado hay que coger los datos de entrada, porque no está en documentación oficial
                         If trFiles("Importada_Version_Procedencia") Is System.DBNull.Value OrElse trFiles("Importada_Version_Procedencia") = 0 Then
@@ -285,11 +285,11 @@ Partial Public Class PdfManager
                         bEntra = True
                         If Not trEstr("Id_Tipo_Sello") Is System.DBNull.Value Then
                             CrearElementoXML(xml, carpetaFisica, "TipoSello", trEstr("Id_Tipo_Sello"))
-                            If trEstr("Id_Tipo_Sello") <> Constantes.TiposSelloEnEstampador.ConSello Then
+                            If trEstr("Id_Tipo_Sello") <> ComponentesDeServidor.Constantes.TiposSelloEnEstampador.ConSello Then
                                 bEntra = False
                             End If
                         Else
-                            CrearElementoXML(xml, carpetaFisica, "TipoSello", Constantes.TiposSelloEnEstampador.ConSello)
+                            CrearElementoXML(xml, carpetaFisica, "TipoSello", ComponentesDeServidor.Constantes.TiposSelloEnEstampador.ConSello)
                         End If
 
                         CrearElementoXML(xml, carpetaFisica, "CodigoExpediente", trEstr("Exp"))
@@ -382,8 +382,8 @@ Partial Public Class PdfManager
 
             xmlVisado.Save(sRutaXmlDatosInformeTrabajos)
 
-            Dim iTipoVisado As Constantes.tiposTramite = CInt(oDocumento.DameValorCampoEnDocumento(dbtrans, iIdExpediente, iIdDocumento, "id_visado_tramite"))
-            Dim iTipoEdificio As Constantes.tiposGrupostematicos = CByte(oDocumento.DameValorCampoEnDocumento(dbtrans, iIdExpediente, iIdDocumento, "id_tipo_grupo_obra"))
+            Dim iTipoVisado As ComponentesDeServidor.Constantes.tiposTramite = CInt(oDocumento.DameValorCampoEnDocumento(dbtrans, iIdExpediente, iIdDocumento, "id_visado_tramite"))
+            Dim iTipoEdificio As ComponentesDeServidor.Constantes.tiposGrupostematicos = CByte(oDocumento.DameValorCampoEnDocumento(dbtrans, iIdExpediente, iIdDocumento, "id_tipo_grupo_obra"))
             Dim bytes() As Byte
             Dim sPlantilla As String
             ' Before the configured FechaEntradaNuevoCalculoComplejidad date, or for an undefined
@@ -391,14 +391,14 @@ Partial Public Class PdfManager
             ' m_bDocumentoCustodiaIteVigo. Otherwise the procedure type picks the registration or
             ' visa template. Or evaluates both sides, so the config date is always parsed and must
             ' be valid. Now is server local time.
-            If Now < CDate(ConfigurationSettings.AppSettings.Get("FechaEntradaNuevoCalculoComplejidad")) Or iTipoEdificio = Constantes.tiposGrupostematicos.NODEFINIDO Then
+            If Now < CDate(ConfigurationSettings.AppSettings.Get("FechaEntradaNuevoCalculoComplejidad")) Or iTipoEdificio = ComponentesDeServidor.Constantes.tiposGrupostematicos.NODEFINIDO Then
                 If m_bDocumentoCustodiaIteVigo Then
                     sPlantilla = System.IO.Path.Combine(IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("RutaPlantillasXsl"), ConfigurationSettings.AppSettings("XslCertificadoRegistroCustodia"))
                 Else
                     sPlantilla = System.IO.Path.Combine(IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("RutaPlantillasXsl"), ConfigurationSettings.AppSettings("XslCertificadoVisado"))
                 End If
             Else
-                If iTipoVisado = Constantes.tiposTramite.TramiteRegistro Then
+                If iTipoVisado = ComponentesDeServidor.Constantes.tiposTramite.TramiteRegistro Then
                     sPlantilla = System.IO.Path.Combine(IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("RutaPlantillasXsl"), ConfigurationSettings.AppSettings("XslCertificadoTramiteRegistro"))
                 Else
                     sPlantilla = System.IO.Path.Combine(IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("RutaPlantillasXsl"), ConfigurationSettings.AppSettings("XslCertificadoTramiteVisado"))

@@ -18,9 +18,9 @@ Public Class AccionesEstados
         ' after this action. Entregado clears it the same way.
         Try
             'Graba Estado Preentrega
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.Preentrega)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.Preentrega)
             'Borra Pendiente de Revisar
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteDeRevisar)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteRevision)
         Catch excp As LogSavedException
             ' This error was already logged further down. It is rethrown as is, so it reaches
             ' the caller without a second log entry.
@@ -40,7 +40,7 @@ Public Class AccionesEstados
         ' again.
         Try
             'Graba Estado Pendiente de Revisar
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteDeRevisar)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteRevision)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -54,9 +54,9 @@ Public Class AccionesEstados
                           ByVal iIdObjetoWorkflow As Integer)
         Try
             'Graba Estado Entregado
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.Entregado)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.Entregado)
             'Borra Pendiente de Revisar
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteDeRevisar)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteRevision)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -72,7 +72,7 @@ Public Class AccionesEstados
         ' written.
         Try
             'Graba Estado Incorporado a Gestion
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.IncorporadoAGestion)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.IncorporadoAGestion)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -85,7 +85,7 @@ Public Class AccionesEstados
                           ByVal iIdObjetoWorkflow As Integer)
         Try
             'Graba Estado Registrado
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.Registrado)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.Registrado)
 
         Catch excp As LogSavedException
             Throw excp
@@ -100,7 +100,7 @@ Public Class AccionesEstados
                           ByVal iIdObjetoWorkflow As Integer)
         Try
             'Graba Estado EnTramite
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.EnTramite)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.EnTramite)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -114,7 +114,7 @@ Public Class AccionesEstados
                                         ByVal iIdObjetoWorkflow As Integer)
         Try
             ' Cleared again by AprobadoAdministrativo and NoAprobadoAdministrativo.
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteAprobadoAdministrativo)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteAprobadoAdministrativo)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -133,13 +133,13 @@ Public Class AccionesEstados
         Try
             Dim bTemp As Boolean = Utilidad.ComprobarTratamientoFisicoDocumento(dbTrans, iIdObjetoWorkflow)
             'Grabar el estado
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteAprobadoTecnico)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteAprobadoTecnico)
             ''Borrar el estado Pendiente Modificacion Tecnica
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteModificacionTecnica)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteModificacionTecnica)
             ''Borrar el estado No Aprobado Tecnicamente
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.NoAprobadoTecnico)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.NoAprobadoTecnico)
             'Actualizar Envio Completo
-            Utilidad.PonerEnvioCompleto(dbTrans, iIdObjetoWorkflow, "WORKFLOW")
+            Utilidad.PonerEnvioCompleto(dbTrans, iIdObjetoWorkflow, New Object() {"WORKFLOW"})
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -162,7 +162,7 @@ Public Class AccionesEstados
         ' completo mark.
         Try
             ''Borrar el estado Pendiente Aprobado Tecnico
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteAprobadoTecnico)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteAprobadoTecnico)
             'Si es Documento OPMC no borra el estado Datos Economicos Introducidos
             bTemp = Utilidad.ComprobarTratamientoFisicoDocumento(dbTrans, iIdObjetoWorkflow)
             ' When ComprobarTratamientoFisicoDocumento is True, only AprobadoAdministrativo is
@@ -173,13 +173,13 @@ Public Class AccionesEstados
                 If Not Utilidad.ComprobarSiTransicionAutomatica(dbTrans, iIdObjetoWorkflow, ETransicionesAutomaticas.Devenga) Then
                     ' Documents with the Devenga automatic transition keep their economic data
                     ' even when sent back.
-                    Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.DatosEconomicosIntroducidos)
+                    Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.DatosEconomicosIntroducidos)
                 End If
                 'Borramos el estado Aprobado Administrativo
-                Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.AprobadoAdministrativo)
+                Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.AprobadoAdministrativo)
             Else
                 'Borramos el estado Aprobado Administrativo
-                Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.AprobadoAdministrativo)
+                Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.AprobadoAdministrativo)
             End If
             ' Borrar avisos de retención que pueda haber
             iTitulo = cDoc.iDameIdTituloDocumento(dbTrans, iIdObjetoWorkflow)
@@ -191,7 +191,7 @@ Public Class AccionesEstados
                 cDoc.EliminarDocumentosColegiadosArchivosDeCategoriaEnlazadosAEstructura(dbTrans, iIdObjetoWorkflow, "WORKFLOW")
             End If
             ' Reverses the PonerEnvioCompleto done by PendienteAprobadoTecnico.
-            Utilidad.QuitarEnvioCompleto(dbTrans, iIdObjetoWorkflow, "WORKFLOW")
+            Utilidad.QuitarEnvioCompleto(dbTrans, iIdObjetoWorkflow, New Object() {"WORKFLOW"})
             ' CDbl throws if the ActivarTraza setting is missing or not numeric. That error is
             ' logged and fails the whole action. Any value other than 1 leaves En_Revision
             ' untouched.
@@ -215,9 +215,9 @@ Public Class AccionesEstados
         ' Cleared again by PendienteAprobadoTecnico.
         Try
             'Grabar el estado No Aprobado Tecnico
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.NoAprobadoTecnico)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.NoAprobadoTecnico)
             ''Borrar el estado PendienteAprobadoTecnico
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteAprobadoTecnico)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteAprobadoTecnico)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -236,16 +236,16 @@ Public Class AccionesEstados
         Dim cDoc As New Documento
         Try
             'Grabar Estado Aprobado Tecnico
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.AprobadoTecnico)
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteAprobadoTecnico)
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteModificacionTecnica)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.AprobadoTecnico)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteAprobadoTecnico)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteModificacionTecnica)
             bTemp = Utilidad.ComprobarTratamientoFisicoDocumento(dbTrans, iIdObjetoWorkflow)
             ' And evaluates every operand, so the title lookup always runs even when the first
             ' check is already False. Almacenado is inserted only for physically treated
             ' documents that are neither a visa document nor title 95.
             If Not Utilidad.ComprobarSiDocumentoVisa(iIdObjetoWorkflow) _
                 And Not (cDoc.iDameIdTituloDocumento(dbTrans, iIdObjetoWorkflow) = 95) And bTemp Then
-                Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.Almacenado)
+                Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.Almacenado)
             End If
             If Utilidad.ComprobarSiTransicionAutomatica(iIdObjetoWorkflow, Constantes.ETransicionesAutomaticas.Visa) Then
                 cDoc.MarcarDocumentoVisadoAutomatico(dbTrans, iIdObjetoWorkflow, "WORKFLOW")
@@ -267,9 +267,9 @@ Public Class AccionesEstados
         ' PendienteAprobadoAdministrativo stay as they are.
         Try
             'Grabar Estado Pendiente Modificacion Administrativa
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteModificacionAdministrativa)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteModificacionAdministrativa)
             ''Borrar el estado Aprobado administrativamente
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.AprobadoAdministrativo)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.AprobadoAdministrativo)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -285,10 +285,10 @@ Public Class AccionesEstados
                           ByVal iIdObjetoWorkflow As Integer)
         Try
             'Grabar Estado No Aprobado Administrativa
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.NoAprobadoAdministrativo)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.NoAprobadoAdministrativo)
             ''Borrar el estado Aprobado administrativamente
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.AprobadoAdministrativo)
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteAprobadoAdministrativo)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.AprobadoAdministrativo)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteAprobadoAdministrativo)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -305,9 +305,9 @@ Public Class AccionesEstados
                           ByVal iIdObjetoWorkflow As Integer)
         Try
             'Grabar Estado Aprobado Administrativa Y borramos Pendiente Aprobado Administrativo y No Aprobado Administrativamente
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.AprobadoAdministrativo)
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteAprobadoAdministrativo)
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.NoAprobadoAdministrativo)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.AprobadoAdministrativo)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteAprobadoAdministrativo)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.NoAprobadoAdministrativo)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -322,7 +322,7 @@ Public Class AccionesEstados
         ' Cleared again by Baremado.
         Try
             'Grabar Estado Pendiente Baremacion
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteBaremacion)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteBaremacion)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -336,9 +336,9 @@ Public Class AccionesEstados
                           ByVal iIdObjetoWorkflow As Integer)
         Try
             'Grabar Estado Baremado
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.Baremado)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.Baremado)
             ''Borrar el estado Pendiente Baremar
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteBaremacion)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteBaremacion)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -353,7 +353,7 @@ Public Class AccionesEstados
         ' Cleared again by DatosEconomicosIntroducidos.
         Try
             'Grabar Estado Pendiente DatosEconomicos
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteDatosEconomicos)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteDatosEconomicos)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -369,9 +369,9 @@ Public Class AccionesEstados
         ' physical treatment or the Devenga transition.
         Try
             'Grabar Estado DatosEconomicosIntroducidos
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.DatosEconomicosIntroducidos)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.DatosEconomicosIntroducidos)
             ''Borrar el estado PendienteDatosEconomicos
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteDatosEconomicos)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteDatosEconomicos)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -386,7 +386,7 @@ Public Class AccionesEstados
         ' Cleared again by Tramitado.
         Try
             'Grabar Estado EsperandoATramitar
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.EsperandoATramitar)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.EsperandoATramitar)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -412,9 +412,9 @@ Public Class AccionesEstados
             ' gets no dbTrans.
             objConceptosEconomicosDocumento.dSetGeneraOperacionesEconomicasDocumento(iIdObjetoWorkflow, "WORKFLOW")
             'Grabar Estado Tramitado
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.Tramitado)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.Tramitado)
             ''Borrar el estado Esperando a Tramitar
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.EsperandoATramitar)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.EsperandoATramitar)
             ' INICIO Avisos tramitados_no_cuadran
             bCorporativoOcultoGenerarAvisoEconomico = Utilidad.ComprobarSiGeneraAvisosEconomicos(dbTrans, iIdObjetoWorkflow)
             ' Economic notices are sent only when ComprobarSiGeneraAvisosEconomicos allows it
@@ -473,7 +473,7 @@ Public Class AccionesEstados
         ' Cleared again by CertificacionesOficialesRealizadas.
         Try
             'Grabar Estado Pendiente De Sellar
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteDeSellar)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteDeSellar)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -489,7 +489,7 @@ Public Class AccionesEstados
         ' has its own pair of states, separate from PendienteDeSellar.
         Try
             'Grabar Estado Pendiente De Sellar Copia Colegial
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteDeSellarCopiaColegial)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteDeSellarCopiaColegial)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -507,9 +507,9 @@ Public Class AccionesEstados
         Dim cResumenesEconomicos As GestionEconomica.ResumenesEconomicos
         Try
             ''Grabar Estado Certificaciones Oficiales Realizadas
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.CertificacionesOficialesRealizadas)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.CertificacionesRealizadas)
             ''Borrar el estado PendienteDeSellar
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteDeSellar)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteDeSellar)
 
         Catch excp As LogSavedException
             Throw excp
@@ -529,9 +529,9 @@ Public Class AccionesEstados
                           ByVal iIdObjetoWorkflow As Integer)
         Try
             ''Grabar Estado Certificaciones Oficiales Realizadas Copia Colegial
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.CertificacionesCCOficialesRealizadas)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.CertificacionesRealizadasCopiaColegial)
             ''Borrar el estado PendienteDeSellarCopiaColegial
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PendienteDeSellarCopiaColegial)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteDeSellarCopiaColegial)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -565,7 +565,7 @@ Public Class AccionesEstados
             ' catch below and the remaining steps are skipped.
             If bTemp Then ' Si es un OPMC
                 'Grabar Estado Preparado para retirar
-                Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PreparadoParaRetirar)
+                Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PreparadoParaRetirar)
                 If Utilidad.ComprobarSiGeneraAvisosEconomicos(dbTrans, iIdObjetoWorkflow) Then 'Cuadre renuncias opmc
                     bCorporativoOcultoGenerarCopias = Utilidad.ComprobarSiGeneraCopias(dbTrans, iIdObjetoWorkflow)
                     If bCorporativoOcultoGenerarCopias Then
@@ -581,7 +581,7 @@ Public Class AccionesEstados
                 cEstructDoc.ActualizaUltimaModificacionFechaEstructuraDocumentalArchivosVisados(iIdObjetoWorkflow)
 
                 'Grabar Estado Preparado para retirar
-                Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.PreparadoParaRetirar)
+                Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PreparadoParaRetirar)
 
                 'ponemos que el título se quede en esta variable!!!!!
                 iIdTitulo = objDocumento.iDameIdTituloDocumento(dbTrans, iIdObjetoWorkflow)
@@ -639,7 +639,7 @@ Public Class AccionesEstados
         ' Cleared again by RetiradoPendientePagar and Retirado.
         Try
             'Grabar Estado EsperandoARetirar
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.EsperandoARetirar)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.EsperandoARetirar)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -654,7 +654,7 @@ Public Class AccionesEstados
         ' Cleared again by Almacenado.
         Try
             'Grabar Estado EsperandoAAlmacenar
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.EsperandoAAlmacenar)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.EsperandoAAlmacenar)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -669,7 +669,7 @@ Public Class AccionesEstados
         ' Cleared again by RecuperadoAlmacen.
         Try
             'Grabar Estado EsperandoRecuperarAlmacen
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.EsperandoRecuperarAlmacen)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.EsperandoARecuperarAlmacen)
 
         Catch excp As LogSavedException
             Throw excp
@@ -688,8 +688,8 @@ Public Class AccionesEstados
         ' Retirado.
         Try
             'Grabar Estado RetiradoPendientePagar
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.RetiradoPendientePagar)
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.EsperandoARetirar)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.RetiradoPendientePagar)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.EsperandoARetirar)
 
         Catch excp As LogSavedException
             Throw excp
@@ -707,12 +707,12 @@ Public Class AccionesEstados
         Dim cNav As GestionEconomica.Navision
         Try
             'Grabar Estado Retirado
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.RetiradoPendientePagar)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.RetiradoPendientePagar)
             ' Retirado is written on top of RetiradoPendientePagar, so both states end up
             ' recorded.
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.Retirado)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.Retirado)
             'Borrar el estado Esperando a retirar
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.EsperandoARetirar)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.EsperandoARetirar)
             cNav = New GestionEconomica.Navision
             ' Called without dbTrans.
             cNav.ActualizaRetiradoDeEfectosDocumento(iIdObjetoWorkflow, 1)
@@ -750,11 +750,11 @@ Public Class AccionesEstados
         ' recorded at a time.
         Try
             'Grabar Estado Almacenado
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.Almacenado)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.Almacenado)
             'Borrar el estado Esperando a almacenar
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.EsperandoAAlmacenar)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.EsperandoAAlmacenar)
             ''Borramos el estado Recuperado de almacen
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.RecuperadoAlmacen)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.RecuperadoAlmacen)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception
@@ -770,11 +770,11 @@ Public Class AccionesEstados
         ' EsperandoARecuperarAlmacen.
         Try
             'Grabar Estado RecuperadoAlmacen
-            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.RecuperadoAlmacen)
+            Utilidad.InsertarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.RecuperadoAlmacen)
             'Borrar el estado jubilado(Archivo)
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.Almacenado)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.Almacenado)
             'Borrar el estado jubilado(Archivo) en proceso
-            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, Constantes.EstadosDocumento.EsperandoRecuperarAlmacen)
+            Utilidad.BorrarEstado(dbTrans, iIdObjetoWorkflow, EstadosDocumento.EsperandoARecuperarAlmacen)
         Catch excp As LogSavedException
             Throw excp
         Catch ex As Exception

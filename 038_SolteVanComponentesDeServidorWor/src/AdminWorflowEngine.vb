@@ -108,7 +108,7 @@ Public Class AdminWorflowEngine
                             ' same id as the process is deleted. If the update throws, the
                             ' state is not deleted.
                             dwAWF.ActualizaDocsEnWorkFlow(alIdObjetoUnicoWorkflow, alIdProceso, Constantes.ProcesamientoWorkflow.Procesables, USUARIO_ADMIN_WORKFLOW)
-                            RegistroDocumental.Utilidad.BorrarEstado(Nothing, iIdObjetoUnicoWorkFlow, CType(iIdProceso, RegistroDocumental.Constantes.EstadosDocumento))
+                            Utilidad.BorrarEstado(Nothing, iIdObjetoUnicoWorkFlow, CType(iIdProceso, RegistroDocumental.Constantes.EstadosDocumento))
                             LogServer.SaveEventInLogFile("Reinsertado en Esperando a Tramitar " & iIdObjetoUnicoWorkFlow.ToString())
                         Case Else
 

@@ -588,7 +588,7 @@ Public Class Transiciones
             bTransicion = Utilidad.ComprobarEnvioCompletoDocumento(dbTrans, iIdObjetoWorkflow)
 
             If bTransicion = False Then
-                bTransicion = Utilidad.ComprobarEstados(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteAprobacionTecnica)
+                bTransicion = Utilidad.ComprobarEstados(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteAprobadoTecnico)
             End If
 
             Return bTransicion
@@ -618,7 +618,7 @@ Public Class Transiciones
 
             ' The move is allowed once PendienteAprobacionTecnica has been recorded again
             ' after the rejection.
-            Return Utilidad.ComprobarEstados(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteAprobacionTecnica)
+            Return Utilidad.ComprobarEstados(dbTrans, iIdObjetoWorkflow, EstadosDocumento.PendienteAprobadoTecnico)
 
         Catch exLog As LogSavedException
             Throw exLog

@@ -72,7 +72,7 @@ Friend Module Utilidad
             ' type not listed here leaves the default False.
             Select Case ETipoTransicion
 
-                Case Constantes.ETransicionesAutomaticas.devengar
+                Case Constantes.ETransicionesAutomaticas.Devenga
 
                     ' Rows(0) requires the type query to return at least one row. An empty
                     ' result throws, and the error reaches the caller as a LogSavedException.
@@ -82,7 +82,7 @@ Friend Module Utilidad
 
                     bTransicionDeshabilitada = Not CBool(dsTipoDocumento.Tables("Transiciones").Rows(0)("Barema"))
 
-                Case Constantes.ETransicionesAutomaticas.sellar
+                Case Constantes.ETransicionesAutomaticas.Sella
 
                     ' Stamping and approval only depend on the document type settings when the
                     ' document has physical handling. A purely electronic document gets False
@@ -97,7 +97,7 @@ Friend Module Utilidad
 
                     End If
 
-                Case Constantes.ETransicionesAutomaticas.visar
+                Case Constantes.ETransicionesAutomaticas.Visa
 
                     If ComprobarTratamientoFisicoDocumento(dbTrans, iIdObjetoWorkFlow) Then
 
@@ -755,7 +755,7 @@ Friend Module Utilidad
                 ' A duplicate key error means the state row already exists, so the insert is
                 ' treated as done. Any other database error is passed to the outer handler,
                 ' which logs it.
-                If Not Database.Item("DBCentral").CheckErrorNumber(ex, DBProvider.ErrorTypes.DuplicatedKey) Then
+                If Not Database.Item("DBCentral").CheckErrorNumber(ex, DBProvider.ErrorTypes.UniqueKeyViolated) Then
                     Throw ex
                 End If
 

@@ -176,6 +176,18 @@ Namespace Generic.Databases
             End Try
         End Sub
 
+        ''' <summary>Fills the table with one page of the select's rows: page iPageNum (from 1) of iPageSize rows.</summary>
+        Public Sub GetDataSetFromQuery(ByVal dbCmd As IDbCommand, ByVal iPageNum As Integer, ByVal iPageSize As Integer, ByVal dsData As DataSet, ByVal sTableName As String)
+            Dim bOwn As Boolean = Connect(dbCmd)
+            Try
+                Dim dbAdapter As DbDataAdapter = m_oFactory.CreateDataAdapter()
+                dbAdapter.SelectCommand = CType(dbCmd, DbCommand)
+                dbAdapter.Fill(dsData, Math.Max(0, iPageNum - 1) * iPageSize, iPageSize, sTableName)
+            Finally
+                Disconnect(dbCmd, bOwn)
+            End Try
+        End Sub
+
         ''' <summary>
         ''' As above for a long select: the command waits up to iTimeout milliseconds, and with
         ''' bAddWithKey the table also takes the select's primary key.

@@ -16,6 +16,8 @@ Namespace Generic.Databases
             SqlServer = 0
             OleDB = 1
             Oracle = 2
+            ''' <summary>SqlServer under the name of its ADO.NET provider.</summary>
+            SqlClient = SqlServer
         End Enum
 
         ''' <summary>Database.Audit reaches the same audit columns as Generic.Databases.Audit.</summary>
@@ -64,6 +66,12 @@ Namespace Generic.Databases
         End Property
 
         Public Shared ReadOnly Property LogicalDBs(ByVal sName As String) As DBProvider
+            Get
+                Return Item(sName)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property Databases(ByVal sName As String) As DBProvider
             Get
                 Return Item(sName)
             End Get

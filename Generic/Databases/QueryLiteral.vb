@@ -14,6 +14,9 @@ Namespace Generic.Databases
             None = 0
             ''' <summary>Any run of characters (%).</summary>
             Any = 1
+            ''' <summary>The names other callers give Any (a % at the end they are passed for).</summary>
+            Both = Any
+            After = Any
         End Enum
 
         Private Const NULL_LITERAL As String = "NULL"
@@ -35,6 +38,8 @@ Namespace Generic.Databases
         End Function
 
         Public Function FromNumber(ByVal oValue As Object) As String
+            ' A Generic.ServiceComponents.Number stands for its value (Nothing when it is missing).
+            If TypeOf oValue Is Generic.ServiceComponents.Number Then oValue = DirectCast(oValue, Generic.ServiceComponents.Number).Value
             If IsNull(oValue) Then Return NULL_LITERAL
             If TypeOf oValue Is Boolean Then Return FromBoolean(CBool(oValue))
             Return Convert.ToString(oValue, CultureInfo.InvariantCulture).Trim()

@@ -9,17 +9,17 @@ Namespace Generic.Log.Server
     ''' Writes events and errors to the daily log file (Log_yyyy_dd_MM.xml) of the log folder.
     ''' The folder is the "LogPath" setting when there is one, else the Log folder beside the application.
     ''' </summary>
-    Public Class LogServer
+    Public Module LogServer
 
         Private Const CLAVE_RUTA_LOG As String = "LogPath"
         Private Const CARPETA_LOG As String = "Log"
         Private Const PREFIJO_FICHERO As String = "Log_"
         Private Const EXTENSION_FICHERO As String = ".xml"
 
-        Private Shared ReadOnly m_oBloqueo As New Object()
+        Private ReadOnly m_oBloqueo As New Object()
 
         ''' <summary>Folder that holds the log files; it is created when missing.</summary>
-        Friend Shared ReadOnly Property LogDirectory() As String
+        Friend ReadOnly Property LogDirectory() As String
             Get
                 Dim sRuta As String = Nothing
                 Try
@@ -37,26 +37,26 @@ Namespace Generic.Log.Server
         End Property
 
         ''' <summary>Today's log file.</summary>
-        Friend Shared ReadOnly Property LogFileName() As String
+        Friend ReadOnly Property LogFileName() As String
             Get
                 Return Path.Combine(LogDirectory, PREFIJO_FICHERO & Now.ToString("yyyy_dd_MM") & EXTENSION_FICHERO)
             End Get
         End Property
 
-        Public Shared Sub SaveErrorInLogFile(ByVal oException As Exception, ByVal ParamArray asInfo() As Object)
+        Public Sub SaveErrorInLogFile(ByVal oException As Exception, ByVal ParamArray asInfo() As Object)
             WriteEntry("Error", If(oException Is Nothing, "", oException.Message), oException, asInfo)
         End Sub
 
-        Public Shared Sub SaveErrorInLogFile(ByVal sMessage As String, ByVal ParamArray asInfo() As Object)
+        Public Sub SaveErrorInLogFile(ByVal sMessage As String, ByVal ParamArray asInfo() As Object)
             WriteEntry("Error", sMessage, Nothing, asInfo)
         End Sub
 
-        Public Shared Sub SaveEventInLogFile(ByVal sMessage As String, ByVal ParamArray asInfo() As Object)
+        Public Sub SaveEventInLogFile(ByVal sMessage As String, ByVal ParamArray asInfo() As Object)
             WriteEntry("Event", sMessage, Nothing, asInfo)
         End Sub
 
         ''' <summary>Deletes the log files last written before dteFecha.</summary>
-        Public Shared Sub DeleteOldFilesLog(ByVal dteFecha As Date)
+        Public Sub DeleteOldFilesLog(ByVal dteFecha As Date)
             SyncLock m_oBloqueo
                 For Each sFichero As String In Directory.GetFiles(LogDirectory, PREFIJO_FICHERO & "*" & EXTENSION_FICHERO)
                     If File.GetLastWriteTime(sFichero) < dteFecha Then
@@ -71,7 +71,7 @@ Namespace Generic.Log.Server
         End Sub
 
         ''' <summary>Text of today's log file ("" when nothing was logged today), to send with an error notice.</summary>
-        Public Shared Function ReadClientLogOnError() As String
+        Public Function ReadClientLogOnError() As String
             Dim sFichero As String = LogFileName
             SyncLock m_oBloqueo
                 If Not File.Exists(sFichero) Then Return ""
@@ -79,7 +79,7 @@ Namespace Generic.Log.Server
             End SyncLock
         End Function
 
-        Friend Shared Sub WriteEntry(ByVal sType As String, ByVal sMessage As String, ByVal oException As Exception, ByVal asInfo() As Object)
+        Friend Sub WriteEntry(ByVal sType As String, ByVal sMessage As String, ByVal oException As Exception, ByVal asInfo() As Object)
             ' Logging must never raise an error of its own into the caller's error path.
             Try
                 Dim oSettings As New XmlWriterSettings()
@@ -109,6 +109,6 @@ Namespace Generic.Log.Server
             End Try
         End Sub
 
-    End Class
+    End Module
 
 End Namespace

@@ -76,10 +76,8 @@ Namespace Generic.Resources
         ''' <summary>The generic error message in the current language (its key when it has no text).</summary>
         Public Shared ReadOnly Property DefaultError() As String
             Get
-                Dim sTexto As String = Nothing
-                If Not m_sDefaultErrorKey Is Nothing AndAlso m_sDefaultErrorKey <> "" Then sTexto = GetString(m_sDefaultErrorKey)
-                If sTexto Is Nothing Then sTexto = m_sDefaultErrorKey
-                Return sTexto
+                If m_sDefaultErrorKey Is Nothing OrElse m_sDefaultErrorKey = "" Then Return m_sDefaultErrorKey
+                Return GetString(m_sDefaultErrorKey)
             End Get
         End Property
 
@@ -87,19 +85,28 @@ Namespace Generic.Resources
         Public Shared ReadOnly Property DefaultErrorSincro() As String
             Get
                 Dim sTexto As String = Nothing
-                If Not m_sDefaultErrorKey Is Nothing AndAlso m_sDefaultErrorKey <> "" Then sTexto = GetString(m_sDefaultErrorKey & "Sincro")
+                If Not m_sDefaultErrorKey Is Nothing AndAlso m_sDefaultErrorKey <> "" Then sTexto = Texto(m_sDefaultErrorKey & "Sincro", m_iActualLanguage)
                 If sTexto Is Nothing Then sTexto = DefaultError
                 Return sTexto
             End Get
         End Property
 
-        ''' <summary>The text under sKey in the current language; Nothing when no item has it.</summary>
+        ''' <summary>The text under sKey in the current language; the key itself when no item has it.</summary>
         Public Shared Function GetString(ByVal sKey As String) As String
             Return GetStringServidor(sKey, m_iActualLanguage)
         End Function
 
-        ''' <summary>The text under sKey in the language asked for (the server answers in the caller's language).</summary>
+        ''' <summary>
+        ''' The text under sKey in the language asked for (the server answers in the caller's language);
+        ''' the key itself when no item has it.
+        ''' </summary>
         Public Shared Function GetStringServidor(ByVal sKey As String, ByVal iLanguage As LanguagesClass.Languages) As String
+            Dim sTexto As String = Texto(sKey, iLanguage)
+            If sTexto Is Nothing Then Return sKey
+            Return sTexto
+        End Function
+
+        Private Shared Function Texto(ByVal sKey As String, ByVal iLanguage As LanguagesClass.Languages) As String
             Dim sTexto As String
             For Each oItem As ResourceItem In Items()
                 sTexto = oItem.GetString(sKey, iLanguage)

@@ -9,6 +9,11 @@ Namespace Generic.ServiceComponents
 
         Private ReadOnly m_oValue As Object
 
+        ''' <summary>A missing number.</summary>
+        Public Sub New()
+            Me.New(Nothing)
+        End Sub
+
         Public Sub New(ByVal oValue As Object)
             If oValue Is Nothing OrElse TypeOf oValue Is DBNull OrElse _
                (TypeOf oValue Is String AndAlso CStr(oValue).Trim() = "") Then

@@ -1,6 +1,7 @@
 ' Stand-in for the SQL dialects of SQL Server (T-SQL) and of the Access/Jet engine: rewrites only what
 ' SQLite lacks of each (TOP, DELETE without FROM, string + and &, N'', #dates#, ISO dates, @@IDENTITY,
-' CONVERT/DATEDIFF with a type or date part for first argument, functions SQLite parses otherwise);
+' CONVERT/DATEDIFF with a type or date part for first argument, functions SQLite parses otherwise,
+' ALTER COLUMN);
 ' the functions the queries call that SQLite has not are SQLite functions (Functions.vb).
 Imports System.Collections.Generic
 Imports System.Globalization
@@ -18,6 +19,8 @@ Friend Class Dialect
     ''' <summary>The statement in SQLite's dialect.</summary>
     Public Shared Function ToSqlite(ByVal sSql As String, ByVal eDialect As SqlDialect) As String
         Dim oTokens As List(Of SqlToken) = SqlTokens.Split(sSql, eDialect = SqlDialect.Jet)
+        Dim sAlterColumn As String = AlterColumn(oTokens)
+        If Not sAlterColumn Is Nothing Then Return sAlterColumn
         Dim iParameter As Integer = 0
         For i As Integer = 0 To oTokens.Count - 1
             Dim oToken As SqlToken = oTokens(i)
@@ -43,6 +46,23 @@ Friend Class Dialect
         If eDialect = SqlDialect.SqlServer Then StringConcatenation(oTokens)
         MoveTop(oTokens)
         Return SqlTokens.Join(oTokens)
+    End Function
+
+    ''' <summary>
+    ''' ALTER TABLE t ALTER COLUMN c type: SQLite keeps text of any length in any column, so the change of
+    ''' length the programs make has nothing to do; the statement only fails, as the servers would, when
+    ''' the column is not there.
+    ''' </summary>
+    Private Shared Function AlterColumn(ByVal oTokens As List(Of SqlToken)) As String
+        Dim aiSolid As New List(Of Integer)
+        Dim i As Integer = SqlTokens.NextSolid(oTokens, 0)
+        While i >= 0 AndAlso aiSolid.Count < 6
+            aiSolid.Add(i)
+            i = SqlTokens.NextSolid(oTokens, i + 1)
+        End While
+        If aiSolid.Count < 6 OrElse Not oTokens(aiSolid(0)).IsWord("ALTER") OrElse Not oTokens(aiSolid(1)).IsWord("TABLE") _
+            OrElse Not oTokens(aiSolid(3)).IsWord("ALTER") OrElse Not oTokens(aiSolid(4)).IsWord("COLUMN") Then Return Nothing
+        Return "SELECT " & oTokens(aiSolid(5)).Value & " FROM " & oTokens(aiSolid(2)).Value & " LIMIT 0"
     End Function
 
     ''' <summary>The name the i-th ? of a statement goes by in SQLite.</summary>

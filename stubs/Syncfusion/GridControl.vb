@@ -399,6 +399,7 @@ Namespace Syncfusion.Windows.Forms.Grid
         Private m_iEditingRow As Integer = -1
         Private m_iTopRow As Integer = 1
         Private m_oHookedEditors As New List(Of Control)
+        Private m_oHiddenViewRows As New HashSet(Of Integer)
         Private m_iColumnKinds() As Integer = New Integer() {}
 
         Private m_iControllerOptions As GridControllerOptions = GridControllerOptions.All
@@ -897,6 +898,13 @@ Namespace Syncfusion.Windows.Forms.Grid
             m_oModel.HideCols.SetRange(from, [to], hide)
         End Sub
 
+        ''' <summary>Hides or shows each column of the range by its own flag (hide(0) is column from).</summary>
+        Public Sub SetColHidden(ByVal from As Integer, ByVal [to] As Integer, ByVal hide() As Boolean)
+            For i As Integer = from To [to]
+                m_oModel.HideCols.SetRange(i, i, hide(i - from))
+            Next
+        End Sub
+
         Public Sub SetRowHidden(ByVal from As Integer, ByVal [to] As Integer, ByVal hide As Boolean)
             m_oModel.HideRows.SetRange(from, [to], hide)
         End Sub
@@ -1008,12 +1016,24 @@ Namespace Syncfusion.Windows.Forms.Grid
 
 #Region " View synchronisation "
 
+        ''' <summary>
+        ''' A style changed: repaint now and bring headers and sizes in line once the current work is done
+        ''' (at once when the view has no window yet).
+        ''' </summary>
         Friend Sub InvalidateView()
             If Me.IsUpdateLocked OrElse m_oModel.IsLocked Then
                 m_bViewDirty = True
                 Return
             End If
-            SyncView()
+            If Not m_oView.IsHandleCreated OrElse m_bSyncing Then
+                SyncView()
+                Return
+            End If
+            If Not m_bViewDirty Then
+                m_bViewDirty = True
+                m_oView.BeginInvoke(New MethodInvoker(AddressOf SyncIfDirty))
+            End If
+            m_oView.Invalidate()
         End Sub
 
         Friend Sub InvalidateCellView(ByVal iRow As Integer, ByVal iCol As Integer)
@@ -1084,11 +1104,16 @@ Namespace Syncfusion.Windows.Forms.Grid
                     If m_oView.IsCurrentCellInEditMode Then m_oView.CancelEdit()
                     m_oView.RowCount = iRows
                 End If
-                For iRow As Integer = 1 To iRows
+                Dim oHidden As New HashSet(Of Integer)(m_oModel.HideRows.Indexes)
+                oHidden.UnionWith(m_oHiddenViewRows)
+                m_oHiddenViewRows.Clear()
+                For Each iRow As Integer In oHidden
+                    If iRow < 1 OrElse iRow > iRows Then Continue For
                     If m_oModel.HideRows(iRow) Then
                         If m_oView.CurrentCell IsNot Nothing AndAlso m_oView.CurrentCell.RowIndex = iRow - 1 Then m_oView.CurrentCell = Nothing
                         m_oView.Rows(iRow - 1).Visible = False
-                    ElseIf m_oView.Rows.SharedRow(iRow - 1).Index >= 0 AndAlso Not m_oView.Rows(iRow - 1).Visible Then
+                        m_oHiddenViewRows.Add(iRow)
+                    ElseIf Not m_oView.Rows(iRow - 1).Visible Then
                         m_oView.Rows(iRow - 1).Visible = True
                     End If
                 Next
@@ -1201,6 +1226,7 @@ Namespace Syncfusion.Windows.Forms.Grid
         Friend Overridable Function IsCellReadOnly(ByVal iRow As Integer, ByVal iCol As Integer) As Boolean
             If m_oModel.ReadOnly OrElse m_oModel.IsHeaderCell(iRow, iCol) Then Return True
             Dim oStyle As GridStyleInfo = m_oModel.GetCellStyle(iRow, iCol, True)
+            If TypeOf m_oModel.CellModels.Item(oStyle.CellType) Is GridStaticCellModel Then Return True
             Return oStyle.ReadOnly OrElse Not oStyle.Enabled
         End Function
 
@@ -1224,7 +1250,12 @@ Namespace Syncfusion.Windows.Forms.Grid
                         OnValidateFailed(New GridValidateFailedEventArgs(iRow, iCol))
                         Return False
                     End If
-                    oValue = oStyle.ParseText(CStr(oValue))
+                    Dim oListValue As Object = Nothing
+                    If oStyle.TryLookupValue(CStr(oValue), oListValue) Then
+                        oValue = oListValue
+                    Else
+                        oValue = oStyle.ParseText(CStr(oValue))
+                    End If
                     If TypeOf oValue Is String AndAlso CStr(oValue) = "" AndAlso Not oStyle.HasValue("CellValueType") AndAlso m_oModel.Binder Is Nothing Then oValue = ""
                 End If
                 m_oModel.StoreCellValue(iRow, iCol, "CellValue", oValue)
@@ -1391,6 +1422,14 @@ Namespace Syncfusion.Windows.Forms.Grid
         Friend Overridable Sub OnViewRowLeave(ByVal iRow As Integer)
         End Sub
 
+        Friend Overridable Function OnViewRowValidating(ByVal iRow As Integer) As Boolean
+            Return True
+        End Function
+
+        Friend Overridable Function OnViewCancelRow(ByVal iRow As Integer) As Boolean
+            Return False
+        End Function
+
         Friend Overridable Sub OnViewRowEditing(ByVal iRow As Integer)
         End Sub
 
@@ -1421,7 +1460,7 @@ Namespace Syncfusion.Windows.Forms.Grid
             If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
             Dim oStyle As GridStyleInfo = GetViewStyle(e.RowIndex + 1, e.ColumnIndex + 1)
             If Not TypeOf m_oView.Columns(e.ColumnIndex) Is DataGridViewCheckBoxColumn Then
-                e.Value = If(m_bEditText, oStyle.Text, oStyle.FormattedText)
+                e.Value = If(m_bEditText AndAlso Not oStyle.IsListLookup(), oStyle.Text, oStyle.FormattedText)
                 e.FormattingApplied = True
             End If
             Dim oBack As Color = oStyle.BackColor
@@ -1601,6 +1640,11 @@ Namespace Syncfusion.Windows.Forms.Grid
             OnViewRowEnter(e.RowIndex + 1)
         End Sub
 
+        Private Sub m_oView_RowValidating(ByVal sender As Object, ByVal e As DataGridViewCellCancelEventArgs) Handles m_oView.RowValidating
+            If m_bQuietMove Then Return
+            If Not OnViewRowValidating(e.RowIndex + 1) Then e.Cancel = True
+        End Sub
+
         Private Sub m_oView_RowLeave(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles m_oView.RowLeave
             m_iEditingRow = -1
             If m_bQuietMove Then Return
@@ -1682,6 +1726,9 @@ Namespace Syncfusion.Windows.Forms.Grid
             If e.Handled Then Return
             Me.OnKeyDown(e)
             If e.Handled Then Return
+            If e.KeyCode = Keys.Escape AndAlso Not m_oView.IsCurrentCellInEditMode AndAlso m_oCurrentCell.RowIndex > 0 Then
+                If OnViewCancelRow(m_oCurrentCell.RowIndex) Then e.Handled = True
+            End If
             If (e.KeyCode = Keys.F4 OrElse (e.Alt AndAlso e.KeyCode = Keys.Down)) AndAlso m_oCurrentCell.HasCurrentCell Then
                 Dim oCombo As GridComboBoxCellRenderer = TryCast(m_oCurrentCell.Renderer, GridComboBoxCellRenderer)
                 If oCombo IsNot Nothing Then

@@ -348,6 +348,12 @@ Namespace Syncfusion.Windows.Forms.Grid
             Next
             m_oModel.OnSizeChanged()
         End Sub
+
+        Friend ReadOnly Property Indexes() As IEnumerable(Of Integer)
+            Get
+                Return m_oHidden
+            End Get
+        End Property
     End Class
 
     ''' <summary>Styles of whole rows or columns, by index (created when first asked for).</summary>
@@ -635,13 +641,13 @@ Namespace Syncfusion.Windows.Forms.Grid
 
         Private Function CreateStandardModel(ByVal sName As String) As GridCellModelBase
             Select Case sName.ToLowerInvariant()
-                Case "combobox", "gridlistcontrol", "dropdowngrid", "dbdropdowngridcell", "gridwincombobox"
+                Case "combobox", "gridlistcontrol", "dropdowngrid", "dbdropdowngridcell", "gridwincombobox", "comboboxreloader"
                     Return New GridComboBoxCellModel(m_oModel)
                 Case "checkbox"
                     Return New GridCheckBoxCellModel(m_oModel)
                 Case "pushbutton"
                     Return New GridPushButtonCellModel(m_oModel)
-                Case "header", "columnheadercell", "rowheadercell", "static"
+                Case "header", "columnheadercell", "rowheadercell", "static", "statictext"
                     Return New GridStaticCellModel(m_oModel)
                 Case Else
                     Return New GridTextBoxCellModel(m_oModel)

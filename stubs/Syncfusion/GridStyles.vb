@@ -583,24 +583,43 @@ Namespace Syncfusion.Windows.Forms.Grid
             End Set
         End Property
 
-        ''' <summary>For list cells (combo box types) with a data source and a value member, finds the display text of a value.</summary>
-        Private Function TryLookupDisplay(ByVal oValue As Object, ByRef sDisplay As String) As Boolean
+        ''' <summary>True for list cells (combo box types) showing a DisplayMember of a DataSource.</summary>
+        Friend Function IsListLookup() As Boolean
             Dim sType As String = CellType
             If sType Is Nothing OrElse (sType.IndexOf("Combo", StringComparison.OrdinalIgnoreCase) < 0 AndAlso sType.IndexOf("DropDown", StringComparison.OrdinalIgnoreCase) < 0) Then Return False
-            If DataSource Is Nothing OrElse DisplayMember = "" Then Return False
+            Return DataSource IsNot Nothing AndAlso DisplayMember <> ""
+        End Function
+
+        ''' <summary>For list cells, finds the display text of a value.</summary>
+        Private Function TryLookupDisplay(ByVal oValue As Object, ByRef sDisplay As String) As Boolean
+            Dim oFound As Object = Nothing
+            If Not LookupList(oValue, True, oFound) Then Return False
+            sDisplay = Convert.ToString(oFound)
+            Return True
+        End Function
+
+        ''' <summary>For list cells, finds the value whose display text is the given text.</summary>
+        Friend Function TryLookupValue(ByVal sDisplay As String, ByRef oValue As Object) As Boolean
+            Return LookupList(sDisplay, False, oValue)
+        End Function
+
+        Private Function LookupList(ByVal oKey As Object, ByVal bByValue As Boolean, ByRef oFound As Object) As Boolean
+            If Not IsListLookup() Then Return False
             Dim sValueMember As String = ValueMember
             If sValueMember = "" Then sValueMember = DisplayMember
             Dim oList As IList = GridStyleInfo.GetList(DataSource)
             If oList Is Nothing Then Return False
-            Dim oProps As System.ComponentModel.PropertyDescriptorCollection = System.ComponentModel.ListBindingHelper.GetListItemProperties(oList)
+            Dim oProps As System.ComponentModel.PropertyDescriptorCollection = System.Windows.Forms.ListBindingHelper.GetListItemProperties(oList)
             Dim oValueProp As System.ComponentModel.PropertyDescriptor = oProps.Find(sValueMember, True)
             Dim oDisplayProp As System.ComponentModel.PropertyDescriptor = oProps.Find(DisplayMember, True)
             If oValueProp Is Nothing OrElse oDisplayProp Is Nothing Then Return False
-            Dim sValue As String = Convert.ToString(oValue, CultureInfo.InvariantCulture)
+            Dim oKeyProp As System.ComponentModel.PropertyDescriptor = If(bByValue, oValueProp, oDisplayProp)
+            Dim oResultProp As System.ComponentModel.PropertyDescriptor = If(bByValue, oDisplayProp, oValueProp)
+            Dim sKey As String = Convert.ToString(oKey, CultureInfo.InvariantCulture)
             For Each oItem As Object In oList
-                Dim oItemValue As Object = oValueProp.GetValue(oItem)
-                If Object.Equals(oItemValue, oValue) OrElse Convert.ToString(oItemValue, CultureInfo.InvariantCulture) = sValue Then
-                    sDisplay = Convert.ToString(oDisplayProp.GetValue(oItem))
+                Dim oItemKey As Object = oKeyProp.GetValue(oItem)
+                If Object.Equals(oItemKey, oKey) OrElse Convert.ToString(oItemKey, CultureInfo.InvariantCulture) = sKey Then
+                    oFound = oResultProp.GetValue(oItem)
                     Return True
                 End If
             Next

@@ -83,7 +83,7 @@ Namespace Client
           Me.btRestore.Enabled = m_oTablesManager.CanDelete
 
           'Force setting the resource keys with the right values.
-          SetResourceKeys()
+          IResourceKeys_SetResourceKeys()
           ' Without modify rights the grid is view-only. Otherwise it opens in Restricted mode.
           If Not m_oTablesManager.CanModify Then
             oDataGrid.ChangeDisplayMode(Gui.DisplayModes.View)

@@ -666,6 +666,23 @@ Public Class TablesManager
         End Try
     End Function
 
+    ''' <summary>
+    ''' Creates the form and shows it as a modal dialog
+    ''' </summary>
+    ''' <param name="sDBProviderKey">Provider key to access db</param>
+    Public Sub ShowDialog(ByVal sDBProviderKey As String)
+        Try
+            InitForm(sDBProviderKey)
+            m_frmTablesManager.ShowDialog()
+
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Throw New LogSavedException
+        End Try
+    End Sub
+
 #End Region
 
 #Region "Funciones Friend"
@@ -799,7 +816,7 @@ Public Class TablesManager
 
                             ' If Using Reloader Combobox set Combo as Grid Type and dont set DataSource only
                             If oCol.ComboReload Then
-                                oGrid.SetColumnCellType(iGridColIndex, WinDataGrid.CellTypes.ComboBoxReloader)
+                                oGrid.SetColumnCellType(iGridColIndex, WinDataGrid.CellTypes.ComboBox)
                             End If
 
                             If oCol.ColumnType <> -1 Then

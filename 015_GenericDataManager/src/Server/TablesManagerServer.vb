@@ -222,7 +222,7 @@ Public Class TablesManagerServer
                         Try
                             Database.Item(sDBProviderKey).ExecuteQuery(oCmd)
                         Catch ex As Exception
-                            If Not Database.Item(sDBProviderKey).CheckErrorNumber(ex, Databases.DBProvider.ErrorTypes.ErrorFK) Then
+                            If Not Database.Item(sDBProviderKey).CheckErrorNumber(ex, Databases.DBProvider.ErrorTypes.ForeignKeyViolation) Then
                                 Throw ex
                             End If
                             'Si la exception es por borrar un valor que está siendo usado por otra tabla, no hago nada, omito la fila para proximos intentos.
@@ -307,7 +307,7 @@ Public Class TablesManagerServer
                         Try
                             Database.Item(sDBProviderKey).ExecuteQuery(oCmd)
                         Catch ex As Exception
-                            If Not Database.Item(sDBProviderKey).CheckErrorNumber(ex, Databases.DBProvider.ErrorTypes.ErrorFK) Then
+                            If Not Database.Item(sDBProviderKey).CheckErrorNumber(ex, Databases.DBProvider.ErrorTypes.ForeignKeyViolation) Then
                                 Throw ex
                             Else
                                 'Si la exception es por borrar un valor que está siendo usado por otra tabla, no hago nada, omito la fila para proximos intentos.
@@ -469,10 +469,10 @@ Public Class TablesManagerServer
 
     Private Sub SaveFailedRows(ByVal sDBProviderKey As String, ByVal oTablesManagerReturnData As TablesManagerReturnData, ByVal exc As Exception, ByVal dTable As DataTable, ByVal dRow As DataRow)
         Try
-            If Database.Item(sDBProviderKey).CheckErrorNumber(exc, DBProvider.ErrorTypes.ErrorPK) Then
+            If Database.Item(sDBProviderKey).CheckErrorNumber(exc, DBProvider.ErrorTypes.UniqueKeyViolated) Then
                 oTablesManagerReturnData.AddTable(TablesManagerReturnData.TablesManagerDBErrorType.ErrorPK, dTable)
                 oTablesManagerReturnData.AddRow(TablesManagerReturnData.TablesManagerDBErrorType.ErrorPK, dTable.TableName, dRow)
-            ElseIf Database.Item(sDBProviderKey).CheckErrorNumber(exc, DBProvider.ErrorTypes.ErrorFK) Then
+            ElseIf Database.Item(sDBProviderKey).CheckErrorNumber(exc, DBProvider.ErrorTypes.ForeignKeyViolation) Then
                 oTablesManagerReturnData.AddTable(TablesManagerReturnData.TablesManagerDBErrorType.ErrorFK, dTable)
                 oTablesManagerReturnData.AddRow(TablesManagerReturnData.TablesManagerDBErrorType.ErrorFK, dTable.TableName, dRow)
             Else

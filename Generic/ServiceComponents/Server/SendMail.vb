@@ -11,6 +11,8 @@ Namespace Generic.ServiceComponents.Server
         Public Enum MessageTypes
             Text = 0
             HTML = 1
+            ''' <summary>HTML under the name the avisos give it.</summary>
+            IdFormatHTML = HTML
         End Enum
 
         Private Const PUERTO_SMTP As Integer = 25
