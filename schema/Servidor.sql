@@ -8,8 +8,8 @@ CREATE TABLE Secuencias (
     Descripcion_Secuencia nvarchar(100) NOT NULL UNIQUE,
     Cuenta_Actual int NOT NULL
 );
-INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (0, 'Secuencias', 1);
-INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (1, 'WorkFlowComprobar', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (0, 'Secuencias', 100);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (100, 'WorkFlowComprobar', 0);
 
 -- Members called by id (Generic.Databases.StoredMembersManager) and their parameters.
 CREATE TABLE TIPOS_LLAMADAS_DINAMICAS_PARAMETROS_CODIGO_FUENTE (
@@ -115,7 +115,9 @@ CREATE TABLE DATOS_ENTIDADES_Entidades (
     NIF nvarchar(20) NULL,
     Observaciones nvarchar(1000) NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL
+    Ultima_Modificacion_Fecha datetime NULL,
+    Id_Propietario int NULL,
+    Id_Entidad_Colegial int NULL
 );
 CREATE TABLE DATOS_ENTIDADES_Personas (
     Id_Entidad int NOT NULL PRIMARY KEY REFERENCES DATOS_ENTIDADES_Entidades (Id_Entidad),
@@ -127,6 +129,7 @@ CREATE TABLE DATOS_ENTIDADES_Personas (
     EsEmpleado bit NULL,
     EsArquitecto bit NULL,
     EsEncargante bit NULL,
+    Id_Tipo_Persona int NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
     Ultima_Modificacion_Fecha datetime NULL
 );
@@ -223,6 +226,23 @@ CREATE TABLE TIPOS_Mail_Idiomas (
     PRIMARY KEY (Id_Tipo_Mail, Id_Idioma)
 );
 -- The searches users keep (SolteVan.ComponentesDeServidor.FiltrosPredefinidosServidor), counter 1.
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (1, 'FiltrosPredefinidos', 0);
+-- The fields a search (predefined filters, FormFiltrosPredefinidos) can ask about, per searchable entity;
+-- nombre_campo_real may name several columns separated by ';', searched together.
+CREATE TABLE TIPOS_Criterios_Entidades_Buscables (
+    Id_Criterio_Busqueda int NOT NULL PRIMARY KEY,
+    Nombre_Campo_Real nvarchar(255) NOT NULL,
+    Tabla_Maestra_De_Tipos nvarchar(100) NULL,
+    Nombre_Id_En_Tabla_De_Tipos nvarchar(100) NULL,
+    EsNumerico bit NOT NULL
+);
+CREATE TABLE TIPOS_Entidades_Criterios (
+    Id_Entidad int NOT NULL,
+    Id_Criterio_Busqueda int NOT NULL REFERENCES TIPOS_Criterios_Entidades_Buscables (Id_Criterio_Busqueda),
+    Criterio_Por_Defecto bit NULL,
+    Valido_En_Busqueda_Sencilla bit NULL,
+    PRIMARY KEY (Id_Entidad, Id_Criterio_Busqueda)
+);
 CREATE TABLE Filtros_Predefinidos (
     Id_Entidad_A_Buscar int NOT NULL,
     Id_Filtro int NOT NULL PRIMARY KEY,
@@ -232,4 +252,553 @@ CREATE TABLE Filtros_Predefinidos (
     Consulta_Vista_Usuario ntext NULL,
     Ultima_Modificacion_Fecha datetime NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL
+);
+-- A member's specialities, edited in the tables editor (Generic.DataManager.Client.TablesManager,
+-- SolteVan.EvlaRex.Arquitectos.ConfiguracionABMsColegiado.ABMEspecialistas); Fecha_Baja set = deleted.
+CREATE TABLE ARQ_Especialista (
+    Id_Colegiado int NOT NULL,
+    Num_Especialidad int NOT NULL,
+    ID_Especialidad int NOT NULL,
+    ID_Estatus_Especialista int NULL,
+    Fecha_Alta datetime NOT NULL,
+    Fecha_Baja datetime NULL,
+    Fecha_Cambio_Estatus datetime NULL,
+    PRIMARY KEY (Id_Colegiado, ID_Especialidad, Fecha_Alta)
+);
+
+-- Security (SolteVan.ComponentesDeServidor.Seguridad.AdminSeguridad): functionalities (each a power of two,
+-- counter 4) with their names per language, users, the permissions users hold, the entities' certificates
+-- (serial number, authority, validity, usage: 1 signing, 2 encryption, 4 authentication, summed), the studio's
+-- authorised members and owners. The inserts without a column list follow these column orders.
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (4, 'TIPOSSEGFuncionalidades', 0);
+CREATE TABLE TIPOS_SEG_Funcionalidades (
+    Id_Funcionalidad int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(255) NULL,
+    ClavePotenciaDeDos bigint NOT NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL
+);
+CREATE TABLE TIPOS_SEG_Funcionalidades_Idiomas (
+    Id_Funcionalidad int NOT NULL REFERENCES TIPOS_SEG_Funcionalidades (Id_Funcionalidad),
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(255) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    PRIMARY KEY (Id_Funcionalidad, Id_Idioma)
+);
+CREATE TABLE SEG_Usuarios (
+    Id_Nombre_Usuario nvarchar(50) NOT NULL PRIMARY KEY,
+    Contrasena nvarchar(255) NULL,
+    Activo bit NOT NULL,
+    Validacion_Windows bit NULL,
+    Id_Entidad int NULL,
+    Id_Entidad_Delegacion int NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL
+);
+-- The delegations a user works for (Usuarios.ObtenerDatosUsuario).
+CREATE TABLE SEG_Usuarios_Delegaciones (
+    Id_Nombre_Usuario nvarchar(50) NOT NULL REFERENCES SEG_Usuarios (Id_Nombre_Usuario),
+    Id_Entidad_Delegacion int NOT NULL,
+    Activa bit NULL,
+    PRIMARY KEY (Id_Nombre_Usuario, Id_Entidad_Delegacion)
+);
+CREATE TABLE SEG_Permisos (
+    Id_Nombre_Usuario nvarchar(50) NOT NULL REFERENCES SEG_Usuarios (Id_Nombre_Usuario),
+    Id_Funcionalidad int NOT NULL REFERENCES TIPOS_SEG_Funcionalidades (Id_Funcionalidad),
+    Observaciones nvarchar(255) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    PRIMARY KEY (Id_Nombre_Usuario, Id_Funcionalidad)
+);
+CREATE TABLE Certificados (
+    Id_Certificado int NOT NULL PRIMARY KEY,
+    Id_Entidad int NOT NULL,
+    NombreContenedor nvarchar(255) NULL,
+    Numero_Serie nvarchar(100) NULL,
+    Id_Autoridad_Certificacion int NULL,
+    Fecha_Inicio_Validez datetime NULL,
+    Fecha_Fin_Validez datetime NULL,
+    Id_Tipo_Uso_Certificado int NULL,
+    Ruta_Certificado nvarchar(255) NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE ARQ_Autorizados (
+    Id_Colegiado int NULL,
+    Id_Entidad int NOT NULL,
+    EsPropietario bit NOT NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL
+);
+
+-- Members (SolteVan.ComponentesDeServidor.Arquitectos.Arquitecto): the member row of an entity, its
+-- statuses from a date on (habilitado, colegial, laboral, pagos), its attributes with the defaults of
+-- TIPOS_ARQ_Atributos, the date of its last change, and the services it is subscribed to; counter 2.
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (2, 'ARQColegiados', 0);
+CREATE TABLE ARQ_Colegiados (
+    Id_Colegiado int NOT NULL PRIMARY KEY,
+    Id_Entidad int NOT NULL REFERENCES DATOS_ENTIDADES_Entidades (Id_Entidad),
+    Id_Colegiado_Actual int NULL,
+    Id_Tipo_Colegiado int NOT NULL,
+    Id_Ultima_Residencia int NULL,
+    Fecha_Primera_Alta datetime NULL,
+    Observaciones nvarchar(1000) NULL,
+    NumConsejoSup nvarchar(50) NULL,
+    Id_Colegio_Origen int NULL,
+    Codigo_Origen nvarchar(50) NULL,
+    Id_Gestion_Cobro int NULL,
+    Extranjero bit NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL
+);
+CREATE TABLE ARQ_Estatus_Habilitado (
+    Id_Colegiado int NOT NULL REFERENCES ARQ_Colegiados (Id_Colegiado),
+    Fecha_Inicial datetime NOT NULL,
+    Fecha_Final datetime NULL,
+    Id_Estatus_Habilitado int NOT NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL
+);
+CREATE TABLE ARQ_Estatus_Colegial (
+    Id_Colegiado int NOT NULL REFERENCES ARQ_Colegiados (Id_Colegiado),
+    Fecha_Inicial datetime NOT NULL,
+    Fecha_Final datetime NULL,
+    Id_Residencia int NULL,
+    Id_Tipo_Cambio int NULL,
+    Id_Estatus_Colegial int NOT NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL
+);
+CREATE TABLE ARQ_Estatus_Laboral (
+    Id_Colegiado int NOT NULL REFERENCES ARQ_Colegiados (Id_Colegiado),
+    Fecha_Inicial datetime NOT NULL,
+    Fecha_Final datetime NULL,
+    Id_Estatus_Laboral int NOT NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL
+);
+CREATE TABLE ARQ_Estatus_Pagos (
+    Id_Colegiado int NOT NULL REFERENCES ARQ_Colegiados (Id_Colegiado),
+    Fecha_Inicial datetime NOT NULL,
+    Fecha_Final datetime NULL,
+    Id_Estatus_Pagos int NOT NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL
+);
+CREATE TABLE TIPOS_ARQ_Atributos (
+    Id_Ambito int NOT NULL,
+    Id_Atributo int NOT NULL,
+    Valor_Defecto nvarchar(255) NULL,
+    PRIMARY KEY (Id_Ambito, Id_Atributo)
+);
+CREATE TABLE ARQ_Atributos (
+    Id_Colegiado int NOT NULL REFERENCES ARQ_Colegiados (Id_Colegiado),
+    Id_Ambito int NOT NULL,
+    Id_Atributo int NOT NULL,
+    Valor nvarchar(255) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    PRIMARY KEY (Id_Colegiado, Id_Ambito, Id_Atributo)
+);
+CREATE TABLE ARQ_Colegiados_Ultima_Modificacion (
+    Id_Colegiado int NOT NULL PRIMARY KEY,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Servicios (
+    Id_Servicio int NOT NULL PRIMARY KEY,
+    Grupo nvarchar(100) NULL,
+    Servicio nvarchar(255) NULL
+);
+CREATE TABLE ARQ_Colegiados_Servicios (
+    Id_Colegiado int NOT NULL REFERENCES ARQ_Colegiados (Id_Colegiado),
+    Id_Servicio int NOT NULL REFERENCES Servicios (Id_Servicio),
+    PRIMARY KEY (Id_Colegiado, Id_Servicio)
+);
+
+-- Economic management (011 SolteVan.ComponentesDeServidor.GestionEconomica): concepts, summaries, invoices.
+CREATE TABLE Tipos_Conceptos_Economicos (
+    Id_Tipo_Concepto int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(255) NULL,
+    Identificador int NULL,
+    Ano int NULL,
+    Id_Delegacion int NULL,
+    PorcentajeIva float NULL,
+    Facturable_Tortafen bit NULL,
+    Facturable_Externo bit NULL,
+    Factura_EsSuplido bit NULL,
+    Automatico bit NULL
+);
+CREATE TABLE Conceptos_Economicos (
+    Id_Concepto int NOT NULL PRIMARY KEY,
+    Id_Tipo_Concepto int NOT NULL REFERENCES Tipos_Conceptos_Economicos (Id_Tipo_Concepto),
+    Id_Entidad_Emisora int NULL,
+    Id_Entidad_Destino int NULL,
+    Descripcion nvarchar(255) NULL,
+    Importe float NULL,
+    Importe_Irpf float NULL,
+    Iva float NULL,
+    Estatus_Concepto nvarchar(1) NULL,
+    Fecha datetime NULL,
+    Id_Concepto_Relacionado int NULL,
+    Id_Delegacion int NULL,
+    Id_Delegacion_Economica int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Conceptos_Economicos_Visado (
+    Id_Concepto int NOT NULL PRIMARY KEY REFERENCES Conceptos_Economicos (Id_Concepto),
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL
+);
+CREATE TABLE Resumenes_Economicos (
+    Id_Resumen int NOT NULL PRIMARY KEY,
+    Importe float NULL,
+    Fecha datetime NULL,
+    Estatus_Resumen nvarchar(1) NULL,
+    Id_Delegacion int NULL,
+    Id_Canal int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Resumenes_Externos (
+    Id_Resumen_Externo int NOT NULL PRIMARY KEY REFERENCES Resumenes_Economicos (Id_Resumen),
+    Id_Entidad_Colegiado int NULL,
+    Id_Entidad_Encargante int NULL,
+    Resumen_Num nvarchar(20) NULL
+);
+CREATE TABLE Resumenes_Tortafen_Liquidaciones (
+    Id_Resumen_Tortafen int NOT NULL PRIMARY KEY REFERENCES Resumenes_Economicos (Id_Resumen),
+    Id_Entidad_Colegiado int NULL,
+    Liquidacion_Num nvarchar(20) NULL
+);
+CREATE TABLE Resumenes_Conceptos_Economicos (
+    Id_Resumen int NOT NULL REFERENCES Resumenes_Economicos (Id_Resumen),
+    Id_Concepto int NOT NULL REFERENCES Conceptos_Economicos (Id_Concepto),
+    Id_Factura int NULL,
+    PRIMARY KEY (Id_Resumen, Id_Concepto)
+);
+CREATE TABLE Facturas (
+    Id_Factura int NOT NULL PRIMARY KEY,
+    Id_Emisor int NULL,
+    Id_Entidad int NULL,
+    NIF_Emisor nvarchar(20) NULL,
+    NIF_Entidad nvarchar(20) NULL,
+    Fecha datetime NULL,
+    Importe_Total float NULL,
+    Importe_Total_Neto float NULL,
+    Importe_Iva float NULL,
+    Importe_Irpf float NULL,
+    Estatus int NULL,
+    Tipo_Tratamiento_Iva int NULL,
+    Texto nvarchar(4000) NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Facturas_Externas (
+    Id_Factura int NOT NULL PRIMARY KEY REFERENCES Facturas (Id_Factura),
+    Num_Factura nvarchar(20) NULL,
+    Serie nvarchar(10) NULL,
+    Num_Iva nvarchar(20) NULL,
+    Tipo_Iva int NULL,
+    Num_Colexiado_IVA nvarchar(20) NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Eco_Contadores_Entidades_Externas (
+    Id_Entidad int NOT NULL,
+    Id_Delegacion nvarchar(10) NOT NULL,
+    Ano nvarchar(4) NOT NULL,
+    Ultimo_Numero_Iva int NOT NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Entidad, Id_Delegacion, Ano)
+);
+CREATE TABLE DATOS_ENTIDADES_Colegios_Delegaciones (
+    Id_Entidad_Delegacion int NOT NULL PRIMARY KEY,
+    Codigo_Delegacion nvarchar(5) NULL
+);
+CREATE TABLE Anticipos (
+    Id_Anticipo int NOT NULL PRIMARY KEY,
+    Id_Resumen int NOT NULL REFERENCES Resumenes_Economicos (Id_Resumen),
+    Importe float NULL,
+    Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+
+-- Navision's customers (dynamicsnav..[TORTAFEN$Customer], through the logical database DBCentralNavision).
+CREATE TABLE [TORTAFEN$Customer] (
+    No_ nvarchar(20) NOT NULL PRIMARY KEY,
+    NumColegiado int NULL,
+    [VAT Registration No_] nvarchar(20) NULL,
+    [Id Entidad] int NULL,
+    [Pago Contado] int NOT NULL DEFAULT 0,
+    [Cobro Aplazado] int NOT NULL DEFAULT 0,
+    [Visado bloqueado] int NOT NULL DEFAULT 0,
+    [Solicita domiciliacion] int NOT NULL DEFAULT 0,
+    [Banco domiciliacion] nvarchar(20) NULL
+);
+
+-- Entities' addresses (with their georeferences), phones and mails, the firms and bodies they belong to or
+-- work with, their owners, professionals and clients (encargantes), and the type tables with their names per
+-- language that SolteVan.ComponentesDeServidor's queries read (Entidad, Entidades, Consultas).
+CREATE TABLE ARQ_Sociedades (
+    Id_Colegiado_Sociedad int NULL
+);
+CREATE TABLE Configuracion_Servidor (
+    Valor nvarchar(255) NULL,
+    id_clave int NOT NULL PRIMARY KEY
+);
+CREATE TABLE DATOS_Domicilios (
+    id_domicilio int NOT NULL PRIMARY KEY,
+    id_localidad int NULL,
+    calle nvarchar(255) NULL,
+    numero nvarchar(255) NULL,
+    piso nvarchar(255) NULL,
+    id_municipio int NULL,
+    codigo_postal nvarchar(255) NULL,
+    Alias nvarchar(255) NULL
+);
+CREATE TABLE Datos_Domicilios_Georeferencias (
+    Georeferencia nvarchar(255) NULL,
+    id_domicilio int NULL,
+    Fecha_Final datetime NULL,
+    longitud float NULL,
+    latitud float NULL
+);
+CREATE TABLE DATOS_ENTIDADES_Ayuntamientos (
+    id_entidad_ayuntamiento int NULL,
+    id_area int NULL
+);
+CREATE TABLE DATOS_ENTIDADES_Colaboradoras (
+    Id_Entidad_Colaboradora int NULL,
+    Id_Entidad int NULL,
+    Fecha_Inicio datetime NULL,
+    Fecha_Fin datetime NULL,
+    Confirmada bit NULL
+);
+CREATE TABLE datos_entidades_colegios (
+    codigo_colegio nvarchar(255) NULL,
+    id_entidad_colegio int NULL
+);
+CREATE TABLE datos_entidades_delegadas (
+    id_entidad int NULL,
+    id_entidad_padre int NULL
+);
+CREATE TABLE datos_entidades_mail (
+    id_mail int NOT NULL PRIMARY KEY,
+    mail nvarchar(255) NULL
+);
+CREATE TABLE DATOS_ENTIDADES_ObraOficial (
+    Id_Entidad int NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    ultima_modificacion_fecha datetime NULL,
+    ultima_modificacion_usuario nvarchar(255) NULL
+);
+CREATE TABLE DATOS_ENTIDADES_Operaciones_Canales_Economicos (
+    Fecha_Final datetime NULL,
+    Id_Entidad int NULL,
+    Id_cuenta int NULL
+);
+CREATE TABLE datos_entidades_telefonos (
+    id_telefono int NOT NULL PRIMARY KEY,
+    telefono nvarchar(255) NULL
+);
+CREATE TABLE Documentos_Encargantes (
+    Id_Encargante int NULL
+);
+CREATE TABLE Encargantes (
+    ultima_modificacion_usuario nvarchar(255) NULL,
+    ultima_modificacion_fecha datetime NULL,
+    id_encargante int NOT NULL PRIMARY KEY,
+    id_tipo int NULL
+);
+CREATE TABLE encargantes_representantes (
+    id_representante int NULL,
+    Id_expediente int NULL,
+    Id_documento int NULL
+);
+CREATE TABLE Entidades_Propietarios (
+    id_entidad int NULL,
+    id_entidad_propietario int NULL,
+    id_entidad_actual int NULL,
+    fecha_inicial datetime NULL,
+    ultima_modificacion_fecha datetime NULL,
+    ultima_modificacion_usuario nvarchar(255) NULL,
+    fecha_final datetime NULL,
+    accion nvarchar(255) NULL,
+    contexto nvarchar(255) NULL,
+    fecha_consolidacion datetime NULL
+);
+CREATE TABLE Profesionales (
+    id_profesional int NOT NULL PRIMARY KEY,
+    id_tipo_profesional int NULL,
+    id_colegiado int NULL,
+    ultima_modificacion_fecha datetime NULL,
+    ultima_modificacion_usuario nvarchar(255) NULL
+);
+CREATE TABLE Tipos_Areas_Geograficas (
+    Id_Area int NOT NULL PRIMARY KEY,
+    Id_Padre_Area int NULL,
+    Id_Ambito_Area int NULL
+);
+CREATE TABLE TIPOS_Areas_Geograficas_Idiomas (
+    Nombre nvarchar(255) NULL,
+    Id_Area int NULL,
+    id_idioma int NULL
+);
+CREATE TABLE tipos_arq_colegiados (
+    Id_Tipo_Colegiado int NOT NULL PRIMARY KEY
+);
+CREATE TABLE Tipos_Autorizacion_Municipal (
+    Id_Tipo_Autorizacion_Municipal int NOT NULL PRIMARY KEY
+);
+CREATE TABLE Tipos_Autorizacion_Municipal_Idiomas (
+    Nombre nvarchar(255) NULL,
+    Id_Tipo_Autorizacion_Municipal int NULL,
+    id_idioma int NULL
+);
+CREATE TABLE Tipos_Documentos_Funciones_Colegiados (
+    id_Funcion int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(255) NULL,
+    Codigo nvarchar(255) NULL,
+    DescripicionLarga nvarchar(255) NULL,
+    Exclusivo_Arquitecto nvarchar(255) NULL,
+    Fecha_Final datetime NULL
+);
+CREATE TABLE TIPOS_Documentos_Funciones_Colegiados_Idiomas (
+    Id_Idioma int NULL,
+    Nombre nvarchar(255) NULL,
+    Nombre_Corto nvarchar(255) NULL,
+    id_Funcion int NULL
+);
+CREATE TABLE TIPOS_Documentos_Titulos (
+    Id_Tipo_Documento_Titulo int NOT NULL PRIMARY KEY,
+    Url_Tramite_Web nvarchar(255) NULL,
+    Solo_Modificados bit NULL,
+    fecha_final datetime NULL
+);
+CREATE TABLE TIPOS_Documentos_Titulos_Idiomas (
+    Nombre nvarchar(255) NULL,
+    Id_Tipo_Documento_Titulo int NULL,
+    id_idioma int NULL
+);
+CREATE TABLE TIPOS_Domicilios (
+    Id_Tipo_Domicilio int NOT NULL PRIMARY KEY
+);
+CREATE TABLE TIPOS_Domicilios_Idiomas (
+    Nombre nvarchar(255) NULL,
+    Id_Tipo_Domicilio int NULL,
+    id_idioma int NULL
+);
+CREATE TABLE TIPOS_Organismos (
+    descripcion nvarchar(255) NULL,
+    Id_Tipo_Organismo int NOT NULL PRIMARY KEY
+);
+CREATE TABLE TIPOS_Telefonos (
+    id_tipo_telefono int NOT NULL PRIMARY KEY
+);
+CREATE TABLE tipos_telefonos_idiomas (
+    nombre nvarchar(255) NULL,
+    id_tipo_telefono int NULL,
+    id_idioma int NULL
+);
+CREATE TABLE Tipos_Trabajos_Usos (
+    Id_Tipo_Trabajo_Uso int NOT NULL PRIMARY KEY
+);
+CREATE TABLE Tipos_Trabajos_Usos_Idiomas (
+    ID int NULL,
+    Id_Tipo_Trabajo_Uso int NULL,
+    nombre nvarchar(255) NULL,
+    fu nvarchar(255) NULL,
+    orden int NULL,
+    Visible nvarchar(255) NULL,
+    fecha_inicio_Aplicacion datetime NULL,
+    fecha_fin_aplicacion datetime NULL,
+    Id_Idioma int NULL
+);
+CREATE TABLE tipos_webce_acciones (
+    Id_Accion int NOT NULL PRIMARY KEY,
+    Nombre nvarchar(255) NULL,
+    mostrar_en_acciones_pendientes bit NULL
+);
+CREATE TABLE Tipos_Wizard_Documentos_Grupos_Tematicos (
+    Id_Tipo_Grupo_Tematico int NULL,
+    Id_Tipo_Autorizacion_Municipal int NULL,
+    visado bit NULL,
+    rexistro bit NULL,
+    visado_obrigatorio bit NULL,
+    rexistro_obrigatorio bit NULL,
+    id_tipo_documento_titulo int NULL,
+    Id_Tipo_Fase int NULL,
+    orden int NULL,
+    Funciones_Permitidas nvarchar(255) NULL,
+    Id_Metodo_Calculo int NULL
+);
+CREATE TABLE Tipos_Wizard_Fases (
+    Id_Tipo_Fase int NOT NULL PRIMARY KEY,
+    orden int NULL
+);
+CREATE TABLE Tipos_Wizard_Fases_Idiomas (
+    Nombre nvarchar(255) NULL,
+    Id_Tipo_Fase int NULL,
+    id_idioma int NULL
+);
+CREATE TABLE Tipos_Wizard_Grupos_Raiz_Idiomas (
+    Id_Tipo_Grupo_Raiz int NULL,
+    Nombre nvarchar(255) NULL,
+    id_idioma int NULL
+);
+CREATE TABLE Tipos_Wizard_Grupos_Raiz_Tematicos (
+    Id_Tipo_Grupo_Raiz int NULL,
+    Id_Tipo_Grupo_Tematico int NULL,
+    Fecha_Final datetime NULL,
+    Observaciones nvarchar(255) NULL,
+    Advertencia nvarchar(255) NULL
+);
+CREATE TABLE Tipos_Wizard_Grupos_Tematicos (
+    Id_Tipo_Grupo_Tematico int NOT NULL PRIMARY KEY
+);
+CREATE TABLE Tipos_Wizard_Grupos_Tematicos_Idiomas (
+    Nombre nvarchar(255) NULL,
+    Id_Tipo_Grupo_Tematico int NULL,
+    Id_Idioma int NULL
+);
+CREATE TABLE Validacion_Usuarios (
+    Id int NULL,
+    IdEntidad int NULL,
+    Usuario nvarchar(255) NULL,
+    Contrasinal nvarchar(255) NULL,
+    Consulta_datos_non_personalizados bit NULL,
+    Consulta_datos_personalizados bit NULL,
+    Consulta_cambio_datos_persoais bit NULL,
+    Forzar_cambio_contrasinal bit NULL,
+    Data_caducidade datetime NULL,
+    Observacions nvarchar(255) NULL
+);
+CREATE TABLE datos_entidades_entidades_mail (
+    id_entidad int NULL REFERENCES DATOS_ENTIDADES_Entidades (id_entidad),
+    ID_MAIL int NULL REFERENCES datos_entidades_mail (id_mail),
+    id_tipo_mail int NULL,
+    fecha_final datetime NULL,
+    mandar_aviso bit NULL,
+    fecha_inicial datetime NULL
+);
+CREATE TABLE datos_entidades_entidades_telefonos (
+    id_entidad int NULL REFERENCES DATOS_ENTIDADES_Entidades (id_entidad),
+    ID_TELEFONO int NULL REFERENCES datos_entidades_telefonos (id_telefono),
+    id_tipo_telefono int NULL,
+    fecha_final datetime NULL,
+    fecha_inicial datetime NULL,
+    mandar_aviso bit NULL
+);
+CREATE TABLE DATOS_Objetos_Domicilios (
+    id_objeto_con_domicilio int NULL,
+    id_domicilio int NULL REFERENCES DATOS_Domicilios (id_domicilio),
+    Fecha_Final datetime NULL,
+    mandarfactura bit NULL,
+    Id_Tipo_Domicilio int NULL,
+    Fecha_Inicial datetime NULL
 );

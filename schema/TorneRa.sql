@@ -9,8 +9,8 @@ CREATE TABLE Secuencias (
     Descripcion_Secuencia VARCHAR(100) NOT NULL UNIQUE,
     Cuenta_Actual INTEGER NOT NULL
 );
-INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (0, 'Secuencias', 1);
-INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (1, 'WorkFlowComprobar', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (0, 'Secuencias', 100);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (100, 'WorkFlowComprobar', 0);
 
 -- Members called by id (Generic.Databases.StoredMembersManager) and their parameters.
 CREATE TABLE TIPOS_LLAMADAS_DINAMICAS_PARAMETROS_CODIGO_FUENTE (
@@ -116,7 +116,9 @@ CREATE TABLE DATOS_ENTIDADES_Entidades (
     NIF VARCHAR(20),
     Observaciones VARCHAR(255),
     Ultima_Modificacion_Usuario VARCHAR(50),
-    Ultima_Modificacion_Fecha DATETIME
+    Ultima_Modificacion_Fecha DATETIME,
+    Id_Propietario INTEGER,
+    Id_Entidad_Colegial INTEGER
 );
 CREATE TABLE DATOS_ENTIDADES_Personas (
     Id_Entidad INTEGER NOT NULL PRIMARY KEY,
@@ -128,6 +130,7 @@ CREATE TABLE DATOS_ENTIDADES_Personas (
     EsEmpleado BIT,
     EsArquitecto BIT,
     EsEncargante BIT,
+    Id_Tipo_Persona INTEGER,
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
@@ -224,6 +227,7 @@ CREATE TABLE TIPOS_Mail_Idiomas (
     CONSTRAINT PK_TIPOS_Mail_Idiomas PRIMARY KEY (Id_Tipo_Mail, Id_Idioma)
 );
 -- The searches users keep (SolteVan.ComponentesDeServidor.FiltrosPredefinidosServidor), counter 1.
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (1, 'FiltrosPredefinidos', 0);
 CREATE TABLE Filtros_Predefinidos (
     Id_Entidad_A_Buscar INTEGER NOT NULL,
     Id_Filtro INTEGER NOT NULL PRIMARY KEY,
@@ -233,4 +237,281 @@ CREATE TABLE Filtros_Predefinidos (
     Consulta_Vista_Usuario MEMO,
     Ultima_Modificacion_Fecha DATETIME,
     Ultima_Modificacion_Usuario VARCHAR(50)
+);
+
+-- Entities' addresses (with their georeferences), phones and mails, the firms and bodies they belong to or
+-- work with, their owners, professionals and clients (encargantes), and the type tables with their names per
+-- language that SolteVan.ComponentesDeServidor's queries read (Entidad, Entidades, Consultas).
+CREATE TABLE arq_autorizados (
+    id_colegiado INTEGER,
+    id_entidad INTEGER
+);
+CREATE TABLE ARQ_Colegiados (
+    id_entidad INTEGER,
+    id_colegiado INTEGER NOT NULL PRIMARY KEY,
+    Id_Colegiado_Actual INTEGER,
+    Id_Tipo_Colegiado INTEGER
+);
+CREATE TABLE ARQ_Sociedades (
+    Id_Colegiado_Sociedad INTEGER
+);
+CREATE TABLE Configuracion_Servidor (
+    Valor VARCHAR(255),
+    id_clave INTEGER NOT NULL PRIMARY KEY
+);
+CREATE TABLE DATOS_Domicilios (
+    id_domicilio INTEGER NOT NULL PRIMARY KEY,
+    id_localidad INTEGER,
+    calle VARCHAR(255),
+    numero VARCHAR(255),
+    piso VARCHAR(255),
+    id_municipio INTEGER,
+    codigo_postal VARCHAR(255),
+    Alias VARCHAR(255)
+);
+CREATE TABLE Datos_Domicilios_Georeferencias (
+    Georeferencia VARCHAR(255),
+    id_domicilio INTEGER,
+    Fecha_Final DATETIME,
+    longitud DOUBLE,
+    latitud DOUBLE
+);
+CREATE TABLE DATOS_ENTIDADES_Ayuntamientos (
+    id_entidad_ayuntamiento INTEGER,
+    id_area INTEGER
+);
+CREATE TABLE DATOS_ENTIDADES_Colaboradoras (
+    Id_Entidad_Colaboradora INTEGER,
+    Id_Entidad INTEGER,
+    Fecha_Inicio DATETIME,
+    Fecha_Fin DATETIME,
+    Confirmada BIT
+);
+CREATE TABLE datos_entidades_colegios (
+    codigo_colegio VARCHAR(255),
+    id_entidad_colegio INTEGER
+);
+CREATE TABLE datos_entidades_colegios_delegaciones (
+    codigo_delegacion VARCHAR(255),
+    id_entidad_delegacion INTEGER
+);
+CREATE TABLE datos_entidades_delegadas (
+    id_entidad INTEGER,
+    id_entidad_padre INTEGER
+);
+CREATE TABLE datos_entidades_mail (
+    id_mail INTEGER NOT NULL PRIMARY KEY,
+    mail VARCHAR(255)
+);
+CREATE TABLE DATOS_ENTIDADES_ObraOficial (
+    Id_Entidad INTEGER,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME,
+    ultima_modificacion_fecha DATETIME,
+    ultima_modificacion_usuario VARCHAR(255)
+);
+CREATE TABLE DATOS_ENTIDADES_Operaciones_Canales_Economicos (
+    Fecha_Final DATETIME,
+    Id_Entidad INTEGER,
+    Id_cuenta INTEGER
+);
+CREATE TABLE datos_entidades_telefonos (
+    id_telefono INTEGER NOT NULL PRIMARY KEY,
+    telefono VARCHAR(255)
+);
+CREATE TABLE Documentos_Encargantes (
+    Id_Encargante INTEGER
+);
+CREATE TABLE Encargantes (
+    ultima_modificacion_usuario VARCHAR(255),
+    ultima_modificacion_fecha DATETIME,
+    id_encargante INTEGER NOT NULL PRIMARY KEY,
+    id_tipo INTEGER
+);
+CREATE TABLE encargantes_representantes (
+    id_representante INTEGER,
+    Id_expediente INTEGER,
+    Id_documento INTEGER
+);
+CREATE TABLE Entidades_Propietarios (
+    id_entidad INTEGER,
+    id_entidad_propietario INTEGER,
+    id_entidad_actual INTEGER,
+    fecha_inicial DATETIME,
+    ultima_modificacion_fecha DATETIME,
+    ultima_modificacion_usuario VARCHAR(255),
+    fecha_final DATETIME,
+    accion VARCHAR(255),
+    contexto VARCHAR(255),
+    fecha_consolidacion DATETIME
+);
+CREATE TABLE Profesionales (
+    id_profesional INTEGER NOT NULL PRIMARY KEY,
+    id_tipo_profesional INTEGER,
+    id_colegiado INTEGER,
+    ultima_modificacion_fecha DATETIME,
+    ultima_modificacion_usuario VARCHAR(255)
+);
+CREATE TABLE Tipos_Areas_Geograficas (
+    Id_Area INTEGER NOT NULL PRIMARY KEY,
+    Id_Padre_Area INTEGER,
+    Id_Ambito_Area INTEGER
+);
+CREATE TABLE TIPOS_Areas_Geograficas_Idiomas (
+    Nombre VARCHAR(255),
+    Id_Area INTEGER,
+    id_idioma INTEGER
+);
+CREATE TABLE tipos_arq_colegiados (
+    Id_Tipo_Colegiado INTEGER NOT NULL PRIMARY KEY
+);
+CREATE TABLE Tipos_Autorizacion_Municipal (
+    Id_Tipo_Autorizacion_Municipal INTEGER NOT NULL PRIMARY KEY
+);
+CREATE TABLE Tipos_Autorizacion_Municipal_Idiomas (
+    Nombre VARCHAR(255),
+    Id_Tipo_Autorizacion_Municipal INTEGER,
+    id_idioma INTEGER
+);
+CREATE TABLE Tipos_Documentos_Funciones_Colegiados (
+    id_Funcion INTEGER NOT NULL PRIMARY KEY,
+    Descripcion VARCHAR(255),
+    Codigo VARCHAR(255),
+    DescripicionLarga VARCHAR(255),
+    Exclusivo_Arquitecto VARCHAR(255),
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Documentos_Funciones_Colegiados_Idiomas (
+    Id_Idioma INTEGER,
+    Nombre VARCHAR(255),
+    Nombre_Corto VARCHAR(255),
+    id_Funcion INTEGER
+);
+CREATE TABLE TIPOS_Documentos_Titulos (
+    Id_Tipo_Documento_Titulo INTEGER NOT NULL PRIMARY KEY,
+    Url_Tramite_Web VARCHAR(255),
+    Solo_Modificados BIT,
+    fecha_final DATETIME
+);
+CREATE TABLE TIPOS_Documentos_Titulos_Idiomas (
+    Nombre VARCHAR(255),
+    Id_Tipo_Documento_Titulo INTEGER,
+    id_idioma INTEGER
+);
+CREATE TABLE TIPOS_Domicilios (
+    Id_Tipo_Domicilio INTEGER NOT NULL PRIMARY KEY
+);
+CREATE TABLE TIPOS_Domicilios_Idiomas (
+    Nombre VARCHAR(255),
+    Id_Tipo_Domicilio INTEGER,
+    id_idioma INTEGER
+);
+CREATE TABLE TIPOS_Organismos (
+    descripcion VARCHAR(255),
+    Id_Tipo_Organismo INTEGER NOT NULL PRIMARY KEY
+);
+CREATE TABLE TIPOS_Telefonos (
+    id_tipo_telefono INTEGER NOT NULL PRIMARY KEY
+);
+CREATE TABLE tipos_telefonos_idiomas (
+    nombre VARCHAR(255),
+    id_tipo_telefono INTEGER,
+    id_idioma INTEGER
+);
+CREATE TABLE Tipos_Trabajos_Usos (
+    Id_Tipo_Trabajo_Uso INTEGER NOT NULL PRIMARY KEY
+);
+CREATE TABLE Tipos_Trabajos_Usos_Idiomas (
+    ID INTEGER,
+    Id_Tipo_Trabajo_Uso INTEGER,
+    nombre VARCHAR(255),
+    fu VARCHAR(255),
+    orden INTEGER,
+    Visible VARCHAR(255),
+    fecha_inicio_Aplicacion DATETIME,
+    fecha_fin_aplicacion DATETIME,
+    Id_Idioma INTEGER
+);
+CREATE TABLE tipos_webce_acciones (
+    Id_Accion INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(255),
+    mostrar_en_acciones_pendientes BIT
+);
+CREATE TABLE Tipos_Wizard_Documentos_Grupos_Tematicos (
+    Id_Tipo_Grupo_Tematico INTEGER,
+    Id_Tipo_Autorizacion_Municipal INTEGER,
+    visado BIT,
+    rexistro BIT,
+    visado_obrigatorio BIT,
+    rexistro_obrigatorio BIT,
+    id_tipo_documento_titulo INTEGER,
+    Id_Tipo_Fase INTEGER,
+    orden INTEGER,
+    Funciones_Permitidas VARCHAR(255),
+    Id_Metodo_Calculo INTEGER
+);
+CREATE TABLE Tipos_Wizard_Fases (
+    Id_Tipo_Fase INTEGER NOT NULL PRIMARY KEY,
+    orden INTEGER
+);
+CREATE TABLE Tipos_Wizard_Fases_Idiomas (
+    Nombre VARCHAR(255),
+    Id_Tipo_Fase INTEGER,
+    id_idioma INTEGER
+);
+CREATE TABLE Tipos_Wizard_Grupos_Raiz_Idiomas (
+    Id_Tipo_Grupo_Raiz INTEGER,
+    Nombre VARCHAR(255),
+    id_idioma INTEGER
+);
+CREATE TABLE Tipos_Wizard_Grupos_Raiz_Tematicos (
+    Id_Tipo_Grupo_Raiz INTEGER,
+    Id_Tipo_Grupo_Tematico INTEGER,
+    Fecha_Final DATETIME,
+    Observaciones VARCHAR(255),
+    Advertencia VARCHAR(255)
+);
+CREATE TABLE Tipos_Wizard_Grupos_Tematicos (
+    Id_Tipo_Grupo_Tematico INTEGER NOT NULL PRIMARY KEY
+);
+CREATE TABLE Tipos_Wizard_Grupos_Tematicos_Idiomas (
+    Nombre VARCHAR(255),
+    Id_Tipo_Grupo_Tematico INTEGER,
+    Id_Idioma INTEGER
+);
+CREATE TABLE Validacion_Usuarios (
+    Id INTEGER,
+    IdEntidad INTEGER,
+    Usuario VARCHAR(255),
+    Contrasinal VARCHAR(255),
+    Consulta_datos_non_personalizados BIT,
+    Consulta_datos_personalizados BIT,
+    Consulta_cambio_datos_persoais BIT,
+    Forzar_cambio_contrasinal BIT,
+    Data_caducidade DATETIME,
+    Observacions VARCHAR(255)
+);
+CREATE TABLE datos_entidades_entidades_mail (
+    id_entidad INTEGER,
+    ID_MAIL INTEGER,
+    id_tipo_mail INTEGER,
+    fecha_final DATETIME,
+    mandar_aviso BIT,
+    fecha_inicial DATETIME
+);
+CREATE TABLE datos_entidades_entidades_telefonos (
+    id_entidad INTEGER,
+    ID_TELEFONO INTEGER,
+    id_tipo_telefono INTEGER,
+    fecha_final DATETIME,
+    fecha_inicial DATETIME,
+    mandar_aviso BIT
+);
+CREATE TABLE DATOS_Objetos_Domicilios (
+    id_objeto_con_domicilio INTEGER,
+    id_domicilio INTEGER,
+    Fecha_Final DATETIME,
+    mandarfactura BIT,
+    Id_Tipo_Domicilio INTEGER,
+    Fecha_Inicial DATETIME
 );

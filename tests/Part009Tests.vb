@@ -1,6 +1,7 @@
 Imports System.Xml
 Imports Generic.Databases
 Imports Generic.Log
+Imports Generic.ServiceComponents.Utilities
 Imports SolteVan.ComponentesDeServidor
 
 ''' <summary>
@@ -77,6 +78,121 @@ Public Class Part009Tests
         End Using
     End Sub
 
+    <Test>
+    Public Sub TextoPredefinidoGuardadoCambiaDeTipo()
+        StandInDatabase.Create("DBCentral")
+        Dim oTextos As New TextosPredefinidos()
+
+        oTextos.GrabarNuevoTexto("Aviso de visado", "<p>Su visado está listo.</p>", 1, TiposFormatoTexto.Html, "prueba")
+
+        Check.IsTrue(oTextos.ExisteNombreDeTextoPredefinido("Aviso de visado", 1), "name taken in type 1")
+        Dim drTexto As DataRow = oTextos.GetNombreDeTextosPredefinidos(1).Tables("Textos").Rows(0)
+        Check.AreEqual("<p>Su visado está listo.</p>", oTextos.GetTextoPredefinido(CInt(drTexto("id_texto"))), "text")
+        oTextos.ActualizaTextoPredefinido(CInt(drTexto("id_texto")), "Aviso", "<p>Listo.</p>", TiposFormatoTexto.Html, 1, 2, True)
+        Check.AreEqual(0, oTextos.GetNombreDeTextosPredefinidos(1).Tables("Textos").Rows.Count, "texts of type 1")
+        Check.AreEqual("Aviso", CStr(oTextos.GetNombreDeTextosPredefinidos(2).Tables("Textos").Rows(0)("nombre")), "text of type 2")
+    End Sub
+
+    ''' <summary>A type closed (Fecha_Final set) is left out of the table in a language.</summary>
+    <Test>
+    Public Sub TablaDeTiposEnIdiomaSinLosCerrados()
+        TiposDeMail(StandInDatabase.Create("DBCentral"))
+
+        Dim dtTipos As DataTable = New TablasTipos().DameTablaEnIdioma(New DataSet(), "TIPOS_Mail", "Id_Tipo_Mail", 2, "")
+
+        Check.AreEqual(1, dtTipos.Rows.Count, "types")
+        Check.AreEqual("Correo do colexio", CStr(dtTipos.Rows(0)("Nombre")), "name in Galician")
+    End Sub
+
+    ''' <summary>A client's cache gets the rows changed since its date, and the whole of a table it lacks.</summary>
+    <Test>
+    Public Sub CacheRecibeSoloLoCambiado()
+        TiposDeMail(StandInDatabase.Create("DBCentral"))
+
+        Dim dsCambios As DataSet = New CacheBDServidor().CompruebaTablas(CacheDelCliente(New Date(2022, 1, 1)))
+
+        Check.AreEqual(1, dsCambios.Tables("TIPOS_Mail").Rows.Count, "changed types")
+        Check.AreEqual(1, CInt(dsCambios.Tables("TIPOS_Mail").Rows(0)("Id_Tipo_Mail")), "changed type")
+        Check.AreEqual(4, dsCambios.Tables("TIPOS_Mail_Idiomas").Rows.Count, "names, a table the cache lacks")
+    End Sub
+
+    ''' <summary>A table name that is not a plain name never reaches the SQL.</summary>
+    <Test>
+    Public Sub CacheRechazaNombreDeTablaNoValido()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase, "INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('Preferencias WHERE 1 = 1', '2024-03-01');" & vbLf)
+
+        Check.Throws(Of LogSavedException)(Sub() Call New CacheBDServidor().CompruebaTablas(CacheDelCliente(New Date(2022, 1, 1))))
+    End Sub
+
+    ''' <summary>A search a user saved is listed for its entity and run, in the entity's default order.</summary>
+    <Test>
+    Public Sub FiltroGuardadoBuscaBancos()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        BancoYTitular(oDatabase)
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (13, 2, 'A15000003');" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre, Id_Tipo_Organismo) VALUES (13, 'Abanca', 7);" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Bancos (Id_Entidad_Banco, Numero_Entidad) VALUES (13, '2095');" & vbLf)
+        Dim oFiltros As New FiltrosPredefinidosServidor()
+
+        oFiltros.GuardarFiltro(TiposEntidadesBuscables.Bancos, "admin", "Banco 2080", "DATOS_ENTIDADES_Bancos.Numero_Entidad = '2080'", "Código = 2080")
+
+        Dim drFiltro As DataRow = oFiltros.ObtenerFiltros(TiposEntidadesBuscables.Bancos).Rows(0)
+        Check.AreEqual("Banco 2080", CStr(drFiltro("descripcion_filtro")), "saved search")
+        Dim iColumna As Integer = 0
+        Dim eOrden As DataOrdering
+        Dim dtBancos As DataTable = oFiltros.ObtenerResultados(TiposEntidadesBuscables.Bancos, CStr(drFiltro("consulta")), 2, iColumna, eOrden)
+        Check.AreEqual(1, dtBancos.Rows.Count, "banks found")
+        Check.AreEqual("Banco do Noroeste", CStr(dtBancos.Rows(0)("Nombre")), "bank found")
+        Check.AreEqual(3, iColumna, "default order column")
+        dtBancos = oFiltros.ObtenerResultados(TiposEntidadesBuscables.Bancos, "", 2, iColumna, DataOrdering.Descending)
+        Check.AreEqual("Banco do Noroeste", CStr(dtBancos.Rows(0)("Nombre")), "first by name descending")
+        Check.AreEqual("Abanca", CStr(dtBancos.Rows(1)("Nombre")), "second by name descending")
+    End Sub
+
+    ''' <summary>An answer zipped for the wire (in the setting CompressionPath's folder) unzips to the same text.</summary>
+    <Test>
+    Public Sub RespuestaComprimidaSeDescomprime()
+        Dim sRespuesta As String = "<Expedientes><Expediente Codigo=""2024/0001"">Vivenda unifamiliar</Expediente></Expedientes>"
+
+        Dim aComprimida() As Byte = Utilidades.zip_Response(sRespuesta)
+
+        Check.AreEqual("PK", Text.Encoding.ASCII.GetString(aComprimida, 0, 2), "a zip")
+        Check.AreEqual(sRespuesta, Utilidades.UnzipResponse(aComprimida), "unzipped")
+    End Sub
+
+    ''' <summary>A zip whose entry would land outside the compression folder is refused.</summary>
+    <Test>
+    Public Sub ZipConRutaFueraDelDirectorioSeRechaza()
+        Dim oZip As New MemoryStream()
+        Using oArchivo As New IO.Compression.ZipArchive(oZip, IO.Compression.ZipArchiveMode.Create, True)
+            Using oEscritor As New StreamWriter(oArchivo.CreateEntry("../fuera.xml").Open())
+                oEscritor.Write("<fuera/>")
+            End Using
+        End Using
+
+        Check.Throws(Of LogSavedException)(Sub() Utilidades.UnzipResponse(oZip.ToArray()))
+        Check.IsTrue(Not File.Exists(Path.Combine(Path.GetDirectoryName(System.Configuration.ConfigurationManager.AppSettings("CompressionPath")), "fuera.xml")), "nothing written outside")
+    End Sub
+
+    ''' <summary>A synchronisation step is logged with its message; a data value that is no number loses the entry, silently.</summary>
+    <Test>
+    Public Sub SincronizacionQuedaEnElLog()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+
+        LogSincronizacion.InsertarLog(12, "colegiado", "EnviarRecibirServidor", "Recibir", "Expedientes")
+        LogSincronizacion.InsertarLog(12, "colegiado", "RemoteFileServer", "Subir", "plano.pdf", "sin número")
+
+        Dim dsLog As New DataSet()
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT Descripcion, Datos FROM LogSincronizacion")
+            oDatabase.GetDataSetFromQuery(dbCmd, dsLog, "Log")
+        End Using
+        Check.AreEqual(1, dsLog.Tables("Log").Rows.Count, "entries")
+        Check.AreEqual("Clase: EnviarRecibirServidor; Método: Recibir; Acción: Expedientes", CStr(dsLog.Tables("Log").Rows(0)("Descripcion")), "message")
+        Check.IsTrue(dsLog.Tables("Log").Rows(0)("Datos") Is DBNull.Value, "no data value")
+    End Sub
+
     ''' <summary>
     ''' A new account of the holder (entity 12) at office 0001 of bank 2080 is stored and read back
     ''' with its bank's and office's names, in the dialect DBCentral has.
@@ -119,6 +235,30 @@ Public Class Part009Tests
             "INSERT INTO DATOS_ENTIDADES_Bancos_Oficinas (Id_Entidad_Oficina, Id_Entidad_Banco, Numero_Oficina) VALUES (11, 10, '0001');" & vbLf &
             "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (12, 1, '32000222L');" & vbLf)
     End Sub
+
+    ''' <summary>Mail types 1 (open, changed in 2024) and 2 (closed in 2020), named in Spanish and Galician.</summary>
+    Private Shared Sub TiposDeMail(ByVal oDatabase As DBProvider)
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial, Fecha_Final, Ultima_Modificacion_Fecha) VALUES (1, '2000-01-01', NULL, '2024-03-01');" & vbLf &
+            "INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial, Fecha_Final, Ultima_Modificacion_Fecha) VALUES (2, '2000-01-01', '2020-01-01', '2020-01-01');" & vbLf &
+            "INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (1, 1, 'Correo del colegio');" & vbLf &
+            "INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (1, 2, 'Correo do colexio');" & vbLf &
+            "INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (2, 1, 'Fax');" & vbLf &
+            "INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (2, 2, 'Fax');" & vbLf &
+            "INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Mail', '2024-03-01');" & vbLf &
+            "INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Mail_Idiomas', '2024-03-01');" & vbLf)
+    End Sub
+
+    ''' <summary>A client's cache that holds TIPOS_Mail as of the date given.</summary>
+    Private Shared Function CacheDelCliente(ByVal dtFecha As Date) As DataSet
+        Dim dsCache As New DataSet()
+        Dim dtModificaciones As DataTable = dsCache.Tables.Add("Tipos_Ultimas_Modificaciones")
+        dtModificaciones.Columns.Add("Id_Nombre_Tabla", GetType(String))
+        dtModificaciones.Columns.Add("Ultima_Modificacion", GetType(Date))
+        dtModificaciones.PrimaryKey = New DataColumn() {dtModificaciones.Columns("Id_Nombre_Tabla")}
+        dtModificaciones.Rows.Add("TIPOS_Mail", dtFecha)
+        Return dsCache
+    End Function
 
     ''' <summary>The accounts grid of an entity as the client sends it: new rows have Id_Cuenta -1.</summary>
     Private Shared Function CuentasNuevas() As DataTable

@@ -7,6 +7,10 @@ Imports Generic.ServiceComponents
 ''' </summary>
 Public Class Part018Tests
 
+    Shared Sub New()
+        GuiColores.Cargar()
+    End Sub
+
     ''' <summary>The grid bound to a table hands its rows back as text, a line per row under the header line.</summary>
     <Test>
     Public Sub WinDataGridShowsBoundRows()
@@ -20,6 +24,7 @@ Public Class Part018Tests
             frm.Controls.Add(oGrid)
             frm.Show()
             oGrid.Bind(dTable)
+            GuiColores.Esperar()
 
             Dim asLines() As String = oGrid.DataGridToStringData(vbLf, vbTab, True, True).Split(CChar(vbLf))
             Check.AreEqual(3, asLines.Length, "header and two rows")
@@ -72,3 +77,27 @@ Public Class Part018Tests
     End Sub
 
 End Class
+
+''' <summary>
+''' The user's colours as the program sets them at start (the defaults), and a pause that lets the
+''' grid's scroll-bar thread (150 ms) end while the grid is still there.
+''' </summary>
+Friend Module GuiColores
+
+    Friend Sub Cargar()
+        ColoresDeUsuario.InicializaVariablesColoresControlesDefault()
+        ColoresDeUsuario.ColorPanelIzquierda = ColoresDeUsuario.COLOR_PANELIZQUIERDA_DEFAULT
+        ColoresDeUsuario.ColorPanelIzquierdaDegradado = ColoresDeUsuario.COLOR_PANELIZQUIERDA_DEGRADADO_DEFAULT
+        ColoresDeUsuario.ColorPanelRedondo = ColoresDeUsuario.COLOR_PANELREDONDO_DEFAULT
+        ColoresDeUsuario.ColorPanelRedondoBorde = ColoresDeUsuario.COLOR_PANELREDONDOBORDE_DEFAULT
+    End Sub
+
+    Friend Sub Esperar()
+        Dim dtFin As Date = Date.Now.AddMilliseconds(400)
+        Do While Date.Now < dtFin
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
+End Module

@@ -39,6 +39,8 @@ Public Module Runner
             End Try
         Next
         Console.WriteLine(String.Format("{0} passed, {1} failed", nPassed, nFailed))
+        ' Windows Forms' threads under Mono would keep the process alive after the last test.
+        Environment.Exit(If(nFailed = 0, 0, 1))
         Return If(nFailed = 0, 0, 1)
     End Function
 

@@ -46,6 +46,10 @@ Public Module Constantes
         Organismo = 7
         Colegio = 8
         Delegacion = 9
+        ''' <summary>The office (estudio) of the colegiado, whose addresses TorneRa shows read-only.</summary>
+        Estudio = 10
+        ''' <summary>Professional offices (despachos), whose new addresses default to the building type.</summary>
+        DespachosProfesionales = 11
     End Enum
 
 #End Region
@@ -109,6 +113,28 @@ Public Module Constantes
         Libroincidencias = 40
         NotificacionCoaatsCfoVisado = 41
         CopiaAutenticada = 42
+        ''' <summary>Every series: -1 leaves the series out of the avisos' filters.</summary>
+        Todas = -1
+        ''' <summary>The series the server's avisos (GestorAvisos, ColaAvisos, Aviso) also send.</summary>
+        AvisoPagoVisadoCierreArquitecto = 43
+        AvisoRetencionDocumentos = 44
+        AvisoRenunciaArquitectoTecnico = 45
+        AvisoPagoRenunciaTecnicosRetirarDocumento = 46
+        AvisoPagoMinutaAdeudoAEntidad = 47
+        AvisoPagoMinutaAEntidad = 48
+        SerieA = 49
+        SerieB = 50
+        SerieC = 51
+        AvisoRetencionCFODiligencia = 52
+        AvisoDiligenciaPendienteVerOVisar = 53
+        IdSerieVisadoProyecto = 54
+        IdSerieCertificacionObra = 55
+        IdSerieFichaTrabajadorTotal = 56
+        IdSerieIdFichaTrabajadorParcial = 57
+        AvisoRenunciaArquitectoTecnicoSinVisado = 58
+        NotificacionPeticionContinuarConRevisionTecnica = 59
+        NotificacionPeticionConfirmacionDocumentacion = 60
+        RetencionDocumentacion = 61
     End Enum
 
 
@@ -139,6 +165,11 @@ Public Module Constantes
         CorreoOrdinario = 4
         SMS = 6
         TorneRa = 5
+        ''' <summary>The channels the server's avisos also name: bulk printing and the web ones.</summary>
+        IdCanalImpresionMasiva = 7
+        eNotificacionWeb = 8
+        EPV = 9
+        Internet = 10
     End Enum
 
     ''' <summary>
@@ -157,12 +188,18 @@ Public Module Constantes
     Public Enum ETipoObjetoAvisable
         Documento
         Expediente
+        ''' <summary>An aviso about a colegiado (by number) or an entity.</summary>
+        ColegiadoNumColegio = 2
+        Entidad = 3
     End Enum
 
     Public Enum TiposClientesParaAvisosEconomicos
         ColegiadoTORTAFEN = 1
         ColegiadoHabilitado = 2
         Profesional = 3
+        Firmante = 4
+        Encargante = 5
+        NoColegiadoExtranjero = 6
     End Enum
 
 
@@ -256,12 +293,31 @@ Public Module Constantes
         CE = 1
         Web = 2
         WebCe = 3
+        Expedientes = 4
+        Tramitador = 5
+        Interesado = 6
+        ConcellosWeb = 7
+        CanalDocumentalWeb = 8
+        ApplicacionExternaSolteVan = 9
+        AplicacionVenBas = 10
+        ConsolaServicios = 11
+        GestionEconomicaAdministracionDocumento = 12
+        DatosSala = 13
+        EREG = 14
+        CASA = 15
+        Jalvario = 16
+        DesdeServidor = 17
+        NINGUNO = 255
     End Enum
 
     Public Enum TiposEstadoAutenticacion
         NoIdentificado = 0
         IdentificadoNoAutorizado = 1
         IdentificadoAutorizado = 2
+        ''' <summary>The client's certificate checks (EvlaRex.Seguridad's CertificadoTORTAFEN): a certificate
+        ''' of the entity's authority is in the store but is not the valid one, or it is.</summary>
+        CertificadoCaducado = 3
+        CertificadoCorrecto = 4
     End Enum
 
     ''' <summary>
@@ -287,6 +343,35 @@ Public Module Constantes
         OperacionProhibida = 403
         RequisitosEconomicosNoSatisfechos = 5
         Informacion = 6
+        Incidencia = 404
+        Información = informacion
+        Errores = 405
+        Avisos = 406
+        [ERROR] = 407
+        aceptacion = 408
+        observaciones = 409
+        clObservacion = 410
+        clIncidencia = 411
+        PermisoDenegado = 412
+        Observacion = 413
+        Aviso = 414
+        Pregunta = 415
+        Observación = 416
+        Warning = 417
+        Comprobacion = 418
+        ErrorControlado = 419
+        AccionRealizada = 420
+        MensajeValidacion = 421
+        ErrorMensaje = 422
+        Confirmacion = 423
+        Advertencia = 424
+        ErrorDeInsertContenidoEnElServidor = 425
+        ErrorAlProcessoPeticion = 426
+        ErrorSinPermisosSobreEsteExpediente = 427
+        ErrorIncidencia = 428
+        AvisoModificable = 429
+        ErrorNoModificable = 430
+        Proceso = 431
     End Enum
 
 #Region "Libros"
@@ -382,6 +467,9 @@ Public Module Constantes
         AnexoIII = 6
         Visado = 7
         AutorizacionCSS = 8
+        VisadoRiesgo = 9
+        Indice = 10
+        Coletivos = 11
     End Enum
 
     ''' <summary>
@@ -465,6 +553,11 @@ Public Module Constantes
         OtrosProfesionales = 3
         ColegiosArquitectosTecnicos = 4
         Otros = 5
+        DIRECCION = 6
+        Profesionales = 7
+        UnidadAdministrativa = 8
+        Profesional = 9
+        Dilixencia = 10
     End Enum
 #End Region
 
@@ -560,6 +653,11 @@ Public Module Constantes
         Trabajos_Profesionales_Acciones = 86
         Trabajos_Profesionales_Fases_Estructura_Documental = 87
         Documentacion_Fisica_Tramitada = 90
+        Superficie = 100
+        Tra_superficies = 101
+        Id_DocumentoObservacion = 102
+        tp_acciones_por_estructura = 103
+        DocumentoObservacion = 104
     End Enum
 
 
@@ -584,6 +682,10 @@ Public Module Constantes
         Sociedades
         PersonasYOrganismos
         Profesionales
+        ''' <summary>Other technicians and other agents (by NIF), and the users, that the search panels also offer.</summary>
+        OtrosTecnicos
+        OtrosAgentes
+        Usuarios
     End Enum
 
     ''' <summary>
@@ -620,6 +722,11 @@ Public Module Constantes
         CERES_UAE = 13
         CERES_CAMERFIRMA = 14
         OtrosCertificados = -1
+        Camerfirma_Cam = 15
+        ''' <summary>The authorities the client's certificate checks also name: an administration's
+        ''' own authority, and a test one whose OCSP check always answers valid.</summary>
+        ESPECIALIZADO_ADMON_ECLERCAL_TOLEDO = 16
+        OSCP_FICTICIO = 17
     End Enum
 
     Public Enum TiposPermisoSincronizacion
@@ -642,6 +749,7 @@ Public Module Constantes
         SelloRexistroCustodia = 12
         SelloEnlace = 13
         SelloEnlaceDocParcial = 14
+        ConSello = 15
     End Enum
 #End Region
 
@@ -660,12 +768,23 @@ Public Module Constantes
         Restaurar = 3
         Agregar = 4
         Eliminar = 5
+        Accion_IniciarTrabajoConFichero = 6
+        Annadir_Documento = 7
+        DiligenciaArchivoExcluir = 8
+        DiligenciaCertificadoSustituyeArchivo = 9
     End Enum
 
     Public Enum TiposAnulacionArchivoCVE
         Anulado = 1
         Sustituido = 2
         AnuladoSustituido = 3
+        AnuladoSensometido = 4
+        Retirada = 5
+        Rectificada = 6
+        Reemplazada = 7
+        TramitacionAnulada = 8
+        AnuladoPorUsuario = 9
+        ModificacionExpediente = 10
     End Enum
 
     ''' <summary>
@@ -678,6 +797,7 @@ Public Module Constantes
         Desconocido = 3
         ''' <summary>No answer could be had from the OCSP server.</summary>
         ErrorDesconocido = 4
+        good = 5
     End Enum
 
     Public Enum TiposArchivosRenuncias
@@ -691,6 +811,15 @@ Public Module Constantes
         Emitida = 2
         Denegada = 3
         Utilizada = 4
+        PendienteRevisarTecnico = 5
+        NoCreada = 6
+        Visado = 7
+        Pendiente = 8
+        Desestimado = 9
+        SolicitadoParaCopiar = 10
+        EnRevisionVisadoCFOCOAG95 = 11
+        Diligenciado = 12
+        Denegado = 13
     End Enum
 
 
@@ -718,6 +847,15 @@ Public Module Constantes
         Borrador = 3
         BorradorConfirmado = 4
         PendienteEmisionIXMEVIO = 5
+        Trabajo_Anulado = 6
+        PendienteFirma = 7
+        Instado = 8
+        Vigente = 9
+        CargadaPedidoCSAE = 10
+        Obsoleta = 11
+        Pendiente = 12
+        Anulada = 13
+        Recibida = 14
     End Enum
 
     Public Enum TiposEstadosLibroIncidencias
@@ -726,6 +864,10 @@ Public Module Constantes
         Recepcionado = 2
         Borrador = 3
         BorradorConfirmado = 4
+        NoDefinido = 5
+        SinDefinir = 6
+        Pendientefirmar = 7
+        SOE = 8
     End Enum
 
     ''' <summary>
@@ -750,6 +892,26 @@ Public Module Constantes
         LibroOrdenes = 3
         LibroIncidencias = 4
         AcusesRecibo = 5
+        ''' <summary>The audit files and the generated files that the avisos attach.</summary>
+        eAuditoria = 6
+        eGenerado = 7
+        Diligencia = 8
+        DocumentosPrincipales = 9
+        ArchivosCFO = 10
+        TiposCFOArchivos = 11
+        RenunciasFunciones = 12
+        Biblioteca = 13
+        CategoríaCFO = 14
+        FuncionesEncargado = 15
+        DocumentacionRenuncia = 16
+        DocumentacionLibroOrdenes = 17
+        DocumentacionDocumento = 18
+        DocumentacionAcusesRecibo = 19
+        _Sin_categoria = 20
+        Recepcion = 21
+        Ninguno = 22
+        SoporteModificado = 23
+        LibroIncidencias1 = 24
     End Enum
 
 #Region "Caracteristicas fisicas"
@@ -783,6 +945,10 @@ Public Module Constantes
     Public Enum TiposEntidades
         Personas = 1
         Organismo = 2
+        Colegio = 3
+        Colegiado = 4
+        PFS = 5
+        EntidadesJuridicas = 6
     End Enum
 
     Public Enum TiposPublicacionesTecnicasTipo
@@ -803,11 +969,16 @@ Public Module Constantes
         Ingeniero = 4
         Otrosprofesionales = 5
         Constructor = 6
+        Colegiado = 7
+        NADA = 8
+        SinCualificar = 9
     End Enum
 
     Public Enum TiposHabilitados
         NoHabilitado = 1
         Habilitado = 2
+        Titular = 3
+        Laboral = 4
     End Enum
 
     Public Enum TiposColegiados
@@ -815,6 +986,16 @@ Public Module Constantes
         Sociedades = 2
         SociedadProfesional = 3
         SociedadMultidisciplinar = 4
+        SCP = 5
+        SLP = 6
+        UTE = 7
+        Profesional = 8
+        Colegiado = 9
+        Individual = 10
+        Arquitecto = 11
+        TipoDesconocido = 12
+        SociedadST = 13
+        SociedadCT = 14
     End Enum
 
     Public Enum TiposEstatusColegial
@@ -822,6 +1003,12 @@ Public Module Constantes
         Baja = 2
         CambioResidencia = 3
         AltaEspecial = 4
+        Ejerciente = 5
+        JUBILADO = 6
+        Comisionado = 7
+        Colegiado = 8
+        clColegiadoDeBaja = 9
+        No_colegiado = 10
     End Enum
 
     Public Enum TiposEstatusLaboral
@@ -829,6 +1016,14 @@ Public Module Constantes
         Jubilado = 2
         Fallecido = 3
         ActivoNoEjerciente = 4
+        Ejerciente = 5
+        EjercienteYAsalariado = 6
+        PARADO = 7
+        DESEMPLEADO = 8
+        BajaLaboral = 9
+        BajaTemporal = 10
+        Eventual = 11
+        clEstatusLaboralActivo = 12
     End Enum
 
     Public Enum TiposEstatusPagos
@@ -858,6 +1053,13 @@ Public Module Constantes
         Estudio = 2
         Ubicacion = 3
         Social = 4
+        ProfesionalPersonal = 5
+        Notificaciones = 6
+        Avisos = 7
+        dtProfesional = 8
+        dtPersonal = 9
+        Profesional = 10
+        Fiscal = 11
     End Enum
 
     Public Enum TiposOrganismos
@@ -883,6 +1085,12 @@ Public Module Constantes
         Notaria = 12
         Europrofesionales = 13
         ColegioArquitectosOtraProvincia = 14
+        Promotor = 19
+        GrupoPromotorSinADefinir = 20
+        Banco = 21
+        OficinaBanco = 22
+        Colegio = 23
+        DelegacionColegio = 24
     End Enum
 
     ''' <summary>
@@ -959,6 +1167,16 @@ Public Module Constantes
     Public Enum TiposFormatos
         Fisico = 1
         Digital = 2
+        Tramitado = 3
+        NoTramitado = 4
+        Numérico = 5
+        SellosNoIncorporados = 6
+        SellosIncorporados = 7
+        Electronico = 8
+        Papel = 9
+        Pdf = 10
+        archivoPDF = 11
+        FDB_Digital = 12
     End Enum
 
     ''' <summary>
@@ -976,6 +1194,7 @@ Public Module Constantes
         Fisico = 1
         Digital = 2
         Digital_IXMEVIO = 3
+        IXMEVIO_FirmaColegio = 4
     End Enum
 
     Public Enum TiposMail
@@ -986,6 +1205,13 @@ Public Module Constantes
         Estudio = 5
         Particular = 6
         Sociedad = 7
+        ''' <summary>The addresses the avisos also use.</summary>
+        IdMailTrabajador = 8
+        Aviso = 9
+        Trabajo = 10
+        Profesionales = 11
+        TrabajoProfesional = 12
+        GeneralProfesional = 13
     End Enum
 
     Public Enum TiposTelefonos
@@ -995,6 +1221,7 @@ Public Module Constantes
         EstudioMovil = 4
         Fax_Estudio = 5
         Contacto = 6
+        Fax = 7
     End Enum
 
     Public Enum TiposWebTORTAFEN
@@ -1030,6 +1257,7 @@ Public Module Constantes
         PorFuera = 1
         PorDentro = 2
         Ninguna = 3
+        SinFirma = 4
     End Enum
 
     Public Enum TiposResultadosFirma
@@ -1046,6 +1274,7 @@ Public Module Constantes
     Public Enum tiposRestricciones
         Advertir = 1
         Denegar = 2
+        Incompatibilidad = 3
     End Enum
 
     Public Enum tiposRestriccionesRelaciones
@@ -1053,12 +1282,21 @@ Public Module Constantes
         Presentado = 1
         Retenido = 2
         Visado = 3
+        Ninguno = 4
+        Pendientes = 5
+        NecesitanModificacion = 6
+        Historicos = 7
+        RetencionSubsanacion = 8
+        VisadoSubsanacion = 9
+        Redactar = 10
+        VisadoContenido = 11
     End Enum
 
     Public Enum tiposRestriccionesReset
         NoReset = 0
         ResetCompleto = 1
         ResetParcial = 2
+        Borrar = 3
     End Enum
 #End Region
 
@@ -1068,6 +1306,26 @@ Public Module Constantes
         Visado = 0
         VisadoUrgente = 1
         Registro = 2
+        licencias = 3
+        comunicaciones = 4
+        Rexistro = 5
+        PresentadoTORTAFEN = 6
+        interColegial = 7
+        VisadoSinPresupuesto = 8
+        TrabajoTradicional = 9
+        Encomienda = 10
+        TrabajoAmplicion = 11
+        SinTipo = 12
+        ENCOMIENDAS = 13
+        PermisoFachada = 14
+        Encomenda = 15
+        clItemTipoTramiteEnMunicipal = 16
+        clItemTipoTramiteEnInicio = 17
+        PresentadoSinProyecto = 18
+        Normal = 19
+        Conjunto = 20
+        Colegiacion = 21
+        TramiteRegistro = 22
     End Enum
 
     ''' <summary>
@@ -1134,6 +1392,8 @@ Public Module Constantes
         Puede = 1
         DebenTodosConAlmenosUnaFuncion = 2
         DebenTodosConTodaslasFunciones = 3
+        FirmaObligatoria = 4
+        FirmaRQEnColegioO1Colegiado = 5
     End Enum
 
     Public Enum ETiposExpedientesAtributos
@@ -1154,6 +1414,7 @@ Public Module Constantes
         ''' Implicit value 9, one after OtrosTramites.
         ''' </summary>
         Ejecucion
+        Arquitecto = 10
     End Enum
 
     Public Enum tiposGruposRaiz
@@ -1180,6 +1441,9 @@ Public Module Constantes
         Urbanizacion = 4
         Planeamiento = 5
         OtrosTrabajos = 6
+        encomiendas = 7
+        GT_EDIFICACION = 8
+        NODEFINIDO = 9
     End Enum
 #End Region
 
@@ -1196,6 +1460,12 @@ Public Module Constantes
         PRO = 1
         DEM = 2
         GEN = 3
+        Arquitectura = 4
+        Urbanismo = 5
+        Instalaciones = 6
+        Proyecto = 7
+        Dirección = 8
+        Ejecución = 9
     End Enum
 #End Region
 
@@ -1206,6 +1476,7 @@ Public Module Constantes
         Encabezado = 0
         Pie = 1
         Info = 2
+        Advertencia = 3
     End Enum
 
     ''' <summary>
@@ -1226,6 +1497,7 @@ Public Module Constantes
         HONORARIOS_MANUALES
         CERTIFICADOS_FINALES_OBRA
         RECONOCIMIENTO_FIRMA
+        Edificacion = 14
     End Enum
 #End Region
 
@@ -1262,6 +1534,7 @@ Public Module Constantes
     Public Enum iTiposPagos
         Liquidaciones = 1
         Cuotas = 2
+        PagosColegios = 3
     End Enum
 
     Public Enum iTiposCanalesEconomicos
@@ -1288,6 +1561,14 @@ Public Module Constantes
         TipoFav = 13
         TipoServicioVisado = 15
         TipoServicioVisadoOO = 16
+        ''' <summary>The commission (encargo) concept the encargantes' avisos look for.</summary>
+        eEncargo = 17
+        SELLO_PROVISIONAL = 18
+        REPERCUSION_COSTE = 19
+        DescuentoCentroUnidadadAdministrativa = 20
+        FacturacionHonorarios = 21
+        Editable_por_el_Colegiado = 22
+        Minutas = 23
     End Enum
 
 #End Region
@@ -1314,6 +1595,8 @@ Public Module Constantes
         AsistenteTiposDocumentacion
 
         AsistenteOtrosTramites
+        ''' <summary>The help on the user's certificates (FormCertificadosCliente).</summary>
+        Usuarios
     End Enum
 #End Region
 
@@ -1329,6 +1612,75 @@ Public Module Constantes
         Provincia = 3
         Region = 2
         Pais = 1
+    End Enum
+
+#End Region
+
+#Region "Constantes que nombran los componentes de servidor (añadidas para RegistroDocumental)"
+    ' Names the server components use and that this module did not declare. Values are numbered in
+    ' the order the callers use them, 0 for the member that means none.
+
+    Public Enum CategoriasArchivos
+        Documento = 1
+    End Enum
+
+    Public NotInheritable Class Constantes_Booleanos
+        Public Const Boolean_True As Boolean = True
+        Public Enum BooleanByte As Byte
+            [False] = 0
+            [True] = 1
+        End Enum
+    End Class
+
+    Public NotInheritable Class Constantes_Tramitacion
+        Public Enum TiposTrabajo
+            ENCOMENDA = 1
+            LIBRO_INCIDENCIAS = 2
+        End Enum
+    End Class
+
+    Public Enum TipoProceso
+        tramitacion = 1
+    End Enum
+
+    Public Enum TiposAreas
+        Administrativo = 1
+    End Enum
+
+    Public Enum TiposDeDocumento
+        CFP = 1
+        Encargo = 2
+    End Enum
+
+    Public Enum TiposDeDocumentos
+        AutorizacionCertificadoFinalObra = 1
+    End Enum
+
+    Public Enum TiposDireccionesIncidencias
+        Aviso = 1
+    End Enum
+
+    Public Enum TiposEstadoVisualEstructura
+        VacioOSinArchivos = 0
+        NormalOConMenosDe20Archivos = 1
+        FirmasRestantes = 2
+    End Enum
+
+    Public Enum iTipoDocumentoTitulo
+        ModificacionProyectoEnEjecucion = 1
+    End Enum
+
+    ''' <summary>A flag stored as a number: Cierto (1) or Falso (0).</summary>
+    Public Enum CosasGuapas
+        Falso = 0
+        Cierto = 1
+    End Enum
+
+    Public Enum tiposCalculoGrupoTematico
+        Demolicion_Urbanizacion = 1
+        sustitucionDeRedesYPavimentacion = 2
+        EdificioPreexistente = 3
+        Demoler_Baleirar_Edificio = 4
     End Enum
 
 #End Region

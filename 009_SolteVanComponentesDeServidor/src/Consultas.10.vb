@@ -14,7 +14,7 @@ Imports Generic.Log.Server
 ''' The caller runs it and disposes it. On any failure the error is written to the log file, and a
 ''' LogSavedException without the original exception is thrown instead.
 ''' </summary>
-Public Module Consultas
+Partial Public Module Consultas
 
 #Region "Consultas a la tabla entidades_propietario"
 

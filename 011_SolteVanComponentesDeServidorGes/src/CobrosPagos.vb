@@ -1363,7 +1363,7 @@ Public Class CobrosPagos
                     drowResumen = dTableResumenes.Rows(irow)
                     'Actualizamos el estatus del resumen a Cobrado (C).
                     ResumenesEconomicos.ActualizaEstatusResumenEconomico(drowResumen.Item(ID_RESUMEN), "C", dbtrans, sUsuario)
-                    ResumenesEconomicos.ActualizaFechaResumenEconomico(drowResumen.Item(ID_RESUMEN), dtFecha.ToShortDateString, sUsuario, dbtrans)
+                    ResumenesEconomicos.ActualizaFechaResumenEconomico(CInt(drowResumen.Item(ID_RESUMEN)), dtFecha.ToShortDateString, sUsuario, dbtrans)
 
                     ResumenesEconomicos.ActualizarEstatusConceptosEconomicos(drowResumen.Item(ID_RESUMEN), "C", dbtrans, sUsuario)
 

@@ -114,7 +114,7 @@ Partial Public Module Consultas
                                   , ByVal sNombreColegiado As String _
                                   , ByVal iTipoEntidad As Integer _
                                   , ByVal sExpedienteCodigoBELLAREX As String _
-                                  , ByVal iTipoServicio As Constantes.TiposServicios) As IDbCommand
+                                  , ByVal iTipoServicio As SolteVan.ComponentesDeServidor.Constantes.TiposServicios) As IDbCommand
 
         Dim sbSql As StringBuilder
         Dim dbCmd As IDbCommand

@@ -323,7 +323,7 @@ Partial Public Module Consultas
         Try
             ' Any provider other than SQL Server falls to the Access-style syntax, not only
             ' OleDB ones.
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.dbProviderSQLServer Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 dbCmd = dbCmdSelectConceptoEconomicosDocumentoIdentificadorSqlServer(iIdExpediente, iIdDocumento, iIdentificador, sStatus)
             Else
                 dbCmd = dbCmdSelectConceptoEconomicosDocumentoIdentificadorOleDB(iIdExpediente, iIdDocumento, iIdentificador, sStatus)

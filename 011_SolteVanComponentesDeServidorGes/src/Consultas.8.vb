@@ -111,7 +111,7 @@ Partial Public Module Consultas
 #Region "Query Para Sacar alguna Propiedad"
     Friend Function dbCmdSelectResumenesDocumento(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer) As IDbCommand
         Try
-            If Database.Item(0).CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlClient Then
+            If Database.Item(0).CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectResumenesDocumentoSqlServer(iIdExpediente, iIdDocumento)
             Else
                 Return dbCmdSelectResumenesDocumentoOleDB(iIdExpediente, iIdDocumento)

@@ -157,7 +157,7 @@ Partial Public Class ResumenesEconomicos
                     dbcmdUpdateEstatusConcepto = Consultas.dbCmdUpdateConceptosEconomicosEstatus(CType(drowConcepto(ID_CONCEPTO), Integer), "P", sUsuario)
                     dbcmdUpdateEstatusConcepto.Transaction = dbtrans
                     Database.Item("DBCentral").ExecuteQuery(dbcmdUpdateEstatusConcepto)
-                    If drowConcepto(IDENTIFICADOR) = Constantes.iTiposConceptosEconomicos.Minuta Then
+                    If drowConcepto(IDENTIFICADOR) = ComponentesDeServidor.Constantes.iTiposConceptosEconomicos.TipoDescuentoMinuta Then
                         bObraOficial = bEsConceptoObraOficial(CType(drowConcepto(ID_CONCEPTO), Integer))
                         ' The code is read before the counter for this year, delegation and
                         ' obra-oficial flag is advanced by 1. A minuta concept therefore gets its
@@ -249,7 +249,7 @@ Partial Public Class ResumenesEconomicos
             dbcmdUpdateEstatusConcepto = Consultas.dbCmdUpdateConceptosEconomicosEstatus(CType(drowResumenConcepto(ID_CONCEPTO), Integer), "P", sUsuario)
             dbcmdUpdateEstatusConcepto.Transaction = dbtrans
             Database.Item("DBCentral").ExecuteQuery(dbcmdUpdateEstatusConcepto)
-            If drowResumenConcepto(IDENTIFICADOR) = Constantes.iTiposConceptosEconomicos.Minuta Then
+            If drowResumenConcepto(IDENTIFICADOR) = ComponentesDeServidor.Constantes.iTiposConceptosEconomicos.TipoDescuentoMinuta Then
                 bObraOficial = bEsConceptoObraOficial(CType(drowResumenConcepto(ID_CONCEPTO), Integer))
                 sCodigoMinuta = sDameCodigoMinuta(dtFechaResumen.Year, iIdDelegacionTramite, bObraOficial)
                 dbcmdUpdateCodigoMinuta = Consultas.dbCmdUpdateCodigoMinuta(CType(drowResumenConcepto(ID_CONCEPTO), Integer), sCodigoMinuta, sUsuario)

@@ -588,7 +588,7 @@ Partial Public Class ResumenesEconomicos
             Dim dSet As New DataSet
             Dim dbCmd As System.Data.IDbCommand
 
-            dbCmd = dbCmdSelectResumenDocumentosImplicados(iIdResumen)
+            dbCmd = Consultas.dbCmdSelectDocumentosEncargantesEnResumen(iIdResumen)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, RESUMEN_DOCUMENTOS)
 
             Return dSet

@@ -197,7 +197,7 @@ Partial Public Class ResumenesEconomicos
             dSet = New DataSet
             ' Only concepts of type MINUTAS with status "A" are read, and no transaction is
             ' used.
-            dbcmd = Consultas.dbCmdSelectConceptoEconomicosDocumentoIdentificador(iIdExpediente, iIdDocumento, Constantes.iTiposConceptosEconomicos.MINUTAS, "A")
+            dbcmd = Consultas.dbCmdSelectConceptoEconomicosDocumentoIdentificador(iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.iTiposConceptosEconomicos.TipoDescuentoMinuta, "A")
             Database.Item("DBCentral").GetDataSetFromQuery(dbcmd, dSet, MINUTAS_DOCUMENTO)
             DameDocumentoMinutas = dSet.Tables(0)
         Catch exc As LogSavedException
@@ -383,8 +383,8 @@ Partial Public Class ResumenesEconomicos
                         ' Any failure in this block is discarded without logging. The concept
                         ' insert above and the minuta insert below still go ahead.
                         Try
-                            If (rowConceptoEconomico.Item(TIPO_ENTIDAD_PARA_NAVISION) = Constantes.TiposEntidadesParaNavision.Abogado _
-                            Or rowConceptoEconomico.Item(TIPO_ENTIDAD_PARA_NAVISION) = Constantes.TiposEntidadesParaNavision.Procurador) Then
+                            If (rowConceptoEconomico.Item(TIPO_ENTIDAD_PARA_NAVISION) = ComponentesDeServidor.Constantes.TiposEntidadesParaNavision.OtrosProfesionales _
+                            Or rowConceptoEconomico.Item(TIPO_ENTIDAD_PARA_NAVISION) = ComponentesDeServidor.Constantes.TiposEntidadesParaNavision.OtrosProfesionales) Then
                                 ' Existing data for the row is deleted first so the insert
                                 ' replaces it rather than adding a second copy. This runs only
                                 ' for the Abogado and Procurador entity types.
@@ -395,7 +395,7 @@ Partial Public Class ResumenesEconomicos
                             'error al insertar datos facturación de otros profesionales
                         End Try
                         'insertar minuta 
-                        If rowConceptoEconomico.Item(IDENTIFICADOR) = Constantes.iTiposConceptosEconomicos.MINUTAS Then
+                        If rowConceptoEconomico.Item(IDENTIFICADOR) = ComponentesDeServidor.Constantes.iTiposConceptosEconomicos.TipoDescuentoMinuta Then
                             InsertaMinuta(rowConceptoEconomico, dbtransGES, sUsuario)
                         End If
 
@@ -539,7 +539,7 @@ Partial Public Class ResumenesEconomicos
                         End If
 
                         'insertar minuta 
-                        If rowConceptoEconomico.Item(IDENTIFICADOR) = Constantes.iTiposConceptosEconomicos.MINUTAS Then
+                        If rowConceptoEconomico.Item(IDENTIFICADOR) = ComponentesDeServidor.Constantes.iTiposConceptosEconomicos.TipoDescuentoMinuta Then
                             If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
                                 InsertaMinutaNav(rowConceptoEconomico, dbtransGES, sUsuario)
                             Else

@@ -107,7 +107,7 @@ Partial Public Class ResumenesEconomicos
             dSet = New DataSet
 
             ' The Nav variant of the query is used when TORNERA is False.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 dbcmd = Consultas.dbCmdSelectConceptoEconomicoMinutaNav(iIdConcepto)
             Else
                 dbcmd = Consultas.dbCmdSelectConceptoEconomicoMinuta(iIdConcepto)
@@ -139,7 +139,7 @@ Partial Public Class ResumenesEconomicos
                     'de bolsa (a peticion o bajo petición con colectividad), se cambia la delegación por
                     'la delegación digital
                     If dSet.Tables("MINUTA").Rows(0)(ID_CONCEPTO_DELEGACION) = 0 Then
-                        iDeleg = Configuration.ConfigurationSettings.AppSettings.Get("CodDelegacionDigital")
+                        iDeleg = System.Configuration.ConfigurationSettings.AppSettings.Get("CodDelegacionDigital")
                     End If
 
                     dbcmd = Consultas.dbCmdSelectUltimoCodigoMinuta(sYear, iDeleg, bTortafen)
@@ -227,7 +227,7 @@ Partial Public Class ResumenesEconomicos
 
         Try
             ' Both branches build the same filter and differ only in which delete routine runs.
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 If sfiltro <> "" Then
                     ' Extends the caller's filter, for example "Estatus='P'" becomes "Estatus='P'
                     ' And automatico=1".
@@ -271,7 +271,7 @@ Partial Public Class ResumenesEconomicos
             Else
                 sfiltro = " identificador='" & 5 & "'"
             End If
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 EliminaConceptosEconomicosProvisionalesDocumento(iIdExpediente, iIdDocumento, dbtrans, dbtransVisado, sfiltro, sUsuario)
             Else
                 EliminaConceptosEconomicosProvisionalesDocumentoNav(iIdExpediente, iIdDocumento, dbtrans, dbtransVisado, sfiltro, sUsuario)

@@ -202,7 +202,11 @@ Partial Class FormInformacion
         Me.Controls.Add(Me.PanelCabecera)
         Me.Controls.Add(Me.Panel1)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
-        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        ' The form's .resx is not among the sources: without it the form keeps the default icon.
+        Try
+            Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Catch ex As System.Resources.MissingManifestResourceException
+        End Try
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "FormInformacion"

@@ -436,7 +436,7 @@ Public Class WinComboBox
 				' The blank entry always occupies index 0 in table mode. The shadowed
 				' SelectedIndex hides it by shifting every index by one.
 				oComboBoxItem = New WinComboBoxItem
-				oComboBoxItem.DisplayText = ""
+				oComboBoxItem.DisplayText = IIf(m_sTextoPrimerElemento Is Nothing, "", m_sTextoPrimerElemento)
 				oComboBoxItem.Value = Nothing
 				Me.Items.Add(oComboBoxItem)
 				If Not oDataView Is Nothing Then
@@ -480,6 +480,19 @@ Public Class WinComboBox
 #End Region
 
 #Region "Propiedades Ofrecidas"
+	''' <summary>
+	''' Text of the blank entry at index 0 in table mode (e.g. "-Seleccionar tipo-"); empty when not set.
+	''' Takes effect when the list is next built, so it is set before DataSource.
+	''' </summary>
+	Private m_sTextoPrimerElemento As String
+	Public Property TextoPrimerElemento() As String
+		Get
+			Return m_sTextoPrimerElemento
+		End Get
+		Set(ByVal value As String)
+			m_sTextoPrimerElemento = value
+		End Set
+	End Property
 	Public Property DataSource() As Object
 		Get
 			Return m_oDataSource

@@ -422,7 +422,7 @@ Public Class WinDataGrid
         Me.BeginUpdate()
 
         Select Case iMode
-            Case DisplayModes.View
+            Case DisplayModes.EditSelection
                 Me.BackColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorForm)
                 ' The add-new setting is saved only when leaving Edit. Going from Print to Print
                 ' again would otherwise save the False set just below, and Edit could not restore
@@ -453,7 +453,7 @@ Public Class WinDataGrid
                 Me.BackColor = Color.White
                 Me.BorderStyle = BorderStyle.FixedSingle
 
-            Case DisplayModes.EditSelection
+            Case DisplayModes.View
                 Me.BackColor = Color.White
                 Me.EnableAddNew = False
                 Me.Properties.DisplayHorzLines = True
@@ -494,7 +494,7 @@ Public Class WinDataGrid
             ' kept.
             If m_iDisplayMode = DisplayModes.Edit Then
                 Me.BackColor = Color.White
-            ElseIf m_iDisplayMode = DisplayModes.View Then
+            ElseIf m_iDisplayMode = DisplayModes.EditSelection Then
                 Me.BackColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorForm)
             End If
 
@@ -535,7 +535,7 @@ Public Class WinDataGrid
 
             If m_iDisplayMode = DisplayModes.Edit Then
                 Me.BackColor = Color.White
-            ElseIf m_iDisplayMode = DisplayModes.View Then
+            ElseIf m_iDisplayMode = DisplayModes.EditSelection Then
                 Me.BackColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorForm)
             End If
 
@@ -573,7 +573,7 @@ Public Class WinDataGrid
 
             If m_iDisplayMode = DisplayModes.Edit Then
                 Me.BackColor = Color.White
-            ElseIf m_iDisplayMode = DisplayModes.View Then
+            ElseIf m_iDisplayMode = DisplayModes.EditSelection Then
                 Me.BackColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorForm)
             End If
 
@@ -741,7 +741,7 @@ Public Class WinDataGrid
                 Me.Binder.InternalColumns.Item(iCounter).StyleInfo.BackColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorTextboxMandatory)
                 Me.Binder.InternalColumns.Item(iCounter).StyleInfo.CellAppearance = GridCellAppearance.Flat
 
-            ElseIf m_iDisplayMode = DisplayModes.View Then
+            ElseIf m_iDisplayMode = DisplayModes.EditSelection Then
                 Me.Binder.InternalColumns.Item(iCounter).StyleInfo.BackColor = Me.BackColor
                 Me.Binder.InternalColumns.Item(iCounter).StyleInfo.CellAppearance = GridCellAppearance.Flat
             End If
@@ -1257,7 +1257,7 @@ Public Class WinDataGrid
                 e.Style.ShowButtons = GridShowButtons.Show
             End If
 
-            If m_iDisplayMode = DisplayModes.EditSelection Then
+            If m_iDisplayMode = DisplayModes.View Then
                 'Asignación de color fila por medio, modo consulta (para lograr un lookup table listado)
                 e.Style.ShowButtons = GridShowButtons.Hide
 

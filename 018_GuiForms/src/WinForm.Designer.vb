@@ -61,7 +61,11 @@ Partial Class WinForm
         Me.BackColor = System.Drawing.SystemColors.Window
         Me.ClientSize = New System.Drawing.Size(488, 238)
         Me.Controls.Add(Me.WinPanel1)
-        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        ' The form's .resx is not among the sources: without it the form keeps the default icon.
+        Try
+            Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Catch ex As System.Resources.MissingManifestResourceException
+        End Try
         Me.Name = "WinForm"
         Me.WinPanel1.ResumeLayout(False)
         CType(Me.buttonWinFormClose, System.ComponentModel.ISupportInitialize).EndInit()

@@ -2195,7 +2195,7 @@ Public Module Consultas
             ' Matches every path that starts with the expediente code followed by a backslash. For
             ' example, code ABC matches ABC\planos\a.pdf but not ABCD\a.pdf, because the backslash
             ' is part of the prefix.
-            iStringBuilder.Append("WHERE Ruta LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(Generic.Databases.QueryLiteral.WildCard.None, sCodExpediente & "\", Generic.Databases.QueryLiteral.WildCard.Multiple) & " ")
+            iStringBuilder.Append("WHERE Ruta LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(Generic.Databases.QueryLiteral.WildCard.None, sCodExpediente & "\", Generic.Databases.QueryLiteral.WildCard.After) & " ")
 
             Return Database.Item("DBCentral").NewCommand(iStringBuilder.ToString)
         Catch ex As Exception

@@ -353,7 +353,7 @@ Partial Module MejoraConsultas
 			' The backslash is appended before the wildcards at both ends are applied, so the
 			' code only matches as a whole folder name. For example, code "A12" matches
 			' "X\A12\plano.pdf" but not "X\A123\plano.pdf".
-			sSQL.Append("WHERE Ruta LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(Generic.Databases.QueryLiteral.WildCard.Primero, sCodExpediente & "\", Generic.Databases.QueryLiteral.WildCard.Ultimo) & " ")
+			sSQL.Append("WHERE Ruta LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(Generic.Databases.QueryLiteral.WildCard.Both, sCodExpediente & "\", Generic.Databases.QueryLiteral.WildCard.Both) & " ")
 			dbCmd = Database.Item("DBCentral").NewCommand(sSQL.ToString)
 			Return dbCmd
 		Catch objException As System.Exception

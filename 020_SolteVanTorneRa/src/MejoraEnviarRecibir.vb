@@ -1205,7 +1205,7 @@ Public Class MejoraEnviarRecibir
             sbSqlSelectAntiguos.Append("= estructura_documental_archivos.id_estructura) ")
             sbSqlSelectAntiguos.Append("INNER JOIN archivos ON estructura_documental_archivos.id_archivo = archivos.id_archivo ")
             sbSqlSelectAntiguos.Append("WHERE   ")
-            sbSqlSelectAntiguos.Append(" ( ARCHIVOS.Ruta like " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(Generic.Databases.QueryLiteral.WildCard.FINAL, sRuta, Generic.Databases.QueryLiteral.WildCard.FINAL) & " or archivos.ruta is null) ")
+            sbSqlSelectAntiguos.Append(" ( ARCHIVOS.Ruta like " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(Generic.Databases.QueryLiteral.WildCard.After, sRuta, Generic.Databases.QueryLiteral.WildCard.After) & " or archivos.ruta is null) ")
 
             Return Database.Item("DBCentral").NewCommand(sbSqlSelectAntiguos.ToString)
         Catch oEx As LogSavedException

@@ -219,7 +219,7 @@ Public Class CacheBDCliente
     ''' </summary>
     Public Function DameTablaAgrupadaEnIdioma(ByVal dSet As DataSet, ByVal sNombreTabla As String, _
                             ByVal sNombreColumnaJoin As String, _
-                            ByVal iIdioma As Integer, ByVal iIdEntidadAgrupadora As Constantes.AgrupadoresTipos) As DataTable
+                            ByVal iIdioma As Integer, ByVal iIdEntidadAgrupadora As ComponentesDeServidor.Constantes.AgrupadoresTipos) As DataTable
         Dim dbCmdSelect As IDbCommand
 
         Try
@@ -1393,7 +1393,7 @@ Public Class CacheBDCliente
     ''' added.
     ''' </summary>
     Public Function dbCmdSelectTablaAgrupadaEnIdioma(ByVal sNombreTabla As String, ByVal sNombreColumnaJoin As String, _
-                                              ByVal iIdioma As Integer, ByVal iIdEntidadAgrupadora As Constantes.AgrupadoresTipos) As IDbCommand
+                                              ByVal iIdioma As Integer, ByVal iIdEntidadAgrupadora As ComponentesDeServidor.Constantes.AgrupadoresTipos) As IDbCommand
         '-- OJO el filtro del idioma está a cargo del que llama a esta funcion
         '   ya que puede hacer un join con una tabla en la que donde idioma = 2 o en la que 
         '   where idioma = 100

@@ -121,7 +121,7 @@ Public Class ConfiguracionABMs
             ' Filter and default both use sIdEntidad. The grid therefore lists only this entity's
             ' phones, and new rows are attached to this entity.
             oCol.Filter = " = " & sIdEntidad
-            oCol.Visibility = TablesManagerColumn.iVisibility.HideCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Hidden
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
@@ -129,7 +129,7 @@ Public Class ConfiguracionABMs
             oCol.Width = 150
             oCol.TableName = NOMBRE_TABLA_TELEFONOS
             oCol.ValidateFunction = AddressOf CheckTelefono
-            oCol.ColumnType = WinDataGrid.CellTypes.SecuenceTextCell
+            oCol.ColumnType = WinDataGrid.CellTypes.TextBox
             oCol.IsPK = True
             ' The number itself lives in Telefonos, and the link table Entidades_Telefonos holds
             ' only its Id_Telefono. These settings tie the typed Telefono text to that id, with
@@ -141,14 +141,14 @@ Public Class ConfiguracionABMs
             oCol.GetValueInServerColumnTo = "Id_Telefono"
             oCol.GetValueInServerColumnValue = "Telefono"
             oCol.GetValueInServerSecuence = "Telefonos"
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
             oCol.ColumnName = "Fecha_Inicial"
             oCol.Width = 85
             oCol.TableName = NOMBRE_TABLA_ENTIDADES_TELEFONOS
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             ' Now is read here, when the dialog is built, not when a row is inserted. For example,
             ' a dialog opened at 23:50 and used after midnight still gives new rows the previous
             ' day as Fecha_Inicial.
@@ -159,7 +159,7 @@ Public Class ConfiguracionABMs
             oCol.ColumnName = "Fecha_Final"
             oCol.Width = 85
             oCol.TableName = NOMBRE_TABLA_ENTIDADES_TELEFONOS
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
@@ -173,7 +173,7 @@ Public Class ConfiguracionABMs
             oCol.ForeignTableName = "TIPOS_Telefonos"
             oCol.Width = 95
             oCol.ForeignDisplayMember = "Nombre"
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
@@ -181,7 +181,7 @@ Public Class ConfiguracionABMs
             oCol.Width = 80
             oCol.TableName = NOMBRE_TABLA_ENTIDADES_TELEFONOS
             oCol.ColumnType = WinDataGrid.CellTypes.CheckBox
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             ' Telefonos is added only for filtering and display. Entidades_Telefonos is the one
@@ -220,7 +220,7 @@ Public Class ConfiguracionABMs
     Private Function CheckTelefono(ByVal o As Object) As Boolean
         Dim oRegExpValidation As New RegExpValidation
 
-        Return oRegExpValidation.Validate(o, RegExpValidation.TypeValidation.TelephoneNumberValidation)
+        Return oRegExpValidation.Validate(o, RegExpValidation.TypeValidation.Telephone)
 
     End Function
 
@@ -308,7 +308,7 @@ Public Class ConfiguracionABMs
             oCol.SetDefaultValue = True
             oCol.DefaultValue = sIdEntidad
             oCol.Filter = " = " & sIdEntidad
-            oCol.Visibility = TablesManagerColumn.iVisibility.HideCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Hidden
             m_oTablesManager.AddColumn(oCol)
 
 
@@ -317,7 +317,7 @@ Public Class ConfiguracionABMs
             oCol.Width = 170
             oCol.TableName = NOMBRE_TABLA_MAILS
             oCol.ValidateFunction = AddressOf CheckMail
-            oCol.ColumnType = WinDataGrid.CellTypes.SecuenceTextCell
+            oCol.ColumnType = WinDataGrid.CellTypes.TextBox
             oCol.IsPK = True
             oCol.GetValueInServer = True
             oCol.GetValueInServerTableFrom = NOMBRE_TABLA_MAILS
@@ -326,25 +326,25 @@ Public Class ConfiguracionABMs
             oCol.GetValueInServerColumnTo = "Id_Mail"
             oCol.GetValueInServerColumnValue = "Mail"
             oCol.GetValueInServerSecuence = "Mails"
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
             oCol.ColumnName = "Fecha_Inicial"
             oCol.Width = 85
             oCol.TableName = NOMBRE_TABLA_ENTIDADES_MAILS
-            oCol.ColumnType = WinDataGrid.CellTypes.DateCell
+            oCol.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             ' As with phones, the default date is taken when the dialog is built.
             oCol.DefaultValue = Database.QueryLiteral.FromDate(Now)
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
             oCol.ColumnName = "Fecha_Final"
             oCol.Width = 85
             oCol.TableName = NOMBRE_TABLA_ENTIDADES_MAILS
-            oCol.ColumnType = WinDataGrid.CellTypes.DateCell
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.ColumnType = WinDataGrid.CellTypes.MonthCalendar
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
@@ -356,7 +356,7 @@ Public Class ConfiguracionABMs
             oCol.ForeignColumnName = "TIPOS_Mail.Id_Tipo_Mail"
             oCol.ForeignTableName = "TIPOS_Mail"
             oCol.ForeignDisplayMember = "Nombre"
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
@@ -365,7 +365,7 @@ Public Class ConfiguracionABMs
             oCol.TableName = NOMBRE_TABLA_ENTIDADES_MAILS
             oCol.ColumnType = WinDataGrid.CellTypes.CheckBox
 
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
 
@@ -399,7 +399,7 @@ Public Class ConfiguracionABMs
     Private Function CheckMail(ByVal o As Object) As Boolean
         Dim oRegExpValidation As New RegExpValidation
 
-        Return oRegExpValidation.Validate(o, RegExpValidation.TypeValidation.EMailValidation)
+        Return oRegExpValidation.Validate(o, RegExpValidation.TypeValidation.Mail)
 
     End Function
 
@@ -432,7 +432,7 @@ Public Class ConfiguracionABMs
 
 #Region " Domicilios "
 
-    Private Function GetMasterTablesDomicilios(ByVal iIdEntidadAgrupadora As Constantes.AgrupadoresTipos) As DataSet
+    Private Function GetMasterTablesDomicilios(ByVal iIdEntidadAgrupadora As ComponentesDeServidor.Constantes.AgrupadoresTipos) As DataSet
         Try
             Dim iLangAltas As LanguagesClass.Languages
             Dim oMasterTables As DataSet
@@ -466,7 +466,7 @@ Public Class ConfiguracionABMs
     ''' Address grid for one entity. The grouping selects both the address types offered and the
     ''' default type for new rows.
     ''' </summary>
-    Public Function ABMDomicilios(ByVal sIdEntidad As String, ByVal iIdEntidadAgrupadora As Constantes.AgrupadoresTipos) As Boolean
+    Public Function ABMDomicilios(ByVal sIdEntidad As String, ByVal iIdEntidadAgrupadora As ComponentesDeServidor.Constantes.AgrupadoresTipos) As Boolean
         Dim oMasterTables As DataSet
         Dim oCol As TablesManagerColumn
         Try
@@ -490,7 +490,7 @@ Public Class ConfiguracionABMs
             oCol.SetDefaultValue = True
             oCol.DefaultValue = sIdEntidad
             oCol.Filter = " = " & sIdEntidad
-            oCol.Visibility = TablesManagerColumn.iVisibility.HideCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Hidden
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
@@ -506,7 +506,7 @@ Public Class ConfiguracionABMs
             oCol.GetValueInServerColumnTo = "Id_Domicilio"
             oCol.GetValueInServerColumnValue = "Calle"
             oCol.GetValueInServerSecuence = "Domicilios"
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             ' The server lookup for an address uses Calle together with Numero, Piso,
             ' Codigo_Postal, Id_Municipio and Id_Localidad. Each of these names must stay equal to
             ' a Domicilios column added below.
@@ -522,7 +522,7 @@ Public Class ConfiguracionABMs
             oCol.TableName = NOMBRE_TABLA_DOMICILIOS
             oCol.Width = 40
             oCol.IsNotManage = True
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
@@ -530,7 +530,7 @@ Public Class ConfiguracionABMs
             oCol.Width = 55
             oCol.TableName = NOMBRE_TABLA_DOMICILIOS
             oCol.IsNotManage = True
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
@@ -546,12 +546,12 @@ Public Class ConfiguracionABMs
             oCol.ComboReload = True
             oCol.ComboReloadFilterColumnName = "ID_Padre_Area"
             oCol.ComboReloadFilterColumnValueIndex = 13
-            oCol.ColumnType = WinDataGrid.CellTypes.ComboID_Desc
+            oCol.ColumnType = WinDataGrid.CellTypes.ComboBox
             oCol.ForeignKey = True
             oCol.ForeignColumnName = "Id_Area"
             oCol.ForeignTableName = "TIPOS_Provincias"
             oCol.ForeignDisplayMember = "Nombre"
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             oCol.AddJoinColumn("Regiones", "Id_Area")
             m_oTablesManager.AddColumn(oCol)
 
@@ -564,13 +564,13 @@ Public Class ConfiguracionABMs
             oCol.ComboReload = True
             oCol.ComboReloadFilterColumnName = "ID_Padre_Area"
             oCol.ComboReloadFilterColumnValueIndex = 5
-            oCol.ColumnType = WinDataGrid.CellTypes.ComboID_Desc
+            oCol.ColumnType = WinDataGrid.CellTypes.ComboBox
             oCol.ForeignKey = True
             oCol.ForeignColumnName = "Id_Area"
             oCol.ForeignTableName = "TIPOS_Municipios"
             oCol.ForeignDisplayMember = "Nombre"
             oCol.AddJoinColumn("Provincias", "Id_Area")
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
@@ -579,7 +579,7 @@ Public Class ConfiguracionABMs
             oCol.TableName = NOMBRE_TABLA_DOMICILIOS
             oCol.IsPK = False
             oCol.IsNotManage = True
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
 
@@ -596,30 +596,30 @@ Public Class ConfiguracionABMs
             oCol.ForeignColumnName = "Id_Area"
             oCol.ForeignTableName = "Localidades"
             oCol.ForeignDisplayMember = "Nombre"
-            oCol.Visibility = TablesManagerColumn.iVisibility.HideCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Hidden
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
             oCol.ColumnName = "Fecha_Inicial"
             oCol.Width = 85
             oCol.TableName = NOMBRE_TABLA_OBJETOS_DOMICILIOS
-            oCol.ColumnType = WinDataGrid.CellTypes.DateCell
+            oCol.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             ' Outside TORNERA, new addresses start on the user's working date for
             ' registrations rather than on today's date.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 oCol.DefaultValue = Database.QueryLiteral.FromDate(ValoresTrabajoUsuario.FechaTrabajoAltas)
             Else
                 oCol.DefaultValue = Database.QueryLiteral.FromDate(Now)
             End If
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
             oCol.ColumnName = "Fecha_Final"
             oCol.Width = 85
             oCol.TableName = NOMBRE_TABLA_OBJETOS_DOMICILIOS
-            oCol.ColumnType = WinDataGrid.CellTypes.DateCell
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.ColumnType = WinDataGrid.CellTypes.MonthCalendar
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
@@ -634,13 +634,13 @@ Public Class ConfiguracionABMs
             oCol.ForeignDisplayMember = "Nombre"
             ' Only DespachosProfesionales and Colegiados get a default address type. For any other
             ' grouping, new rows start with no type.
-            If iIdEntidadAgrupadora = Constantes.AgrupadoresTipos.DespachosProfesionales Then
+            If iIdEntidadAgrupadora = ComponentesDeServidor.Constantes.AgrupadoresTipos.DespachosProfesionales Then
                 oCol.DefaultValue = ID_TIPO_EDIFICIO ' despacho
             End If
-            If iIdEntidadAgrupadora = Constantes.AgrupadoresTipos.Colegiados Then
+            If iIdEntidadAgrupadora = ComponentesDeServidor.Constantes.AgrupadoresTipos.Colegiado Then
                 oCol.DefaultValue = ID_TIPO_DOMICILIO_PARTICULAR  ' Valor por defecto a particular o principal
             End If
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
@@ -654,7 +654,7 @@ Public Class ConfiguracionABMs
             oCol.ForeignTableName = "Paises"
             oCol.ForeignDisplayMember = "Nombre"
             oCol.DefaultValue = ID_AREA_ESPAÑA ' Valor por defecto.
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
@@ -666,13 +666,13 @@ Public Class ConfiguracionABMs
             oCol.ComboReload = True
             oCol.ComboReloadFilterColumnName = "ID_Padre_Area"
             oCol.ComboReloadFilterColumnValueIndex = 12
-            oCol.ColumnType = WinDataGrid.CellTypes.ComboID_Desc
+            oCol.ColumnType = WinDataGrid.CellTypes.ComboBox
             oCol.ForeignKey = True
             oCol.ForeignColumnName = "Id_Area"
             oCol.ForeignTableName = "Regiones"
             oCol.ForeignDisplayMember = "Nombre"
             oCol.DefaultValue = ID_AREA_GALICIA ' Valor por defecto.
-            oCol.Visibility = TablesManagerColumn.iVisibility.ShowCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Visible
             oCol.AddJoinColumn("Paises", "Id_Area")
             m_oTablesManager.AddColumn(oCol)
 
@@ -795,7 +795,7 @@ Public Class ConfiguracionABMs
             ' users never type it.
             oCol.IsIdentity = True
             oCol.ReadOnly = True
-            oCol.Visibility = TablesManagerColumn.iVisibility.HideCol
+            oCol.Visibility = TablesManagerColumn.iVisibility.Hidden
             oCol.SequenceName = NOMBRE_TABLA_CERTIFICADOS
             m_oTablesManager.AddColumn(oCol)
 
@@ -841,14 +841,14 @@ Public Class ConfiguracionABMs
             ' The validity start defaults to the moment the form is built, not the moment a row is
             ' added.
             oCol.DefaultValue = Database.QueryLiteral.FromDate(Now)
-            oCol.ColumnType = WinDataGrid.CellTypes.DateCell
+            oCol.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
             oCol.Width = 85
             oCol.ColumnName = "Fecha_Fin_Validez"
             oCol.TableName = NOMBRE_TABLA_CERTIFICADOS
-            oCol.ColumnType = WinDataGrid.CellTypes.DateCell
+            oCol.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             m_oTablesManager.AddColumn(oCol)
 
             oCol = New TablesManagerColumn
@@ -867,7 +867,7 @@ Public Class ConfiguracionABMs
             oCol.Width = 120
             oCol.TableName = NOMBRE_TABLA_CERTIFICADOS
             ' The path is edited through a file cell rather than as free text.
-            oCol.ColumnType = WinDataGrid.CellTypes.TextFile
+            oCol.ColumnType = WinDataGrid.CellTypes.TextBox
             m_oTablesManager.AddColumn(oCol)
 
             m_oTablesManager.AddTable(NOMBRE_TABLA_CERTIFICADOS, NOMBRE_TABLA_CERTIFICADOS, 1)

@@ -20,6 +20,19 @@ Public Module Constantes
     Public Const COLUMNA_ULTIMA_ACTUALIZACION As String = "Ultima_Modificacion"
 #End Region
 
+#Region " Areas geograficas "
+    ''' <summary>
+    ''' The level of a geographical area (Id_Ambito_Area of TIPOS_Areas_Geograficas), from the
+    ''' widest down: the address screen fills its country, region, province and town lists by it.
+    ''' </summary>
+    Public Enum TipoAreaGeografica
+        Pais = 1
+        Region = 2
+        Provincia = 3
+        Municipio = 4
+    End Enum
+#End Region
+
 #Region " Paginacion "
 
     ''' <summary>

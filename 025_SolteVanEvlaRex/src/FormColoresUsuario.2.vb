@@ -149,7 +149,7 @@ Partial Public Class FormColoresUsuario
             ' ActualizaValorDeAtributo; otherwise it goes through a CacheBDCliente. Both branches
             ' must write the same keys from the same swatches, so a new colour has to be added to
             ' both, to the Load handler and to SetResourceKeys.
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
 
                 ' Each colour is written to storage first and only then copied into
                 ' ColoresDeUsuario. If a write throws, the colours before it are already stored

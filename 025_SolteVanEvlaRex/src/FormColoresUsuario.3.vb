@@ -430,7 +430,7 @@ Partial Public Class FormColoresUsuario
             ' The two editions differ only in the panel borders, context menu borders and context
             ' menu background. The left panel, gradient and rounded panel get the same values in
             ' both branches.
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 labelColorPanelIzq.BackColor = Utilities.ColorStringToRGB("121,148,172")
                 labelColorPanelIzquierdaDegradado.BackColor = Utilities.ColorStringToRGB("223,231,236")
                 ' The default keeps the rounded panel equal to the left panel, as the left panel

@@ -57,7 +57,7 @@ Partial Class FormComboSeleccion
         '
         Me.ComboSeleccion.AllowChangeColor = False
         Me.ComboSeleccion.AutoComplete = False
-        Me.ComboSeleccion.CurrentEditionMode = Gui.EditionModes.NewRecord
+        Me.ComboSeleccion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboSeleccion.DisplayMember = Nothing
         Me.ComboSeleccion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboSeleccion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -111,7 +111,7 @@ Partial Class FormComboSeleccion
         '
         Me.dtPickerFecha.AllowChangeColor = False
         Me.dtPickerFecha.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtPickerFecha.CurrentEditionMode = Gui.EditionModes.NewRecord
+        Me.dtPickerFecha.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtPickerFecha.Font = New System.Drawing.Font("Tahoma", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.dtPickerFecha.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFecha.Location = New System.Drawing.Point(90, 16)

@@ -215,7 +215,7 @@ Partial Class FormDirecciones
         'WinTextBoxAlias
         '
         Me.WinTextBoxAlias.AllowChangeColor = False
-        Me.WinTextBoxAlias.CurrentEditionMode = Gui.EditionModes.All
+        Me.WinTextBoxAlias.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxAlias.DecimalNumber = CType(0, Long)
         Me.WinTextBoxAlias.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxAlias.Location = New System.Drawing.Point(103, 158)
@@ -327,7 +327,7 @@ Partial Class FormDirecciones
         'txtReferenciaCatastral
         '
         Me.txtReferenciaCatastral.AllowChangeColor = False
-        Me.txtReferenciaCatastral.CurrentEditionMode = Gui.EditionModes.All
+        Me.txtReferenciaCatastral.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtReferenciaCatastral.DecimalNumber = CType(0, Long)
         Me.txtReferenciaCatastral.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtReferenciaCatastral.Location = New System.Drawing.Point(103, 23)
@@ -359,7 +359,7 @@ Partial Class FormDirecciones
         'WinTextBoxPiso
         '
         Me.WinTextBoxPiso.AllowChangeColor = False
-        Me.WinTextBoxPiso.CurrentEditionMode = Gui.EditionModes.All
+        Me.WinTextBoxPiso.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxPiso.DecimalNumber = CType(0, Long)
         Me.WinTextBoxPiso.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxPiso.Location = New System.Drawing.Point(191, 96)
@@ -540,7 +540,7 @@ Partial Class FormDirecciones
         'WinTextBoxCodPostal
         '
         Me.WinTextBoxCodPostal.AllowChangeColor = False
-        Me.WinTextBoxCodPostal.CurrentEditionMode = Gui.EditionModes.All
+        Me.WinTextBoxCodPostal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxCodPostal.DecimalNumber = CType(0, Long)
         Me.WinTextBoxCodPostal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxCodPostal.Location = New System.Drawing.Point(319, 96)
@@ -555,7 +555,7 @@ Partial Class FormDirecciones
         'WinTextBoxNumero
         '
         Me.WinTextBoxNumero.AllowChangeColor = False
-        Me.WinTextBoxNumero.CurrentEditionMode = Gui.EditionModes.All
+        Me.WinTextBoxNumero.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxNumero.DecimalNumber = CType(0, Long)
         Me.WinTextBoxNumero.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNumero.Location = New System.Drawing.Point(103, 96)

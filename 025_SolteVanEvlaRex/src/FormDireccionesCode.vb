@@ -57,7 +57,7 @@ Public Class FormDireccionesCode
     Private m_dViewDireccionesFiltrado As DataView
 
     Private m_bEditando As Boolean
-    Private m_iTipoDireccion As Constantes.AgrupadoresTipos
+    Private m_iTipoDireccion As ComponentesDeServidor.Constantes.AgrupadoresTipos
     Private m_bExpedienteNuevo As Boolean
 
     Private m_dSetGeoreferencias As DataSet
@@ -145,7 +145,7 @@ Public Class FormDireccionesCode
     ''' constructora de la clase Form
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub New(ByRef frmFormDirecciones As FormDirecciones, ByVal iIdEntidad As Integer, ByVal iTipoDireccion As Constantes.AgrupadoresTipos, ByVal bExpedienteNuevo As Boolean)
+    Public Sub New(ByRef frmFormDirecciones As FormDirecciones, ByVal iIdEntidad As Integer, ByVal iTipoDireccion As ComponentesDeServidor.Constantes.AgrupadoresTipos, ByVal bExpedienteNuevo As Boolean)
         ' Errors already logged arrive as LogSavedException and pass through unchanged. Any
         ' other error is logged remotely once and replaced, so callers do not log it again.
         Try
@@ -189,7 +189,7 @@ Public Class FormDireccionesCode
 
             m_MefrmFormDirecciones.WinComboMunicipio.DropDownStyle = ComboBoxStyle.DropDown
             m_MefrmFormDirecciones.WinComboProvincia.DropDownStyle = ComboBoxStyle.DropDown
-            m_MefrmFormDirecciones.WinComboTipoDomicilio.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+            m_MefrmFormDirecciones.WinComboTipoDomicilio.ChangeDisplayMode(Gui.DisplayModes.View)
 
             ' The combos must be bound before the state change and address loading below,
             ' because those set combo values.
@@ -225,7 +225,7 @@ Public Class FormDireccionesCode
                 m_MefrmFormDirecciones.btnEliminar.Enabled = False
                 ' An Expedientes owner with no addresses opens directly in new-address mode.
                 ' m_bSinDireccionesAlCargar later makes the cancel button read "Continuar".
-                If (m_iTipoDireccion = Constantes.AgrupadoresTipos.Expedientes) Then
+                If (m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente) Then
                     menuNuevo()
                     m_bSinDireccionesAlCargar = True
                 End If
@@ -234,7 +234,7 @@ Public Class FormDireccionesCode
 
             ComprobarEdicionCheckBoxEnvio()
 
-            If (Constantes.TORNERA And m_iTipoDireccion = Constantes.AgrupadoresTipos.Estudio) Then
+            If (ComponentesDeServidor.Constantes.TORNERA And m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Estudio) Then
                 m_MefrmFormDirecciones.btnEditar.Enabled = False
                 m_MefrmFormDirecciones.btnEliminar.Enabled = False
                 m_MefrmFormDirecciones.btnNuevo.Enabled = False
@@ -242,7 +242,7 @@ Public Class FormDireccionesCode
             End If
 
             ' The TORNERA build has no removed-address view and no restore.
-            If (Constantes.TORNERA) Then
+            If (ComponentesDeServidor.Constantes.TORNERA) Then
                 m_MefrmFormDirecciones.WinRbtVigentes.Visible = False
                 m_MefrmFormDirecciones.WinRbtEliminados.Visible = False
                 m_MefrmFormDirecciones.btnRestaurar.Visible = False
@@ -307,7 +307,7 @@ Public Class FormDireccionesCode
         Try
             Select Case iEstado
                 Case estadoForm.vista 'vista idle
-                    If (Constantes.TORNERA And m_iTipoDireccion = Constantes.AgrupadoresTipos.Estudio) Then
+                    If (ComponentesDeServidor.Constantes.TORNERA And m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Estudio) Then
                         m_MefrmFormDirecciones.btnEditar.Enabled = False
                         m_MefrmFormDirecciones.btnEliminar.Enabled = False
                         m_MefrmFormDirecciones.btnNuevo.Enabled = False
@@ -320,7 +320,7 @@ Public Class FormDireccionesCode
                     End If
                     m_MefrmFormDirecciones.WinButtonAceptar.Enabled = False
                     m_MefrmFormDirecciones.WinButtonCancelar.Enabled = True
-                    m_MefrmFormDirecciones.WinGroupDirecciones.ChangeDisplayMode(DisplayModes.ReadOnly)
+                    m_MefrmFormDirecciones.WinGroupDirecciones.ChangeDisplayMode(DisplayModes.View)
                     m_MefrmFormDirecciones.Height = Me.iHEIGHTFORM
                     m_MefrmFormDirecciones.WinGroupDirecciones.Visible = False
                     m_MefrmFormDirecciones.WinListViewDomicilios.Enabled = True
@@ -329,14 +329,14 @@ Public Class FormDireccionesCode
                     m_MefrmFormDirecciones.btnNuevo.Enabled = False
                     m_MefrmFormDirecciones.btnEditar.Enabled = False
                     m_MefrmFormDirecciones.btnEliminar.Enabled = False
-                    If (Constantes.TORNERA And m_iTipoDireccion = Constantes.AgrupadoresTipos.Estudio) Then
+                    If (ComponentesDeServidor.Constantes.TORNERA And m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Estudio) Then
                         m_MefrmFormDirecciones.btnRestaurar.Enabled = False
                     Else
                         m_MefrmFormDirecciones.btnRestaurar.Enabled = True
                     End If
                     m_MefrmFormDirecciones.WinButtonAceptar.Enabled = False
                     m_MefrmFormDirecciones.WinButtonCancelar.Enabled = True
-                    m_MefrmFormDirecciones.WinGroupDirecciones.ChangeDisplayMode(DisplayModes.ReadOnly)
+                    m_MefrmFormDirecciones.WinGroupDirecciones.ChangeDisplayMode(DisplayModes.View)
                     m_MefrmFormDirecciones.Height = Me.iHEIGHTFORM
                     m_MefrmFormDirecciones.WinGroupDirecciones.Visible = False
                     m_MefrmFormDirecciones.WinListViewDomicilios.Enabled = True
@@ -349,7 +349,7 @@ Public Class FormDireccionesCode
                     m_MefrmFormDirecciones.WinButtonAceptar.Enabled = True
                     m_MefrmFormDirecciones.WinButtonCancelar.Enabled = True
                     m_MefrmFormDirecciones.WinGroupDirecciones.Visible = True
-                    m_MefrmFormDirecciones.WinGroupDirecciones.ChangeDisplayMode(DisplayModes.Editable)
+                    m_MefrmFormDirecciones.WinGroupDirecciones.ChangeDisplayMode(DisplayModes.Edit)
                     m_MefrmFormDirecciones.Height = Me.iHEIGHTFORMEDITING
                     m_MefrmFormDirecciones.WinTextBoxCalle.Focus()
                     ' Only the last Focus call takes effect.
@@ -384,7 +384,7 @@ Public Class FormDireccionesCode
                     m_MefrmFormDirecciones.WinButtonAceptar.Enabled = True
                     m_MefrmFormDirecciones.WinButtonCancelar.Enabled = True
                     m_MefrmFormDirecciones.WinGroupDirecciones.Visible = True
-                    m_MefrmFormDirecciones.WinGroupDirecciones.ChangeDisplayMode(DisplayModes.Editable)
+                    m_MefrmFormDirecciones.WinGroupDirecciones.ChangeDisplayMode(DisplayModes.Edit)
                     m_MefrmFormDirecciones.WinComboTipoDomicilio.Visible = False
                     m_MefrmFormDirecciones.WinLabelTipoDomicilio.Visible = False
 
@@ -403,7 +403,7 @@ Public Class FormDireccionesCode
                     m_MefrmFormDirecciones.txtReferenciaCatastral.Visible = True
                     m_MefrmFormDirecciones.btnValidarReferencia.Visible = True
                     'si el grupo está visible ponemos el checked y el cursor por defecto en el grid
-                    If (Constantes.TORNERA OrElse m_MefrmFormDirecciones.txtReferenciaCatastral.Text <> "") Then
+                    If (ComponentesDeServidor.Constantes.TORNERA OrElse m_MefrmFormDirecciones.txtReferenciaCatastral.Text <> "") Then
                         m_MefrmFormDirecciones.WinGroupDirecciones.Checked = True
                         m_MefrmFormDirecciones.txtReferenciaCatastral.Focus()
                     End If
@@ -501,13 +501,13 @@ Public Class FormDireccionesCode
     ''' </summary>
     Private Sub EstablecerAnchoColumnas()
         Try
-            If (m_iTipoDireccion = Constantes.AgrupadoresTipos.Expedientes) Then
+            If (m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente) Then
                 m_MefrmFormDirecciones.WinListViewDomicilios.Columns(1).Width = 0
             Else
                 m_MefrmFormDirecciones.WinListViewDomicilios.Columns(1).Width = 60
             End If
 
-            If (m_iTipoDireccion = Constantes.AgrupadoresTipos.Estudio And Not Constantes.TORNERA) Then
+            If (m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Estudio And Not ComponentesDeServidor.Constantes.TORNERA) Then
                 m_MefrmFormDirecciones.WinListViewDomicilios.Columns(19).Width = 40
             Else
                 m_MefrmFormDirecciones.WinListViewDomicilios.Columns(19).Width = 0
@@ -518,7 +518,7 @@ Public Class FormDireccionesCode
             m_MefrmFormDirecciones.WinListViewDomicilios.Columns(3).Width = 40
             m_MefrmFormDirecciones.WinListViewDomicilios.Columns(4).Width = 40
             m_MefrmFormDirecciones.WinListViewDomicilios.Columns(5).Width = 45
-            If (m_iTipoDireccion = Constantes.AgrupadoresTipos.Expedientes) Then
+            If (m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente) Then
                 m_MefrmFormDirecciones.WinListViewDomicilios.Columns(6).Width = 144
             Else
                 m_MefrmFormDirecciones.WinListViewDomicilios.Columns(6).Width = 90
@@ -555,7 +555,7 @@ Public Class FormDireccionesCode
     Public Sub menuNuevo()
         Try
             LimpiarForm()
-            If (m_iTipoDireccion = Constantes.AgrupadoresTipos.Expedientes) Then
+            If (m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente) Then
                 CambiarEstadoForm(estadoForm.EdicionExpediente)
             Else
                 CambiarEstadoForm(estadoForm.Edicion)
@@ -587,7 +587,7 @@ Public Class FormDireccionesCode
 
     Public Sub menuEditar()
         Try
-            If (m_iTipoDireccion = Constantes.AgrupadoresTipos.Expedientes) Then
+            If (m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente) Then
                 CambiarEstadoForm(estadoForm.EdicionExpediente)
             Else
                 CambiarEstadoForm(estadoForm.Edicion)
@@ -613,7 +613,7 @@ Public Class FormDireccionesCode
         Try
             ' An Expedientes owner must keep at least one current address, so removing the
             ' last one is refused. Restoring (bEliminar False) has no such limit.
-            If (bEliminar = True AndAlso m_iTipoDireccion = Constantes.AgrupadoresTipos.Expedientes) Then
+            If (bEliminar = True AndAlso m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente) Then
                 'Dejamos como mínimo creado un domicilio si no tiene ni registro puesto
                 If m_MefrmFormDirecciones.WinListViewDomicilios.Items.Count <= 1 Then
                     WinMsgForm.ShowError(ResourcesPool.GetString("TextMessageEliminarUltimoEmplazamientoExpediente"))
@@ -666,7 +666,7 @@ Public Class FormDireccionesCode
                 .WinComboMunicipio.SelectedValue = 0
 
                 ' The Expedientes type is fixed at 3 and is not cleared.
-                If (Not m_iTipoDireccion = Constantes.AgrupadoresTipos.Expedientes) Then
+                If (Not m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente) Then
                     .WinComboTipoDomicilio.SelectedValue = Nothing
                 End If
 
@@ -717,7 +717,7 @@ Public Class FormDireccionesCode
 
             ' While the edit group is editable, clicking another address reloads it and stays
             ' in edit mode for that address.
-            If (m_MefrmFormDirecciones.WinGroupDirecciones.DisplayMode = DisplayModes.Editable) Then 'Estamos en edición
+            If (m_MefrmFormDirecciones.WinGroupDirecciones.DisplayMode = DisplayModes.Edit) Then 'Estamos en edición
                 menuEditar()
             End If
 
@@ -926,7 +926,7 @@ Public Class FormDireccionesCode
                 Dim bCerrar As Boolean = True
                 ' An Expedientes owner may not close the dialog while it has no current
                 ' address.
-                If (m_iTipoDireccion = Constantes.AgrupadoresTipos.Expedientes _
+                If (m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente _
                     AndAlso m_MefrmFormDirecciones.WinRbtVigentes.Checked _
                     AndAlso m_MefrmFormDirecciones.WinListViewDomicilios.Items.Count = 0) Then
                     'Nuevo comportamente, no permitimos que se cierre la ventana ya que no se ha creado ningun domicilio 
@@ -1088,7 +1088,7 @@ Public Class FormDireccionesCode
         Dim bMunicipiosDistintos As Boolean
 
         Try
-            If (m_iTipoDireccion = Constantes.AgrupadoresTipos.Expedientes) Then
+            If (m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente) Then
                 ' A new address must match every listed address. With an empty list nothing is
                 ' compared, so the first address may use any municipality.
                 If (m_bEsNuevo) Then
@@ -1143,7 +1143,7 @@ Public Class FormDireccionesCode
         Try
 
             'solo en el caso de envio cambiamos el comportamiento
-            If (m_iTipoDireccion = Constantes.AgrupadoresTipos.Estudio And Not Constantes.TORNERA) Then
+            If (m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Estudio And Not ComponentesDeServidor.Constantes.TORNERA) Then
 
                 'Si no hay domicilios, por defecto checked y si es el único domicilio checked, disabled
                 'permitimos que se cambie el marcado
@@ -1223,7 +1223,7 @@ Public Class FormDireccionesCode
                 WinMsgForm.ShowError(sError)
                 Exit Sub
             Else
-                If (Constantes.TORNERA) Then
+                If (ComponentesDeServidor.Constantes.TORNERA) Then
                     WinMsgForm.ShowMsg(ResourcesPool.GetString("TextValidacionGeoreferenciaCorrecta"))
                 End If
             End If
@@ -1332,7 +1332,7 @@ Public Class FormDireccionesCode
 
             If (m_MefrmFormDirecciones.WinGroupDirecciones.Checked) Then
 
-                If (m_iTipoDireccion = Constantes.AgrupadoresTipos.Expedientes) Then
+                If (m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente) Then
                     m_MefrmFormDirecciones.WinGroupDirecciones.text = ResourcesPool.GetString("TextDesactivarParaUbicacionManual")
                 Else
                     ' Outside Expedientes the group always shows "Domicilio", whichever mode
@@ -1376,7 +1376,7 @@ Public Class FormDireccionesCode
                 m_MefrmFormDirecciones.WinLabelAlias.Enabled = True
                 m_MefrmFormDirecciones.WinTextBoxAlias.Enabled = True
             Else
-                If (m_iTipoDireccion = Constantes.AgrupadoresTipos.Expedientes) Then
+                If (m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente) Then
                     m_MefrmFormDirecciones.WinGroupDirecciones.text = ResourcesPool.GetString("TextActivarParaUbicacionGeoreferencia")
                 Else
                     m_MefrmFormDirecciones.WinGroupDirecciones.text = "Domicilio" 'TORTAFEN: No está previsto que de otro tipo en tortafen salga el domicilio porque está previsto
@@ -1407,7 +1407,7 @@ Public Class FormDireccionesCode
                 m_MefrmFormDirecciones.WinComboPais.Enabled = True
                 ' In manual mode the reference is optional, and the address fields, type and
                 ' areas are editable again.
-                m_MefrmFormDirecciones.txtReferenciaCatastral.CurrentEditionMode = EditionModes.Editable
+                m_MefrmFormDirecciones.txtReferenciaCatastral.CurrentEditionMode = EditionModes.NotMandatory
                 m_MefrmFormDirecciones.WinTextBoxCalle.Focus()
 
                 m_MefrmFormDirecciones.WinLabelTipoDomicilio.Enabled = True
@@ -1442,10 +1442,10 @@ Public Class FormDireccionesCode
             ' Expedientes gets ID_TIPO_DOMICILIO_UBICACION (combo hidden), and any other owner
             ' gets ID_TIPO_DOMICILIO_PARTICULAR.
             Select Case m_iTipoDireccion
-                Case Constantes.AgrupadoresTipos.Estudio
+                Case ComponentesDeServidor.Constantes.AgrupadoresTipos.Estudio
                     m_MefrmFormDirecciones.WinComboTipoDomicilio.SelectedValue = ID_TIPO_DOMICILIO_ESTUDIO
                     m_MefrmFormDirecciones.WinComboTipoDomicilio.Enabled = True
-                Case Constantes.AgrupadoresTipos.Expedientes
+                Case ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente
                     m_MefrmFormDirecciones.WinComboTipoDomicilio.SelectedValue = ID_TIPO_DOMICILIO_UBICACION
                 Case Else
                     m_MefrmFormDirecciones.WinComboTipoDomicilio.SelectedValue = ID_TIPO_DOMICILIO_PARTICULAR
@@ -1479,7 +1479,7 @@ Public Class FormDireccionesCode
             m_MefrmFormDirecciones.WinComboTipoDomicilio.DisplayMember = "Nombre"
             m_MefrmFormDirecciones.WinComboTipoDomicilio.ValueMember = "Tipos_Domicilios.Id_Tipo_Domicilio"
 
-            If (m_iTipoDireccion = Constantes.AgrupadoresTipos.Expedientes) Then
+            If (m_iTipoDireccion = ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente) Then
                 ' Expedientes addresses always use type 3, the same value as
                 ' ID_TIPO_DOMICILIO_UBICACION, so the combo is hidden.
                 m_MefrmFormDirecciones.WinComboTipoDomicilio.SelectedValue = 3

@@ -322,6 +322,38 @@ Public Class FormDocumentacionCode
     End Sub
 
     ''' <summary>
+    ''' Adds the files the user picks to the documentation folder on the server (the folder the
+    ''' list shows) and reloads the list. A file whose name is already listed is not added.
+    ''' </summary>
+    Friend Sub MenuNuevoDocumento()
+        Dim oDialog As New OpenFileDialog
+        Try
+            oDialog.Multiselect = True
+            oDialog.RestoreDirectory = True
+            If oDialog.ShowDialog() = DialogResult.OK Then
+                If Not Directory.Exists(m_frm.m_sRutaDocumentacionServidor) Then
+                    Directory.CreateDirectory(m_frm.m_sRutaDocumentacionServidor)
+                End If
+                For Each sFichero As String In oDialog.FileNames
+                    If ExisteDocumentoEnListview(sFichero) Then
+                        WinMsgForm.ShowError(IOUtils.GetFileNameFromPath(sFichero) & ": " & ResourcesPool.GetString("TextFicheroYaExiste"))
+                    Else
+                        File.Copy(sFichero, m_frm.m_sRutaDocumentacionServidor & IOUtils.GetFileNameFromPath(sFichero))
+                    End If
+                Next
+                Refrescar()
+            End If
+        Catch exLog As LogSavedException
+            Throw exLog
+        Catch ex As Exception
+            LogClient.SaveErrorInRemoteLogFile(ex)
+            Throw New LogSavedException
+        Finally
+            oDialog.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Refresca la lista de documentos.
     ''' </summary>
     Friend Sub Refrescar()

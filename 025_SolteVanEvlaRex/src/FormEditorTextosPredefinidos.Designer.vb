@@ -68,7 +68,7 @@ Partial Public Class FormEditorTextosPredefinidos
         'WinTextBoxNombre
         '
         Me.WinTextBoxNombre.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.WinTextBoxNombre.CurrentEditionMode = Gui.EditionModes.DefaultEditionMode
+        Me.WinTextBoxNombre.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxNombre.DecimalNumber = CType(0, Double)
         Me.WinTextBoxNombre.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNombre.Location = New System.Drawing.Point(95, 10)
@@ -100,7 +100,7 @@ Partial Public Class FormEditorTextosPredefinidos
         '
         Me.WinComboBoxTipos.AutoComplete = False
         Me.WinComboBoxTipos.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.WinComboBoxTipos.CurrentEditionMode = Gui.EditionModes.DefaultEditionMode
+        Me.WinComboBoxTipos.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinComboBoxTipos.DisplayMember = Nothing
         Me.WinComboBoxTipos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxTipos.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -171,7 +171,7 @@ Partial Class FormFiltrosPredefinidos
         'textBoxValor
         '
         Me.textBoxValor.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.textBoxValor.CurrentEditionMode = Gui.EditionModes.Text
+        Me.textBoxValor.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxValor.DecimalNumber = 0.0R
         Me.textBoxValor.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxValor.Location = New System.Drawing.Point(272, 80)
@@ -186,7 +186,7 @@ Partial Class FormFiltrosPredefinidos
         'textBoxNombreNuevoFiltro
         '
         Me.textBoxNombreNuevoFiltro.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.textBoxNombreNuevoFiltro.CurrentEditionMode = Gui.EditionModes.Text
+        Me.textBoxNombreNuevoFiltro.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxNombreNuevoFiltro.DecimalNumber = 0.0R
         Me.textBoxNombreNuevoFiltro.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxNombreNuevoFiltro.Location = New System.Drawing.Point(160, 24)
@@ -379,7 +379,7 @@ Partial Class FormFiltrosPredefinidos
         '
         Me.ComboBoxOperador.AutoComplete = False
         Me.ComboBoxOperador.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.ComboBoxOperador.CurrentEditionMode = Gui.EditionModes.Combo
+        Me.ComboBoxOperador.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxOperador.DisplayMember = Nothing
         Me.ComboBoxOperador.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxOperador.Font = New System.Drawing.Font("Tahoma", 10.0!)

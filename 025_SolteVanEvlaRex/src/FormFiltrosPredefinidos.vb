@@ -486,14 +486,14 @@ Public Class FormFiltrosPredefinidos
             Me.textBoxNombreNuevoFiltro.ChangeDisplayMode(iMode)
             Me.textBoxValor.ChangeDisplayMode(iMode)
             ' IIf returns Object; the result is converted to Boolean on assignment.
-            Me.listBoxCampos.Visible = IIf(iMode = DisplayModes.HighLight, False, True)
+            Me.listBoxCampos.Visible = IIf(iMode = DisplayModes.View, False, True)
             Me.radioButtonOperadorAND.ChangeDisplayMode(iMode)
             Me.radioButtonOperadorOR.ChangeDisplayMode(iMode)
             Me.checkBoxOperadorNOT.ChangeDisplayMode(iMode)
             Me.ComboBoxOperador.ChangeDisplayMode(iMode)
-            Me.buttonGuardarFiltro.Enabled = IIf(iMode = DisplayModes.HighLight, False, True)
-            Me.buttonLimpiarFiltro.Enabled = IIf(iMode = DisplayModes.HighLight, False, True)
-            Me.buttonParentesisIzquierdo.Enabled = IIf(iMode = DisplayModes.HighLight, False, True)
+            Me.buttonGuardarFiltro.Enabled = IIf(iMode = DisplayModes.View, False, True)
+            Me.buttonLimpiarFiltro.Enabled = IIf(iMode = DisplayModes.View, False, True)
+            Me.buttonParentesisIzquierdo.Enabled = IIf(iMode = DisplayModes.View, False, True)
         Catch oFault As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oFault.Message)
         Catch oEx As Exception

@@ -30,6 +30,7 @@ Partial Friend Class FormFiltrosPredefinidosCode
 
 #Region "Declaraciones"
 
+    Private m_Formulario As FormFiltrosPredefinidos
     Private m_oFPS As ComponentesDeServidor.FiltrosPredefinidosServidor
     Private m_iLastSelectedRow As Integer
     Private m_iPosicionIzquierdaGroupBoxNuevoFiltro As Integer
@@ -934,7 +935,7 @@ Partial Friend Class FormFiltrosPredefinidosCode
                     m_sConsultaReal = ""
                     m_Formulario.buttonModificarFiltro.Enabled = False
                     m_Formulario.buttonAceptar.Enabled = False
-                    m_Formulario.ChangeDisplayMode(DisplayModes.OnlyView)
+                    m_Formulario.ChangeDisplayMode(DisplayModes.View)
                     ValoresInicialesControles()
                     m_Formulario.groupBoxNuevoFiltro.enabled = False
                 Else
@@ -945,7 +946,7 @@ Partial Friend Class FormFiltrosPredefinidosCode
                     ' cargar los datos de la fila seleccionada, si lo hay
                     CargarDatosInicialesFiltroDesdeGrid()
                     ' poner el estado del formulario adecuado
-                    m_Formulario.ChangeDisplayMode(DisplayModes.Both)
+                    m_Formulario.ChangeDisplayMode(DisplayModes.Edit)
                 End If
                 m_Formulario.buttonEliminarFiltro.Enabled = True
             End If
@@ -986,7 +987,7 @@ Partial Friend Class FormFiltrosPredefinidosCode
             ' limpiar las selecciones actuales del grid
             m_Formulario.oWinDataGridFiltros.SelectedItems.Clear()
             ' mostrar el panel de edición
-            m_Formulario.groupBoxNuevoFiltro.ChangeDisplayMode(DisplayModes.Both)
+            m_Formulario.groupBoxNuevoFiltro.ChangeDisplayMode(DisplayModes.Edit)
 
             m_Formulario.groupBoxNuevoFiltro.enabled = True
             ' inicializar los valores de los controles
@@ -1023,7 +1024,7 @@ Partial Friend Class FormFiltrosPredefinidosCode
             MostrarPanelEdicion()
             ' enfatizar el nombre del filtro
             ValoresInicialesControles()
-            m_Formulario.ChangeDisplayMode(DisplayModes.Both)
+            m_Formulario.ChangeDisplayMode(DisplayModes.Edit)
 
         Catch ex As LogSavedException
 

@@ -41,7 +41,7 @@ Public Class FormInputBox
     ''' Overridable and called from the constructor, so an override runs before the derived class's
     ''' own constructor body.
     ''' </summary>
-    Public Overridable Sub SetResourceKeys() 
+    Public Overridable Sub SetResourceKeys() Implements IResourceKeys.SetResourceKeys
         ' Only a blank title key is replaced, so a key given through ResourceKeyForTitle survives
         ' the call made there.
         If ResourceKeyForText = "" Then

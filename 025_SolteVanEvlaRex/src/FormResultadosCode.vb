@@ -211,7 +211,7 @@ Public Class FormResultadosCode
             If m_frm.m_WXPcontextMenu.ItemCount > 2 Then
 
                 Select Case EntidadBuscable
-                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Entidades
+                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.PersonasYOrganismos
                         m_frm.m_WXPcontextMenu.Item(2).Visible = True
                     Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Encargantes
                         m_frm.m_WXPcontextMenu.Item(2).Visible = True

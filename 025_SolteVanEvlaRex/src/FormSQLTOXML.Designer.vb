@@ -41,7 +41,7 @@ Partial Class FormSQLTOXML
         Me.TextBoxXML.Anchor = ((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right)
         Me.TextBoxXML.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.TextBoxXML.CurrentEditionMode = Gui.EditionModes.WRITING
+        Me.TextBoxXML.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxXML.DecimalNumber = 0
         Me.TextBoxXML.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxXML.Location = New System.Drawing.Point(64, 136)
@@ -113,7 +113,7 @@ Partial Class FormSQLTOXML
         Me.TextBoxNombreTabla.Anchor = ((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right)
         Me.TextBoxNombreTabla.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.TextBoxNombreTabla.CurrentEditionMode = Gui.EditionModes.READING
+        Me.TextBoxNombreTabla.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxNombreTabla.DecimalNumber = 0
         Me.TextBoxNombreTabla.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxNombreTabla.Location = New System.Drawing.Point(376, 104)
@@ -147,7 +147,7 @@ Partial Class FormSQLTOXML
         Me.TextBoxConsulta.Anchor = ((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right)
         Me.TextBoxConsulta.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.TextBoxConsulta.CurrentEditionMode = Gui.EditionModes.READING
+        Me.TextBoxConsulta.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxConsulta.DecimalNumber = 0
         Me.TextBoxConsulta.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxConsulta.Location = New System.Drawing.Point(64, 8)

@@ -94,7 +94,7 @@ Friend Class FormSeleccionElementosCode
                 .EnableRemove = False
 
                 m_oform.GridElementos.Bind(m_oform.m_dTableOriginal)
-                .ChangeDisplayMode(DisplayModes.WhenFocusedCellChanges)
+                .ChangeDisplayMode(DisplayModes.Edit)
 
                 Dim i As Integer
 
@@ -102,13 +102,13 @@ Friend Class FormSeleccionElementosCode
                 For i = 0 To m_oform.m_dTableOriginal.Columns.Count - 1
                     ' Every column is set to Edit first so that the loop below can switch only
                     ' the selection columns to checkboxes.
-                    .SetColumnCellType(i, WinDataGrid.CellTypes.Edit)
+                    .SetColumnCellType(i, WinDataGrid.CellTypes.TextBox)
                 Next
 
                 If Not m_oform.m_sNombresColumnasSeleccion Is Nothing Then
                     'Habilitamos los checkboxes
                     For i = 0 To m_oform.m_sNombresColumnasSeleccion.Length - 1
-                        .SetColumnCellType(m_oform.m_dTableOriginal.Columns.IndexOf(m_oform.m_sNombresColumnasSeleccion(i)), WinDataGrid.CellTypes.CheckBoxEx)
+                        .SetColumnCellType(m_oform.m_dTableOriginal.Columns.IndexOf(m_oform.m_sNombresColumnasSeleccion(i)), WinDataGrid.CellTypes.CheckBox)
 
                     Next
                 End If

@@ -44,7 +44,7 @@ Partial Public Class FormTextosPredefinidos
         '
         Me.WinComboBoxTipos.AutoComplete = False
         Me.WinComboBoxTipos.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.WinComboBoxTipos.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.WinComboBoxTipos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboBoxTipos.DisplayMember = Nothing
         Me.WinComboBoxTipos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxTipos.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -131,7 +131,7 @@ Partial Class FormValoresTrabajoUsuario
 
         Me.dtFechaTrabajoAltas.AllowChangeColor = False
         Me.dtFechaTrabajoAltas.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
-        Me.dtFechaTrabajoAltas.CurrentEditionMode = Gui.EditionModes.Edit
+        Me.dtFechaTrabajoAltas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtFechaTrabajoAltas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFechaTrabajoAltas.Format = System.Windows.Forms.DateTimePickerFormat.Short
         Me.dtFechaTrabajoAltas.Location = New System.Drawing.Point(189, 65)
@@ -157,7 +157,7 @@ Partial Class FormValoresTrabajoUsuario
 
         Me.comboDelegacion.AllowChangeColor = False
         Me.comboDelegacion.AutoComplete = True
-        Me.comboDelegacion.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.comboDelegacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboDelegacion.DisplayMember = Nothing
         Me.comboDelegacion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboDelegacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -252,7 +252,7 @@ Partial Class FormValoresTrabajoUsuario
 
         Me.ComboBoxIdioma.AllowChangeColor = False
         Me.ComboBoxIdioma.AutoComplete = True
-        Me.ComboBoxIdioma.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.ComboBoxIdioma.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxIdioma.DisplayMember = Nothing
         Me.ComboBoxIdioma.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxIdioma.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -283,7 +283,7 @@ Partial Class FormValoresTrabajoUsuario
 
         Me.ComboBoxTipoPago.AllowChangeColor = False
         Me.ComboBoxTipoPago.AutoComplete = True
-        Me.ComboBoxTipoPago.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.ComboBoxTipoPago.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxTipoPago.DisplayMember = Nothing
         Me.ComboBoxTipoPago.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxTipoPago.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -314,7 +314,7 @@ Partial Class FormValoresTrabajoUsuario
 
         Me.ComboBoxColumnasIncidencias.AllowChangeColor = False
         Me.ComboBoxColumnasIncidencias.AutoComplete = True
-        Me.ComboBoxColumnasIncidencias.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.ComboBoxColumnasIncidencias.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxColumnasIncidencias.DisplayMember = Nothing
         Me.ComboBoxColumnasIncidencias.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxColumnasIncidencias.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -330,7 +330,7 @@ Partial Class FormValoresTrabajoUsuario
 
         Me.ComboBoxAlmacenes.AllowChangeColor = False
         Me.ComboBoxAlmacenes.AutoComplete = True
-        Me.ComboBoxAlmacenes.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.ComboBoxAlmacenes.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxAlmacenes.DisplayMember = Nothing
         Me.ComboBoxAlmacenes.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxAlmacenes.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -361,7 +361,7 @@ Partial Class FormValoresTrabajoUsuario
 
         Me.ComboBoxExpRecientes.AllowChangeColor = False
         Me.ComboBoxExpRecientes.AutoComplete = True
-        Me.ComboBoxExpRecientes.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.ComboBoxExpRecientes.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxExpRecientes.DisplayMember = Nothing
         Me.ComboBoxExpRecientes.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxExpRecientes.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -415,7 +415,7 @@ Partial Class FormValoresTrabajoUsuario
 
         Me.comboBoxOrdenExplorador.AllowChangeColor = False
         Me.comboBoxOrdenExplorador.AutoComplete = True
-        Me.comboBoxOrdenExplorador.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.comboBoxOrdenExplorador.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboBoxOrdenExplorador.DisplayMember = Nothing
         Me.comboBoxOrdenExplorador.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboBoxOrdenExplorador.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -501,7 +501,7 @@ Partial Class FormValoresTrabajoUsuario
 
         Me.ComboBoxMesesAtrasFechaExplorador.AllowChangeColor = False
         Me.ComboBoxMesesAtrasFechaExplorador.AutoComplete = True
-        Me.ComboBoxMesesAtrasFechaExplorador.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.ComboBoxMesesAtrasFechaExplorador.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxMesesAtrasFechaExplorador.DisplayMember = Nothing
         Me.ComboBoxMesesAtrasFechaExplorador.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxMesesAtrasFechaExplorador.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -585,7 +585,7 @@ Partial Class FormValoresTrabajoUsuario
         Me.WinLabelresena.Text = "Resena"
 
         Me.TextBoxResena.AllowChangeColor = False
-        Me.TextBoxResena.CurrentEditionMode = Gui.EditionModes.Edit
+        Me.TextBoxResena.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxResena.DecimalNumber = 0.0R
         Me.TextBoxResena.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxResena.Location = New System.Drawing.Point(188, 100)
@@ -625,7 +625,7 @@ Partial Class FormValoresTrabajoUsuario
 
         Me.WinComboBoxSelloBackGround.AllowChangeColor = False
         Me.WinComboBoxSelloBackGround.AutoComplete = True
-        Me.WinComboBoxSelloBackGround.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.WinComboBoxSelloBackGround.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboBoxSelloBackGround.DisplayMember = Nothing
         Me.WinComboBoxSelloBackGround.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxSelloBackGround.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -658,7 +658,7 @@ Partial Class FormValoresTrabajoUsuario
 
         Me.ComboTipoEstructura.AllowChangeColor = False
         Me.ComboTipoEstructura.AutoComplete = True
-        Me.ComboTipoEstructura.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.ComboTipoEstructura.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboTipoEstructura.DisplayMember = Nothing
         Me.ComboTipoEstructura.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboTipoEstructura.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -727,7 +727,7 @@ Partial Class FormValoresTrabajoUsuario
 
         Me.comboboxLineasVisado.AllowChangeColor = False
         Me.comboboxLineasVisado.AutoComplete = True
-        Me.comboboxLineasVisado.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.comboboxLineasVisado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboboxLineasVisado.DisplayMember = Nothing
         Me.comboboxLineasVisado.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboboxLineasVisado.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -803,7 +803,7 @@ Partial Class FormValoresTrabajoUsuario
 
         Me.ComboBoxModoPresentacionTrabajos.AllowChangeColor = False
         Me.ComboBoxModoPresentacionTrabajos.AutoComplete = True
-        Me.ComboBoxModoPresentacionTrabajos.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.ComboBoxModoPresentacionTrabajos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxModoPresentacionTrabajos.DisplayMember = Nothing
         Me.ComboBoxModoPresentacionTrabajos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxModoPresentacionTrabajos.Font = New System.Drawing.Font("Tahoma", 10.0!)

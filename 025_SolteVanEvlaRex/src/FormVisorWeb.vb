@@ -66,7 +66,7 @@ Public Class FormVisorWeb
     ''' <remarks>   
     ''' </remarks>
     ''' -----------------------------------------------------------------------------
-    Public Sub SetResourceKeys()
+    Public Sub SetResourceKeys() Implements Generic.Resources.IResourceKeys.SetResourceKeys
         Me.ResourceKeyForText = "TextVisorWeb"
 
     End Sub

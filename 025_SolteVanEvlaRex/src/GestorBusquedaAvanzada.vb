@@ -502,7 +502,7 @@ Public Class GestorBusquedaAvanzada
                     Me.m_oFormularioFiltros.ResourceKeyForText = "TextBusquedaEncargantes"
                 Case TiposEntidadesBuscables.BANCOS
                     Me.m_oFormularioFiltros.ResourceKeyForText = "TextBusquedaBancos"
-                Case TiposEntidadesBuscables.BANCOS_OFICINAS
+                Case TiposEntidadesBuscables.Oficinas
                     Me.m_oFormularioFiltros.ResourceKeyForText = "TextBusquedaOficinas"
                 Case TiposEntidadesBuscables.REGISTROS
                     Me.m_oFormularioFiltros.ResourceKeyForText = "TextBusquedaRegistros"

@@ -387,37 +387,37 @@ Public Class PanelBusquedaSencilla
                 pictureTitulo.Width = 104
                 textBoxBusqueda.Left = pictureTitulo.Left + pictureTitulo.Width + 14
                 Select Case value
-                    Case Constantes.TiposEntidadesBuscables.Arquitectos
+                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Arquitectos
                         pictureTitulo.Image = Generic.Resources.ResourcesPool.GetObject(KEY_ARQUITECTOS)
                         pictureTitulo.ResourceKeyForImage = KEY_ARQUITECTOS
-                    Case Constantes.TiposEntidadesBuscables.Expedientes
+                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Expedientes
                         pictureTitulo.Image = Generic.Resources.ResourcesPool.GetObject(KEY_EXPEDIENTES)
                         pictureTitulo.ResourceKeyForImage = KEY_EXPEDIENTES
-                    Case Constantes.TiposEntidadesBuscables.Documentos
+                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Documentos
                         pictureTitulo.Image = Generic.Resources.ResourcesPool.GetObject(KEY_DOCUMENTOS)
                         pictureTitulo.ResourceKeyForImage = KEY_DOCUMENTOS
-                    Case Constantes.TiposEntidadesBuscables.Bancos
+                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Bancos
                         pictureTitulo.Image = Generic.Resources.ResourcesPool.GetObject(KEY_BANCOS)
                         pictureTitulo.ResourceKeyForImage = KEY_BANCOS
-                    Case Constantes.TiposEntidadesBuscables.Colegios
+                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Colegios
                         pictureTitulo.Image = Generic.Resources.ResourcesPool.GetObject(KEY_COLEGIOS)
                         pictureTitulo.ResourceKeyForImage = KEY_COLEGIOS
-                    Case Constantes.TiposEntidadesBuscables.Encargantes
+                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Encargantes
                         pictureTitulo.Image = Generic.Resources.ResourcesPool.GetObject(KEY_ENCARGANTES)
                         pictureTitulo.ResourceKeyForImage = KEY_ENCARGANTES
-                    Case Constantes.TiposEntidadesBuscables.Oficinas
+                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Oficinas
                         pictureTitulo.Image = Generic.Resources.ResourcesPool.GetObject(KEY_OFICINAS)
                         pictureTitulo.ResourceKeyForImage = KEY_OFICINAS
-                    Case Constantes.TiposEntidadesBuscables.Organismos
+                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Organismos
                         pictureTitulo.Image = Generic.Resources.ResourcesPool.GetObject(KEY_ORGANISMOS)
                         pictureTitulo.ResourceKeyForImage = KEY_ORGANISMOS
-                    Case Constantes.TiposEntidadesBuscables.Personas
+                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Personas
                         pictureTitulo.Image = Generic.Resources.ResourcesPool.GetObject(KEY_PERSONAS)
                         pictureTitulo.ResourceKeyForImage = KEY_PERSONAS
-                    Case Constantes.TiposEntidadesBuscables.Registros
+                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Registros
                         pictureTitulo.Image = Generic.Resources.ResourcesPool.GetObject(KEY_REGISTROS)
                         pictureTitulo.ResourceKeyForImage = KEY_REGISTROS
-                    Case Constantes.TiposEntidadesBuscables.OtrosTecnicos
+                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.OtrosTecnicos
                         pictureTitulo.Width = pictureTitulo.Width + 35
                         textBoxBusqueda.Left = pictureTitulo.Left + pictureTitulo.Width + 14
                         ' English uses the KEY_OUTROSAGENTES image and every other language
@@ -429,7 +429,7 @@ Public Class PanelBusquedaSencilla
                             pictureTitulo.Image = Generic.Resources.ResourcesPool.GetBitmap(KEY_OTROSAGENTES)
                             pictureTitulo.ResourceKeyForImage = KEY_OTROSAGENTES
                         End If
-                    Case Constantes.TiposEntidadesBuscables.OtrosAgentes
+                    Case ComponentesDeServidor.Constantes.TiposEntidadesBuscables.OtrosAgentes
                         pictureTitulo.Width = pictureTitulo.Width + 35
                         textBoxBusqueda.Left = pictureTitulo.Left + pictureTitulo.Width + 14
                         If Generic.Resources.ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.English Then
@@ -555,8 +555,8 @@ Public Class PanelBusquedaSencilla
             textBoxBusqueda.Left = left
             textBoxBusqueda.Width = 100
             textBoxBusqueda.Height = 21
-            textBoxBusqueda.ChangeDisplayMode(Gui.DisplayModes.EditDefault)
-            textBoxBusqueda.CurrentEditionMode = Gui.EditionModes.StandartEdition
+            textBoxBusqueda.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            textBoxBusqueda.CurrentEditionMode = Gui.EditionModes.NotMandatory
             textBoxBusqueda.Name = "textBoxBusqueda"
 
             '------------------------------

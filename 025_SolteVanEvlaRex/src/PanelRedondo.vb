@@ -10,7 +10,7 @@ Public Class PanelRedondo
         Try
             ' Both branches load the same scheme colours; the panel is repainted here only when
             ' TORNERA is not True.
-            If Constantes.TORNERA = True Then
+            If ComponentesDeServidor.Constantes.TORNERA = True Then
                 m_borderColor = Generic.ServiceComponents.Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelRedondoBorde)
                 m_fillColor = Generic.ServiceComponents.Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelRedondo)
             Else

@@ -192,7 +192,7 @@ Public Class UCBusquedayResultados
             ' A new form is built for each advanced search. ShowDialog blocks until the Busqueda
             ' or Cerrar handler closes it.
             m_frmFiltros = New FormFiltrosPredefinidos(CType(iEntidad, TiposEntidadesBuscables), EstadoDeUsuario.UsuarioConectado)
-            m_frmFiltros.ApplyStyle(Gui.Forms.Constantes.oEstilo)
+            m_frmFiltros.ApplyStyle(Constantes.oEstilo)
             m_frmFiltros.ShowDialog()
         Catch exLog As LogSavedException
             Throw exLog
@@ -218,7 +218,7 @@ Public Class UCBusquedayResultados
             ' setting, and CInt throws if that setting is missing or not numeric.
             dTablaResultados = fltPredefinido.ObtenerCuentaYResultadosPaginadosYParametrosOrdenacion(iCuentaResultados, panelBusqueda.EntidadABuscar, _
                                                            sConsultaReal, CInt(ConfigurationSettings.AppSettings.Get(KEY_RESULTADOS_POR_PAGINA)), 1, _
-                                                           CInt(ResourcesPool.ActualLanguage), iOrderingColumn, iOrderingDirection, EstadoDeUsuario.CodigoDelegacion, , True)
+                                                           CInt(ResourcesPool.ActualLanguage), iOrderingColumn, iOrderingDirection, EstadoDeUsuario.CodigoDelegacion, True, True)
 
             gridResultados.Grid.Model.Properties.DisplayHorzLines = False
             gridResultados.Grid.Model.Properties.DisplayVertLines = False

@@ -148,7 +148,7 @@ Public Class UCDirecciones
     ''' <returns></returns>
     ''' <remarks></remarks>
     ''' <revision>25/04/06</revision>
-    Public Property AllowChangeColor() As Boolean Implements Gui.Forms.IColorChanged.AllowChangeColor
+    Public Property AllowChangeColor() As Boolean
         Get
             Try
                 Return m_AllowChangeColor

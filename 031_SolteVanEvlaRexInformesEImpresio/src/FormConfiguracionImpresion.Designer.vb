@@ -138,7 +138,7 @@ Partial Class FormConfiguracionImpresion
         'NUpDownXPegPorPag
         '
         Me.NUpDownXPegPorPag.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.NUpDownXPegPorPag.CurrentEditionMode = Gui.EditionModes.Enabled
+        Me.NUpDownXPegPorPag.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.NUpDownXPegPorPag.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.NUpDownXPegPorPag.Location = New System.Drawing.Point(192, 48)
         Me.NUpDownXPegPorPag.Name = "NUpDownXPegPorPag"
@@ -150,7 +150,7 @@ Partial Class FormConfiguracionImpresion
         '
         Me.comboConfiguraciones.AutoComplete = False
         Me.comboConfiguraciones.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.comboConfiguraciones.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.comboConfiguraciones.CurrentEditionMode = Gui.EditionModes.None
         Me.comboConfiguraciones.DisplayMember = Nothing
         Me.comboConfiguraciones.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboConfiguraciones.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -164,7 +164,7 @@ Partial Class FormConfiguracionImpresion
         'NUpDownNumeroTotalPegatinas
         '
         Me.NUpDownNumeroTotalPegatinas.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.NUpDownNumeroTotalPegatinas.CurrentEditionMode = Gui.EditionModes.Enabled
+        Me.NUpDownNumeroTotalPegatinas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.NUpDownNumeroTotalPegatinas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.NUpDownNumeroTotalPegatinas.Location = New System.Drawing.Point(280, 48)
         Me.NUpDownNumeroTotalPegatinas.Maximum = New Decimal(New Integer() {4000, 0, 0, 0})
@@ -341,7 +341,7 @@ Partial Class FormConfiguracionImpresion
         'NUpDownTamanhoV
         '
         Me.NUpDownTamanhoV.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.NUpDownTamanhoV.CurrentEditionMode = Gui.EditionModes.Enabled
+        Me.NUpDownTamanhoV.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.NUpDownTamanhoV.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.NUpDownTamanhoV.Location = New System.Drawing.Point(256, 96)
         Me.NUpDownTamanhoV.Maximum = New Decimal(New Integer() {200, 0, 0, 0})
@@ -353,7 +353,7 @@ Partial Class FormConfiguracionImpresion
         'NUpDownTamanhoH
         '
         Me.NUpDownTamanhoH.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.NUpDownTamanhoH.CurrentEditionMode = Gui.EditionModes.Enabled
+        Me.NUpDownTamanhoH.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.NUpDownTamanhoH.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.NUpDownTamanhoH.Location = New System.Drawing.Point(256, 72)
         Me.NUpDownTamanhoH.Maximum = New Decimal(New Integer() {200, 0, 0, 0})
@@ -365,7 +365,7 @@ Partial Class FormConfiguracionImpresion
         'NUpDownDesplazamientoV
         '
         Me.NUpDownDesplazamientoV.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.NUpDownDesplazamientoV.CurrentEditionMode = Gui.EditionModes.Enabled
+        Me.NUpDownDesplazamientoV.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.NUpDownDesplazamientoV.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.NUpDownDesplazamientoV.Location = New System.Drawing.Point(256, 48)
         Me.NUpDownDesplazamientoV.Maximum = New Decimal(New Integer() {400, 0, 0, 0})
@@ -377,7 +377,7 @@ Partial Class FormConfiguracionImpresion
         'NUpDownDesplazamientoH
         '
         Me.NUpDownDesplazamientoH.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.NUpDownDesplazamientoH.CurrentEditionMode = Gui.EditionModes.Enabled
+        Me.NUpDownDesplazamientoH.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.NUpDownDesplazamientoH.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.NUpDownDesplazamientoH.Location = New System.Drawing.Point(256, 24)
         Me.NUpDownDesplazamientoH.Maximum = New Decimal(New Integer() {400, 0, 0, 0})
@@ -469,7 +469,7 @@ Partial Class FormConfiguracionImpresion
         'NupDownTamLetra
         '
         Me.NupDownTamLetra.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.NupDownTamLetra.CurrentEditionMode = Gui.EditionModes.Enabled
+        Me.NupDownTamLetra.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.NupDownTamLetra.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.NupDownTamLetra.Location = New System.Drawing.Point(248, 24)
         Me.NupDownTamLetra.Name = "NupDownTamLetra"
@@ -513,7 +513,7 @@ Partial Class FormConfiguracionImpresion
         '
         Me.comboTipoLetra.AutoComplete = False
         Me.comboTipoLetra.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.comboTipoLetra.CurrentEditionMode = Gui.EditionModes.Enabled
+        Me.comboTipoLetra.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTipoLetra.DisplayMember = Nothing
         Me.comboTipoLetra.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoLetra.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -611,7 +611,7 @@ Partial Class FormConfiguracionImpresion
         '
         Me.comboTipoPapel.AutoComplete = False
         Me.comboTipoPapel.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.comboTipoPapel.CurrentEditionMode = Gui.EditionModes.Enabled
+        Me.comboTipoPapel.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTipoPapel.DisplayMember = Nothing
         Me.comboTipoPapel.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoPapel.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -642,7 +642,7 @@ Partial Class FormConfiguracionImpresion
         'NUpDownYPegPorPag
         '
         Me.NUpDownYPegPorPag.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.NUpDownYPegPorPag.CurrentEditionMode = Gui.EditionModes.Enabled
+        Me.NUpDownYPegPorPag.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.NUpDownYPegPorPag.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.NUpDownYPegPorPag.Location = New System.Drawing.Point(320, 48)
         Me.NUpDownYPegPorPag.Name = "NUpDownYPegPorPag"
@@ -653,7 +653,7 @@ Partial Class FormConfiguracionImpresion
         'NumUpDownMargenIzquierdo
         '
         Me.NumUpDownMargenIzquierdo.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.NumUpDownMargenIzquierdo.CurrentEditionMode = Gui.EditionModes.Enabled
+        Me.NumUpDownMargenIzquierdo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.NumUpDownMargenIzquierdo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.NumUpDownMargenIzquierdo.Location = New System.Drawing.Point(256, 144)
         Me.NumUpDownMargenIzquierdo.Maximum = New Decimal(New Integer() {400, 0, 0, 0})
@@ -665,7 +665,7 @@ Partial Class FormConfiguracionImpresion
         'NumUpDownMargenSupeior
         '
         Me.NumUpDownMargenSupeior.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.NumUpDownMargenSupeior.CurrentEditionMode = Gui.EditionModes.Enabled
+        Me.NumUpDownMargenSupeior.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.NumUpDownMargenSupeior.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.NumUpDownMargenSupeior.Location = New System.Drawing.Point(256, 120)
         Me.NumUpDownMargenSupeior.Maximum = New Decimal(New Integer() {400, 0, 0, 0})

@@ -23,6 +23,8 @@ Public Class FormConfiguracionImpresion
         Pegatinas = 1
         Etiquetas
         Sobres
+        ''' <summary>Reports, printed on both sides and so shown one at a time.</summary>
+        Informes
     End Enum
 
     ''' <summary>

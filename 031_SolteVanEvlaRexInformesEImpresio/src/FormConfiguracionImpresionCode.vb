@@ -183,7 +183,7 @@ Public Class FormConfiguracionImpresionCode
 
 
             ' PONEMOS CERO EN TODOS LOS PARAMENTROS RELACIONADOS CON LA VISUALIZACION DE LAS ETIQUETAS
-            If m_ofrm.iTipoImprimible = ObjetosImprimibles.Informes Then
+            If m_ofrm.iTipoImprimible = FormConfiguracionImpresion.TiposImprimibles.Informes Then
                 ' LOS INFORMES SE IMPRIMEN A DOBLE CARA Y POR LO TANTO DEBEN SER VISUALIZADOS DE UNO EN UNO
                 ' PUES LA COLOCACION EN EL PAPEL FISICO ES DIFERENTE SEGUN SE IMPRIMA UNA CARA U OTRA
                 m_ofrm.NUpDownXPegPorPag.Visible = False
@@ -727,7 +727,7 @@ Public Class FormConfiguracionImpresionCode
                     ' SI TIENE PERMISOS O SI ES EL USUARIO QUE LO HA CREADO CONTINUAMOS CON LA ELIMINACION
                     ' DE LO CONTRARIO INFORMARIAMOS AL USUARIO DE QUE CREE NO TIENE PERMISOS PARA EFECTURAR
                     ' LA ELIMINACION 
-                    If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.EditarAuxiliares) Or EstadoDeUsuario.UsuarioConectado = m_sUsuario Then
+                    If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.AdministradorGlobal) Or EstadoDeUsuario.UsuarioConectado = m_sUsuario Then
                         oImpresion = New Impresion()
                         oImpresion.EliminaConfiguracionImpresion(m_iIdConfiguracion)
                         ' actualizamos la lista de configuraciones de impresion
@@ -800,7 +800,7 @@ Public Class FormConfiguracionImpresionCode
                 m_ofrm.NumUpDownMargenSupeior.Value = CDec(dSetConfiguraciones.Tables(0).Rows(iIndex).Item(ColumnasConfiguracionImpresion.Margen_Superior))
                 m_ofrm.NumUpDownMargenIzquierdo.Value = CDec(dSetConfiguraciones.Tables(0).Rows(iIndex).Item(ColumnasConfiguracionImpresion.Margen_Izquierdo))
 
-                If m_ofrm.iTipoImprimible = ObjetosImprimibles.Informes Then
+                If m_ofrm.iTipoImprimible = FormConfiguracionImpresion.TiposImprimibles.Informes Then
                     m_ofrm.NUpDownXPegPorPag.Value = CDec(dSetConfiguraciones.Tables(0).Rows(iIndex).Item(ColumnasConfiguracionImpresion.Numero_Elementos_H))
                     m_ofrm.NUpDownXPegPorPag.Value = CDec(dSetConfiguraciones.Tables(0).Rows(iIndex).Item(ColumnasConfiguracionImpresion.Numero_Elementos_V))
                     m_ofrm.NUpDownNumeroTotalPegatinas.Value = m_ofrm.m_oContenidoImprimible.NumeroTablas

@@ -196,7 +196,7 @@ Public Class FormInformesDescargados
         Try
             ' dataGrid para refrescar pueden venir de dos sitios bien de un menu contextual o bien
             ' del display mode de la grid
-            If (Me.DisplayMode = DisplayModes.ControlRefresh) Then
+            If (Me.DisplayMode = DisplayModes.Edit) Then
                 Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
                 Refrescar(sender, e)
             End If

@@ -148,8 +148,8 @@ Partial Public Class FormInformesDescargadosCode
             m_frmMeFormInformesDescargados.WinDataGridInformes.EnableAddNew = False
             m_frmMeFormInformesDescargados.WinDataGridInformes.EnableEdit = False
             m_frmMeFormInformesDescargados.WinDataGridInformes.EnableRemove = False
-            m_frmMeFormInformesDescargados.WinDataGridInformes.SetColumnCellType(0, Forms.WinDataGrid.CellTypes.ReadOnlyText)
-            m_frmMeFormInformesDescargados.WinDataGridInformes.SetColumnCellType(1, Forms.WinDataGrid.CellTypes.ReadOnlyText)
+            m_frmMeFormInformesDescargados.WinDataGridInformes.SetColumnCellType(0, Forms.WinDataGrid.CellTypes.Static)
+            m_frmMeFormInformesDescargados.WinDataGridInformes.SetColumnCellType(1, Forms.WinDataGrid.CellTypes.Static)
             m_frmMeFormInformesDescargados.WinDataGridInformes.ShowHandCursor = True
 
             ' Widths use grid column numbers, where 1 and 2 are the two data columns. The date

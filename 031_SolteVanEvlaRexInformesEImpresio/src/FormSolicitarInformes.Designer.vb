@@ -228,7 +228,7 @@ Partial Class FormSolicitarInformes
         '
         Me.WinComboBoxGrupos.AllowChangeColor = False
         Me.WinComboBoxGrupos.AutoComplete = False
-        Me.WinComboBoxGrupos.CurrentEditionMode = Gui.EditionModes.Edit
+        Me.WinComboBoxGrupos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboBoxGrupos.DisplayMember = Nothing
         Me.WinComboBoxGrupos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxGrupos.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -81,8 +81,8 @@ Public Class FormSolicitarInformesCode
             ' The "request report" menu item starts disabled and is enabled only by
             ' WinDataGridInformes_RowClick, so nothing can be requested before a report is
             ' chosen. Download is the default, so the e-mail box starts disabled.
-            m_frmMeFormSolicitarInformes.WinDataGridInformes.ChangeDisplayMode(DisplayModes.ReadMode)
-            m_frmMeFormSolicitarInformes.WinDataGridParametros.ChangeDisplayMode(DisplayModes.InsertMode)
+            m_frmMeFormSolicitarInformes.WinDataGridInformes.ChangeDisplayMode(DisplayModes.View)
+            m_frmMeFormSolicitarInformes.WinDataGridParametros.ChangeDisplayMode(DisplayModes.Edit)
             CType(m_frmMeFormSolicitarInformes.WinContextMenu, WinXPContextMenuGroup).Item(MENU_SOLICITAR_INFORME_INDEX)(0).Enabled = False
             CType(m_frmMeFormSolicitarInformes.WinRadioButtonDescargar, RadioButton).Checked = True
             m_frmMeFormSolicitarInformes.TextDireccionCorreo.Enabled = False
@@ -207,7 +207,7 @@ Public Class FormSolicitarInformesCode
                         ' only tried on text that was typed.
                         If m_frmMeFormSolicitarInformes.TextDireccionCorreo.Text <> "" Then
                             Dim RegVal As New RegExpValidation
-                            bCorrecto = RegVal.Validate(m_frmMeFormSolicitarInformes.TextDireccionCorreo.Text, RegExpValidation.TypeValidation.Email)
+                            bCorrecto = RegVal.Validate(m_frmMeFormSolicitarInformes.TextDireccionCorreo.Text, RegExpValidation.TypeValidation.Mail)
                             If Not bCorrecto Then
                                 WinMsgForm.ShowError(ResourcesPool.GetString("TextInformeModMail"))
                             End If
@@ -434,7 +434,7 @@ Public Class FormSolicitarInformesCode
             m_frmMeFormSolicitarInformes.WinDataGridInformes.Bind(oDataview)
 
             m_frmMeFormSolicitarInformes.WinDataGridInformes.SetColHidden(3, 6, True)
-            m_frmMeFormSolicitarInformes.WinDataGridInformes.ChangeDisplayMode(DisplayModes.ReadMode)
+            m_frmMeFormSolicitarInformes.WinDataGridInformes.ChangeDisplayMode(DisplayModes.View)
             m_frmMeFormSolicitarInformes.WinDataGridInformes.ShowHandCursor = True
             m_frmMeFormSolicitarInformes.WinDataGridInformes.Binder.InternalColumns(0).ReadOnly = True
             m_frmMeFormSolicitarInformes.WinDataGridInformes.Binder.InternalColumns(1).ReadOnly = True

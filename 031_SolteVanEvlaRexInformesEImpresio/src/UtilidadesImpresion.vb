@@ -62,9 +62,9 @@ Public Class UtilidadesImpresion
             ' Architects get their professional address and everyone else their fiscal one. This
             ' choice depends only on bEsArquitecto.
             If bEsArquitecto Then
-                dSetDirecciones = oImpresion.DameDireccionesArquitectosEncargantes(sQuery, bEsArquitecto, TiposDomicilios.DomicilioProfesional)
+                dSetDirecciones = oImpresion.DameDireccionesArquitectosEncargantes(sQuery, bEsArquitecto, TiposDomicilios.Profesional)
             Else
-                dSetDirecciones = oImpresion.DameDireccionesArquitectosEncargantes(sQuery, bEsArquitecto, TiposDomicilios.DomicilioFiscal)
+                dSetDirecciones = oImpresion.DameDireccionesArquitectosEncargantes(sQuery, bEsArquitecto, TiposDomicilios.Fiscal)
             End If
             ' The image is only replaced when one is given, so an image already set on the content
             ' is kept.
@@ -170,9 +170,9 @@ Public Class UtilidadesImpresion
             Dim sMunicipio As String
 
             If bEsArquitecto Then
-                dSetDirecciones = oImpresion.DameDireccionesArquitectosEncargantes(sQuery, bEsArquitecto, TiposDomicilios.DomicilioProfesional)
+                dSetDirecciones = oImpresion.DameDireccionesArquitectosEncargantes(sQuery, bEsArquitecto, TiposDomicilios.Profesional)
             Else
-                dSetDirecciones = oImpresion.DameDireccionesArquitectosEncargantes(sQuery, bEsArquitecto, TiposDomicilios.DomicilioFiscal)
+                dSetDirecciones = oImpresion.DameDireccionesArquitectosEncargantes(sQuery, bEsArquitecto, TiposDomicilios.Fiscal)
 
             End If
 
@@ -536,7 +536,7 @@ Public Class UtilidadesImpresion
             Dim sCodPostal As String
             Dim sMunicipio As String
 
-            dSetDirecciones = oImpresion.DameDireccionesDeAvisos(sAvisos, TiposDomicilios.DomicilioFiscal)
+            dSetDirecciones = oImpresion.DameDireccionesDeAvisos(sAvisos, TiposDomicilios.Fiscal)
 
             If Not Image Is Nothing Then oContenidoImprimible.Imagen = Image
 
@@ -592,9 +592,9 @@ Public Class UtilidadesImpresion
                         ' The series type marks second and third notices. Reference "R-15" on a
                         ' second notice prints "R-15   2ª AV". Any other series prints the
                         ' reference alone followed by three spaces.
-                        If dSetDirecciones.Tables(0).Rows(i).Item("id_tipo_serie") = ETipoSerie.AsientoSegundosApellidos Then
+                        If dSetDirecciones.Tables(0).Rows(i).Item("id_tipo_serie") = ETipoSerie.RevisionObraOficialSegundoAviso Then
                             sUnidadesUrbanas = "2ª AV"
-                        ElseIf dSetDirecciones.Tables(0).Rows(i).Item("id_tipo_serie") = ETipoSerie.AsientoTercerosApellidos Then
+                        ElseIf dSetDirecciones.Tables(0).Rows(i).Item("id_tipo_serie") = ETipoSerie.RevisionObraOficialTercerAviso Then
                             sUnidadesUrbanas = "3ª AV"
 
                         End If

@@ -208,7 +208,7 @@ Public Class CertificadoTORTAFEN
                     '   Que coincida el DNI para el resto de entidades
                     If oCert.IssuerName.Name.ToUpper.Contains(sCA.ToUpper()) Then
                         Select Case iIdCA
-                            Case TiposEntidadesCertificadorasReconocidas.COLEGIO_VALENCIA
+                            Case TiposEntidadesCertificadorasReconocidas.TORTAFEN
                                 eResult = TiposEstadoAutenticacion.CertificadoCaducado
 
                                 If oCert.SerialNumber.ToUpper() = sSerialNumberEntidad.Replace(" ", "").ToUpper() Then _
@@ -216,9 +216,9 @@ Public Class CertificadoTORTAFEN
 
                                 Exit For
 
-                            Case TiposEntidadesCertificadorasReconocidas.SOCIEDAD,
+                            Case TiposEntidadesCertificadorasReconocidas.DNIe,
                                  TiposEntidadesCertificadorasReconocidas.CAMERFIRMA,
-                                 TiposEntidadesCertificadorasReconocidas.FNMT_CLASE_2_CA,
+                                 TiposEntidadesCertificadorasReconocidas.FNMT,
                                  TiposEntidadesCertificadorasReconocidas.ESPECIALIZADO_ADMON_ECLERCAL_TOLEDO
                                 eResult = TiposEstadoAutenticacion.CertificadoCaducado
 
@@ -300,7 +300,7 @@ Public Class CertificadoTORTAFEN
                         sDni = sDni.ToUpper()
                         If sDni <> "" Or sNumeroSerie <> "" Then
                             Select Case iIdEntidadCertificadora
-                                Case TiposEntidadesCertificadorasReconocidas.COLEGIO_VALENCIA
+                                Case TiposEntidadesCertificadorasReconocidas.TORTAFEN
                                     If (Not sNumeroSerie Is Nothing And sNumeroSerie <> "") AndAlso oCert.SerialNumber.ToUpper = sNumeroSerie.Replace(" ", "").ToUpper() Then
                                         ' No controlamos la caducidad porque queremos seguir firmando con este certificado
                                         bResult = True
@@ -308,7 +308,7 @@ Public Class CertificadoTORTAFEN
                                     End If
                                     Exit For
 
-                                Case TiposEntidadesCertificadorasReconocidas.SOCIEDAD
+                                Case TiposEntidadesCertificadorasReconocidas.DNIe
                                     ' SOLO SE PUEDEN ELEGIR LOS CERTIFICADO QUE SON DE FIRMA
                                     If ComprobarCertificadoDNI(oCert, sDni) AndAlso oCert.Subject.Contains("FIRMA") Then
                                         ' No controlamos la caducidad, se controla en el webcontrol
@@ -317,7 +317,7 @@ Public Class CertificadoTORTAFEN
                                     Exit For
 
                                 Case TiposEntidadesCertificadorasReconocidas.CAMERFIRMA,
-                                     TiposEntidadesCertificadorasReconocidas.FNMT_CLASE_2_CA,
+                                     TiposEntidadesCertificadorasReconocidas.FNMT,
                                      TiposEntidadesCertificadorasReconocidas.ESPECIALIZADO_ADMON_ECLERCAL_TOLEDO
                                     If ComprobarCertificadoDNI(oCert, sDni) Then
                                         ' No controlamos la caducidad, se controla en el webcontrol
@@ -328,7 +328,7 @@ Public Class CertificadoTORTAFEN
                         ElseIf bMostrarTodosSinfiltrar Then
                             bResult = True
                             ' SI ES UNA SOCIEDAD SE MUESTRAN SOLO LOS DE FIRMA. SE IDENTIFICA PORQUE EL ID_ENTIDAD_CERTIFICADORA=2
-                            If iIdEntidadCertificadora = TiposEntidadesCertificadorasReconocidas.SOCIEDAD AndAlso Not oCert.Subject.Contains("FIRMA") Then
+                            If iIdEntidadCertificadora = TiposEntidadesCertificadorasReconocidas.DNIe AndAlso Not oCert.Subject.Contains("FIRMA") Then
                                 bResult = False
                             End If
                             Exit For
@@ -423,7 +423,7 @@ Public Class CertificadoTORTAFEN
                         ' Para el resto el DNI      
                         iIdEntidadCertificadora = CType(oRow("Id_Entidad_Certificadora"), TiposEntidadesCertificadorasReconocidas)
                         Select Case iIdEntidadCertificadora
-                            Case TiposEntidadesCertificadorasReconocidas.COLEGIO_VALENCIA
+                            Case TiposEntidadesCertificadorasReconocidas.TORTAFEN
                                 iIdEntidad = oFirma.DameIdEntidadDeNumeroSerie(oCert.SerialNumber)
                                 If iIdEntidad > 0 Then
                                     sNif = oEntidad.GetNifDeEntidad(iIdEntidad)
@@ -434,7 +434,7 @@ Public Class CertificadoTORTAFEN
                                 End If
                                 Exit For
 
-                            Case TiposEntidadesCertificadorasReconocidas.SOCIEDAD
+                            Case TiposEntidadesCertificadorasReconocidas.DNIe
                                 ' SOLO SE PUEDEN ELEGIR LOS CERTIFICADO QUE SON DE FIRMA
                                 If ComprobarCertificadoNIFs(oCert, oNifs) AndAlso oCert.Subject.Contains("FIRMA") Then
                                     ' No controlamos la caducidad, se controla en el webcontrol
@@ -443,7 +443,7 @@ Public Class CertificadoTORTAFEN
                                 Exit For
 
                             Case TiposEntidadesCertificadorasReconocidas.CAMERFIRMA,
-                                 TiposEntidadesCertificadorasReconocidas.FNMT_CLASE_2_CA,
+                                 TiposEntidadesCertificadorasReconocidas.FNMT,
                                  TiposEntidadesCertificadorasReconocidas.ESPECIALIZADO_ADMON_ECLERCAL_TOLEDO
                                 If ComprobarCertificadoNIFs(oCert, oNifs) Then
                                     ' No controlamos la caducidad, se controla en el webcontrol
@@ -516,7 +516,7 @@ Public Class CertificadoTORTAFEN
                                                                     "", _
                                                                     False, _
                                                                     False, _
-                                                                    SelloOrganizacion.Usar_sello_organizacion, _
+                                                                    SelloOrganizacion.Encima, _
                                                                     -1, _
                                                                     "", _
                                                                     dFechaFirma, _
@@ -684,16 +684,16 @@ Public Class CertificadoTORTAFEN
     ''' <remarks>
     ''' Llamada desde:
     ''' </remarks>
-    Public Function ComprobarOCSP(ByVal oCert As X509Certificate2, ByVal iIdEntidadCertificadora As Integer, ByRef oRespuestaOCSP As Byte()) As TipoRespuestaOCSP
+    Public Function ComprobarOCSP(ByVal oCert As X509Certificate2, ByVal iIdEntidadCertificadora As Integer, ByRef oRespuestaOCSP As Byte()) As AldeVex.CEv2.Misc.TipoRespuestaOCSP
         Try
             With oFirmador
                 Select Case iIdEntidadCertificadora
-                    Case TiposEntidadesCertificadorasReconocidas.COLEGIO_VALENCIA
+                    Case TiposEntidadesCertificadorasReconocidas.TORTAFEN
                         ComprobarOCSP = ComprobacionOCSP_TORTAFEN(oCert)
 
                     Case TiposEntidadesCertificadorasReconocidas.OSCP_FICTICIO
 
-                        ComprobarOCSP = TipoRespuestaOCSP.Certificado_correcto
+                        ComprobarOCSP = AldeVex.CEv2.Misc.TipoRespuestaOCSP.Valido
 
                     Case Else
 
@@ -709,10 +709,10 @@ Public Class CertificadoTORTAFEN
         End Try
 
     End Function
-    Public Function ComprobarOCSP(ByVal sRutaArchivo As String) As TipoRespuestaOCSP
+    Public Function ComprobarOCSP(ByVal sRutaArchivo As String) As AldeVex.CEv2.Misc.TipoRespuestaOCSP
         Dim oCert As System.Security.Cryptography.X509Certificates.X509Certificate2
         Dim oRespuestaOCSP As Byte()
-        Dim eResult As TipoRespuestaOCSP
+        Dim eResult As AldeVex.CEv2.Misc.TipoRespuestaOCSP
         Dim iIdEntidadCertificadora As Integer
         Dim bRevisado As Boolean = False
         Dim i As Integer
@@ -744,7 +744,7 @@ Public Class CertificadoTORTAFEN
         End Try
 
     End Function
-    Private Function ComprobacionOCSP_TORTAFEN(ByVal oCert As X509Certificate2) As TipoRespuestaOCSP
+    Private Function ComprobacionOCSP_TORTAFEN(ByVal oCert As X509Certificate2) As AldeVex.CEv2.Misc.TipoRespuestaOCSP
         Dim oFirma As SolteVan.ComponentesDeServidor.Seguridad.FirmaDigital
         Dim sSerialNumber As String
 
@@ -752,9 +752,9 @@ Public Class CertificadoTORTAFEN
             sSerialNumber = oCert.GetSerialNumberString()
             oFirma = New SolteVan.ComponentesDeServidor.Seguridad.FirmaDigital
             If oFirma.ExisteCertificadoConEsteNumSerie(sSerialNumber) Then
-                ComprobacionOCSP_TORTAFEN = TipoRespuestaOCSP.Certificado_correcto
+                ComprobacionOCSP_TORTAFEN = AldeVex.CEv2.Misc.TipoRespuestaOCSP.Valido
             Else
-                ComprobacionOCSP_TORTAFEN = TipoRespuestaOCSP.No_comprobable
+                ComprobacionOCSP_TORTAFEN = AldeVex.CEv2.Misc.TipoRespuestaOCSP.Desconocido
             End If
 
         Catch ex As Log.LogSavedException
@@ -977,7 +977,7 @@ Public Class CertificadoTORTAFEN
 
             values = cert.IssuerName.Name.Split(New Char() {","c})
             For Each value As String In values
-                If iTipoCertificado = TiposEntidadesCertificadorasReconocidas.FNMT_CLASE_2_CA Then
+                If iTipoCertificado = TiposEntidadesCertificadorasReconocidas.FNMT Then
                     If value.Contains("OU=") Then
                         cadena = value.Replace("OU=", "").Trim
                         Exit For
@@ -1122,11 +1122,11 @@ Public Class CertificadoTORTAFEN
                 If split.Contains("CN=") Then
                     cadena = split.Replace("CN=", "").Trim
                     Select Case iTipoCertificado
-                        Case TiposEntidadesCertificadorasReconocidas.SOCIEDAD
+                        Case TiposEntidadesCertificadorasReconocidas.DNIe
                             ' Se une con el valor siguiente
                             cadena = cadena & ", " & values(i + 1)
                             cadena = cadena.Replace("""", "")
-                        Case TiposEntidadesCertificadorasReconocidas.FNMT_CLASE_2_CA
+                        Case TiposEntidadesCertificadorasReconocidas.FNMT
                             valuesDos = split.Split(New Char() {"-"c})
                             cadena = valuesDos(0).Replace("CN=", "").Trim
                     End Select
@@ -1162,7 +1162,7 @@ Public Class CertificadoTORTAFEN
 
             Select Case iTipoCertificado
 
-                Case TiposEntidadesCertificadorasReconocidas.COLEGIO_VALENCIA
+                Case TiposEntidadesCertificadorasReconocidas.TORTAFEN
                     If sDniTORTAFEN <> "" Then
                         cadena = sDniTORTAFEN
                     Else
@@ -1178,9 +1178,9 @@ Public Class CertificadoTORTAFEN
                         End If
                     End If
 
-                Case TiposEntidadesCertificadorasReconocidas.SOCIEDAD,
+                Case TiposEntidadesCertificadorasReconocidas.DNIe,
                      TiposEntidadesCertificadorasReconocidas.CAMERFIRMA,
-                     TiposEntidadesCertificadorasReconocidas.FNMT_CLASE_2_CA,
+                     TiposEntidadesCertificadorasReconocidas.FNMT,
                      TiposEntidadesCertificadorasReconocidas.ESPECIALIZADO_ADMON_ECLERCAL_TOLEDO
 
                     cadena = CStr(BuscarDNI(cert.Subject)(0))
@@ -1245,14 +1245,14 @@ Public Class CertificadoTORTAFEN
                     iIdCA = getCACertificado(miFirmante)
 
                     Select Case iIdCA
-                        Case TiposEntidadesCertificadorasReconocidas.COLEGIO_VALENCIA
+                        Case TiposEntidadesCertificadorasReconocidas.TORTAFEN
 
                             If sNumeroSerie = oCertificado.GetSerialNumberString Then _
                                 Return True
 
-                        Case TiposEntidadesCertificadorasReconocidas.SOCIEDAD,
+                        Case TiposEntidadesCertificadorasReconocidas.DNIe,
                              TiposEntidadesCertificadorasReconocidas.CAMERFIRMA,
-                             TiposEntidadesCertificadorasReconocidas.FNMT_CLASE_2_CA,
+                             TiposEntidadesCertificadorasReconocidas.FNMT,
                              TiposEntidadesCertificadorasReconocidas.ESPECIALIZADO_ADMON_ECLERCAL_TOLEDO
 
                             If sDni = BuscarDNI(miFirmante.SubjectDN.ToString())(0) Then
@@ -1376,7 +1376,7 @@ Public Class CertificadoTORTAFEN
                             oReg.Item("FechaFirma") = misFechasFirma(misFirmantes.indexof(miFirmante))
 
                             Select Case iIdCA
-                                Case TiposEntidadesCertificadorasReconocidas.COLEGIO_VALENCIA
+                                Case TiposEntidadesCertificadorasReconocidas.TORTAFEN
 
                                     ' No viene el DNI, lo buscamos en la base de datos, en función del número de serie
                                     oCert = New System.Security.Cryptography.X509Certificates.X509Certificate(miFirmante.GetEncoded())
@@ -1392,9 +1392,9 @@ Public Class CertificadoTORTAFEN
                                         oReg.Item("NIF") = oEntidad.GetNifDeEntidad(oReg.Item("IdEntidad"))
                                     End If
 
-                                Case TiposEntidadesCertificadorasReconocidas.SOCIEDAD,
+                                Case TiposEntidadesCertificadorasReconocidas.DNIe,
                                      TiposEntidadesCertificadorasReconocidas.CAMERFIRMA,
-                                     TiposEntidadesCertificadorasReconocidas.FNMT_CLASE_2_CA,
+                                     TiposEntidadesCertificadorasReconocidas.FNMT,
                                      TiposEntidadesCertificadorasReconocidas.ESPECIALIZADO_ADMON_ECLERCAL_TOLEDO
 
                                     ' Viene el DNI, basta con buscar en la BBDD dicho identificador
@@ -1534,16 +1534,16 @@ Public Class CertificadoTORTAFEN
 
                 Select Case iCA
 
-                    Case TiposEntidadesCertificadorasReconocidas.COLEGIO_VALENCIA
+                    Case TiposEntidadesCertificadorasReconocidas.TORTAFEN
 
                         oRow("NumeroSerie") = oCert.Serialnumber
                         Dim oFirma As New FirmaDigital
                         oRow("IdEntidad") = oFirma.DameIdEntidadDeNumeroSerie(oRow("NumeroSerie"))
                         If Not oRow("IdEntidad") > 0 Then oRow("IdEntidad") = -1
 
-                    Case TiposEntidadesCertificadorasReconocidas.SOCIEDAD,
+                    Case TiposEntidadesCertificadorasReconocidas.DNIe,
                          TiposEntidadesCertificadorasReconocidas.CAMERFIRMA,
-                         TiposEntidadesCertificadorasReconocidas.FNMT_CLASE_2_CA,
+                         TiposEntidadesCertificadorasReconocidas.FNMT,
                          TiposEntidadesCertificadorasReconocidas.ESPECIALIZADO_ADMON_ECLERCAL_TOLEDO
 
 
@@ -1644,14 +1644,14 @@ Public Class CertificadoTORTAFEN
 
                         sRutaArchivoTemporal = GetRutaArchivoTemporal(sRutaArchivo)
                         Select Case eTipoCA
-                            Case TiposEntidadesCertificadorasReconocidas.COLEGIO_VALENCIA
+                            Case TiposEntidadesCertificadorasReconocidas.TORTAFEN
                                 ' Comprobamos si es un certificado protegido
                                 If Not ArchivoProtegido(sRutaArchivo) Then
                                     If oFirmador.BorrarCertificadosDocumento(sRutaArchivo, _
                                                                               sRutaArchivoTemporal, _
                                                                               CStr(oRow("NombreCA")), _
                                                                               sNumeroSerie, _
-                                                                              TipoClaveCertificado.Numero_serie_criptografico) Then
+                                                                              TipoClaveCertificado.NumeroSerie) Then
 
                                         System.IO.File.Copy(sRutaArchivoTemporal, sRutaArchivo, True)
                                         oFirma.BorrarInstanciaFirma(iIdArchivo, CInt(oRow("IdEntidad")))
@@ -2260,7 +2260,7 @@ Public Class CertificadoTORTAFEN
             iCA = CType(getCACertificado(oCert), TiposEntidadesCertificadorasReconocidas)
 
             ' Si el certificado pertenece a un arquitecto colegiado
-            If iCA = TiposEntidadesCertificadorasReconocidas.COLEGIO_VALENCIA Then _
+            If iCA = TiposEntidadesCertificadorasReconocidas.TORTAFEN Then _
                 Return True
 
             Return False

@@ -51,7 +51,7 @@ Partial Class FormAdminSeguridad
         '
         Me.ComboPerRoles.AllowChangeColor = False
         Me.ComboPerRoles.AutoComplete = False
-        Me.ComboPerRoles.CurrentEditionMode = Gui.EditionModes.IsExplorationMode
+        Me.ComboPerRoles.CurrentEditionMode = Gui.EditionModes.None
         Me.ComboPerRoles.DisplayMember = Nothing
         Me.ComboPerRoles.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboPerRoles.Font = New System.Drawing.Font("Tahoma", 10.0!)

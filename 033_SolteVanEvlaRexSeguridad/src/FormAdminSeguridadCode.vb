@@ -85,7 +85,7 @@ Public Class FormAdminSeguridadCode
             CargarDataSetUsuariosEnControles()
 
             ' Inicializamos Form en modo visualizacion
-            m_frmMeFormAdminSeguridad.ChangeDisplayMode(DisplayModes.ShowMode)
+            m_frmMeFormAdminSeguridad.ChangeDisplayMode(DisplayModes.View)
             m_frmMeFormAdminSeguridad.WinDataGridPermisos.BorderStyle = BorderStyle.FixedSingle
             m_frmMeFormAdminSeguridad.LabelRoles.Visible = False
             m_frmMeFormAdminSeguridad.ComboPerRoles.Visible = False
@@ -319,7 +319,7 @@ Public Class FormAdminSeguridadCode
 
             ' The role controls are shown only while editing. WinButtonCancelar_Click and
             ' WinButtonAceptar_Click hide them again.
-            m_frmMeFormAdminSeguridad.ChangeDisplayMode(DisplayModes.EditMode)
+            m_frmMeFormAdminSeguridad.ChangeDisplayMode(DisplayModes.Edit)
             m_frmMeFormAdminSeguridad.LabelRoles.Visible = True
             m_frmMeFormAdminSeguridad.ComboPerRoles.Visible = True
             m_frmMeFormAdminSeguridad.WinButtonAnadirRol.Visible = True
@@ -410,7 +410,7 @@ Public Class FormAdminSeguridadCode
 
         Try
             ' Inicializamos Form en modo visualizacion
-            m_frmMeFormAdminSeguridad.ChangeDisplayMode(DisplayModes.ShowMode)
+            m_frmMeFormAdminSeguridad.ChangeDisplayMode(DisplayModes.View)
             m_frmMeFormAdminSeguridad.LabelRoles.Visible = False
             m_frmMeFormAdminSeguridad.ComboPerRoles.Visible = False
             m_frmMeFormAdminSeguridad.WinButtonAnadirRol.Visible = False
@@ -495,7 +495,7 @@ Public Class FormAdminSeguridadCode
                             EstadoDeUsuario.UsuarioConectado)
 
                 ' Cambiamos Form en modo visualizacion
-                Me.m_frmMeFormAdminSeguridad.ChangeDisplayMode(DisplayModes.ShowMode)
+                Me.m_frmMeFormAdminSeguridad.ChangeDisplayMode(DisplayModes.View)
                 m_frmMeFormAdminSeguridad.LabelRoles.Visible = False
                 m_frmMeFormAdminSeguridad.ComboPerRoles.Visible = False
                 m_frmMeFormAdminSeguridad.WinButtonAnadirRol.Visible = False
@@ -727,7 +727,7 @@ Public Class FormAdminSeguridadCode
                 Me.m_frmMeFormAdminSeguridad.WinDataGridPermisos.Binder.InternalColumns(0).StyleInfo.HorizontalAlignment = GridHorizontalAlignment.Left
 
                 ' Sets the column Nombre as a combobox.
-                Me.m_frmMeFormAdminSeguridad.WinDataGridPermisos.SetColumnCellType(0, WinDataGrid.CellTypes.WinDropDownList)
+                Me.m_frmMeFormAdminSeguridad.WinDataGridPermisos.SetColumnCellType(0, WinDataGrid.CellTypes.ComboBox)
 
                 ' Set the widths
                 Me.m_frmMeFormAdminSeguridad.WinDataGridPermisos.SetColWidth(1, 1, 250)

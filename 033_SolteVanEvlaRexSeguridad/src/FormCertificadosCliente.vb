@@ -427,7 +427,7 @@ Public Class FormCertificadosCliente
        Private Sub picHelp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles picHelp.Click
 
            Try
-               Me.m_frmCertificadosClienteCode.picHelp_Click(Constantes.SeccionesAyudaContextual.Usuarios)
+               Me.m_frmCertificadosClienteCode.picHelp_Click(ComponentesDeServidor.Constantes.SeccionesAyudaContextual.Usuarios)
            Catch oEx As Generic.Log.LogSavedException
                WinMsgForm.ShowError(ResourcesPool.DefaultError, oEx.Message)
            Catch ex As Exception
@@ -442,7 +442,7 @@ Public Class FormCertificadosCliente
        ''' </summary>
        Private Sub picIconoAyudaCertNoTORTAFEN_Click(ByVal sender As Object, ByVal e As EventArgs) Handles picIconoAyudaCertNoTORTAFEN.Click
            Try
-               Me.m_frmCertificadosClienteCode.picHelp_Click(Constantes.SeccionesAyudaContextual.AyudaListaCertificadosNoTORTAFEN)
+               Me.m_frmCertificadosClienteCode.picHelp_Click(ComponentesDeServidor.Constantes.SeccionesAyudaContextual.CertificadosNoTORTAFEN)
 
            Catch oEx As Generic.Log.LogSavedException
                WinMsgForm.ShowError(ResourcesPool.DefaultError, oEx.Message)

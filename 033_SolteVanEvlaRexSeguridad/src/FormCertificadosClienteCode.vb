@@ -776,7 +776,7 @@ Public Class FormCertificadosClienteCode
 
     End Sub
 
-    Friend Sub picHelp_Click(ByVal iSeccion As Constantes.SeccionesAyudaContextual)
+    Friend Sub picHelp_Click(ByVal iSeccion As ComponentesDeServidor.Constantes.SeccionesAyudaContextual)
 
         Try
             Dim sUrlAyuda As String
@@ -928,9 +928,9 @@ Public Class FormCertificadosClienteCode
             For Each data In dSetCertificados.Tables(0).Rows
                 ' Under the signing policy, certificates issued by Colegio_de_Arquitectos are left
                 ' out of the list.
-                If m_bNecesitaCumplirPoliticaFirma AndAlso data.Item("IdEntidadCertificadora") = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.Colegio_de_Arquitectos Then
+                If m_bNecesitaCumplirPoliticaFirma AndAlso data.Item("IdEntidadCertificadora") = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.TORTAFEN Then
                 Else
-                    itemLV = New ListViewItem(data.Item("nombre").ToString, ConfiguraImagen(CType(data.Item("identidadcertificadora"), Constantes.TiposEntidadesCertificadorasReconocidas)))
+                    itemLV = New ListViewItem(data.Item("nombre").ToString, ConfiguraImagen(CType(data.Item("identidadcertificadora"), ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas)))
                     itemLV.Name = data.Item("nombre").ToString
 
                     subitemCA = New ListViewItem.ListViewSubItem(itemLV, data.Item("ca").ToString)
@@ -994,17 +994,17 @@ Public Class FormCertificadosClienteCode
         Try
 
             Select Case iEntidadCertificadora
-                Case Constantes.TiposEntidadesCertificadorasReconocidas.Colegio_de_Arquitectos
+                Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.TORTAFEN
                     Return Imagenes.TORTAFEN
-                Case Constantes.TiposEntidadesCertificadorasReconocidas.Fabrica_Nacional_de_Moneda_y_Timbre
+                Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.FNMT
                     Return Imagenes.FNMT
-                Case Constantes.TiposEntidadesCertificadorasReconocidas.Ministerio_del_Interior
+                Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.DNIe
                     Return Imagenes.DNIe
-                Case Constantes.TiposEntidadesCertificadorasReconocidas.Autoridad_Fedateria_Publica
+                Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.FirmaProfesional
                     Return Imagenes.FirmaProfesional
-                Case Constantes.TiposEntidadesCertificadorasReconocidas.Camerfirma_SA
+                Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.Camerfirma
                     Return Imagenes.Camerfirma
-                Case Constantes.TiposEntidadesCertificadorasReconocidas.Otras_Entidades
+                Case ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.OtrosCertificados
                     Return Imagenes.Certificado
             End Select
 

@@ -29,7 +29,7 @@ Partial Public Class FormGestionUsuarios
   ''' </summary>
   Private m_oMeFormGestionUsuariosCode As FormGestionUsuariosCode = New FormGestionUsuariosCode(Me)
 
-  Public Event ElementosSelecionados(ByVal iEntidadBuscada As Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As ArrayList) Implements IBuscador.ElementosSelecionados
+  Public Event ElementosSelecionados(ByVal iEntidadBuscada As ComponentesDeServidor.Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As ArrayList) Implements IBuscador.ElementosSelecionados
 
   Public Event AltaPersona(ByVal bAltaUsuario As Boolean)
 
@@ -87,7 +87,7 @@ Partial Public Class FormGestionUsuarios
     Me.m_WXPcontextMenu = New Gui.Forms.WinXPContextMenuGroup()
 
     'Sólo la tortafen está autorizada a dar de alta autorizados en module de sistemas
-    If Constantes.TORNERA Then
+    If ComponentesDeServidor.Constantes.TORNERA Then
       'Seleccionar Alta autorizado
       oWCM = New Gui.Forms.WinXPContextMenu()
       oWCM.ResourceKeyForText = "TextVacio"
@@ -294,7 +294,7 @@ Partial Public Class FormGestionUsuarios
 
   End Sub
 
-  Public Sub LevantarElementosSeleccionados(ByVal iEntidadBuscada As Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As ArrayList) Implements IBuscador.LevantarElementosSeleccionados
+  Public Sub LevantarElementosSeleccionados(ByVal iEntidadBuscada As ComponentesDeServidor.Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As ArrayList) Implements IBuscador.LevantarElementosSeleccionados
     Try
 
       ' With no subscriber, the selected rows are dropped without notice.

@@ -559,7 +559,7 @@ Public Class Aviso
         Get
             Try
                 ' Only e-mail and SMS count as automatic.
-                Return (m_iIdTipoCanal = Constantes.ETipoCanal.IdCanalEMail) OrElse (m_iIdTipoCanal = Constantes.ETipoCanal.IdCanalSMS)
+                Return (m_iIdTipoCanal = Constantes.ETipoCanal.CorreoElectronico) OrElse (m_iIdTipoCanal = Constantes.ETipoCanal.SMS)
             Catch exLog As LogSavedException
                 Throw exLog
             Catch ex As Exception
@@ -601,8 +601,8 @@ Public Class Aviso
             If Not m_bEnEspera Then
 
                 Select Case m_iIdTipoCanal
-                    Case Constantes.ETipoCanal.IdCanalEMail
-                        If m_iIdTipoFormatoAviso = Constantes.ETipoFormatoAviso.IdFormatoAvisoInformePDF Then
+                    Case Constantes.ETipoCanal.CorreoElectronico
+                        If m_iIdTipoFormatoAviso = Constantes.ETipoFormatoAviso.PDF Then
                             'Si se ha especificado adjuntar informe en PDF
                             GenerarInformePDFPorCorreoElectronico()
                             bSend = True
@@ -612,7 +612,7 @@ Public Class Aviso
                                 bSend = True
                             End If
                         End If
-                    Case Constantes.ETipoCanal.IdCanalSMS 'Si el canal es SMS
+                    Case Constantes.ETipoCanal.SMS 'Si el canal es SMS
                         EnviarAvisoPorSMS()
                         bSend = True
                     Case Constantes.ETipoCanal.IdCanalImpresionMasiva 'Si el canal es impresión masiva
@@ -680,7 +680,7 @@ Public Class Aviso
                                                   m_sFicherosAdjuntos)
             dbCmd(0).Transaction = dbTrans
             'Si el aviso es Vía MAIL, creamos el registro en la cola de salida del aviso 
-            If (m_iIdTipoCanal = Constantes.ETipoCanal.IdCanalEMail) Then
+            If (m_iIdTipoCanal = Constantes.ETipoCanal.CorreoElectronico) Then
                 'Creamos el registro de los destinatarios pendientes de envíos Mails
                 dbCmd(1) = Consultas.dbCmdInsertAvisosDestinatariosPendientesMail(m_iIdAviso, "")
                 ' For the two worker-record series the generic pending row is replaced by one with
@@ -694,7 +694,7 @@ Public Class Aviso
                 ' same id. Both commands are given dbTrans.
                 Database.Item("DBCentral").ExecuteQuery(dbCmd(0))
                 Database.Item("DBCentral").ExecuteQuery(dbCmd(1))
-            ElseIf (m_iIdTipoCanal = Constantes.ETipoCanal.IdCanalSMS) Then
+            ElseIf (m_iIdTipoCanal = Constantes.ETipoCanal.SMS) Then
                 'Creamos el registro de los destinatarios pendientes de envíos SMS
                 dbCmd(1) = Consultas.dbCmdInsertAvisosDestinatariosPendientesSMS(m_iIdAviso)
                 dbCmd(1).Transaction = dbTrans
@@ -1144,61 +1144,61 @@ Public Class Aviso
             'Recogemos si existe en la base de datos el destino para el correo , teléfono , fax, etc
 
             'Comprobamos si el aviso a enviar va por correo postal.
-            If (iIdCanal = Constantes.ETipoCanal.IdCanalCorreoPostal) Then
+            If (iIdCanal = Constantes.ETipoCanal.CorreoOrdinario) Then
                 oComponenteTipoDomicilios = New SolteVan.ComponentesDeServidor.InformesEImpresion.Impresion()
 
                 ' Colegiados need a work address; others need a private address or, failing that,
                 ' a work address.
                 If (bEsArquitecto = True) Then
                     'Existe una dirección laboral registrada?
-                    If oComponenteTipoDomicilios.DameDireccionesDeEntidades(iIdEntidad.ToString(), Constantes.TiposDomicilios.IdTipo_Laboral).Tables("Direcciones").Rows.Count > 0 Then
+                    If oComponenteTipoDomicilios.DameDireccionesDeEntidades(iIdEntidad.ToString(), Constantes.TiposDomicilios.Estudio).Tables("Direcciones").Rows.Count > 0 Then
                         'Hay dirección laboral.
                         bSiExisteDatoEnvio = True
                     End If
                 Else
                     'Existe una dirección fiscal o particular registrada?
                     'Mandamos los avisos a la dirección particular...
-                    If oComponenteTipoDomicilios.DameDireccionesDeEntidades(iIdEntidad.ToString(), Constantes.TiposDomicilios.IdTipo_Particular).Tables("Direcciones").Rows.Count > 0 Then
+                    If oComponenteTipoDomicilios.DameDireccionesDeEntidades(iIdEntidad.ToString(), Constantes.TiposDomicilios.Particular).Tables("Direcciones").Rows.Count > 0 Then
                         'Hay dirección particular.
                         bSiExisteDatoEnvio = True
                     End If
-                    If ((bSiExisteDatoEnvio = False) And (oComponenteTipoDomicilios.DameDireccionesDeEntidades(iIdEntidad.ToString(), Constantes.TiposDomicilios.IdTipo_Laboral).Tables("Direcciones").Rows.Count > 0)) Then
+                    If ((bSiExisteDatoEnvio = False) And (oComponenteTipoDomicilios.DameDireccionesDeEntidades(iIdEntidad.ToString(), Constantes.TiposDomicilios.Estudio).Tables("Direcciones").Rows.Count > 0)) Then
                         'Hay dirección laboral.
                         bSiExisteDatoEnvio = True
                     End If
                 End If
 
 
-            ElseIf (iIdCanal = Constantes.ETipoCanal.IdCanalEMail) Then
+            ElseIf (iIdCanal = Constantes.ETipoCanal.CorreoElectronico) Then
                 ' Both branches check the same current work e-mail; a non-Nothing result counts as
                 ' a destination.
                 If (bEsArquitecto = True) Then
                     oEntidad = New Entidad()
                     'Comprobamos si el aviso a enviar va por determinados tipos de correo.
-                    If Not oEntidad.GetMailVigente(iIdEntidad, Constantes.TiposMail.IdMailLaboral) Is Nothing Then
+                    If Not oEntidad.GetMailVigente(iIdEntidad, Constantes.TiposMail.Estudio) Is Nothing Then
                         bSiExisteDatoEnvio = True
                     End If
                 Else
                     oEntidad = New Entidad()
                     'Para el resto de tipos
                     'Comprobamos si el aviso a enviar va por el correo laboral.
-                    If Not oEntidad.GetMailVigente(iIdEntidad, Constantes.TiposMail.IdMailLaboral) Is Nothing Then
+                    If Not oEntidad.GetMailVigente(iIdEntidad, Constantes.TiposMail.Estudio) Is Nothing Then
                         bSiExisteDatoEnvio = True
                     End If
                 End If
                 'Comprobamos si el aviso a enviar es por teléfono móvil.
-            ElseIf iIdCanal = Constantes.ETipoCanal.IdCanalTelefonoMovil Then
+            ElseIf iIdCanal = Constantes.ETipoCanal.SMS Then
 
                 ' Only colegiados are checked here. For anyone else the result stays False, and
                 ' CommonNew raises MENSAJE_SIN_DESTINO.
                 If (bEsArquitecto = True) Then
                     oEntidad = New Entidad()
                     'Comprobamos si existe un teléfono móvil vigente.
-                    If Not oEntidad.GetTelefonoVigente(iIdEntidad, Constantes.TiposTelefonos.IdCelular) Is Nothing Then
+                    If Not oEntidad.GetTelefonoVigente(iIdEntidad, Constantes.TiposTelefonos.ParticularMovil) Is Nothing Then
                         bSiExisteDatoEnvio = True
                     End If
                 End If
-            ElseIf iIdCanal = Constantes.ETipoCanal.IdCanalFax Then
+            ElseIf iIdCanal = Constantes.ETipoCanal.Fax Then
                 'Comprobamos si el aviso a enviar va por fax.
                 'Hasta que no tengamos definido el identificador del tipo de teléfono 
                 'de fax en las tablas podemos considerar 100% segura la exisencia 
@@ -1234,14 +1234,14 @@ Public Class Aviso
             dbCmd(0) = Consultas.dbCmdInsertAviso(iIdAviso, iIdTipoSerie, iIdTipoCanal, iIdTipoFormatoAviso, iIdEntidad, dtFechaGeneracion, sMensaje, sUsuario, iIdObjetoUnicoAvisable, bEnEspera, New Number(), "")
             dbCmd(0).Transaction = dbTrans
             'Si el aviso es Vía MAIL, creamos el registro en la cola de salida del aviso 
-            If (iIdTipoCanal = Constantes.ETipoCanal.IdCanalEMail) Then
+            If (iIdTipoCanal = Constantes.ETipoCanal.CorreoElectronico) Then
                 'Creamos el registro de los destinatarios pendientes de envíos Mails
                 dbCmd(1) = Consultas.dbCmdInsertAvisosDestinatariosPendientesMail(iIdAviso, "")
                 dbCmd(1).Transaction = dbTrans
 
                 Database.Item("DBCentral").ExecuteQuery(dbCmd(0))
                 Database.Item("DBCentral").ExecuteQuery(dbCmd(1))
-            ElseIf (iIdTipoCanal = Constantes.ETipoCanal.IdCanalSMS) Then
+            ElseIf (iIdTipoCanal = Constantes.ETipoCanal.SMS) Then
                 'Creamos el registro de los destinatarios pendientes de envíos SMS
                 dbCmd(1) = Consultas.dbCmdInsertAvisosDestinatariosPendientesSMS(iIdAviso)
                 dbCmd(1).Transaction = dbTrans

@@ -192,7 +192,7 @@ Module Consultas
                 ' The OleDB query has no delegation, series, channel or user filter, so those
                 ' arguments only affect the SqlClient path.
                 dbCmd = dbCmdSelectAvisosPendientesParaVentanaOleDB(iIdIdioma, -1)
-            ElseIf Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlClient Then
+            ElseIf Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 ' The delegation id is converted to text because the SqlServer builder takes it as
                 ' a string. The empty name leaves out the last-modifying-user filter.
                 dbCmd = dbCmdSelectAvisosPendientesObjetoAvisableDocumentoParaVentanaSqlServer(iIdIdioma, CStr(iIdDelegacionTramiteDocumento), iIdSerie, iIdCanal, "")
@@ -227,7 +227,7 @@ Module Consultas
             'correspondiente
             If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.OleDB Then
                 dbCmd = dbCmdSelectAvisosPendientesParaVentanaOleDB(iIdIdioma, -1)
-            ElseIf Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlClient Then
+            ElseIf Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 ' snombre is passed through as it is; the SqlServer builder treats empty and
                 ' Nothing alike.
                 dbCmd = dbCmdSelectAvisosPendientesObjetoAvisableDocumentoParaVentanaSqlServer(iIdIdioma, CStr(iIdDelegacionTramiteDocumento), iIdSerie, iIdCanal, snombre)
@@ -609,7 +609,7 @@ Module Consultas
                 ' The OleDB builder takes no delegation, so iIdDelegacion only matters on the
                 ' SqlClient path.
                 dbCmd = dbCmdSelectAvisosHistoricoFiltroOleDB(oFiltrosAvisosHistorico, iIdIdioma)
-            ElseIf (Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlClient) Then
+            ElseIf (Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer) Then
                 ' The delegation number is handed on as text. That builder compares it with the
                 ' first two characters of expediente_codigo.
                 dbCmd = dbCmdSelectAvisosHistoricoObjetoExpedienteFiltroSqlServer(oFiltrosAvisosHistorico, iIdIdioma, CStr(iIdDelegacion))

@@ -91,7 +91,7 @@ Public Class GestorAvisos
                 End If
 
                 'Si el aviso es de este canal y esta en espera no se archiva en el historico ya que lo hará el programa
-                If drow.Item("Id_Tipo_Canal") = Constantes.ETipoCanal.eCorreoElectronico And drow.Item("En_Espera") Then
+                If drow.Item("Id_Tipo_Canal") = Constantes.ETipoCanal.CorreoElectronico And drow.Item("En_Espera") Then
                     bEsquemaNoClienteWeb = False
                 End If
 
@@ -476,15 +476,15 @@ Public Class GestorAvisos
                 If Not drow.Item("acuse_recibo") Is DBNull.Value Then
 
                     If drow.Item("acuse_recibo") = 0 Then
-                        drow.Item("AR") = Constantes.TiposEstadoAvisosConAcusesRecibo.Pendiente.ToString
+                        drow.Item("AR") = Constantes.TiposEstadoAvisosConAcusesRecibo.EnEspera.ToString
                     End If
 
                     If drow.Item("acuse_recibo") = 1 Then
-                        drow.Item("AR") = Constantes.TiposEstadoAvisosConAcusesRecibo.Visto.ToString
+                        drow.Item("AR") = Constantes.TiposEstadoAvisosConAcusesRecibo.Positivo.ToString
                     End If
 
                     If drow.Item("acuse_recibo") = 2 Then
-                        drow.Item("AR") = Constantes.TiposEstadoAvisosConAcusesRecibo.NoVisto.ToString
+                        drow.Item("AR") = Constantes.TiposEstadoAvisosConAcusesRecibo.Negativo.ToString
                     End If
                 End If
 
@@ -918,7 +918,7 @@ Public Class GestorAvisos
                     ' batch again over the same dates therefore adds no duplicates.
                     If dsAvisosGeneradosEntidadObjetoAvisable.Tables("AvisosPendientes").Rows.Count = 0 AndAlso dsAvisosGeneradosEntidadObjetoAvisable.Tables("AvisosEnviados").Rows.Count = 0 Then
 
-                        aviso = New Aviso(ENuevaSerieGenerar, ETipoCanal, ETipoFormatoAviso, iIdEntidad, sUsuario, iIdObjeto, Constantes.ETipoObjetoAvisable.eExpediente, iTipoPlantilla)
+                        aviso = New Aviso(ENuevaSerieGenerar, ETipoCanal, ETipoFormatoAviso, iIdEntidad, sUsuario, iIdObjeto, Constantes.ETipoObjetoAvisable.Expediente, iTipoPlantilla)
                         ' The total counts only notices built here. Example: five candidates,
                         ' two dropped for lacking active concepts and one already queued,
                         ' returns 2.
@@ -1044,11 +1044,11 @@ Public Class GestorAvisos
                             ' AvisoPagoMinutaAEntidad notices are created waiting, with
                             ' receipt Pendiente and values {0, 0}. Other series use the
                             ' constructor's defaults.
-                            aviso = New Aviso(ENuevaSerieGenerar, ETipoCanal, ETipoFormatoAviso, iIdEntidad, sUsuario, iIdObjeto, Constantes.ETipoObjetoAvisable.eExpediente, iTipoPlantilla, True, "", New Generic.ServiceComponents.Number(Constantes.TiposEstadoAvisosConAcusesRecibo.Pendiente), New Object() {0, 0})
+                            aviso = New Aviso(ENuevaSerieGenerar, ETipoCanal, ETipoFormatoAviso, iIdEntidad, sUsuario, iIdObjeto, Constantes.ETipoObjetoAvisable.Expediente, iTipoPlantilla, True, "", New Generic.ServiceComponents.Number(Constantes.TiposEstadoAvisosConAcusesRecibo.EnEspera), New Object() {0, 0})
 
                             iNumeroAvisos += 1
                         Else
-                            aviso = New Aviso(ENuevaSerieGenerar, ETipoCanal, ETipoFormatoAviso, iIdEntidad, sUsuario, iIdObjeto, Constantes.ETipoObjetoAvisable.eExpediente, iTipoPlantilla)
+                            aviso = New Aviso(ENuevaSerieGenerar, ETipoCanal, ETipoFormatoAviso, iIdEntidad, sUsuario, iIdObjeto, Constantes.ETipoObjetoAvisable.Expediente, iTipoPlantilla)
                             iNumeroAvisos += 1
                         End If
 
@@ -1401,7 +1401,7 @@ Public Class GestorAvisos
 
                     If dstReturn.Tables("Conceptos_Economicos_Info_Colegiados").Rows(i).Item("Tipo_Gestion_Cobro") = GESTION_COBRO_ARQUITECTO Then
 
-                        If iIdDocumentoFormato = Constantes.TiposFormatos.Electronico Then
+                        If iIdDocumentoFormato = Constantes.TiposFormatos.Digital Then
 
                             If iCountAvisosPendientesEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.eNotificacionWeb) = 0 AndAlso iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.eNotificacionWeb) = 0 Then
 
@@ -1433,7 +1433,7 @@ Public Class GestorAvisos
                                         ' Uses template 9, the web channel and the
                                         ' expediente-level object, with the constructor's
                                         ' defaults for waiting state and receipt.
-                                        avis = New Aviso(ETipoSerie.AvisoPagoMinutaAdeudoAEntidad, ETipoCanal.eNotificacionWeb, ETipoFormatoAviso.Texto, iIdEntidadEncargante, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.eExpediente, 9)
+                                        avis = New Aviso(ETipoSerie.AvisoPagoMinutaAdeudoAEntidad, ETipoCanal.eNotificacionWeb, ETipoFormatoAviso.Texto, iIdEntidadEncargante, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.Expediente, 9)
                                     End If
                                 End If
                             Next
@@ -1444,14 +1444,14 @@ Public Class GestorAvisos
                     ' Electronic documents get the e-mail whenever none was sent before. Other
                     ' formats get it only when bCobroNoAplazadoConConceptos is set. Only sent
                     ' notices are checked here, so a queued one does not stop a second.
-                    If iIdDocumentoFormato = Constantes.TiposFormatos.Electronico Then
+                    If iIdDocumentoFormato = Constantes.TiposFormatos.Digital Then
 
-                        If iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.eCorreoElectronico) = 0 Then
+                        If iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.CorreoElectronico) = 0 Then
                             ' An exception building the notice is discarded so the loop
                             ' continues with the next colegiado.
                             Try
                                 ' Se genera  un aviso de pago de visado por cada arquitecto tecnico que intervenga en el expediente 
-                                avis = New Aviso(ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.eCorreoElectronico, ETipoFormatoAviso.Texto, iIdEntidadDestino, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.eExpediente, 19, False)
+                                avis = New Aviso(ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.CorreoElectronico, ETipoFormatoAviso.Texto, iIdEntidadDestino, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.Expediente, 19, False)
                             Catch ex As Exception
 
                             End Try
@@ -1460,10 +1460,10 @@ Public Class GestorAvisos
 
                     Else
                         If bCobroNoAplazadoConConceptos = True Then
-                            If iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.eCorreoElectronico) = 0 Then
+                            If iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.CorreoElectronico) = 0 Then
                                 Try
                                     ' Se genera  un aviso de pago de visado por cada arquitecto tecnico que intervenga en el expediente 
-                                    avis = New Aviso(ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.eCorreoElectronico, ETipoFormatoAviso.Texto, iIdEntidadDestino, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.eExpediente, 19, False)
+                                    avis = New Aviso(ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.CorreoElectronico, ETipoFormatoAviso.Texto, iIdEntidadDestino, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.Expediente, 19, False)
                                 Catch ex As Exception
 
                                 End Try
@@ -1487,28 +1487,28 @@ Public Class GestorAvisos
 
                         iIdEntidadDestino = dstReturn.Tables("Conceptos_Economicos_Info_Profesionales").Rows(i).Item("Id_profesional")
 
-                        If iIdDocumentoFormato = Constantes.TiposFormatos.Electronico Then
+                        If iIdDocumentoFormato = Constantes.TiposFormatos.Digital Then
 
                             If iCountAvisosPendientesEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.eNotificacionWeb) = 0 AndAlso iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.eNotificacionWeb) = 0 Then
 
                             End If
                         End If
 
-                        If iIdDocumentoFormato = Constantes.TiposFormatos.Electronico Then
-                            If iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.eCorreoElectronico) = 0 Then
+                        If iIdDocumentoFormato = Constantes.TiposFormatos.Digital Then
+                            If iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.CorreoElectronico) = 0 Then
                                 Try
                                     ' Se genera  un aviso de pago de visado por cada arquitecto tecnico que intervenga en el expediente 
-                                    avis = New Aviso(ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.eCorreoElectronico, ETipoFormatoAviso.Texto, iIdEntidadDestino, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.eExpediente, 19, False)
+                                    avis = New Aviso(ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.CorreoElectronico, ETipoFormatoAviso.Texto, iIdEntidadDestino, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.Expediente, 19, False)
                                 Catch ex As Exception
                                 End Try
                             End If
 
                         Else
                             If bCobroNoAplazadoConConceptos = True Then
-                                If iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.eCorreoElectronico) = 0 Then
+                                If iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.CorreoElectronico) = 0 Then
                                     Try
                                         ' Se genera  un aviso de pago de visado por cada arquitecto tecnico que intervenga en el expediente 
-                                        avis = New Aviso(ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.eCorreoElectronico, ETipoFormatoAviso.Texto, iIdEntidadDestino, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.eExpediente, 19, False)
+                                        avis = New Aviso(ETipoSerie.AvisoPagoVisadoCierreArquitecto, ETipoCanal.CorreoElectronico, ETipoFormatoAviso.Texto, iIdEntidadDestino, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.Expediente, 19, False)
                                     Catch ex As Exception
                                     End Try
                                 End If
@@ -1564,10 +1564,10 @@ Public Class GestorAvisos
 
                     ' Only sent notices are checked, so a notice still queued does not prevent
                     ' another.
-                    If iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoRenunciaTecnicosRetirarDocumento, ETipoCanal.eCorreoElectronico) = 0 Then
+                    If iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoRenunciaTecnicosRetirarDocumento, ETipoCanal.CorreoElectronico) = 0 Then
                         Try
                             ' Se genera  un aviso de pago de visado por cada arquitecto tecnico que intervenga en el expediente 
-                            avis = New Aviso(ETipoSerie.AvisoPagoRenunciaTecnicosRetirarDocumento, ETipoCanal.eCorreoElectronico, ETipoFormatoAviso.Texto, iIdEntidadDestino, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.eExpediente, 20, False)
+                            avis = New Aviso(ETipoSerie.AvisoPagoRenunciaTecnicosRetirarDocumento, ETipoCanal.CorreoElectronico, ETipoFormatoAviso.Texto, iIdEntidadDestino, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.Expediente, 20, False)
                         Catch ex As Exception
                         End Try
                     End If
@@ -1584,10 +1584,10 @@ Public Class GestorAvisos
 
                         iIdEntidadDestino = dstReturn.Tables("Conceptos_Economicos_Info_Profesionales").Rows(i).Item("Id_profesional")
 
-                        If iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoRenunciaTecnicosRetirarDocumento, ETipoCanal.eCorreoElectronico) = 0 Then
+                        If iCountAvisosEnviadosEntidadObjetoAvisable(iIdObjetoUnicoAvisable, iIdEntidadDestino, ETipoSerie.AvisoPagoRenunciaTecnicosRetirarDocumento, ETipoCanal.CorreoElectronico) = 0 Then
                             Try
                                 ' Se genera  un aviso de pago de visado por cada arquitecto tecnico que intervenga en el expediente 
-                                avis = New Aviso(ETipoSerie.AvisoPagoRenunciaTecnicosRetirarDocumento, ETipoCanal.eCorreoElectronico, ETipoFormatoAviso.Texto, iIdEntidadDestino, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.eExpediente, 20, False)
+                                avis = New Aviso(ETipoSerie.AvisoPagoRenunciaTecnicosRetirarDocumento, ETipoCanal.CorreoElectronico, ETipoFormatoAviso.Texto, iIdEntidadDestino, sUsuario, iIdObjetoUnicoAvisable, ETipoObjetoAvisable.Expediente, 20, False)
                             Catch ex As Exception
                             End Try
                         End If
@@ -1682,7 +1682,7 @@ Public Class GestorAvisos
             ' notice, sent as a released e-mail to id_entidad_diligencia.
             If dsDatosDiligenciaResult.Tables("CFO_Diligencias").Rows.Count > 0 Then
                 If dsDatosDiligenciaResult.Tables("CFO_Diligencias").Rows(0).Item("id_estatus_diligencia") = Constantes.TipoEstatusDiligencia.Opcional Then
-                    GeneraAvisoCanal(dsDatosDiligenciaResult.Tables("CFO_Diligencias").Rows(0).Item("id_entidad_diligencia"), iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoDiligenciaPendienteVerOVisar, Constantes.ETipoSerie.AvisoDiligenciaPendienteVerOVisar, False, sUsuario)
+                    GeneraAvisoCanal(dsDatosDiligenciaResult.Tables("CFO_Diligencias").Rows(0).Item("id_entidad_diligencia"), iIdExpediente, iIdDocumento, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoDiligenciaPendienteVerOVisar, Constantes.ETipoSerie.AvisoDiligenciaPendienteVerOVisar, False, sUsuario)
                 End If
             End If
 
@@ -1724,7 +1724,7 @@ Public Class GestorAvisos
             ' Al borrar un aviso de tipo 3 en el canal 4 se genera otro aviso en el canal 3 ( del mismo subtipo ) en estado espera
             If dsAvisoOriginal.Tables("Aviso").Rows(0).Item("id_tipo_serie") = Constantes.ETipoSerie.AvisoRetencionDocumentos And dsAvisoOriginal.Tables("Aviso").Rows(0).Item("id_tipo_canal") = Constantes.ETipoCanal.eNotificacionWeb And dsAvisoOriginal.Tables("Aviso").Rows(0).Item("en_espera") = 0 Then
                 avis = New Aviso()
-                avis.InsertAviso(Nothing, Constantes.ETipoSerie.AvisoRetencionDocumentos, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto, dsAvisoOriginal.Tables("Aviso").Rows(0).Item("id_entidad"), Now(), dsAvisoOriginal.Tables("Aviso").Rows(0).Item("mensaje"), sIdUsuarioSistema, New Generic.ServiceComponents.Number(dsAvisoOriginal.Tables("Aviso").Rows(0).Item("id_objeto_unico_avisable")), False)
+                avis.InsertAviso(Nothing, Constantes.ETipoSerie.AvisoRetencionDocumentos, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto, dsAvisoOriginal.Tables("Aviso").Rows(0).Item("id_entidad"), Now(), dsAvisoOriginal.Tables("Aviso").Rows(0).Item("mensaje"), sIdUsuarioSistema, New Generic.ServiceComponents.Number(dsAvisoOriginal.Tables("Aviso").Rows(0).Item("id_objeto_unico_avisable")), False)
             End If
 
         Catch exNeg As Generic.ServiceComponents.BusinessException
@@ -1869,7 +1869,7 @@ Public Class GestorAvisos
                 iIdEntidadMunicipio = dsDatosAviso.Tables("Aviso").Rows(0).Item("id_entidad")
 
                 ' Obtenemos el tipo de plantilla
-                cmd = Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, dsDatosAviso.Tables("Aviso").Rows(0).Item("id_tipo_serie"), dsDatosAviso.Tables("Aviso").Rows(0).Item("id_tipo_canal"), dsDatosAviso.Tables("Aviso").Rows(0).Item("id_tipo_formato_aviso"))
+                cmd = Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, dsDatosAviso.Tables("Aviso").Rows(0).Item("id_tipo_serie"), dsDatosAviso.Tables("Aviso").Rows(0).Item("id_tipo_canal"), dsDatosAviso.Tables("Aviso").Rows(0).Item("id_tipo_formato_aviso"))
                 Database("DBCentral").GetDataSetFromQuery(cmd, dsDatosAviso, "Plantillas")
                 If dsDatosAviso.Tables("Plantillas").Rows.Count > 0 Then
                     iTipoPLantilla = dsDatosAviso.Tables("Plantillas").Rows(0).Item("id_tipo_plantilla_xsl")
@@ -1880,7 +1880,7 @@ Public Class GestorAvisos
                     ' Skipping the original's entity keeps it from receiving a second copy.
                     If iIdEntidadMunicipio <> dtableEntidadesCol.Rows(iNumero).Item("id_entidad") Then
                         avis = New Aviso()
-                        avis.InsertAviso(Nothing, ETipoSerie.AvisoRetencionDocumentos, ETipoCanal.eCorreoElectronico, ETipoFormatoAviso.Texto, dtableEntidadesCol.Rows(iNumero).Item("id_entidad"), Now(), dsDatosAviso.Tables("Aviso").Rows(0).Item("mensaje"), sIdUsuarioSistema, New Generic.ServiceComponents.Number(dsDatosAviso.Tables("Aviso").Rows(0).Item("id_objeto_unico_avisable")), False)
+                        avis.InsertAviso(Nothing, ETipoSerie.AvisoRetencionDocumentos, ETipoCanal.CorreoElectronico, ETipoFormatoAviso.Texto, dtableEntidadesCol.Rows(iNumero).Item("id_entidad"), Now(), dsDatosAviso.Tables("Aviso").Rows(0).Item("mensaje"), sIdUsuarioSistema, New Generic.ServiceComponents.Number(dsDatosAviso.Tables("Aviso").Rows(0).Item("id_objeto_unico_avisable")), False)
                     End If
 
                 Next
@@ -1987,9 +1987,9 @@ Public Class GestorAvisos
                         Try
                             ' The template id is read from Rows(0) of the named table, and
                             ' this lookup runs again for each colegiado under the same name.
-                            Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, ETipoSerie.AvisoRenunciaArquitectoTecnico, Constantes.ETipoCanal.eCorreoElectronico, 2), dstDatos, "PlantillasXSLRenunciaTORTAFENColegiadoMail")
+                            Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, ETipoSerie.AvisoRenunciaArquitectoTecnico, Constantes.ETipoCanal.CorreoElectronico, 2), dstDatos, "PlantillasXSLRenunciaTORTAFENColegiadoMail")
 
-                            GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoRenunciaArquitectoTecnico, dstDatos.Tables("PlantillasXSLRenunciaTORTAFENColegiadoMail").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario, sAdjuntos, New Generic.ServiceComponents.Number(Nothing), New Object() {iidColegiado, iIdObjetoUnicoAsume})
+                            GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoRenunciaArquitectoTecnico, dstDatos.Tables("PlantillasXSLRenunciaTORTAFENColegiadoMail").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario, sAdjuntos, New Generic.ServiceComponents.Number(Nothing), New Object() {iidColegiado, iIdObjetoUnicoAsume})
                         Catch ex As Exception
                         End Try
                     Next
@@ -1999,7 +1999,7 @@ Public Class GestorAvisos
 
             If bHayRenunciadosConVisado = True Then
 
-                If oArrayTiposSeriesRenuncia.Contains(ETipoSerie.AvisoRenunciaBellaRexAPropietarioADeveloper) Then
+                If oArrayTiposSeriesRenuncia.Contains(ETipoSerie.RenunciaTORTAFENPropiedade) Then
                     ' se generan avisos para cada uno de los propietarios y developer
                     '//////////////////////
                     '/// Obtiene los encargantes asociados al documento
@@ -2015,9 +2015,9 @@ Public Class GestorAvisos
                         iidColegiado = 0
                         ' cambiar la plantilla de destino de aviso
                         Try
-                            Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, ETipoSerie.AvisoRenunciaBellaRexAPropietarioADeveloper, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto), dstDatos, "PlantillaXSLRenunciaTORTAFENPropiedade")
+                            Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, ETipoSerie.RenunciaTORTAFENPropiedade, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto), dstDatos, "PlantillaXSLRenunciaTORTAFENPropiedade")
 
-                            GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoRenunciaBellaRexAPropietarioADeveloper, dstDatos.Tables("PlantillaXSLRenunciaTORTAFENPropiedade").Rows(0).Item("id_tipo_plantilla_xsl"), True, sUsuario, sAdjuntos, New Generic.ServiceComponents.Number(Constantes.TiposEstadoAvisosConAcusesRecibo.Pendiente), New Object() {iidColegiado, iIdObjetoUnicoAsume})
+                            GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.RenunciaTORTAFENPropiedade, dstDatos.Tables("PlantillaXSLRenunciaTORTAFENPropiedade").Rows(0).Item("id_tipo_plantilla_xsl"), True, sUsuario, sAdjuntos, New Generic.ServiceComponents.Number(Constantes.TiposEstadoAvisosConAcusesRecibo.EnEspera), New Object() {iidColegiado, iIdObjetoUnicoAsume})
                         Catch ex As Exception
                         End Try
                     Next
@@ -2025,7 +2025,7 @@ Public Class GestorAvisos
 
                     ' se generan avisos a ayuntamientos por renuncia de derecho a UECE, que tendrán los ayuntamientos que revisan cuando se les piden licencias
                 End If
-                If oArrayTiposSeriesRenuncia.Contains(ETipoSerie.AvisoRenunciaXeralACorporacionMunicipal) Then
+                If oArrayTiposSeriesRenuncia.Contains(ETipoSerie.RenunciaTORTAFENAyuntamiento) Then
                     '//////////////////////
                     '/// Obtiene la corporacion del ayuntamiento asociado al documento 
                     '////////////////////
@@ -2036,12 +2036,12 @@ Public Class GestorAvisos
                     ' LogSavedException.
                     iidColegiado = 0
 
-                    Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, ETipoSerie.AvisoRenunciaXeralACorporacionMunicipal, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto), dstDatos, "PlantillasXSLRenunciaTORTAFENAyuntamiento")
+                    Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, ETipoSerie.RenunciaTORTAFENAyuntamiento, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto), dstDatos, "PlantillasXSLRenunciaTORTAFENAyuntamiento")
 
-                    GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoRenunciaXeralACorporacionMunicipal, dstDatos.Tables("PlantillasXSLRenunciaTORTAFENAyuntamiento").Rows(0).Item("id_tipo_plantilla_xsl"), True, sUsuario, sAdjuntos, New Generic.ServiceComponents.Number(Constantes.TiposEstadoAvisosConAcusesRecibo.Pendiente), New Object() {iidColegiado, iIdObjetoUnicoAsume})
+                    GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.RenunciaTORTAFENAyuntamiento, dstDatos.Tables("PlantillasXSLRenunciaTORTAFENAyuntamiento").Rows(0).Item("id_tipo_plantilla_xsl"), True, sUsuario, sAdjuntos, New Generic.ServiceComponents.Number(Constantes.TiposEstadoAvisosConAcusesRecibo.EnEspera), New Object() {iidColegiado, iIdObjetoUnicoAsume})
                 End If
 
-                If oArrayTiposSeriesRenuncia.Contains(ETipoSerie.AvisoRenunciaBellaRexAColegioAparejadores) Then
+                If oArrayTiposSeriesRenuncia.Contains(ETipoSerie.RenunciaCOAGCOAAT) Then
                     '//////////////////////
                     '/// Obtiene el colegio de arquitectos asociado al BELLAREX
                     '////////////////////
@@ -2054,14 +2054,14 @@ Public Class GestorAvisos
                         'Generamos el canal 4
                         iidColegiado = 0
 
-                        Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, ETipoSerie.AvisoRenunciaBellaRexAColegioAparejadores, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto), dstDatos, "PlantillasXSLRenunciaCOAGCOAAT")
+                        Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, ETipoSerie.RenunciaCOAGCOAAT, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto), dstDatos, "PlantillasXSLRenunciaCOAGCOAAT")
 
-                        GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoRenunciaBellaRexAColegioAparejadores, dstDatos.Tables("PlantillasXSLRenunciaCOAGCOAAT").Rows(0).Item("id_tipo_plantilla_xsl"), True, sUsuario, sAdjuntos, New Generic.ServiceComponents.Number(Constantes.TiposEstadoAvisosConAcusesRecibo.Pendiente), New Object() {iidColegiado, iIdObjetoUnicoAsume})
+                        GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.RenunciaCOAGCOAAT, dstDatos.Tables("PlantillasXSLRenunciaCOAGCOAAT").Rows(0).Item("id_tipo_plantilla_xsl"), True, sUsuario, sAdjuntos, New Generic.ServiceComponents.Number(Constantes.TiposEstadoAvisosConAcusesRecibo.EnEspera), New Object() {iidColegiado, iIdObjetoUnicoAsume})
 
                         ' se genera canal 3 con A8dav si hay renunciados con visado
-                        Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, ETipoSerie.AvisoRenunciaBellaRexAColegioAparejadores, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto), dstDatos, "PlantillasXSLRenunciaCOAGCOAAT")
+                        Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, ETipoSerie.RenunciaCOAGCOAAT, Constantes.ETipoCanal.eNotificacionWeb, Constantes.ETipoFormatoAviso.Texto), dstDatos, "PlantillasXSLRenunciaCOAGCOAAT")
 
-                        GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoRenunciaBellaRexAColegioAparejadores, dstDatos.Tables("PlantillasXSLRenunciaCOAGCOAAT").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario, sAdjuntos, New Generic.ServiceComponents.Number(Nothing), New Object() {iidColegiado, iIdObjetoUnicoAsume})
+                        GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.RenunciaCOAGCOAAT, dstDatos.Tables("PlantillasXSLRenunciaCOAGCOAAT").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario, sAdjuntos, New Generic.ServiceComponents.Number(Nothing), New Object() {iidColegiado, iIdObjetoUnicoAsume})
                     End If
                 End If
             End If
@@ -2258,9 +2258,9 @@ Public Class GestorAvisos
                 iColegiado = iIdEntidadColegiadoOEncargante
 
                 Try
-                    Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, ETipoSerie.AvisoRenunciaTecnicoDireccionTecnica, Constantes.ETipoCanal.eCorreoElectronico, 2), dstDatosRenunciados, "PlantillasXSLRenunciaTORTAFENColegiadoMail")
+                    Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, ETipoSerie.RenunciaOtrosTecnicos, Constantes.ETipoCanal.CorreoElectronico, 2), dstDatosRenunciados, "PlantillasXSLRenunciaTORTAFENColegiadoMail")
                     ' Values is Nothing, so the template receives no extra parameters.
-                    GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoRenunciaTecnicoDireccionTecnica, dstDatosRenunciados.Tables("PlantillasXSLRenunciaTORTAFENColegiadoMail").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario, surlAdjunto, New Generic.ServiceComponents.Number(Nothing), Nothing)
+                    GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.RenunciaOtrosTecnicos, dstDatosRenunciados.Tables("PlantillasXSLRenunciaTORTAFENColegiadoMail").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario, surlAdjunto, New Generic.ServiceComponents.Number(Nothing), Nothing)
                 Catch ex As Exception
                 End Try
             Next
@@ -2323,8 +2323,8 @@ Public Class GestorAvisos
                     iColegiado = iIdEntidadColegiadoOEncargante
 
                     Try
-                        Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, ETipoSerie.AvisoReciboVisadoEncargante, Constantes.ETipoCanal.eCorreoElectronico, 2), dstDatosRenunciados, "PlantillasXSLRenunciaTORTAFENColegiadoMail")
-                        GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoReciboVisadoEncargante, dstDatosRenunciados.Tables("PlantillasXSLRenunciaTORTAFENColegiadoMail").Rows(0).Item("id_tipo_plantilla_xsl"), False, sUsuario, surlAdjunto, New Generic.ServiceComponents.Number(Nothing), New Object() {iIdAvisoOriginal})
+                        Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, ETipoSerie.AcuseRecibo, Constantes.ETipoCanal.CorreoElectronico, 2), dstDatosRenunciados, "PlantillasXSLRenunciaTORTAFENColegiadoMail")
+                        GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AcuseRecibo, dstDatosRenunciados.Tables("PlantillasXSLRenunciaTORTAFENColegiadoMail").Rows(0).Item("id_tipo_plantilla_xsl"), False, sUsuario, surlAdjunto, New Generic.ServiceComponents.Number(Nothing), New Object() {iIdAvisoOriginal})
                     Catch ex As Exception
 
                     End Try
@@ -2396,9 +2396,9 @@ Public Class GestorAvisos
             iIdEntidadMunicipio = gExp.GetIdEntidadMunicipioDeExpediente(iIdExpediente)
             iIdEntidadColegioBELLAREX = gDoc.GetColegioAparejadoresExpediente(iIdExpediente)
 
-            arrTiposSeries.Add(Constantes.ETipoSerie.AvisoRenunciaXeralACorporacionMunicipal)
-            arrTiposSeries.Add(Constantes.ETipoSerie.AvisoRenunciaBellaRexAColegioAparejadores)
-            arrTiposSeries.Add(Constantes.ETipoSerie.AvisoRenunciaBellaRexAPropietarioADeveloper)
+            arrTiposSeries.Add(Constantes.ETipoSerie.RenunciaTORTAFENAyuntamiento)
+            arrTiposSeries.Add(Constantes.ETipoSerie.RenunciaCOAGCOAAT)
+            arrTiposSeries.Add(Constantes.ETipoSerie.RenunciaTORTAFENPropiedade)
             arrTiposSeries.Add(Constantes.ETipoSerie.AvisoRenunciaArquitectoTecnico)
 
             ' bEnEspera is forwarded, so the colegiado e-mails and the COAA e-mail follow it,
@@ -2609,8 +2609,8 @@ Public Class GestorAvisos
                 iIdEntidadColegiadoOEncargante = CInt(dstDatosRenunciados.Tables("Colegiados").Rows(i).Item("id_entidad"))
 
                 Try
-                    Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, ETipoSerie.AvisoCeseArquitectoPorEncargante, Constantes.ETipoCanal.eCorreoElectronico, 2), dstDatosRenunciados, "PlantillasXSLRenunciaTORTAFENColegiadoMail")
-                    GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoCeseArquitectoPorEncargante, dstDatosRenunciados.Tables("PlantillasXSLRenunciaTORTAFENColegiadoMail").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario, surlAdjunto, New Generic.ServiceComponents.Number(Nothing), Nothing)
+                    Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, ETipoSerie.CeseArquitectoPorEncargante, Constantes.ETipoCanal.CorreoElectronico, 2), dstDatosRenunciados, "PlantillasXSLRenunciaTORTAFENColegiadoMail")
+                    GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.CeseArquitectoPorEncargante, dstDatosRenunciados.Tables("PlantillasXSLRenunciaTORTAFENColegiadoMail").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario, surlAdjunto, New Generic.ServiceComponents.Number(Nothing), Nothing)
                 Catch ex As Exception
                 End Try
 
@@ -2657,8 +2657,8 @@ Public Class GestorAvisos
                 iIdEntidadColegiadoOEncargante = CInt(dstDatosRenunciados.Tables("Colegiados").Rows(i).Item("id_entidad"))
 
                 Try
-                    Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, ETipoSerie.AvisoLibroOrdenes, Constantes.ETipoCanal.eCorreoElectronico, 2), dstDatosRenunciados, "PlantillasXSLRenunciaTORTAFENColegiadoMail")
-                    GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoLibroOrdenes, dstDatosRenunciados.Tables("PlantillasXSLRenunciaTORTAFENColegiadoMail").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario, surlAdjunto, New Generic.ServiceComponents.Number(Nothing), Nothing)
+                    Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, ETipoSerie.LibroOrdenes, Constantes.ETipoCanal.CorreoElectronico, 2), dstDatosRenunciados, "PlantillasXSLRenunciaTORTAFENColegiadoMail")
+                    GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.LibroOrdenes, dstDatosRenunciados.Tables("PlantillasXSLRenunciaTORTAFENColegiadoMail").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario, surlAdjunto, New Generic.ServiceComponents.Number(Nothing), Nothing)
                 Catch ex As Exception
 
                 End Try
@@ -2707,7 +2707,7 @@ Public Class GestorAvisos
             dstDatosRenunciados.Tables.Add(gDoc.DameColegiadosDeDocumento(iIdExpediente, iIdDocumento).Tables("Colegiados").Copy)
             ' The document is passed as -1 together with the LIBRO_INCIDENCIAS category, so
             ' the files are looked up by expediente code rather than by this document.
-            dstConsultaLineasDestino = gDoc.DameDocumentoDocumentacion(gExp.DameExpedienteCodigo(iIdExpediente), -1, Constantes.TiposCategoriasArchivos.eLIBRO_INCIDENCIAS, "")
+            dstConsultaLineasDestino = gDoc.DameDocumentoDocumentacion(gExp.DameExpedienteCodigo(iIdExpediente), -1, Constantes.TiposCategoriasArchivos.LibroIncidencias, "")
 
             ' filtramos por las  partes  del libro  del libro de incidencias 
             dvArchivos = New DataView(dstConsultaLineasDestino.Tables(0))
@@ -2731,8 +2731,8 @@ Public Class GestorAvisos
                 iIdEntidadColegiadoOEncargante = CInt(dstDatosRenunciados.Tables("Colegiados").Rows(i).Item("id_entidad"))
 
                 Try
-                    Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, ETipoSerie.AvisoLibroIncidencias, Constantes.ETipoCanal.eCorreoElectronico, 2), dstDatosRenunciados, "PlantillasXSLRenunciaTORTAFENColegiadoMail")
-                    GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoLibroIncidencias, dstDatosRenunciados.Tables("PlantillasXSLRenunciaTORTAFENColegiadoMail").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario, surlAdjunto, New Generic.ServiceComponents.Number(Nothing), Nothing)
+                    Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, ETipoSerie.Libroincidencias, Constantes.ETipoCanal.CorreoElectronico, 2), dstDatosRenunciados, "PlantillasXSLRenunciaTORTAFENColegiadoMail")
+                    GeneraAvisoCanal(iIdEntidadColegiadoOEncargante, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.Libroincidencias, dstDatosRenunciados.Tables("PlantillasXSLRenunciaTORTAFENColegiadoMail").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario, surlAdjunto, New Generic.ServiceComponents.Number(Nothing), Nothing)
                 Catch ex As Exception
 
                 End Try
@@ -2806,10 +2806,10 @@ Public Class GestorAvisos
 
 
                             ' siempre  que no exista un aviso de  retencion   
-                            If bHayAvisosGeneradosOEnviadosDeRetencionEntidadObjetoAvisableTrasRetencion(iIdObjetoUnicoAvisable, iEntidadColegiado, Constantes.ETipoCanal.eCorreoElectronico, dtFechaUltimoEstado) = False Then
-                                Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, ETipoSerie.AvisoRetencionDocumentos, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto), dstAvisos, "PlantillasXSL")
+                            If bHayAvisosGeneradosOEnviadosDeRetencionEntidadObjetoAvisableTrasRetencion(iIdObjetoUnicoAvisable, iEntidadColegiado, Constantes.ETipoCanal.CorreoElectronico, dtFechaUltimoEstado) = False Then
+                                Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, ETipoSerie.AvisoRetencionDocumentos, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto), dstAvisos, "PlantillasXSL")
 
-                                GeneraAvisoCanal(iEntidadColegiado, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoRetencionDocumentos, dstAvisos.Tables("PlantillasXSL").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario)
+                                GeneraAvisoCanal(iEntidadColegiado, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoRetencionDocumentos, dstAvisos.Tables("PlantillasXSL").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario)
                             End If
 
                         Catch ex As Exception
@@ -2827,9 +2827,9 @@ Public Class GestorAvisos
                             Try
                                 ' siempre  que no exista un aviso de  retencion    generado a continuacion de la retencion 
                                 '  (Solo puede existir generado en caso de que hubiera sido generado manualmente)
-                                If bHayAvisosGeneradosOEnviadosDeRetencionEntidadObjetoAvisableTrasRetencion(iIdObjetoUnicoAvisable, iEntidadColegiado, ETipoCanal.eCorreoElectronico, dtFechaUltimoEstado) = False Then
-                                    Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, ETipoSerie.AvisoRetencionDocumentos, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto), dstAvisos, "PlantillasXSL")
-                                    GeneraAvisoCanal(iEntidadColegiado, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoRetencionDocumentos, dstAvisos.Tables("PlantillasXSL").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario)
+                                If bHayAvisosGeneradosOEnviadosDeRetencionEntidadObjetoAvisableTrasRetencion(iIdObjetoUnicoAvisable, iEntidadColegiado, ETipoCanal.CorreoElectronico, dtFechaUltimoEstado) = False Then
+                                    Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, ETipoSerie.AvisoRetencionDocumentos, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto), dstAvisos, "PlantillasXSL")
+                                    GeneraAvisoCanal(iEntidadColegiado, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoRetencionDocumentos, dstAvisos.Tables("PlantillasXSL").Rows(0).Item("id_tipo_plantilla_xsl"), bEnEspera, sUsuario)
                                 End If
                             Catch ex As Exception
                                 ' posiblemente el aviso  existe y  como ha ejecutado esto  mas de una vez no se  ha generado nuevamente 
@@ -2848,9 +2848,9 @@ Public Class GestorAvisos
                     ' another.
                     If iEntidadColegiado <> 0 Then
 
-                        Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(ETipoIdioma.Gallego, ETipoSerie.AvisoRetencionCFODiligencia, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto), dstAvisos, "PlantillasXSL")
+                        Database("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTiposPlantillas(TiposIdiomas.Galego, ETipoSerie.AvisoRetencionCFODiligencia, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto), dstAvisos, "PlantillasXSL")
 
-                        GeneraAvisoCanal(iEntidadColegiado, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoRetencionCFODiligencia, dstAvisos.Tables("PlantillasXSL").Rows(0).Item("id_tipo_plantilla_xsl"), False, sUsuario)
+                        GeneraAvisoCanal(iEntidadColegiado, iIdExpediente, iIdDocumento, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoRetencionCFODiligencia, dstAvisos.Tables("PlantillasXSL").Rows(0).Item("id_tipo_plantilla_xsl"), False, sUsuario)
 
                     End If
 
@@ -2896,7 +2896,7 @@ Public Class GestorAvisos
                     Call GeneraAvisoCanal( _
                                drwColegiados.Item("id_entidad"), _
                                drwVeces.Item("id_expediente"), drwVeces.Item("id_documento"), _
-                               ETipoCanal.eCorreoElectronico, _
+                               ETipoCanal.CorreoElectronico, _
                                ETipoFormatoAviso.Texto, _
                                ETipoSerie.AvisoRetencionDocumentos, 2, False, "sa")
                 Next
@@ -2977,7 +2977,7 @@ Public Class GestorAvisos
             ReDim iEntidades(0)
             ReDim aSerie(1)
 
-            aSerie(0) = ETipoSerie.AvisoRenunciaBellaRexAColegioAparejadores
+            aSerie(0) = ETipoSerie.RenunciaCOAGCOAAT
             aSerie(1) = ETipoSerie.AvisoRenunciaArquitectoTecnicoSinVisado
 
             ' 0 and -1 both select the fixed list of seven entities below. Any other value
@@ -3140,7 +3140,7 @@ Public Class GestorAvisos
             ' registered as "sa", with the copy id and the generated document id as its
             ' values. With no file name, the attachment path stays empty and the notice is
             ' still created.
-            GeneraAvisoCanal(oColegiado.GetIdEntidadFromIdColegiado(iCodCol), iIdExpediente, 0, Constantes.ETipoCanal.eCorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.AvisoGeneraCopiaAutenticada, Constantes.ETipoSerie.AvisoGeneraCopiaAutenticada, False, "sa", sRutaDestino, New Generic.ServiceComponents.Number(Nothing), New Object() {iIdCopia, iIdDocumentoGenerado})
+            GeneraAvisoCanal(oColegiado.GetIdEntidadFromIdColegiado(iCodCol), iIdExpediente, 0, Constantes.ETipoCanal.CorreoElectronico, Constantes.ETipoFormatoAviso.Texto, Constantes.ETipoSerie.CopiaAutenticada, Constantes.ETipoSerie.CopiaAutenticada, False, "sa", sRutaDestino, New Generic.ServiceComponents.Number(Nothing), New Object() {iIdCopia, iIdDocumentoGenerado})
 
         Catch exLog As Generic.Log.LogSavedException
             Throw exLog

@@ -255,7 +255,7 @@ Public Class OtrosAvisosEngine
 			' CodDelegacionDigital value above 255 for CByte, is not caught by the loop and
 			' ends the thread.
 			iCodAyuntamiento = CByte(System.Configuration.ConfigurationSettings.AppSettings.Get("CodDelegacionDigital"))
-			strFechaUltimoAviso = ComponentesDeServidor.Avisos.Utilidades.DameValorConfiguracionServidor(1)
+			strFechaUltimoAviso = ComponentesDeServidor.Utilidades.DameValorConfiguracionServidor(1)
 			' The upper bound is "now" to the second, passed as text in the server culture's
 			' short date format. The next pass starts from the saved document time, not from
 			' this bound.
@@ -273,16 +273,16 @@ Public Class OtrosAvisosEngine
 					' 0 assumes no real id is 0.
 					If (iIdExpedienteAnterior <> viRowColegiadoDocumento("id_expediente")) Or (iIdColegiadoAnterior <> viRowColegiadoDocumento("id_colegiado")) Then
 						Try
-							oAviso = New Aviso(ETipoSerie.AVISO_DOCUMENTO_EN_TRAMITE_DIGITAL, ETipoCanal.EPV, ETipoFormatoAviso.Correo_Electronico_Html, arquitecto.GetIdEntidadFromIdColegiado(viRowColegiadoDocumento("id_colegiado")), m_sUsuarioDelSistemaParaAuditoria, viRowColegiadoDocumento("id_objeto_unico_Avisable"), ETipoObjetoAvisable.ColegiadoNumColegio, ID_TIPO_PLANTILLA_AVISO_DOCUMENTO_ENTRAMITE, False, "", New Number(Nothing), strFechaUltimoAviso, strFechaFinUltimoAviso)
+							oAviso = New Aviso(ETipoSerie.ExpedienteDocumentosEnTramite, ETipoCanal.EPV, ETipoFormatoAviso.HTML, arquitecto.GetIdEntidadFromIdColegiado(viRowColegiadoDocumento("id_colegiado")), m_sUsuarioDelSistemaParaAuditoria, viRowColegiadoDocumento("id_objeto_unico_Avisable"), ETipoObjetoAvisable.ColegiadoNumColegio, ID_TIPO_PLANTILLA_AVISO_DOCUMENTO_ENTRAMITE, False, "", New Number(Nothing), New Object() {strFechaUltimoAviso, strFechaFinUltimoAviso})
 							' Persists this row's document time as the new start of the
 							' window, with the milliseconds appended because the default date
 							' text drops them. Saving after every row means a failure partway
 							' through resumes after the last saved row instead of repeating
 							' the whole batch.
-							ComponentesDeServidor.Avisos.Utilidades.ActualizaValorConfiguracionServidor(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond, 1, m_sUsuarioDelSistemaParaAuditoria)
+							ComponentesDeServidor.Utilidades.ActualizaValorConfiguracionServidor(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond, 1, m_sUsuarioDelSistemaParaAuditoria)
 							LogServer.SaveEventInLogFile("Expediente " & viRowColegiadoDocumento("id_expediente") & " Fecha Ultima generacion inicial" & strFechaUltimoAviso & " Fecha Ultima generacion final" & viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond)
 						Catch ex As BusinessException
-							ComponentesDeServidor.Avisos.Utilidades.ActualizaValorConfiguracionServidor(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond, 1, m_sUsuarioDelSistemaParaAuditoria)
+							ComponentesDeServidor.Utilidades.ActualizaValorConfiguracionServidor(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond, 1, m_sUsuarioDelSistemaParaAuditoria)
 							LogServer.SaveEventInLogFile("Expediente " & viRowColegiadoDocumento("id_expediente") & " Fecha Ultima generacion inicial" & strFechaUltimoAviso & " Fecha Ultima generacion final" & viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond)
 						Catch ex1 As LogSavedException
 						Catch ex2 As Exception
@@ -291,7 +291,7 @@ Public Class OtrosAvisosEngine
 					Else
 						' Repeated rows of the same group create no notice but still move the
 						' window forward, so they are not read again.
-						ComponentesDeServidor.Avisos.Utilidades.ActualizaValorConfiguracionServidor(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond, 1, m_sUsuarioDelSistemaParaAuditoria)
+						ComponentesDeServidor.Utilidades.ActualizaValorConfiguracionServidor(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond, 1, m_sUsuarioDelSistemaParaAuditoria)
 					End If
 					iIdExpedienteAnterior = viRowColegiadoDocumento("id_expediente")
 					iIdColegiadoAnterior = viRowColegiadoDocumento("id_colegiado")
@@ -339,7 +339,7 @@ Public Class OtrosAvisosEngine
 			documento = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
 			' Runs before the Try, so an exception here is not caught by the loop and ends the
 			' thread.
-			strFechaUltimoAviso = ComponentesDeServidor.Avisos.Utilidades.DameValorConfiguracionServidor(2)
+			strFechaUltimoAviso = ComponentesDeServidor.Utilidades.DameValorConfiguracionServidor(2)
 			strFechaFinUltimoAviso = Now.ToShortDateString + " " + Now.Hour.ToString("00") + ":" + Now.Minute.ToString("00") + ":" + Now.Second.ToString("00")
 			iIdExpedienteAnterior = 0
 			iIdColegiadoAnterior = 0
@@ -348,16 +348,16 @@ Public Class OtrosAvisosEngine
 				For Each viRowColegiadoDocumento In ds.Tables(0).Rows
 					If (iIdExpedienteAnterior <> viRowColegiadoDocumento("id_expediente")) Or (iIdColegiadoAnterior <> viRowColegiadoDocumento("id_colegiado")) Then
 						Try
-							oAviso = New Aviso(ETipoSerie.AVISO_DOCUMENTO_EN_TRAMITE_DIGITAL, ETipoCanal.EPV, ETipoFormatoAviso.Correo_Electronico_Html, arquitecto.GetIdEntidadFromIdColegiado(viRowColegiadoDocumento("id_colegiado")), m_sUsuarioDelSistemaParaAuditoria, viRowColegiadoDocumento("id_objeto_unico_Avisable"), ETipoObjetoAvisable.ColegiadoNumColegio, ID_TIPO_PLANTILLA_AVISO_DOCUMENTO_ENTRAMITE, False, "", New Number(Nothing), strFechaUltimoAviso, strFechaFinUltimoAviso)
-							ComponentesDeServidor.Avisos.Utilidades.ActualizaValorConfiguracionServidor(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond, 2, m_sUsuarioDelSistemaParaAuditoria)
+							oAviso = New Aviso(ETipoSerie.ExpedienteDocumentosEnTramite, ETipoCanal.EPV, ETipoFormatoAviso.HTML, arquitecto.GetIdEntidadFromIdColegiado(viRowColegiadoDocumento("id_colegiado")), m_sUsuarioDelSistemaParaAuditoria, viRowColegiadoDocumento("id_objeto_unico_Avisable"), ETipoObjetoAvisable.ColegiadoNumColegio, ID_TIPO_PLANTILLA_AVISO_DOCUMENTO_ENTRAMITE, False, "", New Number(Nothing), New Object() {strFechaUltimoAviso, strFechaFinUltimoAviso})
+							ComponentesDeServidor.Utilidades.ActualizaValorConfiguracionServidor(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond, 2, m_sUsuarioDelSistemaParaAuditoria)
 						Catch ex As BusinessException
-							ComponentesDeServidor.Avisos.Utilidades.ActualizaValorConfiguracionServidor(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond, 2, m_sUsuarioDelSistemaParaAuditoria)
+							ComponentesDeServidor.Utilidades.ActualizaValorConfiguracionServidor(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond, 2, m_sUsuarioDelSistemaParaAuditoria)
 						Catch ex1 As LogSavedException
 						Catch ex2 As Exception
 							LogServer.SaveErrorInLogFile(ex2, "Error en Hilo aviso documento en tramite")
 						End Try
 					Else
-						ComponentesDeServidor.Avisos.Utilidades.ActualizaValorConfiguracionServidor(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond, 2, m_sUsuarioDelSistemaParaAuditoria)
+						ComponentesDeServidor.Utilidades.ActualizaValorConfiguracionServidor(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento") & "." & CDate(viRowColegiadoDocumento("Fecha_Inicial_Ultimo_Documento")).Millisecond, 2, m_sUsuarioDelSistemaParaAuditoria)
 					End If
 					iIdExpedienteAnterior = viRowColegiadoDocumento("id_expediente")
 					iIdColegiadoAnterior = viRowColegiadoDocumento("id_colegiado")
@@ -393,7 +393,7 @@ Public Class OtrosAvisosEngine
 				If Not ds Is Nothing AndAlso ds.Tables.Count > 0 Then
 					For Each viDataRow In ds.Tables(0).Rows
 						Try
-							oAviso = New Aviso(ETipoSerie.AVISO_COLEGIADO_DOCUMENTO_DESCARGADO_ADMINISTRACION, ETipoCanal.EPV, ETipoFormatoAviso.Correo_Electronico_Html, viDataRow("id_entidad"), m_sUsuarioDelSistemaParaAuditoria, viDataRow("id_objeto_unico_Avisable"), ETipoObjetoAvisable.Entidad, ID_TIPO_PLANTILLA_AVISO_COLEGIADO_DOCUMENTO_DESCARGADO_ADMINISTRACION, False, "", New Number(Nothing), viDataRow("Descripcion"), viDataRow("Fecha_Descarga"))
+							oAviso = New Aviso(ETipoSerie.DocumentoDescargadoAdministracion, ETipoCanal.EPV, ETipoFormatoAviso.HTML, viDataRow("id_entidad"), m_sUsuarioDelSistemaParaAuditoria, viDataRow("id_objeto_unico_Avisable"), ETipoObjetoAvisable.Entidad, ID_TIPO_PLANTILLA_AVISO_COLEGIADO_DOCUMENTO_DESCARGADO_ADMINISTRACION, False, "", New Number(Nothing), viDataRow("Descripcion"), viDataRow("Fecha_Descarga"))
 							' The row is marked as notified only after the notice is created.
 							' If creation throws, including a BusinessException, the row is
 							' not marked and is picked up again on the next pass.
@@ -552,7 +552,7 @@ Public Class OtrosAvisosEngine
 				If Not ds Is Nothing AndAlso ds.Tables.Count > 0 Then
 					For Each viDataRow In ds.Tables(0).Rows
 						Try
-							iIdAviso = gestorAvisos.GeneraAvisoCanal(viDataRow("Id_Entidad_Tramite"), viDataRow("Id_Expediente"), viDataRow("Id_Documento"), ETipoCanal.EPV, ETipoFormatoAviso.Correo_Electronico_Html, ID_PLANTILLA_AVISO_DILIGENCIA_CONFORME, ID_PLANTILLA_AVISO_DILIGENCIA_CONFORME, False, m_sUsuarioDelSistemaParaAuditoria)
+							iIdAviso = gestorAvisos.GeneraAvisoCanal(viDataRow("Id_Entidad_Tramite"), viDataRow("Id_Expediente"), viDataRow("Id_Documento"), ETipoCanal.EPV, ETipoFormatoAviso.HTML, ID_PLANTILLA_AVISO_DILIGENCIA_CONFORME, ID_PLANTILLA_AVISO_DILIGENCIA_CONFORME, False, m_sUsuarioDelSistemaParaAuditoria)
 							' Stores the returned aviso id against the diligence, only after
 							' GeneraAvisoCanal has returned.
 							documento.ActualizarCFODiligenciaIdAviso(viDataRow("Id_Expediente"), viDataRow("Id_Documento"), iIdAviso)

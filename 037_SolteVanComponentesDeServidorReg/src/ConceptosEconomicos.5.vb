@@ -422,7 +422,7 @@ Partial Public Class ConceptosEconomicos
     Private Function AplicaImpuestosMinutasProvisionales(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, _
                                                          ByVal dTableInfoMinutas As DataTable, ByVal dTableColegiados As DataTable, _
                                                          ByVal dTableEncargantes As DataTable, ByVal iIdDelegacionEconomica As Integer, _
-                                                         Optional ByVal iAplicacionOrigen As TiposAplicacionesOrigen = TiposAplicacionesOrigen.Nada) As DataTable
+                                                         Optional ByVal iAplicacionOrigen As TiposAplicacionesOrigen = TiposAplicacionesOrigen.NINGUNO) As DataTable
         ' Fills in withholding tax, VAT, concept type and description on each invoice row that
         ' has an amount.
         Dim iIndice As Integer

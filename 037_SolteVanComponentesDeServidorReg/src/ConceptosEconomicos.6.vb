@@ -638,7 +638,7 @@ Partial Public Class ConceptosEconomicos
 
             ' Results are loaded into the shared generation dataset under the named table, and
             ' later code reads that same table from the dataset.
-            DataBases.GetDataSetFromDbID(1, dbiCmdSelect, m_dSetConceptosEconomicosGeneracionInfo, CONCEPTOS_ECONOMICOS_INFO_SOCIEDADES_COLEGIADOS_INFO_DESCUENTOS)
+            Database.Item("DBCentral").GetDataSetFromQuery(dbiCmdSelect, m_dSetConceptosEconomicosGeneracionInfo, CONCEPTOS_ECONOMICOS_INFO_SOCIEDADES_COLEGIADOS_INFO_DESCUENTOS)
 
             dtDatosRC = m_dSetConceptosEconomicosGeneracionInfo.Tables(CONCEPTOS_ECONOMICOS_INFO_SOCIEDADES_COLEGIADOS_INFO_DESCUENTOS)
             sDescripcionRC = ""

@@ -214,7 +214,7 @@ Partial Public Class ConceptosEconomicos
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelect, ds, CONCEPTOS_ECONOMICOS_DOCUMENTO)
 
                 'Concatenamos los conceptos Navision con los de TORTAFEN
-                Utilities.AppendRowsToDataTable(ds.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO), ds.Tables("Conceptos_Economicos_DocumentoNavision"))
+                Generic.ServiceComponents.Utilities.AppendRowsToDataTable(ds.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO), ds.Tables("Conceptos_Economicos_DocumentoNavision"))
 
             End If
 
@@ -355,7 +355,7 @@ Partial Public Class ConceptosEconomicos
             If Not TORNERA Then
                 ' Runs after both fills because it needs the central table and the Navision
                 ' table in ds. With TORNERA set, only the central rows are returned.
-                Utilities.AppendRowsToDataTable(ds.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO), ds.Tables("Conceptos_Economicos_Documentodynamicsnav"))
+                Generic.ServiceComponents.Utilities.AppendRowsToDataTable(ds.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO), ds.Tables("Conceptos_Economicos_Documentodynamicsnav"))
             End If
 
             'Comprobamos si el documento ha sido ya introducido en el sistema (es decir, tiene datos economicos introducidos), y su estado para el balance economico

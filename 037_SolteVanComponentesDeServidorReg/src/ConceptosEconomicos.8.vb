@@ -406,7 +406,7 @@ Partial Public Class ConceptosEconomicos
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectProfesionales, dsInfo, CONCEPTOS_ECONOMICOS_INFO_PROFESIONALES)
 
             'Comprobamos el estado del concepto economico
-            dbCmdSelectEstado = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.DatosEconomicosIntroducidos)
+            dbCmdSelectEstado = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.DatosEconomicosIntroducidos})
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectEstado, dsInfo, CONCEPTOS_ECONOMICOS_INFO_ESTADO)
 
             'automaticos creados, no anulados
@@ -470,7 +470,7 @@ Partial Public Class ConceptosEconomicos
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectProfesionales, dsInfo, CONCEPTOS_ECONOMICOS_INFO_PROFESIONALES)
 
             'Comprobamos el estado del concepto economico
-            dbCmdSelectEstado = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.Tramitado)
+            dbCmdSelectEstado = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.Tramitado})
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectEstado, dsInfo, CONCEPTOS_ECONOMICOS_INFO_ESTADO)
 
             'automaticos creados, no anulados Navision

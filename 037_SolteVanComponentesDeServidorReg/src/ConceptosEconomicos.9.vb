@@ -223,7 +223,7 @@ Partial Public Class ConceptosEconomicos
                 If Documento.bDocumentoComprobarCobroAplazado(Nothing, iIdExpediente, iIdDocumento) Then
                     ' The new state is written before the satisfied-date is updated, in both
                     ' branches. If the state insert throws, the date is not touched.
-                    Documento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PreparadoParaRetirar, sUsuario)
+                    Documento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PreparadoParaRetirar, New Object() {sUsuario})
                     ResumenesEconomicos.ActualizaFechaRegistroSatisfechosDocumentosSatisfechosEc(iIdExpediente, iIdDocumento, sUsuario)
                     ComprobarEsPosiblePrepararParaRetirar = True
                 Else
@@ -231,7 +231,7 @@ Partial Public Class ConceptosEconomicos
                     ' when the amounts are already satisfied. The Academia liquidation title
                     ' moves on to pickup whatever the fee result.
                     If bCantidadesEconomicasSatisfechasDocumento(iIdExpediente, iIdDocumento, True) Or (Documento.iDameIdTituloDocumento(iIdExpediente, iIdDocumento) = eTituloDocumento.LiquidacionAcademia) Then
-                        Documento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PreparadoParaRetirar, sUsuario)
+                        Documento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PreparadoParaRetirar, New Object() {sUsuario})
                         ResumenesEconomicos.ActualizaFechaRegistroSatisfechosDocumentosSatisfechosEc(iIdExpediente, iIdDocumento, sUsuario)
                         ComprobarEsPosiblePrepararParaRetirar = True
                     End If

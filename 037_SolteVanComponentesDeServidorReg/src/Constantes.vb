@@ -202,6 +202,7 @@ Public Module Constantes
         LibroOrdenes = 5
         ''' <summary>Libro de Incidencias digiatable</summary>
         LibroIncidencias = 6
+        VisadoWeb = 7
     End Enum
 
     ''' <summary>
@@ -249,6 +250,7 @@ Public Module Constantes
         CoordinadorCSS = 33
         Promotor = 34
         OtrosTecnicos = 36
+        CoordinadorSeguridadSalud = 37
     End Enum
 
     ''' <summary>
@@ -320,6 +322,12 @@ Public Module Constantes
         Pagado = 21
         Retirado = 22
         Almacenado = 23
+        ''' <summary>States the workflow's actions and transitions (SolteVan.ComponentesDeServidor.Workflow) also record and check.</summary>
+        PendienteRevisarEntrega = 24
+        PendienteFirmarElectronica = 25
+        PendienteFirmarElectronica2 = 26
+        RetiradoPendientePagar = 27
+        RetiradoNoPendienteDePago = 28
         EsperandoATramitar = 31
         EsperandoARetirar = 32
         EsperandoAAlmacenar = 33
@@ -328,6 +336,26 @@ Public Module Constantes
         PendienteDeSellarCopiaColegial = 36
         EsperandoARecuperarAlmacen = 37
         RecuperadoAlmacen = 38
+        Otros = 39
+        enRegistrado = 40
+        Correcta = 41
+        Renovada = 42
+        Interterritorial = 43
+        ComprobacionAdministrativa = 44
+        RecusoIncorrectoReposicion = 45
+        RecursoIncorrecteReposicio = 46
+        Retenido = 47
+        AceptadoTecnico = 48
+        FinalizadoTecnico = 49
+        enCorreccion = 50
+        enDigitalSinOriginalPap = 51
+        Notificado = 52
+        DigitalCompletado = 53
+        Pendiente = 54
+        Emitido = 55
+        EnTramitacionColegial = 56
+        VisadoObservaciones = 57
+        Visado = 58
     End Enum
 
 #End Region
@@ -375,6 +403,7 @@ Public Module Constantes
         PendienteSellarCopiaColegial = 32
         EsperandoARecuperarAlmacen = 33
         RecuperadoAlmacen = 34
+        Expedientes = 35
     End Enum
 
 #End Region
@@ -410,6 +439,7 @@ Public Module Constantes
         Pendiente = 1
         AProcesar = 2
         Procesada = 3
+        NoVerificado = 4
     End Enum
 
     ''' <summary>
@@ -421,6 +451,10 @@ Public Module Constantes
         LI = 2
         CP = 3
         RA = 4
+        PP = 5
+        RT = 6
+        PC = 7
+        CN = 8
     End Enum
 
     ''' <summary>
@@ -434,6 +468,14 @@ Public Module Constantes
     End Enum
 
 #End Region
+
+    ''' <summary>
+    ''' The action filter of the WebCe case-file search: TODOS leaves the list unfiltered; a higher
+    ''' value names the filter that WebCeAplicarFiltroAccion applies.
+    ''' </summary>
+    Public Enum FiltroAccionWebCeBusquedaExpedientes As Byte
+        TODOS = 0
+    End Enum
 
 #Region "XML Parámetros cobro"
     Public Const XML_NODE_PAGOS As String = "Pagos"
@@ -568,6 +610,144 @@ Public Module Constantes
 
 
     Public Const XML_NODE_OTROS_CONCEPTOS As String = "OtrosConceptos"
+
+#End Region
+
+#Region "Constantes que nombran los componentes de RegistroDocumental"
+    ' Names the files use and that this module did not declare. Values follow the callers where they
+    ' show one; elsewhere they are numbered in the order the callers use them, 0 for none.
+
+    ''' <summary>The server components' TORNERA flag (the program runs as TorneRa).</summary>
+    Public ReadOnly Property TORNERA As Boolean
+        Get
+            Return ComponentesDeServidor.Constantes.TORNERA
+        End Get
+    End Property
+
+    ''' <summary>The server components' filter of the web drafts.</summary>
+    Public ReadOnly Property FILTRO_EXCLUIR_BORRADORES_WEBCE As String
+        Get
+            Return ComponentesDeServidor.Constantes.FILTRO_EXCLUIR_BORRADORES_WEBCE
+        End Get
+    End Property
+    ''' <summary>The start of the names the methods give themselves in their traces.</summary>
+    Public Const CLASS_NAME_BASE As String = "SolteVan.ComponentesDeServidor.RegistroDocumental."
+    ''' <summary>The logical database of the program.</summary>
+    Public Const DBCentral As String = "DBCentral"
+    ''' <summary>Document type of the work entered as visado with archive conditions.</summary>
+    Public Const ENTRADO_VISADO_ACTUACIONES_CON_CONDICIONES_DE_ARCHIVO As Integer = 1
+
+    Public Enum ClasesDeNodos
+        TipoDocumento = 1
+    End Enum
+
+    ''' <summary>The provinces of the delegations: an address id starts with its province code.</summary>
+    Public Enum DelegacionGalicia
+        Coruña = 15
+        Lugo = 27
+        Ourense = 32
+        Pontevedra = 36
+    End Enum
+
+    Public Enum EstadosDocumentos
+        PendienteDeFirmar = 1
+        PendienteDeFirmarP = 2
+        PendienteRevisarTecnicamente = 3
+        RevisadoTecnicamente = 4
+    End Enum
+
+    Public Enum EstadosVerificado
+        Verde = 1
+    End Enum
+
+    Public Enum Estados_Documentos
+        Documento_Visado_Preparado_Firma_electronica = 1
+        Documento_Corregido_Preparado_Firma_Electronica = 2
+        Documento_Corregido_Autorizado = 3
+    End Enum
+
+    ''' <summary>Languages, numbered as Generic.Resources.LanguagesClass.Languages; Sistema is none.</summary>
+    Public Enum Idiomas
+        Sistema = 0
+        Castellano = 1
+    End Enum
+
+    Public Enum ObjetoInicioProceso
+        RenunciaCargoColegiado = 1
+    End Enum
+
+    Public Enum TipoEntidadDocumento
+        EncDocumento = 1
+        ProfDocumento = 2
+    End Enum
+
+    Public Enum TiposAccesosObjetoInicioProceso
+        PROCESOACTUALIZACIONAUTOMATICO = 1
+    End Enum
+
+    Public Enum TiposArchivoParaDescargar
+        Archivos = 1
+        ArchivosYSubapretos = 2
+        MarcadoComoDefinitivo = 3
+        SoloArchivos = 4
+    End Enum
+
+    Public Enum TiposAvisos
+        Defuncion = 1
+    End Enum
+
+    Public Enum TiposColegiado
+        CLG_COLECTIVO = 1
+        CLG_TEMPORAL = 2
+        SOCIEDAD = 3
+        OtroColegio = 4
+        UECAC = 5
+        externo = 6
+    End Enum
+
+    Public Enum TiposColegiadoObligado
+        NoObligado = 0
+        Obligado = 1
+    End Enum
+
+    Public Enum TiposDelegaciones
+        dtDtGeneral = 1
+    End Enum
+
+    Public Enum TiposDocumentosTiposImpresos
+        EstudiosTecnicosyProyectos = 1
+        autorizacionLicenciasObras = 2
+        licenciasObras = 3
+    End Enum
+
+    Public Enum TiposNumericosSINO
+        NO = 0
+        SI = 1
+    End Enum
+
+    Public Enum Tipos_Incidencias_Incidencias
+        Abogacia_no_autoriza_firmar_acta_apertura = 1
+    End Enum
+
+    Public Enum TratamientoFormato
+        Telematico = 1
+    End Enum
+
+    Public Enum iTiposDeDomicilio
+        DomicilioNotificacion = 1
+    End Enum
+
+    Public Enum iTiposModulos
+        Economico = 1
+    End Enum
+
+    Public Enum tiposDSVisapages
+        Consorcio = 1
+    End Enum
+
+    Public Enum tiposSanciones
+        Visado = 1
+    End Enum
 
 #End Region
 

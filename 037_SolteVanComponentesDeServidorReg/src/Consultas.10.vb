@@ -236,7 +236,7 @@ Partial Public Module Consultas
     ''' Current addresses of an entity, with names in language iIdioma.
     ''' </summary>
     Friend Function dbCmdSelectXMLDomiciliosEntidad(ByVal iIdEntidad As Integer, _
-            ByVal iIdioma As Integer, ByVal iTipoDomicilio As Integer, ByVal bMandarFactura As Boolean) As IDbCommand
+            ByVal iIdioma As Integer, Optional ByVal iTipoDomicilio As Integer = -1, Optional ByVal bMandarFactura As Boolean = False) As IDbCommand
 
         Dim sbSQL As StringBuilder
 

@@ -264,7 +264,7 @@ Partial Public Module Consultas
 
             ' The SQL text depends on the provider. The SQL Server builders use + concatenation,
             ' Convert and UNION.
-            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.eSQLServerDotNet Then
+            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 'Si el proveedor de datos es SQLServer
                 If bDameColegiadosSociedades = False Then
                     Return dbCmdSelectColegiadosDeDocumentoSqlServer(iIdExpediente, iIdDocumento)
@@ -296,7 +296,7 @@ Partial Public Module Consultas
     Public Function dbCmdSelectColegiadosDeDocumento(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal bDameColegiadosSociedades As Boolean) As IDbCommand
         Try
             'Según el proveedor de datos elijo la sentencia SQL
-            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.eSQLServerDotNet Then
+            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 'Si el proveedor de datos es SQLServer
                 If bDameColegiadosSociedades = False Then
                     Return dbCmdSelectColegiadosDeDocumentoSqlServer(iIdExpediente, iIdDocumento)
@@ -325,7 +325,7 @@ Partial Public Module Consultas
                                            ByVal iIdDocumento As Integer) As IDbCommand
         Try
             'Según el proveedor de datos elijo la sentencia SQL
-            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.eSQLServerDotNet Then
+            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 'Si el proveedor de datos es SQLServer
                 Return dbCmdSelectColegiadoEnDocumentoSqlServer(iIdColegiado, iIdExpediente, iIdDocumento)
             Else
@@ -341,7 +341,7 @@ Partial Public Module Consultas
     Public Function dbCmdSelectDocumento(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer) As IDbCommand
         Try
             'Según el proveedor de datos elijo la sentencia SQL
-            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.eSQLServerDotNet Then
+            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 'Si el proveedor de datos es SQLServer
                 Return dbCmdSelectDocumentoSqlServer(iIdExpediente, iIdDocumento)
             Else

@@ -309,7 +309,7 @@ Partial Public Module Consultas
             ' Any provider other than SQL Server falls through to the OleDb text.
             Select Case ModGen.Databases.Database.Item("DBCentral").CurrentDBProvider
 
-                Case ModGen.Databases.Database.SupportedDBProviders.MicrosoftSQLServer
+                Case ModGen.Databases.Database.SupportedDBProviders.SqlServer
 
                     Return dbCmdSelectEncargantesDocumentoSqlServer(iIdExpediente, iIdDocumento, bSoloEncargantes)
 
@@ -343,7 +343,7 @@ Partial Public Module Consultas
 
             Select Case ModGen.Databases.Database.Item("DBCentral").CurrentDBProvider
 
-                Case ModGen.Databases.Database.SupportedDBProviders.MicrosoftSQLServer
+                Case ModGen.Databases.Database.SupportedDBProviders.SqlServer
 
                     Return dbCmdSelectProfesionalesDocumentoSqlServer(iIdExpediente, iIdDocumento)
 

@@ -398,7 +398,7 @@ Partial Public Module Consultas
 
         Try
 
-            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServerDotNet Then
+            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 dbCmd = dbCmdSelectAtributosDocumentoVigentesSqlServer()
             Else
                 dbCmd = dbCmdSelectAtributosDocumentoVigentesOleDb()

@@ -290,7 +290,7 @@ Partial Public Module Consultas 'Fase 2
          ' fecha_inicial inserts in this module always use FromDateTime, so a change made here
          ' does not carry over to them.
          If SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
-            StrSQL.Append(Database("DBCentral").QueryLiteral.FromDateTimeTorneRa(Now))
+            StrSQL.Append(Database("DBCentral").QueryLiteral.FromDateTime(Now))
          Else
             StrSQL.Append(Database("DBCentral").QueryLiteral.FromDateTime(Now))
          End If

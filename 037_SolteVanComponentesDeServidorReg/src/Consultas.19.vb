@@ -143,12 +143,12 @@ Partial Public Module Consultas
 
             ' When the audit columns are absent, both strings stay Nothing. Appending Nothing
             ' adds no text, so the insert then names only the four id columns.
-            If IsAuditColumnsPresent() Then
+            If Generic.Databases.Audit.IsAuditColumnsPresent() Then
                 ' Obtener strings de campos para insertar auditoria extendida
-                sSqlIntoAuditString = GetSqlInsertIntoStringForAuditColumns()
+                sSqlIntoAuditString = Generic.Databases.Audit.GetSqlInsertIntoStringForAuditColumns()
                 ' oAuditValues is only read when the audit columns exist; otherwise it is
                 ' ignored.
-                sSqlValuesAuditString = GetSqlInsertValuesStringForAuditColumns(oAuditValues)
+                sSqlValuesAuditString = Generic.Databases.Audit.GetSqlInsertValuesStringForAuditColumns(oAuditValues)
 
             End If
 
@@ -758,8 +758,8 @@ Partial Public Module Consultas
         Try
             Dim sSqlString As String = ""
             ' Obtener strings de campos para actualizar auditoria extendida
-            If IsAuditColumnsPresent() Then
-                sSqlString = GetSqlUpdateValuesStringForAuditColumns(oAuditUpdate)
+            If Generic.Databases.Audit.IsAuditColumnsPresent() Then
+                sSqlString = Generic.Databases.Audit.GetSqlUpdateValuesStringForAuditColumns(oAuditUpdate)
             End If
             sql = New StringBuilder(253)
 
@@ -892,7 +892,7 @@ Partial Public Module Consultas
         Try
             ' SQL Server has its own builder. Every other provider uses the OleDb one with
             ' iSignoIds 0, which means current ids according to the note above.
-            If Database.item("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.ProviderSqlServer Then
+            If Database.item("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdDeleteEstructuraDocumentalSqlServer(iIdExpediente, iIdDocumento)
             Else
                 Return dbCmdDeleteEstructuraDocumentalOleDb(iIdExpediente, iIdDocumento, 0)
@@ -911,7 +911,7 @@ Partial Public Module Consultas
     ''' </summary>
     Public Function dbCmdDeleteEstructuraDocumental(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdTipoEstructura As TiposEstructuras) As IDbCommand
         Try
-            If Database.item("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.ProviderSqlServer Then
+            If Database.item("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdDeleteEstructuraDocumentalSqlServer(iIdExpediente, iIdDocumento, iIdTipoEstructura)
             Else
                 ' The OleDb path always uses sign 0 here. Only the structure type narrows
@@ -931,7 +931,7 @@ Partial Public Module Consultas
     ''' </summary>
     Public Function dbCmdDeleteEstructuraDocumental(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iSignoIds As Integer) As IDbCommand
         Try
-            If Database.item("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.ProviderSqlServer Then
+            If Database.item("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdDeleteEstructuraDocumentalSqlServer(iIdExpediente, iIdDocumento)
             Else
                 Return dbCmdDeleteEstructuraDocumentalOleDb(iIdExpediente, iIdDocumento, iSignoIds)

@@ -837,7 +837,7 @@ Partial Public Module Consultas
             sql.Append("FROM expedientes ")
             ' The LIKE pattern, including where the wildcards go, is built by QueryLiteral
             ' from sCodDelConYY.
-            sql.Append("WHERE expediente_codigo_archivo LIKE " & Database("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.SufijoLibre, sCodDelConYY, QueryLiteral.WildCard.SufijoLibre) & " ")
+            sql.Append("WHERE expediente_codigo_archivo LIKE " & Database("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.After, sCodDelConYY, QueryLiteral.WildCard.After) & " ")
 
             dbCmd = Database("DBCentral").NewCommand(sql.ToString)
         Catch ex As Exception

@@ -27,9 +27,9 @@ Partial Public Module Consultas
             ' NULL.
             oSb.Append("WHERE expediente_codigo LIKE " & _
                        Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards( _
-                           Generic.Databases.QueryLiteral.WildCard.Asterisc, _
+                           Generic.Databases.QueryLiteral.WildCard.Both, _
                            sCodConYY, _
-                           Generic.Databases.QueryLiteral.WildCard.Asterisc) & _
+                           Generic.Databases.QueryLiteral.WildCard.Both) & _
                            " ")
 
             ' The command is returned unexecuted. The caller runs it and is responsible for

@@ -408,7 +408,7 @@ Partial Public Module Consultas
             ' This yields 1 when an open Revision_Administrativa state exists, and NULL when
             ' none does. DISTINCT keeps it to the single row that a scalar subquery allows.
             sSQL.Append("  (SELECT distinct case when id_estado_documento is null then 0 else 1 end  FROM estados_documentos " &
-             " WHERE d.id_objeto_unico_workflow = estados_documentos.id_objeto_unico_workflow AND estados_documentos.id_estado_documento = " & Consultas.EstadosTramites.Revision_Administrativa & " AND estados_documentos.fecha_final IS NULL) AS Rev_Adm, ")
+             " WHERE d.id_objeto_unico_workflow = estados_documentos.id_objeto_unico_workflow AND estados_documentos.id_estado_documento = " & EstadosTramites.Revision_Administrativa & " AND estados_documentos.fecha_final IS NULL) AS Rev_Adm, ")
             sSQL.Append(" id_delegacion_entrega ")
             sSQL.Append(" FROM         Documentos d INNER JOIN ")
             sSQL.Append("  Expedientes e ON d.Id_Expediente = e.Id_Expediente INNER JOIN ")

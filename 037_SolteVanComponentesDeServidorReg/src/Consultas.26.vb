@@ -383,7 +383,7 @@ Partial Public Module Consultas
     Public Function dbCmdSelectExpedientesRelacionados(ByVal iIdExpediente As Integer, ByVal iIdIdioma As Integer) As IDbCommand
         Dim dbCommand As IDbCommand
 
-        If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServerDotNet Then
+        If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
             dbCommand = dbCmdSelectExpedientesRelacionadosSqlServer(iIdExpediente, iIdIdioma)
         ElseIf Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.OleDb Then
             dbCommand = dbCmdSelectExpedientesRelacionadosOleDB(iIdExpediente, iIdIdioma)

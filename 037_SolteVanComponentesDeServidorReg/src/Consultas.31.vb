@@ -207,7 +207,7 @@ Partial Public Module Consultas
     Friend Function dbCmdSelectBaremacionFases(ByVal Id_Expediente As Integer, ByVal Id_Documento As Integer) As IDbCommand
         Try
             ' Every provider other than SQL Server takes the Access-syntax branch.
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.DB_SQLServer Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectBaremacionFasesSqlServer(Id_Expediente, Id_Documento)
             Else
                 Return dbCmdSelectBaremacionFasesOleDB(Id_Expediente, Id_Documento)
@@ -394,7 +394,7 @@ Partial Public Module Consultas
         Try
             ' Same provider split as dbCmdSelectBaremacionFases: SQL Server syntax or Access
             ' syntax.
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.DB_SQLServer Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectBaremacionDocumentosSqlServer(iIdExpediente, iIdDocumento)
             Else
                 Return dbCmdSelectBaremacionDocumentosOleDB(iIdExpediente, iIdDocumento)
@@ -452,7 +452,7 @@ Partial Public Module Consultas
         Try
             ' Same provider split: SQL Server returns a decimal, the other branch returns
             ' formatted text.
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.DB_SQLServer Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectBaremacionEdificacionMcPositivoSqlServer(iIdExpediente, iIdDocumento)
             Else
                 Return dbCmdSelectBaremacionEdificacionMcPositivoOleDB(iIdExpediente, iIdDocumento)
@@ -533,7 +533,7 @@ Partial Public Module Consultas
         Try
             ' Same provider split: SQL Server returns a decimal, the other branch returns
             ' formatted text.
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.DB_SQLServer Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectBaremacionEdificacionMcNegativoSqlServer(iIdExpediente, iIdDocumento)
             Else
                 Return dbCmdSelectBaremacionEdificacionMcNegativoOleDB(iIdExpediente, iIdDocumento)

@@ -23,7 +23,7 @@ Partial Public Module Consultas
     ''' </summary>
     Friend Function dbCmdSelectBaremacionEdificacionMcs(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer) As IDbCommand
         Try
-            If Generic.Databases.Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.EvoSqlServer Then
+            If Generic.Databases.Database.Item("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 dbCmdSelectBaremacionEdificacionMcs = dbCmdSelectBaremacionEdificacionMCsSqlServer(iIdExpediente, iIdDocumento)
             Else
                 dbCmdSelectBaremacionEdificacionMcs = dbCmdSelectBaremacionEdificacionMCsOleDb(iIdExpediente, iIdDocumento)
@@ -43,7 +43,7 @@ Partial Public Module Consultas
     ''' </summary>
     Friend Function dbCmdSelectBaremacionEdificacionMcsAnteriores(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer) As IDbCommand
         Try
-            If Generic.Databases.Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.EvoSqlServer Then
+            If Generic.Databases.Database.Item("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 dbCmdSelectBaremacionEdificacionMcsAnteriores = dbCmdSelectBaremacionEdificacionMCsAnterioresSqlServer(iIdExpediente, iIdDocumento)
             Else
                 dbCmdSelectBaremacionEdificacionMcsAnteriores = dbCmdSelectBaremacionEdificacionMCsAnterioresOleDb(iIdExpediente, iIdDocumento)
@@ -78,8 +78,8 @@ Partial Public Module Consultas
             '
             'where
             sbSQL.Append("WHERE ")
-            sbSQL.Append(" id_expediente = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
-            sbSQL.Append(" AND id_documento = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+            sbSQL.Append(" id_expediente = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSQL.Append(" AND id_documento = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             ' Surfaces with a Fecha_Eliminacion are treated as deleted and do not count toward
             ' Mc.
             sbSQL.Append(" AND Fecha_Eliminacion is null")
@@ -87,7 +87,7 @@ Partial Public Module Consultas
             ' never cancel each other. Rows with superficie 0 form their own Signo 0 group.
             sbSQL.Append(" group by id_Expediente,id_Documento,id_tipo_superficie,sign(superficie) ")
             '
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
             '
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -120,12 +120,12 @@ Partial Public Module Consultas
             '
             'where
             sbSQL.Append("WHERE ")
-            sbSQL.Append(" id_expediente = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
-            sbSQL.Append(" AND id_documento = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+            sbSQL.Append(" id_expediente = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSQL.Append(" AND id_documento = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             sbSQL.Append(" AND Fecha_Eliminacion is null")
             sbSQL.Append(" group by id_Expediente,id_Documento,id_tipo_superficie,sgn(superficie) ")
             '
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
             '
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -155,13 +155,13 @@ Partial Public Module Consultas
             '
             'where
             sbSQL.Append("WHERE ")
-            sbSQL.Append(" id_expediente = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSQL.Append(" id_expediente = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
             ' "Earlier" means a strictly lower id_documento within the same expediente.
-            sbSQL.Append(" AND id_documento < " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+            sbSQL.Append(" AND id_documento < " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             sbSQL.Append(" AND Fecha_Eliminacion is null")
             sbSQL.Append(" group by id_Expediente,id_Documento,id_tipo_superficie,sign(superficie) ")
             '
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
             '
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -191,12 +191,12 @@ Partial Public Module Consultas
             '
             'where
             sbSQL.Append("WHERE ")
-            sbSQL.Append(" id_expediente = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
-            sbSQL.Append(" AND id_documento < " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+            sbSQL.Append(" id_expediente = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSQL.Append(" AND id_documento < " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             sbSQL.Append(" AND Fecha_Eliminacion is null")
             sbSQL.Append(" group by id_Expediente,id_Documento,id_tipo_superficie,sgn(superficie) ")
             '
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
             '
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -224,12 +224,12 @@ Partial Public Module Consultas
             sbSQL.Append("SELECT id_expediente , id_documento , Mc_Positivo as Mc,PMb  ")
             sbSQL.Append("FROM baremacion ")
             '
-            sbSQL.Append(" WHERE id_expediente = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
-            sbSQL.Append(" AND id_documento < " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+            sbSQL.Append(" WHERE id_expediente = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSQL.Append(" AND id_documento < " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             ' Keeps only the row each document holds for itself, leaving out the rows it
             ' carries for documents it includes.
             sbSQL.Append(" AND id_documento=id_documento_incluido ")
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
                 dbCmd.Dispose()
@@ -259,10 +259,10 @@ Partial Public Module Consultas
             sbSQL.Append(" WHERE d.id_expediente = b.id_expediente And d.id_documento = b.id_documento ")
             sbSQL.Append(" and t.id_modulo = b.id_modulo ")
             sbSQL.Append(" AND e.id_expediente = d.id_expediente ")
-            sbSQL.Append(" AND d.id_expediente = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
-            sbSQL.Append(" AND d.id_documento < " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+            sbSQL.Append(" AND d.id_expediente = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSQL.Append(" AND d.id_documento < " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             sbSQL.Append(" AND b.id_documento=b.id_documento_incluido ")
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
                 dbCmd.Dispose()
@@ -290,10 +290,10 @@ Partial Public Module Consultas
             sbSQL.Append(" FROM baremacion b , documentos d , tipos_baremacion_modulos t") 'tablas intervinientes
             sbSQL.Append(" WHERE d.id_expediente = b.id_expediente And d.id_documento = b.id_documento ")
             sbSQL.Append(" and t.id_modulo = b.id_modulo ")
-            sbSQL.Append(" AND d.id_expediente = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
-            sbSQL.Append(" AND d.id_documento = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+            sbSQL.Append(" AND d.id_expediente = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSQL.Append(" AND d.id_documento = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             sbSQL.Append(" AND d.id_documento <>d.id_documento_incluido ") 'Si el incluido es el propio documento
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
                 dbCmd.Dispose()
@@ -319,9 +319,9 @@ Partial Public Module Consultas
             sbSQL.Append("SELECT d.id_expediente as Id_Expediente, Expediente_Codigo,d.id_documento as Id_Documento, d.Titulo as Titulo,Superficie as Superficie") 'campos a devolver
             sbSQL.Append(" FROM documentos d , documentos_datostecnicos b, expedientes e") 'tablas intervinientes
             sbSQL.Append(" WHERE e.id_expediente=d.id_expediente And d.id_expediente = b.id_expediente And d.id_documento = b.id_documento ")
-            sbSQL.Append(" AND d.id_expediente = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
-            sbSQL.Append(" AND d.id_documento < " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            sbSQL.Append(" AND d.id_expediente = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSQL.Append(" AND d.id_documento < " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
                 dbCmd.Dispose()
@@ -341,7 +341,7 @@ Partial Public Module Consultas
     ''' </summary>
     Friend Function dbCmdSelectBaremacionFasesAnteriores(ByVal Id_Expediente As Integer, ByVal Id_Documento As Integer) As IDbCommand
         Try
-            If Generic.Databases.Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.EvoSqlServer Then
+            If Generic.Databases.Database.Item("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 dbCmdSelectBaremacionFasesAnteriores = dbCmdSelectBaremacionFasesAnterioresSqlServer(Id_Expediente, Id_Documento)
             Else
                 dbCmdSelectBaremacionFasesAnteriores = dbCmdSelectBaremacionFasesAnterioresOleDB(Id_Expediente, Id_Documento)
@@ -377,7 +377,7 @@ Partial Public Module Consultas
             ' so callers can walk the results document by document.
             sbSQL.Append("ORDER BY documentos_fases_edificacion.id_documento , documentos_fases_edificacion.id_fase; ")
 
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -409,10 +409,10 @@ Partial Public Module Consultas
             sbSQL.Append(" Documentos_Fases_Edificacion.Id_Documento = Honorarios_Edificacion.Id_Documento AND  ")
             sbSQL.Append(" Documentos_Fases_Edificacion.Id_Fase = Honorarios_Edificacion.Id_Fase ")
 
-            sbSQL.Append(" WHERE documentos_fases_edificacion.id_expediente = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(IdExpediente))
-            sbSQL.Append(" AND documentos_fases_edificacion.id_documento < " & Databases.Database("DBCentral").QueryLiteral.FromNumber(IdDocumento))
+            sbSQL.Append(" WHERE documentos_fases_edificacion.id_expediente = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(IdExpediente))
+            sbSQL.Append(" AND documentos_fases_edificacion.id_documento < " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(IdDocumento))
             sbSQL.Append(" order by documentos_fases_edificacion.id_documento,documentos_fases_edificacion.id_fase")
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
             '
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -444,11 +444,11 @@ Partial Public Module Consultas
             '
             'where
             ' Se quiere saber de donde se depende y a quien depende
-            sbSQL.Append(" WHERE id_expediente = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSQL.Append(" WHERE id_expediente = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
             ' The OR is in parentheses so that the expediente filter applies to both sides.
-            sbSQL.Append(" AND (id_documento = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento) & " Or  id_documento_rel = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento) & ")")
+            sbSQL.Append(" AND (id_documento = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento) & " Or  id_documento_rel = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento) & ")")
 
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -487,32 +487,32 @@ Partial Public Module Consultas
             'modif:
             sbSQL.Append("UPDATE baremacion " & _
             "SET " & _
-            "mc_positivo =" & Databases.Database("DBCentral").QueryLiteral.FromNumber(dMcPositivo) & " , " & _
-            "mc_negativo = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(dMcNegativo))
-            sbSQL.Append(", mc_anterior = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(dMcAnterior) & ", " & _
-            "ca = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(dCa) & " , " & _
-            "id_modulo = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(idModulo))
-            sbSQL.Append(", pmb =" & Databases.Database("DBCentral").QueryLiteral.FromNumber(dPmb) & " , " & _
-            "pmb_entrada  = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(dPmbEntrada))
-            sbSQL.Append(", PMB_aplicacion = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(dPmbAplicacion) & " , " & _
-            "id_tipo_baremacion  = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(IdTipoBaremacion))
-            sbSQL.Append(", ca_anual= " & Databases.Database("DBCentral").QueryLiteral.FromNumber(dCaAnual))
-            sbSQL.Append(", sin_basico_visado= " & Databases.Database("DBCentral").QueryLiteral.FromNumber(iSinBasicoVisado))
+            "mc_positivo =" & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dMcPositivo) & " , " & _
+            "mc_negativo = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dMcNegativo))
+            sbSQL.Append(", mc_anterior = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dMcAnterior) & ", " & _
+            "ca = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dCa) & " , " & _
+            "id_modulo = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(idModulo))
+            sbSQL.Append(", pmb =" & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dPmb) & " , " & _
+            "pmb_entrada  = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dPmbEntrada))
+            sbSQL.Append(", PMB_aplicacion = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dPmbAplicacion) & " , " & _
+            "id_tipo_baremacion  = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(IdTipoBaremacion))
+            sbSQL.Append(", ca_anual= " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dCaAnual))
+            sbSQL.Append(", sin_basico_visado= " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iSinBasicoVisado))
             ' Now is the clock of the application host, not of the database server.
-            sbSQL.Append(", ultima_modificacion_fecha = " & Databases.Database("DBCentral").QueryLiteral.FromDateTime(Now) & " , " & _
-            "ultima_modificacion_usuario = " & Databases.Database("DBCentral").QueryLiteral.FromString(sUsuario))
+            sbSQL.Append(", ultima_modificacion_fecha = " & Databases.Database.Item("DBCentral").QueryLiteral.FromDateTime(Now) & " , " & _
+            "ultima_modificacion_usuario = " & Databases.Database.Item("DBCentral").QueryLiteral.FromString(sUsuario))
             '
             sbSQL.Append("")
 
             'where:
-            sbSQL.Append(" WHERE id_expediente = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(idExpediente))
-            sbSQL.Append(" AND id_documento = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(idDocumento))
+            sbSQL.Append(" WHERE id_expediente = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(idExpediente))
+            sbSQL.Append(" AND id_documento = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(idDocumento))
             ' Both id_documento and id_documento_incluido are matched against idDocumento.
             ' Only the document's own row is updated, never the rows it holds for included
             ' documents.
-            sbSQL.Append(" AND  id_documento_incluido= " & Databases.Database("DBCentral").QueryLiteral.FromNumber(idDocumento))
+            sbSQL.Append(" AND  id_documento_incluido= " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(idDocumento))
 
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -544,10 +544,10 @@ Partial Public Module Consultas
             'delete
             sbSQL.Append("delete  from honorarios_edificacion")
             sbSQL.Append(" WHERE ")
-            sbSQL.Append(" id_expediente = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(IdExpediente))
-            sbSQL.Append(" AND id_documento = " & Databases.Database("DBCentral").QueryLiteral.FromNumber(IdDocumento))
+            sbSQL.Append(" id_expediente = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(IdExpediente))
+            sbSQL.Append(" AND id_documento = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(IdDocumento))
             '
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
             '
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -584,14 +584,14 @@ Partial Public Module Consultas
             sbSQL.Append(", ca_anual , sin_basico_visado, ultima_modificacion_fecha , ultima_modificacion_usuario) ")
             ' idDocumentoIncluido is written as given, so passing idDocumento creates the
             ' document's own row, the one the select and update queries look for.
-            sbSQL.Append(" VALUES ( " & Databases.Database("DBCentral").QueryLiteral.FromNumber(idExpediente) & "," & Databases.Database("DBCentral").QueryLiteral.FromNumber(idDocumento) & "," & Databases.Database("DBCentral").QueryLiteral.FromNumber(idDocumentoIncluido))
-            sbSQL.Append(", " & Databases.Database("DBCentral").QueryLiteral.FromNumber(dMcPositivo) & "," & Databases.Database("DBCentral").QueryLiteral.FromNumber(dMcNegativo) & "," & Databases.Database("DBCentral").QueryLiteral.FromNumber(dMcAnterior) & ", " & Databases.Database("DBCentral").QueryLiteral.FromNumber(dCa) & ", " & Databases.Database("DBCentral").QueryLiteral.FromNumber(idModulo))
-            sbSQL.Append(", " & Databases.Database("DBCentral").QueryLiteral.FromNumber(dPmb) & "," & Databases.Database("DBCentral").QueryLiteral.FromNumber(dPmbEntrada) & "," & Databases.Database("DBCentral").QueryLiteral.FromNumber(dPmbAplicacion) & "," & Databases.Database("DBCentral").QueryLiteral.FromNumber(IdTipoBaremacion))
+            sbSQL.Append(" VALUES ( " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(idExpediente) & "," & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(idDocumento) & "," & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(idDocumentoIncluido))
+            sbSQL.Append(", " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dMcPositivo) & "," & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dMcNegativo) & "," & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dMcAnterior) & ", " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dCa) & ", " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(idModulo))
+            sbSQL.Append(", " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dPmb) & "," & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dPmbEntrada) & "," & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dPmbAplicacion) & "," & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(IdTipoBaremacion))
             ' The stamp uses the application host's Now, the same way the update does.
-            sbSQL.Append(", " & Databases.Database("DBCentral").QueryLiteral.FromNumber(dCaAnual) & "," & Databases.Database("DBCentral").QueryLiteral.FromNumber(iSinBasicoVisado) & "," & Databases.Database("DBCentral").QueryLiteral.FromDateTime(Now))
-            sbSQL.Append(", " & Databases.Database("DBCentral").QueryLiteral.FromString(sUsuario) & ")")
+            sbSQL.Append(", " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(dCaAnual) & "," & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iSinBasicoVisado) & "," & Databases.Database.Item("DBCentral").QueryLiteral.FromDateTime(Now))
+            sbSQL.Append(", " & Databases.Database.Item("DBCentral").QueryLiteral.FromString(sUsuario) & ")")
             '
-            dbCmd = Databases.Database("DBCentral").NewCommand(sbSQL.ToString())
+            dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
             '
         Catch ex As Exception
             If dbCmd IsNot Nothing Then

@@ -309,9 +309,9 @@ Partial Public Module Consultas
         Dim oDBCommand As IDbCommand = Nothing
         ' Any provider other than SqlClient and OleDb falls through, and Nothing is returned.
         ' Callers must check for it before executing.
-        If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.sdbpSqlClient Then
+        If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
             oDBCommand = dbCmdSelectSiguienteNumOrdAnualLOrdenesSqlServer()
-        ElseIf Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.sdbpOleDb Then
+        ElseIf Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.OleDB Then
             oDBCommand = dbCmdSelectSiguienteNumOrdAnualLOrdenesOleDB()
         End If
         Return oDBCommand

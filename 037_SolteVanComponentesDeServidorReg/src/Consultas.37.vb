@@ -525,7 +525,7 @@ Partial Public Module Consultas
         Try
             ' Only the SqlClient provider gets the SQL Server form; every other provider gets
             ' the OleDB (Access) syntax.
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.System_Data_SqlClient Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectHist_Encargantes_ExpedienteSqlServer(iIdExpediente)
             Else
                 Return dbCmdSelectHist_Encargantes_ExpedienteOleDB(iIdExpediente)
@@ -636,7 +636,7 @@ Partial Public Module Consultas
     Public Function dbCmdSelectHist_Colegiados_Expediente(ByVal iIdExpediente As Integer, ByVal iIdIdioma As Integer) As IDbCommand
         Try
             ' Same split by provider. The language id reaches only the OleDB builder.
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.System_Data_SqlClient Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectHist_Colegiados_ExpedienteSqlServer(iIdExpediente)
             Else
                 Return dbCmdSelectHist_Colegiados_ExpedienteOleDB(iIdExpediente, iIdIdioma)

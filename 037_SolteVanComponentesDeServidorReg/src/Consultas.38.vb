@@ -138,7 +138,7 @@ Partial Public Module Consultas
     Public Function dbCmdSelectConceptosEconomicosInfoColegiadosNombre(ByVal iIdExpediente As Int32, ByVal IdDocumento As Int32) As IDbCommand
 
         Try
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.spSqlServer Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectConceptosEconomicosInfoColegiadosNombreSqlServer(iIdExpediente, IdDocumento)
             Else
                 Return dbCmdSelectConceptosEconomicosInfoColegiadosNombreOleDb(iIdExpediente, IdDocumento)
@@ -372,7 +372,7 @@ Partial Public Module Consultas
     ''' </summary>
     Public Function dbCmdSelectConceptosEconomicosInfoEncargantesNombre(ByVal iIdExpediente As Int32, ByVal IdDocumento As Int32) As IDbCommand
         Try
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.spSqlServer Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectConceptosEconomicosInfoEncargantesNombreSqlServer(iIdExpediente, IdDocumento)
             Else
                 Return dbCmdSelectConceptosEconomicosInfoEncargantesNombreOleDB(iIdExpediente, IdDocumento)

@@ -299,7 +299,7 @@ Partial Public Module Consultas
     ''' Returns only concept ids for one document, optionally narrowed by type flags and a list of
     ''' identificadores.
     ''' </summary>
-    Public Function dbCmdSelectDocumentoConceptosEconomicos(ByVal idExpediente As Integer, ByVal IdDocumento As Integer, ByVal bAutomaticos As Boolean, ByVal bEditables As Boolean, ByVal sidentificadores As String) As IDbCommand
+    Public Function dbCmdSelectDocumentoConceptosEconomicos(ByVal idExpediente As Integer, ByVal IdDocumento As Integer, ByVal bAutomaticos As Boolean, ByVal bEditables As Boolean, Optional ByVal sidentificadores As String = "") As IDbCommand
         Dim strSelect As StringBuilder
         Dim dbCmd As IDbCommand = Nothing
         Try
@@ -548,7 +548,7 @@ Partial Public Module Consultas
         Try
             ' Only the DBNav provider uses the Nav variant; every other provider falls to the
             ' OleDB variant.
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.DBNav Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectConceptosEconomicosDocumentoSqlServerNav(iIdExpediente, iIdDocumento, bSoloAutomaticos, bSoloEditables)
             Else
                 Return dbCmdSelectConceptosEconomicosDocumentoOleDB(iIdExpediente, iIdDocumento, bSoloAutomaticos, bSoloEditables)

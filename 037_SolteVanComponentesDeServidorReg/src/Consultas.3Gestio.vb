@@ -257,17 +257,17 @@ Partial Public Module Consultas
             ' Each term wraps sFiltro in wildcards at both ends, so it matches anywhere in the
             ' text. The terms are ORed, so one hit is enough. Unlike the displayed Promotor there
             ' is no rtrim, so an empty Apellido2 leaves 'A , B' and a search for 'A, B' misses it.
-            sCommand.Append(" COALESCE(DATOS_ENTIDADES_Personas.Apellido1 + ' ' + DATOS_ENTIDADES_Personas.Apellido2 + ', ' + DATOS_ENTIDADES_Personas.Nombre,   DATOS_ENTIDADES_Organismos.Nombre) LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.StartsAndEndsWithWildCard, sFiltro, QueryLiteral.WildCard.StartsAndEndsWithWildCard) & " ")
-            sCommand.Append(" Or  DATOS_ENTIDADES_Entidades.NIF LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.StartsAndEndsWithWildCard, sFiltro, QueryLiteral.WildCard.StartsAndEndsWithWildCard) & " ")
+            sCommand.Append(" COALESCE(DATOS_ENTIDADES_Personas.Apellido1 + ' ' + DATOS_ENTIDADES_Personas.Apellido2 + ', ' + DATOS_ENTIDADES_Personas.Nombre,   DATOS_ENTIDADES_Organismos.Nombre) LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
+            sCommand.Append(" Or  DATOS_ENTIDADES_Entidades.NIF LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
             ' The searched address differs from the displayed Emplazamiento: the municipality
             ' comes first, with no space between street and number or between floor and postcode.
             ' With municipality M, street C, number 5, floor 2 and postcode 9 the text is 'M C5
             ' 29'. A null municipality or street makes this term null, so it never matches.
-            sCommand.Append(" Or (TIPOS_Areas_Geograficas_Idiomas.Nombre + ' ' + DATOS_Domicilios.Calle + ISNULL(DATOS_Domicilios.Numero, '')  + ' ' + ISNULL(DATOS_Domicilios.Piso, '') + ISNULL(DATOS_Domicilios.Codigo_Postal, '') ) LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.StartsAndEndsWithWildCard, sFiltro, QueryLiteral.WildCard.StartsAndEndsWithWildCard) & " ")
-            sCommand.Append(" Or eXPEDIENTES.TITULO  LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.StartsAndEndsWithWildCard, sFiltro, QueryLiteral.WildCard.StartsAndEndsWithWildCard) & " ")
-            sCommand.Append(" Or DOCUMENTOS.TITULO LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.StartsAndEndsWithWildCard, sFiltro, QueryLiteral.WildCard.StartsAndEndsWithWildCard) & " ")
-            sCommand.Append(" Or EXPEDIENTE_CODIGO LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.StartsAndEndsWithWildCard, sFiltro, QueryLiteral.WildCard.StartsAndEndsWithWildCard) & " ")
-            sCommand.Append(" Or EXPEDIENTE_CODIGO_eSTUDIO LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.StartsAndEndsWithWildCard, sFiltro, QueryLiteral.WildCard.StartsAndEndsWithWildCard) & " ")
+            sCommand.Append(" Or (TIPOS_Areas_Geograficas_Idiomas.Nombre + ' ' + DATOS_Domicilios.Calle + ISNULL(DATOS_Domicilios.Numero, '')  + ' ' + ISNULL(DATOS_Domicilios.Piso, '') + ISNULL(DATOS_Domicilios.Codigo_Postal, '') ) LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
+            sCommand.Append(" Or eXPEDIENTES.TITULO  LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
+            sCommand.Append(" Or DOCUMENTOS.TITULO LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
+            sCommand.Append(" Or EXPEDIENTE_CODIGO LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
+            sCommand.Append(" Or EXPEDIENTE_CODIGO_eSTUDIO LIKE " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
             sCommand.Append(" ) ")
 
 

@@ -621,7 +621,7 @@ Partial Public Module Consultas
                                           , ByVal aEstados() As Constantes.EstadosDocumento _
                                          ) As System.Data.IDbCommand
         Try
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SQL_Server Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectEstadosDocumentosSQLServer(iIdExpediente, iIdDocumento, aEstados, False)
             Else
                 Return dbCmdSelectEstadosDocumentosOleDb(iIdExpediente, iIdDocumento, aEstados, False)

@@ -120,7 +120,7 @@ Partial Public Module Consultas
 
         Try
 
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlClient Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectConceptosEconomicosDocumentoConResumenSqlServer(iIdExpediente, iIdDocumento, bSoloAutomaticos, bSoloEditables)
             Else
                 Return dbCmdSelectConceptosEconomicosDocumentoConResumenOleDB(iIdExpediente, iIdDocumento, bSoloAutomaticos, bSoloEditables)

@@ -73,7 +73,7 @@ Partial Public Module Consultas
     End Function
 
 
-    Public Function dbCmdSelectDocumentoConceptosEconomicosNav(ByVal idExpediente As Integer, ByVal IdDocumento As Integer, ByVal bAutomaticos As Boolean, ByVal bEditables As Boolean, ByVal sidentificadores As String) As IDbCommand
+    Public Function dbCmdSelectDocumentoConceptosEconomicosNav(ByVal idExpediente As Integer, ByVal IdDocumento As Integer, ByVal bAutomaticos As Boolean, ByVal bEditables As Boolean, Optional ByVal sidentificadores As String = "") As IDbCommand
 
         Dim sql As System.Text.StringBuilder
         Dim cmd As IDbCommand = Nothing

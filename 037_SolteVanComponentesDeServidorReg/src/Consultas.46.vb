@@ -43,17 +43,17 @@ Partial Public Module Consultas
             ' audit columns are absent, both fragments are empty.
             sSql.Append(String.Concat(" ", sZonaAuditCol, ")"))
             sSql.Append("VALUES ( ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdColegiado))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdColegiado))
             sSql.Append(" , ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
             sSql.Append(" , ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             sSql.Append(" , ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iAutorizacion))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iAutorizacion))
             sSql.Append(String.Concat(" ", sZonaAuditVal))
             sSql.Append(") ")
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -87,17 +87,17 @@ Partial Public Module Consultas
             sSql = New StringBuilder()
             sSql.Append("Select Id_Agente, Id_Expediente, Id_Documento, Fecha_Descarga, Ordinal_Descarga, Notificado ")
             sSql.Append("FROM SEI_Log_Descargas ")
-            sSql.Append(String.Concat("WHERE Id_Expediente = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
-            sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
+            sSql.Append(String.Concat("WHERE Id_Expediente = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
+            sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
             ' An agent id of -1 drops the agent filter and returns every agent's downloads for
             ' the document.
             If iIdAgente <> -1 Then
-                sSql.Append(String.Concat(" And Id_Agente = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdAgente)))
+                sSql.Append(String.Concat(" And Id_Agente = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdAgente)))
             End If
             ' Downloads are returned oldest first.
             sSql.Append(" ORDER BY Fecha_Descarga ASC")
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -131,12 +131,12 @@ Partial Public Module Consultas
             ' the result is 3.
             sSql.Append("Select MAX(Ordinal_Descarga) ")
             sSql.Append("FROM SEI_Log_Descargas ")
-            sSql.Append(String.Concat("WHERE Id_Expediente = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
-            sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
-            sSql.Append(String.Concat(" And Id_Agente = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdAgente)))
+            sSql.Append(String.Concat("WHERE Id_Expediente = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
+            sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
+            sSql.Append(String.Concat(" And Id_Agente = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdAgente)))
 
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -171,24 +171,24 @@ Partial Public Module Consultas
             sSql.Append("Id_Agente, Id_Expediente, Id_Documento, Fecha_Descarga, Ordinal_Descarga, Notificado ")
             sSql.Append(String.Concat(" ", sZonaAuditCol, ")"))
             sSql.Append("VALUES ( ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdAgente))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdAgente))
             sSql.Append(" , ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
             sSql.Append(" , ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             sSql.Append(" , ")
             ' The download date comes from the database server's clock through getdate(), not
             ' from the calling machine.
             sSql.Append("getdate()")
             sSql.Append(" , ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iOrdinal))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iOrdinal))
             ' New downloads are written with Notificado = 0. The notice query keeps picking
             ' them up until dbCmdUpdateSEINotificadoDescargaDocumento sets the column to 1.
             sSql.Append(" , 0 ")
             sSql.Append(String.Concat(" ", sZonaAuditVal))
             sSql.Append(") ")
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -226,21 +226,21 @@ Partial Public Module Consultas
             sSql.Append("Id_Agente, Exito, Clase, Metodo, Xml_Request, Xml_Response ")
             sSql.Append(String.Concat(" ", sZonaAuditCol, ")"))
             sSql.Append("VALUES ( ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdAgente))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdAgente))
             sSql.Append(" , ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iExito))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iExito))
             sSql.Append(" , ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromString(sClase))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromString(sClase))
             sSql.Append(" , ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromString(sMetodo))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromString(sMetodo))
             sSql.Append(" , ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromString(sXmlRequest))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromString(sXmlRequest))
             sSql.Append(" , ")
-            sSql.Append(Databases.DataBase("DBCentral").QueryLiteral.FromString(sXmlResponse))
+            sSql.Append(Databases.DataBase.Item("DBCentral").QueryLiteral.FromString(sXmlResponse))
             sSql.Append(String.Concat(" ", sZonaAuditVal))
             sSql.Append(") ")
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -289,7 +289,7 @@ Partial Public Module Consultas
             ' other.
             sSql.Append("ORDER BY Documentos.Id_Expediente, Documentos.Id_Documento")
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -326,10 +326,10 @@ Partial Public Module Consultas
             ' query selects.
             sSql.Append("Notificado = 1 ")
             sSql.Append(s)
-            sSql.Append(String.Concat(" WHERE Id_Expediente = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
-            sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
+            sSql.Append(String.Concat(" WHERE Id_Expediente = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
+            sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -360,7 +360,7 @@ Partial Public Module Consultas
             sSql.Append("WHERE ")
             sSql.Append("ID_OBJETO_UNICO_WORKFLOW  = " & iIdObjetoWorkflow & " ")
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -388,11 +388,11 @@ Partial Public Module Consultas
             sSql.Append("Select ted.Id_Estatus_Diligencia, tedi.Estatus ")
             sSql.Append("FROM TIPOS_Estatus_Diligencias ted ")
             sSql.Append("INNER JOIN TIPOS_Estatus_Diligencias_Idiomas tedi On ted.Id_Estatus_Diligencia = tedi.Id_Estatus_Diligencia ")
-            sSql.Append(String.Concat("WHERE tedi.Id_Idioma = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdIdioma)))
+            sSql.Append(String.Concat("WHERE tedi.Id_Idioma = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdIdioma)))
             ' Fecha_Final Is NULL keeps only the statuses still in force.
             sSql.Append(" And ted.Fecha_Final Is NULL")
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -421,13 +421,13 @@ Partial Public Module Consultas
             sSql.Append("Select tac.Id_Tipo_Archivo_CFO, taci.Nombre, tac.Obligatorio_TORTAFEN, tac.Obligatorio_BELLAREX, tac.Orden ")
             sSql.Append("FROM TIPOS_Archivos_CFO tac ")
             sSql.Append("INNER JOIN TIPOS_Archivos_CFO_Idiomas taci On tac.Id_Tipo_Archivo_CFO = taci.Id_Tipo_Archivo_CFO ")
-            sSql.Append(String.Concat("WHERE taci.Id_Idioma = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdIdioma)))
+            sSql.Append(String.Concat("WHERE taci.Id_Idioma = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdIdioma)))
             ' Types with a Fecha_Final are treated as invalidated and left out.
             sSql.Append(" And tac.Fecha_Final Is NULL ")
             ' Rows come back in the configured display order.
             sSql.Append(" ORDER BY tac.Orden")
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -455,16 +455,16 @@ Partial Public Module Consultas
             sSql.Append("Select tac.Id_Tipo_Archivo, taci.Nombre, tac.Obligatorio_TORTAFEN, tac.Obligatorio_BELLAREX, tac.Orden ")
             sSql.Append("FROM TIPOS_Archivos_Categorias tac ")
             sSql.Append("INNER JOIN TIPOS_Archivos_Categorias_Idiomas taci On tac.Id_Tipo_Archivo = taci.Id_Tipo_Archivo ")
-            sSql.Append(String.Concat("WHERE taci.Id_Idioma = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdIdioma)))
+            sSql.Append(String.Concat("WHERE taci.Id_Idioma = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdIdioma)))
             sSql.Append(" And tac.Fecha_Final Is NULL ")
-            sSql.Append(String.Concat(" And tac.Id_Tipo_Archivo_Categoria = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(CType(iIdTipoCategorias, Integer))))
+            sSql.Append(String.Concat(" And tac.Id_Tipo_Archivo_Categoria = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(CType(iIdTipoCategorias, Integer))))
             ' The language table is joined on Id_Tipo_Archivo alone, so it is filtered by
             ' category as well. Without this line, a type id that is reused in another
             ' category would bring in that category's names and duplicate rows.
-            sSql.Append(String.Concat(" And taci.Id_Tipo_Archivo_Categoria = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(CType(iIdTipoCategorias, Integer))))
+            sSql.Append(String.Concat(" And taci.Id_Tipo_Archivo_Categoria = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(CType(iIdTipoCategorias, Integer))))
             sSql.Append(" ORDER BY tac.Orden")
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -491,10 +491,10 @@ Partial Public Module Consultas
             sSql = New StringBuilder()
             sSql.Append("Select Id_Archivo, Ruta, Id_Tipo_Archivo_CFO, Fecha_Alta ")
             sSql.Append("FROM CFO_Archivos ")
-            sSql.Append(String.Concat("WHERE Id_Expediente = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
-            sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
+            sSql.Append(String.Concat("WHERE Id_Expediente = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
+            sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -539,16 +539,16 @@ Partial Public Module Consultas
             sSql = New StringBuilder()
             sSql.Append("Select Id_Archivo, Ruta, Id_Tipo_Archivo, Fecha_Alta, id_almacen ")
             sSql.Append("FROM Archivos_Categorias ")
-            sSql.Append(String.Concat("WHERE Id_Expediente = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
+            sSql.Append(String.Concat("WHERE Id_Expediente = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
             ' A document id of -1 drops the document filter, which returns the files of every
             ' document in the expediente for that category.
-            If iIdDocumento <> -1 Then sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
-            sSql.Append(String.Concat(" And Id_Tipo_Archivo_Categoria = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(CType(iIdTipoCategoria, Integer))))
+            If iIdDocumento <> -1 Then sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
+            sSql.Append(String.Concat(" And Id_Tipo_Archivo_Categoria = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(CType(iIdTipoCategoria, Integer))))
             ' In Visual Basic a Nothing string compares equal to "", so both Nothing and ""
             ' skip the classifier filter.
-            If sClasificador <> "" Then sSql.Append(String.Concat(" And clasificador = ", Databases.DataBase("DBCentral").QueryLiteral.FromString(sClasificador)))
+            If sClasificador <> "" Then sSql.Append(String.Concat(" And clasificador = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromString(sClasificador)))
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -576,13 +576,13 @@ Partial Public Module Consultas
             sSql = New StringBuilder()
             sSql.Append("Select Id_Archivo, Ruta, Id_Tipo_Archivo, Fecha_Alta, id_almacen ")
             sSql.Append("FROM Archivos_Categorias ")
-            sSql.Append(String.Concat("WHERE Id_Expediente = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
-            If iIdDocumento <> -1 Then sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
-            sSql.Append(String.Concat(" And Id_Tipo_Archivo_Categoria = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(CType(iIdTipoCategoria, Integer))))
+            sSql.Append(String.Concat("WHERE Id_Expediente = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
+            If iIdDocumento <> -1 Then sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
+            sSql.Append(String.Concat(" And Id_Tipo_Archivo_Categoria = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(CType(iIdTipoCategoria, Integer))))
             ' A file type of -1 means any type. The comparison uses the enum's underlying
             ' value.
-            If iIdTipoArchivo <> -1 Then sSql.Append(String.Concat(" And id_tipo_archivo = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(CType(iIdTipoArchivo, Integer))))
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            If iIdTipoArchivo <> -1 Then sSql.Append(String.Concat(" And id_tipo_archivo = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(CType(iIdTipoArchivo, Integer))))
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -619,12 +619,12 @@ Partial Public Module Consultas
             ' this join.
             sSql.Append(" TIPOS_Archivos_Categorias On Archivos_Categorias.Id_Tipo_Archivo = TIPOS_Archivos_Categorias.Id_Tipo_Archivo And ")
             sSql.Append(" Archivos_Categorias.Id_Tipo_Archivo_Categoria = TIPOS_Archivos_Categorias.Id_Tipo_Archivo_Categoria ")
-            sSql.Append(String.Concat(" WHERE Documentos_Colegiados_Archivos.Id_Expediente = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
-            sSql.Append(String.Concat(" And Documentos_Colegiados_Archivos.Id_Documento = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
-            sSql.Append(String.Concat(" And Archivos_Categorias.Id_Tipo_Archivo_Categoria = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(CType(iIdTipoCategoria, Integer))))
-            sSql.Append(String.Concat(" And Id_Colegiado = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdColegiado)))
+            sSql.Append(String.Concat(" WHERE Documentos_Colegiados_Archivos.Id_Expediente = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
+            sSql.Append(String.Concat(" And Documentos_Colegiados_Archivos.Id_Documento = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
+            sSql.Append(String.Concat(" And Archivos_Categorias.Id_Tipo_Archivo_Categoria = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(CType(iIdTipoCategoria, Integer))))
+            sSql.Append(String.Concat(" And Id_Colegiado = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdColegiado)))
 
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
@@ -653,13 +653,13 @@ Partial Public Module Consultas
             sSql.Append("Select Id_Archivo, Ruta, CFO_Archivos.Id_Tipo_Archivo_CFO, Fecha_Alta, Nombre ")
             sSql.Append("FROM CFO_Archivos INNER JOIN Tipos_Archivos_CFO_Idiomas On CFO_Archivos.Id_Tipo_Archivo_CFO=Tipos_Archivos_CFO_Idiomas.Id_Tipo_Archivo_CFO ")
             sSql.Append("WHERE ")
-            sSql.Append(String.Concat("  Id_Expediente = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
-            sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
+            sSql.Append(String.Concat("  Id_Expediente = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente)))
+            sSql.Append(String.Concat(" And Id_Documento = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento)))
             ' The join only matches on Id_Tipo_Archivo_CFO, so this language filter is what
             ' keeps one row per file. A file whose type has no name in this language is left
             ' out entirely.
-            sSql.Append(String.Concat(" And Id_idioma = ", Databases.DataBase("DBCentral").QueryLiteral.FromNumber(iIdIdioma)))
-            dbCmd = Databases.DataBase("DBCentral").NewCommand(sSql.ToString)
+            sSql.Append(String.Concat(" And Id_idioma = ", Databases.DataBase.Item("DBCentral").QueryLiteral.FromNumber(iIdIdioma)))
+            dbCmd = Databases.DataBase.Item("DBCentral").NewCommand(sSql.ToString)
 
         Catch ex As Exception
             If dbCmd IsNot Nothing Then

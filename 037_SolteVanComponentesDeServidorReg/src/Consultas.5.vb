@@ -28,7 +28,7 @@ Partial Public Module Consultas
         Try
             ' The provider is read from the "DBCentral" connection on every call. Any provider
             ' other than SQL Server goes to the OLE DB builder.
-            If (Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.prvSQLServer) Then
+            If (Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer) Then
                 Return dbCmdSelectEstadosDocumentosSQLServer(iIdExpediente, iIdDocumento, aEstados, bChequearEstadosHijos)
             End If
 
@@ -152,7 +152,7 @@ Partial Public Module Consultas
                                                  ByVal aEstados() As Constantes.EstadosDocumento) As IDbCommand
         ' Shortcut for the overload below, with child states not checked.
         Try
-            If (Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.prvSQLServer) Then
+            If (Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer) Then
                 Return dbCmdSelectEstadosDocumentosSQLServer(iIdObjetoWorkflow, aEstados, False)
             End If
 
@@ -186,7 +186,7 @@ Partial Public Module Consultas
         ' Same routing as the document overloads. Both builders take the workflow object id
         ' instead of expediente and documento.
         Try
-            If (Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.prvSQLServer) Then
+            If (Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer) Then
                 Return dbCmdSelectEstadosDocumentosSQLServer(iIdObjetoWorkflow, aEstados, bChequearEstadosHijos)
             End If
 
@@ -216,7 +216,7 @@ Partial Public Module Consultas
                                                  ByVal bChequearEstadosHijos As Boolean, _
                                                  ByVal bDevolverDatos As Boolean) As IDbCommand
         Try
-            If (Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.prvSQLServer) Then
+            If (Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer) Then
                 Return dbCmdSelectEstadosDocumentosSQLServer(iIdExpediente, iIdDocumento, aEstados, bChequearEstadosHijos, bDevolverDatos)
             End If
 

@@ -416,7 +416,7 @@ Partial Public Module [Consultas]
             ' Any provider other than SqlClient gets the OleDb variant. That variant builds
             ' its label with CStr and Mid, which are not T-SQL functions, so each SQL dialect
             ' needs its own text.
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlClient Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectVersionesRamaSqlServer(iIdRama, bSoloActivas, bExcluirsinEfecto, iOrden)
             Else
                 Return dbCmdSelectVersionesRamaOleDb(iIdRama, bSoloActivas, bExcluirsinEfecto, iOrden)

@@ -63,7 +63,7 @@ Partial Public Module Consultas
 
             ' The provider picks the SQL dialect. Any provider other than SQL Server gets the
             ' OLE DB form.
-            If Database.Item("DBCentral").CurrentDBProvider() = Database.SupportedDBProviders.dbSQLServer Then
+            If Database.Item("DBCentral").CurrentDBProvider() = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectInfoEstadosDocumentosSQLServer(iIdObjetoWorkflow, aEstados, False)
             Else
                 Return dbCmdSelectInfoEstadosDocumentosOleDb(iIdObjetoWorkflow, aEstados, False)
@@ -81,7 +81,7 @@ Partial Public Module Consultas
 
         Try
 
-            If Database.Item("DBCentral").CurrentDBProvider() = Database.SupportedDBProviders.dbSQLServer Then
+            If Database.Item("DBCentral").CurrentDBProvider() = Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdSelectInfoEstadosDocumentosSQLServer(iIdObjetoWorkflow, aEstados, bChequearHijos)
             Else
                 Return dbCmdSelectInfoEstadosDocumentosOleDb(iIdObjetoWorkflow, aEstados, bChequearHijos)
@@ -282,7 +282,7 @@ Partial Public Module Consultas
                                                  iIdEntidadvisador As Integer) As IDbCommand
         Try
 
-            If Database.Item("DBCentral").CurrentDBProvider() = Database.SupportedDBProviders.dbSQLServer Then
+            If Database.Item("DBCentral").CurrentDBProvider() = Database.SupportedDBProviders.SqlServer Then
                 ' SQL Server takes a delegation list, so the single id is wrapped in a
                 ' one-element array. bPendientesEnvioEnCE only reaches the OLE DB builder and
                 ' has no effect on SQL Server.

@@ -22,8 +22,8 @@ Partial Public Module Consultas
 			oSB = New StringBuilder(352)
 
 			Dim sAuditValues As String = ""
-			If Databases.IsAuditColumnsPresent Then
-				sAuditValues = Databases.GetSqlUpdateValuesStringForAuditColumns(oAuditValues)
+			If Generic.Databases.Audit.IsAuditColumnsPresent Then
+				sAuditValues = Generic.Databases.Audit.GetSqlUpdateValuesStringForAuditColumns(oAuditValues)
 			End If
 
 			oSB.Append("UPDATE Documentacion_Copia_Autenticada SET ")
@@ -69,8 +69,8 @@ Partial Public Module Consultas
 			oSB = New StringBuilder(352)
 
 			Dim sAuditValues As String = ""
-			If Databases.IsAuditColumnsPresent Then
-				sAuditValues = Databases.GetSqlUpdateValuesStringForAuditColumns(oAuditValues)
+			If Generic.Databases.Audit.IsAuditColumnsPresent Then
+				sAuditValues = Generic.Databases.Audit.GetSqlUpdateValuesStringForAuditColumns(oAuditValues)
 			End If
 
 			oSB.Append("UPDATE Documentacion_Copia_Autenticada SET ")
@@ -396,9 +396,9 @@ Partial Public Module Consultas
 			Dim sIntoColumns As String = ""
 			Dim sIntoValues As String = ""
 
-			If Databases.IsAuditColumnsPresent Then
-				sIntoColumns = Databases.GetSqlInsertIntoStringForAuditColumns
-				sIntoValues = Databases.GetSqlInsertValuesStringForAuditColumns(oAuditValues)
+			If Generic.Databases.Audit.IsAuditColumnsPresent Then
+				sIntoColumns = Generic.Databases.Audit.GetSqlInsertIntoStringForAuditColumns
+				sIntoValues = Generic.Databases.Audit.GetSqlInsertValuesStringForAuditColumns(oAuditValues)
 			End If
 
 			oSB.Append("INSERT INTO expedientes ( id_expediente , expediente_codigo_estudio   ")
@@ -448,8 +448,8 @@ Partial Public Module Consultas
 
 		Try
 			Dim sAuditValues As String = ""
-			If Databases.IsAuditColumnsPresent Then
-				sAuditValues = Databases.GetSqlUpdateValuesStringForAuditColumns(oAuditValues)
+			If Generic.Databases.Audit.IsAuditColumnsPresent Then
+				sAuditValues = Generic.Databases.Audit.GetSqlUpdateValuesStringForAuditColumns(oAuditValues)
 			End If
 
 

@@ -74,20 +74,20 @@ Partial Public Module Consultas
             ' With null-yielding concatenation, a null Apellido2 or Nombre makes the person part
             ' null and the organism name is tested instead. Unlike Promotor, the surname pair is
             ' not trimmed here.
-            osbCadena.Append(" COALESCE(DATOS_ENTIDADES_Personas.Apellido1 + ' ' + DATOS_ENTIDADES_Personas.Apellido2 + ', ' + DATOS_ENTIDADES_Personas.Nombre,   DATOS_ENTIDADES_Organismos.Nombre) LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Ambos, sFiltro, QueryLiteral.WildCard.Ambos) & " ")
+            osbCadena.Append(" COALESCE(DATOS_ENTIDADES_Personas.Apellido1 + ' ' + DATOS_ENTIDADES_Personas.Apellido2 + ', ' + DATOS_ENTIDADES_Personas.Nombre,   DATOS_ENTIDADES_Organismos.Nombre) LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
 
-            osbCadena.Append(" Or  DATOS_ENTIDADES_Entidades.NIF LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Ambos, sFiltro, QueryLiteral.WildCard.Ambos) & " ")
+            osbCadena.Append(" Or  DATOS_ENTIDADES_Entidades.NIF LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
             ' The address is matched in a run-together form with no space between street and
             ' number. For example, municipality 'Lugo', street 'Mayor', number '3', floor null and
             ' postcode '15001' give 'Lugo Mayor3 15001', so a filter of 'Mayor 3' does not match
             ' it. A null street makes the whole expression null, and this branch then never
             ' matches.
-            osbCadena.Append(" Or (TIPOS_Areas_Geograficas_Idiomas.Nombre + ' ' + DATOS_Domicilios.Calle + ISNULL(DATOS_Domicilios.Numero, '')  + ' ' + ISNULL(DATOS_Domicilios.Piso, '') + ISNULL(DATOS_Domicilios.Codigo_Postal, '') ) LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Ambos, sFiltro, QueryLiteral.WildCard.Ambos) & " ")
-            osbCadena.Append(" Or eXPEDIENTES.TITULO  LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Ambos, sFiltro, QueryLiteral.WildCard.Ambos) & " ")
-            osbCadena.Append(" Or DOCUMENTOS.TITULO LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Ambos, sFiltro, QueryLiteral.WildCard.Ambos) & " ")
-            osbCadena.Append(" Or EXPEDIENTE_CODIGO LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Ambos, sFiltro, QueryLiteral.WildCard.Ambos) & " ")
+            osbCadena.Append(" Or (TIPOS_Areas_Geograficas_Idiomas.Nombre + ' ' + DATOS_Domicilios.Calle + ISNULL(DATOS_Domicilios.Numero, '')  + ' ' + ISNULL(DATOS_Domicilios.Piso, '') + ISNULL(DATOS_Domicilios.Codigo_Postal, '') ) LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
+            osbCadena.Append(" Or eXPEDIENTES.TITULO  LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
+            osbCadena.Append(" Or DOCUMENTOS.TITULO LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
+            osbCadena.Append(" Or EXPEDIENTE_CODIGO LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
 
-            osbCadena.Append(" Or EXPEDIENTE_CODIGO_eSTUDIO LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Ambos, sFiltro, QueryLiteral.WildCard.Ambos) & " ")
+            osbCadena.Append(" Or EXPEDIENTE_CODIGO_eSTUDIO LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
 
             osbCadena.Append(" ) ")
             ' With DISTINCT, any ORDER BY column must appear in the select list, and
@@ -161,7 +161,7 @@ Partial Public Module Consultas
                 ' sFiltro set to Nothing fails on Trim; the error is logged and LogSavedException
                 ' is thrown. A filter of only spaces adds no condition at all.
                 osbCadena.Append(" And (")
-                osbCadena.Append(" cOALESCE(RTrim(datos_entidades_personas.Nombre) + ' '+rtrim(datos_entidades_personas.Apellido1) + ' ' + rtrim(datos_entidades_personas.Apellido2), rtrim(datos_entidades_organismos.Nombre))   LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Ambos, sFiltro, QueryLiteral.WildCard.Ambos) & " ")
+                osbCadena.Append(" cOALESCE(RTrim(datos_entidades_personas.Nombre) + ' '+rtrim(datos_entidades_personas.Apellido1) + ' ' + rtrim(datos_entidades_personas.Apellido2), rtrim(datos_entidades_organismos.Nombre))   LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
                 ' The member number must match exactly, with the text trimmed and single quotes
                 ' doubled. '12' finds member 12 but not 120, while the name test uses sFiltro
                 ' untrimmed inside LIKE.
@@ -246,8 +246,8 @@ Partial Public Module Consultas
                 ' Visual Basic treats Nothing as equal to "", so a null filter adds no condition.
                 ' Spaces are not trimmed, so a filter of only spaces is applied as given.
                 osbCadena.Append(" And ( ")
-                osbCadena.Append(" cOALESCE (rtrim(datos_entidades_personas.Nombre)+ ' '+rtrim(datos_entidades_personas.Apellido1) + ' ' + rtrim(datos_entidades_personas.Apellido2), rtrim(datos_entidades_organismos.Nombre)) LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Ambos, sFiltro, QueryLiteral.WildCard.Ambos) & " ")
-                osbCadena.Append(" OR nif LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Ambos, sFiltro, QueryLiteral.WildCard.Ambos) & "   ")
+                osbCadena.Append(" cOALESCE (rtrim(datos_entidades_personas.Nombre)+ ' '+rtrim(datos_entidades_personas.Apellido1) + ' ' + rtrim(datos_entidades_personas.Apellido2), rtrim(datos_entidades_organismos.Nombre)) LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
+                osbCadena.Append(" OR nif LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & "   ")
                 osbCadena.Append("  ) ")
             End If
 
@@ -320,8 +320,8 @@ Partial Public Module Consultas
             'Si se ha informado el filtro lo aplicamos
             If sFiltro <> "" Then
                 osbCadena.Append(" And ( ")
-                osbCadena.Append(" cOALESCE (rtrim(datos_entidades_personas.Nombre)+ ' '+rtrim(datos_entidades_personas.Apellido1) + ' ' + rtrim(datos_entidades_personas.Apellido2), rtrim(datos_entidades_organismos.Nombre))  LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Ambos, sFiltro, QueryLiteral.WildCard.Ambos) & " ")
-                osbCadena.Append(" OR nif LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Ambos, sFiltro, QueryLiteral.WildCard.Ambos) & "   ")
+                osbCadena.Append(" cOALESCE (rtrim(datos_entidades_personas.Nombre)+ ' '+rtrim(datos_entidades_personas.Apellido1) + ' ' + rtrim(datos_entidades_personas.Apellido2), rtrim(datos_entidades_organismos.Nombre))  LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & " ")
+                osbCadena.Append(" OR nif LIKE " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sFiltro, QueryLiteral.WildCard.Both) & "   ")
                 osbCadena.Append("  ) ")
             End If
 

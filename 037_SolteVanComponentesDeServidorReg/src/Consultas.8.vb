@@ -604,7 +604,7 @@ Partial Public Module Consultas
 
         Try
 
-            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServerNET Then
+            If Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
                 dbCmd = dbCmdDeleteDocumentoAvisosEnEsperaSqlServer(iIdExpediente, iIdDocumento)
             Else
                 dbCmd = dbCmdDeleteDocumentoAvisosEnEsperaOleDB(iIdExpediente, iIdDocumento)

@@ -518,7 +518,7 @@ Partial Public Module Consultas
         Dim dbCmdReturn As System.Data.IDbCommand
         Try
             Dim iTipo As Integer = Database.DBCentral.CurrentDBProvider
-            If (iTipo = Database.SupportedDBProviders.SqlClient) Then
+            If (iTipo = Database.SupportedDBProviders.SqlServer) Then
                 ' Sql
                 dbCmdReturn = dbCmdSelectArchivosSqlServer(sRutaLike)
             Else

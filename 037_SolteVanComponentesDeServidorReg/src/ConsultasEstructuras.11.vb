@@ -125,7 +125,7 @@ Partial Friend Module ConsultasEstructuras
             sSQL.Append("FROM Archivos ")
             sSQL.Append("WHERE Ruta Like ")
             ' The appended backslash keeps code "EX1" from matching paths under "EX10\".
-            sSQL.Append(Database("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Start, sCodExpediente & "\", QueryLiteral.WildCard.End))
+            sSQL.Append(Database("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.Both, sCodExpediente & "\", QueryLiteral.WildCard.Both))
             sSQL.Append(" ")
 
             Return Database("DBCentral").NewCommand(sSQL.ToString())

@@ -577,7 +577,7 @@ Partial Friend Module ConsultasEstructuras
     ''' Shortest overload: all groups (-1) and only mandatory documentation, since bOpcionales and
     ''' bTodas are both False.
     ''' </summary>
-    Friend Function dbCmdSelectGruposDocumentales(ByVal iIdTipoDocumento As Integer, ByVal iIdIdioma As Integer, ByVal iModalidadPresentacion As Byte) As IDbCommand
+    Friend Function dbCmdSelectGruposDocumentales(ByVal iIdTipoDocumento As Integer, ByVal iIdIdioma As Integer, Optional ByVal iModalidadPresentacion As Byte = 0) As IDbCommand
         Try
             Return dbCmdSelectGruposDocumentales(iIdTipoDocumento, -1, iIdIdioma, False, iModalidadPresentacion)
         Catch ex As Exception
@@ -591,7 +591,7 @@ Partial Friend Module ConsultasEstructuras
     ''' Passes bTodas False, so the opcional filter always applies and bOpcionales chooses between
     ''' optional and mandatory.
     ''' </summary>
-    Friend Function dbCmdSelectGruposDocumentales(ByVal iIdTipoDocumento As Integer, ByVal iIdGrupoDocumental As Integer, ByVal iIdIdioma As Integer, ByVal bOpcionales As Boolean, ByVal iModalidadPresentacion As Byte) As IDbCommand
+    Friend Function dbCmdSelectGruposDocumentales(ByVal iIdTipoDocumento As Integer, ByVal iIdGrupoDocumental As Integer, ByVal iIdIdioma As Integer, ByVal bOpcionales As Boolean, Optional ByVal iModalidadPresentacion As Byte = 0) As IDbCommand
         Try
             Return dbCmdSelectGruposDocumentales(iIdTipoDocumento, iIdGrupoDocumental, iIdIdioma, bOpcionales, False, iModalidadPresentacion)
         Catch ex As Exception

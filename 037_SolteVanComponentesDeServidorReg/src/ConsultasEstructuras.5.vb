@@ -121,7 +121,7 @@ Partial Friend Module ConsultasEstructuras
             dbSentence.Append("SELECT * ")
             dbSentence.Append("FROM estructura_documental ")
 
-            dbSentence.Append("WHERE id_tipo_estructura = " & EstructuraDocumental.Entrega & " AND id_expediente ")
+            dbSentence.Append("WHERE id_tipo_estructura = " & eTipoEstructura.Entrega & " AND id_expediente ")
             dbSentence.Append("= ")
             dbSentence.Append(iIdExpediente)
 
@@ -816,7 +816,7 @@ Partial Friend Module ConsultasEstructuras
             dbSentence.Append(" Archivos On Estructura_Documental_Archivos.Id_Archivo = Archivos.Id_Archivo ")
 
             dbSentence.Append(" Where  Id_Expediente = " & iIdExpediente.ToString & " And Id_Documento = " & iIdDocumento.ToString & "")
-            dbSentence.Append(" And Archivos.ruta Like " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(Generic.Databases.QueryLiteral.WildCard.AfterLiteral, sNombreCertificado, Generic.Databases.QueryLiteral.WildCard.None))
+            dbSentence.Append(" And Archivos.ruta Like " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(Generic.Databases.QueryLiteral.WildCard.After, sNombreCertificado, Generic.Databases.QueryLiteral.WildCard.None))
 
             dbCmd = Database.Item("DBCentral").NewCommand(dbSentence.ToString)
 
@@ -855,7 +855,7 @@ Partial Friend Module ConsultasEstructuras
             dbSentence.Append(" Archivos On Estructura_Documental_Archivos.Id_Archivo = Archivos.Id_Archivo ")
 
             dbSentence.Append(" Where  Id_Expediente = " & iIdExpediente.ToString & " And Id_Documento = " & iIdDocumento.ToString & "")
-            dbSentence.Append(" And Archivos.ruta Like " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(Generic.Databases.QueryLiteral.WildCard.AfterLiteral, sNombreCertificado, Generic.Databases.QueryLiteral.WildCard.None))
+            dbSentence.Append(" And Archivos.ruta Like " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(Generic.Databases.QueryLiteral.WildCard.After, sNombreCertificado, Generic.Databases.QueryLiteral.WildCard.None))
 
             dbCmd = Database.Item("DBCentral").NewCommand(dbSentence.ToString)
 

@@ -21,7 +21,7 @@ Partial Friend Module ConsultasEstructuras
             ByVal iIdExpediente As Integer, _
             ByVal iIdDocumento As Integer, _
             ByVal iIdEstructura As Integer, _
-            ByVal bModoVisadoUrgente As Boolean) As IDbCommand
+            Optional ByVal bModoVisadoUrgente As Boolean = False) As IDbCommand
 
         Dim oSQL As StringBuilder
         Dim oCnmd As IDbCommand = Nothing

@@ -13,7 +13,7 @@ Partial Module ConsultasEstructuras
                                              ) As IDbCommand
 
         Try
-            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.dbSqlServer Then
+            If Database("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
                 Return dbCmdDeleteTpVersionEstructurasSqlServer(iIdVersion)
             Else
                 Return dbCmdDeleteTpVersionEstructurasOleDb(iIdVersion)

@@ -437,7 +437,7 @@ Partial Friend Module ConsultasEstructuras
             If iIdDocumento <> -1 Then sb.Append(" And documentos.id_documento = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             ' sEntrega is matched on the file path with LIKE, using the RightSide wildcard option,
             ' not equality.
-            If sEntrega <> "" Then sb.Append(" And Archivos.ruta Like " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.RightSide, sEntrega, QueryLiteral.WildCard.RightSide))
+            If sEntrega <> "" Then sb.Append(" And Archivos.ruta Like " & Database.Item("DBCentral").QueryLiteral.FromStringWithWildcards(QueryLiteral.WildCard.After, sEntrega, QueryLiteral.WildCard.After))
             If sNumeroSerie <> "" Then sb.Append(" And numero_serie = " & Database.Item("DBCentral").QueryLiteral.FromString(sNumeroSerie))
             sb.Append(" And id_entidad<>0  ")
             ' Sorting by expediente code and then serial number keeps repeated serials together

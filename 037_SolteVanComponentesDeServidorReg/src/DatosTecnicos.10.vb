@@ -304,7 +304,7 @@ Partial Public Class DatosTecnicos
 #End Region
 
 #Region "Query Confirmación"
-            oCmdConfirmacion = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.Baremado)
+            oCmdConfirmacion = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.Baremado})
             Database.Item("DBCentral").GetDataSetFromQuery(oCmdConfirmacion, oDSet, BAREMACION_CONFIRMACION)
 #End Region
 
@@ -420,7 +420,7 @@ Partial Public Class DatosTecnicos
 #End Region
 
 #Region "Query Confirmación"
-            oCmd = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.Baremado)
+            oCmd = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.Baremado})
             Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDSet, BAREMACION_CONFIRMACION)
 #End Region
 

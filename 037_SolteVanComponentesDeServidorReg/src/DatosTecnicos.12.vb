@@ -53,14 +53,14 @@ Partial Public Class DatosTecnicos
                 ' Each flag is saved as 1 or 0 with an update first, and an insert only when the
                 ' update touched no row. The document then keeps one row per key, whether it is
                 ' saved for the first time or again.
-                cmdUpd = dbCmdUpdateDocumentosDocumentacionParcial(iIdExpediente, iIdDocumento, 8, IIf(bPresentaProyectoParcialInstalacionesVisado, 1, 0), sUsuario)
+                cmdUpd = dbCmdUpdateDocumentosDocumentacionParcial(iIdExpediente, iIdDocumento, 8, IIf(bPresentaProyectoParcialInstalacionesVisado, 1, 0), New Object() {sUsuario})
                 ' Every command is attached to the caller's transaction, so all these writes
                 ' commit or roll back together with the rest of the caller's work.
                 cmdUpd.Transaction = dbtrans
-                If Bd.Database("DBCentral").ExecuteQuery(cmdUpd) = 0 Then
-                    cmdInser = dbCmdInsertarDocumentosDocumentacionParcial(iIdExpediente, iIdDocumento, 8, IIf(bPresentaProyectoParcialInstalacionesVisado, 1, 0), sUsuario)
+                If Bd.Database.Item("DBCentral").ExecuteQuery(cmdUpd) = 0 Then
+                    cmdInser = dbCmdInsertarDocumentosDocumentacionParcial(iIdExpediente, iIdDocumento, 8, IIf(bPresentaProyectoParcialInstalacionesVisado, 1, 0), New Object() {sUsuario})
                     cmdInser.Transaction = dbtrans
-                    Bd.Database("DBCentral").ExecuteQuery(cmdInser)
+                    Bd.Database.Item("DBCentral").ExecuteQuery(cmdInser)
                 End If
 
                 'Caracterizamos por formulario web los trabajos como de entrada de guia de 2019
@@ -74,23 +74,23 @@ Partial Public Class DatosTecnicos
                     'Esta documentación parcial(opcional) se guarda como elemento sigular
                     'idElementoSingular	strDescripcionElementoSingular
                     '14	mejora significativa en las condiciones energéticas de la envolvente del edificio aplicables
-                    cmdUpd = dbCmdUpdateDocumentosElementosSingulares(iIdExpediente, iIdDocumento, ID_ELEMENTO_SINGULAR_QUE_PERMITE_NO_INCLUIR_SUPERFICIES_1, IIf(bPresentaMejorasEnvolvente, 1, 0), sUsuario)
+                    cmdUpd = dbCmdUpdateDocumentosElementosSingulares(iIdExpediente, iIdDocumento, ID_ELEMENTO_SINGULAR_QUE_PERMITE_NO_INCLUIR_SUPERFICIES_1, IIf(bPresentaMejorasEnvolvente, 1, 0), New Object() {sUsuario})
                     cmdUpd.Transaction = dbtrans
-                    If Bd.Database("DBCentral").ExecuteQuery(cmdUpd) = 0 Then
-                        cmdInser = dbCmdInsertarDocumentosElementosSingulares(iIdExpediente, iIdDocumento, ID_ELEMENTO_SINGULAR_QUE_PERMITE_NO_INCLUIR_SUPERFICIES_1, IIf(bPresentaMejorasEnvolvente, 1, 0), sUsuario)
+                    If Bd.Database.Item("DBCentral").ExecuteQuery(cmdUpd) = 0 Then
+                        cmdInser = dbCmdInsertarDocumentosElementosSingulares(iIdExpediente, iIdDocumento, ID_ELEMENTO_SINGULAR_QUE_PERMITE_NO_INCLUIR_SUPERFICIES_1, IIf(bPresentaMejorasEnvolvente, 1, 0), New Object() {sUsuario})
                         cmdInser.Transaction = dbtrans
-                        Bd.Database("DBCentral").ExecuteQuery(cmdInser)
+                        Bd.Database.Item("DBCentral").ExecuteQuery(cmdInser)
                     End If
 
                     'Esta documentación parcial(opcional) se guarda como elemento sigular
                     'idElementoSingular	strDescripcionElementoSingular
                     '15	acondicionamiento o reforma significativa de las instalaciones
-                    cmdUpd = dbCmdUpdateDocumentosElementosSingulares(iIdExpediente, iIdDocumento, ID_ELEMENTO_SINGULAR_QUE_PERMITE_NO_INCLUIR_SUPERFICIES_2, IIf(bPresentaAcondicionamientosOElementos, 1, 0), sUsuario)
+                    cmdUpd = dbCmdUpdateDocumentosElementosSingulares(iIdExpediente, iIdDocumento, ID_ELEMENTO_SINGULAR_QUE_PERMITE_NO_INCLUIR_SUPERFICIES_2, IIf(bPresentaAcondicionamientosOElementos, 1, 0), New Object() {sUsuario})
                     cmdUpd.Transaction = dbtrans
-                    If Bd.Database("DBCentral").ExecuteQuery(cmdUpd) = 0 Then
-                        cmdInser = dbCmdInsertarDocumentosElementosSingulares(iIdExpediente, iIdDocumento, ID_ELEMENTO_SINGULAR_QUE_PERMITE_NO_INCLUIR_SUPERFICIES_2, IIf(bPresentaAcondicionamientosOElementos, 1, 0), sUsuario)
+                    If Bd.Database.Item("DBCentral").ExecuteQuery(cmdUpd) = 0 Then
+                        cmdInser = dbCmdInsertarDocumentosElementosSingulares(iIdExpediente, iIdDocumento, ID_ELEMENTO_SINGULAR_QUE_PERMITE_NO_INCLUIR_SUPERFICIES_2, IIf(bPresentaAcondicionamientosOElementos, 1, 0), New Object() {sUsuario})
                         cmdInser.Transaction = dbtrans
-                        Bd.Database("DBCentral").ExecuteQuery(cmdInser)
+                        Bd.Database.Item("DBCentral").ExecuteQuery(cmdInser)
                     End If
 
                 End If
@@ -109,16 +109,16 @@ Partial Public Class DatosTecnicos
                 'tenemos que dar de alta o modificar el tipo de trabajo "otros trabajos con demolición"
                 cmdUpd = dbCmdUpdateDocumentoOtrosTrabajos(iIdExpediente, iIdDocumento, iTipoTrabajo, sUsuario)
                 cmdUpd.Transaction = dbtrans
-                If Bd.Database("DBCentral").ExecuteQuery(cmdUpd) = 0 Then
+                If Bd.Database.Item("DBCentral").ExecuteQuery(cmdUpd) = 0 Then
                     cmdInser = dbCmdInsertDocumentoOtrosTrabajos(iIdExpediente, iIdDocumento, iTipoTrabajo, sUsuario)
                     cmdInser.Transaction = dbtrans
-                    Bd.Database("DBCentral").ExecuteQuery(cmdInser)
+                    Bd.Database.Item("DBCentral").ExecuteQuery(cmdInser)
                 End If
 
                 'borramos de la tabla documentos_otros_trabajos_parametros todos los que ha tenido (por si se cambia la estructura de otro tipo a demolicion)
                 cmdDel = dbCmdDeleteDocumentoOtrosTrabajosParametros(iIdExpediente, iIdDocumento)
                 cmdDel.Transaction = dbtrans
-                Bd.Database("DBCentral").ExecuteQuery(cmdDel)
+                Bd.Database.Item("DBCentral").ExecuteQuery(cmdDel)
 
 
                 ' Type 2 stores only dVolumenDemolicion. Types 3 and 4 store dSuperficieBruta,
@@ -127,20 +127,20 @@ Partial Public Class DatosTecnicos
                     'damos de alta el volumen de la demolición
                     cmdInser = dbCmdInsertDocumentoOtrosTrabajosParametro(iIdExpediente, iIdDocumento, 184, dVolumenDemolicion, sUsuario)
                     cmdInser.Transaction = dbtrans
-                    Bd.Database("DBCentral").ExecuteQuery(cmdInser)
+                    Bd.Database.Item("DBCentral").ExecuteQuery(cmdInser)
                 Else
                     'damos de alta los parametros descomprimidos que trajo el xml exportado al formulario web
                     cmdInser = dbCmdInsertDocumentoOtrosTrabajosParametro(iIdExpediente, iIdDocumento, 185, dSuperficieBruta, sUsuario)
                     cmdInser.Transaction = dbtrans
-                    Bd.Database("DBCentral").ExecuteQuery(cmdInser)
+                    Bd.Database.Item("DBCentral").ExecuteQuery(cmdInser)
 
                     cmdInser = dbCmdInsertDocumentoOtrosTrabajosParametro(iIdExpediente, iIdDocumento, 186, dEdificabilidad, sUsuario)
                     cmdInser.Transaction = dbtrans
-                    Bd.Database("DBCentral").ExecuteQuery(cmdInser)
+                    Bd.Database.Item("DBCentral").ExecuteQuery(cmdInser)
 
                     cmdInser = dbCmdInsertDocumentoOtrosTrabajosParametro(iIdExpediente, iIdDocumento, 187, iTipoUsoCaracteristico, sUsuario)
                     cmdInser.Transaction = dbtrans
-                    Bd.Database("DBCentral").ExecuteQuery(cmdInser)
+                    Bd.Database.Item("DBCentral").ExecuteQuery(cmdInser)
                 End If
             End If
 

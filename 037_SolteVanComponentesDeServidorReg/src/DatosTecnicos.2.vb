@@ -363,7 +363,7 @@ Partial Public Class DatosTecnicos
             ' it. If this call fails, the assessment data is already gone while the state
             ' remains. The call is skipped entirely when TORNERA is set.
             If Not Constantes.TORNERA Then
-                oDocumento.BorraEstadoDocumento(iIdDocumento, iIdExpediente, Constantes.EstadosDocumento.Baremado, sUsuario)
+                oDocumento.BorraEstadoDocumento(iIdDocumento, iIdExpediente, Constantes.EstadosDocumento.Baremado, New Object() {sUsuario})
             End If
 
         Catch exGenLog As Log.LogSavedException

@@ -37,7 +37,7 @@ Partial Public Class DatosTecnicos
             alComandos.Add(dbCmdDeleteHonorariosEdificacion)
             alComandos.Add(dbCmdDeleteHonorarios)
             alComandos.Add(dbCmdDeleteDocumentosBaremacion)
-            dbcmdDeleteDatosTecnicosObraOficial = SolteVan.ComponentesDeServidor.Consultas.dbCmdDeleteDocumentoDatosTecnicosObraOficial(iIdExpediente, iIdDocumento)
+            dbcmdDeleteDatosTecnicosObraOficial = Consultas.dbCmdDeleteDocumentoDatosTecnicosObraOficial(iIdExpediente, iIdDocumento)
             alComandos.Add(dbcmdDeleteDatosTecnicosObraOficial)
 
             ReDim dbCommands(alComandos.Count - 1)
@@ -95,7 +95,7 @@ Partial Public Class DatosTecnicos
             alComandos.Add(dbcmdUpdateDocumentoTrasEliminarCalculo)
             alComandos.Add(dbcmdDeleteDocumentosSuperficiesDocumento)
 
-            dbcmdDeleteDatosTecnicosObraOficial = SolteVan.ComponentesDeServidor.Consultas.dbCmdDeleteDocumentoDatosTecnicosObraOficial(iIdExpediente, iIdDocumento)
+            dbcmdDeleteDatosTecnicosObraOficial = Consultas.dbCmdDeleteDocumentoDatosTecnicosObraOficial(iIdExpediente, iIdDocumento)
             alComandos.Add(dbcmdDeleteDatosTecnicosObraOficial)
 
             ReDim dbCommands(alComandos.Count - 1)

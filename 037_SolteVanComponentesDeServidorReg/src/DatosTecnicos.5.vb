@@ -151,7 +151,7 @@ Partial Public Class DatosTecnicos
             ' para el mismo. Si no hay ninguna fecha (ningún grupo de trabajos aún cobrado), se buscará si tiene honorario de pago. Si 
             ' tiene honorario de pago se comprobará la fecha de sus tasas correspondientes al pago. Si no tiene se cogerá la fechaAlta del 
             ' honorario (es lo que sucede en el caso en que se está visando un supervisado directamente).
-            Dim objConceptosEconomicos As New Facturacion.ConceptosEconomicos
+            Dim objConceptosEconomicos As New ConceptosEconomicos
             ' The yes/no answer is wrapped in a one-column, one-row table so callers read it
             ' from the DataSet like every other result. Exactly one row is always added, True
             ' or False.
@@ -308,7 +308,7 @@ Partial Public Class DatosTecnicos
             ' para el mismo. Si no hay ninguna fecha (ningún grupo de trabajos aún cobrado), se buscará si tiene honorario de pago. Si 
             ' tiene honorario de pago se comprobará la fecha de sus tasas correspondientes al pago. Si no tiene se cogerá la fechaAlta del 
             ' honorario (es lo que sucede en el caso en que se está visando un supervisado directamente).
-            Dim objConceptosEconomicos As New Facturacion.ConceptosEconomicos
+            Dim objConceptosEconomicos As New ConceptosEconomicos
             Dim dtConceptosCobradosEnDocumento As New DataTable
             dtConceptosCobradosEnDocumento.TableName = BAREMACION_CONCEPTOS_COBRADOS
             dtConceptosCobradosEnDocumento.Columns.Add("Conceptos_Confirmados", Type.GetType("System.Boolean"))
@@ -444,7 +444,7 @@ Partial Public Class DatosTecnicos
         Dim cmdTransaccion As IDbCommand
 
         Try
-            cmdTransaccion = Consultas.dbCmdUpdateFechaEliminacionSuperficie(iIdSuperficie, sUsuario)
+            cmdTransaccion = Consultas.dbCmdUpdateFechaEliminacionSuperficie(iIdSuperficie, New Object() {sUsuario})
             ' Attaching the caller's transaction makes this change commit or roll back
             ' together with the caller's other writes. It is not committed here.
             cmdTransaccion.Transaction = dbTrans
@@ -475,7 +475,7 @@ Partial Public Class DatosTecnicos
             Dim iIdSuperficie As Integer = Database.Item("DBCentral").Sequences.GetNextSequence(ComponentesDeServidor.Constantes.Secuencias.Superficie.ToString)
 
             ' Insertar en base de datos la superficie tipo
-            cmdTransaccion = Consultas.dbCmdInsertarSuperficieSupervisionTecnica(iIdSuperficie, iIdExpediente, iIdDocumento, sNivel, iEsReformaParcial, iEsSupNoRequiereRevisionNormativa, iIdTipoPlanta, iIdFilaTransformacion, iNumPlantas, iIdUso, dSuperficie, sUsuario)
+            cmdTransaccion = Consultas.dbCmdInsertarSuperficieSupervisionTecnica(iIdSuperficie, iIdExpediente, iIdDocumento, sNivel, iEsReformaParcial, iEsSupNoRequiereRevisionNormativa, iIdTipoPlanta, iIdFilaTransformacion, iNumPlantas, iIdUso, dSuperficie, New Object() {sUsuario})
             ' Same transaction rule as the delete: the row exists for others only after the
             ' caller commits.
             cmdTransaccion.Transaction = dbTrans
@@ -503,7 +503,7 @@ Partial Public Class DatosTecnicos
         Dim cmdTransaccion As IDbCommand
 
         Try
-            cmdTransaccion = Consultas.dbCmdUpdateSuperficieSupervisionTecnica(iIdSuperficie, sNivel, iEsReformaParcial, iEsSupNoRequiereRevisionNormativa, iIdTipoPlanta, iNumPlantas, iIdUso, dSuperficie, sUsuario)
+            cmdTransaccion = Consultas.dbCmdUpdateSuperficieSupervisionTecnica(iIdSuperficie, sNivel, iEsReformaParcial, iEsSupNoRequiereRevisionNormativa, iIdTipoPlanta, iNumPlantas, iIdUso, dSuperficie, New Object() {sUsuario})
             cmdTransaccion.Transaction = dbTrans
             Database.Item("DBCentral").ExecuteQuery(cmdTransaccion)
 

@@ -135,7 +135,7 @@ Partial Public Class DatosTecnicos
                                                                             iNumPlantas, _
                                                                             iIdUso, _
                                                                             dSuperficie, _
-                                                                            sUsuario)
+                                                                            New Object() {sUsuario})
 
             ' Binding the command to dbTrans makes the insert commit or roll back together
             ' with the caller's other changes. This method never commits.
@@ -189,7 +189,7 @@ Partial Public Class DatosTecnicos
                                                                             iNumPlantas, _
                                                                             iIdUso, _
                                                                             dSuperficie, _
-                                                                            sUsuario)
+                                                                            New Object() {sUsuario})
 
             cmdSuperficies.Transaction = dbTrans
             Database.Item("DBCentral").ExecuteQuery(cmdSuperficies)
@@ -327,7 +327,7 @@ Partial Public Class DatosTecnicos
     Public Function EliminarSuperficiesTrabajos(ByVal iIdSuperficie As Integer, ByVal sUsuario As String, ByVal dbTrans As IDbTransaction)
         Dim cmdSuperficies As IDbCommand
         Try
-            cmdSuperficies = Consultas.dbCmdUpdateFechaEliminacionSuperficiesTrabajos(iIdSuperficie, sUsuario)
+            cmdSuperficies = Consultas.dbCmdUpdateFechaEliminacionSuperficiesTrabajos(iIdSuperficie, New Object() {sUsuario})
             cmdSuperficies.Transaction = dbTrans
             Database.Item("DBCentral").ExecuteQuery(cmdSuperficies)
         Catch ex As BusinessException
@@ -350,7 +350,7 @@ Partial Public Class DatosTecnicos
     Public Function EliminarSuperficiesTrabajos(ByVal iIdExpediente As Integer, ByVal iIdTrabajo As Integer, ByVal sUsuario As String, ByVal dbTrans As IDbTransaction) As Integer
         Dim cmdSuperficies As IDbCommand
         Try
-            cmdSuperficies = Consultas.dbCmdDeleteSuperficiesTrabajos(iIdExpediente, iIdTrabajo, sUsuario)
+            cmdSuperficies = Consultas.dbCmdDeleteSuperficiesTrabajos(iIdExpediente, iIdTrabajo, New Object() {sUsuario})
             cmdSuperficies.Transaction = dbTrans
             Return Database.Item("DBCentral").ExecuteQuery(cmdSuperficies)
         Catch ex As BusinessException

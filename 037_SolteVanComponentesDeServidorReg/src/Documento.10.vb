@@ -201,7 +201,7 @@ Partial Public Class Documento
 					dTableColegiadosInfoEconomica = dsInfoEconomica.Tables("CONCEPTOS_ECONOMICOS_INFO_COLEGIADOS").Copy
 				End If
 				sFirmasRequeridas = TablasTipos.GetFirmasRequeridasCarpeta(iIdGrupoDocumental, -1, CByte(bEsDocumentoModificado(dbtrans, iIdExpediente, iIdDocumento)), _
-																																																						Constantes.ClasesDeNodos.TipoDocumento )
+																																																						Constantes.ClasesDeNodos.TipoDocumento, Nothing)
 
 				Dim dTableColegiados As DataTable = DameColegiadosDeDocumento(Nothing, iIdExpediente, iIdDocumento, True).Tables(0)
 				Dim rowBuscado As DataRow

@@ -43,9 +43,9 @@ Partial Public Class Documento
                 'Funciones del profesional
                 Dim sSQLColsProf As String = Nothing
                 Dim sSQLValsProf As String = Nothing
-                If Databases.Audit.IsAuditColumnsPresent Then
-                    sSQLColsProf = Databases.Audit.GetSqlInsertIntoStringForAuditColumns
-                    sSQLValsProf = Databases.Audit.GetSqlInsertValuesStringForAuditColumns(sUsuario)
+                If Generic.Databases.Audit.IsAuditColumnsPresent Then
+                    sSQLColsProf = Generic.Databases.Audit.GetSqlInsertIntoStringForAuditColumns
+                    sSQLValsProf = Generic.Databases.Audit.GetSqlInsertValuesStringForAuditColumns(sUsuario)
                 End If
                 Dim dsFunciones As New DataSet
                 dbCmdSave = dbCmdSelectFuncionesProfesionalesEnDocumento(iIdExpediente, iIdDocumento, iIdProfesional)
@@ -200,8 +200,8 @@ Partial Public Class Documento
             ' proceeds.
             If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA OrElse (SolteVan.ComponentesDeServidor.Constantes.TORNERA And DameDocumentosEnvioCompleto(iIdExpediente, iIdDocumento) = 0) Then
 
-                If Databases.Audit.IsAuditColumnsPresent Then
-                    sSQLAuditUpdate = Databases.Audit.GetSqlUpdateValuesStringForAuditColumns(oAuditValues)
+                If Generic.Databases.Audit.IsAuditColumnsPresent Then
+                    sSQLAuditUpdate = Generic.Databases.Audit.GetSqlUpdateValuesStringForAuditColumns(oAuditValues)
                 End If
 
                 ' A transaction is opened here only when the caller passed none, and only then
@@ -384,8 +384,8 @@ Partial Public Class Documento
 
             If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA OrElse (SolteVan.ComponentesDeServidor.Constantes.TORNERA And DameDocumentosEnvioCompleto(iIdExpediente, iIdDocumento) = 0) Then
 
-                If Databases.Audit.IsAuditColumnsPresent Then
-                    sSQLAuditUpdate = Databases.Audit.GetSqlUpdateValuesStringForAuditColumns(oAuditValues)
+                If Generic.Databases.Audit.IsAuditColumnsPresent Then
+                    sSQLAuditUpdate = Generic.Databases.Audit.GetSqlUpdateValuesStringForAuditColumns(oAuditValues)
                 End If
                 If dbTransGlobal Is Nothing Then
                     dbTrans = item("DBCentral").OpenTransaction
@@ -466,8 +466,8 @@ Partial Public Class Documento
         Dim drDocumento As DataRow
 
         Try
-            If Databases.Audit.IsAuditColumnsPresent Then
-                sSQLAuditUpdate = Databases.Audit.GetSqlUpdateValuesStringForAuditColumns(oAuditValues)
+            If Generic.Databases.Audit.IsAuditColumnsPresent Then
+                sSQLAuditUpdate = Generic.Databases.Audit.GetSqlUpdateValuesStringForAuditColumns(oAuditValues)
             End If
 
             dbTrans = item("DBCentral").OpenTransaction

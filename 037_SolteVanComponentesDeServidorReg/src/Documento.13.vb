@@ -47,7 +47,7 @@ Partial Public Class Documento
                 dFechaentrada = dataSetDocumentoInfo.Tables(0).Rows(0).Item("fecha_entrada")
                 ' This method never commits or rolls back. The caller owns dbtrans and decides the
                 ' outcome.
-                MarcarDocumentoVisado(dbtrans, iIdexpediente, iIddocumento, dFechaentrada, -1, sUsuario)
+                MarcarDocumentoVisado(dbtrans, iIdexpediente, iIddocumento, dFechaentrada, -1, New Object() {sUsuario})
             End If
         Catch ex As LogSavedException
             ' The exception was already logged further down, so it is rethrown untouched to keep

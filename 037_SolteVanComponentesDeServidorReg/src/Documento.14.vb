@@ -215,8 +215,8 @@ Partial Public Class Documento
                         ' when it has at least one ReadyForWithdrawal entry and no Withdrawn
                         ' entry. The loop does not stop at the first match, and if the workflow
                         ' object has no row the result stays False.
-                        If Database.Item("DBCentral").GetScalarFromQuery(dbCmdSelectEstadosDocumentos(iIdExpediente, CType(dTableDocsCarpeta.Rows(i)("id_documento"), Integer), EstadosDocumento.PreparadoParaRetirar)) > 0 Then
-                            If Database.Item("DBCentral").GetScalarFromQuery(dbCmdSelectEstadosDocumentos(iIdExpediente, CType(dTableDocsCarpeta.Rows(i)("id_documento"), Integer), EstadosDocumento.Retirado)) = 0 Then
+                        If Database.Item("DBCentral").GetScalarFromQuery(dbCmdSelectEstadosDocumentos(iIdExpediente, CType(dTableDocsCarpeta.Rows(i)("id_documento"), Integer), New Constantes.EstadosDocumento() {EstadosDocumento.PreparadoParaRetirar})) > 0 Then
+                            If Database.Item("DBCentral").GetScalarFromQuery(dbCmdSelectEstadosDocumentos(iIdExpediente, CType(dTableDocsCarpeta.Rows(i)("id_documento"), Integer), New Constantes.EstadosDocumento() {EstadosDocumento.Retirado})) = 0 Then
                                 bDocsRetirarSinRetirar = True
                             End If
                         End If
@@ -282,9 +282,9 @@ Partial Public Class Documento
                         ' A document counts only when it reached Processed, has never been
                         ' ReadyForWithdrawal, and carries economic amounts. The nested checks mean
                         ' the economic lookup runs only for documents that pass both state checks.
-                        If Database.Item("DBCentral").GetScalarFromQuery(dbCmdSelectEstadosDocumentos(iIdExpediente, CType(dTableDocsCarpeta.Rows(i)("id_documento"), Integer), EstadosDocumento.Tramitado)) > 0 Then
+                        If Database.Item("DBCentral").GetScalarFromQuery(dbCmdSelectEstadosDocumentos(iIdExpediente, CType(dTableDocsCarpeta.Rows(i)("id_documento"), Integer), New Constantes.EstadosDocumento() {EstadosDocumento.Tramitado})) > 0 Then
 
-                            If Database.Item("DBCentral").GetScalarFromQuery(dbCmdSelectEstadosDocumentos(iIdExpediente, CType(dTableDocsCarpeta.Rows(i)("id_documento"), Integer), EstadosDocumento.PreparadoParaRetirar)) = 0 Then
+                            If Database.Item("DBCentral").GetScalarFromQuery(dbCmdSelectEstadosDocumentos(iIdExpediente, CType(dTableDocsCarpeta.Rows(i)("id_documento"), Integer), New Constantes.EstadosDocumento() {EstadosDocumento.PreparadoParaRetirar})) = 0 Then
                                 If oConceptoEconomico.bHayCantidadesEconomicasEnDocumento(iIdExpediente, CType(dTableDocsCarpeta.Rows(i)("id_documento"), Integer)) Then
                                     bDocsConCantEconomicas = True
                                 End If

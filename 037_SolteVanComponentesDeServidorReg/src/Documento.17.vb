@@ -27,7 +27,7 @@ Partial Public Class Documento
         Dim sUsuario As String
 
         Try
-            Dim cmd As Data.IDbCommand = Documento.Consultas.dbCmdSelectEstadosDocumento(iIdDocumento, iIdExpediente, 2, iEstado)
+            Dim cmd As Data.IDbCommand = Consultas.dbCmdSelectEstadosDocumento(iIdDocumento, iIdExpediente, 2, New Constantes.EstadosDocumento() {iEstado})
             Dim dsEstados As New Data.DataSet
 
             Database.Item("DBCentral").GetDataSetFromQuery(cmd, dsEstados, "EstadosDocumento")
@@ -56,7 +56,7 @@ Partial Public Class Documento
         Dim dtFecha As Date
 
         Try
-            Dim cmd As Data.IDbCommand = Documento.Consultas.dbCmdSelectEstadosDocumento(iIdDocumento, iIdExpediente, 2, iEstado)
+            Dim cmd As Data.IDbCommand = Consultas.dbCmdSelectEstadosDocumento(iIdDocumento, iIdExpediente, 2, New Constantes.EstadosDocumento() {iEstado})
             Dim dsEstados As New Data.DataSet
 
             Database.Item("DBCentral").GetDataSetFromQuery(cmd, dsEstados, "EstadosDocumento")
@@ -460,7 +460,7 @@ Partial Public Class Documento
     Public Sub ActualizaWorkflowEntidadVisadorObjeto(ByVal iIdEntidadVisadorOriginal As Integer, ByVal iIdObjetoWorkflow As Integer, ByVal iIdEntidadVisador As Integer, ByVal dtFechaInicial As Date, ByVal dtFechaFinal As Date, ByVal oAuditValues() As Object)
         Dim cmd, cmd2 As Data.IDbCommand
         Try
-            cmd = Documento.Consultas.dbCmdUpdateWorkflowEntidadVisadorObjetos(iIdEntidadVisadorOriginal, iIdObjetoWorkflow, iIdEntidadVisador, dtFechaInicial, dtFechaFinal, oAuditValues)
+            cmd = Consultas.dbCmdUpdateWorkflowEntidadVisadorObjetos(iIdEntidadVisadorOriginal, iIdObjetoWorkflow, iIdEntidadVisador, dtFechaInicial, dtFechaFinal, oAuditValues)
             Try
                 ' A failure of this update is absorbed by the inner block and never reaches
                 ' the caller.

@@ -23,7 +23,7 @@ Partial Public Class Documento
     ''' selects the document and iIdEntidad the entity the notice is for. Any failure is logged
     ''' and surfaced as LogSavedException.
     ''' </summary>
-    Private Sub ObtenDataSetXMLNotificacionAportaciones(ByRef dbTrans As IDbTransaction, ByVal iIdEntidad As ServiceComponents.Number, ByRef dSetResult As DataSet, ByVal iObjetoUnico As Integer)
+    Private Sub ObtenDataSetXMLNotificacionAportaciones(ByRef dbTrans As IDbTransaction, ByVal iIdEntidad As Generic.ServiceComponents.Number, ByRef dSetResult As DataSet, ByVal iObjetoUnico As Integer)
         Dim dbCmdSelectConceptos As IDbCommand
         Dim dbCmdSelectConceptosTotal As IDbCommand
         Dim dbCmdSelectDocumento As IDbCommand
@@ -314,9 +314,9 @@ Partial Public Class Documento
                     ' The fallback professional gets the Profesional client type. Anything
                     ' else gets NoColegiadoExtranjero.
                     If bEsColegiado Then
-                        dtClientes.Rows.Add([Constantes].TiposClientesParaAvisosEconomicos.Profesional, 0)
+                        dtClientes.Rows.Add(ComponentesDeServidor.Constantes.TiposClientesParaAvisosEconomicos.Profesional, 0)
                     Else
-                        dtClientes.Rows.Add([Constantes].TiposClientesParaAvisosEconomicos.NoColegiadoExtranjero, 0)
+                        dtClientes.Rows.Add(ComponentesDeServidor.Constantes.TiposClientesParaAvisosEconomicos.NoColegiadoExtranjero, 0)
                     End If
                 End If
                 dSetResult.Tables.Add(dtClientes.Copy)

@@ -24,7 +24,7 @@ Partial Public Class Documento
     ''' </summary>
     Public Function dSetInfoVisado(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer) As DataSet
 
-        Dim dsetInfoVisado As New DataSet
+        dsetInfoVisado = New DataSet
         Dim cmdSanciones As IDbCommand
         Dim x As Integer
         Dim id_colegiado As Integer
@@ -532,7 +532,7 @@ Partial Public Class Documento
 
             Dim IdWorkFlow As Integer = Database.Item("DBCentral").GetScalarFromQuery(cmdInsert)
 
-            cmdInsert = Consultas.dbCmdSelectEstadosDocumentos(IdWorkFlow, iIdEstadoDocumento)
+            cmdInsert = Consultas.dbCmdSelectEstadosDocumentos(IdWorkFlow, New Constantes.EstadosDocumento() {iIdEstadoDocumento})
             cmdInsert.Transaction = dbTrans
             Dim IdEstadoDocumentoExistente As Integer = Database.Item("DBCentral").GetScalarFromQuery(cmdInsert)
 

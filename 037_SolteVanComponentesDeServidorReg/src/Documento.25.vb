@@ -69,7 +69,7 @@ Partial Public Class Documento
             ' the deadline is 5 of the next month, shown as "5/<month>/<year>". The setting must
             ' convert with CInt, or the call fails and is logged. The setting is read three times
             ' and Now is taken three times.
-            dRow("Fecha_Aviso_Plazo_Primero") = Now.AddDays(CInt(Configuration.ConfigurationSettings.AppSettings.Get("PlazoDiasPagosAvisosDevengo_Primero"))).Day.ToString() & "/" & Now.AddDays(CInt(Configuration.ConfigurationSettings.AppSettings.Get("PlazoDiasPagosAvisosDevengo_Primero"))).Month.ToString() & "/" & Now.AddDays(CInt(Configuration.ConfigurationSettings.AppSettings.Get("PlazoDiasPagosAvisosDevengo_Primero"))).Year.ToString()
+            dRow("Fecha_Aviso_Plazo_Primero") = Now.AddDays(CInt(System.Configuration.ConfigurationSettings.AppSettings.Get("PlazoDiasPagosAvisosDevengo_Primero"))).Day.ToString() & "/" & Now.AddDays(CInt(System.Configuration.ConfigurationSettings.AppSettings.Get("PlazoDiasPagosAvisosDevengo_Primero"))).Month.ToString() & "/" & Now.AddDays(CInt(System.Configuration.ConfigurationSettings.AppSettings.Get("PlazoDiasPagosAvisosDevengo_Primero"))).Year.ToString()
             dTableEncargantes.Rows.Add(dRow)
 
             dsDocumento.Tables.Add(dTableEncargantes)

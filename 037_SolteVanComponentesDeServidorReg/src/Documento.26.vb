@@ -502,7 +502,7 @@ Partial Public Class Documento
                 cmdDocumentoAceptadoInsert = _
                        dbCmdInsertDocumentoAceptado(iIdExpediente, _
                                               iIdDocumento, iAcepta, _
-                                              sUsuario)
+                                              New Object() {sUsuario})
                 Database.Item("DBCentral").ExecuteQuery(cmdDocumentoAceptadoInsert)
             End If
 

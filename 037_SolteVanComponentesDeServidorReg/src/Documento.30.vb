@@ -206,11 +206,11 @@ Partial Public Class Documento
                                     ' time, so 14:35 today becomes midnight today. That round
                                     ' trip depends on the current culture parsing its own
                                     ' short date format.
-                                    ActualizaWorkflowEntidadVisadorObjeto(CInt(dRowEstructuraDocumental("Id_Entidad_Visador", DataRowVersion.Original)), CInt(dRowEstructuraDocumental("Id_Objeto_Unico_WorkFlow")), CInt(dRowEstructuraDocumental("Id_Entidad_Visador")), CDate(Now.ToShortDateString), Nothing, sUsuario)
+                                    ActualizaWorkflowEntidadVisadorObjeto(CInt(dRowEstructuraDocumental("Id_Entidad_Visador", DataRowVersion.Original)), CInt(dRowEstructuraDocumental("Id_Objeto_Unico_WorkFlow")), CInt(dRowEstructuraDocumental("Id_Entidad_Visador")), CDate(Now.ToShortDateString), Nothing, New Object() {sUsuario})
                                 End If
                                 'No había colegiado visador (lo acaban de poner) y se asignan nuevos objetos en el WorkFlow
                             ElseIf dRowEstructuraDocumental("Id_Entidad_Visador", DataRowVersion.Original) Is DBNull.Value Then
-                                AsignaWorkflowTitularidadObjeto(Nothing, CInt(dRowEstructuraDocumental("Id_Entidad_Visador")), CInt(dRowEstructuraDocumental("Id_Objeto_Unico_WorkFlow")), CInt(dRowEstructuraDocumental("Id_Entidad_Visador")), CDate(Now.ToShortDateString), Nothing, sUsuario)
+                                AsignaWorkflowTitularidadObjeto(Nothing, CInt(dRowEstructuraDocumental("Id_Entidad_Visador")), CInt(dRowEstructuraDocumental("Id_Objeto_Unico_WorkFlow")), CInt(dRowEstructuraDocumental("Id_Entidad_Visador")), CDate(Now.ToShortDateString), Nothing, New Object() {sUsuario})
                             End If
                             bActualizaArbolEncargante = False
                         End If

@@ -22,7 +22,7 @@ Partial Public Class Documento
         Try
             oDS = New DataSet
             oCmd = Consultas.dbCmdSelectDocumentoTipoDocumento(iIdExpediente, iIdDocumento)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmd, oDS, "TipoDocumento")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDS, "TipoDocumento")
 
             If Not oDS Is Nothing AndAlso oDS.Tables.Count > 0 AndAlso oDS.Tables(0).Rows.Count > 0 Then
                 ' Only a value of exactly 1 makes the type mandatory. A missing row, a null or
@@ -69,7 +69,7 @@ Partial Public Class Documento
             oCmd = Consultas.dbCmdSelectDocumentoBasicoPrevio(iIdExpediente)
             ' The current expediente is checked first and returns at once on a match. The
             ' antecedent lookup runs only when nothing is found here.
-            If Generic.Databases.Database("DBCentral").GetScalarFromQuery(oCmd) > 0 Then Return True
+            If Generic.Databases.Database.Item("DBCentral").GetScalarFromQuery(oCmd) > 0 Then Return True
 
             oexp = New Expediente
             Ids = oexp.GetIdsExpedienteCodigoYAntecedente(sCodExpediente)
@@ -80,7 +80,7 @@ Partial Public Class Documento
             'Se toma el expediente antecedente
             If iAntecedente > 0 Then
                 oCmd = Consultas.dbCmdSelectDocumentoBasicoPrevio(iAntecedente)
-                If Generic.Databases.Database("DBCentral").GetScalarFromQuery(oCmd) > 0 Then Return True
+                If Generic.Databases.Database.Item("DBCentral").GetScalarFromQuery(oCmd) > 0 Then Return True
             End If
             Return False
 
@@ -116,7 +116,7 @@ Partial Public Class Documento
             'se tiene en cuenta lo visados y lo previos positivamente
             sData = (48).ToString
             oCmd = Consultas.dbCmdSelectDocumentosPreviosVisados(iIdExpediente, sData)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmd, oDS, "Direcciones")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDS, "Direcciones")
 
             'Visados+previos
             oexp = New Expediente
@@ -130,7 +130,7 @@ Partial Public Class Documento
                 ' Uses the same table name as the first load, since the loops below read only
                 ' "Direcciones".
                 oCmd = Consultas.dbCmdSelectDocumentosPreviosVisados(iAntecedente, sData)
-                Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmd, oDS, "Direcciones")
+                Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDS, "Direcciones")
             End If
 
             ' Billed concepts are searched across all rows before any generated ones. So 1
@@ -192,13 +192,13 @@ Partial Public Class Documento
             ' reported as expired.
             bVigente = True
             oCmd = Consultas.dbCmdSelectDocumento(iIdExpediente, iIdDocumento)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Documento")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Documento")
             If oDs.Tables("Documento").Rows.Count > 0 Then
                 datefechaentrada = oDs.Tables("Documento").Rows(0).Item("fecha_entrada")
             End If
             oCmd = Consultas.dbCmdSelectDocumentoTipoDocumento(iIdExpediente, iIdDocumento)
             ' Both queries fill the same DataSet, each under its own table name.
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmd, oDs, "TipoDocumento")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDs, "TipoDocumento")
             If oDs.Tables("TipoDocumento").Rows.Count > 0 Then
                 datefechainicio = oDs.Tables("TipoDocumento").Rows(0).Item("fecha_inicial")
                 If Not oDs.Tables("TipoDocumento").Rows(0).Item("fecha_final") Is DBNull.Value Then
@@ -257,7 +257,7 @@ Partial Public Class Documento
         Try
             oDs = New DataSet
             oCmd = Consultas.dbCmdSelectDocumentoTiposModificaciones(iIdExpediente, iIdDocumento)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Tipos_Modificaciones")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Tipos_Modificaciones")
 
             'Si han cambiado los datos de los técnicos 
             If dTableTiposModificaciones.Rows.Count > 0 And oDs.Tables("Tipos_Modificaciones").Rows.Count > 0 Then
@@ -270,7 +270,7 @@ Partial Public Class Documento
 
                     'Comprobamos si el docuemento tiene precio final de honorarios
                     oCmd = Consultas.dbCmdSelectDocumentoHonorarios(iIdExpediente, iIdDocumento)
-                    Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Honorarios")
+                    Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Honorarios")
 
                     'Tiene honorarios de precio final
                     If oDs.Tables("Honorarios").Rows.Count > 0 AndAlso Not oDs.Tables("Honorarios").Rows(0).Item("Precio_final") Is DBNull.Value Then
@@ -341,7 +341,7 @@ Partial Public Class Documento
         Try
             oDs = New DataSet
             oCmd = Consultas.dbCmdSelectDocumentoTiposModificaciones(iIdExpediente, iIdDocumento)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Tipos_Modificaciones")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Tipos_Modificaciones")
 
             ' Only row 0 and only three flags are compared. EsNuevo and iEnvioAdministracion
             ' play no part in choosing 0, 1 or 2.
@@ -473,7 +473,7 @@ Partial Public Class Documento
 
             ods = New DataSet
             oCmd = Consultas.dbCmdSelectDocumentoTipoDocumento(iIdExpediente, iIdDocumento)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmd, ods, "TipoDocumento")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmd, ods, "TipoDocumento")
 
             If ods.Tables(0).Rows.Count > 0 Then
                 ' A value of 0 means the document does not go through visado. Any other value
@@ -557,7 +557,7 @@ Partial Public Class Documento
                 Cmd.Transaction = dbTrans
             End If
             Dim iCodigoScalar As Integer
-            iCodigoScalar = CInt(Generic.Databases.Database("DBCentral").GetScalarFromQuery(Cmd))
+            iCodigoScalar = CInt(Generic.Databases.Database.Item("DBCentral").GetScalarFromQuery(Cmd))
             ' Only a scalar of exactly 1 means physical handling. 0 or any other value gives
             ' False.
             If iCodigoScalar = 1 Then
@@ -594,10 +594,10 @@ Partial Public Class Documento
 
         Try
             oCmd = Consultas.dbCmdSelectTipoTrabajoDocumento(iIdExpediente, iIdDocumento, iIdioma)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Tipos_Documentos_Trabajos_Grupos")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Tipos_Documentos_Trabajos_Grupos")
 
             oCmdTT = Consultas.dbCmdSelectTipoTituloDocumento(iIdExpediente, iIdDocumento, iIdioma)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmdTT, oDs, "Tipos_Documentos_Titulos")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmdTT, oDs, "Tipos_Documentos_Titulos")
 
             ' The caller gets both result sets in one DataSet and must read them by these two
             ' table names.
@@ -737,7 +737,7 @@ Partial Public Class Documento
             ' Assigned even when Nothing, which leaves the command outside any transaction.
             ' The overloads without a transaction pass Nothing.
             oCmd.Transaction = dbtrans
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmd, oDsProfesionales, "DocumentosProfesionales")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDsProfesionales, "DocumentosProfesionales")
 
             ' Any returned row counts as having professionals, and no column is inspected.
             If oDsProfesionales.Tables("DocumentosProfesionales").Rows.Count > 0 Then
@@ -770,7 +770,7 @@ Partial Public Class Documento
         Try
             oDs = New DataSet
             oCmd = Consultas.dbCmdSelectDocumentoDeIdWorkflow(iIdObjetoWorkflow)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmd, oDs, "InfoFromWorkflow")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDs, "InfoFromWorkflow")
             ' With no row, both ids stay 0 and the check still runs with them instead of
             ' failing.
             If oDs.Tables("InfoFromWorkflow").Rows.Count > 0 Then

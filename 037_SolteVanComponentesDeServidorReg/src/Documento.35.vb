@@ -452,7 +452,7 @@ Partial Public Class Documento
                     Catch ex As Exception
                         'Habrá encargantes que estén relacionados con otras tablas y no podremos borrarlos por lo que no pasa nada.
                         'Si salta el error por violacion de la integridad referencial lo cogemos y seguimos con el siguiente encargante.
-                        If Not Database("DBCentral").CheckErrorNumber(ex, DBProvider.ErrorTypes.IntegrityReference) Then
+                        If Not Database("DBCentral").CheckErrorNumber(ex, DBProvider.ErrorTypes.ForeignKeyViolation) Then
                             Throw ex
                         End If
                     End Try

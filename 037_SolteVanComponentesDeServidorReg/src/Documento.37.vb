@@ -217,7 +217,7 @@ Partial Public Class Documento
                     estrDoc = New EstructuraDocumental
                     Dim sUltimaRuta2 As String
                     Dim iVersion As Integer
-                    comm = Generic.Databases.Database("DBCentral").OpenTransaction(IsolationLevel.ReadCommitted)
+                    comm = Generic.Databases.Database.Item("DBCentral").OpenTransaction(IsolationLevel.ReadCommitted)
                     dbConn = comm.Connection
                     'generamos la versión completa
                     GenerarYPersistirCveArchivosAVisar(comm, iIdExpediente, iIdDocumento, oAuditValues)
@@ -346,8 +346,8 @@ Partial Public Class Documento
         Finally
             ' Runs on every exit, including when validation failed and no transaction was
             ' opened.
-            Generic.Databases.Database("DBCentral").CloseTransaction(comm)
-            Generic.Databases.Database("DBCentral").CloseConnection(dbConn)
+            Generic.Databases.Database.Item("DBCentral").CloseTransaction(comm)
+            Generic.Databases.Database.Item("DBCentral").CloseConnection(dbConn)
         End Try
 
         Return estadoDocErrores
@@ -459,7 +459,7 @@ Partial Public Class Documento
                 dbComm = dbCmdSelectTipoDocumentosTitulos(iIdTipoDocumentoTitulo)
                 dbComm.Transaction = dbTrans
 
-                Generic.Databases.Database("DBCentral").GetDataSetFromQuery(dbComm, dSetDoc, "Tipo_Documento")
+                Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(dbComm, dSetDoc, "Tipo_Documento")
                 ' The document type must exist; an empty result throws.
                 If dSetDoc.Tables("Tipo_Documento").Rows(0).Item("Custodia") = 1 Then
                     iCustodia = 12
@@ -492,7 +492,7 @@ Partial Public Class Documento
                     ' transaction. Both branches need a row in the SelloBackGround table.
                     iSelloBackground = dSetArchivos.Tables("SelloBackGround").Rows(0).Item("SelloBackGround")
                     For Each drEstructura In dSetArchivos.Tables("archivos").Rows
-                        Generic.Databases.Database("DBCentral").ExecuteQuery(dbCmdUpdateSelloBackgroundEstructura(drEstructura("id_estructura"), iSelloBackground))
+                        Generic.Databases.Database.Item("DBCentral").ExecuteQuery(dbCmdUpdateSelloBackgroundEstructura(drEstructura("id_estructura"), iSelloBackground))
                     Next
                 Else
                     If dSetArchivos.Tables("SelloBackGround").Rows(0).Item("SelloBackGround") = 0 Then

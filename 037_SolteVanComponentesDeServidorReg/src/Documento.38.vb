@@ -531,7 +531,7 @@ Partial Public Class Documento
         Catch lse As LogSavedException
             Throw lse
         Catch ex As Exception
-            Server.LogServer.SaveErrorInLogFile(ex)
+            Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw (New LogSavedException)
         Finally
             ' Disposing the command does not affect the DataSet already filled from it.
@@ -549,7 +549,7 @@ Partial Public Class Documento
         Catch lse As LogSavedException
             Throw lse
         Catch ex As Exception
-            Server.LogServer.SaveErrorInLogFile(ex)
+            Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw (New LogSavedException)
         Finally
         End Try
@@ -604,7 +604,7 @@ Partial Public Class Documento
         Catch lse As LogSavedException
             Throw lse
         Catch ex As Exception
-            Server.LogServer.SaveErrorInLogFile(ex)
+            Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw (New LogSavedException)
         Finally
             If dbcmd IsNot Nothing Then dbcmd.Dispose()

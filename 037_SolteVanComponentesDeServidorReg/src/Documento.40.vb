@@ -389,7 +389,7 @@ Partial Public Class Documento
             Dim oCmd As IDbCommand
             oCmd = Consultas.dbCmdUpdateCFODiligencia(iIdExpediente, iIdDocumento, _
                                                       iEstadoCFODiligenciaNuevo, iIdArchivo, _
-                                                      iIdAviso, sObservaciones, sUsuario)
+                                                      iIdAviso, sObservaciones, New Object() {sUsuario})
             oCmd.Transaction = dbTrans
             Database("DBCentral").ExecuteQuery(oCmd)
 
@@ -418,7 +418,7 @@ Partial Public Class Documento
             oCmd = Consultas.dbCmdUpdateCFODiligencia(iIdExpediente, iIdDocumento, _
                                                       iEstadoCFODiligenciaNuevo, iIdArchivo, _
                                                       iIdAviso, sObservaciones, iUtilizada, _
-                                                      iDelegada, sUsuario)
+                                                      iDelegada, New Object() {sUsuario})
             oCmd.Transaction = dbTrans
             Database("DBCentral").ExecuteQuery(oCmd)
 
@@ -466,7 +466,7 @@ Partial Public Class Documento
             Dim oCmd As IDbCommand
 
             ' Observations always start empty in this overload.
-            oCmd = Consultas.dbCmdInsertCFODiligencia(iIdExpediente, iIdDocumento, iIdEntidadDiligencia, iIdEstadoDiligencia, "", sUsuario)
+            oCmd = Consultas.dbCmdInsertCFODiligencia(iIdExpediente, iIdDocumento, iIdEntidadDiligencia, iIdEstadoDiligencia, "", New Object() {sUsuario})
             oCmd.Transaction = dbTrans
             Database("DBCentral").ExecuteQuery(oCmd)
 
@@ -490,7 +490,7 @@ Partial Public Class Documento
         Try
             Dim oCmd As IDbCommand
 
-            oCmd = Consultas.dbCmdInsertCFODiligencia(iIdExpediente, iIdDocumento, iIdEntidadDiligencia, iIdEstadoDiligencia, sObservaciones, sUsuario)
+            oCmd = Consultas.dbCmdInsertCFODiligencia(iIdExpediente, iIdDocumento, iIdEntidadDiligencia, iIdEstadoDiligencia, sObservaciones, New Object() {sUsuario})
             oCmd.Transaction = dbTrans
             Database("DBCentral").ExecuteQuery(oCmd)
 
@@ -519,7 +519,7 @@ Partial Public Class Documento
 
             oCmd = Consultas.dbCmdInsertCFODiligencia(iIdExpediente, iIdDocumento, iIdEntidadDiligencia, _
                                                       iIdEstadoDiligencia, dFechaSolicitada, dFechaDiligenciada, _
-                                                      iIdArchivo, sObservaciones, sUsuario)
+                                                      iIdArchivo, sObservaciones, New Object() {sUsuario})
             oCmd.Transaction = dbTrans
             Database("DBCentral").ExecuteQuery(oCmd)
 
@@ -557,7 +557,7 @@ Partial Public Class Documento
                                                                iIdArchivoDiligencia, iIdEntidadDiligencia, _
                                                                iIdEstadoDiligencia, sObservaciones, _
                                                                iIdAviso, iUtilizada, iDelegada, _
-                                                               sUsuario)
+                                                               New Object() {sUsuario})
             oCmd.Transaction = dbTrans
             Database("DBCentral").ExecuteQuery(oCmd)
 
@@ -607,7 +607,7 @@ Partial Public Class Documento
             Dim oCmd As IDbCommand
 
             ' The code text parameter is not part of this insert. Observations go in empty.
-            oCmd = Consultas.dbCmdInsertCFOTramite(iIdExpediente, iIdDocumento, iIdEntidadTramite, "", sUsuario)
+            oCmd = Consultas.dbCmdInsertCFOTramite(iIdExpediente, iIdDocumento, iIdEntidadTramite, "", New Object() {sUsuario})
             oCmd.Transaction = dbTrans
             Database("DBCentral").ExecuteQuery(oCmd)
 
@@ -637,7 +637,7 @@ Partial Public Class Documento
             ' The id is drawn from the "Archivos" sequence before the insert so that it can be
             ' returned to the caller.
             iIdArchivo = Database("DBCentral").Sequences.GetNextSequence("Archivos")
-            oCmd = Consultas.dbCmdInsertCFOArchivo(iIdArchivo, iIdExpediente, iIdDocumento, iIdTipoArchivoCFO, sRutaArchivo, sUsuario)
+            oCmd = Consultas.dbCmdInsertCFOArchivo(iIdArchivo, iIdExpediente, iIdDocumento, iIdTipoArchivoCFO, sRutaArchivo, New Object() {sUsuario})
             oCmd.Transaction = dbTrans
             Database("DBCentral").ExecuteQuery(oCmd)
 
@@ -686,7 +686,7 @@ Partial Public Class Documento
             oCmd = Consultas.dbCmdInsertArchivosCategorias(iIdArchivo, iIdExpediente, iIdDocumento, _
                                                            iIdEstructura, iIdTipoCategoriaArchivos, _
                                                            iIdTipoArchivo, sClasificador, sRutaArchivo, _
-                                                           sUsuario)
+                                                           New Object() {sUsuario})
             oCmd.Transaction = dbTrans
             Database("DBCentral").ExecuteQuery(oCmd)
 

@@ -19,7 +19,7 @@ Partial Public Class Documento
         Try
 
             Dim CommandSelect As IDbCommand = Consultas.dbCmdSelectNombreArchivoCFO(iIdTipoArchivoCFO, iIdioma)
-            Return Generic.Databases.Database("DBCentral").GetScalarFromQuery(CommandSelect)
+            Return Generic.Databases.Database.Item("DBCentral").GetScalarFromQuery(CommandSelect)
 
         Catch ex As LogSavedException
 
@@ -104,7 +104,7 @@ Partial Public Class Documento
 
             Dim CommandSelect As IDbCommand = Consultas.dbCmdSelectTiposArchivosCFO(iIdioma)
             Dim dataSet As New DataSet
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Tipos_CFO_Archivos")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Tipos_CFO_Archivos")
 
             Return dataSet
 
@@ -172,7 +172,7 @@ Partial Public Class Documento
 
             'primero recupero  el expediente y el documento
             CommandSelect = Consultas.dbCmdSelectDocumentoDeIdWorkflow(iIdObjetoWorkflow)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Documento")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Documento")
 
             ' Rows(0) assumes the workflow object maps to a document. If no row comes back,
             ' the method fails with a LogSavedException.
@@ -214,14 +214,14 @@ Partial Public Class Documento
             Dim dataSet As New DataSet
 
             CommandSelect = Consultas.dbCmdSelectDocumento(iIdExpediente, iIdDocumento)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Documento")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Documento")
             ' The report reads the document states as Boolean columns of the single Documento
             ' row. Rows(0) assumes the query returned that row.
             dataSet.Tables("Documento").Columns.Add("Documento_Rev_Adm_confirmada", Type.GetType("System.Boolean"))
             dataSet.Tables("Documento").Rows(0)("Documento_Rev_Adm_confirmada") = ComprobarEstados(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.AprobadoAdministrativo)
 
             CommandSelect = Consultas.dbCmdSelectNumIncidenciasAbiertasDocumento(iIdExpediente, iIdDocumento)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "NumIncidenciasAbiertasDocumento")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "NumIncidenciasAbiertasDocumento")
             If Not dataSet.Tables("Documento") Is Nothing Then
                 dataSet.Tables("Documento").Columns.Add("Documento_Pendiente_Modificacion", Type.GetType("System.Boolean"))
                 dataSet.Tables("Documento").Rows(0)("Documento_Pendiente_Modificacion") = ComprobarEstados(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.PendienteModificacionTecnica)
@@ -237,11 +237,11 @@ Partial Public Class Documento
 
             'Obtenemos los tipos de archivos     
             CommandSelect = Consultas.dbCmdSelectTiposArchivosCategorias(iIdioma, iTipoCategoriaArchivo)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Tipos_Archivos")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Tipos_Archivos")
 
             'Obtenemos los archivos subidos para el documento concreto
             CommandSelect = Consultas.dbCmdSelectArchivosCategorias(iIdExpediente, iIdDocumento, iTipoCategoriaArchivo)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Archivos_Tramitacion")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Archivos_Tramitacion")
 
             ' For CFO, the tables are renamed to "Tipos_CFO_Archivos" and "CFO_Archivos", the
             ' same names GetTiposCFOArchivos and GetCFOArchivos fill. The other categories
@@ -258,24 +258,24 @@ Partial Public Class Documento
 
                 'Recuperamos los tipos de estatus para la diligencia
                 CommandSelect = Consultas.dbCmdSelectTiposEstatusDiligencias(iIdioma)
-                Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Tipos_Estatus_Diligencia")
+                Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Tipos_Estatus_Diligencia")
 
                 CommandSelect = Consultas.dbCmdSelectCFODiligencia(iIdExpediente, iIdDocumento)
-                Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "CFO_Diligencias")
+                Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "CFO_Diligencias")
 
                 CommandSelect = Consultas.dbCmdSelectCFOTramite(iIdExpediente, iIdDocumento)
-                Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "CFO_Tramite")
+                Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "CFO_Tramite")
 
             ElseIf iTipoCategoriaArchivo = SolteVan.ComponentesDeServidor.Constantes.TiposCategoriasArchivos.RenunciasFunciones Then
 
                 CommandSelect = Consultas.dbCmdSelectTablaTiposIdiomas("Tipos_Renuncias_Funciones", "Id_Tipo_Renuncia_Funcion", 2, True)
-                Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Tipos_Renuncias_funciones")
+                Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Tipos_Renuncias_funciones")
 
                 CommandSelect = Consultas.dbCmdSelectRenunciasFuncionesDeColegiado(iIdExpediente, iIdDocumento, iIdColegiado)
-                Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Documentos_Renuncias_funciones_Colegiados")
+                Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Documentos_Renuncias_funciones_Colegiados")
 
                 CommandSelect = Consultas.dbCmdSelectColegiadosArchivosCategorias(iIdExpediente, iIdDocumento, iIdColegiado, iTipoCategoriaArchivo)
-                Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Archivos_Tramitacion_Colegiados")
+                Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "Archivos_Tramitacion_Colegiados")
             End If
 
             'Añadimos el número de ficheros de la documentación que tiene el documento
@@ -300,7 +300,7 @@ Partial Public Class Documento
 
                 'DocumentacionFisica
                 CommandSelect = Consultas.dbCmdSelectDatosDocumentacionFisica(iIdExpediente, iIdDocumento, 2)
-                Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "DocumentacionFisica")
+                Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "DocumentacionFisica")
 
             Catch ex3 As Exception
 
@@ -378,7 +378,7 @@ Partial Public Class Documento
             ' passed in by the caller is never committed or closed here; the caller does that.
             If dbTrans Is Nothing Then
 
-                dbTransLocal = Databases.Database("DBCentral").OpenTransaction()
+                dbTransLocal = Databases.Database.Item("DBCentral").OpenTransaction()
                 dbConn = dbTransLocal.Connection
                 dbTrans = dbTransLocal
             End If
@@ -408,8 +408,8 @@ Partial Public Class Documento
         Finally
 
             If Not dbTransLocal Is Nothing Then
-                Generic.Databases.Database("DBCentral").CloseTransaction(dbTransLocal)
-                Generic.Databases.Database("DBCentral").CloseConnection(dbConn)
+                Generic.Databases.Database.Item("DBCentral").CloseTransaction(dbTransLocal)
+                Generic.Databases.Database.Item("DBCentral").CloseConnection(dbConn)
             End If
         End Try
 
@@ -430,7 +430,7 @@ Partial Public Class Documento
             'Si no nos llegan transacción la creamos
             If dbTrans Is Nothing Then
 
-                dbTransLocal = Databases.Database("DBCentral").OpenTransaction()
+                dbTransLocal = Databases.Database.Item("DBCentral").OpenTransaction()
                 dbConn = dbTransLocal.Connection
                 dbTrans = dbTransLocal
             End If
@@ -460,8 +460,8 @@ Partial Public Class Documento
         Finally
 
             If Not dbTransLocal Is Nothing Then
-                Generic.Databases.Database("DBCentral").CloseTransaction(dbTransLocal)
-                Generic.Databases.Database("DBCentral").CloseConnection(dbConn)
+                Generic.Databases.Database.Item("DBCentral").CloseTransaction(dbTransLocal)
+                Generic.Databases.Database.Item("DBCentral").CloseConnection(dbConn)
             End If
         End Try
 
@@ -483,7 +483,7 @@ Partial Public Class Documento
             dsWf = New DataSet
 
             cmdSelect = Consultas.dbCmdSelectDocumentoDeIdWorkflow(iIdObjetoWorkflow)
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(cmdSelect, dsWf, "Documento")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(cmdSelect, dsWf, "Documento")
             ' Rows(0) assumes the workflow object maps to a document. If no row comes back,
             ' the exception is logged and a LogSavedException is thrown.
             Dim iIdExpediente As Integer = dsWf.Tables(0).Rows(0)("Id_Expediente")
@@ -527,7 +527,7 @@ Partial Public Class Documento
             ' The read runs inside dbTrans, so it sees rows changed earlier in the same
             ' transaction.
             command.Transaction = dbTrans
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(command, dsArchivos, "Archivos")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(command, dsArchivos, "Archivos")
 
             ' Each call runs in the same transaction and re-reads the sibling rows, so rows
             ' already deleted earlier in this loop no longer count. For two rows sharing one
@@ -576,7 +576,7 @@ Partial Public Class Documento
             dsArchivo = New DataSet
             command = Consultas.dbCmdSelectArchivoCategorias(iIdArchivo)
             command.Transaction = dbTrans
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(command, dsArchivo, "Archivo")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(command, dsArchivo, "Archivo")
             ' Rows(0) requires the file row to exist. An unknown iIdArchivo ends as a logged
             ' LogSavedException.
             drArchivo = dsArchivo.Tables(0).Rows(0)
@@ -636,7 +636,7 @@ Partial Public Class Documento
                 ' transaction are not counted.
                 command.Transaction = dbTrans
                 dsArchivos = New DataSet
-                Generic.Databases.Database("DBCentral").GetDataSetFromQuery(command, dsArchivos, "Archivos")
+                Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(command, dsArchivos, "Archivos")
 
                 dwArchivosMismaRuta = dsArchivos.Tables(0).DefaultView
                 ' Single quotes are doubled so the path stays a single string literal inside
@@ -655,9 +655,9 @@ Partial Public Class Documento
                                                                           iIdDocumentoComprobar, _
                                                                           drArchivo("Id_Tipo_Archivo_categoria"), _
                                                                           drArchivo("id_tipo_archivo"),
-                                                                          sClasificador, sRutaBBDDHistorico, drArchivo("Fecha_Alta"), sUsuario)
+                                                                          sClasificador, sRutaBBDDHistorico, drArchivo("Fecha_Alta"), New Object() {sUsuario})
                 command.Transaction = dbTrans
-                Generic.Databases.Database("DBCentral").ExecuteQuery(command)
+                Generic.Databases.Database.Item("DBCentral").ExecuteQuery(command)
 
             End If
 
@@ -665,7 +665,7 @@ Partial Public Class Documento
             command = Consultas.dbCmdDeleteArchivoCategorias(iIdArchivo)
             command.Transaction = dbTrans
             ' The row is deleted whether or not the physical file was found.
-            Generic.Databases.Database("DBCentral").ExecuteQuery(command)
+            Generic.Databases.Database.Item("DBCentral").ExecuteQuery(command)
 
         Catch ex As LogSavedException
 
@@ -727,7 +727,7 @@ Partial Public Class Documento
             ' moved to the history folder and no history row is written.
             command = Consultas.dbCmdDeleteArchivoCategoriasDeDocumentoEnlazadasAEstructura(iIdExpediente, iIdDocumento)
             command.Transaction = dbTrans
-            Generic.Databases.Database("DBCentral").ExecuteQuery(command)
+            Generic.Databases.Database.Item("DBCentral").ExecuteQuery(command)
 
         Catch ex As LogSavedException
 
@@ -758,7 +758,7 @@ Partial Public Class Documento
 
             ' Always opens its own transaction and passes it down, so the whole deletion
             ' commits or rolls back as one unit.
-            dbTrans = Databases.Database("DBCentral").OpenTransaction()
+            dbTrans = Databases.Database.Item("DBCentral").OpenTransaction()
             dbConn = dbTrans.Connection
 
             EliminarCFOArchivo(dbTrans, iIdArchivo, sUsuario)
@@ -779,8 +779,8 @@ Partial Public Class Documento
 
         Finally
 
-            Databases.Database("DBCentral").CloseTransaction(dbTrans)
-            Databases.Database("DBCentral").CloseConnection(dbConn)
+            Databases.Database.Item("DBCentral").CloseTransaction(dbTrans)
+            Databases.Database.Item("DBCentral").CloseConnection(dbConn)
 
         End Try
     End Sub
@@ -803,7 +803,7 @@ Partial Public Class Documento
 
             Dim CommandSelect As IDbCommand = Consultas.dbCmdSelectArchivoCFO(iIdExpediente, iIdDocumento, iIdTipoCFOArchivo)
             Dim dataSet As New DataSet
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "CFO_Archivo")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "CFO_Archivo")
             Return dataSet
 
         Catch ex As LogSavedException
@@ -832,7 +832,7 @@ Partial Public Class Documento
 
             Dim CommandSelect As IDbCommand = Consultas.dbCmdSelectArchivosCFO(iIdExpediente, iIdDocumento)
             Dim dataSet As New DataSet
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "CFO_Archivos")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(CommandSelect, dataSet, "CFO_Archivos")
             Return dataSet
 
         Catch ex As LogSavedException

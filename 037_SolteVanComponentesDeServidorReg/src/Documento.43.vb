@@ -473,14 +473,14 @@ Partial Public Class Documento
                                         iIdDocumento, _
                                         iIdExpediente, _
                                         EstadosDocumento.EnTramite, _
-                                        sUsuario)
+                                        New Object() {sUsuario})
 
 
 
                 ' Unlike InsertarEstadoDocumento above, this call and ComprobarEstados receive
                 ' no transaction. A rollback of tTrans in the Catch blocks therefore does not
                 ' cover them through this method.
-                InsertarObjetoProceso(iIdDocumento, iIdExpediente, EstadosWorkflow.EnTramite, sUsuario)
+                InsertarObjetoProceso(iIdDocumento, iIdExpediente, EstadosWorkflow.EnTramite, New Object() {sUsuario})
 
 
             ElseIf (ComprobarEstados(iIdExpediente, _
@@ -495,7 +495,7 @@ Partial Public Class Documento
                                         iIdDocumento, _
                                         iIdExpediente, _
                                         EstadosDocumento.PendienteAprobadoTecnico, _
-                                        sUsuario)
+                                        New Object() {sUsuario})
             End If
 
             ' The commit happens only after every step above succeeds. Any exception before it

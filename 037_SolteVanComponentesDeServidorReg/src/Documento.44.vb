@@ -608,7 +608,7 @@ Partial Public Class Documento
             dbTrans = Database.Item("DBCentral").OpenTransaction
 
             'Denegamos el cfo diligencia para que el técnico revise las modificaciones.
-            dbCmd = Consultas.dbCmdUpdateCFODiligenciaDenegar(iIdExpediente, iIdDocumento, sUsuario)
+            dbCmd = Consultas.dbCmdUpdateCFODiligenciaDenegar(iIdExpediente, iIdDocumento, New Object() {sUsuario})
             ' Each command must be attached to dbTrans. A command left unattached would run
             ' outside the rollback.
             dbCmd.Transaction = dbTrans

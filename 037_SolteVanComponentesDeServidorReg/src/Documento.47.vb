@@ -38,7 +38,7 @@ Partial Public Class Documento
         Try
 
             dsDocumentosAnteriores = New DataSet
-            dbcmd = Documento.Consultas.dbCmdSelectDocumentosAnteriores(iIdExpediente, iIdDocumento)
+            dbcmd = Consultas.dbCmdSelectDocumentosAnteriores(iIdExpediente, iIdDocumento)
             dbcmd.Transaction = dbTrans
             Database.Item("DBCentral").GetDataSetFromQuery(dbcmd, dsDocumentosAnteriores, "Documentos_Anteriores")
             ' With no earlier documents nothing is copied and the method returns without error,
@@ -53,7 +53,7 @@ Partial Public Class Documento
                     Dim strCodArch As String
                     strCodArch = sCodigoArchivoExpedienteFromIdExpediente(iIdExpediente)
                     If strCodArch <> "" Then
-                        oDelegacion = Database.Item("DBCentral").GetScalarFromQuery(Documento.Consultas.dbCmdSelectCodigoDelegacion(strCodArch.Substring(0, 2)))
+                        oDelegacion = Database.Item("DBCentral").GetScalarFromQuery(Consultas.dbCmdSelectCodigoDelegacion(strCodArch.Substring(0, 2)))
                     Else
                         oDelegacion = 9
                     End If
@@ -210,7 +210,7 @@ Partial Public Class Documento
         Try
 
             dsSuperficies_Anteriores = New DataSet
-            dbcmd = Documento.Consultas.dbCmdSelectDocumentosSuperficiesSupTecAnteriores(iIdExpediente, iIdDocumento)
+            dbcmd = Consultas.dbCmdSelectDocumentosSuperficiesSupTecAnteriores(iIdExpediente, iIdDocumento)
             dbcmd.Transaction = dbTrans
             Database.Item("DBCentral").GetDataSetFromQuery(dbcmd, dsSuperficies_Anteriores, "Documentos_Anteriores")
             If Not dsSuperficies_Anteriores Is Nothing AndAlso dsSuperficies_Anteriores.Tables.Count > 0 AndAlso dsSuperficies_Anteriores.Tables(0).Rows.Count > 0 Then
@@ -289,7 +289,7 @@ Partial Public Class Documento
         Try
             ' The link row is written inside dbtrans, so it commits or rolls back with the rest of
             ' that transaction.
-            dbcmd = Documento.Consultas.dbCmdInsertarTrabajoProfesionalRamaDocumento(iIdRama, iIdExpediente, iIdDocumento, oAuditValues)
+            dbcmd = Consultas.dbCmdInsertarTrabajoProfesionalRamaDocumento(iIdRama, iIdExpediente, iIdDocumento, oAuditValues)
             dbcmd.Transaction = dbtrans
             Database.Item("DBCentral").ExecuteQuery(dbcmd)
         Catch ExcepcionLog As Log.LogSavedException
@@ -309,7 +309,7 @@ Partial Public Class Documento
                                                    ByVal oAuditValues() As Object)
         Dim dbcmd As IDbCommand
         Try
-            dbcmd = Documento.Consultas.dbCmdUpdateDocumentoIdVersionProcedencia(iIdExpediente, _
+            dbcmd = Consultas.dbCmdUpdateDocumentoIdVersionProcedencia(iIdExpediente, _
                                                                                   iIdDocumento, _
                                                                                   iIdVersionProcedencia, _
                                                                                   oAuditValues)
@@ -332,7 +332,7 @@ Partial Public Class Documento
                                                    ByVal oAuditValues() As Object)
         Dim dbcmd As IDbCommand
         Try
-            dbcmd = Documento.Consultas.dbCmdUpdateDocumentoTipoRama(iIdExpediente, _
+            dbcmd = Consultas.dbCmdUpdateDocumentoTipoRama(iIdExpediente, _
                                                                                   iIdDocumento, _
                                                                                   iIdTipoRama, _
                                                                                   oAuditValues)
@@ -356,7 +356,7 @@ Partial Public Class Documento
     Public Function DameRamaDeDocumento(ByVal dbtrans As IDbTransaction, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer) As Integer
         Dim dbcmd As IDbCommand
         Try
-            dbcmd = Documento.Consultas.dbCmdSelectRamaDeDocumento(iIdExpediente, iIdDocumento)
+            dbcmd = Consultas.dbCmdSelectRamaDeDocumento(iIdExpediente, iIdDocumento)
             dbcmd.Transaction = dbtrans
             Return Database.Item("DBCentral").GetScalarFromQuery(dbcmd)
         Catch ExcepcionLog As Log.LogSavedException
@@ -372,7 +372,7 @@ Partial Public Class Documento
     Public Function DameIdTipoRamaDeDocumento(ByVal dbtrans As IDbTransaction, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer) As TiposRamas
         Dim dbcmd As IDbCommand
         Try
-            dbcmd = Documento.Consultas.dbCmdSelectIdTipoRamaDeDocumento(iIdExpediente, iIdDocumento)
+            dbcmd = Consultas.dbCmdSelectIdTipoRamaDeDocumento(iIdExpediente, iIdDocumento)
             dbcmd.Transaction = dbtrans
             Return Database.Item("DBCentral").GetScalarFromQuery(dbcmd)
         Catch ExcepcionLog As Log.LogSavedException
@@ -389,7 +389,7 @@ Partial Public Class Documento
         Dim iRama As Integer
         Dim ds As DataSet
         Try
-            dbcmd = Documento.Consultas.dbCmdSelectRamaDeDocumento(iIdExpediente, iIdDocumento)
+            dbcmd = Consultas.dbCmdSelectRamaDeDocumento(iIdExpediente, iIdDocumento)
             dbcmd.Transaction = dbtrans
             iRama = Database.Item("DBCentral").GetScalarFromQuery(dbcmd)
 
@@ -406,7 +406,7 @@ Partial Public Class Documento
         Dim dbcmd As IDbCommand
         Dim dtsVersionesRama As New DataSet
         Try
-            dbcmd = Documento.Consultas.dbCmdSelectVersionesRama(iIdRama, bSoloActivas, bExcluirsinEfecto, iOrden)
+            dbcmd = Consultas.dbCmdSelectVersionesRama(iIdRama, bSoloActivas, bExcluirsinEfecto, iOrden)
             dbcmd.Transaction = dbtrans
             Database.Item("DBCentral").GetDataSetFromQuery(dbcmd, dtsVersionesRama, "VersionesDeRama")
         Catch ExcepcionLog As Log.LogSavedException
@@ -426,7 +426,7 @@ Partial Public Class Documento
         Dim dbcmd As IDbCommand
         Dim dtsVersionesRama As New DataSet
         Try
-            dbcmd = Documento.Consultas.dbCmdSelectVersionesRama(iIdRama, bSoloActivas, False, 0)
+            dbcmd = Consultas.dbCmdSelectVersionesRama(iIdRama, bSoloActivas, False, 0)
             dbcmd.Transaction = dbtrans
             Database.Item("DBCentral").GetDataSetFromQuery(dbcmd, dtsVersionesRama, "VersionesDeRama")
         Catch ExcepcionLog As Log.LogSavedException
@@ -523,7 +523,7 @@ Partial Public Class Documento
         Dim dbcmd As IDbCommand
         Dim dsDocumentos As New DataSet
         Try
-            dbcmd = Documento.Consultas.dbCmdSelectDocumentoTiposModificaciones(iIdExpediente, iIdDocumento)
+            dbcmd = Consultas.dbCmdSelectDocumentoTiposModificaciones(iIdExpediente, iIdDocumento)
             dbcmd.Transaction = dbtrans
 
             Database.Item("DBCentral").GetDataSetFromQuery(dbcmd, dsDocumentos, "TiposModificaciones")

@@ -166,7 +166,7 @@ Partial Public Class Documento
                     End If
 
                     If iIdTipoArchivoCategoria = TiposCategoriasArchivos.DocumentacionDocumento AndAlso iIdTipoArchivo = 7 Then
-                        InsertarEstadoDocumento(iIdDocumento, iIdExpediente, EstadosDocumento.Almacenado, sUsuario)
+                        InsertarEstadoDocumento(iIdDocumento, iIdExpediente, EstadosDocumento.Almacenado, New Object() {sUsuario})
                     End If
 
 
@@ -441,7 +441,7 @@ Partial Public Class Documento
 
             ' Test helper: it visas with fixed arguments under the user "PruebasTraza",
             ' stamped with the current time.
-            Visar(iIdExpediente, iIdDocumento, 1, "Visado para pruebas", Constantes.EstadosDocumento.AprobadoTecnico, Constantes.EstadosDocumento.FinalizadoTecnico, Now, "", 2, 9776, 11, "PruebasTraza")
+            Visar(iIdExpediente, iIdDocumento, 1, "Visado para pruebas", Constantes.EstadosDocumento.AprobadoTecnico, Constantes.EstadosDocumento.FinalizadoTecnico, Now, "", 2, 9776, 11, New Object() {"PruebasTraza"})
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception

@@ -254,17 +254,17 @@ Partial Public Class Documento
                 End If
                 ' The date is written for the whole expediente before this copy is marked
                 ' verified.
-                cmd = Consultas.dbCmdUdpateDocumentacionFechaProcesamientoExpediente(iIdExpediente, dtFechaProcesado, "sa")
+                cmd = Consultas.dbCmdUdpateDocumentacionFechaProcesamientoExpediente(iIdExpediente, dtFechaProcesado, New Object() {"sa"})
                 cmd.Transaction = dbTrans
                 Database.Item("DBCentral").ExecuteQuery(cmd)
-                cmd = Consultas.dbCmdUdpateDocumentacionCopiaAutenticadaVerificacion(iIdCopia, True, iIdExpediente, sExpedienteCodigo, sIdTipo, sIdTipoTramitacion, sCodCol, CopiaAutenticadaEstatus.AProcesar, dtFechaProcesado, "", "sa")
+                cmd = Consultas.dbCmdUdpateDocumentacionCopiaAutenticadaVerificacion(iIdCopia, True, iIdExpediente, sExpedienteCodigo, sIdTipo, sIdTipoTramitacion, sCodCol, CopiaAutenticadaEstatus.AProcesar, dtFechaProcesado, "", New Object() {"sa"})
                 cmd.Transaction = dbTrans
                 Database.Item("DBCentral").ExecuteQuery(cmd)
                 ' Both outcomes come back as a String: the processing date as text, or the
                 ' error text built up above, where each message starts with a space.
                 ValidarDocumentacionCopiaAutenticada = dtFechaProcesado
             Else
-                cmd = Consultas.dbCmdUdpateDocumentacionCopiaAutenticadaVerificacion(iIdCopia, False, iIdExpediente, sExpedienteCodigo, sIdTipo, sIdTipoTramitacion, sCodCol, CopiaAutenticadaEstatus.NoVerificado, Nothing, sError, "sa")
+                cmd = Consultas.dbCmdUdpateDocumentacionCopiaAutenticadaVerificacion(iIdCopia, False, iIdExpediente, sExpedienteCodigo, sIdTipo, sIdTipoTramitacion, sCodCol, CopiaAutenticadaEstatus.NoVerificado, Nothing, sError, New Object() {"sa"})
                 cmd.Transaction = dbTrans
                 Database.Item("DBCentral").ExecuteQuery(cmd)
                 ValidarDocumentacionCopiaAutenticada = sError

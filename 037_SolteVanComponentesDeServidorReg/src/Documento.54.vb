@@ -190,7 +190,7 @@ Partial Public Class Documento
 
                                 ' The hash is computed over the raw XML text as read. Only a
                                 ' positive result leads to validation and moving the files.
-                                iResult = InsertarDocumentacionCopiaAutenticada(Nothing, TipoCopiaAutenticada, EnTaTt, CodigoExpediente, ColegiadoAut, IOUtils.GetFileNameFromPath(sNombreArchivo), userID, Utilities.GeneraHash(sDataXml), False, dFechaCA, Nothing, Nothing, New Number(Nothing), ScanDeviceSerialNumber, Nothing, New Object() {"sa"})
+                                iResult = InsertarDocumentacionCopiaAutenticada(Nothing, TipoCopiaAutenticada, EnTaTt, CodigoExpediente, ColegiadoAut, IOUtils.GetFileNameFromPath(sNombreArchivo), userID, Generic.ServiceComponents.Utilities.GeneraHash(sDataXml), False, dFechaCA, Nothing, Nothing, New Number(Nothing), ScanDeviceSerialNumber, Nothing, New Object() {"sa"})
 
                                 If iResult > 0 Then
                                     ValidarDocumentacionCopiaAutenticada(Nothing, iResult, TipoCopiaAutenticada, EnTaTt, CodigoExpediente, ColegiadoAut, dFechaCA, New Object() {"sa"})
@@ -359,7 +359,7 @@ Partial Public Class Documento
                             If Not dSet.Tables("trabajos") Is Nothing Then
                             End If
                             'No hay manera de que nos llegue
-                            Utilities.AppendRowsToDataTable(dTableMensajesProcesado, dSet.Tables("MensajesProcesado"))
+                            Generic.ServiceComponents.Utilities.AppendRowsToDataTable(dTableMensajesProcesado, dSet.Tables("MensajesProcesado"))
                         End If
                     Next
                 End If
@@ -444,11 +444,11 @@ Partial Public Class Documento
                             If iCount = 1 Then
                                 dSetResult.Tables.Add(dSet.Tables("trabajos").Copy)
                             Else
-                                Utilities.AppendRowsToDataTable(dSetResult.Tables("trabajos"), dSet.Tables("trabajos"))
+                                Generic.ServiceComponents.Utilities.AppendRowsToDataTable(dSetResult.Tables("trabajos"), dSet.Tables("trabajos"))
                             End If
                         End If
                         'No hay manera de que nos llegue
-                        Utilities.AppendRowsToDataTable(dTableMensajesProcesado, dSet.Tables("MensajesProcesado"))
+                        Generic.ServiceComponents.Utilities.AppendRowsToDataTable(dTableMensajesProcesado, dSet.Tables("MensajesProcesado"))
                     End If
                 Next
             End If

@@ -313,7 +313,7 @@ Partial Public Class Documento
 
             If Not bError Then
                 'realizamos retirado -> insertar
-                InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, EstadosDocumento.Retirado, sUsuario)
+                InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, EstadosDocumento.Retirado, New Object() {sUsuario})
 
                 ' A one-row "Retirado" table holding the string "1" tells the caller the
                 ' withdrawal was recorded. It is absent when a check failed.
@@ -569,7 +569,7 @@ Partial Public Class Documento
             If Not bError Then WebCeComprobacionesDeleteTrabajoColegiadosEnEncomenda(dTableErrores, bError, bIgnorarObservaciones, iIdioma, iIdEntidadPropietario, iIdExpediente, iIdTrabajo, iIdColegiado)
 
             'Editamos Colegiado
-            If Not bError Then DarDeBajaColegiadoDeDocumento(iIdExpediente, iIdTrabajo, iIdColegiado, False, DocumentosInterinos.SinCambios, sUsuario)
+            If Not bError Then DarDeBajaColegiadoDeDocumento(iIdExpediente, iIdTrabajo, iIdColegiado, False, DocumentosInterinos.SinCambios, New Object() {sUsuario})
 
         Catch eLogSaved As LogSavedException
             WebCeMensajesProcesadoError(dTableErrores, eLogSaved.Message)
@@ -609,7 +609,7 @@ Partial Public Class Documento
             WebCeComprobacionesInsertDeleteTrabajoColegiadosPromotoresSoloEncomenda(dTableErrores, bError, bIgnorarObservaciones, iIdioma, iIdEntidadPropietario, iIdExpediente, iIdTrabajo)
 
             'Editamos Encargante
-            If Not bError Then DarDeBajaEncarganteDeDocumento(iIdExpediente, iIdTrabajo, iIdEntidad, False, sUsuario)
+            If Not bError Then DarDeBajaEncarganteDeDocumento(iIdExpediente, iIdTrabajo, iIdEntidad, False, New Object() {sUsuario})
 
         Catch eLogSaved As LogSavedException
             WebCeMensajesProcesadoError(dTableErrores, eLogSaved.Message)
@@ -646,7 +646,7 @@ Partial Public Class Documento
             WebCeComprobacionesActualizarTrabajo(dTableErrores, bError, bIgnorarObservaciones, iIdioma, iIdEntidadPropietario, iIdExpediente, iIdTrabajo)
 
             'Editamos Profesional
-            If Not bError Then DarDeBajaProfesionalDeDocumento(iIdExpediente, iIdTrabajo, iIdEntidad, sUsuario)
+            If Not bError Then DarDeBajaProfesionalDeDocumento(iIdExpediente, iIdTrabajo, iIdEntidad, New Object() {sUsuario})
 
         Catch eLogSaved As LogSavedException
             WebCeMensajesProcesadoError(dTableErrores, eLogSaved.Message)

@@ -186,7 +186,7 @@ Partial Public Class Documento
                 ' Reached only when no check has set bHuboError. The three checks before the
                 ' insert check are not gated on bHuboError here, so all of their messages are
                 ' collected before the decision.
-                Call Me.WebCeDarDeAltaColegiadosEnDocumento(Nothing, iIdExpediente, iIdTrabajo, dTableColegiados, iIdEntidadPropietario, sUsuario)
+                Call Me.WebCeDarDeAltaColegiadosEnDocumento(Nothing, iIdExpediente, iIdTrabajo, dTableColegiados, iIdEntidadPropietario, New Object() {sUsuario})
                 ' Rellenamos los datos del trabajo
                 Call Me.WebCeDatosTrabajosAgentes(iIdExpediente, iIdTrabajo, iIdioma, iIdEntidadPropietario, dsCargaDocumento)
                 ' WebCeDatosTrabajosAgentes fills Colegiados, Promotores and OtrosAgentes. The
@@ -252,7 +252,7 @@ Partial Public Class Documento
             'Si no se han encontrado hasta el ultimo momento no se ha encontado ningun error, proseguimos
             If Not bHuboError Then
                 'Damos de alta el o los encarcgantes en el documento
-                Call Me.WebCeDarDeAltaPromotoresEnDocumento(Nothing, iIdExpediente, iIdTrabajo, dTablePromotores, Nothing, iIdEntidadPropietario, sUsuario)
+                Call Me.WebCeDarDeAltaPromotoresEnDocumento(Nothing, iIdExpediente, iIdTrabajo, dTablePromotores, Nothing, iIdEntidadPropietario, New Object() {sUsuario})
                 ' Rellenamos los datos del trabajo
                 Call Me.WebCeDatosTrabajosAgentes(iIdExpediente, iIdTrabajo, iIdioma, iIdEntidadPropietario, dsCargaDocumento)
                 ' Same trimming as in the colegiado insert, leaving only Promotores. A missing

@@ -85,7 +85,7 @@ Partial Public Class Documento
                 ' Built before any removal or addition. Only rows of this table in Added state
                 ' are passed on later, filtered by id_sociedad equal to the company's
                 ' id_colegiado, as the members of that company.
-                Dim dTableColegiadosSociedades As DataTable = WebCePreparadtColegiadosParaAltaMiembrosDeSociedadesEnDocumento(dbtrans, iIdExpediente, iIdTrabajoEncomenda, dTableColegiados, iIdEntidadPropietario, sUsuario)
+                Dim dTableColegiadosSociedades As DataTable = WebCePreparadtColegiadosParaAltaMiembrosDeSociedadesEnDocumento(dbtrans, iIdExpediente, iIdTrabajoEncomenda, dTableColegiados, iIdEntidadPropietario, New Object() {sUsuario})
 
                 ' >>> Colegiados
                 ' 1. Se comprueba si es necesario darlos de baja
@@ -157,7 +157,7 @@ Partial Public Class Documento
                             ' Se da de alta el nuevo colegiado
                             DardeAltaColegiadoDeDocumento(dbtrans, iIdExpediente, iIdTrabajoEncomenda, dRowAgenteNuevo("id_colegiado"), dRowAgenteNuevo("ids_funciones"), _
                                                             dRowAgenteNuevo("porcentaje"), 1, New DataView(dTableColegiadosSociedades, "id_sociedad=" & dRowAgenteNuevo("id_colegiado"), "", DataViewRowState.Added).ToTable, 9, _
-                                                            dRowAgenteNuevo("porcentaje_equitativo"), sUsuario)
+                                                            dRowAgenteNuevo("porcentaje_equitativo"), New Object() {sUsuario})
 
                             bHayAltasColegiadosDocumento = True
                         Else
@@ -171,7 +171,7 @@ Partial Public Class Documento
                 ' shares fall outside 99.99 to 101.01, the equitable-share recalculation is
                 ' run for the commission.
                 If Not ComprobarPorcentajesAgentes(dTableColegiados) Then
-                    WebCeActualizarColegiadosDeDocumentoPorcentajesEquitativos(dbtrans, iIdExpediente, iIdTrabajoEncomenda, sUsuario)
+                    WebCeActualizarColegiadosDeDocumentoPorcentajesEquitativos(dbtrans, iIdExpediente, iIdTrabajoEncomenda, New Object() {sUsuario})
                 End If
 
                 ' >>> Promotores
@@ -181,7 +181,7 @@ Partial Public Class Documento
                     ' stored value do not turn into a removal plus an addition.
                     If dTablePromotores.Select("nif='" & dRowPromotorActual("nif").Trim & "'").Length = 0 Then
                         ' Se da de baja el promotor
-                        DarDeBajaEncarganteDeDocumento(dbtrans, iIdExpediente, iIdTrabajoEncomenda, CInt(dRowPromotorActual("id_entidad")), False, sUsuario)
+                        DarDeBajaEncarganteDeDocumento(dbtrans, iIdExpediente, iIdTrabajoEncomenda, CInt(dRowPromotorActual("id_entidad")), False, New Object() {sUsuario})
 
                         ' Loops over all current architects, including the owner, those
                         ' removed above and non-Arquitecto types. For each one whose reachable
@@ -217,12 +217,12 @@ Partial Public Class Documento
                     Dim dRowPromotorActual() As DataRow = dTablePromotoresActuales.Select("nif='" & dRowPromotorNuevo("nif").Trim & "'")
                     If dRowPromotorActual.Length = 0 Then
                         ' Se da de alta el nuevo promotor
-                        WebCeDarDeAltaPromotorEnDocumento(dbtrans, iIdExpediente, iIdTrabajoEncomenda, dRowPromotorNuevo, dTableColegiados, iIdEntidadPropietario, sUsuario)
+                        WebCeDarDeAltaPromotorEnDocumento(dbtrans, iIdExpediente, iIdTrabajoEncomenda, dRowPromotorNuevo, dTableColegiados, iIdEntidadPropietario, New Object() {sUsuario})
                         bHayAltasPromotoresDocumento = True
                     Else
                         ' Se actualiza el promotor (Datos personales y Aporta documentación)
                         Dim iIdEntidadActual As Integer = dRowPromotorActual(0)("id_entidad")
-                        WebCeActualizarPromotorEnDocumento(dbtrans, iIdExpediente, iIdTrabajoEncomenda, iIdEntidadActual, dRowPromotorNuevo, dTableColegiados, iIdEntidadPropietario, sUsuario)
+                        WebCeActualizarPromotorEnDocumento(dbtrans, iIdExpediente, iIdTrabajoEncomenda, iIdEntidadActual, dRowPromotorNuevo, dTableColegiados, iIdEntidadPropietario, New Object() {sUsuario})
 
                     End If
                 Next
@@ -230,7 +230,7 @@ Partial Public Class Documento
                 ' If the client table has no id_sociedad column, every row's share counts
                 ' toward the total.
                 If Not ComprobarPorcentajesAgentes(dTablePromotores) Then
-                    WebCeActualizarPromotorDeDocumentoPorcentajesEquitativos(dbtrans, iIdExpediente, iIdTrabajoEncomenda, sUsuario)
+                    WebCeActualizarPromotorDeDocumentoPorcentajesEquitativos(dbtrans, iIdExpediente, iIdTrabajoEncomenda, New Object() {sUsuario})
                 End If
 
             Else
@@ -242,13 +242,13 @@ Partial Public Class Documento
                     If dRowPromotorActual.Length <> 0 Then
                         ' Se actualiza el promotor (Datos personales y Aporta documentación)
                         Dim iIdEntidadActual As Integer = dRowPromotorActual(0)("id_entidad")
-                        WebCeActualizarPromotorEnDocumento(dbtrans, iIdExpediente, iIdTrabajoEncomenda, iIdEntidadActual, dRowPromotorNuevo, dTableColegiados, iIdEntidadPropietario, sUsuario)
+                        WebCeActualizarPromotorEnDocumento(dbtrans, iIdExpediente, iIdTrabajoEncomenda, iIdEntidadActual, dRowPromotorNuevo, dTableColegiados, iIdEntidadPropietario, New Object() {sUsuario})
                     End If
                 Next
 
                 ' The share check and recalculation run in this mode too.
                 If Not ComprobarPorcentajesAgentes(dTablePromotores) Then
-                    WebCeActualizarPromotorDeDocumentoPorcentajesEquitativos(dbtrans, iIdExpediente, iIdTrabajoEncomenda, sUsuario)
+                    WebCeActualizarPromotorDeDocumentoPorcentajesEquitativos(dbtrans, iIdExpediente, iIdTrabajoEncomenda, New Object() {sUsuario})
                 End If
 
             End If

@@ -382,7 +382,7 @@ Partial Public Class Documento
                 ' An update is tried first. The insert runs only when the update reports False, so
                 ' repeated calls do not add the same client twice to this document.
                 If ActualizarEncarganteDeDocumento(dbtrans, iIdExpediente, iIdDocumento, idPromotor, dtPorcentaje, sUsuario, "", "", "", "", Nothing) = False Then
-                    InsertarEncarganteDeDocumento(dbtrans, iIdExpediente, iIdDocumento, idPromotor, dtPorcentaje, sUsuario)
+                    InsertarEncarganteDeDocumento(dbtrans, iIdExpediente, iIdDocumento, idPromotor, dtPorcentaje, New Object() {sUsuario})
                 End If
                 IncluirInformacionEntidadEncarganteEnDocumento(dbtrans, iIdExpediente, iIdDocumento, idPromotor, sNif, sNombre, sApellido1, sApellido2, dTableInfoContacto, sUsuario)
                 ' The shares are recalculated after the client is added, so the new client is
@@ -404,7 +404,7 @@ Partial Public Class Documento
                         ' annulled documents keep their clients. These get a plain insert, with no
                         ' update attempt first.
                         If drow("fecha_visado") Is DBNull.Value And drow("titulo_complementario").ToString.IndexOf("[Anulado]") = -1 Then
-                            InsertarEncarganteDeDocumento(dbtrans, iIdExpediente, drow("id_documento"), idPromotor, dtPorcentaje, sUsuario)
+                            InsertarEncarganteDeDocumento(dbtrans, iIdExpediente, drow("id_documento"), idPromotor, dtPorcentaje, New Object() {sUsuario})
                             IncluirInformacionEntidadEncarganteEnDocumento(dbtrans, iIdExpediente, drow("id_documento"), idPromotor, sNif, sNombre, sApellido1, sApellido2, dTableInfoContacto, sUsuario)
                         End If
                     Next

@@ -91,7 +91,7 @@ Partial Public Class Documento
             Database.Item("DBCentral").GetDataSetFromQuery(dbCommand, dSetResultados, "NumIncidenciasAbiertasDocumento")
 
             ' obtiene los estados pendiente de modificacion tecnica para ver si es vuelta atrás
-            dbCmdEstados = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.PendienteModificacionTecnica)
+            dbCmdEstados = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.PendienteModificacionTecnica})
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdEstados, dSetResultados, "PendienteModificacionTecnica")
 
             ' The DataSet holds two tables, "NumIncidenciasAbiertasDocumento" and

@@ -44,7 +44,7 @@ Partial Public Class Documento
             ' rather than in the temporary upload area, and that selects the copy source below.
             Dim bYaEstabaEnTramit As Boolean = Me.ComprobarEstados(iIdExpediente, iIdTrabajo, EstadosDocumento.EnTramite)
 
-            dTransact = CType(Database.Item("DBCentral"), Database).OpenTransaction
+            dTransact = Database.Item("DBCentral").OpenTransaction
             dbConnection = dTransact.Connection
 
             ' A new case code and archive code are assigned only for codes not recognised by
@@ -55,14 +55,14 @@ Partial Public Class Documento
                 sCodigoExpediente = iIdExpediente.ToString
                 sCodigoExpediente = oExpediente.GetCodigoGeneralNuevoExpediente(dTransact, Now, 9, True)
 
-                oExpediente.UpdateExpedienteCodigo(dTransact, iIdExpediente, sCodigoExpediente, sUsuario)
-                oExpediente.UpdateExpedienteCodigoArchivo(dTransact, iIdExpediente, oExpediente.GetCodigoArchivoNuevoExpediente(dTransact, Now, iCodDelegacion, True), sUsuario)
-                oExpediente.UpdateExpedienteFechaEntrada(dTransact, iIdExpediente, Now, sUsuario)
+                oExpediente.UpdateExpedienteCodigo(dTransact, iIdExpediente, sCodigoExpediente, New Object() {sUsuario})
+                oExpediente.UpdateExpedienteCodigoArchivo(dTransact, iIdExpediente, oExpediente.GetCodigoArchivoNuevoExpediente(dTransact, Now, iCodDelegacion, True), New Object() {sUsuario})
+                oExpediente.UpdateExpedienteFechaEntrada(dTransact, iIdExpediente, Now, New Object() {sUsuario})
 
                 LogServer.SaveEventInLogFile("expediente creado:" & sCodigoExpediente)
             End If
 
-            sCarpetaExpediente = lOEstructuraDocumental.WebCeCerrarEntrega(dTransact, iIdExpediente, iIdTrabajo, iIdEstructuraEntrega, dTableEstructuras, sUsuario)
+            sCarpetaExpediente = lOEstructuraDocumental.WebCeCerrarEntrega(dTransact, iIdExpediente, iIdTrabajo, iIdEstructuraEntrega, dTableEstructuras, New Object() {sUsuario})
 
             If Not bYaEstabaEnTramit Then
 
@@ -70,14 +70,14 @@ Partial Public Class Documento
                 ' case id to the store path keyed by the case code, and the files are copied to
                 ' match. The path rewrite and the copy must use the same folder name returned by
                 ' WebCeCerrarEntrega.
-                lOEstructuraDocumental.WebCeActualizarRutaEstructurasArchivo(dTransact, dTableArchivos, iIdExpediente.ToString & "\" & iIdTrabajo.ToString & "\" & CARPETA_ENTREGA, sCodigoExpediente & "\" & iIdTrabajo.ToString & "\" & sCarpetaExpediente.ToString, False, sUsuario)
+                lOEstructuraDocumental.WebCeActualizarRutaEstructurasArchivo(dTransact, dTableArchivos, iIdExpediente.ToString & "\" & iIdTrabajo.ToString & "\" & CARPETA_ENTREGA, sCodigoExpediente & "\" & iIdTrabajo.ToString & "\" & sCarpetaExpediente.ToString, False, New Object() {sUsuario})
 
                 Generic.ServiceComponents.IOUtils.CopyDirectories(sRutaBaseWebCe & "\" & iIdExpediente & "\" & iIdTrabajo.ToString & "\" & CARPETA_ENTREGA, sRutaBase & "\" & sCodigoExpediente & "\" & iIdTrabajo.ToString & "\" & sCarpetaExpediente.ToString)
             Else
 
                 ' On a resubmission, the source is the CARPETA_ENTREGA folder already in the
                 ' store, and the destination folder is created before copying.
-                lOEstructuraDocumental.WebCeActualizarRutaEstructurasArchivo(dTransact, dTableArchivos, sCodigoExpediente & "\" & iIdTrabajo.ToString & "\" & CARPETA_ENTREGA, sCodigoExpediente & "\" & iIdTrabajo.ToString & "\" & sCarpetaExpediente.ToString, False, sUsuario)
+                lOEstructuraDocumental.WebCeActualizarRutaEstructurasArchivo(dTransact, dTableArchivos, sCodigoExpediente & "\" & iIdTrabajo.ToString & "\" & CARPETA_ENTREGA, sCodigoExpediente & "\" & iIdTrabajo.ToString & "\" & sCarpetaExpediente.ToString, False, New Object() {sUsuario})
                 IO.Directory.CreateDirectory(sRutaBase & "\" & sCodigoExpediente & "\" & iIdTrabajo.ToString & "\" & sCarpetaExpediente.ToString)
 
                 LogServer.SaveErrorInLogFile(" copiando de   " & sRutaBase & "\" & sCodigoExpediente & "\" & iIdTrabajo.ToString & "\" & CARPETA_ENTREGA & "     a    " & sRutaBase & "\" & sCodigoExpediente & "\" & iIdTrabajo.ToString & "\" & sCarpetaExpediente.ToString)
@@ -99,14 +99,14 @@ Partial Public Class Documento
             ' and stamps the entry date. A work already incorporated only gets
             ' PendienteAprobadoTecnico added.
             If Not Me.ComprobarEstados(iIdExpediente, iIdTrabajo, EstadosDocumento.IncorporadoAGestion) Then
-                Me.InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, EstadosDocumento.Entregado, sUsuario)
-                Me.InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, EstadosDocumento.IncorporadoAGestion, sUsuario)
-                Me.InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, EstadosDocumento.EnTramite, sUsuario)
+                Me.InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, EstadosDocumento.Entregado, New Object() {sUsuario})
+                Me.InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, EstadosDocumento.IncorporadoAGestion, New Object() {sUsuario})
+                Me.InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, EstadosDocumento.EnTramite, New Object() {sUsuario})
 
                 ' Passing Nothing runs the update outside any transaction.
                 Me.UpdateTrabajoFechaEntrada(Nothing, iIdExpediente, iIdTrabajo, Now, New Object() {sUsuario})
             Else
-                Me.InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, EstadosDocumento.PendienteAprobadoTecnico, sUsuario)
+                Me.InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, EstadosDocumento.PendienteAprobadoTecnico, New Object() {sUsuario})
 
             End If
 
@@ -161,7 +161,7 @@ Partial Public Class Documento
             command = dbCmdUpdateDocumentoPresentado(iIdExpediente, iIdTrabajo, 1)
 
             command.Transaction = dbtrans
-            CType(Database.Item("DBCentral"), Database).ExecuteQuery(command)
+            Database.Item("DBCentral").ExecuteQuery(command)
 
         Catch oLogExc As LogSavedException
             Throw oLogExc
@@ -184,7 +184,7 @@ Partial Public Class Documento
             command = dbCmdUpdateTrabajoFechaEntrada(iIdExpediente, iIdTrabajo, dtFechaEntrada, oAuditUpdate)
             command.Transaction = dbtrans
 
-            Return CType(Database.Item("DBCentral"), Database).ExecuteQuery(command)
+            Return Database.Item("DBCentral").ExecuteQuery(command)
 
         Catch oLogExc As LogSavedException
             Throw oLogExc

@@ -606,7 +606,7 @@ Partial Public Class Documento
             If iError > 0 Then
                 ' The state is set back to PendienteAprobadoTecnico before the document is
                 ' marked for resync.
-                Me.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, EstadosDocumento.PendienteAprobadoTecnico, sUsuario)
+                Me.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, EstadosDocumento.PendienteAprobadoTecnico, New Object() {sUsuario})
                 ' The calling thread is blocked for two seconds between the two steps.
                 System.Threading.Thread.Sleep(2000)
                 Me.MarcarDocumentoParaResincronizar(iIdExpediente, iIdDocumento, sUsuario)

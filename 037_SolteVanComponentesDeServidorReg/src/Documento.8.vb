@@ -290,7 +290,7 @@ Partial Public Class Documento
                 If Not ComponentesDeServidor.Constantes.TORNERA Then
                     ' oAuditValues(0) is taken as the initial user, so the audit array needs at
                     ' least one element.
-                    dbCmd = ComponentesDeServidor.Consultas.dbCmdUpdateDocumentoAuditoriaUsuarioInicial(iIdExpediente, iIdDocumentoTitulo, oAuditValues(0), ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.NINGUNO, 0)
+                    dbCmd = Consultas.dbCmdUpdateDocumentoAuditoriaUsuarioInicial(iIdExpediente, iIdDocumentoTitulo, oAuditValues(0), ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.NINGUNO, 0)
                     dbCmd.Transaction = dbTrans
                     Database.Item("DBCentral").ExecuteQuery(dbCmd)
                 End If
@@ -322,7 +322,7 @@ Partial Public Class Documento
                 InsertarFasesSegunDocumentoTitulo(dbTrans, iIdExpediente, iIdDocumentoTitulo, iIdTipoDocumentoTitulo, oAuditValues)
                 Try
                     ' Counter insertion errors are ignored, so this step never fails the save.
-                    If ComponentesDeServidor.Constantes.TORNERA Then Database.Item("DBCentral").ExecuteQuery(ComponentesDeServidor.Consultas.dbCmdInsertDocumentoContadores(iIdExpediente, iIdDocumentoTitulo, oAuditValues))
+                    If ComponentesDeServidor.Constantes.TORNERA Then Database.Item("DBCentral").ExecuteQuery(Consultas.dbCmdInsertDocumentoContadores(iIdExpediente, iIdDocumentoTitulo, oAuditValues))
                 Catch ex As Exception
                 End Try
                 ' Si el documento es un "Certificado Final De Obra", iniciamos el circuito de tramitación por TORTAFEN
@@ -439,7 +439,7 @@ Partial Public Class Documento
             Database.Item("DBCentral").ExecuteQuery(dbCmdInsert)
 
             If Not ComponentesDeServidor.Constantes.TORNERA Then
-                dbCmd = ComponentesDeServidor.Consultas.dbCmdUpdateDocumentoAuditoriaUsuarioInicial(iIdExpediente, iIdDocumentoTitulo, oAuditValues(0), ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.NINGUNO, 0)
+                dbCmd = Consultas.dbCmdUpdateDocumentoAuditoriaUsuarioInicial(iIdExpediente, iIdDocumentoTitulo, oAuditValues(0), ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.NINGUNO, 0)
                 dbCmd.Transaction = dbTrans
                 Database.Item("DBCentral").ExecuteQuery(dbCmd)
             End If
@@ -608,7 +608,7 @@ Partial Public Class Documento
                     ' Reseña data is applied only in TORNERA and only when the attribute
                     ' has a value.
                     If Not sValor Is Nothing Then
-                        dbCmd = ComponentesDeServidor.Consultas.dbCmdUpdateConceptoEconomicosInfoColegiadosResena(iIdExpediente, iIdDocumento, iIdColegiado, sValor)
+                        dbCmd = Consultas.dbCmdUpdateConceptoEconomicosInfoColegiadosResena(iIdExpediente, iIdDocumento, iIdColegiado, sValor)
                         dbCmd.Transaction = dbTransaction
                         Database.Item("DBCentral").ExecuteQuery(dbCmd)
                     End If

@@ -302,7 +302,7 @@ Partial Public Class Documento
             Dim id As Integer = Database("DBCentral").Sequences.GetNextSequence(90)
 
             'Creamos una Documentación física vacia para ese documento por si no ha subido los archivos a la base de datos
-            dbCmd = Consultas.dbCmdInsertDatosDocumentacionFisica(id, iIdExpediente, iIdDocumento, iIdGrupoDocumental, iIdDocumentacion, iIdDelegacion, dtFechaEntrada, sObservaciones, sUsuario)
+            dbCmd = Consultas.dbCmdInsertDatosDocumentacionFisica(id, iIdExpediente, iIdDocumento, iIdGrupoDocumental, iIdDocumentacion, iIdDelegacion, dtFechaEntrada, sObservaciones, New Object() {sUsuario})
             Database("DBCentral").ExecuteQuery(dbCmd)
 
         Catch exLog As LogSavedException
@@ -319,7 +319,7 @@ Partial Public Class Documento
 
             ' Removal goes through an update command keyed by id, not a delete, and records the
             ' user.
-            dbCmd = Consultas.dbCmdUpdateDatosDocumentacionFisicaFechaFinal(iIdDocumentacionFisica, sUsuario)
+            dbCmd = Consultas.dbCmdUpdateDatosDocumentacionFisicaFechaFinal(iIdDocumentacionFisica, New Object() {sUsuario})
             Database("DBCentral").ExecuteQuery(dbCmd)
 
         Catch exLog As LogSavedException
@@ -355,7 +355,7 @@ Partial Public Class Documento
             Dim id As Integer = Database("DBCentral").Sequences.GetNextSequence("Archivos")
 
             'Creamos el archivo asociado a la documentación
-            dbCmd = Consultas.dbCmdInsertArchivoDocumentacionFisica(id, iIdExpediente, iIdDocumento, iIdDocumentacion, sRuta, dtFechaEntrada, sUsuario)
+            dbCmd = Consultas.dbCmdInsertArchivoDocumentacionFisica(id, iIdExpediente, iIdDocumento, iIdDocumentacion, sRuta, dtFechaEntrada, New Object() {sUsuario})
             Database("DBCentral").ExecuteQuery(dbCmd)
 
         Catch exLog As LogSavedException
@@ -371,7 +371,7 @@ Partial Public Class Documento
         Try
             Dim dbCmd As IDbCommand
 
-            dbCmd = Consultas.dbCmdUpdateArchivoDocumentacionFisica(iIdArchivo, iIdDocumentacion, dtFechaEntrada, sRuta, sUsuario)
+            dbCmd = Consultas.dbCmdUpdateArchivoDocumentacionFisica(iIdArchivo, iIdDocumentacion, dtFechaEntrada, sRuta, New Object() {sUsuario})
             Database("DBCentral").ExecuteQuery(dbCmd)
 
         Catch exLog As LogSavedException
@@ -429,7 +429,7 @@ Partial Public Class Documento
             sRutaAModificar = sRutaArchivoAntiguo.Replace(sRutaAntiguaAReplace, Path.Combine(sDirectorioArchivosEliminados, NombreArchivoNuevo))
 
             ' The record keeps pointing at the file under its new name and location.
-            dbCmd = Consultas.dbCmdUpdateArchivoDocumentacionFisicaFechaFinal(iIdArchivo, sRutaAModificar, sUsuario)
+            dbCmd = Consultas.dbCmdUpdateArchivoDocumentacionFisicaFechaFinal(iIdArchivo, sRutaAModificar, New Object() {sUsuario})
             Database("DBCentral").ExecuteQuery(dbCmd)
 
         Catch exLog As LogSavedException

@@ -259,7 +259,7 @@ Partial Public Class Documento
                 ' ComprobarEstados takes no transaction; it is given only the document keys.
                 If ComprobarEstados(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.PendienteModificacionTecnica) Then
                     ' Inserto el estado.
-                    InsertarEstadoDocumento(dbTrans, iIdDocumento, iIdExpediente, Constantes.EstadosDocumento.PendienteAprobadoTecnico, sUsuario)
+                    InsertarEstadoDocumento(dbTrans, iIdDocumento, iIdExpediente, Constantes.EstadosDocumento.PendienteAprobadoTecnico, New Object() {sUsuario})
                 End If
             Else
                 drIncidencias = dsDocumentosAsociados.Tables("Incidencias").Select("Fecha_Baja IS NULL AND Id_Incidencia = " & 888)
@@ -394,7 +394,7 @@ Partial Public Class Documento
                                                Now, sUsuario)
                 If ComprobarEstados(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.PendienteModificacionTecnica) Then
                     ' Inserto el estado.
-                    InsertarEstadoDocumento(dbTrans, iIdDocumento, iIdExpediente, Constantes.EstadosDocumento.PendienteAprobadoTecnico, sUsuario)
+                    InsertarEstadoDocumento(dbTrans, iIdDocumento, iIdExpediente, Constantes.EstadosDocumento.PendienteAprobadoTecnico, New Object() {sUsuario})
                 End If
             Else
                 ' Doy de baja las incidencias pendientes de ese tipo.
@@ -616,7 +616,7 @@ Partial Public Class Documento
                                                                         1, _
                                                                         True, _
                                                                         Now, sCalle, sNumero, sPiso, sCodPostal, _
-                                                                        sCodMunicipio, New Generic.ServiceComponents.Number(50000), sUsuario)
+                                                                        sCodMunicipio, New Generic.ServiceComponents.Number(50000), New Object() {sUsuario})
                     End If
 
                     ' Ahora nos preocupamos de modificar el Mail del ciudadano
@@ -636,7 +636,7 @@ Partial Public Class Documento
                                                              3, _
                                                              sCodigoMail, _
                                                              True, _
-                                                             sUsuario)
+                                                             New Object() {sUsuario})
                     End If
 
                 End If

@@ -14,6 +14,7 @@ Public Enum TiposEstadoVerificado As Integer
     Pendiente = 0
     Reservado = 1
     Revisado = 2
+    Verificado = 3
 End Enum
 
 Public Enum TiposEstadosInformaticos As Integer
@@ -33,4 +34,5 @@ Public Enum TiposEstructuras As Integer
     FicheroBasico = 3
     Fichero = 4
     Entrega = 5
+    Archivo = 6
 End Enum

@@ -57,14 +57,6 @@ Partial Public Class EstructuraDocumental
 
     End Function
 
-    Private Function bRutaDentroDeCarpeta(sRutaBase As String, sRuta As String) As Boolean
-        Dim sBase As String = IO.Path.GetFullPath(IO.Path.Combine(sRutaBase, "."))
-        If Not sBase.EndsWith(IO.Path.DirectorySeparatorChar.ToString()) Then
-            sBase &= IO.Path.DirectorySeparatorChar
-        End If
-        Return IO.Path.GetFullPath(sRuta).StartsWith(sBase, StringComparison.OrdinalIgnoreCase)
-    End Function
-
     Public Function GetPropiedadesDocumento(iIdAgente As Integer, iIdExpediente As Integer, iIdDocumento As Integer, ByRef sXmlResponse As String) As String
 
         Dim oExpediente As Expediente = New Expediente()
@@ -312,7 +304,7 @@ Partial Public Class EstructuraDocumental
         End Try
     End Function
 
-    Public Function CrearXmlResponse(sCodRespuesta As String, sError As String, oParams As ArrayList) As String
+    Public Function CrearXmlResponse(sCodRespuesta As String, Optional sError As String = "", Optional oParams As ArrayList = Nothing) As String
         Try
             Dim xml As XmlDocument
             Dim xmlElemento As XmlElement

@@ -5,7 +5,6 @@ Imports System.IO
 Partial Public Class EstructuraDocumental
 Inherits MarshalByRefObject
 
-    Private Property m_oEstructuraDocBBDD As EstructuraDocumentalBBDD
 
 #Region "Tablas de registro de archivos"
     Friend Function DameIdArchivoDeEstructuraDocumental(ByVal dbtrans As System.Data.IDbTransaction, ByVal iIdEstructura As Integer) As Integer

@@ -12,7 +12,6 @@ Partial Public Class EstructuraDocumental
     Inherits MarshalByRefObject
 
 
-    Private Property m_oEstructuraDocBBDD As EstructuraDocumentalBBDD
 
 
 #Region " Descarga de archivos"

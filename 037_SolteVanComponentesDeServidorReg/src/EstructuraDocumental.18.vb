@@ -214,7 +214,7 @@ Partial Public Class EstructuraDocumental
             If Not iErrores Then WebCeComprobacionesPostArchivo(oDt, iErrores, True, iIdioma, iIdEstructuraPadre, sNombreArchivo, iIdExpediente, iIdTrabajo, oBytesArchivo)
             If Not iErrores Then
                 iId_Archivo = InsertarArchivoDesdeOrigen(Nothing, iIdExpediente, iIdTrabajo, iIdEstructuraPadre, "", sNombreArchivo, _
-                                                           oBytesArchivo, iIdioma, sUsuario)
+                                                           oBytesArchivo, iIdioma, New Object() {sUsuario})
                 dsNewEstructuras = WebCePreparadSetEstructurasArchivos(iIdExpediente, iIdTrabajo, iIdEstructuraPadre, Nothing)
                 oDs = dsNewEstructuras
             End If
@@ -259,7 +259,7 @@ Partial Public Class EstructuraDocumental
                 Dim dtEstructuras As New DataTable
                 dtEstructuras.Columns.Add("Id_Estructura", Type.GetType("System.Int32"))
                 dtEstructuras.Rows.Add(iIdEstructura)
-                m_oEstructuraDocBBDD.WebCeBorrarEstructuras(iIdExpediente, iIdTrabajo, dtEstructuras, sUsuario)
+                m_oEstructuraDocBBDD.WebCeBorrarEstructuras(iIdExpediente, iIdTrabajo, dtEstructuras, New Object() {sUsuario})
             End If
         Catch ex As LogSavedException
             Call WebCeMensajesProcesadoError(oDt, ex.Message)
@@ -329,7 +329,7 @@ Partial Public Class EstructuraDocumental
             If Not iErrores Then
                 'Nos guardamos las carpetas contenedoras
                 dtCarpetasEstructuras = WebCeDameCarpetasDeArchivos(iIdExpediente, iIdTrabajo, dTableEstructuras)
-                m_oEstructuraDocBBDD.WebCeBorrarEstructuras(iIdExpediente, iIdTrabajo, dTableEstructuras, sUsuario)
+                m_oEstructuraDocBBDD.WebCeBorrarEstructuras(iIdExpediente, iIdTrabajo, dTableEstructuras, New Object() {sUsuario})
 
                 dsNewEstructuras = WebCePreparadSetEstructurasArchivos(iIdExpediente, iIdTrabajo, iIdEstructuraPadreMostrarArchivos, dtCarpetasEstructuras)
                 oDs = dsNewEstructuras
@@ -391,7 +391,7 @@ Partial Public Class EstructuraDocumental
 
             If Not iErrores Then WebCeComprobacionesSelectEstructura(oDt, iErrores, True, iIdioma, iIdEntidadPropietario, iIdExpediente, iIdTrabajo, iIdEstructura, False)
             If Not iErrores Then WebCeComprobacionesSelectEstructuraCarpeta(oDt, iErrores, True, iIdioma, iIdEntidadPropietario, iIdEstructura)
-            If Not iErrores Then m_oEstructuraDocBBDD.WebCeBorrarEstructurasDeCarpeta(iIdExpediente, iIdTrabajo, iIdEstructura, sUsuario)
+            If Not iErrores Then m_oEstructuraDocBBDD.WebCeBorrarEstructurasDeCarpeta(iIdExpediente, iIdTrabajo, iIdEstructura, New Object() {sUsuario})
 
         Catch ex As LogSavedException
             Call WebCeMensajesProcesadoError(oDt, ex.Message)

@@ -8,7 +8,7 @@ Imports Generic.Log.Server.LogServer
 Imports Generic.ServiceComponents
 Imports Generic.Resources
 Imports Generic.Resources.ResourcesPool
-Imports Generic = Generic.Resources.LanguagesClass
+Imports Generic.Resources.LanguagesClass
 Imports SolteVan.ComponentesDeServidor.Constantes
 Imports SolteVan.ComponentesDeServidor.Seguridad
 Imports SolteVan.ComponentesDeServidor
@@ -80,7 +80,7 @@ Public Function WebCeReconocimientoArchivos(ByVal iIdExpediente As Integer, _
          ' A stored value of 0 for Id_tipo_grupo_obra stops the process with an information
          ' message, not an exception.
          If oRegDocumental.DameValorCampoEnDocumento(iIdExpediente, iIdTrabajo, "Id_tipo_grupo_obra") = 0 Then
-            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Informacion, ResourcesPool.GetStringServidor("TextTrabajo", CType(iIdioma, Generic.Languages)) + " anterior entrada Gúia de Tramitación. " + ResourcesPool.GetStringServidor("TextNo", CType(iIdioma, Generic.Languages)) + "  permite asignación automática.")
+            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Informacion, ResourcesPool.GetStringServidor("TextTrabajo", CType(iIdioma, Languages)) + " anterior entrada Gúia de Tramitación. " + ResourcesPool.GetStringServidor("TextNo", CType(iIdioma, Languages)) + "  permite asignación automática.")
             bError = True
          End If
       End If
@@ -88,7 +88,7 @@ Public Function WebCeReconocimientoArchivos(ByVal iIdExpediente As Integer, _
       'Si el trabajo es un ENCARGO, no se permite la identificación
       If Not bError Then
          If iIdTrabajo = 219 Then
-            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Informacion, ResourcesPool.GetStringServidor("TextEncargo", CType(iIdioma, Generic.Languages)) + " " + ResourcesPool.GetStringServidor("TextNo", CType(iIdioma, Generic.Languages)) + "  permite asignación automática.")
+            WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Informacion, ResourcesPool.GetStringServidor("TextEncargo", CType(iIdioma, Languages)) + " " + ResourcesPool.GetStringServidor("TextNo", CType(iIdioma, Languages)) + "  permite asignación automática.")
             bError = True
          End If
       End If
@@ -755,7 +755,7 @@ Friend Function DameDocumentosRecientesParaInicioWebCe(ByVal iNumExpedientesReci
       dsRespuesta.Tables("trabajos").AcceptChanges()
 
       'Cortamos la tabla con los resultados para obtener los documentos en paginas.
-      dsRespuesta.Tables.Add(PaginaResultados(dsRespuesta.Tables("Trabajos"), iNumPag, iFilasPag).Copy)
+      dsRespuesta.Tables.Add(Generic.ServiceComponents.Utilities.PaginaResultados(dsRespuesta.Tables("Trabajos"), iNumPag, iFilasPag).Copy)
 
       FormateaTituloDocumentoSegunTipoTramite(dsRespuesta.Tables("Trabajos"))
 

@@ -46,7 +46,7 @@ Partial Public Class EstructuraDocumental
                 End If
             End If
             If Not bError Then
-                iIdArchivo = InsertarArchivoDesdeOrigen(Nothing, iIdExpediente, iIdTrabajo, iIdEstructuraPadre, "", sNombreArchivo, bytesArchivo, iIdioma, sUsuario)
+                iIdArchivo = InsertarArchivoDesdeOrigen(Nothing, iIdExpediente, iIdTrabajo, iIdEstructuraPadre, "", sNombreArchivo, bytesArchivo, iIdioma, New Object() {sUsuario})
                 If iIdArchivo > 0 Then File.Delete(DameRutaArchivoAlmacenTemporal(iIdExpediente, sNombreArchivo))
                 dsResultado = WebCePreparadSetEstructurasArchivos(iIdExpediente, iIdTrabajo, iIdEstructuraPadreMostrarArchivos, Nothing)
                 dsResultado.Tables.Remove("Carpetas")
@@ -115,7 +115,7 @@ Partial Public Class EstructuraDocumental
             If Not bError Then
                 For Each drArchivo In dtableArchivos.Rows
                     sNombreArchivo = CStr(drArchivo("Nombre"))
-                    iIdArchivo = InsertarArchivoDesdeOrigen(Nothing, iIdExpediente, iIdTrabajo, iIdEstructuraPadre, "", CStr(drArchivo("Nombre")), CType(drArchivo("obytesarchivo"), Byte()), iIdioma, sUsuario)
+                    iIdArchivo = InsertarArchivoDesdeOrigen(Nothing, iIdExpediente, iIdTrabajo, iIdEstructuraPadre, "", CStr(drArchivo("Nombre")), CType(drArchivo("obytesarchivo"), Byte()), iIdioma, New Object() {sUsuario})
                     If iIdArchivo > 0 Then File.Delete(DameRutaArchivoAlmacenTemporal(iIdExpediente, sNombreArchivo))
                 Next
                 dsResultado = WebCePreparadSetEstructurasArchivos(iIdExpediente, iIdTrabajo, iIdEstructuraPadreMostrarArchivos, Nothing)
@@ -240,7 +240,7 @@ Partial Public Class EstructuraDocumental
                 If File.Exists(sRutaArchivo) Then
                     sNombreArchivo = Generic.ServiceComponents.IOUtils.GetFileNameFromPath(sRutaArchivo)
                     File.Copy(sRutaArchivo, sRutaTemporal & "\" & iIdExpediente.ToString() & "\" & sNombreArchivo, True)
-                    If Not bEliminadoTrabajo Then m_oEstructuraDocBBDD.BorrarEstructura(CInt(drArchivo("id_estructura")), sUsuario)
+                    If Not bEliminadoTrabajo Then m_oEstructuraDocBBDD.BorrarEstructura(CInt(drArchivo("id_estructura")), New Object() {sUsuario})
                 End If
             Next
         Catch ex As LogSavedException

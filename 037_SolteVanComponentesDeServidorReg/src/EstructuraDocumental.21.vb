@@ -514,7 +514,7 @@ Partial Public Class EstructuraDocumental
                     drNew("Ruta_Relativa_Web") = sDirectorioBaseDestino
                     drNew("Ruta_Relativa_Web_Hash") = sUrlDescarga
 
-                    oDocumento2.InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Retirado, sUsuario)
+                    oDocumento2.InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Retirado, New Object() {sUsuario})
 
                 End If
             End If
@@ -581,7 +581,7 @@ Partial Public Class EstructuraDocumental
                 Dim sFecha As String = oNavision.DameFechaDeFactura(sNumDocumento)
                 Dim sCliente As String = oNavision.DameClienteDeFactura(sNumDocumento)
                 If (sFecha = "" Or sCliente = "") Then
-                    WebCeMensajesProcesadoNuevoRegistro(dtMensajes, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Comprobacion, "Factura " & sNumDocumento & " " & ResourcesPool.GetStringServidor("TextNo", Languages.Espanol) & " existente")
+                    WebCeMensajesProcesadoNuevoRegistro(dtMensajes, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Comprobacion, "Factura " & sNumDocumento & " " & ResourcesPool.GetStringServidor("TextNo", Languages.Spanish) & " existente")
                     bError = True
                 End If
                 DsResultado.Tables.Add(CreadTableDatosArchivo(sNumDocumento,
@@ -635,7 +635,7 @@ Partial Public Class EstructuraDocumental
             sFecha = oNavision.DameFechaDeFactura(sNumDocumento)
             sCliente = oNavision.DameClienteDeFactura(sNumDocumento)
             If (sFecha = "" Or sCliente = "") Then
-                WebCeMensajesProcesadoNuevoRegistro(dtMensajes, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Comprobacion, "Factura " & sNumDocumento & " " & ResourcesPool.GetStringServidor("TextNo", Languages.Espanol) & " existente")
+                WebCeMensajesProcesadoNuevoRegistro(dtMensajes, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Comprobacion, "Factura " & sNumDocumento & " " & ResourcesPool.GetStringServidor("TextNo", Languages.Spanish) & " existente")
                 bError = True
             End If
             Generic.Log.Server.LogServer.SaveErrorInLogFile("exc: " & " " & sNumDocumento, sFecha, sCliente)

@@ -125,7 +125,7 @@ Partial Public Class EstructuraDocumental
 
             'cambiamos el estado del transaccion
             If oDataDoc.ComprobarEstados(iIdExpediente, iIdTrabajo, EstadosDocumento.PreparadoParaRetirar) Then
-                oDataDoc.InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, EstadosDocumento.Retirado, sUsuario)
+                oDataDoc.InsertarEstadoDocumento(iIdTrabajo, iIdExpediente, EstadosDocumento.Retirado, New Object() {sUsuario})
             End If
         Catch ex As LogSavedException
             Throw ex
@@ -511,14 +511,14 @@ Partial Public Class EstructuraDocumental
                         sTexto = ""
                     End If
                     If iIdObservacion = 0 Then
-                        iIdObservacion = m_oEstructuraDocBBDD.WebCeInsertarDocumentoObservacion(iIdExpediente, iIdTrabajo, iIdEstructuraEntrega, sTexto, sTextoMotivoUrgencia, dTableMotivos, sUsuario)
+                        iIdObservacion = m_oEstructuraDocBBDD.WebCeInsertarDocumentoObservacion(iIdExpediente, iIdTrabajo, iIdEstructuraEntrega, sTexto, sTextoMotivoUrgencia, dTableMotivos, New Object() {sUsuario})
                     Else
-                        m_oEstructuraDocBBDD.WebCeActualizarDocumentoObservacion(iIdObservacion, iIdExpediente, iIdTrabajo, iIdEstructuraEntrega, sTexto, sTextoMotivoUrgencia, dTableMotivos, False, sUsuario)
+                        m_oEstructuraDocBBDD.WebCeActualizarDocumentoObservacion(iIdObservacion, iIdExpediente, iIdTrabajo, iIdEstructuraEntrega, sTexto, sTextoMotivoUrgencia, dTableMotivos, False, New Object() {sUsuario})
                     End If
                 Else
                     'Si está vacío el contenido y hay un registro en la tabla lo borramos.
                     If iIdObservacion > 0 Then
-                        m_oEstructuraDocBBDD.WebCeEliminarDocumentoObservacion(iIdObservacion, sUsuario)
+                        m_oEstructuraDocBBDD.WebCeEliminarDocumentoObservacion(iIdObservacion, New Object() {sUsuario})
                     End If
                 End If
                 dSet = m_oEstructuraDocBBDD.WebCeGetComunicacionesVisado(iIdExpediente, iIdTrabajo, iIdEstructuraEntrega, bModoUrgente)

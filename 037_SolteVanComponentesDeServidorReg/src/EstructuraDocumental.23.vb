@@ -37,7 +37,7 @@ Partial Public Class EstructuraDocumental
                 dsResultado = m_oEstructuraDocBBDD.WebCeGetComunicacionesVisado(iIdExpediente, iIdTrabajo, iIdEstructuraEntrega, bModoUrgente)
                 If dsResultado.Tables(0).Rows.Count > 0 Then
                     Dim iidObservacion As Integer = CInt(dsResultado.Tables(0).Rows(0)("id_observacion"))
-                    m_oEstructuraDocBBDD.WebCeEliminarDocumentoObservacion(iidObservacion, sUsuario)
+                    m_oEstructuraDocBBDD.WebCeEliminarDocumentoObservacion(iidObservacion, New Object() {sUsuario})
                 End If
             End If
         Catch exLogSaved As LogSavedException
@@ -75,11 +75,11 @@ Partial Public Class EstructuraDocumental
         Try
             dtEstructura = m_oEstructuraDocBBDD.WebCeObtenerEstructuraConInfoCarpetaDe(iIdEstructura)
             If dtEstructura.Rows(0)("id_tipo_estructura") <> TiposEstructuras.Fichero Then
-                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, dtEstructura.Rows(0)("Titulo") & ResourcesPool.GetStringServidor("TextEstructuraDebeSerArchivo", LanguagesClass.Languages(iIdioma)))
+                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, dtEstructura.Rows(0)("Titulo") & ResourcesPool.GetStringServidor("TextEstructuraDebeSerArchivo", CType(iIdioma, LanguagesClass.Languages)))
                 bHayMensajesQueImpidenOperacion = True
             End If
             If Not bHayMensajesQueImpidenOperacion AndAlso dtEstructura.Rows(0)("envio_completo") = 1 Then
-                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajoNoSePermiteAnexarArchivos", LanguagesClass.Languages(iIdioma)))
+                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, ResourcesPool.GetStringServidor("TextTrabajoNoSePermiteAnexarArchivos", CType(iIdioma, LanguagesClass.Languages)))
                 bHayMensajesQueImpidenOperacion = True
             End If
         Catch exLogSaved As LogSavedException
@@ -140,20 +140,20 @@ Partial Public Class EstructuraDocumental
             End If
             If Not bHayMensajesQueImpidenOperacion AndAlso Not IsDBNull(dtEstructura.Rows(0)("Permite_Anexar_Archivos")) Then
                 If dtEstructura.Rows(0)("Permite_Anexar_Archivos") = 0 Then
-                    WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, dtEstructura.Rows(0)("Titulo") & " " & ResourcesPool.GetStringServidor("TextCarpetaNoPermiteArchivos", LanguagesClass.Languages(iIdioma)))
+                    WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, dtEstructura.Rows(0)("Titulo") & " " & ResourcesPool.GetStringServidor("TextCarpetaNoPermiteArchivos", CType(iIdioma, LanguagesClass.Languages)))
                     bHayMensajesQueImpidenOperacion = True
                 End If
             End If
             If Not bHayMensajesQueImpidenOperacion AndAlso Not IsDBNull(dtEstructura.Rows(0)("Numero_Maximo_Archivos_Permitidos")) AndAlso dtEstructura.Rows(0)("Numero_Maximo_Archivos_Permitidos") = 1 Then
                 If m_oEstructuraDocBBDD.DameValorCampoEnEstructuraDocumental(Nothing, "id_estructura_padre=" & iIdEstructura & " And fecha_final Is null", "id_estructura") > 0 Then
-                    WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, dtEstructura.Rows(0)("Titulo") & " " & ResourcesPool.GetStringServidor("TextCarpetaDeUnSoloArchivo", LanguagesClass.Languages(iIdioma)))
+                    WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, dtEstructura.Rows(0)("Titulo") & " " & ResourcesPool.GetStringServidor("TextCarpetaDeUnSoloArchivo", CType(iIdioma, LanguagesClass.Languages)))
                     bHayMensajesQueImpidenOperacion = True
                 End If
             End If
             If Not bHayMensajesQueImpidenOperacion Then
                 If iIdTrabajo <> -1 Then
                     If m_oEstructuraDocBBDD.WebCeCompruebaHayArchivos(iIdExpediente, iIdTrabajo, "Archivo in ('" & Replace(sTituloArchivo, "'", "''") & "') ") Then
-                        WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, sTituloArchivo & " existente en " & ResourcesPool.GetStringServidor("TextTrabajo", LanguagesClass.Languages(iIdioma)))
+                        WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, sTituloArchivo & " existente en " & ResourcesPool.GetStringServidor("TextTrabajo", CType(iIdioma, LanguagesClass.Languages)))
                         bHayMensajesQueImpidenOperacion = True
                     End If
                 Else
@@ -187,7 +187,7 @@ Partial Public Class EstructuraDocumental
                 oCertAcrobat = New CertificadoTORTAFENServidor
                 If iIdDocumentacion <> 0 And iIdDocumentacion <> -1 Then
                     If Not oCertAcrobat.VerificarIntegridadFirmas(oBytesArchivo) Then
-                        WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, sTituloArchivo & ": " & ResourcesPool.GetStringServidor("TextNoCumpleIntegridad", LanguagesClass.Languages(iIdioma)))
+                        WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, sTituloArchivo & ": " & ResourcesPool.GetStringServidor("TextNoCumpleIntegridad", CType(iIdioma, LanguagesClass.Languages)))
                         bHayMensajesQueImpidenOperacion = True
                     End If
                 End If
@@ -214,7 +214,7 @@ Partial Public Class EstructuraDocumental
             End If
             'comprobación que nombre no excede lontitud maxima
             If sTituloArchivo.Length > 50 Then
-                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, sTituloArchivo & " " & ResourcesPool.GetStringServidor("TextNombreFicheroLongitudExcedida", LanguagesClass.Languages(iIdioma)) & " " & 50.ToString())
+                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, sTituloArchivo & " " & ResourcesPool.GetStringServidor("TextNombreFicheroLongitudExcedida", CType(iIdioma, LanguagesClass.Languages)) & " " & 50.ToString())
                 bHayMensajesQueImpidenOperacion = True
             End If
         Catch exLogSaved As LogSavedException
@@ -269,7 +269,7 @@ Partial Public Class EstructuraDocumental
                     sListadoArchivos &= "<p>" & oRowArchivo(NOMBRE_NODO_ARCHIVO) & " </p> "
                 Next
                 sListadoArchivos = sListadoArchivos.Substring(0, sListadoArchivos.Length - 1)
-                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, " Existen en " & ResourcesPool.GetStringServidor("TextTrabajo", LanguagesClass.Languages(iIdioma)) & ": " & "<br><br> " & sListadoArchivos)
+                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, " Existen en " & ResourcesPool.GetStringServidor("TextTrabajo", CType(iIdioma, LanguagesClass.Languages)) & ": " & "<br><br> " & sListadoArchivos)
                 bHayMensajesQueImpidenOperacion = True
             End If
         Catch exLogSaved As LogSavedException
@@ -288,7 +288,7 @@ Partial Public Class EstructuraDocumental
         Try
             dtEstructura = m_oEstructuraDocBBDD.WebCeObtenerEstructuraConInfoCarpetaDe(iIdEstructura)
             If dtEstructura.Rows.Count > 0 AndAlso dtEstructura.Rows(0)("id_tipo_estructura") <> TiposEstructuras.Fichero Then
-                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Observacion, dtEstructura.Rows(0)("Titulo") & ResourcesPool.GetStringServidor("TextEstructuraDebeSerArchivo", LanguagesClass.Languages(iIdioma)))
+                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Observacion, dtEstructura.Rows(0)("Titulo") & ResourcesPool.GetStringServidor("TextEstructuraDebeSerArchivo", CType(iIdioma, LanguagesClass.Languages)))
             End If
         Catch exLogSaved As LogSavedException
             Throw exLogSaved
@@ -308,7 +308,7 @@ Partial Public Class EstructuraDocumental
         Dim oDocumento As New Documento
         Try
             If oDocumento.ComprobarEstados(iIdExpediente, iIdTrabajo, Constantes.EstadosDocumento.Tramitado) AndAlso Not oDocumento.ComprobarEstados(iIdExpediente, iIdTrabajo, Constantes.EstadosDocumento.PreparadoParaRetirar) Then
-                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.MensajeValidacion, ResourcesPool.GetStringServidor("TextMessageDocumentoNoSatisfechoEconomicamente", LanguagesClass.Languages(iIdioma)))
+                WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.MensajeValidacion, ResourcesPool.GetStringServidor("TextMessageDocumentoNoSatisfechoEconomicamente", CType(iIdioma, LanguagesClass.Languages)))
                 bHayMensajesQueImpidenOperacion = True
             End If
 

@@ -52,22 +52,22 @@ Partial Public Class EstructuraDocumental
             dvEstructuras.RowFilter = "id_tipo_estructura=" & CStr(4)
             ' The loop walks a copy of the filtered rows.
             For Each drEstructura In dvEstructuras.ToTable().Rows
-                BorrarEstructuraPorId(oTransaccion, CInt(drEstructura("id_estructura")), True, sUsuario)
+                BorrarEstructuraPorId(oTransaccion, CInt(drEstructura("id_estructura")), True, New Object() {sUsuario})
             Next
 
             dvEstructuras = New DataView(dsEstructuras.Tables("EstructurasDocumentales"))
             dvEstructuras.RowFilter = "nivel_documentacion=2 And id_tipo_estructura=" & CStr(1)
             For Each drEstructura In dvEstructuras.ToTable().Rows
-                BorrarEstructuraPorId(oTransaccion, CInt(drEstructura("id_estructura")), True, sUsuario)
+                BorrarEstructuraPorId(oTransaccion, CInt(drEstructura("id_estructura")), True, New Object() {sUsuario})
             Next
 
             dvEstructuras = New DataView(dsEstructuras.Tables("EstructurasDocumentales"))
             dvEstructuras.RowFilter = "nivel_documentacion=1 And id_tipo_estructura=" & CStr(1)
             For Each drEstructura In dvEstructuras.ToTable().Rows
-                BorrarEstructuraPorId(oTransaccion, CInt(drEstructura("id_estructura")), True, sUsuario)
+                BorrarEstructuraPorId(oTransaccion, CInt(drEstructura("id_estructura")), True, New Object() {sUsuario})
             Next
 
-            BorrarEstructuraPorId(oTransaccion, iIdEstructura, True, sUsuario)
+            BorrarEstructuraPorId(oTransaccion, iIdEstructura, True, New Object() {sUsuario})
 
             oTransaccion.Commit()
 

@@ -220,7 +220,7 @@ Partial Public Class EstructuraDocumental
     ''' <summary>
     ''' Devuelve la fecha en la que se firmaron por ultima vez todos los elementos de la fase actual de la estructura documental
     ''' </summary>
-    Public Function DameFechaFirmaFicherosEnDocumento(iIdExpediente As Integer, iIdDocumento As Integer, ByVal dbtrans As IDbTransaction) As DateTime
+    Public Function DameFechaFirmaFicherosEnDocumento(iIdExpediente As Integer, iIdDocumento As Integer, Optional ByVal dbtrans As IDbTransaction = Nothing) As DateTime
         Try
             ' Now is the default result. It is set before the query, so it is what comes back
             ' when no row exists or the date is null.
@@ -571,7 +571,7 @@ Partial Public Class EstructuraDocumental
                                 ' last delivery D, the target is <store base>\E1\7\D.
                                 Generic.ServiceComponents.IOUtils.CopyDirectories((sRutaActualExpOut & "\" & sIdUltimaEntrega), (sRutaActualDoc & "\" & sIdUltimaEntrega))
                                 'Actualizamos los estado del documento de Certificaciones Realizadas
-                                oDoc.InsertarEstadoDocumento(sIdDoc, sIdEx, Constantes.EstadosDocumento.CertificacionesRealizadas, "sa")
+                                oDoc.InsertarEstadoDocumento(sIdDoc, sIdEx, Constantes.EstadosDocumento.CertificacionesRealizadas, New Object() {"sa"})
 
                                 ' The Out and In document folders are deleted only after the
                                 ' copy and the state insert have returned. If either throws,

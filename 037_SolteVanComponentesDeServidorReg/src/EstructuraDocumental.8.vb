@@ -24,7 +24,7 @@ Partial Public Class EstructuraDocumental
     Public Function InsertarComprobacionOCSP(ByVal sNumeroSerie As String, ByVal RespuestaOCSP As Byte(), ByVal iIdEntidad As Integer, ByVal sNif As String, ByVal sUsuario As String) As Integer
         Try
             Dim iIdObjetoOCSP As Integer = Database.Item("DBCentral").Sequences.GetNextSequence(82)
-            Dim oDbCmd As IDbCommand = Consultas.dbCmdInsertComprobacionOCSP(iIdObjetoOCSP, sNumeroSerie, RespuestaOCSP, iIdEntidad, sNif, sUsuario)
+            Dim oDbCmd As IDbCommand = Consultas.dbCmdInsertComprobacionOCSP(iIdObjetoOCSP, sNumeroSerie, RespuestaOCSP, iIdEntidad, sNif, New Object() {sUsuario})
             Database.Item("DBCentral").ExecuteQuery(oDbCmd)
             Return iIdObjetoOCSP
         Catch ex As LogSavedException
@@ -38,7 +38,7 @@ Partial Public Class EstructuraDocumental
 
     Public Function ActualizarObjetoOCSPArchivo(ByVal iIdArchivo As Integer, ByVal iIdObjetoUnicoOCSP As Integer, ByVal sUsuario As String) As Object
         Try
-            Dim oDbCmd As IDbCommand = Consultas.dbCmdUpdateObjetoOCSPArchivo(iIdArchivo, iIdObjetoUnicoOCSP, sUsuario)
+            Dim oDbCmd As IDbCommand = Consultas.dbCmdUpdateObjetoOCSPArchivo(iIdArchivo, iIdObjetoUnicoOCSP, New Object() {sUsuario})
             Database.Item("DBCentral").ExecuteQuery(oDbCmd)
 
         Catch ex As LogSavedException
@@ -54,7 +54,7 @@ Partial Public Class EstructuraDocumental
     ''' </summary>
     Public Function ActualizarObjetoOCSPArchivo(ByVal sIdsArchivos As String, ByVal sUsuario As String) As Object
         Try
-            Dim oDbCmd As IDbCommand = Consultas.dbCmdUpdateObjetoOCSPArchivo(sIdsArchivos, sUsuario)
+            Dim oDbCmd As IDbCommand = Consultas.dbCmdUpdateObjetoOCSPArchivo(sIdsArchivos, New Object() {sUsuario})
             Database.Item("DBCentral").ExecuteQuery(oDbCmd)
 
         Catch ex As LogSavedException

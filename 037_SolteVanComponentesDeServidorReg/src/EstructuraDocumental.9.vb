@@ -133,11 +133,11 @@ Partial Public Class EstructuraDocumental
                     parent.RemoveChild(xmlDoc.GetElementsByTagName("idExpediente").Item(0))
                 End While
 
-                InsertarLogActividad(1, "EstructuraDocumental", "GetListadoDocumentos", "", CrearXmlResponse("0", "", Nothing), 1)
+                InsertarLogActividad(1, "EstructuraDocumental", "GetListadoDocumentos", "", CrearXmlResponse("0", "", Nothing), New Object() {1})
 
                 Return xmlDoc.OuterXml
             Else
-                InsertarLogActividad(1, "EstructuraDocumental", "GetListadoDocumentos", "", CrearXmlResponse("1", "", Nothing), 1)
+                InsertarLogActividad(1, "EstructuraDocumental", "GetListadoDocumentos", "", CrearXmlResponse("1", "", Nothing), New Object() {1})
                 Return ""
             End If
 
@@ -289,19 +289,19 @@ Partial Public Class EstructuraDocumental
                     CrearElementoXML(xmlDocument, xmlRootElement, "id_descarga", sFichero)
                     CrearElementoXML(xmlDocument, xmlRootElement, "num_llamadas", iNumLlamadas)
                     xmlDocument.AppendChild(xmlRootElement)
-                    InsertarLogActividad(1, "EstructuraDocumental", "GetIdentificadorZipDocumento", "", CrearXmlResponse("0", "", Nothing), 1)
+                    InsertarLogActividad(1, "EstructuraDocumental", "GetIdentificadorZipDocumento", "", CrearXmlResponse("0", "", Nothing), New Object() {1})
                 Else
                     xmlRootElement = xmlDocument.CreateElement("info")
                     CrearElementoXML(xmlDocument, xmlRootElement, "resultado", Boolean.FalseString)
                     CrearElementoXML(xmlDocument, xmlRootElement, "error", sError)
 
                     xmlDocument.AppendChild(xmlRootElement)
-                    InsertarLogActividad(1, "EstructuraDocumental", "GetIdentificadorZipDocumento", "", CrearXmlResponse("1", "", Nothing), 1)
+                    InsertarLogActividad(1, "EstructuraDocumental", "GetIdentificadorZipDocumento", "", CrearXmlResponse("1", "", Nothing), New Object() {1})
 
                 End If
                 Return xmlDocument.OuterXml
             Else
-                InsertarLogActividad(1, "EstructuraDocumental", "GetIdentificadorZipDocumento", "", CrearXmlResponse("1", "Token incorrecto", Nothing), 1)
+                InsertarLogActividad(1, "EstructuraDocumental", "GetIdentificadorZipDocumento", "", CrearXmlResponse("1", "Token incorrecto", Nothing), New Object() {1})
 
                 xmlDocument = New System.Xml.XmlDocument
                 xmlRootElement = xmlDocument.CreateElement("info")
@@ -349,13 +349,13 @@ Partial Public Class EstructuraDocumental
                     Dim byRetorno As Byte()
 
                     byRetorno = ObtenerBytesSegmentoArchivo(sFicheroZip, iTamano, iNumLlamada)
-                    InsertarLogActividad(1, "EstructuraDocumental", "GetZipDocumento", "", CrearXmlResponse("0", "", Nothing), 1)
+                    InsertarLogActividad(1, "EstructuraDocumental", "GetZipDocumento", "", CrearXmlResponse("0", "", Nothing), New Object() {1})
                     Return byRetorno
                 End If
 
             End If
 
-            InsertarLogActividad(1, "EstructuraDocumental", "GetZipDocumento", "", CrearXmlResponse("1", "", Nothing), 1)
+            InsertarLogActividad(1, "EstructuraDocumental", "GetZipDocumento", "", CrearXmlResponse("1", "", Nothing), New Object() {1})
             Return Nothing
         Catch exLog As LogSavedException
             LogServer.SaveErrorInLogFile(exLog.Message, "Error descargando zip concello:")
@@ -396,13 +396,13 @@ Partial Public Class EstructuraDocumental
                 Dim oExp As New Expediente
                 Dim iIdExpediente As Integer
                 iIdExpediente = oExp.GetIdExpedienteCodigo(sCodigoExpediente)
-                InsertarLogActividad(1, "EstructuraDocumental", "ConfirmacionDescargaDocumento", "", CrearXmlResponse("0", "", Nothing), 1)
+                InsertarLogActividad(1, "EstructuraDocumental", "ConfirmacionDescargaDocumento", "", CrearXmlResponse("0", "", Nothing), New Object() {1})
                 Call bDocumentoDescargado(iIdExpediente, iIdDocumento, 1, sMensaje)
-                InsertarLogDescargas(1, iIdExpediente, iIdDocumento, 1)
+                InsertarLogDescargas(1, iIdExpediente, iIdDocumento, New Object() {1})
                 Return True
 
             Else
-                InsertarLogActividad(1, "EstructuraDocumental", "ConfirmacionDescargaDocumento", "", CrearXmlResponse("1", "Token incorrecto", Nothing), 1)
+                InsertarLogActividad(1, "EstructuraDocumental", "ConfirmacionDescargaDocumento", "", CrearXmlResponse("1", "Token incorrecto", Nothing), New Object() {1})
                 Return False
             End If
 

@@ -69,7 +69,7 @@ Partial Friend Class EstructuraDocumentalBBDD
             Dim iIdExpediente As Integer = dsDocumento.Tables("Documento").Rows(0)("id_expediente")
             Dim iIdDocumento As Integer = dsDocumento.Tables("Documento").Rows(0)("id_documento")
 
-            CrearEntrega(dbTrans, iIdExpediente, iIdDocumento, "Workflow")
+            CrearEntrega(dbTrans, iIdExpediente, iIdDocumento, New Object() {"Workflow"})
         Catch exLogged As LogSavedException
             Throw exLogged
         Catch ex As Exception

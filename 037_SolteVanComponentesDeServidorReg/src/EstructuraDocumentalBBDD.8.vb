@@ -31,7 +31,7 @@ Partial Friend Class EstructuraDocumentalBBDD
 #End Region
     'Versión nueva que trae las direcciones de los documentos del trabajo
 
-    Public Function DameDatosExpediente(ByVal iIdExpediente As Integer, ByVal iIdioma As LanguagesClass.Languages) As DataSet
+    Public Function DameDatosExpediente(ByVal iIdExpediente As Integer, Optional ByVal iIdioma As LanguagesClass.Languages = LanguagesClass.Languages.Spanish) As DataSet
 
         Dim bActivarTraza As Boolean
         Dim trabajosporfesionales As New Expediente

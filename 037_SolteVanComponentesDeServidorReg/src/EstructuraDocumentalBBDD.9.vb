@@ -5,7 +5,7 @@ Imports Generic.ServiceComponents
 Imports SolteVan.ComponentesDeServidor.Constantes
 Imports Generic.Databases
 Imports Generic.Utils
-Imports solido = SolteVan.ComponentesDeServidor.Constantes.CosasGuapas
+Imports solido = SolteVan.ComponentesDeServidor.Constantes
 
 Partial Friend Class EstructuraDocumentalBBDD
 

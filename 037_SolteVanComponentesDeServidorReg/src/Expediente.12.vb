@@ -125,7 +125,7 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
      Dim iTipoCategoria As Integer
      If iIdOrden <> -1 Then
        '-- Modificacion
-       ModificarDatosLibroOrdenes(iIdExpediente, iIdOrden, Date.MinValue, ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Vigente, ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Borrador, False, "", Nothing, sUsuario)
+       ModificarDatosLibroOrdenes(iIdExpediente, iIdOrden, Date.MinValue, ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Vigente, ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Borrador, False, "", Nothing, New Object() {sUsuario})
        iIdDoc = 1
        iIdFormatoArchivo = 1
        iTipoCategoria = 50
@@ -148,11 +148,11 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
          ' so they are committed together or not at all.
          IdArchivo = oDoc.AsociarArchivoCategoria(oTrans, iIdExpediente, iIdDocumento, ComponentesDeServidor.Constantes.TiposCategoriasArchivos.SoporteModificado, 1, adArchivo, sNombreArchivo, sUsuario, 0, 0)
          iIdArchivoCreado = IdArchivo
-         oCmd = Consultas.dbCmdInsertArchivosCategoriasLibroOrdenes(IdArchivo, iIdOrden, iIdDoc, iIdFormatoArchivo, iTipoCategoria, sUsuario)
+         oCmd = Consultas.dbCmdInsertArchivosCategoriasLibroOrdenes(IdArchivo, iIdOrden, iIdDoc, iIdFormatoArchivo, iTipoCategoria, New Object() {sUsuario})
          oCmd.Transaction = oTrans
          Database.Item("DBCentral").ExecuteQuery(oCmd)
 
-         oCmd = ConsultasEstructuras.dbCmdInsertArchivosCVE(IdArchivo, sCve, dFechaAux, sUsuario)
+         oCmd = ConsultasEstructuras.dbCmdInsertArchivosCVE(IdArchivo, sCve, dFechaAux, New Object() {sUsuario})
          oCmd.Transaction = oTrans
          Database.Item("DBCentral").ExecuteQuery(oCmd)
        End If
@@ -235,7 +235,7 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
      If iIdOrden <> -1 Then
        ' An existing order is moved to the CargadaPedidoCSAE state. When iIdOrden is -1, nothing
        ' is written.
-       ModificarDatosLibroOrdenes(iIdExpediente, iIdOrden, Date.MinValue, ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.CargadaPedidoCSAE, ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Borrador, False, "", Nothing, sUsuario)
+       ModificarDatosLibroOrdenes(iIdExpediente, iIdOrden, Date.MinValue, ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.CargadaPedidoCSAE, ComponentesDeServidor.Constantes.TiposEstadosLibroOrdenes.Borrador, False, "", Nothing, New Object() {sUsuario})
      End If
 
 
@@ -494,7 +494,7 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
    Try
      Dim oCmdExe As IDbCommand
 
-     oCmdExe = Consultas.dbCmdUpdateDescargadoArchivoLibroOrdenes(iIdArchivo, sUsuario)
+     oCmdExe = Consultas.dbCmdUpdateDescargadoArchivoLibroOrdenes(iIdArchivo, New Object() {sUsuario})
 
      ' The update runs outside any transaction.
      Database.Item("DBCentral").ExecuteQuery(oCmdExe)
@@ -561,7 +561,7 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
        Threading.Thread.Sleep(1000)
        ' Only non-drafts are marked visado and given administrative approval, then technical
        ' approval. Drafts keep just the created document.
-       oDoc.MarcarDocumentoVisado(Nothing, iIdExpediente, iIdDoc, Now, -1, -1, "sa")
+       oDoc.MarcarDocumentoVisado(Nothing, iIdExpediente, iIdDoc, Now, -1, -1, New Object() {"sa"})
        oDoc.InsertarEstadoDocumento(Nothing, iIdDoc, iIdExpediente, Constantes.EstadosDocumento.AprobadoAdministrativo, New Object() {sUsuario})
 
        oDoc.InsertarEstadoDocumento(Nothing, iIdDoc, iIdExpediente, Constantes.EstadosDocumento.AprobadoTecnico, New Object() {sUsuario})

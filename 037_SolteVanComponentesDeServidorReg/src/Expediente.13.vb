@@ -174,7 +174,7 @@ Partial Public Class Expediente
                                     ' id is never added to ArrayArqDesado, only its members' ids,
                                     ' so if it also appears in DirectoresObra it is linked again
                                     ' in that pass.
-                                    oDoc.InsertarColegiadoDeDocumento(iIdExpediente, idDoc, iIdArquitecto, sTipoRelProj, 0, 1, dTblPersonal, 9, sUsuario)
+                                    oDoc.InsertarColegiadoDeDocumento(iIdExpediente, idDoc, iIdArquitecto, sTipoRelProj, 0, 1, dTblPersonal, 9, New Object() {sUsuario})
                                 End If
                             Else
                                 Continue For
@@ -211,7 +211,7 @@ Partial Public Class Expediente
                                     End If
                                 End If
 
-                                oDoc.InsertarColegiadoDeDocumento(iIdExpediente, idDoc, iIdArquitecto, sLstTipoRelacion, 0, 1, Nothing, 9, sUsuario)
+                                oDoc.InsertarColegiadoDeDocumento(iIdExpediente, idDoc, iIdArquitecto, sLstTipoRelacion, 0, 1, Nothing, 9, New Object() {sUsuario})
                                 ArrayArqDesado.Add(iIdArquitecto)
                             End If
                         End If
@@ -236,7 +236,7 @@ Partial Public Class Expediente
                                     sLstTipoRelacion = "31"
                                 End If
 
-                                oDoc.InsertarColegiadoDeDocumento(iIdExpediente, idDoc, iIdArquitecto, sLstTipoRelacion, 0, 1, Nothing, 9, sUsuario)
+                                oDoc.InsertarColegiadoDeDocumento(iIdExpediente, idDoc, iIdArquitecto, sLstTipoRelacion, 0, 1, Nothing, 9, New Object() {sUsuario})
                             End If
                         End If
                     Next
@@ -253,7 +253,7 @@ Partial Public Class Expediente
                         ' decimals, so the total need not be 100: three promoters get 33.33 each,
                         ' 99.99 in all. Id_Entidad is read without a DBNull check, so every
                         ' promoter row must carry one.
-                        oDoc.InsertarEncarganteDeDocumento(Nothing, iIdExpediente, idDoc, iIdEntidad, CSng(Math.Round(100 / dSetDatos.Tables("Promotores").Rows.Count, 2)), sUsuario)
+                        oDoc.InsertarEncarganteDeDocumento(Nothing, iIdExpediente, idDoc, iIdEntidad, CSng(Math.Round(100 / dSetDatos.Tables("Promotores").Rows.Count, 2)), New Object() {sUsuario})
                     Next
                 End If
             End If
@@ -262,15 +262,15 @@ Partial Public Class Expediente
             ' technical one, and then the document is marked visado.
             If Not bBorrador Then
                 oDoc.InsertarEstadoDocumento(idDoc, iIdExpediente, _
-                    Constantes.EstadosDocumento.AprobadoAdministrativo, sUsuario)
+                    Constantes.EstadosDocumento.AprobadoAdministrativo, New Object() {sUsuario})
                 oDoc.InsertarEstadoDocumento(idDoc, iIdExpediente, _
-                    Constantes.EstadosDocumento.AprobadoTecnico, sUsuario)
+                    Constantes.EstadosDocumento.AprobadoTecnico, New Object() {sUsuario})
 
                 'GrpProtección de Datos (Marcar documentos como visados)
                 Try
                     ' Any failure here is swallowed, so the id is still returned with both
                     ' approval states recorded. The marking is done as user "sa", not sUsuario.
-                    oDoc.MarcarDocumentoVisado(Nothing, iIdExpediente, idDoc, Now, -1, -1, "sa")
+                    oDoc.MarcarDocumentoVisado(Nothing, iIdExpediente, idDoc, Now, -1, -1, New Object() {"sa"})
                 Catch ex As Exception
                 End Try
             End If
@@ -359,7 +359,7 @@ Partial Public Class Expediente
                 ' opens none.
                 dIdTran = Database.Item("DBCentral").OpenTransaction
 
-                dCmdUpdate = Consultas.dbCmdUpdateFechaFinalLibroOrdenes(iIdOrden, sMotivo, sUsuario)
+                dCmdUpdate = Consultas.dbCmdUpdateFechaFinalLibroOrdenes(iIdOrden, sMotivo, New Object() {sUsuario})
                 dCmdUpdate.Transaction = dIdTran
                 Database.Item("DBCentral").ExecuteQuery(dCmdUpdate)
 
@@ -466,14 +466,14 @@ Partial Public Class Expediente
             oTablasTipos = New TablasTipos
             Dim sNombreTipo As String = oTablasTipos.DameNombreEnTablaDeIdioma("Tipos_Documentos_Titulos", iIdTipoDocumentoTitulo, 2)
             idDoc = oDoc.GuardarTrabajoNuevo(iIdExpediente, iIdTipoDocumentoTitulo, dTblModificaciones, 1, 1, 3, 2, 0, 2, True, Nothing, Nothing, _
-                            SolteVan.ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.Ninguna, iIdEntidadPropietario, "sa")
+                            SolteVan.ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.NINGUNO, iIdEntidadPropietario, New Object() {"sa"})
             If Not bBorrador Then
                 System.Threading.Thread.Sleep(1000)
-                oDoc.MarcarDocumentoVisado(Nothing, iIdExpediente, idDoc, Now, -1, -1, "sa")
+                oDoc.MarcarDocumentoVisado(Nothing, iIdExpediente, idDoc, Now, -1, -1, New Object() {"sa"})
                 oDoc.InsertarEstadoDocumento(Nothing, idDoc, iIdExpediente, _
-                    Constantes.EstadosDocumento.AprobadoAdministrativo, sUsuario)
+                    Constantes.EstadosDocumento.AprobadoAdministrativo, New Object() {sUsuario})
                 oDoc.InsertarEstadoDocumento(Nothing, idDoc, iIdExpediente, _
-                    Constantes.EstadosDocumento.AprobadoTecnico, sUsuario)
+                    Constantes.EstadosDocumento.AprobadoTecnico, New Object() {sUsuario})
             End If
         Catch exLog As LogSavedException
             Throw exLog

@@ -564,7 +564,7 @@ Partial Public Class Expediente
                                                 iEstado, _
                                                 iIdTipoFormato, _
                                                 strMotivoSolicitud, _
-                                                sUsuario)
+                                                New Object() {sUsuario})
 
                 ' Enlists the insert in the caller's transaction. The sequence request above was
                 ' not given this transaction.
@@ -753,7 +753,7 @@ Partial Public Class Expediente
                                                 strArquitectoCoordinadorSS, _
                                                 strProyectista, _
                                                 strMotivoSolicitud, _
-                                                sUsuario)
+                                                New Object() {sUsuario})
 
                 ' dbTrans is Nothing when this is called from ModificarDatosLibroOrdenes, so the
                 ' update then runs on its own.

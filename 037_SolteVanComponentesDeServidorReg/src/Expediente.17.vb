@@ -157,7 +157,7 @@ Partial Public Class Expediente
                 End If
 
                 dbCmd = Consultas.dbCmdUpdatelibroIncidencias(iIdExpediente, iIdOrden, sDirectoresEjecucion, sConstructores, _
-                                                              sDirectoresObra, sPromotores, sCoordinadoresSS, sProyectistas, sCoordinadoresProyecto, sAutores, sMotivoSol, sUsuario)
+                                                              sDirectoresObra, sPromotores, sCoordinadoresSS, sProyectistas, sCoordinadoresProyecto, sAutores, sMotivoSol, New Object() {sUsuario})
 
                 ' The update joins the caller's transaction. This method never commits or rolls
                 ' back, so the caller owns the outcome.
@@ -389,7 +389,7 @@ Partial Public Class Expediente
                                                               dSetDatos.Tables("DatosObra").Rows(0).Item("Descripcion"), _
                                                               dSetDatos.Tables("DatosObra").Rows(0).Item("Fecha"), _
                                                               "01/01/1900", sDirectoresEjecucion, sConstructores, sDirectoresObra, _
-                                                              sPromotores, sCoordinadoresSS, sProyectistas, sCoordinadoresProyecto, sAutores, 0, iEstado, iIdTipoFormato, sMotivoSol, sUsuario)
+                                                              sPromotores, sCoordinadoresSS, sProyectistas, sCoordinadoresProyecto, sAutores, 0, iEstado, iIdTipoFormato, sMotivoSol, New Object() {sUsuario})
 
                 ' The insert joins the caller's transaction. This method never commits or rolls
                 ' back, so the caller owns the outcome.

@@ -289,7 +289,7 @@ Partial Public Class Expediente
         Try
             Dim oDBCmd As IDbCommand
 
-            oDBCmd = dbCmdUpdateDescargadoArchivoLibroIncidencias(iIdArchivo, sUsuario)
+            oDBCmd = dbCmdUpdateDescargadoArchivoLibroIncidencias(iIdArchivo, New Object() {sUsuario})
             Database.Item("DBCentral").ExecuteQuery(oDBCmd)
         Catch ex As LogSavedException
             Throw ex
@@ -325,7 +325,7 @@ Partial Public Class Expediente
                 If oDRAux.Length > 0 Then
                     oDBTran = Database.Item("DBCentral").OpenTransaction
 
-                    Dim oDBCmd As IDbCommand = dbCmdUpdateFechaFinalLibroIncidencias(iIdOrden, sMotivo, sUsuario)
+                    Dim oDBCmd As IDbCommand = dbCmdUpdateFechaFinalLibroIncidencias(iIdOrden, sMotivo, New Object() {sUsuario})
                     oDBCmd.Transaction = oDBTran
 
                     Database.Item("DBCentral").ExecuteQuery(oDBCmd)

@@ -445,7 +445,7 @@ Partial Public Class Expediente
                         ' This Return leaves the method with the dataset built by
                         ' WebCeInsertTrabajo. The Finally block still runs, but it adds the
                         ' messages to dsExpediente, so this dataset never receives them.
-                        Return oDocumento.WebCeInsertTrabajo(iIdExpediente, Now, 1, BooleanInteger.True, TipoTrabajoFront.LO, 2, SolteVan.ComponentesDeServidor.Constantes.Constantes_Tramitacion.TiposTrabajo.LIBRO_INCIDENCIAS, Nothing, BooleanInteger.True, 0, 0, 0, 0, Nothing, Nothing, Nothing, iIdEntidadPropietario, iIdioma, Boolean_True, sUsuario)
+                        Return oDocumento.WebCeInsertTrabajo(iIdExpediente, Now, 1, BooleanInteger.True, TipoTrabajoFront.LO, 2, SolteVan.ComponentesDeServidor.Constantes.Constantes_Tramitacion.TiposTrabajo.LIBRO_INCIDENCIAS, Nothing, BooleanInteger.True, 0, 0, 0, 0, Nothing, Nothing, Nothing, iIdEntidadPropietario, iIdioma, Constantes_Booleanos.Boolean_True, sUsuario)
 
                     End If
 
@@ -559,7 +559,7 @@ Partial Public Class Expediente
                 dbTrans = Database.Item("DBCentral").OpenTransaction
                 DbConnection = dbTrans.Connection
 
-                iIdExpediente = WebCeInsertaExpediente(dbTrans, sCodigoExpedienteEstudio, dtFechaEntrada, sTitulo, sObservaciones, sCodigoAntecedente, sUsuario)
+                iIdExpediente = WebCeInsertaExpediente(dbTrans, sCodigoExpedienteEstudio, dtFechaEntrada, sTitulo, sObservaciones, sCodigoAntecedente, New Object() {sUsuario})
 
                 'Insertar el domicilio
                 For Each dRow In dTableEmplazamientos.Rows
@@ -570,7 +570,7 @@ Partial Public Class Expediente
 
 
                 'Insertar la Propiedad del Expediente
-                InsertaExpedientePropietario(dbTrans, iIdExpediente, iIdEntidadPropietario, sUsuario)
+                InsertaExpedientePropietario(dbTrans, iIdExpediente, iIdEntidadPropietario, New Object() {sUsuario})
 
                 'Aceptamos toda la transaccion
                 dbTrans.Commit()
@@ -632,7 +632,7 @@ Partial Public Class Expediente
 
             If Not bOperacionNoPuedeRealizarse Then
                 'Cambiamos los valores del Expediente
-                iFilasAfectadas = WebCeActualizaExpediente(iIdExpediente, sCodigoExpedienteEstudio, dtFechaEntrada, sTitulo, sObservaciones, sCodigoAntecedente, sUsuario)
+                iFilasAfectadas = WebCeActualizaExpediente(iIdExpediente, sCodigoExpedienteEstudio, dtFechaEntrada, sTitulo, sObservaciones, sCodigoAntecedente, New Object() {sUsuario})
 
                 'Insertar o Actualizamos el domicilio
                 If Not dTableEmplazamientos Is Nothing Then WebCeInsertUpdateEmplazamientos(iIdExpediente, dTableEmplazamientos, iIdEntidadPropietario, idIdioma, bIgnorarObservaciones, sUsuario)

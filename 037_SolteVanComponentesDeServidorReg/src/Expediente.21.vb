@@ -149,7 +149,7 @@ Partial Public Class Expediente
 		iIdExpediente = Generic.Databases.Database.Item("DBCentral").Sequences.GetNextSequence(SequenceKeys.Expediente)
 
 		' sacamos la clave del registro
-		If Generic.Databases.Database.Item("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.sqlAdapter Then
+		If Generic.Databases.Database.Item("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
 			iIdExpediente = Generic.Databases.Database.Item("DBCentral").Sequences.GetNextSequence(SequenceKeys.Expediente)
 		End If
 

@@ -58,7 +58,7 @@ Partial Public Class Expediente
             For Each dr In dsResultado.Tables(TABLA_DIRECCIONES).Rows
                 ' One query per address, and only the first georeference row is used. A null
                 ' Id_Domicilio makes CInt throw and fails the whole call.
-                mdbDataComand2 = Consultas.dbCmdSelectDatosGeoreferencias(CInt(dr("Id_Domicilio")))
+                mdbDataComand2 = ComponentesDeServidor.Consultas.dbCmdSelectDatosGeoreferencias(CInt(dr("Id_Domicilio")))
                 Database.Item("DBCentral").GetDataSetFromQuery(mdbDataComand2, dsResultado, "Georeferencias")
                 If dsResultado.Tables("Georeferencias").Rows.Count > 0 Then
                     ' Database nulls become "", so callers see an empty string rather than

@@ -26,7 +26,7 @@ Partial Public Class Expediente
 
             Dim dtb As New DataSet
 
-            dbCmdSelect = Consultas.dbCmdSelectDomicilios(iIdExpediente, iIdioma)
+            dbCmdSelect = ComponentesDeServidor.Consultas.dbCmdSelectDomicilios(iIdExpediente, iIdioma)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelect, dtb, TABLA_DIRECCIONES)
 
             'ahora vamos a obtener la georeferencia
@@ -35,7 +35,7 @@ Partial Public Class Expediente
 
                 ' This runs one extra query per address row. A missing map reference is stored
                 ' as an empty string, not left null.
-                Dim dbcmdgeorefencia As IDbCommand = Consultas.dbCmdSelectGeoreferencias(CInt(oFila("Id_Domicilio")))
+                Dim dbcmdgeorefencia As IDbCommand = ComponentesDeServidor.Consultas.dbCmdSelectGeoreferencias(CInt(oFila("Id_Domicilio")))
                 Dim georefencia As String = CStr(Database.Item("DBCentral").GetScalarFromQuery(dbcmdgeorefencia))
                 oFila("Georeferencia") = IIf(georefencia Is Nothing, "", georefencia)
 
@@ -78,12 +78,12 @@ Partial Public Class Expediente
             Dim iIdEntidad As Integer = -1
             Dim dSet As New DataSet
             Dim dbCmdSelect As IDbCommand
-            dbCmdSelect = Consultas.dbCmdSelectDomicilios(iIdExpediente, 2)
+            dbCmdSelect = ComponentesDeServidor.Consultas.dbCmdSelectDomicilios(iIdExpediente, 2)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelect, dSet, "SituacionExpediente")
             If dSet.Tables("SituacionExpediente").Rows.Count > 0 Then
                 Dim iIdMunicipio As Integer = CInt(dSet.Tables("SituacionExpediente").Rows(0).Item("id_municipio"))
                 'aqui hay que sacar el Id_entidad
-                dbCmdSelect = Consultas.dbCmdSelectIdEntidadFromIdAreaDeMunicipio(iIdMunicipio)
+                dbCmdSelect = ComponentesDeServidor.Consultas.dbCmdSelectIdEntidadFromIdAreaDeMunicipio(iIdMunicipio)
                 If Not dSet.Tables("SituacionExpediente").Columns.Contains("Id_entidad") Then
                     dSet.Tables("SituacionExpediente").Columns.Add("Id_entidad")
                 End If
@@ -116,7 +116,7 @@ Partial Public Class Expediente
             Dim iIdMunicipio As Integer = 0
             Dim dSet As New DataSet
             Dim dbCmdSelect As IDbCommand
-            dbCmdSelect = Consultas.dbCmdSelectDomicilios(iIdExpediente, 2)
+            dbCmdSelect = ComponentesDeServidor.Consultas.dbCmdSelectDomicilios(iIdExpediente, 2)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelect, dSet, "SituacionExpediente")
             If dSet.Tables("SituacionExpediente").Rows.Count > 0 Then
                 iIdMunicipio = CInt(dSet.Tables("SituacionExpediente").Rows(0).Item("id_municipio"))
@@ -141,7 +141,7 @@ Partial Public Class Expediente
             Dim sMunicipio As String = ""
             Dim dSet As New DataSet
             Dim dbCmdSelect As IDbCommand
-            dbCmdSelect = Consultas.dbCmdSelectDomicilios(iIdExpediente, 2)
+            dbCmdSelect = ComponentesDeServidor.Consultas.dbCmdSelectDomicilios(iIdExpediente, 2)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelect, dSet, "SituacionExpediente")
             If dSet.Tables("SituacionExpediente").Rows.Count > 0 Then
                 ' A null municipality in the first row makes CStr throw, and the caller gets

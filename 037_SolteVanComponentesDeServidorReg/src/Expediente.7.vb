@@ -83,7 +83,7 @@ Partial Public Class Expediente
             End If
             ' The id comes from the sequence and does not use dbTrans. It is returned so the
             ' caller can refer to the new branch.
-            Dim iIdTrabajoProfesionalRama As Integer = Database.Item(ConstantesConfiguracion.DATABASE_CENTRAL).Sequences.GetNextSequence(Sequences.seTrabajos_Internos)
+            Dim iIdTrabajoProfesionalRama As Integer = Database.Item(ConstantesConfiguracion.DATABASE_CENTRAL).Sequences.GetNextSequence(ComponentesDeServidor.Constantes.Secuencias.Trabajos_Profesionales_Ramas)
             ' ** inserta la rama del trabajo profesional
             Dim oDbCommand As System.Data.IDbCommand = Consultas.dbCmdInsertarTrabajoProfesionalRama(iIdTrabajoProfesionalRama, iIdTrabajoProfesional, sNumeroRama, iIdTipoRama, oAuditValues)
             ' The insert joins the caller's transaction. The caller owns the commit or

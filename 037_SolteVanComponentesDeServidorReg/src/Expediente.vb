@@ -533,7 +533,7 @@ Partial Public Class Expediente
                 ' A duplicate key is swallowed and the function result is never assigned, so a row
                 ' that already exists yields 0. Any other insert error is rethrown to the outer
                 ' handler and logged.
-                If Not Database.Item("DBCentral").CheckErrorNumber(exInsercion, DBProvider.ErrorTypes.DuplicateKey) Then Throw exInsercion
+                If Not Database.Item("DBCentral").CheckErrorNumber(exInsercion, DBProvider.ErrorTypes.UniqueKeyViolated) Then Throw exInsercion
             End Try
         Catch ex As LogSavedException
             Throw ex

@@ -177,7 +177,7 @@ Partial Public Class Expediente
     ''' written only when a row matches, so callers should preset them. Every query here runs on
     ''' dbtrans; Nothing runs them outside any transaction.
     ''' </summary>
-    Public Function ComprobarExisteComunicacionEncomenda(ByVal dbtrans As IDbTransaction, ByRef iIdExpediente As Integer, ByVal bComprobarAntecedente As Boolean, ByVal bVisada As Boolean, Optional ByRef bEncomendaEnAntecedente As Boolean = False, Optional ByRef iIdUltimoExpedienteConEncomenda As Integer = 0) As Integer
+    Public Function ComprobarExisteComunicacionEncomenda(ByVal dbtrans As IDbTransaction, ByRef iIdExpediente As Integer, Optional ByVal bComprobarAntecedente As Boolean = False, Optional ByVal bVisada As Boolean = False, Optional ByRef bEncomendaEnAntecedente As Boolean = False, Optional ByRef iIdUltimoExpedienteConEncomenda As Integer = 0) As Integer
         Dim dbCmd As IDbCommand
         Dim ds As New DataSet
         Dim dr As DataRow

@@ -158,7 +158,7 @@ Partial Public Class FirmaEngine
                                         Dim dFechaVisado_CFO As String = "01/01/1900"
                                         Dim DocCfoGen As Boolean = False
                                         'Generación de PDF con respuesta AUS /SDC si es CFO
-                                        If SolteVan.ComponentesDeServidor.RegistroDocumental.Utils.CompruebaEsDocumentoTipoCertificadoFinalObra(IdTituloDoc) Then
+                                        If Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(IdTituloDoc) Then
                                             ' The result must hold at least three items: the
                                             ' already-generated flag, the file reference, and
                                             ' the visa date.

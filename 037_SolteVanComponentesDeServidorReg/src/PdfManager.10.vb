@@ -31,7 +31,6 @@ Partial Public Class PdfManager
     ''' <summary>
     ''' Used only as the number base 16 for the random hex blocks in GetAleatorio.
     ''' </summary>
-    Private Const LEADING_COLEGIACION As Double = 16
 
     Private Function GetDatosCompendio(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer) As DataTable
         Try

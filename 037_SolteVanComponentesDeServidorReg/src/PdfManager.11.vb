@@ -22,7 +22,7 @@ Partial Public Class PdfManager
 
             'Vamos a rellenar un conjunto con los tipos de trabajos que se corresponden con otros trabajos
             cmd = Consultas.dbCmdSelectTiposTrabajosDeGrupo(eGrupoTipoTrabajo.OtrosTrabajos)
-            DBCentral.GetDataSetFromQuery(cmd, dtsOtrosTrabajos, cTblOtrosTrabajos)
+            Generic.Databases.Database.DBCentral.GetDataSetFromQuery(cmd, dtsOtrosTrabajos, cTblOtrosTrabajos)
 
             Return dtsOtrosTrabajos
         Catch ex As Generic.Log.LogSavedException
@@ -355,7 +355,7 @@ Public Class EventsCertVisado
             ' The query runs in the caller's transaction so it sees rows written earlier in that
             ' transaction.
             cmd.Transaction = m_dbTrans
-            DBCentral.GetDataSetFromQuery(cmd, dtsDatosVisador, cTblDatosVisador)
+            Generic.Databases.Database.DBCentral.GetDataSetFromQuery(cmd, dtsDatosVisador, cTblDatosVisador)
 
             ' Falls back to the entity's data when the document has no reviewer row or that row
             ' has no entity. The new DataSet keeps the first, empty result out of the second
@@ -364,7 +364,7 @@ Public Class EventsCertVisado
                 dtsDatosVisador = New DataSet
                 cmd = Consultas.dbCmdDatosVisador(m_iIdEntidad)
                 cmd.Transaction = m_dbTrans
-                DBCentral.GetDataSetFromQuery(cmd, dtsDatosVisador, cTblDatosVisador)
+                Generic.Databases.Database.DBCentral.GetDataSetFromQuery(cmd, dtsDatosVisador, cTblDatosVisador)
             End If
 
             If dtsDatosVisador.Tables(cTblDatosVisador).Rows.Count > 0 AndAlso Not dtsDatosVisador.Tables(cTblDatosVisador).Rows(0)(cFld_IdEntidad) Is DBNull.Value Then

@@ -13,13 +13,11 @@ Partial Public Class PdfManager
     ''' <summary>
     ''' The capacity of the first index table in CambiarPagina's row units; later tables use 28.
     ''' </summary>
-    Private Const TAMAÑO_MAXIMO_TABLA_ARCHIVOS As Double = 27
     ''' <summary>
     ''' The size a placed folder row adds; CambiarPagina reserves 1.7 before placing one.
     ''' </summary>
     Private Const TAMAÑO_FILA_CARPETA As Double = 0.6
     Private Const XML_VERSION As String = "1.0"
-    Private Const LEADING As Double = 10
 
     ''' <summary>
     ''' Builds the data sheet as a 20-column table. In every row the third GetCelda arguments

@@ -132,7 +132,7 @@ Partial Public Class PdfManager
 
             dSet = New DataSet()
 
-            dbCmdSelectDir = Consultas.dbCmdSelectDomicilios(m_iIdExpediente, m_iIdIdioma)
+            dbCmdSelectDir = ComponentesDeServidor.Consultas.dbCmdSelectDomicilios(m_iIdExpediente, m_iIdIdioma)
             ' Each command joins m_dbtrans so the reads take part in the caller's transaction.
             ' When it is Nothing they run without one.
             dbCmdSelectDir.Transaction = m_dbtrans
@@ -168,7 +168,7 @@ Partial Public Class PdfManager
             ' values and empty results are left as they are.
             If dSet.Tables("DatosTecnicos").Rows.Count > 0 Then
                 If Not IsDBNull(dSet.Tables("DatosTecnicos").Rows(0).Item("Superficie")) Then
-                    dSet.Tables("DatosTecnicos").Rows(0).Item("Superficie") = Utilities.Round(CDbl(dSet.Tables("DatosTecnicos").Rows(0).Item("Superficie")), 2)
+                    dSet.Tables("DatosTecnicos").Rows(0).Item("Superficie") = Generic.ServiceComponents.Utilities.Round(CDbl(dSet.Tables("DatosTecnicos").Rows(0).Item("Superficie")), 2)
                 End If
             End If
             Return dSet
@@ -201,7 +201,7 @@ Partial Public Class PdfManager
             m_iIdIdioma = 2
             m_dbtrans = Nothing
 
-            dbCmdSelectDir = Consultas.dbCmdSelectDomicilios(m_iIdExpediente, m_iIdIdioma)
+            dbCmdSelectDir = ComponentesDeServidor.Consultas.dbCmdSelectDomicilios(m_iIdExpediente, m_iIdIdioma)
             dbCmdSelectDir.Transaction = m_dbtrans
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectDir, dSet, "Direcciones")
 
@@ -232,7 +232,7 @@ Partial Public Class PdfManager
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectDatotesc, dSet, "DatosTecnicos")
             If dSet.Tables("DatosTecnicos").Rows.Count > 0 Then
                 If Not IsDBNull(dSet.Tables("DatosTecnicos").Rows(0).Item("Superficie")) Then
-                    dSet.Tables("DatosTecnicos").Rows(0).Item("Superficie") = Utilities.Round(CDbl(dSet.Tables("DatosTecnicos").Rows(0).Item("Superficie")), 2)
+                    dSet.Tables("DatosTecnicos").Rows(0).Item("Superficie") = Generic.ServiceComponents.Utilities.Round(CDbl(dSet.Tables("DatosTecnicos").Rows(0).Item("Superficie")), 2)
                 End If
             End If
             Return dSet
@@ -336,8 +336,8 @@ Partial Public Class PdfManager
                 ' The hash input joins, as text, the series number, both descriptions, the Gallego
                 ' language id and the requested language id. For member 1234, both descriptions
                 ' carry "1234". The same member and language always give the same hash.
-                sHash = CInt(TortafenWSCve.TiposCVESeries.VisadoWeb) & "Certificado de colegiación, Colegiado " & iIdColegiado.ToString & "Certificado de colexiación, Colexiado " & iIdColegiado.ToString & CInt(EIdiomas.Gallego) & iIdIdioma
-                sHash = Utilities.GeneraHash(sHash)
+                sHash = CInt(Constantes.TiposCVESeries.VisadoWeb) & "Certificado de colegiación, Colegiado " & iIdColegiado.ToString & "Certificado de colexiación, Colexiado " & iIdColegiado.ToString & CInt(EIdiomas.Gallego) & iIdIdioma
+                sHash = Generic.ServiceComponents.Utilities.GeneraHash(sHash)
 
                 bResultado = oWsCve.SetCVE(sHash, CInt(Constantes.TiposCVESeries.VisadoWeb), bCertificado, aDescripcion, TortafenWSCve.TiposCVEMostrable.Si, iIdIdioma, sUsuario)
                 ' When the service refuses the registration, the caller gets Nothing instead of an
@@ -395,7 +395,7 @@ Partial Public Class PdfManager
                         sHash = CInt(TortafenWSCve.TiposCVESeries.CertProyectos) & "Listado de Documentación tramitada, " & sTituloNormaIcor & "Listado de Documentación tramitada, " & sTituloNormaIcor & CInt(EIdiomas.Gallego) & iIdIdioma
 
                 End Select
-                sHash = Utilities.GeneraHash(sHash)
+                sHash = Generic.ServiceComponents.Utilities.GeneraHash(sHash)
                 bDocumento = IOUtils.readFileContent(sRutaInforme)
                 ' The document is registered under CertProyectos whatever iIdSerieCVE holds. The
                 ' series used for the hash and the one used for registration therefore match only

@@ -12,7 +12,6 @@ Partial Public Class PdfManager
 #Region "Constantes"
     Private Const SIMBOLO_LISTA As String = "•    "
     Private Const TAMAÑO_LETRA_REGISTRO As Double = 9.5
-    Private Const LEADING As Double = 10
 #End Region
 
 #Region "Variables"
@@ -218,7 +217,7 @@ Partial Public Class PdfManager
             Dim dbcmdDirecciones As IDbCommand
 
             'Dirección del expediente (sólo una)
-            dbcmdDirecciones = Consultas.dbCmdSelectDomicilios(m_iIdExpediente, m_iIdIdioma)
+            dbcmdDirecciones = ComponentesDeServidor.Consultas.dbCmdSelectDomicilios(m_iIdExpediente, m_iIdIdioma)
             dbcmdDirecciones.Transaction = m_dbtrans
             ' Each query loads its own named table. The names must match the ones
             ' GetInfoRegistroDocumento reads.

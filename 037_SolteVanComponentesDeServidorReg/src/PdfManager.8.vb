@@ -120,13 +120,13 @@ Partial Public Class PdfManager
             ' Only title 95 requested for Coaats lists the Indice files of the CFO category. Every
             ' other case lists the CFO category of the document files.
             If DocLogic.iDameIdTituloDocumento(iIdExpediente, iIdDocumento) = 95 And bParaCoaats Then
-                idCmd = SolteVan.ComponentesDeServidor.Consultas.dbCmdSelectArchivosCategorias(iIdExpediente, iIdDocumento, SolteVan.ComponentesDeServidor.Constantes.TiposCategoriasArchivos.CFO, SolteVan.ComponentesDeServidor.Constantes.TiposArchivosCFO.Indice)
+                idCmd = Consultas.dbCmdSelectArchivosCategorias(iIdExpediente, iIdDocumento, SolteVan.ComponentesDeServidor.Constantes.TiposCategoriasArchivos.CFO, SolteVan.ComponentesDeServidor.Constantes.TiposArchivosCFO.Indice)
                 Database.Item("DBCentral").GetDataSetFromQuery(idCmd, dtCFOArchivos, "CFOArchivos")
                 ' The column is renamed in both branches so the loops below can read
                 ' Id_Tipo_Archivo_CFO either way.
                 dtCFOArchivos.Tables("CFOArchivos").Columns("id_tipo_archivo").ColumnName = "Id_Tipo_Archivo_CFO"
             Else
-                idCmd = SolteVan.ComponentesDeServidor.Consultas.dbCmdSelectArchivosCategorias(iIdExpediente, iIdDocumento, SolteVan.ComponentesDeServidor.Constantes.CategoriasArchivos.Documento, SolteVan.ComponentesDeServidor.Constantes.TiposCategoriasArchivos.CFO)
+                idCmd = Consultas.dbCmdSelectArchivosCategorias(iIdExpediente, iIdDocumento, SolteVan.ComponentesDeServidor.Constantes.CategoriasArchivos.Documento, SolteVan.ComponentesDeServidor.Constantes.TiposCategoriasArchivos.CFO)
                 Database.Item("DBCentral").GetDataSetFromQuery(idCmd, dtCFOArchivos, "CFOArchivos")
                 dtCFOArchivos.Tables("CFOArchivos").Columns("id_tipo_archivo").ColumnName = "Id_Tipo_Archivo_CFO"
             End If
@@ -144,7 +144,7 @@ Partial Public Class PdfManager
                 sRutaCarpetaDestino = Path.Combine(sRutaCarpetaDestino, sDirectorioDocumentacion)
                 If Not Directory.Exists(sRutaCarpetaDestino) Then Directory.CreateDirectory(sRutaCarpetaDestino)
 
-                idCmd = SolteVan.ComponentesDeServidor.Consultas.dbCmdSelectIdWorkFlowDocumento(iIdDocumento, iIdExpediente)
+                idCmd = Consultas.dbCmdSelectIdWorkFlowDocumento(iIdDocumento, iIdExpediente)
                 ' Or does not short-circuit, so ComprobarTratamientoFisicoDocumento runs even when
                 ' bParaCoaats is False.
                 If Not bParaCoaats Or DocLogic.ComprobarTratamientoFisicoDocumento(iIdExpediente, iIdDocumento) Then

@@ -290,7 +290,7 @@ Partial Public Class PdfManager
             ' example, "D:\docs", "a\b.pdf" and "X1" give the input "D:\docs\a\b.pdf X1".
             ' Changing the config value, the backslash or the space changes every key, and
             ' keys already issued for protected files stop matching.
-            sClaveDesproteccion = Utilities.GeneraHash(ConfigurationSettings.AppSettings.Get("RemoteDocStructPathServer") + "\" + sRutaRelativaFichero + " " + sCodigoDocumento)
+            sClaveDesproteccion = Generic.ServiceComponents.Utilities.GeneraHash(ConfigurationSettings.AppSettings.Get("RemoteDocStructPathServer") + "\" + sRutaRelativaFichero + " " + sCodigoDocumento)
             Return sClaveDesproteccion
         Catch oEx As Log.LogSavedException
             Throw oEx

@@ -89,7 +89,7 @@ Public Class ReqDocEcoSatisfechosEngine
                     Next
 
                     Dim dSet As New DataSet()
-                    Generic.Databases.Database.DB("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectDocumentosTramitadosyCertificadosPendientesdeRetirar, dSet, "DocumentoPendientesretirar")
+                    Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectDocumentosTramitadosyCertificadosPendientesdeRetirar, dSet, "DocumentoPendientesretirar")
 
                     dt = dSet.Tables(0)
 

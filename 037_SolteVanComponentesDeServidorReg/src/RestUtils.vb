@@ -345,7 +345,7 @@ Public Class RestUtils
 
             dbCmd = Consultas.dbCmdSelectLlamadasPendientes(usuario_receptor, estado, solosinleer, solosincerrar)
 
-            Generic.Databases.Database.DB("DBCentral").GetDataSetFromQuery(dbCmd, dst, "dTableLlamadas")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dst, "dTableLlamadas")
             Return dst
 
         Catch ex As LogSavedException

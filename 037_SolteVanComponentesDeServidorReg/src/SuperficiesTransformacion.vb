@@ -1126,7 +1126,7 @@ Public Class SuperficiesTransformacion
 
                     ' Each new record takes the next value of the Documentos_Superficies_Baremar
                     ' sequence.
-                    rowInicial.Item(ID_SUPERFICIE) = DataBases.Database(m_DBORIGEN).Sequences.GetNextSequence(TABLA_SUPERFICIES)
+                    rowInicial.Item(ID_SUPERFICIE) = DataBases.Database.Item(m_DBORIGEN).Sequences.GetNextSequence(TABLA_SUPERFICIES)
                     rowInicial.Item(EXPEDIENTE) = m_iIdExpediente
                     rowInicial.Item(DOCUMENTO) = m_iIdDocumento
 
@@ -1402,11 +1402,11 @@ Public Class SuperficiesTransformacion
                 ' cargamos las tablas de CU
                 m_dSetTipos = New DataSet
 
-                Dim cm As IDbCommand = DataBases.Database(m_DBORIGEN).NewCommand(sQuerySelectCu(iIdiomaActual))
-                DataBases.Database(m_DBORIGEN).GetDataSetFromQuery(cm, m_dSetTipos, TIPOS_CU)
+                Dim cm As IDbCommand = DataBases.Database.Item(m_DBORIGEN).NewCommand(sQuerySelectCu(iIdiomaActual))
+                DataBases.Database.Item(m_DBORIGEN).GetDataSetFromQuery(cm, m_dSetTipos, TIPOS_CU)
 
-                cm = DataBases.Database(m_DBORIGEN).NewCommand(sQuerySelectCt(iIdiomaActual))
-                DataBases.Database(m_DBORIGEN).GetDataSetFromQuery(cm, m_dSetTipos, TIPOS_CT)
+                cm = DataBases.Database.Item(m_DBORIGEN).NewCommand(sQuerySelectCt(iIdiomaActual))
+                DataBases.Database.Item(m_DBORIGEN).GetDataSetFromQuery(cm, m_dSetTipos, TIPOS_CT)
 
                 cm = Nothing
 
@@ -1434,8 +1434,8 @@ Public Class SuperficiesTransformacion
                     m_dSetTipos.Tables.Remove(TIPOS_CU)
                 End If
 
-                Dim cm As IDbCommand = DataBases.Database(m_DBORIGEN).NewCommand(sQuerySelectCu(iIdiomaActual))
-                DataBases.Database(m_DBORIGEN).GetDataSetFromQuery(cm, m_dSetTipos, TIPOS_CU)
+                Dim cm As IDbCommand = DataBases.Database.Item(m_DBORIGEN).NewCommand(sQuerySelectCu(iIdiomaActual))
+                DataBases.Database.Item(m_DBORIGEN).GetDataSetFromQuery(cm, m_dSetTipos, TIPOS_CU)
 
 
                 cm = Nothing
@@ -1475,7 +1475,7 @@ Public Class SuperficiesTransformacion
             StrSQL.Append(" T.Id_Tipo_Coeficiente_Uso =  I.Id_Tipo_Coeficiente_Uso ")
             StrSQL.Append(" AND T.Id_Coeficiente_Uso =  I.Id_Coeficiente_Uso ")
             StrSQL.Append(" AND T.Id_Tipo_Coeficiente_Uso = 2")
-            StrSQL.Append(" AND Id_Idioma = " & DataBases.Database(m_DBORIGEN).QueryLiteral.FromNumber(iIdiomaActual))
+            StrSQL.Append(" AND Id_Idioma = " & DataBases.Database.Item(m_DBORIGEN).QueryLiteral.FromNumber(iIdiomaActual))
             StrSQL.Append(" AND T.Id_coeficiente_uso<>0")
             StrSQL.Append("  order by t.orden desc, i.nombre ")
             Return StrSQL.ToString
@@ -1495,7 +1495,7 @@ Public Class SuperficiesTransformacion
             StrSQL.Append(" T.Id_Tipo_Coeficiente_Uso =  I.Id_Tipo_Coeficiente_Uso ")
             StrSQL.Append(" AND T.Id_Coeficiente_Uso =  I.Id_Coeficiente_Uso ")
             StrSQL.Append(" AND T.Id_Tipo_Coeficiente_Uso = 1")
-            StrSQL.Append(" AND Id_Idioma = " & DataBases.Database(m_DBORIGEN).QueryLiteral.FromNumber(iIdiomaActual))
+            StrSQL.Append(" AND Id_Idioma = " & DataBases.Database.Item(m_DBORIGEN).QueryLiteral.FromNumber(iIdiomaActual))
             StrSQL.Append(" AND T.Id_coeficiente_uso<>0")
             StrSQL.Append(" ORDER BY I.nombre ")
             Return StrSQL.ToString

@@ -104,13 +104,10 @@ Namespace Generic.Databases
         ''' inherited from machine.config are left out.
         ''' </summary>
         Private Shared Function LogicalDBNames() As List(Of String)
-            Dim sMachineConfig As String = ConfigurationManager.OpenMachineConfiguration().FilePath
+            Dim oMachine As ConnectionStringSettingsCollection = ConfigurationManager.OpenMachineConfiguration().ConnectionStrings.ConnectionStrings
             Dim oNames As New List(Of String)
             For Each oSettings As ConnectionStringSettings In ConfigurationManager.ConnectionStrings
-                Dim sSource As String = oSettings.ElementInformation.Source
-                If sSource Is Nothing OrElse Not String.Equals(IO.Path.GetFullPath(sSource), IO.Path.GetFullPath(sMachineConfig), StringComparison.OrdinalIgnoreCase) Then
-                    oNames.Add(oSettings.Name)
-                End If
+                If oMachine(oSettings.Name) Is Nothing Then oNames.Add(oSettings.Name)
             Next
             Return oNames
         End Function

@@ -42,6 +42,8 @@ Namespace Generic.Databases
             If TypeOf oValue Is Generic.ServiceComponents.Number Then oValue = DirectCast(oValue, Generic.ServiceComponents.Number).Value
             If IsNull(oValue) Then Return NULL_LITERAL
             If TypeOf oValue Is Boolean Then Return FromBoolean(CBool(oValue))
+            ' an enumeration's member stands for its number
+            If TypeOf oValue Is [Enum] Then oValue = Convert.ToInt64(oValue, CultureInfo.InvariantCulture)
             Return Convert.ToString(oValue, CultureInfo.InvariantCulture).Trim()
         End Function
 

@@ -26,7 +26,13 @@ Namespace Generic.ServiceComponents
         ''' <summary>Creates (or replaces) the zip file and makes it the current one.</summary>
         Public Sub CreateZipFile(ByVal sRutaZip As String)
             CloseCurrentZipFile()
-            m_oZip = ZipFile.Create(sRutaZip)
+            ' The empty zip is written first and then opened as any other, so that between updates the
+            ' zip is held for reading only and others may read it while it is current.
+            Using oNuevo As ZipFile = ZipFile.Create(sRutaZip)
+                oNuevo.BeginUpdate()
+                oNuevo.CommitUpdate()
+            End Using
+            m_oZip = New ZipFile(sRutaZip)
         End Sub
 
         ''' <summary>Opens the zip file and makes it the current one.</summary>

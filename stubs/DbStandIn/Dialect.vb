@@ -1,7 +1,8 @@
 ' Stand-in for the SQL dialects of SQL Server (T-SQL) and of the Access/Jet engine: rewrites only what
 ' SQLite lacks of each (TOP, DELETE without FROM, string + and &, N'', #dates#, ISO dates, @@IDENTITY,
 ' CONVERT/DATEDIFF with a type or date part for first argument, functions SQLite parses otherwise,
-' ALTER COLUMN);
+' ALTER COLUMN, dbo., joins nested without parentheses, SELECT Alias = expression, text compared
+' regardless of case);
 ' the functions the queries call that SQLite has not are SQLite functions (Functions.vb).
 Imports System.Collections.Generic
 Imports System.Globalization
@@ -43,7 +44,12 @@ Friend Class Dialect
                     RewriteWord(oTokens, i, eDialect)
             End Select
         Next
-        If eDialect = SqlDialect.SqlServer Then StringConcatenation(oTokens)
+        oTokens.RemoveAll(Function(oToken) oToken.Value.Length = 0)
+        StringConcatenation(oTokens)
+        CaseInsensitiveText(oTokens)
+        If eDialect = SqlDialect.SqlServer Then ColumnAliases(oTokens)
+        If eDialect = SqlDialect.SqlServer Then UpdateFromSameTable(oTokens)
+        NestedJoins(oTokens)
         MoveTop(oTokens)
         Return SqlTokens.Join(oTokens)
     End Function
@@ -79,7 +85,21 @@ Friend Class Dialect
         ElseIf oToken.IsWord("SCOPE_IDENTITY") AndAlso bCall Then
             oToken.Value = "last_insert_rowid"
         ElseIf oToken.IsWord("ISNULL") AndAlso bCall Then
-            oToken.Value = "IFNULL"
+            ' T-SQL's ISNULL(value, otherwise); Jet's IsNull(value) is a test
+            oToken.Value = If(eDialect = SqlDialect.SqlServer, "IFNULL", "JETISNULL")
+        ElseIf oToken.IsWord("dbo") AndAlso i + 1 < oTokens.Count AndAlso oTokens(i + 1).IsSymbol(".") Then
+            ' [master.]dbo.name is name: the file holds one database and one schema
+            oToken.Value = ""
+            oTokens(i + 1).Value = ""
+            If i >= 2 AndAlso oTokens(i - 1).IsSymbol(".") AndAlso oTokens(i - 2).Kind = TokenKind.Word Then
+                oTokens(i - 1).Value = ""
+                oTokens(i - 2).Value = ""
+            End If
+        ElseIf i + 2 < oTokens.Count AndAlso oTokens(i + 1).IsSymbol(".") AndAlso oTokens(i + 2).IsSymbol(".") Then
+            ' database..name (as dynamicsnav..[TORTAFEN$Customer]) is name: the file holds one database
+            oToken.Value = ""
+            oTokens(i + 1).Value = ""
+            oTokens(i + 2).Value = ""
         ElseIf oToken.IsWord("LEFT") AndAlso bCall Then
             oToken.Value = "SQLLEFT"
         ElseIf oToken.IsWord("RIGHT") AndAlso bCall Then
@@ -126,7 +146,7 @@ Friend Class Dialect
     End Function
 
     ''' <summary>
-    ''' T-SQL's + joins text when one side is text: every + of a chain of operands that holds a text
+    ''' T-SQL's + (and Jet's) joins text when one side is text: every + of a chain of operands that holds a text
     ''' literal becomes ||.
     ''' </summary>
     Private Shared Sub StringConcatenation(ByVal oTokens As List(Of SqlToken))
@@ -190,6 +210,215 @@ Friend Class Dialect
         If iNext > 0 AndAlso oTokens(iNext).IsSymbol("(") AndAlso oTokens(i).Kind = TokenKind.Word Then Return SqlTokens.Closing(oTokens, iNext)
         Return i
     End Function
+
+    Private Shared ReadOnly s_asTextTypes() As String = {"VARCHAR", "NVARCHAR", "CHAR", "NCHAR", "TEXT", "NTEXT", "MEMO", "LONGTEXT", "STRING"}
+
+    ''' <summary>
+    ''' SQL Server's usual collation and Jet compare text without regard to case: the text columns of
+    ''' CREATE TABLE and ALTER TABLE are COLLATE NOCASE.
+    ''' </summary>
+    Private Shared Sub CaseInsensitiveText(ByVal oTokens As List(Of SqlToken))
+        Dim iFirst As Integer = SqlTokens.NextSolid(oTokens, 0)
+        Dim iSecond As Integer = If(iFirst >= 0, SqlTokens.NextSolid(oTokens, iFirst + 1), -1)
+        If iSecond < 0 OrElse Not oTokens(iFirst).IsWord("CREATE", "ALTER") OrElse Not oTokens(iSecond).IsWord("TABLE") Then Return
+        For i As Integer = iSecond + 1 To oTokens.Count - 1
+            If Not oTokens(i).IsWord(s_asTextTypes) Then Continue For
+            Dim iPrevious As Integer = SqlTokens.PreviousSolid(oTokens, i - 1)
+            ' a type follows a column's name
+            If iPrevious < 0 OrElse Not (oTokens(iPrevious).Kind = TokenKind.Word OrElse oTokens(iPrevious).Kind = TokenKind.Bracketed) Then Continue For
+            Dim iLast As Integer = i
+            Dim iNext As Integer = SqlTokens.NextSolid(oTokens, i + 1)
+            If iNext >= 0 AndAlso oTokens(iNext).IsSymbol("(") Then iLast = SqlTokens.Closing(oTokens, iNext)
+            oTokens(iLast).Value &= " COLLATE NOCASE"
+        Next
+    End Sub
+
+    ''' <summary>T-SQL's SELECT Alias = expression, ... is SELECT expression AS Alias, ...</summary>
+    Private Shared Sub ColumnAliases(ByVal oTokens As List(Of SqlToken))
+        For i As Integer = 0 To oTokens.Count - 1
+            If Not oTokens(i).IsWord("SELECT") Then Continue For
+            Dim iItem As Integer = i + 1
+            Dim j As Integer = i + 1
+            While j <= oTokens.Count
+                Dim bEnd As Boolean = j = oTokens.Count OrElse oTokens(j).IsSymbol(")") OrElse oTokens(j).IsWord("FROM", "INTO", "UNION")
+                If bEnd OrElse oTokens(j).IsSymbol(",") Then
+                    Dim iName As Integer = SqlTokens.NextSolid(oTokens, iItem)
+                    Dim iEquals As Integer = If(iName >= 0 AndAlso iName < j, SqlTokens.NextSolid(oTokens, iName + 1), -1)
+                    If iEquals >= 0 AndAlso iEquals < j AndAlso oTokens(iEquals).IsSymbol("=") AndAlso Not oTokens(iName).IsWord("TOP", "DISTINCT", "ALL") _
+                        AndAlso (oTokens(iName).Kind = TokenKind.Word OrElse oTokens(iName).Kind = TokenKind.Bracketed) Then
+                        Dim sName As String = oTokens(iName).Value
+                        oTokens(iName).Value = ""
+                        oTokens(iEquals).Value = ""
+                        Dim iLast As Integer = SqlTokens.PreviousSolid(oTokens, j - 1)
+                        oTokens(iLast).Value &= " AS " & sName
+                    End If
+                    If bEnd Then Exit While
+                    iItem = j + 1
+                ElseIf oTokens(j).IsSymbol("(") Then
+                    j = SqlTokens.Closing(oTokens, j)
+                End If
+                j += 1
+            End While
+        Next
+    End Sub
+
+#Region "Nested joins"
+
+    ' a JOIN b JOIN c ON x ON y is a JOIN (b JOIN c ON x) ON y: SQLite wants the parentheses
+
+    Private Shared ReadOnly s_asJoinWords() As String = {"JOIN", "INNER", "LEFT", "RIGHT", "FULL", "OUTER", "CROSS"}
+    Private Shared ReadOnly s_asClauseEnds() As String = {"WHERE", "GROUP", "ORDER", "HAVING", "UNION", "SELECT", "SET", "VALUES", "LIMIT"}
+
+    Private Shared Sub NestedJoins(ByVal oTokens As List(Of SqlToken))
+        For i As Integer = 0 To oTokens.Count - 1
+            If oTokens(i).IsWord("FROM") OrElse oTokens(i).IsWord("UPDATE") Then
+                Dim iStart As Integer = SqlTokens.NextSolid(oTokens, i + 1)
+                If iStart < 0 Then Exit For
+                JoinSource(oTokens, iStart)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Reads a source and the joins on it from iStart, wraps each right side that is itself a join in
+    ''' parentheses, and returns the index after it.
+    ''' </summary>
+    Private Shared Function JoinSource(ByVal oTokens As List(Of SqlToken), ByVal iStart As Integer) As Integer
+        Dim i As Integer = Primary(oTokens, iStart)
+        Do
+            Dim iJoin As Integer = SqlTokens.NextSolid(oTokens, i)
+            If iJoin < 0 OrElse Not oTokens(iJoin).IsWord(s_asJoinWords) Then Return i
+            Dim iRight As Integer = iJoin
+            While iRight < oTokens.Count AndAlso (oTokens(iRight).IsWord(s_asJoinWords) OrElse oTokens(iRight).Kind = TokenKind.Space)
+                iRight += 1
+            End While
+            Dim bCross As Boolean = oTokens(iJoin).IsWord("CROSS")
+            Dim iRightEnd As Integer = RightSource(oTokens, iRight)
+            Dim iOn As Integer = SqlTokens.NextSolid(oTokens, iRightEnd)
+            If iOn >= 0 AndAlso oTokens(iOn).IsWord("ON") AndAlso Not bCross Then
+                i = Condition(oTokens, iOn + 1)
+            Else
+                i = iRightEnd
+            End If
+        Loop
+    End Function
+
+    ''' <summary>The right side of a join: a source with its own joins, wrapped when there are any.</summary>
+    Private Shared Function RightSource(ByVal oTokens As List(Of SqlToken), ByVal iStart As Integer) As Integer
+        Dim iPrimaryEnd As Integer = Primary(oTokens, iStart)
+        Dim iEnd As Integer = JoinSource(oTokens, iStart)
+        If iEnd <> iPrimaryEnd Then
+            oTokens(iStart).Value = "(" & oTokens(iStart).Value
+            oTokens(iEnd - 1).Value = oTokens(iEnd - 1).Value & ")"
+        End If
+        Return iEnd
+    End Function
+
+    ''' <summary>A table or (subquery) with its alias; returns the index after it.</summary>
+    Private Shared Function Primary(ByVal oTokens As List(Of SqlToken), ByVal iStart As Integer) As Integer
+        Dim i As Integer = iStart
+        If oTokens(i).IsSymbol("(") Then
+            i = SqlTokens.Closing(oTokens, i) + 1
+        Else
+            i += 1
+            While i + 1 < oTokens.Count AndAlso oTokens(i).IsSymbol(".")
+                i += 2
+            End While
+        End If
+        Dim iNext As Integer = SqlTokens.NextSolid(oTokens, i)
+        If iNext >= 0 AndAlso oTokens(iNext).IsWord("AS") Then iNext = SqlTokens.NextSolid(oTokens, iNext + 1)
+        If iNext >= 0 AndAlso (oTokens(iNext).Kind = TokenKind.Word OrElse oTokens(iNext).Kind = TokenKind.Bracketed) _
+            AndAlso Not oTokens(iNext).IsWord(s_asJoinWords) AndAlso Not oTokens(iNext).IsWord(s_asClauseEnds) _
+            AndAlso Not oTokens(iNext).IsWord("ON", "WITH") Then
+            i = iNext + 1
+        End If
+        Return i
+    End Function
+
+    ''' <summary>The end of a join condition: a join, another ON, a clause, a comma or the query's end.</summary>
+    Private Shared Function Condition(ByVal oTokens As List(Of SqlToken), ByVal iStart As Integer) As Integer
+        Dim i As Integer = iStart
+        While i < oTokens.Count
+            Dim oToken As SqlToken = oTokens(i)
+            If oToken.IsSymbol("(") Then
+                i = SqlTokens.Closing(oTokens, i) + 1
+                Continue While
+            End If
+            If oToken.IsSymbol(")") OrElse oToken.IsSymbol(",") OrElse oToken.IsSymbol(";") OrElse oToken.IsWord("ON") _
+                OrElse oToken.IsWord(s_asClauseEnds) OrElse (oToken.IsWord(s_asJoinWords) AndAlso Not oToken.IsWord("LEFT", "RIGHT")) _
+                OrElse (oToken.IsWord("LEFT", "RIGHT") AndAlso Not NextIsCall(oTokens, i)) Then
+                ' back over the space before it
+                While i > iStart AndAlso oTokens(i - 1).Kind = TokenKind.Space
+                    i -= 1
+                End While
+                Return i
+            End If
+            i += 1
+        End While
+        Return i
+    End Function
+
+    Private Shared Function NextIsCall(ByVal oTokens As List(Of SqlToken), ByVal i As Integer) As Boolean
+        Dim iNext As Integer = SqlTokens.NextSolid(oTokens, i + 1)
+        Return iNext >= 0 AndAlso oTokens(iNext).IsSymbol("(")
+    End Function
+
+#End Region
+
+    ''' <summary>
+    ''' T-SQL's UPDATE t SET ... FROM t [alias], u ... WHERE ... updates the rows of t the FROM names;
+    ''' SQLite's UPDATE t [AS alias] SET ... FROM u ... WHERE ... does so (its FROM may not name t again).
+    ''' </summary>
+    Private Shared Sub UpdateFromSameTable(ByVal oTokens As List(Of SqlToken))
+        Dim iUpdate As Integer = SqlTokens.NextSolid(oTokens, 0)
+        If iUpdate < 0 OrElse Not oTokens(iUpdate).IsWord("UPDATE") Then Return
+        Dim iTarget As Integer = SqlTokens.NextSolid(oTokens, iUpdate + 1)
+        If iTarget < 0 Then Return
+        Dim sTarget As String = oTokens(iTarget).Value.Trim("["c, "]"c)
+        ' the FROM of the statement itself, its list up to WHERE
+        Dim iDepth As Integer = 0
+        Dim iFrom As Integer = -1
+        Dim iEnd As Integer = oTokens.Count
+        For j As Integer = iTarget + 1 To oTokens.Count - 1
+            If oTokens(j).IsSymbol("(") Then iDepth += 1
+            If oTokens(j).IsSymbol(")") Then iDepth -= 1
+            If iDepth <> 0 Then Continue For
+            If iFrom < 0 AndAlso oTokens(j).IsWord("FROM") Then
+                iFrom = j
+            ElseIf iFrom >= 0 AndAlso oTokens(j).IsWord("WHERE") Then
+                iEnd = j
+                Exit For
+            End If
+        Next
+        If iFrom < 0 Then Return
+        ' the items of the list, token ranges between commas
+        Dim iStart As Integer = iFrom + 1
+        iDepth = 0
+        For j As Integer = iFrom + 1 To iEnd
+            If j < iEnd AndAlso oTokens(j).IsSymbol("(") Then iDepth += 1
+            If j < iEnd AndAlso oTokens(j).IsSymbol(")") Then iDepth -= 1
+            If j = iEnd OrElse (iDepth = 0 AndAlso oTokens(j).IsSymbol(",")) Then
+                Dim iName As Integer = SqlTokens.NextSolid(oTokens, iStart)
+                Dim iAlias As Integer = If(iName >= 0 AndAlso iName < j, SqlTokens.NextSolid(oTokens, iName + 1), -1)
+                If iAlias >= 0 AndAlso iAlias < j AndAlso oTokens(iAlias).IsWord("AS") Then iAlias = SqlTokens.NextSolid(oTokens, iAlias + 1)
+                Dim bAlias As Boolean = iAlias >= 0 AndAlso iAlias < j AndAlso oTokens(iAlias).Kind = TokenKind.Word
+                If iName >= 0 AndAlso iName < j AndAlso (bAlias OrElse iAlias < 0 OrElse iAlias >= j) _
+                    AndAlso String.Equals(oTokens(iName).Value.Trim("["c, "]"c), sTarget, StringComparison.OrdinalIgnoreCase) Then
+                    ' the item goes with the comma after it, or before it when it is the last
+                    Dim iFirst As Integer = If(j = iEnd AndAlso iStart > iFrom + 1, iStart - 1, iStart)
+                    Dim iLast As Integer = If(j < iEnd, j, j - 1)
+                    Dim sAlias As String = If(bAlias, oTokens(iAlias).Value, "")
+                    For k As Integer = iFirst To iLast
+                        oTokens(k).Value = ""
+                    Next
+                    If iFirst = iFrom + 1 AndAlso j = iEnd Then oTokens(iFrom).Value = ""
+                    If bAlias Then oTokens(iTarget).Value &= " AS " & sAlias
+                    Return
+                End If
+                iStart = j + 1
+            End If
+        Next
+    End Sub
 
     ''' <summary>SELECT [DISTINCT] TOP n ... is SELECT [DISTINCT] ... LIMIT n, at the end of its own query.</summary>
     Private Shared Sub MoveTop(ByVal oTokens As List(Of SqlToken))

@@ -1,6 +1,6 @@
 ' Stand-in for the built-in functions of SQL Server (GETDATE, LEN, CHARINDEX, CONVERT, DATEDIFF, DATEADD,
-' DATEPART, YEAR, MONTH, DAY, LEFT, RIGHT) and of the Access/Jet engine (Now, Mid, Nz, Len, InStr, UCase,
-' LCase, CStr, CInt, CLng, CDbl, Val) that the queries call and SQLite has not: SQLite functions.
+' DATEPART, YEAR, MONTH, DAY, LEFT, RIGHT, HASHBYTES, fn_varbintohexstr) and of the Access/Jet engine (Now,
+' Mid, Nz, IsNull, Len, InStr, UCase, LCase, CStr, CInt, CLng, CDbl, Val) that the queries call and SQLite has not: SQLite functions.
 ' Dates are kept as text yyyy-MM-dd HH:mm:ss.
 Imports System.Globalization
 Imports Mono.Data.Sqlite
@@ -292,6 +292,38 @@ Friend Class Functions
         Public Overrides Function Invoke(ByVal args() As Object) As Object
             If Not IsNull(args(0)) Then Return args(0)
             Return If(args.Length > 1, args(1), "")
+        End Function
+    End Class
+
+    ''' <summary>Jet's IsNull(value): whether it is null.</summary>
+    <SqliteFunction(Name:="JETISNULL", Arguments:=1, FuncType:=FunctionType.Scalar)>
+    Private Class JetIsNull
+        Inherits SqliteFunction
+        Public Overrides Function Invoke(ByVal args() As Object) As Object
+            Return If(IsNull(args(0)), 1, 0)
+        End Function
+    End Class
+
+    ''' <summary>HASHBYTES('MD5' | 'SHA1' | 'SHA2_256', text): the hash of the text's bytes (Unicode for N'' text is not told apart).</summary>
+    <SqliteFunction(Name:="HASHBYTES", Arguments:=2, FuncType:=FunctionType.Scalar)>
+    Private Class HashBytes
+        Inherits SqliteFunction
+        Public Overrides Function Invoke(ByVal args() As Object) As Object
+            If IsNull(args(1)) Then Return DBNull.Value
+            Dim abData() As Byte = If(TypeOf args(1) Is Byte(), CType(args(1), Byte()), System.Text.Encoding.Default.GetBytes(Text(args(1))))
+            Using oHash As Security.Cryptography.HashAlgorithm = Security.Cryptography.HashAlgorithm.Create(Text(args(0)).Replace("SHA2_", "SHA").Replace("_", ""))
+                Return oHash.ComputeHash(abData)
+            End Using
+        End Function
+    End Class
+
+    ''' <summary>fn_varbintohexstr(bytes): 0x and the bytes in hexadecimal.</summary>
+    <SqliteFunction(Name:="FN_VARBINTOHEXSTR", Arguments:=1, FuncType:=FunctionType.Scalar)>
+    Private Class VarBinToHexStr
+        Inherits SqliteFunction
+        Public Overrides Function Invoke(ByVal args() As Object) As Object
+            If IsNull(args(0)) Then Return DBNull.Value
+            Return "0x" & BitConverter.ToString(CType(args(0), Byte())).Replace("-", "").ToLowerInvariant()
         End Function
     End Class
 

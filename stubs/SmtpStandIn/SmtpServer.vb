@@ -43,6 +43,7 @@ Public Class SmtpServer
         Catch ex As SocketException
             ' Stop closed the listener.
         Catch ex As ObjectDisposedException
+        Catch ex As InvalidOperationException
         End Try
     End Sub
 

@@ -2,7 +2,6 @@
 Namespace Syncfusion.Drawing
 
     ''' <summary>Solid or gradient fill description; the grid paints it as its back colour.</summary>
-    <Serializable()> _
     Public Class BrushInfo
 
         Private m_oBackColor As Color

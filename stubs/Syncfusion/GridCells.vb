@@ -281,6 +281,11 @@ Namespace Syncfusion.Windows.Forms.Grid
             Return New Rectangle(iX, oCell.Top + 1, iWidth - 1, oCell.Height - 3)
         End Function
 
+        Friend Sub SetPosition(ByVal iRow As Integer, ByVal iCol As Integer)
+            m_iRow = iRow
+            m_iCol = iCol
+        End Sub
+
         Friend Sub PerformInitialize(ByVal iRow As Integer, ByVal iCol As Integer)
             m_iRow = iRow
             m_iCol = iCol
@@ -380,13 +385,24 @@ Namespace Syncfusion.Windows.Forms.Grid
         Public ReadOnly Property TextBox() As TextBox
             Get
                 If Not IsEditing AndAlso RowIndex >= 0 AndAlso Not IsReadOnly() Then Grid.BeginEditCell(RowIndex, ColIndex)
-                Dim oTextBox As TextBox = TryCast(Grid.EditingControl, TextBox)
-                If oTextBox IsNot Nothing AndAlso IsEditing Then Return oTextBox
-                If m_oDetachedTextBox Is Nothing Then m_oDetachedTextBox = New TextBox()
-                If RowIndex >= 0 Then m_oDetachedTextBox.Text = Grid.Model.Item(RowIndex, ColIndex).Text
-                Return m_oDetachedTextBox
+                Return CurrentTextBox()
             End Get
         End Property
+
+        ''' <summary>The editing text box, or (not editing) a text box holding the cell's text.</summary>
+        Public Overrides ReadOnly Property Control() As Control
+            Get
+                Return CurrentTextBox()
+            End Get
+        End Property
+
+        Private Function CurrentTextBox() As TextBox
+            Dim oTextBox As TextBox = TryCast(Grid.EditingControl, TextBox)
+            If oTextBox IsNot Nothing AndAlso IsEditing Then Return oTextBox
+            If m_oDetachedTextBox Is Nothing Then m_oDetachedTextBox = New TextBox()
+            If RowIndex >= 0 Then m_oDetachedTextBox.Text = Grid.Model.Item(RowIndex, ColIndex).Text
+            Return m_oDetachedTextBox
+        End Function
     End Class
 
     ''' <summary>

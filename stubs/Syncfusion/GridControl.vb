@@ -87,7 +87,9 @@ Namespace Syncfusion.Windows.Forms.Grid
         Public ReadOnly Property Renderer() As GridCellRendererBase
             Get
                 If Not HasCurrentCell Then Return Nothing
-                Return m_oGrid.GetCellRenderer(m_iRow, m_iCol)
+                Dim oRenderer As GridCellRendererBase = m_oGrid.GetCellRenderer(m_iRow, m_iCol)
+                If oRenderer.RowIndex <> m_iRow OrElse oRenderer.ColIndex <> m_iCol Then oRenderer.SetPosition(m_iRow, m_iCol)
+                Return oRenderer
             End Get
         End Property
 
@@ -174,6 +176,19 @@ Namespace Syncfusion.Windows.Forms.Grid
         Public Sub Refresh()
             If HasCurrentCell Then m_oGrid.RefreshRange(GridRangeInfo.Cell(m_iRow, m_iCol))
         End Sub
+
+        ''' <summary>True while the current cell's editing control has the focus; setting True starts editing and focuses it.</summary>
+        Public Property HasControlFocus() As Boolean
+            Get
+                Return IsEditing AndAlso m_oGrid.EditingControl IsNot Nothing AndAlso m_oGrid.EditingControl.Focused
+            End Get
+            Set(ByVal value As Boolean)
+                If value AndAlso HasCurrentCell Then
+                    m_oGrid.BeginEditCell(m_iRow, m_iCol)
+                    If m_oGrid.EditingControl IsNot Nothing Then m_oGrid.EditingControl.Focus()
+                End If
+            End Set
+        End Property
 
         Public Property ActivateOnGotFocus() As Boolean
             Get
@@ -1075,7 +1090,9 @@ Namespace Syncfusion.Windows.Forms.Grid
                     For Each iKind As Integer In iKinds
                         Dim oColumn As DataGridViewColumn
                         If iKind = KIND_CHECK Then
+                            ' The grid toggles check boxes itself, so that CheckBoxClick can cancel the change.
                             oColumn = New DataGridViewCheckBoxColumn()
+                            oColumn.ReadOnly = True
                         Else
                             oColumn = New DataGridViewTextBoxColumn()
                         End If
@@ -1117,6 +1134,9 @@ Namespace Syncfusion.Windows.Forms.Grid
                         m_oView.Rows(iRow - 1).Visible = True
                     End If
                 Next
+                For Each iRow As Integer In New List(Of Integer)(m_oModel.RowHeights.Indexes)
+                    If iRow >= 1 AndAlso iRow <= iRows Then m_oView.Rows(iRow - 1).Height = Math.Max(2, m_oModel.RowHeights(iRow))
+                Next
                 m_oView.BackgroundColor = m_oModel.Properties.BackgroundColor
                 m_oView.GridColor = m_oModel.Properties.GridLineColor
                 If m_oModel.Properties.DisplayHorzLines AndAlso m_oModel.Properties.DisplayVertLines Then
@@ -1152,8 +1172,8 @@ Namespace Syncfusion.Windows.Forms.Grid
             Return m_oModel.GetCellStyle(iRow, iCol, False).CellType
         End Function
 
-        Private Shared Function IsCheckBoxType(ByVal sType As String) As Boolean
-            Return String.Equals(sType, "CheckBox", StringComparison.OrdinalIgnoreCase)
+        Private Function IsCheckBoxType(ByVal sType As String) As Boolean
+            Return TypeOf m_oModel.CellModels.Item(sType) Is GridCheckBoxCellModel
         End Function
 
         Private Shared Function ToAlignment(ByVal oStyle As GridStyleInfo) As DataGridViewContentAlignment
@@ -1685,11 +1705,24 @@ Namespace Syncfusion.Windows.Forms.Grid
 
         Private Sub m_oView_CellContentClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles m_oView.CellContentClick
             If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
-            If TypeOf m_oView.Columns(e.ColumnIndex) Is DataGridViewCheckBoxColumn AndAlso m_oView.IsCurrentCellInEditMode Then
-                m_oView.CommitEdit(DataGridViewDataErrorContexts.Commit)
-                OnCheckBoxClick(New GridCellClickEventArgs(e.RowIndex + 1, e.ColumnIndex + 1, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
-                OnCurrentCellChanged(EventArgs.Empty)
+            If TypeOf m_oView.Columns(e.ColumnIndex) Is DataGridViewCheckBoxColumn Then ToggleCheckBox(e.RowIndex + 1, e.ColumnIndex + 1)
+        End Sub
+
+        ''' <summary>Raises CheckBoxClick and, unless cancelled, stores the other check value in the cell.</summary>
+        Private Sub ToggleCheckBox(ByVal iRow As Integer, ByVal iCol As Integer)
+            If IsCellReadOnly(iRow, iCol) Then Return
+            Dim oArgs As New GridCellClickEventArgs(iRow, iCol, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+            OnCheckBoxClick(oArgs)
+            If oArgs.Cancel Then Return
+            Dim oStyle As GridStyleInfo = m_oModel.GetCellStyle(iRow, iCol, True)
+            Dim bChecked As Boolean = Not IsChecked(oStyle)
+            If TypeOf oStyle.CellValue Is Boolean OrElse oStyle.CellValueType Is GetType(Boolean) Then
+                StoreEditedValue(iRow, iCol, bChecked)
+            Else
+                StoreEditedValue(iRow, iCol, If(bChecked, oStyle.CheckBoxOptions.CheckedValue, oStyle.CheckBoxOptions.UncheckedValue))
             End If
+            If iRow <= m_oView.RowCount AndAlso iCol <= m_oView.ColumnCount Then m_oView.InvalidateCell(iCol - 1, iRow - 1)
+            OnCurrentCellChanged(EventArgs.Empty)
         End Sub
 
         Private Sub m_oView_CellMouseEnter(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles m_oView.CellMouseEnter

@@ -8,6 +8,7 @@ Namespace Syncfusion.Windows.Forms.Grid
 
     ''' <summary>A column of a data bound grid: the field it shows, its header text and its style.</summary>
     Public Class GridBoundColumn
+        Inherits System.ComponentModel.Component
 
         Private m_sMappingName As String = ""
         Private m_sHeaderText As String
@@ -245,7 +246,7 @@ Namespace Syncfusion.Windows.Forms.Grid
     End Class
 
     ''' <summary>Connects a data bound grid to its list: records, columns, reading and writing field values.</summary>
-    Public Class GridModelDataBinder
+    Public Class GridDataBinder
 
         Private m_oGrid As GridDataBoundGrid
         Private m_oDataSource As Object
@@ -263,8 +264,11 @@ Namespace Syncfusion.Windows.Forms.Grid
             m_oAutoColumns = New GridBoundColumnsCollection(Nothing)
         End Sub
 
+        ''' <summary>The bound source; for a DataSet with a DataMember, the member table.</summary>
         Public Property DataSource() As Object
             Get
+                Dim oSet As DataSet = TryCast(m_oDataSource, DataSet)
+                If oSet IsNot Nothing AndAlso m_sDataMember <> "" AndAlso oSet.Tables.Contains(m_sDataMember) Then Return oSet.Tables(m_sDataMember)
                 Return m_oDataSource
             End Get
             Set(ByVal value As Object)
@@ -534,8 +538,9 @@ Namespace Syncfusion.Windows.Forms.Grid
         Private Shared Function ConvertTo(ByVal oValue As Object, ByVal oTarget As Type) As Object
             Dim oType As Type = If(Nullable.GetUnderlyingType(oTarget), oTarget)
             If oValue Is Nothing OrElse TypeOf oValue Is DBNull Then Return DBNull.Value
-            If oType.IsInstanceOfType(oValue) OrElse oType Is GetType(Object) Then Return oValue
             Dim sText As String = TryCast(oValue, String)
+            If sText IsNot Nothing AndAlso sText = "" Then Return DBNull.Value
+            If oType.IsInstanceOfType(oValue) OrElse oType Is GetType(Object) Then Return oValue
             If sText IsNot Nothing Then
                 If sText.Trim() = "" Then Return DBNull.Value
                 If oType Is GetType(Boolean) Then
@@ -619,7 +624,7 @@ Namespace Syncfusion.Windows.Forms.Grid
     Public Class GridDataBoundGrid
         Inherits GridControlBase
 
-        Private m_oBinder As GridModelDataBinder
+        Private m_oBinder As GridDataBinder
         Private m_oGridBoundColumns As GridBoundColumnsCollection
         Private m_oDataSource As Object
         Private m_sDataMember As String = ""
@@ -639,7 +644,9 @@ Namespace Syncfusion.Windows.Forms.Grid
         Public Sub New()
             MyBase.New()
             m_oGridBoundColumns = New GridBoundColumnsCollection(Me)
-            m_oBinder = New GridModelDataBinder(Me)
+            m_oBinder = New GridDataBinder(Me)
+            Me.Model.RowCount = 0
+            Me.Model.ColCount = 0
             Me.Model.Binder = m_oBinder
             Me.Model.NumberedRowHeaders = False
             Me.Model.NumberedColHeaders = False
@@ -650,7 +657,7 @@ Namespace Syncfusion.Windows.Forms.Grid
             Me.Model.Binder = m_oBinder
         End Sub
 
-        Public ReadOnly Property Binder() As GridModelDataBinder
+        Public ReadOnly Property Binder() As GridDataBinder
             Get
                 Return m_oBinder
             End Get
@@ -737,6 +744,27 @@ Namespace Syncfusion.Windows.Forms.Grid
             End Set
         End Property
 
+        ''' <summary>Sorts the records by a grid column (again by the same column reverses the order).</summary>
+        Public Sub SortColumn(ByVal colIndex As Integer)
+            m_oBinder.Sort(colIndex)
+            If colIndex >= 1 AndAlso colIndex - 1 < View.ColumnCount AndAlso (m_iSortBehavior And GridSortBehavior.NoMultisortAndHideSortIcon) = 0 Then
+                For Each oColumn As DataGridViewColumn In View.Columns
+                    oColumn.HeaderCell.SortGlyphDirection = SortOrder.None
+                Next
+                View.Columns(colIndex - 1).HeaderCell.SortGlyphDirection = If(m_oBinder.SortDescending, SortOrder.Descending, SortOrder.Ascending)
+            End If
+        End Sub
+
+        ''' <summary>Stores the current cell's edit and commits a record added from the new row.</summary>
+        Public Sub CommitChanges()
+            If Me.CurrentCell.IsEditing Then Me.CurrentCell.ConfirmChanges()
+            Dim iRow As Integer = m_oBinder.PendingRowIndex
+            If iRow > 0 Then
+                m_oBinder.EndPendingRecord()
+                OnRowSaved(New GridRowEventArgs(iRow))
+            End If
+        End Sub
+
         Friend Overrides Function IsCellReadOnly(ByVal iRow As Integer, ByVal iCol As Integer) As Boolean
             If Not m_bEnableEdit AndAlso iRow <= m_oBinder.RecordCount Then Return True
             Return MyBase.IsCellReadOnly(iRow, iCol)
@@ -817,15 +845,7 @@ Namespace Syncfusion.Windows.Forms.Grid
             If m_iSortBehavior = GridSortBehavior.None Then Return
             Dim bSingle As Boolean = (m_iSortBehavior And GridSortBehavior.SingleClick) <> 0
             Dim bDouble As Boolean = (m_iSortBehavior And GridSortBehavior.DoubleClick) <> 0
-            If (bDoubleClick AndAlso bDouble) OrElse (Not bDoubleClick AndAlso bSingle) Then
-                m_oBinder.Sort(iCol)
-                If (m_iSortBehavior And GridSortBehavior.NoMultisortAndHideSortIcon) = 0 AndAlso iCol - 1 < View.ColumnCount Then
-                    For Each oColumn As DataGridViewColumn In View.Columns
-                        oColumn.HeaderCell.SortGlyphDirection = SortOrder.None
-                    Next
-                    View.Columns(iCol - 1).HeaderCell.SortGlyphDirection = If(m_oBinder.SortDescending, SortOrder.Descending, SortOrder.Ascending)
-                End If
-            End If
+            If (bDoubleClick AndAlso bDouble) OrElse (Not bDoubleClick AndAlso bSingle) Then SortColumn(iCol)
         End Sub
 
     End Class

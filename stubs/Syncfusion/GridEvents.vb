@@ -34,6 +34,7 @@ Namespace Syncfusion.Windows.Forms.Grid
         GridSkinStyle = 16
         GhostedSolid = 17
         GreaterSize = 18
+        [Default] = 19
     End Enum
 
     <Flags()> _
@@ -49,6 +50,7 @@ Namespace Syncfusion.Windows.Forms.Grid
         AlphaBlend = 128
         MixRangeType = 256
         [Protected] = 512
+        [Alt] = 1024
         Any = 1 Or 2 Or 4 Or 8 Or 16 Or 32 Or 64 Or 256
     End Enum
 
@@ -189,29 +191,14 @@ Namespace Syncfusion.Windows.Forms.Grid
 
     ''' <summary>Style of a cell about to be drawn; handlers change it for this drawing only.</summary>
     Public Class GridPrepareViewStyleInfoEventArgs
-        Inherits EventArgs
+        Inherits GridCellCancelEventArgs
 
-        Private m_iRow As Integer
-        Private m_iCol As Integer
         Private m_oStyle As GridStyleInfo
 
         Public Sub New(ByVal rowIndex As Integer, ByVal colIndex As Integer, ByVal style As GridStyleInfo)
-            m_iRow = rowIndex
-            m_iCol = colIndex
+            MyBase.New(rowIndex, colIndex)
             m_oStyle = style
         End Sub
-
-        Public ReadOnly Property RowIndex() As Integer
-            Get
-                Return m_iRow
-            End Get
-        End Property
-
-        Public ReadOnly Property ColIndex() As Integer
-            Get
-                Return m_iCol
-            End Get
-        End Property
 
         Public ReadOnly Property Style() As GridStyleInfo
             Get

@@ -14,7 +14,6 @@ Namespace Syncfusion.Windows.Forms.Grid
     End Enum
 
     ''' <summary>A rectangular range of cells, whole rows, whole columns or the whole table.</summary>
-    <Serializable()> _
     Public Class GridRangeInfo
 
         Private m_iType As GridRangeInfoType
@@ -203,7 +202,6 @@ Namespace Syncfusion.Windows.Forms.Grid
         End Function
     End Class
 
-    <Serializable()> _
     Public Class GridRangeInfoList
         Inherits System.Collections.ObjectModel.Collection(Of GridRangeInfo)
 
@@ -227,7 +225,6 @@ Namespace Syncfusion.Windows.Forms.Grid
     End Class
 
     ''' <summary>Widths of columns or heights of rows, by index; unset entries have the default size.</summary>
-    <Serializable()> _
     Public Class GridModelRowColSizes
 
         Private m_oModel As GridModel
@@ -261,6 +258,13 @@ Namespace Syncfusion.Windows.Forms.Grid
                 m_iDefaultSize = value
                 m_oModel.OnSizeChanged()
             End Set
+        End Property
+
+        ''' <summary>Indexes whose size was set.</summary>
+        Friend ReadOnly Property Indexes() As IEnumerable(Of Integer)
+            Get
+                Return m_oSizes.Keys
+            End Get
         End Property
 
         Public Sub SetSize(ByVal index As Integer, ByVal size As Integer)
@@ -322,7 +326,6 @@ Namespace Syncfusion.Windows.Forms.Grid
     End Enum
 
     ''' <summary>Hidden state of rows or columns, by index.</summary>
-    <Serializable()> _
     Public Class GridModelHideRowColsIndexer
 
         Private m_oModel As GridModel
@@ -357,7 +360,6 @@ Namespace Syncfusion.Windows.Forms.Grid
     End Class
 
     ''' <summary>Styles of whole rows or columns, by index (created when first asked for).</summary>
-    <Serializable()> _
     Public Class GridModelRowColStyles
 
         Private m_oModel As GridModel
@@ -399,7 +401,6 @@ Namespace Syncfusion.Windows.Forms.Grid
     End Class
 
     ''' <summary>Count of header rows (or columns) and frozen rows.</summary>
-    <Serializable()> _
     Public Class GridModelRowColOperations
 
         Private m_oModel As GridModel
@@ -432,7 +433,6 @@ Namespace Syncfusion.Windows.Forms.Grid
         End Property
     End Class
 
-    <Serializable()> _
     Public Class GridModelProperties
 
         Private m_oModel As GridModel
@@ -639,19 +639,25 @@ Namespace Syncfusion.Windows.Forms.Grid
             End Get
         End Property
 
+        ''' <summary>
+        ''' The model a cell type name stands for, by what the name says: lists (combo, drop down, choice),
+        ''' check boxes (check, boolean, logical), buttons, not editable cells (header, label, static,
+        ''' read-only, image, icon, hidden, link) and otherwise a text box.
+        ''' </summary>
         Private Function CreateStandardModel(ByVal sName As String) As GridCellModelBase
-            Select Case sName.ToLowerInvariant()
-                Case "combobox", "gridlistcontrol", "dropdowngrid", "dbdropdowngridcell", "gridwincombobox", "comboboxreloader"
-                    Return New GridComboBoxCellModel(m_oModel)
-                Case "checkbox"
-                    Return New GridCheckBoxCellModel(m_oModel)
-                Case "pushbutton"
-                    Return New GridPushButtonCellModel(m_oModel)
-                Case "header", "columnheadercell", "rowheadercell", "static", "statictext"
-                    Return New GridStaticCellModel(m_oModel)
-                Case Else
-                    Return New GridTextBoxCellModel(m_oModel)
-            End Select
+            Dim sLower As String = sName.ToLowerInvariant()
+            If ContainsAny(sLower, "combo", "dropdown", "choicelist", "gridlistcontrol") Then Return New GridComboBoxCellModel(m_oModel)
+            If ContainsAny(sLower, "check", "bool", "logical") Then Return New GridCheckBoxCellModel(m_oModel)
+            If ContainsAny(sLower, "button", "toggle") Then Return New GridPushButtonCellModel(m_oModel)
+            If ContainsAny(sLower, "header", "label", "static", "readonly", "imag", "icon", "hid", "link") Then Return New GridStaticCellModel(m_oModel)
+            Return New GridTextBoxCellModel(m_oModel)
+        End Function
+
+        Private Shared Function ContainsAny(ByVal sText As String, ByVal ParamArray sParts() As String) As Boolean
+            For Each sPart As String In sParts
+                If sText.Contains(sPart) Then Return True
+            Next
+            Return False
         End Function
     End Class
 
@@ -659,7 +665,6 @@ Namespace Syncfusion.Windows.Forms.Grid
     ''' The data of a grid: counts, stored cell styles, row/column styles and sizes. A data bound grid's model
     ''' takes its counts and values from the grid's binder.
     ''' </summary>
-    <Serializable()> _
     Public Class GridModel
 
         Private m_iRowCount As Integer
@@ -679,11 +684,11 @@ Namespace Syncfusion.Windows.Forms.Grid
         Private m_bReadOnly As Boolean
         Private m_bNumberedRowHeaders As Boolean = True
         Private m_bNumberedColHeaders As Boolean = True
-        <NonSerialized()> Private m_oCellModels As GridCellModelCollection
-        <NonSerialized()> Private m_oTextDataExchange As GridModelTextDataExchange
-        <NonSerialized()> Private m_iUpdate As Integer
-        <NonSerialized()> Friend Grid As GridControlBase
-        <NonSerialized()> Friend Binder As GridModelDataBinder
+        Private m_oCellModels As GridCellModelCollection
+        Private m_oTextDataExchange As GridModelTextDataExchange
+        Private m_iUpdate As Integer
+        Friend Grid As GridControlBase
+        Friend Binder As GridDataBinder
 
         Public Sub New()
             m_iRowCount = 10
@@ -705,15 +710,6 @@ Namespace Syncfusion.Windows.Forms.Grid
             m_oTableStyle = New GridStyleInfo()
             m_oTableStyle.Model = Me
             m_oTableStyle.WriteBack = AddressOf StyleChanged
-        End Sub
-
-        <System.Runtime.Serialization.OnDeserialized()> _
-        Private Sub OnDeserializedModel(ByVal context As System.Runtime.Serialization.StreamingContext)
-            m_oTableStyle.Model = Me
-            m_oTableStyle.WriteBack = AddressOf StyleChanged
-            For Each oStyle As GridStyleInfo In m_oCells.Values
-                oStyle.Model = Me
-            Next
         End Sub
 
         Private Sub StyleChanged(ByVal sName As String, ByVal oValue As Object)

@@ -70,7 +70,6 @@ Namespace Syncfusion.Windows.Forms.Grid
     End Enum
 
     ''' <summary>One side of a cell border.</summary>
-    <Serializable()> _
     Public Class GridBorder
 
         Private m_iStyle As GridBorderStyle
@@ -122,7 +121,6 @@ Namespace Syncfusion.Windows.Forms.Grid
     End Class
 
     ''' <summary>Part of a style whose values are stored in the owning style under a prefix.</summary>
-    <Serializable()> _
     Public MustInherit Class GridStyleInfoSubObject
 
         Private m_oStyle As GridStyleInfo
@@ -150,7 +148,6 @@ Namespace Syncfusion.Windows.Forms.Grid
         End Property
     End Class
 
-    <Serializable()> _
     Public Class GridFontInfo
         Inherits GridStyleInfoSubObject
 
@@ -238,19 +235,28 @@ Namespace Syncfusion.Windows.Forms.Grid
             End Get
         End Property
 
-        ''' <summary>The Windows Forms font these values describe.</summary>
+        Private Shared ReadOnly s_oFonts As New Dictionary(Of String, Font)
+
+        ''' <summary>The Windows Forms font these values describe (one shared instance per description).</summary>
         Public ReadOnly Property GdipFont() As Font
             Get
-                Try
-                    Return New Font(Facename, Size, FontStyle, Unit)
-                Catch ex As ArgumentException
-                    Return Control.DefaultFont
-                End Try
+                Dim sKey As String = Facename & "|" & Size.ToString(Globalization.CultureInfo.InvariantCulture) & "|" & CInt(FontStyle) & "|" & CInt(Unit)
+                SyncLock s_oFonts
+                    Dim oFont As Font = Nothing
+                    If Not s_oFonts.TryGetValue(sKey, oFont) Then
+                        Try
+                            oFont = New Font(Facename, Size, FontStyle, Unit)
+                        Catch ex As ArgumentException
+                            oFont = Control.DefaultFont
+                        End Try
+                        s_oFonts(sKey) = oFont
+                    End If
+                    Return oFont
+                End SyncLock
             End Get
         End Property
     End Class
 
-    <Serializable()> _
     Public Class GridBordersInfo
         Inherits GridStyleInfoSubObject
 
@@ -304,7 +310,6 @@ Namespace Syncfusion.Windows.Forms.Grid
         End Property
     End Class
 
-    <Serializable()> _
     Public Class GridCheckBoxCellInfo
         Inherits GridStyleInfoSubObject
 
@@ -341,7 +346,6 @@ Namespace Syncfusion.Windows.Forms.Grid
     End Class
 
     ''' <summary>Rules a typed cell value must meet before the grid accepts it.</summary>
-    <Serializable()> _
     Public Class GridCellValidateValueInfo
         Inherits GridStyleInfoSubObject
 
@@ -409,15 +413,14 @@ Namespace Syncfusion.Windows.Forms.Grid
     ''' The style of a cell, row, column, table or base style. Values not set here are looked up in the
     ''' base style named by BaseStyle (through the grid model's BaseStylesMap) and then in the defaults.
     ''' </summary>
-    <Serializable()> _
     Public Class GridStyleInfo
 
         Private m_oValues As New Dictionary(Of String, Object)(StringComparer.Ordinal)
 
         ''' <summary>Model whose BaseStylesMap resolves BaseStyle names.</summary>
-        <NonSerialized()> Friend Model As GridModel
+        Friend Model As GridModel
         ''' <summary>Called with each value set on a style got from a cell, to store it in that cell.</summary>
-        <NonSerialized()> Friend WriteBack As Action(Of String, Object)
+        Friend WriteBack As Action(Of String, Object)
 
         Public Sub New()
         End Sub
@@ -575,6 +578,12 @@ Namespace Syncfusion.Windows.Forms.Grid
                 If sFormat <> "" AndAlso TypeOf oValue Is String AndAlso CellValueType IsNot Nothing AndAlso CellValueType IsNot GetType(String) Then
                     Dim oParsed As Object = ParseText(CStr(oValue))
                     If TypeOf oParsed Is IFormattable AndAlso Not TypeOf oParsed Is String Then Return DirectCast(oParsed, IFormattable).ToString(sFormat, Culture)
+                ElseIf sFormat <> "" AndAlso TypeOf oValue Is String AndAlso CellValueType Is Nothing Then
+                    ' Text with a format and no value type is formatted when it reads as a number or a date.
+                    Dim dNumber As Double
+                    Dim dtDate As DateTime
+                    If Double.TryParse(CStr(oValue), NumberStyles.Any, Culture, dNumber) Then Return dNumber.ToString(sFormat, Culture)
+                    If DateTime.TryParse(CStr(oValue), Culture, DateTimeStyles.None, dtDate) Then Return dtDate.ToString(sFormat, Culture)
                 End If
                 Return Text
             End Get
@@ -1016,7 +1025,6 @@ Namespace Syncfusion.Windows.Forms.Grid
     End Class
 
     ''' <summary>A named style that other styles name in their BaseStyle.</summary>
-    <Serializable()> _
     Public Class GridBaseStyle
 
         Private m_sName As String
@@ -1047,7 +1055,6 @@ Namespace Syncfusion.Windows.Forms.Grid
     End Class
 
     ''' <summary>The grid's base styles by name ("Standard", "Header", "Column Header", "Row Header" and any added).</summary>
-    <Serializable()> _
     Public Class GridBaseStylesMap
         Implements IEnumerable
 

@@ -667,13 +667,15 @@ Public Class TablesManager
     End Function
 
     ''' <summary>
-    ''' Creates the form and shows it as a modal dialog
+    ''' Creates the form and shows it as a modal dialog. Returns True once it has closed, so the
+    ''' callers reload what the editor may have changed.
     ''' </summary>
     ''' <param name="sDBProviderKey">Provider key to access db</param>
-    Public Sub ShowDialog(ByVal sDBProviderKey As String)
+    Public Function ShowDialog(ByVal sDBProviderKey As String) As Boolean
         Try
             InitForm(sDBProviderKey)
             m_frmTablesManager.ShowDialog()
+            Return True
 
         Catch ex As LogSavedException
             Throw ex
@@ -681,7 +683,7 @@ Public Class TablesManager
             Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
-    End Sub
+    End Function
 
 #End Region
 

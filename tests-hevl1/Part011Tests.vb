@@ -1,0 +1,132 @@
+Imports Generic.Databases
+Imports SolteVan.ComponentesDeServidor.GestionEconomica
+
+''' <summary>
+''' 011 SolteVan.ComponentesDeServidor.GestionEconomica on the database stand-in: the invoice of an
+''' external summary (minuta), the search of TORTAFEN liquidations, and Navision's treasury checks
+''' (DBCentralNavision).
+''' </summary>
+Public Class Part011Tests
+
+    Private Shared Function Escalar(ByVal oDatabase As DBProvider, ByVal sQuery As String) As Object
+        Using dbCmd As IDbCommand = oDatabase.NewCommand(sQuery)
+            Return oDatabase.GetScalarFromQuery(dbCmd)
+        End Using
+    End Function
+
+    ''' <summary>A member (entity 10, colegiado 7) and a client (entity 20) of delegation 1 (code C).</summary>
+    Private Shared Function NuevaBaseEconomica() As DBProvider
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (101, 'Facturas', 0);" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (10, 1, '10000000A');" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (20, 1, '20000000B');" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2) VALUES (10, 'Ana', 'Pazos', 'Rial');" & vbLf &
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (7, 10, 1);" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion) VALUES (1, 'C');" & vbLf &
+            "INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador, PorcentajeIva, Facturable_Externo) VALUES (5, 'Minuta', 5, 21, 1);" & vbLf)
+        Return oDatabase
+    End Function
+
+    ''' <summary>An external summary of the member's minuta for the client, with one concept.</summary>
+    Private Shared Sub NuevaMinuta(ByVal oDatabase As DBProvider, ByVal iId As Integer, ByVal dImporte As Double, ByVal dIrpf As Double, ByVal dIva As Double)
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO Conceptos_Economicos (Id_Concepto, Id_Tipo_Concepto, Id_Entidad_Emisora, Id_Entidad_Destino, Importe, Importe_Irpf, Iva, Estatus_Concepto) VALUES (" & iId & ", 5, 10, 20, " & dImporte & ", " & dIrpf & ", " & dIva & ", 'C');" & vbLf &
+            "INSERT INTO Resumenes_Economicos (Id_Resumen, Importe, Estatus_Resumen, Id_Delegacion) VALUES (" & iId & ", " & (dImporte + dIva - dIrpf) & ", 'C', 1);" & vbLf &
+            "INSERT INTO Resumenes_Externos (Id_Resumen_Externo, Id_Entidad_Colegiado, Id_Entidad_Encargante, Resumen_Num) VALUES (" & iId & ", 10, 20, 'M" & iId & "');" & vbLf &
+            "INSERT INTO Resumenes_Conceptos_Economicos (Id_Resumen, Id_Concepto) VALUES (" & iId & ", " & iId & ");" & vbLf)
+    End Sub
+
+    Private Shared Sub Facturar(ByVal oDatabase As DBProvider, ByVal iIdResumen As Integer)
+        Dim dbTrans As IDbTransaction = oDatabase.OpenTransaction()
+        Call New Facturacion().GeneraFacturaDeResumen(iIdResumen, "A", "1", New Date(2014, 3, 10), "test", dbTrans)
+        dbTrans.Commit()
+    End Sub
+
+    ''' <summary>
+    ''' An external invoice: total = net + IVA - IRPF, and the member's IVA numbers count up per
+    ''' delegation and year (code, two digits of the year, /n).
+    ''' </summary>
+    <Test>
+    Public Sub ExternalSummaryInvoiceTotalsAndIvaNumbers()
+        Dim oDatabase As DBProvider = NuevaBaseEconomica()
+        NuevaMinuta(oDatabase, 1, 1000, 150, 210)
+        NuevaMinuta(oDatabase, 2, 200, 30, 42)
+
+        Facturar(oDatabase, 1)
+        Facturar(oDatabase, 2)
+
+        Check.AreEqual(1060.0, CDbl(Escalar(oDatabase, "SELECT Importe_Total FROM Facturas WHERE Id_Factura = 1")), "total")
+        Check.AreEqual(150.0, CDbl(Escalar(oDatabase, "SELECT Importe_Irpf FROM Facturas WHERE Id_Factura = 1")), "IRPF")
+        Check.AreEqual("20000000B", CStr(Escalar(oDatabase, "SELECT NIF_Entidad FROM Facturas WHERE Id_Factura = 1")), "client's NIF")
+        Check.AreEqual("C14/1", CStr(Escalar(oDatabase, "SELECT Num_Iva FROM Facturas_Externas WHERE Id_Factura = 1")), "first IVA number")
+        Check.AreEqual("C14/2", CStr(Escalar(oDatabase, "SELECT Num_Iva FROM Facturas_Externas WHERE Id_Factura = 2")), "second IVA number")
+        Check.AreEqual(2, CInt(Escalar(oDatabase, "SELECT Id_Factura FROM Resumenes_Conceptos_Economicos WHERE Id_Resumen = 2")), "summary's invoice")
+    End Sub
+
+    ''' <summary>An unknown summary is an error the component has logged.</summary>
+    <Test>
+    Public Sub InvoiceOfUnknownSummaryFails()
+        Dim oDatabase As DBProvider = NuevaBaseEconomica()
+        Check.Throws(Of Generic.Log.LogSavedException)(Sub() Facturar(oDatabase, 99))
+    End Sub
+
+    ''' <summary>The member's provisional liquidations: iSaldo 1 gives those to collect, -1 those to transfer.</summary>
+    <Test>
+    Public Sub LiquidationsSearchBySign()
+        Dim oDatabase As DBProvider = NuevaBaseEconomica()
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO Resumenes_Economicos (Id_Resumen, Importe, Fecha, Estatus_Resumen, Id_Delegacion) VALUES (31, 120.5, '2014-03-01', 'P', 1);" & vbLf &
+            "INSERT INTO Resumenes_Economicos (Id_Resumen, Importe, Fecha, Estatus_Resumen, Id_Delegacion) VALUES (32, -80, '2014-03-02', 'P', 1);" & vbLf &
+            "INSERT INTO Resumenes_Tortafen_Liquidaciones (Id_Resumen_Tortafen, Id_Entidad_Colegiado, Liquidacion_Num) VALUES (31, 10, 'L31');" & vbLf &
+            "INSERT INTO Resumenes_Tortafen_Liquidaciones (Id_Resumen_Tortafen, Id_Entidad_Colegiado, Liquidacion_Num) VALUES (32, 10, 'L32');" & vbLf)
+        Dim oResumenes As New ResumenesEconomicos
+
+        Dim dTableCobrar As DataTable = oResumenes.dSetGetResumenesTortafenBusquedaGeneral(7, "P", "", False, Now, Now, 1, 1, False).Tables(ResumenesEconomicos.RESUMENES_GENERADOS)
+        Dim dTableTransferir As DataTable = oResumenes.dSetGetResumenesTortafenBusquedaGeneral(7, "P", "", False, Now, Now, 1, -1, False).Tables(ResumenesEconomicos.RESUMENES_GENERADOS)
+
+        Check.AreEqual(1, dTableCobrar.Rows.Count, "to collect")
+        Check.AreEqual("L31", CStr(dTableCobrar.Rows(0)("Num_Liq")), "liquidation to collect")
+        Check.AreEqual("Pazos Rial, Ana", CStr(dTableCobrar.Rows(0)("Nombre")), "member's name")
+        Check.AreEqual(1, dTableTransferir.Rows.Count, "to transfer")
+        Check.AreEqual("L32", CStr(dTableTransferir.Rows(0)("Num_Liq")), "liquidation to transfer")
+    End Sub
+
+    ''' <summary>Advance payments on a summary: new rows (id -1) are added, changed rows updated, deleted rows removed.</summary>
+    <Test>
+    Public Sub AdvancePaymentsOnSummary()
+        Dim oDatabase As DBProvider = NuevaBaseEconomica()
+        NuevaMinuta(oDatabase, 1, 1000, 150, 210)
+        StandInDatabase.Run(oDatabase, "INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (102, 'Anticipos', 0);" & vbLf)
+        Dim oCobros As New CobrosPagos
+        Dim dTable As DataTable = oCobros.dSetGetAnticiposResumen(1).Tables(0)
+        dTable.Rows.Add(-1, 1, 300.0, New Date(2014, 3, 1))
+        dTable.Rows.Add(-1, 1, 50.0, New Date(2014, 3, 2))
+
+        dTable = oCobros.ActualizaAnticipos(1, dTable, "test").Tables(0)
+        Check.AreEqual(2, dTable.Rows.Count, "advances added")
+        dTable.Select("Importe = 50")(0).Delete()
+        dTable.Select("Importe = 300")(0)("Importe") = 250.0
+        dTable = oCobros.ActualizaAnticipos(1, dTable, "test").Tables(0)
+
+        Check.AreEqual(1, dTable.Rows.Count, "advances left")
+        Check.AreEqual(250.0, CDbl(dTable.Rows(0)("Importe")), "changed amount")
+    End Sub
+
+    ''' <summary>Navision's treasury flags of its customers: cash payment by NIF, blocked visa by member.</summary>
+    <Test>
+    Public Sub NavisionTreasuryChecks()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentralNavision")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO [TORTAFEN$Customer] (No_, NumColegiado, [VAT Registration No_], [Pago Contado], [Visado bloqueado]) VALUES ('C001', 7, '10000000A', 1, 1);" & vbLf &
+            "INSERT INTO [TORTAFEN$Customer] (No_, NumColegiado, [VAT Registration No_], [Pago Contado], [Visado bloqueado]) VALUES ('C002', 8, '20000000B', 0, 0);" & vbLf)
+        Dim oNavision As New Navision
+
+        Check.IsTrue(oNavision.bCompruebaEntidadConPagoContado("10000000A"), "cash payment")
+        Check.IsTrue(Not oNavision.bCompruebaEntidadConPagoContado("20000000B"), "no cash payment")
+        Check.AreEqual(1, oNavision.iEsColegiadoVisadoBloqueadoTesoreria(7), "member 7 blocked")
+        Check.AreEqual(0, oNavision.iEsColegiadoVisadoBloqueadoTesoreria(8), "member 8 not blocked")
+        Check.AreEqual(1, oNavision.dTableGetEntidadesVisadoBloqueadoTesoreria("10000000A").Rows.Count, "blocked customer by NIF")
+    End Sub
+
+End Class

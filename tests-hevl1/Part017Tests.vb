@@ -1,0 +1,136 @@
+Imports Generic.UtilityForms
+
+''' <summary>
+''' 017 Generic.UtilityForms: a wizard moves to the next step only when the step's data are right,
+''' the splash screen shows its status with moving dots, and the pending-changes dialog answers
+''' with the button pressed.
+''' </summary>
+Public Class Part017Tests
+
+    Shared Sub New()
+        GuiColores.Cargar()
+    End Sub
+
+    ''' <summary>A wizard step whose data are right or not, as the test says.</summary>
+    Private Class Paso
+        Inherits UserControl
+        Implements IWizardable
+
+        Public bDatosCorrectos As Boolean
+        Private ReadOnly m_sNombre As String
+        Private ReadOnly m_iSiguiente As Integer
+
+        Public Sub New(ByVal sNombre As String, ByVal iSiguiente As Integer)
+            m_sNombre = sNombre
+            m_iSiguiente = iSiguiente
+        End Sub
+
+        Public Function GetNextPanel(ByVal hChoices As Hashtable) As Integer Implements IWizardable.GetNextPanel
+            Return m_iSiguiente
+        End Function
+        Public Function GetPreviousPanel() As Integer Implements IWizardable.GetPreviousPanel
+            Return 1
+        End Function
+        Public Function GetName() As String Implements IWizardable.GetName
+            Return m_sNombre
+        End Function
+        Public Function GetUserChoice(ByVal hChoices As Hashtable) As Object Implements IWizardable.GetUserChoice
+            hChoices(m_sNombre) = bDatosCorrectos
+            Return hChoices
+        End Function
+        Public Function SetUserChoice(ByVal hChoices As Hashtable) As Object Implements IWizardable.SetUserChoice
+            Return Nothing
+        End Function
+        Public Function ChangeVisibility(ByVal bVisible As Boolean) As Object Implements IWizardable.ChangeVisibility
+            Visible = bVisible
+            Return Nothing
+        End Function
+        Public Function ComprobarDatos() As Boolean Implements IWizardable.ComprobarDatos
+            Return bDatosCorrectos
+        End Function
+
+        Public Event DisableNext() Implements IWizardable.DisableNext
+        Public Event DisablePrevious() Implements IWizardable.DisablePrevious
+        Public Event EnableNext() Implements IWizardable.EnableNext
+        Public Event EnablePrevious() Implements IWizardable.EnablePrevious
+        Public Event EnableFinish() Implements IWizardable.EnableFinish
+        Public Event DisableFinish() Implements IWizardable.DisableFinish
+        Public Event GoToPanel(ByVal iPanel As Integer) Implements IWizardable.GoToPanel
+        Public Event LaunchMDIAccion() Implements IWizardable.LaunchMDIAccion
+        Public Event CancelWizard() Implements IWizardable.CancelWizard
+    End Class
+
+    Private Shared Sub Pulsar(ByVal frm As Form, ByVal sBoton As String)
+        DirectCast(frm.Controls.Find(sBoton, True)(0), Button).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Next stays on the step while its data are wrong, and goes on once they are right.</summary>
+    <Test>
+    Public Sub WizardGoesOnOnlyWhenStepDataAreRight()
+        Dim oPaso1 As New Paso("Datos", 2)
+        Dim oPaso2 As New Paso("Resumen", 2)
+        Using frm As New FormWizard
+            frm.AddWizardable(1, oPaso1)
+            frm.AddWizardable(2, oPaso2)
+            frm.Show()
+            Application.DoEvents()
+            Check.IsTrue(oPaso1.Visible AndAlso Not oPaso2.Visible, "the wizard starts on the first step")
+
+            Pulsar(frm, "btNext")
+            Check.IsTrue(oPaso1.Visible AndAlso Not oPaso2.Visible, "wrong data keep the first step")
+
+            oPaso1.bDatosCorrectos = True
+            Pulsar(frm, "btNext")
+            Check.IsTrue(oPaso2.Visible AndAlso Not oPaso1.Visible, "right data go on to the second step")
+        End Using
+    End Sub
+
+    ''' <summary>The status line shows the status after a space, with the dots that move while the form is up.</summary>
+    <Test>
+    Public Sub SplashShowsStatusWithDots()
+        Using frm As New FormSplash
+            frm.StatusText = "Cargando recursos"
+            Check.AreEqual(" Cargando recursos..", frm.labelCurrentStatus.Text)
+            Check.AreEqual("Cargando recursos", frm.StatusText)
+        End Using
+    End Sub
+
+    ''' <summary>The results show the basic columns only, and all of them again on View all columns.</summary>
+    <Test>
+    Public Sub ResultsShowBasicColumnsOrAll()
+        Dim dTable As New DataTable
+        dTable.Columns.Add("Nombre")
+        dTable.Columns.Add("Nif")
+        dTable.Columns.Add("Direccion")
+        dTable.Rows.Add("Ana", "1X", "Rúa Nova 1")
+        Dim oVistas As New List(Of FormResults.ColumnsView)
+        Using frm As New FormResults
+            AddHandler frm.ChangeColumnsView, Sub(iVista As FormResults.ColumnsView) oVistas.Add(iVista)
+            frm.Show()
+            frm.Bind(dTable)
+            frm.BasicColumns = New ArrayList(New Object() {dTable.Columns("Nombre")})
+            frm.ShowBasicColumnsOnly()
+            Dim oGrid As Gui.Forms.WinDataGrid = frm.oWinPaginationDataGrid.Grid
+            Check.IsTrue(Not oGrid.GetColHidden(1) AndAlso oGrid.GetColHidden(2) AndAlso oGrid.GetColHidden(3), "only Nombre shown")
+
+            frm.buttonViewAllColumns.PerformClick()
+            Check.IsTrue(Not oGrid.GetColHidden(2) AndAlso Not oGrid.GetColHidden(3), "every column shown")
+            Check.AreEqual(FormResults.ColumnsView.All, oVistas(oVistas.Count - 1))
+            GuiColores.Esperar()
+        End Using
+    End Sub
+
+    ''' <summary>The pending-changes dialog answers Reject when the user discards the changes.</summary>
+    <Test>
+    Public Sub DoUndoCancelAnswersWithButtonPressed()
+        Using frm As New FormDoUndoCancel("Hay cambios sin guardar")
+            Check.AreEqual(FormDoUndoCancel.ReturnType.Cancel, frm.ReturnValue, "before an answer")
+            frm.Show()
+            Pulsar(frm, "btReject")
+            Check.AreEqual(FormDoUndoCancel.ReturnType.Reject, frm.ReturnValue)
+            Check.IsTrue(Not frm.Visible, "the dialog closes")
+        End Using
+    End Sub
+
+End Class

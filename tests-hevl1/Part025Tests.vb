@@ -1,0 +1,92 @@
+Imports Generic.Databases
+Imports SolteVan.ComponentesDeServidor.Constantes
+
+''' <summary>
+''' 025 SolteVan.EvlaRex: the user's colours read at start (ColoresDeUsuario, from the client's
+''' cache that FormColoresUsuario writes) and a predefined filter built, saved and applied in
+''' FormFiltrosPredefinidos, on the database stand-in.
+''' </summary>
+Public Class Part025Tests
+
+    Shared Sub New()
+        GuiColores.Cargar()
+    End Sub
+
+    ''' <summary>A colour the user stored is the one the controls get; one never stored keeps its default.</summary>
+    <Test>
+    Public Sub LeeColoresDeUsuarioReadsTheStoredColours()
+        StandInDatabase.Create("DBCache")
+        Try
+            Call New SolteVan.EvlaRex.CacheBDCliente().ActualizaValorDeAtributo("COLORFORM", "10,20,30")
+
+            SolteVan.EvlaRex.ColoresDeUsuario.LeeColoresDeUsuario()
+
+            Check.AreEqual("10,20,30", Gui.Forms.ColoresDeUsuario.ColorForm, "stored colour")
+            Check.AreEqual(Gui.Forms.ColoresDeUsuario.COLOR_LABEL_DEFAULT, Gui.Forms.ColoresDeUsuario.ColorLabel, "colour never stored")
+        Finally
+            GuiColores.Cargar()
+        End Try
+    End Sub
+
+    ''' <summary>A cache without the preferences table gets it, with its first values, on the first read.</summary>
+    <Test>
+    Public Sub CacheWithoutPreferenciasCreatesItOnFirstRead()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oDatabase, "DROP TABLE Preferencias;" & vbLf)
+        Dim oCache As New SolteVan.EvlaRex.CacheBDCliente
+
+        Check.IsTrue(String.IsNullOrEmpty(oCache.DameValorDeAtributo("COLORFORM")), "nothing stored yet")
+        Check.AreEqual("0", oCache.DameValorDeAtributo("IntroduccionDatosTecnicosNuevoDocumento"), "first values")
+    End Sub
+
+    ''' <summary>
+    ''' A filter on the members' number is built from the field list, saved under a name, and, once
+    ''' picked from the list of saved filters, searched with: the search gets the saved query.
+    ''' </summary>
+    <Test>
+    Public Sub PredefinedFilterIsSavedAndApplied()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO TIPOS_Criterios_Entidades_Buscables (Id_Criterio_Busqueda, Nombre_Campo_Real, EsNumerico) VALUES (1, 'Numero_Colegiado;Numero_Anterior', 1);" & vbLf &
+            "INSERT INTO TIPOS_Entidades_Criterios (Id_Entidad, Id_Criterio_Busqueda) VALUES (0, 1);" & vbLf)
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "ana"
+        Dim sBuscada As String = Nothing
+
+        Using frm As New SolteVan.EvlaRex.FormFiltrosPredefinidos(TiposEntidadesBuscables.Arquitectos, "ana")
+            AddHandler frm.Busqueda, Sub(sReal As String, sVista As String) sBuscada = sReal
+            frm.Show()
+            Pulsar(frm, "buttonNuevoFiltro")
+            Control(Of ListBox)(frm, "listBoxCampos").SelectedIndex = 0
+            Control(Of TextBox)(frm, "textBoxValor").Text = "7"
+            Pulsar(frm, "buttonAniadir")
+            Control(Of TextBox)(frm, "textBoxNombreNuevoFiltro").Text = "Colegiado 7"
+            Pulsar(frm, "buttonGuardarFiltro")
+
+            Dim dTable As New DataSet
+            oDatabase.GetDataSetFromQuery(oDatabase.NewCommand("SELECT Descripcion_Filtro, Consulta, Id_Usuario FROM Filtros_Predefinidos WHERE Id_Entidad_A_Buscar = 0"), dTable, "Filtros")
+            Check.AreEqual(1, dTable.Tables("Filtros").Rows.Count, "filters saved")
+            Dim sGuardada As String = CStr(dTable.Tables("Filtros").Rows(0)("Consulta"))
+            Check.AreEqual("Colegiado 7", dTable.Tables("Filtros").Rows(0)("Descripcion_Filtro"))
+            Check.AreEqual("ana", dTable.Tables("Filtros").Rows(0)("Id_Usuario"))
+            Check.IsTrue(sGuardada.Contains("(Numero_Colegiado = 7)") AndAlso sGuardada.Contains(" OR  (Numero_Anterior = 7)"), "one clause per column: " & sGuardada)
+
+            Dim oLista As ListView = Control(Of ListView)(frm, "oWinDataGridFiltros")
+            Check.AreEqual(1, oLista.Items.Count, "saved filters listed")
+            oLista.Items(0).Selected = True
+            Pulsar(frm, "buttonAceptar")
+            Check.AreEqual(sGuardada, sBuscada, "query searched")
+        End Using
+    End Sub
+
+    Private Shared Function Control(Of T As Control)(ByVal frm As Form, ByVal sNombre As String) As T
+        Return DirectCast(frm.Controls.Find(sNombre, True)(0), T)
+    End Function
+
+    Private Shared Sub Pulsar(ByVal frm As Form, ByVal sBoton As String)
+        Dim oBoton As Button = Control(Of Button)(frm, sBoton)
+        Check.IsTrue(oBoton.Enabled, sBoton & " enabled")
+        oBoton.PerformClick()
+        Application.DoEvents()
+    End Sub
+
+End Class
