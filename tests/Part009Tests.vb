@@ -36,11 +36,12 @@ Public Class Part009Tests
         EnTorneRa(AddressOf CuentaBancariaGuardadaSeLee)
     End Sub
 
-    ''' <summary>A bank code that no bank has, with no fallback bank 385 either: nothing of the batch stays.</summary>
+    ''' <summary>A bank code that no bank has, with no fallback bank 385 either: the whole batch is undone, its good account too.</summary>
     <Test>
     Public Sub CuentaDeBancoDesconocidoDeshaceTodoElLote()
         BancoYTitular(StandInDatabase.Create("DBCentral"))
         Dim dtCuentas As DataTable = CuentasNuevas()
+        dtCuentas.Rows.Add(-1, "2080", "0001", "12", "3456789012", "20800001123456789012", New Date(2020, 1, 1), DBNull.Value)
         dtCuentas.Rows.Add(-1, "9999", "0001", "34", "5555555555", "99990001345555555555", New Date(2021, 1, 1), DBNull.Value)
 
         Check.Throws(Of LogSavedException)(Sub() Call New Entidad().ActualizaCuentasBancariasEntidad(12, dtCuentas, New Object() {"prueba"}))

@@ -3,8 +3,8 @@ Imports SolteVan.ComponentesDeServidor.GestionEconomica
 
 ''' <summary>
 ''' 011 SolteVan.ComponentesDeServidor.GestionEconomica on the database stand-in: the invoice of an
-''' external summary (minuta), the search of TORTAFEN liquidations, and Navision's treasury checks
-''' (DBCentralNavision).
+''' external summary (minuta), advance payments on a summary, the search of TORTAFEN liquidations,
+''' and Navision's treasury checks (DBCentralNavision).
 ''' </summary>
 Public Class Part011Tests
 
@@ -111,6 +111,26 @@ Public Class Part011Tests
 
         Check.AreEqual(1, dTable.Rows.Count, "advances left")
         Check.AreEqual(250.0, CDbl(dTable.Rows(0)("Importe")), "changed amount")
+    End Sub
+
+    ''' <summary>A document's provisional concepts are those generated or pending (A, P), ASEMAS's (identificador 6) left out on request.</summary>
+    <Test>
+    Public Sub ProvisionalConceptsOfDocument()
+        Dim oDatabase As DBProvider = NuevaBaseEconomica()
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador, Automatico) VALUES (6, 'ASEMAS', 6, 1);" & vbLf &
+            "INSERT INTO Conceptos_Economicos (Id_Concepto, Id_Tipo_Concepto, Id_Entidad_Emisora, Id_Entidad_Destino, Importe, Estatus_Concepto) VALUES (41, 5, 10, 20, 100, 'A');" & vbLf &
+            "INSERT INTO Conceptos_Economicos (Id_Concepto, Id_Tipo_Concepto, Id_Entidad_Emisora, Id_Entidad_Destino, Importe, Estatus_Concepto) VALUES (42, 5, 10, 20, 200, 'C');" & vbLf &
+            "INSERT INTO Conceptos_Economicos (Id_Concepto, Id_Tipo_Concepto, Id_Entidad_Emisora, Id_Entidad_Destino, Importe, Estatus_Concepto) VALUES (43, 6, 0, 10, 30, 'P');" & vbLf &
+            "INSERT INTO Conceptos_Economicos_Visado (Id_Concepto, Id_Expediente, Id_Documento) VALUES (41, 5, 1);" & vbLf &
+            "INSERT INTO Conceptos_Economicos_Visado (Id_Concepto, Id_Expediente, Id_Documento) VALUES (42, 5, 1);" & vbLf &
+            "INSERT INTO Conceptos_Economicos_Visado (Id_Concepto, Id_Expediente, Id_Documento) VALUES (43, 5, 1);" & vbLf)
+        Dim oResumenes As New ResumenesEconomicos
+
+        Check.AreEqual(2, oResumenes.dTableGetConceptosEconomicosProvisionalesDocumento(5, 1, False, Nothing).Rows.Count, "provisional")
+        Dim dTable As DataTable = oResumenes.dTableGetConceptosEconomicosProvisionalesDocumento(5, 1, True, Nothing)
+        Check.AreEqual(1, dTable.Rows.Count, "without ASEMAS")
+        Check.AreEqual(41, CInt(dTable.Rows(0)("Id_Concepto")), "the member's concept")
     End Sub
 
     ''' <summary>Navision's treasury flags of its customers: cash payment by NIF, blocked visa by member.</summary>

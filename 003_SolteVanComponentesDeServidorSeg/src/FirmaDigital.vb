@@ -91,4 +91,99 @@ Public Class FirmaDigital
         End Try
     End Function
 
+    ''' <summary>
+    ''' The entity's signing certificate: its id, serial number and the date it is valid from (as text).
+    ''' Returns 1 when it is valid today, -1 when the entity's latest one has expired, 0 when it has none.
+    ''' </summary>
+    Public Function DameInformacionDeFirma(ByVal iIdEntidad As Integer, ByRef iIdCertificado As Integer, ByRef sNumeroSerie As String, ByRef sValidoDesde As String) As Integer
+        Dim dSet As New DataSet
+        Dim dRow As DataRow
+        Try
+            Database.Item("DBCentral").GetDataSetFromQuery(dbCmdCertificadosEntidad(iIdEntidad), dSet, TABLA_CERTIFICADOS)
+            If dSet.Tables(TABLA_CERTIFICADOS).Rows.Count = 0 Then Return 0
+            dRow = dSet.Tables(TABLA_CERTIFICADOS).Rows(0)
+            iIdCertificado = CInt(dRow("Id_Certificado"))
+            sNumeroSerie = CStr(dRow("Numero_Serie"))
+            sValidoDesde = CStr(dRow("Fecha_Inicio_Validez"))
+            If Now > CDate(dRow("Fecha_Fin_Validez")) Then Return -1
+            Return 1
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex, iIdEntidad)
+            Throw New LogSavedException()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The state of the entity's certificates: -2 it has none, -1 none is valid today, 0 one is valid but
+    ''' expires within iDiasMargen days, otherwise how many are valid today.
+    ''' </summary>
+    Public Function ComprobarCaducidadCertificados(ByVal iIdEntidad As Integer, ByVal iDiasMargen As Integer) As Integer
+        Dim dSet As New DataSet
+        Dim iValidos As Integer
+        Dim dFechaFin As DateTime
+        Try
+            Database.Item("DBCentral").GetDataSetFromQuery(dbCmdCertificadosEntidad(iIdEntidad), dSet, TABLA_CERTIFICADOS)
+            If dSet.Tables(TABLA_CERTIFICADOS).Rows.Count = 0 Then Return -2
+            For Each dRow As DataRow In dSet.Tables(TABLA_CERTIFICADOS).Rows
+                If Now >= CDate(dRow("Fecha_Inicio_Validez")) AndAlso Now <= CDate(dRow("Fecha_Fin_Validez")) Then
+                    iValidos += 1
+                    dFechaFin = CDate(dRow("Fecha_Fin_Validez"))
+                End If
+            Next
+            If iValidos = 0 Then Return -1
+            If iValidos = 1 AndAlso Now.AddDays(iDiasMargen) > dFechaFin Then Return 0
+            Return iValidos
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex, iIdEntidad, iDiasMargen)
+            Throw New LogSavedException()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Removes the entity's signatures of a file (its Instancias_Firmas rows), once the signature has been
+    ''' taken out of the document.
+    ''' </summary>
+    Public Sub BorrarInstanciaFirma(ByVal iIdArchivo As Integer, ByVal iIdEntidad As Integer)
+        Dim dbCmd As IDbCommand = Nothing
+        Try
+            dbCmd = NuevoComando("DELETE FROM Instancias_Firmas WHERE Id_Elemento_Firmado IN (SELECT Id_Elemento_Firmado FROM Archivos WHERE Id_Archivo = {0}) " & _
+                                 "AND Id_Certificado IN (SELECT Id_Certificado FROM Certificados WHERE Id_Entidad = {1})", iIdArchivo, iIdEntidad)
+            Database.Item("DBCentral").ExecuteQuery(dbCmd)
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex, iIdArchivo, iIdEntidad)
+            Throw New LogSavedException()
+        Finally
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>The entity's signing certificates, the latest to expire first.</summary>
+    Private Function dbCmdCertificadosEntidad(ByVal iIdEntidad As Integer) As IDbCommand
+        Return NuevoComando("SELECT Id_Certificado, Numero_Serie, Fecha_Inicio_Validez, Fecha_Fin_Validez FROM Certificados " & _
+                            "WHERE Id_Entidad = {0} AND Id_Tipo_Uso_Certificado IN ({1}, {2}, {3}, {4}) ORDER BY Fecha_Fin_Validez DESC", iIdEntidad, _
+                            TIPO_USO_CERTIFICADO_FIRMA, TIPO_USO_CERTIFICADO_FIRMA_ENCRIPTACION, TIPO_USO_CERTIFICADO_FIRMA_AUTENTICACION, TIPO_USO_CERTIFICADO_FIRMA_ENCRIPTACION_AUTENTICACION)
+    End Function
+
+    ''' <summary>A command on DBCentral with its values as parameters ({0}, {1}... in the text).</summary>
+    Private Function NuevoComando(ByVal sQuery As String, ByVal ParamArray aoValores() As Object) As IDbCommand
+        Dim oDatabase As DBProvider = Database.Item("DBCentral")
+        Dim dbCmd As IDbCommand = oDatabase.NewCommand()
+        Dim asMarcas(aoValores.Length - 1) As Object
+        For i As Integer = 0 To aoValores.Length - 1
+            Dim dbParam As IDbDataParameter = dbCmd.CreateParameter()
+            dbParam.ParameterName = "@p" & i
+            dbParam.Value = aoValores(i)
+            dbCmd.Parameters.Add(dbParam)
+            asMarcas(i) = If(oDatabase.CurrentDBProvider = Database.SupportedDBProviders.OleDB, "?", "@p" & i)
+        Next
+        dbCmd.CommandText = String.Format(sQuery, asMarcas)
+        Return dbCmd
+    End Function
+
 End Class

@@ -972,6 +972,8 @@ Public Module Constantes
         Colegiado = 7
         NADA = 8
         SinCualificar = 9
+        ''' <summary>The visado's person (the professionals' ficha asks for its mail).</summary>
+        PERSONA_VISADOR = 10
     End Enum
 
     Public Enum TiposHabilitados
@@ -1091,6 +1093,14 @@ Public Module Constantes
         OficinaBanco = 22
         Colegio = 23
         DelegacionColegio = 24
+        ''' <summary>The public bodies the encargantes' ficha names (a new encargante may not be one of the
+        ''' first four; PÚBLICO is its default type) and a type still to be defined.</summary>
+        ORGANISMO_PÚBLICO = 25
+        JUNTA_GOBIERNO_COLEGIO = 26
+        CONSEJERIA_SOLDEREL = 27
+        DSNGP_DIPUTACION_SEVILLA = 28
+        PÚBLICO = 29
+        TIPOS_NO_DEFINIDOS = 30
     End Enum
 
     ''' <summary>

@@ -141,6 +141,41 @@ Partial Public Module Consultas
         End Try
     End Function
 
+    ''' <summary>The invoice of a summary's concepts (the greatest, when there are several).</summary>
+    Public Function dbCmdSelectFacturaDeResumen(ByVal iIdResumen As Integer) As IDbCommand
+        Try
+            Dim alValores As New ArrayList
+            Return ComandoConParametros("DBCentral", " SELECT MAX(Id_Factura) FROM Resumenes_Conceptos_Economicos WHERE Id_Resumen = " & Marca(alValores, iIdResumen), alValores)
+        Catch ex As Exception
+            SaveErrorInLogFile(ex)
+            Throw New LogSavedException
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The lines of a minuta (external summary): amounts (Importe, Irpf, Iva), number (Minuta_Num),
+    ''' status, document (expediente code, document) and the member's IVA number of its invoice.
+    ''' </summary>
+    Public Function dbCmdSelectLineasMinuta(ByVal iIdResumen As Integer) As IDbCommand
+        Try
+            Dim alValores As New ArrayList
+            Dim sbQuery As New StringBuilder(" SELECT c.Importe, c.Importe_Irpf AS Irpf, c.Iva, l.Resumen_Num AS Minuta_Num, r.Estatus_Resumen AS Estatus,")
+            sbQuery.Append(" e.Expediente_Codigo + ',' + CONVERT(varchar, v.Id_Documento) AS Documento, COALESCE(fe.Num_Colexiado_IVA, '') AS Num_Colexiado_IVA")
+            sbQuery.Append(" FROM Resumenes_Economicos r")
+            sbQuery.Append(" INNER JOIN Resumenes_Externos l ON r.Id_Resumen = l.Id_Resumen_Externo")
+            sbQuery.Append(" INNER JOIN Resumenes_Conceptos_Economicos rc ON r.Id_Resumen = rc.Id_Resumen")
+            sbQuery.Append(" INNER JOIN Conceptos_Economicos c ON rc.Id_Concepto = c.Id_Concepto")
+            sbQuery.Append(" LEFT OUTER JOIN Conceptos_Economicos_Visado v ON c.Id_Concepto = v.Id_Concepto")
+            sbQuery.Append(" LEFT OUTER JOIN Expedientes e ON v.Id_Expediente = e.Id_Expediente")
+            sbQuery.Append(" LEFT OUTER JOIN Facturas_Externas fe ON rc.Id_Factura = fe.Id_Factura")
+            sbQuery.Append(" WHERE r.Id_Resumen = " & Marca(alValores, iIdResumen))
+            Return ComandoConParametros("DBCentral", sbQuery.ToString(), alValores)
+        Catch ex As Exception
+            SaveErrorInLogFile(ex)
+            Throw New LogSavedException
+        End Try
+    End Function
+
     ''' <summary>Adds the value to the list and returns its mark {n}.</summary>
     Private Function Marca(ByVal alValores As ArrayList, ByVal oValor As Object) As String
         alValores.Add(oValor)

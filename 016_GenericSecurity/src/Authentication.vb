@@ -92,4 +92,64 @@ Public Class Authentication
 
     End Function
 
+    ''' <summary>
+    ''' The certificates on the token, in its order: those with a private key in the current user's
+    ''' personal store, where CryptoWrapper's ImportPFX puts the token's certificates.
+    ''' </summary>
+    Private Function TokenCertificates() As List(Of X509Certificate2)
+        Dim oStore As New X509Store(StoreName.My, StoreLocation.CurrentUser)
+        Dim oCertificates As New List(Of X509Certificate2)
+        oStore.Open(OpenFlags.ReadOnly Or OpenFlags.OpenExistingOnly)
+        Try
+            For Each oCertificate As X509Certificate2 In oStore.Certificates
+                If oCertificate.HasPrivateKey Then oCertificates.Add(oCertificate)
+            Next
+        Catch oEx As System.Security.Cryptography.CryptographicException
+        Finally
+            oStore.Close()
+        End Try
+        Return oCertificates
+    End Function
+
+    ''' <summary>True when the token holds a certificate.</summary>
+    Public Function IsTokenInserted() As Boolean
+        Return TokenCertificates().Count > 0
+    End Function
+
+    ''' <summary>How many key containers the token holds.</summary>
+    Public Function GetTokenContainerCount() As Integer
+        Return TokenCertificates().Count
+    End Function
+
+    ''' <summary>
+    ''' The name of the token's container iIndex: its key's container name, or the certificate's
+    ''' friendly name when the key has none.
+    ''' </summary>
+    Public Function GetTokenContainerName(ByVal iIndex As Integer) As String
+        Dim oCertificate As X509Certificate2 = TokenCertificates()(iIndex)
+        Dim oKey As System.Security.Cryptography.RSACryptoServiceProvider = TryCast(oCertificate.PrivateKey, System.Security.Cryptography.RSACryptoServiceProvider)
+        If oKey IsNot Nothing AndAlso Not String.IsNullOrEmpty(oKey.CspKeyContainerInfo.KeyContainerName) Then
+            Return oKey.CspKeyContainerInfo.KeyContainerName
+        End If
+        Return oCertificate.FriendlyName
+    End Function
+
+    ''' <summary>True when one of the token's containers bears this name.</summary>
+    Public Function IsContainerInToken(ByVal sContainerName As String) As Boolean
+        For i As Integer = 0 To GetTokenContainerCount() - 1
+            If String.Equals(GetTokenContainerName(i), sContainerName, StringComparison.OrdinalIgnoreCase) Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>The token's certificate iIndex.</summary>
+    Public Function GetCertificate(ByVal iIndex As Integer) As X509Certificate
+        Return TokenCertificates()(iIndex)
+    End Function
+
+    ''' <summary>The serial number of the token's certificate iIndex, as the certificate shows it.</summary>
+    Public Function GetTokenCertificateSerialNumber(ByVal iIndex As Integer) As String
+        Return TokenCertificates()(iIndex).SerialNumber
+    End Function
+
 End Class

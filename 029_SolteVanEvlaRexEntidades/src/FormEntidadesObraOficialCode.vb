@@ -257,7 +257,7 @@ Public Class FormEntidadesObraOficialCode
                 '' Asigna la fuente de datos del grid
                 m_oForm.GridEntidadesObraOficial.Bind(m_dSet.Tables("EntidadesObraOficial"))
                 ' Cambiamos la vista
-                .ChangeDisplayMode(Gui.DisplayModes.ReportsView)
+                .ChangeDisplayMode(Gui.DisplayModes.View)
 
                 'No se permite insertar
                 .EnableAddNew = False
@@ -265,13 +265,13 @@ Public Class FormEntidadesObraOficialCode
                 .EnableRemove = True
 
                 'Establece las columnas
-                .SetColumnCellType(Columnas.id_entidad, WinDataGrid.CellTypes.Label)
+                .SetColumnCellType(Columnas.id_entidad, WinDataGrid.CellTypes.[Static])
                 ' Each date, name and nif column is set as a label, so it is shown read-only in
                 ' the grid even though editing is enabled.
-                .SetColumnCellType(Columnas.Fecha_Final + 1, WinDataGrid.CellTypes.Label)
-                .SetColumnCellType(Columnas.Fecha_inicial + 1, WinDataGrid.CellTypes.Label)
-                .SetColumnCellType(Columnas.Nombre + 1, WinDataGrid.CellTypes.Label)
-                .SetColumnCellType(Columnas.nif + 1, WinDataGrid.CellTypes.Label)
+                .SetColumnCellType(Columnas.Fecha_Final + 1, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(Columnas.Fecha_inicial + 1, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(Columnas.Nombre + 1, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(Columnas.nif + 1, WinDataGrid.CellTypes.[Static])
 
                 ' Se establece el tamaño de las columnas
                 .Model.ColWidths(Columnas.nif + 1) = 70

@@ -233,7 +233,7 @@ Partial Class FormFichaBanco
         'WinTextBoxObservaciones
         '
         Me.WinTextBoxObservaciones.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxObservaciones.DecimalNumber = 0.0R
         Me.WinTextBoxObservaciones.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxObservaciones.Location = New System.Drawing.Point(135, 72)
@@ -265,7 +265,7 @@ Partial Class FormFichaBanco
         'WinTextBoxNombre
         '
         Me.WinTextBoxNombre.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.WinTextBoxNombre.CurrentEditionMode = Gui.EditionModes.Only_Read
+        Me.WinTextBoxNombre.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxNombre.DecimalNumber = 0.0R
         Me.WinTextBoxNombre.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNombre.Location = New System.Drawing.Point(135, 44)
@@ -280,7 +280,7 @@ Partial Class FormFichaBanco
         'WinTextBoxNIF
         '
         Me.WinTextBoxNIF.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.WinTextBoxNIF.CurrentEditionMode = Gui.EditionModes.Only_Read
+        Me.WinTextBoxNIF.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxNIF.DecimalNumber = 0.0R
         Me.WinTextBoxNIF.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNIF.Location = New System.Drawing.Point(135, 17)
@@ -372,7 +372,7 @@ Partial Class FormFichaBanco
         'WinTextBoxCodigo
         '
         Me.WinTextBoxCodigo.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.WinTextBoxCodigo.CurrentEditionMode = Gui.EditionModes.Only_Read
+        Me.WinTextBoxCodigo.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxCodigo.DecimalNumber = 0.0R
         Me.WinTextBoxCodigo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxCodigo.Location = New System.Drawing.Point(550, 20)

@@ -86,7 +86,7 @@ Public Class FormFichaBancoCode
             ' The tax ID of a saved bank is shown but cannot be changed.
             m_frmMeFormFichaBanco.WinTextBoxNIF.Enabled = False
             m_frmMeFormFichaBanco.SuspendLayout()
-            m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.UpdateProperty)
+            m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.Edit)
             m_frmMeFormFichaBanco.ResumeLayout()
             m_frmMeFormFichaBanco.Text() = m_frmMeFormFichaBanco.WinTextBoxNombre.Text
             m_frmMeFormFichaBanco.EstablecerTitulo(m_frmMeFormFichaBanco.WinTextBoxNombre.Text)
@@ -119,8 +119,8 @@ Public Class FormFichaBancoCode
       Try
          If m_frmMeFormFichaBanco.IdEntidad <> -1 Then
             m_frmMeFormFichaBanco.SuspendLayout()
-            m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.AddMode)
-            m_frmMeFormFichaBanco.WinTextBoxNIF.ChangeDisplayMode(Gui.DisplayModes.UpdateProperty)
+            m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            m_frmMeFormFichaBanco.WinTextBoxNIF.ChangeDisplayMode(Gui.DisplayModes.Edit)
             m_frmMeFormFichaBanco.ResumeLayout()
             m_frmMeFormFichaBanco.WinRoundPanel1.Enabled = True
          Else
@@ -309,7 +309,7 @@ Public Class FormFichaBancoCode
                bResultado = GuardarCambios()
                If bResultado Then
                   m_frmMeFormFichaBanco.SuspendLayout()
-                  m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.UpdateProperty)
+                  m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.Edit)
                   m_frmMeFormFichaBanco.ResumeLayout()
                   m_frmMeFormFichaBanco.WinRoundPanel1.Enabled = False
                   m_frmMeFormFichaBanco.Text() = m_frmMeFormFichaBanco.WinTextBoxNombre.Text
@@ -325,7 +325,7 @@ Public Class FormFichaBancoCode
                bResultado = GuardarNuevoBanco()
                If bResultado Then
                   m_frmMeFormFichaBanco.SuspendLayout()
-                  m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.UpdateProperty)
+                  m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.Edit)
                   m_frmMeFormFichaBanco.ResumeLayout()
                   m_frmMeFormFichaBanco.WinRoundPanel1.Enabled = False
                   m_frmMeFormFichaBanco.WinMenuEliminarOficina.Enabled = True
@@ -355,7 +355,7 @@ Public Class FormFichaBancoCode
          If m_frmMeFormFichaBanco.IdEntidad <> -1 Then
             CargarDataSetBancoEnControles()
             m_frmMeFormFichaBanco.SuspendLayout()
-            m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.UpdateProperty)
+            m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.Edit)
             m_frmMeFormFichaBanco.ResumeLayout()
             m_frmMeFormFichaBanco.WinRoundPanel1.Enabled = False
          Else
@@ -678,7 +678,7 @@ Public Class FormFichaBancoCode
          m_frmMeFormFichaBanco.WinListViewMails.Items.Clear()
          m_frmMeFormFichaBanco.WinListViewOficinas.Items.Clear()
          m_frmMeFormFichaBanco.SuspendLayout()
-         m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.AddMode)
+         m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.Edit)
          m_frmMeFormFichaBanco.ResumeLayout()
          m_frmMeFormFichaBanco.WinRoundPanel1.Enabled = True
       Catch ex As LogSavedException

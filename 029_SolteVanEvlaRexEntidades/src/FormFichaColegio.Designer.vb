@@ -244,7 +244,7 @@ Partial Class FormFichaColegio
         'WinTextBoxObservaciones
         '
         Me.WinTextBoxObservaciones.AllowChangeColor = False
-        Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.NOT_EDITABLE
+        Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxObservaciones.DecimalNumber = CType(0, Double)
         Me.WinTextBoxObservaciones.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxObservaciones.Location = New System.Drawing.Point(135, 72)
@@ -277,7 +277,7 @@ Partial Class FormFichaColegio
         'WinTextBoxNombre
         '
         Me.WinTextBoxNombre.AllowChangeColor = False
-        Me.WinTextBoxNombre.CurrentEditionMode = Gui.EditionModes.EDITABLE
+        Me.WinTextBoxNombre.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxNombre.DecimalNumber = CType(0, Double)
         Me.WinTextBoxNombre.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNombre.Location = New System.Drawing.Point(136, 44)
@@ -292,7 +292,7 @@ Partial Class FormFichaColegio
         'WinTextBoxNIF
         '
         Me.WinTextBoxNIF.AllowChangeColor = False
-        Me.WinTextBoxNIF.CurrentEditionMode = Gui.EditionModes.EDITABLE
+        Me.WinTextBoxNIF.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxNIF.DecimalNumber = CType(0, Double)
         Me.WinTextBoxNIF.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNIF.Location = New System.Drawing.Point(136, 17)
@@ -358,7 +358,7 @@ Partial Class FormFichaColegio
         'WinTextBoxCodigo
         '
         Me.WinTextBoxCodigo.AllowChangeColor = False
-        Me.WinTextBoxCodigo.CurrentEditionMode = Gui.EditionModes.EDITABLE
+        Me.WinTextBoxCodigo.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxCodigo.DecimalNumber = CType(0, Double)
         Me.WinTextBoxCodigo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxCodigo.Location = New System.Drawing.Point(544, 16)

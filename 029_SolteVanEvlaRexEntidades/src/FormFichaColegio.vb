@@ -85,7 +85,7 @@ Public Class FormFichaColegio : Inherits WinForm : Implements Generic.Resources.
     ''' Each key replaces the designer text of its control. A key with no entry in the resource pool
     ''' affects only that control.
     ''' </summary>
-    Public Sub SetResourceKeys()
+    Public Sub SetResourceKeys() Implements Generic.Resources.IResourceKeys.SetResourceKeys
         WinGroupBoxDatos.ResourceKeyForText = "TextDatosPersonales"
         WinLabelNIF.ResourceKeyForText = "TextNif"
         WinLabelNombre.ResourceKeyForText = "TextNombre"

@@ -55,7 +55,7 @@ Partial Class FormFichaDelegacion
   Me.WinLabelMails = New Gui.Forms.WinLabel
   Me.WinLabelTelefonos = New Gui.Forms.WinLabel
   Me.WinLabelDirecciones = New Gui.Forms.WinLabel
-  Me.WinRoundPanel1 = New SolteVan.EvlaRex.Entidades.PanelRedondo
+  Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo
   Me.WinButtonCancelar = New Gui.Forms.WinButton
   Me.WinButtonAceptar = New Gui.Forms.WinButton
   Me.WinGroupBoxDatos = New Gui.Forms.WinGroupBox
@@ -235,7 +235,7 @@ Partial Class FormFichaDelegacion
   'WinTextBoxObservaciones
   '
   Me.WinTextBoxObservaciones.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-  Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.Editing
+  Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.NotMandatory
   Me.WinTextBoxObservaciones.DecimalNumber = CType(0, Long)
   Me.WinTextBoxObservaciones.Font = New System.Drawing.Font("Tahoma", 10.0!)
   Me.WinTextBoxObservaciones.Location = New System.Drawing.Point(128, 104)
@@ -267,7 +267,7 @@ Partial Class FormFichaDelegacion
   'WinTextBoxNombre
   '
   Me.WinTextBoxNombre.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-  Me.WinTextBoxNombre.CurrentEditionMode = Gui.EditionModes.NotEditing
+  Me.WinTextBoxNombre.CurrentEditionMode = Gui.EditionModes.Mandatory
   Me.WinTextBoxNombre.DecimalNumber = CType(0, Long)
   Me.WinTextBoxNombre.Font = New System.Drawing.Font("Tahoma", 10.0!)
   Me.WinTextBoxNombre.Location = New System.Drawing.Point(128, 44)
@@ -282,7 +282,7 @@ Partial Class FormFichaDelegacion
   'WinTextBoxNIF
   '
   Me.WinTextBoxNIF.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-  Me.WinTextBoxNIF.CurrentEditionMode = Gui.EditionModes.NotEditing
+  Me.WinTextBoxNIF.CurrentEditionMode = Gui.EditionModes.Mandatory
   Me.WinTextBoxNIF.DecimalNumber = CType(0, Long)
   Me.WinTextBoxNIF.Font = New System.Drawing.Font("Tahoma", 10.0!)
   Me.WinTextBoxNIF.Location = New System.Drawing.Point(128, 17)
@@ -329,7 +329,7 @@ Partial Class FormFichaDelegacion
   'WinTextBoxCodigo
   '
   Me.WinTextBoxCodigo.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-  Me.WinTextBoxCodigo.CurrentEditionMode = Gui.EditionModes.NotEditing
+  Me.WinTextBoxCodigo.CurrentEditionMode = Gui.EditionModes.Mandatory
   Me.WinTextBoxCodigo.DecimalNumber = CType(0, Long)
   Me.WinTextBoxCodigo.Font = New System.Drawing.Font("Tahoma", 10.0!)
   Me.WinTextBoxCodigo.Location = New System.Drawing.Point(128, 72)

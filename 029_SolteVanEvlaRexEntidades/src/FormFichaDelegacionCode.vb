@@ -110,7 +110,7 @@ Public Class FormFichaDelegacionCode
                 ' Layout is suspended around the display mode switch so the controls are not
                 ' laid out once per change.
                 m_frmMeFormFichaDelegacion.SuspendLayout()
-                m_frmMeFormFichaDelegacion.ChangeDisplayMode(DisplayModes.Browse)
+                m_frmMeFormFichaDelegacion.ChangeDisplayMode(DisplayModes.View)
                 m_frmMeFormFichaDelegacion.ResumeLayout()
                 ' The title reads the name and code text boxes, so this must run after the
                 ' controls are filled.
@@ -290,7 +290,7 @@ Public Class FormFichaDelegacionCode
                 If ComprobarCamposObligatorios() Then
                     If GuardarCambios() Then
                         m_frmMeFormFichaDelegacion.SuspendLayout()
-                        m_frmMeFormFichaDelegacion.ChangeDisplayMode(DisplayModes.Browse)
+                        m_frmMeFormFichaDelegacion.ChangeDisplayMode(DisplayModes.View)
                         m_frmMeFormFichaDelegacion.ResumeLayout()
                         ' After a successful save the fields are locked again.
                         m_frmMeFormFichaDelegacion.WinRoundPanel1.Enabled = False
@@ -305,7 +305,7 @@ Public Class FormFichaDelegacionCode
                 If ComprobarCamposObligatorios() Then
                     If GuardarNuevoDelegacion() Then
                         m_frmMeFormFichaDelegacion.SuspendLayout()
-                        m_frmMeFormFichaDelegacion.ChangeDisplayMode(DisplayModes.Browse)
+                        m_frmMeFormFichaDelegacion.ChangeDisplayMode(DisplayModes.View)
                         m_frmMeFormFichaDelegacion.ResumeLayout()
                         m_frmMeFormFichaDelegacion.WinRoundPanel1.Enabled = False
                     Else
@@ -342,7 +342,7 @@ Public Class FormFichaDelegacionCode
 
                 'Formulario en modo No Editable
                 m_frmMeFormFichaDelegacion.SuspendLayout()
-                m_frmMeFormFichaDelegacion.ChangeDisplayMode(DisplayModes.Browse)
+                m_frmMeFormFichaDelegacion.ChangeDisplayMode(DisplayModes.View)
                 m_frmMeFormFichaDelegacion.ResumeLayout()
 
                 m_frmMeFormFichaDelegacion.WinRoundPanel1.Enabled = False
@@ -569,7 +569,7 @@ Public Class FormFichaDelegacionCode
                 drDelegacion.Item(CAMPO_OBSERVACIONES) = m_frmMeFormFichaDelegacion.WinTextBoxObservaciones.Text.Trim
                 drDelegacion.Item(CAMPO_CODIGO) = m_frmMeFormFichaDelegacion.WinTextBoxCodigo.Text.Trim
                 ' Every update also sets the organism type to DelegacionColegial.
-                drDelegacion.Item(CAMPO_TIPO_ORGANISMO) = ComponentesDeServidor.Constantes.TiposOrganismos.DelegacionColegial
+                drDelegacion.Item(CAMPO_TIPO_ORGANISMO) = ComponentesDeServidor.Constantes.TiposOrganismos.DelegacionColegio
                 delDelegacion = New ComponentesDeServidor.Entidades.Delegacion
                 lActualizadoCorrecto = delDelegacion.UpdateDelegacion(m_frmMeFormFichaDelegacion.IdEntidad, m_frmMeFormFichaDelegacion.IdColegio, m_dSetDelegacion, EstadoDeUsuario.UsuarioConectado)
                 If lActualizadoCorrecto Then

@@ -143,7 +143,7 @@ Partial Class FormFichaEncargante
         'WinTextBoxPorcentaje
         '
         Me.WinTextBoxPorcentaje.AllowChangeColor = False
-        Me.WinTextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.WinTextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxPorcentaje.DecimalNumber = 0.0R
         Me.WinTextBoxPorcentaje.Enabled = False
         Me.WinTextBoxPorcentaje.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -444,7 +444,7 @@ Partial Class FormFichaEncargante
         'WinTextBoxCodPostal
         '
         Me.WinTextBoxCodPostal.AllowChangeColor = False
-        Me.WinTextBoxCodPostal.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.WinTextBoxCodPostal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxCodPostal.DecimalNumber = 0.0R
         Me.WinTextBoxCodPostal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxCodPostal.Location = New System.Drawing.Point(136, 48)
@@ -459,7 +459,7 @@ Partial Class FormFichaEncargante
         'WinTextBoxPiso
         '
         Me.WinTextBoxPiso.AllowChangeColor = False
-        Me.WinTextBoxPiso.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.WinTextBoxPiso.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxPiso.DecimalNumber = 0.0R
         Me.WinTextBoxPiso.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxPiso.Location = New System.Drawing.Point(472, 24)
@@ -474,7 +474,7 @@ Partial Class FormFichaEncargante
         'WinTextBoxNumero
         '
         Me.WinTextBoxNumero.AllowChangeColor = False
-        Me.WinTextBoxNumero.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.WinTextBoxNumero.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxNumero.DecimalNumber = 0.0R
         Me.WinTextBoxNumero.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNumero.Location = New System.Drawing.Point(432, 24)
@@ -597,7 +597,7 @@ Partial Class FormFichaEncargante
         '
         Me.WinComboTipoMail.AllowChangeColor = False
         Me.WinComboTipoMail.AutoComplete = False
-        Me.WinComboTipoMail.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.WinComboTipoMail.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboTipoMail.DisplayMember = Nothing
         Me.WinComboTipoMail.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboTipoMail.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -611,7 +611,7 @@ Partial Class FormFichaEncargante
         'WinTextBoxMail
         '
         Me.WinTextBoxMail.AllowChangeColor = False
-        Me.WinTextBoxMail.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.WinTextBoxMail.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxMail.DecimalNumber = 0.0R
         Me.WinTextBoxMail.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxMail.Location = New System.Drawing.Point(136, 120)
@@ -627,7 +627,7 @@ Partial Class FormFichaEncargante
         '
         Me.WinComboTipoTelefono.AllowChangeColor = False
         Me.WinComboTipoTelefono.AutoComplete = False
-        Me.WinComboTipoTelefono.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.WinComboTipoTelefono.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboTipoTelefono.DisplayMember = Nothing
         Me.WinComboTipoTelefono.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboTipoTelefono.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -641,7 +641,7 @@ Partial Class FormFichaEncargante
         'WinTextBoxTelefono
         '
         Me.WinTextBoxTelefono.AllowChangeColor = False
-        Me.WinTextBoxTelefono.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.WinTextBoxTelefono.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxTelefono.DecimalNumber = 0.0R
         Me.WinTextBoxTelefono.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxTelefono.Location = New System.Drawing.Point(136, 96)

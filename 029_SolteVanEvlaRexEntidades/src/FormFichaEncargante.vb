@@ -185,7 +185,7 @@ Partial Public Class FormFichaEncargante
 
 #Region "Métodos públicos"
 
-    Public Sub SetResourceKeys()
+    Public Sub SetResourceKeys() Implements IResourceKeys.SetResourceKeys
         Try
             Me.WinRadioPersona.ResourceKeyForText = "TextPersona"
             Me.WinRadioOrganismo.ResourceKeyForText = "TextOrganismo"

@@ -137,7 +137,7 @@ Public Class FormFichaEncarganteCode
             If (ComponentesDeServidor.Constantes.TORNERA) Then
                 Me.m_frmFichaEncargante.ucDatosOrganismo.WinLabelNifDelegado.Visible = False
                 Me.m_frmFichaEncargante.ucDatosOrganismo.comboNifDelegado.Visible = False
-                Me.m_frmFichaEncargante.WinTextBoxCodPostal.CurrentEditionMode = Gui.EditionModes.EDITING_MODE
+                Me.m_frmFichaEncargante.WinTextBoxCodPostal.CurrentEditionMode = Gui.EditionModes.NotMandatory
             Else
                 Me.m_frmFichaEncargante.checkboxAvisoLPO.Visible = False
             End If
@@ -392,10 +392,10 @@ Public Class FormFichaEncarganteCode
         Try
             If Me.m_frmFichaEncargante.WinCheckBoxPorcentajeEquitativo.Checked Then
                 Me.m_frmFichaEncargante.WinTextBoxPorcentaje.Enabled = False
-                Me.m_frmFichaEncargante.WinTextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.VIEWING_MODE
+                Me.m_frmFichaEncargante.WinTextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.None
             Else
                 Me.m_frmFichaEncargante.WinTextBoxPorcentaje.Enabled = True
-                Me.m_frmFichaEncargante.WinTextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.EDITING_MODE
+                Me.m_frmFichaEncargante.WinTextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.NotMandatory
             End If
 
         Catch ex As Generic.Log.LogSavedException
@@ -424,7 +424,7 @@ Public Class FormFichaEncarganteCode
                     Me.m_frmFichaEncargante.comboEncargantesDocumento.DisplayMember = "Nombre"
                     Me.m_frmFichaEncargante.comboEncargantesDocumento.ValueMember = "Id_Encargante"
                     Me.m_frmFichaEncargante.comboEncargantesDocumento.Enabled = True
-                    Me.m_frmFichaEncargante.comboEncargantesDocumento.CurrentEditionMode = Gui.EditionModes.EDITING_MODE
+                    Me.m_frmFichaEncargante.comboEncargantesDocumento.CurrentEditionMode = Gui.EditionModes.NotMandatory
                     Me.m_frmFichaEncargante.comboEncargantesDocumento.Visible = True
                     Me.m_frmFichaEncargante.comboEncargantesDocumento.SelectedValue = dSetEncargantesDeDocumento.Tables(0).Rows(0)("id_Encargante")
                     Me.m_frmFichaEncargante.comboEncargantesDocumento.Focus()
@@ -435,7 +435,7 @@ Public Class FormFichaEncarganteCode
                 Me.m_frmFichaEncargante.LabelNumeroExpedientesMunicipio.Visible = False
             Else
                 Me.m_frmFichaEncargante.comboEncargantesDocumento.Enabled = False
-                Me.m_frmFichaEncargante.comboEncargantesDocumento.CurrentEditionMode = Gui.EditionModes.VIEWING_MODE
+                Me.m_frmFichaEncargante.comboEncargantesDocumento.CurrentEditionMode = Gui.EditionModes.None
                 Me.m_frmFichaEncargante.comboEncargantesDocumento.Visible = False
                 Me.m_frmFichaEncargante.LabelNumeroExpedientesMunicipio.Visible = True
             End If
@@ -457,12 +457,12 @@ Public Class FormFichaEncarganteCode
     Friend Sub WinTextBoxTelefono_KeyUp()
         Try
             If Me.m_frmFichaEncargante.WinTextBoxTelefono.Text = "" Then
-                If Me.m_frmFichaEncargante.WinComboTipoTelefono.CurrentEditionMode <> Gui.EditionModes.VIEWING_MODE Then
-                    Me.m_frmFichaEncargante.WinComboTipoTelefono.CurrentEditionMode = Gui.EditionModes.VIEWING_MODE
+                If Me.m_frmFichaEncargante.WinComboTipoTelefono.CurrentEditionMode <> Gui.EditionModes.None Then
+                    Me.m_frmFichaEncargante.WinComboTipoTelefono.CurrentEditionMode = Gui.EditionModes.None
                 End If
             Else
-                If Me.m_frmFichaEncargante.WinComboTipoTelefono.CurrentEditionMode <> Gui.EditionModes.EDITING_MODE Then
-                    Me.m_frmFichaEncargante.WinComboTipoTelefono.CurrentEditionMode = Gui.EditionModes.EDITING_MODE
+                If Me.m_frmFichaEncargante.WinComboTipoTelefono.CurrentEditionMode <> Gui.EditionModes.NotMandatory Then
+                    Me.m_frmFichaEncargante.WinComboTipoTelefono.CurrentEditionMode = Gui.EditionModes.NotMandatory
                 End If
             End If
         Catch ex As Generic.Log.LogSavedException
@@ -479,12 +479,12 @@ Public Class FormFichaEncarganteCode
     Friend Sub WinTextBoxMail_KeyUp()
         Try
             If Me.m_frmFichaEncargante.WinTextBoxMail.Text = "" Then
-                If Me.m_frmFichaEncargante.WinComboTipoMail.CurrentEditionMode <> Gui.EditionModes.VIEWING_MODE Then
-                    Me.m_frmFichaEncargante.WinComboTipoMail.CurrentEditionMode = Gui.EditionModes.VIEWING_MODE
+                If Me.m_frmFichaEncargante.WinComboTipoMail.CurrentEditionMode <> Gui.EditionModes.None Then
+                    Me.m_frmFichaEncargante.WinComboTipoMail.CurrentEditionMode = Gui.EditionModes.None
                 End If
             Else
-                If Me.m_frmFichaEncargante.WinComboTipoMail.CurrentEditionMode <> Gui.EditionModes.EDITING_MODE Then
-                    Me.m_frmFichaEncargante.WinComboTipoMail.CurrentEditionMode = Gui.EditionModes.EDITING_MODE
+                If Me.m_frmFichaEncargante.WinComboTipoMail.CurrentEditionMode <> Gui.EditionModes.NotMandatory Then
+                    Me.m_frmFichaEncargante.WinComboTipoMail.CurrentEditionMode = Gui.EditionModes.NotMandatory
                 End If
             End If
         Catch ex As Generic.Log.LogSavedException
@@ -981,14 +981,14 @@ Public Class FormFichaEncarganteCode
 
             'Ajustamos modo de visualización
             If Me.m_frmFichaEncargante.ucDatosPersona.WinCheckBoxArquitecto.Checked Then
-                Me.m_frmFichaEncargante.ucDatosPersona.ChangeDisplayMode(Gui.DisplayModes.EXPANDED)
-                Me.m_frmFichaEncargante.WinGroupDireccionTelefonoMail.ChangeDisplayMode(Gui.DisplayModes.EXPANDED)
+                Me.m_frmFichaEncargante.ucDatosPersona.ChangeDisplayMode(Gui.DisplayModes.View)
+                Me.m_frmFichaEncargante.WinGroupDireccionTelefonoMail.ChangeDisplayMode(Gui.DisplayModes.View)
             Else
-                Me.m_frmFichaEncargante.ucDatosPersona.ChangeDisplayMode(Gui.DisplayModes.CONTRACTED)
+                Me.m_frmFichaEncargante.ucDatosPersona.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 Me.m_frmFichaEncargante.ucDatosPersona.WinCheckBoxArquitecto.Enabled = False
                 Me.m_frmFichaEncargante.ucDatosPersona.WinCheckBoxEncargante.Enabled = False
                 Me.m_frmFichaEncargante.ucDatosPersona.WinCheckBoxEmpleado.Enabled = False
-                Me.m_frmFichaEncargante.WinGroupDireccionTelefonoMail.ChangeDisplayMode(Gui.DisplayModes.CONTRACTED)
+                Me.m_frmFichaEncargante.WinGroupDireccionTelefonoMail.ChangeDisplayMode(Gui.DisplayModes.Edit)
             End If
 
         Catch ex As Generic.Log.LogSavedException
@@ -1036,16 +1036,16 @@ Public Class FormFichaEncarganteCode
             End If
 
             Me.CargaEntidadesDelegadasEnControles()
-            Me.m_frmFichaEncargante.ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.VIEWING_MODE
+            Me.m_frmFichaEncargante.ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.None
 
             If bBasicosConRows AndAlso Not IsDBNull(drDatos("Id_Tipo_Entidad")) Then
                 'Ajustamos modo de visualización
-                If drDatos("Id_Tipo_Organismo") = ComponentesDeServidor.Constantes.TiposOrganismos.SOCIEDAD_ARQUITECTURA Then
-                    Me.m_frmFichaEncargante.ucDatosOrganismo.ChangeDisplayMode(Gui.DisplayModes.EXPANDED)
-                    Me.m_frmFichaEncargante.WinGroupDireccionTelefonoMail.ChangeDisplayMode(Gui.DisplayModes.EXPANDED)
+                If drDatos("Id_Tipo_Organismo") = ComponentesDeServidor.Constantes.TiposOrganismos.SociedadesDeArquitectura Then
+                    Me.m_frmFichaEncargante.ucDatosOrganismo.ChangeDisplayMode(Gui.DisplayModes.View)
+                    Me.m_frmFichaEncargante.WinGroupDireccionTelefonoMail.ChangeDisplayMode(Gui.DisplayModes.View)
                 Else
-                    Me.m_frmFichaEncargante.ucDatosOrganismo.ChangeDisplayMode(Gui.DisplayModes.CONTRACTED)
-                    Me.m_frmFichaEncargante.WinGroupDireccionTelefonoMail.ChangeDisplayMode(Gui.DisplayModes.CONTRACTED)
+                    Me.m_frmFichaEncargante.ucDatosOrganismo.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    Me.m_frmFichaEncargante.WinGroupDireccionTelefonoMail.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 End If
                 If ComponentesDeServidor.Constantes.TORNERA Then
                     Me.m_frmFichaEncargante.ucDatosOrganismo.WinLabelNifDelegado.Visible = False
@@ -1313,7 +1313,7 @@ Public Class FormFichaEncarganteCode
                                           "TIPOS_Domicilios", _
                                           "ID_TIPO_DOMICILIO", _
                                           Generic.Resources.ResourcesPool.ActualLanguage, _
-                                          ComponentesDeServidor.Constantes.AgrupadoresTipos.DOMICILIOS)
+                                          ComponentesDeServidor.Constantes.AgrupadoresTipos.Encargante)
 
             Me.m_frmFichaEncargante.WinComboTipoDomicilio.DataSource = Me.m_dSetTipos.Tables("TIPOS_Domicilios")
             Me.m_frmFichaEncargante.WinComboTipoDomicilio.DisplayMember = "Nombre"
@@ -1412,7 +1412,7 @@ Public Class FormFichaEncarganteCode
                                                 "TIPOS_Municipios", _
                                                 Consultas.sQuerySelectAreasGeograficas( _
                                                 Generic.Resources.ResourcesPool.ActualLanguage, _
-                                                ComponentesDeServidor.Constantes.NumEstructura.ESTRUCTURA_MUNICIPIOS))
+                                                ComponentesDeServidor.Constantes.AmbitosAreasGeograficas.Municipio))
             End If
 
             If iIdAreaGeograficaPadre <= 0 Then
@@ -1462,7 +1462,7 @@ Public Class FormFichaEncarganteCode
                                                 "TIPOS_Provincias", _
                                                 Consultas.sQuerySelectAreasGeograficas( _
                                                 Generic.Resources.ResourcesPool.ActualLanguage, _
-                                                ComponentesDeServidor.Constantes.NumEstructura.ESTRUCTURA_PROVINCIAS))
+                                                ComponentesDeServidor.Constantes.AmbitosAreasGeograficas.Provincia))
             End If
 
             iIdAreaGeograficaPadre = iIdAreaGeograficaPadre
@@ -1856,23 +1856,23 @@ Public Class FormFichaEncarganteCode
             Me.m_frmFichaEncargante.WinButtonAceptar.Enabled = False
 
             If Me.m_frmFichaEncargante.WinRadioPersona.Checked Then
-                Me.m_frmFichaEncargante.WinRadioPersona.ChangeDisplayMode(Gui.DisplayModes.EXPANDED)
+                Me.m_frmFichaEncargante.WinRadioPersona.ChangeDisplayMode(Gui.DisplayModes.View)
                 Me.m_frmFichaEncargante.WinRadioOrganismo.Visible = False
             End If
             If Me.m_frmFichaEncargante.WinRadioOrganismo.Checked Then
-                Me.m_frmFichaEncargante.WinRadioOrganismo.ChangeDisplayMode(Gui.DisplayModes.EXPANDED)
+                Me.m_frmFichaEncargante.WinRadioOrganismo.ChangeDisplayMode(Gui.DisplayModes.View)
                 Me.m_frmFichaEncargante.WinRadioPersona.Visible = False
             End If
-            Me.m_frmFichaEncargante.ucDatosPersona.ChangeDisplayMode(Gui.DisplayModes.EXPANDED)
-            Me.m_frmFichaEncargante.ucDatosOrganismo.ChangeDisplayMode(Gui.DisplayModes.EXPANDED)
+            Me.m_frmFichaEncargante.ucDatosPersona.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_frmFichaEncargante.ucDatosOrganismo.ChangeDisplayMode(Gui.DisplayModes.View)
 
             If ComponentesDeServidor.Constantes.TORNERA Then
                 Me.m_frmFichaEncargante.ucDatosOrganismo.WinLabelNifDelegado.Visible = False
                 Me.m_frmFichaEncargante.ucDatosOrganismo.comboNifDelegado.Visible = False
             End If
 
-            Me.m_frmFichaEncargante.WinGroupCaracteristicasEncargante.ChangeDisplayMode(Gui.DisplayModes.EXPANDED)
-            Me.m_frmFichaEncargante.WinGroupDireccionTelefonoMail.ChangeDisplayMode(Gui.DisplayModes.EXPANDED)
+            Me.m_frmFichaEncargante.WinGroupCaracteristicasEncargante.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_frmFichaEncargante.WinGroupDireccionTelefonoMail.ChangeDisplayMode(Gui.DisplayModes.View)
 
         Catch ex As Generic.Log.LogSavedException
             Throw ex
@@ -1889,12 +1889,12 @@ Public Class FormFichaEncarganteCode
     Private Sub CambiarAModoEdicion()
         Try
             Me.m_frmFichaEncargante.WinButtonAceptar.Enabled = True
-            Me.m_frmFichaEncargante.WinRadioPersona.ChangeDisplayMode(Gui.DisplayModes.CONTRACTED)
-            Me.m_frmFichaEncargante.WinRadioOrganismo.ChangeDisplayMode(Gui.DisplayModes.CONTRACTED)
-            Me.m_frmFichaEncargante.ucDatosPersona.ChangeDisplayMode(Gui.DisplayModes.CONTRACTED)
-            Me.m_frmFichaEncargante.ucDatosOrganismo.ChangeDisplayMode(Gui.DisplayModes.CONTRACTED)
-            Me.m_frmFichaEncargante.WinGroupCaracteristicasEncargante.ChangeDisplayMode(Gui.DisplayModes.CONTRACTED)
-            Me.m_frmFichaEncargante.WinGroupDireccionTelefonoMail.ChangeDisplayMode(Gui.DisplayModes.CONTRACTED)
+            Me.m_frmFichaEncargante.WinRadioPersona.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            Me.m_frmFichaEncargante.WinRadioOrganismo.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            Me.m_frmFichaEncargante.ucDatosPersona.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            Me.m_frmFichaEncargante.ucDatosOrganismo.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            Me.m_frmFichaEncargante.WinGroupCaracteristicasEncargante.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            Me.m_frmFichaEncargante.WinGroupDireccionTelefonoMail.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
             If ComponentesDeServidor.Constantes.TORNERA Then
                 Me.m_frmFichaEncargante.ucDatosOrganismo.WinLabelNifDelegado.Visible = False
@@ -1944,7 +1944,7 @@ Public Class FormFichaEncarganteCode
                     End If
 
                     'Si es organismo, require nif entidad delegada
-                    If .ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.EDITING_MODE Then
+                    If .ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.NotMandatory Then
                         ' Once bCompruebaNuevoEncarganteExisteNif has put this combo in editing
                         ' mode, a delegated entity must be selected.
                         If .ucDatosOrganismo.comboNifDelegado.SelectedValue Is Nothing Then
@@ -1956,11 +1956,11 @@ Public Class FormFichaEncarganteCode
                 'Si no han introducido teléfono/mail, ponemos telefono/mail por defecto
                 If .WinTextBoxTelefono.Text.Trim = "" Then
                     .WinComboTipoTelefono.SelectedValue = ID_TIPO_TELEFONO_PARTICULAR_FIJO
-                    .WinComboTipoTelefono.CurrentEditionMode = Gui.EditionModes.VIEWING_MODE
+                    .WinComboTipoTelefono.CurrentEditionMode = Gui.EditionModes.None
                 End If
                 If .WinTextBoxMail.Text.Trim = "" Then
                     .WinComboTipoMail.SelectedValue = ID_TIPO_MAIL_PARTICULAR
-                    .WinComboTipoMail.CurrentEditionMode = Gui.EditionModes.VIEWING_MODE
+                    .WinComboTipoMail.CurrentEditionMode = Gui.EditionModes.None
                 End If
 
                 ' Being an ElseIf chain, at most one of these conditions is reported. All of them
@@ -2020,7 +2020,7 @@ Public Class FormFichaEncarganteCode
                 ' Runs only when every other check passed. Answering No to the architecture-firm
                 ' question clears the whole form.
                 If bsalir And .WinRadioOrganismo.Checked Then
-                    If Not (.ucDatosOrganismo.WinComboBoxTipos.SelectedValue Is Nothing) AndAlso .ucDatosOrganismo.WinComboBoxTipos.SelectedValue = ComponentesDeServidor.Constantes.TiposOrganismos.SOCIEDAD_ARQUITECTURA Then
+                    If Not (.ucDatosOrganismo.WinComboBoxTipos.SelectedValue Is Nothing) AndAlso .ucDatosOrganismo.WinComboBoxTipos.SelectedValue = ComponentesDeServidor.Constantes.TiposOrganismos.SociedadesDeArquitectura Then
                         If Gui.Forms.WinMsgForm.ShowQuestion(Generic.Resources.ResourcesPool.GetString("TextMessageEncarganteSociedadArquitectura"), _
                                                                 MessageBoxButtons.YesNo) = DialogResult.No Then
                             .Refresh()
@@ -2562,7 +2562,7 @@ Public Class FormFichaEncarganteCode
         Dim objEntidad As ComponentesDeServidor.Entidad
         Dim sNif As String
         Try
-            If Me.m_bEsNuevoEncargante AndAlso Not (Me.m_frmFichaEncargante.WinRadioOrganismo.Checked And Me.m_frmFichaEncargante.ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.EDITING_MODE) Then
+            If Me.m_bEsNuevoEncargante AndAlso Not (Me.m_frmFichaEncargante.WinRadioOrganismo.Checked And Me.m_frmFichaEncargante.ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.NotMandatory) Then
                 sNif = ""
                 If Me.m_frmFichaEncargante.WinRadioPersona.Checked Then
                     sNif = Me.m_frmFichaEncargante.ucDatosPersona.WinTextBoxNIF.Text.Trim
@@ -2584,7 +2584,7 @@ Public Class FormFichaEncarganteCode
                     ' an error.
                     If Not (ComponentesDeServidor.Constantes.TORNERA) AndAlso Me.m_frmFichaEncargante.WinRadioOrganismo.Checked AndAlso Not (dDatosEnc.Tables("EntidadesDelegadas") Is Nothing) Then
                         Me.CargaComboEntidadesDelegadas(dDatosEnc.Tables("EntidadesDelegadas"))
-                        Me.m_frmFichaEncargante.ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.EDITING_MODE
+                        Me.m_frmFichaEncargante.ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.NotMandatory
                         Gui.Forms.WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString("TextMessageIndicarEntidadPadre"))
                         Me.m_frmFichaEncargante.ucDatosOrganismo.comboNifDelegado.Focus()
                     Else

@@ -53,7 +53,7 @@ Partial Class FormFichaOficinaBanco
         Me.WinLabelMails = New Gui.Forms.WinLabel()
         Me.WinLabelTelefonos = New Gui.Forms.WinLabel()
         Me.WinLabelDirecciones = New Gui.Forms.WinLabel()
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.Entidades.PanelRedondo()
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo()
         Me.WinButtonCancelar = New Gui.Forms.WinButton()
         Me.WinButtonAceptar = New Gui.Forms.WinButton()
         Me.WinGroupBoxDatos = New Gui.Forms.WinGroupBox()
@@ -235,7 +235,7 @@ Partial Class FormFichaOficinaBanco
         'WinTextBoxObservaciones
         '
         Me.WinTextBoxObservaciones.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.CanCreate
+        Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxObservaciones.DecimalNumber = 0.0R
         Me.WinTextBoxObservaciones.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxObservaciones.Location = New System.Drawing.Point(128, 104)
@@ -267,7 +267,7 @@ Partial Class FormFichaOficinaBanco
         'WinTextBoxNombre
         '
         Me.WinTextBoxNombre.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.WinTextBoxNombre.CurrentEditionMode = Gui.EditionModes.CanEdit
+        Me.WinTextBoxNombre.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxNombre.DecimalNumber = 0.0R
         Me.WinTextBoxNombre.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNombre.Location = New System.Drawing.Point(128, 44)
@@ -282,7 +282,7 @@ Partial Class FormFichaOficinaBanco
         'WinTextBoxNIF
         '
         Me.WinTextBoxNIF.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.WinTextBoxNIF.CurrentEditionMode = Gui.EditionModes.CanEdit
+        Me.WinTextBoxNIF.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxNIF.DecimalNumber = 0.0R
         Me.WinTextBoxNIF.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNIF.Location = New System.Drawing.Point(128, 17)
@@ -329,7 +329,7 @@ Partial Class FormFichaOficinaBanco
         'WinTextBoxCodigo
         '
         Me.WinTextBoxCodigo.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.WinTextBoxCodigo.CurrentEditionMode = Gui.EditionModes.CanEdit
+        Me.WinTextBoxCodigo.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxCodigo.DecimalNumber = 0.0R
         Me.WinTextBoxCodigo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxCodigo.Location = New System.Drawing.Point(128, 72)
@@ -375,7 +375,7 @@ Partial Class FormFichaOficinaBanco
         'textBanco
         '
         Me.textBanco.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textBanco.CurrentEditionMode = Gui.EditionModes.CanCreate
+        Me.textBanco.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBanco.DecimalNumber = 0.0R
         Me.textBanco.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBanco.Location = New System.Drawing.Point(144, 16)

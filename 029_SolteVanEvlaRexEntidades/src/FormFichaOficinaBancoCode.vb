@@ -75,7 +75,7 @@ Public Class FormFichaOficinaBancoCode
                 ' SuspendLayout and ResumeLayout keep the form from laying out once per
                 ' control while the display mode changes.
                 m_frmMeFormFichaOficinaBanco.SuspendLayout()
-                m_frmMeFormFichaOficinaBanco.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmMeFormFichaOficinaBanco.ChangeDisplayMode(DisplayModes.View)
                 m_frmMeFormFichaOficinaBanco.ResumeLayout()
                 ' This must run after the controls are filled, since the "existente" title is
                 ' built from the bank and branch names on screen.
@@ -105,9 +105,9 @@ Public Class FormFichaOficinaBancoCode
                 m_frmMeFormFichaOficinaBanco.SuspendLayout()
                 ' AllowEdit applies to the whole form, so NIF and bank must be set back to
                 ' read-only after it, not before.
-                m_frmMeFormFichaOficinaBanco.ChangeDisplayMode(DisplayModes.AllowEdit)
-                m_frmMeFormFichaOficinaBanco.WinTextBoxNIF.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_frmMeFormFichaOficinaBanco.textBanco.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmMeFormFichaOficinaBanco.ChangeDisplayMode(DisplayModes.Edit)
+                m_frmMeFormFichaOficinaBanco.WinTextBoxNIF.ChangeDisplayMode(DisplayModes.View)
+                m_frmMeFormFichaOficinaBanco.textBanco.ChangeDisplayMode(DisplayModes.View)
                 m_frmMeFormFichaOficinaBanco.ResumeLayout()
                 m_frmMeFormFichaOficinaBanco.WinRoundPanel1.Enabled = True
 
@@ -134,7 +134,7 @@ Public Class FormFichaOficinaBancoCode
                 Dim mgrDirecciones As New ConfiguracionABMs(m_frmMeFormFichaOficinaBanco.TablesManager1)
                 ' The id is passed as a string. The lists reload only when the editor returns
                 ' True.
-                If mgrDirecciones.ABMDomicilios(CType(m_frmMeFormFichaOficinaBanco.IdEntidad, String), AgrupadoresTipos.DefinicionOrganismos) Then
+                If mgrDirecciones.ABMDomicilios(CType(m_frmMeFormFichaOficinaBanco.IdEntidad, String), AgrupadoresTipos.Oficina) Then
                     CargarDataSetDomTelMails()
                     CargarDataSetDomTelMailEnControles()
                 End If
@@ -223,7 +223,7 @@ Public Class FormFichaOficinaBancoCode
                 If ComprobarCamposObligatorios() Then
                     If GuardarCambios() Then
                         m_frmMeFormFichaOficinaBanco.SuspendLayout()
-                        m_frmMeFormFichaOficinaBanco.ChangeDisplayMode(DisplayModes.ReadOnly)
+                        m_frmMeFormFichaOficinaBanco.ChangeDisplayMode(DisplayModes.View)
                         m_frmMeFormFichaOficinaBanco.ResumeLayout()
                         m_frmMeFormFichaOficinaBanco.WinRoundPanel1.Enabled = False
                     Else
@@ -237,7 +237,7 @@ Public Class FormFichaOficinaBancoCode
                 If ComprobarCamposObligatorios() Then
                     If GuardarNuevoOficinaBanco() Then
                         m_frmMeFormFichaOficinaBanco.SuspendLayout()
-                        m_frmMeFormFichaOficinaBanco.ChangeDisplayMode(DisplayModes.ReadOnly)
+                        m_frmMeFormFichaOficinaBanco.ChangeDisplayMode(DisplayModes.View)
                         m_frmMeFormFichaOficinaBanco.ResumeLayout()
                         m_frmMeFormFichaOficinaBanco.WinRoundPanel1.Enabled = False
 
@@ -263,7 +263,7 @@ Public Class FormFichaOficinaBancoCode
                 ' which discards unsaved edits.
                 CargarDataSetOficinaBancoEnControles()
                 m_frmMeFormFichaOficinaBanco.SuspendLayout()
-                m_frmMeFormFichaOficinaBanco.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmMeFormFichaOficinaBanco.ChangeDisplayMode(DisplayModes.View)
                 m_frmMeFormFichaOficinaBanco.ResumeLayout()
                 m_frmMeFormFichaOficinaBanco.WinRoundPanel1.Enabled = False
 
@@ -435,7 +435,7 @@ Public Class FormFichaOficinaBancoCode
                 drOficinaBanco.Item(CAMPO_OBSERVACIONES) = m_frmMeFormFichaOficinaBanco.WinTextBoxObservaciones.Text.Trim()
                 drOficinaBanco.Item(CAMPO_CODIGO) = m_frmMeFormFichaOficinaBanco.WinTextBoxCodigo.Text.Trim()
                 ' The organism type is forced to Oficina on every save.
-                drOficinaBanco.Item(CAMPO_TIPO_ORGANISMO) = TiposOrganismos.Oficina
+                drOficinaBanco.Item(CAMPO_TIPO_ORGANISMO) = TiposOrganismos.OficinaBanco
                 Dim objOficinaBanco As New OficinaBanco()
                 If objOficinaBanco.UpdateOficinaBanco(m_frmMeFormFichaOficinaBanco.IdEntidad, m_frmMeFormFichaOficinaBanco.IdBanco, m_dSetOficinaBanco, EstadoDeUsuario.UsuarioConectado) Then
                     m_dSetOficinaBanco.AcceptChanges()
@@ -489,7 +489,7 @@ Public Class FormFichaOficinaBancoCode
             rwNuevoOficinaBanco(3) = m_frmMeFormFichaOficinaBanco.WinTextBoxNombre.Text.Trim
 
             dtOficinaBanco.Columns.Add(CAMPO_TIPO_ORGANISMO, Type.GetType("System.Int64"))
-            rwNuevoOficinaBanco(4) = CInt(TiposOrganismos.Oficina)
+            rwNuevoOficinaBanco(4) = CInt(TiposOrganismos.OficinaBanco)
 
             dtOficinaBanco.Columns.Add(CAMPO_CODIGO, Type.GetType("System.String"))
             rwNuevoOficinaBanco(5) = m_frmMeFormFichaOficinaBanco.WinTextBoxCodigo.Text.Trim
@@ -546,7 +546,7 @@ Public Class FormFichaOficinaBancoCode
             m_frmMeFormFichaOficinaBanco.WinListViewTelefonos.Items.Clear()
             m_frmMeFormFichaOficinaBanco.WinListViewMails.Items.Clear()
             m_frmMeFormFichaOficinaBanco.SuspendLayout()
-            m_frmMeFormFichaOficinaBanco.ChangeDisplayMode(DisplayModes.AllowEdit)
+            m_frmMeFormFichaOficinaBanco.ChangeDisplayMode(DisplayModes.Edit)
             m_frmMeFormFichaOficinaBanco.ResumeLayout()
             m_frmMeFormFichaOficinaBanco.WinRoundPanel1.Enabled = True
         Catch exLog As LogSavedException
@@ -646,7 +646,7 @@ Public Class FormFichaOficinaBancoCode
                 Case "nuevo"
                     m_frmMeFormFichaOficinaBanco.EstablecerTitulo(ResourcesPool.GetString("TextNuevaOficina"))
                     m_frmMeFormFichaOficinaBanco.Text = ResourcesPool.GetString("TextNuevaOficina")
-                    m_frmMeFormFichaOficinaBanco.WinLabelBanco.ChangeDisplayMode(DisplayModes.ReadOnly)
+                    m_frmMeFormFichaOficinaBanco.WinLabelBanco.ChangeDisplayMode(DisplayModes.View)
 
                 Case "existente"
                     m_frmMeFormFichaOficinaBanco.EstablecerTitulo(m_frmMeFormFichaOficinaBanco.textBanco.Text + " - " + m_frmMeFormFichaOficinaBanco.WinTextBoxNombre.Text)

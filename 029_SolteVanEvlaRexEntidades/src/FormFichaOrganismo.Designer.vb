@@ -28,7 +28,7 @@ Partial Class FormFichaOrganismo
         Me.WinLabelMails = New Gui.Forms.WinLabel
         Me.WinLabelTelefonos = New Gui.Forms.WinLabel
         Me.WinLabelDirecciones = New Gui.Forms.WinLabel
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.Entidades.PanelRedondo
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo
         Me.WinButtonCancelar = New Gui.Forms.WinButton
         Me.WinButtonAceptar = New Gui.Forms.WinButton
         Me.TablesManager1 = New Generic.DataManager.Client.TablesManager(Me.components)

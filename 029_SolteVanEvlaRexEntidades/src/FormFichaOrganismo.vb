@@ -572,7 +572,7 @@ Public Class FormFichaOrganismo
         Try
             ' Refresh runs only in Normal display mode. The Finally block restores the default
             ' cursor even when nothing was refreshed or the refresh failed.
-            If Me.DisplayMode = Gui.DisplayModes.Normal Then
+            If Me.DisplayMode = Gui.DisplayModes.View Then
                 Me.Cursor = Cursors.WaitCursor
                 ' This shares MenuRefrescar's own error handling. Any failure inside it is
                 ' reported there, so the Catch blocks here rarely run.

@@ -107,7 +107,7 @@ Public Class FormFichaOrganismoCode
 
                 'Suspendemos el layout
                 Me.m_frmMeFormFichaOrganismo.SuspendLayout()
-                Me.m_frmMeFormFichaOrganismo.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+                Me.m_frmMeFormFichaOrganismo.ChangeDisplayMode(Gui.DisplayModes.View)
 
                 '2828: Conserje: No visualizar nif delegado en TORTAFEN 
                 If ComponentesDeServidor.Constantes.TORNERA Then
@@ -179,7 +179,7 @@ Public Class FormFichaOrganismoCode
                     Me.m_frmMeFormFichaOrganismo.SuspendLayout()
 
                     'Pasamos el formulario a modo edicion
-                    Me.m_frmMeFormFichaOrganismo.ChangeDisplayMode(Gui.DisplayModes.Edition)
+                    Me.m_frmMeFormFichaOrganismo.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
                     '2828: Conserje: No visualizar nif delegado en TORTAFEN 
                     If ComponentesDeServidor.Constantes.TORNERA Then
@@ -189,7 +189,7 @@ Public Class FormFichaOrganismoCode
                         ' The parent combo becomes editable only when a parent is already
                         ' selected.
                         If (Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.SelectedValue Is Nothing) = False Then
-                            Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.Edition
+                            Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.NotMandatory
                         End If
                     End If
                     'Activamos el repintado del formulario
@@ -235,7 +235,7 @@ Public Class FormFichaOrganismoCode
                 If bContinuar = True Then
 
                     'Instanciamos el formulario de direcciones
-                    frmDirecciones = New FormDirecciones(Me.m_frmMeFormFichaOrganismo.IdEntidad, ComponentesDeServidor.Constantes.AgrupadoresTipos.Organismos, False)
+                    frmDirecciones = New FormDirecciones(Me.m_frmMeFormFichaOrganismo.IdEntidad, ComponentesDeServidor.Constantes.AgrupadoresTipos.Organismo, False)
 
                     'Cambiamos las propiedades de los controles
                     frmDirecciones.ChangeLanguage(Resources.ResourcesPool.Manager)
@@ -404,7 +404,7 @@ Public Class FormFichaOrganismoCode
             Dim oSobre As New SolteVan.EvlaRex.InformesEImpresion.ContenidoImprimible
             Dim utilidadesImpresion As New SolteVan.EvlaRex.InformesEImpresion.UtilidadesImpresion
             ' The envelope content is read for the principal address of this entity.
-            oSobre = utilidadesImpresion.LeerContenidoImprimibleSobre(Nothing, oSobre, Me.m_frmMeFormFichaOrganismo.IdEntidad, ComponentesDeServidor.Constantes.TiposDomicilios.Principal)
+            oSobre = utilidadesImpresion.LeerContenidoImprimibleSobre(Nothing, oSobre, Me.m_frmMeFormFichaOrganismo.IdEntidad, ComponentesDeServidor.Constantes.TiposDomicilios.Social)
 
             'Creamos el formulario de configuración de impresión
             Dim frmConfig As SolteVan.EvlaRex.InformesEImpresion.FormConfiguracionImpresion = New SolteVan.EvlaRex.InformesEImpresion.FormConfiguracionImpresion(3, Me.m_frmMeFormFichaOrganismo.PrintPreviewDialogOrganismo.Document, oSobre, EstadoDeUsuario.IdEntidadUsuario, EstadoDeUsuario.CodigoDelegacion)
@@ -443,7 +443,7 @@ Public Class FormFichaOrganismoCode
                 If Me.ComprobarCamposObligatorios = True Then
 
                     'Comprobamos si hay que buscar entidad Padre
-                    If Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.View Then
+                    If Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.None Then
                         'Buscamos el NIF en la base de datos
                         oEntidad = New ComponentesDeServidor.Entidad
                         ds = New DataSet
@@ -476,7 +476,7 @@ Public Class FormFichaOrganismoCode
                         '2828: Conserje: No visualizar nif delegado en TORTAFEN 
                         If ComponentesDeServidor.Constantes.TORNERA = False AndAlso IsNothing(ds.Tables("EntidadesDelegadas")) = False Then
                             Me.CargaComboEntidadesDelegadas(ds.Tables("EntidadesDelegadas"))
-                            Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.Edition
+                            Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.NotMandatory
                             Gui.Forms.WinMsgForm.ShowMsg(Resources.ResourcesPool.GetString("TextMessageIndicarEntidadPadre"))
                             Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.Focus()
                         Else
@@ -506,7 +506,7 @@ Public Class FormFichaOrganismoCode
 
                 'Suspendemos el layout
                 Me.m_frmMeFormFichaOrganismo.SuspendLayout()
-                Me.m_frmMeFormFichaOrganismo.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+                Me.m_frmMeFormFichaOrganismo.ChangeDisplayMode(Gui.DisplayModes.View)
 
                 '2828: Conserje: No visualizar nif delegado en TORTAFEN 
                 If ComponentesDeServidor.Constantes.TORNERA = True Then
@@ -904,7 +904,7 @@ Public Class FormFichaOrganismoCode
 
             Me.CargaEntidadesDelegadasEnControles()
             ' View mode keeps the parent combo read-only until an edit opens it.
-            Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.View
+            Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.None
 
             ' Organismos of type TORTAFEN get the data, address, phone, mail and NIF-change menus
             ' disabled on every load. MenuEdicion(True), called after saving or cancelling,
@@ -1284,7 +1284,7 @@ Public Class FormFichaOrganismoCode
                 ComprobarCamposObligatorios = False
             End If
             'Comprobamos que el comboNifDelegado tenga indicado uno
-            If Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.Edition Then
+            If Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.NotMandatory Then
                 If Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.SelectedValue Is Nothing = True Then
                     Gui.Forms.WinMsgForm.ShowMsg(Resources.ResourcesPool.GetString("TextMessageIndicarEntidadPadre"))
                     ComprobarCamposObligatorios = False

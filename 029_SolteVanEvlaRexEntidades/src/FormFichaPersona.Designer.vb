@@ -11,11 +11,11 @@ Partial Class FormFichaPersona
 
     Private components As System.ComponentModel.IContainer
 
-    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.Entidades.PanelRedondo
+    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.PanelRedondo
     Friend WithEvents WinButtonCancelar As Gui.Forms.WinButton
     Friend WithEvents WinButtonAceptar As Gui.Forms.WinButton
     Public WithEvents UcDatosPersona As SolteVan.EvlaRex.Entidades.UCDatosPersona
-    Friend WithEvents UcDirecciones As SolteVan.EvlaRex.Entidades.UCDirecciones
+    Friend WithEvents UcDirecciones As SolteVan.EvlaRex.UCDirecciones
     Protected Friend WithEvents TablesManager1 As Generic.DataManager.Client.TablesManager
     Friend WithEvents PrintPreviewDialogPersona As System.Windows.Forms.PrintPreviewDialog
 
@@ -25,12 +25,12 @@ Partial Class FormFichaPersona
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FormFichaPersona))
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.Entidades.PanelRedondo
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo
         Me.WinButtonCancelar = New Gui.Forms.WinButton
         Me.WinButtonAceptar = New Gui.Forms.WinButton
         Me.TablesManager1 = New Generic.DataManager.Client.TablesManager(Me.components)
         Me.UcDatosPersona = New SolteVan.EvlaRex.Entidades.UCDatosPersona
-        Me.UcDirecciones = New SolteVan.EvlaRex.Entidades.UCDirecciones
+        Me.UcDirecciones = New SolteVan.EvlaRex.UCDirecciones
         Me.PrintPreviewDialogPersona = New System.Windows.Forms.PrintPreviewDialog
         Me.WinRoundPanel1.SuspendLayout()
         Me.SuspendLayout()

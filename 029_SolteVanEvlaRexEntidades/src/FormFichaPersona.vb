@@ -543,13 +543,13 @@ Public Class FormFichaPersona
 
 #Region " Funcionalidad del Buscador "
 
-    Public Event ElementosSelecionados(ByVal iEntidadBuscada As Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As ArrayList) Implements IBuscador.ElementosSelecionados
+    Public Event ElementosSelecionados(ByVal iEntidadBuscada As ComponentesDeServidor.Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As ArrayList) Implements IBuscador.ElementosSelecionados
 
     ''' <summary>
     ''' Exceptions thrown by subscribers of ElementosSelecionados are caught and shown here instead
     ''' of reaching the caller.
     ''' </summary>
-    Friend Sub LevantarElementosSeleccionados(ByVal iEntidadBuscada As Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As ArrayList) Implements IBuscador.LevantarElementosSeleccionados
+    Friend Sub LevantarElementosSeleccionados(ByVal iEntidadBuscada As ComponentesDeServidor.Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As ArrayList) Implements IBuscador.LevantarElementosSeleccionados
         Try
             RaiseEvent ElementosSelecionados(iEntidadBuscada, DataRowsCollection)
         Catch ex As LogSavedException
@@ -590,7 +590,7 @@ Public Class FormFichaPersona
     ''' </summary>
     Public Overrides Sub RefrescarPantalla(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            If DisplayMode = Gui.DisplayModes.Normal Then
+            If DisplayMode = Gui.DisplayModes.View Then
                 Cursor = Cursors.WaitCursor
                 Me.MenuRefrescar(sender, e)
             End If

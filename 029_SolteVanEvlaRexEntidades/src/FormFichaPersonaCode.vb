@@ -86,7 +86,7 @@ Public Class FormFichaPersonaCode
                 CargarDataSetPersonaEnControles()
                 CargarDataSetDomTelMailEnControles()
                 m_frmMeFormFichaPersona.SuspendLayout()
-                m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.Visualizacion)
+                m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.View)
                 m_frmMeFormFichaPersona.ResumeLayout()
 
                 ' For an existing person the NIF box stays read-only; the NIF is changed
@@ -139,7 +139,7 @@ Public Class FormFichaPersonaCode
                 End If
                 If bContinuar Then
                     m_frmMeFormFichaPersona.SuspendLayout()
-                    m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.Edicion)
+                    m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.Edit)
                     m_frmMeFormFichaPersona.ResumeLayout()
                     m_frmMeFormFichaPersona.WinRoundPanel1.Enabled = True
                     MenuEdicion(False)
@@ -301,14 +301,14 @@ Public Class FormFichaPersonaCode
             sConsulta = DameFiltroConsulta()
             ' Only the first page of 25 rows is fetched. iRegistros receives the total count
             ' of matches and decides which branch follows.
-            dtResultadosConsulta = oFiltrosPredefinidos.ObtenerCuentaYResultadosPaginadosYParametrosOrdenacion(iRegistros, TiposEntidadesBuscables.Doc, sConsulta, 25, 1, ActualLanguage, iOrderingColumn, lOrderingDirection, iIdDelegacion, True, True)
+            dtResultadosConsulta = oFiltrosPredefinidos.ObtenerCuentaYResultadosPaginadosYParametrosOrdenacion(iRegistros, TiposEntidadesBuscables.Documentos, sConsulta, 25, 1, ActualLanguage, iOrderingColumn, lOrderingDirection, iIdDelegacion, True, True)
 
             If iRegistros > 0 Then
                 ' A single match is opened directly, with no results list shown.
                 If iRegistros = 1 Then
                     alResultsConBasicData = New ArrayList(1)
                     alResultsConBasicData.Add(dtResultadosConsulta.Rows(0))
-                    m_frmMeFormFichaPersona.LevantarElementosSeleccionados(TiposEntidadesBuscables.Doc, alResultsConBasicData)
+                    m_frmMeFormFichaPersona.LevantarElementosSeleccionados(TiposEntidadesBuscables.Documentos, alResultsConBasicData)
                 Else
                     oFormResults = New FormResultados()
                     oFormResults.oWinPaginationDataGrid.OrderingColumn = iOrderingColumn
@@ -316,11 +316,11 @@ Public Class FormFichaPersonaCode
                     oFormResults.Consulta = sConsulta
                     oFormResults.buttonSelect.Visible = False
                     oFormResults.buttonSearch.Visible = False
-                    oFormResults.EntidadABuscar = TiposEntidadesBuscables.Doc
+                    oFormResults.EntidadABuscar = TiposEntidadesBuscables.Documentos
                     oFormResults.TabbedForm = True
                     oFormResults.MultipleSelection = False
                     oFormResults.oWinPaginationDataGrid.RegisterCount = iRegistros
-                    oFormResults.BasicColumns = oFormResults.DameColumnasBasicas(dtResultadosConsulta, TiposEntidadesBuscables.Doc)
+                    oFormResults.BasicColumns = oFormResults.DameColumnasBasicas(dtResultadosConsulta, TiposEntidadesBuscables.Documentos)
                     ' Picking a row in the list opens it through the same method as the
                     ' single-match case.
                     AddHandler oFormResults.DataSelected, AddressOf m_frmMeFormFichaPersona.LevantarElementosSeleccionados
@@ -367,13 +367,13 @@ Public Class FormFichaPersonaCode
         Try
             oFiltrosPredefinidos = New ComponentesDeServidor.FiltrosPredefinidosServidor
             sConsulta = DameFiltroConsulta()
-            dtResultadosConsulta = oFiltrosPredefinidos.ObtenerCuentaYResultadosPaginadosYParametrosOrdenacion(iRegistros, TiposEntidadesBuscables.Exp, sConsulta, 25, 1, ActualLanguage, iOrderingColumn, lOrderingDirection, iIdDelegacion, True, True)
+            dtResultadosConsulta = oFiltrosPredefinidos.ObtenerCuentaYResultadosPaginadosYParametrosOrdenacion(iRegistros, TiposEntidadesBuscables.Expedientes, sConsulta, 25, 1, ActualLanguage, iOrderingColumn, lOrderingDirection, iIdDelegacion, True, True)
 
             If iRegistros > 0 Then
                 If iRegistros = 1 Then
                     alResultsConBasicData = New ArrayList(1)
                     alResultsConBasicData.Add(dtResultadosConsulta.Rows(0))
-                    m_frmMeFormFichaPersona.LevantarElementosSeleccionados(TiposEntidadesBuscables.Exp, alResultsConBasicData)
+                    m_frmMeFormFichaPersona.LevantarElementosSeleccionados(TiposEntidadesBuscables.Expedientes, alResultsConBasicData)
                 Else
                     oFormResults = New FormResultados()
                     oFormResults.oWinPaginationDataGrid.OrderingColumn = iOrderingColumn
@@ -381,11 +381,11 @@ Public Class FormFichaPersonaCode
                     oFormResults.Consulta = sConsulta
                     oFormResults.buttonSelect.Visible = False
                     oFormResults.buttonSearch.Visible = False
-                    oFormResults.EntidadABuscar = TiposEntidadesBuscables.Exp
+                    oFormResults.EntidadABuscar = TiposEntidadesBuscables.Expedientes
                     oFormResults.TabbedForm = True
                     oFormResults.MultipleSelection = False
                     oFormResults.oWinPaginationDataGrid.RegisterCount = iRegistros
-                    oFormResults.BasicColumns = oFormResults.DameColumnasBasicas(dtResultadosConsulta, TiposEntidadesBuscables.Exp)
+                    oFormResults.BasicColumns = oFormResults.DameColumnasBasicas(dtResultadosConsulta, TiposEntidadesBuscables.Expedientes)
                     AddHandler oFormResults.DataSelected, AddressOf m_frmMeFormFichaPersona.LevantarElementosSeleccionados
                     AddHandler oFormResults.PreviousPage, AddressOf Utilidades.frmResultados_PaginarResultados
                     AddHandler oFormResults.NextPage, AddressOf Utilidades.frmResultados_PaginarResultados
@@ -479,7 +479,7 @@ Public Class FormFichaPersonaCode
                 If ComprobarCamposObligatorios() Then
                     GuardarCambios()
                     m_frmMeFormFichaPersona.SuspendLayout()
-                    m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.Visualizacion)
+                    m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.View)
                     m_frmMeFormFichaPersona.ResumeLayout()
                     m_frmMeFormFichaPersona.WinRoundPanel1.Enabled = False
                     MenuEdicion(True)
@@ -492,7 +492,7 @@ Public Class FormFichaPersonaCode
                     If Not oEntidad.ExisteNIF(m_frmMeFormFichaPersona.UcDatosPersona.WinTextBoxNIF.Text.Trim, iIdEntidad) Then
                         GuardarNuevaPersona()
                         m_frmMeFormFichaPersona.SuspendLayout()
-                        m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.Visualizacion)
+                        m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.View)
                         m_frmMeFormFichaPersona.ResumeLayout()
                         m_frmMeFormFichaPersona.WinRoundPanel1.Enabled = False
                         MenuEdicion(True)
@@ -566,7 +566,7 @@ Public Class FormFichaPersonaCode
                 ' because GuardarCambios calls AcceptChanges after each update.
                 CargarDataSetPersonaEnControles()
                 m_frmMeFormFichaPersona.SuspendLayout()
-                m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.Visualizacion)
+                m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.View)
                 m_frmMeFormFichaPersona.ResumeLayout()
                 m_frmMeFormFichaPersona.WinRoundPanel1.Enabled = False
                 MenuEdicion(True)
@@ -603,7 +603,7 @@ Public Class FormFichaPersonaCode
                     EstablecerPropiedadesFormulario("existente")
                     ' The age shown is recalculated after the language change.
                     m_frmMeFormFichaPersona.UcDatosPersona.CalcularValorDeEdad()
-                    m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.Visualizacion)
+                    m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.View)
                 End If
             Else
                 EstablecerPropiedadesFormulario("nuevo")
@@ -1045,7 +1045,7 @@ Public Class FormFichaPersonaCode
             m_frmMeFormFichaPersona.UcDirecciones.Limpiar()
             'Cambio del modo de los controles
             m_frmMeFormFichaPersona.SuspendLayout()
-            m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.Edicion)
+            m_frmMeFormFichaPersona.ChangeDisplayMode(Gui.DisplayModes.Edit)
             m_frmMeFormFichaPersona.ResumeLayout()
             m_frmMeFormFichaPersona.WinRoundPanel1.Enabled = True
         Catch exLog As LogSavedException
@@ -1193,7 +1193,7 @@ Public Class FormFichaPersonaCode
             oDatosImprimibles = oUtilidadesImpresion.LeerContenidoImprimibleSobre(Nothing, _
                                                                                  oDatosImprimibles, _
                                                                                  m_frmMeFormFichaPersona.IdEntidad, _
-                                                                                 ComponentesDeServidor.Constantes.TiposDomicilios.Personal)
+                                                                                 ComponentesDeServidor.Constantes.TiposDomicilios.Particular)
 
             ' The print form receives the connected user's entity and delegation code.
             oFormConfigImpresion = New FormConfiguracionImpresion(ComponentesDeServidor.Constantes.TiposEntidades.Sobre, _

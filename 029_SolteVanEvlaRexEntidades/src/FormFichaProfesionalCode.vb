@@ -140,9 +140,9 @@ Public Class FormFichaProfesionalCode
             m_frmfichaprofesional.PanelBusquedaSencillaProfesionales.BackColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorForm)
 
             ' En l'actualitat no s'utilitza, ja que els profesionals no admeten tipus telefons ni mails.
-            m_frmfichaprofesional.WinComboTipoMail.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_frmfichaprofesional.WinComboTipoMail.ChangeDisplayMode(DisplayModes.View)
             m_frmfichaprofesional.WinComboTipoMail.Visible = False
-            m_frmfichaprofesional.WinComboTipoDomicilio.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_frmfichaprofesional.WinComboTipoDomicilio.ChangeDisplayMode(DisplayModes.View)
             m_frmfichaprofesional.WinComboTipoDomicilio.Visible = False
             m_frmfichaprofesional.WinLabelTipoDomicilio.Visible = False
 
@@ -150,7 +150,7 @@ Public Class FormFichaProfesionalCode
             If ComponentesDeServidor.Constantes.TORNERA Then
                 m_frmfichaprofesional.ucDatosOrganismo.WinLabelNifDelegado.Visible = False
                 m_frmfichaprofesional.ucDatosOrganismo.comboNifDelegado.Visible = False
-                m_frmfichaprofesional.WinTextBoxCodPostal.CurrentEditionMode = EditionModes.Edition
+                m_frmfichaprofesional.WinTextBoxCodPostal.CurrentEditionMode = EditionModes.NotMandatory
             End If
 
         Catch slEx As LogSavedException
@@ -223,7 +223,7 @@ Public Class FormFichaProfesionalCode
             Sfiltro = DameFiltroConsulta()
 
             'el 1 es para numeros de paginas a mostrar en el grid
-            dtTable = dsFiltroPredefinido.ObtenerCuentaYResultadosPaginadosYParametrosOrdenacion(iNumRegs, ComponentesDeServidor.Constantes.TiposEntidadesBuscables.ENTIDAD_PROFESIONAL, Sfiltro, 25, 1, ResourcesPool.ActualLanguage, iIndiceColumnaOrden, iOrdering, 0, True, True)
+            dtTable = dsFiltroPredefinido.ObtenerCuentaYResultadosPaginadosYParametrosOrdenacion(iNumRegs, ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Profesionales, Sfiltro, 25, 1, ResourcesPool.ActualLanguage, iIndiceColumnaOrden, iOrdering, 0, True, True)
             ' A single hit is opened directly through LevantarElementosSeleccionados. Two or more
             ' hits open a paged results form. Zero hits shows a message only.
             If iNumRegs > 0 Then
@@ -231,7 +231,7 @@ Public Class FormFichaProfesionalCode
                 If iNumRegs = 1 Then
                     arrElementosSeleccionados = New ArrayList(1)
                     arrElementosSeleccionados.Add(dtTable.Rows(0))
-                    m_frmfichaprofesional.LevantarElementosSeleccionados(ComponentesDeServidor.Constantes.TiposEntidadesBuscables.ENTIDAD_PROFESIONAL, arrElementosSeleccionados)
+                    m_frmfichaprofesional.LevantarElementosSeleccionados(ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Profesionales, arrElementosSeleccionados)
                 Else
                     Dim FrmResults As New FormResultados()
 
@@ -244,7 +244,7 @@ Public Class FormFichaProfesionalCode
                     FrmResults.buttonSelect.Visible = False
                     FrmResults.buttonSearch.Visible = False
 
-                    FrmResults.EntidadABuscar = ComponentesDeServidor.Constantes.TiposEntidadesBuscables.ENTIDAD_PROFESIONAL
+                    FrmResults.EntidadABuscar = ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Profesionales
 
                     FrmResults.TabbedForm = True            'Se está en condiciones de crear pestañas
 
@@ -252,7 +252,7 @@ Public Class FormFichaProfesionalCode
 
                     FrmResults.oWinPaginationDataGrid.RegisterCount = iNumRegs
 
-                    FrmResults.BasicColumns = FrmResults.DameColumnasBasicas(dtTable, ComponentesDeServidor.Constantes.TiposEntidadesBuscables.ENTIDAD_PROFESIONAL)
+                    FrmResults.BasicColumns = FrmResults.DameColumnasBasicas(dtTable, ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Profesionales)
                     AddHandler FrmResults.DataSelected, AddressOf m_frmfichaprofesional.LevantarElementosSeleccionados
 
                     AddHandler FrmResults.PreviousPage, AddressOf Utilidades.frmResultados_PaginarResultados
@@ -436,10 +436,10 @@ Public Class FormFichaProfesionalCode
         Try
             If m_frmfichaprofesional.WinCheckBoxPorcentajeEquitativo.Checked = True Then
                 m_frmfichaprofesional.WinTextBoxPorcentaje.Enabled = False
-                m_frmfichaprofesional.WinTextBoxPorcentaje.CurrentEditionMode = EditionModes.ReadOnly
+                m_frmfichaprofesional.WinTextBoxPorcentaje.CurrentEditionMode = EditionModes.None
             Else
                 m_frmfichaprofesional.WinTextBoxPorcentaje.Enabled = True
-                m_frmfichaprofesional.WinTextBoxPorcentaje.CurrentEditionMode = EditionModes.Edition
+                m_frmfichaprofesional.WinTextBoxPorcentaje.CurrentEditionMode = EditionModes.NotMandatory
             End If
         Catch slEx As LogSavedException
             Throw slEx
@@ -458,12 +458,12 @@ Public Class FormFichaProfesionalCode
             ' The phone type combo can be edited only while the phone box has text. A box holding
             ' only spaces still counts as text here.
             If m_frmfichaprofesional.WinTextBoxTelefono.Text = "" Then
-                If m_frmfichaprofesional.WinComboTipoTelefono.CurrentEditionMode <> EditionModes.ReadOnly Then
-                    m_frmfichaprofesional.WinComboTipoTelefono.CurrentEditionMode = EditionModes.ReadOnly
+                If m_frmfichaprofesional.WinComboTipoTelefono.CurrentEditionMode <> EditionModes.None Then
+                    m_frmfichaprofesional.WinComboTipoTelefono.CurrentEditionMode = EditionModes.None
                 End If
             Else
-                If m_frmfichaprofesional.WinComboTipoTelefono.CurrentEditionMode <> EditionModes.Edition Then
-                    m_frmfichaprofesional.WinComboTipoTelefono.CurrentEditionMode = EditionModes.Edition
+                If m_frmfichaprofesional.WinComboTipoTelefono.CurrentEditionMode <> EditionModes.NotMandatory Then
+                    m_frmfichaprofesional.WinComboTipoTelefono.CurrentEditionMode = EditionModes.NotMandatory
                 End If
             End If
         Catch slEx As LogSavedException
@@ -482,12 +482,12 @@ Public Class FormFichaProfesionalCode
         Try
             ' The mail box follows the same rule for the mail type combo.
             If m_frmfichaprofesional.WinTextBoxMail.Text = "" Then
-                If m_frmfichaprofesional.WinComboTipoMail.CurrentEditionMode <> EditionModes.ReadOnly Then
-                    m_frmfichaprofesional.WinComboTipoMail.CurrentEditionMode = EditionModes.ReadOnly
+                If m_frmfichaprofesional.WinComboTipoMail.CurrentEditionMode <> EditionModes.None Then
+                    m_frmfichaprofesional.WinComboTipoMail.CurrentEditionMode = EditionModes.None
                 End If
             Else
-                If m_frmfichaprofesional.WinComboTipoMail.CurrentEditionMode <> EditionModes.Edition Then
-                    m_frmfichaprofesional.WinComboTipoMail.CurrentEditionMode = EditionModes.Edition
+                If m_frmfichaprofesional.WinComboTipoMail.CurrentEditionMode <> EditionModes.NotMandatory Then
+                    m_frmfichaprofesional.WinComboTipoMail.CurrentEditionMode = EditionModes.NotMandatory
                 End If
             End If
         Catch slEx As LogSavedException
@@ -979,16 +979,16 @@ Public Class FormFichaProfesionalCode
             ' An architect's personal data and address are shown read only. For anyone else they
             ' can be edited, but the three type checkboxes stay locked.
             If m_frmfichaprofesional.ucDatosPersona.WinCheckBoxArquitecto.Checked Then
-                m_frmfichaprofesional.ucDatosPersona.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_frmfichaprofesional.WinGroupDireccionTelefonoMail.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmfichaprofesional.ucDatosPersona.ChangeDisplayMode(DisplayModes.View)
+                m_frmfichaprofesional.WinGroupDireccionTelefonoMail.ChangeDisplayMode(DisplayModes.View)
             Else
-                m_frmfichaprofesional.ucDatosPersona.ChangeDisplayMode(DisplayModes.Edition)
+                m_frmfichaprofesional.ucDatosPersona.ChangeDisplayMode(DisplayModes.Edit)
 
                 m_frmfichaprofesional.ucDatosPersona.WinCheckBoxArquitecto.Enabled = False
                 m_frmfichaprofesional.ucDatosPersona.WinCheckBoxEncargante.Enabled = False
                 m_frmfichaprofesional.ucDatosPersona.WinCheckBoxEmpleado.Enabled = False
 
-                m_frmfichaprofesional.WinGroupDireccionTelefonoMail.ChangeDisplayMode(DisplayModes.Edition)
+                m_frmfichaprofesional.WinGroupDireccionTelefonoMail.ChangeDisplayMode(DisplayModes.Edit)
             End If
 
         Catch slEx As LogSavedException
@@ -1039,17 +1039,17 @@ Public Class FormFichaProfesionalCode
 
             CargaEntidadesDelegadasEnControles()
 
-            m_frmfichaprofesional.ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = EditionModes.ReadOnly
+            m_frmfichaprofesional.ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = EditionModes.None
 
             ' The read-only rule for SOCIEDAD_DE_ARQUITECTURA applies only when Id_Tipo_Entidad is
             ' not null. Otherwise the panel keeps the edition mode that LimpiarForm gave it.
             If (bExiste AndAlso Not IsDBNull(oDatosBasicos("Id_Tipo_Entidad"))) Then
-                If (oDatosBasicos("Id_Tipo_Organismo") = ComponentesDeServidor.Constantes.TiposOrganismos.SOCIEDAD_DE_ARQUITECTURA) Then
-                    m_frmfichaprofesional.ucDatosOrganismo.ChangeDisplayMode(DisplayModes.ReadOnly)
-                    m_frmfichaprofesional.WinGroupDireccionTelefonoMail.ChangeDisplayMode(DisplayModes.ReadOnly)
+                If (oDatosBasicos("Id_Tipo_Organismo") = ComponentesDeServidor.Constantes.TiposOrganismos.SociedadesDeArquitectura) Then
+                    m_frmfichaprofesional.ucDatosOrganismo.ChangeDisplayMode(DisplayModes.View)
+                    m_frmfichaprofesional.WinGroupDireccionTelefonoMail.ChangeDisplayMode(DisplayModes.View)
                 Else
-                    m_frmfichaprofesional.ucDatosOrganismo.ChangeDisplayMode(DisplayModes.Edition)
-                    m_frmfichaprofesional.WinGroupDireccionTelefonoMail.ChangeDisplayMode(DisplayModes.Edition)
+                    m_frmfichaprofesional.ucDatosOrganismo.ChangeDisplayMode(DisplayModes.Edit)
+                    m_frmfichaprofesional.WinGroupDireccionTelefonoMail.ChangeDisplayMode(DisplayModes.Edit)
                 End If
 
                 If ComponentesDeServidor.Constantes.TORNERA Then
@@ -1332,7 +1332,7 @@ Public Class FormFichaProfesionalCode
             m_frmfichaprofesional.WinComboTipoProfesional.DisplayMember = "Nombre"
             m_frmfichaprofesional.WinComboTipoProfesional.ValueMember = "TIPOS_Profesionales.Id_Tipo_Profesional"
 
-            csContador.DameTablaAgrupadaEnIdioma(m_dSetTipos, "TIPOS_Domicilios", "ID_TIPO_DOMICILIO", ResourcesPool.ActualLanguage, ComponentesDeServidor.Constantes.AgrupadoresTipos.LOCALIZACION)
+            csContador.DameTablaAgrupadaEnIdioma(m_dSetTipos, "TIPOS_Domicilios", "ID_TIPO_DOMICILIO", ResourcesPool.ActualLanguage, ComponentesDeServidor.Constantes.AgrupadoresTipos.Encargante)
 
             m_frmfichaprofesional.WinComboTipoDomicilio.DataSource = m_dSetTipos.Tables("TIPOS_Domicilios")
             m_frmfichaprofesional.WinComboTipoDomicilio.DisplayMember = "Nombre"
@@ -1601,7 +1601,7 @@ Public Class FormFichaProfesionalCode
 
             ' The phone and mail type defaults are applied even while those boxes are empty, so a
             ' later save always has a type to send.
-            m_frmfichaprofesional.WinComboTipoDomicilio.SelectedValue = ComponentesDeServidor.Constantes.TiposDomicilios.DOMICILIO_PARTICULAR
+            m_frmfichaprofesional.WinComboTipoDomicilio.SelectedValue = ComponentesDeServidor.Constantes.TiposDomicilios.Particular
 
             m_frmfichaprofesional.WinComboTipoTelefono.SelectedValue = ID_TIPO_TELEFONO_PARTICULAR_FIJO
 
@@ -1617,7 +1617,7 @@ Public Class FormFichaProfesionalCode
     Private Sub SeleccionarValoresPorDefectoEnComponentes()
         Try
             m_frmfichaprofesional.WinRadioPersona.Checked = True
-            m_frmfichaprofesional.PanelBusquedaSencillaProfesionales.EntidadABuscar = ComponentesDeServidor.Constantes.TiposEntidadesBuscables.ENTIDAD_TODAS_DIRECCIONES
+            m_frmfichaprofesional.PanelBusquedaSencillaProfesionales.EntidadABuscar = ComponentesDeServidor.Constantes.TiposEntidadesBuscables.PersonasYOrganismos
             m_frmfichaprofesional.PanelBusquedaSencillaProfesionales.HabilitaRetornoParaBuscar = True
 
             m_frmfichaprofesional.ucDatosPersona.WinCheckBoxEncargante.Checked = False
@@ -1681,24 +1681,24 @@ Public Class FormFichaProfesionalCode
             m_frmfichaprofesional.WinButtonAceptar.Enabled = False
 
             If m_frmfichaprofesional.WinRadioPersona.Checked = True Then
-                m_frmfichaprofesional.WinRadioPersona.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmfichaprofesional.WinRadioPersona.ChangeDisplayMode(DisplayModes.View)
                 m_frmfichaprofesional.WinRadioOrganismo.Visible = False
             End If
 
             If m_frmfichaprofesional.WinRadioOrganismo.Checked = True Then
-                m_frmfichaprofesional.WinRadioOrganismo.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmfichaprofesional.WinRadioOrganismo.ChangeDisplayMode(DisplayModes.View)
                 m_frmfichaprofesional.WinRadioPersona.Visible = False
             End If
 
-            m_frmfichaprofesional.ucDatosPersona.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_frmfichaprofesional.ucDatosOrganismo.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_frmfichaprofesional.ucDatosPersona.ChangeDisplayMode(DisplayModes.View)
+            m_frmfichaprofesional.ucDatosOrganismo.ChangeDisplayMode(DisplayModes.View)
             If ComponentesDeServidor.Constantes.TORNERA Then
                 m_frmfichaprofesional.ucDatosOrganismo.WinLabelNifDelegado.Visible = False
                 m_frmfichaprofesional.ucDatosOrganismo.comboNifDelegado.Visible = False
             End If
 
-            m_frmfichaprofesional.WinGroupCaracteristicasEncargante.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_frmfichaprofesional.WinGroupDireccionTelefonoMail.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_frmfichaprofesional.WinGroupCaracteristicasEncargante.ChangeDisplayMode(DisplayModes.View)
+            m_frmfichaprofesional.WinGroupDireccionTelefonoMail.ChangeDisplayMode(DisplayModes.View)
         Catch slEx As LogSavedException
             Throw slEx
         Catch ex As Exception
@@ -1712,12 +1712,12 @@ Public Class FormFichaProfesionalCode
         Try
             m_frmfichaprofesional.WinButtonAceptar.Enabled = True
 
-            m_frmfichaprofesional.WinRadioPersona.ChangeDisplayMode(DisplayModes.Edition)
-            m_frmfichaprofesional.WinRadioOrganismo.ChangeDisplayMode(DisplayModes.Edition)
-            m_frmfichaprofesional.ucDatosPersona.ChangeDisplayMode(DisplayModes.Edition)
-            m_frmfichaprofesional.ucDatosOrganismo.ChangeDisplayMode(DisplayModes.Edition)
-            m_frmfichaprofesional.WinGroupCaracteristicasEncargante.ChangeDisplayMode(DisplayModes.Edition)
-            m_frmfichaprofesional.WinGroupDireccionTelefonoMail.ChangeDisplayMode(DisplayModes.Edition)
+            m_frmfichaprofesional.WinRadioPersona.ChangeDisplayMode(DisplayModes.Edit)
+            m_frmfichaprofesional.WinRadioOrganismo.ChangeDisplayMode(DisplayModes.Edit)
+            m_frmfichaprofesional.ucDatosPersona.ChangeDisplayMode(DisplayModes.Edit)
+            m_frmfichaprofesional.ucDatosOrganismo.ChangeDisplayMode(DisplayModes.Edit)
+            m_frmfichaprofesional.WinGroupCaracteristicasEncargante.ChangeDisplayMode(DisplayModes.Edit)
+            m_frmfichaprofesional.WinGroupDireccionTelefonoMail.ChangeDisplayMode(DisplayModes.Edit)
 
             If ComponentesDeServidor.Constantes.TORNERA Then
                 m_frmfichaprofesional.ucDatosOrganismo.WinLabelNifDelegado.Visible = False
@@ -1763,7 +1763,7 @@ Public Class FormFichaProfesionalCode
 
                     ' The delegate NIF is required only while its combo is editable. Under
                     ' TORNERA that combo is hidden on every load path.
-                    If .ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = EditionModes.Edition Then
+                    If .ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = EditionModes.NotMandatory Then
                         If .ucDatosOrganismo.comboNifDelegado.SelectedValue Is Nothing Then
                             bCampoRellenado = False
                         End If
@@ -1776,7 +1776,7 @@ Public Class FormFichaProfesionalCode
                 ' combo, so the saved row carries that type.
                 If .WinTextBoxTelefono.Text.Trim = "" Then
                     .WinComboTipoTelefono.SelectedValue = 1
-                    .WinComboTipoTelefono.CurrentEditionMode = EditionModes.ReadOnly
+                    .WinComboTipoTelefono.CurrentEditionMode = EditionModes.None
                 End If
 
                 ' These checks form an ElseIf chain, so only the first one that fails counts. The
@@ -1819,11 +1819,11 @@ Public Class FormFichaProfesionalCode
                 End If
 
                 'Se si dan en Aceptar de esta manera se comprueban si es el nuevo profesional tiene como 
-                'tipo visador Constantes.TiposOrganismos.SOCIEDAD_DE_ARQUITECTURA, si es asi es requisito sine quo
+                'tipo visador Constantes.TiposOrganismos.SociedadesDeArquitectura, si es asi es requisito sine quo
                 'non que el profesional se aun arquitecto (la misma persona).
                 If (bCampoRellenado And .WinRadioOrganismo.Checked) Then
                     If ((Not .ucDatosOrganismo.WinComboBoxTipos.SelectedValue Is Nothing) AndAlso _
-                        (.ucDatosOrganismo.WinComboBoxTipos.SelectedValue = ComponentesDeServidor.Constantes.TiposOrganismos.SOCIEDAD_DE_ARQUITECTURA)) Then
+                        (.ucDatosOrganismo.WinComboBoxTipos.SelectedValue = ComponentesDeServidor.Constantes.TiposOrganismos.SociedadesDeArquitectura)) Then
 
                         'pregunto si es un arquitecto y no una sociedad
                         bConfirmacion = WinMsgForm.ShowQuestion(ResourcesPool.GetString("TextMessageProfesionalSociedadArquitectura"), MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.No
@@ -2350,7 +2350,7 @@ Public Class FormFichaProfesionalCode
             ' delegate combo is editable. An existing professional keeps its own NIF without being
             ' checked.
             If m_bEsNuevoProfesional AndAlso Not (m_frmfichaprofesional.WinRadioOrganismo.Checked And _
-               m_frmfichaprofesional.ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = EditionModes.Edition) Then
+               m_frmfichaprofesional.ucDatosOrganismo.comboNifDelegado.CurrentEditionMode = EditionModes.NotMandatory) Then
 
                 sNifProfesional = ""
                 If m_frmfichaprofesional.WinRadioPersona.Checked Then

@@ -89,7 +89,7 @@ Partial Class FormFusionEntidades
         'textboxNombre
         '
         Me.textboxNombre.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxNombre.CurrentEditionMode = Gui.EditionModes.View
+        Me.textboxNombre.CurrentEditionMode = Gui.EditionModes.None
         Me.textboxNombre.DecimalNumber = 0
         Me.textboxNombre.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNombre.Location = New System.Drawing.Point(120, 368)
@@ -122,7 +122,7 @@ Partial Class FormFusionEntidades
         'textboxEntidad
         '
         Me.textboxEntidad.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxEntidad.CurrentEditionMode = Gui.EditionModes.View
+        Me.textboxEntidad.CurrentEditionMode = Gui.EditionModes.None
         Me.textboxEntidad.DecimalNumber = 0
         Me.textboxEntidad.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxEntidad.Location = New System.Drawing.Point(64, 16)

@@ -120,7 +120,7 @@ Public Class FormFusionEntidadesCode
             ' Creamos nuestro datatable para Entidades
             CreaTablaEntidadesLocal()
             ' El grid estará en modo consulta para poder mostrar las entidades
-            m_oForm.GridEntidades.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_oForm.GridEntidades.ChangeDisplayMode(DisplayModes.View)
             ' habilitamos el lanzamiento del case del currentCellChanged del grid
             m_bLanzarEvento = True
 
@@ -307,7 +307,7 @@ Public Class FormFusionEntidadesCode
         Try
             ResetForm()
             ' Edit mode is entered only from Display mode. Other modes are left as they are.
-            If m_oForm.displayMode = DisplayModes.Display Then
+            If m_oForm.displayMode = DisplayModes.View Then
                 ModoEdicion()
             End If
             m_oForm.textboxEntidad.Focus()
@@ -474,7 +474,7 @@ Public Class FormFusionEntidadesCode
             sCondiciones = "DATOS_ENTIDADES_ENTIDADES.NIF='" & Replace(sNif, "'", "''") & "'"
             ' m_dTableEntidades is replaced on every search. Only m_dTableEntidadesLocal keeps
             ' earlier results.
-            m_dTableEntidades = oFiltrosPredefinidos.ObtenerResultados(TiposEntidadesBuscables.Donante_Organismo_Organo, sCondiciones, ResourcesPool.ActualLanguage, iNumeroParametros, oOrden)
+            m_dTableEntidades = oFiltrosPredefinidos.ObtenerResultados(TiposEntidadesBuscables.PersonasYOrganismos, sCondiciones, ResourcesPool.ActualLanguage, iNumeroParametros, oOrden)
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
@@ -505,10 +505,10 @@ Public Class FormFusionEntidadesCode
                 ' The grid is bound to the same table instance on each call, so rows added
                 ' between calls appear after this runs again.
                 .Binder.DataSource = dTable
-                .ChangeDisplayMode(DisplayModes.ReadOnly)
-                .SetColumnCellType(0, WinDataGrid.CellTypes.ReadOnly)
-                .SetColumnCellType(iColumnsEntidades.Nombre, WinDataGrid.CellTypes.ReadOnly)
-                .SetColumnCellType(iColumnsEntidades.Nif, WinDataGrid.CellTypes.ReadOnly)
+                .ChangeDisplayMode(DisplayModes.View)
+                .SetColumnCellType(0, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsEntidades.Nombre, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsEntidades.Nif, WinDataGrid.CellTypes.[Static])
                 .SetColumnCellType(iColumnsEntidades.Seleccion, WinDataGrid.CellTypes.CheckBox)
                 .AllowResizeToFit = False
 
@@ -680,7 +680,7 @@ Public Class FormFusionEntidadesCode
     Private Sub ModoEdicion()
         Try
             m_oForm.SuspendLayout()
-            m_oForm.ChangeDisplayMode(DisplayModes.EditForm)
+            m_oForm.ChangeDisplayMode(DisplayModes.Edit)
             'cambiar el context menu
             ControlesModoEdicion()
             m_oForm.ResumeLayout()
@@ -695,7 +695,7 @@ Public Class FormFusionEntidadesCode
     Private Sub ModoConsulta()
         Try
             m_oForm.SuspendLayout()
-            m_oForm.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_oForm.ChangeDisplayMode(DisplayModes.View)
             'cambiar el context menu
             ControlesModoConsulta()
             m_oForm.ResumeLayout()

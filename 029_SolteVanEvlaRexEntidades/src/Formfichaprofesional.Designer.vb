@@ -133,7 +133,7 @@ Partial Class Formfichaprofesional
         'WinTextBoxPorcentaje
         '
         Me.WinTextBoxPorcentaje.AllowChangeColor = False
-        Me.WinTextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinTextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxPorcentaje.DecimalNumber = 0
         Me.WinTextBoxPorcentaje.Enabled = False
         Me.WinTextBoxPorcentaje.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -204,7 +204,7 @@ Partial Class Formfichaprofesional
         'WinTextBoxNumCol
         '
         Me.WinTextBoxNumCol.AllowChangeColor = False
-        Me.WinTextBoxNumCol.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinTextBoxNumCol.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxNumCol.DecimalNumber = 0
         Me.WinTextBoxNumCol.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNumCol.Location = New System.Drawing.Point(688, 48)
@@ -219,7 +219,7 @@ Partial Class Formfichaprofesional
         '
         Me.WinComboTipoProfesional.AllowChangeColor = False
         Me.WinComboTipoProfesional.AutoComplete = False
-        Me.WinComboTipoProfesional.CurrentEditionMode = Gui.EditionModes.CanNotEdit
+        Me.WinComboTipoProfesional.CurrentEditionMode = Gui.EditionModes.None
         Me.WinComboTipoProfesional.DisplayMember = Nothing
         Me.WinComboTipoProfesional.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboTipoProfesional.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -454,7 +454,7 @@ Partial Class Formfichaprofesional
         'WinTextBoxCodPostal
         '
         Me.WinTextBoxCodPostal.AllowChangeColor = False
-        Me.WinTextBoxCodPostal.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinTextBoxCodPostal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxCodPostal.DecimalNumber = 0
         Me.WinTextBoxCodPostal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxCodPostal.Location = New System.Drawing.Point(136, 48)
@@ -468,7 +468,7 @@ Partial Class Formfichaprofesional
         'WinTextBoxPiso
         '
         Me.WinTextBoxPiso.AllowChangeColor = False
-        Me.WinTextBoxPiso.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinTextBoxPiso.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxPiso.DecimalNumber = 0
         Me.WinTextBoxPiso.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxPiso.Location = New System.Drawing.Point(472, 24)
@@ -482,7 +482,7 @@ Partial Class Formfichaprofesional
         'WinTextBoxNumero
         '
         Me.WinTextBoxNumero.AllowChangeColor = False
-        Me.WinTextBoxNumero.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinTextBoxNumero.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxNumero.DecimalNumber = 0
         Me.WinTextBoxNumero.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNumero.Location = New System.Drawing.Point(432, 24)
@@ -496,7 +496,7 @@ Partial Class Formfichaprofesional
         'WinTextBoxCalle
         '
         Me.WinTextBoxCalle.AllowChangeColor = False
-        Me.WinTextBoxCalle.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinTextBoxCalle.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxCalle.DecimalNumber = 0
         Me.WinTextBoxCalle.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxCalle.Location = New System.Drawing.Point(136, 24)
@@ -511,7 +511,7 @@ Partial Class Formfichaprofesional
         '
         Me.WinComboProvincia.AllowChangeColor = False
         Me.WinComboProvincia.AutoComplete = True
-        Me.WinComboProvincia.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinComboProvincia.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboProvincia.DisplayMember = Nothing
         Me.WinComboProvincia.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboProvincia.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -526,7 +526,7 @@ Partial Class Formfichaprofesional
         '
         Me.WinComboTipoDomicilio.AllowChangeColor = False
         Me.WinComboTipoDomicilio.AutoComplete = False
-        Me.WinComboTipoDomicilio.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinComboTipoDomicilio.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboTipoDomicilio.DisplayMember = Nothing
         Me.WinComboTipoDomicilio.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboTipoDomicilio.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -541,7 +541,7 @@ Partial Class Formfichaprofesional
         '
         Me.WinComboRegion.AllowChangeColor = False
         Me.WinComboRegion.AutoComplete = False
-        Me.WinComboRegion.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinComboRegion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboRegion.DisplayMember = Nothing
         Me.WinComboRegion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboRegion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -556,7 +556,7 @@ Partial Class Formfichaprofesional
         '
         Me.WinComboPais.AllowChangeColor = False
         Me.WinComboPais.AutoComplete = False
-        Me.WinComboPais.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinComboPais.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboPais.DisplayMember = Nothing
         Me.WinComboPais.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboPais.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -571,7 +571,7 @@ Partial Class Formfichaprofesional
         '
         Me.WinComboMunicipio.AllowChangeColor = False
         Me.WinComboMunicipio.AutoComplete = True
-        Me.WinComboMunicipio.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinComboMunicipio.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboMunicipio.DisplayMember = Nothing
         Me.WinComboMunicipio.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboMunicipio.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -603,7 +603,7 @@ Partial Class Formfichaprofesional
         '
         Me.WinComboTipoMail.AllowChangeColor = False
         Me.WinComboTipoMail.AutoComplete = False
-        Me.WinComboTipoMail.CurrentEditionMode = Gui.EditionModes.CanNotEdit
+        Me.WinComboTipoMail.CurrentEditionMode = Gui.EditionModes.None
         Me.WinComboTipoMail.DisplayMember = Nothing
         Me.WinComboTipoMail.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboTipoMail.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -618,7 +618,7 @@ Partial Class Formfichaprofesional
         'WinTextBoxMail
         '
         Me.WinTextBoxMail.AllowChangeColor = False
-        Me.WinTextBoxMail.CurrentEditionMode = Gui.EditionModes.CanNotEdit
+        Me.WinTextBoxMail.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxMail.DecimalNumber = 0
         Me.WinTextBoxMail.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxMail.Location = New System.Drawing.Point(136, 120)
@@ -633,7 +633,7 @@ Partial Class Formfichaprofesional
         '
         Me.WinComboTipoTelefono.AllowChangeColor = False
         Me.WinComboTipoTelefono.AutoComplete = False
-        Me.WinComboTipoTelefono.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinComboTipoTelefono.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboTipoTelefono.DisplayMember = Nothing
         Me.WinComboTipoTelefono.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboTipoTelefono.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -647,7 +647,7 @@ Partial Class Formfichaprofesional
         'WinTextBoxTelefono
         '
         Me.WinTextBoxTelefono.AllowChangeColor = False
-        Me.WinTextBoxTelefono.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinTextBoxTelefono.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxTelefono.DecimalNumber = 0
         Me.WinTextBoxTelefono.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxTelefono.Location = New System.Drawing.Point(136, 96)

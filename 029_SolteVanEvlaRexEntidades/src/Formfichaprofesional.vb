@@ -577,17 +577,17 @@ Public Class Formfichaprofesional
                 ' read-only and the membership number is shown. Any other type makes them
                 ' editable and hides the number. Number, floor, phone and the address combos
                 ' are never touched here.
-                If Me.WinComboTipoProfesional.SelectedValue = TiposProfesionales.ProfesionalColegiado Then
-                    Me.WinTextBoxCalle.CurrentEditionMode = EditionModes.CanNotEdit
-                    Me.WinTextBoxCodPostal.CurrentEditionMode = EditionModes.CanNotEdit
-                    Me.WinTextBoxMail.CurrentEditionMode = EditionModes.CanNotEdit
+                If Me.WinComboTipoProfesional.SelectedValue = TiposProfesionales.Colegiado Then
+                    Me.WinTextBoxCalle.CurrentEditionMode = EditionModes.None
+                    Me.WinTextBoxCodPostal.CurrentEditionMode = EditionModes.None
+                    Me.WinTextBoxMail.CurrentEditionMode = EditionModes.None
 
                     Me.WinTextBoxNumCol.Visible = True
                     Me.WinLabelNumCol.Visible = True
                 Else
-                    Me.WinTextBoxCalle.CurrentEditionMode = EditionModes.Edition
-                    Me.WinTextBoxCodPostal.CurrentEditionMode = EditionModes.Edition
-                    Me.WinTextBoxMail.CurrentEditionMode = EditionModes.Edition
+                    Me.WinTextBoxCalle.CurrentEditionMode = EditionModes.NotMandatory
+                    Me.WinTextBoxCodPostal.CurrentEditionMode = EditionModes.NotMandatory
+                    Me.WinTextBoxMail.CurrentEditionMode = EditionModes.NotMandatory
 
                     Me.WinLabelNumCol.Visible = False
                     Me.WinTextBoxNumCol.Visible = False

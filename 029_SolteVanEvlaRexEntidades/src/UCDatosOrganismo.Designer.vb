@@ -86,7 +86,7 @@ Partial Public Class UCDatosOrganismo
         '
         Me.comboNifDelegado.AllowChangeColor = False
         Me.comboNifDelegado.AutoComplete = True
-        Me.comboNifDelegado.CurrentEditionMode = Global.Gui.EditionModes.Edit
+        Me.comboNifDelegado.CurrentEditionMode = Global.Gui.EditionModes.NotMandatory
         Me.comboNifDelegado.DisplayMember = Nothing
         Me.comboNifDelegado.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboNifDelegado.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -101,7 +101,7 @@ Partial Public Class UCDatosOrganismo
         '
         Me.WinComboBoxTipos.AllowChangeColor = False
         Me.WinComboBoxTipos.AutoComplete = False
-        Me.WinComboBoxTipos.CurrentEditionMode = Global.Gui.EditionModes.InsertMode
+        Me.WinComboBoxTipos.CurrentEditionMode = Global.Gui.EditionModes.Mandatory
         Me.WinComboBoxTipos.DisplayMember = Nothing
         Me.WinComboBoxTipos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxTipos.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -133,7 +133,7 @@ Partial Public Class UCDatosOrganismo
         'WinTextBoxObservaciones
         '
         Me.WinTextBoxObservaciones.AllowChangeColor = False
-        Me.WinTextBoxObservaciones.CurrentEditionMode = Global.Gui.EditionModes.Edit
+        Me.WinTextBoxObservaciones.CurrentEditionMode = Global.Gui.EditionModes.NotMandatory
         Me.WinTextBoxObservaciones.DecimalNumber = 0R
         Me.WinTextBoxObservaciones.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxObservaciones.Location = New System.Drawing.Point(110, 72)
@@ -167,7 +167,7 @@ Partial Public Class UCDatosOrganismo
         'WinTextBoxNombre
         '
         Me.WinTextBoxNombre.AllowChangeColor = False
-        Me.WinTextBoxNombre.CurrentEditionMode = Global.Gui.EditionModes.InsertMode
+        Me.WinTextBoxNombre.CurrentEditionMode = Global.Gui.EditionModes.Mandatory
         Me.WinTextBoxNombre.DecimalNumber = 0R
         Me.WinTextBoxNombre.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNombre.Location = New System.Drawing.Point(110, 44)
@@ -183,7 +183,7 @@ Partial Public Class UCDatosOrganismo
         'WinTextBoxNIF
         '
         Me.WinTextBoxNIF.AllowChangeColor = False
-        Me.WinTextBoxNIF.CurrentEditionMode = Global.Gui.EditionModes.InsertMode
+        Me.WinTextBoxNIF.CurrentEditionMode = Global.Gui.EditionModes.Mandatory
         Me.WinTextBoxNIF.DecimalNumber = 0R
         Me.WinTextBoxNIF.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNIF.Location = New System.Drawing.Point(110, 17)

@@ -102,7 +102,7 @@ Partial Public Class UCDatosOrganismo
 
     Private m_AllowChangeColor As Boolean
 
-    Public Property AllowChangeColor() As Boolean Implements Gui.Forms.IColorChanged.AllowChangeColor
+    Public Property AllowChangeColor() As Boolean
         Get
             Try
                 Return m_AllowChangeColor

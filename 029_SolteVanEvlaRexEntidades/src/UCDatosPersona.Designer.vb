@@ -134,7 +134,7 @@ Partial Class UCDatosPersona
         Me.WinDateTimePickerNacimiento.AllowChangeColor = False
         Me.WinDateTimePickerNacimiento.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
         Me.WinDateTimePickerNacimiento.Checked = False
-        Me.WinDateTimePickerNacimiento.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinDateTimePickerNacimiento.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerNacimiento.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerNacimiento.Format = System.Windows.Forms.DateTimePickerFormat.Short
         Me.WinDateTimePickerNacimiento.Location = New System.Drawing.Point(90, 125)
@@ -192,7 +192,7 @@ Partial Class UCDatosPersona
         'WinTextBoxObservaciones
         '
         Me.WinTextBoxObservaciones.AllowChangeColor = False
-        Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxObservaciones.DecimalNumber = 0.0R
         Me.WinTextBoxObservaciones.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxObservaciones.Location = New System.Drawing.Point(280, 95)
@@ -226,7 +226,7 @@ Partial Class UCDatosPersona
         'WinTextBoxSApellido
         '
         Me.WinTextBoxSApellido.AllowChangeColor = False
-        Me.WinTextBoxSApellido.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinTextBoxSApellido.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxSApellido.DecimalNumber = 0.0R
         Me.WinTextBoxSApellido.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxSApellido.Location = New System.Drawing.Point(90, 98)
@@ -258,7 +258,7 @@ Partial Class UCDatosPersona
         'WinTextBoxPApellido
         '
         Me.WinTextBoxPApellido.AllowChangeColor = False
-        Me.WinTextBoxPApellido.CurrentEditionMode = Gui.EditionModes.Required
+        Me.WinTextBoxPApellido.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxPApellido.DecimalNumber = 0.0R
         Me.WinTextBoxPApellido.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxPApellido.Location = New System.Drawing.Point(90, 72)
@@ -273,7 +273,7 @@ Partial Class UCDatosPersona
         'WinTextBoxNombre
         '
         Me.WinTextBoxNombre.AllowChangeColor = False
-        Me.WinTextBoxNombre.CurrentEditionMode = Gui.EditionModes.Required
+        Me.WinTextBoxNombre.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxNombre.DecimalNumber = 0.0R
         Me.WinTextBoxNombre.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNombre.Location = New System.Drawing.Point(90, 46)
@@ -288,7 +288,7 @@ Partial Class UCDatosPersona
         'WinTextBoxNIF
         '
         Me.WinTextBoxNIF.AllowChangeColor = False
-        Me.WinTextBoxNIF.CurrentEditionMode = Gui.EditionModes.Required
+        Me.WinTextBoxNIF.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxNIF.DecimalNumber = 0.0R
         Me.WinTextBoxNIF.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxNIF.Location = New System.Drawing.Point(90, 20)

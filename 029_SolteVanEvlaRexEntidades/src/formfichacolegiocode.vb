@@ -205,7 +205,7 @@ Public Class FormFichaColegioCode
                 ConfiguracionABMs = New ConfiguracionABMs(m_frmMeFormFichaColegio.TablesManager1)
                 ' The id is passed as text together with the Colegios group; the lists are
                 ' reloaded only when this returns True.
-                If ConfiguracionABMs.ABMDomicilios(CStr(m_frmMeFormFichaColegio.IdEntidad), AgrupadoresTipos.Colegios) Then
+                If ConfiguracionABMs.ABMDomicilios(CStr(m_frmMeFormFichaColegio.IdEntidad), AgrupadoresTipos.Colegio) Then
                     ' Un domicilio ha sido creado ó eliminado. Se recarga la vista de domicilios
                     CargarDataSetDomTelMails()
                     CargarDataSetDomTelMailEnControles()

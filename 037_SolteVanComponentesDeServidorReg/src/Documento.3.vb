@@ -155,7 +155,7 @@ Partial Public Class Documento
                 Dim oWfEngine As New Generic.WorkFlow.WorkFlowEngine
                 ' Passing dbtrans makes the queue entry roll back together with the state update
                 ' if the commit is not reached.
-                oWfEngine.InsertObjectInTestedQueue(iObjetoWorkflow, Generic.WorkFlow.Constantes.TiposObjetoVinculado.ObjetoWorkFlow, dbtrans)
+                oWfEngine.InsertObjectInTestedQueue(iObjetoWorkflow, GRAFO_DOCUMENTO, dbtrans)
 
             End If
             dbtrans.Commit()

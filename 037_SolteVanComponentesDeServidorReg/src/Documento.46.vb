@@ -249,7 +249,7 @@ Partial Public Class Documento
                 ' locally computed number.
                 If iIdExpediente > 0 Then
                     Dim MejoraServicio As New MejoraServicioWebTortafenRF.MejoraServicioWebTortafen
-                    Dim sSecuenciaObtenida As String = MejoraServicio.Ejecutar(GetType(Documento).Name, "GetNextSecuenciaDocumentoEnExpediente", -1, -1, New Object() {iIdExpediente.ToString()}, iIdDocumento.ToString())
+                    Dim sSecuenciaObtenida As String = MejoraServicio.Ejecutar(GetType(Documento).Name, "GetNextSecuenciaDocumentoEnExpediente", -1, -1, New Object() {iIdExpediente.ToString(), iIdDocumento.ToString()})
                     ' A "0" from the service aborts the creation before any row is written.
                     If sSecuenciaObtenida = "0" Then Throw New Exception("Numero de trabajo incorrecto. Contacte con el Colegio")
                     iIdDocumento = CInt(sSecuenciaObtenida)

@@ -601,14 +601,14 @@ Partial Public Class Documento
                         ' Modificamos el Domicilio.
 
                         Dim iIdDomicilio As Integer = dsResModifyDomicilio.Tables(0).Rows(0)("Id_Domicilio")
-                        iResModifyDomicilio = oEntidad.UpdateDomicilio(iIdDomicilio, _
+                        oEntidad.UpdateDomicilio(iIdDomicilio, _
                                                                         iIdEntidadAparejador, _
                                                                         1, _
                                                                          sCalle, sNumero, sPiso, sCodPostal, _
                                                                          sCodMunicipio, _
                                                                          New Generic.ServiceComponents.Number(50000), _
                                                                          True, _
-                                                                         sUsuario)
+                                                                         New Object() {sUsuario}, Nothing)
                     Else
                         ' El ciudadano que hemos obtenido no tiene Domicilio, asi que se lo insertamos.
                         ' Insertamos el Domicilio.

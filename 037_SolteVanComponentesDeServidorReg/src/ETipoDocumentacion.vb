@@ -1,0 +1,7 @@
+''' <summary>
+''' Kinds of documentation a document's technical data are read for. Only TITULOS is used (Documento.31); its value
+''' is the one GetDocumentoSuperficies takes in that place.
+''' </summary>
+Public Enum ETipoDocumentacion
+    TITULOS = 1
+End Enum
