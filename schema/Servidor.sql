@@ -156,7 +156,9 @@ CREATE TABLE DATOS_ENTIDADES_Bancos (
 CREATE TABLE DATOS_ENTIDADES_Bancos_Oficinas (
     Id_Entidad_Oficina int NOT NULL PRIMARY KEY REFERENCES DATOS_ENTIDADES_Organismos (Id_Entidad),
     Id_Entidad_Banco int NOT NULL REFERENCES DATOS_ENTIDADES_Bancos (Id_Entidad_Banco),
-    Numero_Oficina nvarchar(4) NULL
+    Numero_Oficina nvarchar(4) NULL,
+    -- set when the bank's ficha closes the office (Banco.EliminarOficinaLogicamente)
+    Fecha_Baja datetime NULL
 );
 CREATE TABLE DATOS_ENTIDADES_Cuentas_Bancarias (
     Id_Cuenta int NOT NULL PRIMARY KEY,
@@ -289,9 +291,8 @@ CREATE TABLE TIPOS_SEG_Funcionalidades_Idiomas (
 CREATE TABLE SEG_Usuarios (
     Id_Nombre_Usuario nvarchar(50) NOT NULL PRIMARY KEY,
     Contrasena nvarchar(255) NULL,
-    Activo bit NOT NULL,
-    Validacion_Windows bit NULL,
     Id_Entidad int NULL,
+    Activo bit NOT NULL,
     Id_Entidad_Delegacion int NULL,
     Ultima_Modificacion_Fecha datetime NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL
@@ -801,4 +802,97 @@ CREATE TABLE DATOS_Objetos_Domicilios (
     mandarfactura bit NULL,
     Id_Tipo_Domicilio int NULL,
     Fecha_Inicial datetime NULL
+);
+
+-- 037 RegistroDocumental: the documents (works) of an expediente, their professionals, their files, and the
+-- signatures of signed elements (by certificate, and the newer ones by entity).
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (37, 'Elementos_Firmados', 0);
+CREATE TABLE Expedientes (
+    Id_Expediente int NOT NULL PRIMARY KEY,
+    Expediente_Codigo nvarchar(50) NULL
+);
+CREATE TABLE Documentos (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Objeto_Unico_WorkFlow int NULL,
+    Id_Tipo_Documento_Titulo int NULL,
+    Id_Elemento_Firmado int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento)
+);
+CREATE TABLE Documentos_Profesionales (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Profesional int NOT NULL,
+    Porcentaje float NULL,
+    Irpf int NULL,
+    Firma tinyint NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Documentos_Profesionales_Funciones (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Profesional int NOT NULL,
+    Id_Funcion int NOT NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Archivos (
+    Id_Archivo int NOT NULL PRIMARY KEY,
+    Ruta nvarchar(255) NULL,
+    Id_Elemento_Firmado int NULL
+);
+CREATE TABLE Elementos_Firmados (
+    Id_Elemento_Firmado int NOT NULL PRIMARY KEY,
+    Id_Transformacion int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Instancias_Firmas (
+    Id_Elemento_Firmado int NOT NULL,
+    Id_Certificado int NOT NULL,
+    Id_Orden smallint NOT NULL,
+    Firma ntext NULL,
+    Id_Elemento_Firmado_Forzar_Envio tinyint NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Instancias_Nuevas_Firmas (
+    Id_Elemento_Firmado int NOT NULL,
+    Id_Entidad int NOT NULL,
+    Id_Entidad_Certificadora int NULL,
+    Numero_Serie nvarchar(100) NULL,
+    Nif_En_Archivo nvarchar(20) NULL,
+    Nombre_En_Archivo nvarchar(255) NULL,
+    NombreCa_En_Archivo nvarchar(255) NULL,
+    Fecha_Firma datetime NULL,
+    Fecha_Inicio_Validez_Certificado datetime NULL,
+    Fecha_Fin_Validez_Certificado datetime NULL,
+    Firma_Certificacion int NULL,
+    Firma ntext NULL,
+    Retencion tinyint NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+
+-- RTF reports (SolteVan.ComponentesDeservidor.InformesRtf): the XSL templates by report type, group and
+-- language; Ruta is the file's name in the folder of the setting RutaPlantillasXslInformesRtf.
+CREATE TABLE TIPOS_Plantillas_XSL_Grupos (
+    Id_Tipo_Grupo_Plantilla_XSL int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL
+);
+CREATE TABLE TIPOS_Plantillas_XSL (
+    Id_Tipo_Plantilla_XSL int NOT NULL PRIMARY KEY,
+    Id_Tipo_Grupo_Plantilla_XSL int NOT NULL REFERENCES TIPOS_Plantillas_XSL_Grupos (Id_Tipo_Grupo_Plantilla_XSL)
+);
+CREATE TABLE TIPOS_Plantillas_XSL_Idiomas (
+    Id_Tipo_Plantilla_XSL int NOT NULL REFERENCES TIPOS_Plantillas_XSL (Id_Tipo_Plantilla_XSL),
+    Id_Idioma int NOT NULL,
+    Ruta nvarchar(255) NULL,
+    PRIMARY KEY (Id_Tipo_Plantilla_XSL, Id_Idioma)
 );

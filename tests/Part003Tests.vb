@@ -5,7 +5,7 @@ Imports SolteVan.ComponentesDeServidor.Seguridad
 ''' <summary>
 ''' 003 SolteVan.ComponentesDeServidor.Seguridad on the database stand-in: AdminSeguridad adds a
 ''' functionality, grants it to a user and checks it; it validates a user's password and tells owners
-''' apart; FirmaDigital finds the entity of a certificate.
+''' apart; Usuarios registers a user; FirmaDigital finds the entity of a certificate.
 ''' </summary>
 Public Class Part003Tests
 
@@ -45,6 +45,22 @@ Public Class Part003Tests
         Dim ex As LogSavedException = Check.Throws(Of LogSavedException)(Sub() oAdmin.ActualizarPermisos("ana", PermisoNuevo(1), Nothing, 1, "admin"))
 
         Check.AreEqual("Se esta intentando añadir un permiso que ya existe.", ex.Message, "message")
+    End Sub
+
+    ''' <summary>A new user is found by name and by entity, with its delegation's code; its name is taken once only.</summary>
+    <Test>
+    Public Sub UsuarioNuevoSeEncuentraConSuDelegacion()
+        Dim oDatabase As DBProvider = NuevaBase()
+        StandInDatabase.Run(oDatabase, "INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion) VALUES (3, 'COR');" & vbLf)
+        Dim oUsuarios As New Usuarios()
+
+        Check.IsTrue(oUsuarios.NuevoUsuario("luis", "h-luis", 20, True, 3, "admin"), "stored")
+
+        Check.IsTrue(oUsuarios.ExisteUsuarioByNombreUsuario("luis"), "by name")
+        Check.IsTrue(oUsuarios.ExisteUsuarioByIdEntidad(20), "by entity")
+        Check.AreEqual("luis", oUsuarios.GetUsuarioDeEntidad(20), "user of the entity")
+        Check.AreEqual("COR", CStr(oUsuarios.ObtenerDatosUsuario("luis").Tables("Datos_Usuario").Rows(0)("codigo_delegacion")), "delegation")
+        Check.Throws(Of LogSavedException)(Sub() oUsuarios.NuevoUsuario("luis", "otra", 21, True, 3, "admin"))
     End Sub
 
     ''' <summary>In the studio (TORNERA) the password hash alone decides; an inactive user never passes.</summary>

@@ -6,7 +6,7 @@ Imports Generic.Databases
 ''' The entities' digital certificates as the server keeps them in the certificados table
 ''' (serial number, authority and validity). Written from the calls the server components make.
 ''' </summary>
-Public Class FirmaDigital
+Partial Public Class FirmaDigital
     Inherits MarshalByRefObject
 
     Private Const TABLA_CERTIFICADOS As String = "Certificados"
@@ -157,6 +157,33 @@ Public Class FirmaDigital
             Throw ex
         Catch ex As Exception
             LogServer.SaveErrorInLogFile(ex, iIdArchivo, iIdEntidad)
+            Throw New LogSavedException()
+        Finally
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Gives the new signatures kept under an entity that did not exist yet (iIdEntidadInexistente, with the
+    ''' signer's NIF as the file shows it) to the entity just registered with that NIF. aoAuditoria(0) is the
+    ''' user; with dbTrans the update joins that transaction.
+    ''' </summary>
+    Public Sub ReemplazaEnInstanciasNuevaFirmasEntidadInexistente(ByVal iIdEntidadInexistente As Integer, ByVal sNif As String, ByVal iIdEntidad As Integer, ByVal aoAuditoria() As Object, ByVal dbTrans As IDbTransaction)
+        Dim dbCmd As IDbCommand = Nothing
+        Try
+            dbCmd = NuevoComando("UPDATE Instancias_Nuevas_Firmas SET Id_Entidad = {0}, Ultima_Modificacion_Usuario = {1}, Ultima_Modificacion_Fecha = {2} " & _
+                                 "WHERE Id_Entidad = {3} AND Nif_En_Archivo = {4}", iIdEntidad, CStr(aoAuditoria(0)), Now, iIdEntidadInexistente, sNif)
+            If dbTrans Is Nothing Then
+                Database.Item("DBCentral").ExecuteQuery(dbCmd)
+            Else
+                dbCmd.Connection = dbTrans.Connection
+                dbCmd.Transaction = dbTrans
+                dbCmd.ExecuteNonQuery()
+            End If
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex, iIdEntidadInexistente, sNif, iIdEntidad)
             Throw New LogSavedException()
         Finally
             If dbCmd IsNot Nothing Then dbCmd.Dispose()

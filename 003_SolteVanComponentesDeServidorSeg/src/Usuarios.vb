@@ -15,27 +15,11 @@ Public Class Usuarios
     Private Const TABLA_USUARIO_DELEGACIONES As String = "Usuario_Delegaciones"
 
     ''' <summary>
-    ''' Adds the user, and on the server its delegation too (none when iCodigoDelegacion is -1), in one
-    ''' transaction. True once stored.
+    ''' Adds the user, on the server with its own delegation (-1 for none). True once stored.
     ''' </summary>
     Public Function NuevoUsuario(ByVal sUsuario As String, ByVal sPassword As String, ByVal iIdEntidad As Integer, ByVal bActivo As Boolean, _
                                  ByVal iCodigoDelegacion As Integer, ByVal sUsuarioModificacion As String) As Boolean
-        Dim dbCmds() As IDbCommand
-        Try
-            If iCodigoDelegacion <> -1 AndAlso Database("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer Then
-                dbCmds = New IDbCommand() {Consultas.dbCmdInsertUsuarios(sUsuario, sPassword, iIdEntidad, bActivo, iCodigoDelegacion, sUsuarioModificacion), _
-                                           Consultas.dbCmdInsertUsuarioDelegaciones(sUsuario, iCodigoDelegacion, sUsuarioModificacion)}
-            Else
-                dbCmds = New IDbCommand() {Consultas.dbCmdInsertUsuarios(sUsuario, sPassword, iIdEntidad, bActivo, iCodigoDelegacion, sUsuarioModificacion)}
-            End If
-            Database("DBCentral").ExecuteTransaction(dbCmds)
-            Return True
-        Catch ex As LogSavedException
-            Throw ex
-        Catch ex As Exception
-            LogServer.SaveErrorInLogFile(ex, sUsuario, iIdEntidad, iCodigoDelegacion, sUsuarioModificacion)
-            Throw New LogSavedException("Error al dar de alta un usuario.")
-        End Try
+        Return Ejecuta(Consultas.dbCmdInsertUsuarios(sUsuario, sPassword, iIdEntidad, bActivo, iCodigoDelegacion, sUsuarioModificacion)) > 0
     End Function
 
     Public Function ExisteUsuarioByNombreUsuario(ByVal sUsuario As String) As Boolean

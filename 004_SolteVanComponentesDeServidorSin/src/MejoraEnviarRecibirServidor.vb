@@ -448,7 +448,7 @@ Public Class TablaSincronizar
         m_sColumnPK = {sColumnPK}
     End Sub
 
-    Public Sub New(ByVal sTableName As String, ByVal sColumnPK() As String)
+    Public Sub New(ByVal sTableName As String, ByVal ParamArray sColumnPK() As String)
         m_sTableName = sTableName
         m_sColumnPK = sColumnPK
     End Sub

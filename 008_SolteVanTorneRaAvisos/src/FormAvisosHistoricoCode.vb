@@ -23,7 +23,7 @@ Public Class FormAvisosHistoricoCode
             ' Locks the channel so the user cannot pick another; SelectedValue set from code
             ' still applies to a disabled combo.
             Me.m_frmMeFormAvisosHistorico.WinComboBoxCanal.Enabled = False
-            Me.m_frmMeFormAvisosHistorico.WinComboBoxCanal.SelectedValue = Constantes.TiposCanales.TLF
+            Me.m_frmMeFormAvisosHistorico.WinComboBoxCanal.SelectedValue = Constantes.TiposCanales.TorneRa
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception

@@ -1103,6 +1103,14 @@ Public Module Constantes
         TIPOS_NO_DEFINIDOS = 30
     End Enum
 
+    ''' <summary>The organism types that take no part in a visado (a new professional may not be one).</summary>
+    Public Enum TiposEntidadesNoVisadas
+        ENTIDAD_PROMOTORA = TiposOrganismos.Promotor
+        ENTIDAD_CONTRATISTA = 31
+        ENTIDAD_SUBCONTRATISTA = 32
+        ENTIDAD_LABORATORIO = 33
+    End Enum
+
     ''' <summary>
     ''' Role of a promoter in Encargantes; the web registration writes 3 as id_tipo_encargante.
     ''' </summary>

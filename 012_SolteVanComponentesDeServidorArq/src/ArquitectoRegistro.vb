@@ -128,4 +128,22 @@ Partial Public Class Arquitecto
         End Try
     End Function
 
+    ''' <summary>The firm's partners: those in force today when bVigentes, otherwise every one it had.</summary>
+    Public Function GetColegiadosDeSociedad(ByVal iIdColegiado As Integer, ByVal bVigentes As Boolean) As DataTable
+        If bVigentes Then Return GetColegiadosDeSociedad(iIdColegiado, Now)
+        Return GetColegiadosDeSociedad(iIdColegiado)
+    End Function
+
+    ''' <summary>The member's firms: only those it is a partner of today when bVigentes.</summary>
+    Public Function GetSociedadesDeColegiado(ByVal iIdColegiado As Integer, ByVal bVigentes As Boolean) As DataTable
+        Dim dtSociedades As DataTable = GetSociedadesDeColegiado(iIdColegiado)
+        If bVigentes Then
+            For Each drSociedad As DataRow In dtSociedades.Select()
+                If GetColegiadosDeSociedad(CInt(drSociedad("id_colegiado")), Now).Select("id_colegiado = " & iIdColegiado).Length = 0 Then drSociedad.Delete()
+            Next
+            dtSociedades.AcceptChanges()
+        End If
+        Return dtSociedades
+    End Function
+
 End Class

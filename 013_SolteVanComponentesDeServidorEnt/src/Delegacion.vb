@@ -31,4 +31,30 @@ Public Class Delegacion : Inherits MarshalByRefObject
     Private Const CAMPO_CODIGODELEGACION As String = "Codigo_Delegacion"
 #End Region
 
+#Region "Ficha de delegacion"
+    ''' <summary>The delegation as its ficha shows it (table Delegaciones).</summary>
+    Public Function GetDelegacion(ByVal iIdEntidad As Integer) As DataSet
+        Dim dSet As New DataSet
+        Leer(dSet, TABLA_DELEGACION, Organismo.SELECT_ORGANISMO & ", cd.Codigo_Delegacion" & Organismo.FROM_ORGANISMO & _
+             " LEFT JOIN DATOS_ENTIDADES_Colegios_Delegaciones cd ON cd.Id_Entidad_Delegacion = e.Id_Entidad WHERE e.Id_Entidad = {0}", iIdEntidad)
+        Return dSet
+    End Function
+
+    ''' <summary>Registers the delegation of the first table of dSet in the college; returns its Id_Entidad.</summary>
+    Public Function InsertDelegacion(ByVal dSet As DataSet, ByVal sUsuario As String, ByVal iIdColegio As Integer) As Integer
+        Dim dRow As DataRow = dSet.Tables(0).Rows(0)
+        Return Organismo.Insertar(dRow, sUsuario, _
+                                  Function(iIdEntidad As Integer) Comando("INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion) VALUES ({0}, {1})", iIdEntidad, dRow(CAMPO_CODIGODELEGACION)), _
+                                  Function(iIdEntidad As Integer) Comando("INSERT INTO datos_entidades_delegadas (id_entidad, id_entidad_padre) VALUES ({0}, {1})", iIdEntidad, iIdColegio))
+    End Function
+
+    ''' <summary>Saves the delegation of the first table of dSet; True once saved.</summary>
+    Public Function UpdateDelegacion(ByVal iIdEntidad As Integer, ByVal iIdColegio As Integer, ByVal dSet As DataSet, ByVal sUsuario As String) As Boolean
+        Dim dRow As DataRow = dSet.Tables(0).Rows(0)
+        Organismo.Actualizar(iIdEntidad, dRow, sUsuario, _
+                             Comando("UPDATE DATOS_ENTIDADES_Colegios_Delegaciones SET Codigo_Delegacion = {0} WHERE Id_Entidad_Delegacion = {1}", dRow(CAMPO_CODIGODELEGACION), iIdEntidad), _
+                             Comando("UPDATE datos_entidades_delegadas SET id_entidad_padre = {0} WHERE id_entidad = {1}", iIdColegio, iIdEntidad))
+        Return True
+    End Function
+#End Region
 End Class

@@ -88,4 +88,213 @@ Public Class Encargante : Inherits MarshalByRefObject
     Public Const ID_LOCALIDAD_PREDEFINIDA As Integer = 50000
 #End Region
 
+#Region "Fichas"
+    ''' <summary>True when the entity stands as encargante of some document (Documentos_Encargantes).</summary>
+    Public Function ExisteEntidadComoEncarganteDeDocsVisados(ByVal iIdEntidad As Integer) As Boolean
+        Try
+            Return CInt(Escalar("SELECT COUNT(*) FROM Documentos_Encargantes WHERE Id_Encargante = {0}", iIdEntidad)) > 0
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            Log.Server.LogServer.SaveErrorInLogFile(ex, iIdEntidad)
+            Throw New LogSavedException
+        End Try
+    End Function
+#End Region
+#Region "Fichas de encargante y profesional"
+    ''' <summary>
+    ''' The encargante as its ficha shows it: DatosBasicos, DatosPorcentaje, DatosDireccion, DatosTelefono,
+    ''' DatosEmail, EntidadPadre and EntidadesDelegadas (the form reads the current address, phone and mail).
+    ''' </summary>
+    Public Function GetEncargante(ByVal iIdEntidad As Integer, ByVal iTipoOrganismo As Integer, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer) As DataSet
+        Dim dSet As New DataSet
+        Try
+            Leer(dSet, TABLA_DATOS_BASICOS, "SELECT e.Id_Entidad, e.Id_Tipo_Entidad, e.NIF AS Nif, e.Observaciones, COALESCE(p.Nombre, o.Nombre) AS Nombre, p.Apellido1, p.Apellido2, " & _
+                 "p.Fecha_Nacimiento, p.Sexo, p.EsEmpleado, p.EsArquitecto, p.EsEncargante, o.Id_Tipo_Organismo, NULL AS id_colegiado_actual, en.id_tipo " & _
+                 "FROM DATOS_ENTIDADES_Entidades e LEFT JOIN DATOS_ENTIDADES_Personas p ON p.Id_Entidad = e.Id_Entidad " & _
+                 "LEFT JOIN DATOS_ENTIDADES_Organismos o ON o.Id_Entidad = e.Id_Entidad LEFT JOIN Encargantes en ON en.id_encargante = e.Id_Entidad WHERE e.Id_Entidad = {0}", iIdEntidad)
+            dSet.Tables.Add(TABLA_DATOS_PORCENTAJE).Columns.Add("Porcentaje", GetType(Single))
+            Leer(dSet, TABLA_DATOS_DIRECCION, "SELECT d.id_domicilio AS Id_domicilio, od.Id_Tipo_Domicilio AS TipoDomicilio, d.calle AS Calle, d.numero AS Numero, d.piso AS Piso, " & _
+                 "d.codigo_postal AS CP, NULL AS Pais, NULL AS Region, NULL AS Provincia, d.id_municipio AS Municipio FROM DATOS_Domicilios d " & _
+                 "INNER JOIN DATOS_Objetos_Domicilios od ON od.id_domicilio = d.id_domicilio WHERE od.id_objeto_con_domicilio = {0} AND od.Fecha_Final IS NULL", iIdEntidad)
+            Leer(dSet, TABLA_DATOS_TELEFONO, "SELECT t.id_telefono AS Id_telefono, et.id_tipo_telefono AS Id_Tipo_Telefono, t.telefono AS Telefono FROM datos_entidades_telefonos t " & _
+                 "INNER JOIN datos_entidades_entidades_telefonos et ON et.ID_TELEFONO = t.id_telefono WHERE et.id_entidad = {0} AND et.fecha_final IS NULL", iIdEntidad)
+            Leer(dSet, TABLA_DATOS_EMAIL, "SELECT m.id_mail AS Id_mail, em.id_tipo_mail AS Id_Tipo_Mail, m.mail AS Mail FROM datos_entidades_mail m " & _
+                 "INNER JOIN datos_entidades_entidades_mail em ON em.ID_MAIL = m.id_mail WHERE em.id_entidad = {0} AND em.fecha_final IS NULL", iIdEntidad)
+            Leer(dSet, TABLA_DATOS_ENTIDAD_PADRE, "SELECT id_entidad_padre AS Id_entidad_Padre FROM datos_entidades_delegadas WHERE id_entidad = {0}", iIdEntidad)
+            Dim dSetDelegadas As DataSet = New SolteVan.ComponentesDeServidor.Entidad().GetEntidadesDelegadasSinPadreEntidad(iIdEntidad)
+            If dSetDelegadas.Tables.Contains(TABLA_DATOS_ENTIDADES_DELEGADAS) Then dSet.Tables.Add(dSetDelegadas.Tables(TABLA_DATOS_ENTIDADES_DELEGADAS).Copy())
+            Return dSet
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            Log.Server.LogServer.SaveErrorInLogFile(ex, iIdEntidad, iIdExpediente, iIdDocumento)
+            Throw New LogSavedException
+        End Try
+    End Function
+
+    ''' <summary>The professional as its ficha shows it; the same tables as an encargante's.</summary>
+    Public Function GetProfesional(ByVal iIdEntidad As Integer, ByVal iTipoOrganismo As Integer, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer) As DataSet
+        Return GetEncargante(iIdEntidad, iTipoOrganismo, iIdExpediente, iIdDocumento)
+    End Function
+
+    ''' <summary>
+    ''' Saves the encargante of the ficha (DatosBasicos and its address, phone and mail): a new entity, or
+    ''' the one whose Id_entidad the row holds, and marks it as encargante. Returns its Id_Entidad.
+    ''' </summary>
+    Public Function InsertEncargante(ByVal dSet As DataSet, ByVal bEsNuevo As Boolean, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal sUsuario As String) As Integer
+        Dim iIdEntidad As Integer
+        Try
+            iIdEntidad = GuardarEntidad(dSet, bEsNuevo, sUsuario)
+            If CInt(Escalar("SELECT COUNT(*) FROM Encargantes WHERE id_encargante = {0}", iIdEntidad)) = 0 Then
+                Ejecutar(Comando("INSERT INTO Encargantes (id_encargante, ultima_modificacion_usuario, ultima_modificacion_fecha) VALUES ({0}, {1}, {2})", iIdEntidad, sUsuario, Now))
+            End If
+            Return iIdEntidad
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            Log.Server.LogServer.SaveErrorInLogFile(ex, iIdExpediente, iIdDocumento)
+            Throw New LogSavedException
+        End Try
+    End Function
+
+    ''' <summary>Saves the professional of the ficha, as InsertEncargante its data; returns its Id_Entidad.</summary>
+    Public Function ActualizarProfesional(ByVal dSet As DataSet, ByVal bEsNuevo As Boolean, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal sUsuario As String) As Integer
+        Try
+            Return GuardarEntidad(dSet, bEsNuevo, sUsuario)
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            Log.Server.LogServer.SaveErrorInLogFile(ex, iIdExpediente, iIdDocumento)
+            Throw New LogSavedException
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Merges the entities of dTable (column Id_Entidad) into iIdEntidad: their documents and encargante
+    ''' rows pass to it and they are deleted. Returns "0" once done.
+    ''' </summary>
+    Public Function FusionarEntidades(ByVal iIdEntidad As Integer, ByVal dTable As DataTable, ByVal sUsuario As String) As String
+        Dim oEntidad As New SolteVan.ComponentesDeServidor.Entidad
+        Try
+            For Each dRow As DataRow In dTable.Rows
+                Dim iIdOtra As Integer = CInt(dRow(ID_ENTIDAD))
+                If iIdOtra = iIdEntidad Then Continue For
+                Ejecutar(Comando("UPDATE Documentos_Encargantes SET Id_Encargante = {0} WHERE Id_Encargante = {1}", iIdEntidad, iIdOtra), _
+                         Comando("DELETE FROM Encargantes WHERE id_encargante = {0}", iIdOtra))
+                oEntidad.BorrarEntidad(iIdOtra, Nothing)
+            Next
+            oEntidad.ActualizaAuditoriaEntidad(iIdEntidad, sUsuario)
+            Return "0"
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            Log.Server.LogServer.SaveErrorInLogFile(ex, iIdEntidad)
+            Throw New LogSavedException
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' TorneRa: merges the entities the college merged, each row's id_entidad_origen into its
+    ''' id_entidad_destino, as FusionarEntidades does.
+    ''' </summary>
+    Public Sub FusionarEntidadesTorneRa(ByVal dTable As DataTable, ByVal sUsuario As String)
+        Dim dtOrigen As New DataTable
+        dtOrigen.Columns.Add(ID_ENTIDAD, GetType(Integer))
+        For Each dRow As DataRow In dTable.Rows
+            dtOrigen.Rows.Clear()
+            dtOrigen.Rows.Add(CInt(dRow("id_entidad_origen")))
+            FusionarEntidades(CInt(dRow("id_entidad_destino")), dtOrigen, sUsuario)
+        Next
+    End Sub
+
+    ''' <summary>The entity's row of Encargantes (id_encargante, id_tipo, ultima_modificacion_*), in the first table.</summary>
+    Public Function GetEntidadEncargante(ByVal iIdEntidad As Integer) As DataSet
+        Dim dSet As New DataSet
+        Try
+            Leer(dSet, TABLA_ENCARGANTES_EXPEDIENTE, "SELECT id_encargante, id_tipo, ultima_modificacion_usuario, ultima_modificacion_fecha FROM Encargantes WHERE id_encargante = {0}", iIdEntidad)
+            Return dSet
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            Log.Server.LogServer.SaveErrorInLogFile(ex, iIdEntidad)
+            Throw New LogSavedException
+        End Try
+    End Function
+
+    Public Function ExisteEncargante(ByVal iIdEntidad As Integer) As Boolean
+        Return CInt(Escalar("SELECT COUNT(*) FROM Encargantes WHERE id_encargante = {0}", iIdEntidad)) > 0
+    End Function
+
+    ''' <summary>Marks an entity as encargante of the given type.</summary>
+    Public Sub InsertEncargante(ByVal iIdEntidad As Integer, ByVal oIdTipo As Object, ByVal oUsuario As Object)
+        Try
+            Ejecutar(Comando("INSERT INTO Encargantes (id_encargante, id_tipo, ultima_modificacion_usuario, ultima_modificacion_fecha) VALUES ({0}, {1}, {2}, {3})", iIdEntidad, oIdTipo, oUsuario, Now))
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            Log.Server.LogServer.SaveErrorInLogFile(ex, iIdEntidad)
+            Throw New LogSavedException
+        End Try
+    End Sub
+
+    ''' <summary>The person or organism of DatosBasicos (new, or updated) with its address, phone and mail.</summary>
+    Private Function GuardarEntidad(ByVal dSet As DataSet, ByVal bEsNuevo As Boolean, ByVal sUsuario As String) As Integer
+        Dim dRow As DataRow = dSet.Tables(TABLA_DATOS_BASICOS).Rows(0)
+        Dim oEntidad As New SolteVan.ComponentesDeServidor.Entidad
+        Dim iIdEntidad As Integer
+        Dim oAudit() As Object = {sUsuario}
+        If CInt(dRow("Id_tipo_entidad")) = CInt(SolteVan.ComponentesDeServidor.Constantes.TiposEntidades.Personas) Then
+            Dim oPersona As New Persona
+            Dim dtNacimiento As DateTime = If(IsDBNull(dRow("fecha_nacimiento")), Nothing, CDate(dRow("fecha_nacimiento")))
+            If bEsNuevo Then
+                iIdEntidad = oPersona.InsertPersona(CStr(dRow("nif")), CStr(dRow("nombre")), dRow("apellido1").ToString(), dRow("apellido2").ToString(), dtNacimiento, _
+                                                    If(IsDBNull(dRow("sexo")), Nothing, CStr(dRow("sexo"))), CBool(dRow("esEmpleado")), CBool(dRow("esArquitecto")), True, dRow("observaciones").ToString(), sUsuario)
+            Else
+                iIdEntidad = CInt(dRow("Id_entidad"))
+                oPersona.UpdatePersona(iIdEntidad, CStr(dRow("nif")), CStr(dRow("nombre")), dRow("apellido1").ToString(), dRow("apellido2").ToString(), dtNacimiento, _
+                                       If(IsDBNull(dRow("sexo")), Nothing, CStr(dRow("sexo"))), CBool(dRow("esEmpleado")), CBool(dRow("esArquitecto")), True, dRow("observaciones").ToString(), sUsuario)
+            End If
+        Else
+            Dim dtOrganismo As New DataTable
+            For Each sColumna As String In New String() {"Nif", "Observaciones", "Nombre", "Id_Tipo_Organismo"}
+                dtOrganismo.Columns.Add(sColumna)
+            Next
+            dtOrganismo.Rows.Add(dRow("nif"), dRow("observaciones"), dRow("nombre"), dRow("Id_tipo_organismo"))
+            If bEsNuevo Then
+                iIdEntidad = Organismo.Insertar(dtOrganismo.Rows(0), sUsuario)
+            Else
+                iIdEntidad = CInt(dRow("Id_entidad"))
+                Organismo.Actualizar(iIdEntidad, dtOrganismo.Rows(0), sUsuario)
+            End If
+        End If
+        For Each dDir As DataRow In dSet.Tables(TABLA_DATOS_DIRECCION).Rows
+            If IsDBNull(dDir("calle")) OrElse CStr(dDir("calle")) = "" Then Continue For
+            If IsDBNull(dDir("id_domicilio")) OrElse CInt(dDir("id_domicilio")) <= 0 Then
+                oEntidad.InsertDomicilio(iIdEntidad, CInt(dDir("id_tipo_domicilio")), False, Now, CStr(dDir("calle")), dDir("numero").ToString(), dDir("piso").ToString(), _
+                                         dDir("codigopostal").ToString(), CInt(dDir("municipio")), Nothing, oAudit)
+            Else
+                oEntidad.UpdateDomicilio(CInt(dDir("id_domicilio")), iIdEntidad, CInt(dDir("id_tipo_domicilio")), CStr(dDir("calle")), dDir("numero").ToString(), dDir("piso").ToString(), _
+                                         dDir("codigopostal").ToString(), CInt(dDir("municipio")), Nothing, False, oAudit, Nothing)
+            End If
+        Next
+        For Each dTel As DataRow In dSet.Tables(TABLA_DATOS_TELEFONO).Rows
+            If IsDBNull(dTel("telefono")) OrElse CStr(dTel("telefono")) = "" Then Continue For
+            If IsDBNull(dTel("id_telefono")) OrElse CInt(dTel("id_telefono")) <= 0 Then
+                oEntidad.InsertTelefono(Nothing, iIdEntidad, CInt(dTel("id_tipo_telefono")), CStr(dTel("telefono")), False, oAudit)
+            Else
+                oEntidad.UpdateTelefono(Nothing, CInt(dTel("id_telefono")), iIdEntidad, CInt(dTel("id_tipo_telefono")), CStr(dTel("telefono")), False, oAudit)
+            End If
+        Next
+        For Each dMail As DataRow In dSet.Tables(TABLA_DATOS_EMAIL).Rows
+            If IsDBNull(dMail("mail")) OrElse CStr(dMail("mail")) = "" Then Continue For
+            If IsDBNull(dMail("id_mail")) OrElse CInt(dMail("id_mail")) <= 0 Then
+                oEntidad.InsertMail(Nothing, iIdEntidad, CInt(dMail("id_tipo_mail")), CStr(dMail("mail")), False, oAudit)
+            Else
+                oEntidad.UpdateMail(Nothing, CInt(dMail("id_mail")), iIdEntidad, CInt(dMail("id_tipo_mail")), CStr(dMail("mail")), False, oAudit)
+            End If
+        Next
+        Return iIdEntidad
+    End Function
+#End Region
 End Class

@@ -267,7 +267,7 @@ Public Class AccesoWebService
     'Los métodos paginados deben devolver un array donde la primera coordenada es un entero
     'que indica el número de objeto en su colección desde el cual deben empezar a devolverse.
     'La posición [0] de cada array siempre es el número de página.
-    Public Shared Function EjecutarConAutentificacionPaginado(ByVal NumSerieToken As String, ByVal FirmaDeNumSerieToken As String, ByVal Clase As String, ByVal Metodo As String, ByVal Parametros() As Object) As Object
+    Public Shared Function EjecutarConAutentificacionPaginado(ByVal NumSerieToken As String, ByVal FirmaDeNumSerieToken As String, ByVal Clase As String, ByVal Metodo As String, ByVal ParamArray Parametros() As Object) As Object
 
         Dim iNumFreeWorkerThreads As Integer
         Dim iNumFreeCompletionPortThreads As Integer
@@ -347,7 +347,7 @@ Public Class AccesoWebService
 
     'Llamada a metodo publico del server ejecutado en IIS (servidor)
     'con autentificacion pero sin paginacion
-    Public Shared Function EjecutarConAutentificacion(ByVal NumSerieToken As String, ByVal FirmaDeNumSerieToken As String, ByVal Clase As String, ByVal Metodo As String, ByVal Parametros() As Object) As Object
+    Public Shared Function EjecutarConAutentificacion(ByVal NumSerieToken As String, ByVal FirmaDeNumSerieToken As String, ByVal Clase As String, ByVal Metodo As String, ByVal ParamArray Parametros() As Object) As Object
 
         ' This works like the paginated call, but sends NO_PAGINADO (-1) as page and size. It
         ' uses the same callback, so the result must also be XML.
@@ -396,7 +396,7 @@ Public Class AccesoWebService
 
     'Llamada a metodo publico del server ejecutado en IIS (servidor)
     'sin paginacion
-    Public Shared Function Ejecutar(ByVal Clase As String, ByVal Metodo As String, ByVal Parametros() As Object) As Object
+    Public Shared Function Ejecutar(ByVal Clase As String, ByVal Metodo As String, ByVal ParamArray Parametros() As Object) As Object
 
         Dim iNumFreeWorkerThreads As Integer
         Dim iNumFreeCompletionPortThreads As Integer

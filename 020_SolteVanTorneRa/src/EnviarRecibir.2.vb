@@ -58,7 +58,7 @@ Partial Public Class EnviarRecibir
         Dim sResultadoPreSincro As String
         Dim sError As String
         Try
-            ActualizaInfoProgreso(ResourcesPool.GetString("TextComprobarConexion"), True, False)
+            Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextComprobarConexion"), True, False)
             ' The backup is taken and the "ConBakcup" preference is set before anything else. Only
             ' the full success branch deletes that preference, so it stays set after a missing
             ' connection, a server error reply or any exception. The key must be spelt exactly as
@@ -94,10 +94,10 @@ Partial Public Class EnviarRecibir
                         oBackUp.hacerBackupSincronizacion(sPathRelativoMDB)
                         'no es el usuario original
                         bUsuarioOriginal = False
-                        ActualizaInfoProgreso(ResourcesPool.GetString("TextComprobandoIntegridadDocumental"), False, False)
+                        Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextComprobandoIntegridadDocumental"), False, False)
                         dsPreSincro = ObtenerDataSetAutorizadosYActualizacionesExpediente()
                         sResultadoPreSincro = XmlUtils.GetXmlDataAndSchemaFromDataset(dsPreSincro)
-                        ActualizaInfoProgreso(ResourcesPool.GetString("TextComprobandoIntegridadDocumental"), False, False)
+                        Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextComprobandoIntegridadDocumental"), False, False)
                         ' When PreSincro returns any permission rows, the local data set is read
                         ' and serialised again. This way the XML sent to ComprobarSincronizacion
                         ' reflects the state after PreSincro. dsPermisos must contain at least one
@@ -107,7 +107,7 @@ Partial Public Class EnviarRecibir
                             dsPreSincro = ObtenerDataSetAutorizadosYActualizacionesExpediente()
                             sResultadoPreSincro = XmlUtils.GetXmlDataAndSchemaFromDataset(dsPreSincro)
                         End If
-                        ActualizaInfoProgreso(ResourcesPool.GetString("TextPreparandoSincronizacion"), True, False)
+                        Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextPreparandoSincronizacion"), True, False)
                         'enviar sincronizacion
                         sError = ComprobarSincronizacion( _
                             m_sNumSerie, _
@@ -137,7 +137,7 @@ Partial Public Class EnviarRecibir
                             Try
                                 'Enviar
                                 alDocumentosAEnviar = DameArrayListDocumentosEnviar(dsPostSincro)
-                                ActualizaInfoProgreso(ResourcesPool.GetString("TextEnviandoDatos"), True, False)
+                                Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextEnviandoDatos"), True, False)
                                 ' The returned table needs id_expediente and id_documento columns,
                                 ' because both date updates build their filters from them.
                                 dTableExpedientesSubidos = Enviar(dsPostSincro, alDocumentosAEnviar)
@@ -178,7 +178,7 @@ Partial Public Class EnviarRecibir
                                 Throw New Generic.Log.LogSavedException(Generic.Resources.ResourcesPool.GetString("TextErrorEnviarDatos"))
                             End Try
                             Try
-                                ActualizaInfoProgreso(ResourcesPool.GetString("TextRecbiendoDatos"), False, False)
+                                Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextRecbiendoDatos"), False, False)
                                 Recibir(dsRecibidos)
                             Catch boxEx As Generic.ServiceComponents.BusinessException
                                 Throw boxEx
@@ -192,7 +192,7 @@ Partial Public Class EnviarRecibir
                                 Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
                                 Throw New Generic.Log.LogSavedException(Generic.Resources.ResourcesPool.GetString("TextErrorRecibirDatos"))
                             End Try
-                            ActualizaInfoProgreso(ResourcesPool.GetString("TextFinalizandoSincronizacion"), False, False)
+                            Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextFinalizandoSincronizacion"), False, False)
                             ' Downloads are stamped with the time captured before the clock check.
                             ' That time is earlier than the upload stamp.
                             ActualizarFechaUltimaSincronizacionExpedientesBajados(
@@ -210,7 +210,7 @@ Partial Public Class EnviarRecibir
                             'pues no queremos recuperar el backup en el siguiente arranque de la aplicación
                             Try
                                 'Compruebo en estado de los documentos tras la sincronizacion
-                                ActualizaInfoProgreso(ResourcesPool.GetString("TextFinalizandoSincronizacion"), True, False)
+                                Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextFinalizandoSincronizacion"), True, False)
                                 ' Errors here are ignored. The sync has already completed and the
                                 ' backup preference has been removed, so a failed check does not
                                 ' roll anything back.

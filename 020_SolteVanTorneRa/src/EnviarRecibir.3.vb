@@ -250,10 +250,10 @@ Partial Class EnviarRecibir
             Dim dSetExpedientesAutorizar_ActualizadoExpediente As New DataSet
 
             Dim dbCmd As IDbCommand = Consultas.dbCmdSelectArqAutorizados()
-            Database.GetSingletonDatabase("DBCentral").GetDataSetFromQuery(dbCmd, dSetExpedientesAutorizar_ActualizadoExpediente, "Autorizados")
+            Database.GetDatabase("DBCentral").GetDataSetFromQuery(dbCmd, dSetExpedientesAutorizar_ActualizadoExpediente, "Autorizados")
 
             dbCmd = Consultas.dbCmdSelectActualizacionesExpedientes()
-            Database.GetSingletonDatabase("DBCentral").GetDataSetFromQuery(dbCmd, dSetExpedientesAutorizar_ActualizadoExpediente, "Actualizaciones_Expedientes")
+            Database.GetDatabase("DBCentral").GetDataSetFromQuery(dbCmd, dSetExpedientesAutorizar_ActualizadoExpediente, "Actualizaciones_Expedientes")
             ' The primary key lets rows be found by Id_Expediente. Setting it throws if the query
             ' returns duplicate or null ids.
             dSetExpedientesAutorizar_ActualizadoExpediente.Tables.Item("Actualizaciones_Expedientes").PrimaryKey = New DataColumn() {dSetExpedientesAutorizar_ActualizadoExpediente.Tables.Item("Actualizaciones_Expedientes").Columns.Item("Id_Expediente")}

@@ -493,7 +493,7 @@ Partial Public Class EnviarRecibir
                 For Each drDocs In dSetDocs.Tables.Item(0).Rows
                     ' Only documents in the Visada resync state are deleted. All other rows
                     ' are left untouched.
-                    If drDocs("Id_Estado_Resincronizacion") = Constantes.iTiposEstadosResincronizacion.Visada Then
+                    If drDocs("Id_Estado_Resincronizacion") = ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.Pendiente Then
                         ' The expediente's update timestamp is set to a moment a century
                         ' before now. For example, running now gives Now minus 100 years. That
                         ' is older than any update written from a current clock.
@@ -506,7 +506,7 @@ Partial Public Class EnviarRecibir
 
                         ' The row is marked Eliminada only after both server calls for it have
                         ' succeeded. A failure leaves the row in the Visada state.
-                        drDocs("Id_Estado_Resincronizacion") = Constantes.iTiposEstadosResincronizacion.Eliminada
+                        drDocs("Id_Estado_Resincronizacion") = ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.EliminadoEnCliente
 
                     End If
                 Next

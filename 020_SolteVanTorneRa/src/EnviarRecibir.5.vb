@@ -41,9 +41,9 @@ Partial Public Class EnviarRecibir
                 For Each dRow As DataRow In dSetDocs.Tables(0).Rows
                     bExiste = doc.bExisteDocumento(dRow("Id_Expediente"), dRow("Id_Documento"))
                     If bExiste = True Then
-                        dRow("Id_Estado_Resincronizacion") = ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.OK_RES
+                        dRow("Id_Estado_Resincronizacion") = ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.Resincronizado
                     Else
-                        dRow("Id_Estado_Resincronizacion") = ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.DOCUMENTO_RETIRADO
+                        dRow("Id_Estado_Resincronizacion") = ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.EliminadoEnCliente
                     End If
                 Next
             End If
@@ -513,7 +513,7 @@ Partial Public Class EnviarRecibir
         Dim iIdEntidadActual As Integer = Integer.MinValue
         Dim dbCmd As IDbCommand
         Try
-            dbCmd = ComponentesDeServidor.Sincronizacion.Consultas.dbCmdSelectIdEntidadDeColegiado(iIdColegiado)
+            dbCmd = ComponentesDeServidor.Consultas.dbCmdSelectIdEntidadDeColegiado(iIdColegiado)
             Dim objIdEntidadActual As Object = Database.Item("DBCentral").GetScalarFromQuery(dbCmd)
             If Not objIdEntidadActual Is Nothing Then
                 iIdEntidadActual = CType(objIdEntidadActual, Integer)

@@ -51,7 +51,7 @@ Partial Public Class EnviarRecibir
 
         Try
             'obtencion de las estructuras documentales a enviar
-            dbCmdEstructurasDocumentalesObs = dbCmdSelectEstructurasDocumentalesObservacionesAEnviar()
+            dbCmdEstructurasDocumentalesObs = MejoraConsultas.m_dbCmdSelectEstructurasDocumentalObservacionesAEnviar()
             ' Fills dSetIds directly under the name IdsEstructuraDocumentalObservaciones.
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdEstructurasDocumentalesObs, dSetIds, "IdsEstructuraDocumentalObservaciones")
 

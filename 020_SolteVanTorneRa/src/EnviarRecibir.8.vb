@@ -163,7 +163,7 @@ Public Partial Class EnviarRecibir
         Dim dbComando As IDbCommand = Nothing
 
         Try
-            dbComando = ComponentesDeServidor.Sincronizacion.Consultas.dbCmdSelectIdEntidadDeColegiado(iIdColegiado)
+            dbComando = ComponentesDeServidor.Consultas.dbCmdSelectIdEntidadDeColegiado(iIdColegiado)
             ' CInt turns a Nothing scalar into 0, but throws on DBNull.
             Dim iIdEntidad As Integer = CInt(Database("DBCentral").GetScalarFromQuery(dbComando))
 
@@ -248,21 +248,21 @@ Public Partial Class EnviarRecibir
             ' The specific names are checked before bTablasDocumentos, so "carpetas" always uses
             ' dbCmdSelectDatosExpedientes, whichever list it comes from.
             If oTabla.TableName.ToLower() = "datos_objetos_domicilios" Then
-                dbComando = ComponentesDeServidor.Sincronizacion.Consultas.dbCmdSelectDomiciliosPorExpedientes(oTabla.TableName, "Id_Objeto_Con_Domicilio", sWhereTabla)
+                dbComando = MejoraConsultas.m_dbCmdSelectDomiciliosPorExpedientes(oTabla.TableName, "Id_Objeto_Con_Domicilio", sWhereTabla)
             ElseIf oTabla.TableName.ToLower() = "expedientes" Then
-                dbComando = ComponentesDeServidor.Sincronizacion.Consultas.dbCmdSelectExpedientesConDocumentosColegiados(sWhereTabla)
+                dbComando = MejoraConsultas.m_dbCmdSelectExpedientesConDocumentosColegiados(sWhereTabla)
             ElseIf oTabla.TableName.ToLower() = "incidencias_documentos" Then
-                dbComando = ComponentesDeServidor.Sincronizacion.Consultas.dbCmdSelectIncidenciasDocumentos(sWhereTabla)
+                dbComando = MejoraConsultas.m_dbCmdSelectIncidenciasDocumentos(sWhereTabla)
             ElseIf oTabla.TableName.ToLower() = "carpetas" Then
                 dbComando = Consultas.dbCmdSelectDatosExpedientes(oTabla.TableName, sWhereTabla)
             ElseIf oTabla.TableName.ToLower() = "conceptos_economicos" OrElse oTabla.TableName.ToLower() = "conceptos_economicos_visado" Then
-                dbComando = ComponentesDeServidor.Sincronizacion.Consultas.dbCmdSelectDocumentosConceptosEconomicos(oTabla.TableName, sWhereTabla)
+                dbComando = MejoraConsultas.m_dbCmdSelectDocumentosConceptosEconomicos(oTabla.TableName, sWhereTabla)
             ElseIf oTabla.TableName.ToLower() = "minutas" Then
-                dbComando = ComponentesDeServidor.Sincronizacion.Consultas.dbCmdSelectDocumentosMinutas(oTabla.TableName, sWhereTabla)
+                dbComando = MejoraConsultas.m_dbCmdSelectDocumentosMinutas(oTabla.TableName, sWhereTabla)
             ElseIf oTabla.TableName.ToLower() = "documentos_colegiados_sociedades" Then
                 ' Built from the raw sWhere rather than sWhereTabla, so the colegiado ids are
                 ' matched against this table's Id_Colegiado_Sociedad and not Dc.Id_Colegiado.
-                dbComando = ComponentesDeServidor.Sincronizacion.Consultas.dbCmdSelectDocumentos_Colegiados_Sociedades_Sincro(sWhere.Replace(COLUMNA_PK, oTabla.TableName.ToLower() & ".Id_Colegiado_Sociedad"))
+                dbComando = MejoraConsultas.m_dbCmdSelectDocumentosColegiadosSociedades(sWhere.Replace(COLUMNA_PK, oTabla.TableName.ToLower() & ".Id_Colegiado_Sociedad"))
             ElseIf bTablasDocumentos = True Then ' Tabla Documentos o derivadas
                 dbComando = Consultas.dbCmdSelectDocumentosExpedientes(oTabla.TableName, sWhereTabla)
             Else
@@ -303,7 +303,7 @@ Public Partial Class EnviarRecibir
         Try
             sWhere = sWhere.Replace(COLUMNA_PK, "Dc.Id_Colegiado")
             sWhere = sWhere.Replace(TABLA_PEDIDA, "Estados_Documentos")
-            dbComando = ComponentesDeServidor.Sincronizacion.Consultas.dbCmdSelectEstadoDocumentoFechaModificacionCS(sWhere)
+            dbComando = MejoraConsultas.m_dbCmdSelectEstadoDocumentoFechaModificacionCS(sWhere)
             Database("DBCentral").GetDataSetFromQuery(dbComando, dSetDatosGestion, "Estados_Documentos")
             ' A row is unique only on these three columns together. A repeated triple makes this
             ' assignment throw, and the error is logged.

@@ -336,7 +336,7 @@ Partial Public Class EnviarRecibir
             For i = 0 To dSetRecuperados.Tables(0).Rows.Count - 1
                 iCmd = Consultas.dbCmdUpdateNullElementoFirmadoEnArchivo(CInt(dSetRecuperados.Tables(0).Rows(i).Item("id_elemento_firmado")))
                 Database.Item("DBCentral").ExecuteQuery(iCmd)
-                oFirmaDigital.BorrarElementoFirmado(CInt(dSetRecuperados.Tables(0).Rows(i).Item("id_elemento_firmado")))
+                oFirmaDigital.BorrarElementoFirmadoInstanciasFirmasArchivo(CInt(dSetRecuperados.Tables(0).Rows(i).Item("id_elemento_firmado")))
             Next
 
         Catch ex As LogSavedException

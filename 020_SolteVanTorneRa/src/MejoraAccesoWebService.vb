@@ -233,7 +233,7 @@ Public Class MejoraAccesoWebService
         End Select
     End Sub
 
-    Public Shared Function EjecutarConAutentificacionPaginado(ByVal NumSerieToken As String, ByVal FirmaDeNumSerieToken As String, ByVal Clase As String, ByVal Metodo As String, ByVal Parametros() As Object) As Object
+    Public Shared Function EjecutarConAutentificacionPaginado(ByVal NumSerieToken As String, ByVal FirmaDeNumSerieToken As String, ByVal Clase As String, ByVal Metodo As String, ByVal ParamArray Parametros() As Object) As Object
         Dim oAsyncRes As IAsyncResult
         Dim iTamanoPagina As Integer
         Try
@@ -271,7 +271,7 @@ Public Class MejoraAccesoWebService
         End Try
     End Function
 
-    Public Shared Function EjecutarConAutentificacion(ByVal NumSerieToken As String, ByVal FirmaDeNumSerieToken As String, ByVal Clase As String, ByVal Metodo As String, ByVal Parametros() As Object) As Object
+    Public Shared Function EjecutarConAutentificacion(ByVal NumSerieToken As String, ByVal FirmaDeNumSerieToken As String, ByVal Clase As String, ByVal Metodo As String, ByVal ParamArray Parametros() As Object) As Object
 
         Dim oAsyncRes As IAsyncResult
         Try
@@ -309,7 +309,7 @@ Public Class MejoraAccesoWebService
         End Try
     End Function
 
-    Public Shared Function Ejecutar(ByVal Clase As String, ByVal Metodo As String, ByVal Parametros() As Object) As Object
+    Public Shared Function Ejecutar(ByVal Clase As String, ByVal Metodo As String, ByVal ParamArray Parametros() As Object) As Object
         Dim oAsyncRes As IAsyncResult
         Try
             m_sResultWebService = Nothing

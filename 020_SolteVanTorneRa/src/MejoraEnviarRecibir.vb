@@ -191,11 +191,11 @@ Public Class MejoraEnviarRecibir
                     oDS_InfoPreSincro = oRecibirInformacion.RecibirDatosPreSincro()
                     PreSincro(oDS_InfoPreSincro)
 
-                    oDS_PrepararInfo = oPrepararInformacion.PrepararInformacion(m_sNumSerie, m_sFirmaNumSerieToken)
+                    oDS_PrepararInfo = oPrepararInformacion.obtenerDataSetPrimeraSincronizacion(m_sNumSerie, m_sFirmaNumSerieToken)
                     Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextEnviandoDatos"), True, False)
-                    oEnviarInformacion.EnviarInformacion(m_sNumSerie, m_sFirmaNumSerieToken, oDS_PrepararInfo)
+                    oEnviarInformacion.Enviar(m_sNumSerie, m_sFirmaNumSerieToken, oDS_PrepararInfo)
                     Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextRecbiendoDatos"), False, False)
-                    oDS_RecibirInfo = oRecibirInformacion.RecibirInformacion(oArrayDirectoriosAntiguos, oArrayDirectoriosNuevos, False)
+                    oDS_RecibirInfo = oRecibirInformacion.RecibirInformacionNueva(oArrayDirectoriosAntiguos, oArrayDirectoriosNuevos, False)
 
                     ActualizarFechas(oDS_RecibirInfo)
                     Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextFinalizandoSincronizacion"), True, False)
@@ -773,7 +773,7 @@ Public Class MejoraEnviarRecibir
 
         Try
             Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextComprobandoUltimaSincronizacion"), False, False)
-            ds = oRecibirInformacion.RecibirInformacion(oArrayDirectoriosAntiguos, oArrayDirectoriosNuevos, True)
+            ds = oRecibirInformacion.RecibirInformacionNueva(oArrayDirectoriosAntiguos, oArrayDirectoriosNuevos, True)
 
             ActualizarFechas(ds)
             ConfirmarSincronizacion()
@@ -1383,7 +1383,7 @@ Public Class MejoraEnviarRecibir
                 ' row points to a removed element.
                 dbCmd = Consultas.dbCmdUpdateNullElementoFirmadoEnArchivo(dsElementosFirmados.Tables(0).Rows(i).Item("id_elemento_firmado"))
                 Database.Item("DBCentral").ExecuteQuery(dbCmd)
-                [oF].BorrarElementoFirmado(dsElementosFirmados.Tables(0).Rows(i).Item("id_elemento_firmado"))
+                [oF].BorrarElementoFirmadoInstanciasFirmasArchivo(dsElementosFirmados.Tables(0).Rows(i).Item("id_elemento_firmado"))
             Next
 
         Catch oLogEx As LogSavedException

@@ -451,7 +451,7 @@ Public Class PrepararInformacion
 
         Try
 
-            dbCmd = ComponentesDeServidor.Sincronizacion.Consultas.dbCmdSelectIdEntidadDeColegiado(iIdColegiado)
+            dbCmd = ComponentesDeServidor.Consultas.dbCmdSelectIdEntidadDeColegiado(iIdColegiado)
             objResultado = Database("DBCentral").GetScalarFromQuery(dbCmd)
             If objResultado IsNot Nothing Then
                 iIdEntidadActual = CInt(objResultado)
@@ -1150,7 +1150,7 @@ Public Class PrepararInformacion
             For iIdEntidad = 0 To dsDatosNuevos.Tables("Nuevos_DATOS_ENTIDADES_Entidades").Rows.Count - 1
 
                 'Solo nos interesan las Personas o Organismos nuevos
-                If CType(dsDatosNuevos.Tables("Nuevos_DATOS_ENTIDADES_Entidades").Rows(iIdEntidad).Item("id_tipo_entidad"), TiposEntidades) = TiposEntidades.PERSONA Then
+                If CType(dsDatosNuevos.Tables("Nuevos_DATOS_ENTIDADES_Entidades").Rows(iIdEntidad).Item("id_tipo_entidad"), TiposEntidades) = TiposEntidades.Personas Then
                     alIdsEntidadesPersona.Add(dsDatosNuevos.Tables("Nuevos_DATOS_ENTIDADES_Entidades").Rows(iIdEntidad).Item("id_entidad"))
                 Else
                     alIdsEntidadesOrganismo.Add(dsDatosNuevos.Tables("Nuevos_DATOS_ENTIDADES_Entidades").Rows(iIdEntidad).Item("id_entidad"))
@@ -1191,7 +1191,7 @@ Public Class PrepararInformacion
             For iIdEntidad = 0 To dsDatosNuevos.Tables("Nuevos_DATOS_ENTIDADES_Entidades").Rows.Count - 1
 
                 'Solo nos interesan las Personas o Organismos nuevos
-                If CType(dsDatosNuevos.Tables("Nuevos_DATOS_ENTIDADES_Entidades").Rows(iIdEntidad).Item("id_tipo_entidad"), TiposEntidades) = TiposEntidades.PERSONA Then
+                If CType(dsDatosNuevos.Tables("Nuevos_DATOS_ENTIDADES_Entidades").Rows(iIdEntidad).Item("id_tipo_entidad"), TiposEntidades) = TiposEntidades.Personas Then
                     alIdsEntidadesPersona.Add(dsDatosNuevos.Tables("Nuevos_DATOS_ENTIDADES_Entidades").Rows(iIdEntidad).Item("id_entidad"))
                 Else
                     alIdsEntidadesOrganismo.Add(dsDatosNuevos.Tables("Nuevos_DATOS_ENTIDADES_Entidades").Rows(iIdEntidad).Item("id_entidad"))

@@ -600,6 +600,45 @@ Public Class FormEntidadesObraOficialCode
 
     End Sub
 
+    ''' <summary>
+    ''' The simple search's results: a single one is taken as chosen; several are shown in the results
+    ''' form, and the rows chosen there come back through m_frmResultadosBusqueda_DataSelected.
+    ''' </summary>
+    Friend Sub PanelBusquedaSencilla_ResultadosDisponibles(ByVal dTablaResultados As System.Data.DataTable, ByVal iCuentaResultados As Integer, ByVal dColumnasBasicas As System.Collections.ArrayList, ByVal sFiltro As String, ByVal iOrderingColumn As Integer, ByVal iOrderingDirection As Generic.ServiceComponents.Utilities.DataOrdering)
+        Dim DataRowsCollection As System.Collections.ArrayList
+        Try
+            If iCuentaResultados = 0 Then
+                Gui.Forms.WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString("TextBusquedaSinResultados"))
+            ElseIf iCuentaResultados = 1 Then
+                DataRowsCollection = New System.Collections.ArrayList(1)
+                DataRowsCollection.Add(dTablaResultados.Rows(0))
+                oGestorBusquedaAvanzada_DataSelected(m_oForm.PanelBusquedaSencilla.EntidadABuscar, DataRowsCollection)
+            Else
+                m_frmResultadosBusqueda = New FormResultados
+                m_frmResultadosBusqueda.EntidadABuscar = m_oForm.PanelBusquedaSencilla.EntidadABuscar
+                m_frmResultadosBusqueda.OrderingColumn = iOrderingColumn
+                m_frmResultadosBusqueda.OrderingDirection = iOrderingDirection
+                m_frmResultadosBusqueda.RegisterCount = iCuentaResultados
+                m_frmResultadosBusqueda.Consulta = m_oForm.PanelBusquedaSencilla.Consulta
+                m_frmResultadosBusqueda.MultipleSelection = False
+                m_frmResultadosBusqueda.BasicColumns = dColumnasBasicas
+                m_frmResultadosBusqueda.Bind(dTablaResultados)
+                m_frmResultadosBusqueda.ShowBasicColumnsOnly()
+                EstablecerAspectoFormularioResultados(m_frmResultadosBusqueda)
+                m_frmResultadosBusqueda.ShowDialog()
+            End If
+        Catch eLogSaved As Generic.Log.LogSavedException
+            Throw eLogSaved
+        Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex, iCuentaResultados, sFiltro)
+            Throw New Generic.Log.LogSavedException()
+        End Try
+    End Sub
+
+    Private Sub m_frmResultadosBusqueda_DataSelected(ByVal iEntidad As ComponentesDeServidor.Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As System.Collections.ArrayList) Handles m_frmResultadosBusqueda.DataSelected
+        oGestorBusquedaAvanzada_DataSelected(iEntidad, DataRowsCollection)
+    End Sub
+
     Friend Sub PanelBusquedaSencilla_MostrarBusquedaAvanzada(ByVal iEntidad As ComponentesDeServidor.Constantes.TiposEntidadesBuscables)
 
         Try

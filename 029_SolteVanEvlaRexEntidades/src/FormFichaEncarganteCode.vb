@@ -698,6 +698,45 @@ Public Class FormFichaEncarganteCode
     ''' A new manager is created for each search. Because the field is WithEvents, assigning it
     ''' detaches the handlers from the previous manager.
     ''' </summary>
+    ''' <summary>
+    ''' The simple search's results: a single one is taken as chosen; several are shown in the results
+    ''' form, and the rows chosen there come back through m_frmResultadosBusqueda_DataSelected.
+    ''' </summary>
+    Friend Sub PanelBusquedaSencillaEncargantes_ResultadosDisponibles(ByVal dTablaResultados As System.Data.DataTable, ByVal iCuentaResultados As Integer, ByVal dColumnasBasicas As System.Collections.ArrayList, ByVal sFiltro As String, ByVal iOrderingColumn As Integer, ByVal iOrderingDirection As Generic.ServiceComponents.Utilities.DataOrdering)
+        Dim DataRowsCollection As System.Collections.ArrayList
+        Try
+            If iCuentaResultados = 0 Then
+                Gui.Forms.WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString("TextBusquedaSinResultados"))
+            ElseIf iCuentaResultados = 1 Then
+                DataRowsCollection = New System.Collections.ArrayList(1)
+                DataRowsCollection.Add(dTablaResultados.Rows(0))
+                oGestorBusquedaAvanzada_DataSelected(Me.m_frmFichaEncargante.PanelBusquedaSencillaEncargantes.EntidadABuscar, DataRowsCollection)
+            Else
+                m_frmResultadosBusqueda = New FormResultados
+                m_frmResultadosBusqueda.EntidadABuscar = Me.m_frmFichaEncargante.PanelBusquedaSencillaEncargantes.EntidadABuscar
+                m_frmResultadosBusqueda.OrderingColumn = iOrderingColumn
+                m_frmResultadosBusqueda.OrderingDirection = iOrderingDirection
+                m_frmResultadosBusqueda.RegisterCount = iCuentaResultados
+                m_frmResultadosBusqueda.Consulta = Me.m_frmFichaEncargante.PanelBusquedaSencillaEncargantes.Consulta
+                m_frmResultadosBusqueda.MultipleSelection = False
+                m_frmResultadosBusqueda.BasicColumns = dColumnasBasicas
+                m_frmResultadosBusqueda.Bind(dTablaResultados)
+                m_frmResultadosBusqueda.ShowBasicColumnsOnly()
+                EstablecerAspectoFormularioResultados(m_frmResultadosBusqueda)
+                m_frmResultadosBusqueda.ShowDialog()
+            End If
+        Catch eLogSaved As Generic.Log.LogSavedException
+            Throw eLogSaved
+        Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex, iCuentaResultados, sFiltro)
+            Throw New Generic.Log.LogSavedException()
+        End Try
+    End Sub
+
+    Private Sub m_frmResultadosBusqueda_DataSelected(ByVal iEntidad As ComponentesDeServidor.Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As System.Collections.ArrayList) Handles m_frmResultadosBusqueda.DataSelected
+        oGestorBusquedaAvanzada_DataSelected(iEntidad, DataRowsCollection)
+    End Sub
+
     Friend Sub PanelBusquedaSencillaEncargantes_MostrarBusquedaAvanzada(ByVal iEntidad As ComponentesDeServidor.Constantes.TiposEntidadesBuscables)
         Try
             Me.oGestorBusquedaAvanzada = New GestorBusquedaAvanzada(Me.m_frmFichaEncargante, CInt(iEntidad), EstadoDeUsuario.UsuarioConectado)
@@ -1518,7 +1557,7 @@ Public Class FormFichaEncarganteCode
 
                 If Me.m_dSetTipos.Tables("Regiones") Is Nothing Then
                     oDBCache.DameTablaSelect(Me.m_dSetTipos, "Regiones", _
-                        Consultas.sQuerySelectAreasGeograficas(Generic.Resources.ResourcesPool.ActualLanguage, ComponentesDeServidor.Constantes.NumEstructura.ESTRUCTURA_REGIONES))
+                        Consultas.sQuerySelectAreasGeograficas(Generic.Resources.ResourcesPool.ActualLanguage, ComponentesDeServidor.Constantes.AmbitosAreasGeograficas.Region))
                 End If
 
                 drArrTmp = Me.m_dSetTipos.Tables("Regiones").Select("ID_Padre_area = " & _
@@ -1559,7 +1598,7 @@ Public Class FormFichaEncarganteCode
             oDBCache = New CacheBDCliente
             If Me.m_dSetTipos.Tables("Paises") Is Nothing Then
                 oDBCache.DameTablaSelect(Me.m_dSetTipos, "Paises", _
-                        Consultas.sQuerySelectAreasGeograficas(Generic.Resources.ResourcesPool.ActualLanguage, ComponentesDeServidor.Constantes.NumEstructura.ESTRUCTURA_PAISES))
+                        Consultas.sQuerySelectAreasGeograficas(Generic.Resources.ResourcesPool.ActualLanguage, ComponentesDeServidor.Constantes.AmbitosAreasGeograficas.Pais))
             End If
 
             Me.m_frmFichaEncargante.WinComboPais.DataSource = Me.m_dSetTipos.Tables("Paises")

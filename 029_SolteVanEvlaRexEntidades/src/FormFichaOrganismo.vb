@@ -488,7 +488,7 @@ Public Class FormFichaOrganismo
         Try
             ' This uses the same call as MenuVerDocumentos, but with the delegation code of the
             ' logged-in user.
-            Me.m_oMeFormFichaOrganismoCode.MenuVerDocumentos(SolteVan.EvlaRex.Seguridad.EstadoDeUsuario.CodigoDelegacion)
+            Me.m_oMeFormFichaOrganismoCode.MenuVerDocumentos(SolteVan.EvlaRex.EstadoDeUsuario.CodigoDelegacion)
         Catch oEx1 As Generic.Log.LogSavedException
             Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, oEx1.Message)
         Catch oEx2 As Exception
@@ -503,7 +503,7 @@ Public Class FormFichaOrganismo
         Try
             ' This uses the same call as MenuVerExpedientes, but with the delegation code of the
             ' logged-in user.
-            Me.m_oMeFormFichaOrganismoCode.MenuVerExpedientes(SolteVan.EvlaRex.Seguridad.EstadoDeUsuario.CodigoDelegacion)
+            Me.m_oMeFormFichaOrganismoCode.MenuVerExpedientes(SolteVan.EvlaRex.EstadoDeUsuario.CodigoDelegacion)
         Catch oEx1 As Generic.Log.LogSavedException
             Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, oEx1.Message)
         Catch oEx2 As Exception

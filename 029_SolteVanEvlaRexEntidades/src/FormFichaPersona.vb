@@ -127,7 +127,7 @@ Public Class FormFichaPersona
             ' administration menu.
             If Not Permisos.PermisosUsuario Is Nothing Then
 
-                m_bPermisosAdministrador = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.CSU_ADMINISTRADORES)
+                m_bPermisosAdministrador = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.AdministradorGlobal)
 
             Else
                 'Permitir el acceso al formulario pero son sólo permisos de consulta.
@@ -178,7 +178,7 @@ Public Class FormFichaPersona
     Protected Friend WithEvents WinMenuImprimirSobres As Gui.Forms.WinXPContextMenuItem
 
     ''' <summary>
-    ''' Which groups exist depends on Constantes.TORNERA and on administrator rights, so
+    ''' Which groups exist depends on ComponentesDeServidor.Constantes.TORNERA and on administrator rights, so
     ''' several menu item fields stay Nothing. Any code that touches them must check for Nothing
     ''' first.
     ''' </summary>
@@ -208,7 +208,7 @@ Public Class FormFichaPersona
 
         ' The delegation groups are built only outside TORNERA mode. In that mode
         ' WinMenuVerExpedientesDelegacion and WinMenuVerDocumentosDelegacion stay Nothing.
-        If Not Constantes.TORNERA Then
+        If Not ComponentesDeServidor.Constantes.TORNERA Then
             Dim WinXPContextMenu6 As New Gui.Forms.WinXPContextMenu
             WinXPContextMenu6.ResourceKeyForText = "TextVacio"
             WinMenuVerExpedientesDelegacion = WinXPContextMenu6.AddMenuItem("TextVerExpedientesDelegacion", AddressOf MenuVerExpedientesDelegacion)
@@ -222,7 +222,7 @@ Public Class FormFichaPersona
         ' data, addresses, phones, e-mails and tax ID. A Nothing code compares equal to "" in
         ' Visual Basic, so the constructors that don't set it leave the items enabled. Outside
         ' this mode the items are never disabled here.
-        If Constantes.TORNERA And m_sDocumentoCodigo <> "" Then
+        If ComponentesDeServidor.Constantes.TORNERA And m_sDocumentoCodigo <> "" Then
 
             WinMenuEditarDatos.Enabled = False
             WinMenuEditarDirecciones.Enabled = False
@@ -233,7 +233,7 @@ Public Class FormFichaPersona
         End If
 
         ' WinMenuImprimirSobres and WinMenuRefrescar exist only outside TORNERA mode.
-        If Not Constantes.TORNERA Then
+        If Not ComponentesDeServidor.Constantes.TORNERA Then
 
             Dim WinXPContextMenu3 As New Gui.Forms.WinXPContextMenu
             WinXPContextMenu3.ResourceKeyForText = "TextOtros"
@@ -257,7 +257,7 @@ Public Class FormFichaPersona
 
             ' The conversion item is also left out in TORNERA mode, even for
             ' administrators.
-            If Not Constantes.TORNERA Then m_oWinMenuConvertirAOrganismo = WinXPContextMenuAdmin.AddMenuItem("TextConvertirAOrganismo", AddressOf MenuConvertirAOrganismo)
+            If Not ComponentesDeServidor.Constantes.TORNERA Then m_oWinMenuConvertirAOrganismo = WinXPContextMenuAdmin.AddMenuItem("TextConvertirAOrganismo", AddressOf MenuConvertirAOrganismo)
 
             m_WXPcontextMenu.AddContextMenu(WinXPContextMenuAdmin)
 
@@ -509,7 +509,7 @@ Public Class FormFichaPersona
 
     Protected Sub MenuVerDocumentosDelegacion(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
-            m_oMeFormFichaPersonaCode.MenuVerDocumentos(Seguridad.EstadoDeUsuario.CodigoDelegacion)
+            m_oMeFormFichaPersonaCode.MenuVerDocumentos(EstadoDeUsuario.CodigoDelegacion)
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
@@ -520,7 +520,7 @@ Public Class FormFichaPersona
 
     Protected Sub MenuVerExpedientesDelegacion(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
-            m_oMeFormFichaPersonaCode.MenuVerExpedientes(Seguridad.EstadoDeUsuario.CodigoDelegacion)
+            m_oMeFormFichaPersonaCode.MenuVerExpedientes(EstadoDeUsuario.CodigoDelegacion)
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception

@@ -4,7 +4,7 @@ Imports Generic.Log
 Imports Generic.Log.Client.LogClient
 Imports Generic.Resources.ResourcesPool
 Imports Gui.Forms.WinMsgForm
-Imports SolteVan.ComponentesDeServidor.Seguridad.EstadoDeUsuario
+Imports SolteVan.EvlaRex.EstadoDeUsuario
 Imports SolteVan.EvlaRex.InformesEImpresion
 Imports SolteVan.ComponentesDeServidor.Entidades.Persona
 Imports SolteVan.ComponentesDeServidor.Entidades
@@ -619,7 +619,7 @@ Public Class FormFichaPersonaCode
         Try
             Dim oPersona As New ComponentesDeServidor.Entidades.Persona
             oPersona.ConvertirAOrganismo (m_frmMeFormFichaPersona.IdEntidad, _
-                                        ComponentesDeServidor.Seguridad.EstadoDeUsuario.UsuarioConectado)
+                                        EvlaRex.EstadoDeUsuario.UsuarioConectado)
             ' FormId is cleared before the organism form for the same IdEntidad is shown.
             m_frmMeFormFichaPersona.FormId = ""
 

@@ -465,7 +465,7 @@ Public Class FormFusionEntidadesCode
         Dim oFiltrosPredefinidos As FiltrosPredefinidosServidor
         Dim sCondiciones As String
         Dim iNumeroParametros As Integer = 2  ' nombre y nif
-        Dim oOrden As DataOrdering = DataOrdering.Nombre
+        Dim oOrden As DataOrdering = DataOrdering.Ascending
 
         Try
             oFiltrosPredefinidos = New FiltrosPredefinidosServidor

@@ -63,7 +63,7 @@ Partial Public Module Consultas
             sbSql.Append(iIdColegiado)
 
             'Creamos el comando
-            dbCmd = ModGen.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
+            dbCmd = Generic.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
 
         Catch ex As Exception
 
@@ -138,7 +138,7 @@ Partial Public Module Consultas
             End If
 
             'Creamos el comando
-            dbCmd = ModGen.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
+            dbCmd = Generic.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
 
         Catch ex As Exception
 
@@ -200,7 +200,7 @@ Partial Public Module Consultas
             sbSql.Append(iIdColegiado)
 
             'Creamos el comando
-            dbCmd = ModGen.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
+            dbCmd = Generic.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
 
         Catch ex As Exception
 
@@ -249,9 +249,9 @@ Partial Public Module Consultas
             ' All three literals go through QueryLiteral.FromNumber, both here and in the
             ' second SELECT. Both halves must keep identical filters and column order for the
             ' UNION.
-            sbSql.Append("WHERE (((Documentos_Colegiados_Funciones.Id_Expediente) = " & ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
-            sbSql.Append(") AND ((Documentos_Colegiados_Funciones.Id_Documento)=" & ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
-            sbSql.Append(") AND ((ARQ_Colegiados.Id_Entidad)=" & ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdEntidad) & "))")
+            sbSql.Append("WHERE (((Documentos_Colegiados_Funciones.Id_Expediente) = " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSql.Append(") AND ((Documentos_Colegiados_Funciones.Id_Documento)=" & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+            sbSql.Append(") AND ((ARQ_Colegiados.Id_Entidad)=" & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdEntidad) & "))")
             sbSql.Append(" AND Documentos_Colegiados_Funciones.fecha_final is null ")
             ' UNION rather than UNION ALL collapses a function that appears in both tables
             ' into one row.
@@ -261,13 +261,13 @@ Partial Public Module Consultas
             sbSql.Append("SELECT Documentos_Colegiados_Sociedades_Funciones.Id_Expediente, Documentos_Colegiados_Sociedades_Funciones.Id_Documento, ARQ_Colegiados.Id_Entidad, Documentos_Colegiados_Sociedades_Funciones.Id_Funcion ")
             sbSql.Append("FROM Documentos_Colegiados_Sociedades_Funciones ")
             sbSql.Append("INNER JOIN ARQ_Colegiados ON Documentos_Colegiados_Sociedades_Funciones.Id_Colegiado = ARQ_Colegiados.Id_Colegiado ")
-            sbSql.Append("WHERE (((Documentos_Colegiados_Sociedades_Funciones.Id_Expediente) = " & ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
-            sbSql.Append(") AND ((Documentos_Colegiados_Sociedades_Funciones.Id_Documento)=" & ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
-            sbSql.Append(") AND ((ARQ_Colegiados.Id_Entidad)=" & ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdEntidad) & "))")
+            sbSql.Append("WHERE (((Documentos_Colegiados_Sociedades_Funciones.Id_Expediente) = " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSql.Append(") AND ((Documentos_Colegiados_Sociedades_Funciones.Id_Documento)=" & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+            sbSql.Append(") AND ((ARQ_Colegiados.Id_Entidad)=" & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdEntidad) & "))")
             sbSql.Append(" AND Documentos_Colegiados_Sociedades_Funciones.fecha_final is null ")
 
             'Creamos el comando
-            dbCmd = ModGen.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
+            dbCmd = Generic.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
 
         Catch ex As Exception
 
@@ -307,9 +307,9 @@ Partial Public Module Consultas
         Try
 
             ' Any provider other than SQL Server falls through to the OleDb text.
-            Select Case ModGen.Databases.Database.Item("DBCentral").CurrentDBProvider
+            Select Case Generic.Databases.Database.Item("DBCentral").CurrentDBProvider
 
-                Case ModGen.Databases.Database.SupportedDBProviders.SqlServer
+                Case Generic.Databases.Database.SupportedDBProviders.SqlServer
 
                     Return dbCmdSelectEncargantesDocumentoSqlServer(iIdExpediente, iIdDocumento, bSoloEncargantes)
 
@@ -341,9 +341,9 @@ Partial Public Module Consultas
         ' Chooses the provider-specific query that lists a document's professionals.
         Try
 
-            Select Case ModGen.Databases.Database.Item("DBCentral").CurrentDBProvider
+            Select Case Generic.Databases.Database.Item("DBCentral").CurrentDBProvider
 
-                Case ModGen.Databases.Database.SupportedDBProviders.SqlServer
+                Case Generic.Databases.Database.SupportedDBProviders.SqlServer
 
                     Return dbCmdSelectProfesionalesDocumentoSqlServer(iIdExpediente, iIdDocumento)
 
@@ -391,7 +391,7 @@ Partial Public Module Consultas
 
 
             'Creamos el comando
-            dbCmd = ModGen.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
+            dbCmd = Generic.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
 
         Catch ex As Exception
 
@@ -446,10 +446,10 @@ Partial Public Module Consultas
             sbSql.Append(" DATOS_ENTIDADES_Organismos ON DATOS_ENTIDADES_Entidades.Id_Entidad = DATOS_ENTIDADES_Organismos.Id_Entidad")
             sbSql.Append(" WHERE ")
             sbSql.Append(" Histo_Encargantes_Expediente.Id_Expediente = ")
-            sbSql.Append(ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSql.Append(Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
             sbSql.Append(" AND Histo_Encargantes_Expediente.Id_Documento = ")
-            sbSql.Append(ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
-            dbCmd = ModGen.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
+            sbSql.Append(Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+            dbCmd = Generic.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
 
         Catch ex As Exception
 
@@ -511,10 +511,10 @@ Partial Public Module Consultas
             sbSql.Append(" DATOS_ENTIDADES_Organismos ON DATOS_ENTIDADES_Entidades.Id_Entidad = DATOS_ENTIDADES_Organismos.Id_Entidad")
             sbSql.Append(" WHERE ")
             sbSql.Append(" Documentos_Encargantes.Id_Expediente = ")
-            sbSql.Append(ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSql.Append(Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
             If iIdDocumento <> 0 Then
                 sbSql.Append(" AND Documentos_Encargantes.Id_Documento = ")
-                sbSql.Append(ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+                sbSql.Append(Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             End If
             ' Both SELECTs of the UNION must return the same number of columns in the same
             ' order. That is why Id_Propietario is appended to both under the same
@@ -543,13 +543,13 @@ Partial Public Module Consultas
                 sbSql.Append(" DATOS_ENTIDADES_Personas ON DATOS_ENTIDADES_Entidades.Id_Entidad = DATOS_ENTIDADES_Personas.Id_Entidad ")
                 sbSql.Append(" WHERE ")
                 sbSql.Append(" Encargantes_representantes.Id_Expediente = ")
-                sbSql.Append(ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+                sbSql.Append(Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
                 If iIdDocumento <> 0 Then
                     sbSql.Append(" AND Encargantes_representantes.Id_Documento = ")
-                    sbSql.Append(ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+                    sbSql.Append(Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
                 End If
             End If
-            dbCmd = ModGen.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
+            dbCmd = Generic.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
 
         Catch ex As Exception
 
@@ -602,10 +602,10 @@ Partial Public Module Consultas
 
             sbSql.Append("WHERE ")
             sbSql.Append("Documentos_Encargantes.Id_Expediente = ")
-            sbSql.Append(ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            sbSql.Append(Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
             If iIdDocumento <> 0 Then
                 sbSql.Append(" AND Documentos_Encargantes.Id_Documento = ")
-                sbSql.Append(ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+                sbSql.Append(Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             End If
             ' Both SELECTs here return eight columns. Anything added to one has to be added to
             ' the other, or the UNION fails.
@@ -623,10 +623,10 @@ Partial Public Module Consultas
 
                 sbSql.Append(" WHERE ")
                 sbSql.Append(" Encargantes_representantes.Id_Expediente = ")
-                sbSql.Append(ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+                sbSql.Append(Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
                 If iIdDocumento <> 0 Then
                     sbSql.Append(" AND Encargantes_representantes.Id_Documento = ")
-                    sbSql.Append(ModGen.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
+                    sbSql.Append(Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
                 End If
             End If
 
@@ -635,7 +635,7 @@ Partial Public Module Consultas
             ' together.
             sbSql.Append(" order by id_encargante ")
             'Creamos el comando
-            dbCmd = ModGen.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
+            dbCmd = Generic.Databases.Database.Item("DBCentral").NewCommand(sbSql.ToString)
 
         Catch ex As Exception
 

@@ -323,7 +323,7 @@ Partial Public Class Documento
                 ' The fee-delivery work type is checked with the commission's own phase, procedure
                 ' and participant tables. The listed works at 274 are checked without participant
                 ' tables.
-                WebCeComprobacionesCompletasInsertTrabajo(dTableMensajesProcesado, bEncomendaModificada, bTrabajoAdministrativoExistente, bIgnorarObservaciones, iIdioma, iIdEntidadPropietario, iIdExpediente, dtFechaEntrada, IdTipoGrupoObra, IdTipoTramiteMunicipal, IdTipoFase, IdTipoTramite, TiposTrabajos.Constantes.I_TipoTrabajoEntregaTasas, dTableColegiados, dTablePromotores, dTableProfesionales)
+                WebCeComprobacionesCompletasInsertTrabajo(dTableMensajesProcesado, bEncomendaModificada, bTrabajoAdministrativoExistente, bIgnorarObservaciones, iIdioma, iIdEntidadPropietario, iIdExpediente, dtFechaEntrada, IdTipoGrupoObra, IdTipoTramiteMunicipal, IdTipoFase, IdTipoTramite, ComponentesDeServidor.Constantes.ID_TIPO_DOCUMENTO_COMUNICACION_ENCOMENDA, dTableColegiados, dTablePromotores, dTableProfesionales)
             End If
 
             If Not bEncomendaModificada Then
@@ -346,14 +346,14 @@ Partial Public Class Documento
                 ' Before this line a True flag means a check failed. From here it holds the write
                 ' result, and True means the commission was stored, which is what allows the works
                 ' below to be inserted.
-                bEncomendaModificada = WebCeOperacionesAltaModificacionEncomenda(dTableMensajesProcesado, iIdExpediente, dtFechaEntrada, IdTipoGrupoObra, IdTipoTramiteMunicipal, IdTipoFase, IdTipoTramite, ComponentesDeServidor.Constantes.TiposTrabajos.Constantes.I_TipoTrabajoEntregaTasas, iEnvioAdministracion, dTableColegiados, dTablePromotores, dTableProfesionales, sEstadoEncomenda, dSet, iIdioma, iIdEntidadPropietario, sUsuario)
+                bEncomendaModificada = WebCeOperacionesAltaModificacionEncomenda(dTableMensajesProcesado, iIdExpediente, dtFechaEntrada, IdTipoGrupoObra, IdTipoTramiteMunicipal, IdTipoFase, IdTipoTramite, ComponentesDeServidor.Constantes.ID_TIPO_DOCUMENTO_COMUNICACION_ENCOMENDA, iEnvioAdministracion, dTableColegiados, dTablePromotores, dTableProfesionales, sEstadoEncomenda, dSet, iIdioma, iIdEntidadPropietario, sUsuario)
                 '********* Va a haber Enter de Expediente y ni Duplicarse ni Cancelarse
                 If bEncomendaModificada Then
 
                     For Each dRow In dTableTrabajos.Rows
                         ' Fee-delivery rows are skipped because that work type was already passed
                         ' to the commission write above.
-                        If Not dRow("id_tipo_trabajo") = TiposTrabajos.Constantes.I_TipoTrabajoEntregaTasas Then
+                        If Not dRow("id_tipo_trabajo") = ComponentesDeServidor.Constantes.ID_TIPO_DOCUMENTO_COMUNICACION_ENCOMENDA Then
                             dSet = WebCeInsertTrabajo(iIdExpediente, dtFechaEntrada, IdTipoGrupoObra, IdTipoTramiteMunicipal, dRow("id_tipo_fase"), dRow("id_tipo_tramite"), dRow("id_tipo_trabajo"), Nothing, dRow("Es_Trabajo_Nuevo"), dRow("Es_Trabajo_Modificado_Correcion_Basica"), dRow("Es_Trabajo_Modificado_Sustancial"), dRow("Es_Trabajo_Modificado_Requerido_Administracion"), dRow("Envio_Administracion"), dTableColegiados, dTablePromotores, dTableProfesionales, iIdEntidadPropietario, iIdioma, bIgnorarObservaciones, sUsuario)
                             'En este punto la tabla "trabajos" sobra por implementación
                             If Not dSet.Tables("trabajos") Is Nothing Then
@@ -376,7 +376,7 @@ Partial Public Class Documento
                 ' The state can be "30" here only if the failure came from the modification check
                 ' at 281.
                 If sEstadoEncomenda = "30" Then
-                    WebCeOperacionesAltaModificacionEncomenda(dTableMensajesProcesado, iIdExpediente, dtFechaEntrada, IdTipoGrupoObra, IdTipoTramiteMunicipal, IdTipoFase, IdTipoTramite, ComponentesDeServidor.Constantes.TiposTrabajos.Constantes.I_TipoTrabajoEntregaTasas, iEnvioAdministracion, dTableColegiados, dTablePromotores, dTableProfesionales, sEstadoEncomenda, dSet, iIdioma, iIdEntidadPropietario, sUsuario)
+                    WebCeOperacionesAltaModificacionEncomenda(dTableMensajesProcesado, iIdExpediente, dtFechaEntrada, IdTipoGrupoObra, IdTipoTramiteMunicipal, IdTipoFase, IdTipoTramite, ComponentesDeServidor.Constantes.ID_TIPO_DOCUMENTO_COMUNICACION_ENCOMENDA, iEnvioAdministracion, dTableColegiados, dTablePromotores, dTableProfesionales, sEstadoEncomenda, dSet, iIdioma, iIdEntidadPropietario, sUsuario)
                 End If
 
             End If

@@ -207,7 +207,7 @@ Partial Public Class EstructuraDocumental
     Public Function GetInfoPropiedadesArchivosColeccion(ByVal iIdsArchivos() As Integer, ByRef sResultado As String) As String
         Dim filtro As String = "("
         Dim iIdArchivo As Integer
-        Dim oManager As New Generic.Pdf.PdfManager
+        Dim oManager As New PdfManager
         Dim oAsientoCtrl As New Expediente
         Dim oConcellos As New Expediente.Archivos_Info_Propiedades
         Try

@@ -502,7 +502,7 @@ Partial Public Class EstructuraDocumental
 
         Dim oEstructuraDocServer As EstructuraDocumental
         Dim dbtrans As IDbTransaction
-        Dim oDB As IDatabase
+        Dim oDB As DBProvider
 
 
         Try
@@ -611,7 +611,7 @@ Partial Public Class EstructuraDocumental
 
         Dim dbtrans As IDbTransaction
         Dim dbcon As IDbConnection
-        Dim oDB As IDatabase
+        Dim oDB As DBProvider
 
         Try
 

@@ -28,9 +28,20 @@ Namespace Generic.Databases
             Return NextValue("Id_Secuencia", iIdSequence)
         End Function
 
-        ''' <summary>Moves the counter with this description one step and returns its new value.</summary>
+        ''' <summary>
+        ''' Moves the counter with this description one step and returns its new value. Text that is a
+        ''' number and no counter's description (CInt(id).ToString) names the counter by its id.
+        ''' </summary>
         Public Function GetNextSequence(ByVal sSequence As String) As Integer
+            Dim iIdSequence As Integer
+            If Integer.TryParse(sSequence, iIdSequence) AndAlso Not HasDescription(sSequence) Then Return NextValue("Id_Secuencia", iIdSequence)
             Return NextValue("Descripcion_Secuencia", sSequence)
+        End Function
+
+        Private Function HasDescription(ByVal sSequence As String) As Boolean
+            Using dbCmd As IDbCommand = NewCommand("SELECT COUNT(*) FROM Secuencias WHERE Descripcion_Secuencia = {0}", sSequence)
+                Return CInt(m_oDatabase.GetScalarFromQuery(dbCmd)) > 0
+            End Using
         End Function
 
         ''' <summary>The counter's current value; fails when no counter has this description.</summary>

@@ -7,8 +7,7 @@ Imports System.ServiceModel
 
 Namespace MtomServiceTortafen
     
-    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
-     System.CodeDom.Compiler.GeneratedCodeAttribute("System.Runtime.Serialization", "4.0.0.0")>  _
+    <System.SerializableAttribute()>  _
     Partial Public Class Result
         Inherits Object
         Implements System.Runtime.Serialization.IExtensibleDataObject, System.ComponentModel.INotifyPropertyChanged

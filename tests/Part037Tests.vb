@@ -1,0 +1,156 @@
+Imports Generic.Databases
+Imports Generic.Log
+Imports SolteVan.ComponentesDeServidor.RegistroDocumental
+Imports SolteVan.ComponentesDeServidor.Seguridad
+
+''' <summary>
+''' 037 SolteVan.ComponentesDeServidor.RegistroDocumental on the database stand-in: a document is signed
+''' (its signed element, and the signatures by certificate that 003's FirmaDigital stores), a professional
+''' is put on a document with his functions, and PdfManager tells protected PDFs from open ones.
+''' </summary>
+Public Class Part037Tests
+
+    ''' <summary>A new server database with document 2 of expediente 1.</summary>
+    Private Shared Function ConDocumento() As DBProvider
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase, "INSERT INTO Documentos (Id_Expediente, Id_Documento) VALUES (1, 2);" & vbLf)
+        Return oDatabase
+    End Function
+
+    Private Shared Function Tabla(ByVal oDatabase As DBProvider, ByVal sSql As String) As DataTable
+        Dim dSet As New DataSet
+        Using dbCmd As IDbCommand = oDatabase.NewCommand(sSql)
+            oDatabase.GetDataSetFromQuery(dbCmd, dSet, "T")
+        End Using
+        Return dSet.Tables("T")
+    End Function
+
+    ''' <summary>Signs document 2 with the certificate, in a transaction of the caller's, as the server does.</summary>
+    Private Shared Sub Firmar(ByVal oDatabase As DBProvider, ByVal iIdCertificado As Integer, ByVal sFirma As String)
+        Dim dbTrans As IDbTransaction = oDatabase.OpenTransaction()
+        Dim dbConn As IDbConnection = dbTrans.Connection
+        Try
+            Call New Documento().FirmarDocumento(dbTrans, 10, New Object() {"prueba"}, 1, 2, 3, iIdCertificado, sFirma)
+            dbTrans.Commit()
+        Finally
+            oDatabase.CloseTransaction(dbTrans)
+            oDatabase.CloseConnection(dbConn)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The first signature creates the signed element and links the document to it; the same certificate
+    ''' again replaces its signature; another certificate adds one after it.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentoFirmadoGuardaUnaFirmaPorCertificado()
+        Dim oDatabase As DBProvider = ConDocumento()
+
+        Firmar(oDatabase, 5, "FIRMA-1")
+        Dim oElemento As Object = Tabla(oDatabase, "SELECT Id_Elemento_Firmado FROM Documentos WHERE Id_Expediente = 1 AND Id_Documento = 2").Rows(0)(0)
+        Check.IsTrue(Not IsDBNull(oElemento) AndAlso CInt(oElemento) > 0, "document linked to its signed element")
+        Check.AreEqual(3, CInt(Tabla(oDatabase, "SELECT Id_Transformacion FROM Elementos_Firmados WHERE Id_Elemento_Firmado = " & CInt(oElemento)).Rows(0)(0)), "transformation")
+
+        Firmar(oDatabase, 5, "FIRMA-2")
+        Firmar(oDatabase, 6, "FIRMA-3")
+
+        Dim dtFirmas As DataTable = Tabla(oDatabase, "SELECT Id_Certificado, Id_Orden, Firma FROM Instancias_Firmas WHERE Id_Elemento_Firmado = " & CInt(oElemento) & " ORDER BY Id_Orden")
+        Check.AreEqual(2, dtFirmas.Rows.Count, "signatures")
+        Check.AreEqual("5|1|FIRMA-2", dtFirmas.Rows(0)(0).ToString() & "|" & dtFirmas.Rows(0)(1).ToString() & "|" & dtFirmas.Rows(0)(2).ToString(), "replaced")
+        Check.AreEqual("6|2|FIRMA-3", dtFirmas.Rows(1)(0).ToString() & "|" & dtFirmas.Rows(1)(1).ToString() & "|" & dtFirmas.Rows(1)(2).ToString(), "added")
+    End Sub
+
+    ''' <summary>A document that is not in the expediente cannot be signed: the error is logged, LogSavedException thrown.</summary>
+    <Test>
+    Public Sub DocumentoInexistenteNoSeFirma()
+        Dim oDatabase As DBProvider = ConDocumento()
+        StandInDatabase.Run(oDatabase, "DELETE FROM Documentos;" & vbLf)
+
+        Check.Throws(Of LogSavedException)(Sub() Firmar(oDatabase, 5, "FIRMA"))
+        Check.AreEqual(0, Tabla(oDatabase, "SELECT * FROM Instancias_Firmas").Rows.Count, "signatures")
+    End Sub
+
+    ''' <summary>A work for an expediente that does not exist is not stored: the reason comes back as a message, not thrown.</summary>
+    <Test>
+    Public Sub TrabajoEnExpedienteInexistenteSeRechaza()
+        Dim oDatabase As DBProvider = ConDocumento()
+
+        Dim dSet As DataSet = New Documento().WebCeInsertTrabajo(99, Now, 1, 1, 1, 2, 7, "", 1, 0, 0, 0, 0, Nothing, Nothing, Nothing, 10, 1, True, "prueba")
+
+        Check.IsTrue(dSet.Tables("Trabajos") Is Nothing, "no work returned")
+        Dim dtMensajes As DataTable = dSet.Tables("MensajesProcesado")
+        Check.AreEqual(1, dtMensajes.Rows.Count, "messages")
+        Check.AreEqual(425, CInt(dtMensajes.Rows(0)("IdTipo")), "error of the expediente")
+        Check.IsTrue(CStr(dtMensajes.Rows(0)("Mensaje")).EndsWith(" 99"), "names the expediente: " & CStr(dtMensajes.Rows(0)("Mensaje")))
+        Check.AreEqual(1, Tabla(oDatabase, "SELECT * FROM Documentos").Rows.Count, "documents")
+    End Sub
+
+    ''' <summary>
+    ''' A professional not yet on the document is added with his functions; updating him then keeps only the
+    ''' functions listed (the others are closed).
+    ''' </summary>
+    <Test>
+    Public Sub ProfesionalDelDocumentoConSusFunciones()
+        Dim oDatabase As DBProvider = ConDocumento()
+        StandInDatabase.Run(oDatabase, "INSERT INTO Tipos_Documentos_Funciones_Colegiados (id_Funcion, Codigo) VALUES (3, 'DO');" & vbLf &
+                                       "INSERT INTO Tipos_Documentos_Funciones_Colegiados (id_Funcion, Codigo) VALUES (4, 'DEO');" & vbLf)
+        Dim oDocumento As New Documento()
+
+        Check.IsTrue(Not oDocumento.ActualizarProfesionalDeDocumento(Nothing, 1, 2, 7, 50, 1, "3", "prueba"), "not on the document yet")
+        oDocumento.InsertarProfesionalDeDocumento(Nothing, 1, 2, 7, 1, 50, 1, "3,4", New Object() {"prueba"})
+        Check.AreEqual(2, Tabla(oDatabase, "SELECT * FROM Documentos_Profesionales_Funciones WHERE Fecha_Final IS NULL").Rows.Count, "functions")
+
+        Check.IsTrue(oDocumento.ActualizarProfesionalDeDocumento(Nothing, 1, 2, 7, 100, 0, "3", "prueba"), "updated")
+        Dim dtProfesional As DataTable = Tabla(oDatabase, "SELECT Porcentaje, Firma FROM Documentos_Profesionales WHERE Id_Profesional = 7")
+        Check.AreEqual(1, dtProfesional.Rows.Count, "one row")
+        Check.AreEqual(100.0, CDbl(dtProfesional.Rows(0)("Porcentaje")), "share")
+        Dim dtFunciones As DataTable = Tabla(oDatabase, "SELECT Id_Funcion FROM Documentos_Profesionales_Funciones WHERE Fecha_Final IS NULL")
+        Check.AreEqual(1, dtFunciones.Rows.Count, "functions in force")
+        Check.AreEqual(3, CInt(dtFunciones.Rows(0)(0)), "function kept")
+    End Sub
+
+    ''' <summary>Files to approve: one without a signature fails the check, naming the file.</summary>
+    <Test>
+    Public Sub ArchivoSinFirmaNoPasaLaComprobacion()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase, "INSERT INTO Archivos (Id_Archivo, Id_Elemento_Firmado) VALUES (20, 8);" & vbLf &
+                                       "INSERT INTO Archivos (Id_Archivo) VALUES (21);" & vbLf &
+                                       "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Numero_Serie, Fecha_Inicio_Validez_Certificado, Fecha_Fin_Validez_Certificado) VALUES (8, 10, 'AB12', '2020-01-01 00:00:00', '2030-01-01 00:00:00');" & vbLf)
+        Dim dSetArchivos As New DataSet
+        Dim dtArchivos As DataTable = dSetArchivos.Tables.Add("Archivos")
+        dtArchivos.Columns.Add("id_archivo", GetType(Integer))
+        dtArchivos.Columns.Add("titulo", GetType(String))
+        dtArchivos.Rows.Add(20, "Memoria.pdf")
+        Dim sErrores As String = ""
+
+        Check.IsTrue(New FirmaDigital().ComprobarFirmas(dSetArchivos, New Date(2024, 3, 1), sErrores), "signed with a valid certificate")
+        dtArchivos.Rows.Add(21, "Planos.pdf")
+        Check.IsTrue(Not New FirmaDigital().ComprobarFirmas(dSetArchivos, New Date(2024, 3, 1), sErrores), "file without signature")
+        Check.IsTrue(sErrores.Contains("Planos.pdf"), "reason names the file: " & sErrores)
+    End Sub
+
+    ''' <summary>An encrypted PDF counts as protected, an open one does not.</summary>
+    <Test>
+    Public Sub PdfCifradoEsProtegido()
+        Dim sAbierto As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "p037-abierto.pdf")
+        Dim sCifrado As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "p037-cifrado.pdf")
+        Directory.CreateDirectory(Path.GetDirectoryName(sAbierto))
+        EscribirPdf(sAbierto, False)
+        EscribirPdf(sCifrado, True)
+
+        Check.IsTrue(Not New PdfManager().ArchivoProtegido(sAbierto), "open PDF")
+        Check.IsTrue(New PdfManager().ArchivoProtegido(sCifrado), "encrypted PDF")
+    End Sub
+
+    Private Shared Sub EscribirPdf(ByVal sRuta As String, ByVal bCifrado As Boolean)
+        Using oStream As New FileStream(sRuta, FileMode.Create)
+            Dim oDocumento As New iTextSharp.text.Document()
+            Dim oWriter As iTextSharp.text.pdf.PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(oDocumento, oStream)
+            If bCifrado Then oWriter.SetEncryption(Nothing, Text.Encoding.ASCII.GetBytes("clave"), iTextSharp.text.pdf.PdfWriter.AllowPrinting, iTextSharp.text.pdf.PdfWriter.STANDARD_ENCRYPTION_128)
+            oDocumento.Open()
+            oDocumento.Add(New iTextSharp.text.Paragraph("Memoria del proyecto"))
+            oDocumento.Close()
+        End Using
+    End Sub
+
+End Class
