@@ -896,3 +896,52 @@ CREATE TABLE TIPOS_Plantillas_XSL_Idiomas (
     Ruta nvarchar(255) NULL,
     PRIMARY KEY (Id_Tipo_Plantilla_XSL, Id_Idioma)
 );
+
+-- The states a document's workflow object goes through (SolteVan.ComponentesDeServidor.Workflow's actions record
+-- them, its transitions check the open ones, Fecha_Final NULL) and the types of state, with their parent.
+CREATE TABLE TIPOS_ESTADOS_DOCUMENTO (
+    Id_Estado_Documento int NOT NULL PRIMARY KEY,
+    Id_Estado_Documento_Padre int NULL
+);
+CREATE TABLE ESTADOS_DOCUMENTOS (
+    Id_Estado_Documento int NOT NULL REFERENCES TIPOS_ESTADOS_DOCUMENTO (Id_Estado_Documento),
+    Id_Objeto_Unico_WorkFlow int NOT NULL,
+    Fecha_Inicial datetime NOT NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+-- The label sheets' layouts (SolteVan.ComponentesDeServidor.InformesEImpresion.Impresion), counter 38.
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (38, 'Configuraciones_Impresion', 0);
+CREATE TABLE CONFIGURACIONES_IMPRESION (
+    Id_Configuracion int NOT NULL PRIMARY KEY,
+    Id_Tipo_Configuracion int NOT NULL,
+    Id_Delegacion int NULL,
+    Id_Entidad_Creador_Configuracion int NULL,
+    Descripcion_Configuracion nvarchar(255) NULL,
+    Desplazamiento_H int NULL,
+    Desplazamiento_V int NULL,
+    Dimension_H int NULL,
+    Dimension_V int NULL,
+    Numero_Elementos_H int NULL,
+    Numero_Elementos_V int NULL,
+    Localizacion_Primer_Elemento int NULL,
+    Id_Fuente int NULL,
+    Tamaño_Fuente int NULL,
+    Estilo_Fuente nvarchar(50) NULL,
+    Id_Tipo_Papel int NULL,
+    Id_Orientacion int NULL,
+    Margen_Superior int NULL,
+    Margen_Izquierdo int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+-- The avisos waiting to be sent and those already sent (SolteVan.ComponentesDeServidor.Avisos), with the files they attach.
+CREATE TABLE COLA_AVISOS_PENDIENTES (
+    Id_Aviso int NOT NULL PRIMARY KEY,
+    Adjuntos nvarchar(1000) NULL
+);
+CREATE TABLE HISTO_AVISOS (
+    Id_Aviso int NOT NULL PRIMARY KEY,
+    Adjuntos nvarchar(1000) NULL
+);

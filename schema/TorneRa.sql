@@ -244,7 +244,10 @@ CREATE TABLE Filtros_Predefinidos (
 -- language that SolteVan.ComponentesDeServidor's queries read (Entidad, Entidades, Consultas).
 CREATE TABLE arq_autorizados (
     id_colegiado INTEGER,
-    id_entidad INTEGER
+    id_entidad INTEGER,
+    esPropietario BIT,
+    Fecha_Ultima_Sincronizacion DATETIME,
+    Firma_Instalacion VARCHAR(255)
 );
 CREATE TABLE ARQ_Colegiados (
     id_entidad INTEGER,

@@ -55,7 +55,7 @@ Public Class Part001Tests
         CE2ConfigFactory.Serializar(oConfig, sRutaConfig.Substring(0, sRutaConfig.Length - ".Serializado.xml".Length))
     End Sub
 
-    Private Function CrearPdf(ByVal sNombre As String, ByVal iPaginas As Integer) As String
+    Friend Function CrearPdf(ByVal sNombre As String, ByVal iPaginas As Integer) As String
         Dim sRuta As String = Path.Combine(m_sCarpeta, sNombre)
         Using fs As New FileStream(sRuta, FileMode.Create)
             Dim oDoc As New iTextSharp.text.Document(iTextSharp.text.PageSize.A4)
@@ -144,7 +144,7 @@ Public Class Part001Tests
     ''' <summary>
     ''' A self-signed RSA certificate with its private key, made with BouncyCastle and read back from a PFX.
     ''' </summary>
-    Private Shared Function CrearCertificado() As X509Certificate2
+    Friend Shared Function CrearCertificado() As X509Certificate2
         Dim oGenClaves As New Org.BouncyCastle.Crypto.Generators.RsaKeyPairGenerator()
         oGenClaves.Init(New Org.BouncyCastle.Crypto.KeyGenerationParameters(New Org.BouncyCastle.Security.SecureRandom(), 2048))
         Dim oClaves As Org.BouncyCastle.Crypto.AsymmetricCipherKeyPair = oGenClaves.GenerateKeyPair()

@@ -277,7 +277,7 @@ Public Class Part009Tests
     ''' Runs the test in an application domain whose DBCentral is TorneRa's local Access file, as in
     ''' TorneRa's own configuration (the connection of DBCentralLocal under the name DBCentral).
     ''' </summary>
-    Private Shared Sub EnTorneRa(ByVal oPrueba As CrossAppDomainDelegate)
+    Friend Shared Sub EnTorneRa(ByVal oPrueba As CrossAppDomainDelegate)
         Dim oConfig As New XmlDocument()
         oConfig.Load(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
         Dim oCentral As XmlElement = CType(oConfig.SelectSingleNode("/configuration/connectionStrings/add[@name='DBCentral']"), XmlElement)

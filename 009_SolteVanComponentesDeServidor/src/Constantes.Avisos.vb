@@ -29,4 +29,9 @@ Partial Public Module Constantes
         eDocPagoVisado = 1
     End Enum
 
+    ''' <summary>Id_Tipo_Archivo of a file attached to a renuncia: the supporting annex.</summary>
+    Public Enum ETipoArchivo
+        AnexoAcreditativo = 1
+    End Enum
+
 End Module

@@ -135,6 +135,107 @@ Public Module Constantes
         NotificacionPeticionContinuarConRevisionTecnica = 59
         NotificacionPeticionConfirmacionDocumentacion = 60
         RetencionDocumentacion = 61
+        ''' <summary>Named by the client's avisos screens (SolteVan.EvlaRex.Avisos).</summary>
+        AAE2_ActuacionesRegistradas = 62
+        AAE3_ActuacionesRegistradas = 63
+        APM = 64
+        ActuacionesPendientesArq = 65
+        ActuacionesPendientesArq_AAL3 = 66
+        ActuacionesRegistradas = 67
+        ActuacionesVisadasArq_30 = 68
+        ActualizacionEstadoEntidadManual = 69
+        Ambiental = 70
+        AperConOP = 71
+        AutoresEstudioGeotecnico = 72
+        AutorizaDocumento = 73
+        AvisoPeq = 74
+        AvisoResponsabilidadAudit = 75
+        Aviso_de_Baja_No_Presentacion_pago_MUSAAT = 76
+        Aviso_de_Baja_Voluntaria_por_la_Junta_de_Gobierno_Propuesta = 77
+        CertificadoFinObra = 78
+        CertificadoFinalObraModificado = 79
+        CertificadoNConVFirmaWeb = 80
+        ColegiadoTieneEfectos = 81
+        ConsultaAdhQualifiedAudit = 82
+        ConsultaRegistroPII = 83
+        Correspondencia = 84
+        DILIGENCIA = 85
+        DILIGENCIA_DOC_CONFORME = 86
+        DILIGENCIA_DOC_NO_CONFORME = 87
+        DOCUMENTOS_DESCARGADOS = 88
+        DocAperConOP = 89
+        Documento_Alegaciones = 90
+        Documento_Alegaciones_de_clientes_y_compañias_de_seguros_reingreso_rehabilitacion = 91
+        Documento_Aviso_Calificacion_Favorable = 92
+        Documento_Aviso_Comision_contencion = 93
+        Documento_Aviso_Comision_contencionsobre_Baja_No_Presentacion_pago_MUSAAT = 94
+        Documento_Aviso_Comision_contencionsobre_Baja_voluntaria = 95
+        Documento_Aviso_Renuncia_al_colegiado = 96
+        Documento_Aviso_Resolucion_Comision_Deontologica_Protocolo_Sindicaturos_Ratificacion = 97
+        Documento_Aviso_baja_por_renuncia_sanidaturos = 98
+        Documento_Bajas_Alegaciones_a_la_Deontologica_Resolucion_Baja_Alegaciones_a_la_deontologica = 99
+        Documento_Bajas_Alegaciones_a_la_deontologica = 100
+        Documento_Bajas_Suspension_Propuesto = 101
+        Documento_Designacion_Comision_Contencion_MUSSAT = 102
+        Documento_Exposicion_de_personas_con_interes_legitimo_reingreso_rehabilitacion = 103
+        Documento_Propuesta_de_Reserva = 104
+        Documento_Ratificacion_de_bajas_por_la_Junta_de_Gobierno = 105
+        Documento_Resolucion_Citacion_Comision_Deontologia = 106
+        Documento_Resolucion_Comision_Deontologica_PROTOCOLO_SINDICATUROS_CALIFIFICACION = 107
+        Documento_Resolucion_Desfavorable_Comision_Deontologica_Protocolo_Sindicaturos_Ratificacion = 108
+        Documento_Resolucion_Junta_Directiva_de_Reingreso = 109
+        Documento_Resolucion_Junta_de_Gobierno_Baja_Realizada_Protocolo_Sindicaturos = 110
+        Documento_Resolucion_Reingreso_Rehabilitacion = 111
+        Documento_Resolucion_baja_no_presentacion_MUSAAT = 112
+        Documento_Valoracion_Solicitud_de_Reingreso = 113
+        Documento_Valoracion_y_propuesta_de_resolucion_proceso_de_reingreso = 114
+        ELECRegistroPII = 115
+        Eco = 116
+        Economico = 117
+        Economicos_exentos = 118
+        ElevProtocol = 119
+        ElevProtocolNO_SDS = 120
+        FacturacionP = 121
+        Generico = 122
+        INTERCAMBIO_DE_DOCUMENATACION = 123
+        Inc = 124
+        Incidencia = 125
+        InfoInteresados = 126
+        Licencia_apertura = 127
+        ListadoPeticDocTrib = 128
+        NPSerieA = 129
+        Ninguna = 130
+        NoAValidReFirWeb = 131
+        NoAutorizaDocumento = 132
+        NoColegiadoTieneMinutas = 133
+        ObraOficial1 = 134
+        ObraOficial2 = 135
+        ObraOficial3 = 136
+        Obra_civil = 137
+        PREPARADO = 138
+        PROTOCOLO_DE_SINDICATUROS = 139
+        PreguntasAudited = 140
+        PrevioVisadoDesdeEntidad = 141
+        Primera_Ocupacion = 142
+        PropuestaResol = 143
+        PropuestaResolNO_SDS = 144
+        ProyectoModificado = 145
+        QuejaPeticInfoCerr = 146
+        QuejaPeticInfoPend = 147
+        RenunRetir = 148
+        RevocNoResponsable = 149
+        SerieAvisoCeseArquitecto = 150
+        SerieAvisoCeseRenuncia = 151
+        SerieAvisoRecepcionOficiodePago = 152
+        SerieAvisoSubsanaciones = 153
+        SerieCartaFinObra = 154
+        SerieFactura = 155
+        SerieRenuncia = 156
+        TramitesEntrada = 157
+        TraslInoperante = 158
+        Urbanismo = 159
+        VisConsultaADHAudited = 160
+        otraEX = 161
     End Enum
 
 
@@ -170,6 +271,13 @@ Public Module Constantes
         eNotificacionWeb = 8
         EPV = 9
         Internet = 10
+        ''' <summary>Named by the client's avisos screens (SolteVan.EvlaRex.Avisos).</summary>
+        Almacen = 11
+        Carta = 12
+        Correo = 13
+        ELECTRONICO_INTERNET = 14
+        Llamada_telefonica_notarial = 15
+        SEDE_ELECTRONICA = 16
     End Enum
 
     ''' <summary>
@@ -179,6 +287,13 @@ Public Module Constantes
         Texto = 1
         PDF = 3
         HTML = 2
+        ''' <summary>Named by the client's avisos screens (SolteVan.EvlaRex.Avisos).</summary>
+        Carta = 4
+        Digital = 5
+        FORMATO_CARD = 6
+        PLANTILLA_PREDEFINIDA = 7
+        Plantilla = 8
+        PorDefecto = 9
     End Enum
 
 
@@ -877,6 +992,8 @@ Public Module Constantes
         EnEspera = 0
         Positivo = 1
         Negativo = 2
+        ''' <summary>Named by the client's avisos screens (SolteVan.EvlaRex.Avisos).</summary>
+        NoAcuse = 3
     End Enum
 
     Public Enum TiposVerificacionFirmas
@@ -912,6 +1029,8 @@ Public Module Constantes
         Ninguno = 22
         SoporteModificado = 23
         LibroIncidencias1 = 24
+        ''' <summary>Named by the client's avisos screens (SolteVan.EvlaRex.Avisos).</summary>
+        Anexos = 25
     End Enum
 
 #Region "Caracteristicas fisicas"
@@ -1101,6 +1220,9 @@ Public Module Constantes
         DSNGP_DIPUTACION_SEVILLA = 28
         PÚBLICO = 29
         TIPOS_NO_DEFINIDOS = 30
+        ''' <summary>Named by the client's avisos screens (SolteVan.EvlaRex.Avisos).</summary>
+        ICP = 31
+        TipoCFinalObraParaLAT = 32
     End Enum
 
     ''' <summary>The organism types that take no part in a visado (a new professional may not be one).</summary>
@@ -1195,6 +1317,8 @@ Public Module Constantes
         Pdf = 10
         archivoPDF = 11
         FDB_Digital = 12
+        ''' <summary>Named by the client's avisos screens (SolteVan.EvlaRex.Avisos).</summary>
+        Cuadriplicado = 13
     End Enum
 
     ''' <summary>

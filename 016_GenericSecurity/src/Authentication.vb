@@ -152,4 +152,29 @@ Public Class Authentication
         Return TokenCertificates()(iIndex).SerialNumber
     End Function
 
+    ''' <summary>Opens the token: its session's handle, 0 when no token is inserted.</summary>
+    Public Function TokenOpen() As Integer
+        Return New CryptoWrapper.Authentication().TokenOpen()
+    End Function
+
+    ''' <summary>True when sPIN is the PIN of the token's open session iSessionHandle.</summary>
+    Public Function CheckPIN(ByVal sPIN As String, ByVal iSessionHandle As Integer) As Boolean
+        Return New CryptoWrapper.Authentication().CheckPIN(sPIN, iSessionHandle)
+    End Function
+
+    ''' <summary>The date the token's certificate iIndex comes into force.</summary>
+    Public Function GetTokenCertificateEffectiveDate(ByVal iIndex As Integer) As Date
+        Return TokenCertificates()(iIndex).NotBefore
+    End Function
+
+    ''' <summary>The date the token's certificate iIndex expires.</summary>
+    Public Function GetTokenCertificateExpirationDate(ByVal iIndex As Integer) As Date
+        Return TokenCertificates()(iIndex).NotAfter
+    End Function
+
+    ''' <summary>The name of the authority that issued the token's certificate iIndex.</summary>
+    Public Function GetTokenCertificateIssuerCA(ByVal iIndex As Integer) As String
+        Return TokenCertificates()(iIndex).GetNameInfo(X509NameType.SimpleName, True)
+    End Function
+
 End Class

@@ -37,7 +37,11 @@ Partial Class UCHTMLEditor
         Me.HtmlEditorControl.Enabled = True
         Me.HtmlEditorControl.Location = New System.Drawing.Point(8, 40)
         Me.HtmlEditorControl.Name = "HtmlEditorControl"
-        Me.HtmlEditorControl.OcxState = CType(resources.GetObject("HtmlEditorControl.OcxState"), System.Windows.Forms.AxHost.State)
+        ' The control's .resx is not among the sources: without it the editor starts from its own state.
+        Try
+            Me.HtmlEditorControl.OcxState = CType(resources.GetObject("HtmlEditorControl.OcxState"), System.Windows.Forms.AxHost.State)
+        Catch ex As System.Resources.MissingManifestResourceException
+        End Try
         Me.HtmlEditorControl.Size = New System.Drawing.Size(464, 400)
         Me.HtmlEditorControl.TabIndex = 2
         '

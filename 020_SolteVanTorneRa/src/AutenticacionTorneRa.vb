@@ -341,7 +341,7 @@ Public Class AutenticacionTorneRa
 
                             iIdEntidad = oColegiadoAutorizado.GetNextIdEntidad()
                             iNumCertificado = oUs.GetNextSequence("DBCentral", "Certificados")
-                            dbCmdEntidad = SolteVan.ComponentesDeServidor.Consultas.dbCmdInsertEntidades(iIdEntidad, SolteVan.ComponentesDeServidor.Constantes.TipoPersonaArquitecto.SIN_DEFINIR, " ", sAuditInsertInto, sAuditInsertValues, "")
+                            dbCmdEntidad = SolteVan.ComponentesDeServidor.Consultas.dbCmdInsertEntidades(iIdEntidad, SolteVan.ComponentesDeServidor.Constantes.TiposEntidades.Personas, " ", sAuditInsertInto, sAuditInsertValues, "")
                             dbCmdEntidad.Transaction = dbTrans
                             Database.Item("DBCentral").ExecuteQuery(dbCmdEntidad)
 
@@ -354,15 +354,15 @@ Public Class AutenticacionTorneRa
 
                             ' The member number is used both as the member id and as the
                             ' number. Sex and issuing centre are fixed values.
-                            dbCmdColegiado = Consultas.dbCmdInsertArqColegiado(iNumColegiado, iIdEntidad, iNumColegiado, SolteVan.ComponentesDeServidor.Constantes.TiposSexoArquitecto.MASCULINO, Constantes.TiposCentroExpedidor.TORTAFEN, sAuditInsertInto, sAuditInsertValues)
+                            dbCmdColegiado = Consultas.dbCmdInsertArqColegiado(iNumColegiado, iIdEntidad, iNumColegiado, SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos, SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.TORTAFEN, sAuditInsertInto, sAuditInsertValues)
                             dbCmdColegiado.Transaction = dbTrans
                             Database.Item("DBCentral").ExecuteQuery(dbCmdColegiado)
 
-                            dbCmdEstatusColegial = SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusColegial(iNumColegiado, Now, Date.MinValue, SolteVan.ComponentesDeServidor.Constantes.TiposEstadoColegial.ALTA, Nothing, SolteVan.ComponentesDeServidor.Constantes.TiposAuditoria.SISTEMA, sAuditInsertInto, sAuditInsertValues)
+                            dbCmdEstatusColegial = SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusColegial(iNumColegiado, Now, Date.MinValue, SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.TORTAFEN, Nothing, SolteVan.ComponentesDeServidor.Constantes.TiposEstatusColegial.Alta, sAuditInsertInto, sAuditInsertValues)
                             dbCmdEstatusColegial.Transaction = dbTrans
                             Database.Item("DBCentral").ExecuteQuery(dbCmdEstatusColegial)
 
-                            dbCmdEstatusLaboral = SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusLaboral(iNumColegiado, Now, Date.MinValue, SolteVan.ComponentesDeServidor.Constantes.TiposEstadoLaboral.EJERCIENTE, sAuditInsertInto, sAuditInsertValues)
+                            dbCmdEstatusLaboral = SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusLaboral(iNumColegiado, Now, Date.MinValue, SolteVan.ComponentesDeServidor.Constantes.TiposEstatusLaboral.Ejerciente, sAuditInsertInto, sAuditInsertValues)
                             dbCmdEstatusLaboral.Transaction = dbTrans
                             Database.Item("DBCentral").ExecuteQuery(dbCmdEstatusLaboral)
 
@@ -1203,7 +1203,7 @@ Public Class AutenticacionTorneRa
 
             If Not bResultado Then      '   Aquí entraríamos en el caso de que no este dado de Alta el Colegiado Autorizado en Tabla Entidades
                 iIdEntidadColegiado = oColegiadoAutorizado.GetNextIdEntidad()
-                dbCmdColegiado = SolteVan.ComponentesDeServidor.Consultas.dbCmdInsertEntidades(iIdEntidadColegiado, SolteVan.ComponentesDeServidor.Constantes.TipoPersonaArquitecto.SIN_DEFINIR, " ", sAuditInsertInto, sAuditInsertValues, "")
+                dbCmdColegiado = SolteVan.ComponentesDeServidor.Consultas.dbCmdInsertEntidades(iIdEntidadColegiado, SolteVan.ComponentesDeServidor.Constantes.TiposEntidades.Personas, " ", sAuditInsertInto, sAuditInsertValues, "")
                 dbCmdColegiado.Transaction = dbtrans
                 Database.Item("DBCentral").ExecuteQuery(dbCmdColegiado)
             Else
@@ -1216,17 +1216,17 @@ Public Class AutenticacionTorneRa
 
             If Not bResultado Then   '   Aquí entraríamos en el caso de que no esté dado de Alta el colegiado
                 '   Insertamos en la tabla de ArqColegiado
-                dbCmdColegiado = Consultas.dbCmdInsertArqColegiado(iNumColegiado, iIdEntidadColegiado, iNumColegiado, SolteVan.ComponentesDeServidor.Constantes.TiposSexoArquitecto.MASCULINO, Constantes.TiposCentroExpedidor.TORTAFEN, sAuditInsertInto, sAuditInsertValues)
+                dbCmdColegiado = Consultas.dbCmdInsertArqColegiado(iNumColegiado, iIdEntidadColegiado, iNumColegiado, SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos, SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.TORTAFEN, sAuditInsertInto, sAuditInsertValues)
                 dbCmdColegiado.Transaction = dbtrans
                 Database.Item("DBCentral").ExecuteQuery(dbCmdColegiado)
 
                 '   Insertamos en la tabla del Estatus Registral de Colegiado
-                dbCmdEstatusColegial = SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusColegial(iNumColegiado, Now, Date.MinValue, SolteVan.ComponentesDeServidor.Constantes.TiposEstadoColegial.ALTA, Nothing, SolteVan.ComponentesDeServidor.Constantes.TiposAuditoria.SISTEMA, sAuditInsertInto, sAuditInsertValues)
+                dbCmdEstatusColegial = SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusColegial(iNumColegiado, Now, Date.MinValue, SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.TORTAFEN, Nothing, SolteVan.ComponentesDeServidor.Constantes.TiposEstatusColegial.Alta, sAuditInsertInto, sAuditInsertValues)
                 dbCmdEstatusColegial.Transaction = dbtrans
                 Database.Item("DBCentral").ExecuteQuery(dbCmdEstatusColegial)
 
                 '   Insertamos en la tabla de Estatus Laboral
-                dbCmdEstatusLaboral = SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusLaboral(iNumColegiado, Now, Date.MinValue, SolteVan.ComponentesDeServidor.Constantes.TiposEstadoLaboral.EJERCIENTE, sAuditInsertInto, sAuditInsertValues)
+                dbCmdEstatusLaboral = SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusLaboral(iNumColegiado, Now, Date.MinValue, SolteVan.ComponentesDeServidor.Constantes.TiposEstatusLaboral.Ejerciente, sAuditInsertInto, sAuditInsertValues)
                 dbCmdEstatusLaboral.Transaction = dbtrans
                 Database.Item("DBCentral").ExecuteQuery(dbCmdEstatusLaboral)
             End If

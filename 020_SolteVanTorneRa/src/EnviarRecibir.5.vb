@@ -146,7 +146,7 @@ Partial Public Class EnviarRecibir
     ''' </summary>
     Private Sub SincronizaEstadoDocResincronizados_DocRetirados(ByVal dSetResincronizados As DataSet)
 
-        Dim iEstadosDocEnEvidencia() As Integer = {EstadosDocumento.EnEvidencia}
+        Dim iEstadosDocEnEvidencia() As Integer = {EstadosDocumento.Retirado}
         Dim objAutenticacion As Autenticacion = Nothing
         Dim doc As Documento = Nothing
         Dim sSerialEncriptado As String = Nothing
@@ -158,7 +158,7 @@ Partial Public Class EnviarRecibir
 
             doc = New Documento()
 
-            dSetDocs = doc.DameDocumentosCuyoEstado(EstadosDocumento.Completo_enviado_AGC, Nothing, iEstadosDocEnEvidencia, "", "")
+            dSetDocs = doc.DameDocumentosCuyoEstado(EstadosDocumento.PreparadoParaRetirar, Nothing, iEstadosDocEnEvidencia, "", "")
 
             Dim sEnvioDatosDocs As String
             sEnvioDatosDocs = XmlUtils.GetXmlDataAndSchemaFromDataset(dSetDocs)

@@ -394,7 +394,7 @@ Partial Public Class EnviarRecibir
             m_oAppUpdater = New AppUpdater
             m_oAppUpdater.AppStartConfigPath = "..\TorneRa.config"
             m_oAppUpdater.AutoFileLoad = False
-            m_oAppUpdater.ChangeDetectionMode = ChangeDetectionModes.version
+            m_oAppUpdater.ChangeDetectionMode = ChangeDetectionModes.ServerManifestCheck
             m_oAppUpdater.Downloader.DownloadRetryAttempts = 1
             m_oAppUpdater.Downloader.SecondsBetweenDownloadRetry = 0
             m_oAppUpdater.Downloader.UpdateRetryAttempts = 1

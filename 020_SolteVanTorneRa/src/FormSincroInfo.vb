@@ -329,6 +329,13 @@ Public Class FormSincroInfo
 
 #Region "Eventos WinFROM"
 
+    ''' <summary>
+    ''' Keeps where the mouse took the form, so MsgForm_MouseMove keeps that point under the cursor.
+    ''' </summary>
+    Friend Sub MsgForm_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Me.m_oMouseOffset = New Point(-e.X, -e.Y)
+    End Sub
+
     Friend Sub MsgForm_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles imgBackground.MouseMove
 
         Try

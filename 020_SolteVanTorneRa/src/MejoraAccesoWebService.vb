@@ -108,7 +108,7 @@ Public Class MejoraAccesoWebService
             Dim VSCodeDebugging As Boolean
             ' Any registered Debug listener sets Timeout to -1, which means no limit. Otherwise
             ' the limit is 200000 ms, which is 200 s.
-            VSCodeDebugging = (Diagnostics.Debug.Listeners.Count > 0)
+            VSCodeDebugging = (System.Diagnostics.Debug.Listeners.Count > 0)
             If VSCodeDebugging Then
                 m_oEnviarRecibirServidor.Timeout = -1
             Else

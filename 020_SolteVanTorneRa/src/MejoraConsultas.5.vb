@@ -398,8 +398,8 @@ Partial Module MejoraConsultas
             oSB.Append(" AND Fecha_Baja is null ) As Incidencias,")
             oSB.Append(" (SELECT max(id_Estado_documento) FROM estados_documentos " & _
                        " WHERE documentos.id_objeto_unico_workflow = estados_documentos.id_objeto_unico_workflow " & _
-                       "AND estados_documentos.id_estado_documento in (" & EvlaRex.EstadosGestionDocumentos.Tecnico & "," & _
-                       EvlaRex.EstadosGestionDocumentos.Edicion & "  )  AND estados_documentos.fecha_final IS NULL) AS EstadoTecnico ")
+                       "AND estados_documentos.id_estado_documento in (" & SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.PendienteModificacionTecnica & "," & _
+                       SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.AprobadoTecnico & "  )  AND estados_documentos.fecha_final IS NULL) AS EstadoTecnico ")
             oSB.Append("FROM   ")
             oSB.Append(" Expedientes INNER JOIN (((Documentos INNER JOIN Actualizaciones_Expedientes ON Documentos.Id_Expediente = Actualizaciones_Expedientes.Id_Expediente) ")
             oSB.Append(" INNER JOIN Actualizaciones_Documentos ON (Documentos.Id_Expediente = Actualizaciones_Documentos.Id_Expediente) ")

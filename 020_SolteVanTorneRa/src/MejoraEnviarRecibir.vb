@@ -977,7 +977,7 @@ Public Class MejoraEnviarRecibir
             'Resincronizo los documentos resincronizados de los estados.
             If dTableReArmadoReSincro.Rows.Count > 0 Then
                 For Each dsRowDocsTratados In dTableReArmadoReSincro.Rows
-                    If oDocumento.bExisteDocumento(ResourcesPool.ActualLanguage, dsRowDocsTratados("Id_Expediente"), dsRowDocsTratados("Id_Documento")) Then
+                    If oDocumento.bExisteDocumento(CInt(dsRowDocsTratados("Id_Expediente")), CInt(dsRowDocsTratados("Id_Documento"))) Then
                         If dsRowDocsTratados("Id_Estado_Resincronizacion") = CType(1, ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion) Then
                             dsRowDocsTratados("Id_Estado_Resincronizacion") = CType(2, ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion)
                         End If

@@ -195,7 +195,7 @@ Public Class PrepararInformacion
         Dim bResultado As Boolean = False
         Try
             dbCmd = MejoraConsultas.m_dbCmdCheckNumerosColegiado()
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(dbCmd, dsInformacionAEnviar, "CheckNumerosColegiado")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsInformacionAEnviar, "CheckNumerosColegiado")
         Catch exLog As Log.LogSavedException
             Throw exLog
         Catch ex As Exception

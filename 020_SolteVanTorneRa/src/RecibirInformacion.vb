@@ -1090,9 +1090,9 @@ Public Class RecibirInformacion
                                                 ' workflow ids take the next value of their
                                                 ' sequence, and any other field keeps the old value.
                                                 If (CStr(oArrayCampos.Item(iH)).ToLower = "id_objeto_unico_avisable".ToLower) Then
-                                                    strBStringComand.Append(Database.Item("DBCentral").Sequences.GetNextSequence(Generic.DataManager.Databases.enuSequence.SEQ_ID_OBJETO_UNICO_AVISABLE))
+                                                    strBStringComand.Append(Database.Item("DBCentral").Sequences.GetNextSequence(SolteVan.ComponentesDeServidor.Constantes.Secuencias.ObjetoAvisable))
                                                 ElseIf (CStr(oArrayCampos.Item(iH)).ToLower = "id_objeto_unico_workflow".ToLower) Then
-                                                    strBStringComand.Append(Database.Item("DBCentral").Sequences.GetNextSequence(Generic.DataManager.Databases.enuSequence.SEQ_ID_OBJETO_UNICO_WORKFLOW))
+                                                    strBStringComand.Append(Database.Item("DBCentral").Sequences.GetNextSequence(SolteVan.ComponentesDeServidor.Constantes.Secuencias.ObjetoWorkflow))
                                                 Else
                                                     strBStringComand.Append(oDataSet.Tables(sNombreTabla).Rows(iFila).Item(i))
                                                 End If

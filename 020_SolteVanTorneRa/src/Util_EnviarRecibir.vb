@@ -720,9 +720,9 @@ Public Module Util_EnviarRecibir
         End Try
     End Function
     Public Function GetDatosCatastro(ByVal sRefCatastral As String, ByVal iIdIdioma As Integer, ByRef sError As String) As DataSet
-        Dim oMejoraServicioWebTortafen As MejoraServicioWebTortafen
+        Dim oMejoraServicioWebTortafen As MejoraServiciowebTortafen.MejoraServicioWebTortafen
         Try
-            oMejoraServicioWebTortafen = New MejoraServicioWebTortafen
+            oMejoraServicioWebTortafen = New MejoraServiciowebTortafen.MejoraServicioWebTortafen
             Return oMejoraServicioWebTortafen.GetDatosCatastro(sRefCatastral, iIdIdioma, sError, True)
         Catch loEx As LogSavedException
             Throw loEx

@@ -799,7 +799,11 @@ Partial Class FormDirecciones
         Me.Controls.Add(Me.WinGroupDirecciones)
         Me.Controls.Add(Me.WinRoundPanel1)
         Me.Controls.Add(Me.WinListViewDomicilios)
-        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        ' The form's .resx is not among the sources: without it the form keeps the default icon.
+        Try
+            Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Catch ex As System.Resources.MissingManifestResourceException
+        End Try
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "FormDirecciones"

@@ -115,7 +115,11 @@ Partial Class FormInputBox
         Me.Controls.Add(Me.WinButtonCancelar)
         Me.Controls.Add(Me.WinButtonAceptar)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
-        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        ' The form's .resx is not among the sources: without it the form keeps the default icon.
+        Try
+            Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Catch ex As System.Resources.MissingManifestResourceException
+        End Try
         Me.Name = "FormInputBox"
         Me.Text = "Entrada de datos"
         Me.Controls.SetChildIndex(Me.WinButtonAceptar, 0)

@@ -70,7 +70,7 @@ Public Class FormAvisosAcuseReciboCode
 
                             If Not m_oArchivo Is Nothing Then
                                 oDoc = New Documento()
-                                oDoc.AsociarArchivoCategoria(Nothing, CType(m_oFrm.iIdExpediente, Integer), CType(m_oFrm.iIdDocumento, Integer), Constantes.TiposCategoriasArchivos.AcuseRecibo, 1, m_oFrm.iIdAviso, _
+                                oDoc.AsociarArchivoCategoria(Nothing, CType(m_oFrm.iIdExpediente, Integer), CType(m_oFrm.iIdDocumento, Integer), ComponentesDeServidor.Constantes.TiposCategoriasArchivos.AcusesRecibo, 1, m_oFrm.iIdAviso, _
                                                                    m_oArchivo, IOUtils.GetFileNameFromPath(m_oFrm.WinTextBoxRuta.Text), EstadoDeUsuario.UsuarioConectado, 0, 0)
                             End If
 
@@ -81,12 +81,12 @@ Public Class FormAvisosAcuseReciboCode
                         End If
 
                         If Not bHemosAdjuntado Then
-                            If m_oFrm.WinComboBoxTipoAcuse.SelectedValue = Constantes.TiposEstadoAvisosConAcusesRecibo.Negativo Or m_oFrm.WinComboBoxTipoAcuse.SelectedValue = Constantes.TiposEstadoAvisosConAcusesRecibo.Positivo Then
+                            If m_oFrm.WinComboBoxTipoAcuse.SelectedValue = ComponentesDeServidor.Constantes.TiposEstadoAvisosConAcusesRecibo.Negativo Or m_oFrm.WinComboBoxTipoAcuse.SelectedValue = ComponentesDeServidor.Constantes.TiposEstadoAvisosConAcusesRecibo.Positivo Then
                                 WinMsgForm.ShowError("Indique ruta acuse recibo")
                                 blnDejamos = False
                             End If
                         End If
-                        If bHemosAdjuntado AndAlso m_oFrm.WinComboBoxTipoAcuse.SelectedValue = Constantes.TiposEstadoAvisosConAcusesRecibo.NoAcuse Then
+                        If bHemosAdjuntado AndAlso m_oFrm.WinComboBoxTipoAcuse.SelectedValue = ComponentesDeServidor.Constantes.TiposEstadoAvisosConAcusesRecibo.NoAcuse Then
                             WinMsgForm.ShowError("Indique positivo-negativo")
                             blnDejamos = False
                         End If
@@ -95,7 +95,7 @@ Public Class FormAvisosAcuseReciboCode
                 ' A follow-up notice to the member needs a positive or negative state, whether or
                 ' not a file was attached.
                 If CType(m_oFrm.WinCheckBoxGenerarAvisoAlColegiado, CheckBox).Checked = True Then
-                    If m_oFrm.WinComboBoxTipoAcuse.SelectedValue = Constantes.TiposEstadoAvisosConAcusesRecibo.NoAcuse Then
+                    If m_oFrm.WinComboBoxTipoAcuse.SelectedValue = ComponentesDeServidor.Constantes.TiposEstadoAvisosConAcusesRecibo.NoAcuse Then
                         WinMsgForm.ShowError("Indique positivo-negativo")
                         blnDejamos = False
                     End If
@@ -103,7 +103,7 @@ Public Class FormAvisosAcuseReciboCode
                 ' The state is saved only when every check passed. Only then is DialogResult set
                 ' to OK, so the dialog stays open after any error message.
                 If blnDejamos Then
-                    oGestorAviso.CambiarEstadoAcuseReciboAviso(m_oFrm.iIdAviso, CType(m_oFrm.WinComboBoxTipoAcuse.SelectedValue, Constantes.TiposEstadoAvisosConAcusesRecibo), EstadoDeUsuario.UsuarioConectado)
+                    oGestorAviso.CambiarEstadoAcuseReciboAviso(m_oFrm.iIdAviso, CType(m_oFrm.WinComboBoxTipoAcuse.SelectedValue, ComponentesDeServidor.Constantes.TiposEstadoAvisosConAcusesRecibo), EstadoDeUsuario.UsuarioConectado)
                     ' The new state is written back to the form so the caller can read it after
                     ' the dialog closes.
                     m_oFrm.sEstadoAcuseRecibo = m_oFrm.WinComboBoxTipoAcuse.SelectedValue
@@ -214,7 +214,7 @@ Public Class FormAvisosAcuseReciboCode
             Dim iCountAvisos As Integer = oGestorAvisos.iCountAvisosConFicheroAdjunto(m_oFrm.WinTextBoxRuta.Text)
 
             If iCountAvisos = 0 Then
-                oDoc.EliminarArchivoCategoria(Nothing, CType(m_iIdArchivo, Integer), Constantes.TiposCategoriasArchivos.AcuseRecibo, m_oFrm.iIdAviso.ToString, _
+                oDoc.EliminarArchivoCategoria(Nothing, CType(m_iIdArchivo, Integer), ComponentesDeServidor.Constantes.TiposCategoriasArchivos.AcusesRecibo, m_oFrm.iIdAviso.ToString, _
                                               EstadoDeUsuario.UsuarioConectado)
                 ' Reloading switches the form back to no-file mode, clearing the box and hiding
                 ' the view and delete buttons.
@@ -247,7 +247,7 @@ Public Class FormAvisosAcuseReciboCode
 
         Try
 
-            objDstArchivos = oDoc.GetArchivosCategoria(Nothing, CInt(m_oFrm.iIdExpediente), CInt(m_oFrm.iIdDocumento), Constantes.TiposCategoriasArchivos.AcuseRecibo, m_oFrm.iIdAviso.ToString, 0)
+            objDstArchivos = oDoc.GetArchivosCategoria(Nothing, CInt(m_oFrm.iIdExpediente), CInt(m_oFrm.iIdDocumento), ComponentesDeServidor.Constantes.TiposCategoriasArchivos.AcusesRecibo, m_oFrm.iIdAviso.ToString, 0)
 
             ' Only the first row is used. When there are no rows, m_iIdArchivo is set to -1 and
             ' the path box is made editable again.
@@ -307,7 +307,7 @@ Public Class FormAvisosAcuseReciboCode
         Dim GestorAviso As New GestorAvisos
 
         Try
-            GestorAviso.GenerarAvisosAcuseRecibo(CType(m_oFrm.iIdExpediente, Integer), CType(m_oFrm.iIdDocumento, Integer), Constantes.ETipoSerie.Correspondencia, CType(m_oFrm.iIdAviso, Integer), EstadoDeUsuario.UsuarioConectado)
+            GestorAviso.GenerarAvisosAcuseRecibo(CType(m_oFrm.iIdExpediente, Integer), CType(m_oFrm.iIdDocumento, Integer), ComponentesDeServidor.Constantes.ETipoSerie.Correspondencia, CType(m_oFrm.iIdAviso, Integer), EstadoDeUsuario.UsuarioConectado)
         Catch lse As LogSavedException
             Throw lse
         Catch ex As System.Exception
@@ -328,9 +328,9 @@ Public Class FormAvisosAcuseReciboCode
 
             ' These ids are saved as TiposEstadoAvisosConAcusesRecibo values, so each must equal
             ' the numeric value of the enum member shown beside it.
-            dtTipos.Rows.Add(0, Constantes.TiposEstadoAvisosConAcusesRecibo.NoAcuse.ToString)
-            dtTipos.Rows.Add(1, Constantes.TiposEstadoAvisosConAcusesRecibo.Negativo.ToString)
-            dtTipos.Rows.Add(2, Constantes.TiposEstadoAvisosConAcusesRecibo.Positivo.ToString)
+            dtTipos.Rows.Add(0, ComponentesDeServidor.Constantes.TiposEstadoAvisosConAcusesRecibo.NoAcuse.ToString)
+            dtTipos.Rows.Add(1, ComponentesDeServidor.Constantes.TiposEstadoAvisosConAcusesRecibo.Negativo.ToString)
+            dtTipos.Rows.Add(2, ComponentesDeServidor.Constantes.TiposEstadoAvisosConAcusesRecibo.Positivo.ToString)
 
             m_oFrm.WinComboBoxTipoAcuse.DataSource = dtTipos
             m_oFrm.WinComboBoxTipoAcuse.DisplayMember = "Descripcion"

@@ -28,7 +28,7 @@ Partial Class FormAvisosAcuseRecibo
         Me.WinLabelArchivo = New Gui.Forms.WinLabel
         Me.WinTextBoxRuta = New Gui.Forms.WinTextBox
         Me.WinCheckBoxGenerarAvisoAlColegiado = New Gui.Forms.WinCheckBox
-        Me.WinRoundPanel1 = New Avisos.PanelRedondo
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo
         Me.buttonCancelar = New Gui.Forms.WinButton
         Me.buttonAceptar = New Gui.Forms.WinButton
         Me.btnEliminar = New Gui.Forms.WinButton
@@ -54,7 +54,7 @@ Partial Class FormAvisosAcuseRecibo
         '
         Me.WinComboBoxTipoAcuse.AllowChangeColor = False
         Me.WinComboBoxTipoAcuse.AutoComplete = False
-        Me.WinComboBoxTipoAcuse.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinComboBoxTipoAcuse.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboBoxTipoAcuse.DisplayMember = Nothing
         Me.WinComboBoxTipoAcuse.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxTipoAcuse.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -105,7 +105,7 @@ Partial Class FormAvisosAcuseRecibo
         'WinTextBoxRuta
         '
         Me.WinTextBoxRuta.AllowChangeColor = False
-        Me.WinTextBoxRuta.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinTextBoxRuta.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxRuta.DecimalNumber = 0
         Me.WinTextBoxRuta.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxRuta.Location = New System.Drawing.Point(132, 23)
@@ -240,7 +240,7 @@ Partial Class FormAvisosAcuseRecibo
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents WinRoundPanel1 As Avisos.PanelRedondo
+    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.PanelRedondo
     Friend WithEvents buttonCancelar As Gui.Forms.WinButton
     Friend WithEvents buttonAceptar As Gui.Forms.WinButton
     Friend WithEvents btnSubirArchivos As Gui.Forms.WinButton

@@ -60,7 +60,7 @@ Partial Class FormAvisosHistorico
         '
         Me.WinComboBoxSerie.AllowChangeColor = False
         Me.WinComboBoxSerie.AutoComplete = False
-        Me.WinComboBoxSerie.CurrentEditionMode = Gui.EditionModes.VisualizationMode
+        Me.WinComboBoxSerie.CurrentEditionMode = Gui.EditionModes.None
         Me.WinComboBoxSerie.DisplayMember = Nothing
         Me.WinComboBoxSerie.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxSerie.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -75,7 +75,7 @@ Partial Class FormAvisosHistorico
         '
         Me.WinComboBoxCanal.AllowChangeColor = False
         Me.WinComboBoxCanal.AutoComplete = False
-        Me.WinComboBoxCanal.CurrentEditionMode = Gui.EditionModes.VisualizationMode
+        Me.WinComboBoxCanal.CurrentEditionMode = Gui.EditionModes.None
         Me.WinComboBoxCanal.DisplayMember = Nothing
         Me.WinComboBoxCanal.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxCanal.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -175,7 +175,7 @@ Partial Class FormAvisosHistorico
         'WinTextBoxUsuarioOrigen
         '
         Me.WinTextBoxUsuarioOrigen.AllowChangeColor = False
-        Me.WinTextBoxUsuarioOrigen.CurrentEditionMode = Gui.EditionModes.VisualizationMode
+        Me.WinTextBoxUsuarioOrigen.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxUsuarioOrigen.DecimalNumber = 0.0R
         Me.WinTextBoxUsuarioOrigen.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxUsuarioOrigen.Location = New System.Drawing.Point(512, 16)
@@ -190,7 +190,7 @@ Partial Class FormAvisosHistorico
         'WinTextBoxEntidad
         '
         Me.WinTextBoxEntidad.AllowChangeColor = False
-        Me.WinTextBoxEntidad.CurrentEditionMode = Gui.EditionModes.LinesEditionMode
+        Me.WinTextBoxEntidad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxEntidad.DecimalNumber = 0.0R
         Me.WinTextBoxEntidad.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxEntidad.Location = New System.Drawing.Point(120, 40)
@@ -205,7 +205,7 @@ Partial Class FormAvisosHistorico
         '
         Me.WinDateTimePickerFechaAviso.AllowChangeColor = False
         Me.WinDateTimePickerFechaAviso.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.WinDateTimePickerFechaAviso.CurrentEditionMode = Gui.EditionModes.LinesEditionMode
+        Me.WinDateTimePickerFechaAviso.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaAviso.CustomFormat = "dd/MM/yyyy"
         Me.WinDateTimePickerFechaAviso.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaAviso.Format = System.Windows.Forms.DateTimePickerFormat.Custom
@@ -253,7 +253,7 @@ Partial Class FormAvisosHistorico
         '
         Me.WinDateTimePickerFechaAvisoHasta.AllowChangeColor = False
         Me.WinDateTimePickerFechaAvisoHasta.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.WinDateTimePickerFechaAvisoHasta.CurrentEditionMode = Gui.EditionModes.LinesEditionMode
+        Me.WinDateTimePickerFechaAvisoHasta.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaAvisoHasta.CustomFormat = "dd/MM/yyyy"
         Me.WinDateTimePickerFechaAvisoHasta.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaAvisoHasta.Format = System.Windows.Forms.DateTimePickerFormat.Custom

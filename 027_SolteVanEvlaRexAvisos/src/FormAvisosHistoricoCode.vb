@@ -184,7 +184,7 @@ Public Class FormAvisosHistoricoCode
 
             m_frmMeFormAvisosHistorico.WinDataGridAvisosHistorico.Bind(m_dSetAvisosHistorico, "Avisos")
 
-            m_frmMeFormAvisosHistorico.WinDataGridAvisosHistorico.ChangeDisplayMode(DisplayModes.Results)
+            m_frmMeFormAvisosHistorico.WinDataGridAvisosHistorico.ChangeDisplayMode(DisplayModes.View)
             m_frmMeFormAvisosHistorico.WinDataGridAvisosHistorico.Properties.ColHeaders = True
             m_frmMeFormAvisosHistorico.WinDataGridAvisosHistorico.Properties.RowHeaders = True
 

@@ -85,7 +85,7 @@ Partial Class FormAvisosManuales
         '
         Me.comboEntidad.AllowChangeColor = False
         Me.comboEntidad.AutoComplete = False
-        Me.comboEntidad.CurrentEditionMode = Gui.EditionModes.Inserting
+        Me.comboEntidad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboEntidad.DisplayMember = Nothing
         Me.comboEntidad.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboEntidad.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -193,7 +193,7 @@ Partial Class FormAvisosManuales
         '
         Me.ComboEntidadEncargante.AllowChangeColor = False
         Me.ComboEntidadEncargante.AutoComplete = False
-        Me.ComboEntidadEncargante.CurrentEditionMode = Gui.EditionModes.Inserting
+        Me.ComboEntidadEncargante.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboEntidadEncargante.DisplayMember = Nothing
         Me.ComboEntidadEncargante.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboEntidadEncargante.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -287,7 +287,7 @@ Partial Class FormAvisosManuales
         '
         Me.WinComboBoxTiposSeriesCol.AllowChangeColor = False
         Me.WinComboBoxTiposSeriesCol.AutoComplete = False
-        Me.WinComboBoxTiposSeriesCol.CurrentEditionMode = Gui.EditionModes.Inserting
+        Me.WinComboBoxTiposSeriesCol.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboBoxTiposSeriesCol.DisplayMember = Nothing
         Me.WinComboBoxTiposSeriesCol.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxTiposSeriesCol.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -320,7 +320,7 @@ Partial Class FormAvisosManuales
         '
         Me.WinComboBoxTiposSeriesEnc.AllowChangeColor = False
         Me.WinComboBoxTiposSeriesEnc.AutoComplete = False
-        Me.WinComboBoxTiposSeriesEnc.CurrentEditionMode = Gui.EditionModes.Inserting
+        Me.WinComboBoxTiposSeriesEnc.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboBoxTiposSeriesEnc.DisplayMember = Nothing
         Me.WinComboBoxTiposSeriesEnc.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxTiposSeriesEnc.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -735,7 +735,7 @@ Public Class FormAvisosManuales
 
             If WinRadioCol.Checked And m_bLoad = True Then
 
-                ETipoReceptor = EReceptoresAvisosManuales.Colegiado
+                ETipoReceptor = EReceptoresAvisosManuales.Colegiados
                 ' Restores the series passed to the constructor, which undoes the
                 ' NoColegiadoTieneMinutas set by the Encargantes radio. Only the first constructor
                 ' fills m_EnumSerieInicial, so after the other constructor it holds the enum
@@ -781,7 +781,7 @@ Public Class FormAvisosManuales
             ' The Encargantes view always starts on NoColegiadoTieneMinutas, whatever series the
             ' form was opened with.
             If WinRadioEnc.Checked And m_bLoad = True Then
-                ETipoReceptor = EReceptoresAvisosManuales.Encargante
+                ETipoReceptor = EReceptoresAvisosManuales.Encargantes
 
                 EnumSerieAviso = ETipoSerie.NoColegiadoTieneMinutas
                 m_bLoad = False
@@ -827,7 +827,7 @@ Public Class FormAvisosManuales
         Try
             If winradioOtros.Checked And m_bLoad = True Then
 
-                ETipoReceptor = EReceptoresAvisosManuales.Otro
+                ETipoReceptor = EReceptoresAvisosManuales.Otros
                 ' Otros shows no entity and no series. The entity combos and the history toggle
                 ' are hidden, and the first menu group is disabled.
                 EnumSerieAviso = ETipoSerie.Ninguna
@@ -956,7 +956,7 @@ Public Class FormAvisosManuales
 
             If WinRadioCol.Checked And m_bLoad = True Then
 
-                ETipoReceptor = EReceptoresAvisosManuales.Colegiado
+                ETipoReceptor = EReceptoresAvisosManuales.Colegiados
                 ' SelectedValue must hold an integer series code, which becomes the active series
                 ' for the load and for later messages.
                 EnumSerieAviso = DirectCast(CType(WinComboBoxTiposSeriesCol.SelectedValue, System.Int32), ETipoSerie)
@@ -999,7 +999,7 @@ Public Class FormAvisosManuales
     Private Sub WinTipoSerieEnc_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles WinComboBoxTiposSeriesEnc.SelectedValueChanged
         Try
             If WinRadioEnc.Checked And m_bLoad = True Then
-                ETipoReceptor = EReceptoresAvisosManuales.Encargante
+                ETipoReceptor = EReceptoresAvisosManuales.Encargantes
                 EnumSerieAviso = DirectCast(CType(WinComboBoxTiposSeriesEnc.SelectedValue, System.Int32), ETipoSerie)
                 m_bLoad = False
                 m_bLoad = True
@@ -1041,7 +1041,7 @@ Public Class FormAvisosManuales
             If WinCheckBoxHistorico.Checked = True Then
 
                 Me.WinContextMenu.Enabled = False
-                Me.ChangeDisplayMode(Gui.DisplayModes.Searching)
+                Me.ChangeDisplayMode(Gui.DisplayModes.EditSelection)
 
                 ' Outside a renuncia document the Otros radio is hidden whether or not history is
                 ' on.
@@ -1049,27 +1049,27 @@ Public Class FormAvisosManuales
                     winradioOtros.Visible = False
                 End If
                 If WinRadioCol.Checked = True Then
-                    comboEntidad.ChangeDisplayMode(Gui.DisplayModes.EditingAndSearching)
-                    WinComboBoxTiposSeriesCol.ChangeDisplayMode(Gui.DisplayModes.EditingAndSearching)
+                    comboEntidad.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    WinComboBoxTiposSeriesCol.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 ElseIf WinRadioEnc.Checked = True Then
-                    ComboEntidadEncargante.ChangeDisplayMode(Gui.DisplayModes.EditingAndSearching)
-                    WinComboBoxTiposSeriesEnc.ChangeDisplayMode(Gui.DisplayModes.EditingAndSearching)
+                    ComboEntidadEncargante.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    WinComboBoxTiposSeriesEnc.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 End If
-                WinCheckBoxHistorico.ChangeDisplayMode(Gui.DisplayModes.EditingAndSearching)
+                WinCheckBoxHistorico.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 Refrescar(sender, e)
             Else
 
                 Me.WinContextMenu.Enabled = True
-                Me.ChangeDisplayMode(Gui.DisplayModes.EditingAndSearching)
+                Me.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 If m_bDocumentodeRenuncia = False Then
                     winradioOtros.Visible = False
                 End If
                 If WinRadioCol.Checked = True Then
-                    comboEntidad.ChangeDisplayMode(Gui.DisplayModes.EditingAndSearching)
+                    comboEntidad.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 ElseIf WinRadioEnc.Checked = True Then
-                    ComboEntidadEncargante.ChangeDisplayMode(Gui.DisplayModes.EditingAndSearching)
+                    ComboEntidadEncargante.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 End If
-                WinCheckBoxHistorico.ChangeDisplayMode(Gui.DisplayModes.EditingAndSearching)
+                WinCheckBoxHistorico.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 Refrescar(sender, e)
             End If
 

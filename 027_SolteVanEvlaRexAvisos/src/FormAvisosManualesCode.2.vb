@@ -52,7 +52,7 @@ Partial Public Class FormAvisosManualesCode
                         ' gate below skips generation after the message.
                         If Me.m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.SerieAvisoSubsanaciones Or Me.m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.SerieAvisoRecepcionOficiodePago Then
                             Dim oDocumento As New Documento
-                            If Not oDocumento.ComprobarEstados(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.TramitadoDocumento) Then
+                            If Not oDocumento.ComprobarEstados(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Tramitado) Then
                                 Call WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageDocumentoNoTramitado"))
                                 Me.m_frmMeFormAvisosManuales.EnumSerieAviso = -1
                             End If
@@ -75,7 +75,7 @@ Partial Public Class FormAvisosManualesCode
                         If Me.m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.SerieAvisoSubsanaciones Or Me.m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.SerieAvisoRecepcionOficiodePago Then
 
                             Dim oDocumento As New Documento
-                            If Not oDocumento.ComprobarEstados(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.TramitadoDocumento) Then
+                            If Not oDocumento.ComprobarEstados(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Tramitado) Then
                                 Call WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageDocumentoNoTramitado"))
                                 Me.m_frmMeFormAvisosManuales.EnumSerieAviso = -1
                             End If
@@ -213,7 +213,7 @@ Partial Public Class FormAvisosManualesCode
                 If Not Me.m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.SelectedValue Is Nothing Then
                     Me.m_frmMeFormAvisosManuales.EnumSerieAviso = Me.m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.SelectedValue
                     If Me.m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.SerieAvisoSubsanaciones Or Me.m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.SerieAvisoRecepcionOficiodePago Then
-                        If Not oDocumento.ComprobarEstados(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.TramitadoDocumento) Then
+                        If Not oDocumento.ComprobarEstados(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Tramitado) Then
                             Call WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageDocumentoNoTramitado"))
                             Me.m_frmMeFormAvisosManuales.EnumSerieAviso = -1
                         End If
@@ -229,7 +229,7 @@ Partial Public Class FormAvisosManualesCode
                 If Not Me.m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesEnc.SelectedValue Is Nothing Then
                     Me.m_frmMeFormAvisosManuales.EnumSerieAviso = Me.m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesEnc.SelectedValue
                     If Me.m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.SerieAvisoSubsanaciones Or Me.m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.SerieAvisoRecepcionOficiodePago Then
-                        If Not oDocumento.ComprobarEstados(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.TramitadoDocumento) Then
+                        If Not oDocumento.ComprobarEstados(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Tramitado) Then
                             Call WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageDocumentoNoTramitado"))
                             Me.m_frmMeFormAvisosManuales.EnumSerieAviso = -1
                         End If
@@ -392,7 +392,7 @@ Partial Public Class FormAvisosManualesCode
 
                         If Me.m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.SerieAvisoSubsanaciones Or Me.m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.SerieAvisoRecepcionOficiodePago Then
                             Dim oDocumento As New Documento
-                            If Not oDocumento.ComprobarEstados(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.TramitadoDocumento) Then
+                            If Not oDocumento.ComprobarEstados(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Tramitado) Then
                                 Call WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageDocumentoNoTramitado"))
                                 Me.m_frmMeFormAvisosManuales.EnumSerieAviso = -1
                             End If
@@ -410,7 +410,7 @@ Partial Public Class FormAvisosManualesCode
                         If Me.m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.SerieAvisoSubsanaciones Or Me.m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.SerieAvisoRecepcionOficiodePago Then
 
                             Dim oDocumento As New Documento
-                            If Not oDocumento.ComprobarEstados(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.TramitadoDocumento) Then
+                            If Not oDocumento.ComprobarEstados(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Tramitado) Then
                                 Call WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageDocumentoNoTramitado"))
                                 Me.m_frmMeFormAvisosManuales.EnumSerieAviso = -1
                             End If

@@ -155,11 +155,11 @@ Partial Public Class FormAvisosManualesCode
 			m_frmMeFormAvisosManuales.m_bLoad = False
 
 			Select Case m_frmMeFormAvisosManuales.ETipoReceptor
-				Case SolteVan.ComponentesDeServidor.Constantes.EReceptoresAvisosManuales.Colegiado
+				Case SolteVan.ComponentesDeServidor.Constantes.EReceptoresAvisosManuales.Colegiados
 					m_frmMeFormAvisosManuales.comboEntidad.Visible = True
 					m_frmMeFormAvisosManuales.ComboEntidadEncargante.Visible = False
 					Me.CargarComboEntidadesColegiados(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento)
-				Case SolteVan.ComponentesDeServidor.Constantes.EReceptoresAvisosManuales.Engargante
+				Case SolteVan.ComponentesDeServidor.Constantes.EReceptoresAvisosManuales.Encargantes
 					m_frmMeFormAvisosManuales.comboEntidad.Visible = False
 					m_frmMeFormAvisosManuales.ComboEntidadEncargante.Visible = True
 					Me.CargarComboEntidadesEncargantes(Me.m_frmMeFormAvisosManuales.Id_Expediente, Me.m_frmMeFormAvisosManuales.Id_Documento)

@@ -236,13 +236,13 @@ Partial Public Class FormAvisosManualesCode
                 ' shown.
                 If iEntidad > 0 Then
                     Dim arqui As New Arquitecto
-                    Dim tipoDom As Constantes.TiposDomicilios
+                    Dim tipoDom As ComponentesDeServidor.Constantes.TiposDomicilios
                     ' An entity with a colegiado id gets its professional address. Any other
                     ' entity gets its social (registered) address.
                     If Not arqui.GetIdColegiadoFromIdEntidad(iEntidad) = 0 Then
-                        tipoDom = TiposDomicilios.DomicilioProfesional
+                        tipoDom = TiposDomicilios.Profesional
                     Else
-                        tipoDom = TiposDomicilios.DomicilioSocial
+                        tipoDom = TiposDomicilios.Social
                     End If
                     ' Fills the printable content from the entity and the address type chosen
                     ' above. The returned object replaces the one passed in.
@@ -258,13 +258,13 @@ Partial Public Class FormAvisosManualesCode
                 ' selected. Without one, the user is told to select a notice.
                 If iEntidadSeleccionada <> Nothing Then
                     Dim arqui As New Arquitecto
-                    Dim tipoDom As Constantes.TiposDomicilios
+                    Dim tipoDom As ComponentesDeServidor.Constantes.TiposDomicilios
                     ' Same rule as above: professional address for a colegiado, social address
                     ' otherwise.
                     If Not arqui.GetIdColegiadoFromIdEntidad(iEntidadSeleccionada) = 0 Then
-                        tipoDom = TiposDomicilios.DomicilioProfesional
+                        tipoDom = TiposDomicilios.Profesional
                     Else
-                        tipoDom = TiposDomicilios.DomicilioSocial
+                        tipoDom = TiposDomicilios.Social
                     End If
                     cIContenidoImprimible = uiImpresion.LeerContenidoImprimibleSobre(Nothing, cIContenidoImprimible, iEntidadSeleccionada, tipoDom)
                     Dim formConfigurarImpresion As New InformesEImpresion.FormConfiguracionImpresion(EstructuraDesarrollador.FormPestañas, _

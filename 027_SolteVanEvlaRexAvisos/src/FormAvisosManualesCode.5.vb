@@ -392,21 +392,21 @@ Partial Public Class FormAvisosManualesCode
                 .BeginUpdate(Syncfusion.Windows.Forms.BeginUpdateOptions.Invalidate)
                 .AllowResizeToFit = False 'Para evitar desajustes espontáneos
 
-                .ChangeDisplayMode(DisplayModes.Browse)
+                .ChangeDisplayMode(DisplayModes.View)
 
                 'Ajustamos los datos a los anchos de las columnas
                 .Model.ColWidths.ResizeToFit(m_frmMeFormAvisosManuales.GridColaAvisos.Model.GridCellsRange)
 
                 'Establecemos el tipo de columna de los combos
-                .SetColumnCellType(4, WinDataGrid.CellTypes.ComboBoxStyle)
+                .SetColumnCellType(4, WinDataGrid.CellTypes.ComboBox)
 
                 'Establecemos el tipo de columna del check box
-                .SetColumnCellType(3, WinDataGrid.CellTypes.CheckBoxStyle)
+                .SetColumnCellType(3, WinDataGrid.CellTypes.CheckBox)
 
-                .SetColumnCellType(5, WinDataGrid.CellTypes.CheckBoxStyle)
-                .SetColumnCellType(7, WinDataGrid.CellTypes.CheckBoxStyle)
-                .SetColumnCellType(10, WinDataGrid.CellTypes.CheckBoxStyle)
-                .SetColumnCellType(9, WinDataGrid.CellTypes.DateTimeStyle)
+                .SetColumnCellType(5, WinDataGrid.CellTypes.CheckBox)
+                .SetColumnCellType(7, WinDataGrid.CellTypes.CheckBox)
+                .SetColumnCellType(10, WinDataGrid.CellTypes.CheckBox)
+                .SetColumnCellType(9, WinDataGrid.CellTypes.MonthCalendar)
 
                 .EnableAddNew = False
                 .EnableRemove = False
@@ -518,8 +518,8 @@ Partial Public Class FormAvisosManualesCode
 
         Try
             m_frmMeFormAvisosManuales.WinContextMenu.Enabled = False
-            m_frmMeFormAvisosManuales.ChangeDisplayMode(DisplayModes.Browse)
-            m_frmMeFormAvisosManuales.comboEntidad.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_frmMeFormAvisosManuales.ChangeDisplayMode(DisplayModes.View)
+            m_frmMeFormAvisosManuales.comboEntidad.ChangeDisplayMode(DisplayModes.View)
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception

@@ -74,11 +74,11 @@ Partial Public Class FormAvisosManualesCode
                     ' Order matters. The first series wins whenever it was sent exactly once. Zero
                     ' or several sends fall through to the second series, and when neither was
                     ' sent exactly once the case is only logged.
-                    If objGestor.iCountAvisosEnviadosEntidadObjetoAvisable(iObjetoUnico, fila.Item("Id_Entidad_Destino"), ETipoSerie.PrevioVisadoDesdeEntidad, ETipoCanal.Email) = 1 Then
-                        objGestor.GeneraAvisoCanal(fila.Item("Id_Entidad_Destino"), fila.Item("Id_Expediente"), fila.Item("Id_documento"), ETipoCanal.Email, ETipoFormatoAviso.PorDefecto, ETipoSerie.PrevioVisadoDesdeEntidad, 20, EstadoDeUsuario.UsuarioConectado)
+                    If objGestor.iCountAvisosEnviadosEntidadObjetoAvisable(iObjetoUnico, fila.Item("Id_Entidad_Destino"), ETipoSerie.PrevioVisadoDesdeEntidad, ETipoCanal.CorreoElectronico) = 1 Then
+                        objGestor.GeneraAvisoCanal(fila.Item("Id_Entidad_Destino"), fila.Item("Id_Expediente"), fila.Item("Id_documento"), ETipoCanal.CorreoElectronico, ETipoFormatoAviso.PorDefecto, ETipoSerie.PrevioVisadoDesdeEntidad, 20, EstadoDeUsuario.UsuarioConectado)
                         LogClient.SaveErrorInRemoteLogFile("reaxuste de preparado para retirar " & fila.Item("Expediente_Codigo"), fila.Item("Id_documento"))
-                    ElseIf objGestor.iCountAvisosEnviadosEntidadObjetoAvisable(iObjetoUnico, fila.Item("Id_Entidad_Destino"), ETipoSerie.ActualizacionEstadoEntidadManual, ETipoCanal.Email) = 1 Then
-                        objGestor.GeneraAvisoCanal(fila.Item("Id_Entidad_Destino"), fila.Item("Id_Expediente"), fila.Item("Id_documento"), ETipoCanal.Email, ETipoFormatoAviso.PorDefecto, ETipoSerie.ActualizacionEstadoEntidadManual, 19, EstadoDeUsuario.UsuarioConectado)
+                    ElseIf objGestor.iCountAvisosEnviadosEntidadObjetoAvisable(iObjetoUnico, fila.Item("Id_Entidad_Destino"), ETipoSerie.ActualizacionEstadoEntidadManual, ETipoCanal.CorreoElectronico) = 1 Then
+                        objGestor.GeneraAvisoCanal(fila.Item("Id_Entidad_Destino"), fila.Item("Id_Expediente"), fila.Item("Id_documento"), ETipoCanal.CorreoElectronico, ETipoFormatoAviso.PorDefecto, ETipoSerie.ActualizacionEstadoEntidadManual, 19, EstadoDeUsuario.UsuarioConectado)
                         LogClient.SaveErrorInRemoteLogFile("reaxuste de notificacion de visado " & fila.Item("Expediente_Codigo"), fila.Item("Id_documento"))
                     Else
                         LogClient.SaveErrorInRemoteLogFile("non había aviso " & fila.Item("Expediente_Codigo"), fila.Item("Id_documento"))

@@ -118,14 +118,14 @@ Partial Public Class FormAvisosManualesCode
                     m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.Visible = True
                 End If
             End If
-            If m_frmMeFormAvisosManuales.EnumSerieAviso = Constantes.ETipoSerie.SerieFactura Then
+            If m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.SerieFactura Then
                 m_frmMeFormAvisosManuales.WinRadioCol.Visible = False
                 m_frmMeFormAvisosManuales.WinRadioEnc.Visible = False
                 m_frmMeFormAvisosManuales.winradioOtros.Visible = False
                 m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.Visible = True
                 m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesEnc.Visible = False
                 m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.SelectedValue = m_frmMeFormAvisosManuales.EnumSerieAviso
-            ElseIf m_frmMeFormAvisosManuales.EnumSerieAviso = Constantes.ETipoSerie.ListadoPeticDocTrib Then
+            ElseIf m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.ListadoPeticDocTrib Then
                 m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.Visible = True
                 m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesEnc.Visible = False
                 m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesEnc.SelectedValue = m_frmMeFormAvisosManuales.EnumSerieAviso
@@ -163,7 +163,7 @@ Partial Public Class FormAvisosManualesCode
                 ' The series stays selected after the combo is hidden on the next lines, so
                 ' CargarAvisos still picks the invoice series list for this document title
                 ' type even though the user cannot see or change it.
-                m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.SelectedValue = Constantes.ETipoSerie.SerieFactura
+                m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.SelectedValue = ComponentesDeServidor.Constantes.ETipoSerie.SerieFactura
                 m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.Visible = False
                 m_frmMeFormAvisosManuales.WinCheckBoxHistorico.Visible = False
                 m_frmMeFormAvisosManuales.LabelSerie.Visible = False
@@ -204,7 +204,7 @@ Partial Public Class FormAvisosManualesCode
                 ' previous entity or series.
                 m_dSetAvisosHistorico = New DataSet
 
-                Dim aTipoSerie() As Constantes.ETipoSerie = Nothing
+                Dim aTipoSerie() As ComponentesDeServidor.Constantes.ETipoSerie = Nothing
                 Dim sNombreEntidad As String
 
                 ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -213,7 +213,7 @@ Partial Public Class FormAvisosManualesCode
 
 
                 '12/06/2009 TAREA 5485
-                If m_frmMeFormAvisosManuales.ETipoReceptor = Constantes.EReceptoresAvisosManuales.Colegiado Then
+                If m_frmMeFormAvisosManuales.ETipoReceptor = ComponentesDeServidor.Constantes.EReceptoresAvisosManuales.Colegiados Then
                     ' The guard above checks only the combo text. If the text matches no item,
                     ' SelectedValue is Nothing and the late-bound conversion to Integer gives
                     ' 0, not an error.
@@ -222,101 +222,101 @@ Partial Public Class FormAvisosManualesCode
 
                     ' Choosing ListadoPeticDocTrib also brings in the related follow-up
                     ' series, so the notices sent in response appear in the same queue.
-                    If m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.SelectedValue = Constantes.ETipoSerie.ListadoPeticDocTrib Then
-                        aTipoSerie = New Constantes.ETipoSerie() {Constantes.ETipoSerie.AvisoPeq, _
-                                                    Constantes.ETipoSerie.QuejaPeticInfoPend, _
-                                                    Constantes.ETipoSerie.QuejaPeticInfoCerr, _
-                                                    Constantes.ETipoSerie.ListadoPeticDocTrib, _
-                                                    Constantes.ETipoSerie.PropuestaResol, _
-                                                    Constantes.ETipoSerie.PropuestaResolNO_SDS, _
-                                                    Constantes.ETipoSerie.ElevProtocol, _
-                                                    Constantes.ETipoSerie.ElevProtocolNO_SDS, _
-                                                    Constantes.ETipoSerie.TraslInoperante, _
-                                                    Constantes.ETipoSerie.InfoInteresados, _
-                                                    Constantes.ETipoSerie.RevocNoResponsable, _
-                                                    Constantes.ETipoSerie.FacturacionP}
-                    ElseIf m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.SelectedValue = Constantes.ETipoSerie.SerieFactura Then
+                    If m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.SelectedValue = ComponentesDeServidor.Constantes.ETipoSerie.ListadoPeticDocTrib Then
+                        aTipoSerie = New ComponentesDeServidor.Constantes.ETipoSerie() {ComponentesDeServidor.Constantes.ETipoSerie.AvisoPeq, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.QuejaPeticInfoPend, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.QuejaPeticInfoCerr, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.ListadoPeticDocTrib, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.PropuestaResol, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.PropuestaResolNO_SDS, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.ElevProtocol, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.ElevProtocolNO_SDS, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.TraslInoperante, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.InfoInteresados, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.RevocNoResponsable, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.FacturacionP}
+                    ElseIf m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.SelectedValue = ComponentesDeServidor.Constantes.ETipoSerie.SerieFactura Then
                         ' Choosing SerieFactura also brings in NPSerieA and the later
                         ' follow-up series, not just invoice notices.
-                        aTipoSerie = New Constantes.ETipoSerie() {Constantes.ETipoSerie.SerieFactura, _
-                                                    Constantes.ETipoSerie.NPSerieA, _
-                                                    Constantes.ETipoSerie.TraslInoperante, _
-                                                    Constantes.ETipoSerie.InfoInteresados, _
-                                                    Constantes.ETipoSerie.RevocNoResponsable, _
-                                                    Constantes.ETipoSerie.FacturacionP}
-                    ElseIf m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.SelectedValue = Constantes.ETipoSerie.ConsultaRegistroPII Then
+                        aTipoSerie = New ComponentesDeServidor.Constantes.ETipoSerie() {ComponentesDeServidor.Constantes.ETipoSerie.SerieFactura, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.NPSerieA, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.TraslInoperante, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.InfoInteresados, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.RevocNoResponsable, _
+                                                    ComponentesDeServidor.Constantes.ETipoSerie.FacturacionP}
+                    ElseIf m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.SelectedValue = ComponentesDeServidor.Constantes.ETipoSerie.ConsultaRegistroPII Then
                         ' ConsultaRegistroPII is shown on its own, with no related series.
-                        aTipoSerie = New Constantes.ETipoSerie() {Constantes.ETipoSerie.ConsultaRegistroPII}
+                        aTipoSerie = New ComponentesDeServidor.Constantes.ETipoSerie() {ComponentesDeServidor.Constantes.ETipoSerie.ConsultaRegistroPII}
                     Else
                         ' With no series chosen, the list depends on the document. The list
                         ' without a document adds ELECRegistroPII, TraslInoperante,
                         ' InfoInteresados, RevocNoResponsable and FacturacionP, which the list
                         ' for a document leaves out.
                         If m_frmMeFormAvisosManuales.Id_Documento > 0 Then
-                            aTipoSerie = New Constantes.ETipoSerie() {Constantes.ETipoSerie.AvisoPeq, _
-                                                        Constantes.ETipoSerie.QuejaPeticInfoPend, _
-                                                        Constantes.ETipoSerie.QuejaPeticInfoCerr, _
-                                                        Constantes.ETipoSerie.ListadoPeticDocTrib, _
-                                                        Constantes.ETipoSerie.PropuestaResol, _
-                                                        Constantes.ETipoSerie.SerieFactura, _
-                                                        Constantes.ETipoSerie.NPSerieA, _
-                                                        Constantes.ETipoSerie.PropuestaResolNO_SDS, _
-                                                        Constantes.ETipoSerie.ElevProtocol, _
-                                                        Constantes.ETipoSerie.ConsultaRegistroPII, _
-                                                        Constantes.ETipoSerie.ElevProtocolNO_SDS, _
-                                                        Constantes.ETipoSerie.NoAValidReFirWeb, _
-                                                        Constantes.ETipoSerie.CertificadoNConVFirmaWeb, _
-                                                        Constantes.ETipoSerie.DocAperConOP, _
-                                                        Constantes.ETipoSerie.AperConOP}
+                            aTipoSerie = New ComponentesDeServidor.Constantes.ETipoSerie() {ComponentesDeServidor.Constantes.ETipoSerie.AvisoPeq, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.QuejaPeticInfoPend, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.QuejaPeticInfoCerr, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.ListadoPeticDocTrib, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.PropuestaResol, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.SerieFactura, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.NPSerieA, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.PropuestaResolNO_SDS, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.ElevProtocol, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.ConsultaRegistroPII, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.ElevProtocolNO_SDS, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.NoAValidReFirWeb, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.CertificadoNConVFirmaWeb, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.DocAperConOP, _
+                                                        ComponentesDeServidor.Constantes.ETipoSerie.AperConOP}
                         Else
-                            aTipoSerie = New Constantes.ETipoSerie() {Constantes.ETipoSerie.AvisoPeq, _
-                                                            Constantes.ETipoSerie.QuejaPeticInfoPend, _
-                                                            Constantes.ETipoSerie.QuejaPeticInfoCerr, _
-                                                            Constantes.ETipoSerie.ListadoPeticDocTrib, _
-                                                            Constantes.ETipoSerie.PropuestaResol, _
-                                                            Constantes.ETipoSerie.SerieFactura, _
-                                                            Constantes.ETipoSerie.NPSerieA, _
-                                                            Constantes.ETipoSerie.PropuestaResolNO_SDS, _
-                                                            Constantes.ETipoSerie.ElevProtocol, _
-                                                            Constantes.ETipoSerie.ConsultaRegistroPII, _
-                                                            Constantes.ETipoSerie.ELECRegistroPII, _
-                                                            Constantes.ETipoSerie.ElevProtocolNO_SDS, _
-                                                            Constantes.ETipoSerie.TraslInoperante, _
-                                                            Constantes.ETipoSerie.InfoInteresados, _
-                                                            Constantes.ETipoSerie.RevocNoResponsable, _
-                                                            Constantes.ETipoSerie.FacturacionP, _
-                                                            Constantes.ETipoSerie.NoAValidReFirWeb, _
-                                                            Constantes.ETipoSerie.CertificadoNConVFirmaWeb, _
-                                                            Constantes.ETipoSerie.DocAperConOP, _
-                                                            Constantes.ETipoSerie.AperConOP}
+                            aTipoSerie = New ComponentesDeServidor.Constantes.ETipoSerie() {ComponentesDeServidor.Constantes.ETipoSerie.AvisoPeq, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.QuejaPeticInfoPend, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.QuejaPeticInfoCerr, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.ListadoPeticDocTrib, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.PropuestaResol, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.SerieFactura, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.NPSerieA, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.PropuestaResolNO_SDS, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.ElevProtocol, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.ConsultaRegistroPII, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.ELECRegistroPII, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.ElevProtocolNO_SDS, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.TraslInoperante, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.InfoInteresados, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.RevocNoResponsable, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.FacturacionP, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.NoAValidReFirWeb, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.CertificadoNConVFirmaWeb, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.DocAperConOP, _
+                                                            ComponentesDeServidor.Constantes.ETipoSerie.AperConOP}
                         End If
 
                     End If
 
-                ElseIf m_frmMeFormAvisosManuales.ETipoReceptor = Constantes.EReceptoresAvisosManuales.Encargante Then
+                ElseIf m_frmMeFormAvisosManuales.ETipoReceptor = ComponentesDeServidor.Constantes.EReceptoresAvisosManuales.Encargantes Then
 
                     ' Cod. BUG [6911] GRAPHITI DOCUMENTOS DE RENUNCIA
                     iEntidad = m_frmMeFormAvisosManuales.ComboEntidadEncargante.SelectedValue
                     ' Encargantes only get these four series, whatever the series combo holds.
-                    aTipoSerie = New Constantes.ETipoSerie() {Constantes.ETipoSerie.ConsultaAdhQualifiedAudit, _
-                                                              Constantes.ETipoSerie.VisConsultaADHAudited, _
-                                                              Constantes.ETipoSerie.AvisoResponsabilidadAudit, _
-                                                              Constantes.ETipoSerie.PreguntasAudited}
+                    aTipoSerie = New ComponentesDeServidor.Constantes.ETipoSerie() {ComponentesDeServidor.Constantes.ETipoSerie.ConsultaAdhQualifiedAudit, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.VisConsultaADHAudited, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.AvisoResponsabilidadAudit, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.PreguntasAudited}
                 Else  'Caso de las renuncias
                     iEntidad = -1 ' Para que se obtengan las series de todos los colegios
-                    aTipoSerie = New Constantes.ETipoSerie() {Constantes.ETipoSerie.PreguntasAudited, _
-                                                              Constantes.ETipoSerie.AutorizaDocumento, _
-                                                              Constantes.ETipoSerie.NoAutorizaDocumento, _
-                                                              Constantes.ETipoSerie.RenunRetir, _
-                                                              Constantes.ETipoSerie.SerieRenuncia, _
-                                                              Constantes.ETipoSerie.NPSerieA, _
-                                                              Constantes.ETipoSerie.TraslInoperante, _
-                                                              Constantes.ETipoSerie.InfoInteresados, _
-                                                              Constantes.ETipoSerie.RevocNoResponsable, _
-                                                              Constantes.ETipoSerie.FacturacionP, _
-                                                              Constantes.ETipoSerie.CertificadoNConVFirmaWeb, _
-                                                              Constantes.ETipoSerie.DocAperConOP, _
-                                                              Constantes.ETipoSerie.AperConOP}
+                    aTipoSerie = New ComponentesDeServidor.Constantes.ETipoSerie() {ComponentesDeServidor.Constantes.ETipoSerie.PreguntasAudited, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.AutorizaDocumento, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.NoAutorizaDocumento, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.RenunRetir, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.SerieRenuncia, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.NPSerieA, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.TraslInoperante, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.InfoInteresados, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.RevocNoResponsable, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.FacturacionP, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.CertificadoNConVFirmaWeb, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.DocAperConOP, _
+                                                              ComponentesDeServidor.Constantes.ETipoSerie.AperConOP}
                 End If
 
 

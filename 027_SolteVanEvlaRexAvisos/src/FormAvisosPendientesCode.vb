@@ -148,16 +148,16 @@ Public Class FormAvisosPendientesCode
                 ' below must be applied again after every rebind.
                 m_frmMeFormAvisosPendientes.WinDataGridAvisosPendientes.Bind(m_dSetAvisosPendientes, "Avisos")
 
-                .ChangeDisplayMode(DisplayModes.ChildData)
+                .ChangeDisplayMode(DisplayModes.View)
                 .EnableEdit = True
 
-                .SetColumnCellType(Columnas.id_Aviso, WinDataGrid.CellTypes.Button)
-                .SetColumnCellType(Columnas.Canal, WinDataGrid.CellTypes.Button)
-                .SetColumnCellType(Columnas.Destinatario, WinDataGrid.CellTypes.Button)
-                .SetColumnCellType(Columnas.Fecha_Generacion, WinDataGrid.CellTypes.Button)
-                .SetColumnCellType(Columnas.Formato, WinDataGrid.CellTypes.Button)
-                .SetColumnCellType(Columnas.Mensaje, WinDataGrid.CellTypes.Button)
-                .SetColumnCellType(Columnas.Serie, WinDataGrid.CellTypes.Button)
+                .SetColumnCellType(Columnas.id_Aviso, WinDataGrid.CellTypes.PushButton)
+                .SetColumnCellType(Columnas.Canal, WinDataGrid.CellTypes.PushButton)
+                .SetColumnCellType(Columnas.Destinatario, WinDataGrid.CellTypes.PushButton)
+                .SetColumnCellType(Columnas.Fecha_Generacion, WinDataGrid.CellTypes.PushButton)
+                .SetColumnCellType(Columnas.Formato, WinDataGrid.CellTypes.PushButton)
+                .SetColumnCellType(Columnas.Mensaje, WinDataGrid.CellTypes.PushButton)
+                .SetColumnCellType(Columnas.Serie, WinDataGrid.CellTypes.PushButton)
                 .SetColumnCellType(Columnas.En_Espera, WinDataGrid.CellTypes.Checkbox)
                 .SetColumnCellType(Columnas.Seleccion, WinDataGrid.CellTypes.Checkbox)
                 .SetColumnCellType(Columnas.AcuseRecibo, WinDataGrid.CellTypes.Textbox)
@@ -863,8 +863,8 @@ Public Class FormAvisosPendientesCode
 
             ''Selecciona el primero si hay
             If m_frmMeFormAvisosPendientes.WinComboBoxCanal.Items.Count > 0 Then
-                Dim canal As Constantes.ETipoCanal
-                canal = Constantes.ETipoCanal.Correo
+                Dim canal As ComponentesDeServidor.Constantes.ETipoCanal
+                canal = ComponentesDeServidor.Constantes.ETipoCanal.Correo
                 ' When the channel list is not empty, the Correo channel is preselected, so
                 ' the first load is already filtered by it.
                 m_frmMeFormAvisosPendientes.WinComboBoxCanal.SelectedValue = canal

@@ -21,7 +21,7 @@ Partial Class FormAvisosRenuncias
 
     Friend WithEvents buttonCancelar As Gui.Forms.WinButton
     Friend WithEvents buttonAceptar As Gui.Forms.WinButton
-    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.Avisos.PanelRedondo
+    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.PanelRedondo
     Friend WithEvents comboboxDocAsume As Gui.Forms.WinComboBox
     Friend WithEvents labelTipoRenuncia As Gui.Forms.WinLabel
     Friend WithEvents checkedListRenuncias As System.Windows.Forms.CheckedListBox
@@ -91,7 +91,7 @@ Partial Class FormAvisosRenuncias
         '
         Me.comboboxDocAsume.AutoComplete = False
         Me.comboboxDocAsume.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.comboboxDocAsume.CurrentEditionMode = Gui.EditionModes.ReadWriteMode
+        Me.comboboxDocAsume.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboboxDocAsume.DisplayMember = Nothing
         Me.comboboxDocAsume.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboboxDocAsume.Font = New System.Drawing.Font("Tahoma", 8.0!)
@@ -130,7 +130,7 @@ Partial Class FormAvisosRenuncias
         '
         Me.ComboBoxAyuntamiento.AutoComplete = False
         Me.ComboBoxAyuntamiento.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.ComboBoxAyuntamiento.CurrentEditionMode = Gui.EditionModes.ReadWriteMode
+        Me.ComboBoxAyuntamiento.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxAyuntamiento.DisplayMember = Nothing
         Me.ComboBoxAyuntamiento.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxAyuntamiento.Font = New System.Drawing.Font("Tahoma", 8.0!)
@@ -193,7 +193,7 @@ Partial Class FormAvisosRenuncias
         '
         Me.comboboxAparejadores.AutoComplete = False
         Me.comboboxAparejadores.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.comboboxAparejadores.CurrentEditionMode = Gui.EditionModes.ReadWriteMode
+        Me.comboboxAparejadores.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboboxAparejadores.DisplayMember = Nothing
         Me.comboboxAparejadores.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboboxAparejadores.Font = New System.Drawing.Font("Tahoma", 8.0!)

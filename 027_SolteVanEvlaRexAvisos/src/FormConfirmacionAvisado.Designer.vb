@@ -129,7 +129,7 @@ Partial Class FormConfirmacionAvisado
         'WinTextBoxDestinatario
         '
         Me.WinTextBoxDestinatario.AllowChangeColor = False
-        Me.WinTextBoxDestinatario.CurrentEditionMode = Gui.EditionModes.READ_ONLY
+        Me.WinTextBoxDestinatario.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxDestinatario.DecimalNumber = 0
         Me.WinTextBoxDestinatario.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxDestinatario.Location = New System.Drawing.Point(124, 16)
@@ -143,7 +143,7 @@ Partial Class FormConfirmacionAvisado
         'WinTextBoxSerie
         '
         Me.WinTextBoxSerie.AllowChangeColor = False
-        Me.WinTextBoxSerie.CurrentEditionMode = Gui.EditionModes.READ_ONLY
+        Me.WinTextBoxSerie.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxSerie.DecimalNumber = 0
         Me.WinTextBoxSerie.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxSerie.Location = New System.Drawing.Point(124, 43)
@@ -157,7 +157,7 @@ Partial Class FormConfirmacionAvisado
         'WinTextBoxCanal
         '
         Me.WinTextBoxCanal.AllowChangeColor = False
-        Me.WinTextBoxCanal.CurrentEditionMode = Gui.EditionModes.READ_ONLY
+        Me.WinTextBoxCanal.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxCanal.DecimalNumber = 0
         Me.WinTextBoxCanal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxCanal.Location = New System.Drawing.Point(124, 70)

@@ -80,11 +80,11 @@ Public Class FormConfirmacionAvisado
             m_oMeFormConfirmacionAvisado = New FormConfirmacionAvisadoCode(CType(Me, FormConfirmacionAvisado), iIdAviso)
 
             ' Changin display mode to read_only
-            WinTextBoxCanal.ChangeDisplayMode(DisplayModes.READ_ONLY)
-            WinTextBoxDestinatario.ChangeDisplayMode(DisplayModes.READ_ONLY)
-            WinTextBoxSerie.ChangeDisplayMode(DisplayModes.READ_ONLY)
+            WinTextBoxCanal.ChangeDisplayMode(DisplayModes.View)
+            WinTextBoxDestinatario.ChangeDisplayMode(DisplayModes.View)
+            WinTextBoxSerie.ChangeDisplayMode(DisplayModes.View)
 
-            Me.ChangeDisplayMode(DisplayModes.READ_ONLY)
+            Me.ChangeDisplayMode(DisplayModes.View)
 
 
             ' Indicates that the form is being loaded
@@ -148,7 +148,7 @@ Public Class FormConfirmacionAvisado
             ' Changin display mode to read_only
             buttonAceptar.Enabled = False
 
-            Me.ChangeDisplayMode(DisplayModes.READ_ONLY)
+            Me.ChangeDisplayMode(DisplayModes.View)
 
             ' Indicates that the form is being loaded
             UcHtmlMensaje.ChangeDisplayMode(DisplayModes.VIEW)

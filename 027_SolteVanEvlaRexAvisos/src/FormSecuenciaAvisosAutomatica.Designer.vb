@@ -54,7 +54,7 @@ Partial Class FormSecuenciaAvisosAutomatica
 		'dtFechaPartida
 		'
 		Me.dtFechaPartida.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-		Me.dtFechaPartida.CurrentEditionMode = Gui.EditionModes.ReadWrite
+		Me.dtFechaPartida.CurrentEditionMode = Gui.EditionModes.NotMandatory
 		Me.dtFechaPartida.Font = New System.Drawing.Font("Tahoma", 10.0!)
 		Me.dtFechaPartida.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
 		Me.dtFechaPartida.Location = New System.Drawing.Point(72, 32)
@@ -98,7 +98,7 @@ Partial Class FormSecuenciaAvisosAutomatica
 		'textboxNumeroDias
 		'
 		Me.textboxNumeroDias.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-		Me.textboxNumeroDias.CurrentEditionMode = Gui.EditionModes.ReadWrite
+		Me.textboxNumeroDias.CurrentEditionMode = Gui.EditionModes.NotMandatory
 		Me.textboxNumeroDias.DecimalNumber = 0
 		Me.textboxNumeroDias.Font = New System.Drawing.Font("Tahoma", 10.0!)
 		Me.textboxNumeroDias.Location = New System.Drawing.Point(72, 64)
@@ -136,7 +136,7 @@ Partial Class FormSecuenciaAvisosAutomatica
 		'dtFechaHasta
 		'
 		Me.dtFechaHasta.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-		Me.dtFechaHasta.CurrentEditionMode = Gui.EditionModes.ReadWrite
+		Me.dtFechaHasta.CurrentEditionMode = Gui.EditionModes.NotMandatory
 		Me.dtFechaHasta.Font = New System.Drawing.Font("Tahoma", 10.0!)
 		Me.dtFechaHasta.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
 		Me.dtFechaHasta.Location = New System.Drawing.Point(240, 32)

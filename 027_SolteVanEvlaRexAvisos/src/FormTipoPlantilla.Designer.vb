@@ -58,7 +58,7 @@ Partial Class FormTipoPlantilla
     '
     Me.comboTipoPlantilla.AutoComplete = False
     Me.comboTipoPlantilla.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-    Me.comboTipoPlantilla.CurrentEditionMode = Gui.EditionModes.CanRead
+    Me.comboTipoPlantilla.CurrentEditionMode = Gui.EditionModes.None
     Me.comboTipoPlantilla.DisplayMember = Nothing
     Me.comboTipoPlantilla.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
     Me.comboTipoPlantilla.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -206,7 +206,11 @@ Partial Class FormFichaOrganismo
         Me.PrintPreviewDialogOrganismo.AutoScrollMinSize = New System.Drawing.Size(0, 0)
         Me.PrintPreviewDialogOrganismo.ClientSize = New System.Drawing.Size(400, 300)
         Me.PrintPreviewDialogOrganismo.Enabled = True
-        Me.PrintPreviewDialogOrganismo.Icon = CType(resources.GetObject("PrintPreviewDialogOrganismo.Icon"), System.Drawing.Icon)
+        ' The form's .resx is not among the sources: without it the form keeps the default icon.
+        Try
+            Me.PrintPreviewDialogOrganismo.Icon = CType(resources.GetObject("PrintPreviewDialogOrganismo.Icon"), System.Drawing.Icon)
+        Catch ex As System.Resources.MissingManifestResourceException
+        End Try
         Me.PrintPreviewDialogOrganismo.Location = New System.Drawing.Point(88, 60)
         Me.PrintPreviewDialogOrganismo.MinimumSize = New System.Drawing.Size(375, 250)
         Me.PrintPreviewDialogOrganismo.Name = "PrintPreviewDialogOrganismo"

@@ -110,7 +110,11 @@ Partial Class FormFichaPersona
         Me.PrintPreviewDialogPersona.AutoScrollMinSize = New System.Drawing.Size(0, 0)
         Me.PrintPreviewDialogPersona.ClientSize = New System.Drawing.Size(400, 300)
         Me.PrintPreviewDialogPersona.Enabled = True
-        Me.PrintPreviewDialogPersona.Icon = CType(resources.GetObject("PrintPreviewDialogPersona.Icon"), System.Drawing.Icon)
+        ' The form's .resx is not among the sources: without it the form keeps the default icon.
+        Try
+            Me.PrintPreviewDialogPersona.Icon = CType(resources.GetObject("PrintPreviewDialogPersona.Icon"), System.Drawing.Icon)
+        Catch ex As System.Resources.MissingManifestResourceException
+        End Try
         Me.PrintPreviewDialogPersona.Name = "PrintPreviewDialogPersona"
         Me.PrintPreviewDialogPersona.Visible = False
         '

@@ -1196,7 +1196,7 @@ Public Class FormFichaPersonaCode
                                                                                  ComponentesDeServidor.Constantes.TiposDomicilios.Particular)
 
             ' The print form receives the connected user's entity and delegation code.
-            oFormConfigImpresion = New FormConfiguracionImpresion(ComponentesDeServidor.Constantes.TiposEntidades.Sobre, _
+            oFormConfigImpresion = New FormConfiguracionImpresion(ComponentesDeServidor.Constantes.TiposImprimibles.Sobres, _
                                                                   m_frmMeFormFichaPersona.PrintPreviewDialogPersona.Document, _
                                                                   oDatosImprimibles, _
                                                                   EstadoDeUsuario.IdEntidadUsuario, _

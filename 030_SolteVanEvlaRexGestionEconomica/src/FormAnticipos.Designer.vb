@@ -71,7 +71,7 @@ Partial Class FormAnticipos
         'textBoxNumMinuta
         '
         Me.textBoxNumMinuta.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textBoxNumMinuta.CurrentEditionMode = Gui.EditionModes.UpperCase
+        Me.textBoxNumMinuta.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxNumMinuta.DecimalNumber = 0
         Me.textBoxNumMinuta.Enabled = False
         Me.textBoxNumMinuta.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -220,8 +220,8 @@ Public Class FormAnticiposCode
     Private Sub ControlesModoEdicion()
         ' Modifica los controles para ajustarlos al modo de edicion
         Try
-            m_oForm.textBoxNumMinuta.ChangeDisplayMode(Gui.DisplayModes.EditMode)
-            m_oForm.labelNumMinuta.ChangeDisplayMode(Gui.DisplayModes.EditMode)
+            m_oForm.textBoxNumMinuta.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            m_oForm.labelNumMinuta.ChangeDisplayMode(Gui.DisplayModes.Edit)
             ' Lets the grid add, edit and remove rows, and enables both buttons, so advances can
             ' be entered and saved.
             m_oForm.GridAnticipos.EnableAddNew = True
@@ -252,7 +252,7 @@ Public Class FormAnticiposCode
         Try
             'ajusto la interface de formulario a modo de edicion
             m_oForm.SuspendLayout()
-            m_oForm.ChangeDisplayMode(Gui.DisplayModes.EditMode)
+            m_oForm.ChangeDisplayMode(Gui.DisplayModes.Edit)
             ControlesModoEdicion()
             'Se ha acabado el modo edición
             m_oForm.ResumeLayout()
@@ -277,7 +277,7 @@ Public Class FormAnticiposCode
         Try
             'La minuta esta cobrada, no se puede modificar los anticipos
             m_oForm.SuspendLayout()
-            m_oForm.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
+            m_oForm.ChangeDisplayMode(Gui.DisplayModes.View)
             ' The button panel and Cancel stay enabled so the window can still be closed. Only
             ' Save is turned off.
             m_oForm.panelBotones.Enabled = True
@@ -353,8 +353,8 @@ Public Class FormAnticiposCode
                 .Binder.DataSource = dtable
 
                 'Se establece el tipo de lacelda
-                .SetColumnCellType(3, Gui.Forms.WinDataGrid.CellTypes.Date)
-                .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.DoubleNumber)
+                .SetColumnCellType(3, Gui.Forms.WinDataGrid.CellTypes.MonthCalendar)
+                .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.TextBox)
 
                 ' Amounts are shown with thousands separators and two decimals, e.g. 1234.5
                 ' displays as 1,234.50.

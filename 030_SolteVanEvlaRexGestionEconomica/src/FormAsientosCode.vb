@@ -32,7 +32,7 @@ Public Class FormAsientosCode
         Try
             ' Layout is suspended so the mode change lays out the controls once.
             Me.m_oForm.SuspendLayout()
-            Me.m_oForm.ChangeDisplayMode(DisplayModes.Edition)
+            Me.m_oForm.ChangeDisplayMode(DisplayModes.Edit)
             Me.m_oForm.ResumeLayout()
         Catch ex As LogSavedException
             Throw ex
@@ -45,7 +45,7 @@ Public Class FormAsientosCode
     Private Sub ModoConsulta()
         Try
             Me.m_oForm.SuspendLayout()
-            Me.m_oForm.ChangeDisplayMode(DisplayModes.Consult)
+            Me.m_oForm.ChangeDisplayMode(DisplayModes.View)
             Me.m_oForm.ResumeLayout()
         Catch ex As LogSavedException
             Throw ex

@@ -88,7 +88,7 @@ Partial Class FormCobro
         'textboxEntidad
         '
         Me.textboxEntidad.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxEntidad.CurrentEditionMode = Gui.EditionModes.Insert
+        Me.textboxEntidad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxEntidad.DecimalNumber = 0.0!
         Me.textboxEntidad.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxEntidad.Location = New System.Drawing.Point(128, 8)
@@ -138,7 +138,7 @@ Partial Class FormCobro
         'textboxLiq
         '
         Me.textboxLiq.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxLiq.CurrentEditionMode = Gui.EditionModes.Insert
+        Me.textboxLiq.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxLiq.DecimalNumber = 0.0!
         Me.textboxLiq.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxLiq.Location = New System.Drawing.Point(88, 24)
@@ -154,7 +154,7 @@ Partial Class FormCobro
         'dtFechaFinal
         '
         Me.dtFechaFinal.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.dtFechaFinal.CurrentEditionMode = Gui.EditionModes.Consult
+        Me.dtFechaFinal.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtFechaFinal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFechaFinal.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFechaFinal.Location = New System.Drawing.Point(448, 24)
@@ -182,7 +182,7 @@ Partial Class FormCobro
         'dtFechaInicial
         '
         Me.dtFechaInicial.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.dtFechaInicial.CurrentEditionMode = Gui.EditionModes.Consult
+        Me.dtFechaInicial.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtFechaInicial.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFechaInicial.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFechaInicial.Location = New System.Drawing.Point(264, 24)
@@ -256,7 +256,7 @@ Partial Class FormCobro
         'textboxPendiente
         '
         Me.textboxPendiente.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxPendiente.CurrentEditionMode = Gui.EditionModes.Insert
+        Me.textboxPendiente.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxPendiente.DecimalNumber = 0.0!
         Me.textboxPendiente.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxPendiente.Location = New System.Drawing.Point(584, 296)
@@ -288,7 +288,7 @@ Partial Class FormCobro
         'TextBoxImporteCobro
         '
         Me.TextBoxImporteCobro.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.TextBoxImporteCobro.CurrentEditionMode = Gui.EditionModes.Insert
+        Me.TextBoxImporteCobro.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxImporteCobro.DecimalNumber = 0.0!
         Me.TextBoxImporteCobro.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxImporteCobro.Location = New System.Drawing.Point(584, 256)
@@ -350,7 +350,7 @@ Partial Class FormCobro
         'dtPickerFechaFactura
         '
         Me.dtPickerFechaFactura.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtPickerFechaFactura.CurrentEditionMode = Gui.EditionModes.Insert
+        Me.dtPickerFechaFactura.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtPickerFechaFactura.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerFechaFactura.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFechaFactura.Location = New System.Drawing.Point(136, 192)
@@ -402,7 +402,7 @@ Partial Class FormCobro
         'textboxImporteAnticipos
         '
         Me.textboxImporteAnticipos.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxImporteAnticipos.CurrentEditionMode = Gui.EditionModes.Insert
+        Me.textboxImporteAnticipos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxImporteAnticipos.DecimalNumber = 0.0!
         Me.textboxImporteAnticipos.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxImporteAnticipos.Location = New System.Drawing.Point(352, 192)
@@ -434,7 +434,7 @@ Partial Class FormCobro
         'textBoxImporteTotal
         '
         Me.textBoxImporteTotal.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textBoxImporteTotal.CurrentEditionMode = Gui.EditionModes.Insert
+        Me.textBoxImporteTotal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxImporteTotal.DecimalNumber = 0.0!
         Me.textBoxImporteTotal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxImporteTotal.Location = New System.Drawing.Point(584, 192)
@@ -512,7 +512,7 @@ Partial Class FormCobro
         'textboxNombre
         '
         Me.textboxNombre.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxNombre.CurrentEditionMode = Gui.EditionModes.Insert
+        Me.textboxNombre.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNombre.DecimalNumber = 0.0!
         Me.textboxNombre.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNombre.Location = New System.Drawing.Point(280, 8)

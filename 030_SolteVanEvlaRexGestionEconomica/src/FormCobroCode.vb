@@ -523,7 +523,7 @@ Public Class FormCobroCode
             ' ResetForm also sets m_iIdResumen and m_iIdColegiado to -1, so the FormId and
             ' title fall back to the form with no member.
             ResetForm()
-            If m_oForm.DisplayMode = DisplayModes.ConsultMode Then
+            If m_oForm.DisplayMode = DisplayModes.View Then
                 ModoEdicion()
             End If
             EstableceTituloSolapa()
@@ -590,7 +590,7 @@ Public Class FormCobroCode
             ' they are typed. m_bLanzarEvento is lowered while grids are cleared or rewritten
             ' in code. Consult mode skips the handler because a recorded charge does not
             ' change here.
-            If m_bLanzarEvento And Not (m_oForm.DisplayMode = DisplayModes.ConsultMode) Then
+            If m_bLanzarEvento And Not (m_oForm.DisplayMode = DisplayModes.View) Then
                 dCurrentCell = m_oForm.GridLineasCobro.CurrentCell
                 TotalizarImportesLineasCobro()
                 HabilitarCobro()
@@ -917,7 +917,7 @@ Public Class FormCobroCode
 
         Try
             oServicioDocumento = New Documento
-            oServicioDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.eRetiradoenPostal, EstadoDeUsuario.UsuarioConectado)
+            oServicioDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Retirado, New Object() {EstadoDeUsuario.UsuarioConectado})
 
         Catch excp As LogSavedException
             Throw excp
@@ -940,7 +940,7 @@ Public Class FormCobroCode
 
         Try
             oServicioDocumento = New Documento
-            oServicioDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.eSelladoCore, EstadoDeUsuario.UsuarioConectado)
+            oServicioDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Sellado, New Object() {EstadoDeUsuario.UsuarioConectado})
 
 
         Catch excp As LogSavedException
@@ -963,7 +963,7 @@ Public Class FormCobroCode
 
         Try
             oServicioDocumento = New Documento
-            oServicioDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.ePendienteDeRetirarPostal, EstadoDeUsuario.UsuarioConectado)
+            oServicioDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PreparadoParaRetirar, New Object() {EstadoDeUsuario.UsuarioConectado})
 
         Catch excp As LogSavedException
             Throw excp
@@ -1264,13 +1264,13 @@ Public Class FormCobroCode
             gGrid.EnableRemove = False
 
             gGrid.Binder.DataSource = dTable
-            gGrid.SetColumnCellType(iColumnsResumenes.Id_colegiado, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsResumenes.Resumen_Num, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsResumenes.Importe, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsResumenes.Nombre, WinDataGrid.CellTypes.Label)
+            gGrid.SetColumnCellType(iColumnsResumenes.Id_colegiado, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsResumenes.Resumen_Num, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsResumenes.Importe, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsResumenes.Nombre, WinDataGrid.CellTypes.[Static])
 
-            gGrid.SetColumnCellType(iColumnsResumenes.Fecha, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsResumenes.Estatus_Resumen, WinDataGrid.CellTypes.Label)
+            gGrid.SetColumnCellType(iColumnsResumenes.Fecha, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsResumenes.Estatus_Resumen, WinDataGrid.CellTypes.[Static])
 
             gGrid.SetColumnCellType(iColumnsResumenes.id_canal, WinDataGrid.CellTypes.ComboBox)
             ' Every data column is hidden first, then Id_colegiado through seleccion are shown
@@ -1279,7 +1279,7 @@ Public Class FormCobroCode
             gGrid.SetColHidden(iColumnsResumenes.Id_colegiado, iColumnsResumenes.seleccion, False)
             If bMostrarSeleccion Then
 
-                gGrid.SetColumnCellType(iColumnsResumenes.seleccion, WinDataGrid.CellTypes.Check)
+                gGrid.SetColumnCellType(iColumnsResumenes.seleccion, WinDataGrid.CellTypes.CheckBox)
                 gGrid.SetColHidden(iColumnsResumenes.seleccion + 1, iColumnsResumenes.seleccion + 1, False)
             End If
 
@@ -1324,11 +1324,11 @@ Public Class FormCobroCode
 
             gGrid.SuspendLayout()
             gGrid.Binder.DataSource = dTable
-            gGrid.SetColumnCellType(iColumnsLineasCobro.id_cobro, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsLineasCobro.id_resumen, WinDataGrid.CellTypes.Label)
+            gGrid.SetColumnCellType(iColumnsLineasCobro.id_cobro, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsLineasCobro.id_resumen, WinDataGrid.CellTypes.[Static])
             gGrid.SetColumnCellType(iColumnsLineasCobro.Canal, WinDataGrid.CellTypes.ComboBox)
-            gGrid.SetColumnCellType(iColumnsLineasCobro.Fecha, WinDataGrid.CellTypes.DateTime)
-            gGrid.SetColumnCellType(iColumnsLineasCobro.importe, WinDataGrid.CellTypes.Currency)
+            gGrid.SetColumnCellType(iColumnsLineasCobro.Fecha, WinDataGrid.CellTypes.MonthCalendar)
+            gGrid.SetColumnCellType(iColumnsLineasCobro.importe, WinDataGrid.CellTypes.TextBox)
 
             ' The channel combo shows Cuenta and stores CodigoCuenta from m_dTableCanales,
             ' loaded in CargarTipos.
@@ -1378,20 +1378,20 @@ Public Class FormCobroCode
                 gGrid = m_oForm.GridLineasCobro
                 If Not m_oForm.GridLineasCobro.EnableEdit Then
                     gGrid.SuspendLayout()
-                    m_oForm.GridLineasCobro.ChangeDisplayMode(DisplayModes.EditMode)
+                    m_oForm.GridLineasCobro.ChangeDisplayMode(DisplayModes.Edit)
                     m_oForm.GridLineasCobro.EnableEdit = True
-                    gGrid.SetColumnCellType(iColumnsLineasCobro.id_cobro, WinDataGrid.CellTypes.Label)
-                    gGrid.SetColumnCellType(iColumnsLineasCobro.id_resumen, WinDataGrid.CellTypes.Label)
+                    gGrid.SetColumnCellType(iColumnsLineasCobro.id_cobro, WinDataGrid.CellTypes.[Static])
+                    gGrid.SetColumnCellType(iColumnsLineasCobro.id_resumen, WinDataGrid.CellTypes.[Static])
                     gGrid.SetColumnCellType(iColumnsLineasCobro.Canal, WinDataGrid.CellTypes.ComboBox)
-                    gGrid.SetColumnCellType(iColumnsLineasCobro.Fecha, WinDataGrid.CellTypes.Label)
-                    gGrid.SetColumnCellType(iColumnsLineasCobro.importe, WinDataGrid.CellTypes.Label)
+                    gGrid.SetColumnCellType(iColumnsLineasCobro.Fecha, WinDataGrid.CellTypes.[Static])
+                    gGrid.SetColumnCellType(iColumnsLineasCobro.importe, WinDataGrid.CellTypes.[Static])
                     gGrid.ResumeLayout()
                 Else
                     ' The lines are replaced with the table ActualizarCanalCobrosPagos
                     ' returns, then the grid is rebound to it in consult mode.
                     m_dTableLineasCobro = ActualizarCanalCobrosPagos.Copy
                     gGrid.SuspendLayout()
-                    m_oForm.GridLineasCobro.ChangeDisplayMode(DisplayModes.ConsultMode)
+                    m_oForm.GridLineasCobro.ChangeDisplayMode(DisplayModes.View)
 
                     RellenarGridLineasCobro(m_dTableLineasCobro)
                     gGrid.ResumeLayout()
@@ -1988,9 +1988,9 @@ Public Class FormCobroCode
                 ' prepare-to-withdraw choice. All others choose between sealing and
                 ' withdrawing.
                 If EstadoDeUsuario.CodigoDelegacion.ToString() <> ConfigurationSettings.AppSettings("CodDelegacionDigital") Then
-                    oSeleccionElementos = New FormSeleccionElementos(dSet.Tables("Documentos_Cantidades_Satisfechas"), True, sMensaje, sTextoSellar, sTextoRetirar)
+                    oSeleccionElementos = New FormSeleccionElementos(dSet.Tables("Documentos_Cantidades_Satisfechas"), True, sMensaje, New String() {sTextoSellar, sTextoRetirar})
                 Else
-                    oSeleccionElementos = New FormSeleccionElementos(dSet.Tables("Documentos_Cantidades_Satisfechas"), True, sMensaje, sTextoPrepararParaRetirar)
+                    oSeleccionElementos = New FormSeleccionElementos(dSet.Tables("Documentos_Cantidades_Satisfechas"), True, sMensaje, New String() {sTextoPrepararParaRetirar})
                 End If
 
                 oSeleccionElementos.ChangeLanguage(ResourcesPool.Manager)
@@ -2336,17 +2336,17 @@ Public Class FormCobroCode
             Call AñadirColumnaSeleccion(dTable)
             gGrid.Bind(dTable)
 
-            gGrid.SetColumnCellType(iColumnsDom.id_Resumen, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsDom.Id_colegiado, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsDom.Resumen_Num, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsDom.Nombre, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsDom.Canal, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsDom.Fecha, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsDom.Importe, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsDom.Seleccion, WinDataGrid.CellTypes.Check)
-            gGrid.SetColumnCellType(iColumnsDom.CuentaPago, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsDom.Estatus_Resumen, WinDataGrid.CellTypes.Label)
-            gGrid.SetColumnCellType(iColumnsDom.Csb, WinDataGrid.CellTypes.Label)
+            gGrid.SetColumnCellType(iColumnsDom.id_Resumen, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsDom.Id_colegiado, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsDom.Resumen_Num, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsDom.Nombre, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsDom.Canal, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsDom.Fecha, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsDom.Importe, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsDom.Seleccion, WinDataGrid.CellTypes.CheckBox)
+            gGrid.SetColumnCellType(iColumnsDom.CuentaPago, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsDom.Estatus_Resumen, WinDataGrid.CellTypes.[Static])
+            gGrid.SetColumnCellType(iColumnsDom.Csb, WinDataGrid.CellTypes.[Static])
 
             gGrid.Binder.InternalColumns.Item(iColumnsDom.Importe).StyleInfo.Format = FORMATO_GRID_CELDA_MONETARIA
             gGrid.Binder.InternalColumns.Item(iColumnsDom.Fecha).StyleInfo.Format = FORMATO_GRID_CELDA_DATE
@@ -2398,11 +2398,11 @@ Public Class FormCobroCode
 
             ' The totals are always read-only because they are computed, never typed. Cobrar
             ' stays off until HabilitarCobro finds nothing pending.
-            m_oForm.textboxNombre.ChangeDisplayMode(DisplayModes.ConsultMode)
-            m_oForm.textBoxImporteTotal.ChangeDisplayMode(DisplayModes.ConsultMode)
-            m_oForm.textboxImporteAnticipos.ChangeDisplayMode(DisplayModes.ConsultMode)
-            m_oForm.textboxPendiente.ChangeDisplayMode(DisplayModes.ConsultMode)
-            m_oForm.TextBoxImporteCobro.ChangeDisplayMode(DisplayModes.ConsultMode)
+            m_oForm.textboxNombre.ChangeDisplayMode(DisplayModes.View)
+            m_oForm.textBoxImporteTotal.ChangeDisplayMode(DisplayModes.View)
+            m_oForm.textboxImporteAnticipos.ChangeDisplayMode(DisplayModes.View)
+            m_oForm.textboxPendiente.ChangeDisplayMode(DisplayModes.View)
+            m_oForm.TextBoxImporteCobro.ChangeDisplayMode(DisplayModes.View)
             If Not m_bModoDomiciliacion Then
                 WinMenuNuevoCobro.Enabled = True
             End If
@@ -2431,7 +2431,7 @@ Public Class FormCobroCode
         Try
 
             m_oForm.SuspendLayout()
-            m_oForm.ChangeDisplayMode(DisplayModes.EditMode)
+            m_oForm.ChangeDisplayMode(DisplayModes.Edit)
             ControlesModoEdicion()
             m_oForm.ResumeLayout()
 
@@ -2447,7 +2447,7 @@ Public Class FormCobroCode
         Try
 
             m_oForm.SuspendLayout()
-            m_oForm.ChangeDisplayMode(DisplayModes.ConsultMode)
+            m_oForm.ChangeDisplayMode(DisplayModes.View)
             ControlesModoConsulta()
             m_oForm.ResumeLayout()
 
@@ -2500,7 +2500,7 @@ Public Class FormCobroCode
     Private Sub ControlesModoConsulta()
         Try
 
-            m_oForm.GridLineasCobro.ChangeDisplayMode(DisplayModes.ConsultMode)
+            m_oForm.GridLineasCobro.ChangeDisplayMode(DisplayModes.View)
             ' Outside direct-debit mode searching is off after a charge, so the next charge
             ' must start from NuevoCobro, which resets the form. In direct-debit mode
             ' searching stays on, and BuscarYMostrarResumenesEntidadPendientes resets the

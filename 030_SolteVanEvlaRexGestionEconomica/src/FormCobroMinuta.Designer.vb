@@ -72,7 +72,7 @@ Partial Class FormCobroMinuta
         'textboxEntidad
         '
         Me.textboxEntidad.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.textboxEntidad.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.textboxEntidad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxEntidad.DecimalNumber = 0
         Me.textboxEntidad.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxEntidad.Location = New System.Drawing.Point(128, 8)
@@ -103,7 +103,7 @@ Partial Class FormCobroMinuta
         'textboxPendiente
         '
         Me.textboxPendiente.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.textboxPendiente.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.textboxPendiente.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxPendiente.DecimalNumber = 0
         Me.textboxPendiente.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxPendiente.Location = New System.Drawing.Point(584, 296)
@@ -135,7 +135,7 @@ Partial Class FormCobroMinuta
         'TextBoxImporteCobro
         '
         Me.TextBoxImporteCobro.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.TextBoxImporteCobro.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.TextBoxImporteCobro.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxImporteCobro.DecimalNumber = 0
         Me.TextBoxImporteCobro.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxImporteCobro.Location = New System.Drawing.Point(584, 256)
@@ -197,7 +197,7 @@ Partial Class FormCobroMinuta
         'dtPickerFechaFactura
         '
         Me.dtPickerFechaFactura.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.dtPickerFechaFactura.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.dtPickerFechaFactura.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtPickerFechaFactura.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerFechaFactura.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFechaFactura.Location = New System.Drawing.Point(136, 192)
@@ -249,7 +249,7 @@ Partial Class FormCobroMinuta
         'textboxImporteAnticipos
         '
         Me.textboxImporteAnticipos.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.textboxImporteAnticipos.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.textboxImporteAnticipos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxImporteAnticipos.DecimalNumber = 0
         Me.textboxImporteAnticipos.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxImporteAnticipos.Location = New System.Drawing.Point(352, 192)
@@ -281,7 +281,7 @@ Partial Class FormCobroMinuta
         'textBoxImporteTotal
         '
         Me.textBoxImporteTotal.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.textBoxImporteTotal.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.textBoxImporteTotal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxImporteTotal.DecimalNumber = 0
         Me.textBoxImporteTotal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxImporteTotal.Location = New System.Drawing.Point(584, 192)
@@ -359,7 +359,7 @@ Partial Class FormCobroMinuta
         'textboxNombre
         '
         Me.textboxNombre.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.textboxNombre.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.textboxNombre.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNombre.DecimalNumber = 0
         Me.textboxNombre.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNombre.Location = New System.Drawing.Point(280, 8)

@@ -474,7 +474,7 @@ Public Class FormCobroMinutaCode
             ResetForm()
 
             ' Cambiamos a modo edición el contenido de la página
-            If m_oForm.DisplayMode = DisplayModes.ReadOnly Then
+            If m_oForm.DisplayMode = DisplayModes.View Then
                 ModoEdicion()
             End If
 
@@ -541,7 +541,7 @@ Public Class FormCobroMinutaCode
         Try
 
             ' Totalizamos solo si NO es modo display
-            If m_bLanzarEvento And Not (m_oForm.DisplayMode = DisplayModes.ReadOnly) Then
+            If m_bLanzarEvento And Not (m_oForm.DisplayMode = DisplayModes.View) Then
 
                 Dim oCurrentCell As GridCurrentCell = m_oForm.GridLineasCobro.CurrentCell
 
@@ -625,7 +625,7 @@ Public Class FormCobroMinutaCode
         Try
             oDoc = New ComponentesDeServidor.RegistroDocumental.Documento
 
-            oDoc.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Retirado, EstadoDeUsuario.UsuarioConectado)
+            oDoc.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Retirado, New Object() {EstadoDeUsuario.UsuarioConectado})
 
         Catch ex As Generic.Log.LogSavedException
             Throw ex
@@ -643,7 +643,7 @@ Public Class FormCobroMinutaCode
         Try
             oDoc = New ComponentesDeServidor.RegistroDocumental.Documento
 
-            oDoc.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Sellado, EstadoDeUsuario.UsuarioConectado)
+            oDoc.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Sellado, New Object() {EstadoDeUsuario.UsuarioConectado})
 
         Catch ex As Generic.Log.LogSavedException
             Throw ex
@@ -661,7 +661,7 @@ Public Class FormCobroMinutaCode
         Try
             oDoc = New ComponentesDeServidor.RegistroDocumental.Documento
 
-            oDoc.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PreparadoParaRetirar, EstadoDeUsuario.UsuarioConectado)
+            oDoc.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PreparadoParaRetirar, New Object() {EstadoDeUsuario.UsuarioConectado})
 
         Catch ex As Generic.Log.LogSavedException
             Throw ex
@@ -781,9 +781,9 @@ Public Class FormCobroMinutaCode
                 Dim sPrepararParaRetirar As String = ResourcesPool.GetString("TextPrepararParaRetirar")
                 Dim sTexto As String = ResourcesPool.GetString("TextMessageDocumentosCantidadesSatisfechas")
                 If Not EstadoDeUsuario.CodigoDelegacion.ToString = System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital") Then
-                    frmSeleccion = New FormSeleccionElementos(dSet.Tables("Documentos_Cantidades_Satisfechas"), True, sTexto, sSellar, sRetirar)
+                    frmSeleccion = New FormSeleccionElementos(dSet.Tables("Documentos_Cantidades_Satisfechas"), True, sTexto, New String() {sSellar, sRetirar})
                 Else
-                    frmSeleccion = New FormSeleccionElementos(dSet.Tables("Documentos_Cantidades_Satisfechas"), True, sTexto, sPrepararParaRetirar)
+                    frmSeleccion = New FormSeleccionElementos(dSet.Tables("Documentos_Cantidades_Satisfechas"), True, sTexto, New String() {sPrepararParaRetirar})
                 End If
                 ' Forzamos el cambio de idioma
                 frmSeleccion.ChangeLanguage(ResourcesPool.Manager)
@@ -1085,13 +1085,13 @@ Public Class FormCobroMinutaCode
                 .Binder.DataSource = dTable
 
                 ' Le decimos que las columnas van como strings
-                .SetColumnCellType(iColumnsResumenesMinutas.Fecha, WinDataGrid.CellTypes.String)
-                .SetColumnCellType(iColumnsResumenesMinutas.Id_colegiado, WinDataGrid.CellTypes.String)
-                .SetColumnCellType(iColumnsResumenesMinutas.Resumen_Num, WinDataGrid.CellTypes.String)
-                .SetColumnCellType(iColumnsResumenesMinutas.Nombre, WinDataGrid.CellTypes.String)
-                .SetColumnCellType(iColumnsResumenesMinutas.Estatus_Resumen, WinDataGrid.CellTypes.String)
-                .SetColumnCellType(iColumnsResumenesMinutas.Anticipos, WinDataGrid.CellTypes.String)
-                .SetColumnCellType(iColumnsResumenesMinutas.Importe, WinDataGrid.CellTypes.String)
+                .SetColumnCellType(iColumnsResumenesMinutas.Fecha, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsResumenesMinutas.Id_colegiado, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsResumenesMinutas.Resumen_Num, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsResumenesMinutas.Nombre, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsResumenesMinutas.Estatus_Resumen, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsResumenesMinutas.Anticipos, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsResumenesMinutas.Importe, WinDataGrid.CellTypes.[Static])
 
                 ' Ocultamos todas las columnas y mostramos las del resumen
                 .SetColHidden(iColumnsResumenesMinutas.id_Resumen + 1, .Binder.InternalColumns.Count, True)
@@ -1099,7 +1099,7 @@ Public Class FormCobroMinutaCode
                 .SetColHidden(iColumnsResumenesMinutas.Resumen_Num + 1, iColumnsResumenesMinutas.Estatus_Resumen + 1, False)
                 ' Mostramos la selección
                 If bMostrarSeleccion Then
-                    .SetColumnCellType(iColumnsResumenesMinutas.seleccion, WinDataGrid.CellTypes.Logical)
+                    .SetColumnCellType(iColumnsResumenesMinutas.seleccion, WinDataGrid.CellTypes.CheckBox)
                     .SetColHidden(iColumnsResumenesMinutas.seleccion + 1, iColumnsResumenesMinutas.seleccion + 1, False)
 
                 End If
@@ -1148,17 +1148,17 @@ Public Class FormCobroMinutaCode
                 .Binder.DataSource = dTable
 
                 ' Le decimos que el id de cobro, y resumen van como strings
-                .SetColumnCellType(iColumnsLineasCobro.id_cobro, WinDataGrid.CellTypes.String)
-                .SetColumnCellType(iColumnsLineasCobro.id_resumen, WinDataGrid.CellTypes.String)
+                .SetColumnCellType(iColumnsLineasCobro.id_cobro, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsLineasCobro.id_resumen, WinDataGrid.CellTypes.[Static])
 
                 ' Le decimos que las fechas son calendarios
-                .SetColumnCellType(iColumnsLineasCobro.Fecha, WinDataGrid.CellTypes.Calendar)
+                .SetColumnCellType(iColumnsLineasCobro.Fecha, WinDataGrid.CellTypes.MonthCalendar)
 
                 ' Le decimos que el canal es un combo
-                .SetColumnCellType(iColumnsLineasCobro.Canal, WinDataGrid.CellTypes.Combo)
+                .SetColumnCellType(iColumnsLineasCobro.Canal, WinDataGrid.CellTypes.ComboBox)
 
                 ' Le decimos que el importe es moneda
-                .SetColumnCellType(iColumnsLineasCobro.importe, WinDataGrid.CellTypes.Currency)
+                .SetColumnCellType(iColumnsLineasCobro.importe, WinDataGrid.CellTypes.TextBox)
 
                 ' Pasamos los canales al ComboBox del grid
                 .Binder.InternalColumns(iColumnsLineasCobro.Canal).StyleInfo.DataSource = m_dTableCanales
@@ -1209,23 +1209,23 @@ Public Class FormCobroMinutaCode
                     If Not m_oForm.GridLineasCobro.EnableEdit Then
                         ' Ponemos el grid por si acaso en modo por defecto
                         .SuspendLayout()
-                        m_oForm.GridLineasCobro.ChangeDisplayMode(DisplayModes.Default)
+                        m_oForm.GridLineasCobro.ChangeDisplayMode(DisplayModes.Edit)
 
                         ' permitimos editar
                         .EnableEdit = True
 
                         ' Le decimos que el id de cobro, y resumen van como strings
-                        .SetColumnCellType(iColumnsLineasCobro.id_cobro, WinDataGrid.CellTypes.String)
-                        .SetColumnCellType(iColumnsLineasCobro.id_resumen, WinDataGrid.CellTypes.String)
+                        .SetColumnCellType(iColumnsLineasCobro.id_cobro, WinDataGrid.CellTypes.[Static])
+                        .SetColumnCellType(iColumnsLineasCobro.id_resumen, WinDataGrid.CellTypes.[Static])
 
                         ' Le decimos que la fecha va como string
-                        .SetColumnCellType(iColumnsLineasCobro.Fecha, WinDataGrid.CellTypes.String)
+                        .SetColumnCellType(iColumnsLineasCobro.Fecha, WinDataGrid.CellTypes.[Static])
 
                         ' Le decimos que el canal es un combo
-                        .SetColumnCellType(iColumnsLineasCobro.Canal, WinDataGrid.CellTypes.Combo)
+                        .SetColumnCellType(iColumnsLineasCobro.Canal, WinDataGrid.CellTypes.ComboBox)
 
                         ' Bloqueamos la configuración del importe para no permitirle cambiarlo
-                        .SetColumnCellType(iColumnsLineasCobro.importe, WinDataGrid.CellTypes.String)
+                        .SetColumnCellType(iColumnsLineasCobro.importe, WinDataGrid.CellTypes.[Static])
 
                         .ResumeLayout()
 
@@ -1237,7 +1237,7 @@ Public Class FormCobroMinutaCode
                         .SuspendLayout()
 
                         ' bloqueamos el grid
-                        m_oForm.GridLineasCobro.ChangeDisplayMode(DisplayModes.ReadOnly)
+                        m_oForm.GridLineasCobro.ChangeDisplayMode(DisplayModes.View)
                         RellenarGridLineasCobro(m_dTableLineasCobro)
 
                         .ResumeLayout()
@@ -1996,11 +1996,11 @@ Public Class FormCobroMinutaCode
         Try
 
             ' Bloqueamos el nombre de la entidad y todos los TextBox que contienen importes
-            m_oForm.textboxNombre.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_oForm.textBoxImporteTotal.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_oForm.textboxImporteAnticipos.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_oForm.textboxPendiente.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_oForm.TextBoxImporteCobro.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_oForm.textboxNombre.ChangeDisplayMode(DisplayModes.View)
+            m_oForm.textBoxImporteTotal.ChangeDisplayMode(DisplayModes.View)
+            m_oForm.textboxImporteAnticipos.ChangeDisplayMode(DisplayModes.View)
+            m_oForm.textboxPendiente.ChangeDisplayMode(DisplayModes.View)
+            m_oForm.TextBoxImporteCobro.ChangeDisplayMode(DisplayModes.View)
 
             'Menus
             WinMenuNuevoCobro.Enabled = True
@@ -2032,7 +2032,7 @@ Public Class FormCobroMinutaCode
             m_oForm.SuspendLayout()
 
             ' Cambiamos de página a editable por única vez
-            m_oForm.ChangeDisplayMode(DisplayModes.Default)
+            m_oForm.ChangeDisplayMode(DisplayModes.Edit)
 
             ControlesModoEdicion()
 
@@ -2055,7 +2055,7 @@ Public Class FormCobroMinutaCode
             m_oForm.SuspendLayout()
 
             ' Cambiamos de página a solo lectura
-            m_oForm.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_oForm.ChangeDisplayMode(DisplayModes.View)
 
             ControlesModoConsulta()
 
@@ -2090,7 +2090,7 @@ Public Class FormCobroMinutaCode
         Try
 
             ' Bloqueamos el grid
-            m_oForm.GridLineasCobro.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_oForm.GridLineasCobro.ChangeDisplayMode(DisplayModes.View)
 
             'Menus
             WinMenuNuevoCobro.Enabled = True

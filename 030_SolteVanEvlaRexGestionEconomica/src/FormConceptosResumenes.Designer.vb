@@ -79,7 +79,7 @@ Partial Public Class FormConceptosResumenes
         'textboxEntidad
         '
         Me.textboxEntidad.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.textboxEntidad.CurrentEditionMode = Gui.EditionModes.Numeric
+        Me.textboxEntidad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxEntidad.DecimalNumber = 0
         Me.textboxEntidad.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxEntidad.Location = New System.Drawing.Point(104, 8)
@@ -116,7 +116,7 @@ Partial Public Class FormConceptosResumenes
         'dtFecha
         '
         Me.dtFecha.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.dtFecha.CurrentEditionMode = Gui.EditionModes.Query
+        Me.dtFecha.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtFecha.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFecha.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFecha.Location = New System.Drawing.Point(64, 272)
@@ -144,7 +144,7 @@ Partial Public Class FormConceptosResumenes
         'textboxTotal
         '
         Me.textboxTotal.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.textboxTotal.CurrentEditionMode = Gui.EditionModes.Numeric
+        Me.textboxTotal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxTotal.DecimalNumber = 0
         Me.textboxTotal.Font = New System.Drawing.Font("Tahoma", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.textboxTotal.Location = New System.Drawing.Point(664, 272)
@@ -219,7 +219,7 @@ Partial Public Class FormConceptosResumenes
         'TextboxIva
         '
         Me.TextboxIva.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.TextboxIva.CurrentEditionMode = Gui.EditionModes.Numeric
+        Me.TextboxIva.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextboxIva.DecimalNumber = 0
         Me.TextboxIva.Font = New System.Drawing.Font("Tahoma", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.TextboxIva.Location = New System.Drawing.Point(504, 272)
@@ -250,7 +250,7 @@ Partial Public Class FormConceptosResumenes
         'TextboxImporte
         '
         Me.TextboxImporte.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.TextboxImporte.CurrentEditionMode = Gui.EditionModes.Numeric
+        Me.TextboxImporte.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextboxImporte.DecimalNumber = 0
         Me.TextboxImporte.Font = New System.Drawing.Font("Tahoma", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.TextboxImporte.Location = New System.Drawing.Point(328, 272)
@@ -295,7 +295,7 @@ Partial Public Class FormConceptosResumenes
         'textboxNombre
         '
         Me.textboxNombre.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.textboxNombre.CurrentEditionMode = Gui.EditionModes.Numeric
+        Me.textboxNombre.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNombre.DecimalNumber = 0
         Me.textboxNombre.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNombre.Location = New System.Drawing.Point(288, 8)

@@ -1204,12 +1204,12 @@ Public Class FormConceptosResumenesCode
                 .Bind(dTable)
 
                 'hay que darle el formato a las columnas
-                .SetColumnCellType(iColumnsConceptos.Descripcion, WinDataGrid.CellTypes.UserCell)
-                .SetColumnCellType(iColumnsConceptos.Recibe, WinDataGrid.CellTypes.UserCell)
-                .SetColumnCellType(iColumnsConceptos.Emite, WinDataGrid.CellTypes.UserCell)
-                .SetColumnCellType(iColumnsConceptos.Importe, WinDataGrid.CellTypes.UserCell)
-                .SetColumnCellType(iColumnsConceptos.Iva, WinDataGrid.CellTypes.UserCell)
-                .SetColumnCellType(iColumnsConceptos.Fecha, WinDataGrid.CellTypes.UserCell)
+                .SetColumnCellType(iColumnsConceptos.Descripcion, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsConceptos.Recibe, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsConceptos.Emite, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsConceptos.Importe, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsConceptos.Iva, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsConceptos.Fecha, WinDataGrid.CellTypes.[Static])
                 .SetColumnCellType(iColumnsConceptos.id_canal, WinDataGrid.CellTypes.Combobox)
                 .SetColumnCellType(iColumnsConceptos.Seleccion, WinDataGrid.CellTypes.CheckBox)
 
@@ -1255,7 +1255,7 @@ Public Class FormConceptosResumenesCode
 
                 .Refresh()
 
-                m_oForm.GridConceptos.ChangeDisplayMode(DisplayModes.EditMode)
+                m_oForm.GridConceptos.ChangeDisplayMode(DisplayModes.Edit)
                 .ResumeLayout()
             End With
 
@@ -1288,12 +1288,12 @@ Public Class FormConceptosResumenesCode
                 .Bind(dTable)
 
                 'hay que darle el formato a las columnas
-                .SetColumnCellType(iColumnsResumen.Id_colegiado, WinDataGrid.CellTypes.UserCell)
-                .SetColumnCellType(iColumnsResumen.Liquidacion_Num, WinDataGrid.CellTypes.UserCell)
-                .SetColumnCellType(iColumnsResumen.Importe, WinDataGrid.CellTypes.UserCell)
-                .SetColumnCellType(iColumnsResumen.Nombre, WinDataGrid.CellTypes.UserCell)
-                .SetColumnCellType(iColumnsResumen.Fecha, WinDataGrid.CellTypes.UserCell)
-                .SetColumnCellType(iColumnsResumen.Estatus_Resumen, WinDataGrid.CellTypes.UserCell)
+                .SetColumnCellType(iColumnsResumen.Id_colegiado, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsResumen.Liquidacion_Num, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsResumen.Importe, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsResumen.Nombre, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsResumen.Fecha, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnsResumen.Estatus_Resumen, WinDataGrid.CellTypes.[Static])
                 .SetColumnCellType(iColumnsResumen.id_canal, WinDataGrid.CellTypes.Combobox)
 
                 'Ocultamos columnas ocultas
@@ -1497,12 +1497,12 @@ Public Class FormConceptosResumenesCode
         Try
             m_oForm.SuspendLayout()
             'Ponemos los controles despues de resumen en modo edición
-            m_oForm.ChangeDisplayMode(DisplayModes.EditMode)
-            m_oForm.textboxNombre.ChangeDisplayMode(DisplayModes.QueryMode)
-            m_oForm.TextboxImporte.ChangeDisplayMode(DisplayModes.QueryMode)
-            m_oForm.GridResumen.ChangeDisplayMode(DisplayModes.QueryMode)
-            m_oForm.TextboxIva.ChangeDisplayMode(DisplayModes.QueryMode)
-            m_oForm.textboxTotal.ChangeDisplayMode(DisplayModes.QueryMode)
+            m_oForm.ChangeDisplayMode(DisplayModes.Edit)
+            m_oForm.textboxNombre.ChangeDisplayMode(DisplayModes.View)
+            m_oForm.TextboxImporte.ChangeDisplayMode(DisplayModes.View)
+            m_oForm.GridResumen.ChangeDisplayMode(DisplayModes.View)
+            m_oForm.TextboxIva.ChangeDisplayMode(DisplayModes.View)
+            m_oForm.textboxTotal.ChangeDisplayMode(DisplayModes.View)
 
             ' These indexes come from iItemsMenu0 and iItemsMenu1 and only work while they
             ' match the order of the AddMenuItem calls in InitWinXPContextMenu. Item(0) is the
@@ -1534,8 +1534,8 @@ Public Class FormConceptosResumenesCode
         Try
 
             m_oForm.SuspendLayout()
-            m_oForm.ChangeDisplayMode(DisplayModes.QueryMode)
-            m_oForm.GridResumen.ChangeDisplayMode(DisplayModes.QueryMode)
+            m_oForm.ChangeDisplayMode(DisplayModes.View)
+            m_oForm.GridResumen.ChangeDisplayMode(DisplayModes.View)
 
             m_WinXPcontextMenu.Item(0)(iItemsMenu0.NuevaLiquidacion).Enabled = True
             m_WinXPcontextMenu.Item(0)(iItemsMenu0.GenerarLiquidacion).Enabled = False

@@ -46,7 +46,7 @@ Public Class FormGeneracionAutomaticaCode
             ' Layout stays suspended while the display mode changes, so the form is laid out
             ' once when it resumes.
             Me.m_oForm.SuspendLayout()
-            Me.m_oForm.ChangeDisplayMode(DisplayModes.Edition)
+            Me.m_oForm.ChangeDisplayMode(DisplayModes.Edit)
             Me.m_oForm.ResumeLayout()
 
         Catch ex As Log.LogSavedException
@@ -63,7 +63,7 @@ Public Class FormGeneracionAutomaticaCode
     Private Sub ModoConsulta()
         Try
             Me.m_oForm.SuspendLayout()
-            Me.m_oForm.ChangeDisplayMode(DisplayModes.Inquiry)
+            Me.m_oForm.ChangeDisplayMode(DisplayModes.View)
             Me.m_oForm.ResumeLayout()
 
         Catch ex As Log.LogSavedException

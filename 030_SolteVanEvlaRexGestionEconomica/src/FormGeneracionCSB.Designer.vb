@@ -79,7 +79,7 @@ Partial Class FormGeneracionCSB
         'textBoxOficina
         '
         Me.textBoxOficina.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textBoxOficina.CurrentEditionMode = Gui.EditionModes.ReadWrite
+        Me.textBoxOficina.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxOficina.DecimalNumber = 0.0R
         Me.textBoxOficina.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxOficina.Location = New System.Drawing.Point(224, 40)
@@ -95,7 +95,7 @@ Partial Class FormGeneracionCSB
         'textBoxEntidad
         '
         Me.textBoxEntidad.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textBoxEntidad.CurrentEditionMode = Gui.EditionModes.ReadWrite
+        Me.textBoxEntidad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxEntidad.DecimalNumber = 0.0R
         Me.textBoxEntidad.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxEntidad.Location = New System.Drawing.Point(176, 40)
@@ -127,7 +127,7 @@ Partial Class FormGeneracionCSB
         'TextBoxDC
         '
         Me.TextBoxDC.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.TextBoxDC.CurrentEditionMode = Gui.EditionModes.ReadWrite
+        Me.TextBoxDC.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxDC.DecimalNumber = 0.0R
         Me.TextBoxDC.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxDC.Location = New System.Drawing.Point(272, 40)
@@ -143,7 +143,7 @@ Partial Class FormGeneracionCSB
         'textBoxCuenta
         '
         Me.textBoxCuenta.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textBoxCuenta.CurrentEditionMode = Gui.EditionModes.ReadWrite
+        Me.textBoxCuenta.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxCuenta.DecimalNumber = 0.0R
         Me.textBoxCuenta.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxCuenta.Location = New System.Drawing.Point(312, 40)
@@ -175,7 +175,7 @@ Partial Class FormGeneracionCSB
         'dtFecha
         '
         Me.dtFecha.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.dtFecha.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.dtFecha.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtFecha.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFecha.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFecha.Location = New System.Drawing.Point(176, 8)

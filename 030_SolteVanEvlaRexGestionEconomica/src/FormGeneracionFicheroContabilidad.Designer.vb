@@ -75,7 +75,7 @@ Partial Class FormGeneracionFicheroContabilidad
         'textboxEmpresa
         '
         Me.textboxEmpresa.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxEmpresa.CurrentEditionMode = Gui.EditionModes.AllMode
+        Me.textboxEmpresa.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxEmpresa.DecimalNumber = 0.0R
         Me.textboxEmpresa.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxEmpresa.Location = New System.Drawing.Point(96, 56)
@@ -91,7 +91,7 @@ Partial Class FormGeneracionFicheroContabilidad
         'textBoxEjercicio
         '
         Me.textBoxEjercicio.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textBoxEjercicio.CurrentEditionMode = Gui.EditionModes.AllMode
+        Me.textBoxEjercicio.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxEjercicio.DecimalNumber = 0.0R
         Me.textBoxEjercicio.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxEjercicio.Location = New System.Drawing.Point(96, 24)

@@ -74,7 +74,7 @@ Partial Class FormGestionMinutas
         'textboxColegiado
         '
         Me.textboxColegiado.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxColegiado.DecimalNumber = 0
         Me.textboxColegiado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxColegiado.Location = New System.Drawing.Point(128, 64)
@@ -117,7 +117,7 @@ Partial Class FormGestionMinutas
         '
         Me.comboEstatus.AutoComplete = True
         Me.comboEstatus.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.comboEstatus.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.comboEstatus.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboEstatus.DisplayMember = Nothing
         Me.comboEstatus.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboEstatus.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -147,7 +147,7 @@ Partial Class FormGestionMinutas
         'textboxNumMinuta
         '
         Me.textboxNumMinuta.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.textboxNumMinuta.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.textboxNumMinuta.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNumMinuta.DecimalNumber = 0
         Me.textboxNumMinuta.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNumMinuta.Location = New System.Drawing.Point(128, 16)
@@ -178,7 +178,7 @@ Partial Class FormGestionMinutas
         'textboxNif
         '
         Me.textboxNif.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.textboxNif.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.textboxNif.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNif.DecimalNumber = 0
         Me.textboxNif.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNif.Location = New System.Drawing.Point(128, 40)
@@ -193,7 +193,7 @@ Partial Class FormGestionMinutas
         'dtFechaFinal
         '
         Me.dtFechaFinal.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.dtFechaFinal.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.dtFechaFinal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtFechaFinal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFechaFinal.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFechaFinal.Location = New System.Drawing.Point(128, 136)
@@ -205,7 +205,7 @@ Partial Class FormGestionMinutas
         'dtFechaInicial
         '
         Me.dtFechaInicial.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.dtFechaInicial.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.dtFechaInicial.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtFechaInicial.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFechaInicial.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFechaInicial.Location = New System.Drawing.Point(128, 112)

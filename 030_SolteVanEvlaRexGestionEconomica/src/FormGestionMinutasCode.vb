@@ -877,19 +877,19 @@ Public Class FormGestionMinutasCode
             'en la Grid
             grid.Bind(dTable)
 
-            grid.ChangeDisplayMode(DisplayModes.ReadOnly)
+            grid.ChangeDisplayMode(DisplayModes.View)
 
-            grid.SetColumnCellType(iColumnsResumenes.Resumen_Num, WinDataGrid.CellTypes.ReadOnly)
-            grid.SetColumnCellType(iColumnsResumenes.NifCliente, WinDataGrid.CellTypes.ReadOnly)
-            grid.SetColumnCellType(iColumnsResumenes.Cliente, WinDataGrid.CellTypes.ReadOnly)
-            grid.SetColumnCellType(iColumnsResumenes.Id_Colegiado, WinDataGrid.CellTypes.ReadOnly)
-            grid.SetColumnCellType(iColumnsResumenes.Colegiado, WinDataGrid.CellTypes.ReadOnly)
-            grid.SetColumnCellType(iColumnsResumenes.Importe, WinDataGrid.CellTypes.ReadOnly)
-            grid.SetColumnCellType(iColumnsResumenes.Irpf, WinDataGrid.CellTypes.ReadOnly)
-            grid.SetColumnCellType(iColumnsResumenes.Iva, WinDataGrid.CellTypes.ReadOnly)
-            grid.SetColumnCellType(iColumnsResumenes.Total, WinDataGrid.CellTypes.ReadOnly)
-            grid.SetColumnCellType(iColumnsResumenes.Fecha, WinDataGrid.CellTypes.ReadOnly)
-            grid.SetColumnCellType(iColumnsResumenes.Documento, WinDataGrid.CellTypes.ReadOnly)
+            grid.SetColumnCellType(iColumnsResumenes.Resumen_Num, WinDataGrid.CellTypes.[Static])
+            grid.SetColumnCellType(iColumnsResumenes.NifCliente, WinDataGrid.CellTypes.[Static])
+            grid.SetColumnCellType(iColumnsResumenes.Cliente, WinDataGrid.CellTypes.[Static])
+            grid.SetColumnCellType(iColumnsResumenes.Id_Colegiado, WinDataGrid.CellTypes.[Static])
+            grid.SetColumnCellType(iColumnsResumenes.Colegiado, WinDataGrid.CellTypes.[Static])
+            grid.SetColumnCellType(iColumnsResumenes.Importe, WinDataGrid.CellTypes.[Static])
+            grid.SetColumnCellType(iColumnsResumenes.Irpf, WinDataGrid.CellTypes.[Static])
+            grid.SetColumnCellType(iColumnsResumenes.Iva, WinDataGrid.CellTypes.[Static])
+            grid.SetColumnCellType(iColumnsResumenes.Total, WinDataGrid.CellTypes.[Static])
+            grid.SetColumnCellType(iColumnsResumenes.Fecha, WinDataGrid.CellTypes.[Static])
+            grid.SetColumnCellType(iColumnsResumenes.Documento, WinDataGrid.CellTypes.[Static])
             grid.SetColumnCellType(iColumnsResumenes.Seleccion, WinDataGrid.CellTypes.CheckBox)
 
             'Ocultamos la columnas que nos sobran del DataSet Resumen
@@ -1285,7 +1285,7 @@ Public Class FormGestionMinutasCode
             'El Cambio de modo a Edicion no se hace directamente en el form ya que de ser así se envia un mensaje LoadModuleModel al Modulo Padre, que esta interceptado
             'y no permite que se esten realizando dos cargas de modulo simultaneamente y de hacerlo evento sale sin realizar el LoadModuleModel
             'Provocando posiblemente por el timeout del modulo de aceptar
-            m_oForm.ChangeDisplayMode(Gui.DisplayModes.Edition)
+            m_oForm.ChangeDisplayMode(Gui.DisplayModes.Edit)
             ControlesModoEdicion()
 
             m_oForm.ResumeLayout()
@@ -1304,7 +1304,7 @@ Public Class FormGestionMinutasCode
             'El Cambio de modo a Edicion no se hace directamente en el form ya que de ser así se envia un mensaje LoadModuleModel al Modulo Padre, que esta interceptado
             'y no permite que se esten realizando dos cargas de modulo simultaneamente y de hacerlo evento sale sin realizar el LoadModuleModel
             'Provocando posiblemente por el timeout del modulo de aceptar
-            m_oForm.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+            m_oForm.ChangeDisplayMode(Gui.DisplayModes.View)
 
             m_oForm.ResumeLayout()
         Catch ex As LogSavedException

@@ -120,7 +120,7 @@ Partial Class FormGestionResumenes
         '
         Me.comboEstatus.AutoComplete = True
         Me.comboEstatus.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.comboEstatus.CurrentEditionMode = Gui.EditionModes.DisplayMode
+        Me.comboEstatus.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboEstatus.DisplayMember = Nothing
         Me.comboEstatus.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboEstatus.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -150,7 +150,7 @@ Partial Class FormGestionResumenes
         'textboxNumLiquidacion
         '
         Me.textboxNumLiquidacion.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxNumLiquidacion.CurrentEditionMode = Gui.EditionModes.DisplayMode
+        Me.textboxNumLiquidacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNumLiquidacion.DecimalNumber = 0.0R
         Me.textboxNumLiquidacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNumLiquidacion.Location = New System.Drawing.Point(136, 16)
@@ -181,7 +181,7 @@ Partial Class FormGestionResumenes
         'textboxColegiado
         '
         Me.textboxColegiado.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.DisplayMode
+        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxColegiado.DecimalNumber = 0.0R
         Me.textboxColegiado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxColegiado.Location = New System.Drawing.Point(136, 40)
@@ -196,7 +196,7 @@ Partial Class FormGestionResumenes
         'dtFechaFinal
         '
         Me.dtFechaFinal.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtFechaFinal.CurrentEditionMode = Gui.EditionModes.DisplayMode
+        Me.dtFechaFinal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtFechaFinal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFechaFinal.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFechaFinal.Location = New System.Drawing.Point(136, 112)
@@ -224,7 +224,7 @@ Partial Class FormGestionResumenes
         'dtFechaInicial
         '
         Me.dtFechaInicial.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtFechaInicial.CurrentEditionMode = Gui.EditionModes.DisplayMode
+        Me.dtFechaInicial.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtFechaInicial.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFechaInicial.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFechaInicial.Location = New System.Drawing.Point(136, 88)

@@ -1144,7 +1144,7 @@ Public Class FormGestionResumenesCode
 
                 .Bind(dTable)
 
-                .ChangeDisplayMode(Gui.DisplayModes.Browse)
+                .ChangeDisplayMode(Gui.DisplayModes.View)
 
                 .SetColumnCellType(iColumnsResumenes.Id_colegiado, Gui.Forms.WinDataGrid.CellTypes.Static)
                 .SetColumnCellType(iColumnsResumenes.Resumen_Num, Gui.Forms.WinDataGrid.CellTypes.Static)
@@ -1943,7 +1943,7 @@ Public Class FormGestionResumenesCode
             ' ControlesModoEdicion runs after ChangeDisplayMode, so its settings are the ones
             ' left in place.
             m_oForm.SuspendLayout()
-            m_oForm.ChangeDisplayMode(Gui.DisplayModes.EditMode)
+            m_oForm.ChangeDisplayMode(Gui.DisplayModes.Edit)
             ControlesModoEdicion()
             m_oForm.ResumeLayout()
 
@@ -1959,7 +1959,7 @@ Public Class FormGestionResumenesCode
     Private Sub ModoConsulta()
         Try
             m_oForm.SuspendLayout()
-            m_oForm.ChangeDisplayMode(Gui.DisplayModes.Browse)
+            m_oForm.ChangeDisplayMode(Gui.DisplayModes.View)
             m_oForm.ResumeLayout()
         Catch Exc As Generic.Log.LogSavedException
             Throw Exc

@@ -113,7 +113,7 @@ Partial Class FormPago
         'textboxLiq
         '
         Me.textboxLiq.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.textboxLiq.CurrentEditionMode = Gui.EditionModes.Editable
+        Me.textboxLiq.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxLiq.DecimalNumber = 0
         Me.textboxLiq.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxLiq.Location = New System.Drawing.Point(88, 24)
@@ -130,7 +130,7 @@ Partial Class FormPago
         '
         Me.comboCanales.AutoComplete = True
         Me.comboCanales.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.comboCanales.CurrentEditionMode = Gui.EditionModes.Editable
+        Me.comboCanales.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboCanales.DisplayMember = Nothing
         Me.comboCanales.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboCanales.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -144,7 +144,7 @@ Partial Class FormPago
         'dtFechaPagosRealizadosFinal
         '
         Me.dtFechaPagosRealizadosFinal.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.dtFechaPagosRealizadosFinal.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.dtFechaPagosRealizadosFinal.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtFechaPagosRealizadosFinal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFechaPagosRealizadosFinal.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFechaPagosRealizadosFinal.Location = New System.Drawing.Point(496, 24)
@@ -172,7 +172,7 @@ Partial Class FormPago
         'dtFechaPagosRealizadosInicial
         '
         Me.dtFechaPagosRealizadosInicial.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.dtFechaPagosRealizadosInicial.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.dtFechaPagosRealizadosInicial.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtFechaPagosRealizadosInicial.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFechaPagosRealizadosInicial.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFechaPagosRealizadosInicial.Location = New System.Drawing.Point(312, 24)
@@ -246,7 +246,7 @@ Partial Class FormPago
         'textboxCuentaTalones
         '
         Me.textboxCuentaTalones.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.textboxCuentaTalones.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.textboxCuentaTalones.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.textboxCuentaTalones.DecimalNumber = 0
         Me.textboxCuentaTalones.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxCuentaTalones.Location = New System.Drawing.Point(496, 192)
@@ -278,7 +278,7 @@ Partial Class FormPago
         'textboxCuentaTransferencias
         '
         Me.textboxCuentaTransferencias.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.textboxCuentaTransferencias.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.textboxCuentaTransferencias.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.textboxCuentaTransferencias.DecimalNumber = 0
         Me.textboxCuentaTransferencias.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxCuentaTransferencias.Location = New System.Drawing.Point(312, 192)
@@ -331,7 +331,7 @@ Partial Class FormPago
         'textboxNumTalon
         '
         Me.textboxNumTalon.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.textboxNumTalon.CurrentEditionMode = Gui.EditionModes.Editable
+        Me.textboxNumTalon.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNumTalon.DecimalNumber = 0
         Me.textboxNumTalon.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNumTalon.Location = New System.Drawing.Point(704, 192)
@@ -347,7 +347,7 @@ Partial Class FormPago
         'dtFecha
         '
         Me.dtFecha.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.dtFecha.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.dtFecha.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtFecha.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFecha.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFecha.Location = New System.Drawing.Point(88, 192)

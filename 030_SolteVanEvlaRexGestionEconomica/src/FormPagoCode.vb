@@ -1152,7 +1152,7 @@ Public Class FormPagoCode
     Private Sub ModoEdicion()
         Try
             Me.m_oForm.SuspendLayout()
-            Me.m_oForm.ChangeDisplayMode(Gui.DisplayModes.EditMode)
+            Me.m_oForm.ChangeDisplayMode(Gui.DisplayModes.Edit)
             Me.ControlesModoEdicion()
             Me.m_oForm.ResumeLayout()
         Catch ex As LogSavedException
@@ -1166,8 +1166,8 @@ Public Class FormPagoCode
     Private Sub ModoConsulta()
         Try
             Me.m_oForm.SuspendLayout()
-            Me.m_oForm.ChangeDisplayMode(Gui.DisplayModes.QueryMode)
-            Me.m_oForm.gridPagosRealizados.ChangeDisplayMode(Gui.DisplayModes.QueryMode)
+            Me.m_oForm.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oForm.gridPagosRealizados.ChangeDisplayMode(Gui.DisplayModes.View)
             Me.m_oForm.ResumeLayout()
         Catch ex As LogSavedException
             Throw ex
@@ -1225,7 +1225,7 @@ Public Class FormPagoCode
 
                 GridPagosRealizados.SuspendLayout()
                 'con modo consulta no se abren las opciones para la edicion
-                GridPagosRealizados.ChangeDisplayMode(Gui.DisplayModes.EditMode)
+                GridPagosRealizados.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 ' Creating the table here is what marks edit mode; it stays empty until the saving
                 ' click fills it.
                 Me.CreaTablaLineasCobro()
@@ -1250,7 +1250,7 @@ Public Class FormPagoCode
                 GridPagosRealizados.SuspendLayout()
                 GridPagosRealizados.CurrentCell.MoveTo(0, 0)
                 Me.m_dTableLineasCobro = Nothing
-                GridPagosRealizados.ChangeDisplayMode(Gui.DisplayModes.QueryMode)
+                GridPagosRealizados.ChangeDisplayMode(Gui.DisplayModes.View)
                 ' Rerunning the transfer search reloads the saved accounts, re-enables the menu
                 ' items and clears the channel combo to -1.
                 Me.MenuBuscarTransferencias(sender, e)

@@ -99,7 +99,7 @@ Partial Class FormVisorNav
         'textboxExpediente
         '
         Me.textboxExpediente.AllowChangeColor = False
-        Me.textboxExpediente.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.textboxExpediente.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxExpediente.DecimalNumber = 0
         Me.textboxExpediente.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxExpediente.Location = New System.Drawing.Point(56, 8)
@@ -115,7 +115,7 @@ Partial Class FormVisorNav
         'textboxDocumento
         '
         Me.textboxDocumento.AllowChangeColor = False
-        Me.textboxDocumento.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.textboxDocumento.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxDocumento.DecimalNumber = 0
         Me.textboxDocumento.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxDocumento.Location = New System.Drawing.Point(128, 8)
@@ -131,7 +131,7 @@ Partial Class FormVisorNav
         'textboxColegiado
         '
         Me.textboxColegiado.AllowChangeColor = False
-        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxColegiado.DecimalNumber = 0
         Me.textboxColegiado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxColegiado.Location = New System.Drawing.Point(200, 8)
@@ -147,7 +147,7 @@ Partial Class FormVisorNav
         'textboxEncargante
         '
         Me.textboxEncargante.AllowChangeColor = False
-        Me.textboxEncargante.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.textboxEncargante.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxEncargante.DecimalNumber = 0
         Me.textboxEncargante.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxEncargante.Location = New System.Drawing.Point(296, 8)
@@ -374,7 +374,7 @@ Partial Class FormVisorNav
         '
         Me.comboFormaPago.AllowChangeColor = False
         Me.comboFormaPago.AutoComplete = True
-        Me.comboFormaPago.CurrentEditionMode = Gui.EditionModes.Select
+        Me.comboFormaPago.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.comboFormaPago.DisplayMember = Nothing
         Me.comboFormaPago.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboFormaPago.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -405,7 +405,7 @@ Partial Class FormVisorNav
         'textBoxImporteTotal
         '
         Me.textBoxImporteTotal.AllowChangeColor = False
-        Me.textBoxImporteTotal.CurrentEditionMode = Gui.EditionModes.Select
+        Me.textBoxImporteTotal.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.textBoxImporteTotal.DecimalNumber = 0
         Me.textBoxImporteTotal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxImporteTotal.Location = New System.Drawing.Point(720, 248)
@@ -438,7 +438,7 @@ Partial Class FormVisorNav
         '
         Me.dtPickerFecha.AllowChangeColor = False
         Me.dtPickerFecha.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.dtPickerFecha.CurrentEditionMode = Gui.EditionModes.Select
+        Me.dtPickerFecha.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtPickerFecha.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerFecha.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFecha.Location = New System.Drawing.Point(288, 248)
@@ -501,7 +501,7 @@ Partial Class FormVisorNav
         'textboxCopias
         '
         Me.textboxCopias.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.textboxCopias.CurrentEditionMode = Gui.EditionModes.Select
+        Me.textboxCopias.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.textboxCopias.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxCopias.Location = New System.Drawing.Point(200, 248)
         Me.textboxCopias.Name = "textboxCopias"
@@ -513,7 +513,7 @@ Partial Class FormVisorNav
         'textboxSegReg
         '
         Me.textboxSegReg.AllowChangeColor = False
-        Me.textboxSegReg.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.textboxSegReg.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxSegReg.DecimalNumber = 0
         Me.textboxSegReg.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxSegReg.Location = New System.Drawing.Point(776, 8)
@@ -546,7 +546,7 @@ Partial Class FormVisorNav
         'textboxseg
         '
         Me.textboxseg.AllowChangeColor = False
-        Me.textboxseg.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.textboxseg.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxseg.DecimalNumber = 0
         Me.textboxseg.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxseg.Location = New System.Drawing.Point(744, 20)
@@ -562,7 +562,7 @@ Partial Class FormVisorNav
         'TextBoxInfo
         '
         Me.TextBoxInfo.AllowChangeColor = False
-        Me.TextBoxInfo.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.TextBoxInfo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxInfo.DecimalNumber = 0
         Me.TextBoxInfo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxInfo.Location = New System.Drawing.Point(176, 20)
@@ -578,7 +578,7 @@ Partial Class FormVisorNav
         'textBoxTop
         '
         Me.textBoxTop.AllowChangeColor = False
-        Me.textBoxTop.CurrentEditionMode = Gui.EditionModes.Select
+        Me.textBoxTop.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.textBoxTop.DecimalNumber = 0
         Me.textBoxTop.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxTop.Location = New System.Drawing.Point(120, 20)

@@ -71,7 +71,7 @@ Public Class FormVisorNav
         End Get
     End Property
 
-    Protected Overridable Sub InitWXPContextMenu() Implements IContextMenuProvider.InitWXPContextMenu
+    Protected Overridable Sub InitWXPContextMenu()
 
         Try
             ' A new group is built on each call. The property above returns whatever was last

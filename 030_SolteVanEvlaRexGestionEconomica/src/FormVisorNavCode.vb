@@ -813,7 +813,7 @@ Public Class FormVisorNavCode
                 Dim dtableview As DataView = New DataView(m_dTableConceptos)
                 dtableview.Sort = "ID Colegiado"
                 .Bind(dtableview)
-                .ChangeDisplayMode(Gui.DisplayModes.PropertyBased)
+                .ChangeDisplayMode(Gui.DisplayModes.View)
                 ' Every column is set to a text box first, then the selection column is switched
                 ' to a check box.
                 For i = 0 To 18
@@ -875,7 +875,7 @@ Public Class FormVisorNavCode
                 .EnableEdit = False
                 .EnableRemove = False
                 .Bind(m_dTableHistorico)
-                .ChangeDisplayMode(Gui.DisplayModes.PropertyBased)
+                .ChangeDisplayMode(Gui.DisplayModes.View)
                 .SetColHidden(iColumnsConceptos.ID_Común, iColumnsConceptos.ID_Común, True)
                 .SetColHidden(iColumnsConceptos.ID_Colegiado, iColumnsConceptos.ID_Colegiado, True)
                 .SetColHidden(iColumnsConceptos.Identificador + 1, iColumnsConceptos.Identificador + 1, True)
@@ -913,7 +913,7 @@ Public Class FormVisorNavCode
                 .EnableAddNew = False
                 .EnableEdit = False
                 .EnableRemove = False
-                .ChangeDisplayMode(Gui.DisplayModes.PropertyBased)
+                .ChangeDisplayMode(Gui.DisplayModes.View)
                 .Bind(dTableLiq)
                 .Binder.InternalColumns(iColumnsLiquidaciones.Importe).StyleInfo.Format = FORMATO_GRID_CELDA_MONETARIA
                 .SetColWidth(iColumnsLiquidaciones.Fecha, iColumnsLiquidaciones.Fecha, 100)
@@ -941,7 +941,7 @@ Public Class FormVisorNavCode
         Try
             With m_oForm.gridFacturas
                 .SuspendLayout()
-                .ChangeDisplayMode(Gui.DisplayModes.PropertyBased)
+                .ChangeDisplayMode(Gui.DisplayModes.View)
                 .EnableAddNew = False
                 .EnableEdit = False
                 .EnableRemove = False
@@ -1834,7 +1834,7 @@ Public Class FormVisorNavCode
 
         Try
             oDocumento = New Documento
-            oDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Retirado, EstadoDeUsuario.UsuarioConectado)
+            oDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Retirado, New Object() {EstadoDeUsuario.UsuarioConectado})
         Catch ex As Generic.Log.LogSavedException
             Throw ex
 
@@ -1852,7 +1852,7 @@ Public Class FormVisorNavCode
 
         Try
             oDocumento = New Documento
-            oDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Sellado, EstadoDeUsuario.UsuarioConectado)
+            oDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Sellado, New Object() {EstadoDeUsuario.UsuarioConectado})
         Catch ex As Generic.Log.LogSavedException
             Throw ex
 
@@ -1870,7 +1870,7 @@ Public Class FormVisorNavCode
 
         Try
             oDocumento = New Documento
-            oDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Preparado_Retirar, EstadoDeUsuario.UsuarioConectado)
+            oDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PreparadoParaRetirar, New Object() {EstadoDeUsuario.UsuarioConectado})
         Catch ex As Generic.Log.LogSavedException
             Throw ex
 

@@ -90,7 +90,7 @@ Partial Class FormVisorNavHistorico
         'textboxNumLiquidacion
         '
         Me.textboxNumLiquidacion.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxNumLiquidacion.CurrentEditionMode = Gui.EditionModes.Sensitive
+        Me.textboxNumLiquidacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNumLiquidacion.DecimalNumber = 0
         Me.textboxNumLiquidacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNumLiquidacion.Location = New System.Drawing.Point(104, 32)
@@ -121,7 +121,7 @@ Partial Class FormVisorNavHistorico
         'textboxColegiado
         '
         Me.textboxColegiado.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.Sensitive
+        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxColegiado.DecimalNumber = 0
         Me.textboxColegiado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxColegiado.Location = New System.Drawing.Point(104, 56)
@@ -136,7 +136,7 @@ Partial Class FormVisorNavHistorico
         'dtFechaInicial
         '
         Me.dtFechaInicial.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtFechaInicial.CurrentEditionMode = Gui.EditionModes.Sensitive
+        Me.dtFechaInicial.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtFechaInicial.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFechaInicial.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFechaInicial.Location = New System.Drawing.Point(104, 80)
@@ -197,7 +197,7 @@ Partial Class FormVisorNavHistorico
         'dtFechaFinal
         '
         Me.dtFechaFinal.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtFechaFinal.CurrentEditionMode = Gui.EditionModes.Sensitive
+        Me.dtFechaFinal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtFechaFinal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFechaFinal.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFechaFinal.Location = New System.Drawing.Point(104, 104)
@@ -226,7 +226,7 @@ Partial Class FormVisorNavHistorico
         'textboxregistros
         '
         Me.textboxregistros.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxregistros.CurrentEditionMode = Gui.EditionModes.Sensitive
+        Me.textboxregistros.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxregistros.DecimalNumber = 0
         Me.textboxregistros.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxregistros.Location = New System.Drawing.Point(640, 104)
@@ -242,7 +242,7 @@ Partial Class FormVisorNavHistorico
         '
         Me.combotipo.AutoComplete = True
         Me.combotipo.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.combotipo.CurrentEditionMode = Gui.EditionModes.Sensitive
+        Me.combotipo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.combotipo.DisplayMember = Nothing
         Me.combotipo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.combotipo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -273,7 +273,7 @@ Partial Class FormVisorNavHistorico
         'textboxExpediente
         '
         Me.textboxExpediente.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxExpediente.CurrentEditionMode = Gui.EditionModes.Sensitive
+        Me.textboxExpediente.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxExpediente.DecimalNumber = 0
         Me.textboxExpediente.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxExpediente.Location = New System.Drawing.Point(104, 8)
@@ -289,7 +289,7 @@ Partial Class FormVisorNavHistorico
         'textboxDocumento
         '
         Me.textboxDocumento.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxDocumento.CurrentEditionMode = Gui.EditionModes.Sensitive
+        Me.textboxDocumento.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxDocumento.DecimalNumber = 0
         Me.textboxDocumento.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxDocumento.Location = New System.Drawing.Point(176, 8)

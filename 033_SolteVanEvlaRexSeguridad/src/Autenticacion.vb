@@ -242,6 +242,8 @@ Public Class Autenticacion
             '*********************************************************
             If Not Directory.Exists(Environment.GetFolderPath(Environment.SpecialFolder.System).ToLower.Replace("system32", "syswow64")) Then
                 SystemPath = Environment.GetFolderPath(Environment.SpecialFolder.System)
+                ' Off Windows there is no system folder: CAPICOM is then the stand-in library beside the program.
+                If SystemPath = "" Then SystemPath = Application.StartupPath
                 Dim CapicomPath As String = SystemPath & "\capicom.dll"
 
                 'Quitar el registro de capicom

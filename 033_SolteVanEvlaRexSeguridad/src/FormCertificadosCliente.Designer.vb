@@ -293,7 +293,11 @@ Partial Class FormCertificadosCliente
         Me.Controls.Add(Me.winRoundPanel1)
         Me.Controls.Add(Me.WinButtonRecargar)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
-        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        ' The form's .resx is not among the sources: without it the form keeps the default icon.
+        Try
+            Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Catch ex As System.Resources.MissingManifestResourceException
+        End Try
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "FormCertificadosCliente"

@@ -49,7 +49,11 @@ Partial Public Class FormGestionUsuarios
     'ImageListUsuarios
     '
     Me.ImageListUsuarios.ImageSize = New System.Drawing.Size(16, 16)
-    Me.ImageListUsuarios.ImageStream = CType(resources.GetObject("ImageListUsuarios.ImageStream"), System.Windows.Forms.ImageListStreamer)
+    ' The form's .resx is not among the sources: without it the list's images are not loaded.
+    Try
+      Me.ImageListUsuarios.ImageStream = CType(resources.GetObject("ImageListUsuarios.ImageStream"), System.Windows.Forms.ImageListStreamer)
+    Catch ex As System.Resources.MissingManifestResourceException
+    End Try
     Me.ImageListUsuarios.TransparentColor = System.Drawing.Color.Transparent
     '
     'WinListViewUsuarios

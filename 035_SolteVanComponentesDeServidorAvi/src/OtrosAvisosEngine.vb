@@ -393,11 +393,11 @@ Public Class OtrosAvisosEngine
 				If Not ds Is Nothing AndAlso ds.Tables.Count > 0 Then
 					For Each viDataRow In ds.Tables(0).Rows
 						Try
-							oAviso = New Aviso(ETipoSerie.DocumentoDescargadoAdministracion, ETipoCanal.EPV, ETipoFormatoAviso.HTML, viDataRow("id_entidad"), m_sUsuarioDelSistemaParaAuditoria, viDataRow("id_objeto_unico_Avisable"), ETipoObjetoAvisable.Entidad, ID_TIPO_PLANTILLA_AVISO_COLEGIADO_DOCUMENTO_DESCARGADO_ADMINISTRACION, False, "", New Number(Nothing), viDataRow("Descripcion"), viDataRow("Fecha_Descarga"))
+							oAviso = New Aviso(ETipoSerie.DocumentoDescargadoAdministracion, ETipoCanal.EPV, ETipoFormatoAviso.HTML, viDataRow("id_entidad"), m_sUsuarioDelSistemaParaAuditoria, viDataRow("id_objeto_unico_Avisable"), ETipoObjetoAvisable.Entidad, ID_TIPO_PLANTILLA_AVISO_COLEGIADO_DOCUMENTO_DESCARGADO_ADMINISTRACION, False, "", New Number(Nothing), New Object() {viDataRow("Descripcion"), viDataRow("Fecha_Descarga")})
 							' The row is marked as notified only after the notice is created.
 							' If creation throws, including a BusinessException, the row is
 							' not marked and is picked up again on the next pass.
-							estructuraDocumental.ActualizarNotificadoDescargaDocumento(viDataRow("id_expediente"), viDataRow("id_documento"), m_sUsuarioDelSistemaParaAuditoria)
+							estructuraDocumental.ActualizarNotificadoDescargaDocumento(viDataRow("id_expediente"), viDataRow("id_documento"), New Object() {m_sUsuarioDelSistemaParaAuditoria})
 						Catch ex As BusinessException
 						Catch ex1 As LogSavedException
 						Catch ex2 As Exception

@@ -356,6 +356,12 @@ Public Module Constantes
         EnTramitacionColegial = 56
         VisadoObservaciones = 57
         Visado = 58
+        ''' <summary>Named by the client's avisos screens (SolteVan.EvlaRex.Avisos).</summary>
+        AvisoConsultaInterna = 59
+        DocFirmadoEnConforme = 60
+        Renunciado = 61
+        ''' <summary>Sealed on the day the fees are collected (the client's GestionEconomica and ColasTrabajo).</summary>
+        Sellado = 62
     End Enum
 
 #End Region

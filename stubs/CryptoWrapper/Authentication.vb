@@ -20,6 +20,29 @@ Namespace CryptoWrapper
             Return True
         End Function
 
+        ''' <summary>Opens a session on the token: 1, or 0 when no certificate with its key is in the store.</summary>
+        Public Function TokenOpen() As Integer
+            Dim oStore As New X509Store(StoreName.My, StoreLocation.CurrentUser)
+            oStore.Open(OpenFlags.ReadOnly)
+            Try
+                For Each oCertificate As X509Certificate2 In oStore.Certificates
+                    If oCertificate.HasPrivateKey Then Return 1
+                Next
+                Return 0
+            Finally
+                oStore.Close()
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' True when sPIN is the PIN of the open session: the PIN of this machine's token is the
+        ''' setting TokenPIN (none set: every PIN is refused).
+        ''' </summary>
+        Public Function CheckPIN(ByVal sPIN As String, ByVal iSessionHandle As Integer) As Boolean
+            Dim sPinToken As String = System.Configuration.ConfigurationManager.AppSettings("TokenPIN")
+            Return iSessionHandle <> 0 AndAlso Not String.IsNullOrEmpty(sPinToken) AndAlso String.Equals(sPIN, sPinToken, StringComparison.Ordinal)
+        End Function
+
     End Class
 
 End Namespace

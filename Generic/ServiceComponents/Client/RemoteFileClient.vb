@@ -22,6 +22,9 @@ Namespace Generic.ServiceComponents.Client
             End Set
         End Property
 
+        ''' <summary>The size, in bytes, of the pieces a file is read and written in.</summary>
+        Public Property BufferSize() As Integer = 4096
+
         ''' <summary>Sends the file to ServerFolderPath under its own name.</summary>
         Public Overridable Function SendFile(ByVal sFullPath As String) As Boolean
             Dim oServidor As New RemoteFileServer()

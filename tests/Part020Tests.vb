@@ -1,0 +1,78 @@
+Imports SolteVan.ComponentesDeServidor
+Imports SolteVan.TorneRa
+
+''' <summary>
+''' 020 SolteVan.TorneRa on TorneRa's local Access file (DBCentral in TorneRa's configuration, see
+''' Part009Tests.EnTorneRa): the login checks TorneRa's start makes (AutenticacionTorneRa, the last
+''' synchronisation) and the safety copy of the local file around a synchronisation (BackUp).
+''' The college's web services are not called.
+''' </summary>
+Public Class Part020Tests
+
+    <Test>
+    Public Sub PropietarioAutorizadoEntraYOtroNo()
+        Part009Tests.EnTorneRa(AddressOf PropietarioAutorizado)
+    End Sub
+
+    <Test>
+    Public Sub CopiaDeSincronizacionDevuelveElFicheroLocal()
+        Part009Tests.EnTorneRa(AddressOf CopiaDeSincronizacion)
+    End Sub
+
+    <Test>
+    Public Sub SinPropietarioSincronizadoNoHayFechaDeSincro()
+        Part009Tests.EnTorneRa(AddressOf SinFechaDeSincro)
+    End Sub
+
+    ''' <summary>
+    ''' The owner (entity 12, member 3456, installation signed) is found and let in; entity 99, not
+    ''' authorised on this installation, is refused and has no installation signature.
+    ''' </summary>
+    Public Shared Sub PropietarioAutorizado()
+        StandInDatabase.Run(StandInDatabase.Create("DBCentral"),
+            "INSERT INTO arq_autorizados (id_colegiado, id_entidad, esPropietario, Fecha_Ultima_Sincronizacion, Firma_Instalacion) VALUES (3456, 12, 1, '2024-03-01 10:00:00', 'FIRMA-12');" & vbLf)
+        Dim oAutenticacion As New AutenticacionTorneRa()
+
+        Check.IsTrue(oAutenticacion.ExistePropietario(), "owner registered")
+        Check.IsTrue(oAutenticacion.CompruebaSiAutorizado(12), "owner authorised")
+        Check.IsTrue(Not oAutenticacion.CompruebaSiAutorizado(99), "other entity refused")
+        Check.AreEqual("FIRMA-12", oAutenticacion.DameHayFirmaInstalacionAutorizado(12), "installation signature")
+        Check.IsTrue(oAutenticacion.DameHayFirmaInstalacionAutorizado(99) Is Nothing, "no signature for another entity")
+        Check.AreEqual(New Date(2024, 3, 1, 10, 0, 0), CDate(Util_EnviarRecibir.GetFechaUltimaSincro()), "last synchronisation")
+    End Sub
+
+    ''' <summary>An owner who never synchronised has no date: the start's check fails, logged.</summary>
+    Public Shared Sub SinFechaDeSincro()
+        StandInDatabase.Run(StandInDatabase.Create("DBCentral"),
+            "INSERT INTO arq_autorizados (id_colegiado, id_entidad, esPropietario) VALUES (3456, 12, 1);" & vbLf)
+
+        Check.Throws(Of Generic.Log.LogSavedException)(Sub() Util_EnviarRecibir.GetFechaUltimaSincro())
+    End Sub
+
+    ''' <summary>
+    ''' The copy taken before a synchronisation ("TorneRaBackUp.mdb" beside the file) is put back at the
+    ''' next start when the preference ConBakcup is set: the changes made since are gone, and so is the
+    ''' preference.
+    ''' </summary>
+    Public Shared Sub CopiaDeSincronizacion()
+        StandInDatabase.Create("DBCentral")
+        Dim sCarpeta As String = CStr(AppDomain.CurrentDomain.GetData("DataDirectory"))
+        Dim sActual As String = Directory.GetCurrentDirectory()
+        Directory.SetCurrentDirectory(sCarpeta)
+        Try
+            Utilidades.ActualizaValorDeAtributo("ConBakcup", "1")
+            Dim oBackUp As New BackUp()
+            oBackUp.hacerBackupSincronizacion("TorneRa.mdb")
+            Check.IsTrue(File.Exists(Path.Combine(sCarpeta, "TorneRaBackUp.mdb")), "copy beside the file")
+
+            Utilidades.ActualizaValorDeAtributo("IdiomaPredefinido", "2")
+            oBackUp.recuperaBackupSincronizacion("TorneRa.mdb")
+
+            Check.IsTrue(Utilidades.DameValorDeAtributo("IdiomaPredefinido") Is Nothing, "change after the copy undone")
+            Check.IsTrue(Utilidades.DameValorDeAtributo("ConBakcup") Is Nothing, "preference cleared")
+        Finally
+            Directory.SetCurrentDirectory(sActual)
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,77 @@
+Imports Generic.Databases
+Imports Gui.Forms
+Imports SolteVan.EvlaRex.Entidades
+
+''' <summary>
+''' 029 SolteVan.EvlaRex.Entidades: the person's ficha (FormFichaPersona) registers a new person on the
+''' server's database stand-in and shows it again when opened by its id.
+''' </summary>
+Public Class Part029Tests
+
+    Shared Sub New()
+        GuiColores.Cargar()
+    End Sub
+
+    Private Shared Function Campo(Of T As Control)(ByVal frm As Form, ByVal sNombre As String) As T
+        Return DirectCast(frm.Controls.Find(sNombre, True)(0), T)
+    End Function
+
+    ''' <summary>Fills the new person's ficha and accepts; returns the id it got (-1 when not saved) and the errors shown.</summary>
+    Private Shared Function Alta(ByVal sNif As String, ByVal sNombre As String, ByVal sApellido1 As String, ByRef iErrores As Integer) As Integer
+        Dim iErroresVistos As Integer
+        Using oCierre As New Timer With {.Interval = 100}
+            AddHandler oCierre.Tick, Sub()
+                                         For Each frmAbierto As Form In Application.OpenForms
+                                             If TypeOf frmAbierto Is WinMsgForm Then iErroresVistos += 1 : frmAbierto.Close() : Exit For
+                                         Next
+                                     End Sub
+            oCierre.Start()
+            Using frm As New FormFichaPersona()
+                frm.Show()
+                GuiColores.Esperar()
+                Campo(Of TextBox)(frm, "WinTextBoxNIF").Text = sNif
+                Campo(Of TextBox)(frm, "WinTextBoxNombre").Text = sNombre
+                Campo(Of TextBox)(frm, "WinTextBoxPApellido").Text = sApellido1
+                Campo(Of TextBox)(frm, "WinTextBoxSApellido").Text = "Ruiz"
+                Campo(Of RadioButton)(frm, "WinRadioButtonMujer").Checked = True
+                Campo(Of Button)(frm, "WinButtonAceptar").PerformClick()
+                GuiColores.Esperar()
+                iErrores = iErroresVistos
+                Return frm.IdEntidad
+            End Using
+        End Using
+    End Function
+
+    ''' <summary>A new person is saved and its ficha, opened by the new id, shows what was typed.</summary>
+    <Test>
+    Public Sub PersonaFichaSavesAndReloads()
+        StandInDatabase.Create("DBCentral")
+        Dim iErrores As Integer
+        Dim iIdEntidad As Integer = Alta("12345678Z", "Ana", "Pérez", iErrores)
+        Check.AreEqual(0, iErrores, "no error shown")
+        Check.IsTrue(iIdEntidad > 0, "the person got an id")
+
+        Using frm As New FormFichaPersona(iIdEntidad)
+            frm.Show()
+            GuiColores.Esperar()
+            Check.AreEqual("12345678Z", Campo(Of TextBox)(frm, "WinTextBoxNIF").Text, "NIF")
+            Check.AreEqual("Ana", Campo(Of TextBox)(frm, "WinTextBoxNombre").Text, "name")
+            Check.AreEqual("Pérez", Campo(Of TextBox)(frm, "WinTextBoxPApellido").Text, "first surname")
+            Check.AreEqual("Ruiz", Campo(Of TextBox)(frm, "WinTextBoxSApellido").Text, "second surname")
+            Check.IsTrue(Campo(Of RadioButton)(frm, "WinRadioButtonMujer").Checked, "sex")
+        End Using
+    End Sub
+
+    ''' <summary>Without the first surname the ficha says data are missing and saves nothing.</summary>
+    <Test>
+    Public Sub PersonaFichaWithoutSurnameIsNotSaved()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        Dim iErrores As Integer
+        Check.AreEqual(-1, Alta("12345678Z", "Ana", "", iErrores), "not saved")
+        Check.AreEqual(1, iErrores, "missing data shown")
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT COUNT(*) FROM DATOS_ENTIDADES_Personas")
+            Check.AreEqual(0, CInt(oDatabase.GetScalarFromQuery(dbCmd)), "no person row")
+        End Using
+    End Sub
+
+End Class

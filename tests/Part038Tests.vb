@@ -1,0 +1,86 @@
+Imports Generic.Databases
+Imports Generic.Log
+Imports SolteVan.ComponentesDeServidor.Workflow
+
+''' <summary>
+''' 038 Workflow: the transitions' conditions (Transiciones) and the states' actions (AccionesEstados),
+''' which Generic.WorkFlow calls by the names stored in LLAMADAS_DINAMICAS_CODIGO_FUENTE, on the document
+''' states of the database stand-in; and AdminWorkflow, which puts workflow objects back into processing.
+''' </summary>
+Public Class Part038Tests
+
+    Private Const OBJETO As Integer = 38
+    Private Const ENSAMBLADO As String = "SolteVan.ComponentesDeServidor.Workflow"
+
+    ''' <summary>A document (workflow object 38) pending technical approval (state 6); condition 601, action 602.</summary>
+    Private Shared Function NuevoDocumento() As DBProvider
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Objeto_Unico_WorkFlow) VALUES (1, 1, 38);" & vbLf &
+            "INSERT INTO TIPOS_ESTADOS_DOCUMENTO (Id_Estado_Documento) VALUES (6);" & vbLf &
+            "INSERT INTO TIPOS_ESTADOS_DOCUMENTO (Id_Estado_Documento) VALUES (8);" & vbLf &
+            "INSERT INTO ESTADOS_DOCUMENTOS (Id_Estado_Documento, Id_Objeto_Unico_WorkFlow, Fecha_Inicial) VALUES (6, 38, '2024-05-02T10:00:00');" & vbLf &
+            "INSERT INTO LLAMADAS_DINAMICAS_CODIGO_FUENTE (Id_Miembro, Ensamblado, Clase, Miembro) VALUES (601, '" & ENSAMBLADO & "', 'SolteVan.ComponentesDeServidor.Workflow.Transiciones', 'PendienteAprobacionTecnica_NoAprobadoTecnico');" & vbLf &
+            "INSERT INTO LLAMADAS_DINAMICAS_CODIGO_FUENTE (Id_Miembro, Ensamblado, Clase, Miembro) VALUES (602, '" & ENSAMBLADO & "', 'SolteVan.ComponentesDeServidor.Workflow.AccionesEstados', 'NoAprobadoTecnico');" & vbLf)
+        Return oDatabase
+    End Function
+
+    Private Shared Function EstadoAbierto(ByVal oDatabase As DBProvider, ByVal iEstado As Integer) As Boolean
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT COUNT(*) FROM ESTADOS_DOCUMENTOS WHERE Id_Objeto_Unico_WorkFlow = 38 AND Fecha_Final IS NULL AND Id_Estado_Documento = " & iEstado)
+            Return CInt(oDatabase.GetScalarFromQuery(dbCmd)) > 0
+        End Using
+    End Function
+
+    ''' <summary>The move to NoAprobadoTecnico is allowed only once its action has recorded the state, and the action closes the pending one.</summary>
+    <Test>
+    Public Sub CondicionYAccionLlamadasPorSuNombreGuardado()
+        Dim oDatabase As DBProvider = NuevoDocumento()
+        Dim oMiembros As New StoredMembersManager("DBCentral")
+
+        Check.AreEqual(False, CBool(oMiembros.InvokeMethod(601, New Object() {Nothing, OBJETO})), "condition before the action")
+        oMiembros.InvokeMethod(602, New Object() {Nothing, OBJETO})
+
+        Check.AreEqual(True, CBool(oMiembros.InvokeMethod(601, New Object() {Nothing, OBJETO})), "condition after the action")
+        Check.IsTrue(EstadoAbierto(oDatabase, 8), "NoAprobadoTecnico open")
+        Check.IsTrue(Not EstadoAbierto(oDatabase, 6), "PendienteAprobadoTecnico closed")
+    End Sub
+
+    ''' <summary>Recording a state already open leaves one row.</summary>
+    <Test>
+    Public Sub AccionRepetidaNoDuplicaElEstado()
+        Dim oDatabase As DBProvider = NuevoDocumento()
+        Call New AccionesEstados().NoAprobadoTecnico(Nothing, OBJETO)
+        Call New AccionesEstados().NoAprobadoTecnico(Nothing, OBJETO)
+
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT COUNT(*) FROM ESTADOS_DOCUMENTOS WHERE Id_Estado_Documento = 8")
+            Check.AreEqual(1, CInt(oDatabase.GetScalarFromQuery(dbCmd)))
+        End Using
+    End Sub
+
+    ''' <summary>AdminWorkflow marks the open stays of the objects in their processes as processable again.</summary>
+    <Test>
+    Public Sub ActualizaDocsEnWorkFlow_VuelveAProcesar()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO WORKFLOW_Procesos (Id_Proceso, Nombre_Proceso) VALUES (21, 'Esperando a tramitar');" & vbLf &
+            "INSERT INTO WORKFLOW_Procesos_Objetos (Id_Objeto, Id_Proceso, Fecha_Inicial, Fecha_Final, Procesar) VALUES (38, 21, '2024-05-02T10:00:00', NULL, 0);" & vbLf &
+            "INSERT INTO WORKFLOW_Procesos_Objetos (Id_Objeto, Id_Proceso, Fecha_Inicial, Fecha_Final, Procesar) VALUES (38, 21, '2024-05-01T10:00:00', '2024-05-01T11:00:00', 0);" & vbLf)
+
+        Call New AdminWorkflow().ActualizaDocsEnWorkFlow(New ArrayList From {OBJETO}, New ArrayList From {21}, ProcesamientoWorkflow.Procesables, USUARIO_ADMIN_WORKFLOW)
+
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT COUNT(*) FROM WORKFLOW_Procesos_Objetos WHERE Procesar = 1 AND Fecha_Final IS NULL")
+            Check.AreEqual(1, CInt(oDatabase.GetScalarFromQuery(dbCmd)), "open stay processable")
+        End Using
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT COUNT(*) FROM WORKFLOW_Procesos_Objetos WHERE Procesar = 0")
+            Check.AreEqual(1, CInt(oDatabase.GetScalarFromQuery(dbCmd)), "closed stay untouched")
+        End Using
+    End Sub
+
+    ''' <summary>Fewer processes than objects: the pair that has none fails, logged.</summary>
+    <Test>
+    Public Sub ActualizaDocsEnWorkFlow_SinProcesoParaUnObjetoFalla()
+        StandInDatabase.Create("DBCentral")
+        Check.Throws(Of LogSavedException)(Sub() Call New AdminWorkflow().ActualizaDocsEnWorkFlow(New ArrayList From {OBJETO, 39}, New ArrayList From {21}, ProcesamientoWorkflow.Procesables, USUARIO_ADMIN_WORKFLOW))
+    End Sub
+
+End Class
