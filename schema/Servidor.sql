@@ -939,9 +939,23 @@ CREATE TABLE CONFIGURACIONES_IMPRESION (
 -- The avisos waiting to be sent and those already sent (SolteVan.ComponentesDeServidor.Avisos), with the files they attach.
 CREATE TABLE COLA_AVISOS_PENDIENTES (
     Id_Aviso int NOT NULL PRIMARY KEY,
-    Adjuntos nvarchar(1000) NULL
+    Adjuntos nvarchar(1000) NULL,
+    Acuse_Recibo int NULL
 );
 CREATE TABLE HISTO_AVISOS (
     Id_Aviso int NOT NULL PRIMARY KEY,
-    Adjuntos nvarchar(1000) NULL
+    Adjuntos nvarchar(1000) NULL,
+    Acuse_Recibo int NULL
+);
+-- The files filed under a category of a document (the acuses de recibo of its avisos among them), by classifier.
+CREATE TABLE Archivos_Categorias (
+    Id_Archivo int NOT NULL PRIMARY KEY,
+    Id_Expediente int NULL,
+    Id_Documento int NULL,
+    Id_Tipo_Archivo_Categoria int NULL,
+    Clasificador nvarchar(100) NULL,
+    Ruta nvarchar(500) NULL,
+    Id_Tipo_Archivo int NULL,
+    Fecha_Alta datetime NULL,
+    Id_Almacen int NULL
 );

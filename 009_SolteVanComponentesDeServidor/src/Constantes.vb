@@ -992,8 +992,8 @@ Public Module Constantes
         EnEspera = 0
         Positivo = 1
         Negativo = 2
-        ''' <summary>Named by the client's avisos screens (SolteVan.EvlaRex.Avisos).</summary>
-        NoAcuse = 3
+        ''' <summary>No acuse yet: the client's avisos screens (SolteVan.EvlaRex.Avisos) name EnEspera so.</summary>
+        NoAcuse = EnEspera
     End Enum
 
     Public Enum TiposVerificacionFirmas

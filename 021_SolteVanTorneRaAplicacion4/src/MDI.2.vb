@@ -20,34 +20,17 @@ Partial Public Class MDI
 
 
 #Region " Controles "
-    Friend WithEvents MenuAdministracionArqAutorizados As Gui.Forms.WinMenuItem
-    Friend WithEvents MenuAdministracionCertificados As Gui.Forms.WinMenuItem
-    Friend WithEvents MenuAdministracionComprobarActualizacionesVersion As Gui.Forms.WinMenuItem
-    Friend WithEvents MenuAdministracionObtenerUltimosArchivosVersion As Gui.Forms.WinMenuItem
-    Friend WithEvents MenuAyuda As Gui.Forms.WinMenuItem
-    Friend WithEvents MenuAyudaContenidos As Gui.Forms.WinMenuItem
-    Friend WithEvents MenuAyudaFAQ As Gui.Forms.WinMenuItem
-    Friend WithEvents MenuAyudaOnline As Gui.Forms.WinMenuItem
-    Friend WithEvents MenuAyudaAcercaDe As Gui.Forms.WinMenuItem
 
-    Friend WithEvents MenuVacio As Gui.Forms.WinMenuItem
-    Friend WithEvents MenuActualizaciones As Gui.Forms.WinMenuItem
 
-    Friend WithEvents MenuVentana As Gui.Forms.WinMenuItem
 
     'Busqueda sencilla
-    Friend WithEvents oBusquedaSencilla As EvlaRex.PanelBusquedaSencilla
 
-    Friend WithEvents oGestorBusquedaAvanzada As EvlaRex.GestorBusquedaAvanzada
 
-    Friend WithEvents imgNoMenuContextual As Gui.Forms.WinPictureBox
-    Friend WithEvents imgCaptura As Gui.Forms.WinPictureBox
 #End Region
 
 #Region "Inicializaciones"
 
     'Variables
-    Private m_oMDI As MDICode
 
     Public Sub New()
         MyBase.New()
@@ -124,29 +107,6 @@ Partial Public Class MDI
         MyBase.Dispose(disposing)
     End Sub
 
-    Friend WithEvents panelBusqueda As EvlaRex.WinPanelTortafen
-    Friend WithEvents oAppUpdater As AppUpdater
-    Friend WithEvents panelOcultarLineas3 As EvlaRex.WinPanelTortafen
-    Friend WithEvents panelSplitterIzq As EvlaRex.WinPanelTortafen
-    Friend WithEvents pictureToken As WinPictureBox
-    Friend WithEvents panelIzquierda As SolteVan.EvlaRex.WinPanelTortafen
-    Friend WithEvents panelMenuContextual As SolteVan.EvlaRex.WinPanelTortafen
-    Friend WithEvents GrupoMenusContextuales As Gui.Forms.WinPanel
-    Friend WithEvents labelUsuario As Gui.Forms.WinLabel
-    Friend WithEvents labelEstadoToken As Gui.Forms.WinLabel
-    Friend WithEvents WinToolTip1 As Gui.Forms.WinToolTip
-    Friend WithEvents UcExploradorExpedientes1 As SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes
-    Friend WithEvents WinPanelExplorador As SolteVan.EvlaRex.WinPanelTortafen
-    Friend WithEvents WinSplitterExplorador As SolteVan.EvlaRex.WinSplitterTortafen
-    Friend WithEvents panelOcultarLineas1 As EvlaRex.WinPanelTortafen
-    Friend WithEvents ImageListIconos As System.Windows.Forms.ImageList
-    Friend WithEvents buttonCerrarTodo As Gui.Forms.WinImageButton
-    Friend WithEvents panelLineaPestania As EvlaRex.WinPanelTortafen
-    Friend WithEvents WinPanelSeparadorExploradorIzquierda As EvlaRex.WinPanelTortafen
-    Friend WithEvents winpanelSeparadorExploradorDerecha As EvlaRex.WinPanelTortafen
-    Friend WithEvents WinPanelSeparadorIzquierdaPanelExplorador As SolteVan.EvlaRex.WinPanelTortafen
-    Friend WithEvents toolBarMenu As Gui.Forms.WinToolbar
-    Friend WithEvents panelpestanias As SolteVan.EvlaRex.WinPanelTortafen
 
 #End Region
 

@@ -25,13 +25,6 @@ Partial Public Class MDI
     Implements Generic.Resources.IResourceKeys
 
 
-    ''' <summary>
-    ''' True only while MenuEnviarRecibir_Click is running. Declared Friend so other code in the
-    ''' assembly can read it.
-    ''' </summary>
-    Friend m_bSincronizando As Boolean
-    Friend WithEvents MenuEnviarRecibir As Gui.Forms.WinMenuItem
-    Friend WithEvents MenuHerramientasVerCertificados As Gui.Forms.WinMenuItem
 
 
 #Region "Inicializar componentes"

@@ -144,7 +144,6 @@ Partial Public Class MDI
         End Try
     End Sub
 
-    Friend FormSplashAcercaDe As FormSplash
     Private Sub MenuAyudaMenuAyudaAcercaDe_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuAyudaAcercaDe.Click
         Try
 

@@ -407,5 +407,4 @@ Partial Public Class MDI
 
 #End Region
 
-    Friend WithEvents MenuHerramientasValoresUsuario As WinMenuItem
 End Class

@@ -10,12 +10,6 @@ Partial Public Class MDI
     Implements IResourceKeys
 
 #Region " Windows Form Designer generated code "
-    ''' <summary>
-    ''' Nothing while no floating explorer is open. The Shift+F11 toggle uses this as its
-    ''' floating-state flag.
-    ''' </summary>
-    Public m_oExplorador As FormExplorador
-    Friend WithEvents MenuHerramientasColoresUsuario As Gui.Forms.WinMenuItem
 
 #End Region
 

@@ -103,7 +103,7 @@ Public Class FormAvisosAcuseReciboCode
                 ' The state is saved only when every check passed. Only then is DialogResult set
                 ' to OK, so the dialog stays open after any error message.
                 If blnDejamos Then
-                    oGestorAviso.CambiarEstadoAcuseReciboAviso(m_oFrm.iIdAviso, CType(m_oFrm.WinComboBoxTipoAcuse.SelectedValue, ComponentesDeServidor.Constantes.TiposEstadoAvisosConAcusesRecibo), EstadoDeUsuario.UsuarioConectado)
+                    oGestorAviso.CambiarEstadoAcuseReciboAviso(m_oFrm.iIdAviso, CType(m_oFrm.WinComboBoxTipoAcuse.SelectedValue, ComponentesDeServidor.Constantes.TiposEstadoAvisosConAcusesRecibo), New Object() {EstadoDeUsuario.UsuarioConectado})
                     ' The new state is written back to the form so the caller can read it after
                     ' the dialog closes.
                     m_oFrm.sEstadoAcuseRecibo = m_oFrm.WinComboBoxTipoAcuse.SelectedValue

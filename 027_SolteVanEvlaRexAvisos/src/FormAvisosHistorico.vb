@@ -57,7 +57,7 @@ Public Class FormAvisosHistorico
         Try
             If Not Seguridad.Permisos.PermisosUsuario Is Nothing Then
                 m_bPermisosAdministrador = Seguridad.Permisos.PermisosUsuario.TienePermisosPara( _
-                    SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.Administradores)
+                    SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.AdministradorGlobal)
             Else
                 m_bPermisosAdministrador = False
             End If

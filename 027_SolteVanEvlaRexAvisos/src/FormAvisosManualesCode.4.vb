@@ -105,7 +105,7 @@ Partial Public Class FormAvisosManualesCode
 
                 ' A telephone channel is treated as an automatic notice. Every other channel
                 ' leaves the flag False.
-                If iTipoCanal = CInt(TipoCanal.Teléfono) Then
+                If iTipoCanal = CInt(ComponentesDeServidor.Constantes.ETipoCanal.ContactoHablado) Then
                     IsAvisoAutomatico = True
                 End If
 
@@ -171,11 +171,11 @@ Partial Public Class FormAvisosManualesCode
                         gestorAvisos = New GestorAvisos
                         ' The notice's waiting state is stored as the check value as it stands
                         ' after the change.
-                        gestorAvisos.CambiarEstadoAviso(iIdAviso, bEsperaSeleccion, EstadoDeUsuario.UsuarioConectado)
+                        gestorAvisos.CambiarEstadoAviso(iIdAviso, bEsperaSeleccion, New Object() {EstadoDeUsuario.UsuarioConectado})
 
                         'BUG 9537
                         If Not bEsperaSeleccion AndAlso Me.m_frmMeFormAvisosManuales.EnumSerieAviso = ETipoSerie.Aviso_de_Baja_Voluntaria_por_la_Junta_de_Gobierno_Propuesta _
-                           AndAlso iTipoCanal = TipoCanal.Teléfono _
+                           AndAlso iTipoCanal = ComponentesDeServidor.Constantes.ETipoCanal.ContactoHablado _
                            AndAlso (Me.m_frmMeFormAvisosManuales.comboEntidad.DataSource.rows.count > 1) _
                            AndAlso (Not Me.m_frmMeFormAvisosManuales.m_iIdTipoDocumentoTitulo = 95) Then
 
@@ -204,7 +204,7 @@ Partial Public Class FormAvisosManualesCode
                     End If
                 End If
             End If
-        Catch exBus As BusinessException
+        Catch exBus As Generic.ServiceComponents.BusinessException
             Throw exBus
         Catch exLogged As LogSavedException
             Throw exLogged
@@ -249,7 +249,7 @@ Partial Public Class FormAvisosManualesCode
                     cIContenidoImprimible = uiImpresion.LeerContenidoImprimibleSobre(Nothing, cIContenidoImprimible, iEntidad, tipoDom)
                     ' The print configuration form works on the preview dialog's document, so
                     ' the envelope shares that document with the notice preview.
-                    Dim formConfigurarImpresion As New InformesEImpresion.FormConfiguracionImpresion(EstructuraDesarrollador.FormPestañas, _
+                    Dim formConfigurarImpresion As New InformesEImpresion.FormConfiguracionImpresion(ComponentesDeServidor.Constantes.TiposImprimibles.Sobres, _
                                       Me.m_frmMeFormAvisosManuales.PrintPreviewDialogAviso.Document, cIContenidoImprimible, EstadoDeUsuario.IdEntidadUsuario, EstadoDeUsuario.CodigoDelegacion)
                     Me.m_frmMeFormAvisosManuales.OnFormShow(formConfigurarImpresion, True)
                 End If
@@ -267,7 +267,7 @@ Partial Public Class FormAvisosManualesCode
                         tipoDom = TiposDomicilios.Social
                     End If
                     cIContenidoImprimible = uiImpresion.LeerContenidoImprimibleSobre(Nothing, cIContenidoImprimible, iEntidadSeleccionada, tipoDom)
-                    Dim formConfigurarImpresion As New InformesEImpresion.FormConfiguracionImpresion(EstructuraDesarrollador.FormPestañas, _
+                    Dim formConfigurarImpresion As New InformesEImpresion.FormConfiguracionImpresion(ComponentesDeServidor.Constantes.TiposImprimibles.Sobres, _
                                       Me.m_frmMeFormAvisosManuales.PrintPreviewDialogAviso.Document, cIContenidoImprimible, EstadoDeUsuario.IdEntidadUsuario, EstadoDeUsuario.CodigoDelegacion)
                     Me.m_frmMeFormAvisosManuales.OnFormShow(formConfigurarImpresion, True)
                 Else

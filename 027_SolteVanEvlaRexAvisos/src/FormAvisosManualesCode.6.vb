@@ -620,7 +620,7 @@ Partial Public Class FormAvisosManualesCode
                                      nIdPlantilla, _
                                      True, _
                                      EstadoDeUsuario.UsuarioConectado, _
-                                     "Ayuntamiento Ejemplo", Now.ToString)
+                                     New Object() {"Ayuntamiento Ejemplo", Now.ToString})
 
                     Refrescar()
 

@@ -87,7 +87,7 @@ Public Class FormConfirmacionAvisadoCode
             ' The cleaned HTML is saved and the form stays open. Confirmation sends the HTML as it
             ' is shown, with no cleanup.
             oGestorAvisosServidor.CanbiarTextoDeAvisoEnEspera(m_iIdAviso, sHtml, _
-                   EstadoDeUsuario.UsuarioConectado)
+                   New Object() {EstadoDeUsuario.UsuarioConectado})
             oGestorAvisosServidor = Nothing
         Catch ex As Generic.Log.LogSavedException
             Throw ex
@@ -259,7 +259,7 @@ Public Class FormConfirmacionAvisadoCode
             If Gui.Forms.WinMsgForm.ShowQuestion(Generic.Resources.ResourcesPool.GetString("TextMessageImprimirYConfirmar"), _
             MessageBoxButtons.YesNo) = System.Windows.Forms.DialogResult.Yes Then
                 Dim oGestorAvisosServidor As New ComponentesDeServidor.Avisos.GestorAvisos
-                oGestorAvisosServidor.CambiarEstadoAviso(m_iIdAviso, False, EstadoDeUsuario.UsuarioConectado)
+                oGestorAvisosServidor.CambiarEstadoAviso(m_iIdAviso, False, New Object() {EstadoDeUsuario.UsuarioConectado})
                 If m_frmMeFormConfirmacionAvisado.m_iTipoCanal <> 3 And m_frmMeFormConfirmacionAvisado.m_iTipoCanal <> 6 Then
                     ConfirmarAviso()
                 Else

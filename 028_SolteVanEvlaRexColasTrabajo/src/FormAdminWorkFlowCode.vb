@@ -329,7 +329,7 @@ Public Class FormAdminWorkFlowCode
     ''' The table name is the enum member's name, so the loaded DataSet must contain a table
     ''' named EnWorkflow or FueraDeWorkflow, with at least nine columns in the order read below.
     ''' </summary>
-    Private Sub RellenarDataGridDocs(ByVal iTipoProcesables As Constantes.ProcesamientoWorkflow)
+    Private Sub RellenarDataGridDocs(ByVal iTipoProcesables As ComponentesDeServidor.Workflow.Constantes.ProcesamientoWorkflow)
         Try
 
             m_frmAdminWorkFlow.WinDataGridDocs.Hide()

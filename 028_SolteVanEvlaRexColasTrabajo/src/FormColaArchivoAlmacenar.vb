@@ -13,8 +13,8 @@ Partial Public Class FormColaArchivoAlmacenar
 
     Friend WithEvents m_oMeFormColaArchivoAlmacenarCode As FormColaArchivoAlmacenarCode
 
-    Friend m_iEstado As Constantes.EstadosDocumento
-    Friend m_iProceso As Constantes.EstadosWorkflow
+    Friend m_iEstado As ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento
+    Friend m_iProceso As ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow
 
 #Region " Windows Form Designer generated code "
     ''' <summary>
@@ -71,8 +71,8 @@ Partial Public Class FormColaArchivoAlmacenar
         m_oMeFormColaArchivoAlmacenarCode = New FormColaArchivoAlmacenarCode(Me)
         'Por defecto iProceso = 26 (Coste Alta) e iEstado = 23 (Notificado)
         'Cuando se llama con New() se llama con iProceso = 26 (Coste Alta)
-        m_iProceso = CType(26, Constantes.EstadosWorkflow)
-        m_iEstado = CType(23, Constantes.EstadosDocumento)
+        m_iProceso = CType(26, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow)
+        m_iEstado = CType(23, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento)
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
@@ -84,7 +84,7 @@ Partial Public Class FormColaArchivoAlmacenar
         Me.Text = ResourcesPool.GetString("TextColaArchivoAlmacenar")
     End Sub
 
-    Sub New(ByVal iProceso As Constantes.EstadosWorkflow, ByVal iEstado As Constantes.EstadosDocumento)
+    Sub New(ByVal iProceso As ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow, ByVal iEstado As ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento)
         MyBase.New()
         m_oMeFormColaArchivoAlmacenarCode = New FormColaArchivoAlmacenarCode(Me)
         ' The process and state must be stored before SetResourceKeys and InitWXPContextMenu run,

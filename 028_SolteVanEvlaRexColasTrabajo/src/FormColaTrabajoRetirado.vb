@@ -71,17 +71,17 @@ Public Class FormColaTrabajoRetirado
     ''' Declared WithEvents so that its FormShow event reaches m_frmFormCode_FormShow.
     ''' </summary>
     Friend WithEvents m_oMeFormColaTrabajoRetiradoCode As FormColaTrabajoRetiradoCode
-    Friend m_iEstado As Constantes.EstadosDocumento
-    Friend m_iProceso As Constantes.EstadosWorkflow
+    Friend m_iEstado As ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento
+    Friend m_iProceso As ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow
 
     Sub New()
         ' The code object is built before InitializeComponent, so the controls are still Nothing
         ' here. Its constructor cannot reach them through the form it is given.
         m_oMeFormColaTrabajoRetiradoCode = New FormColaTrabajoRetiradoCode(Me)
-        m_iProceso = Constantes.EstadosWorkflow.ColaRetirado
+        m_iProceso = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.ColaRetirado
         ' m_iProceso and m_iEstado must be set before SetResourceKeys runs, because it picks the
         ' title key from m_iProceso. Moving these below it would leave ResourceKeyForText unset.
-        m_iEstado = Constantes.EstadosDocumento.Retirado
+        m_iEstado = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Retirado
 
         'Llamada necesaria para el Diseñador de Windows Forms.
         InitializeComponent()
@@ -103,9 +103,9 @@ Public Class FormColaTrabajoRetirado
 
         ' The Sellado branch never runs in this form, since the constructor always sets
         ' ColaRetirado before this call.
-        If m_iProceso = Constantes.EstadosWorkflow.Sellado Then
+        If m_iProceso = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.Sellado Then
             Me.ResourceKeyForText = "TextSellado"
-        ElseIf m_iProceso = Constantes.EstadosWorkflow.ColaRetirado Then
+        ElseIf m_iProceso = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.ColaRetirado Then
             Me.ResourceKeyForText = "TextColaRetirado"
         End If
 

@@ -2563,7 +2563,7 @@ Public Class FormCobroCode
 
                 oFormCsb = New FormGeneracionCSB(m_dSetCsb)
                 oFormCsb.ChangeLanguage(ResourcesPool.Manager)
-                oFormCsb.TipoCsb = Csb.DomiciliacionColegiado
+                oFormCsb.TipoCsb = FormGeneracionCSB.tiposCsb.Domiciliaciones
                 oFormCsb.ShowDialog()
 
                 ' The status update and re-search run only when the dialog left sExito set and

@@ -439,7 +439,7 @@ Public Class FormGestionResumenesCode
                     m_oForm.Cursor = Cursors.WaitCursor
                     m_oForm.Refresh()
                     ' The message is shown before the wait cursor is set.
-                    m_dSetResumenes = oResumenesEconomicos.GeneracionAutomaticaResumenesConMinutaTortafen(dFechaInicial, dFechaFinal, Estados.EstadoDeUsuario.CodigoDelegacion, dFechaResumen, Estados.EstadoDeUsuario.UsuarioConectado)
+                    m_dSetResumenes = oResumenesEconomicos.GeneracionAutomaticaResumenesConMinutaTortafen(dFechaInicial, dFechaFinal, EstadoDeUsuario.CodigoDelegacion, dFechaResumen, EstadoDeUsuario.UsuarioConectado)
                     ' The column must exist before the sign filter, which writes into
                     ' Seleccion.
                     AñadirColumnaSeleccion(m_dSetResumenes.Tables(RESUMENES_GENERADOS))
@@ -452,7 +452,7 @@ Public Class FormGestionResumenesCode
                     Gui.Forms.WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString("TextMessageProcesoGeneracionAutomaticaDomiciliaciones"))
                     m_oForm.Cursor = Cursors.WaitCursor
                     m_oForm.Refresh()
-                    m_dSetResumenes = oResumenesEconomicos.GeneracionAutomaticaResumenesDomiciliacion(dFechaInicial, dFechaFinal, Estados.EstadoDeUsuario.CodigoDelegacion, dFechaResumen, Estados.EstadoDeUsuario.UsuarioConectado)
+                    m_dSetResumenes = oResumenesEconomicos.GeneracionAutomaticaResumenesDomiciliacion(dFechaInicial, dFechaFinal, EstadoDeUsuario.CodigoDelegacion, dFechaResumen, EstadoDeUsuario.UsuarioConectado)
                     AñadirColumnaSeleccion(m_dSetResumenes.Tables(RESUMENES_GENERADOS))
                     ' SeleccionarResumenesDomiciliar rethrows. The catch below then shows the
                     ' error and the grid is not filled.
@@ -601,7 +601,7 @@ Public Class FormGestionResumenesCode
                     For i = 0 To m_dTableResumenes.Rows.Count - 1
                         oResumenesEconomicos = New ResumenesEconomicos
                         dSet = oResumenesEconomicos.dSetGetResumenFacturaImpresionInfo(CInt(m_dTableResumenes.Rows(i).Item("Id_Resumen")), _
-                                                             Estados.EstadoDeUsuario.CodigoDelegacion, Generic.Resources.ResourcesPool.ActualLanguage, Estados.EstadoDeUsuario.UsuarioConectado)
+                                                             EstadoDeUsuario.CodigoDelegacion, Generic.Resources.ResourcesPool.ActualLanguage, EstadoDeUsuario.UsuarioConectado)
                         If dSet.Tables("Facturas").Rows.Count > 0 Then
                             dSet.DataSetName = "FACTURA DE DESCUENTOS"
                             oContenidoFactura = New ContenidoInformesImpresion(dSet)
@@ -714,7 +714,7 @@ Public Class FormGestionResumenesCode
 
                     ' After a Yes, the list is re-queried whether or not BorrarLiquidacion
                     ' returns True.
-                    If oResumenesEconomicos.BorrarLiquidacion(iIdResumen, Estados.EstadoDeUsuario.UsuarioConectado) Then
+                    If oResumenesEconomicos.BorrarLiquidacion(iIdResumen, EstadoDeUsuario.UsuarioConectado) Then
                         WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString("TextMessagePagoLiquidacionAnulado"))
                     End If
 
@@ -785,7 +785,7 @@ Public Class FormGestionResumenesCode
                     ' The date is sent as a short date string in the current culture. On
                     ' success the filter switches to confirmed and the list is re-queried, so
                     ' the confirmed summaries show and the menus follow the new status.
-                    If oCobrosPagos.ConfirmarResumenesLiquidacion(m_dTableResumenes, CDate(fecha).ToShortDateString, Estados.EstadoDeUsuario.CodigoDelegacion, Estados.EstadoDeUsuario.UsuarioConectado) Then
+                    If oCobrosPagos.ConfirmarResumenesLiquidacion(m_dTableResumenes, CDate(fecha).ToShortDateString, EstadoDeUsuario.CodigoDelegacion, EstadoDeUsuario.UsuarioConectado) Then
                         m_oForm.comboEstatus.SelectedValue = "C"
                         ConsultarMostrarResumenes()
                         ControlesModoEdicion()
@@ -920,7 +920,7 @@ Public Class FormGestionResumenesCode
 
                         ' Obtiene el dataset de impresión para una liquidación seleccionada
                         dSet = oResumenesEconomicos.dSetGetResumenImpresionInfo(CInt(m_dTableResumenes.Rows(i).Item("Id_Resumen")), _
-                              Estados.EstadoDeUsuario.CodigoDelegacion, Generic.Resources.ResourcesPool.ActualLanguage)
+                              EstadoDeUsuario.CodigoDelegacion, Generic.Resources.ResourcesPool.ActualLanguage)
 
                         dSet.DataSetName = "LIQUIDACION DE HONORARIOS"
 
@@ -1087,12 +1087,12 @@ Public Class FormGestionResumenesCode
             If Not m_oForm.comboEstatus.SelectedValue Is Nothing Then
                 ' Both dates are always sent as short date strings in the current culture;
                 ' blnFechas tells whether they apply. The number is sent trimmed.
-                m_dSetResumenes = oResumenesEconomicos.dSetGetResumenesTortafenBusquedaGeneral(iIdColegiado, sEstado, m_oForm.textboxNumLiquidacion.Text.Trim, blnFechas, m_oForm.dtFechaInicial.Value.ToShortDateString, m_oForm.dtFechaFinal.Value.ToShortDateString, Estados.EstadoDeUsuario.CodigoDelegacion, iCoaRele, bDomiciliado, bPagCheckNumFactura)
+                m_dSetResumenes = oResumenesEconomicos.dSetGetResumenesTortafenBusquedaGeneral(iIdColegiado, sEstado, m_oForm.textboxNumLiquidacion.Text.Trim, blnFechas, m_oForm.dtFechaInicial.Value.ToShortDateString, m_oForm.dtFechaFinal.Value.ToShortDateString, EstadoDeUsuario.CodigoDelegacion, iCoaRele, bDomiciliado, bPagCheckNumFactura)
             Else
                 ' With no status selected, the reduced overload is used. It takes member,
                 ' delegation and dates only, and the dates are passed whatever the state of
                 ' the date check.
-                m_dSetResumenes = oResumenesEconomicos.dSetGetResumenesTortafenBusquedaGeneral(iIdColegiado, Estados.EstadoDeUsuario.CodigoDelegacion, m_oForm.dtFechaInicial.Value.ToShortDateString, m_oForm.dtFechaFinal.Value.ToShortDateString)
+                m_dSetResumenes = oResumenesEconomicos.dSetGetResumenesTortafenBusquedaGeneral(iIdColegiado, EstadoDeUsuario.CodigoDelegacion, m_oForm.dtFechaInicial.Value.ToShortDateString, m_oForm.dtFechaFinal.Value.ToShortDateString)
             End If
 
         Catch Exc As Generic.Log.LogSavedException

@@ -400,7 +400,7 @@ Public Class FormPagoCode
         Try
             ' The combo is set to the transfer channel only so BuscarPagosResumenes reads it, and
             ' it is cleared again at the end.
-            Me.m_oForm.comboCanales.SelectedValue = Constantes.iTiposCanalesEconomicos.CanalTransferencia
+            Me.m_oForm.comboCanales.SelectedValue = ComponentesDeServidor.Constantes.iTiposCanalesEconomicos.Transferencia
             Me.m_bTransferencias = True
             ' Clearing m_dTableLineasCobro leaves account edit mode and stops the CuentaPago
             ' highlight.
@@ -521,7 +521,7 @@ Public Class FormPagoCode
                 dSetClon.Tables.Add(Me.m_dTableTrans)
 
                 frmCsb = New FormGeneracionCSB(dSetClon)
-                frmCsb.TipoCsb = iTiposCsbGenerados.AbonoPagoTransferencia
+                frmCsb.TipoCsb = FormGeneracionCSB.tiposCsb.Transferencias
                 frmCsb.ChangeLanguage(Generic.Resources.ResourcesPool.Manager)
                 frmCsb.ShowDialog()
                 ' "-1" from the dialog means no file was produced; only otherwise are the selected

@@ -27,6 +27,12 @@ Public Class Permisos
         ConsultaRegistro = 1024
         EdicionRegistro = 2048
         RecursosHumanos = 4096
+        ''' <summary>Importing charges and credits (GestionEconomica's FormConceptosResumenes).</summary>
+        Cargos_Abonos = 8192
+        ''' <summary>Rights the avisos screens (SolteVan.EvlaRex.Avisos) ask for.</summary>
+        GestionAvisosColegiados = 16384
+        PermisoVerHistorialRevisarAvisosSol = 32768
+        ColegioProf = 65536
     End Enum
 
 #End Region
