@@ -325,6 +325,20 @@ CREATE TABLE Certificados (
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
     Ultima_Modificacion_Fecha datetime NULL
 );
+-- The certificate waiting to replace an entity's ones (FirmaDigital.DameCertificados/Renovar, the certificates screen).
+CREATE TABLE Certificados_Renovacion (
+    Id_Entidad int NOT NULL,
+    NombreContenedor nvarchar(255) NULL,
+    Numero_Serie nvarchar(100) NULL,
+    Id_Autoridad_Certificacion int NULL,
+    Fecha_Inicio_Validez datetime NULL,
+    Fecha_Fin_Validez datetime NULL,
+    Id_Tipo_Uso_Certificado int NULL,
+    Ruta_Certificado nvarchar(255) NULL,
+    Password nvarchar(100) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL
+);
 CREATE TABLE ARQ_Autorizados (
     Id_Colegiado int NULL,
     Id_Entidad int NOT NULL,

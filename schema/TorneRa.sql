@@ -243,11 +243,49 @@ CREATE TABLE Filtros_Predefinidos (
 -- work with, their owners, professionals and clients (encargantes), and the type tables with their names per
 -- language that SolteVan.ComponentesDeServidor's queries read (Entidad, Entidades, Consultas).
 CREATE TABLE arq_autorizados (
-    id_colegiado INTEGER,
     id_entidad INTEGER,
+    id_colegiado INTEGER,
     esPropietario BIT,
     Fecha_Ultima_Sincronizacion DATETIME,
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Fecha_Ultima_Sincronizacion_Servidor DATETIME,
     Firma_Instalacion VARCHAR(255)
+);
+-- 014 FormArqAutorizados: the local expedientes and documents with the dates of their last update
+-- from the server, and the local users; arq_autorizados' columns in the order the screen shows them.
+CREATE TABLE Expedientes (
+    Id_Expediente INTEGER NOT NULL PRIMARY KEY,
+    Expediente_Codigo_Estudio VARCHAR(50),
+    Expediente_Codigo VARCHAR(50),
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Documentos (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Fecha_Entrada DATETIME,
+    Fecha_Visado DATETIME,
+    EnvioCompleto INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Actualizaciones_Expedientes (
+    Id_Expediente INTEGER NOT NULL,
+    Fecha_Ultima_Actualizacion DATETIME
+);
+CREATE TABLE Actualizaciones_Documentos (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Fecha_Ultima_Actualizacion DATETIME
+);
+CREATE TABLE Usuarios (
+    Id_Nombre_Usuario VARCHAR(50) NOT NULL PRIMARY KEY,
+    Contrasena VARCHAR(255),
+    Id_Entidad INTEGER,
+    Activo BIT,
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50)
 );
 CREATE TABLE ARQ_Colegiados (
     id_entidad INTEGER,

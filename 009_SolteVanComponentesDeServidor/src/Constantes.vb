@@ -773,6 +773,9 @@ Public Module Constantes
         Id_DocumentoObservacion = 102
         tp_acciones_por_estructura = 103
         DocumentoObservacion = 104
+        ''' <summary>TorneRa's sequences registered by its version updates (Actualizacion_15, Actualizacion_16).</summary>
+        EntregaOdenObservaciones = 105
+        secuenciasSuperficiesSupervicionTecnica = 106
     End Enum
 
 
@@ -801,6 +804,8 @@ Public Module Constantes
         OtrosTecnicos
         OtrosAgentes
         Usuarios
+        ''' <summary>TorneRa's search of the architects in conflict (they open as encargantes).</summary>
+        ArquitectosEnConflicto
     End Enum
 
     ''' <summary>
@@ -887,6 +892,9 @@ Public Module Constantes
         Annadir_Documento = 7
         DiligenciaArchivoExcluir = 8
         DiligenciaCertificadoSustituyeArchivo = 9
+        ' Saves of the structure screen (023) that only check it: they copy no file to the server.
+        Comprobar = 10
+        Comprobar_Historial = 11
     End Enum
 
     Public Enum TiposAnulacionArchivoCVE
@@ -1319,6 +1327,9 @@ Public Module Constantes
         FDB_Digital = 12
         ''' <summary>Named by the client's avisos screens (SolteVan.EvlaRex.Avisos).</summary>
         Cuadriplicado = 13
+        ''' <summary>Named by the client's work queues (SolteVan.EvlaRex.ColasTrabajo).</summary>
+        Manual = 14
+        TipoDinamico = 15
     End Enum
 
     ''' <summary>

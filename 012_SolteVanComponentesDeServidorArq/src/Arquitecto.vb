@@ -128,7 +128,7 @@ Public Class Arquitecto
             ' is resolved first.
             iIdEntidad = GetIdEntidadFromIdColegiado(iIdColegiado)
 
-            dBCmdEntidad = Consultas.dbCmdSelectEntidades(iIdEntidad)
+            dBCmdEntidad = ComponentesDeServidor.Consultas.dbCmdSelectEntidades(iIdEntidad)
 
             'Obtenemos los datos básicos de la entidad.
             dSetColegiado = New System.Data.DataSet
@@ -1705,7 +1705,7 @@ Public Class Arquitecto
             dSet = New DataSet
 
             iIdEntidad = GetIdEntidadFromIdColegiado(iIdColegiado)
-            cmdEntidad = Consultas.dbCmdSelectEntidades(iIdEntidad)
+            cmdEntidad = ComponentesDeServidor.Consultas.dbCmdSelectEntidades(iIdEntidad)
             Database("DBCentral").GetDataSetFromQuery(cmdEntidad, dSet, TABLA_ENTIDADES)
 
             ' cargamos los datos sobre colegiado

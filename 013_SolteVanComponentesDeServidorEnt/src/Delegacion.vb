@@ -56,5 +56,12 @@ Public Class Delegacion : Inherits MarshalByRefObject
                              Comando("UPDATE datos_entidades_delegadas SET id_entidad_padre = {0} WHERE id_entidad = {1}", iIdColegio, iIdEntidad))
         Return True
     End Function
+
+    ''' <summary>The code of the delegation iIdEntidad (the digital delegation TorneRa works in); Nothing when it has none.</summary>
+    Public Function GetCodigoDelegacion(ByVal iIdEntidad As Integer) As String
+        Dim oCodigo As Object = Escalar("SELECT Codigo_Delegacion FROM DATOS_ENTIDADES_Colegios_Delegaciones WHERE Id_Entidad_Delegacion = {0}", iIdEntidad)
+        If oCodigo Is Nothing OrElse oCodigo Is DBNull.Value Then Return Nothing
+        Return oCodigo.ToString()
+    End Function
 #End Region
 End Class

@@ -15,6 +15,18 @@ Partial Public Class EntidadGenerica
     Private Const AMBITO_MUNICIPIO As Integer = 4
 
     ''' <summary>
+    ''' Address of a map placed on a cadastral reference (the explorer and the expediente screen open it
+    ''' in the browser). The address pattern of each map type is the setting
+    ''' "UrlMapaReferenciaCatastral" followed by the type name (GoogleMaps, GoolZoom), with {0} for the
+    ''' reference; without that setting the result is "", and the callers then search by address.
+    ''' </summary>
+    Public Function GetUrlMapaReferenciaCatastral(ByVal sReferenciaCatastral As String, ByVal iTipoMapa As SolteVan.ComponentesDeServidor.Constantes.TiposMapasReferenciaCatastral) As String
+        Dim sPatron As String = System.Configuration.ConfigurationManager.AppSettings("UrlMapaReferenciaCatastral" & iTipoMapa.ToString())
+        If String.IsNullOrEmpty(sPatron) Then Return ""
+        Return String.Format(sPatron, Uri.EscapeDataString(sReferenciaCatastral.Trim()))
+    End Function
+
+    ''' <summary>
     ''' One row (table "DatosCatastro") with the area ids (Id_Pais, Id_Region, Id_Provincia,
     ''' Id_Municipio), Calle, Numero, Planta and Codigo_Postal of the property. When the registry
     ''' answers with an error, sError gets its text and Nothing is returned; Nothing too when the

@@ -346,7 +346,7 @@ Partial Public Class FormArqAutorizados
         '
         Me.ComboBoxTipoPin.AllowChangeColor = False
         Me.ComboBoxTipoPin.AutoComplete = True
-        Me.ComboBoxTipoPin.CurrentEditionMode = Gui.EditionModes.Edit
+        Me.ComboBoxTipoPin.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxTipoPin.DisplayMember = Nothing
         Me.ComboBoxTipoPin.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxTipoPin.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -434,7 +434,7 @@ Partial Public Class FormArqAutorizados
         '
         Me.ComboBoxMb.AllowChangeColor = False
         Me.ComboBoxMb.AutoComplete = True
-        Me.ComboBoxMb.CurrentEditionMode = Gui.EditionModes.Edit
+        Me.ComboBoxMb.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxMb.DisplayMember = Nothing
         Me.ComboBoxMb.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxMb.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -611,7 +611,7 @@ Partial Public Class FormArqAutorizados
         'txtpathDatos
         '
         Me.txtpathDatos.AllowChangeColor = False
-        Me.txtpathDatos.CurrentEditionMode = Gui.EditionModes.Insert
+        Me.txtpathDatos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtpathDatos.DecimalNumber = 0
         Me.txtpathDatos.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtpathDatos.Location = New System.Drawing.Point(102, 197)

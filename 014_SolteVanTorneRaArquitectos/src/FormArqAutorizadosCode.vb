@@ -272,7 +272,7 @@ Public Class FormArqAutorizadosCode
             dg = Me.m_oForm.GridArqAutorizados
             With dg
                 .BeginUpdate(Syncfusion.Windows.Forms.BeginUpdateOptions.Invalidate)
-                .ChangeDisplayMode(Gui.DisplayModes.Update)
+                .ChangeDisplayMode(Gui.DisplayModes.Edit)
 
 
                 ' Bind comes first because the cell types, widths and formats below refer to
@@ -284,17 +284,17 @@ Public Class FormArqAutorizadosCode
                 .EnableRemove = False
 
 
-                .SetColumnCellType(Columnas.id_entidad, Gui.Forms.WinDataGrid.CellTypes.StaticText)
-                .SetColumnCellType(Columnas.id_colegiado, Gui.Forms.WinDataGrid.CellTypes.StaticText)
+                .SetColumnCellType(Columnas.id_entidad, Gui.Forms.WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(Columnas.id_colegiado, Gui.Forms.WinDataGrid.CellTypes.[Static])
                 ' The owner flag is editable as a number only for userwebcall. Everyone else
                 ' sees it as static text.
                 If SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado.ToLower <> "userwebcall" Then
-                    .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.StaticText)
+                    .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.[Static])
                 Else
-                    .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.TextNumber)
+                    .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.TextBox)
                 End If
-                .SetColumnCellType(3, Gui.Forms.WinDataGrid.CellTypes.DateTime)
-                .SetColumnCellType(6, Gui.Forms.WinDataGrid.CellTypes.DateTime)
+                .SetColumnCellType(3, Gui.Forms.WinDataGrid.CellTypes.MonthCalendar)
+                .SetColumnCellType(6, Gui.Forms.WinDataGrid.CellTypes.MonthCalendar)
 
                 ' Model.ColWidths counts the row header as column 0, so index n is data column
                 ' n-1. For example, 1 is id_entidad, 3 is espropietario, 4 is
@@ -366,7 +366,7 @@ Public Class FormArqAutorizadosCode
                 Me.m_oForm.Cursor = Cursors.WaitCursor
                 ' The whole table is sent with its row states, together with the connected
                 ' user name.
-                oArquitecto.ActualizaArqAutorizados(m_dSetArqAutorizados.Tables("ArqAutorizados"), SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado)
+                oArquitecto.ActualizaArqAutorizados(m_dSetArqAutorizados.Tables("ArqAutorizados"), New Object() {SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado})
                 ' Marks rows as unchanged. Refrescar then replaces the whole dataset and
                 ' rebinds the grid.
                 m_dSetArqAutorizados.Tables("ArqAutorizados").AcceptChanges()
@@ -691,7 +691,7 @@ Public Class FormArqAutorizadosCode
             dg = Me.m_oForm.gridActExp
             With dg
                 .BeginUpdate(Syncfusion.Windows.Forms.BeginUpdateOptions.Invalidate)
-                .ChangeDisplayMode(Gui.DisplayModes.Update)
+                .ChangeDisplayMode(Gui.DisplayModes.Edit)
 
                 .Bind(Me.m_dSetActualizacionesExp.Tables("ActualizacionesExpedientes"))
 
@@ -700,13 +700,13 @@ Public Class FormArqAutorizadosCode
                 .EnableRemove = False
 
 
-                .SetColumnCellType(ColumnasAct.id_expediente, Gui.Forms.WinDataGrid.CellTypes.StaticText)
-                .SetColumnCellType(ColumnasAct.ultima_mod_fecha, Gui.Forms.WinDataGrid.CellTypes.StaticText)
-                .SetColumnCellType(ColumnasAct.ultima_mod_usuario, Gui.Forms.WinDataGrid.CellTypes.StaticText)
-                .SetColumnCellType(ColumnasAct.Expediente_Codigo, Gui.Forms.WinDataGrid.CellTypes.StaticText)
-                .SetColumnCellType(ColumnasAct.Expediente_Codigo_Estudio, Gui.Forms.WinDataGrid.CellTypes.StaticText)
+                .SetColumnCellType(ColumnasAct.id_expediente, Gui.Forms.WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(ColumnasAct.ultima_mod_fecha, Gui.Forms.WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(ColumnasAct.ultima_mod_usuario, Gui.Forms.WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(ColumnasAct.Expediente_Codigo, Gui.Forms.WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(ColumnasAct.Expediente_Codigo_Estudio, Gui.Forms.WinDataGrid.CellTypes.[Static])
 
-                .SetColumnCellType(ColumnasAct.fecha_ultima_actualizacion_expediente, Gui.Forms.WinDataGrid.CellTypes.Text)
+                .SetColumnCellType(ColumnasAct.fecha_ultima_actualizacion_expediente, Gui.Forms.WinDataGrid.CellTypes.TextBox)
 
                 .Model.ColWidths.Item(ColumnasAct.Expediente_Codigo_Estudio) = 80
                 .Model.ColWidths.Item(ColumnasAct.ultima_mod_usuario) = 80
@@ -771,18 +771,18 @@ Public Class FormArqAutorizadosCode
             dg = Me.m_oForm.gridDocs
             With dg
                 .BeginUpdate(Syncfusion.Windows.Forms.BeginUpdateOptions.Invalidate)
-                .ChangeDisplayMode(Gui.DisplayModes.Update)
+                .ChangeDisplayMode(Gui.DisplayModes.Edit)
 
                 .Bind(Me.m_dSetDocs.Tables("Docs"))
 
-                .SetColumnCellType(ColumnasDocs.envio_completo, Gui.Forms.WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(ColumnasDocs.ultima_mod_fecha, Gui.Forms.WinDataGrid.CellTypes.StaticText)
-                .SetColumnCellType(ColumnasDocs.fecha_ultima_actualizacion_documento, Gui.Forms.WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(ColumnasDocs.fecha_entrada, Gui.Forms.WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(ColumnasDocs.fecha_visado, Gui.Forms.WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(ColumnasDocs.Expediente_Codigo, Gui.Forms.WinDataGrid.CellTypes.StaticText)
-                .SetColumnCellType(ColumnasDocs.id_documento, Gui.Forms.WinDataGrid.CellTypes.StaticText)
-                .SetColumnCellType(ColumnasDocs.id_expediente, Gui.Forms.WinDataGrid.CellTypes.StaticText)
+                .SetColumnCellType(ColumnasDocs.envio_completo, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(ColumnasDocs.ultima_mod_fecha, Gui.Forms.WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(ColumnasDocs.fecha_ultima_actualizacion_documento, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(ColumnasDocs.fecha_entrada, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(ColumnasDocs.fecha_visado, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(ColumnasDocs.Expediente_Codigo, Gui.Forms.WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(ColumnasDocs.id_documento, Gui.Forms.WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(ColumnasDocs.id_expediente, Gui.Forms.WinDataGrid.CellTypes.[Static])
 
                 .Model.ColWidths.Item(ColumnasDocs.Expediente_Codigo_Estudio) = 63
                 .Model.ColWidths.Item(ColumnasDocs.id_documento) = 64
@@ -980,13 +980,13 @@ Public Class FormArqAutorizadosCode
             dg = Me.m_oForm.GridUsuarios
             With dg
                 .BeginUpdate(Syncfusion.Windows.Forms.BeginUpdateOptions.Invalidate)
-                .ChangeDisplayMode(Gui.DisplayModes.Update)
+                .ChangeDisplayMode(Gui.DisplayModes.Edit)
 
                 .Bind(Me.m_dSetUsuarios.Tables("Usuarios"))
 
 
-                .SetColumnCellType(0, Gui.Forms.WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(1, Gui.Forms.WinDataGrid.CellTypes.Text)
+                .SetColumnCellType(0, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(1, Gui.Forms.WinDataGrid.CellTypes.TextBox)
 
                 .Model.ColWidths.Item(1) = 70
                 .Model.ColWidths.Item(2) = 55

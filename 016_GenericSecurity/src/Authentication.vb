@@ -177,4 +177,39 @@ Public Class Authentication
         Return TokenCertificates()(iIndex).GetNameInfo(X509NameType.SimpleName, True)
     End Function
 
+    ''' <summary>Closes the token's session iSessionHandle (TokenOpen keeps nothing open).</summary>
+    Public Sub TokenClose(ByVal iSessionHandle As Integer)
+    End Sub
+
+    ''' <summary>
+    ''' Prepares the token for a new certificate (TorneRa's certificate renewal): True when it was empty
+    ''' and is now ready, False when it already held certificates (the caller then deletes them).
+    ''' </summary>
+    Public Function InitializeToken(ByVal sPIN As String, ByVal sCSP As String, ByVal iSlot As Integer, ByVal sLabel As String, ByVal sPassword As String) As Boolean
+        Return TokenCertificates().Count = 0
+    End Function
+
+    ''' <summary>Removes the token's certificates (with their keys) from the store that holds them.</summary>
+    Public Sub DeleteCertificate(ByVal iSessionHandle As Integer)
+        Dim oStore As New X509Store(StoreName.My, StoreLocation.CurrentUser)
+        oStore.Open(OpenFlags.ReadWrite)
+        Try
+            For Each oCertificate As X509Certificate2 In TokenCertificates()
+                oStore.Remove(oCertificate)
+            Next
+        Finally
+            oStore.Close()
+        End Try
+    End Sub
+
+    ''' <summary>Removes the token's public keys: they go with its certificates (DeleteCertificate).</summary>
+    Public Sub DeletePublicKey(ByVal iSessionHandle As Integer)
+        DeleteCertificate(iSessionHandle)
+    End Sub
+
+    ''' <summary>Removes the token's private keys: they go with its certificates (DeleteCertificate).</summary>
+    Public Sub DeletePrivateKey(ByVal iSessionHandle As Integer)
+        DeleteCertificate(iSessionHandle)
+    End Sub
+
 End Class

@@ -204,6 +204,76 @@ Public Class FormInformacion
         End Set
     End Property
 
+    Private m_bCheckObligatorio As Boolean
+    Private m_sRutaFicheroInformacion As String
+    Private m_sTextoEnlaceFicheroInformacion As String
+
+    ''' <summary>Back colour of the form and its title, applied at Load.</summary>
+    Public WriteOnly Property ColorFondo() As Color
+        Set(ByVal value As Color)
+            Me.m_COLOR_FONDO = value
+        End Set
+    End Property
+
+    ''' <summary>Colour of the header strip, applied at Load.</summary>
+    Public WriteOnly Property ColorCabecera() As Color
+        Set(ByVal value As Color)
+            Me.m_COLOR_CABECERA = value
+        End Set
+    End Property
+
+    ''' <summary>Colour of the title text.</summary>
+    Public WriteOnly Property ColorLabel() As Color
+        Set(ByVal value As Color)
+            Me.LabelTitulo.ForeColor = value
+        End Set
+    End Property
+
+    ''' <summary>Resource key of the check box text; the check box is shown.</summary>
+    Public WriteOnly Property CheckLabel() As String
+        Set(ByVal value As String)
+            Me.chkNoVolverMostrar.ResourceKeyForText = value
+            Me.ShowCheck = True
+        End Set
+    End Property
+
+    ''' <summary>When True, Accept stays disabled until the check box is ticked.</summary>
+    Public WriteOnly Property CheckMandatory() As Boolean
+        Set(ByVal value As Boolean)
+            Me.m_bCheckObligatorio = value
+            Me.btnAceptar.Enabled = Not value OrElse Me.chkNoVolverMostrar.Checked
+        End Set
+    End Property
+
+    ''' <summary>Shows the "I understand and accept" check box, which must be ticked to accept.</summary>
+    Public WriteOnly Property ShowCheckEntenderAceptar() As Boolean
+        Set(ByVal value As Boolean)
+            If value Then
+                Me.CheckLabel = "TextEntenderAceptar"
+            End If
+            Me.CheckMandatory = value
+        End Set
+    End Property
+
+    ''' <summary>A file shown as a link under the text, with LinkTextFileInformation as its text.</summary>
+    Public WriteOnly Property PathFileInformacion() As String
+        Set(ByVal value As String)
+            Me.m_sRutaFicheroInformacion = value
+        End Set
+    End Property
+
+    Public WriteOnly Property LinkTextFileInformation() As String
+        Set(ByVal value As String)
+            Me.m_sTextoEnlaceFicheroInformacion = value
+        End Set
+    End Property
+
+    Private Sub chkNoVolverMostrar_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkNoVolverMostrar.CheckedChanged
+        If Me.m_bCheckObligatorio Then
+            Me.btnAceptar.Enabled = Me.chkNoVolverMostrar.Checked
+        End If
+    End Sub
+
     Private Sub FormInformacion_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim lIncrement As Integer
 
@@ -240,7 +310,12 @@ Public Class FormInformacion
             If Me.m_bMostrarGrid = True AndAlso Me.m_dtInfoGrid IsNot Nothing Then
                 Me.CargarDataGrid()
             Else
-                Me.WebBrowserInfo.DocumentText = Me.m_sTexto
+                If Me.m_sRutaFicheroInformacion <> "" Then
+                    Me.WebBrowserInfo.DocumentText = Me.m_sTexto & "<br/><a href=""" & New Uri(Me.m_sRutaFicheroInformacion).AbsoluteUri & """>" & _
+                        System.Net.WebUtility.HtmlEncode(If(Me.m_sTextoEnlaceFicheroInformacion, Me.m_sRutaFicheroInformacion)) & "</a>"
+                Else
+                    Me.WebBrowserInfo.DocumentText = Me.m_sTexto
+                End If
             End If
 
             Me.LabelTitulo.Text = Me.m_sTitulo

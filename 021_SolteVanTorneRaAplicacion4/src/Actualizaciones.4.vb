@@ -556,7 +556,7 @@ Partial Public Class Actualizaciones
 
 
 
-                sqlQuery = "select Descripcion_secuencia from  secuencias where Descripcion_secuencia= '" & Constantes.Secuencias.EntregaOdenObservaciones.ToString & "'"
+                sqlQuery = "select Descripcion_secuencia from  secuencias where Descripcion_secuencia= '" & SolteVan.ComponentesDeServidor.Constantes.Secuencias.EntregaOdenObservaciones.ToString & "'"
                 comm = Database.Item("DBCentral").NewCommand()
                 comm.CommandText = sqlQuery
 
@@ -566,7 +566,7 @@ Partial Public Class Actualizaciones
 
                     ' The INSERT has no column list, so it depends on the column order of
                     ' secuencias: id, description, then current count.
-                    sqlQuery = "insert into secuencias  values (" & id_secuencia + 1 & ",'" & Constantes.Secuencias.EntregaOdenObservaciones.ToString & "',0)"
+                    sqlQuery = "insert into secuencias  values (" & id_secuencia + 1 & ",'" & SolteVan.ComponentesDeServidor.Constantes.Secuencias.EntregaOdenObservaciones.ToString & "',0)"
                     comm = Database.Item("DBCentral").NewCommand()
                     comm.CommandText = sqlQuery
                     Database.Item("DBCentral").ExecuteQuery(comm)

@@ -359,7 +359,7 @@ Partial Public Class Actualizaciones
         Try
 
             'Atributos de tipo Logico (boolean) 0-false, -1 o çue sea true
-            If Utilidades.DameValorDeAtributo("AvisarRetenerDocumentosObsoletos") = "" Then Utilidades.ActualizaValorDeAtributo("AvisarRetenerDocumentosObsoletos", "0")
+            If SolteVan.ComponentesDeServidor.Utilidades.DameValorDeAtributo("AvisarRetenerDocumentosObsoletos") = "" Then SolteVan.ComponentesDeServidor.Utilidades.ActualizaValorDeAtributo("AvisarRetenerDocumentosObsoletos", "0")
 
         Catch pEx As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.GetString("TextMessageErrorActualizandoVersionTorneRa"))
@@ -642,12 +642,12 @@ Partial Public Class Actualizaciones
 
             ' The default is written only when the attribute is empty, so a value already set is
             ' kept.
-            If Utilidades.DameValorDeAtributo("MapeoCertTokenTortafenToStoreWindows") = "" Then Utilidades.ActualizaValorDeAtributo("MapeoCertTokenTortafenToStoreWindows", 1)
+            If SolteVan.ComponentesDeServidor.Utilidades.DameValorDeAtributo("MapeoCertTokenTortafenToStoreWindows") = "" Then SolteVan.ComponentesDeServidor.Utilidades.ActualizaValorDeAtributo("MapeoCertTokenTortafenToStoreWindows", 1)
 
             Call MigrarFuncionesDeColegiadosArquitectosEnDocumentosPendientes()
 
             ' para poder no mantener transparente el sello cuando se inserte en el plano
-            If Utilidades.DameValorDeAtributo("SelloBackground") = "" Then Utilidades.ActualizaValorDeAtributo("SelloBackground", 1)
+            If SolteVan.ComponentesDeServidor.Utilidades.DameValorDeAtributo("SelloBackground") = "" Then SolteVan.ComponentesDeServidor.Utilidades.ActualizaValorDeAtributo("SelloBackground", 1)
 
             ' File.Delete throws if the file is in use or access is denied. The outer catch then
             ' logs the error, and BorrarBancos does not run. Everything before this line has

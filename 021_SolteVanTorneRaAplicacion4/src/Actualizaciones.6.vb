@@ -104,11 +104,11 @@ Partial Public Class Actualizaciones
                                 ' would pass " 13" with its leading space.
                                 FuncionesAInsertar = LaListadeFunciones.Split(","c)
                                 'creamos un nuevo registro por arquitecto que ha hecho la funcion
-                                If dbrPadre("id_tipo_colegiado") = Constantes.TiposColegiados.ARQUITECTO Then
+                                If dbrPadre("id_tipo_colegiado") = SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.ARQUITECTO Then
 
                                     For iCont = 0 To FuncionesAInsertar.Length - 1
                                         'Creamos las funciones
-                                        dbcmd = Consultas.dbCmdInsertFuncionDeColegiado(dbrPadre("Id_Expediente"), dbrPadre("Id_Documento"), dbrPadre("Id_Colegiado"), FuncionesAInsertar(iCont), sqlInsertAuditoria, sqlInsertValues)
+                                        dbcmd = SolteVan.ComponentesDeServidor.RegistroDocumental.Consultas.dbCmdInsertFuncionDeColegiado(dbrPadre("Id_Expediente"), dbrPadre("Id_Documento"), dbrPadre("Id_Colegiado"), FuncionesAInsertar(iCont), sqlInsertAuditoria, sqlInsertValues)
 
                                         dbcmd.Transaction = dbtran
                                         Database.Item("DBCentral").ExecuteQuery(dbcmd)
@@ -132,7 +132,7 @@ Partial Public Class Actualizaciones
                                         'Creamos las funciones
                                         For iCont = 0 To FuncionesAInsertar.Length - 1
                                             'Creamos las funciones
-                                            dbcmd = Consultas.dbCmdInsertFuncionDeColegiadoEnSociedad(dbrPadre("Id_Expediente"), dbrPadre("Id_Documento"), dbrPadre("Id_Colegiado"), dbr("id_colegiado"), FuncionesAInsertar(iCont), sqlInsertAuditoria, sqlInsertValues)
+                                            dbcmd = SolteVan.ComponentesDeServidor.RegistroDocumental.Consultas.dbCmdInsertFuncionDeColegiadoEnSociedad(dbrPadre("Id_Expediente"), dbrPadre("Id_Documento"), dbrPadre("Id_Colegiado"), dbr("id_colegiado"), FuncionesAInsertar(iCont), sqlInsertAuditoria, sqlInsertValues)
 
                                             dbcmd.Transaction = dbtran
                                             Database.Item("DBCentral").ExecuteQuery(dbcmd)

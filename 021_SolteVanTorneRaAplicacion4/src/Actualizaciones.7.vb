@@ -72,7 +72,7 @@ Partial Public Class Actualizaciones
                 oDbCommand = Database.LogicalDBs("DBCentral").NewCommand()
                 oDbCommand.CommandText = sqlQuery
                 IdSecuencia = Database.LogicalDBs("DBCentral").GetScalarFromQuery(oDbCommand)
-                sqlQuery = "select Descripcion_secuencia from  secuencias where Descripcion_secuencia= '" & Constantes.Secuencias.Trabajo_Profesional_Acciones.ToString & "'"
+                sqlQuery = "select Descripcion_secuencia from  secuencias where Descripcion_secuencia= '" & SolteVan.ComponentesDeServidor.Constantes.Secuencias.Trabajos_Profesionales_Acciones.ToString & "'"
                 oDbCommand = Database.LogicalDBs("DBCentral").NewCommand()
                 oDbCommand.CommandText = sqlQuery
                 ' The insert only runs when no row has this description, so running the update
@@ -80,7 +80,7 @@ Partial Public Class Actualizaciones
                 If Database.LogicalDBs("DBCentral").GetScalarFromQuery(oDbCommand) Is Nothing Then
                     ' The values are positional, so the column order of secuencias must be id,
                     ' description and then the third value.
-                    sqlQuery = "insert into secuencias  values (" + (IdSecuencia + 1).ToString + ",'" + Constantes.Secuencias.Trabajo_Profesional_Acciones.ToString + "',0)"
+                    sqlQuery = "insert into secuencias  values (" + (IdSecuencia + 1).ToString + ",'" + SolteVan.ComponentesDeServidor.Constantes.Secuencias.Trabajos_Profesionales_Acciones.ToString + "',0)"
                     oDbCommand = Database.LogicalDBs("DBCentral").NewCommand()
                     oDbCommand.CommandText = sqlQuery
                     Database.LogicalDBs("DBCentral").ExecuteQuery(oDbCommand)
@@ -112,11 +112,11 @@ Partial Public Class Actualizaciones
                 oDbCommand = Database.LogicalDBs("DBCentral").NewCommand()
                 oDbCommand.CommandText = sqlQuery
                 IdSecuencia = Database.LogicalDBs("DBCentral").GetScalarFromQuery(oDbCommand)
-                sqlQuery = "select Descripcion_secuencia from  secuencias where Descripcion_secuencia= '" & Constantes.Secuencias.Fases_EstructuraDocumental.ToString & "'"
+                sqlQuery = "select Descripcion_secuencia from  secuencias where Descripcion_secuencia= '" & SolteVan.ComponentesDeServidor.Constantes.Secuencias.Trabajos_Profesionales_Fases_Estructura_Documental.ToString & "'"
                 oDbCommand = Database.LogicalDBs("DBCentral").NewCommand()
                 oDbCommand.CommandText = sqlQuery
                 If Database.LogicalDBs("DBCentral").GetScalarFromQuery(oDbCommand) Is Nothing Then
-                    sqlQuery = "insert into secuencias  values (" + (IdSecuencia + 1).ToString + ",'" + Constantes.Secuencias.Fases_EstructuraDocumental.ToString + "',0)"
+                    sqlQuery = "insert into secuencias  values (" + (IdSecuencia + 1).ToString + ",'" + SolteVan.ComponentesDeServidor.Constantes.Secuencias.Trabajos_Profesionales_Fases_Estructura_Documental.ToString + "',0)"
                     oDbCommand = Database.LogicalDBs("DBCentral").NewCommand()
                     oDbCommand.CommandText = sqlQuery
                     Database.LogicalDBs("DBCentral").ExecuteQuery(oDbCommand)
@@ -513,7 +513,7 @@ Partial Public Class Actualizaciones
                             ' path asks with empty text.
                             If ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Spanish Then
                                 sMessage = dtAct.Rows(0)("MensajeActualizacionEspanhol")
-                            ElseIf ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Gallego Then
+                            ElseIf ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Galician Then
                                 sMessage = dtAct.Rows(0)("MensajeActualizacionGallego")
                             End If
                             sErrorVersionActualizada = CInt(ResultadoComprobarVersion.VersionNuevaEncontrada)
@@ -536,7 +536,7 @@ Partial Public Class Actualizaciones
                         Case 2
                             If ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Spanish Then
                                 sMessage = dtAct.Rows(0)("MensajeActualizacionOpcionalEspanhol")
-                            ElseIf ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Gallego Then
+                            ElseIf ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Galician Then
                                 sMessage = dtAct.Rows(0)("MensajeActualizacionOpcionalGallego")
                             End If
 

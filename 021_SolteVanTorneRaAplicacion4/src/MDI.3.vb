@@ -232,6 +232,72 @@ Partial Public Class MDI
         End Try
     End Sub
 
+    Private Sub MenuArchivoBuscarPersona_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuArchivoBuscarPersona.Click
+        Try
+            m_oMDI.MenuArchivoBuscarPersona_Click()
+        Catch ex As Generic.Log.LogSavedException
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
+        Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    Private Sub MenuArchivoBuscarOrganismo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuArchivoBuscarOrganismo.Click
+        Try
+            m_oMDI.MenuArchivoBuscarOrganismo_Click()
+        Catch ex As Generic.Log.LogSavedException
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
+        Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    Private Sub MenuArchivoBuscarColegio_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuArchivoBuscarColegio.Click
+        Try
+            m_oMDI.MenuArchivoBuscarColegio_Click()
+        Catch ex As Generic.Log.LogSavedException
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
+        Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    Private Sub MenuArchivoBuscarBanco_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuArchivoBuscarBanco.Click
+        Try
+            m_oMDI.MenuArchivoBuscarBanco_Click()
+        Catch ex As Generic.Log.LogSavedException
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
+        Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    Private Sub MenuArchivoBuscarOficinaBancaria_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuArchivoBuscarOficinaBancaria.Click
+        Try
+            m_oMDI.MenuArchivoBuscarOficinaBancaria_Click()
+        Catch ex As Generic.Log.LogSavedException
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
+        Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    Private Sub MenuArchivoBuscarRegistro_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuArchivoBuscarRegistro.Click
+        Try
+            m_oMDI.MenuArchivoBuscarRegistro_Click()
+        Catch ex As Generic.Log.LogSavedException
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
+        Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
 #End Region
 
 #Region "Gestión de menú: Informes"
@@ -286,6 +352,21 @@ Partial Public Class MDI
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
 
+    End Sub
+
+    ''' <summary>
+    ''' The handler name and the delegated method name differ here (EditorHTML versus
+    ''' MenuEditorHTMLEditor_Click), so search by the delegated name.
+    ''' </summary>
+    Private Sub MenuHerramientasEditorHTML_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuHerramientasEditorHTML.Click
+        Try
+            m_oMDI.MenuEditorHTMLEditor_Click()
+        Catch ex As Generic.Log.LogSavedException
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
+        Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+        End Try
     End Sub
 
     Private Sub MenuHerramientasLogin_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuHerramientasLogin.Click

@@ -123,10 +123,10 @@ Partial Public Class MDI
             MenuHerramientasCambiarIdioma_Click(sender, e)
             ' Shows the language active after the switch. Any language other than these two leaves
             ' the text as it was.
-            If Generic.Resources.ResourcesPool.ActualLanguage = LanguagesClass.Languages.SPANYOL Then
+            If Generic.Resources.ResourcesPool.ActualLanguage = LanguagesClass.Languages.Spanish Then
                 Me.WinLinkLabelIdioma.Text = "Castellano"
             Else
-                If Generic.Resources.ResourcesPool.ActualLanguage = LanguagesClass.Languages.GAL Then
+                If Generic.Resources.ResourcesPool.ActualLanguage = LanguagesClass.Languages.Galician Then
                     Me.WinLinkLabelIdioma.Text = "Galego"
                 End If
             End If

@@ -546,6 +546,66 @@ Partial Public Class MDICode
 
     End Sub
 
+    ''' <summary>Shows the user an informative message (no error) over the main window.</summary>
+    Private Sub MostrarMensajeInformativo(ByVal sMensaje As String)
+        [Shared].WinMsgForm.ShowMsg(sMensaje)
+    End Sub
+
+    Private Function ConfirmarPin()
+        Dim frmInputBox As FormInputBox
+        Dim sRespuesta As String
+        Try
+            frmInputBox = New FormInputBox
+            frmInputBox.ResourceKeyForQuestion = "TextIntroduzcaPIN"
+            frmInputBox.IsPassword = True
+            frmInputBox.StartPosition = FormStartPosition.CenterParent
+            frmInputBox.ResourceKeyForTitle = "TextFormInputBoxPIN"
+            frmInputBox.ChangeLanguage(ResourcesPool.Manager)
+            ' Pending messages are processed so the main window repaints before the modal PIN box
+            ' opens.
+            System.Windows.Forms.Application.DoEvents()
+            Dim bRetorno As Boolean
+            If frmInputBox.ShowDialog() = Windows.Forms.DialogResult.OK Then
+                sRespuesta = frmInputBox.Respuesta
+                bRetorno = True
+            Else
+                bRetorno = False
+            End If
+            ' The input box is hidden and repainted away before the token is opened, so it does
+            ' not stay on screen during the PIN check.
+            frmInputBox.Visible = False
+            System.Windows.Forms.Application.DoEvents()
+            frmInputBox.Refresh()
+            Me.m_frmMeMDI.Refresh()
+            If bRetorno Then
+                Dim oAuth As New Generic.Security.Authentication
+                Dim hToken As Integer = oAuth.TokenOpen()
+
+                ' A blank or whitespace-only PIN is rejected without calling CheckPIN.
+                ' TokenValidado is set only after a successful check.
+                If Not sRespuesta.Trim() = "" AndAlso oAuth.CheckPIN(sRespuesta, hToken) Then
+                    EstadoDeUsuario.TokenValidado = True
+                    Return True
+                Else
+                    [Shared].WinMsgForm.ShowMsg(ResourcesPool.GetString("TextPinIncorrecto"))
+                    Return False
+                End If
+            Else
+                Return False
+            End If
+
+        Catch ex As LogSavedException
+            [Shared].WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Catch ex As Exception
+            LogClient.SaveErrorInRemoteLogFile(ex)
+            Throw New LogSavedException
+        Finally
+            ' The input box is closed and disposed on every path, including when the user cancels.
+            frmInputBox.Close()
+            frmInputBox.Dispose()
+        End Try
+    End Function
+
 #End Region
 
 End Class

@@ -11,10 +11,6 @@ Imports Gui.Forms
 Partial Public Class MDICode
 
 #Region "Variables públicas, privadas y de sólo lectura"
-    ''' <summary>
-    ''' Every method here goes through this form, so it must be set before any of them is called.
-    ''' </summary>
-    Private Property m_frmMeMDI As MDI
 
 #End Region
 

@@ -217,7 +217,7 @@ Partial Public Class MDICode
 
                 Else
                     'Es un futuro expediente digital
-                    If TORNERA Or EstadoDeUsuario.CodigoDelegacion <> CDbl(ConfigurationSettings.AppSettings.Get(DELEGACION_DIGITAL)) Then
+                    If SolteVan.ComponentesDeServidor.Constantes.TORNERA Or EstadoDeUsuario.CodigoDelegacion <> CDbl(ConfigurationSettings.AppSettings.Get(DELEGACION_DIGITAL)) Then
                         ' And binds tighter than OrElse. A user qualifies with a positive
                         ' IdEntidadUsuario, or with a negative one only when not an architect. An
                         ' IdEntidadUsuario of zero, or an empty last-sync value, never opens the
@@ -225,7 +225,7 @@ Partial Public Class MDICode
                         If (EstadoDeUsuario.FechaUltimaSincro <> "") And ((EstadoDeUsuario.IdEntidadUsuario > 0) OrElse (EstadoDeUsuario.IdEntidadUsuario < 0) And EstadoDeUsuario.UsuarioConectadoEsArquitecto = False) Then
                             Dim FrmExpte As New FormExpediente
                             MostrarFormulario(FrmExpte, True)
-                        ElseIf TORNERA Then
+                        ElseIf SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
                             PreguntarSiSincronizarAntesAnadirNuevaInformacion()
                         End If
 

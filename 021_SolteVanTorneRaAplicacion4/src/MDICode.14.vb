@@ -98,7 +98,7 @@ Partial Public Class MDICode
             Else
             End If
 
-            m_frmMeMDI.WinPanelSeparadorToolbar.BackColor = Generic.ServiceComponents.Utilities.ColorStringToRGB(ColoresDeUsuario.ColorSeparadorToolBarSolapas)
+            m_frmMeMDI.WinPanelSeparadorToolbar.BackColor = Generic.ServiceComponents.Utilities.ColorStringToRGB(Gui.Forms.ColoresDeUsuario.ColorSeparadorToolBarSolapas)
 
         Catch lsex As Generic.Log.LogSavedException
             '######################

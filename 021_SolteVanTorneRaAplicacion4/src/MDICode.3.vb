@@ -488,17 +488,17 @@ Partial Public Class MDICode
 
                 lBackUp = New Backup
 
-                Dim lEstado As BackUp.EstadoHacerCopiaDeSeguridad
+                Dim lEstado As BackUp.HacerCopiaSeguridad
                 m_frmMeMDI.Cursor = Cursors.WaitCursor
                 lEstado = lBackUp.HacerCopiaDeSeguridad(lFBD.SelectedPath, True)
 
                 Select Case lEstado
 
-                    Case BackUp.EstadoHacerCopiaDeSeguridad.NoSeHaEncontradoMDB
+                    Case BackUp.HacerCopiaSeguridad.NoExisteCarpetaMDB
                         WinMsgForm.ShowMsg(ResourcesPool.GetString("TextNoExisteCarpetaMDB"))
-                    Case BackUp.EstadoHacerCopiaDeSeguridad.NoSeHaEncontradoCarpetaDocumentos
+                    Case BackUp.HacerCopiaSeguridad.NoExisteCarpetaDocumentos
                         WinMsgForm.ShowMsg(ResourcesPool.GetString("TextNoExisteCarpetaDocumentos"))
-                    Case BackUp.EstadoHacerCopiaDeSeguridad.NoSeHaEncontradoMDBNiCarpetaDocumentos
+                    Case BackUp.HacerCopiaSeguridad.NoExistenCarpetas
                         WinMsgForm.ShowMsg(ResourcesPool.GetString("TextNoExistenCarpetas"))
                     ' Case Else covers success and any other state the backup returns.
                     Case Else
@@ -582,11 +582,11 @@ Partial Public Class MDICode
                         lResulTypeRestore = lBackUp.RestaurarCopiaDeSeguridad(lFBD.SelectedPath)
 
                         Select Case lResulTypeRestore
-                            Case BackUp.EstadoRestaurarCopiaDeSeguridad.NoSeHaEncontradoMDB
+                            Case BackUp.HacerCopiaSeguridad.NoExisteCarpetaMDB
                                 WinMsgForm.ShowMsg(ResourcesPool.GetString("TextNoExisteCarpetaMDB"))
-                            Case BackUp.EstadoRestaurarCopiaDeSeguridad.NoSeHaEncontradoCarpetaDocumentos
+                            Case BackUp.HacerCopiaSeguridad.NoExisteCarpetaDocumentos
                                 WinMsgForm.ShowMsg(ResourcesPool.GetString("TextNoExisteCarpetaDocumentos"))
-                            Case BackUp.EstadoRestaurarCopiaDeSeguridad.NoSeHaEncontradoMDBNiCarpetaDocumentos
+                            Case BackUp.HacerCopiaSeguridad.NoExistenCarpetas
                                 WinMsgForm.ShowMsg(ResourcesPool.GetString("TextNoExistenCarpetas"))
                             ' On success the progress panel closes before the message. Then
                             ' the client cache is cleared, the version update runs and the

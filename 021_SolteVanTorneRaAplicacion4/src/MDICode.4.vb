@@ -277,7 +277,7 @@ Partial Public Class MDICode
 
                         ' The token state is re-read after the dialog, because pressing OK does
                         ' not prove that a token is present.
-                        If m_oControladorToken.EstadoDelToken = GestorToken.EstadoToken.TokenPresente Then
+                        If m_oControladorToken.EstadoDelToken = GestorToken.EstadoToken.Introducido Then
                             m_frmMeMDI.Refresh()
 
                             'Ahora comprobamos que no estaba ya dado de alta el arquitecto

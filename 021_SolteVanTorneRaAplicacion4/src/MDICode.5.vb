@@ -95,7 +95,7 @@ Partial Public Class MDICode
             If TypeOf m_frmMeMDI.Menu Is WinMainMenu Then
                 DirectCast(m_frmMeMDI.Menu, WinMainMenu).ChangeLanguage(oMultiLanguage)
             End If
-            If TypeOf m_frmMeMDI.ContextMenu Is WinMainMenu Then
+            If TypeOf m_frmMeMDI.ContextMenu Is WinContextMenu Then
                 DirectCast(m_frmMeMDI.ContextMenu, WinContextMenu).ChangeLanguage(oMultiLanguage)
             End If
 
@@ -137,7 +137,7 @@ Partial Public Class MDICode
             m_frmMeMDI.WinLabelBarra.Text = "|"
             m_frmMeMDI.WinLabelBarra2.Text = "|"
             'Metemos aqui una solucion total a la falla que perdia el nombre del idioma de la esquina inferior drch
-            If Generic.Resources.ResourcesPool.ActualLanguage = LanguagesClass.Languages.Castellano Then
+            If Generic.Resources.ResourcesPool.ActualLanguage = LanguagesClass.Languages.Spanish Then
                 m_frmMeMDI.WinLinkLabelIdioma.Text = "Castellano"
             ElseIf Generic.Resources.ResourcesPool.ActualLanguage = LanguagesClass.Languages.Galician Then
                 m_frmMeMDI.WinLinkLabelIdioma.Text = "Galego"
@@ -288,7 +288,7 @@ Partial Public Class MDICode
 
 
                 woBoton = New WinToolbarButton
-                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.Seperator
+                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.Separator
                 woBoton.Height = 32
                 woBoton.Width = 8
                 .toolBarMenu.ToolbarButtons.Add(woBoton)
@@ -422,7 +422,7 @@ Partial Public Class MDICode
                 ' The expiry check runs only when all of these hold: the user is an architect, a
                 ' card is inserted, the card's entity matches the connected user's entity, and the
                 ' certificate is an association certificate.
-                If m_oControladorToken.EstadoDelToken = GestorToken.EstadoToken.Insertado Then
+                If m_oControladorToken.EstadoDelToken = GestorToken.EstadoToken.Introducido Then
                     Dim oCA As New AutenticacionTorneRa
                     If EstadoDeUsuario.IdEntidadUsuario = DirectCast(oCA, SolteVan.EvlaRex.Seguridad.Autenticacion). _
                     DameIdEntidadDeToken() Then

@@ -140,15 +140,15 @@ Partial Public Class MDICode
         Dim oAUtenticacion As New EvlaRex.Seguridad.Autenticacion
         Try
             '------------ Interfaz ---------------
-            m_frmMeMDI.labelEstadoToken.BackColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelToolBar)
+            m_frmMeMDI.labelEstadoToken.BackColor = Utilities.ColorStringToRGB(Gui.Forms.ColoresDeUsuario.ColorPanelToolBar)
             ' The colours are reapplied on every refresh, because this method is also called
             ' outside MDI_Load.
-            m_frmMeMDI.labelUsuario.BackColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelIzquierda)
+            m_frmMeMDI.labelUsuario.BackColor = Utilities.ColorStringToRGB(Gui.Forms.ColoresDeUsuario.ColorPanelIzquierda)
 
             '-------------------------------------
             bUsuarioConectado = False
             'Capturamos el evento si el usuario está conectado.
-            If Me.m_oControladorToken.EstadoDelToken = GestorToken.EstadoToken.USUARIO_CONECTADO Then
+            If Me.m_oControladorToken.EstadoDelToken = GestorToken.EstadoToken.Introducido Then
                 bTokenTortafen = bEsTokenTortafen()
                 If bTokenTortafen Then
                     If EstadoDeUsuario.TokenIntroducido AndAlso bTokenTortafen Then
@@ -266,7 +266,7 @@ Partial Public Class MDICode
 
 
             '------------------ Comprobación de lector --------------------
-            If m_oControladorToken.EstadoDelToken = GestorToken.EstadoToken.USUARIO_CONECTADO Then
+            If m_oControladorToken.EstadoDelToken = GestorToken.EstadoToken.Introducido Then
                 ' The token handler is called directly so that a token already connected at
                 ' startup gets the same state checks as one inserted later.
                 m_oControladorToken_TokenIntroducido()
@@ -274,7 +274,7 @@ Partial Public Class MDICode
             '--------------------------------------------------------------
 
 
-            oCmd = Consultas.dbCmdSelectDatosInicialesPropietario()
+            oCmd = SolteVan.ComponentesDeServidor.Consultas.dbCmdSelectDatosInicialesPropietario()
             ' A value of 0 means the owner's data has not been entered yet. That case is
             ' handled after the window is shown.
             iPropietario = CType(Database("DBCentral").GetScalarFromQuery(oCmd), Integer)
@@ -474,7 +474,7 @@ Partial Public Class MDICode
                 ' "1".
                 If dTableEnvios.Rows.Count > 0 Then
 
-                    oFormSeleccionAvisos = New FormSeleccionElementos(dTableEnvios, True, ResourcesPool.GetString("TextLeyendaAvisoAbrirEnvioDeDocumentosConTituloObsoletoEnTramite"), "Abrir Envío")
+                    oFormSeleccionAvisos = New FormSeleccionElementos(dTableEnvios, True, ResourcesPool.GetString("TextLeyendaAvisoAbrirEnvioDeDocumentosConTituloObsoletoEnTramite"), New String() {"Abrir Envío"})
                     oFormSeleccionAvisos.ChangeLanguage(ResourcesPool.Manager)
                     oFormSeleccionAvisos.BringToFront()
                     ' Only OK applies the selection. Any other result leaves the documents
@@ -517,15 +517,15 @@ Partial Public Class MDICode
         Try
             ' Inicializca el estilo a usar en toda la aplicación.
             oEstilo = New WinStyle
-            oEstilo.BorderColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelRedondoBorde)
-            oEstilo.FillColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelRedondo)
+            oEstilo.BorderColor = Utilities.ColorStringToRGB(Gui.Forms.ColoresDeUsuario.ColorPanelRedondoBorde)
+            oEstilo.FillColor = Utilities.ColorStringToRGB(Gui.Forms.ColoresDeUsuario.ColorPanelRedondo)
 
             ' Stored globally for every form to use. MDI_Load calls this first, before any
             ' panel is built.
             EvlaRex.Constantes.oEstilo = oEstilo
 
             'efine el estilo de toda la aplicación (Colores.ColorPanelRedondo).
-            m_frmMeMDI.labelUsuario.BackColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelIzquierda)
+            m_frmMeMDI.labelUsuario.BackColor = Utilities.ColorStringToRGB(Gui.Forms.ColoresDeUsuario.ColorPanelIzquierda)
 
         Catch olog As LogSavedException
             Throw olog

@@ -96,8 +96,8 @@ Partial Public Class MDICode
                 frm.TabbedForm = True
 
 
-                m_frmMeMDI.panelOcultarLineas1.BackColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorForm)
-                m_frmMeMDI.panelOcultarLineas3.BackColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorForm)
+                m_frmMeMDI.panelOcultarLineas1.BackColor = Utilities.ColorStringToRGB(Gui.Forms.ColoresDeUsuario.ColorForm)
+                m_frmMeMDI.panelOcultarLineas3.BackColor = Utilities.ColorStringToRGB(Gui.Forms.ColoresDeUsuario.ColorForm)
 
                 ' The 6-pixel shift is applied only when the first tab is added to an empty tab
                 ' control.
@@ -170,35 +170,35 @@ Partial Public Class MDICode
 
             If sender.ButtonPushed Then
                 With m_frmMeMDI.oBusquedaSencilla
-                    ' Each case is tied to the button's position in the toolbar. 2 = delivery
-                    ' package, 3 = project, 4 = document, 5 = job, 6 = task. Reordering the
+                    ' Each case is tied to the button's position in the toolbar (BotonesDeBusquedaEnToolbar):
+                    ' 2 = expedientes, 3 = documentos, 4 = arquitectos, 5 = encargante, 6 = otros técnicos. Reordering the
                     ' buttons changes which entity is searched. Any other pushed index, such as 1,
                     ' does nothing here.
                     Select Case iButtonIndex
-                        Case 4
-                            .EntidadABuscar = Constantes.TiposEntidadesBuscables.Documento
+                        Case BotonesDeBusquedaEnToolbar.Arquitectos
+                            .EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Arquitectos
                             PanelBusquedaVisible = True
                             LevantarBotonesToggleDistintosDelSeleccionado(iButtonIndex)
-                        Case 2
-                            .EntidadABuscar = Constantes.TiposEntidadesBuscables.PaqueteDeEntrega
+                        Case BotonesDeBusquedaEnToolbar.Expedientes
+                            .EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Expedientes
                             PanelBusquedaVisible = True
                             LevantarBotonesToggleDistintosDelSeleccionado(iButtonIndex)
-                        Case 3
-                            .EntidadABuscar = Constantes.TiposEntidadesBuscables.Proyecto
+                        Case BotonesDeBusquedaEnToolbar.Documentos
+                            .EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Documentos
                             PanelBusquedaVisible = True
                             LevantarBotonesToggleDistintosDelSeleccionado(iButtonIndex)
-                        Case 5
-                            .EntidadABuscar = Constantes.TiposEntidadesBuscables.Trabajo
+                        Case BotonesDeBusquedaEnToolbar.Encargante
+                            .EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Encargantes
                             PanelBusquedaVisible = True
                             LevantarBotonesToggleDistintosDelSeleccionado(iButtonIndex)
-                        Case 6
-                            .EntidadABuscar = Constantes.TiposEntidadesBuscables.Tarea
+                        Case BotonesDeBusquedaEnToolbar.OtrosTecnicos
+                            .EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.OtrosTecnicos
                             PanelBusquedaVisible = True
                             LevantarBotonesToggleDistintosDelSeleccionado(iButtonIndex)
                         ' Button 0 hides the search panel. The question about opening obsolete
                         ' complete-delivery sends is asked only when MenuEnviarRecibir returns
                         ' True.
-                        Case 0
+                        Case BotonesDeBusquedaEnToolbar.Sincronizacion
                             PanelBusquedaVisible = False
                             If MenuEnviarRecibir() Then
                                 PreguntarAbrirEnvioDocumentosEnvioCompletoObsoletos()

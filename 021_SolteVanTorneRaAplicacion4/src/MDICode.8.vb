@@ -163,14 +163,14 @@ Partial Public Class MDICode
                 ' hides 2, and any other entity shows columns 1 and 2.
                 If m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Bancos _
                     OrElse m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Oficinas _
-                    OrElse m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Organismo _
-                    OrElse m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Persona _
+                    OrElse m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Organismos _
+                    OrElse m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Personas _
                     OrElse m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Colegios _
-                    OrElse m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Encargante _
+                    OrElse m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Encargantes _
                     OrElse m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Registros _
-                    OrElse m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Expediente Then
+                    OrElse m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Expedientes Then
                     frmResultados.oWinPaginationDataGrid.Grid.SetColHidden(1, 1, True)
-                ElseIf m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Documento Then
+                ElseIf m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Documentos Then
                     frmResultados.oWinPaginationDataGrid.Grid.SetColHidden(1, 2, True)
                 Else
                     If m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Arquitectos Then
@@ -185,17 +185,17 @@ Partial Public Class MDICode
                 Select Case frmResultados.EntidadABuscar
                     Case TiposEntidadesBuscables.Arquitectos
                         frmResultados.ResourceKeyForText = "TextBusquedaArq"
-                    Case TiposEntidadesBuscables.Expediente
+                    Case TiposEntidadesBuscables.Expedientes
                         frmResultados.ResourceKeyForText = "TextBusquedaExp"
-                    Case TiposEntidadesBuscables.Documento
+                    Case TiposEntidadesBuscables.Documentos
                         frmResultados.ResourceKeyForText = "TextBusquedaDoc"
-                    Case TiposEntidadesBuscables.Persona
+                    Case TiposEntidadesBuscables.Personas
                         frmResultados.ResourceKeyForText = "TextBusquedaPersonas"
-                    Case TiposEntidadesBuscables.Organismo
+                    Case TiposEntidadesBuscables.Organismos
                         frmResultados.ResourceKeyForText = "TextBusquedaOrgs"
                     Case TiposEntidadesBuscables.Colegios
                         frmResultados.ResourceKeyForText = "TextBusquedaColegios"
-                    Case TiposEntidadesBuscables.Encargante
+                    Case TiposEntidadesBuscables.Encargantes
                         frmResultados.ResourceKeyForText = "TextBusquedaEncargantes"
                     Case TiposEntidadesBuscables.Bancos
                         frmResultados.ResourceKeyForText = "TextBusquedaBancos"
@@ -260,7 +260,7 @@ Partial Public Class MDICode
                         MostrarFormulario(frmFicha, True)
                     Next
 
-                Case TiposEntidadesBuscables.Encargante
+                Case TiposEntidadesBuscables.Encargantes
                     Dim iIdEncargante As Integer
                     Dim iTipoOrganismo As Integer
                     For i = 0 To DataRowsCollection.Count - 1
@@ -299,7 +299,7 @@ Partial Public Class MDICode
                         AbrirFichaEncargante(iIdEncargante, iTipoOrganismo)
                     Next
 
-                Case TiposEntidadesBuscables.Organismo
+                Case TiposEntidadesBuscables.Organismos
                     Dim iIdEntidad As Integer
                     For i = 0 To DataRowsCollection.Count - 1
                         Dim drocurEntidad As System.Data.DataRow
@@ -309,7 +309,7 @@ Partial Public Class MDICode
 
                         MostrarFormulario(frmFicha, True)
                     Next
-                Case TiposEntidadesBuscables.Persona
+                Case TiposEntidadesBuscables.Personas
                     Dim iIdEntidad As Integer
                     For i = 0 To DataRowsCollection.Count - 1
                         Dim drocurEntidad As System.Data.DataRow
@@ -351,7 +351,7 @@ Partial Public Class MDICode
 
                         MostrarFormulario(frmFicha, True)
                     Next
-                Case TiposEntidadesBuscables.Expediente
+                Case TiposEntidadesBuscables.Expedientes
 
                     Dim iIdExpediente As Integer
                     For i = 0 To DataRowsCollection.Count - 1
@@ -361,7 +361,7 @@ Partial Public Class MDICode
                         Dim frmFicha As New SolteVan.TorneRa.RegistroDocumental.FormExpediente(iIdExpediente)
                         MostrarFormulario(frmFicha, True)
                     Next
-                Case TiposEntidadesBuscables.Documento
+                Case TiposEntidadesBuscables.Documentos
 
                     Dim iIdDocumento As Integer
                     Dim iIdExpediente As Integer

@@ -33,7 +33,6 @@ Imports SolteVan.ComponentesDeServidor.Constantes
 
 Partial Public Class MDICode
 
-    Private Property m_frmMeMDI As MDI
 
 #Region "Funciones generales y handlers"
 
@@ -253,7 +252,7 @@ Partial Public Class MDICode
             frmResultado.Bind(oFiltrosPredefinidosServidor.ObtenerResultadosPaginados(frmResultado.EntidadABuscar,
                                                 frmResultado.Consulta,
                                                 m_iNumeroResultadosPorPagina,
-                                                frmResultado.CurrentPage,
+                                                frmResultado.oWinPaginationDataGrid.CurrentPage,
                                                 Generic.Resources.ResourcesPool.ActualLanguage,
                                                 iDataOrderColumn,
                                                 iDataOrderType))
@@ -404,18 +403,18 @@ Partial Public Class MDICode
             Else
                 ' Specific forms for each organism type are used only when TORNERA is False.
                 ' When it is True, every organism opens the generic FormFichaOrganismo.
-                If Not TORNERA Then
+                If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
                     Select Case iIdTipoOrganismo
-                        Case TiposOrganismos.COLEGIO_OFICIAL_APAREJADORES
+                        Case TiposOrganismos.ColegiosAparejadores
                             oFichaColegio = New SolteVan.EvlaRex.Entidades.FormFichaColegio(iIdEncargante)
                             MostrarFormulario(oFichaColegio, True)
-                        Case TiposOrganismos.DELEGACION_ADMINISTRACION
+                        Case TiposOrganismos.DelegacionColegio
                             oFichaDelegacion = New SolteVan.EvlaRex.Entidades.FormFichaDelegacion(iIdEncargante)
                             MostrarFormulario(oFichaDelegacion, True)
                         Case TiposOrganismos.BANCO
                             oFichaBanco = New SolteVan.EvlaRex.Entidades.FormFichaBanco(iIdEncargante)
                             MostrarFormulario(oFichaBanco, True)
-                        Case TiposOrganismos.OFICINA_BANCO
+                        Case TiposOrganismos.OficinaBanco
                             oFichaOficinaBanco = New SolteVan.EvlaRex.Entidades.FormFichaOficinaBanco(iIdEncargante)
                             MostrarFormulario(oFichaOficinaBanco, True)
                         Case Else

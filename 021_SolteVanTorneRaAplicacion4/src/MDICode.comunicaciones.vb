@@ -397,7 +397,7 @@ Partial Public Class MDICode
             ' index is passed to LevantarBotonesToggleDistintosDelSeleccionado so the other toggle
             ' buttons are released. Indices used here: 0 sync, 2 project, 3 document, 4 architect,
             ' 5 client, 6 other technician.
-            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Arquitecto
+            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Arquitectos
             m_frmMeMDI.toolBarMenu.ToolbarButtons(4).ButtonPushed = True
             LevantarBotonesToggleDistintosDelSeleccionado(4)
             PanelBusquedaVisible = True
@@ -413,7 +413,7 @@ Partial Public Class MDICode
     Friend Sub MenuArchivoBuscarExpediente_Click()
 
         Try
-            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Expediente
+            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Expedientes
             m_frmMeMDI.toolBarMenu.ToolbarButtons(2).ButtonPushed = True
             LevantarBotonesToggleDistintosDelSeleccionado(2)
             PanelBusquedaVisible = True
@@ -430,7 +430,7 @@ Partial Public Class MDICode
 
         Try
 
-            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Documento
+            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Documentos
             m_frmMeMDI.toolBarMenu.ToolbarButtons(3).ButtonPushed = True
             LevantarBotonesToggleDistintosDelSeleccionado(3)
             PanelBusquedaVisible = True
@@ -448,7 +448,7 @@ Partial Public Class MDICode
 
         Try
 
-            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.OtroTecnico
+            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.OtrosTecnicos
             m_frmMeMDI.toolBarMenu.ToolbarButtons(6).ButtonPushed = True
             LevantarBotonesToggleDistintosDelSeleccionado(6)
             PanelBusquedaVisible = True
@@ -466,7 +466,7 @@ Partial Public Class MDICode
 
         Try
 
-            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Encargante
+            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Encargantes
             m_frmMeMDI.toolBarMenu.ToolbarButtons(5).ButtonPushed = True
             LevantarBotonesToggleDistintosDelSeleccionado(5)
             PanelBusquedaVisible = True
@@ -476,6 +476,78 @@ Partial Public Class MDICode
         Catch ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException
+        End Try
+    End Sub
+
+    Friend Sub MenuArchivoBuscarPersona_Click()
+        Try
+            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Personas
+            PanelBusquedaVisible = True
+        Catch objError As LogSavedException
+            Throw objError
+        Catch objException As Exception
+            LogClient.SaveErrorInRemoteLogFile(objException)
+            Throw New LogSavedException
+        End Try
+    End Sub
+
+    Friend Sub MenuArchivoBuscarOrganismo_Click()
+        Try
+            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Organismos
+            PanelBusquedaVisible = True
+        Catch objError As LogSavedException
+            Throw objError
+        Catch objException As Exception
+            LogClient.SaveErrorInRemoteLogFile(objException)
+            Throw New LogSavedException
+        End Try
+    End Sub
+
+    Friend Sub MenuArchivoBuscarColegio_Click()
+        Try
+            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Colegios
+            PanelBusquedaVisible = True
+        Catch objError As LogSavedException
+            Throw objError
+        Catch objException As Exception
+            LogClient.SaveErrorInRemoteLogFile(objException)
+            Throw New LogSavedException
+        End Try
+    End Sub
+
+    Friend Sub MenuArchivoBuscarBanco_Click()
+        Try
+            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Bancos
+            PanelBusquedaVisible = True
+        Catch objError As LogSavedException
+            Throw objError
+        Catch objException As Exception
+            LogClient.SaveErrorInRemoteLogFile(objException)
+            Throw New LogSavedException
+        End Try
+    End Sub
+
+    Friend Sub MenuArchivoBuscarOficinaBancaria_Click()
+        Try
+            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Oficinas
+            PanelBusquedaVisible = True
+        Catch objError As LogSavedException
+            Throw objError
+        Catch objException As Exception
+            LogClient.SaveErrorInRemoteLogFile(objException)
+            Throw New LogSavedException
+        End Try
+    End Sub
+
+    Friend Sub MenuArchivoBuscarRegistro_Click()
+        Try
+            m_frmMeMDI.oBusquedaSencilla.EntidadABuscar = TiposEntidadesBuscables.Registros
+            PanelBusquedaVisible = True
+        Catch objError As LogSavedException
+            Throw objError
+        Catch objException As Exception
+            LogClient.SaveErrorInRemoteLogFile(objException)
+            Throw New LogSavedException
         End Try
     End Sub
 
@@ -543,6 +615,19 @@ Partial Public Class MDICode
             Throw New Generic.Log.LogSavedException
         End Try
 
+    End Sub
+
+    Friend Sub MenuEditorHTMLEditor_Click()
+        Try
+            Dim f As EvlaRex.FormEditorHTML = New EvlaRex.FormEditorHTML
+
+            MostrarFormulario(f, True)
+        Catch objError As LogSavedException
+            Throw objError
+        Catch objException As Exception
+            LogClient.SaveErrorInRemoteLogFile(objException)
+            Throw New LogSavedException
+        End Try
     End Sub
 
 End Class

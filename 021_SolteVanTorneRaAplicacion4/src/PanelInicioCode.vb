@@ -1447,7 +1447,7 @@ Public Class PanelInicioCode
                 ' These two document states are the ones collected into the workflow state array.
                 Dim colectionEstados As New ArrayList
 
-                colectionEstados.Add(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PendienteRevisionTecnica)
+                colectionEstados.Add(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PendienteAprobadoTecnico)
                 colectionEstados.Add(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AprobadoPeroConIncidenciasYRegistro)
 
                 Dim num As Integer
@@ -1627,7 +1627,7 @@ Public Class PanelInicioCode
                                 Select Case .Items(L).SubItems(Columnas.preparado).Text
                                     ' A document ready to collect and one already collected each
                                     ' have their own icon.
-                                    Case ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.PorentregarUsuario
+                                    Case ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.PreparadoParaRetirar
                                         .Items(L).ImageIndex = INDEX_imgIconoDocumentoPreparadoParaRetirar
                                     Case ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.Retirado
                                         .Items(L).ImageIndex = INDEX_imgIconoDocumentoRetirado

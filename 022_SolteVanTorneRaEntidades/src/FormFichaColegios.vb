@@ -124,6 +124,20 @@ Public Class FormFichaColegios
 #Region "Menús"
 
     ''' <summary>
+    ''' The menu's Nueva delegación opens TorneRa's delegation card (FormFichaColegiosCode).
+    ''' </summary>
+    Protected Overrides Sub MenuNuevaDelegacion(ByVal sender As Object, ByVal e As System.EventArgs)
+        Try
+            ofrmColegiosCode.MenuNuevaOficina()
+        Catch ex As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
+        Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' dRow is not used. The handling is delegated to FormFichaColegiosCode.
     ''' </summary>
     Protected Overrides Sub WinListViewDelegaciones_ItemDblClick(ByVal sender As Object, ByVal dRow As System.Collections.ArrayList) Handles WinListViewDelegaciones.ItemDblClick

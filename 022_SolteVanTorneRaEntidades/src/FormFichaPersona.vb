@@ -264,4 +264,26 @@ Public Class FormFichaPersona
 
     End Sub
 
+    ''' <summary>
+    ''' The menu's Crear usuario: the login is made with TorneRa's dialog (FormFichaPersonaCode).
+    ''' </summary>
+    Protected Shadows Sub MenuCrearUsuarioDelSistema(ByVal sender As Object, ByVal e As EventArgs)
+
+        Try
+
+            m_frmMeCode.MenuCrearUsuarioDelSistema()
+
+        Catch ex As LogSavedException
+
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
+
+        Catch ex As Exception
+
+            LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+
+        End Try
+
+    End Sub
+
 End Class

@@ -76,7 +76,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 			Me.textBoxCarpeta.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
 						Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
 			Me.textBoxCarpeta.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-			Me.textBoxCarpeta.CurrentEditionMode = Gui.EditionModes.Default
+			Me.textBoxCarpeta.CurrentEditionMode = Gui.EditionModes.Mandatory
 			Me.textBoxCarpeta.DecimalNumber = 0R
 			Me.textBoxCarpeta.Font = New System.Drawing.Font("Tahoma", 10.0!)
 			Me.textBoxCarpeta.Location = New System.Drawing.Point(96, 88)
@@ -92,7 +92,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 			'textBoxNombreFichero
 			'
 			Me.textBoxNombreFichero.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-			Me.textBoxNombreFichero.CurrentEditionMode = Gui.EditionModes.Default
+			Me.textBoxNombreFichero.CurrentEditionMode = Gui.EditionModes.Mandatory
 			Me.textBoxNombreFichero.DecimalNumber = 0R
 			Me.textBoxNombreFichero.Font = New System.Drawing.Font("Tahoma", 10.0!)
 			Me.textBoxNombreFichero.Location = New System.Drawing.Point(24, 32)

@@ -35,11 +35,11 @@ Public Class FormDatosTecnicosNuevoCalculo2016
                    ByVal sExpediente As String, ByVal iTipoTrabajo As Integer, _
                    ByVal FormatoDocumento As Constantes.TiposFormatos, _
                    ByVal iEnvioCompleto As Integer, ByVal iIdTituloDocumento As Integer, _
-                   ByVal iIdDelegacionTramite As Integer)
+                   ByVal iIdDelegacionTramite As Integer, ByVal dtFechaEntrada As DateTime)
 
         ' The base constructor runs outside the Try, so a failure there reaches the caller rather
         ' than the error dialog.
-        MyBase.New(IdExpediente, IdDocumento, sExpediente, iTipoTrabajo, FormatoDocumento, iEnvioCompleto, iIdTituloDocumento, iIdDelegacionTramite)
+        MyBase.New(IdExpediente, IdDocumento, sExpediente, iTipoTrabajo, FormatoDocumento, iEnvioCompleto, iIdTituloDocumento, iIdDelegacionTramite, dtFechaEntrada)
 
         Try
             'This call is required by the Windows Form Designer.
@@ -116,7 +116,7 @@ Public Class FormDatosTecnicosNuevoCalculo2016
             oWXPcontextMenu = New WinXPContextMenu
             oWXPcontextMenu.ResourceKeyForText = "TextVacio"
 
-            m_oWCMrefrescar = oWXPcontextMenu.AddMenuItem("TextRefrescar", AddressOf MenuRefrescar)
+            m_oWCMrefrescar = oWXPcontextMenu.AddMenuItem("TextRefrescar", AddressOf RefrescarPantalla)
             m_oWCMrefrescar.ResourceKeyForPicture = "imgRefrescar"
             m_oWCMrefrescar.PictureVisible = True
 

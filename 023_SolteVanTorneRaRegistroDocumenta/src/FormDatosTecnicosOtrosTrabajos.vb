@@ -22,7 +22,7 @@ Public Class FormDatosTecnicosOtrosTrabajos
                    ByVal IdDocumento As Int32, _
                    ByVal sExpedienteCodigo As String, _
                    ByVal iTipoTrabajo As Integer, _
-                   ByVal TipoFormato As Constantes.TiposFormatos, ByVal iEnvioCompleto As Integer, ByVal iIdTituloDocumento As Integer, _
+                   ByVal TipoFormato As ComponentesDeServidor.Constantes.TiposFormatos, ByVal iEnvioCompleto As Integer, ByVal iIdTituloDocumento As Integer, _
                    ByVal iIdDelegacionTramite As Integer)
 
         ' The base class receives the identifiers here, and the Code class later reads them back

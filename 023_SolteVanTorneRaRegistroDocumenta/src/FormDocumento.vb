@@ -726,7 +726,7 @@ Public Class FormDocumento
 
             ' In Browsing mode the base handling is kept. In any other display mode the click goes
             ' to the code object.
-            If Me.DisplayMode = DisplayModes.Browsing Then
+            If Me.DisplayMode = DisplayModes.View Then
                 MyBase.WinDataGridEncargantesDocumento_CellClick(Sender, e)
             Else
                 m_frmMeCode.WinDataGridEncargantesDocumento_CellClick(e)
@@ -744,7 +744,7 @@ Public Class FormDocumento
     Protected Overrides Sub WinDataGridColegiadosDocumento_CellClick(ByVal Sender As Object, ByVal e As Syncfusion.Windows.Forms.Grid.GridCellClickEventArgs)
 
         Try
-            If Me.DisplayMode = DisplayModes.Browsing Then
+            If Me.DisplayMode = DisplayModes.View Then
                 MyBase.WinDataGridColegiadosDocumento_CellClick(Sender, e)
             Else
                 m_frmMeCode.WinDataGridColegiadosDocumento_CellClick(e)

@@ -132,13 +132,13 @@ Public Class FormDocumentoCode
             ' handler and raises the editing flag before the form is shown.
             If Not m_frmDocumento.bEsDocumentoNuevo Then
             Else ' El documento es nuevo
-                If Constantes.TORNERA Then
+                If ComponentesDeServidor.Constantes.TORNERA Then
                     frm.BeforeCloseActionDelegate = AddressOf m_frmDocumento.EditandoEstrDocNuevoDocumento
                 End If
                 AddHandler frm.Closed, AddressOf m_frmDocumento.CerrarAltaEstructuraDocumentalNuevoDocumento
                 m_frmDocumento.bEditandoEstDocNuevoDocumento = True
             End If
-            m_frmDocumento.OnFormShow(frm)
+            m_frmDocumento.OnFormShow(frm, True)
         Catch eLogSave As LogSavedException
             Throw eLogSave
         Catch ex As System.Exception
@@ -173,7 +173,7 @@ Public Class FormDocumentoCode
                 End If
                 ' For an existing document the menu is refreshed when the form closes.
                 AddHandler frm.Closed, AddressOf m_frmDocumento.RefrescarMenuDatosEconomicos
-                m_frmDocumento.OnFormShow(frm)
+                m_frmDocumento.OnFormShow(frm, True)
                 m_frmDocumento.Cursor = Cursors.Default
                 Exit Sub
             End If
@@ -182,7 +182,7 @@ Public Class FormDocumentoCode
             frm.FinalizingDelegate = AddressOf MostrarEstructuraDocumental
             AddHandler frm.Closed, AddressOf m_frmDocumento.CerrarAltaDatosEconomicosNuevoDocumento
             m_frmDocumento.bEditandoEstDocNuevoDocumento = True
-            m_frmDocumento.OnFormShow(frm)
+            m_frmDocumento.OnFormShow(frm, True)
             m_frmDocumento.Cursor = Cursors.Default
         Catch eLogSave As LogSavedException
             m_frmDocumento.Cursor = Cursors.Default
@@ -237,17 +237,17 @@ Public Class FormDocumentoCode
                     Select Case frmDatosTecnicos.GetType().FullName
                         Case "SolteVan.TorneRa.RegistroDocumental.FormDatosTecnicos"
                             CType(frmDatosTecnicos, FormDatosTecnicos).BeforeCloseActionDelegate = AddressOf m_frmDocumento.EditandoDatosTecnicosNuevoDocumento
-                            If Constantes.TORNERA Then
+                            If ComponentesDeServidor.Constantes.TORNERA Then
                                 CType(frmDatosTecnicos, FormDatosTecnicos).FinalizingDelegate = AddressOf MostrarEstructuraDocumental
                             End If
                         Case "SolteVan.TorneRa.RegistroDocumental.FormDatosTecnicosNuevoCalculo2016"
                             CType(frmDatosTecnicos, FormDatosTecnicosNuevoCalculo2016).BeforeCloseActionDelegate = AddressOf m_frmDocumento.EditandoDatosTecnicosNuevoDocumento
-                            If Constantes.TORNERA Then
+                            If ComponentesDeServidor.Constantes.TORNERA Then
                                 CType(frmDatosTecnicos, FormDatosTecnicosNuevoCalculo2016).FinalizingDelegate = AddressOf MostrarEstructuraDocumental
                             End If
                         Case "SolteVan.TorneRa.RegistroDocumental.FormDatosTecnicosOtrosTrabajos"
                             CType(frmDatosTecnicos, FormDatosTecnicosOtrosTrabajos).BeforeCloseActionDelegate = AddressOf m_frmDocumento.EditandoDatosTecnicosNuevoDocumento
-                            If Constantes.TORNERA Then
+                            If ComponentesDeServidor.Constantes.TORNERA Then
                                 CType(frmDatosTecnicos, FormDatosTecnicosOtrosTrabajos).FinalizingDelegate = AddressOf MostrarEstructuraDocumental
                             End If
                     End Select
@@ -257,7 +257,7 @@ Public Class FormDocumentoCode
                     ' shown.
                     m_frmDocumento.bEditandoDatosTecnicosNuevoDocumento = True
                 End If
-                m_frmDocumento.OnFormShow(frmDatosTecnicos)
+                m_frmDocumento.OnFormShow(frmDatosTecnicos, True)
             Else
                 ' No form was returned, so the closing handler runs directly with Nothing
                 ' arguments and the new-document flow goes on as if a technical data form had
@@ -328,7 +328,7 @@ Public Class FormDocumentoCode
                         AddHandler frmObraOficialAportaciones.Closed, AddressOf m_frmDocumento.CerrarAltaDatosTecnicosNuevoDocumento
                         m_frmDocumento.bEditandoDatosTecnicosNuevoDocumento = True
                     End If
-                    m_frmDocumento.OnFormShow(frmObraOficialAportaciones)
+                    m_frmDocumento.OnFormShow(frmObraOficialAportaciones, True)
                 Else
                     frmEd = New FormDatosTecnicosEdificacion(m_frmDocumento.IdExpediente, m_frmDocumento.IdDocumento, m_frmDocumento.textBoxExpediente.Text, CType(m_frmDocumento.comboTrabajoDe.SelectedValue, Integer), m_frmDocumento.TipoFormato, m_frmDocumento.EnvioCompleto, m_frmDocumento.comboTitulo.SelectedValue, m_frmDocumento.IdDelegacionTramite)
                     If Not m_frmDocumento.bEsDocumentoNuevo Then
@@ -351,7 +351,7 @@ Public Class FormDocumentoCode
                         AddHandler frmEd.Closed, AddressOf m_frmDocumento.CerrarAltaDatosTecnicosNuevoDocumento
                         m_frmDocumento.bEditandoDatosTecnicosNuevoDocumento = True
                     End If
-                    m_frmDocumento.OnFormShow(frmEd)
+                    m_frmDocumento.OnFormShow(frmEd, True)
                 End If
             Else
                 Dim frmOC As FormDatosTecnicosOtrosTrabajos
@@ -383,7 +383,7 @@ Public Class FormDocumentoCode
                     AddHandler frmOC.Closed, AddressOf m_frmDocumento.CerrarAltaDatosTecnicosNuevoDocumento
                     m_frmDocumento.bEditandoDatosTecnicosNuevoDocumento = True
                 End If
-                m_frmDocumento.OnFormShow(frmOC)
+                m_frmDocumento.OnFormShow(frmOC, True)
             End If
             m_frmDocumento.Cursor = Cursors.Default
         Catch eLogSave As LogSavedException
@@ -560,7 +560,7 @@ Public Class FormDocumentoCode
                     m_oFormAsistenteDocNuevo = EvlaRex.RegistroDocumental.Utilidades.GetWizardDocumentoNuevo2(Me.m_frmDocumento.IdExpediente, Me.m_dSetDatosAsistente, Me.m_dSetTiposAsistente, Me.m_frmDocumento.textBoxExpediente.Text, True, False)
                     ' Finishing the wizard reopens this document in a new FormDocumento window.
                     Me.m_oFormAsistenteDocNuevo.FinalizingDelegate = AddressOf Me.VolverAFormularioActual
-                    If ResourcesPool.ActualLanguage = LanguagesClass.Languages.gal Then
+                    If ResourcesPool.ActualLanguage = LanguagesClass.Languages.Galician Then
                         ' The title is in Galician for the gal language and in Spanish otherwise.
                         Me.m_oFormAsistenteDocNuevo.Text = "Cambiar Tipo Encomenda en Expediente " + Me.m_frmDocumento.textBoxExpediente.Text
                     Else
@@ -706,7 +706,7 @@ Public Class FormDocumentoCode
                         frmFichaE.BeforeCloseActionDelegate = AddressOf m_frmDocumento.EditandoDatosTecnicosNuevoDocumento
                     Else
                         frmFichaE.BeforeCloseActionDelegate = AddressOf m_frmDocumento.EditandoEncargantesNuevoDocumento
-                        If Constantes.TORNERA Then
+                        If ComponentesDeServidor.Constantes.TORNERA Then
                             frmFichaE.FinalizingDelegate = AddressOf MostrarEstructuraDocumental
                         End If
                     End If
@@ -789,7 +789,7 @@ Public Class FormDocumentoCode
                         frmFichaP.BeforeCloseActionDelegate = AddressOf m_frmDocumento.EditandoDatosTecnicosNuevoDocumento
                     Else
                         frmFichaP.BeforeCloseActionDelegate = AddressOf m_frmDocumento.EditantoProfesionalesNuevoDocumento
-                        If Constantes.TORNERA Then
+                        If ComponentesDeServidor.Constantes.TORNERA Then
                             frmFichaP.FinalizingDelegate = AddressOf MostrarEstructuraDocumental
                         End If
                     End If
@@ -912,7 +912,7 @@ Public Class FormDocumentoCode
 
     Private WithEvents m_oFormAsistenteDocCambioTitulo As FormWizard
     Friend Sub LanzarAsistenteDocumentoCambioTitulo()
-        Dim eTipoRama As Constantes.TiposRamas
+        Dim eTipoRama As ComponentesDeServidor.Constantes.TiposRamas
         Dim oDocumento As New ComponentesDeServidor.RegistroDocumental.Documento
         Try
 
@@ -967,14 +967,14 @@ Public Class FormDocumentoCode
                 ' The form goes back to normal display only when works are not shown in modal
                 ' windows.
                 If Not SolteVan.EvlaRex.ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
-                    m_frmDocumento.ChangeDisplayMode(Gui.DisplayModes.Normal)
+                    m_frmDocumento.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 End If
                 m_frmDocumento.RefrescarPantalla(Nothing, Nothing)
             Else
                 m_frmDocumento.Cursor = Cursors.Default
                 ' The message is in Spanish for esp and in Galician otherwise. This is the
                 ' opposite test from the wizard title.
-                If ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.esp Then
+                If ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Spanish Then
                     WinMsgForm.ShowMsg("No se ha cambiado el Tipo del Encargo")
                 Else
                     WinMsgForm.ShowMsg("Non se cambiou o Tipo de Encomenda")

@@ -76,8 +76,8 @@ Public Class FormEstructuraDocumental
             ' the base load assigns is replaced.
             MyBase.OnLoad(e)
             m_oFormCodeHijo.InicializarMenuContextual()
-            textBoxExpediente.ChangeDisplayMode(DisplayModes.ReadOnly)
-            TextBoxTitulo.ChangeDisplayMode(DisplayModes.ReadOnly)
+            textBoxExpediente.ChangeDisplayMode(DisplayModes.View)
+            TextBoxTitulo.ChangeDisplayMode(DisplayModes.View)
         Catch exLogSaved As Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, exLogSaved.Message)
         Catch ex As Exception
@@ -145,7 +145,7 @@ Public Class FormEstructuraDocumental
         End Try
     End Sub
 
-    Protected Overrides Sub treeEstructura_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Protected Overrides Function treeEstructura_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) As Boolean
 
         Try
             MyBase.treeEstructura_AfterSelect(sender, e)
@@ -173,7 +173,7 @@ Public Class FormEstructuraDocumental
                 MyBase.Cursor = Cursors.Default
             End If
         End Try
-    End Sub
+    End Function
 
     Public Overloads Overrides Sub m_MenuIrAExpediente_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
@@ -202,7 +202,7 @@ Public Class FormEstructuraDocumental
 
             If MyBase.m_MenuAniadirFichero_Click(sender, e) Then
                 m_oFormCodeHijo.InicializaLaBarra(1, ResourcesPool.GetString("TextIncorporando"))
-                m_oFormCodeHijo.buttonGuardar_Click(Constantes.TiposAcciones.AnadirFichero)
+                m_oFormCodeHijo.buttonGuardar_Click(ComponentesDeServidor.Constantes.TiposAcciones.Agregar)
             End If
             ' These two calls run whether or not the base added a file, so they also run after a
             ' cancelled dialog.
@@ -233,7 +233,7 @@ Public Class FormEstructuraDocumental
             DesactivarGuardar(True)
             If MyBase.m_MenuSustituirFichero_Click(sender, e) Then
                 m_oFormCodeHijo.InicializaLaBarra(1, ResourcesPool.GetString("TextIncorporando"))
-                m_oFormCodeHijo.buttonGuardar_Click(Constantes.TiposAcciones.ReemplazarFichero)
+                m_oFormCodeHijo.buttonGuardar_Click(ComponentesDeServidor.Constantes.TiposAcciones.Sustituir)
             End If
 
             Try
@@ -261,6 +261,8 @@ Public Class FormEstructuraDocumental
         End Try
     End Function
 
+    ' Another version's restore action: no base handler, menu or code-class step of it exists, so it stays out.
+#If False Then
     Public Overrides Function m_MenuRestaurarFichero_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) As Boolean
 
         Try
@@ -288,6 +290,7 @@ Public Class FormEstructuraDocumental
             DesactivarGuardar(False)
         End Try
     End Function
+#End If
 
     Public Overrides Sub m_MenuFirmar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
@@ -326,7 +329,7 @@ Public Class FormEstructuraDocumental
         End Try
     End Sub
 
-    Public Overrides Function TreeEstructura_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) As Object
+    Public Overrides Function TreeEstructura_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) As String
 
         Try
             ' The base returns Object. CBool turns Nothing into False, so only an explicit True
@@ -459,7 +462,7 @@ Public Class FormEstructuraDocumental
             If MyBase.m_MenuBorrarFichero_Click(sender, e) > 0 Then
                 'Cambio de estado y lo guardo
                 MyBase.Cursor = Cursors.WaitCursor
-                m_oFormCodeHijo.buttonGuardar_Click(Constantes.TiposAcciones.BorrarFichero)
+                m_oFormCodeHijo.buttonGuardar_Click(ComponentesDeServidor.Constantes.TiposAcciones.Eliminar)
             End If
         Catch exLogSaved As Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, exLogSaved.Message)

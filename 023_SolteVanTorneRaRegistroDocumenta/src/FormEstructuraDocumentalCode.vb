@@ -93,7 +93,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 				' The full-delivery check mirrors the node's flagVisado attribute. A missing
 				' attribute counts as unchecked. The per-type setup below reads this Checked
 				' state, so it must be set first.
-				If m_frm.ObtenerValorAtributoEnNodo(nodeSeleccionado, TipoAtributos.flagVisado) Is Nothing OrElse m_frm.ObtenerValorAtributoEnNodo(nodeSeleccionado, TipoAtributos.flagVisado) = False Then
+				If m_frm.ObtenerValorAtributoEnNodo(nodeSeleccionado, TipoAtributos.EnvioCompleto) Is Nothing OrElse m_frm.ObtenerValorAtributoEnNodo(nodeSeleccionado, TipoAtributos.EnvioCompleto) = False Then
 					m_frm.m_MenuEnvioCompleto.Checked = False
 				Else : m_frm.m_MenuEnvioCompleto.Checked = True
 				End If
@@ -102,7 +102,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 					DeshabilitarTodosLosMenus()
 				Else
 					' Inicializar el menú de acuerdo a las características del nodo seleccionado
-					Select Case CType(m_frm.ObtenerValorAtributoEnNodo(nodeSeleccionado, TipoAtributos.Tipo_Nodo), TipoNodo)
+					Select Case CType(m_frm.ObtenerValorAtributoEnNodo(nodeSeleccionado, TipoAtributos.TipoNodo), TipoNodo)
 						Case TipoNodo.Carpeta
 							InicializarMenuCarpeta(nodeSeleccionado)
 						Case TipoNodo.Documento
@@ -201,8 +201,8 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 					' Full delivery can be enabled only when it is unchecked and the node allows
 					' basic structures.
 					m_frm.m_MenuEnvioCompleto.Enabled = (Not m_frm.m_MenuEnvioCompleto.Checked And m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.PermitirCrearEstructurasBasicas))
-					If m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.IdTipoDocumento) IsNot Nothing Then
-						If Not ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.IdTipoDocumento)) Then
+					If m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.IdTipoDocumentoTitulo) IsNot Nothing Then
+						If Not ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.IdTipoDocumentoTitulo)) Then
 							If m_frm.m_MenuAniadirDirectorio IsNot Nothing Then m_frm.m_MenuAniadirDirectorio.Enabled = Not m_frm.m_MenuEnvioCompleto.Checked
 						End If
 					End If
@@ -252,13 +252,13 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 					If m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.CodigoSubfase) IsNot Nothing AndAlso Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.CodigoSubfase).isnothing Then
 					End If
 					If m_frm.m_MenuGestionarDirectoriosFasesTemporales IsNot Nothing Then m_frm.m_MenuGestionarDirectoriosFasesTemporales.Enabled = False
-					If m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.TipoEstructura) = TiposEstructuras.Fichero Then
+					If m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstructuraIdTipoEstructura) = TiposEstructuras.Fichero Then
 						If m_frm.m_MenuBorrarDirectorio IsNot Nothing Then m_frm.m_MenuBorrarDirectorio.Enabled = False
 					Else : m_frm.m_MenuBorrarDirectorio.Enabled = Not m_frm.m_MenuEnvioCompleto.Checked
 					End If
 					' Files can be added only when the template accepts changes and
 					' EstatusInformatico is not 100.
-					m_frm.m_MenuAniadirFichero.Enabled = (m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.TemplateAceptaModif) And Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstatusInformatico) = 100)
+					m_frm.m_MenuAniadirFichero.Enabled = (m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.TemplateAceptaModif) And Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.ArchivoEstatusInformatico) = 100)
 
 				End If
 				m_frm.m_MenuEnvioCompleto.Enabled = False
@@ -404,7 +404,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 
 		Friend Function buttonGuardar_Click() As Boolean
 			Try
-				buttonGuardar_Click(TiposAcciones.Guardar)
+				buttonGuardar_Click(TiposAcciones.Ninguna)
 			Catch ex As Exception
 				Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
 				Throw New Generic.Log.LogSavedException
@@ -424,7 +424,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 
 				sXmlEntrega = m_frm.GenerarXMLEntrega()
 				oEstructuraDocumental = New EstructuraDocumental
-				sXmlEstructura = oEstructuraDocumental.ConsolidaEstructuraDocumental(sXmlEntrega, EstadoDeUsuario.UsuarioConectado)
+				sXmlEstructura = oEstructuraDocumental.ConsolidaEstructuraDocumental(sXmlEntrega, New Object() {EstadoDeUsuario.UsuarioConectado})
 				xmlDocret = New XmlDocument
 				xmlDocret.LoadXml(sXmlEstructura)
 				' Files are copied only when the structure was not just signed and the action is
@@ -456,7 +456,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 				End Try
 
 
-				Me.buttonGuardar_Click = True
+				buttonGuardar_Click = True
 
 				m_frm.m_bCambiosEstructuraDocumental = False
 
@@ -514,7 +514,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 			Try
 
 				m_frm.ProgressBarWorking.CreateControl()
-				m_frm.ProgressBarWorking.WorkingMode = WinProgressBar.ProgressWorkingMode.Continuous
+				m_frm.ProgressBarWorking.WorkingMode = WinProgressBar.ProgressWorkingMode.Sequential
 				m_frm.ProgressBarWorking.BorderStyle = BorderStyle.None
 				' The bar never has more than NSTEPS (40) segments. Larger counts are scaled in
 				' ActualizaBarraProgreso.
@@ -613,15 +613,15 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 					If xNodo.Attributes(ATRIBUTO_ID_FICHERO_CLIENTE).Value IsNot Nothing AndAlso xNodo.Attributes(ATRIBUTO_ID_FICHERO_CLIENTE).Value <> "" Then
 						valCliente = xNodo.Attributes(ATRIBUTO_ID_FICHERO_CLIENTE).Value
 					End If
-					nodo = Me.m_frm.BuscarNodoPorAtributo(Me.m_frm.treeEstructura.Nodes(0), TipoAtributos.IdFicheroCliente, valCliente)
-					If m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.flagSubirAServidor) = True Then
+					nodo = Me.m_frm.BuscarNodoPorAtributo(Me.m_frm.treeEstructura.Nodes(0), TipoAtributos.ArchivoIdCliente, valCliente)
+					If m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.ArchivoSubirAServidor) = True Then
 						valNulo = m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.IdArchivoAbsoluto)
 						If valNulo Is Nothing OrElse valNulo Is DBNull.Value Then
 							iAbsoluta = -1
 						Else
 							iAbsoluta = CType(valNulo, Integer)
 						End If
-						sFichDestino = CType(m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.RutaAbsoluta), String)
+						sFichDestino = CType(m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.ArchivoRutaCliente), String)
 						iIdArchivo = xNodo.Attributes(ATRIBUTO_ID).Value
 						cmdComando = m_frm.dbCmdInsertarArchivoPorSubir(iIdArchivo, sFichDestino, iAbsoluta)
 						Database.Item("DBCache").ExecuteQuery(cmdComando)
@@ -646,13 +646,13 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 					If xNodo.Attributes(ATRIBUTO_ID_FICHERO_CLIENTE).Value IsNot Nothing AndAlso xNodo.Attributes(ATRIBUTO_ID_FICHERO_CLIENTE).Value <> "" Then
 						valCliente = xNodo.Attributes(ATRIBUTO_ID_FICHERO_CLIENTE).Value
 					End If
-					nodo = Me.m_frm.BuscarNodoPorAtributo(Me.m_frm.treeEstructura.Nodes(0), TipoAtributos.IdFicheroCliente, valCliente)
+					nodo = Me.m_frm.BuscarNodoPorAtributo(Me.m_frm.treeEstructura.Nodes(0), TipoAtributos.ArchivoIdCliente, valCliente)
 					' The server structure id is stored on every file node, whether or not it is
 					' uploaded in this pass.
-					m_frm.AsignarAtributoANodo(nodo, "IdEstructura", TipoAtributos.IdEstructura, False, GetType(System.Int32), iIdEstructura)
-					If m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.flagSubirAServidor) = True Then
+					m_frm.AsignarAtributoANodo(nodo, "IdEstructura", TipoAtributos.EstructuraIdEstructura, False, GetType(System.Int32), iIdEstructura)
+					If m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.ArchivoSubirAServidor) = True Then
 						' Se mueve el documento a la ruta definitiva en tortafen
-						iIdExpedFondo = CType(m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.IdFase), Integer)
+						iIdExpedFondo = CType(m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.IdDocumento), Integer)
 						origen = oEstructuraDocumental.DameRutaDeFichero(m_frm.m_iIdExpediente, iIdExpedFondo, iIdEstructura)
 						path = origen + nodo.Text
 						' The folder part is cut at the last backslash of the combined relative
@@ -662,7 +662,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 						Try
 							' Overwrites any file of the same name. A failed copy marks the whole
 							' upload as failed but does not stop the loop.
-							System.IO.File.Copy(CType(m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.RutaAbsoluta), String), sRutaEntrega & "\" & path, True)
+							System.IO.File.Copy(CType(m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.ArchivoRutaCliente), String), sRutaEntrega & "\" & path, True)
 						Catch ex As Exception
 							bRes = False
 						End Try
@@ -671,31 +671,31 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 						' FicheroVisadoOPresentado.
 						If System.IO.File.Exists(sRutaEntrega & "\" & path) Then
 							iIdArchivoValido = oEstructuraDocumental.ArchivoValido(origen + nodo.Text, iIdEstructura, iAbsoluta)
-							m_frm.AsignarAtributoANodo(nodo, "IdArchivo", TipoAtributos.IdArchivo, False, GetType(System.Int32), iIdArchivoValido)
-							m_frm.AsignarAtributoANodo(nodo, "SubirAServidor", TipoAtributos.flagSubirAServidor, True, GetType(System.Boolean), False)
-							m_frm.AsignarAtributoANodo(nodo, "EstatusInformatico", TipoAtributos.EstadoInformatico, False, GetType(TiposEstadosInformaticos), TiposEstadosInformaticos.FicheroVisadoOPresentado)
-							m_frm.AsignarAtributoANodo(nodo, "RutaServidor", TipoAtributos.RutaServidor, True, GetType(System.String), origen + nodo.Text)
+							m_frm.AsignarAtributoANodo(nodo, "IdArchivo", TipoAtributos.ArchivoIdArchivo, False, GetType(System.Int32), iIdArchivoValido)
+							m_frm.AsignarAtributoANodo(nodo, "SubirAServidor", TipoAtributos.ArchivoSubirAServidor, True, GetType(System.Boolean), False)
+							m_frm.AsignarAtributoANodo(nodo, "EstatusInformatico", TipoAtributos.ArchivoEstatusInformatico, False, GetType(TiposEstadosInformaticos), TiposEstadosInformaticos.FicheroVisadoOPresentado)
+							m_frm.AsignarAtributoANodo(nodo, "RutaServidor", TipoAtributos.ArchivoRutaServidor, True, GetType(System.String), origen + nodo.Text)
 							cmdBorrarArchivo = m_frm.dbCmdBorrarArchivoPorSubir(iIdEstructura)
 							Database.Item("DBCache").ExecuteQuery(cmdBorrarArchivo)
 						End If
-					ElseIf m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.TipoFormato) = TratamientoFormatoDocumento.FormatoFisico Then
+					ElseIf m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.Formato) = TratamientoFormatoDocumento.Fisico Then
 						' Se mueven los archivos con formato que están en la ruta de entrega y ya existen
 						' en prod.
 						oArchivoConFormato = nodo
 						' Walks up to the owning Documento node, because the signed-off flag is
 						' read from the document and not from the file.
-						While Not CType(m_frm.ObtenerValorAtributoEnNodo(oArchivoConFormato, TipoAtributos.Tipo_Nodo), Integer) = TipoNodo.Documento
+						While Not CType(m_frm.ObtenerValorAtributoEnNodo(oArchivoConFormato, TipoAtributos.TipoNodo), Integer) = TipoNodo.Documento
 							oArchivoConFormato = oArchivoConFormato.Parent
 						End While
-						If m_frm.ObtenerValorAtributoEnNodo(oArchivoConFormato, TipoAtributos.flagVisado) = True Then
-							If m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.RutaServidor) IsNot Nothing Then
-								sFichDestino = sRutaEntrega & "\" & m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.RutaServidor)
+						If m_frm.ObtenerValorAtributoEnNodo(oArchivoConFormato, TipoAtributos.EnvioCompleto) = True Then
+							If m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.ArchivoRutaServidor) IsNot Nothing Then
+								sFichDestino = sRutaEntrega & "\" & m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.ArchivoRutaServidor)
 								' Only server routes that contain "ENTREGA" are moved to the final
 								' folder. Any other route is taken as already moved, and this is
 								' only written to the console.
 								If sFichDestino.LastIndexOf("ENTREGA") > -1 Then
-									sRutaFichero = sRutaEntrega & "\" & oEstructuraDocumental.DameRutaDeFichero(m_frm.m_iIdExpediente, CType(m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.IdFase), Integer), iIdEstructura) & Generic.ServiceComponents.IOUtils.GetFileNameFromPath(sFichDestino)
-									oEstructuraDocumental.MoverArchivo(m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.IdArchivo), sFichDestino, sRutaFichero)
+									sRutaFichero = sRutaEntrega & "\" & oEstructuraDocumental.DameRutaDeFichero(m_frm.m_iIdExpediente, CType(m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.IdDocumento), Integer), iIdEstructura) & Generic.ServiceComponents.IOUtils.GetFileNameFromPath(sFichDestino)
+									oEstructuraDocumental.MoverArchivo(m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.ArchivoIdArchivo), sFichDestino, sRutaFichero)
 								Else
 									Console.WriteLine("El archivo {0} ya fue movido de la entrega a la ruta definitiva.", sFichDestino)
 								End If
@@ -757,7 +757,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 			Try
 				nodo = m_frm.treeEstructura.SelectedNode
 				With m_frm
-					If .ObtenerValorAtributoEnNodo(nodo, TipoAtributos.Tipo_Nodo) = TipoNodo.Archivo Then
+					If .ObtenerValorAtributoEnNodo(nodo, TipoAtributos.TipoNodo) = TipoNodo.Archivo Then
 						If (m_frm.listViewDetalles.Items.Count = 1) Then
 							AbrirArchivoListViewDetalles(Nothing)
 						End If
@@ -791,7 +791,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 		Friend Sub m_MenuIrADocumento_Click()
 			Try
 				Dim frm As FormDocumento
-				Dim idFase As Integer = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdFase)
+				Dim idFase As Integer = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDocumento)
 				m_frm.Cursor = Cursors.WaitCursor
 				frm = New FormDocumento(m_frm.m_iIdExpediente, idFase)
 				UtilidadesCE.MostrarModal(frm, 395, 822, m_frm, FormBorderStyle.FixedSingle, False)
@@ -815,7 +815,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 		Friend Sub m_MenuIraEncargo_Click()
 			Try
 				Dim frm As FormDocumento
-				Dim idFase As Integer = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdFaseEncargo)
+				Dim idFase As Integer = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDocEncomenda)
 				' An IdFaseEncargo of 0 or less opens nothing.
 				If idFase > 0 Then
 					m_frm.Cursor = Cursors.WaitCursor
@@ -841,19 +841,19 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 		Friend Sub m_MenuIrAIncidencias_Click()
 			Try
 				Dim frmIncidencias As FormIncidenciasDocumentoNuevo
-				Dim idFase As Integer = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdFase)
-				Dim idTipoFormato As Integer = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.TipoFormato)
+				Dim idFase As Integer = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDocumento)
+				Dim idTipoFormato As Integer = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.Formato)
 				Dim idTipoDoc As Integer
-				Dim idTipoAgrupacion As Integer = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.TipoAgrupacion)
+				Dim idTipoAgrupacion As Integer = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDelegacionTramite)
 
-				idTipoDoc = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoDocumento)
+				idTipoDoc = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoDocumentoTitulo)
 				frmIncidencias = New FormIncidenciasDocumentoNuevo(m_frm.m_iIdExpediente, idFase, idTipoFormato, idTipoDoc, idTipoAgrupacion)
 				Dim sCodFase As String = m_frm.textBoxExpediente.Text & ", " & idFase
 				frmIncidencias.CodigoDocumento = sCodFase
 
 				' Shown non-modally unless both TORNERA and modal works are on. In modal mode the
 				' width is 1084 when ColumnasIncidencias is "3", and 804 otherwise.
-				If Not TORNERA Or Not ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
+				If Not ComponentesDeServidor.Constantes.TORNERA Or Not ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
 					m_frm.OnFormShow(frmIncidencias, True)
 				Else
 					If ComponentesDeServidor.Utilidades.DameValorDeAtributo("ColumnasIncidencias") <> "3" Then
@@ -877,8 +877,8 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 
 				' Depends on the TipoNodo order. Only Documento and the values declared after it
 				' open technical data.
-				If Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.Tipo_Nodo) >= TipoNodo.Documento Then
-					Dim frmDatosTecnicos As WinForm = UtilidadesCE.IrADatosTecnicos(Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.FechaAceptacion), Me.m_frm.m_iIdExpediente, Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdFase), Me.m_frm.textBoxExpediente.Text, Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.EstadoDocumento), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.TipoFormato), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.flagVisado), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoDocumento), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.TipoAgrupacion), 0)
+				If Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.TipoNodo) >= TipoNodo.Documento Then
+					Dim frmDatosTecnicos As WinForm = UtilidadesCE.IrADatosTecnicos(Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.FechaEntrada), Me.m_frm.m_iIdExpediente, Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDocumento), Me.m_frm.textBoxExpediente.Text, Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoTrabajo), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.Formato), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.EnvioCompleto), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoDocumentoTitulo), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDelegacionTramite), 0)
 					If frmDatosTecnicos IsNot Nothing Then UtilidadesCE.MostrarModal(frmDatosTecnicos, -1, 840, Me.m_frm)
 				End If
 
@@ -894,7 +894,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 
 		Friend Sub MuestraDatosEconomicos()
 			Try
-				Dim frmConceptosEconomicos As New FormConceptosEconomicos(m_frm.m_iIdExpediente, m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdFase), m_frm.textBoxExpediente.Text, m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.EstadoDocumento), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.TipoFormato), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.flagVisado), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoDocumento), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.TipoAgrupacion))
+				Dim frmConceptosEconomicos As New FormConceptosEconomicos(m_frm.m_iIdExpediente, m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDocumento), m_frm.textBoxExpediente.Text, m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoTrabajo), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.Formato), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.EnvioCompleto), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoDocumentoTitulo), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDelegacionTramite))
 				UtilidadesCE.MostrarModal(frmConceptosEconomicos, 296, 818, m_frm, FormBorderStyle.FixedSingle, True)
 			Catch excp As Generic.Log.LogSavedException
 				Throw excp
@@ -960,10 +960,10 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 					If xNodo.Attributes(ATRIBUTO_ID_FICHERO_CLIENTE).Value IsNot Nothing AndAlso xNodo.Attributes(ATRIBUTO_ID_FICHERO_CLIENTE).Value <> "" Then
 						iIdFichDesdeCliente = xNodo.Attributes(ATRIBUTO_ID_FICHERO_CLIENTE).Value
 					End If
-					nodo = m_frm.BuscarNodoPorAtributo(m_frm.treeEstructura.Nodes(0), TipoAtributos.IdFicheroCliente, iIdFichDesdeCliente)
-					If m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.flagSubirAServidor) = True Then
+					nodo = m_frm.BuscarNodoPorAtributo(m_frm.treeEstructura.Nodes(0), TipoAtributos.ArchivoIdCliente, iIdFichDesdeCliente)
+					If m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.ArchivoSubirAServidor) = True Then
 						iIdEstructura = xNodo.Attributes(ATRIBUTO_ID).Value
-						oEstructura.BorrarEstructuraPorId(iIdEstructura, SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado)
+						oEstructura.BorrarEstructuraPorId(iIdEstructura, New Object() {SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado})
 						cmdBorrarEstr = m_frm.dbCmdBorrarArchivoPorSubir(iIdEstructura)
 						Database.Item("DBCache").ExecuteQuery(cmdBorrarEstr)
 						sNodosNoOk = sNodosNoOk & vbCrLf & " - " & nodo.Text
@@ -997,7 +997,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 				Database.Item("DBCache").GetDataSetFromQuery(dbCmdArchivos, ColRutasAbsolutas, "Archivos")
 				For i = 0 To ColRutasAbsolutas.Tables(0).Rows.Count - 1
 					iIdArchivoAbsoluto = ColRutasAbsolutas.Tables(0).Rows(i).Item("id_estructura")
-					oEstructuraDocumental.BorrarEstructuraPorId(iIdArchivoAbsoluto, EstadoDeUsuario.UsuarioConectado)
+					oEstructuraDocumental.BorrarEstructuraPorId(iIdArchivoAbsoluto, New Object() {EstadoDeUsuario.UsuarioConectado})
 					dbCmdArchivos = m_frm.dbCmdBorrarArchivoPorSubir(iIdArchivoAbsoluto)
 					Database.Item("DBCache").ExecuteQuery(dbCmdArchivos)
 				Next
@@ -1032,7 +1032,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 				For i = 0 To ColRutasAbsolutas.Tables(0).Rows.Count - 1
 					If ColRutasAbsolutas.Tables(0).Rows(i).Item("ruta").ToString().Trim() = "" Then
 						iIdArchivoAbsoluto = ColRutasAbsolutas.Tables(0).Rows(i).Item("id_estructura")
-						oEstructuraDocumental.BorrarEstructuraPorId(iIdArchivoAbsoluto, EstadoDeUsuario.UsuarioConectado)
+						oEstructuraDocumental.BorrarEstructuraPorId(iIdArchivoAbsoluto, New Object() {EstadoDeUsuario.UsuarioConectado})
 						dbCmdArchivos = m_frm.dbCmdBorrarArchivoPorSubir(iIdArchivoAbsoluto)
 						Database.Item("DBCache").ExecuteQuery(dbCmdArchivos)
 					End If
@@ -1151,17 +1151,17 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 				End If
 				If oLvwItem IsNot Nothing Then
 					sRutaBase = System.Configuration.ConfigurationSettings.AppSettings.Get(KEY_DIRECTORIO_BASE_REMOTO)
-					tratamiento = m_frm.ObtenerValorAtributoEnListView(oLvwItem, TipoAtributos.TipoFormato)
+					tratamiento = m_frm.ObtenerValorAtributoEnListView(oLvwItem, TipoAtributos.Formato)
 					' Abre el fichero asociado al tipo de formato físico
-					If tratamiento = TratamientoFormatoDocumento.FormatoFisico Then
-						iId = m_frm.ObtenerValorAtributoEnListView(oLvwItem, TipoAtributos.IdArchivo)
+					If tratamiento = TratamientoFormatoDocumento.Fisico Then
+						iId = m_frm.ObtenerValorAtributoEnListView(oLvwItem, TipoAtributos.ArchivoIdArchivo)
 						If iId IsNot Nothing Then
 							iIdArchivo = iId
 						Else
 							iIdArchivo = 0
 						End If
-						nodo = m_frm.BuscarNodoPorAtributo(m_frm.treeEstructura.Nodes(0), TipoAtributos.IdFicheroCliente, m_frm.ObtenerValorAtributoEnListView(oLvwItem, TipoAtributos.IdFicheroCliente))
-						path = m_frm.ObtenerValorAtributoEnListView(oLvwItem, TipoAtributos.RutaAbsoluta)
+						nodo = m_frm.BuscarNodoPorAtributo(m_frm.treeEstructura.Nodes(0), TipoAtributos.ArchivoIdCliente, m_frm.ObtenerValorAtributoEnListView(oLvwItem, TipoAtributos.ArchivoIdCliente))
+						path = m_frm.ObtenerValorAtributoEnListView(oLvwItem, TipoAtributos.ArchivoRutaCliente)
 						If iIdArchivo = 0 Then
 							If File.Exists(path) Then
 								Generic.ServiceComponents.IOUtils.StartFile(path)
@@ -1171,7 +1171,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 
 							End If
 						Else
-							path = m_frm.ObtenerValorAtributoEnListView(oLvwItem, TipoAtributos.RutaServidor)
+							path = m_frm.ObtenerValorAtributoEnListView(oLvwItem, TipoAtributos.ArchivoRutaServidor)
 							path = System.Configuration.ConfigurationSettings.AppSettings.Get(FormEstructuraDocumentalCode.KEY_DIRECTORIO_BASE_REMOTO) + "\" + path
 							If File.Exists(path) Then
 								Generic.ServiceComponents.IOUtils.StartFile(path)
@@ -1210,7 +1210,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 				Dim sCodExp As String
 				Dim validacion As Boolean
 				Dim frmDatosTecnicos As WinForm
-				frmDatosTecnicos = UtilidadesCE.IrADatosTecnicos(Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.FechaAceptacion), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdExpediente), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdFase), Me.m_frm.textBoxExpediente.Text & ", " & Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdFase), 1, Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.TipoFormato), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.flagVisado), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoDocumento), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.TipoAgrupacion), 0)
+				frmDatosTecnicos = UtilidadesCE.IrADatosTecnicos(Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.FechaEntrada), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdExpediente), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDocumento), Me.m_frm.textBoxExpediente.Text & ", " & Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDocumento), 1, Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.Formato), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.EnvioCompleto), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoDocumentoTitulo), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDelegacionTramite), 0)
 				If frmDatosTecnicos IsNot Nothing Then m_frm.OnFormShow(CType(frmDatosTecnicos, WinForm), True)
 			Catch excp As Generic.Log.LogSavedException
 				Throw excp
@@ -1227,9 +1227,9 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 		Private Sub InicializaMenusFicheros(ByVal oNodoSeleccionado As TreeNode)
 			Try
 				Dim bFichFasesTemporales As Boolean
-				bFichFasesTemporales = m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.flagVisado)
+				bFichFasesTemporales = m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EnvioCompleto)
 
-				If m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.Tipo_Nodo) = TipoNodo.Archivo Then
+				If m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.TipoNodo) = TipoNodo.Archivo Then
 					If bFichFasesTemporales Or m_frm.bModoHistorico Or m_frm.bModoVistatematica Then
 						m_frm.m_MenuBorrarFichero.Enabled = False
 						m_frm.m_MenusubirordenFichero.Enabled = False
@@ -1240,7 +1240,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 							m_frm.m_MenurestaurarFicherosExcluidos.Enabled = False
 						End If
 					Else
-						m_frm.m_MenuFirmar.Enabled = (Not bFichFasesTemporales And Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstatusInformatico) = 100)
+						m_frm.m_MenuFirmar.Enabled = (Not bFichFasesTemporales And Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.ArchivoEstatusInformatico) = 100)
 						' Deletion is allowed when PermitirEliminarFichero is 0 or IdFlujo is 1.
 						m_frm.m_MenuBorrarFichero.Enabled = (Not bFichFasesTemporales And (m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.PermitirEliminarFichero) = 0 Or m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.IdFlujo) = 1))
 						m_frm.m_MenusubirordenFichero.Enabled = True
@@ -1264,7 +1264,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 					End If
 					' Without the restore menu, replacing follows the delete option and is also
 					' blocked when EstatusInformatico is 100.
-					If m_frm.m_MenurestaurarFichero Is Nothing AndAlso m_frm.m_MenuSustituirFichero IsNot Nothing Then m_frm.m_MenuSustituirFichero.Enabled = m_frm.m_MenuBorrarFichero.Enabled And Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstatusInformatico) = 100
+					If m_frm.m_MenurestaurarFichero Is Nothing AndAlso m_frm.m_MenuSustituirFichero IsNot Nothing Then m_frm.m_MenuSustituirFichero.Enabled = m_frm.m_MenuBorrarFichero.Enabled And Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.ArchivoEstatusInformatico) = 100
 				Else
 					If m_frm.m_MenusubirordenFichero IsNot Nothing Then m_frm.m_MenusubirordenFichero.Enabled = False
 					If m_frm.m_MenubajarordenFichero IsNot Nothing Then m_frm.m_MenubajarordenFichero.Enabled = False
@@ -1279,11 +1279,11 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 							Else
 								' Restoring excluded files is offered on every node that is not
 								' signed off, except the case file and folder nodes.
-								m_frm.m_MenurestaurarFicherosExcluidos.Enabled = (Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.Tipo_Nodo) = TipoNodo.Expediente And Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.Tipo_Nodo) = TipoNodo.Carpeta)
+								m_frm.m_MenurestaurarFicherosExcluidos.Enabled = (Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.TipoNodo) = TipoNodo.Expediente And Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.TipoNodo) = TipoNodo.Carpeta)
 							End If
 						End If
 					End If
-					If m_frm.m_MenurestaurarFichero Is Nothing AndAlso m_frm.m_MenuSustituirFichero IsNot Nothing Then m_frm.m_MenuSustituirFichero.Enabled = m_frm.m_MenuBorrarFichero.Enabled And Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstatusInformatico) = 100
+					If m_frm.m_MenurestaurarFichero Is Nothing AndAlso m_frm.m_MenuSustituirFichero IsNot Nothing Then m_frm.m_MenuSustituirFichero.Enabled = m_frm.m_MenuBorrarFichero.Enabled And Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.ArchivoEstatusInformatico) = 100
 				End If
 			Catch excp As Generic.Log.LogSavedException
 				Throw excp
@@ -1383,7 +1383,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 
 				bModoFormatoDinamico = hChoice("DOCUMENTONUEVOCOPIARCOLEGIADOS") And Not (hChoice("DOCUMENTOMODOCOMUNICACIONENCOMENDA"))
 
-				iidDocumento = oDocumento.GuardarDocumentoTrabajoNuevoAsistente(iIdexpediente, hChoice("DOCUMENTONUEVODATOS"), hChoice("DOCUMENTONUEVOIDTIPOGRUPOTEMATICO"), hChoice("DOCUMENTONUEVOIDTIPOTRAMITEMUNICIPAL"), iAltaColegiados, ResourcesPool.ActualLanguage, bModoFormatoDinamico, EstadoDeUsuario.UsuarioConectado)
+				iidDocumento = oDocumento.GuardarDocumentoTrabajoNuevoAsistente(iIdexpediente, hChoice("DOCUMENTONUEVODATOS"), hChoice("DOCUMENTONUEVOIDTIPOGRUPOTEMATICO"), hChoice("DOCUMENTONUEVOIDTIPOTRAMITEMUNICIPAL"), iAltaColegiados, ResourcesPool.ActualLanguage, bModoFormatoDinamico, New Object() {EstadoDeUsuario.UsuarioConectado})
 				If hChoice("DOCUMENTOMODOCOMUNICACIONENCOMENDA") Then
 					m_frm.BringToFront()
 					' In assignment-notice mode the new document is expected to have title id 219,

@@ -151,7 +151,7 @@ Public Class FormExpedienteCode
                                                                                 hChoice("DOCUMENTONUEVOIDTIPOTRAMITEMUNICIPAL"), _
                                                                                 CByte(iEnvioAdministracion), CInt(ResourcesPool.ActualLanguage), _
                                                                                 bGuardarColegiados, _
-                                                                                EvlaRex.EstadoDeUsuario.UsuarioConectado)
+                                                                                New Object() {EvlaRex.EstadoDeUsuario.UsuarioConectado})
 
             m_frmExpediente.RefrescarPantalla(Nothing, Nothing)
             m_frmExpediente.Refresh()
@@ -627,7 +627,7 @@ Public Class FormExpedienteCode
         ' el evento click no estaba definido en el control
         Try
             ' si esta cremallando no hacemos intercepcion
-            If m_frmExpediente.DisplayMode = DisplayModes.Zipping Then
+            If m_frmExpediente.DisplayMode = DisplayModes.View Then
                 Exit Sub
             End If
 

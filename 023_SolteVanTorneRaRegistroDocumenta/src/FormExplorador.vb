@@ -114,19 +114,19 @@ Namespace SolteVan.TorneRa.RegistroDocumental
                 With UcExploradorExpedientes1
                     ' Routes on the type attribute of the selected node. An Anotacion node, or any
                     ' type not listed here, opens nothing and only returns focus to the explorer.
-                    If .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, TipoAtributos.Tipo) = EvlaRex.RegistroDocumental.TipoNodo.Expediente Then
+                    If .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = EvlaRex.RegistroDocumental.TipoNodo.Expediente Then
                         TreeWiewIrAExpediente_Click(.TreeView.SelectedNode)
-                    ElseIf .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, TipoAtributos.Tipo) = EvlaRex.RegistroDocumental.TipoNodo.Documento Then
+                    ElseIf .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = EvlaRex.RegistroDocumental.TipoNodo.Documento Then
                         TreeWiewIrADocumento_Click(UcExploradorExpedientes1.TreeView.SelectedNode)
-                    ElseIf .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, TipoAtributos.Tipo) = UcExploradorExpedientes.TipoNodo.DatosTecnicos Then
+                    ElseIf .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.DatosTecnicos Then
                         TreeWiewIrADatosTecnicos_Click(.TreeView.SelectedNode)
-                    ElseIf .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, TipoAtributos.Tipo) = UcExploradorExpedientes.TipoNodo.EstructuraDocumental Then
+                    ElseIf .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.EstructuraDocumental Then
                         TreeWiewIrAEstructuradocumental_Click(.TreeView.SelectedNode)
-                    ElseIf .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, TipoAtributos.Tipo) = UcExploradorExpedientes.TipoNodo.DatosEconomicos Then
+                    ElseIf .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.DatosEconomicos Then
                         TreeWiewIrADatosEconomicos_Click(.TreeView.SelectedNode)
-                    ElseIf .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, TipoAtributos.Tipo) = UcExploradorExpedientes.TipoNodo.Incidencias Then
+                    ElseIf .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Incidencias Then
                         TreeWiewIrAIncidencias_Click(.TreeView.SelectedNode)
-                    ElseIf .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, TipoAtributos.Tipo) = UcExploradorExpedientes.TipoNodo.Anotacion Then
+                    ElseIf .ObtenerValorAtributoEnNodo(.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Aviso Then
                     End If
                     .Focus()
                 End With
@@ -146,19 +146,19 @@ Namespace SolteVan.TorneRa.RegistroDocumental
                 With UcExploradorExpedientes1
                     ' The documents tree uses EstructuraDocumentalDocs where the case-file tree
                     ' uses EstructuraDocumental, and both lead to the same structure form.
-                    If .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, TipoAtributos.Tipo) = UcExploradorExpedientes.TipoNodo.Expediente Then
+                    If .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Expediente Then
                         TreeWiewIrAExpediente_Click(.TreeViewDocs.SelectedNode)
-                    ElseIf .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, TipoAtributos.Tipo) = UcExploradorExpedientes.TipoNodo.Documento Then
+                    ElseIf .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Documento Then
                         TreeWiewIrADocumento_Click(.TreeViewDocs.SelectedNode)
-                    ElseIf .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, TipoAtributos.Tipo) = UcExploradorExpedientes.TipoNodo.DatosTecnicos Then
+                    ElseIf .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.DatosTecnicos Then
                         TreeWiewIrADatosTecnicos_Click(.TreeViewDocs.SelectedNode)
-                    ElseIf .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, TipoAtributos.Tipo) = UcExploradorExpedientes.TipoNodo.EstructuraDocumentalDocs Then
+                    ElseIf .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.EstructuraDocumentalArchivos Then
                         TreeWiewIrAEstructuradocumental_Click(.TreeViewDocs.SelectedNode)
-                    ElseIf .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, TipoAtributos.Tipo) = UcExploradorExpedientes.TipoNodo.DatosEconomicos Then
+                    ElseIf .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.DatosEconomicos Then
                         TreeWiewIrADatosEconomicos_Click(.TreeViewDocs.SelectedNode)
-                    ElseIf .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, TipoAtributos.Tipo) = UcExploradorExpedientes.TipoNodo.Incidencias Then
+                    ElseIf .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Incidencias Then
                         TreeWiewIrAIncidencias_Click(.TreeViewDocs.SelectedNode)
-                    ElseIf .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, TipoAtributos.Tipo) = UcExploradorExpedientes.TipoNodo.Anotacion Then
+                    ElseIf .ObtenerValorAtributoEnNodo(.TreeViewDocs.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Aviso Then
                     End If
                     .Focus()
                 End With
@@ -178,7 +178,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 
                 ' An id of 0 does nothing. An id of -1 marks the entry for creating a new
                 ' expediente. Any other value opens that expediente.
-                Dim iId As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID)
+                Dim iId As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdExpediente)
                 Select Case iId
                     Case 0
                     Case -1
@@ -186,7 +186,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
                         ' Or and And do not short-circuit, so the CodDelegacionDigital setting is
                         ' read and converted with CDbl even when TORNERA is set. Outside
                         ' TORNERA, users of that delegation get a message instead of the form.
-                        If Constantes.TORNERA Or Not EvlaRex.EstadoDeUsuario.CodigoDelegacion = CDbl(Configuration.ConfigurationSettings.AppSettings.Get("CodDelegacionDigital")) Then
+                        If ComponentesDeServidor.Constantes.TORNERA Or Not EvlaRex.EstadoDeUsuario.CodigoDelegacion = CDbl(Configuration.ConfigurationSettings.AppSettings.Get("CodDelegacionDigital")) Then
                             ' Creation also needs a non-empty last-sync date and a user entity id
                             ' above 0, or below 0 for a user who is not an architect. Outside
                             ' TORNERA a failed check shows nothing.
@@ -194,7 +194,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
                                 frmAltaExpediente = New FormExpediente()
                                 MyBase.OnFormShow(frmAltaExpediente, True)
                             Else
-                                If Constantes.TORNERA Then
+                                If ComponentesDeServidor.Constantes.TORNERA Then
                                     WinMsgForm.ShowMsg(ResourcesPool.GetString("TextAunNoSeHaSincronizadosinPreguntar"))
                                 End If
                             End If
@@ -223,8 +223,8 @@ Namespace SolteVan.TorneRa.RegistroDocumental
             Try
                 Me.Cursor = Cursors.WaitCursor
 
-                Dim iIdExpediente As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID)
-                Dim iIdDocumento As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO)
+                Dim iIdExpediente As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdExpediente)
+                Dim iIdDocumento As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdDocumento)
                 ' A positive id opens the existing document, either through the document form or,
                 ' when the user's modal-work setting is on, through its structure. Here the choice
                 ' does not depend on TORNERA.
@@ -245,7 +245,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 
                     ' When this check fails, nothing is shown. Calling MenuNuevoDocumento directly
                     ' would show the requirements message instead.
-                    If Utilidades.ComprobarNuevasTablasTipos Then
+                    If EvlaRex.RegistroDocumental.Utilidades.ComprobarNuevasTablasTipos Then
 
                         MenuNuevoDocumento(iIdExpediente)
                     End If
@@ -263,7 +263,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
         Private Sub TreeWiewIrAEstructuradocumental_Click(ByVal tNode As TreeNode)
             Try
                 Me.Cursor = Cursors.WaitCursor
-                Dim iIdExpediente As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID)
+                Dim iIdExpediente As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdExpediente)
                 Dim oFormEstructuraDocumental As New FormEstructuraDocumental(iIdExpediente)
                 MyBase.OnFormShow(oFormEstructuraDocumental, True)
             Catch ex As LogSavedException
@@ -281,31 +281,32 @@ Namespace SolteVan.TorneRa.RegistroDocumental
             Try
                 Me.Cursor = Cursors.WaitCursor
 
-                Dim iIdExpediente As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID)
+                Dim iIdExpediente As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdExpediente)
                 ' On technical-data nodes the attribute slots carry other meanings: ID_DOCUMENTO
                 ' holds the iteration, COMISION_PREFIJO the registration date and ID_DOCUMENTO_RF
                 ' the technical-data document id. A value above 255 overflows the Byte conversion
                 ' and is logged as an error.
-                Dim bIteracciond As Byte = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO)
-                Dim eTipoFormato As Constantes.TiposFormatos = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_TIPO_FORMATO)
-                Dim eTipoTrabajo As Constantes.TiposTrabajos = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.TIPO_TRABAJO)
+                Dim bIteracciond As Byte = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdDocumento)
+                Dim eTipoFormato As ComponentesDeServidor.Constantes.TiposFormatos = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.Formato)
+                Dim eTipoTrabajo As ComponentesDeServidor.Constantes.TiposTrabajos = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdTipoTrabajo)
                 Dim iDocumentoAsociado As Integer
                 ' A DBNull associated document leaves the id at its default of 0.
-                If UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO_ASOCIADO) Is DBNull.Value = False Then
-                    iDocumentoAsociado = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO_ASOCIADO)
+                If UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdTipoDocumentoTitulo) Is DBNull.Value = False Then
+                    iDocumentoAsociado = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdTipoDocumentoTitulo)
                 End If
-                Dim bIsla As Byte = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_ISLA)
-                Dim sCodExpediente As String = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.DESCRIPCION)
-                Dim iIdDocDatosTecnicos As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO_RF)
-                Dim dFechaAltaDocumento As Date = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.COMISION_PREFIJO)
-                Dim bIsDocumentoDeDatosTecnicosPI As Boolean = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_CATALOGO_LINEA_TRABAJO)
-                Dim iIdDocumentoPadre As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO_PADRE)
+                Dim bIsla As Byte = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.EnvioCompleto)
+                Dim sCodExpediente As String = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ExpedienteCodigo)
+                Dim iIdDocDatosTecnicos As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdDelegacionTramite)
+                Dim dFechaAltaDocumento As Date = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.FechaEntrada)
+                ' Unused, and the explorer's nodes carry no ID_CATALOGO_LINEA_TRABAJO attribute:
+                'Dim bIsDocumentoDeDatosTecnicosPI As Boolean = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_CATALOGO_LINEA_TRABAJO)
+                Dim iIdDocumentoPadre As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdObjetoUnicoWorkflow)
                 oForm = UtilidadesCE.IrADatosTecnicos(dFechaAltaDocumento, iIdExpediente, bIteracciond, sCodExpediente, eTipoTrabajo, eTipoFormato, bIsla, iDocumentoAsociado, iIdDocDatosTecnicos, iIdDocumentoPadre)
                 ' When IrADatosTecnicos returns Nothing, no form is shown.
                 If Not oForm Is Nothing Then
                     ' The modal window is used only when both TORNERA and the user's modal-work
                     ' setting are on. Otherwise the form opens through OnFormShow.
-                    If Not Constantes.TORNERA Or Not ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
+                    If Not ComponentesDeServidor.Constantes.TORNERA Or Not ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
                         MyBase.OnFormShow(oForm, True)
                     Else
                         UtilidadesCE.MostrarModal(oForm, 662, 834, Nothing)
@@ -325,24 +326,24 @@ Namespace SolteVan.TorneRa.RegistroDocumental
             Try
                 Me.Cursor = Cursors.WaitCursor
 
-                Dim iIdExpediente As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID)
-                Dim bIteraccionD As Byte = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO)
-                Dim eTipoFormato As Constantes.TiposFormatos = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_TIPO_FORMATO)
-                Dim eTipoTrabajo As Constantes.TiposTrabajos = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.TIPO_TRABAJO)
+                Dim iIdExpediente As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdExpediente)
+                Dim bIteraccionD As Byte = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdDocumento)
+                Dim eTipoFormato As ComponentesDeServidor.Constantes.TiposFormatos = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.Formato)
+                Dim eTipoTrabajo As ComponentesDeServidor.Constantes.TiposTrabajos = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdTipoTrabajo)
                 Dim iDocumentoAsociado As Integer
-                If UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO_ASOCIADO) Is DBNull.Value = False Then
-                    iDocumentoAsociado = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO_ASOCIADO)
+                If UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdTipoDocumentoTitulo) Is DBNull.Value = False Then
+                    iDocumentoAsociado = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdTipoDocumentoTitulo)
                 End If
-                Dim bIsla As Byte = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_ISLA)
-                Dim sCodExpediente As String = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.DESCRIPCION)
-                Dim iIdDocDatosEconomicos As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO_RF)
-                Dim dFechaAlta As Date = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.COMISION_PREFIJO)
-                Dim iIdDocumentoPadre As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO_PADRE)
+                Dim bIsla As Byte = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.EnvioCompleto)
+                Dim sCodExpediente As String = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ExpedienteCodigo)
+                Dim iIdDocDatosEconomicos As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdDelegacionTramite)
+                Dim dFechaAlta As Date = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.FechaEntrada)
+                Dim iIdDocumentoPadre As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdObjetoUnicoWorkflow)
                 ' And binds tighter than AndAlso, so the first two tests are always evaluated and
                 ' the validity lookup runs only when the parent id is negative and the island
                 ' value is 0. When all three hold, the economic form is not opened and the user is
                 ' sent to the document view instead.
-                If iIdDocumentoPadre < 0 And bIsla = 0 AndAlso Utilidades.bCompruebaDocumentoNoVigenteEnSuFechadeAlta(iDocumentoAsociado, dFechaAlta) Then
+                If iIdDocumentoPadre < 0 And bIsla = 0 AndAlso EvlaRex.RegistroDocumental.Utilidades.bCompruebaDocumentoNoVigenteEnSuFechadeAlta(iDocumentoAsociado, dFechaAlta) Then
                     WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageDocumentoObsoletoDebeEditar"))
                     MyBase.Refresh()
                     ' The document view reads ID and ID_DOCUMENTO from this same node, so the
@@ -354,7 +355,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
                     ' comma. For example, code X with iteration 2 gives "X,2".
                     oform = New FormConceptosEconomicos(iIdExpediente, bIteraccionD, sCodExpediente & "," & bIteraccionD, eTipoTrabajo, eTipoFormato, bIsla, _
                     iDocumentoAsociado, iIdDocDatosEconomicos)
-                    If Not Constantes.TORNERA Or Not ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
+                    If Not ComponentesDeServidor.Constantes.TORNERA Or Not ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
                         MyBase.OnFormShow(oform, True)
                     Else
                         UtilidadesCE.MostrarModal(oform, 296, 818, Nothing, FormBorderStyle.FixedSingle, True)
@@ -373,18 +374,18 @@ Namespace SolteVan.TorneRa.RegistroDocumental
             Dim oForm As FormIncidenciasDocumentoNuevo
             Try
                 Me.Cursor = Cursors.WaitCursor
-                Dim iIdExpediente As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID)
-                Dim iIdDocumento As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO)
-                Dim eTipoFormato As Constantes.TiposFormatos = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_TIPO_FORMATO)
+                Dim iIdExpediente As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdExpediente)
+                Dim iIdDocumento As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdDocumento)
+                Dim eTipoFormato As ComponentesDeServidor.Constantes.TiposFormatos = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.Formato)
                 ' The document code is the node description, a comma and the document id. For
                 ' example, X with id 5 gives "X,5".
-                Dim sIdentificacionDocumento As String = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.DESCRIPCION) & "," & iIdDocumento.ToString
+                Dim sIdentificacionDocumento As String = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ExpedienteCodigo) & "," & iIdDocumento.ToString
                 Dim iDocumentoAsociado As Integer
-                If UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO_ASOCIADO) Is DBNull.Value = False Then
-                    iDocumentoAsociado = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO_ASOCIADO)
+                If UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdTipoDocumentoTitulo) Is DBNull.Value = False Then
+                    iDocumentoAsociado = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdTipoDocumentoTitulo)
                 End If
                 ' The value passed as the parent document is taken from the ID_DOCUMENTO_RF slot.
-                Dim iIdDocumentoPadre As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ID_DOCUMENTO_RF)
+                Dim iIdDocumentoPadre As Integer = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdDelegacionTramite)
                 oForm = New FormIncidenciasDocumentoNuevo(iIdExpediente, iIdDocumento, eTipoFormato, iDocumentoAsociado, iIdDocumentoPadre)
                 oForm.CodigoDocumento = sIdentificacionDocumento
                 MyBase.OnFormShow(oForm, True)
@@ -420,10 +421,10 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 
                 ' Every path returns 0, including the early Exit Function, so callers cannot tell
                 ' which branch ran.
-                If Utilidades.ComprobarNuevasTablasTipos Then
+                If EvlaRex.RegistroDocumental.Utilidades.ComprobarNuevasTablasTipos Then
                     ' Before the new complexity calculation takes effect at the current time, the
                     ' classic document form is used and the wizard is never reached.
-                    If Not Utilidades.bEntradaEnVigorNuevoCalculoComplejidad(Now) Then
+                    If Not EvlaRex.RegistroDocumental.Utilidades.bEntradaEnVigorNuevoCalculoComplejidad(Now) Then
                         'abrimos el formulario Clasico y salimos del método
                         oFormDocumento = New FormDocumento(iIdExpediente)
                         MyBase.OnFormShow(oFormDocumento, True)
@@ -433,7 +434,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
                     Dim sCodExpediente As String
 
                     'Cargamos datasets para abrir Asistente
-                    Utilidades.GetDatosAsistenteDocumentoNuevo(iIdExpediente, dSetDatosAsistente, dSetTiposAsistente)
+                    EvlaRex.RegistroDocumental.Utilidades.GetDatosAsistenteDocumentoNuevo(iIdExpediente, dSetDatosAsistente, dSetTiposAsistente)
 
                     'Solo por 1º Documento del Expediente: Vemos si hay algún Documento en el DataSEt de Tipos
                     If dSetDatosAsistente.Tables("Documentos_Expediente").Rows.Count = 0 Then
@@ -442,15 +443,15 @@ Namespace SolteVan.TorneRa.RegistroDocumental
                         'Damos opción a generar Cominicaciones de Encargo con Asistente Cuyos Documentos Independientes nacerán 
                         'relacionados con el Documento de Comunicación
 
-                        Utilidades.MensajeInicialRequerirEncomendaPrimerDocumentoEnExpedienteNuevoModelo()
+                        EvlaRex.RegistroDocumental.Utilidades.MensajeInicialRequerirEncomendaPrimerDocumentoEnExpedienteNuevoModelo()
                         'Como no se ha comunicado la Encomernda, abrimos el Asistente en modo "Comunicación Rápida Encomenda"
 
                         LanzarAsistenteDocumentoNuevo(iIdExpediente, dSetDatosAsistente, dSetTiposAsistente, True)
                     Else
                         ' The expediente has documents but no engagement notice, so the wizard is
                         ' opened in the mode that registers the notice together with other works.
-                        If Utilidades.ComprobarComunicacionEncomenda(dSetDatosAsistente) = 0 Then
-                            Utilidades.MensajeRequerirEncomendaEnExpedienteExistente()
+                        If EvlaRex.RegistroDocumental.Utilidades.ComprobarComunicacionEncomenda(dSetDatosAsistente) = 0 Then
+                            EvlaRex.RegistroDocumental.Utilidades.MensajeRequerirEncomendaEnExpedienteExistente()
 
                             LanzarAsistenteDocumentoNuevo(iIdExpediente, dSetDatosAsistente, dSetTiposAsistente, False, True)
                         Else
@@ -486,7 +487,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
                 Me.Cursor = Cursors.WaitCursor
                 MyBase.Refresh()
                 'Pedimos el Wizard de Nuevo Documento 
-                m_oFormAsistenteDocNuevo = Utilidades.GetWizardDocumentoNuevo2(iIdExpediente, dSetDatosAsistente, dSetTiposAsistente, bModoComunicacionEncomendaExclusiva, bModoComunicacionEncomendaYOtrosTrabajos, False)
+                m_oFormAsistenteDocNuevo = EvlaRex.RegistroDocumental.Utilidades.GetWizardDocumentoNuevo2(iIdExpediente, dSetDatosAsistente, dSetTiposAsistente, bModoComunicacionEncomendaExclusiva, bModoComunicacionEncomendaYOtrosTrabajos, False)
 
                 m_oFormAsistenteDocNuevo.Width = 830
                 CType(m_oFormAsistenteDocNuevo, WinForm).ChangeLanguage(ResourcesPool.Manager)
@@ -529,7 +530,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
                 Dim bCopiarColegiadosProy As Boolean = hChoice("DOCUMENTONUEVOCOPIARCOLEGIADOS") And Not hChoice("DOCUMENTOMODOCOMUNICACIONENCOMENDA")
 
                 'Guardamos el Documento Sin enviar Datos relacionados y devolvemos iDocumento(de Expediente) guardado
-                iExpDocumentoNuevo = oDocumento.GuardarDocumentoTrabajoNuevoAsistente(iIdExpediente, hChoice("DOCUMENTONUEVODATOS"), hChoice("DOCUMENTONUEVOIDTIPOGRUPOTEMATICO"), hChoice("DOCUMENTONUEVOIDTIPOTRAMITEMUNICIPAL"), iDocRelacionadoNuevo, ResourcesPool.ActualLanguage, bCopiarColegiadosProy, SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado)
+                iExpDocumentoNuevo = oDocumento.GuardarDocumentoTrabajoNuevoAsistente(iIdExpediente, hChoice("DOCUMENTONUEVODATOS"), hChoice("DOCUMENTONUEVOIDTIPOGRUPOTEMATICO"), hChoice("DOCUMENTONUEVOIDTIPOTRAMITEMUNICIPAL"), iDocRelacionadoNuevo, ResourcesPool.ActualLanguage, bCopiarColegiadosProy, New Object() {SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado})
 
                 ' The wizard is closed and disposed before any follow-up dialog. A nested
                 ' MenuNuevoDocumento call assigns a new wizard to this WithEvents field, which

@@ -13,7 +13,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 
 #Region "Constructor"
         Public Sub New(ByVal IdExpediente As Integer, ByVal IdDocumento As Integer, ByVal sExpediente As String, _
-                       ByVal iTipoTrabajo As Integer, ByVal FormatoDocumento As Constantes.TiposFormatos, ByVal iEnvioCompleto As Integer, _
+                       ByVal iTipoTrabajo As Integer, ByVal FormatoDocumento As ComponentesDeServidor.Constantes.TiposFormatos, ByVal iEnvioCompleto As Integer, _
                         ByVal iIdTituloDocumento As Integer, ByVal iIdDelegacionTramite As Integer)
 
             ' The base constructor and InitializeComponent run before the code object is built. A
@@ -74,7 +74,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
                 ' With TORNERA set, no visado item is added and m_oWCMVisar is not assigned here,
                 ' so code that uses it must allow for that. This menu then has two items instead
                 ' of three.
-                If Not (Constantes.TORNERA) Then
+                If Not (ComponentesDeServidor.Constantes.TORNERA) Then
                     Me.m_oWCMVisar = oWinContextMenu.AddMenuItem("TextVisado", AddressOf Me.MenuMuestraVisar)
                     Me.m_oWCMVisar.ResourceKeyForPicture = "ImgConfirmado"
                 End If

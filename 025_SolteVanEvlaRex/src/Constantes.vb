@@ -30,6 +30,8 @@ Public Module Constantes
         Region = 2
         Provincia = 3
         Municipio = 4
+        ''' <summary>The town (id_localidad of an address), below its municipality.</summary>
+        Localidad = 5
     End Enum
 #End Region
 

@@ -136,9 +136,9 @@ Public Class ConfiguracionABMsColegiado
         Try
             ' With no PermisosUsuario every flag is False, and every dialog opens disabled.
             If PermisosUsuario IsNot Nothing Then
-                bPermisoGestionArquitecto = PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PermisoGestionArquitecto)
-                bPermisoGestionRegistroDocs = PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PermisosRegistroDocumental)
-                bPermisoGestionAdministradorGlobal = PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PermisoGestionAdministradorGlobal)
+                bPermisoGestionArquitecto = PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestionDeArquitectos)
+                bPermisoGestionRegistroDocs = PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestionYRegistroDeDocumentos)
+                bPermisoGestionAdministradorGlobal = PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.AdministradorGlobal)
             Else
                 bPermisoGestionArquitecto = False
                 bPermisoGestionRegistroDocs = False
@@ -227,7 +227,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -241,7 +241,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.OrderBy = True
             oColumn.IsIdentity = True
             oColumn.ReadOnly = True
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             oColumn.SequenceName = TABLA_ESPECIALIDADES
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -280,7 +280,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn = New TablesManagerColumn
             oColumn.ColumnName = "Fecha_Alta"
             oColumn.TableName = TABLA_ESPECIALIDADES
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             oColumn.IsPK = True
             oColumn.Width = 85
             ' This default is evaluated once, when the dialog is configured, as text in the
@@ -297,7 +297,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Baja"
             oColumn.TableName = TABLA_ESPECIALIDADES
             oColumn.Width = 85
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -306,7 +306,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Cambio_Estatus"
             oColumn.TableName = TABLA_ESPECIALIDADES
             oColumn.Width = 85
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -436,7 +436,7 @@ Public Class ConfiguracionABMsColegiado
 
             ' These names are the foreign tables of ID_Tipo_Incompatibilidad and ID_Municipio.
             oCacheBDCliente.DameTablaEnIdioma(dsMaster, "TIPOS_ARQ_Incompatibilidades", "Id_Incompatibilidad", iIdioma)
-            oCacheBDCliente.DameTablaSelect(dsMaster, "TIPOS_Municipios", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.ComponentesDeServidor.Constantes.TiposAreasGeograficas.Municipio))
+            oCacheBDCliente.DameTablaSelect(dsMaster, "TIPOS_Municipios", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.EvlaRex.Constantes.TipoAreaGeografica.Municipio))
 
             Return dsMaster
 
@@ -484,7 +484,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -496,7 +496,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.IsPK = True
             oColumn.OrderBy = True
             oColumn.IsIdentity = True
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             oColumn.SequenceName = TABLA_INCOMPATIBILIDADES
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -506,7 +506,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Descripcion"
             oColumn.Width = 95
             oColumn.TableName = TABLA_INCOMPATIBILIDADES
-            oColumn.ColumnType = WinDataGrid.CellTypes.TEXTAREA
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -548,7 +548,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Observaciones"
             oColumn.Width = 95
             oColumn.TableName = TABLA_INCOMPATIBILIDADES
-            oColumn.ColumnType = WinDataGrid.CellTypes.TEXTAREA
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -557,7 +557,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Excedencia"
             oColumn.Width = 80
             oColumn.TableName = TABLA_INCOMPATIBILIDADES
-            oColumn.ColumnType = WinDataGrid.CellTypes.BOOLEAN
+            oColumn.ColumnType = WinDataGrid.CellTypes.CheckBox
 
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -581,7 +581,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Inicial"
             oColumn.Width = 85
             oColumn.TableName = TABLA_INCOMPATIBILIDADES
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             oColumn.DefaultValue = CStr(Now)
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -591,7 +591,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Final"
             oColumn.Width = 85
             oColumn.TableName = TABLA_INCOMPATIBILIDADES
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -703,7 +703,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -717,7 +717,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.OrderBy = True
             oColumn.IsIdentity = True
             oColumn.ReadOnly = True
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             oColumn.SequenceName = TABLA_SANCIONES
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -727,7 +727,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Descripcion"
             oColumn.Width = 360
             oColumn.TableName = TABLA_SANCIONES
-            oColumn.ColumnType = WinDataGrid.CellTypes.TEXTAREA
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -737,7 +737,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.Width = 85
             oColumn.DefaultValue = CStr(Now)
             oColumn.TableName = TABLA_SANCIONES
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -746,7 +746,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Final"
             oColumn.Width = 85
             oColumn.TableName = TABLA_SANCIONES
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -755,7 +755,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Inhabilita_IXMEVIO"
             oColumn.Width = ID_AREA_ESPAÑA
             oColumn.TableName = TABLA_SANCIONES
-            oColumn.ColumnType = WinDataGrid.CellTypes.BOOLEAN
+            oColumn.ColumnType = WinDataGrid.CellTypes.CheckBox
             oColumn.Visibility = TablesManagerColumn.iVisibility.Visible
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -854,9 +854,9 @@ Public Class ConfiguracionABMsColegiado
 
             '2.Tipos_Areas_Geograficas.
             'Provincias
-            oCacheBDCliente.DameTablaSelect(ds, "Provincias", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.ComponentesDeServidor.Constantes.TiposAreasGeograficas.Provincia))
-            oCacheBDCliente.DameTablaSelect(ds, "Regiones", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.ComponentesDeServidor.Constantes.TiposAreasGeograficas.Region))
-            oCacheBDCliente.DameTablaSelect(ds, "Paises", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.ComponentesDeServidor.Constantes.TiposAreasGeograficas.Pais))
+            oCacheBDCliente.DameTablaSelect(ds, "Provincias", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.EvlaRex.Constantes.TipoAreaGeografica.Provincia))
+            oCacheBDCliente.DameTablaSelect(ds, "Regiones", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.EvlaRex.Constantes.TipoAreaGeografica.Region))
+            oCacheBDCliente.DameTablaSelect(ds, "Paises", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.EvlaRex.Constantes.TipoAreaGeografica.Pais))
 
             '3. TIPOS_ARQ_Entidades_Academicas.
             oCacheBDCliente.DameTablaEnIdioma(ds, "TIPOS_ARQ_Entidades_Academicas", "Id_Entidad_Academica", iIdioma)
@@ -904,7 +904,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -918,7 +918,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.IsPK = True
             oColumn.IsIdentity = True
             oColumn.ReadOnly = True
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             oColumn.SequenceName = TABLA_TITULOS
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -941,7 +941,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Descripcion"
             oColumn.Width = ID_AREA_ESPAÑA
             oColumn.TableName = TABLA_TITULOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.TEXTAREA
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1056,7 +1056,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.Width = 85
             oColumn.DefaultValue = CStr(Now)
             oColumn.TableName = TABLA_TITULOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1065,7 +1065,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Convalidacion"
             oColumn.Width = 95
             oColumn.TableName = TABLA_TITULOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1074,7 +1074,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Baja"
             oColumn.Width = 85
             oColumn.TableName = TABLA_TITULOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1182,8 +1182,8 @@ Public Class ConfiguracionABMsColegiado
             iIdioma = ResourcesPool.ActualLanguage
 
 
-            oCacheBDCliente.DameTablaSelect(dsMaster, "TIPOS_Municipios", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.ComponentesDeServidor.Constantes.TiposAreasGeograficas.Municipio))
-            oCacheBDCliente.DameTablaSelect(dsMaster, "TIPOS_Provincias", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.ComponentesDeServidor.Constantes.TiposAreasGeograficas.Provincia))
+            oCacheBDCliente.DameTablaSelect(dsMaster, "TIPOS_Municipios", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.EvlaRex.Constantes.TipoAreaGeografica.Municipio))
+            oCacheBDCliente.DameTablaSelect(dsMaster, "TIPOS_Provincias", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.EvlaRex.Constantes.TipoAreaGeografica.Provincia))
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
@@ -1227,7 +1227,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1240,7 +1240,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.OrderBy = True
             oColumn.ReadOnly = True
             oColumn.IsIdentity = True
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             oColumn.SequenceName = TABLA_HABILITADOS
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -1251,7 +1251,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Descripcion"
             oColumn.Width = 90
             oColumn.TableName = TABLA_HABILITADOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.TEXTAREA
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1260,7 +1260,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Emplazamiento"
             oColumn.Width = ID_AREA_ESPAÑA
             oColumn.TableName = TABLA_HABILITADOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.TEXTAREA
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1270,7 +1270,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Encargante"
             oColumn.Width = ID_AREA_ESPAÑA
             oColumn.TableName = TABLA_HABILITADOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.TEXTAREA
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1279,7 +1279,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.Width = 90
             oColumn.ColumnName = "NIF_Encargante"
             oColumn.TableName = TABLA_HABILITADOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.CODEBOX
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1288,7 +1288,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Comentario"
             oColumn.Width = 90
             oColumn.TableName = TABLA_HABILITADOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.TEXTAREA
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1335,7 +1335,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.TableName = TABLA_HABILITADOS
             oColumn.Width = 108
             oColumn.DefaultValue = CStr(Now)
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1344,7 +1344,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.Width = 105
             oColumn.ColumnName = "Fecha_Inhabilitacion"
             oColumn.TableName = TABLA_HABILITADOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1490,7 +1490,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1517,7 +1517,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.DefaultValue = CStr(Now)
             oColumn.IsPK = True
             oColumn.Width = 85
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1526,7 +1526,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Final"
             oColumn.Width = 85
             oColumn.TableName = TABLA_ESTATUS_LABORAL
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1710,7 +1710,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1764,7 +1764,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.TableName = TABLA_ESTATUS_COLEGIAL
             oColumn.IsPK = True
             oColumn.Width = 85
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             ' As in the working status grid, the key is member plus Fecha_Inicial, with a
             ' default fixed at opening time.
             oColumn.DefaultValue = CStr(Now)
@@ -1776,7 +1776,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Final"
             oColumn.Width = 85
             oColumn.TableName = TABLA_ESTATUS_COLEGIAL
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1928,7 +1928,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1955,7 +1955,7 @@ Public Class ConfiguracionABMsColegiado
             ' computed once, when the dialog opens.
             oColumn.DefaultValue = Database.QueryLiteral.FromDateTime(Now)
             oColumn.IsPK = True
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -1963,7 +1963,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn = New TablesManagerColumn
             oColumn.ColumnName = "Fecha_Final"
             oColumn.TableName = TABLA_ESTATUS_PAGOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             oColumn.Width = 85
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -2114,7 +2114,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -2140,7 +2140,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.Width = 85
             oColumn.IsPK = True
             oColumn.TableName = TABLA_ESTATUS_HABILITADO
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             oColumn.DefaultValue = CStr(Now)
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -2150,7 +2150,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Final"
             oColumn.Width = 85
             oColumn.TableName = TABLA_ESTATUS_HABILITADO
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -2258,7 +2258,7 @@ Public Class ConfiguracionABMsColegiado
             'Obtenemos las MasterTable
 
             'Tipos_Datos_publicos.
-            oCacheBDCliente.DameTablaSelect(ds, "TIPOS_DatosPublicos", sQuerySelectAtributosporAmbito(iIdioma, Constantes.AmbitoAtributo.DatoPublicoColegiado))
+            oCacheBDCliente.DameTablaSelect(ds, "TIPOS_DatosPublicos", sQuerySelectAtributosporAmbito(iIdioma, ComponentesDeServidor.Constantes.AmbitosAtributosColegiados.DatosPublicosWeb))
             Return ds
 
         Catch ex As LogSavedException
@@ -2304,7 +2304,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -2316,12 +2316,12 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Id_Ambito"
             oColumn.TableName = TABLA_ATRIBUTOS
             oColumn.IsPK = True
-            oColumn.Filter = " =" & Constantes.AmbitoAtributo.DatoPublicoColegiado
+            oColumn.Filter = " =" & ComponentesDeServidor.Constantes.AmbitosAtributosColegiados.DatosPublicosWeb
             'Valor por defecto
             oColumn.SetDefaultValue = True
-            oColumn.DefaultValue = Constantes.AmbitoAtributo.DatoPublicoColegiado
+            oColumn.DefaultValue = ComponentesDeServidor.Constantes.AmbitosAtributosColegiados.DatosPublicosWeb
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -2347,7 +2347,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Valor"
             oColumn.Width = 50
             oColumn.TableName = TABLA_ATRIBUTOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.BOOLEAN
+            oColumn.ColumnType = WinDataGrid.CellTypes.CheckBox
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -2429,7 +2429,7 @@ Public Class ConfiguracionABMsColegiado
 
             ' The result is stored under TIPOS_DatosPublicos, the name the Id_Atributo foreign
             ' key looks up, even though the scope differs from ABMDatosPublicos.
-            oCacheBDCliente.DameTablaSelect(ds, "TIPOS_DatosPublicos", sQuerySelectAtributosporAmbito(iIdioma, Constantes.AmbitoAtributo.OtrosDatosPublicosColegiado))
+            oCacheBDCliente.DameTablaSelect(ds, "TIPOS_DatosPublicos", sQuerySelectAtributosporAmbito(iIdioma, ComponentesDeServidor.Constantes.AmbitosAtributosColegiados.DatosEditablesColegiado))
 
             Return ds
 
@@ -2476,7 +2476,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -2485,12 +2485,12 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Id_Ambito"
             oColumn.TableName = TABLA_ATRIBUTOS
             oColumn.IsPK = True
-            oColumn.Filter = " =" & Constantes.AmbitoAtributo.OtrosDatosPublicosColegiado
+            oColumn.Filter = " =" & ComponentesDeServidor.Constantes.AmbitosAtributosColegiados.DatosEditablesColegiado
             'Valor por defecto
             oColumn.SetDefaultValue = True
-            oColumn.DefaultValue = Constantes.AmbitoAtributo.OtrosDatosPublicosColegiado
+            oColumn.DefaultValue = ComponentesDeServidor.Constantes.AmbitosAtributosColegiados.DatosEditablesColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -2516,7 +2516,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Valor"
             oColumn.Width = 220
             oColumn.TableName = TABLA_ATRIBUTOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.CODEBOX
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -2631,7 +2631,7 @@ Public Class ConfiguracionABMsColegiado
             'Creamos el dataSEt
             ds = New DataSet
             iIdioma = ResourcesPool.ActualLanguage
-            oCacheBDCliente.DameTablaSelect(ds, "TIPOS_ProtecciondeDatos", sQuerySelectAtributosporAmbito(iIdioma, Constantes.AmbitoAtributo.ProtecciondeDatos))
+            oCacheBDCliente.DameTablaSelect(ds, "TIPOS_ProtecciondeDatos", sQuerySelectAtributosporAmbito(iIdioma, ComponentesDeServidor.Constantes.AmbitosAtributosColegiados.ProteccionDeDatos))
 
             Return ds
 
@@ -2679,7 +2679,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -2688,12 +2688,12 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Id_Ambito"
             oColumn.TableName = TABLA_ATRIBUTOS
             oColumn.IsPK = True
-            oColumn.Filter = " =" & Constantes.AmbitoAtributo.ProtecciondeDatos
+            oColumn.Filter = " =" & ComponentesDeServidor.Constantes.AmbitosAtributosColegiados.ProteccionDeDatos
             'Valor por defecto
             oColumn.SetDefaultValue = True
-            oColumn.DefaultValue = Constantes.AmbitoAtributo.ProtecciondeDatos
+            oColumn.DefaultValue = ComponentesDeServidor.Constantes.AmbitosAtributosColegiados.ProteccionDeDatos
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -2719,7 +2719,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.Width = 50
             oColumn.TableName = TABLA_ATRIBUTOS
             oColumn.DefaultValue = "0"
-            oColumn.ColumnType = WinDataGrid.CellTypes.BOOLEAN
+            oColumn.ColumnType = WinDataGrid.CellTypes.CheckBox
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -2887,7 +2887,7 @@ Public Class ConfiguracionABMsColegiado
             ' Users without global administration see only their own delegation in the combo.
             ' The Id_Delegacion column filter in ABMCobrosPagos applies the same limit to the
             ' rows shown.
-            If Not PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PermisoGestionAdministradorGlobal) Then
+            If Not PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.AdministradorGlobal) Then
                 sSQLAux = sSQLAux & "And d.Id_Entidad_Delegacion=" & EstadoDeUsuario.CodigoDelegacion
             End If
             oCacheBDCliente.DameTablaSelect(dsMaster, "DATOS_ENTIDADES_Colegios_Delegaciones", sSQLAux)
@@ -2940,7 +2940,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.DefaultValue = sIdEntidad
             oColumn.IsPK = True
             oColumn.Filter = " = " & sIdEntidad
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
             '2.2. Identificador del canal
@@ -3000,7 +3000,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ForeignDisplayMember = "Nombre"
             oColumn.ForeignColumnName = "ID_Entidad_Delegacion"
             'Por defecto si no el admin global se pone la suya
-            If Not PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PermisoGestionAdministradorGlobal) Then
+            If Not PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.AdministradorGlobal) Then
                 ' Rows of other delegations are hidden for users without global
                 ' administration. CodigoDelegacion is concatenated as-is.
                 oColumn.Filter = " = " & EstadoDeUsuario.CodigoDelegacion
@@ -3015,7 +3015,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.TableName = "DATOS_ENTIDADES_Operaciones_Canales_Economicos"
             oColumn.DefaultValue = Database.QueryLiteral.FromDateTime(Now)
             oColumn.IsPK = True
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             oColumn.Visibility = TablesManagerColumn.iVisibility.Visible
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -3025,7 +3025,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Final"
             oColumn.Width = 85
             oColumn.TableName = "DATOS_ENTIDADES_Operaciones_Canales_Economicos"
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             oColumn.Visibility = TablesManagerColumn.iVisibility.Visible
 
             'Lo añadimos
@@ -3201,7 +3201,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -3227,7 +3227,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.Width = 90
             oColumn.ColumnName = "Porcentaje_Descuento"
             oColumn.TableName = "ARQ_Descuentos_Personales"
-            oColumn.ColumnType = WinDataGrid.CellTypes.PERCENTAGEBOX
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -3239,7 +3239,7 @@ Public Class ConfiguracionABMsColegiado
 
             oColumn.Width = 85
             oColumn.DefaultValue = CStr(Now)
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -3248,7 +3248,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Final"
             oColumn.Width = 85
             oColumn.TableName = "ARQ_Descuentos_Personales"
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -3529,7 +3529,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdEntidad
             oColumn.Filter = " = " & sIdEntidad
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
             ''1. Id del banco
@@ -3614,7 +3614,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Inicial"
             oColumn.Width = 85
             oColumn.TableName = "DATOS_ENTIDADES_Entidades_Cuentas_Bancarias"
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             oColumn.DefaultValue = CStr(Now)
             oColumn.Visibility = TablesManagerColumn.iVisibility.Visible
             'Lo añadimos
@@ -3625,7 +3625,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Final"
             oColumn.Width = 85
             oColumn.TableName = "DATOS_ENTIDADES_Entidades_Cuentas_Bancarias"
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             oColumn.Visibility = TablesManagerColumn.iVisibility.Visible
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -3843,7 +3843,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdEntidad
             oColumn.Filter = " = " & sIdEntidad
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -3854,7 +3854,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.Width = 150
             oColumn.TableName = NOMBRE_TABLA_TELEFONOS
             oColumn.ValidateFunction = New TablesManagerColumn.Validate(AddressOf Me.CheckTelefono)
-            oColumn.ColumnType = WinDataGrid.CellTypes.CODEBOX
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             ' The key is entity, number and phone type, so the same number can be linked once
             ' per type.
             oColumn.IsPK = True
@@ -3911,7 +3911,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Mandar_Aviso"
             oColumn.Width = 80
             oColumn.TableName = NOMBRE_TABLA_ENTIDADES_TELEFONOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.BOOLEAN
+            oColumn.ColumnType = WinDataGrid.CellTypes.CheckBox
             oColumn.Visibility = TablesManagerColumn.iVisibility.Visible
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -3961,7 +3961,7 @@ Public Class ConfiguracionABMsColegiado
         ' pattern and adds no rule of its own.
         Dim oVal As New RegExpValidation
         Dim bTel As Boolean
-        bTel = oVal.Validate(o, RegExpValidation.TypeValidation.Telefono)
+        bTel = oVal.Validate(o, RegExpValidation.TypeValidation.Telephone)
         Return bTel
 
     End Function
@@ -4062,7 +4062,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdEntidad
             oColumn.Filter = " = " & sIdEntidad
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -4072,7 +4072,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.Width = 170
             oColumn.TableName = NOMBRE_TABLA_MAILS
             oColumn.ValidateFunction = New TablesManagerColumn.Validate(AddressOf Me.CheckMail)
-            oColumn.ColumnType = WinDataGrid.CellTypes.CODEBOX
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             ' The key is entity, address and mail type. New addresses are numbered from the
             ' Mails sequence and linked through Id_Mail.
             oColumn.IsPK = True
@@ -4094,7 +4094,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.Width = 85
             oColumn.TableName = NOMBRE_TABLA_ENTIDADES_MAILS
 
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             oColumn.DefaultValue = CStr(Now)
             oColumn.Visibility = TablesManagerColumn.iVisibility.Visible
             'Lo añadimos
@@ -4106,7 +4106,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.Width = 85
             oColumn.TableName = NOMBRE_TABLA_ENTIDADES_MAILS
 
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             oColumn.Visibility = TablesManagerColumn.iVisibility.Visible
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -4130,7 +4130,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Mandar_Aviso"
             oColumn.Width = 80
             oColumn.TableName = NOMBRE_TABLA_ENTIDADES_MAILS
-            oColumn.ColumnType = WinDataGrid.CellTypes.BOOLEAN
+            oColumn.ColumnType = WinDataGrid.CellTypes.CheckBox
             oColumn.Visibility = TablesManagerColumn.iVisibility.Visible
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -4237,15 +4237,15 @@ Public Class ConfiguracionABMsColegiado
             'Tipos Domicilio
             oCacheBDCliente.DameTablaAgrupadaEnIdioma(dsMaster, "TIPOS_Domicilios", "ID_TIPO_DOMICILIO", ResourcesPool.ActualLanguage, iIdEntidadAgrupadora)
             ' Poblaciones
-            oCacheBDCliente.DameTablaSelect(dsMaster, "Localidades", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.ComponentesDeServidor.Constantes.TiposAreasGeograficas.Localidad))
+            oCacheBDCliente.DameTablaSelect(dsMaster, "Localidades", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.EvlaRex.Constantes.TipoAreaGeografica.Localidad))
             ' Municipios
-            oCacheBDCliente.DameTablaSelect(dsMaster, "TIPOS_Municipios", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.ComponentesDeServidor.Constantes.TiposAreasGeograficas.Municipio))
+            oCacheBDCliente.DameTablaSelect(dsMaster, "TIPOS_Municipios", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.EvlaRex.Constantes.TipoAreaGeografica.Municipio))
             ' Provincias
-            oCacheBDCliente.DameTablaSelect(dsMaster, "TIPOS_Provincias", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.ComponentesDeServidor.Constantes.TiposAreasGeograficas.Provincia))
+            oCacheBDCliente.DameTablaSelect(dsMaster, "TIPOS_Provincias", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.EvlaRex.Constantes.TipoAreaGeografica.Provincia))
             ' Regiones
-            oCacheBDCliente.DameTablaSelect(dsMaster, "Regiones", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.ComponentesDeServidor.Constantes.TiposAreasGeograficas.Region))
+            oCacheBDCliente.DameTablaSelect(dsMaster, "Regiones", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.EvlaRex.Constantes.TipoAreaGeografica.Region))
             ' Paises
-            oCacheBDCliente.DameTablaSelect(dsMaster, "Paises", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.ComponentesDeServidor.Constantes.TiposAreasGeograficas.Pais))
+            oCacheBDCliente.DameTablaSelect(dsMaster, "Paises", Consultas.sQuerySelectAreasGeograficas(iIdioma, SolteVan.EvlaRex.Constantes.TipoAreaGeografica.Pais))
 
             Return dsMaster
         Catch ex As LogSavedException
@@ -4291,7 +4291,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdEntidad
             oColumn.Filter = " = " & sIdEntidad
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
             '2.5. Calle
@@ -4423,7 +4423,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ForeignColumnName = "Id_Area"
             oColumn.ForeignTableName = "Localidades"
             oColumn.ForeignDisplayMember = "Nombre"
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -4432,7 +4432,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Inicial"
             oColumn.Width = 85
             oColumn.TableName = NOMBRE_TABLA_OBJETOS_DOMICILIOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             oColumn.DefaultValue = CStr(Now)
             oColumn.Visibility = TablesManagerColumn.iVisibility.Visible
 
@@ -4444,7 +4444,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnName = "Fecha_Final"
             oColumn.Width = 85
             oColumn.TableName = NOMBRE_TABLA_OBJETOS_DOMICILIOS
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             oColumn.Visibility = TablesManagerColumn.iVisibility.Visible
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -4462,7 +4462,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ForeignDisplayMember = "Nombre"
             ' Only member addresses get a default type. For other groupings the type starts
             ' empty.
-            If iIdEntidadAgrupadora = SolteVan.ComponentesDeServidor.Constantes.AgrupadoresTipos.ColegiadoDomicilio Then
+            If iIdEntidadAgrupadora = SolteVan.ComponentesDeServidor.Constantes.AgrupadoresTipos.Colegiado Then
                 oColumn.DefaultValue = CStr(3) ' La dirección profesional
             End If
             oColumn.Visibility = TablesManagerColumn.iVisibility.Visible
@@ -4652,7 +4652,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.SetDefaultValue = True
             oColumn.DefaultValue = sIdColegiado
             'La visiblidad es para que no se muestre en pantalla
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -4662,7 +4662,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.ColumnAlias = "Numero"
             oColumn.TableName = "Arq_Avisos"
             oColumn.IsPK = True
-            oColumn.Visibility = TablesManagerColumn.iVisibility.NoVisible
+            oColumn.Visibility = TablesManagerColumn.iVisibility.Hidden
             oColumn.OrderBy = True
             oColumn.IsIdentity = True
             oColumn.SequenceName = "Arq_Avisos"
@@ -4674,7 +4674,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn = New TablesManagerColumn
             oColumn.ColumnName = "Descripcion"
             oColumn.TableName = "Arq_Avisos"
-            oColumn.ColumnType = WinDataGrid.CellTypes.TEXTAREA
+            oColumn.ColumnType = WinDataGrid.CellTypes.TextBox
             oColumn.Width = 120
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
@@ -4696,7 +4696,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.TableName = "Arq_Avisos"
             oColumn.Width = 85
             oColumn.DefaultValue = CStr(Now)
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 
@@ -4706,7 +4706,7 @@ Public Class ConfiguracionABMsColegiado
             oColumn.Width = 85
             oColumn.TableName = "Arq_Avisos"
 
-            oColumn.ColumnType = WinDataGrid.CellTypes.DATETIMEPICKER
+            oColumn.ColumnType = WinDataGrid.CellTypes.MonthCalendar
             'Lo añadimos
             m_oTablesManager.AddColumn(oColumn)
 

@@ -308,7 +308,7 @@ Partial Class FormCargos
         'WTCentro
         '
         Me.WTCentro.AllowChangeColor = False
-        Me.WTCentro.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WTCentro.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WTCentro.DecimalNumber = 0
         Me.WTCentro.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WTCentro.Location = New System.Drawing.Point(88, 88)
@@ -344,7 +344,7 @@ Partial Class FormCargos
         '
         Me.WCBTiposAdministracion.AllowChangeColor = False
         Me.WCBTiposAdministracion.AutoComplete = False
-        Me.WCBTiposAdministracion.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WCBTiposAdministracion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WCBTiposAdministracion.DisplayMember = Nothing
         Me.WCBTiposAdministracion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WCBTiposAdministracion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -380,7 +380,7 @@ Partial Class FormCargos
         '
         Me.WCBTipoCargoTortafen.AllowChangeColor = False
         Me.WCBTipoCargoTortafen.AutoComplete = False
-        Me.WCBTipoCargoTortafen.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WCBTipoCargoTortafen.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WCBTipoCargoTortafen.DisplayMember = Nothing
         Me.WCBTipoCargoTortafen.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WCBTipoCargoTortafen.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -416,7 +416,7 @@ Partial Class FormCargos
         '
         Me.WCBTiposContrato.AllowChangeColor = False
         Me.WCBTiposContrato.AutoComplete = False
-        Me.WCBTiposContrato.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WCBTiposContrato.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WCBTiposContrato.DisplayMember = Nothing
         Me.WCBTiposContrato.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WCBTiposContrato.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -433,7 +433,7 @@ Partial Class FormCargos
         '
         Me.WCBProvincia.AllowChangeColor = False
         Me.WCBProvincia.AutoComplete = False
-        Me.WCBProvincia.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WCBProvincia.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WCBProvincia.DisplayMember = Nothing
         Me.WCBProvincia.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WCBProvincia.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -450,7 +450,7 @@ Partial Class FormCargos
         '
         Me.WCBMunicipio.AllowChangeColor = False
         Me.WCBMunicipio.AutoComplete = False
-        Me.WCBMunicipio.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WCBMunicipio.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WCBMunicipio.DisplayMember = Nothing
         Me.WCBMunicipio.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WCBMunicipio.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -467,7 +467,7 @@ Partial Class FormCargos
         '
         Me.WCBTipoOrgano.AllowChangeColor = False
         Me.WCBTipoOrgano.AutoComplete = False
-        Me.WCBTipoOrgano.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WCBTipoOrgano.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WCBTipoOrgano.DisplayMember = Nothing
         Me.WCBTipoOrgano.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WCBTipoOrgano.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -484,7 +484,7 @@ Partial Class FormCargos
         '
         Me.WCBTipoDedicacion.AllowChangeColor = False
         Me.WCBTipoDedicacion.AutoComplete = False
-        Me.WCBTipoDedicacion.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WCBTipoDedicacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WCBTipoDedicacion.DisplayMember = Nothing
         Me.WCBTipoDedicacion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WCBTipoDedicacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -501,7 +501,7 @@ Partial Class FormCargos
         '
         Me.WCBTiposDocencia.AllowChangeColor = False
         Me.WCBTiposDocencia.AutoComplete = False
-        Me.WCBTiposDocencia.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WCBTiposDocencia.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WCBTiposDocencia.DisplayMember = Nothing
         Me.WCBTiposDocencia.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WCBTiposDocencia.Font = New System.Drawing.Font("Tahoma", 10.0!)

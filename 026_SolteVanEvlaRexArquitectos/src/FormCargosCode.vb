@@ -172,7 +172,7 @@ Public Class FormCargosCode
     Private Sub CargarPermisos()
         Try
             If Not Permisos.PermisosUsuario Is Nothing Then
-                bPermisoGestionArquitecto = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestionNumStop)
+                bPermisoGestionArquitecto = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestionDeArquitectos)
             Else
                 bPermisoGestionArquitecto = False
             End If
@@ -715,14 +715,14 @@ Public Class FormCargosCode
 
                 ' Colegiado and Num_Cargo are filled by WinDataGridCargos_RowInserting and are
                 ' shown read-only.
-                .SetColumnCellType(Columnas.Colegiado, WinDataGrid.CellTypes.HEADERCELL)
-                .SetColumnCellType(Columnas.NumCargo, WinDataGrid.CellTypes.HEADERCELL)
+                .SetColumnCellType(Columnas.Colegiado, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(Columnas.NumCargo, WinDataGrid.CellTypes.[Static])
 
                 .Binder.InternalColumns(CAMPO_ID_COLEGIADO).StyleInfo.Clickable = False
                 .Binder.InternalColumns(CAMPO_NUM_CARGO).StyleInfo.Clickable = False
 
 
-                .SetColumnCellType(Columnas.TipoCargo, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.TipoCargo, WinDataGrid.CellTypes.ComboBox)
 
                 ' Tables(0) is TIPOS_ARQ_Cargos only because CargarTablasdeTipos loads it first.
                 With .Binder.InternalColumns(Columnas.TipoCargo).StyleInfo
@@ -732,7 +732,7 @@ Public Class FormCargosCode
                 End With
 
 
-                .SetColumnCellType(Columnas.OrganoTortafen, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.OrganoTortafen, WinDataGrid.CellTypes.ComboBox)
 
                 With .Binder.InternalColumns(Columnas.OrganoTortafen).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_ORGANOS_TORTAFEN)
@@ -740,7 +740,7 @@ Public Class FormCargosCode
                     .ValueMember = m_dSetTipos.Tables(TIPOS_ORGANOS_TORTAFEN).Columns(0).ColumnName
                 End With
 
-                .SetColumnCellType(Columnas.CargoTortafen, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.CargoTortafen, WinDataGrid.CellTypes.ComboBox)
 
                 With .Binder.InternalColumns(Columnas.CargoTortafen).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_CARGOS_TORTAFEN)
@@ -748,40 +748,40 @@ Public Class FormCargosCode
                     .ValueMember = m_dSetTipos.Tables(TIPOS_CARGOS_TORTAFEN).Columns(0).ColumnName
                 End With
 
-                .SetColumnCellType(Columnas.TipoAdministracion, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.TipoAdministracion, WinDataGrid.CellTypes.ComboBox)
                 With .Binder.InternalColumns(Columnas.TipoAdministracion).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_ADMINISTRACION)
                     .DisplayMember = m_dSetTipos.Tables(TIPOS_ADMINISTRACION).Columns(1).ColumnName
                     .ValueMember = m_dSetTipos.Tables(TIPOS_ADMINISTRACION).Columns(0).ColumnName
                 End With
 
-                .SetColumnCellType(Columnas.TipoDocencia, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.TipoDocencia, WinDataGrid.CellTypes.ComboBox)
                 With .Binder.InternalColumns(Columnas.TipoDocencia).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_DOCENCIA)
                     .DisplayMember = m_dSetTipos.Tables(TIPOS_DOCENCIA).Columns(1).ColumnName
                     .ValueMember = m_dSetTipos.Tables(TIPOS_DOCENCIA).Columns(0).ColumnName
                 End With
 
-                .SetColumnCellType(Columnas.TipoDedicacion, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.TipoDedicacion, WinDataGrid.CellTypes.ComboBox)
                 With .Binder.InternalColumns(Columnas.TipoDedicacion).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_DEDICACION)
                     .DisplayMember = m_dSetTipos.Tables(TIPOS_DEDICACION).Columns(1).ColumnName
                     .ValueMember = m_dSetTipos.Tables(TIPOS_DEDICACION).Columns(0).ColumnName
                 End With
 
-                .SetColumnCellType(Columnas.TipoContrato, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.TipoContrato, WinDataGrid.CellTypes.ComboBox)
                 With .Binder.InternalColumns(Columnas.TipoContrato).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_CONTRATOS)
                     .DisplayMember = m_dSetTipos.Tables(TIPOS_CONTRATOS).Columns(1).ColumnName
                     .ValueMember = m_dSetTipos.Tables(TIPOS_CONTRATOS).Columns(0).ColumnName
                 End With
 
-                .SetColumnCellType(Columnas.Descripcion, WinDataGrid.CellTypes.TEXTCELL)
-                .SetColumnCellType(Columnas.Centro, WinDataGrid.CellTypes.TEXTCELL)
+                .SetColumnCellType(Columnas.Descripcion, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.Centro, WinDataGrid.CellTypes.TextBox)
 
-                .SetColumnCellType(Columnas.DescuentoAplicado, WinDataGrid.CellTypes.CHECKBOXCELL)
+                .SetColumnCellType(Columnas.DescuentoAplicado, WinDataGrid.CellTypes.CheckBox)
 
-                .SetColumnCellType(Columnas.Provincia, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.Provincia, WinDataGrid.CellTypes.ComboBox)
                 With .Binder.InternalColumns(Columnas.Provincia).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_PROVINCIAS)
                     .DisplayMember = "nombre"
@@ -789,7 +789,7 @@ Public Class FormCargosCode
                 End With
 
 
-                .SetColumnCellType(Columnas.Municipio, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.Municipio, WinDataGrid.CellTypes.ComboBox)
                 With .Binder.InternalColumns(Columnas.Municipio).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_MUNICIPIOS)
                     .DisplayMember = "nombre"
@@ -797,10 +797,10 @@ Public Class FormCargosCode
                 End With
 
 
-                .SetColumnCellType(Columnas.Observaciones, WinDataGrid.CellTypes.TEXTCELL)
+                .SetColumnCellType(Columnas.Observaciones, WinDataGrid.CellTypes.TextBox)
 
-                .SetColumnCellType(Columnas.FechaInicial, WinDataGrid.CellTypes.DATECELL)
-                .SetColumnCellType(Columnas.FechaFinal, WinDataGrid.CellTypes.DATECELL)
+                .SetColumnCellType(Columnas.FechaInicial, WinDataGrid.CellTypes.MonthCalendar)
+                .SetColumnCellType(Columnas.FechaFinal, WinDataGrid.CellTypes.MonthCalendar)
 
                 ' establecemos las columnas ocultas
                 .SetColHidden(1, 2, True)
@@ -856,14 +856,14 @@ Public Class FormCargosCode
                 ' ARQ_Cargos and not TABLA_CARGOS_ELIMINADOS.
                 .Bind(m_dSetCargosEliminados.Tables(TABLA_CARGOS))
 
-                .SetColumnCellType(Columnas.Colegiado, WinDataGrid.CellTypes.HEADERCELL)
-                .SetColumnCellType(Columnas.NumCargo, WinDataGrid.CellTypes.HEADERCELL)
+                .SetColumnCellType(Columnas.Colegiado, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(Columnas.NumCargo, WinDataGrid.CellTypes.[Static])
 
                 .Binder.InternalColumns(CAMPO_ID_COLEGIADO).StyleInfo.Clickable = False
                 .Binder.InternalColumns(CAMPO_NUM_CARGO).StyleInfo.Clickable = False
 
 
-                .SetColumnCellType(Columnas.TipoCargo, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.TipoCargo, WinDataGrid.CellTypes.ComboBox)
 
                 With .Binder.InternalColumns(Columnas.TipoCargo).StyleInfo
                     .DataSource = m_dSetTipos.Tables(0)
@@ -875,7 +875,7 @@ Public Class FormCargosCode
                 .Binder.InternalColumns(Columnas.TipoCargo).StyleInfo.Clickable = False
 
 
-                .SetColumnCellType(Columnas.OrganoTortafen, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.OrganoTortafen, WinDataGrid.CellTypes.ComboBox)
 
                 With .Binder.InternalColumns(Columnas.OrganoTortafen).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_ORGANOS_TORTAFEN)
@@ -883,7 +883,7 @@ Public Class FormCargosCode
                     .ValueMember = m_dSetTipos.Tables(TIPOS_ORGANOS_TORTAFEN).Columns(0).ColumnName
                 End With
 
-                .SetColumnCellType(Columnas.CargoTortafen, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.CargoTortafen, WinDataGrid.CellTypes.ComboBox)
 
                 With .Binder.InternalColumns(Columnas.CargoTortafen).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_CARGOS_TORTAFEN)
@@ -891,40 +891,40 @@ Public Class FormCargosCode
                     .ValueMember = m_dSetTipos.Tables(TIPOS_CARGOS_TORTAFEN).Columns(0).ColumnName
                 End With
 
-                .SetColumnCellType(Columnas.TipoAdministracion, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.TipoAdministracion, WinDataGrid.CellTypes.ComboBox)
                 With .Binder.InternalColumns(Columnas.TipoAdministracion).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_ADMINISTRACION)
                     .DisplayMember = m_dSetTipos.Tables(TIPOS_ADMINISTRACION).Columns(1).ColumnName
                     .ValueMember = m_dSetTipos.Tables(TIPOS_ADMINISTRACION).Columns(0).ColumnName
                 End With
 
-                .SetColumnCellType(Columnas.TipoDocencia, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.TipoDocencia, WinDataGrid.CellTypes.ComboBox)
                 With .Binder.InternalColumns(Columnas.TipoDocencia).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_DOCENCIA)
                     .DisplayMember = m_dSetTipos.Tables(TIPOS_DOCENCIA).Columns(1).ColumnName
                     .ValueMember = m_dSetTipos.Tables(TIPOS_DOCENCIA).Columns(0).ColumnName
                 End With
 
-                .SetColumnCellType(Columnas.TipoDedicacion, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.TipoDedicacion, WinDataGrid.CellTypes.ComboBox)
                 With .Binder.InternalColumns(Columnas.TipoDedicacion).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_DEDICACION)
                     .DisplayMember = m_dSetTipos.Tables(TIPOS_DEDICACION).Columns(1).ColumnName
                     .ValueMember = m_dSetTipos.Tables(TIPOS_DEDICACION).Columns(0).ColumnName
                 End With
 
-                .SetColumnCellType(Columnas.TipoContrato, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.TipoContrato, WinDataGrid.CellTypes.ComboBox)
                 With .Binder.InternalColumns(Columnas.TipoContrato).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_CONTRATOS)
                     .DisplayMember = m_dSetTipos.Tables(TIPOS_CONTRATOS).Columns(1).ColumnName
                     .ValueMember = m_dSetTipos.Tables(TIPOS_CONTRATOS).Columns(0).ColumnName
                 End With
 
-                .SetColumnCellType(Columnas.Descripcion, WinDataGrid.CellTypes.HEADERCELL)
-                .SetColumnCellType(Columnas.Centro, WinDataGrid.CellTypes.HEADERCELL)
+                .SetColumnCellType(Columnas.Descripcion, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(Columnas.Centro, WinDataGrid.CellTypes.[Static])
 
-                .SetColumnCellType(Columnas.DescuentoAplicado, WinDataGrid.CellTypes.CHECKBOXCELL)
+                .SetColumnCellType(Columnas.DescuentoAplicado, WinDataGrid.CellTypes.CheckBox)
 
-                .SetColumnCellType(Columnas.Provincia, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.Provincia, WinDataGrid.CellTypes.ComboBox)
                 With .Binder.InternalColumns(Columnas.Provincia).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_PROVINCIAS)
                     .DisplayMember = "nombre"
@@ -932,7 +932,7 @@ Public Class FormCargosCode
                 End With
 
 
-                .SetColumnCellType(Columnas.Municipio, WinDataGrid.CellTypes.COMBOCELL)
+                .SetColumnCellType(Columnas.Municipio, WinDataGrid.CellTypes.ComboBox)
                 With .Binder.InternalColumns(Columnas.Municipio).StyleInfo
                     .DataSource = m_dSetTipos.Tables(TIPOS_MUNICIPIOS)
                     .DisplayMember = "nombre"
@@ -940,10 +940,10 @@ Public Class FormCargosCode
                 End With
 
 
-                .SetColumnCellType(Columnas.Observaciones, WinDataGrid.CellTypes.HEADERCELL)
+                .SetColumnCellType(Columnas.Observaciones, WinDataGrid.CellTypes.[Static])
 
-                .SetColumnCellType(Columnas.FechaInicial, WinDataGrid.CellTypes.HEADERCELL)
-                .SetColumnCellType(Columnas.FechaFinal, WinDataGrid.CellTypes.HEADERCELL)
+                .SetColumnCellType(Columnas.FechaInicial, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(Columnas.FechaFinal, WinDataGrid.CellTypes.[Static])
 
                 ' establecemos las columnas ocultas
                 .SetColHidden(1, 2, True)

@@ -87,7 +87,7 @@ Partial Class FormCuentasBancarias
         'textboxEntidad
         '
         Me.textboxEntidad.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxEntidad.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.textboxEntidad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxEntidad.DecimalNumber = 0
         Me.textboxEntidad.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxEntidad.Location = New System.Drawing.Point(96, 160)

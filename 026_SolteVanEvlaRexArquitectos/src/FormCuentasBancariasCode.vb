@@ -147,10 +147,10 @@ Public Class FormCuentasBancariasCode
             If m_bMostrarActuales Then
                 'Actualizamos la tabla de cuentas activas con los datos
                 'Pasamos un objetos estadodeusuario en el array de objetos
-                m_dSetCuentasBancarias = oEntidad.ActualizaCuentasBancariasEntidad(CInt(m_oForm.IdEntidad), m_dTableCuentasActuales, EstadoDeUsuario.UsuarioConectado)
+                m_dSetCuentasBancarias = oEntidad.ActualizaCuentasBancariasEntidad(CInt(m_oForm.IdEntidad), m_dTableCuentasActuales, New Object() {EstadoDeUsuario.UsuarioConectado})
             Else
                 'Esta pasamos la tabla viejas
-                m_dSetCuentasBancarias = oEntidad.ActualizaCuentasBancariasEntidad(CInt(m_oForm.IdEntidad), m_dTableCuentasEliminadas, EstadoDeUsuario.UsuarioConectado)
+                m_dSetCuentasBancarias = oEntidad.ActualizaCuentasBancariasEntidad(CInt(m_oForm.IdEntidad), m_dTableCuentasEliminadas, New Object() {EstadoDeUsuario.UsuarioConectado})
             End If
 
             'nos ponemos a mostrar actuales
@@ -344,7 +344,7 @@ Public Class FormCuentasBancariasCode
     ''' </summary>
     Private Sub ControlesModoEdicion()
         Try
-            m_oForm.textboxEntidad.ChangeDisplayMode(DisplayModes.DisplayMode)
+            m_oForm.textboxEntidad.ChangeDisplayMode(DisplayModes.View)
             m_oForm.textboxEntidad.Visible = False
             m_oForm.labelEntidad.Visible = False
 
@@ -368,7 +368,7 @@ Public Class FormCuentasBancariasCode
             m_oForm.SuspendLayout()
 
             'Llamamos al metodo del padre
-            m_oForm.ChangeDisplayMode(DisplayModes.EditMode)
+            m_oForm.ChangeDisplayMode(DisplayModes.Edit)
 
             'Ponemos en modo edicion los controles
             ControlesModoEdicion()
@@ -390,7 +390,7 @@ Public Class FormCuentasBancariasCode
             m_oForm.SuspendLayout()
 
             'Llamamos al metodo del padre
-            m_oForm.ChangeDisplayMode(DisplayModes.DisplayMode)
+            m_oForm.ChangeDisplayMode(DisplayModes.View)
 
             m_oForm.ResumeLayout()
 

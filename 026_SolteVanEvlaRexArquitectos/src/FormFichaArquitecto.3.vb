@@ -248,7 +248,7 @@ Partial Public Class FormFichaArquitecto
         '
         Me.WinComboBoxSituacion.AllowChangeColor = False
         Me.WinComboBoxSituacion.AutoComplete = False
-        Me.WinComboBoxSituacion.CurrentEditionMode = Gui.EditionModes.All
+        Me.WinComboBoxSituacion.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinComboBoxSituacion.DisplayMember = Nothing
         Me.WinComboBoxSituacion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxSituacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -281,7 +281,7 @@ Partial Public Class FormFichaArquitecto
         '
         Me.WinComboBoxGesCobro.AllowChangeColor = False
         Me.WinComboBoxGesCobro.AutoComplete = False
-        Me.WinComboBoxGesCobro.CurrentEditionMode = Gui.EditionModes.All
+        Me.WinComboBoxGesCobro.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinComboBoxGesCobro.DisplayMember = Nothing
         Me.WinComboBoxGesCobro.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxGesCobro.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -344,7 +344,7 @@ Partial Public Class FormFichaArquitecto
         '
         Me.WinComboBoxDelegacion.AllowChangeColor = False
         Me.WinComboBoxDelegacion.AutoComplete = False
-        Me.WinComboBoxDelegacion.CurrentEditionMode = Gui.EditionModes.All
+        Me.WinComboBoxDelegacion.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinComboBoxDelegacion.DisplayMember = Nothing
         Me.WinComboBoxDelegacion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxDelegacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -359,7 +359,7 @@ Partial Public Class FormFichaArquitecto
         '
         Me.WinComboBoxEstado.AllowChangeColor = False
         Me.WinComboBoxEstado.AutoComplete = False
-        Me.WinComboBoxEstado.CurrentEditionMode = Gui.EditionModes.All
+        Me.WinComboBoxEstado.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinComboBoxEstado.DisplayMember = Nothing
         Me.WinComboBoxEstado.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxEstado.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -488,7 +488,7 @@ Partial Public Class FormFichaArquitecto
         '
         Me.WinComboBoxTipoColegiado.AllowChangeColor = False
         Me.WinComboBoxTipoColegiado.AutoComplete = False
-        Me.WinComboBoxTipoColegiado.CurrentEditionMode = Gui.EditionModes.All
+        Me.WinComboBoxTipoColegiado.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinComboBoxTipoColegiado.DisplayMember = Nothing
         Me.WinComboBoxTipoColegiado.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxTipoColegiado.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -519,7 +519,7 @@ Partial Public Class FormFichaArquitecto
         'WinTextBoxNumColegiado
         '
         Me.WinTextBoxNumColegiado.AllowChangeColor = False
-        Me.WinTextBoxNumColegiado.CurrentEditionMode = Gui.EditionModes.All
+        Me.WinTextBoxNumColegiado.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxNumColegiado.DecimalNumber = 0.0R
         Me.WinTextBoxNumColegiado.Enabled = False
         Me.WinTextBoxNumColegiado.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -608,7 +608,11 @@ Partial Public Class FormFichaArquitecto
         Me.PrintPreviewDialogArquitecto.AutoScrollMinSize = New System.Drawing.Size(0, 0)
         Me.PrintPreviewDialogArquitecto.ClientSize = New System.Drawing.Size(400, 300)
         Me.PrintPreviewDialogArquitecto.Enabled = True
-        Me.PrintPreviewDialogArquitecto.Icon = CType(resources.GetObject("PrintPreviewDialogArquitecto.Icon"), System.Drawing.Icon)
+        ' The form's .resx is not among the sources: without it the dialog keeps the default icon.
+        Try
+            Me.PrintPreviewDialogArquitecto.Icon = CType(resources.GetObject("PrintPreviewDialogArquitecto.Icon"), System.Drawing.Icon)
+        Catch ex As System.Resources.MissingManifestResourceException
+        End Try
         Me.PrintPreviewDialogArquitecto.Name = "PrintPreviewDialogArquitecto"
         Me.PrintPreviewDialogArquitecto.Visible = False
         '

@@ -272,7 +272,7 @@ Partial Public Class FormFichaArquitecto
     Public Overrides Sub RefrescarPantalla(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             ' Reloading happens only in Consult mode. In other modes the call does nothing.
-            If DisplayMode = DisplayModes.Consult Then
+            If DisplayMode = DisplayModes.View Then
                 Me.Cursor = Cursors.WaitCursor
                 MenuRefrescar(sender, e)
             End If

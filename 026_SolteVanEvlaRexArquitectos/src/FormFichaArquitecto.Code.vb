@@ -32,7 +32,7 @@ Partial Public Class FormFichaArquitectoCode
             ' IdEntidad's type. For a numeric id, 0 therefore counts as no entity loaded.
             If Not m_frmMeFormFichaArquitecto.IdEntidad = Nothing Then
 
-                Dim wfFormSobresyEtiquetas As New FormSobresyEtiquetas(ComponentesDeServidor.Constantes.TiposEntidadesBuscables.TEB_Arquitectos, EstadoDeUsuario.UsuarioConectado)
+                Dim wfFormSobresyEtiquetas As New FormSobresyEtiquetas(ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Arquitectos, EstadoDeUsuario.UsuarioConectado)
                 wfFormSobresyEtiquetas.Show()
 
             Else
@@ -124,7 +124,7 @@ Partial Public Class FormFichaArquitectoCode
             Dim cUtilidadesImpresion As New UtilidadesImpresion
             ' Envelopes and labels read the same visado address content for the entity. Only
             ' the document type passed to the print configuration differs.
-            ContenidoSobre = cUtilidadesImpresion.LeerContenidoImprimibleSobre(Nothing, ContenidoSobre, CStr(m_frmMeFormFichaArquitecto.IdEntidad), ComponentesDeServidor.Constantes.TiposDomicilios.TD_Visado)
+            ContenidoSobre = cUtilidadesImpresion.LeerContenidoImprimibleSobre(Nothing, ContenidoSobre, CStr(m_frmMeFormFichaArquitecto.IdEntidad), ComponentesDeServidor.Constantes.TiposDomicilios.Estudio)
 
 
             ' When there is no content or no rows, nothing is shown and no message is given.
@@ -132,7 +132,7 @@ Partial Public Class FormFichaArquitectoCode
             If Not ContenidoSobre.dSetContenido Is Nothing Then
                 If ContenidoSobre.dSetContenido.Tables(0).Rows.Count > 0 Then
                     Dim frm As WinForm
-                    Dim wfFormConfiguracionImpresion As New FormConfiguracionImpresion(InformesEImpresion.constantes.TipoDocumento.TD_SobresVisado, _
+                    Dim wfFormConfiguracionImpresion As New FormConfiguracionImpresion(ComponentesDeServidor.Constantes.TiposImprimibles.Sobres, _
                                                                                 m_frmMeFormFichaArquitecto.PrintPreviewDialogArquitecto.Document, _
                                                                                 ContenidoSobre, _
                                                                                 CInt(EstadoDeUsuario.IdEntidadUsuario), _
@@ -159,12 +159,12 @@ Partial Public Class FormFichaArquitectoCode
         Try
             Dim ContenidoEtiqueta As New ContenidoImprimible
             Dim cUtilidadesImpresion As New UtilidadesImpresion
-            ContenidoEtiqueta = cUtilidadesImpresion.LeerContenidoImprimibleSobre(Nothing, ContenidoEtiqueta, CStr(m_frmMeFormFichaArquitecto.IdEntidad), ComponentesDeServidor.Constantes.TiposDomicilios.TD_Visado)
+            ContenidoEtiqueta = cUtilidadesImpresion.LeerContenidoImprimibleSobre(Nothing, ContenidoEtiqueta, CStr(m_frmMeFormFichaArquitecto.IdEntidad), ComponentesDeServidor.Constantes.TiposDomicilios.Estudio)
 
             If Not ContenidoEtiqueta.dSetContenido Is Nothing Then
                 ' As with envelopes, an empty result silently skips the print configuration.
                 If ContenidoEtiqueta.dSetContenido.Tables(0).Rows.Count > 0 Then
-                    Dim wfFormConfiguracionImpresion As New FormConfiguracionImpresion(InformesEImpresion.constantes.TipoDocumento.TD_EtiquetasVisado, _
+                    Dim wfFormConfiguracionImpresion As New FormConfiguracionImpresion(ComponentesDeServidor.Constantes.TiposImprimibles.Etiquetas, _
                                                                             m_frmMeFormFichaArquitecto.PrintPreviewDialogArquitecto.Document, _
                                                                             ContenidoEtiqueta, _
                                                                             CInt(EstadoDeUsuario.IdEntidadUsuario), _
@@ -304,7 +304,7 @@ Partial Public Class FormFichaArquitectoCode
 
                 DatosEntidad = m_dSetColegiado.Tables(TABLA_ENTIDADES).Rows(0)
 
-                If DatosEntidad.Item(CAMPO_ID_TIPO_ENTIDAD) = ComponentesDeServidor.Constantes.TiposEntidades.TE_Persona Then
+                If DatosEntidad.Item(CAMPO_ID_TIPO_ENTIDAD) = ComponentesDeServidor.Constantes.TiposEntidades.Personas Then
 
                     m_frmMeFormFichaArquitecto.UcDatosOrganismo1.Visible = False
                     m_frmMeFormFichaArquitecto.UcDatosPersona1.Visible = True
@@ -387,7 +387,7 @@ Partial Public Class FormFichaArquitectoCode
                     'Fin Datos personales del colegiado
 
 
-                ElseIf DatosEntidad.Item(CAMPO_ID_TIPO_ENTIDAD) = ComponentesDeServidor.Constantes.TiposEntidades.TE_Organizacion Then
+                ElseIf DatosEntidad.Item(CAMPO_ID_TIPO_ENTIDAD) = ComponentesDeServidor.Constantes.TiposEntidades.Organismo Then
                     'Datos del organismo
 
 

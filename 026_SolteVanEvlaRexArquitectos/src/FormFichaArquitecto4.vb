@@ -52,15 +52,15 @@ Partial Public Class FormFichaArquitecto
             ' previous values.
             If Not Seguridad.Permisos.PermisosUsuario Is Nothing Then
                 'Gestion de arquitectos y arquitectos tecnicos
-                m_bPermisoGestionArquitecto = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionArquitectos)
+                m_bPermisoGestionArquitecto = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionDeArquitectos)
 
                 'Comprobamos que el usuario tiene permiso para gestión economica
-                m_bPermisoGestionEconomica = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionEconomica)
+                m_bPermisoGestionEconomica = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestorEconomico)
 
                 'Gestion de administradores globales
                 m_bPermisoGestionAdministradorGlobal = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.AdministradorGlobal)
                 'Comprobamos que el usuario tiene permiso para gestion de registro de documentos y libro de actas
-                m_bPermisoGestionRegistroDocs = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionRegistroDocs)
+                m_bPermisoGestionRegistroDocs = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionYRegistroDeDocumentos)
             Else
                 ' With no permission set loaded, only architect management is switched on; the
                 ' economic, global administrator and document register flags are not touched here
@@ -250,7 +250,7 @@ Partial Public Class FormFichaArquitecto
         WinMenuColegiadoAnterior.PictureVisible = True
 
         'Acceso al test
-        If Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.AdminSistema) Then
+        If Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.AdministradorGlobal) Then
             ' Unlike CargarPermisos, this check reads PermisosUsuario with no Nothing test, so the
             ' menu can only be built once a permission set is loaded. The test item is not kept in
             ' a field, so nothing can enable, disable or remove it later.

@@ -118,7 +118,7 @@ Partial Public Class FormFichaArquitectoCode
                             'Colegiado habilitado mostrado
                             Me.m_frmMeFormFichaArquitecto.WinTextBoxNumColegiado.Text = Me.m_iIdColegiadoMostrado
                         Else
-                            If Me.m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.Persona_Fisica_Habilitada Then
+                            If Me.m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos Then
                                 'Colegiado No habilitado mostrado
                                 Me.m_frmMeFormFichaArquitecto.WinTextBoxNumColegiado.Text = Me.m_iIdColegiado
                             Else
@@ -132,7 +132,7 @@ Partial Public Class FormFichaArquitectoCode
                         'Colegiado No habilitado mostrado
                         Me.m_frmMeFormFichaArquitecto.WinTextBoxNumColegiado.Text = Me.m_iIdColegiadoHabilitado
                     Else
-                        If Me.m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.Persona_Fisica_Habilitada Then
+                        If Me.m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos Then
                             'Colegiado No habilitado mostrado
                             Me.m_frmMeFormFichaArquitecto.WinTextBoxNumColegiado.Text = Me.m_iIdColegiado
                         Else
@@ -179,13 +179,13 @@ Partial Public Class FormFichaArquitectoCode
             End If
 
             ' In read mode the mode is applied again, so the controls just reloaded follow it.
-            If Me.m_frmMeFormFichaArquitecto.DisplayMode = DisplayModes.ReadMode Then
-                Me.m_frmMeFormFichaArquitecto.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+            If Me.m_frmMeFormFichaArquitecto.DisplayMode = DisplayModes.View Then
+                Me.m_frmMeFormFichaArquitecto.ChangeDisplayMode(Gui.DisplayModes.View)
             End If
 
             ' Photo and signature are loaded only in read mode. The signature is skipped under
             ' TORNERA.
-            If Me.m_frmMeFormFichaArquitecto.DisplayMode = DisplayModes.ReadMode Then
+            If Me.m_frmMeFormFichaArquitecto.DisplayMode = DisplayModes.View Then
                 'mostrar imagen
                 CargarFotoColegiado()
                 If Not ComponentesDeServidor.Constantes.TORNERA Then
@@ -223,7 +223,7 @@ Partial Public Class FormFichaArquitectoCode
                     GuardarCambios()
                     ''cambiamos el controlbox del formulario
                     Me.m_frmMeFormFichaArquitecto.SuspendLayout()
-                    Me.m_frmMeFormFichaArquitecto.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+                    Me.m_frmMeFormFichaArquitecto.ChangeDisplayMode(Gui.DisplayModes.View)
                     Me.m_frmMeFormFichaArquitecto.ResumeLayout()
                     ' The panel is disabled after read mode is applied. ChangeDisplayMode
                     ' enables it again for write mode.
@@ -286,7 +286,7 @@ Partial Public Class FormFichaArquitectoCode
                 m_bLanzarEventos = True
                 'cambiamos el controlbox del formulario
                 Me.m_frmMeFormFichaArquitecto.SuspendLayout()
-                Me.m_frmMeFormFichaArquitecto.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+                Me.m_frmMeFormFichaArquitecto.ChangeDisplayMode(Gui.DisplayModes.View)
                 Me.m_frmMeFormFichaArquitecto.ResumeLayout()
                 Me.m_frmMeFormFichaArquitecto.WinRoundPanel1.Enabled = False
             Else
@@ -348,15 +348,15 @@ Partial Public Class FormFichaArquitectoCode
     Friend Sub ChangeDisplayMode(ByVal iMode As DisplayModes)
 
         Try
-            If (iMode = DisplayModes.WriteMode) Then
-                Me.m_frmMeFormFichaArquitecto.WinCheckBoxHabilitado.ChangeDisplayMode(DisplayModes.ReadMode)
-                Me.m_frmMeFormFichaArquitecto.WinComboBoxBajas.ChangeDisplayMode(DisplayModes.ReadMode)
-                Me.m_frmMeFormFichaArquitecto.WinComboBoxSituacion.ChangeDisplayMode(DisplayModes.ReadMode)
-                Me.m_frmMeFormFichaArquitecto.WinComboBoxEstado.ChangeDisplayMode(DisplayModes.ReadMode)
-                Me.m_frmMeFormFichaArquitecto.winComboBoxEstatusPagos.ChangeDisplayMode(DisplayModes.ReadMode)
-                Me.m_frmMeFormFichaArquitecto.WinComboBoxGesCobro.ChangeDisplayMode(DisplayModes.ReadMode)
+            If (iMode = DisplayModes.Edit) Then
+                Me.m_frmMeFormFichaArquitecto.WinCheckBoxHabilitado.ChangeDisplayMode(DisplayModes.View)
+                Me.m_frmMeFormFichaArquitecto.WinComboBoxBajas.ChangeDisplayMode(DisplayModes.View)
+                Me.m_frmMeFormFichaArquitecto.WinComboBoxSituacion.ChangeDisplayMode(DisplayModes.View)
+                Me.m_frmMeFormFichaArquitecto.WinComboBoxEstado.ChangeDisplayMode(DisplayModes.View)
+                Me.m_frmMeFormFichaArquitecto.winComboBoxEstatusPagos.ChangeDisplayMode(DisplayModes.View)
+                Me.m_frmMeFormFichaArquitecto.WinComboBoxGesCobro.ChangeDisplayMode(DisplayModes.View)
                 If Me.m_frmMeFormFichaArquitecto.IdColegiado > 0 Then
-                    Me.m_frmMeFormFichaArquitecto.WinComboBoxDelegacion.ChangeDisplayMode(DisplayModes.ReadMode)
+                    Me.m_frmMeFormFichaArquitecto.WinComboBoxDelegacion.ChangeDisplayMode(DisplayModes.View)
                 End If
                 'Se establece el panel como habilitado en modo edición
                 Me.m_frmMeFormFichaArquitecto.WinRoundPanel1.Enabled = True
@@ -424,11 +424,11 @@ Partial Public Class FormFichaArquitectoCode
                         'adjudicamos el manejador del evento que nos envia niColegiado
                         AddHandler frm.DataSelected, AddressOf Me.m_frmMeFormFichaArquitecto.LevantarElementosSeleccionados
                         '//añadimos el manejador del evento clickbutton del datagrid, para repaginar
-                        AddHandler frm.PreviousPage, AddressOf Utilidades.frmResultados_PaginarResultados
-                        AddHandler frm.NextPage, AddressOf Utilidades.frmResultados_PaginarResultados
-                        AddHandler frm.BeforePrintPreview, AddressOf Utilidades.frmResultados_BeforePrint
-                        AddHandler frm.BeforePrint, AddressOf Utilidades.frmResultados_BeforePrint
-                        AddHandler frm.OrderByColumn, AddressOf Utilidades.frmResultados_OrderByColumn
+                        AddHandler frm.PreviousPage, AddressOf SolteVan.EvlaRex.Entidades.Utilidades.frmResultados_PaginarResultados
+                        AddHandler frm.NextPage, AddressOf SolteVan.EvlaRex.Entidades.Utilidades.frmResultados_PaginarResultados
+                        AddHandler frm.BeforePrintPreview, AddressOf SolteVan.EvlaRex.Entidades.Utilidades.frmResultados_BeforePrint
+                        AddHandler frm.BeforePrint, AddressOf SolteVan.EvlaRex.Entidades.Utilidades.frmResultados_BeforePrint
+                        AddHandler frm.OrderByColumn, AddressOf SolteVan.EvlaRex.Entidades.Utilidades.frmResultados_OrderByColumn
                         'añadimos el resultado de la consulta en el datasource del datagrid
                         frm.Bind(dtResultados)
 
@@ -506,11 +506,11 @@ Partial Public Class FormFichaArquitectoCode
                     'adjudicamos el manejador del evento que nos envia niColegiado
                     AddHandler frm.DataSelected, AddressOf Me.m_frmMeFormFichaArquitecto.LevantarElementosSeleccionados
                     '//añadimos el manejador del evento clickbutton del datagrid, para repaginar
-                    AddHandler frm.PreviousPage, AddressOf Utilidades.frmResultados_PaginarResultados
-                    AddHandler frm.NextPage, AddressOf Utilidades.frmResultados_PaginarResultados
-                    AddHandler frm.BeforePrintPreview, AddressOf Utilidades.frmResultados_BeforePrint
-                    AddHandler frm.BeforePrint, AddressOf Utilidades.frmResultados_BeforePrint
-                    AddHandler frm.OrderByColumn, AddressOf Utilidades.frmResultados_OrderByColumn
+                    AddHandler frm.PreviousPage, AddressOf SolteVan.EvlaRex.Entidades.Utilidades.frmResultados_PaginarResultados
+                    AddHandler frm.NextPage, AddressOf SolteVan.EvlaRex.Entidades.Utilidades.frmResultados_PaginarResultados
+                    AddHandler frm.BeforePrintPreview, AddressOf SolteVan.EvlaRex.Entidades.Utilidades.frmResultados_BeforePrint
+                    AddHandler frm.BeforePrint, AddressOf SolteVan.EvlaRex.Entidades.Utilidades.frmResultados_BeforePrint
+                    AddHandler frm.OrderByColumn, AddressOf SolteVan.EvlaRex.Entidades.Utilidades.frmResultados_OrderByColumn
                     'añadimos el resultado de la consulta en el datasource del datagrid
                     frm.Bind(dtResultados)
 

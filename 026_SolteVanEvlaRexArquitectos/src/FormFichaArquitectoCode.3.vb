@@ -132,9 +132,9 @@ Partial Public Class FormFichaArquitectoCode
 			m_frmMeFormFichaArquitecto.SuspendLayout()
 			' Editable enables every control, so the read-only and disabled settings that follow
 			' must come after this call or they would be overridden.
-			m_frmMeFormFichaArquitecto.ChangeDisplayMode(Gui.DisplayModes.Editable)
-			m_frmMeFormFichaArquitecto.textNumCol.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-			m_frmMeFormFichaArquitecto.textNumColActual.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+			m_frmMeFormFichaArquitecto.ChangeDisplayMode(Gui.DisplayModes.Edit)
+			m_frmMeFormFichaArquitecto.textNumCol.ChangeDisplayMode(Gui.DisplayModes.View)
+			m_frmMeFormFichaArquitecto.textNumColActual.ChangeDisplayMode(Gui.DisplayModes.View)
 			m_frmMeFormFichaArquitecto.UcDatosPersona1.WinCheckBoxArquitecto.Enabled = False
 			If Not ComponentesDeServidor.Constantes.TORNERA Then
 				m_frmMeFormFichaArquitecto.UcDatosPersona1.WinCheckBoxEmpleado.Enabled = True 'solo si no es TORNERA
@@ -423,7 +423,7 @@ Partial Public Class FormFichaArquitectoCode
 		Dim sNIF As String
 		Try
 
-			If m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.Persona Then
+			If m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos Then
 				' The NIF is read from the person or organisation panel depending on the member
 				' type.
 				sNIF = m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxNIF.Text.Trim

@@ -143,7 +143,7 @@ Partial Public Class FormFichaArquitectoCode
                     ' Runs after the sync whether or not a save happened. For
                     ' ArquitectoTecnico members with collegial status id 2, it only warns if
                     ' the member belongs to any sociedad. Nothing is changed.
-                    If estColegial = 2 And (m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.ArquitectoTecnico) Then
+                    If estColegial = 2 And (m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos) Then
                         Dim est As New ComponentesDeServidor.Arquitectos.Arquitecto
                         Dim t As DataTable
                         t = est.GetSociedadesDeColegiado(m_frmMeFormFichaArquitecto.IdColegiado)
@@ -317,7 +317,7 @@ Partial Public Class FormFichaArquitectoCode
             ' The rows of tablaComplementarios are added to tablaCol, which becomes the only
             ' table shown.
             AppendRowsToDataTable(tablaCol, tablaComplementarios)
-            Dim frm As FormSeleccionElementos = New FormSeleccionElementos(tablaCol, , ResourcesPool.GetString("TextServiciosContratados"))
+            Dim frm As FormSeleccionElementos = New FormSeleccionElementos(tablaCol, False, ResourcesPool.GetString("TextServiciosContratados"), New String() {})
             frm.Width = 650
             frm.ChangeLanguage(ResourcesPool.Manager)
             frm.ChangeColor()
@@ -343,7 +343,7 @@ Partial Public Class FormFichaArquitectoCode
             Dim ds As DataSet = objArquitecto.dSetDameServiciosSubscritos(CInt(m_frmMeFormFichaArquitecto.IdColegiado.ToString))
             Dim tablaServicios As DataTable = ds.Tables("servicios").Copy
             DeleteColumnsFromTable(tablaServicios, "grupo", "servicio")
-            Dim frm As FormSeleccionElementos = New FormSeleccionElementos(tablaServicios, , ResourcesPool.GetString("TextServiciosContratados"))
+            Dim frm As FormSeleccionElementos = New FormSeleccionElementos(tablaServicios, False, ResourcesPool.GetString("TextServiciosContratados"), New String() {})
             frm.Width = 650
             frm.ChangeLanguage(ResourcesPool.Manager)
             frm.ChangeColor()

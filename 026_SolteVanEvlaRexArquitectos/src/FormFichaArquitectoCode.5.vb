@@ -102,7 +102,7 @@ Partial Public Class FormFichaArquitectoCode
 
                 If Not IsDBNull(dRowColegiado(CAMPO_ID_ESTATUS_COLEGIAL)) Then
                     m_frmMeFormFichaArquitecto.WinComboBoxEstado.SelectedValue = dRowColegiado(CAMPO_ID_ESTATUS_COLEGIAL)
-                    If (m_frmMeFormFichaArquitecto.WinComboBoxEstado.SelectedValue = Constantes.TiposEstatusColegial.Baja) Then
+                    If (m_frmMeFormFichaArquitecto.WinComboBoxEstado.SelectedValue = ComponentesDeServidor.Constantes.TiposEstatusColegial.Baja) Then
                         If Not IsDBNull(dRowColegiado(CAMPO_ID_TIPO_CAMBIO)) Then
                         End If
                     End If
@@ -110,7 +110,7 @@ Partial Public Class FormFichaArquitectoCode
 
                 ' Only a payment status above Alta is selected. A null status, Alta or a lower one
                 ' clears the selection. The combo is hidden in either case.
-                If (Not IsDBNull(dRowColegiado(CAMPO_ID_ESTATUS_PAGOS))) AndAlso (dRowColegiado(CAMPO_ID_ESTATUS_PAGOS) > Constantes.TiposEstatusPagos.Alta) Then
+                If (Not IsDBNull(dRowColegiado(CAMPO_ID_ESTATUS_PAGOS))) AndAlso (dRowColegiado(CAMPO_ID_ESTATUS_PAGOS) > ComponentesDeServidor.Constantes.TiposEstatusPagos.SinDeudas) Then
                     m_frmMeFormFichaArquitecto.winComboBoxEstatusPagos.Visible = False
                     m_frmMeFormFichaArquitecto.winComboBoxEstatusPagos.SelectedValue = dRowColegiado(CAMPO_ID_ESTATUS_PAGOS)
                     m_frmMeFormFichaArquitecto.winComboBoxEstatusPagos.ForeColor = Color.FromArgb(1, 0, 0)

@@ -34,7 +34,7 @@ Partial Public Class FormFichaArquitectoCode
             CargarDataSetColegiado()
 
             ' Datos de pestaña Persona o Datos de pestaña Organismo.
-            If m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.Personal Then
+            If m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos Then
 
                 ' Datos de la persona.
                 If m_dSetColegiado.Tables(TABLA_PERSONAS).Rows.Count > 0 Then
@@ -285,7 +285,7 @@ Partial Public Class FormFichaArquitectoCode
             If Not IsDBNull(oRowColegiado(CAMPO_HABILITADO)) Then
                 If (oRowColegiado(CAMPO_HABILITADO) = SolteVan.ComponentesDeServidor.Constantes.TiposHabilitados.Habilitado) Then
                     If m_frmMeFormFichaArquitecto.WinCheckBoxHabilitado.Checked Then
-                        oRowColegiado(CAMPO_HABILITADO) = SolteVan.ComponentesDeServidor.Constantes.TiposHabilitados.Deshabilitado
+                        oRowColegiado(CAMPO_HABILITADO) = SolteVan.ComponentesDeServidor.Constantes.TiposHabilitados.NoHabilitado
                         bInsertado = True
                     End If
                 Else
@@ -298,7 +298,7 @@ Partial Public Class FormFichaArquitectoCode
                 ' With NULL stored, the field is always written and counted as a plain change,
                 ' and bInsertado stays False.
                 If m_frmMeFormFichaArquitecto.WinCheckBoxHabilitado.Checked Then
-                    oRowColegiado(CAMPO_HABILITADO) = SolteVan.ComponentesDeServidor.Constantes.TiposHabilitados.Deshabilitado
+                    oRowColegiado(CAMPO_HABILITADO) = SolteVan.ComponentesDeServidor.Constantes.TiposHabilitados.NoHabilitado
                 Else
                     oRowColegiado(CAMPO_HABILITADO) = SolteVan.ComponentesDeServidor.Constantes.TiposHabilitados.Habilitado
                 End If
@@ -345,9 +345,9 @@ Partial Public Class FormFichaArquitectoCode
             End If
 
             ' Parametros para el SP de insert o update.
-            If m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.Personal Then
+            If m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos Then
                 ' PERSONAL.
-                nTipoEntidad = SolteVan.ComponentesDeServidor.Constantes.TiposEntidades.PersonasFiscas
+                nTipoEntidad = SolteVan.ComponentesDeServidor.Constantes.TiposEntidades.Personas
                 ' The server calls use these control values, not the row values. Observations
                 ' are sent untrimmed here, while the row receives trimmed text.
                 sNIF = m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxNIF.Text.Trim()
@@ -360,7 +360,7 @@ Partial Public Class FormFichaArquitectoCode
                 End If
             Else
                 ' ORGANISMO.
-                nTipoEntidad = SolteVan.ComponentesDeServidor.Constantes.TiposEntidades.Organismos
+                nTipoEntidad = SolteVan.ComponentesDeServidor.Constantes.TiposEntidades.Organismo
                 sNIF = m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinTextBoxNIF.Text.Trim()
                 sObservaciones = m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinTextBoxObservaciones.Text
                 sNombre = m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinTextBoxNombre.Text.Trim()

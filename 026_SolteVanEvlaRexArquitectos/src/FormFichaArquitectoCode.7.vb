@@ -50,9 +50,9 @@ Partial Public Class FormFichaArquitectoCode
 
             ' Option Strict is not on, so SelectedValue is compared late-bound. The same test is
             ' repeated further down, and all of them must agree on person versus organisation.
-            If m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = Constantes.TiposColegiados.P Then
+            If m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos Then
                 'Si es una persona fisica guardamos el NIF de la persona en nif de entidad
-                aColumnsEntidades(1) = Constantes.TiposEntidad.Personas
+                aColumnsEntidades(1) = ComponentesDeServidor.Constantes.TiposEntidades.Personas
                 ' The NIF column is added in both branches so that it always sits at position 2,
                 ' matching aColumnsEntidades(2).
                 dtEntidades.Columns.Add(CAMPO_NIF, Type.GetType("System.String"))
@@ -60,7 +60,7 @@ Partial Public Class FormFichaArquitectoCode
                 aColumnsEntidades(2) = sNif
             Else
                 'Si es un organismo guardamos el NIF del organismo en el nif de entidad
-                aColumnsEntidades(1) = Constantes.TiposEntidad.Organismos
+                aColumnsEntidades(1) = ComponentesDeServidor.Constantes.TiposEntidades.Organismo
                 dtEntidades.Columns.Add(CAMPO_NIF, Type.GetType("System.String"))
                 Dim sNif As String = m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinTextBoxNIF.Text.Trim()
                 aColumnsEntidades(2) = sNif
@@ -138,7 +138,7 @@ Partial Public Class FormFichaArquitectoCode
             m_dSetColegiado.Tables.Add(dtColegiados)
 
             ' Only one of Personas or Organismos is added, so the data set never holds both.
-            If Me.m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = Constantes.TiposColegiados.P Then
+            If Me.m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos Then
                 'Si es tipo 1 significa que es una persona
                 Dim dtPersonas As New DataTable(TABLA_PERSONAS)
 
@@ -219,8 +219,8 @@ Partial Public Class FormFichaArquitectoCode
             Dim sObservacionesIntroducido As String
             Dim sSexo As String
 
-            If Me.m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = Constantes.TiposColegiados.P Then
-                iTipoColegiado = Constantes.TiposEntidad.Personas
+            If Me.m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos Then
+                iTipoColegiado = ComponentesDeServidor.Constantes.TiposEntidades.Personas
                 sNifIntrooducido = m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxNIF.Text.Trim()
                 sObservacionesIntroducido = m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxObservaciones.Text()
                 sNombreIntroducido = Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxNombre.Text.Trim()
@@ -229,7 +229,7 @@ Partial Public Class FormFichaArquitectoCode
                 End If
 
             Else
-                iTipoColegiado = Constantes.TiposEntidad.Organismos
+                iTipoColegiado = ComponentesDeServidor.Constantes.TiposEntidades.Organismo
                 sNifIntrooducido = m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinTextBoxNIF.Text.Trim()
                 sObservacionesIntroducido = m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinTextBoxObservaciones.Text()
                 sNombreIntroducido = Me.m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinTextBoxNombre.Text.Trim()
@@ -477,7 +477,7 @@ Partial Public Class FormFichaArquitectoCode
 
             ' A person needs NIF, name and first surname. An organisation needs NIF and name. The
             ' ElseIf chain stops at the first empty field, and the result is the same either way.
-            If Me.m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = Constantes.TiposColegiados.P Then
+            If Me.m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos Then
                 If Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxNIF.Text.Trim = "" Then
                     bResultado = False
                 ElseIf Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxNombre.Text.Trim = "" Then
@@ -508,7 +508,7 @@ Partial Public Class FormFichaArquitectoCode
             ' This check uses And, not AndAlso, so all three operands are always evaluated. An
             ' S-type member in add mode with IdColegiado still 0 is refused with its own message,
             ' and bCamposColegio then stops the generic missing-data error from also appearing.
-            If Me.m_frmMeFormFichaArquitecto.DisplayMode = Gui.DisplayModes.AddMode And Me.m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = Constantes.TiposColegiados.S AndAlso Me.m_frmMeFormFichaArquitecto.IdColegiado = 0 Then
+            If Me.m_frmMeFormFichaArquitecto.DisplayMode = Gui.DisplayModes.Edit And Me.m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.Sociedades AndAlso Me.m_frmMeFormFichaArquitecto.IdColegiado = 0 Then
                 Gui.Forms.WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageIndicarSociedadProfesionalOMultidisciplinar"))
                 bResultado = False
                 bCamposColegio = True

@@ -57,7 +57,7 @@ Partial Public Class FormFichaArquitectoCode
 
                 Select Case NuevoEstado
                     '[SIN EJERCICIO]
-                    Case TiposHabilitados.SinEjercicio
+                    Case TiposHabilitados.NoHabilitado
 
                         'Saber qué tipo de colegiado es para asignarle el idColegiado que corresponde
                         CalcularIdColegiadosSegunTipo()
@@ -73,7 +73,7 @@ Partial Public Class FormFichaArquitectoCode
                         ' An individual member (ARQ) takes its data from the person panel with
                         ' IdHabilitado 1; every other type takes the organisation panel with
                         ' IdHabilitado 2.
-                        If m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = TiposColegiados.ARQ Then
+                        If m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = TiposColegiados.Arquitectos Then
 
                             idTipoColegiado = m_iIdColegiado
                             IdHabilitado = 1
@@ -129,9 +129,9 @@ Partial Public Class FormFichaArquitectoCode
 
                 'Refrescar el formulario
                 m_frmMeFormFichaArquitecto.SuspendLayout()
-                m_frmMeFormFichaArquitecto.ChangeDisplayMode(DisplayModes.EditMode)
-                m_frmMeFormFichaArquitecto.textNumCol.ChangeDisplayMode(DisplayModes.ViewMode)
-                m_frmMeFormFichaArquitecto.textNumColActual.ChangeDisplayMode(DisplayModes.ViewMode)
+                m_frmMeFormFichaArquitecto.ChangeDisplayMode(DisplayModes.Edit)
+                m_frmMeFormFichaArquitecto.textNumCol.ChangeDisplayMode(DisplayModes.View)
+                m_frmMeFormFichaArquitecto.textNumColActual.ChangeDisplayMode(DisplayModes.View)
 
                 m_frmMeFormFichaArquitecto.ResumeLayout()
 
@@ -145,7 +145,7 @@ Partial Public Class FormFichaArquitectoCode
                 m_bLanzarEventos = True
 
                 m_frmMeFormFichaArquitecto.SuspendLayout()
-                m_frmMeFormFichaArquitecto.ChangeDisplayMode(DisplayModes.ViewMode)
+                m_frmMeFormFichaArquitecto.ChangeDisplayMode(DisplayModes.View)
                 m_frmMeFormFichaArquitecto.ResumeLayout()
 
             End If
@@ -196,7 +196,7 @@ Partial Public Class FormFichaArquitectoCode
             '[ title="Comprobar si está suspendido o sancionado"]
             '1. Se pone invisible el control de suspendido
             m_frmMeFormFichaArquitecto.labelSuspendido.Visible = False
-            m_frmMeFormFichaArquitecto.labelSuspendido.ChangeDisplayMode(DisplayModes.ViewMode)
+            m_frmMeFormFichaArquitecto.labelSuspendido.ChangeDisplayMode(DisplayModes.View)
             m_frmMeFormFichaArquitecto.labelSuspendido.Refresh()
             m_frmMeFormFichaArquitecto.labelSuspendido.Text = ""
             m_bSuspendidoSancionado = False
@@ -213,7 +213,7 @@ Partial Public Class FormFichaArquitectoCode
                                 ' cash-payment text below is appended to it.
                                 m_frmMeFormFichaArquitecto.labelSuspendido.Text = ResourcesPool.GetString("TextSuspendido")
                                 m_frmMeFormFichaArquitecto.labelSuspendido.Visible = True
-                                m_frmMeFormFichaArquitecto.labelSuspendido.ChangeDisplayMode(DisplayModes.ViewMode)
+                                m_frmMeFormFichaArquitecto.labelSuspendido.ChangeDisplayMode(DisplayModes.View)
 
                                 m_frmMeFormFichaArquitecto.labelSuspendido.ForeColor = System.Drawing.Color.FromArgb(255, 0, 0)
 
@@ -235,7 +235,7 @@ Partial Public Class FormFichaArquitectoCode
                             End With
 
                             m_frmMeFormFichaArquitecto.labelSuspendido.Visible = True
-                            m_frmMeFormFichaArquitecto.labelSuspendido.ChangeDisplayMode(DisplayModes.ViewMode)
+                            m_frmMeFormFichaArquitecto.labelSuspendido.ChangeDisplayMode(DisplayModes.View)
                             m_frmMeFormFichaArquitecto.labelSuspendido.ForeColor = System.Drawing.Color.FromArgb(255, 0, 0)
                             m_frmMeFormFichaArquitecto.labelSuspendido.Refresh()
                             ' Treasury blocks and sanctions set m_bSuspendidoSancionado. Cash
@@ -254,7 +254,7 @@ Partial Public Class FormFichaArquitectoCode
                     End With
 
                     m_frmMeFormFichaArquitecto.labelSuspendido.Visible = True
-                    m_frmMeFormFichaArquitecto.labelSuspendido.ChangeDisplayMode(DisplayModes.ViewMode)
+                    m_frmMeFormFichaArquitecto.labelSuspendido.ChangeDisplayMode(DisplayModes.View)
                     m_frmMeFormFichaArquitecto.labelSuspendido.ForeColor = System.Drawing.Color.FromArgb(255, 0, 0)
                     m_frmMeFormFichaArquitecto.labelSuspendido.Refresh()
                 End If

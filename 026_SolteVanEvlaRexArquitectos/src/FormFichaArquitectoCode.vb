@@ -34,10 +34,6 @@ Partial Public Class FormFichaArquitectoCode
 
     Private Const SEXO_HOMBRE As String = "H"
     Private Const SEXO_MUJER As String = "M"
-    Private Const ITAMAÑOFOTOX As Int32 = 224
-    Private Const ITAMAÑOFOTOY As Int32 = 296
-    Private Const ITAMAÑOFIRMAX As Int32 = 406
-    Private Const ITAMAÑOFIRMAY As Int32 = 196
     Private Const TIPOS_ARQ_ESTATUS_LABORAL As String = "Tipos_Arq_Estatus_Laboral"
     Private Const TIPOS_ARQ_ESTATUS_COLEGIAL As String = "Tipos_Arq_Estatus_Colegial"
     Private Const TIPOS_ARQ_COLEGIADOS As String = "Tipos_Arq_Colegiados"
@@ -175,7 +171,7 @@ Partial Public Class FormFichaArquitectoCode
 
                 'Actualizamos el modo del formulario
                 m_frmMeFormFichaArquitecto.SuspendLayout()
-                m_frmMeFormFichaArquitecto.ChangeDisplayMode(DisplayModes.ModoView)
+                m_frmMeFormFichaArquitecto.ChangeDisplayMode(DisplayModes.View)
                 m_frmMeFormFichaArquitecto.ResumeLayout()
 
                 ' Only the envelopes menu is tested for Nothing; the labels menu is assumed
@@ -189,7 +185,7 @@ Partial Public Class FormFichaArquitectoCode
                 ' values are never overwritten.
                 If (m_frmMeFormFichaArquitecto.WinComboBoxGesCobro.SelectedValue Is Nothing) Then m_frmMeFormFichaArquitecto.WinComboBoxGesCobro.SelectedValue = 1
 
-                If (constantes.TORNERA) Then
+                If (ComponentesDeServidor.Constantes.TORNERA) Then
                     If (m_frmMeFormFichaArquitecto.WinComboBoxDelegacion.SelectedValue Is Nothing) Then m_frmMeFormFichaArquitecto.WinComboBoxDelegacion.SelectedValue = 0
                     If (m_frmMeFormFichaArquitecto.WinComboBoxSituacion.SelectedValue Is Nothing) Then m_frmMeFormFichaArquitecto.WinComboBoxSituacion.SelectedValue = 1
                     If (m_frmMeFormFichaArquitecto.WinComboBoxEstado.SelectedValue Is Nothing) Then m_frmMeFormFichaArquitecto.WinComboBoxEstado.SelectedValue = 1
@@ -208,28 +204,28 @@ Partial Public Class FormFichaArquitectoCode
             Else
                 'Modo aparición
                 Me.m_bYaCambioModoView = True
-                m_frmMeFormFichaArquitecto.ChangeDisplayMode(DisplayModes.ModoAparicion)
+                m_frmMeFormFichaArquitecto.ChangeDisplayMode(DisplayModes.Edit)
 
                 ' The number fields are read-only for a new member, while WinCheckBoxHabilitado
                 ' stays editable.
-                m_frmMeFormFichaArquitecto.textNumCol.ChangeDisplayMode(Gui.DisplayModes.ModoView)
-                m_frmMeFormFichaArquitecto.textNumColActual.ChangeDisplayMode(Gui.DisplayModes.ModoView)
+                m_frmMeFormFichaArquitecto.textNumCol.ChangeDisplayMode(Gui.DisplayModes.View)
+                m_frmMeFormFichaArquitecto.textNumColActual.ChangeDisplayMode(Gui.DisplayModes.View)
 
-                m_frmMeFormFichaArquitecto.WinCheckBoxHabilitado.ChangeDisplayMode(Gui.DisplayModes.ModoAparicion)
+                m_frmMeFormFichaArquitecto.WinCheckBoxHabilitado.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
-                m_frmMeFormFichaArquitecto.textNumCol.ChangeDisplayMode(Gui.DisplayModes.ModoView)
+                m_frmMeFormFichaArquitecto.textNumCol.ChangeDisplayMode(Gui.DisplayModes.View)
                 'FIX: Problema al cargar un colegiado, pulsar nuevo persona e intentar sustituir el colegiado anterior por el nuevo: pillava el id del colegiado anterior y no su MaxId+1
-                'Solucion: Anyadir '.ChangeDisplayMode(DisplayModes.ModoView)' al campo Numero de Colegiado en 
+                'Solucion: Anyadir '.ChangeDisplayMode(DisplayModes.View)' al campo Numero de Colegiado en 
                 'tiempo de Alta.
                 Me.m_frmMeFormFichaArquitecto.UcDatosOrganismo1.Visible = False
                 ' The organism panel is hidden, but its type is still set and locked, so the new
                 ' record carries a defined organism type.
-                Me.m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinComboBoxTipos.SelectedValue = TiposOrganismos.NO_ESPECIFICADO
-                Me.m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinComboBoxTipos.ChangeDisplayMode(Gui.DisplayModes.ModoView)
+                Me.m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinComboBoxTipos.SelectedValue = TiposOrganismos.TIPOS_NO_DEFINIDOS
+                Me.m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinComboBoxTipos.ChangeDisplayMode(Gui.DisplayModes.View)
                 m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = 1 'Arquitecto
                 m_frmMeFormFichaArquitecto.WinComboBoxGesCobro.SelectedValue = 1 'TipoPersonal
 
-                If (constantes.TORNERA) Then
+                If (ComponentesDeServidor.Constantes.TORNERA) Then
                     If (m_frmMeFormFichaArquitecto.WinComboBoxDelegacion.SelectedValue Is Nothing) Then m_frmMeFormFichaArquitecto.WinComboBoxDelegacion.SelectedValue = 0
                     If (m_frmMeFormFichaArquitecto.WinComboBoxSituacion.SelectedValue Is Nothing) Then m_frmMeFormFichaArquitecto.WinComboBoxSituacion.SelectedValue = 1
                     If (m_frmMeFormFichaArquitecto.WinComboBoxEstado.SelectedValue Is Nothing) Then m_frmMeFormFichaArquitecto.WinComboBoxEstado.SelectedValue = 1
@@ -254,7 +250,7 @@ Partial Public Class FormFichaArquitectoCode
                 End If
 
                 ' Only the full edition preselects the user's working values for a new record.
-                If (constantes.TORNERA = False) Then
+                If (ComponentesDeServidor.Constantes.TORNERA = False) Then
                     SeleccionarValoresTrabajoUsuario()
                 End If
             End If
@@ -265,7 +261,7 @@ Partial Public Class FormFichaArquitectoCode
 
             ' The TORNERA edition hides fields; the other edition checks linked queries
             ' instead.
-            If (constantes.TORNERA) Then
+            If (ComponentesDeServidor.Constantes.TORNERA) Then
                 OcultarInfoTorneRa()
             Else
                 ComprobarConsultasVinculadas()

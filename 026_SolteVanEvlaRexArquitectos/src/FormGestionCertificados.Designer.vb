@@ -16,10 +16,10 @@ Partial Class FormGestionCertificados
     Friend WithEvents textboxColegiado As Gui.Forms.WinTextBox
     Friend WithEvents WinDataGridCertificados As Gui.Forms.WinDataGrid
     Friend WithEvents WinDataGridCertificadosRenovacion As Gui.Forms.WinDataGrid
-    Friend WithEvents PanelRedondo1 As SolteVan.EvlaRex.Arquitectos.PanelRedondo
+    Friend WithEvents PanelRedondo1 As SolteVan.EvlaRex.PanelRedondo
     Friend WithEvents buttonCancelar As Gui.Forms.WinButton
     Friend WithEvents buttonGuardar As Gui.Forms.WinButton
-    Friend WithEvents PanelRedondo2 As SolteVan.EvlaRex.Arquitectos.PanelRedondo
+    Friend WithEvents PanelRedondo2 As SolteVan.EvlaRex.PanelRedondo
     Friend WithEvents buttonCancelarRev As Gui.Forms.WinButton
     Friend WithEvents buttonGuardarRev As Gui.Forms.WinButton
     Friend WithEvents Labelregistros As Gui.Forms.WinLabel
@@ -43,10 +43,10 @@ Partial Class FormGestionCertificados
         Me.textboxColegiado = New Gui.Forms.WinTextBox
         Me.LabelColegiado = New Gui.Forms.WinLabel
         Me.WinDataGridCertificadosRenovacion = New Gui.Forms.WinDataGrid
-        Me.PanelRedondo1 = New SolteVan.EvlaRex.Arquitectos.PanelRedondo
+        Me.PanelRedondo1 = New SolteVan.EvlaRex.PanelRedondo
         Me.buttonCancelar = New Gui.Forms.WinButton
         Me.buttonGuardar = New Gui.Forms.WinButton
-        Me.PanelRedondo2 = New SolteVan.EvlaRex.Arquitectos.PanelRedondo
+        Me.PanelRedondo2 = New SolteVan.EvlaRex.PanelRedondo
         Me.buttonCancelarRev = New Gui.Forms.WinButton
         Me.buttonGuardarRev = New Gui.Forms.WinButton
         Me.textboxRegistros = New Gui.Forms.WinTextBox
@@ -97,7 +97,7 @@ Partial Class FormGestionCertificados
         'textboxColegiado
         '
         Me.textboxColegiado.AllowChangeColor = False
-        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.Numeric
+        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxColegiado.DecimalNumber = 0
         Me.textboxColegiado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxColegiado.Location = New System.Drawing.Point(72, 16)
@@ -238,7 +238,7 @@ Partial Class FormGestionCertificados
         'textboxRegistros
         '
         Me.textboxRegistros.AllowChangeColor = False
-        Me.textboxRegistros.CurrentEditionMode = Gui.EditionModes.Numeric
+        Me.textboxRegistros.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxRegistros.DecimalNumber = 0
         Me.textboxRegistros.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxRegistros.Location = New System.Drawing.Point(832, 376)
@@ -271,7 +271,7 @@ Partial Class FormGestionCertificados
         'textboxregistrosrev
         '
         Me.textboxregistrosrev.AllowChangeColor = False
-        Me.textboxregistrosrev.CurrentEditionMode = Gui.EditionModes.Numeric
+        Me.textboxregistrosrev.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxregistrosrev.DecimalNumber = 0
         Me.textboxregistrosrev.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxregistrosrev.Location = New System.Drawing.Point(832, 608)

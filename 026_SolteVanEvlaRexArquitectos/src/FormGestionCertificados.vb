@@ -103,7 +103,7 @@ Public Class FormGestionCertificados
     ''' </summary>
     ''' <remarks>
     ''' </remarks>
-    Public Sub SetResourceKeys()
+    Public Sub SetResourceKeys() Implements Generic.Resources.IResourceKeys.SetResourceKeys
         ResourceKeyForText = "TextCertificados"
         LabelColegiado.ResourceKeyForText = "CAMPO.ARQ_Colegiados.Id_Colegiado_Actual"
         buttonCancelar.ResourceKeyForText = "TextCancelar"

@@ -161,7 +161,7 @@ Public Class FormGestionCertificadosCode
                 ' Column 2 of the first data row is the column RowInserting fills with
                 ' m_iIdentidad, so the value passed is that row's entity id.
                 idcertificado = m_frmGestionCertificados.WinDataGridCertificados.Item(1, 2).Text
-                iExisteRenovante = firmaDigital.Renovar(idcertificado, UsuarioConectado)
+                iExisteRenovante = firmaDigital.Renovar(idcertificado, EstadoDeUsuario.UsuarioConectado)
                 ' -1 means requisites are missing and 1 means renewed, followed by a reload. Any
                 ' other result shows no message.
                 If iExisteRenovante = -1 Then
@@ -217,11 +217,11 @@ Public Class FormGestionCertificadosCode
 
             ' Without write permission on members (outside TORNERA), both panels and the
             ' member filter are locked.
-            If TORNERA OrElse TienePermisosPara(Funcionalidades.EscrituraArquitectos) Then
+            If TORNERA OrElse PermisosUsuario.TienePermisosPara(Funcionalidades.GestionDeArquitectos) Then
             Else
                 m_frmGestionCertificados.PanelRedondo1.Enabled = False
                 m_frmGestionCertificados.PanelRedondo2.Enabled = False
-                m_frmGestionCertificados.textboxColegiado.ChangeDisplayMode(Gui.DisplayModes.Closed)
+                m_frmGestionCertificados.textboxColegiado.ChangeDisplayMode(Gui.DisplayModes.View)
             End If
             m_frmGestionCertificados.Refresh()
 
@@ -297,7 +297,7 @@ Public Class FormGestionCertificadosCode
             ' passes. The reload then replaces local edits with server data.
             If CompruebaFechasCertificadosCol() Then
                 firmaDigital = New FirmaDigital
-                firmaDigital.ActualizaCertificados(m_dset.Tables("Certificados"), UsuarioConectado)
+                firmaDigital.ActualizaCertificados(m_dset.Tables("Certificados"), EstadoDeUsuario.UsuarioConectado)
                 Refrescar(m_frmGestionCertificados.textboxColegiado.Text)
             End If
 
@@ -324,7 +324,7 @@ Public Class FormGestionCertificadosCode
             ' save.
             If CompruebaFechasCertificadosColrenovacion() Then
                 firmaDigital = New FirmaDigital
-                firmaDigital.ActualizaCertificadosRenovacion(m_dset.Tables("CertificadosRenovacion"), UsuarioConectado)
+                firmaDigital.ActualizaCertificadosRenovacion(m_dset.Tables("CertificadosRenovacion"), EstadoDeUsuario.UsuarioConectado)
                 Refrescar(m_frmGestionCertificados.textboxColegiado.Text)
             End If
 
@@ -348,7 +348,7 @@ Public Class FormGestionCertificadosCode
             winDataGrid = sender
             ' Opening files requires documentary-register write permission; without it the
             ' double-click does nothing.
-            If TienePermisosPara(Funcionalidades.EscrituraRegistroDocumental) Then
+            If PermisosUsuario.TienePermisosPara(Funcionalidades.GestionYRegistroDeDocumentos) Then
                 ' Only the icon column reacts. Row 0 is the header.
                 If e.RowIndex > 0 And e.ColIndex = ColumnasCer.Cer + 1 Then
                     ' Column 9 holds the stored file name, joined to the configured root, e.g.
@@ -463,7 +463,7 @@ Public Class FormGestionCertificadosCode
                     ' 14:30 ends on 10-05 two years later at 00:00.
                     m_frmGestionCertificados.WinDataGridCertificados.Item(e.RowIndex, 7).Text = Now.AddYears(2).ToShortDateString
                     m_frmGestionCertificados.WinDataGridCertificados.Item(e.RowIndex, 10).Text = Now
-                    m_frmGestionCertificados.WinDataGridCertificados.Item(e.RowIndex, 11).Text = UsuarioConectado
+                    m_frmGestionCertificados.WinDataGridCertificados.Item(e.RowIndex, 11).Text = EstadoDeUsuario.UsuarioConectado
                 End If
 
             End If
@@ -491,7 +491,7 @@ Public Class FormGestionCertificadosCode
                     ' The end date is two years ahead as a short date, so it falls at midnight.
                     m_frmGestionCertificados.WinDataGridCertificadosRenovacion.Item(e.RowIndex, 6).Text = Now.AddYears(2).ToShortDateString
                     m_frmGestionCertificados.WinDataGridCertificadosRenovacion.Item(e.RowIndex, 10).Text = Now
-                    m_frmGestionCertificados.WinDataGridCertificadosRenovacion.Item(e.RowIndex, 11).Text = UsuarioConectado
+                    m_frmGestionCertificados.WinDataGridCertificadosRenovacion.Item(e.RowIndex, 11).Text = EstadoDeUsuario.UsuarioConectado
                     m_frmGestionCertificados.WinDataGridCertificadosRenovacion.Item(e.RowIndex, 7).Text = 7
                     m_frmGestionCertificados.WinDataGridCertificadosRenovacion.Item(e.RowIndex, 4).Text = 4
 
@@ -579,10 +579,10 @@ Public Class FormGestionCertificadosCode
                 If sIdColegiado <> -1 Then
 
 
-                    Me.m_frmGestionCertificados.buttonGuardar.Enabled = TienePermisosPara(Funcionalidades.EscrituraRegistroDocumental)
-                    Me.m_frmGestionCertificados.WinDataGridCertificados.ChangeDisplayMode(Gui.DisplayModes.Modify)
-                    Me.m_frmGestionCertificados.WinDataGridCertificadosRenovacion.ChangeDisplayMode(Gui.DisplayModes.Modify)
-                    Me.m_frmGestionCertificados.buttonGuardarRev.Enabled = TienePermisosPara(Funcionalidades.EscrituraRegistroDocumental)
+                    Me.m_frmGestionCertificados.buttonGuardar.Enabled = PermisosUsuario.TienePermisosPara(Funcionalidades.GestionYRegistroDeDocumentos)
+                    Me.m_frmGestionCertificados.WinDataGridCertificados.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    Me.m_frmGestionCertificados.WinDataGridCertificadosRenovacion.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    Me.m_frmGestionCertificados.buttonGuardarRev.Enabled = PermisosUsuario.TienePermisosPara(Funcionalidades.GestionYRegistroDeDocumentos)
                     m_MenuRenovar.Enabled = True
 
                 Else
@@ -590,23 +590,23 @@ Public Class FormGestionCertificadosCode
                     m_MenuRenovar.Enabled = False
                     Me.m_frmGestionCertificados.buttonGuardar.Enabled = False
                     Me.m_frmGestionCertificados.buttonGuardarRev.Enabled = False
-                    Me.m_frmGestionCertificados.WinDataGridCertificados.ChangeDisplayMode(Gui.DisplayModes.Closed)
-                    Me.m_frmGestionCertificados.WinDataGridCertificadosRenovacion.ChangeDisplayMode(Gui.DisplayModes.Closed)
+                    Me.m_frmGestionCertificados.WinDataGridCertificados.ChangeDisplayMode(Gui.DisplayModes.View)
+                    Me.m_frmGestionCertificados.WinDataGridCertificadosRenovacion.ChangeDisplayMode(Gui.DisplayModes.View)
                 End If
                 Configura_Columnas_Grid_Cer()
                 Configura_Columnas_Grid_CerRenovacion()
                 m_frmGestionCertificados.textboxRegistros.Text = m_frmGestionCertificados.WinDataGridCertificados.Binder.RecordCount
-                m_frmGestionCertificados.textboxRegistros.ChangeDisplayMode(Gui.DisplayModes.Closed)
+                m_frmGestionCertificados.textboxRegistros.ChangeDisplayMode(Gui.DisplayModes.View)
                 m_frmGestionCertificados.textboxregistrosrev.Text = m_frmGestionCertificados.WinDataGridCertificadosRenovacion.Binder.RecordCount
-                m_frmGestionCertificados.textboxregistrosrev.ChangeDisplayMode(Gui.DisplayModes.Closed)
+                m_frmGestionCertificados.textboxregistrosrev.ChangeDisplayMode(Gui.DisplayModes.View)
             Else
                 Configura_Columnas_Grid_Cer()
                 ' TORNERA allows editing existing rows but never adding new ones.
                 Me.m_frmGestionCertificados.buttonGuardar.Enabled = True
-                Me.m_frmGestionCertificados.WinDataGridCertificados.ChangeDisplayMode(Gui.DisplayModes.Modify)
+                Me.m_frmGestionCertificados.WinDataGridCertificados.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 Me.m_frmGestionCertificados.WinDataGridCertificados.EnableAddNew = False
                 m_frmGestionCertificados.textboxRegistros.Text = m_frmGestionCertificados.WinDataGridCertificados.Binder.RecordCount
-                m_frmGestionCertificados.textboxRegistros.ChangeDisplayMode(Gui.DisplayModes.Closed)
+                m_frmGestionCertificados.textboxRegistros.ChangeDisplayMode(Gui.DisplayModes.View)
             End If
         Catch ex As LogSavedException
 

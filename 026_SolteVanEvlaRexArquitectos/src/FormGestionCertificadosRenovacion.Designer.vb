@@ -63,7 +63,7 @@ Partial Class FormGestionCertificadosRenovacion
         'textboxregistrosrev
         '
         Me.textboxregistrosrev.AllowChangeColor = False
-        Me.textboxregistrosrev.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.textboxregistrosrev.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxregistrosrev.DecimalNumber = 0R
         Me.textboxregistrosrev.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxregistrosrev.Location = New System.Drawing.Point(1214, 586)
@@ -95,7 +95,7 @@ Partial Class FormGestionCertificadosRenovacion
         'textboxRegistros
         '
         Me.textboxRegistros.AllowChangeColor = False
-        Me.textboxRegistros.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.textboxRegistros.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxRegistros.DecimalNumber = 0R
         Me.textboxRegistros.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxRegistros.Location = New System.Drawing.Point(1214, 38)
@@ -176,7 +176,7 @@ Partial Class FormGestionCertificadosRenovacion
         'textboxColegiado
         '
         Me.textboxColegiado.AllowChangeColor = False
-        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxColegiado.DecimalNumber = 0R
         Me.textboxColegiado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxColegiado.Location = New System.Drawing.Point(433, 10)
@@ -229,7 +229,7 @@ Partial Class FormGestionCertificadosRenovacion
         '
         Me.WinDateTimePickerAlta.AllowChangeColor = False
         Me.WinDateTimePickerAlta.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerAlta.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.WinDateTimePickerAlta.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerAlta.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerAlta.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerAlta.Location = New System.Drawing.Point(118, 583)
@@ -274,7 +274,7 @@ Partial Class FormGestionCertificadosRenovacion
         'TextBoxDias
         '
         Me.TextBoxDias.AllowChangeColor = False
-        Me.TextBoxDias.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.TextBoxDias.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxDias.DecimalNumber = 0R
         Me.TextBoxDias.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxDias.Location = New System.Drawing.Point(48, 7)

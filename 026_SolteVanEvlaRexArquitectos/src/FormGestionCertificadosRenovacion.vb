@@ -99,7 +99,7 @@ Public Class FormGestionCertificadosRenovacion
 
         End Get
     End Property
-    Protected Overridable Sub InitWXPContextMenu() Implements Gui.Forms.IContextMenuProvider.InitWXPContextMenu
+    Protected Overridable Sub InitWXPContextMenu()
 
         Try
             m_frmGestionCertificadosRenovacionCode.InitWXPContextMenu()

@@ -138,7 +138,7 @@ Public Class FormGestionCertificadosRenovacioncode
 
             ' In TORNERA mode no renewal menu is built, so m_MenuRenovar stays
             ' Nothing; code that uses it checks the same flag.
-            If (Constantes.TORNERA) Then
+            If (ComponentesDeServidor.Constantes.TORNERA) Then
                 fEntrillada.AddMenuItem("TextVerCertificados", AddressOf MenuVerCertificados)
             Else
                 fEntrillada.AddMenuItem("TextRefrescar", AddressOf MenuVerCertificadosVigentes)
@@ -148,7 +148,7 @@ Public Class FormGestionCertificadosRenovacioncode
             m_frmGestionCertificadosRenovacion.WXPcontextMenuGroup.AddContextMenu(fEntrillada)
 
             'RENOVAR
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 fEntrillada = New WinXPContextMenu
                 fEntrillada.ResourceKeyForText = "TextRenovacion"
 
@@ -381,8 +381,8 @@ Public Class FormGestionCertificadosRenovacioncode
 
             ' Without the BuscarPorColegiado permission the member box is read-only, except in
             ' TORNERA mode.
-            If Not (Constantes.TORNERA) AndAlso Not (Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.BuscarPorColegiado)) Then
-                m_frmGestionCertificadosRenovacion.textboxColegiado.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+            If Not (ComponentesDeServidor.Constantes.TORNERA) AndAlso Not (Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionDeArquitectos)) Then
+                m_frmGestionCertificadosRenovacion.textboxColegiado.ChangeDisplayMode(Gui.DisplayModes.View)
             End If
 
             m_frmGestionCertificadosRenovacion.Refresh()
@@ -470,7 +470,7 @@ Public Class FormGestionCertificadosRenovacioncode
             ' This handler runs for every painted cell, so columns 20 and 21 check the local
             ' folder on each repaint. A file added or removed there shows up on the next
             ' paint.
-            If (m_bFormLoad) And Not (Constantes.TORNERA) Then
+            If (m_bFormLoad) And Not (ComponentesDeServidor.Constantes.TORNERA) Then
                 If (winGrid IsNot Nothing) AndAlso winGrid.Binder.RecordCount > 0 Then
 
                     ' Column 20 gets the certificate icon when the .cer file named in the row
@@ -633,7 +633,7 @@ Public Class FormGestionCertificadosRenovacioncode
             ' example 14:35 on a given day becomes midnight of that day.
             CargaDatos(sidColegiado, CDate(m_frmGestionCertificadosRenovacion.WinDateTimePickerAlta.Value.ToShortDateString))
 
-            If Not (Constantes.TORNERA) Then
+            If Not (ComponentesDeServidor.Constantes.TORNERA) Then
 
                 ' The renewal menu item exists only outside TORNERA mode, and this
                 ' block runs under the same condition.
@@ -643,10 +643,10 @@ Public Class FormGestionCertificadosRenovacioncode
                 Configura_Columnas_Grid_CerRenovacion()
 
                 m_frmGestionCertificadosRenovacion.textboxRegistros.Text = m_frmGestionCertificadosRenovacion.WinDataGridCertificados.Binder.RecordCount
-                m_frmGestionCertificadosRenovacion.textboxRegistros.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmGestionCertificadosRenovacion.textboxRegistros.ChangeDisplayMode(DisplayModes.View)
 
                 m_frmGestionCertificadosRenovacion.textboxregistrosrev.Text = m_frmGestionCertificadosRenovacion.WinDataGridCertificadosRenovacion.Binder.RecordCount
-                m_frmGestionCertificadosRenovacion.textboxregistrosrev.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmGestionCertificadosRenovacion.textboxregistrosrev.ChangeDisplayMode(DisplayModes.View)
 
             End If
 
@@ -676,7 +676,7 @@ Public Class FormGestionCertificadosRenovacioncode
                 .DataSource = m_dset.Tables("CertificadosRenovacion")
 
                 For i = 0 To m_dset.Tables("CertificadosRenovacion").Columns.Count - 1
-                    .SetColumnCellType(i, WinDataGrid.CellTypes.Text)
+                    .SetColumnCellType(i, WinDataGrid.CellTypes.TextBox)
                 Next
 
 
@@ -694,9 +694,9 @@ Public Class FormGestionCertificadosRenovacioncode
                 .Model.ColWidths.Item(10) = 60
                 .Model.ColWidths.Item(11) = 110
                 .Model.ColWidths.Item(12) = 70
-                If Not (Constantes.TORNERA) Then
+                If Not (ComponentesDeServidor.Constantes.TORNERA) Then
 
-                    .SetColumnCellType(15, WinDataGrid.CellTypes.IconPictureCombined)
+                    .SetColumnCellType(15, WinDataGrid.CellTypes.[Static])
                     .Binder.InternalColumns(15).StyleInfo.ReadOnly = True
                     ' Columns 13 and 14 hold the flags read when painting columns 15 and 16.
                     ' They are hidden but must stay in the table.
@@ -712,7 +712,7 @@ Public Class FormGestionCertificadosRenovacioncode
 
                 .BorderStyle = Windows.Forms.BorderStyle.FixedSingle
                 .ChangeLanguage(ResourcesPool.Manager)
-                m_frmGestionCertificadosRenovacion.WinDataGridCertificadosRenovacion.ChangeDisplayMode(DisplayModes.Editable)
+                m_frmGestionCertificadosRenovacion.WinDataGridCertificadosRenovacion.ChangeDisplayMode(DisplayModes.Edit)
             End With
 
         Catch exReg As LogSavedException
@@ -742,7 +742,7 @@ Public Class FormGestionCertificadosRenovacioncode
                 m_frmGestionCertificadosRenovacion.WinDataGridCertificados.Bind(m_dset.Tables("Certificados"))
 
                 For i = 0 To m_dset.Tables("Certificados").Columns.Count - 1
-                    .SetColumnCellType(i, WinDataGrid.CellTypes.Text)
+                    .SetColumnCellType(i, WinDataGrid.CellTypes.TextBox)
                 Next
 
                 ' A width of 0 hides the column while keeping its values readable by index.
@@ -770,7 +770,7 @@ Public Class FormGestionCertificadosRenovacioncode
                 .Model.ColWidths.Item(20) = 20
                 .Model.ColWidths.Item(21) = 20
 
-                If Not (Constantes.TORNERA) Then
+                If Not (ComponentesDeServidor.Constantes.TORNERA) Then
 
                     .Binder.InternalColumns(ColumnasCer.Cer).StyleInfo.ReadOnly = True
 
@@ -786,7 +786,7 @@ Public Class FormGestionCertificadosRenovacioncode
                 .ChangeLanguage(ResourcesPool.Manager)
 
                 .BorderStyle = Windows.Forms.BorderStyle.FixedSingle
-                m_frmGestionCertificadosRenovacion.WinDataGridCertificados.ChangeDisplayMode(DisplayModes.Editable)
+                m_frmGestionCertificadosRenovacion.WinDataGridCertificados.ChangeDisplayMode(DisplayModes.Edit)
             End With
 
         Catch exReg As LogSavedException
@@ -886,7 +886,7 @@ Public Class FormGestionCertificadosRenovacioncode
 
 
             frmGrid = sender
-            If Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.ActualizarDatos) Then
+            If Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionDeArquitectos) Then
                 If e.RowIndex > 0 And e.ColIndex = 20 Then
                     ' Opens the local .cer file only when it exists and the user holds the
                     ' ActualizarDatos permission.
@@ -912,7 +912,7 @@ Public Class FormGestionCertificadosRenovacioncode
 
 
             frmGrid = sender
-            If Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.ActualizarDatos) Then
+            If Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionDeArquitectos) Then
                 If e.RowIndex > 0 And e.ColIndex = 15 Then
                     ' The file named in column 9 is opened from the server folder, not the
                     ' local one.

@@ -33,13 +33,13 @@ Partial Class FormRegistroSociedad
         Me.txtNotario = New Gui.Forms.WinTextBox
         Me.lblLugar = New Gui.Forms.WinLabel
         Me.lblNotario = New Gui.Forms.WinLabel
-        Me.PanelRedondo2 = New SolteVan.EvlaRex.Arquitectos.PanelRedondo
+        Me.PanelRedondo2 = New SolteVan.EvlaRex.PanelRedondo
         Me.WinButtonCancelar = New Gui.Forms.WinButton
         Me.WinButtonAceptar = New Gui.Forms.WinButton
         Me.grpDatosEliminacion = New Gui.Forms.WinGroupBox
         Me.lblTipoBorrado = New Gui.Forms.WinLabel
         Me.cmbTiposBorrado = New Gui.Forms.WinComboBox
-        Me.PanelRedondo1 = New SolteVan.EvlaRex.Arquitectos.PanelRedondo
+        Me.PanelRedondo1 = New SolteVan.EvlaRex.PanelRedondo
         Me.WinButtonCancelarEliminacion = New Gui.Forms.WinButton
         Me.WinButtonAceptarEliminacion = New Gui.Forms.WinButton
         Me.rbtEliminados = New Gui.Forms.WinRadioButton
@@ -134,7 +134,7 @@ Partial Class FormRegistroSociedad
         'TextBoxProtocolo
         '
         Me.TextBoxProtocolo.AllowChangeColor = False
-        Me.TextBoxProtocolo.CurrentEditionMode = Gui.EditionModes.View
+        Me.TextBoxProtocolo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxProtocolo.DecimalNumber = 0
         Me.TextBoxProtocolo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxProtocolo.Location = New System.Drawing.Point(152, 152)
@@ -168,7 +168,7 @@ Partial Class FormRegistroSociedad
         '
         Me.cmbConcellos.AllowChangeColor = False
         Me.cmbConcellos.AutoComplete = True
-        Me.cmbConcellos.CurrentEditionMode = Gui.EditionModes.View
+        Me.cmbConcellos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cmbConcellos.DisplayMember = Nothing
         Me.cmbConcellos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cmbConcellos.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -183,7 +183,7 @@ Partial Class FormRegistroSociedad
         '
         Me.dtpFechaEscrituras.AllowChangeColor = False
         Me.dtpFechaEscrituras.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtpFechaEscrituras.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.dtpFechaEscrituras.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtpFechaEscrituras.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtpFechaEscrituras.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtpFechaEscrituras.Location = New System.Drawing.Point(152, 120)
@@ -213,7 +213,7 @@ Partial Class FormRegistroSociedad
         '
         Me.dtpFechaInscripcion.AllowChangeColor = False
         Me.dtpFechaInscripcion.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.dtpFechaInscripcion.CurrentEditionMode = Gui.EditionModes.View
+        Me.dtpFechaInscripcion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtpFechaInscripcion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtpFechaInscripcion.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtpFechaInscripcion.Location = New System.Drawing.Point(152, 88)
@@ -242,7 +242,7 @@ Partial Class FormRegistroSociedad
         'txtNotario
         '
         Me.txtNotario.AllowChangeColor = False
-        Me.txtNotario.CurrentEditionMode = Gui.EditionModes.View
+        Me.txtNotario.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtNotario.DecimalNumber = 0
         Me.txtNotario.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtNotario.Location = New System.Drawing.Point(152, 24)
@@ -360,7 +360,7 @@ Partial Class FormRegistroSociedad
         '
         Me.cmbTiposBorrado.AllowChangeColor = False
         Me.cmbTiposBorrado.AutoComplete = False
-        Me.cmbTiposBorrado.CurrentEditionMode = Gui.EditionModes.View
+        Me.cmbTiposBorrado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cmbTiposBorrado.DisplayMember = Nothing
         Me.cmbTiposBorrado.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cmbTiposBorrado.Font = New System.Drawing.Font("Tahoma", 10.0!)

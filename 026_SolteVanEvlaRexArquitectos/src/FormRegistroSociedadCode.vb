@@ -103,7 +103,7 @@ Public Class FormRegistroSociedadCode
                ' again. With no permissions object, m_bPermisoArq stays False and the menus are
                ' left as they are.
                If Not PermisosUsuario Is Nothing Then
-                   m_bPermisoArq = PermisosUsuario.TienePermisosPara(Funcionalidades.Arquitectos)
+                   m_bPermisoArq = PermisosUsuario.TienePermisosPara(Funcionalidades.GestionDeArquitectos)
                    If Not m_bPermisoArq Then
                        m_frmMeFormRegistroSociedad.WinMenuNuevaInscripcion.Enabled = False
                        m_frmMeFormRegistroSociedad.WinMenuEliminarInscripcion.Enabled = False
@@ -127,9 +127,9 @@ Public Class FormRegistroSociedadCode
                    End If
 			' Removed registrations can only be viewed.
 			If m_frmMeFormRegistroSociedad.rbtEliminados.Checked Then
-				m_frmMeFormRegistroSociedad.GridRegistro.ChangeDisplayMode(DisplayModes.ReadOnly)
+				m_frmMeFormRegistroSociedad.GridRegistro.ChangeDisplayMode(DisplayModes.View)
 			Else
-				m_frmMeFormRegistroSociedad.GridRegistro.ChangeDisplayMode(DisplayModes.EditOnPlace)
+				m_frmMeFormRegistroSociedad.GridRegistro.ChangeDisplayMode(DisplayModes.Edit)
 			End If
 		Catch eLog As LogSavedException
 			Throw eLog
@@ -216,9 +216,9 @@ Public Class FormRegistroSociedadCode
 			' registration.
 			dView = Me.GetDataViewRegistros(True)
 			If dView.Count = 0 Then
-				m_frmMeFormRegistroSociedad.GridRegistro.ChangeDisplayMode(DisplayModes.ReadOnly)
-				m_frmMeFormRegistroSociedad.rbtVigentes.ChangeDisplayMode(DisplayModes.ReadOnly)
-				m_frmMeFormRegistroSociedad.rbtEliminados.ChangeDisplayMode(DisplayModes.ReadOnly)
+				m_frmMeFormRegistroSociedad.GridRegistro.ChangeDisplayMode(DisplayModes.View)
+				m_frmMeFormRegistroSociedad.rbtVigentes.ChangeDisplayMode(DisplayModes.View)
+				m_frmMeFormRegistroSociedad.rbtEliminados.ChangeDisplayMode(DisplayModes.View)
 
 				m_frmMeFormRegistroSociedad.WinMenuEliminarInscripcion.Enabled = False
 				m_frmMeFormRegistroSociedad.WinMenuNuevaInscripcion.Enabled = False
@@ -253,9 +253,9 @@ Public Class FormRegistroSociedadCode
 			If Me.m_frmMeFormRegistroSociedad.GridRegistro.CurrentCell.RowIndex > 0 And m_dView.Count > 0 Then
 				m_frmMeFormRegistroSociedad.WinMenuEliminarInscripcion.Enabled = False
 				m_frmMeFormRegistroSociedad.WinMenuNuevaInscripcion.Enabled = False
-				m_frmMeFormRegistroSociedad.GridRegistro.ChangeDisplayMode(DisplayModes.ReadOnly)
-				m_frmMeFormRegistroSociedad.rbtVigentes.ChangeDisplayMode(DisplayModes.ReadOnly)
-				m_frmMeFormRegistroSociedad.rbtEliminados.ChangeDisplayMode(DisplayModes.ReadOnly)
+				m_frmMeFormRegistroSociedad.GridRegistro.ChangeDisplayMode(DisplayModes.View)
+				m_frmMeFormRegistroSociedad.rbtVigentes.ChangeDisplayMode(DisplayModes.View)
+				m_frmMeFormRegistroSociedad.rbtEliminados.ChangeDisplayMode(DisplayModes.View)
 				m_frmMeFormRegistroSociedad.grpDatosEliminacion.Visible = True
 				iFila = Me.m_frmMeFormRegistroSociedad.GridRegistro.CurrentCell.RowIndex
 				' The key of the registration to remove is read from the column at index
@@ -420,7 +420,7 @@ Public Class FormRegistroSociedadCode
                ' selection.
                If m_dSetConcellos.Tables("TIPOS_Municipios") Is Nothing Then
                    oCache = New CacheBDCliente
-                   oCache.DameTablaSelect(m_dSetConcellos, "TIPOS_Municipios", Consultas.sQuerySelectAreasGeograficas(ResourcesPool.ActualLanguage, ENUM_TIPOS_TERRITORIO_DEL_SISTEMA.CONCELLOS))
+                   oCache.DameTablaSelect(m_dSetConcellos, "TIPOS_Municipios", Consultas.sQuerySelectAreasGeograficas(ResourcesPool.ActualLanguage, SolteVan.EvlaRex.Constantes.TipoAreaGeografica.Municipio))
 
                    drConcellos = m_dSetConcellos.Tables("TIPOS_Municipios").Select()
                    dsConcellos = New DataSet
@@ -456,9 +456,9 @@ Public Class FormRegistroSociedadCode
 		Try
                Me.m_frmMeFormRegistroSociedad.WinMenuEliminarInscripcion.Enabled = True
                Me.m_frmMeFormRegistroSociedad.WinMenuNuevaInscripcion.Enabled = True
-               Me.m_frmMeFormRegistroSociedad.GridRegistro.ChangeDisplayMode(DisplayModes.EditOnPlace)
-               Me.m_frmMeFormRegistroSociedad.rbtVigentes.ChangeDisplayMode(DisplayModes.EditOnPlace)
-               Me.m_frmMeFormRegistroSociedad.rbtEliminados.ChangeDisplayMode(DisplayModes.EditOnPlace)
+               Me.m_frmMeFormRegistroSociedad.GridRegistro.ChangeDisplayMode(DisplayModes.Edit)
+               Me.m_frmMeFormRegistroSociedad.rbtVigentes.ChangeDisplayMode(DisplayModes.Edit)
+               Me.m_frmMeFormRegistroSociedad.rbtEliminados.ChangeDisplayMode(DisplayModes.Edit)
                Me.m_frmMeFormRegistroSociedad.grpInscripcionMercantil.Visible = False
                Me.m_frmMeFormRegistroSociedad.grpDatosEliminacion.Visible = False
                Me.m_frmMeFormRegistroSociedad.PanelRedondo2.Visible = False

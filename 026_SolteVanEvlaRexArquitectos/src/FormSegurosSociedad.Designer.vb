@@ -47,7 +47,7 @@ Partial Public Class FormSegurosSociedad
     Friend WithEvents lblEuros As Gui.Forms.WinLabel
     Friend WithEvents rbtVigentes As Gui.Forms.WinRadioButton
     Friend WithEvents rbtEliminados As Gui.Forms.WinRadioButton
-    Friend WithEvents PanelBusquedaSencilla As SolteVan.EvlaRex.Arquitectos.PanelBusquedaSencilla
+    Friend WithEvents PanelBusquedaSencilla As SolteVan.EvlaRex.PanelBusquedaSencilla
     Friend WithEvents UcDatosOrganismo1 As SolteVan.EvlaRex.Entidades.UCDatosOrganismo
     Friend WithEvents cmbTiposBorrado As Gui.Forms.WinComboBox
     Friend WithEvents lblTipoBorrado As Gui.Forms.WinLabel
@@ -65,13 +65,13 @@ Partial Public Class FormSegurosSociedad
         Me.lblFechaFinal = New Gui.Forms.WinLabel
         Me.lblFechaInicial = New Gui.Forms.WinLabel
         Me.lblSuma = New Gui.Forms.WinLabel
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.Arquitectos.PanelRedondo
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo
         Me.WinButtonCancelar = New Gui.Forms.WinButton
         Me.WinButtonAceptar = New Gui.Forms.WinButton
         Me.grpDatosEliminacion = New Gui.Forms.WinGroupBox
         Me.txtCIFEliminacion = New Gui.Forms.WinTextBox
         Me.lblCIFEliminacion = New Gui.Forms.WinLabel
-        Me.WinRoundPanel2 = New SolteVan.EvlaRex.Arquitectos.PanelRedondo
+        Me.WinRoundPanel2 = New SolteVan.EvlaRex.PanelRedondo
         Me.WinButtonCancelarEliminacion = New Gui.Forms.WinButton
         Me.WinButtonAceptarEliminacion = New Gui.Forms.WinButton
         Me.cmbTiposBorrado = New Gui.Forms.WinComboBox
@@ -79,7 +79,7 @@ Partial Public Class FormSegurosSociedad
         Me.ToolTipBorrado = New System.Windows.Forms.ToolTip(Me.components)
         Me.rbtVigentes = New Gui.Forms.WinRadioButton
         Me.rbtEliminados = New Gui.Forms.WinRadioButton
-        Me.PanelBusquedaSencilla = New SolteVan.EvlaRex.Arquitectos.PanelBusquedaSencilla
+        Me.PanelBusquedaSencilla = New SolteVan.EvlaRex.PanelBusquedaSencilla
         Me.UcDatosOrganismo1 = New SolteVan.EvlaRex.Entidades.UCDatosOrganismo
         CType(Me.GridSeguros, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.grpDatos.SuspendLayout()
@@ -181,7 +181,7 @@ Partial Public Class FormSegurosSociedad
         '
         Me.dtpFechaInicial.AllowChangeColor = False
         Me.dtpFechaInicial.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.dtpFechaInicial.CurrentEditionMode = Gui.EditionModes.InsertMode
+        Me.dtpFechaInicial.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtpFechaInicial.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtpFechaInicial.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtpFechaInicial.Location = New System.Drawing.Point(592, 32)
@@ -194,7 +194,7 @@ Partial Public Class FormSegurosSociedad
         Me.dtpFechaFinal.AllowChangeColor = False
         Me.dtpFechaFinal.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
         Me.dtpFechaFinal.Checked = False
-        Me.dtpFechaFinal.CurrentEditionMode = Gui.EditionModes.InsertMode
+        Me.dtpFechaFinal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtpFechaFinal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtpFechaFinal.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtpFechaFinal.Location = New System.Drawing.Point(592, 64)
@@ -206,7 +206,7 @@ Partial Public Class FormSegurosSociedad
         'txtSuma
         '
         Me.txtSuma.AllowChangeColor = False
-        Me.txtSuma.CurrentEditionMode = Gui.EditionModes.InsertMode
+        Me.txtSuma.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtSuma.DecimalNumber = 0.0R
         Me.txtSuma.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtSuma.Location = New System.Drawing.Point(128, 32)
@@ -326,7 +326,7 @@ Partial Public Class FormSegurosSociedad
         'txtCIFEliminacion
         '
         Me.txtCIFEliminacion.AllowChangeColor = False
-        Me.txtCIFEliminacion.CurrentEditionMode = Gui.EditionModes.InsertMode
+        Me.txtCIFEliminacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtCIFEliminacion.DecimalNumber = 0.0R
         Me.txtCIFEliminacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtCIFEliminacion.Location = New System.Drawing.Point(96, 32)
@@ -396,7 +396,7 @@ Partial Public Class FormSegurosSociedad
         '
         Me.cmbTiposBorrado.AllowChangeColor = False
         Me.cmbTiposBorrado.AutoComplete = False
-        Me.cmbTiposBorrado.CurrentEditionMode = Gui.EditionModes.InsertMode
+        Me.cmbTiposBorrado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cmbTiposBorrado.DisplayMember = Nothing
         Me.cmbTiposBorrado.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cmbTiposBorrado.Font = New System.Drawing.Font("Tahoma", 10.0!)

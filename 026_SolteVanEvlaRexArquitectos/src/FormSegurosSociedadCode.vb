@@ -146,7 +146,7 @@ Public Class FormSegurosSociedadCode
             If Not Seguridad.Permisos.PermisosUsuario Is Nothing Then
                 ' When PermisosUsuario is Nothing, m_bPermisoArq keeps its previous value and the
                 ' menus keep the enabled state set by InicializarFormulario.
-                m_bPermisoArq = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.AdministracionArquitectos)
+                m_bPermisoArq = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionDeArquitectos)
                 If (Not m_bPermisoArq) Then
                     m_frmMeFormSegurosSociedad.WinMenuEliminarSeguro.Enabled = False
                     m_frmMeFormSegurosSociedad.WinMenuNuevoSeguro.Enabled = False
@@ -290,9 +290,9 @@ Public Class FormSegurosSociedadCode
             ' AdministracionArquitectos permission.
             If m_bPermisoArq Then m_frmMeFormSegurosSociedad.WinMenuEliminarSeguro.Enabled = m_frmMeFormSegurosSociedad.rbtVigentes.Checked
             If m_frmMeFormSegurosSociedad.rbtEliminados.Checked Then
-                m_frmMeFormSegurosSociedad.GridSeguros.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
+                m_frmMeFormSegurosSociedad.GridSeguros.ChangeDisplayMode(Gui.DisplayModes.Edit)
             Else
-                m_frmMeFormSegurosSociedad.GridSeguros.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+                m_frmMeFormSegurosSociedad.GridSeguros.ChangeDisplayMode(Gui.DisplayModes.View)
             End If
         Catch ex As LogSavedException
             Throw ex
@@ -309,6 +309,42 @@ Public Class FormSegurosSociedadCode
             Throw ex
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
+            Throw New LogSavedException
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The simple search's results: a single one is taken as chosen; several are shown in the results
+    ''' form, and the row chosen there comes back to DataSelected.
+    ''' </summary>
+    Friend Sub PanelBusquedaSencilla_ResultadosDisponibles(ByVal dTablaResultados As System.Data.DataTable, ByVal iCuentaResultados As Integer, ByVal dColumnasBasicas As System.Collections.ArrayList, ByVal sFiltro As String, ByVal iOrderingColumn As Integer, ByVal iOrderingDirection As Generic.ServiceComponents.Utilities.DataOrdering)
+        Dim DataRowsCollection As System.Collections.ArrayList
+        Try
+            If iCuentaResultados = 0 Then
+                Gui.Forms.WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString("TextBusquedaSinResultados"))
+            ElseIf iCuentaResultados = 1 Then
+                DataRowsCollection = New System.Collections.ArrayList(1)
+                DataRowsCollection.Add(dTablaResultados.Rows(0))
+                DataSelected(m_frmMeFormSegurosSociedad.PanelBusquedaSencilla.EntidadABuscar, DataRowsCollection)
+            Else
+                m_frmResultadosBusqueda = New FormResultados
+                m_frmResultadosBusqueda.EntidadABuscar = m_frmMeFormSegurosSociedad.PanelBusquedaSencilla.EntidadABuscar
+                m_frmResultadosBusqueda.OrderingColumn = iOrderingColumn
+                m_frmResultadosBusqueda.OrderingDirection = iOrderingDirection
+                m_frmResultadosBusqueda.RegisterCount = iCuentaResultados
+                m_frmResultadosBusqueda.Consulta = m_frmMeFormSegurosSociedad.PanelBusquedaSencilla.Consulta
+                m_frmResultadosBusqueda.MultipleSelection = False
+                m_frmResultadosBusqueda.BasicColumns = dColumnasBasicas
+                m_frmResultadosBusqueda.Bind(dTablaResultados)
+                m_frmResultadosBusqueda.ShowBasicColumnsOnly()
+                AddHandler m_frmResultadosBusqueda.DataSelected, AddressOf DataSelected
+                EstablecerAspectoFormularioResultados(m_frmResultadosBusqueda)
+                m_frmResultadosBusqueda.ShowDialog()
+            End If
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogClient.SaveErrorInRemoteLogFile(ex, iCuentaResultados, sFiltro)
             Throw New LogSavedException
         End Try
     End Sub
@@ -444,9 +480,9 @@ Public Class FormSegurosSociedadCode
     Private Sub InicializarFormularioAlta()
         Try
 
-            m_frmMeFormSegurosSociedad.GridSeguros.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-            m_frmMeFormSegurosSociedad.rbtVigentes.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-            m_frmMeFormSegurosSociedad.rbtEliminados.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
+            m_frmMeFormSegurosSociedad.GridSeguros.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            m_frmMeFormSegurosSociedad.rbtVigentes.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            m_frmMeFormSegurosSociedad.rbtEliminados.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
             ' In add mode the menus stay disabled until InicializarFormulario runs again on load
             ' or refresh.
@@ -475,7 +511,7 @@ Public Class FormSegurosSociedadCode
             m_frmMeFormSegurosSociedad.UcDatosOrganismo1.WinTextBoxNIF.Enabled = True
             m_frmMeFormSegurosSociedad.UcDatosOrganismo1.WinLabelNifDelegado.Visible = False
             m_frmMeFormSegurosSociedad.UcDatosOrganismo1.comboNifDelegado.Visible = False
-            m_frmMeFormSegurosSociedad.PanelBusquedaSencilla.EntidadABuscar = Constantes.TiposEntidadesBuscables.Organismos
+            m_frmMeFormSegurosSociedad.PanelBusquedaSencilla.EntidadABuscar = ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Organismos
             m_frmMeFormSegurosSociedad.PanelBusquedaSencilla.HabilitaRetornoParaBuscar = True
             m_frmMeFormSegurosSociedad.PanelBusquedaSencilla.Visible = True
             m_frmMeFormSegurosSociedad.PanelBusquedaSencilla.InicializarFoco()
@@ -501,12 +537,12 @@ Public Class FormSegurosSociedadCode
             m_frmMeFormSegurosSociedad.WinMenuNuevoSeguro.Enabled = False
             m_frmMeFormSegurosSociedad.WinMenuRefrescar.Enabled = False
             m_frmMeFormSegurosSociedad.WinMenuIrAFicha.Enabled = False
-            m_frmMeFormSegurosSociedad.GridSeguros.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
+            m_frmMeFormSegurosSociedad.GridSeguros.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
-            m_frmMeFormSegurosSociedad.grpDatosEliminacion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-            m_frmMeFormSegurosSociedad.txtCIFEliminacion.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-            m_frmMeFormSegurosSociedad.rbtVigentes.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-            m_frmMeFormSegurosSociedad.rbtEliminados.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
+            m_frmMeFormSegurosSociedad.grpDatosEliminacion.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmMeFormSegurosSociedad.txtCIFEliminacion.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            m_frmMeFormSegurosSociedad.rbtVigentes.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            m_frmMeFormSegurosSociedad.rbtEliminados.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
             m_frmMeFormSegurosSociedad.grpDatosEliminacion.Visible = True
 
@@ -621,8 +657,8 @@ Public Class FormSegurosSociedadCode
             ' view.
             m_frmMeFormSegurosSociedad.Refresh()
             'Establecemos los tipos de celda
-            oGrid.SetColumnCellType(Columnas.Compania, WinDataGrid.CellTypes.Hidden)
-            oGrid.SetColumnCellType(Columnas.NIF, WinDataGrid.CellTypes.Hidden)
+            oGrid.SetColumnCellType(Columnas.Compania, WinDataGrid.CellTypes.[Static])
+            oGrid.SetColumnCellType(Columnas.NIF, WinDataGrid.CellTypes.[Static])
 
             'Configuramos la celda combo de tipos de compañía al final de la grid
             If m_frmMeFormSegurosSociedad.rbtEliminados.Checked Then
@@ -639,8 +675,8 @@ Public Class FormSegurosSociedadCode
 
             End If
             ''PARA EL ID_ENTIDAD SEGURO (columna 1) haremos una columna oculta, en la cadena del grid formatearé la columna
-            oGrid.SetColumnCellType(Columnas.Fecha_Inicial, WinDataGrid.CellTypes.Hidden)
-            oGrid.SetColumnCellType(Columnas.Fecha_Final, WinDataGrid.CellTypes.Hidden)
+            oGrid.SetColumnCellType(Columnas.Fecha_Inicial, WinDataGrid.CellTypes.[Static])
+            oGrid.SetColumnCellType(Columnas.Fecha_Final, WinDataGrid.CellTypes.[Static])
 
             'PARA LA SUMA DE SEGUROS: formatear columna
             oGrid.Binder.InternalColumns(Columnas.Suma).StyleInfo.Format = FORMATO_GRID_CELDA_MONETARIA
@@ -869,7 +905,7 @@ Public Class FormSegurosSociedadCode
             m_dSetOrganismo.Tables.Add(dTablaPadreEntidad)
 
             objOrganismo = New Organismo
-            iResultadoInsercion = objOrganismo.InsertOrganismo(m_dSetOrganismo, Seguridad.EstadoDeUsuario.UsuarioConectado)
+            iResultadoInsercion = objOrganismo.InsertOrganismo(m_dSetOrganismo, EstadoDeUsuario.UsuarioConectado)
 
             ' -1 from InsertOrganismo means the insert failed. The function then returns its
             ' default False and leaves m_iIdEntidadSeguro at 0.
@@ -997,9 +1033,9 @@ Public Class FormSegurosSociedadCode
             m_frmMeFormSegurosSociedad.UcDatosOrganismo1.Visible = False
 
             ' The list starts read-only until add or cancel mode switches it.
-            m_frmMeFormSegurosSociedad.GridSeguros.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-            m_frmMeFormSegurosSociedad.rbtVigentes.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-            m_frmMeFormSegurosSociedad.rbtEliminados.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+            m_frmMeFormSegurosSociedad.GridSeguros.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmMeFormSegurosSociedad.rbtVigentes.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmMeFormSegurosSociedad.rbtEliminados.ChangeDisplayMode(Gui.DisplayModes.View)
 
             m_frmMeFormSegurosSociedad.WinMenuEliminarSeguro.Enabled = True
             m_frmMeFormSegurosSociedad.WinMenuNuevoSeguro.Enabled = True

@@ -20,7 +20,7 @@ Partial Class FormSociedades
     Friend WithEvents butonGuardar As Gui.Forms.WinButton
     Friend WithEvents butonBuscarColegiado As Gui.Forms.WinButton
     Friend WithEvents butonAgregar As Gui.Forms.WinButton
-    Friend WithEvents UcBusquedayResultados As SolteVan.EvlaRex.Arquitectos.UCBusquedayResultados
+    Friend WithEvents UcBusquedayResultados As SolteVan.EvlaRex.UCBusquedayResultados
     Friend WithEvents GridSociedades As Gui.Forms.WinDataGrid
     Friend WithEvents butonAgregarColegiado As Gui.Forms.WinButton
     Friend WithEvents butonAgragarSociedad As Gui.Forms.WinButton
@@ -46,7 +46,7 @@ Partial Class FormSociedades
         Me.butonGuardar = New Gui.Forms.WinButton
         Me.butonBuscarColegiado = New Gui.Forms.WinButton
         Me.butonAgregar = New Gui.Forms.WinButton
-        Me.UcBusquedayResultados = New SolteVan.EvlaRex.Arquitectos.UCBusquedayResultados
+        Me.UcBusquedayResultados = New SolteVan.EvlaRex.UCBusquedayResultados
         Me.GridSociedades = New Gui.Forms.WinDataGrid
         Me.butonAgregarColegiado = New Gui.Forms.WinButton
         Me.butonAgragarSociedad = New Gui.Forms.WinButton
@@ -54,7 +54,7 @@ Partial Class FormSociedades
         Me.radioShowCurrent = New Gui.Forms.WinRadioButton
         Me.radioShowDeleted = New Gui.Forms.WinRadioButton
         Me.btExpand = New Gui.Forms.WinImageButton
-        Me.WinRoundPanel3 = New SolteVan.EvlaRex.Arquitectos.PanelRedondo
+        Me.WinRoundPanel3 = New SolteVan.EvlaRex.PanelRedondo
         Me.btCancel = New Gui.Forms.WinButton
         Me.btSave = New Gui.Forms.WinButton
         Me.btRejectChanges = New Gui.Forms.WinButton

@@ -261,6 +261,30 @@ Public Class FormSociedades
         End Try
     End Sub
 
+    ''' <summary>Soft-deletes the selected rows (BorrarFila); the grid's filter then moves them to the deleted view.</summary>
+    Private Sub btDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Try
+            Me.m_oFormSociedadesCode.DeleteRestoreRow(AddressOf Me.m_oFormSociedadesCode.BorrarFila)
+        Catch exc As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, exc.Message)
+        Catch exc As Exception
+            SaveErrorInRemoteLogFile(exc)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    ''' <summary>Restores the selected deleted rows (RestaurarFila).</summary>
+    Private Sub btRestore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Try
+            Me.m_oFormSociedadesCode.DeleteRestoreRow(AddressOf Me.m_oFormSociedadesCode.RestaurarFila)
+        Catch exc As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, exc.Message)
+        Catch exc As Exception
+            SaveErrorInRemoteLogFile(exc)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Only this radio is handled. CheckedChanged fires whether it turns on or off, so this one
     ''' handler also sees a switch back to current rows.

@@ -147,7 +147,7 @@ Public Class FormSociedadesCode
             ' False on first load.
             If Seguridad.Permisos.PermisosUsuario IsNot Nothing Then
                 'Comprobamos si tiene permisos de visualización libre en la aplicación
-                bPermisoGestionArquitecto = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionArquitecto)
+                bPermisoGestionArquitecto = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionDeArquitectos)
             Else
                 bPermisoGestionArquitecto = False
             End If
@@ -286,7 +286,7 @@ Public Class FormSociedadesCode
                 End If
                 ' In TORNERA the visibility of the delete and restore buttons is left
                 ' unchanged.
-                If Not (Constantes.TORNERA) Then
+                If Not (ComponentesDeServidor.Constantes.TORNERA) Then
                     Me.m_frmFormSociedades.btRestore.Visible = True
                     Me.m_frmFormSociedades.btDelete.Visible = False
                 End If
@@ -295,7 +295,7 @@ Public Class FormSociedadesCode
                 If Not (Me.m_frmFormSociedades.GridSociedades.DataSource() Is Nothing) Then
                     DirectCast(Me.m_frmFormSociedades.GridSociedades.DataSource, System.Data.DataView).RowFilter = " NOT ( " + RowFilterDeleted + " ) "
                 End If
-                If Not (Constantes.TORNERA) Then
+                If Not (ComponentesDeServidor.Constantes.TORNERA) Then
                     Me.m_frmFormSociedades.btRestore.Visible = False
                     Me.m_frmFormSociedades.btDelete.Visible = True
                 End If
@@ -318,9 +318,9 @@ Public Class FormSociedadesCode
             ' Only the three member-list types are summed, since their rows are the links of
             ' one society. For Sin_Asignar the check is skipped and the flag is always
             ' cleared.
-            If (m_dSetDatos IsNot Nothing) And (m_frmFormSociedades.Id_Tipo_Colegiado = TiposEntidadesBuscables.TiposColegiado.Participado Or _
-                m_frmFormSociedades.Id_Tipo_Colegiado = TiposEntidadesBuscables.TiposColegiado.Competent_Tècnic Or _
-                m_frmFormSociedades.Id_Tipo_Colegiado = TiposEntidadesBuscables.TiposColegiado.Tècnic_Competent) Then
+            If (m_dSetDatos IsNot Nothing) And (m_frmFormSociedades.Id_Tipo_Colegiado = ComponentesDeServidor.Constantes.TiposColegiados.Sociedades Or _
+                m_frmFormSociedades.Id_Tipo_Colegiado = ComponentesDeServidor.Constantes.TiposColegiados.SociedadProfesional Or _
+                m_frmFormSociedades.Id_Tipo_Colegiado = ComponentesDeServidor.Constantes.TiposColegiados.SociedadMultidisciplinar) Then
                 'Comprobamos para las tablas Aparejadores, Técnici Competent y Apareja como Tècnic Competent que el tanto por ciento no supere 100% de participación
                 For i = 0 To m_dSetDatos.Tables(0).Rows.Count - 1
 
@@ -466,7 +466,7 @@ Public Class FormSociedadesCode
             ' This runs after CargarTablas, which may have shown butonAgragarSociedad, so the
             ' button ends up hidden in every case.
             Me.m_frmFormSociedades.butonAgragarSociedad.Visible = False ' Esta funcionalidad no está operativa aún
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 Me.m_frmFormSociedades.butonAgregarColegiado.Visible = False
                 Me.m_frmFormSociedades.btDelete.Visible = False
             End If
@@ -502,13 +502,13 @@ Public Class FormSociedadesCode
                 Select Case m_frmFormSociedades.Id_Tipo_Colegiado
                     ' The three member types open the member in column 2 of the row.
                     ' Sin_Asignar opens the id in column 0.
-                    Case TiposEntidadesBuscables.TiposColegiado.Participado 'Me muestra sólo las sociedades en que está participada por me usuario
+                    Case ComponentesDeServidor.Constantes.TiposColegiados.Sociedades 'Me muestra sólo las sociedades en que está participada por me usuario
                         MenuAbrirFichaArquitecto()
-                    Case TiposEntidadesBuscables.TiposColegiado.Competent_Tècnic 'Sociedades en que está participado por el arquitecto
+                    Case ComponentesDeServidor.Constantes.TiposColegiados.SociedadProfesional 'Sociedades en que está participado por el arquitecto
                         MenuAbrirFichaArquitecto()
-                    Case TiposEntidadesBuscables.TiposColegiado.Tècnic_Competent 'Sociedades de las que el arquitecto depende del propio arquitecto
+                    Case ComponentesDeServidor.Constantes.TiposColegiados.SociedadMultidisciplinar 'Sociedades de las que el arquitecto depende del propio arquitecto
                         MenuAbrirFichaArquitecto()
-                    Case TiposEntidadesBuscables.TiposColegiado.Sin_Asignar 'Arquitectos de una sociedad
+                    Case ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos 'Arquitectos de una sociedad
                         'Sólo abriremos las fichas en el caso de que clickemos sobre alguna fila 
                         MenuAbrirFichaSociedad()
                 End Select
@@ -604,7 +604,7 @@ Public Class FormSociedadesCode
             ' the new id.
             Call AñadirElementoTablaTipos(oColeccionFilasSeleccionadas)
             Select Case m_frmFormSociedades.Id_Tipo_Colegiado
-                Case TiposEntidadesBuscables.TiposColegiado.Participado 'Me muestra sólo las sociedades en que está participada por me usuario
+                Case ComponentesDeServidor.Constantes.TiposColegiados.Sociedades 'Me muestra sólo las sociedades en que está participada por me usuario
                     ' Table.Select searches the whole table and ignores the view's RowFilter.
                     ' An existing link to this member therefore blocks a new one even when it
                     ' is soft-deleted. Rows in Deleted state are not matched.
@@ -623,7 +623,7 @@ Public Class FormSociedadesCode
                     ' hidden.
                     Call CheckShowDeleted()
 
-                Case TiposEntidadesBuscables.TiposColegiado.Competent_Tècnic 'Sociedades en que está participado por el arquitecto
+                Case ComponentesDeServidor.Constantes.TiposColegiados.SociedadProfesional 'Sociedades en que está participado por el arquitecto
                     If DirectCast(Me.m_frmFormSociedades.GridSociedades.DataSource, DataView).Table.Select("arquitecto=" + CType(CType(oColeccionFilasSeleccionadas.Item(0).Item("Id_Colegiado_Actual"), Integer), String)).Length = 0 Then
                         Me.m_frmFormSociedades.GridSociedades.EnableAddNew = True
                         DirectCast(Me.m_frmFormSociedades.GridSociedades.DataSource, DataView).Table.Rows.Add(m_iIColegiado, m_iIColegiado, CType(oColeccionFilasSeleccionadas.Item(0).Item("Id_Colegiado_Actual"), Integer), CType(oColeccionFilasSeleccionadas.Item(0).Item("Id_Colegiado_Actual"), Integer), 0, ValoresTrabajoUsuario.FechaTrabajoAltas)
@@ -631,7 +631,7 @@ Public Class FormSociedadesCode
                     End If
                     Call CheckShowDeleted()
 
-                Case TiposEntidadesBuscables.TiposColegiado.Tècnic_Competent 'Sociedades de las que el arquitecto depende del propio arquitecto
+                Case ComponentesDeServidor.Constantes.TiposColegiados.SociedadMultidisciplinar 'Sociedades de las que el arquitecto depende del propio arquitecto
                     If DirectCast(Me.m_frmFormSociedades.GridSociedades.DataSource, DataView).Table.Select("arquitecto=" + CType(CType(oColeccionFilasSeleccionadas.Item(0).Item("Id_Colegiado_Actual"), Integer), String)).Length = 0 Then
                         Me.m_frmFormSociedades.GridSociedades.EnableAddNew = True
                         DirectCast(Me.m_frmFormSociedades.GridSociedades.DataSource, DataView).Table.Rows.Add(m_iIColegiado, m_iIColegiado, CType(oColeccionFilasSeleccionadas.Item(0).Item("Id_Colegiado_Actual"), Integer), CType(oColeccionFilasSeleccionadas.Item(0).Item("Id_Colegiado_Actual"), Integer), 0, ValoresTrabajoUsuario.FechaTrabajoAltas)
@@ -639,7 +639,7 @@ Public Class FormSociedadesCode
                     End If
                     Call CheckShowDeleted()
 
-                Case TiposEntidadesBuscables.TiposColegiado.Sin_Asignar 'Arquitectos de una sociedad
+                Case ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos 'Arquitectos de una sociedad
                     'Sólo abriremos las fichas en el caso de que clickemos sobre alguna fila 
                     If DirectCast(Me.m_frmFormSociedades.GridSociedades.DataSource, DataView).Table.Select("sociedad=" + CType(CType(oColeccionFilasSeleccionadas.Item(0).Item("Id_Colegiado_Actual"), Integer), String)).Length = 0 Then
                         Me.m_frmFormSociedades.GridSociedades.EnableAddNew = True
@@ -701,7 +701,7 @@ Public Class FormSociedadesCode
             Me.m_frmFormSociedades.GridSociedades.Enabled = True
             Me.m_frmFormSociedades.GridSociedades.EnableRemove = False
 
-            Me.m_frmFormSociedades.GridSociedades.ChangeDisplayMode(Gui.DisplayModes.Read)
+            Me.m_frmFormSociedades.GridSociedades.ChangeDisplayMode(Gui.DisplayModes.View)
             Me.m_frmFormSociedades.GridSociedades.SetColHidden(0, 0, False)
             Me.m_frmFormSociedades.GridSociedades.ShowHandCursor = False
             Me.m_frmFormSociedades.GridSociedades.BorderStyle = BorderStyle.FixedSingle
@@ -724,7 +724,7 @@ Public Class FormSociedadesCode
         ' The search looks for societies for Sin_Asignar and for members otherwise, matching
         ' configuraGrid.
         Try
-            If m_frmFormSociedades.Id_Tipo_Colegiado = TiposEntidadesBuscables.TiposColegiado.Sin_Asignar Then
+            If m_frmFormSociedades.Id_Tipo_Colegiado = ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos Then
                 Me.m_frmFormSociedades.UcBusquedayResultados.EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Sociedades
             Else
                 Me.m_frmFormSociedades.UcBusquedayResultados.EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Arquitectos
@@ -833,7 +833,7 @@ Public Class FormSociedadesCode
                     ' The three member types share one layout: columns 1 and 2 are hidden and
                     ' column 2 is the member combo. Sin_Asignar hides 3 and 4 and uses column
                     ' 1 as the society combo.
-                    Case TiposEntidadesBuscables.TiposColegiado.Participado 'Me muestra sólo las sociedades en que está participada por me usuario
+                    Case ComponentesDeServidor.Constantes.TiposColegiados.Sociedades 'Me muestra sólo las sociedades en que está participada por me usuario
                         Me.m_frmFormSociedades.UcBusquedayResultados.EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Arquitectos
 
                         .SetColumnCellType(0, WinDataGrid.CellTypes.TextBox)
@@ -871,7 +871,7 @@ Public Class FormSociedadesCode
                         .Binder.InternalColumns(2).StyleInfo.DisplayMember = m_dSetTipos.Tables("DatosPersonalesColegiados").Columns(1).ColumnName
                         .Binder.InternalColumns(2).StyleInfo.ValueMember = m_dSetTipos.Tables("DatosPersonalesColegiados").Columns(0).ColumnName
 
-                    Case TiposEntidadesBuscables.TiposColegiado.Competent_Tècnic 'Sociedades en que está participado por el arquitecto
+                    Case ComponentesDeServidor.Constantes.TiposColegiados.SociedadProfesional 'Sociedades en que está participado por el arquitecto
                         Me.m_frmFormSociedades.UcBusquedayResultados.EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Arquitectos
 
                         .SetColumnCellType(0, WinDataGrid.CellTypes.TextBox)
@@ -905,7 +905,7 @@ Public Class FormSociedadesCode
                         .Binder.InternalColumns(2).StyleInfo.DataSource = m_dSetTipos.Tables("DatosPersonalesColegiados")
                         .Binder.InternalColumns(2).StyleInfo.DisplayMember = m_dSetTipos.Tables("DatosPersonalesColegiados").Columns(1).ColumnName
                         .Binder.InternalColumns(2).StyleInfo.ValueMember = m_dSetTipos.Tables("DatosPersonalesColegiados").Columns(0).ColumnName
-                    Case TiposEntidadesBuscables.TiposColegiado.Tècnic_Competent 'Sociedades de las que el arquitecto depende del propio arquitecto
+                    Case ComponentesDeServidor.Constantes.TiposColegiados.SociedadMultidisciplinar 'Sociedades de las que el arquitecto depende del propio arquitecto
                         Me.m_frmFormSociedades.UcBusquedayResultados.EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Arquitectos
 
                         .SetColumnCellType(0, WinDataGrid.CellTypes.TextBox)
@@ -940,7 +940,7 @@ Public Class FormSociedadesCode
                         .Binder.InternalColumns(2).StyleInfo.DisplayMember = m_dSetTipos.Tables("DatosPersonalesColegiados").Columns(1).ColumnName
                         .Binder.InternalColumns(2).StyleInfo.ValueMember = m_dSetTipos.Tables("DatosPersonalesColegiados").Columns(0).ColumnName
 
-                    Case TiposEntidadesBuscables.TiposColegiado.Sin_Asignar 'Arquitectos de una sociedad
+                    Case ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos 'Arquitectos de una sociedad
                         Me.m_frmFormSociedades.UcBusquedayResultados.EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Sociedades
                         .SetColumnCellType(0, WinDataGrid.CellTypes.TextBox)
                         .SetColumnCellType(1, WinDataGrid.CellTypes.ComboBox)
@@ -990,14 +990,14 @@ Public Class FormSociedadesCode
                 End Select
 
 
-                .SetColumnCellType(4, WinDataGrid.CellTypes.Percent)
-                .SetColumnCellType(5, WinDataGrid.CellTypes.DateTimePicker)
-                .SetColumnCellType(6, WinDataGrid.CellTypes.DateTimePicker)
-                .SetColumnCellType(7, WinDataGrid.CellTypes.DateTimePicker)
+                .SetColumnCellType(4, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(5, WinDataGrid.CellTypes.MonthCalendar)
+                .SetColumnCellType(6, WinDataGrid.CellTypes.MonthCalendar)
+                .SetColumnCellType(7, WinDataGrid.CellTypes.MonthCalendar)
 
                 ' Column 8 exists only outside TORNERA, matching the Administrador
                 ' column added last in GetSaveTablaColegiadosTraer.
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
                     .SetColumnCellType(8, WinDataGrid.CellTypes.CheckBox)
                     .Model.ColWidths(9) = 35
                 End If
@@ -1033,9 +1033,9 @@ Public Class FormSociedadesCode
 
         Try
             'Traemos los datos en función del tipo de colegiado
-            If m_frmFormSociedades.Id_Tipo_Colegiado = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.TiposColegiado.Participado Or _
-                m_frmFormSociedades.Id_Tipo_Colegiado = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.TiposColegiado.Tècnic_Competent Or _
-                m_frmFormSociedades.Id_Tipo_Colegiado = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.TiposColegiado.Competent_Tècnic Then
+            If m_frmFormSociedades.Id_Tipo_Colegiado = SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.Sociedades Or _
+                m_frmFormSociedades.Id_Tipo_Colegiado = SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.SociedadMultidisciplinar Or _
+                m_frmFormSociedades.Id_Tipo_Colegiado = SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.SociedadProfesional Then
 
                 oTablesManagerServer = New TablesManagerServer
                 oAuxiliar = New Arquitecto
@@ -1198,9 +1198,9 @@ Public Class FormSociedadesCode
 
         Try
 
-            If m_frmFormSociedades.Id_Tipo_Colegiado = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.TiposColegiado.Participado Or _
-                m_frmFormSociedades.Id_Tipo_Colegiado = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.TiposColegiado.Tècnic_Competent Or _
-                m_frmFormSociedades.Id_Tipo_Colegiado = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.TiposColegiado.Competent_Tècnic Then
+            If m_frmFormSociedades.Id_Tipo_Colegiado = SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.Sociedades Or _
+                m_frmFormSociedades.Id_Tipo_Colegiado = SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.SociedadMultidisciplinar Or _
+                m_frmFormSociedades.Id_Tipo_Colegiado = SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.SociedadProfesional Then
 
 
                 oDataRows = m_dSetTipos.Tables("DatosPersonalesColegiados").Select("Id_Colegiado=" + CType(CType(oColeccionFilasSeleccionadas.Item(0).Item("Id_Colegiado_Actual"), Integer), String))
@@ -1387,7 +1387,7 @@ Public Class FormSociedadesCode
             ' whose Id_Colegiado equals it. For example, m_iIColegiado 57 gives the filter
             ' "=57".
             Select Case m_frmFormSociedades.Id_Tipo_Colegiado
-                Case TiposEntidadesBuscables.TiposColegiado.Participado 'Me muestra sólo las sociedades en que está participada por me usuario
+                Case ComponentesDeServidor.Constantes.TiposColegiados.Sociedades 'Me muestra sólo las sociedades en que está participada por me usuario
                     oColumn = New TablesManagerColumn
                     With oColumn
                         .ColumnName = "Id_Colegiado_Sociedad"
@@ -1397,7 +1397,7 @@ Public Class FormSociedadesCode
                     End With
                     Me.oTablesManagerDataCliente.AddColumnOnlyForFilter(oColumn)
 
-                Case TiposEntidadesBuscables.TiposColegiado.Competent_Tècnic 'Sociedades en que está participado por el arquitecto
+                Case ComponentesDeServidor.Constantes.TiposColegiados.SociedadProfesional 'Sociedades en que está participado por el arquitecto
                     oColumn = New TablesManagerColumn
                     With oColumn
                         .ColumnName = "Id_Colegiado_Sociedad"
@@ -1407,7 +1407,7 @@ Public Class FormSociedadesCode
                     End With
                     Me.oTablesManagerDataCliente.AddColumnOnlyForFilter(oColumn)
 
-                Case TiposEntidadesBuscables.TiposColegiado.Tècnic_Competent 'Sociedades de las que el arquitecto depende del propio arquitecto
+                Case ComponentesDeServidor.Constantes.TiposColegiados.SociedadMultidisciplinar 'Sociedades de las que el arquitecto depende del propio arquitecto
                     oColumn = New TablesManagerColumn
                     With oColumn
                         .ColumnName = "Id_Colegiado_Sociedad"
@@ -1417,7 +1417,7 @@ Public Class FormSociedadesCode
                     End With
                     Me.oTablesManagerDataCliente.AddColumnOnlyForFilter(oColumn)
 
-                Case TiposEntidadesBuscables.TiposColegiado.Sin_Asignar 'Arquitectos de una sociedad
+                Case ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos 'Arquitectos de una sociedad
                     oColumn = New TablesManagerColumn
                     With oColumn
                         .ColumnName = "Id_Colegiado"
@@ -1430,7 +1430,7 @@ Public Class FormSociedadesCode
 
             ' Administrador is added last so it takes position 8, after every column the class
             ' indexes by number.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 oColumn = New TablesManagerColumn
                 With oColumn
                     .ColumnName = "Administrador"
@@ -1538,7 +1538,7 @@ Public Class FormSociedadesCode
             oTablesManagerDataServidor.AddColumnOnlyForFilter(oColumn)
 
             Select Case m_frmFormSociedades.Id_Tipo_Colegiado
-                Case TiposEntidadesBuscables.TiposColegiado.Participado 'Me muestra sólo las sociedades en que está participada por me usuario
+                Case ComponentesDeServidor.Constantes.TiposColegiados.Sociedades 'Me muestra sólo las sociedades en que está participada por me usuario
                     oColumn = New TablesManagerColumn
                     With oColumn
                         .ColumnName = "Id_Colegiado_Sociedad"
@@ -1548,7 +1548,7 @@ Public Class FormSociedadesCode
                     End With
                     Me.oTablesManagerDataServidor.AddColumnOnlyForFilter(oColumn)
 
-                Case TiposEntidadesBuscables.TiposColegiado.Competent_Tècnic 'Sociedades en que está participado por el arquitecto
+                Case ComponentesDeServidor.Constantes.TiposColegiados.SociedadProfesional 'Sociedades en que está participado por el arquitecto
                     oColumn = New TablesManagerColumn
                     With oColumn
                         .ColumnName = "Id_Colegiado_Sociedad"
@@ -1558,7 +1558,7 @@ Public Class FormSociedadesCode
                     End With
                     Me.oTablesManagerDataServidor.AddColumnOnlyForFilter(oColumn)
 
-                Case TiposEntidadesBuscables.TiposColegiado.Tècnic_Competent 'Sociedades de las que el arquitecto depende del propio arquitecto
+                Case ComponentesDeServidor.Constantes.TiposColegiados.SociedadMultidisciplinar 'Sociedades de las que el arquitecto depende del propio arquitecto
                     oColumn = New TablesManagerColumn
                     With oColumn
                         .ColumnName = "Id_Colegiado_Sociedad"
@@ -1568,7 +1568,7 @@ Public Class FormSociedadesCode
                     End With
                     Me.oTablesManagerDataServidor.AddColumnOnlyForFilter(oColumn)
 
-                Case TiposEntidadesBuscables.TiposColegiado.Sin_Asignar 'Arquitectos de una sociedad
+                Case ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos 'Arquitectos de una sociedad
                     oColumn = New TablesManagerColumn
                     With oColumn
                         .ColumnName = "Id_Colegiado"
@@ -1579,7 +1579,7 @@ Public Class FormSociedadesCode
                     Me.oTablesManagerDataServidor.AddColumnOnlyForFilter(oColumn)
             End Select
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 oColumn = New TablesManagerColumn
                 With oColumn
                     .ColumnName = "Administrador"

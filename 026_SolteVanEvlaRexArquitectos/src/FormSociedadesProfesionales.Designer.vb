@@ -30,7 +30,7 @@ Partial Public Class FormSociedadesProfesionales
         Me.butonBuscarColegiado = New Gui.Forms.WinButton
         Me.butonAgregar = New Gui.Forms.WinButton
         Me.GridSociedades = New Gui.Forms.WinDataGrid
-        Me.WinRoundPanel3 = New SolteVan.EvlaRex.Arquitectos.PanelRedondo
+        Me.WinRoundPanel3 = New SolteVan.EvlaRex.PanelRedondo
         Me.btRejectChanges = New Gui.Forms.WinButton
         Me.btSave = New Gui.Forms.WinButton
         Me.btCancel = New Gui.Forms.WinButton
@@ -39,7 +39,7 @@ Partial Public Class FormSociedadesProfesionales
         Me.PanelAceptarProfesional = New Gui.Forms.WinRoundPanel
         Me.buttonCancelar = New Gui.Forms.WinButton
         Me.buttonAceptarProfesional = New Gui.Forms.WinButton
-        Me.PanelBusquedaSencilla = New SolteVan.EvlaRex.Arquitectos.PanelBusquedaSencilla
+        Me.PanelBusquedaSencilla = New SolteVan.EvlaRex.PanelBusquedaSencilla
         Me.NUpDownPorcentaje = New Gui.Forms.WinNumericUpDown
         Me.labelPorcentaje = New Gui.Forms.WinLabel
         Me.labelFechaInicial = New Gui.Forms.WinLabel
@@ -226,7 +226,7 @@ Partial Public Class FormSociedadesProfesionales
         'TextBoxProfesion
         '
         Me.TextBoxProfesion.AllowChangeColor = False
-        Me.TextBoxProfesion.CurrentEditionMode = Gui.EditionModes.Id
+        Me.TextBoxProfesion.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.TextBoxProfesion.DecimalNumber = CType(0, Double)
         Me.TextBoxProfesion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxProfesion.Location = New System.Drawing.Point(96, 50)
@@ -388,7 +388,7 @@ Partial Public Class FormSociedadesProfesionales
         'textboxColegio
         '
         Me.textboxColegio.AllowChangeColor = False
-        Me.textboxColegio.CurrentEditionMode = Gui.EditionModes.Id
+        Me.textboxColegio.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.textboxColegio.DecimalNumber = CType(0, Double)
         Me.textboxColegio.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxColegio.Location = New System.Drawing.Point(96, 76)
@@ -404,7 +404,7 @@ Partial Public Class FormSociedadesProfesionales
         'textBoxNumColegiado
         '
         Me.textBoxNumColegiado.AllowChangeColor = False
-        Me.textBoxNumColegiado.CurrentEditionMode = Gui.EditionModes.Id
+        Me.textBoxNumColegiado.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.textBoxNumColegiado.DecimalNumber = CType(0, Double)
         Me.textBoxNumColegiado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxNumColegiado.Location = New System.Drawing.Point(424, 76)
@@ -438,7 +438,7 @@ Partial Public Class FormSociedadesProfesionales
         '
         Me.dtPickerFechaInicio.AllowChangeColor = False
         Me.dtPickerFechaInicio.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtPickerFechaInicio.CurrentEditionMode = Gui.EditionModes.Id
+        Me.dtPickerFechaInicio.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtPickerFechaInicio.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerFechaInicio.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFechaInicio.Location = New System.Drawing.Point(96, 24)
@@ -492,7 +492,7 @@ Partial Public Class FormSociedadesProfesionales
         '
         Me.comboBoxMotivo.AllowChangeColor = False
         Me.comboBoxMotivo.AutoComplete = False
-        Me.comboBoxMotivo.CurrentEditionMode = Gui.EditionModes.Id
+        Me.comboBoxMotivo.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.comboBoxMotivo.DisplayMember = Nothing
         Me.comboBoxMotivo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboBoxMotivo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -541,7 +541,7 @@ Partial Public Class FormSociedadesProfesionales
         '
         Me.dtPickerFechaFinalSoc.AllowChangeColor = False
         Me.dtPickerFechaFinalSoc.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtPickerFechaFinalSoc.CurrentEditionMode = Gui.EditionModes.Id
+        Me.dtPickerFechaFinalSoc.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtPickerFechaFinalSoc.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerFechaFinalSoc.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFechaFinalSoc.Location = New System.Drawing.Point(96, 74)
@@ -554,7 +554,7 @@ Partial Public Class FormSociedadesProfesionales
         '
         Me.dtPickerFechaInicialSoc.AllowChangeColor = False
         Me.dtPickerFechaInicialSoc.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtPickerFechaInicialSoc.CurrentEditionMode = Gui.EditionModes.Id
+        Me.dtPickerFechaInicialSoc.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtPickerFechaInicialSoc.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerFechaInicialSoc.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFechaInicialSoc.Location = New System.Drawing.Point(96, 48)
@@ -754,7 +754,7 @@ Partial Public Class FormSociedadesProfesionales
         '
         Me.dtTimePickerFechaFinRep.AllowChangeColor = False
         Me.dtTimePickerFechaFinRep.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtTimePickerFechaFinRep.CurrentEditionMode = Gui.EditionModes.Id
+        Me.dtTimePickerFechaFinRep.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtTimePickerFechaFinRep.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtTimePickerFechaFinRep.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtTimePickerFechaFinRep.Location = New System.Drawing.Point(664, 76)
@@ -767,7 +767,7 @@ Partial Public Class FormSociedadesProfesionales
         '
         Me.dtTimePickerFechaInicioRep.AllowChangeColor = False
         Me.dtTimePickerFechaInicioRep.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtTimePickerFechaInicioRep.CurrentEditionMode = Gui.EditionModes.Id
+        Me.dtTimePickerFechaInicioRep.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.dtTimePickerFechaInicioRep.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtTimePickerFechaInicioRep.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtTimePickerFechaInicioRep.Location = New System.Drawing.Point(664, 50)
@@ -992,12 +992,12 @@ Partial Public Class FormSociedadesProfesionales
     Friend WithEvents butonBuscarColegiado As Gui.Forms.WinButton
     Friend WithEvents butonAgregar As Gui.Forms.WinButton
     Friend WithEvents GridSociedades As Gui.Forms.WinDataGrid
-    Friend WithEvents WinRoundPanel3 As SolteVan.EvlaRex.Arquitectos.PanelRedondo
+    Friend WithEvents WinRoundPanel3 As SolteVan.EvlaRex.PanelRedondo
     Friend WithEvents btCancel As Gui.Forms.WinButton
     Friend WithEvents btSave As Gui.Forms.WinButton
     Friend WithEvents btRejectChanges As Gui.Forms.WinButton
     Friend WithEvents Labelprofesion As Gui.Forms.WinLabel
-    Friend WithEvents PanelBusquedaSencilla As SolteVan.EvlaRex.Arquitectos.PanelBusquedaSencilla
+    Friend WithEvents PanelBusquedaSencilla As SolteVan.EvlaRex.PanelBusquedaSencilla
     Friend WithEvents TextBoxProfesion As Gui.Forms.WinTextBox
     Friend WithEvents buttonAceptarProfesional As Gui.Forms.WinButton
     Friend WithEvents PanelAceptarProfesional As Gui.Forms.WinRoundPanel

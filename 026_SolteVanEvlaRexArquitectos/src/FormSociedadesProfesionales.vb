@@ -554,7 +554,7 @@ Partial Public Class FormSociedadesProfesionales
             If checkBoxProfesional.Checked Then
                 TextBoxProfesion.CurrentEditionMode = EditionModes.None
             Else
-                TextBoxProfesion.CurrentEditionMode = EditionModes.Id
+                TextBoxProfesion.CurrentEditionMode = EditionModes.Mandatory
             End If
         Catch oEx As LogSavedException
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, oEx.Message)

@@ -129,7 +129,7 @@ Public Class FormSociedadesProfesionalesCode
 
         Try
             If Seguridad.Permisos.PermisosUsuario IsNot Nothing Then
-                Me.bPermisoGestionArquitecto = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GESTION_ARQUITECTOS)
+                Me.bPermisoGestionArquitecto = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionDeArquitectos)
             Else
                 Me.bPermisoGestionArquitecto = False 'Si es nulo el Permisos es que no está conectado
             End If
@@ -713,7 +713,7 @@ Public Class FormSociedadesProfesionalesCode
                 CType(m_frmFormSociedades.gridHistorialCaracteristicas, GridDataBoundGrid).SetColHidden(3, 3, True) 'Id_Colegiado
 
 
-                m_frmFormSociedades.gridHistorialCaracteristicas.ChangeDisplayMode(DisplayModes.Consult)
+                m_frmFormSociedades.gridHistorialCaracteristicas.ChangeDisplayMode(DisplayModes.View)
                 m_frmFormSociedades.gridHistorialCaracteristicas.Visible = True
                 m_frmFormSociedades.gridHistorialCaracteristicas.BringToFront()
 
@@ -748,7 +748,7 @@ Public Class FormSociedadesProfesionalesCode
                 End If
             Else
                 configuraGridhistorico(m_dSetDatos.Tables("SociedadesProfesionalesHistorico"))
-                m_frmFormSociedades.gridHistorialMiembros.ChangeDisplayMode(DisplayModes.Consult)
+                m_frmFormSociedades.gridHistorialMiembros.ChangeDisplayMode(DisplayModes.View)
                 m_frmFormSociedades.gridHistorialMiembros.Visible = True
                 m_frmFormSociedades.gridHistorialMiembros.BringToFront()
                 m_frmFormSociedades.btSave.Enabled = False
@@ -776,7 +776,7 @@ Public Class FormSociedadesProfesionalesCode
 
             m_frmFormSociedades.PanelBusquedaSencilla.LimpiarTextoBusqueda()
             'Establecer el focus sobre el textbox del panel buscador
-            m_frmFormSociedades.PanelBusquedaSencilla.EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Todas
+            m_frmFormSociedades.PanelBusquedaSencilla.EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Arquitectos
             m_frmFormSociedades.PanelBusquedaSencilla.HabilitaRetornoParaBuscar = True
             m_frmFormSociedades.PanelBusquedaSencilla.Focus()
             m_frmFormSociedades.PanelBusquedaSencilla.InicializarFoco()
@@ -808,7 +808,7 @@ Public Class FormSociedadesProfesionalesCode
             m_frmFormSociedades.PanelBusquedaSencilla.LimpiarTextoBusqueda()
             'Establecer el focus sobre el textbox del panel buscador
 
-            m_frmFormSociedades.PanelBusquedaSencilla.EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.PersonaFisica
+            m_frmFormSociedades.PanelBusquedaSencilla.EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Personas
             m_frmFormSociedades.PanelBusquedaSencilla.HabilitaRetornoParaBuscar = True
             m_frmFormSociedades.PanelBusquedaSencilla.Focus()
             m_frmFormSociedades.PanelBusquedaSencilla.InicializarFoco()
@@ -1378,7 +1378,7 @@ Public Class FormSociedadesProfesionalesCode
                 ' A new DataView over the same table, so edits in the grid land in m_dSetDatos and
                 ' are seen by the checks and the save.
                 .Bind(New DataView(dTableToShow))
-                .ChangeDisplayMode(DisplayModes.Insert)
+                .ChangeDisplayMode(DisplayModes.Edit)
                 .EnableAddNew = False
                 .EnableEdit = True
                 .EnableRemove = False
@@ -1386,10 +1386,10 @@ Public Class FormSociedadesProfesionalesCode
                 For i = 0 To CType(m_frmFormSociedades.GridSociedades, GridDataBoundGrid).Binder.InternalColumns.Count - 1
                     .SetColumnCellType(i, WinDataGrid.CellTypes.TextBox)
                 Next
-                .SetColumnCellType(Columns.Fecha_Final, WinDataGrid.CellTypes.Date)
-                .SetColumnCellType(14, WinDataGrid.CellTypes.Integer)
-                .SetColumnCellType(Columns.profesional, WinDataGrid.CellTypes.Integer)
-                .SetColumnCellType(Columns.EsArquitecto, WinDataGrid.CellTypes.Integer)
+                .SetColumnCellType(Columns.Fecha_Final, WinDataGrid.CellTypes.MonthCalendar)
+                .SetColumnCellType(14, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columns.profesional, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columns.EsArquitecto, WinDataGrid.CellTypes.TextBox)
 
                 .SetColumnCellType(Columns.Historico, WinDataGrid.CellTypes.ComboBox)
 
@@ -1486,10 +1486,10 @@ Public Class FormSociedadesProfesionalesCode
                     .SetColumnCellType(i, WinDataGrid.CellTypes.TextBox)
                 Next
 
-                .SetColumnCellType(Columns.Fecha_Final, WinDataGrid.CellTypes.Date)
-                .SetColumnCellType(14, WinDataGrid.CellTypes.Integer)
-                .SetColumnCellType(Columns.profesional, WinDataGrid.CellTypes.Integer)
-                .SetColumnCellType(Columns.EsArquitecto, WinDataGrid.CellTypes.Integer)
+                .SetColumnCellType(Columns.Fecha_Final, WinDataGrid.CellTypes.MonthCalendar)
+                .SetColumnCellType(14, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columns.profesional, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columns.EsArquitecto, WinDataGrid.CellTypes.TextBox)
 
                 .SetColumnCellType(Columns.Historico, WinDataGrid.CellTypes.ComboBox)
 
@@ -1734,6 +1734,42 @@ Public Class FormSociedadesProfesionalesCode
     ''' Each request makes a new search manager. Assigning the WithEvents field moves the
     ''' DataSelected and FormShow handlers to it.
     ''' </summary>
+    ''' <summary>
+    ''' The simple search's results: a single one is taken as chosen; several are shown in the results
+    ''' form, and the row chosen there comes back to DataSelected.
+    ''' </summary>
+    Friend Sub PanelBusquedaSencilla_ResultadosDisponibles(ByVal dTablaResultados As System.Data.DataTable, ByVal iCuentaResultados As Integer, ByVal dColumnasBasicas As System.Collections.ArrayList, ByVal sFiltro As String, ByVal iOrderingColumn As Integer, ByVal iOrderingDirection As Generic.ServiceComponents.Utilities.DataOrdering)
+        Dim DataRowsCollection As System.Collections.ArrayList
+        Try
+            If iCuentaResultados = 0 Then
+                Gui.Forms.WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString("TextBusquedaSinResultados"))
+            ElseIf iCuentaResultados = 1 Then
+                DataRowsCollection = New System.Collections.ArrayList(1)
+                DataRowsCollection.Add(dTablaResultados.Rows(0))
+                DataSelected(m_frmFormSociedades.PanelBusquedaSencilla.EntidadABuscar, DataRowsCollection)
+            Else
+                m_frmResultadosBusqueda = New FormResultados
+                m_frmResultadosBusqueda.EntidadABuscar = m_frmFormSociedades.PanelBusquedaSencilla.EntidadABuscar
+                m_frmResultadosBusqueda.OrderingColumn = iOrderingColumn
+                m_frmResultadosBusqueda.OrderingDirection = iOrderingDirection
+                m_frmResultadosBusqueda.RegisterCount = iCuentaResultados
+                m_frmResultadosBusqueda.Consulta = m_frmFormSociedades.PanelBusquedaSencilla.Consulta
+                m_frmResultadosBusqueda.MultipleSelection = False
+                m_frmResultadosBusqueda.BasicColumns = dColumnasBasicas
+                m_frmResultadosBusqueda.Bind(dTablaResultados)
+                m_frmResultadosBusqueda.ShowBasicColumnsOnly()
+                AddHandler m_frmResultadosBusqueda.DataSelected, AddressOf DataSelected
+                EstablecerAspectoFormularioResultados(m_frmResultadosBusqueda)
+                m_frmResultadosBusqueda.ShowDialog()
+            End If
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogClient.SaveErrorInRemoteLogFile(ex, iCuentaResultados, sFiltro)
+            Throw New LogSavedException
+        End Try
+    End Sub
+
     Friend Sub PanelBusquedaSencilla_MostrarBusquedaAvanzada(ByVal iEntidad As SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables)
         'lanzar pantalla de búsqueda avanzada
         Try
@@ -2064,7 +2100,7 @@ Public Class FormSociedadesProfesionalesCode
                     If m_frmFormSociedades.UcDatosPersona.WinTextBoxPApellido.Text.Trim = "" Then
                         bOk = False
                     Else
-                        If m_frmFormSociedades.TextBoxProfesion.Text.Trim = "" AndAlso Not m_bAgregarCol AndAlso m_frmFormSociedades.TextBoxProfesion.CurrentEditionMode = Gui.EditionModes.Normal Then
+                        If m_frmFormSociedades.TextBoxProfesion.Text.Trim = "" AndAlso Not m_bAgregarCol AndAlso m_frmFormSociedades.TextBoxProfesion.CurrentEditionMode = Gui.EditionModes.Mandatory Then
                             bOk = False
                         Else
                             If m_frmFormSociedades.NUpDownPorcentaje.Text.Trim = "" Then
@@ -2092,7 +2128,7 @@ Public Class FormSociedadesProfesionalesCode
         Try
             With m_frmFormSociedades
                 .UcDatosPersona.WinTextBoxNIF.Enabled = True
-                .UcDatosPersona.ChangeDisplayMode(DisplayModes.Insert)
+                .UcDatosPersona.ChangeDisplayMode(DisplayModes.Edit)
                 .UcDatosPersona.WinCheckBoxArquitecto.Checked = False
                 .UcDatosPersona.WinCheckBoxEmpleado.Checked = False
                 .UcDatosPersona.WinDateTimePickerNacimiento.Value = Date.Now
@@ -2262,7 +2298,7 @@ Public Class FormSociedadesProfesionalesCode
             ' architect mode and with a colegiado id, so it can't be added as a plain
             ' professional.
             If m_frmFormSociedades.UcDatosPersona.WinCheckBoxArquitecto.Checked Then
-                m_frmFormSociedades.UcDatosPersona.ChangeDisplayMode(DisplayModes.Consult)
+                m_frmFormSociedades.UcDatosPersona.ChangeDisplayMode(DisplayModes.View)
                 'Añadir al panel de la persona la foto de los arquitectos si lo es
                 If m_bAgregarCol AndAlso m_iIdColegiado <> -1 Then
                     Me.CargarFotoColegiado()
@@ -2273,7 +2309,7 @@ Public Class FormSociedadesProfesionalesCode
                 m_frmFormSociedades.NUpDownPorcentaje.Focus()
 
             Else
-                m_frmFormSociedades.UcDatosPersona.ChangeDisplayMode(DisplayModes.Insert)
+                m_frmFormSociedades.UcDatosPersona.ChangeDisplayMode(DisplayModes.Edit)
                 m_frmFormSociedades.UcDatosPersona.WinCheckBoxArquitecto.Enabled = False
                 m_frmFormSociedades.UcDatosPersona.WinCheckBoxEncargante.Enabled = False
                 m_frmFormSociedades.UcDatosPersona.WinCheckBoxEmpleado.Enabled = False
@@ -2388,7 +2424,7 @@ Public Class FormSociedadesProfesionalesCode
             If m_frmFormSociedades.TextBoxPatrimonio.Text.Trim = "" Then
                 bOk = False
             End If
-            If m_frmFormSociedades.comboBoxMotivo.CurrentEditionMode = Gui.EditionModes.Normal AndAlso m_frmFormSociedades.comboBoxMotivo.Text = "" Then
+            If m_frmFormSociedades.comboBoxMotivo.CurrentEditionMode = Gui.EditionModes.Mandatory AndAlso m_frmFormSociedades.comboBoxMotivo.Text = "" Then
                 bOk = False
             End If
 
@@ -2455,12 +2491,12 @@ Public Class FormSociedadesProfesionalesCode
             'Mostrar u ocultar el combo de bajas
             If bHayDatos Then
                 m_frmFormSociedades.labelMotivo.Visible = True
-                m_frmFormSociedades.comboBoxMotivo.CurrentEditionMode = Gui.EditionModes.Normal
+                m_frmFormSociedades.comboBoxMotivo.CurrentEditionMode = Gui.EditionModes.Mandatory
                 m_frmFormSociedades.comboBoxMotivo.Visible = True
             Else
                 m_frmFormSociedades.labelMotivo.Visible = False
                 m_frmFormSociedades.comboBoxMotivo.Visible = False
-                m_frmFormSociedades.comboBoxMotivo.CurrentEditionMode = Gui.EditionModes.Disabled
+                m_frmFormSociedades.comboBoxMotivo.CurrentEditionMode = Gui.EditionModes.None
             End If
 
         Catch errsav As LogSavedException
@@ -2560,7 +2596,7 @@ Public Class FormSociedadesProfesionalesCode
 
     Private Function ValoresPorDefectoEnControles()
         Try
-            m_frmFormSociedades.PanelBusquedaSencilla.EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Todas
+            m_frmFormSociedades.PanelBusquedaSencilla.EntidadABuscar = SolteVan.ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Arquitectos
             m_frmFormSociedades.PanelBusquedaSencilla.HabilitaRetornoParaBuscar = True
            
             m_frmFormSociedades.UcDatosPersona.WinCheckBoxArquitecto.Enabled = False

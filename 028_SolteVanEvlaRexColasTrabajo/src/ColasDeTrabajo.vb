@@ -16,4 +16,6 @@ Public Enum ColasDeTrabajo
     PendienteAlmacenar = 12
     RetiradoFinal = 13
     AlmacenadoFinal = 14
+    ''' <summary>Received and waiting for the register (the queue before PendienteRegistrar).</summary>
+    PendienteRecepcion = 15
 End Enum

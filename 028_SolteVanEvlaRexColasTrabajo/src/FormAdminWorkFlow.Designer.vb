@@ -136,7 +136,7 @@ Partial Class FormAdminWorkFlow
         '
         Me.WinDateTimePickerFechaEntradaII.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaII.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.View
+        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.None
         Me.WinDateTimePickerFechaEntradaII.Enabled = False
         Me.WinDateTimePickerFechaEntradaII.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaII.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
@@ -149,7 +149,7 @@ Partial Class FormAdminWorkFlow
         '
         Me.WinDateTimePickerFechaEntradaI.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaI.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.View
+        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.None
         Me.WinDateTimePickerFechaEntradaI.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaI.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaEntradaI.Location = New System.Drawing.Point(288, 16)

@@ -118,7 +118,7 @@ Partial Public Class FormColaArchivoAlmacenar
         '
         Me.WinDateTimePickerFechaEntradaII.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaII.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.Minimal
+        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaII.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaII.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaEntradaII.Location = New System.Drawing.Point(424, 16)
@@ -130,7 +130,7 @@ Partial Public Class FormColaArchivoAlmacenar
         '
         Me.WinDateTimePickerFechaEntradaI.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaI.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.Minimal
+        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaI.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaI.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaEntradaI.Location = New System.Drawing.Point(264, 16)
@@ -159,7 +159,7 @@ Partial Public Class FormColaArchivoAlmacenar
         'textboxColegiado
         '
         Me.textboxColegiado.AllowChangeColor = False
-        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.Minimal
+        Me.textboxColegiado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxColegiado.DecimalNumber = 0
         Me.textboxColegiado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxColegiado.Location = New System.Drawing.Point(728, 88)
@@ -175,7 +175,7 @@ Partial Public Class FormColaArchivoAlmacenar
         'TextoBoxRegistros
         '
         Me.TextoBoxRegistros.AllowChangeColor = False
-        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.Minimal
+        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextoBoxRegistros.DecimalNumber = 0
         Me.TextoBoxRegistros.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextoBoxRegistros.Location = New System.Drawing.Point(728, 16)

@@ -76,7 +76,7 @@ Partial Public Class FormColaArchivoAlmacenar
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
-        SetResourceKeys()
+        IResourceKeys_SetResourceKeys()
         InitWXPContextMenu()
 
         ' This id differs from the one the two-argument constructor gives for the same process 26.
@@ -95,7 +95,7 @@ Partial Public Class FormColaArchivoAlmacenar
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
-        SetResourceKeys()
+        IResourceKeys_SetResourceKeys()
         InitWXPContextMenu()
 
         If iProceso = 26 Then

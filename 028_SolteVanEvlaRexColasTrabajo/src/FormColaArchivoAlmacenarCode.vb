@@ -89,13 +89,13 @@ Public Class FormColaArchivoAlmacenarCode
 
                'Rellenamos el ComboBox de tipos de delegaciones
                RellenarComboDelegaciones()
-               m_frmMeFormColaArchivoAlmacenar.TextoBoxRegistros.ChangeDisplayMode(DisplayModes.ReadOnly)
+               m_frmMeFormColaArchivoAlmacenar.TextoBoxRegistros.ChangeDisplayMode(DisplayModes.View)
 
-               If m_frmMeFormColaArchivoAlmacenar.m_iProceso = Constantes.EstadosWorkflow.Archivo_ArchivarDocOriginal Then
+               If m_frmMeFormColaArchivoAlmacenar.m_iProceso = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.Archivo_ArchivarDocOriginal Then
                    dFechaII = Now
                    ' This goes six months back from now and keeps the current time of day.
                    dFechaI = dFechaII.AddMonths(-6)
-               ElseIf m_frmMeFormColaArchivoAlmacenar.m_iProceso = Constantes.EstadosWorkflow.Almacen_Colegio_para_archivar Then
+               ElseIf m_frmMeFormColaArchivoAlmacenar.m_iProceso = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.Almacen_Colegio_para_archivar Then
                    ' For this process the start date is a literal converted with the current
                    ' culture. For any other process, dFechaI keeps the Date default value.
                    dFechaI = "01/01/2004"
@@ -237,14 +237,14 @@ Public Class FormColaArchivoAlmacenarCode
                    .EnableRemove = False
 
                    m_frmMeFormColaArchivoAlmacenar.GridColaRetirado.Bind(m_dSetColaArchivoAlmacenar.Tables(0))
-                   m_frmMeFormColaArchivoAlmacenar.GridColaRetirado.ChangeDisplayMode(DisplayModes.EditMode)
+                   m_frmMeFormColaArchivoAlmacenar.GridColaRetirado.ChangeDisplayMode(DisplayModes.Edit)
 
-                   .SetColumnCellType(Columnas.id_expediente, WinDataGrid.CellTypes.Text)
-                   .SetColumnCellType(Columnas.id_documento, WinDataGrid.CellTypes.Text)
-                   .SetColumnCellType(Columnas.documento_codigo, WinDataGrid.CellTypes.Text)
-                   .SetColumnCellType(Columnas.documento_titulo, WinDataGrid.CellTypes.Text)
-                   .SetColumnCellType(Columnas.fecha_entrada, WinDataGrid.CellTypes.Text)
-                   .SetColumnCellType(Columnas.seleccion, WinDataGrid.CellTypes.Check)
+                   .SetColumnCellType(Columnas.id_expediente, WinDataGrid.CellTypes.TextBox)
+                   .SetColumnCellType(Columnas.id_documento, WinDataGrid.CellTypes.TextBox)
+                   .SetColumnCellType(Columnas.documento_codigo, WinDataGrid.CellTypes.TextBox)
+                   .SetColumnCellType(Columnas.documento_titulo, WinDataGrid.CellTypes.TextBox)
+                   .SetColumnCellType(Columnas.fecha_entrada, WinDataGrid.CellTypes.TextBox)
+                   .SetColumnCellType(Columnas.seleccion, WinDataGrid.CellTypes.CheckBox)
                    .Model.ColWidths(Columnas.id_expediente + 1) = 0
                    .Model.ColWidths(Columnas.id_documento + 1) = 0
                    .Model.ColWidths(Columnas.documento_codigo + 1) = 95

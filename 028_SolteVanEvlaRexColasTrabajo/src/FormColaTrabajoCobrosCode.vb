@@ -189,14 +189,14 @@ Public Class FormColaTrabajoCobrosCode
                 m_frmMeFormColaTrabajoCobros.GridColaCobros.Bind(m_dSetColaTrabajoCobros.Tables(0))
                 Me.m_frmMeFormColaTrabajoCobros.GridColaCobros.ChangeDisplayMode(DisplayModes.View)
 
-                .SetColumnCellType(Columnas.id_expediente, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(Columnas.id_documento, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(Columnas.codigo, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(Columnas.documento, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(Columnas.id_colegiado, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(Columnas.Colegiado, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(Columnas.Encargante, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(Columnas.Emprazamento, WinDataGrid.CellTypes.IntegerCellType)
+                .SetColumnCellType(Columnas.id_expediente, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.id_documento, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.codigo, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.documento, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.id_colegiado, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.Colegiado, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.Encargante, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.Emprazamento, WinDataGrid.CellTypes.TextBox)
 
                 .Binder.InternalColumns(Columnas.importe - 1).StyleInfo.Format = FORMATO_GRID_CELDA_MONETARIA
                 .Binder.InternalColumns(Columnas.Fecha - 1).StyleInfo.Format = FORMATO_GRID_CELDA_FECHA
@@ -256,15 +256,15 @@ Public Class FormColaTrabajoCobrosCode
 
                 .ChangeDisplayMode(DisplayModes.View)
 
-                .SetColumnCellType(ColumnasCol.id_expediente, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(ColumnasCol.id_documento, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(ColumnasCol.codigo, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(ColumnasCol.documento, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(ColumnasCol.id_colegiado, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(ColumnasCol.Colegiado, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(ColumnasCol.Emprazamento, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(ColumnasCol.id_entidad, WinDataGrid.CellTypes.IntegerCellType)
-                .SetColumnCellType(ColumnasCol.Fecha, WinDataGrid.CellTypes.IntegerCellType)
+                .SetColumnCellType(ColumnasCol.id_expediente, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(ColumnasCol.id_documento, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(ColumnasCol.codigo, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(ColumnasCol.documento, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(ColumnasCol.id_colegiado, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(ColumnasCol.Colegiado, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(ColumnasCol.Emprazamento, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(ColumnasCol.id_entidad, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(ColumnasCol.Fecha, WinDataGrid.CellTypes.TextBox)
 
                 .Binder.InternalColumns(Columnas.importe).StyleInfo.Format = FORMATO_GRID_CELDA_MONETARIA
                 .Binder.InternalColumns(Columnas.Fecha).StyleInfo.Format = FORMATO_GRID_CELDA_FECHA
@@ -493,7 +493,7 @@ Public Class FormColaTrabajoCobrosCode
 
             ' Table 0 feeds GridColaCobros and table 1 feeds GridColaCobrosMinutas. Both are
             ' filtered by the user's delegation, the start date and the interface language.
-            m_dSetColaTrabajoCobros = objResumenesEconomicos.dSetDameCobrosPendientes(Seguridad.EstadoDeUsuario.CodigoDelegacion, dtFechaInicio, ResourcesPool.ActualLanguage)
+            m_dSetColaTrabajoCobros = objResumenesEconomicos.dSetDameCobrosPendientes(EstadoDeUsuario.CodigoDelegacion, dtFechaInicio, ResourcesPool.ActualLanguage)
 
         Catch exLog As Generic.Log.LogSavedException
 

@@ -43,7 +43,7 @@ Public Class FormColaTrabajoEstadosCode
     Friend Sub FormColaTrabajoEstados_Load()
         Try
             m_frmMeFormColaTrabajoEstados.TextoBoxRegistros.Text = ""
-            m_frmMeFormColaTrabajoEstados.TextoBoxRegistros.ChangeDisplayMode(Gui.DisplayModes.Data)
+            m_frmMeFormColaTrabajoEstados.TextoBoxRegistros.ChangeDisplayMode(Gui.DisplayModes.View)
             m_frmMeFormColaTrabajoEstados.WinDateTimePickerFechaEntradaI.Checked = True
             ' The default range runs from today to tomorrow, so a first load on day D lists
             ' entries from D to D+1. Only the start picker is forced checked here.
@@ -193,13 +193,13 @@ Public Class FormColaTrabajoEstadosCode
 
                 'Carga del DataSet
                 Me.m_frmMeFormColaTrabajoEstados.GridColaSellado.Bind(Me.m_dSetColaTrabajoEstados.Tables(0))
-                Me.m_frmMeFormColaTrabajoEstados.GridColaSellado.ChangeDisplayMode(Gui.DisplayModes.Lookup)
+                Me.m_frmMeFormColaTrabajoEstados.GridColaSellado.ChangeDisplayMode(Gui.DisplayModes.EditSelection)
 
-                .SetColumnCellType(0, WinDataGrid.CellTypes.CheckBoxWin)
-                .SetColumnCellType(1, WinDataGrid.CellTypes.CheckBoxWin)
-                .SetColumnCellType(2, WinDataGrid.CellTypes.CheckBoxWin)
-                .SetColumnCellType(3, WinDataGrid.CellTypes.CheckBoxWin)
-                .SetColumnCellType(5, WinDataGrid.CellTypes.CheckBoxWin)
+                .SetColumnCellType(0, WinDataGrid.CellTypes.CheckBox)
+                .SetColumnCellType(1, WinDataGrid.CellTypes.CheckBox)
+                .SetColumnCellType(2, WinDataGrid.CellTypes.CheckBox)
+                .SetColumnCellType(3, WinDataGrid.CellTypes.CheckBox)
+                .SetColumnCellType(5, WinDataGrid.CellTypes.CheckBox)
                 'Ocultamos  las columnas de identificador
                 .Model.ColWidths(1) = 0
                 .Model.ColWidths(2) = 0

@@ -126,7 +126,7 @@ Public Class FormColaTrabajoRetiradoCode
             'Llenamos el combo de Delegaciones
             RellenarComboDelegaciones()
             'Mostramos las etiquetas del grid con el colores diferentes
-            m_frmMeFormColaTrabajoRetirado.TextoBoxRegistros.ChangeDisplayMode(Gui.DisplayModes.Consult)
+            m_frmMeFormColaTrabajoRetirado.TextoBoxRegistros.ChangeDisplayMode(Gui.DisplayModes.EditSelection)
             'Ponemos la fecha ultimos dos meses
             Dim dFecha As DateTime = Now.AddMonths(-2)
             m_frmMeFormColaTrabajoRetirado.WinDateTimePickerFechaEntradaI.Checked = True
@@ -299,19 +299,19 @@ Public Class FormColaTrabajoRetiradoCode
                 .EnableRemove = False
 
                 m_frmMeFormColaTrabajoRetirado.GridColaRetirado.Bind(m_dSetColaTrabajoRetirado.Tables(0))
-                m_frmMeFormColaTrabajoRetirado.GridColaRetirado.ChangeDisplayMode(Gui.DisplayModes.Enabled)
+                m_frmMeFormColaTrabajoRetirado.GridColaRetirado.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
-                .SetColumnCellType(Columnas.id_expediente, Gui.Forms.WinDataGrid.CellTypes.Imagen)
+                .SetColumnCellType(Columnas.id_expediente, Gui.Forms.WinDataGrid.CellTypes.Static)
 
                 'Configuramos las columnas del grid
-                .SetColumnCellType(Columnas.id_documento, Gui.Forms.WinDataGrid.CellTypes.Imagen)
-                .SetColumnCellType(Columnas.documento_codigo, Gui.Forms.WinDataGrid.CellTypes.Imagen)
-                .SetColumnCellType(Columnas.documento_titulo, Gui.Forms.WinDataGrid.CellTypes.Imagen)
-                .SetColumnCellType(Columnas.fecha_entrada, Gui.Forms.WinDataGrid.CellTypes.Imagen)
+                .SetColumnCellType(Columnas.id_documento, Gui.Forms.WinDataGrid.CellTypes.Static)
+                .SetColumnCellType(Columnas.documento_codigo, Gui.Forms.WinDataGrid.CellTypes.Static)
+                .SetColumnCellType(Columnas.documento_titulo, Gui.Forms.WinDataGrid.CellTypes.Static)
+                .SetColumnCellType(Columnas.fecha_entrada, Gui.Forms.WinDataGrid.CellTypes.Static)
                 'Ahora las columnas especiales, checkbox e imagen
-                .SetColumnCellType(Columnas.aceptadoImagen, Gui.Forms.WinDataGrid.CellTypes.Imagen)
-                .SetColumnCellType(Columnas.importeinicial, Gui.Forms.WinDataGrid.CellTypes.Imagen)
-                .SetColumnCellType(Columnas.facturadoImagen, Gui.Forms.WinDataGrid.CellTypes.Imagen)
+                .SetColumnCellType(Columnas.aceptadoImagen, Gui.Forms.WinDataGrid.CellTypes.Static)
+                .SetColumnCellType(Columnas.importeinicial, Gui.Forms.WinDataGrid.CellTypes.Static)
+                .SetColumnCellType(Columnas.facturadoImagen, Gui.Forms.WinDataGrid.CellTypes.Static)
 
                 'Columna marca de seleccion
                 .SetColumnCellType(Columnas.seleccion, Gui.Forms.WinDataGrid.CellTypes.CheckBox)
@@ -451,7 +451,7 @@ Public Class FormColaTrabajoRetiradoCode
         Try
             odoc = New Documento
             ' The state written is the form's m_iEstado, recorded against the connected user.
-            odoc.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, m_frmMeFormColaTrabajoRetirado.m_iEstado, EstadoDeUsuario.UsuarioConectado)
+            odoc.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, m_frmMeFormColaTrabajoRetirado.m_iEstado, New String() {EstadoDeUsuario.UsuarioConectado})
 
         Catch ex As LogSavedException
             Throw ex

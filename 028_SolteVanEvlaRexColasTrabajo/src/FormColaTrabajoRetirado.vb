@@ -250,7 +250,7 @@ Public Class FormColaTrabajoRetirado
     ''' <param name="e">Parámetros del evento (Evento normal .net)</param>
     Private Sub SeleccionarDocumentos(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
-            Me.m_oMeFormColaTrabajoRetiradoCode.SeleccionarDocumentos(TiposOperacionesGrid.SeleccionaTodos)
+            Me.m_oMeFormColaTrabajoRetiradoCode.SeleccionarDocumentos(1)
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
@@ -349,7 +349,7 @@ Public Class FormColaTrabajoRetirado
     Private Sub InsertarAceptadoNavision(ByVal sender As Object, ByVal e As EventArgs)
         Try
             Me.Cursor = Cursors.WaitCursor
-            Me.m_oMeFormColaTrabajoRetiradoCode.InsertarAceptadoNavision(Constantes.AceptadoSatisfecho.Aceptado)
+            Me.m_oMeFormColaTrabajoRetiradoCode.InsertarAceptadoNavision(ComponentesDeServidor.Constantes.AceptadoSatisfecho.Aceptado)
             Me.m_oMeFormColaTrabajoRetiradoCode.RefrescarGrid()
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
@@ -369,7 +369,7 @@ Public Class FormColaTrabajoRetirado
     Private Sub DeshacerAceptadoNavision(ByVal sender As Object, ByVal e As EventArgs)
         Try
             Me.Cursor = Cursors.WaitCursor
-            Me.m_oMeFormColaTrabajoRetiradoCode.InsertarAceptadoNavision(Constantes.AceptadoSatisfecho.SinDefinir)
+            Me.m_oMeFormColaTrabajoRetiradoCode.InsertarAceptadoNavision(ComponentesDeServidor.Constantes.AceptadoSatisfecho.SinDefinir)
             Me.m_oMeFormColaTrabajoRetiradoCode.RefrescarGrid()
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)

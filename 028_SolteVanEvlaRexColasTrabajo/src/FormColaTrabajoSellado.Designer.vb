@@ -90,7 +90,7 @@ Partial Class FormColaTrabajoSellado
         '
         Me.comboProcesos.AllowChangeColor = False
         Me.comboProcesos.AutoComplete = True
-        Me.comboProcesos.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.comboProcesos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboProcesos.DisplayMember = Nothing
         Me.comboProcesos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboProcesos.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -106,7 +106,7 @@ Partial Class FormColaTrabajoSellado
         '
         Me.comboEstadoDocumentoInsertar.AllowChangeColor = False
         Me.comboEstadoDocumentoInsertar.AutoComplete = True
-        Me.comboEstadoDocumentoInsertar.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.comboEstadoDocumentoInsertar.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboEstadoDocumentoInsertar.DisplayMember = Nothing
         Me.comboEstadoDocumentoInsertar.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboEstadoDocumentoInsertar.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -194,7 +194,7 @@ Partial Class FormColaTrabajoSellado
         '
         Me.WinDateTimePickerFechaEntradaII.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaII.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaII.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaII.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaEntradaII.Location = New System.Drawing.Point(440, 16)
@@ -207,7 +207,7 @@ Partial Class FormColaTrabajoSellado
         '
         Me.WinDateTimePickerFechaEntradaI.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaI.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaI.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaI.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaEntradaI.Location = New System.Drawing.Point(264, 16)
@@ -238,7 +238,7 @@ Partial Class FormColaTrabajoSellado
         '
         Me.comboEstadoDocumentoInsertarII.AllowChangeColor = False
         Me.comboEstadoDocumentoInsertarII.AutoComplete = True
-        Me.comboEstadoDocumentoInsertarII.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.comboEstadoDocumentoInsertarII.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboEstadoDocumentoInsertarII.DisplayMember = Nothing
         Me.comboEstadoDocumentoInsertarII.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboEstadoDocumentoInsertarII.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -253,7 +253,7 @@ Partial Class FormColaTrabajoSellado
         'TextoBoxRegistros
         '
         Me.TextoBoxRegistros.AllowChangeColor = False
-        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextoBoxRegistros.DecimalNumber = CType(0, Double)
         Me.TextoBoxRegistros.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextoBoxRegistros.Location = New System.Drawing.Point(728, 16)

@@ -109,7 +109,7 @@ Public Class FormColaTrabajoSelladoCode
             Call RellenarComboDelegaciones()
 
             'Cambiamos a modo READ del texto box de totales
-            Me.m_frmMeFormColaTrabajoSellado.TextoBoxRegistros.ChangeDisplayMode(Gui.DisplayModes.READ)
+            Me.m_frmMeFormColaTrabajoSellado.TextoBoxRegistros.ChangeDisplayMode(Gui.DisplayModes.View)
 
             'Inicializamos a vacio el texto box de totales
             Me.m_frmMeFormColaTrabajoSellado.TextoBoxRegistros.Text = ""
@@ -349,13 +349,13 @@ Public Class FormColaTrabajoSelladoCode
                 'Se rellena el grid con los datos del dataset
                 Me.m_frmMeFormColaTrabajoSellado.GridColaSellado.ChangeDisplayMode(Gui.DisplayModes.EDIT)
 
-                .SetColumnCellType(Columnas.id_expediente, WinDataGrid.CellTypes.HIDE)
-                .SetColumnCellType(Columnas.id_documento, WinDataGrid.CellTypes.HIDE)
-                .SetColumnCellType(Columnas.documento_codigo, WinDataGrid.CellTypes.HIDE)
+                .SetColumnCellType(Columnas.id_expediente, WinDataGrid.CellTypes.Static)
+                .SetColumnCellType(Columnas.id_documento, WinDataGrid.CellTypes.Static)
+                .SetColumnCellType(Columnas.documento_codigo, WinDataGrid.CellTypes.Static)
 
-                .SetColumnCellType(Columnas.documento_titulo, WinDataGrid.CellTypes.HIDE)
-                .SetColumnCellType(Columnas.fecha_entrada, WinDataGrid.CellTypes.HIDE)
-                .SetColumnCellType(Columnas.seleccion, WinDataGrid.CellTypes.CHECK)
+                .SetColumnCellType(Columnas.documento_titulo, WinDataGrid.CellTypes.Static)
+                .SetColumnCellType(Columnas.fecha_entrada, WinDataGrid.CellTypes.Static)
+                .SetColumnCellType(Columnas.seleccion, WinDataGrid.CellTypes.CheckBox)
                 .model.ColWidths(Columnas.id_documento) = 0
                 .model.ColWidths(Columnas.documento_codigo) = 0
                 .model.ColWidths(Columnas.documento_titulo) = 95
@@ -367,7 +367,7 @@ Public Class FormColaTrabajoSelladoCode
                 .model.ColWidths(Columnas.seleccion) = 50
                 .model.ColWidths(Columnas.delegacion_entrega) = 0
 
-                Me.m_frmMeFormColaTrabajoSellado.GridColaSellado.SetColumnCellType(Columnas.delegacion_entrega, WinDataGrid.CellTypes.DROPDOWNLIST)
+                Me.m_frmMeFormColaTrabajoSellado.GridColaSellado.SetColumnCellType(Columnas.delegacion_entrega, WinDataGrid.CellTypes.ComboBox)
                 ' Uses the table filled once by RellenarComboDelegaciones at load; Refrescar does
                 ' not reload it.
                 Me.m_frmMeFormColaTrabajoSellado.GridColaSellado.Binder.InternalColumns(Columnas.delegacion_entrega).StyleInfo.DataSource = Me.m_dSetTipos.Tables("TIPOS_DELEGACIONES_FISICAS")
@@ -486,7 +486,7 @@ Public Class FormColaTrabajoSelladoCode
 
     Friend Sub InsertarEstado(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer)
         Dim cDocumento As Documento
-        Dim aEstado() As Constantes.EstadosDocumento
+        Dim aEstado() As ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento
 
         Try
 
@@ -496,15 +496,15 @@ Public Class FormColaTrabajoSelladoCode
             ' call, first combo then second.
             If Me.m_frmMeFormColaTrabajoSellado.comboEstadoDocumentoInsertarII.SelectedValue Is Nothing Then
 
-                cDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, CType(CInt(Me.m_frmMeFormColaTrabajoSellado.comboEstadoDocumentoInsertar.SelectedValue), Constantes.EstadosDocumento), New String() {EstadoDeUsuario.UsuarioConectado})
+                cDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, CType(CInt(Me.m_frmMeFormColaTrabajoSellado.comboEstadoDocumentoInsertar.SelectedValue), ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento), New String() {EstadoDeUsuario.UsuarioConectado})
 
             Else
 
                 ' Upper bound 1 gives two slots, for the first and second state.
                 ReDim aEstado(1)
 
-                aEstado(0) = CType(CInt(Me.m_frmMeFormColaTrabajoSellado.comboEstadoDocumentoInsertar.SelectedValue), Constantes.EstadosDocumento)
-                aEstado(1) = CType(CInt(Me.m_frmMeFormColaTrabajoSellado.comboEstadoDocumentoInsertarII.SelectedValue), Constantes.EstadosDocumento)
+                aEstado(0) = CType(CInt(Me.m_frmMeFormColaTrabajoSellado.comboEstadoDocumentoInsertar.SelectedValue), ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento)
+                aEstado(1) = CType(CInt(Me.m_frmMeFormColaTrabajoSellado.comboEstadoDocumentoInsertarII.SelectedValue), ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento)
 
                 cDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, New String() {EstadoDeUsuario.UsuarioConectado}, aEstado)
 
@@ -638,7 +638,7 @@ Public Class FormColaTrabajoSelladoCode
             cDocumento = New Documento()
 
             'Se rellena el grid con los datos del dataset, previamente filtrados por estado
-            Me.m_dSetColaTrabajoSellado = cDocumento.DameDocumentosEstadosWorkFlowInfo(CType(iIdEstado, Constantes.EstadosWorkflow), New Number(EstadoDeUsuario.CodigoDelegacion), sdtFechaFinalAux, sdtFechaInicialAux)
+            Me.m_dSetColaTrabajoSellado = cDocumento.DameDocumentosEstadosWorkFlowInfo(CType(iIdEstado, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow), New Number(EstadoDeUsuario.CodigoDelegacion), sdtFechaFinalAux, sdtFechaInicialAux)
 
             Me.AñadirColumnaSeleccion()
 

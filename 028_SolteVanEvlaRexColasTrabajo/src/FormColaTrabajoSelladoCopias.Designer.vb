@@ -104,7 +104,7 @@ Partial Class FormColaTrabajoSelladoCopias
         '
         Me.WinDateTimePickerFechaEntradaII.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaII.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.Render
+        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.None
         Me.WinDateTimePickerFechaEntradaII.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaII.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaEntradaII.Location = New System.Drawing.Point(448, 16)
@@ -117,7 +117,7 @@ Partial Class FormColaTrabajoSelladoCopias
         '
         Me.WinDateTimePickerFechaEntradaI.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaI.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.Render
+        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.None
         Me.WinDateTimePickerFechaEntradaI.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaI.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaEntradaI.Location = New System.Drawing.Point(272, 16)
@@ -129,7 +129,7 @@ Partial Class FormColaTrabajoSelladoCopias
         'TextoBoxRegistros
         '
         Me.TextoBoxRegistros.AllowChangeColor = False
-        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.Render
+        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.None
         Me.TextoBoxRegistros.DecimalNumber = 0R
         Me.TextoBoxRegistros.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextoBoxRegistros.Location = New System.Drawing.Point(728, 16)

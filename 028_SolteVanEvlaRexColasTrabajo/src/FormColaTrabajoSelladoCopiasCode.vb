@@ -92,7 +92,7 @@ Public Class FormColaTrabajoSelladoCopiasCode
             RellenarComboDelegaciones()
 
             'Colocamos el textbox de registros en modo lectura.
-            m_frmMeFormColaTrabajoSellado.TextoBoxRegistros.ChangeDisplayMode(Gui.DisplayModes.Read)
+            m_frmMeFormColaTrabajoSellado.TextoBoxRegistros.ChangeDisplayMode(Gui.DisplayModes.View)
 
             ' SOLICITAMOS AL COMPONENTE DE SERVIDOR SUS DOCUMENTOS PENDIENTES DE SELLADO
             'Solo obtenemos los pendientes de los últimos seis meses
@@ -257,14 +257,14 @@ Public Class FormColaTrabajoSelladoCopiasCode
                 m_frmMeFormColaTrabajoSellado.GridColaSellado.Bind(m_dSetColaTrabajoSellado.Tables(0))
 
                 'Lo pasamos a modo ReadWrite
-                m_frmMeFormColaTrabajoSellado.GridColaSellado.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
+                m_frmMeFormColaTrabajoSellado.GridColaSellado.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
                 'Tipos de datos
-                .SetColumnCellType(Columnas.id_expediente, WinDataGrid.CellTypes.Number)
-                .SetColumnCellType(Columnas.id_documento, WinDataGrid.CellTypes.Number)
-                .SetColumnCellType(Columnas.documento_codigo, WinDataGrid.CellTypes.Number)
-                .SetColumnCellType(Columnas.documento_titulo, WinDataGrid.CellTypes.Number)
-                .SetColumnCellType(Columnas.fecha_entrada, WinDataGrid.CellTypes.Number)
+                .SetColumnCellType(Columnas.id_expediente, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.id_documento, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.documento_codigo, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.documento_titulo, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.fecha_entrada, WinDataGrid.CellTypes.TextBox)
                 .SetColumnCellType(Columnas.seleccion, WinDataGrid.CellTypes.checkBox)
 
 
@@ -283,7 +283,7 @@ Public Class FormColaTrabajoSelladoCopiasCode
                 ' The dropdown stores id_entidad_delegacion and shows codigo_delegacion.
                 ' Values in the Delegacion_Entrega column must be those ids, or the cell shows
                 ' no code.
-                .SetColumnCellType(Columnas.Delegacion_Entrega, WinDataGrid.CellTypes.DropDownList)
+                .SetColumnCellType(Columnas.Delegacion_Entrega, WinDataGrid.CellTypes.ComboBox)
                 .Binder.InternalColumns(Columnas.Delegacion_Entrega).StyleInfo.DataSource = m_dSetTipos.Tables("TIPOS_DELEGACIONES_FISICAS")
                 .Binder.InternalColumns(Columnas.Delegacion_Entrega).StyleInfo.ValueMember = m_dSetTipos.Tables("TIPOS_DELEGACIONES_FISICAS").Columns("id_entidad_delegacion").ColumnName
                 .Binder.InternalColumns(Columnas.Delegacion_Entrega).StyleInfo.DisplayMember = m_dSetTipos.Tables("TIPOS_DELEGACIONES_FISICAS").Columns("codigo_delegacion").ColumnName
@@ -396,7 +396,7 @@ Public Class FormColaTrabajoSelladoCopiasCode
 
             ' The server receives the document first and the case second, the reverse of this
             ' method's parameter order.
-            objDocum.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, Constantes.EstadosDocumento.Sellado_firmar, New String() {EstadoDeUsuario.UsuarioConectado})
+            objDocum.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Sellado_firmar, New String() {EstadoDeUsuario.UsuarioConectado})
 
         Catch ex As LogSavedException
             Throw ex

@@ -95,7 +95,7 @@ Public Class FormColaTrabajoVisadosCode
         Try
             'Inicializamos el textboxregistros
             Me.m_frmMeFormColaTrabajoVisados.TextoBoxRegistros.Text = ""
-            Me.m_frmMeFormColaTrabajoVisados.TextoBoxRegistros.ChangeDisplayMode(DisplayModes.ReadOnly)
+            Me.m_frmMeFormColaTrabajoVisados.TextoBoxRegistros.ChangeDisplayMode(DisplayModes.View)
 
             'Condicionado a que exista en el app.config
             If IsNumeric(ConfigurationSettings.AppSettings.Item("PeriodoVisualizacionColasVisados")) Then
@@ -163,14 +163,14 @@ Public Class FormColaTrabajoVisadosCode
             'Asociamos los datos al datagrid
             Me.m_frmMeFormColaTrabajoVisados.GridColaVisados.Bind(m_dSetColaTrabajoVisados.Tables(0))
 
-            mgrid.ChangeDisplayMode(DisplayModes.Browse)
+            mgrid.ChangeDisplayMode(DisplayModes.View)
 
-            mgrid.SetColumnCellType(1, WinDataGrid.CellTypes.ConImagen)  'se cambian a formato imagen
-            mgrid.SetColumnCellType(2, WinDataGrid.CellTypes.ConImagen)  'se cambian a formato imagen
-            mgrid.SetColumnCellType(3, WinDataGrid.CellTypes.ConImagen)  'se cambian a formato imagen
-            mgrid.SetColumnCellType(4, WinDataGrid.CellTypes.ConImagen)  'se cambian a formato imagen
-            mgrid.SetColumnCellType(5, WinDataGrid.CellTypes.ConImagen)  'se cambian a formato imagen
-            mgrid.SetColumnCellType(6, WinDataGrid.CellTypes.ConImagen)  'se cambian a formato imagen
+            mgrid.SetColumnCellType(1, WinDataGrid.CellTypes.Static)  'se cambian a formato imagen
+            mgrid.SetColumnCellType(2, WinDataGrid.CellTypes.Static)  'se cambian a formato imagen
+            mgrid.SetColumnCellType(3, WinDataGrid.CellTypes.Static)  'se cambian a formato imagen
+            mgrid.SetColumnCellType(4, WinDataGrid.CellTypes.Static)  'se cambian a formato imagen
+            mgrid.SetColumnCellType(5, WinDataGrid.CellTypes.Static)  'se cambian a formato imagen
+            mgrid.SetColumnCellType(6, WinDataGrid.CellTypes.Static)  'se cambian a formato imagen
 
             mgrid.SetColumnCellType(9, WinDataGrid.CellTypes.Checkbox)  ' Columna selección
             mgrid.Binder.InternalColumns(3).StyleInfo.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Center
@@ -264,7 +264,7 @@ Public Class FormColaTrabajoVisadosCode
                         ' earlier in the loop stay confirmed.
                         If documento.ComprobarEstados(iIdExp, iIdDoc, estados) Then
                             ' The new state is recorded against the connected user.
-                            documento.InsertarEstadoDocumento(iIdDoc, iIdExp, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.ConfirmacionRevisionAdmin, EstadoDeUsuario.UsuarioConectado)
+                            documento.InsertarEstadoDocumento(iIdDoc, iIdExp, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.ConfirmacionRevisionAdmin, New String() {EstadoDeUsuario.UsuarioConectado})
                         Else
                             WinMsgForm.ShowError(dr("Documento_codigo").ToString & ": " & vbCrLf & ResourcesPool.GetString("TextConfirmarRevisionAdministrativaRequiereDatosTecnicosEconomicos"))
                             Me.m_frmMeFormColaTrabajoVisados.Refresh()

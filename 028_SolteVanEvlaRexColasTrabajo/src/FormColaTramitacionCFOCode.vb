@@ -75,7 +75,7 @@ Public Class FormColaTramitacionCFOCode
             ' Rellena los Combos
             RellenarComboDelegaciones()
 
-            m_frmMeFormColaTramitacion.TextoBoxRegistros.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_frmMeFormColaTramitacion.TextoBoxRegistros.ChangeDisplayMode(DisplayModes.View)
 
             ' When the setting is numeric, the range runs from that many days ago until now,
             ' e.g. 30 gives the last 30 days. Otherwise the pickers keep their current values.
@@ -163,14 +163,14 @@ Public Class FormColaTramitacionCFOCode
                 ' settings below are reapplied after it.
                 m_frmMeFormColaTramitacion.GridColaVisados.Bind(m_dSetColaTramitacion.Tables(0))
 
-                .ChangeDisplayMode(DisplayModes.Query)
+                .ChangeDisplayMode(DisplayModes.EditSelection)
                 .SetColumnCellType(Columnas.id_expediente, WinDataGrid.CellTypes.textbox)
                 .SetColumnCellType(Columnas.id_documento, WinDataGrid.CellTypes.textbox)
                 .SetColumnCellType(Columnas.codigo, WinDataGrid.CellTypes.textbox)
                 .SetColumnCellType(Columnas.documento, WinDataGrid.CellTypes.textbox)
                 .SetColumnCellType(Columnas.Entrada, WinDataGrid.CellTypes.textbox)
                 .SetColumnCellType(Columnas.visaADM, WinDataGrid.CellTypes.textbox)
-                .SetColumnCellType(Columnas.delegacion_entrega, WinDataGrid.CellTypes.dropdownlist)
+                .SetColumnCellType(Columnas.delegacion_entrega, WinDataGrid.CellTypes.ComboBox)
 
                 ' Needs the TIPOS_DELEGACIONES_FISICAS table filled by
                 ' RellenarComboDelegaciones. If it is missing, the column lookups below fail
@@ -328,9 +328,9 @@ Public Class FormColaTramitacionCFOCode
                         ' The icon depends on the value in the id_expediente column matching
                         ' one of the two pending-approval states. Any other value leaves the
                         ' cell without an icon.
-                        If (psVal = Constantes.EstadosWorkflow.Flujo_Pendiente_Visar) Then
+                        If (psVal = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.Flujo_Pendiente_Visar) Then
                             e.Style.BackgroundImage = ResourcesPool.GetBitmap("imgIconoDocumentoBmp")
-                        ElseIf (psVal = Constantes.EstadosWorkflow.Flujo_Pendiente_Visar_Retenido) Then
+                        ElseIf (psVal = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.Flujo_Pendiente_Visar_Retenido) Then
                             e.Style.BackgroundImage = ResourcesPool.GetBitmap("imgIconoDocumentoRetenidoBmp")
                         End If
                     End If

@@ -76,7 +76,7 @@ Partial Public Class FormColasTrabajo
         Me.treeViewColas.NodeImages = Nothing
         Me.treeViewColas.ParentIdColumn = ""
         Me.treeViewColas.ResourceKeyForTooltip = Nothing
-        Me.treeViewColas.RootMode = Gui.Forms.WinTreeView.RootDescription.DefaultDescription
+        Me.treeViewColas.RootMode = Gui.Forms.WinTreeView.RootDescription.NullValueInTable
         Me.treeViewColas.RootNode = Nothing
         Me.treeViewColas.RootValue = Nothing
         Me.treeViewColas.SelectedImageIndex = -1
@@ -112,7 +112,7 @@ Partial Public Class FormColasTrabajo
         '
         Me.cboDelegacion.AutoComplete = False
         Me.cboDelegacion.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.cboDelegacion.CurrentEditionMode = Gui.EditionModes.Write
+        Me.cboDelegacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cboDelegacion.DisplayMember = Nothing
         Me.cboDelegacion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboDelegacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -160,7 +160,7 @@ Partial Public Class FormColasTrabajo
         '
         Me.cboUsuariosDelegacion.AutoComplete = False
         Me.cboUsuariosDelegacion.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.cboUsuariosDelegacion.CurrentEditionMode = Gui.EditionModes.Write
+        Me.cboUsuariosDelegacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cboUsuariosDelegacion.DisplayMember = Nothing
         Me.cboUsuariosDelegacion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboUsuariosDelegacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -207,7 +207,7 @@ Partial Public Class FormColasTrabajo
         '
         Me.WinDateTimePickerFechaEntradaF.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
         Me.WinDateTimePickerFechaEntradaF.Checked = False
-        Me.WinDateTimePickerFechaEntradaF.CurrentEditionMode = Gui.EditionModes.Write
+        Me.WinDateTimePickerFechaEntradaF.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaF.CustomFormat = "dd/MM/yyyy"
         Me.WinDateTimePickerFechaEntradaF.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaF.Format = System.Windows.Forms.DateTimePickerFormat.Custom
@@ -221,7 +221,7 @@ Partial Public Class FormColasTrabajo
         '
         Me.WinDateTimePickerFechaEntradaI.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
         Me.WinDateTimePickerFechaEntradaI.Checked = False
-        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.Write
+        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaI.CustomFormat = "dd/MM/yyyy"
         Me.WinDateTimePickerFechaEntradaI.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaI.Format = System.Windows.Forms.DateTimePickerFormat.Custom

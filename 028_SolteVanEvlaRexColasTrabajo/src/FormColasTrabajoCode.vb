@@ -219,8 +219,8 @@ Friend Class FormColasTrabajoCode
             If Not Seguridad.Permisos.PermisosUsuario.TienePermisosPara( _
                Seguridad.Permisos.Funcionalidades.Coagestion_ColasTrabajo_AcederColasOtrasDelegaciones) Then
 
-                m_frmFormColaTrabajos.cboDelegacion.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_frmFormColaTrabajos.cboUsuariosDelegacion.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmFormColaTrabajos.cboDelegacion.ChangeDisplayMode(DisplayModes.View)
+                m_frmFormColaTrabajos.cboUsuariosDelegacion.ChangeDisplayMode(DisplayModes.View)
             Else
                 m_frmFormColaTrabajos.cboDelegacion.Enabled = True
                 m_frmFormColaTrabajos.cboUsuariosDelegacion.Enabled = True
@@ -465,7 +465,7 @@ Friend Class FormColasTrabajoCode
                     dTableDCI.Rows.Add(oDataRow)
                     ' Each selected row is handed to the queue's action one at a time, and the
                     ' form is repainted between rows.
-                    oInfo.Action(oDataRow)
+                    oInfo.Action.Invoke(oDataRow)
 
                     Me.m_frmFormColaTrabajos.Refresh()
 
@@ -1236,7 +1236,7 @@ Friend Class FormColasTrabajoCode
 
             End Select
             oDocumento = New Documento
-            oDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, oAction, EstadoDeUsuario.UsuarioConectado)
+            oDocumento.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, oAction, New String() {EstadoDeUsuario.UsuarioConectado})
 
         Catch eL As LogSavedException
             Throw eL

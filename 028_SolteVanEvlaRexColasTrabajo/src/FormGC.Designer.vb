@@ -184,7 +184,7 @@ Partial Class FormGC
         '
         Me.comboPrioridad.AllowChangeColor = False
         Me.comboPrioridad.AutoComplete = True
-        Me.comboPrioridad.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.comboPrioridad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboPrioridad.DisplayMember = Nothing
         Me.comboPrioridad.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboPrioridad.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -199,7 +199,7 @@ Partial Class FormGC
         '
         Me.comboEstado.AllowChangeColor = False
         Me.comboEstado.AutoComplete = True
-        Me.comboEstado.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.comboEstado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboEstado.DisplayMember = Nothing
         Me.comboEstado.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboEstado.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -268,7 +268,7 @@ Partial Class FormGC
         '
         Me.WinDateTimePickerFechaEntradaII.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaII.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaII.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaII.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaEntradaII.Location = New System.Drawing.Point(144, 16)
@@ -281,7 +281,7 @@ Partial Class FormGC
         '
         Me.WinDateTimePickerFechaEntradaI.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaI.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaI.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaI.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaEntradaI.Location = New System.Drawing.Point(22, 16)
@@ -311,7 +311,7 @@ Partial Class FormGC
         'textboxcolegiado
         '
         Me.textboxcolegiado.AllowChangeColor = False
-        Me.textboxcolegiado.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.textboxcolegiado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxcolegiado.DecimalNumber = 0
         Me.textboxcolegiado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxcolegiado.Location = New System.Drawing.Point(472, 64)
@@ -343,7 +343,7 @@ Partial Class FormGC
         'TextoBoxRegistros
         '
         Me.TextoBoxRegistros.AllowChangeColor = False
-        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextoBoxRegistros.DecimalNumber = 0
         Me.TextoBoxRegistros.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextoBoxRegistros.Location = New System.Drawing.Point(702, 224)
@@ -396,7 +396,7 @@ Partial Class FormGC
         '
         Me.comboAmbito.AllowChangeColor = False
         Me.comboAmbito.AutoComplete = True
-        Me.comboAmbito.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.comboAmbito.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboAmbito.DisplayMember = Nothing
         Me.comboAmbito.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboAmbito.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -410,7 +410,7 @@ Partial Class FormGC
         'txtCodExpediente
         '
         Me.txtCodExpediente.AllowChangeColor = False
-        Me.txtCodExpediente.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.txtCodExpediente.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtCodExpediente.DecimalNumber = 0
         Me.txtCodExpediente.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtCodExpediente.Location = New System.Drawing.Point(288, 64)
@@ -445,7 +445,7 @@ Partial Class FormGC
         '
         Me.comboUsuarioApertura.AllowChangeColor = False
         Me.comboUsuarioApertura.AutoComplete = True
-        Me.comboUsuarioApertura.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.comboUsuarioApertura.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboUsuarioApertura.DisplayMember = Nothing
         Me.comboUsuarioApertura.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboUsuarioApertura.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -459,7 +459,7 @@ Partial Class FormGC
         'txtDocumento
         '
         Me.txtDocumento.AllowChangeColor = False
-        Me.txtDocumento.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.txtDocumento.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtDocumento.DecimalNumber = 0
         Me.txtDocumento.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtDocumento.Location = New System.Drawing.Point(368, 64)
@@ -495,7 +495,7 @@ Partial Class FormGC
         '
         Me.comboEficaz.AllowChangeColor = False
         Me.comboEficaz.AutoComplete = True
-        Me.comboEficaz.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.comboEficaz.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboEficaz.DisplayMember = Nothing
         Me.comboEficaz.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboEficaz.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -511,7 +511,7 @@ Partial Class FormGC
         '
         Me.comboUsuarioRevisor.AllowChangeColor = False
         Me.comboUsuarioRevisor.AutoComplete = True
-        Me.comboUsuarioRevisor.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.comboUsuarioRevisor.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboUsuarioRevisor.DisplayMember = Nothing
         Me.comboUsuarioRevisor.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboUsuarioRevisor.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -525,7 +525,7 @@ Partial Class FormGC
         'txtNCRelacionada
         '
         Me.txtNCRelacionada.AllowChangeColor = False
-        Me.txtNCRelacionada.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.txtNCRelacionada.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtNCRelacionada.DecimalNumber = 0
         Me.txtNCRelacionada.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtNCRelacionada.Location = New System.Drawing.Point(144, 16)
@@ -665,7 +665,7 @@ Partial Class FormGC
         '
         Me.comboProcesos.AllowChangeColor = False
         Me.comboProcesos.AutoComplete = True
-        Me.comboProcesos.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.comboProcesos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboProcesos.DisplayMember = Nothing
         Me.comboProcesos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboProcesos.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -680,7 +680,7 @@ Partial Class FormGC
         '
         Me.comboUsuarioCierre.AllowChangeColor = False
         Me.comboUsuarioCierre.AutoComplete = True
-        Me.comboUsuarioCierre.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.comboUsuarioCierre.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboUsuarioCierre.DisplayMember = Nothing
         Me.comboUsuarioCierre.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboUsuarioCierre.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -694,7 +694,7 @@ Partial Class FormGC
         'TextBoxObservaciones
         '
         Me.TextBoxObservaciones.AllowChangeColor = False
-        Me.TextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.TextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxObservaciones.DecimalNumber = 0
         Me.TextBoxObservaciones.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxObservaciones.Location = New System.Drawing.Point(96, 64)
@@ -729,7 +729,7 @@ Partial Class FormGC
         'textBoxSolucion
         '
         Me.textBoxSolucion.AllowChangeColor = False
-        Me.textBoxSolucion.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.textBoxSolucion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxSolucion.DecimalNumber = 0
         Me.textBoxSolucion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxSolucion.Location = New System.Drawing.Point(96, 40)
@@ -747,7 +747,7 @@ Partial Class FormGC
         '
         Me.ComboBoxEstadoResolucion.AllowChangeColor = False
         Me.ComboBoxEstadoResolucion.AutoComplete = False
-        Me.ComboBoxEstadoResolucion.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.ComboBoxEstadoResolucion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxEstadoResolucion.DisplayMember = Nothing
         Me.ComboBoxEstadoResolucion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxEstadoResolucion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -780,7 +780,7 @@ Partial Class FormGC
         '
         Me.comboTipoDeteccion.AllowChangeColor = False
         Me.comboTipoDeteccion.AutoComplete = False
-        Me.comboTipoDeteccion.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.comboTipoDeteccion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTipoDeteccion.DisplayMember = Nothing
         Me.comboTipoDeteccion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoDeteccion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -901,7 +901,7 @@ Partial Class FormGC
         '
         Me.comboUsuarioActual.AllowChangeColor = False
         Me.comboUsuarioActual.AutoComplete = True
-        Me.comboUsuarioActual.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.comboUsuarioActual.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboUsuarioActual.DisplayMember = Nothing
         Me.comboUsuarioActual.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboUsuarioActual.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -951,7 +951,7 @@ Partial Class FormGC
         Me.WinDateTimePickerFechaFinI.AllowChangeColor = False
         Me.WinDateTimePickerFechaFinI.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.WinDateTimePickerFechaFinI.Checked = False
-        Me.WinDateTimePickerFechaFinI.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.WinDateTimePickerFechaFinI.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaFinI.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaFinI.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaFinI.Location = New System.Drawing.Point(22, 16)
@@ -983,7 +983,7 @@ Partial Class FormGC
         Me.WinDateTimePickerFechaFinII.AllowChangeColor = False
         Me.WinDateTimePickerFechaFinII.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.WinDateTimePickerFechaFinII.Checked = False
-        Me.WinDateTimePickerFechaFinII.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.WinDateTimePickerFechaFinII.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaFinII.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaFinII.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaFinII.Location = New System.Drawing.Point(144, 16)
@@ -1030,7 +1030,7 @@ Partial Class FormGC
         'textboxCodigo
         '
         Me.textboxCodigo.AllowChangeColor = False
-        Me.textboxCodigo.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.textboxCodigo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxCodigo.DecimalNumber = 0
         Me.textboxCodigo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxCodigo.Location = New System.Drawing.Point(472, 16)
@@ -1081,7 +1081,7 @@ Partial Class FormGC
         'textBoxCausas
         '
         Me.textBoxCausas.AllowChangeColor = False
-        Me.textBoxCausas.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.textBoxCausas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxCausas.DecimalNumber = 0
         Me.textBoxCausas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxCausas.Location = New System.Drawing.Point(96, 112)
@@ -1116,7 +1116,7 @@ Partial Class FormGC
         'textboxDescripcion
         '
         Me.textboxDescripcion.AllowChangeColor = False
-        Me.textboxDescripcion.CurrentEditionMode = Gui.EditionModes.FilterMode
+        Me.textboxDescripcion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxDescripcion.DecimalNumber = 0
         Me.textboxDescripcion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxDescripcion.Location = New System.Drawing.Point(96, 88)

@@ -570,7 +570,7 @@ Public Class FormGCCode
                 oGrid.Model.ColWidths(i) = 100
             Next
 
-            oGrid.ChangeDisplayMode(DisplayModes.NoEdit)
+            oGrid.ChangeDisplayMode(DisplayModes.View)
 
             oGrid.SetColumnCellType(Columnas.iIdUsuarioActual, Gui.Forms.WinDataGrid.CellTypes.ComboBox)
             oGrid.SetColumnCellType(Columnas.iIdUsuarioRevisor, Gui.Forms.WinDataGrid.CellTypes.ComboBox)
@@ -793,7 +793,7 @@ Public Class FormGCCode
             For i As Integer = 1 To m_dSetUsuarios.Tables(0).Columns.Count - 1
                 oGrid.Model.ColWidths(i) = 100
             Next
-            oGrid.ChangeDisplayMode(DisplayModes.NoEdit)
+            oGrid.ChangeDisplayMode(DisplayModes.View)
 
             oGrid.SetColumnCellType(Columnas_Usuarios.iIdUsuario, Gui.Forms.WinDataGrid.CellTypes.ComboBox)
             oGrid.SetColumnCellType(Columnas_Usuarios.sdtFechaInicial, Gui.Forms.WinDataGrid.CellTypes.TextBox)
@@ -870,7 +870,7 @@ Public Class FormGCCode
             For i As Integer = 1 To m_dSetAcciones.Tables(0).Columns.Count - 1
                 oGrid.Model.ColWidths(i) = 100
             Next
-            oGrid.ChangeDisplayMode(DisplayModes.NoEdit)
+            oGrid.ChangeDisplayMode(DisplayModes.View)
 
             oGrid.SetColumnCellType(Columnas_Acciones.iIdUsuarioResponsable, Gui.Forms.WinDataGrid.CellTypes.ComboBox)
             oGrid.SetColumnCellType(Columnas_Acciones.sAccion, Gui.Forms.WinDataGrid.CellTypes.TextBox)

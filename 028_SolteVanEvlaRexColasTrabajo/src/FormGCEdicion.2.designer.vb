@@ -107,7 +107,7 @@ Partial Public Class FormGCEdicion
         'TextBoxCodigoIncidencia
         '
         Me.TextBoxCodigoIncidencia.AllowChangeColor = False
-        Me.TextBoxCodigoIncidencia.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.TextBoxCodigoIncidencia.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxCodigoIncidencia.DecimalNumber = CType(0, Double)
         Me.TextBoxCodigoIncidencia.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.TextBoxCodigoIncidencia.Location = New System.Drawing.Point(104, 18)
@@ -148,7 +148,7 @@ Partial Public Class FormGCEdicion
         '
         Me.comboUsuarioCierre.AllowChangeColor = False
         Me.comboUsuarioCierre.AutoComplete = True
-        Me.comboUsuarioCierre.CurrentEditionMode = Gui.EditionModes.Query
+        Me.comboUsuarioCierre.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboUsuarioCierre.DisplayMember = Nothing
         Me.comboUsuarioCierre.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboUsuarioCierre.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -164,7 +164,7 @@ Partial Public Class FormGCEdicion
         '
         Me.comboEstadoResolucion.AllowChangeColor = False
         Me.comboEstadoResolucion.AutoComplete = False
-        Me.comboEstadoResolucion.CurrentEditionMode = Gui.EditionModes.Query
+        Me.comboEstadoResolucion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboEstadoResolucion.DisplayMember = Nothing
         Me.comboEstadoResolucion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboEstadoResolucion.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -180,7 +180,7 @@ Partial Public Class FormGCEdicion
         '
         Me.WinDateTimePickerFCierre.AllowChangeColor = False
         Me.WinDateTimePickerFCierre.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFCierre.CurrentEditionMode = Gui.EditionModes.Query
+        Me.WinDateTimePickerFCierre.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFCierre.CustomFormat = "dd-MM-yyyy HH:mm"
         Me.WinDateTimePickerFCierre.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.WinDateTimePickerFCierre.Format = System.Windows.Forms.DateTimePickerFormat.Custom
@@ -193,7 +193,7 @@ Partial Public Class FormGCEdicion
         'TextBoxObservaciones
         '
         Me.TextBoxObservaciones.AllowChangeColor = False
-        Me.TextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.Query
+        Me.TextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxObservaciones.DecimalNumber = CType(0, Double)
         Me.TextBoxObservaciones.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.TextBoxObservaciones.Location = New System.Drawing.Point(90, 82)
@@ -264,7 +264,7 @@ Partial Public Class FormGCEdicion
         '
         Me.comboEstado.AllowChangeColor = False
         Me.comboEstado.AutoComplete = False
-        Me.comboEstado.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.comboEstado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboEstado.DisplayMember = Nothing
         Me.comboEstado.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboEstado.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -330,7 +330,7 @@ Partial Public Class FormGCEdicion
         'textboxSolucion
         '
         Me.textboxSolucion.AllowChangeColor = False
-        Me.textboxSolucion.CurrentEditionMode = Gui.EditionModes.Query
+        Me.textboxSolucion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxSolucion.DecimalNumber = CType(0, Double)
         Me.textboxSolucion.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.textboxSolucion.Location = New System.Drawing.Point(90, 46)
@@ -349,7 +349,7 @@ Partial Public Class FormGCEdicion
         '
         Me.comboUsuarioRevisor.AllowChangeColor = False
         Me.comboUsuarioRevisor.AutoComplete = True
-        Me.comboUsuarioRevisor.CurrentEditionMode = Gui.EditionModes.Query
+        Me.comboUsuarioRevisor.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboUsuarioRevisor.DisplayMember = Nothing
         Me.comboUsuarioRevisor.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboUsuarioRevisor.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -382,7 +382,7 @@ Partial Public Class FormGCEdicion
         'textboxNCRelacionada
         '
         Me.textboxNCRelacionada.AllowChangeColor = False
-        Me.textboxNCRelacionada.CurrentEditionMode = Gui.EditionModes.Query
+        Me.textboxNCRelacionada.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNCRelacionada.DecimalNumber = CType(0, Double)
         Me.textboxNCRelacionada.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.textboxNCRelacionada.Location = New System.Drawing.Point(200, 18)
@@ -483,7 +483,7 @@ Partial Public Class FormGCEdicion
         '
         Me.comboTipoDeteccion.AllowChangeColor = False
         Me.comboTipoDeteccion.AutoComplete = False
-        Me.comboTipoDeteccion.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.comboTipoDeteccion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTipoDeteccion.DisplayMember = Nothing
         Me.comboTipoDeteccion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoDeteccion.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -516,7 +516,7 @@ Partial Public Class FormGCEdicion
         '
         Me.comboProcesos.AllowChangeColor = False
         Me.comboProcesos.AutoComplete = False
-        Me.comboProcesos.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.comboProcesos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboProcesos.DisplayMember = Nothing
         Me.comboProcesos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboProcesos.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -566,7 +566,7 @@ Partial Public Class FormGCEdicion
         '
         Me.comboUsuarioApertura.AllowChangeColor = False
         Me.comboUsuarioApertura.AutoComplete = True
-        Me.comboUsuarioApertura.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.comboUsuarioApertura.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboUsuarioApertura.DisplayMember = Nothing
         Me.comboUsuarioApertura.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboUsuarioApertura.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -615,7 +615,7 @@ Partial Public Class FormGCEdicion
         'textboxDescripcion
         '
         Me.textboxDescripcion.AllowChangeColor = False
-        Me.textboxDescripcion.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.textboxDescripcion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxDescripcion.DecimalNumber = CType(0, Double)
         Me.textboxDescripcion.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.textboxDescripcion.Location = New System.Drawing.Point(104, 98)
@@ -650,7 +650,7 @@ Partial Public Class FormGCEdicion
         'textBoxCausas
         '
         Me.textBoxCausas.AllowChangeColor = False
-        Me.textBoxCausas.CurrentEditionMode = Gui.EditionModes.Query
+        Me.textBoxCausas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxCausas.DecimalNumber = CType(0, Double)
         Me.textBoxCausas.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.textBoxCausas.Location = New System.Drawing.Point(104, 134)
@@ -686,7 +686,7 @@ Partial Public Class FormGCEdicion
         '
         Me.comboUsuarioActual.AllowChangeColor = False
         Me.comboUsuarioActual.AutoComplete = True
-        Me.comboUsuarioActual.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.comboUsuarioActual.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboUsuarioActual.DisplayMember = Nothing
         Me.comboUsuarioActual.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboUsuarioActual.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -702,7 +702,7 @@ Partial Public Class FormGCEdicion
         '
         Me.comboPrioridad.AllowChangeColor = False
         Me.comboPrioridad.AutoComplete = True
-        Me.comboPrioridad.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.comboPrioridad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboPrioridad.DisplayMember = Nothing
         Me.comboPrioridad.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboPrioridad.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -844,7 +844,7 @@ Partial Public Class FormGCEdicion
         '
         Me.comboUsuarioAccion.AllowChangeColor = False
         Me.comboUsuarioAccion.AutoComplete = True
-        Me.comboUsuarioAccion.CurrentEditionMode = Gui.EditionModes.Query
+        Me.comboUsuarioAccion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboUsuarioAccion.DisplayMember = Nothing
         Me.comboUsuarioAccion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboUsuarioAccion.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -862,7 +862,7 @@ Partial Public Class FormGCEdicion
         Me.dtPickerFechaFinal.AllowChangeColor = False
         Me.dtPickerFechaFinal.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.dtPickerFechaFinal.Checked = False
-        Me.dtPickerFechaFinal.CurrentEditionMode = Gui.EditionModes.Query
+        Me.dtPickerFechaFinal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtPickerFechaFinal.CustomFormat = "dd-MM-yy HH:mm:ss"
         Me.dtPickerFechaFinal.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.dtPickerFechaFinal.Format = System.Windows.Forms.DateTimePickerFormat.Custom
@@ -878,7 +878,7 @@ Partial Public Class FormGCEdicion
         Me.dtPickerFechaInicial.AllowChangeColor = False
         Me.dtPickerFechaInicial.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.dtPickerFechaInicial.Checked = False
-        Me.dtPickerFechaInicial.CurrentEditionMode = Gui.EditionModes.Query
+        Me.dtPickerFechaInicial.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtPickerFechaInicial.CustomFormat = "dd-MM-yy HH:mm:ss"
         Me.dtPickerFechaInicial.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.dtPickerFechaInicial.Format = System.Windows.Forms.DateTimePickerFormat.Custom
@@ -903,7 +903,7 @@ Partial Public Class FormGCEdicion
         'textboxIdAccion
         '
         Me.textboxIdAccion.AllowChangeColor = False
-        Me.textboxIdAccion.CurrentEditionMode = Gui.EditionModes.Query
+        Me.textboxIdAccion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxIdAccion.DecimalNumber = CType(0, Double)
         Me.textboxIdAccion.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.textboxIdAccion.Location = New System.Drawing.Point(28, 144)
@@ -919,7 +919,7 @@ Partial Public Class FormGCEdicion
         'NUpDownduracionSeg
         '
         Me.NUpDownduracionSeg.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.NUpDownduracionSeg.CurrentEditionMode = Gui.EditionModes.Query
+        Me.NUpDownduracionSeg.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.NUpDownduracionSeg.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.NUpDownduracionSeg.Location = New System.Drawing.Point(682, 168)
         Me.NUpDownduracionSeg.Maximum = New Decimal(New Integer() {360, 0, 0, 0})
@@ -933,7 +933,7 @@ Partial Public Class FormGCEdicion
         'NUpDownduracion
         '
         Me.NUpDownduracion.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.NUpDownduracion.CurrentEditionMode = Gui.EditionModes.Query
+        Me.NUpDownduracion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.NUpDownduracion.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.NUpDownduracion.Location = New System.Drawing.Point(640, 168)
         Me.NUpDownduracion.Maximum = New Decimal(New Integer() {108000, 0, 0, 0})
@@ -964,7 +964,7 @@ Partial Public Class FormGCEdicion
         'textboxAccion
         '
         Me.textboxAccion.AllowChangeColor = False
-        Me.textboxAccion.CurrentEditionMode = Gui.EditionModes.Query
+        Me.textboxAccion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxAccion.DecimalNumber = CType(0, Double)
         Me.textboxAccion.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.textboxAccion.Location = New System.Drawing.Point(48, 144)
@@ -1058,7 +1058,7 @@ Partial Public Class FormGCEdicion
         Me.dtPickerFechaFinalUsu.AllowChangeColor = False
         Me.dtPickerFechaFinalUsu.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.dtPickerFechaFinalUsu.Checked = False
-        Me.dtPickerFechaFinalUsu.CurrentEditionMode = Gui.EditionModes.Query
+        Me.dtPickerFechaFinalUsu.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtPickerFechaFinalUsu.CustomFormat = "dd-MM-yy HH:mm"
         Me.dtPickerFechaFinalUsu.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.dtPickerFechaFinalUsu.Format = System.Windows.Forms.DateTimePickerFormat.Custom
@@ -1074,7 +1074,7 @@ Partial Public Class FormGCEdicion
         Me.dtPickerFechaInicialUsu.AllowChangeColor = False
         Me.dtPickerFechaInicialUsu.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.dtPickerFechaInicialUsu.Checked = False
-        Me.dtPickerFechaInicialUsu.CurrentEditionMode = Gui.EditionModes.Query
+        Me.dtPickerFechaInicialUsu.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtPickerFechaInicialUsu.CustomFormat = "dd-MM-yy HH:mm"
         Me.dtPickerFechaInicialUsu.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.dtPickerFechaInicialUsu.Format = System.Windows.Forms.DateTimePickerFormat.Custom
@@ -1136,7 +1136,7 @@ Partial Public Class FormGCEdicion
         '
         Me.WinDateTimePickerApertura.AllowChangeColor = False
         Me.WinDateTimePickerApertura.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerApertura.CurrentEditionMode = Gui.EditionModes.Query
+        Me.WinDateTimePickerApertura.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerApertura.CustomFormat = "dd-MM-yyyy HH:mm"
         Me.WinDateTimePickerApertura.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerApertura.Format = System.Windows.Forms.DateTimePickerFormat.Custom
@@ -1148,7 +1148,7 @@ Partial Public Class FormGCEdicion
         'textboxCodExpediente
         '
         Me.textboxCodExpediente.AllowChangeColor = False
-        Me.textboxCodExpediente.CurrentEditionMode = Gui.EditionModes.Query
+        Me.textboxCodExpediente.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxCodExpediente.DecimalNumber = CType(0, Double)
         Me.textboxCodExpediente.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.textboxCodExpediente.Location = New System.Drawing.Point(392, 74)
@@ -1164,7 +1164,7 @@ Partial Public Class FormGCEdicion
         'textboxcolegiado
         '
         Me.textboxcolegiado.AllowChangeColor = False
-        Me.textboxcolegiado.CurrentEditionMode = Gui.EditionModes.Query
+        Me.textboxcolegiado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxcolegiado.DecimalNumber = CType(0, Double)
         Me.textboxcolegiado.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.textboxcolegiado.Location = New System.Drawing.Point(672, 74)
@@ -1198,7 +1198,7 @@ Partial Public Class FormGCEdicion
         'textboxDocumento
         '
         Me.textboxDocumento.AllowChangeColor = False
-        Me.textboxDocumento.CurrentEditionMode = Gui.EditionModes.Query
+        Me.textboxDocumento.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxDocumento.DecimalNumber = CType(0, Double)
         Me.textboxDocumento.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.textboxDocumento.Location = New System.Drawing.Point(458, 74)
@@ -1215,7 +1215,7 @@ Partial Public Class FormGCEdicion
         '
         Me.comboAmbito.AllowChangeColor = False
         Me.comboAmbito.AutoComplete = True
-        Me.comboAmbito.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.comboAmbito.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboAmbito.DisplayMember = Nothing
         Me.comboAmbito.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboAmbito.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -1314,7 +1314,7 @@ Partial Public Class FormGCEdicion
         '
         Me.comboUsuario.AllowChangeColor = False
         Me.comboUsuario.AutoComplete = True
-        Me.comboUsuario.CurrentEditionMode = Gui.EditionModes.Query
+        Me.comboUsuario.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboUsuario.DisplayMember = Nothing
         Me.comboUsuario.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboUsuario.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))

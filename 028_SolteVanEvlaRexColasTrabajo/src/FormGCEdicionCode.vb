@@ -1420,14 +1420,14 @@ Public Class FormGCEdicionCode
 
 
             ' Indicamos los tipos de las columnas.
-            grid.SetColumnCellType(0, WinDataGrid.CellTypes.One2OneEasy)
-            grid.SetColumnCellType(1, WinDataGrid.CellTypes.One2OneEasy)
-            grid.SetColumnCellType(2, WinDataGrid.CellTypes.One2OneEasy)
+            grid.SetColumnCellType(0, WinDataGrid.CellTypes.TextBox)
+            grid.SetColumnCellType(1, WinDataGrid.CellTypes.TextBox)
+            grid.SetColumnCellType(2, WinDataGrid.CellTypes.TextBox)
 
             'creamos el tipo combo para la columna de usuario
-            grid.SetColumnCellType(3, WinDataGrid.CellTypes.WinCombo)
-            grid.SetColumnCellType(4, WinDataGrid.CellTypes.One2OneEasy)
-            grid.SetColumnCellType(5, WinDataGrid.CellTypes.One2OneEasy)
+            grid.SetColumnCellType(3, WinDataGrid.CellTypes.ComboBox)
+            grid.SetColumnCellType(4, WinDataGrid.CellTypes.TextBox)
+            grid.SetColumnCellType(5, WinDataGrid.CellTypes.TextBox)
 
             ' define the datasource and the members to value and display
             grid.Binder.InternalColumns(3).StyleInfo.DataSource = m_dSetTipos.Tables("SEG_Usuarios")
@@ -1505,10 +1505,10 @@ Public Class FormGCEdicionCode
             End If
 
             ' Indicamos los tipos de las columnas.
-            grid.SetColumnCellType(1, WinDataGrid.CellTypes.WinCombo)
-            grid.SetColumnCellType(2, WinDataGrid.CellTypes.One2OneEasy)
+            grid.SetColumnCellType(1, WinDataGrid.CellTypes.ComboBox)
+            grid.SetColumnCellType(2, WinDataGrid.CellTypes.TextBox)
 
-            grid.SetColumnCellType(3, WinDataGrid.CellTypes.One2OneEasy)
+            grid.SetColumnCellType(3, WinDataGrid.CellTypes.TextBox)
 
             'alineacion a la izquierda del texto de la columna de usuario
             grid.Binder.InternalColumns(1).StyleInfo.TextAlign = Syncfusion.Windows.Forms.Grid.GridTextAlign.Left

@@ -88,7 +88,7 @@ Partial Class FormGestionVisado
         Me.CheckBoxPendienteAprobadoAdministrativo = New Gui.Forms.WinCheckBox
         Me.labelRevisadoAdm = New Gui.Forms.WinLabel
         Me.CheckBoxCFONoDiligenciados = New Gui.Forms.WinCheckBox
-        Me.panelBotones = New SolteVan.EvlaRex.ColasTrabajo.PanelRedondo
+        Me.panelBotones = New SolteVan.EvlaRex.PanelRedondo
         Me.buttonCancelar = New Gui.Forms.WinButton
         Me.buttonGuardar = New Gui.Forms.WinButton
         CType(Me.GridGestionVisado, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -200,7 +200,7 @@ Partial Class FormGestionVisado
         '
         Me.WinDateTimePickerFechaEntradaII.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaII.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.ReadWrite
+        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaII.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaII.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaEntradaII.Location = New System.Drawing.Point(72, 56)
@@ -212,7 +212,7 @@ Partial Class FormGestionVisado
         '
         Me.WinDateTimePickerFechaEntradaI.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaI.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.ReadWrite
+        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaI.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaI.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaEntradaI.Location = New System.Drawing.Point(72, 32)
@@ -258,7 +258,7 @@ Partial Class FormGestionVisado
         '
         Me.cboVisadores.AllowChangeColor = False
         Me.cboVisadores.AutoComplete = False
-        Me.cboVisadores.CurrentEditionMode = Gui.EditionModes.ReadWrite
+        Me.cboVisadores.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cboVisadores.DisplayMember = Nothing
         Me.cboVisadores.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboVisadores.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -307,7 +307,7 @@ Partial Class FormGestionVisado
         'TextoBoxRegistros
         '
         Me.TextoBoxRegistros.AllowChangeColor = False
-        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.ReadWrite
+        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextoBoxRegistros.DecimalNumber = 0
         Me.TextoBoxRegistros.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextoBoxRegistros.Location = New System.Drawing.Point(760, 40)
@@ -403,7 +403,7 @@ Partial Class FormGestionVisado
         'textboxpeso
         '
         Me.textboxpeso.AllowChangeColor = False
-        Me.textboxpeso.CurrentEditionMode = Gui.EditionModes.ReadWrite
+        Me.textboxpeso.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxpeso.DecimalNumber = 0
         Me.textboxpeso.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxpeso.Location = New System.Drawing.Point(760, 64)

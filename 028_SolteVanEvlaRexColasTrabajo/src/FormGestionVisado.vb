@@ -72,7 +72,7 @@ Partial Public Class FormGestionVisado
         m_WXPcontextMenu.AddContextMenu(oContextMenu)
         ' The second menu group is added only outside TORNERA and only for users allowed
         ' to generate compendiums. Otherwise WinMenuCompendiar stays Nothing.
-        If Not Constantes.TORNERA Then
+        If Not ComponentesDeServidor.Constantes.TORNERA Then
             If PermisosUsuario.TienePermisosPara(Funcionalidades.GenerarRealizarCompendios) Then
                 oContextMenu = New WinXPContextMenu
                 oContextMenu.ResourceKeyForText = "TextVacio"
@@ -129,7 +129,7 @@ Partial Public Class FormGestionVisado
     Private Sub SetResourceKeys() Implements Generic.Resources.IResourceKeys.SetResourceKeys
         ' Under TORNERA the window takes a different text key from the one used
         ' otherwise.
-        If Not Constantes.TORNERA Then
+        If Not ComponentesDeServidor.Constantes.TORNERA Then
             Me.ResourceKeyForText = "TextGestionVisado"
         Else
             Me.ResourceKeyForText = "TextUltimosDocumentos"
@@ -471,7 +471,7 @@ Partial Public Class FormGestionVisado
 
             ' The comparison uses the language recorded at construction or at the previous call.
             If Me.m_iCurrentLanguage = Generic.Resources.ResourcesPool.ActualLanguage Then
-                If Not Constantes.TORNERA And Me.m_bFormLoaded Then
+                If Not ComponentesDeServidor.Constantes.TORNERA And Me.m_bFormLoaded Then
                 End If
 
             End If
@@ -556,7 +556,7 @@ Partial Public Class FormGestionVisado
     Private Sub FormGestionVisado_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Deactivate
         Try
             ' Deactivation is forwarded only outside TORNERA.
-            If Not Constantes.TORNERA Then Me.m_oMeFormGestionVisadoCode.Form_Deactivated()
+            If Not ComponentesDeServidor.Constantes.TORNERA Then Me.m_oMeFormGestionVisadoCode.Form_Deactivated()
 
         Catch oEx As LogSavedException
             Me.Cursor = Cursors.Default
@@ -572,7 +572,7 @@ Partial Public Class FormGestionVisado
     Private Sub FormGestionVisado_Activate(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         Try
             ' Activation is forwarded only outside TORNERA, the same rule as Deactivate.
-            If Not Constantes.TORNERA Then Me.m_oMeFormGestionVisadoCode.Form_Activated()
+            If Not ComponentesDeServidor.Constantes.TORNERA Then Me.m_oMeFormGestionVisadoCode.Form_Activated()
 
         Catch oEx As LogSavedException
             Me.Cursor = Cursors.Default

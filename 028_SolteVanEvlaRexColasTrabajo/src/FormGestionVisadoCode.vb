@@ -63,16 +63,16 @@ Public Class FormGestionVisadoCode
 
             m_MefrmFormGestionVisado = frmFormGestionVisado
 
-            If TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 'DataSets de combos
-                Dim oAdminSeguridad As New Seguridad.AdminSeguridad()
+                Dim oAdminSeguridad As New ComponentesDeServidor.Seguridad.AdminSeguridad()
 
                 'leemos el valor de la constante del fichero de configuración 
                 sleep_time_thread = CInt(System.Configuration.ConfigurationSettings.AppSettings("IntervaloRefrescoGestionVisado"))
 
                 m_dSetVisadores = New DataSet()
                 ' Copy gives a table with no owning DataSet, which Tables.Add requires.
-                m_dSetVisadores.Tables.Add(oAdminSeguridad.GetUsuariosConPermisos(Constantes.PermisosWorflow.CanVisarDocumento, Seguridad.Propiedades.EstadoDeUsuario.CodigoDelegacion).Copy)
+                m_dSetVisadores.Tables.Add(oAdminSeguridad.GetUsuariosConPermisos(EvlaRex.Seguridad.Permisos.Funcionalidades.Visado, EstadoDeUsuario.CodigoDelegacion).Copy)
 
                 ' Weight choices for the Peso column. Id_Peso equals the shown value, so choosing
                 ' 20 stores 20.
@@ -125,11 +125,11 @@ Public Class FormGestionVisadoCode
             End If
 
 
-            If TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 'Por defecto no se muestran los CFO en no tramitado
                 m_MefrmFormGestionVisado.CheckBoxCFONoDiligenciados.Visible = False
                 'Controlamos el visado de cada visador por delegación
-                If Seguridad.Propiedades.EstadoDeUsuario.CodigoDelegacion = System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital") Then
+                If EstadoDeUsuario.CodigoDelegacion = System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital") Then
                     m_MefrmFormGestionVisado.checkedListDelegaciones.Visible = True
                 Else
                     m_MefrmFormGestionVisado.checkedListDelegaciones.Visible = False
@@ -139,10 +139,10 @@ Public Class FormGestionVisadoCode
                 'Carga combo visadores
                 CargaComboVisadores()
 
-                If Seguridad.Propiedades.EstadoDeUsuario.CodigoDelegacion = System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital") Then
+                If EstadoDeUsuario.CodigoDelegacion = System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital") Then
                     ' Digital-office reviewers start on their own list. A SelectedIndexChanged
                     ' raised here does not query yet, because m_bLanzarEvento is False.
-                    m_MefrmFormGestionVisado.cboVisadores.SelectedValue = Seguridad.Propiedades.EstadoDeUsuario.IdEntidadUsuario
+                    m_MefrmFormGestionVisado.cboVisadores.SelectedValue = EstadoDeUsuario.IdEntidadUsuario
                 End If
 
                 ' Started before the first Refrescar; its first pass skips refreshing.
@@ -221,11 +221,11 @@ Public Class FormGestionVisadoCode
 
             End If
 
-            m_MefrmFormGestionVisado.TextoBoxRegistros.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-            m_MefrmFormGestionVisado.textboxpeso.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+            m_MefrmFormGestionVisado.TextoBoxRegistros.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_MefrmFormGestionVisado.textboxpeso.ChangeDisplayMode(Gui.DisplayModes.View)
 
 
-            If TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 m_MefrmFormGestionVisado.labelpeso.Visible = False
                 m_MefrmFormGestionVisado.textboxpeso.Visible = False
             End If
@@ -242,7 +242,7 @@ Public Class FormGestionVisadoCode
 
             m_MefrmFormGestionVisado.cboVisadores.Enabled = False
 
-            If TORNERA = False AndAlso (Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PuedeVisarYRetener) Or PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PuedeVisarSinRevAdm)) Then
+            If ComponentesDeServidor.Constantes.TORNERA = False AndAlso (Seguridad.Permisos.PermisosUsuario.TienePermisosPara(EvlaRex.Seguridad.Permisos.Funcionalidades.PuedeVisarYRetener) Or PermisosUsuario.TienePermisosPara(EvlaRex.Seguridad.Permisos.Funcionalidades.PuedeVisarSinRevAdm)) Then
                 m_MefrmFormGestionVisado.labelpeso.Visible = True
                 m_MefrmFormGestionVisado.textboxpeso.Visible = True
                 m_MefrmFormGestionVisado.cboVisadores.Enabled = True
@@ -250,7 +250,7 @@ Public Class FormGestionVisadoCode
             End If
             ' The empty branch keeps the combo as set above. Otherwise it is enabled even without
             ' a visar permission.
-            If TORNERA OrElse Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.PuedeGestionarVisado) = True Then
+            If ComponentesDeServidor.Constantes.TORNERA OrElse Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.PuedeGestionarVisado) = True Then
             Else
                 m_MefrmFormGestionVisado.cboVisadores.Enabled = True
 
@@ -311,7 +311,7 @@ Public Class FormGestionVisadoCode
 
                 oDocumento = New ComponentesDeServidor.RegistroDocumental.Documento()
                 'Actualizamos los datos de pendiente de revision administrativa
-                oDocumento.ActualizaGestionVisado(m_dSetGestionVisado.Tables(0), Seguridad.Propiedades.EstadoDeUsuario.UsuarioConectado)
+                oDocumento.ActualizaGestionVisado(m_dSetGestionVisado, EstadoDeUsuario.UsuarioConectado)
                 ' Marks every row Unchanged, so the saved edits no longer count as pending changes
                 ' of this table.
                 m_dSetGestionVisado.AcceptChanges()
@@ -322,12 +322,12 @@ Public Class FormGestionVisadoCode
 
             m_MefrmFormGestionVisado.GridGestionVisado.EnableEdit = False
 
-            If TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 If Not m_MefrmFormGestionVisado.WinMenuCompendiar Is Nothing Then
                     m_MefrmFormGestionVisado.WinMenuCompendiar.Enabled = False
                 End If
 
-                If ((Not Constantes.TORNERA) And Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PuedeVisarYRetener)) AndAlso m_MefrmFormGestionVisado.GridGestionVisado.EnableEdit Then
+                If ((Not ComponentesDeServidor.Constantes.TORNERA) And EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara(EvlaRex.Seguridad.Permisos.Funcionalidades.PuedeVisarYRetener)) AndAlso m_MefrmFormGestionVisado.GridGestionVisado.EnableEdit Then
                     'se puede editar, mostramos la columna de seleccion
                     m_MefrmFormGestionVisado.GridGestionVisado.SetColHidden(28, 28, False)
                 Else
@@ -365,7 +365,7 @@ Public Class FormGestionVisadoCode
         Try
             m_MefrmFormGestionVisado.panelBotones.Enabled = False
             m_MefrmFormGestionVisado.WinMenuRefrescar.Enabled = True
-            If TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 If Not m_MefrmFormGestionVisado.WinMenuCompendiar Is Nothing Then
                     m_MefrmFormGestionVisado.WinMenuCompendiar.Enabled = False
                 End If
@@ -400,7 +400,7 @@ Public Class FormGestionVisadoCode
             If m_MefrmFormGestionVisado.GridGestionVisado.EnableEdit = False Then
 
                 With m_MefrmFormGestionVisado.GridGestionVisado
-                    If TORNERA = False Then
+                    If ComponentesDeServidor.Constantes.TORNERA = False Then
                         ' Acts only outside edit mode. Columns 9 and 11 open the document, 12 the
                         ' expediente, and 10 the earlier file when it has a value.
                         If e.RowIndex > 0 AndAlso (.CurrentCell.ColIndex = 9 Or .CurrentCell.ColIndex = 11) Then
@@ -419,7 +419,7 @@ Public Class FormGestionVisadoCode
                             m_MefrmFormGestionVisado.Cursor = Cursors.Default
                         End If
 
-                        If TORNERA = False Then
+                        If ComponentesDeServidor.Constantes.TORNERA = False Then
                             If e.RowIndex > 0 AndAlso .CurrentCell.ColIndex = 10 AndAlso Not .Item(e.RowIndex, 10).CellValue Is DBNull.Value Then
                                 m_MefrmFormGestionVisado.Cursor = Cursors.WaitCursor
                                 .CurrentCell.SetCurrentCellNoActivate(.CurrentCell.RowIndex, 1)
@@ -480,7 +480,7 @@ Public Class FormGestionVisadoCode
             If m_bLanzarEvento Then
                 If (Not (odr Is Nothing) AndAlso odr.Binder.RecordCount > 0) And _
                     (e.RowIndex > (CType(sender, Gui.Forms.WinDataGrid).Model.Rows.HeaderCount)) Then
-                    If TORNERA = False Then
+                    If ComponentesDeServidor.Constantes.TORNERA = False Then
 
                         If e.ColIndex = 9 Then
                             ' FromArgb rejects a negative component, so the incoming blue value
@@ -490,16 +490,16 @@ Public Class FormGestionVisadoCode
                             Dim stipo As String = CStr(odr.Item(e.RowIndex, 4).Text)
                             ' Column 4 is compared with TiposDocumento. For CFOMadre, an empty
                             ' column 8 gives the plain icon and any text gives the corrected one.
-                            If stipo = CStr(Constantes.TiposDocumento.CFOMadre) Then
+                            If stipo = CStr(ComponentesDeServidor.Constantes.TiposDocumento.CFOMadre) Then
                                 If CType(sender, Gui.Forms.WinDataGrid).Item(e.RowIndex, 8).Text = "" Then
                                     e.Style.BackgroundImage = CType(Generic.Resources.ResourcesPool.GetBitmap("imgIconoDocumento"), System.Drawing.Image)
                                 Else
                                     e.Style.BackgroundImage = CType(Generic.Resources.ResourcesPool.GetBitmap("imgIconoDocumentoCorregidoBmp"), System.Drawing.Image)
                                 End If
 
-                            ElseIf stipo = CStr(Constantes.TiposDocumento.CFORevRetenida) Then
+                            ElseIf stipo = CStr(ComponentesDeServidor.Constantes.TiposDocumento.CFORevRetenida) Then
                                 e.Style.BackgroundImage = CType(Generic.Resources.ResourcesPool.GetBitmap("imgIconoDocumentoRetenidoBmp"), System.Drawing.Image)
-                            ElseIf stipo = CStr(Constantes.TiposDocumento.CFOVisado) Then
+                            ElseIf stipo = CStr(ComponentesDeServidor.Constantes.TiposDocumento.CFOVisado) Then
 
                                 ' An empty column 19 gives the visado icon. 20 and 22 pick the
                                 ' other two icons, and any other number leaves none. Non-numeric
@@ -543,13 +543,13 @@ Public Class FormGestionVisadoCode
                             ' decides, as above.
                             If CType(sender, Gui.Forms.WinDataGrid).Item(e.RowIndex, 7).Text = "" Then
 
-                                If CType(sender, Gui.Forms.WinDataGrid).Item(e.RowIndex, 18).Text = CStr(Constantes.EstadosDocumento.AprobadoAdministrativo) Then
+                                If CType(sender, Gui.Forms.WinDataGrid).Item(e.RowIndex, 18).Text = CStr(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AprobadoAdministrativo) Then
                                     If CType(sender, Gui.Forms.WinDataGrid).Item(e.RowIndex, 17).Text = CStr(1) Then
                                         e.Style.BackgroundImage = CType(Generic.Resources.ResourcesPool.GetBitmap("imgIconoDocumentoCorregidoEnvioCerradoBmp"), System.Drawing.Image)
                                     Else
                                         e.Style.BackgroundImage = CType(Generic.Resources.ResourcesPool.GetBitmap("imgIconoDocumentoEditable"), System.Drawing.Image)
                                     End If
-                                ElseIf CType(sender, Gui.Forms.WinDataGrid).Item(e.RowIndex, 18).Text = CStr(Constantes.EstadosDocumento.RetenidoAdm) Then
+                                ElseIf CType(sender, Gui.Forms.WinDataGrid).Item(e.RowIndex, 18).Text = CStr(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.RetenidoAdm) Then
                                     If CType(sender, Gui.Forms.WinDataGrid).Item(e.RowIndex, 17).Text = CStr(1) Then
                                         e.Style.BackgroundImage = CType(Generic.Resources.ResourcesPool.GetBitmap("imgIconoDocumentoRetenidoEnvioCerradoBmp"), System.Drawing.Image)
                                     Else
@@ -567,9 +567,9 @@ Public Class FormGestionVisadoCode
                             Else
                                 If CType(sender, Gui.Forms.WinDataGrid).Item(e.RowIndex, 19).Text = "" Then
                                     e.Style.BackgroundImage = CType(Generic.Resources.ResourcesPool.GetBitmap("imgIconoDocumentoVisadoBmp"), System.Drawing.Image)
-                                ElseIf CType(sender, Gui.Forms.WinDataGrid).Item(e.RowIndex, 19).Text = CStr(Constantes.EstadosDocumento.PreparadoParaRetirar) Then
+                                ElseIf CType(sender, Gui.Forms.WinDataGrid).Item(e.RowIndex, 19).Text = CStr(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PreparadoParaRetirar) Then
                                     e.Style.BackgroundImage = CType(Generic.Resources.ResourcesPool.GetBitmap("imgIconoDocumentoPreparadoParaRetirarBmp"), System.Drawing.Image)
-                                ElseIf CType(sender, Gui.Forms.WinDataGrid).Item(e.RowIndex, 19).Text = CStr(Constantes.EstadosDocumento.RetiradoObra) Then
+                                ElseIf CType(sender, Gui.Forms.WinDataGrid).Item(e.RowIndex, 19).Text = CStr(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.RetiradoObra) Then
                                     e.Style.BackgroundImage = CType(Generic.Resources.ResourcesPool.GetBitmap("imgIconoDocumentoRetiradoBmp"), System.Drawing.Image)
                                 End If
 
@@ -645,7 +645,7 @@ Public Class FormGestionVisadoCode
                     ' CertificadoFinObra titles are fetched from the server on every opening and
                     ' written to the temp folder as the column 3 value plus ".pdf". Other
                     ' documents open only if already cached.
-                    If iIdTituloDoc = Constantes.TitulosDocumentos.CertificadoFinObra Or
+                    If iIdTituloDoc = ComponentesDeServidor.Constantes.TitulosDocumentos.CertificadoFinObra Or
                         Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(iIdTituloDoc) Then
                         'Se pide el pdf
                         sArchLocalCarpeta = Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CarpetaTemporales")
@@ -677,13 +677,13 @@ Public Class FormGestionVisadoCode
                         ' Opening from one's own list marks the document En_Revision; viewing
                         ' another reviewer's list does not.
                         If m_MefrmFormGestionVisado.cboVisadores.SelectedValue IsNot Nothing AndAlso _
-                          Seguridad.Propiedades.EstadoDeUsuario.IdEntidadUsuario = m_MefrmFormGestionVisado.cboVisadores.SelectedValue Then
-                            oDocumentoFinObra.UpdateValorCampoEnDocumento(iIdDocumento, iidExpediente, "En_Revision", "1", Seguridad.Propiedades.EstadoDeUsuario.UsuarioConectado)
+                          EstadoDeUsuario.IdEntidadUsuario = m_MefrmFormGestionVisado.cboVisadores.SelectedValue Then
+                            oDocumentoFinObra.UpdateValorCampoEnDocumento(iIdDocumento, iidExpediente, "En_Revision", "1", EstadoDeUsuario.UsuarioConectado)
                         End If
 
                         ' One tab-separated line per opening. Code "E1" with column 2 value 45 and
                         ' column 1 value 12 gives "E1,45<tab>12<tab>45<tab>now<tab>user".
-                        sLogInsercion = sCodigoExp & "," & iidExpediente.ToString & vbTab & iIdDocumento.ToString & vbTab & iidExpediente.ToString & vbTab & Now & vbTab & Seguridad.Propiedades.EstadoDeUsuario.UsuarioConectado
+                        sLogInsercion = sCodigoExp & "," & iidExpediente.ToString & vbTab & iIdDocumento.ToString & vbTab & iidExpediente.ToString & vbTab & Now & vbTab & EstadoDeUsuario.UsuarioConectado
                         oEstruDocumental = New ComponentesDeServidor.RegistroDocumental.EstructuraDocumental
                         oEstruDocumental.SaveLogControlVisado(sLogInsercion)
 
@@ -767,7 +767,7 @@ Public Class FormGestionVisadoCode
 
                 ' In visado mode a start date is always applied, so the visado list never spans
                 ' the whole history.
-                If TORNERA = False AndAlso m_MefrmFormGestionVisado.CheckBoxAprobadoTecnico.Checked Then
+                If ComponentesDeServidor.Constantes.TORNERA = False AndAlso m_MefrmFormGestionVisado.CheckBoxAprobadoTecnico.Checked Then
                     m_MefrmFormGestionVisado.WinDateTimePickerFechaEntradaI.Checked = True
                     m_MefrmFormGestionVisado.Refresh()
                 End If
@@ -778,7 +778,7 @@ Public Class FormGestionVisadoCode
 
                 scantidadsuma = m_MefrmFormGestionVisado.WinDateTimePickerFechaEntradaII.Value
 
-                If TORNERA And Not m_MefrmFormGestionVisado.WinDateTimePickerFechaEntradaI.Checked Then
+                If ComponentesDeServidor.Constantes.TORNERA And Not m_MefrmFormGestionVisado.WinDateTimePickerFechaEntradaI.Checked Then
                     'Si no esta seleccionada la fecha de entrada inicial y fecha final nos traemos
                     'todos los que esten pendientes de firmar anteriores a la fecha actual.
                     UnaFecha = "01/01/2004"
@@ -790,7 +790,7 @@ Public Class FormGestionVisadoCode
                 ' server query. Delete only marks rows, so the index loop stays valid, and
                 ' AcceptChanges then removes them so the grid, record count and weight sum exclude
                 ' them.
-                If TORNERA = False AndAlso m_MefrmFormGestionVisado.checkboxPendientesAprobadoTecnico.Checked Then
+                If ComponentesDeServidor.Constantes.TORNERA = False AndAlso m_MefrmFormGestionVisado.checkboxPendientesAprobadoTecnico.Checked Then
 
                     With m_dSetGestionVisado.Tables(0)
                         If Not IsNothing(m_dSetGestionVisado) Then
@@ -805,7 +805,7 @@ Public Class FormGestionVisadoCode
                                             ' PendienteRevisionAdministrativa are removed. With
                                             ' approved ticked, rows whose value is null or 0 are
                                             ' removed.
-                                            If (.Item(19) IsNot DBNull.Value AndAlso .Item(19) = Constantes.EstadosDocumento.PendienteRevisionAdministrativa) Then
+                                            If (.Item(19) IsNot DBNull.Value AndAlso .Item(19) = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PendienteRevisionAdministrativa) Then
                                                 .Delete()
                                             End If
                                         ElseIf m_MefrmFormGestionVisado.CheckBoxAprobadoAdministrativo.Checked Then
@@ -877,14 +877,14 @@ Public Class FormGestionVisadoCode
                 m_MefrmFormGestionVisado.panelBotones.Enabled = True
                 m_MefrmFormGestionVisado.WinMenuRefrescar.Enabled = False
 
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     If Not m_MefrmFormGestionVisado.WinMenuCompendiar Is Nothing Then
                         m_MefrmFormGestionVisado.WinMenuCompendiar.Enabled = True
                     End If
 
                     m_MefrmFormGestionVisado.GridGestionVisado.CurrentCell.MoveTo(m_MefrmFormGestionVisado.GridGestionVisado.CurrentCell.RowIndex, 9)
 
-                    If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PuedeModifVisado) AndAlso m_MefrmFormGestionVisado.GridGestionVisado.EnableEdit Then
+                    If EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara(EvlaRex.Seguridad.Permisos.Funcionalidades.PuedeModifVisado) AndAlso m_MefrmFormGestionVisado.GridGestionVisado.EnableEdit Then
                         m_MefrmFormGestionVisado.GridGestionVisado.SetColHidden(28, 28, False)
                     Else
                         m_MefrmFormGestionVisado.GridGestionVisado.SetColHidden(28, 28, True)
@@ -910,7 +910,7 @@ Public Class FormGestionVisadoCode
             Refrescar()
 
             If (Not m_MefrmFormGestionVisado.cboVisadores.SelectedValue Is Nothing) AndAlso _
-                m_MefrmFormGestionVisado.cboVisadores.SelectedValue = Seguridad.Propiedades.EstadoDeUsuario.IdEntidadUsuario Then
+                m_MefrmFormGestionVisado.cboVisadores.SelectedValue = EstadoDeUsuario.IdEntidadUsuario Then
                 ' EnRevision is available only while the combo shows the user's own list.
                 m_MefrmFormGestionVisado.WinMenuEnRevision.Enabled = True
             Else
@@ -932,7 +932,7 @@ Public Class FormGestionVisadoCode
 
             ' Editing needs PuedeVisarYRetener or PuedeVisarSinRevAdm. Without either, the Editar
             ' menu is disabled and nothing else changes.
-            If ((Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PuedeVisarYRetener)) Or Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.PuedeVisarSinRevAdm)) Then
+            If ((Seguridad.Permisos.PermisosUsuario.TienePermisosPara(EvlaRex.Seguridad.Permisos.Funcionalidades.PuedeVisarYRetener)) Or Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.PuedeVisarSinRevAdm)) Then
                 m_MefrmFormGestionVisado.WinMenuEditar.Enabled = True
 
                 m_MefrmFormGestionVisado.GridGestionVisado.EnableEdit = True
@@ -940,7 +940,7 @@ Public Class FormGestionVisadoCode
                 m_MefrmFormGestionVisado.panelBotones.Enabled = True
                 m_MefrmFormGestionVisado.WinMenuRefrescar.Enabled = False
 
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     If Not m_MefrmFormGestionVisado.WinMenuCompendiar Is Nothing Then
                         ' Generating compendiums is enabled only in edit mode, while the refresh
                         ' thread is blocked. No reload therefore replaces the rows MenuCompendiar
@@ -952,7 +952,7 @@ Public Class FormGestionVisadoCode
 
                     ' Column 28 is the compendium selection read by MenuCompendiar. Only
                     ' PuedeVisarYRetener users in edit mode see it.
-                    If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PuedeVisarYRetener) AndAlso m_MefrmFormGestionVisado.GridGestionVisado.EnableEdit Then
+                    If EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara(EvlaRex.Seguridad.Permisos.Funcionalidades.PuedeVisarYRetener) AndAlso m_MefrmFormGestionVisado.GridGestionVisado.EnableEdit Then
                         'se puede editar, mostramos la columna de seleccion
                         m_MefrmFormGestionVisado.GridGestionVisado.SetColHidden(28, 28, False)
                     Else
@@ -988,7 +988,7 @@ Public Class FormGestionVisadoCode
 
                 m_bLanzarEvento = False
 
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     ' Unticking disables both administrative sub-filters, which Refrescar applies
                     ' only while this box is ticked.
                     If m_MefrmFormGestionVisado.checkboxPendientesAprobadoTecnico.Checked = False Then
@@ -1026,7 +1026,7 @@ Public Class FormGestionVisadoCode
 
     Friend Sub checkboxPendientesEnvio_CheckedChanged()
         Try
-            If TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 If m_bLanzarEvento Then
                     m_MefrmFormGestionVisado.Refresh()
                 End If
@@ -1047,7 +1047,7 @@ Public Class FormGestionVisadoCode
             If m_bLanzarEvento Then
 
                 m_bLanzarEvento = False
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     m_MefrmFormGestionVisado.CheckBoxAprobadoTecnico.Checked = False
                 End If
                 m_bLanzarEvento = True
@@ -1069,7 +1069,7 @@ Public Class FormGestionVisadoCode
             If m_bLanzarEvento Then
                 m_bLanzarEvento = False
 
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     m_MefrmFormGestionVisado.checkboxPendientesAprobadoTecnico.Checked = False
                     m_MefrmFormGestionVisado.CheckBoxAprobadoAdministrativo.Checked = False
                     m_MefrmFormGestionVisado.CheckBoxPendienteAprobadoAdministrativo.Checked = False
@@ -1099,7 +1099,7 @@ Public Class FormGestionVisadoCode
             If m_bLanzarEvento Then
                 m_bLanzarEvento = False
 
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     ' The two administrative filters exclude each other, and only ticking one
                     ' clears the other.
                     If m_MefrmFormGestionVisado.CheckBoxAprobadoAdministrativo.Checked Then
@@ -1125,7 +1125,7 @@ Public Class FormGestionVisadoCode
             If m_bLanzarEvento Then
                 m_bLanzarEvento = False
 
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     If m_MefrmFormGestionVisado.CheckBoxPendienteAprobadoAdministrativo.Checked Then
                         m_MefrmFormGestionVisado.CheckBoxAprobadoAdministrativo.Checked = False
                     End If
@@ -1152,7 +1152,7 @@ Public Class FormGestionVisadoCode
             ' For digital-office users, any check change is forced to Checked while the selected
             ' item's first field equals the digital office code. It reads SelectedItem, not the
             ' item at e.Index.
-            If (Seguridad.Propiedades.EstadoDeUsuario.CodigoDelegacion = System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital")) AndAlso _
+            If (EstadoDeUsuario.CodigoDelegacion = System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital")) AndAlso _
             (m_MefrmFormGestionVisado.checkedListDelegaciones.SelectedItem(0) = System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital")) Then
                 e.NewValue = CheckState.Checked
             End If
@@ -1250,15 +1250,15 @@ Public Class FormGestionVisadoCode
                 .EnableRemove = False
 
                 .Bind(m_dSetGestionVisado.Tables(0))
-                .ChangeDisplayMode(Gui.DisplayModes.Browse)
+                .ChangeDisplayMode(Gui.DisplayModes.View)
                 .BorderStyle = BorderStyle.FixedSingle
                 m_MefrmFormGestionVisado.Refresh()
 
                 .SetRowHeight(0, 0, 35)
                 'Establecemos las listas desplegables
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
 
-                    .SetColumnCellType(15, Gui.Forms.WinDataGrid.CellTypes.ComboBoxCellType)
+                    .SetColumnCellType(15, Gui.Forms.WinDataGrid.CellTypes.ComboBox)
                     ' Reviewer cells show id_nombre_usuario and store id_entidad as Int32, the
                     ' same pairing cboVisadores uses.
                     .Binder.InternalColumns(15).StyleInfo.DataSource = m_dSetVisadores.Tables(0)
@@ -1278,7 +1278,7 @@ Public Class FormGestionVisadoCode
                 .Model.ColWidths(21) = 30
                 .Model.ColWidths(22) = 30
 
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     .Model.ColWidths(12) = 150
                     .Model.ColWidths(11) = 150
                     .Model.ColWidths(14) = 120
@@ -1297,8 +1297,8 @@ Public Class FormGestionVisadoCode
 
                 .Model.ColWidths(28) = 20
 
-                If TORNERA = False Then
-                    If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PuedeVisarYRetener) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PuedeVisarSinRevAdm) Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
+                    If EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara(EvlaRex.Seguridad.Permisos.Funcionalidades.PuedeVisarYRetener) Or EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara(EvlaRex.Seguridad.Permisos.Funcionalidades.PuedeVisarSinRevAdm) Then
                         .Model.ColWidths(15) = 35
                     Else
                         ' Users without either visar permission see the reviewer column but cannot
@@ -1327,7 +1327,7 @@ Public Class FormGestionVisadoCode
                 .SetColHidden(23, 23, True)
                 .SetColHidden(18, 18, True)
 
-                If TORNERA Then
+                If ComponentesDeServidor.Constantes.TORNERA Then
                     .SetColHidden(8, 8, True)
                     .SetColHidden(16, 16, True)
                     .SetColHidden(27, 27, True)
@@ -1343,10 +1343,10 @@ Public Class FormGestionVisadoCode
                     .SetColHidden(22, 22, True)
                 End If
 
-                If TORNERA = False Then
-                    .SetColumnCellType(14, Gui.Forms.WinDataGrid.CellTypes.ComboBoxCellType)
-                    .SetColumnCellType(26, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                    .SetColumnCellType(27, Gui.Forms.WinDataGrid.CellTypes.CheckBoxCellType)
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
+                    .SetColumnCellType(14, Gui.Forms.WinDataGrid.CellTypes.ComboBox)
+                    .SetColumnCellType(26, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(27, Gui.Forms.WinDataGrid.CellTypes.CheckBox)
 
                     .Binder.InternalColumns(14).StyleInfo.DataSource = m_dSetPesos.Tables(0)
                     .Binder.InternalColumns(14).StyleInfo.DisplayMember = m_dSetPesos.Tables(0).Columns("Peso").ColumnName
@@ -1373,7 +1373,7 @@ Public Class FormGestionVisadoCode
                     End If
 
                 Else
-                    .ChangeDisplayMode(Gui.DisplayModes.Browse)
+                    .ChangeDisplayMode(Gui.DisplayModes.View)
                 End If
 
 
@@ -1381,26 +1381,26 @@ Public Class FormGestionVisadoCode
                 .Binder.InternalColumns(7).StyleInfo.Format = "dd-MM-yy"
                 .Binder.InternalColumns(6).StyleInfo.Format = "dd-MM-yy"
 
-                .SetColumnCellType(0, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(1, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(3, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(4, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(5, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(6, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(7, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(8, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(25, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(20, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(21, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(9, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(11, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(10, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(12, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
-                .SetColumnCellType(13, Gui.Forms.WinDataGrid.CellTypes.TextBoxCellType)
+                .SetColumnCellType(0, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(1, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(3, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(4, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(5, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(6, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(7, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(8, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(25, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(20, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(21, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(9, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(11, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(10, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(12, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(13, Gui.Forms.WinDataGrid.CellTypes.TextBox)
 
 
-                If ((Not Constantes.TORNERA) AndAlso Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.PuedeVisarYRetener)) AndAlso m_MefrmFormGestionVisado.GridGestionVisado.EnableEdit Then
+                If ((Not ComponentesDeServidor.Constantes.TORNERA) AndAlso EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara(EvlaRex.Seguridad.Permisos.Funcionalidades.PuedeVisarYRetener)) AndAlso m_MefrmFormGestionVisado.GridGestionVisado.EnableEdit Then
                     .SetColHidden(28, 28, False)
                 Else
                     .SetColHidden(28, 28, True)
@@ -1409,7 +1409,7 @@ Public Class FormGestionVisadoCode
                 ' These run after the hiding block, so outside ESTUDIO columns 16 and 27 end up
                 ' visible and 25 hidden.
                 .Model.ColWidths(16) = 65
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     .SetColHidden(16, 16, False)
                     .SetColHidden(27, 27, False)
                     .SetColHidden(25, 25, True)
@@ -1472,7 +1472,7 @@ Public Class FormGestionVisadoCode
                 ' ESTUDIO maps these boxes to document states (RetenidoTecnico,
                 ' AprobadoAdministrativo), and CheckBoxPendientesModificacionesTecnicas adds
                 ' nothing there.
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     alListaEstadosApoyo.Add(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.AprobadoTecnico)
                 Else
                     alListaEstadosApoyo.Add(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.RetenidoTecnico)
@@ -1481,14 +1481,14 @@ Public Class FormGestionVisadoCode
 
             If m_MefrmFormGestionVisado.CheckBoxPendientesModificacionesTecnicas.Checked Then
 
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     alListaEstadosApoyo.Add(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.PendienteModifTecnica)
                 End If
             End If
 
             If m_MefrmFormGestionVisado.CheckBoxAprobadoTecnico.Checked Then
 
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     alListaEstadosApoyo.Add(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.Visado)
                 Else
                     alListaEstadosApoyo.Add(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AprobadoAdministrativo)
@@ -1514,12 +1514,12 @@ Public Class FormGestionVisadoCode
                     iIdUsuarioDisenador = m_MefrmFormGestionVisado.cboVisadores.SelectedValue
                 End If
 
-                If TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     ' With no office ticked, only the user's own office is queried. Item(0) below
                     ' is the first column of each checked office row.
                     If m_MefrmFormGestionVisado.checkedListDelegaciones.CheckedItems.Count = 0 Then
                         ReDim aListaDelegaciones(0 To 0)
-                        aListaDelegaciones(0) = Seguridad.Propiedades.EstadoDeUsuario.CodigoDelegacion
+                        aListaDelegaciones(0) = EstadoDeUsuario.CodigoDelegacion
                     Else
                         ReDim aListaDelegaciones(0 To m_MefrmFormGestionVisado.checkedListDelegaciones.CheckedItems.Count - 1)
 
@@ -1531,7 +1531,7 @@ Public Class FormGestionVisadoCode
                 Else
                     ' ESTUDIO queries only the user's own office and passes CheckBoxPendienteEnvio
                     ' as the flag argument.
-                    m_dSetGestionVisado = oEstruDocumental.DameDocumentosEstadosPesoCache(dtFechaEntradaInicial, dtFechaEntradaFinal, Seguridad.Propiedades.EstadoDeUsuario.CodigoDelegacion, aListaEstados, m_MefrmFormGestionVisado.CheckBoxPendienteEnvio.Checked, iIdUsuarioDisenador)
+                    m_dSetGestionVisado = oEstruDocumental.DameDocumentosEstadosPesoCache(dtFechaEntradaInicial, dtFechaEntradaFinal, EstadoDeUsuario.CodigoDelegacion, aListaEstados, m_MefrmFormGestionVisado.CheckBoxPendienteEnvio.Checked, iIdUsuarioDisenador)
                 End If
 
             Else
@@ -1564,10 +1564,10 @@ Public Class FormGestionVisadoCode
                     'documento (solo será válido para delineantes que trabajen en delegaciones).
                     iidExpediente = CInt(.Item(.CurrentCell.RowIndex, 2).CellValue)
 
-                    If TORNERA = False Then
+                    If ComponentesDeServidor.Constantes.TORNERA = False Then
                         ' Digital-office users get the structure form; others get the document
                         ' form.
-                        If CStr(System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital")) = Seguridad.Propiedades.EstadoDeUsuario.CodigoDelegacion Then
+                        If CStr(System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital")) = EstadoDeUsuario.CodigoDelegacion Then
                             fEstruDocumental = New EvlaRex.RegistroDocumental.FormEstructuraDocumental(iIdDocumento, iidExpediente)
                             RaiseEvent FormShow(fEstruDocumental, True)
                         Else
@@ -1709,7 +1709,7 @@ Public Class FormGestionVisadoCode
                 m_dSetGestionVisado.Tables(0).Columns.Add("   ", Type.GetType(("System.Int16")))
                 m_dSetGestionVisado.Tables(0).Columns("   ").DefaultValue = 0
             End If
-            If TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 RefrescarIconoCacheadoRAyER()
             End If
         Catch exLog As Log.LogSavedException
@@ -1732,7 +1732,7 @@ Public Class FormGestionVisadoCode
                 For iCont = 0 To m_dSetGestionVisado.Tables(0).Rows.Count - 1
                     ' Only digital-office users get the per-row file check, which touches the disk
                     ' once per row on every refresh.
-                    If System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital") = Seguridad.Propiedades.EstadoDeUsuario.CodigoDelegacion Then
+                    If System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital") = EstadoDeUsuario.CodigoDelegacion Then
                         sAntecendente = IIf(Not m_dSetGestionVisado.Tables(0).Rows(iCont).Item(4) Is DBNull.Value, m_dSetGestionVisado.Tables(0).Rows(iCont).Item(4), "")
                         ' Takes the text before the first comma of documento_Codigo, trimmed, so
                         ' "E-100 , 3" gives "E-100". A code without a comma makes Substring throw.
@@ -1899,7 +1899,7 @@ Public Class FormGestionVisadoCode
 
                 oUsuarios = New SolteVan.ComponentesDeServidor.Seguridad.Usuarios()
 
-                odSet = oUsuarios.ObtenerDatosUsuario(Seguridad.Propiedades.EstadoDeUsuario.UsuarioConectado)
+                odSet = oUsuarios.ObtenerDatosUsuario(EstadoDeUsuario.UsuarioConectado)
 
                 m_MefrmFormGestionVisado.checkedListDelegaciones.DataSource = odSet.Tables("Usuario_Delegaciones")
 
@@ -1909,7 +1909,7 @@ Public Class FormGestionVisadoCode
 
                 ' Ticks the user's own office. If it is not in the list, nothing is ticked, and
                 ' CargarDataSetGestionVisado falls back to that office anyway.
-                m_MefrmFormGestionVisado.checkedListDelegaciones.SelectedValue = Seguridad.Propiedades.EstadoDeUsuario.CodigoDelegacion
+                m_MefrmFormGestionVisado.checkedListDelegaciones.SelectedValue = EstadoDeUsuario.CodigoDelegacion
                 If Not m_MefrmFormGestionVisado.checkedListDelegaciones.SelectedIndex = -1 Then
                     m_MefrmFormGestionVisado.checkedListDelegaciones.SetItemChecked(m_MefrmFormGestionVisado.checkedListDelegaciones.SelectedIndex, True)
                 End If

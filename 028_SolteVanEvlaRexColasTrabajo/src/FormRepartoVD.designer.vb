@@ -26,7 +26,7 @@ Partial Class FormRepartoVD
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Dim GridStyleInfo1 As Syncfusion.Windows.Forms.Grid.GridStyleInfo = New Syncfusion.Windows.Forms.Grid.GridStyleInfo()
-        Me.panelBotones = New SolteVan.EvlaRex.ColasTrabajo.PanelRedondo()
+        Me.panelBotones = New SolteVan.EvlaRex.PanelRedondo()
         Me.buttonCancelar = New Gui.Forms.WinButton()
         Me.buttonGuardar = New Gui.Forms.WinButton()
         Me.GridRepartoVD = New Gui.Forms.WinDataGrid()

@@ -133,10 +133,10 @@ Public Class FormRepartoVDCode
                 .SetColHidden(Columnas.EntraEnReparto + 1, Columnas.EntraEnReparto + 1, True)
                 .SetColHidden(Columnas.MaximoPesoDiario + 1, Columnas.MaximoPesoDiario + 1, True)
 
-                .SetColumnCellType(Columnas.Visador, Forms.WinDataGrid.CellTypes.Label)
-                .SetColumnCellType(Columnas.Porcentaje, Forms.WinDataGrid.CellTypes.Numeric)
-                .SetColumnCellType(Columnas.porcentajeRecurso, Forms.WinDataGrid.CellTypes.Numeric)
-                .SetColumnCellType(Columnas.MaximoPesoDiario, Forms.WinDataGrid.CellTypes.Numeric)
+                .SetColumnCellType(Columnas.Visador, Forms.WinDataGrid.CellTypes.Static)
+                .SetColumnCellType(Columnas.Porcentaje, Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.porcentajeRecurso, Forms.WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas.MaximoPesoDiario, Forms.WinDataGrid.CellTypes.TextBox)
 
                 For iColIndex = 1 To Me.m_dSetRepartoVD.Tables(0).Columns.Count
                     Select Case iColIndex
@@ -144,7 +144,7 @@ Public Class FormRepartoVDCode
                         ' and keep Int32 values.
                         Case Columnas.AntecedentesVD, Columnas.AntecedentesVF, Columnas.EntraEnReparto, Columnas.VisibleWeb
                             'Convierto en combobox de Sí/No estas columnas
-                            .SetColumnCellType(iColIndex, Forms.WinDataGrid.CellTypes.ChoiceList)
+                            .SetColumnCellType(iColIndex, Forms.WinDataGrid.CellTypes.ComboBox)
 
                             .Binder.InternalColumns(iColIndex).StyleInfo.DataSource = dsVisadorVD.Tables(0)
                             .Binder.InternalColumns(iColIndex).StyleInfo.DisplayMember = dsVisadorVD.Tables(0).Columns("Valor").ColumnName
@@ -157,7 +157,7 @@ Public Class FormRepartoVDCode
                     ' stored by its Id.
                     If iColIndex = Columnas.DelegacionPreferencia Then
                         'Convierto en combobox estas columnas para el visador VF
-                        .SetColumnCellType(iColIndex, Forms.WinDataGrid.CellTypes.ChoiceList)
+                        .SetColumnCellType(iColIndex, Forms.WinDataGrid.CellTypes.ComboBox)
 
                         .Binder.InternalColumns(iColIndex).StyleInfo.DataSource = dsVisadorVF.Tables(0)
                         .Binder.InternalColumns(iColIndex).StyleInfo.DisplayMember = dsVisadorVF.Tables(0).Columns("Valor").ColumnName

@@ -138,7 +138,7 @@ Partial Class FormSeguimientoSincro
         '
         Me.WinDateTimePickerFechaEntradaII.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaII.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.Update
+        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaII.CustomFormat = "dd-MM-yyyy HH:mm"
         Me.WinDateTimePickerFechaEntradaII.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.WinDateTimePickerFechaEntradaII.Format = System.Windows.Forms.DateTimePickerFormat.Custom
@@ -151,7 +151,7 @@ Partial Class FormSeguimientoSincro
         '
         Me.WinDateTimePickerFechaEntradaI.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaI.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.Update
+        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaI.CustomFormat = "dd-MM-yyyy HH:mm"
         Me.WinDateTimePickerFechaEntradaI.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.WinDateTimePickerFechaEntradaI.Format = System.Windows.Forms.DateTimePickerFormat.Custom
@@ -163,7 +163,7 @@ Partial Class FormSeguimientoSincro
         'textboxEntidad
         '
         Me.textboxEntidad.AllowChangeColor = False
-        Me.textboxEntidad.CurrentEditionMode = Gui.EditionModes.Update
+        Me.textboxEntidad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxEntidad.DecimalNumber = 0
         Me.textboxEntidad.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxEntidad.Location = New System.Drawing.Point(694, 23)
@@ -197,7 +197,7 @@ Partial Class FormSeguimientoSincro
         '
         Me.cboFiltro.AllowChangeColor = False
         Me.cboFiltro.AutoComplete = False
-        Me.cboFiltro.CurrentEditionMode = Gui.EditionModes.Update
+        Me.cboFiltro.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cboFiltro.DisplayMember = Nothing
         Me.cboFiltro.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboFiltro.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -246,7 +246,7 @@ Partial Class FormSeguimientoSincro
         'TextoBoxRegistros
         '
         Me.TextoBoxRegistros.AllowChangeColor = False
-        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.Update
+        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextoBoxRegistros.DecimalNumber = 0
         Me.TextoBoxRegistros.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextoBoxRegistros.Location = New System.Drawing.Point(896, 28)
@@ -261,7 +261,7 @@ Partial Class FormSeguimientoSincro
         'TextBoxUsuarios
         '
         Me.TextBoxUsuarios.AllowChangeColor = False
-        Me.TextBoxUsuarios.CurrentEditionMode = Gui.EditionModes.Update
+        Me.TextBoxUsuarios.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxUsuarios.DecimalNumber = 0
         Me.TextBoxUsuarios.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxUsuarios.Location = New System.Drawing.Point(1008, 28)
@@ -333,7 +333,7 @@ Partial Class FormSeguimientoSincro
         '
         Me.cboTablas.AllowChangeColor = False
         Me.cboTablas.AutoComplete = False
-        Me.cboTablas.CurrentEditionMode = Gui.EditionModes.Update
+        Me.cboTablas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cboTablas.DisplayMember = Nothing
         Me.cboTablas.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboTablas.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -286,7 +286,7 @@ Public Class FormSeguimientoSincroCode
 
                 Next
 
-                Me.m_frmSeguimientoSincro.WinDataGridRegistros.ChangeDisplayMode(Gui.DisplayModes.SelectionMode)
+                Me.m_frmSeguimientoSincro.WinDataGridRegistros.ChangeDisplayMode(Gui.DisplayModes.EditSelection)
 
                 ' Every column becomes an editable text box and rows can be added and removed.
                 ' Edits change the bound table in m_dset, which MenuAceptarTablaXml then sends.
@@ -578,7 +578,7 @@ Public Class FormSeguimientoSincroCode
             Me.m_frmSeguimientoSincro.LabelFechaFinal.Visible = True
 
 
-            Me.m_frmSeguimientoSincro.TextoBoxRegistros.ChangeDisplayMode(Gui.DisplayModes.ReportMode)
+            Me.m_frmSeguimientoSincro.TextoBoxRegistros.ChangeDisplayMode(Gui.DisplayModes.View)
 
             ' The first refresh uses whatever is in the entity box; the box is cleared afterwards.
             Me.Refrescar(Me.m_frmSeguimientoSincro.WinDateTimePickerFechaEntradaI.Value, Me.m_frmSeguimientoSincro.WinDateTimePickerFechaEntradaII.Value, Me.m_frmSeguimientoSincro.textboxEntidad.Text, Me.m_frmSeguimientoSincro.cboFiltro.Text)
@@ -747,7 +747,7 @@ Public Class FormSeguimientoSincroCode
             Configura_Columnas_Grid()
 
             Me.m_frmSeguimientoSincro.TextoBoxRegistros.Text = Me.m_frmSeguimientoSincro.WinDataGridDocs.Binder.RecordCount
-            Me.m_frmSeguimientoSincro.TextBoxUsuarios.ChangeDisplayMode(Gui.DisplayModes.ReportMode)
+            Me.m_frmSeguimientoSincro.TextBoxUsuarios.ChangeDisplayMode(Gui.DisplayModes.View)
 
             ' IndexOf = 0 means the filter text starts with ": Check "; only then is the distinct
             ' member count shown.
@@ -820,12 +820,12 @@ Public Class FormSeguimientoSincroCode
             With Me.m_frmSeguimientoSincro.WinDataGridDocs
                 .SuspendLayout()               'para que repinte una vez haya hecho todos los cambios
                 .BeginUpdate(Syncfusion.Windows.Forms.BeginUpdateOptions.None)
-                .ChangeDisplayMode(Gui.DisplayModes.ReportMode)           ' DEBE ESTAR EN MODO REPORTE PARA PINTARLO BIEN
+                .ChangeDisplayMode(Gui.DisplayModes.View)           ' DEBE ESTAR EN MODO REPORTE PARA PINTARLO BIEN
                 'bloqueo que el grid no modifique y no entre al change del binder
 
                 Me.m_frmSeguimientoSincro.WinDataGridDocs.Bind(Me.m_dset.Tables("LogSincro"))
 
-                .ChangeDisplayMode(Gui.DisplayModes.ReportMode)
+                .ChangeDisplayMode(Gui.DisplayModes.View)
 
                 .SetColHidden(CInt(Columnas.id_colegiado), CInt(Columnas.id_colegiado), True)
 
@@ -904,7 +904,7 @@ Public Class FormSeguimientoSincroCode
 
                 .Bind(dtable)
 
-                .ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+                .ChangeDisplayMode(Gui.DisplayModes.View)
                 'bloqueo que el grid no modifique y no entre al change del binder
 
                 .SortColumn(ColumnasPen.ultima_modificacion_fecha + 1)

@@ -120,7 +120,7 @@ Partial Class FormTareas
         '
         Me.comboPrioridad.AllowChangeColor = False
         Me.comboPrioridad.AutoComplete = True
-        Me.comboPrioridad.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.comboPrioridad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboPrioridad.DisplayMember = Nothing
         Me.comboPrioridad.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboPrioridad.Enabled = False
@@ -137,7 +137,7 @@ Partial Class FormTareas
         '
         Me.comboEstado.AllowChangeColor = False
         Me.comboEstado.AutoComplete = True
-        Me.comboEstado.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.comboEstado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboEstado.DisplayMember = Nothing
         Me.comboEstado.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboEstado.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -225,7 +225,7 @@ Partial Class FormTareas
         '
         Me.WinDateTimePickerFechaEntradaII.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaII.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.WinDateTimePickerFechaEntradaII.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaII.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaII.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaEntradaII.Location = New System.Drawing.Point(72, 32)
@@ -238,7 +238,7 @@ Partial Class FormTareas
         '
         Me.WinDateTimePickerFechaEntradaI.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaI.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaI.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFechaEntradaI.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFechaEntradaI.Location = New System.Drawing.Point(72, 8)
@@ -250,7 +250,7 @@ Partial Class FormTareas
         'textboxTarea
         '
         Me.textboxTarea.AllowChangeColor = False
-        Me.textboxTarea.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.textboxTarea.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxTarea.DecimalNumber = 0.0R
         Me.textboxTarea.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxTarea.Location = New System.Drawing.Point(72, 208)
@@ -287,7 +287,7 @@ Partial Class FormTareas
         '
         Me.comboUsuario.AllowChangeColor = False
         Me.comboUsuario.AutoComplete = True
-        Me.comboUsuario.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.comboUsuario.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboUsuario.DisplayMember = Nothing
         Me.comboUsuario.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboUsuario.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -319,7 +319,7 @@ Partial Class FormTareas
         'textboxAsunto
         '
         Me.textboxAsunto.AllowChangeColor = False
-        Me.textboxAsunto.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.textboxAsunto.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxAsunto.DecimalNumber = 0.0R
         Me.textboxAsunto.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxAsunto.Location = New System.Drawing.Point(72, 184)
@@ -354,7 +354,7 @@ Partial Class FormTareas
         'textboxcolegiado
         '
         Me.textboxcolegiado.AllowChangeColor = False
-        Me.textboxcolegiado.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.textboxcolegiado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxcolegiado.DecimalNumber = 0.0R
         Me.textboxcolegiado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxcolegiado.Location = New System.Drawing.Point(96, 24)
@@ -389,7 +389,7 @@ Partial Class FormTareas
         'TextoBoxRegistros
         '
         Me.TextoBoxRegistros.AllowChangeColor = False
-        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.TextoBoxRegistros.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextoBoxRegistros.DecimalNumber = 0.0R
         Me.TextoBoxRegistros.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextoBoxRegistros.Location = New System.Drawing.Point(808, 224)
@@ -442,7 +442,7 @@ Partial Class FormTareas
         '
         Me.comboAmbito.AllowChangeColor = False
         Me.comboAmbito.AutoComplete = True
-        Me.comboAmbito.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.comboAmbito.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboAmbito.DisplayMember = Nothing
         Me.comboAmbito.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboAmbito.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -475,7 +475,7 @@ Partial Class FormTareas
         '
         Me.comboTipo.AllowChangeColor = False
         Me.comboTipo.AutoComplete = True
-        Me.comboTipo.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.comboTipo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTipo.DisplayMember = Nothing
         Me.comboTipo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -489,7 +489,7 @@ Partial Class FormTareas
         'txtCodExpediente
         '
         Me.txtCodExpediente.AllowChangeColor = False
-        Me.txtCodExpediente.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.txtCodExpediente.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtCodExpediente.DecimalNumber = 0.0R
         Me.txtCodExpediente.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtCodExpediente.Location = New System.Drawing.Point(72, 64)
@@ -542,7 +542,7 @@ Partial Class FormTareas
         '
         Me.comboUsuarioCreador.AllowChangeColor = False
         Me.comboUsuarioCreador.AutoComplete = True
-        Me.comboUsuarioCreador.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.comboUsuarioCreador.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboUsuarioCreador.DisplayMember = Nothing
         Me.comboUsuarioCreador.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboUsuarioCreador.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -556,7 +556,7 @@ Partial Class FormTareas
         'txtDocumento
         '
         Me.txtDocumento.AllowChangeColor = False
-        Me.txtDocumento.CurrentEditionMode = Gui.EditionModes.FullEdition
+        Me.txtDocumento.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtDocumento.DecimalNumber = 0.0R
         Me.txtDocumento.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtDocumento.Location = New System.Drawing.Point(160, 64)

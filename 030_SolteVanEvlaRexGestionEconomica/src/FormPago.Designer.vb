@@ -408,7 +408,11 @@ Partial Class FormPago
         Me.PrintPreviewDialogResumenes.AutoScrollMinSize = New System.Drawing.Size(0, 0)
         Me.PrintPreviewDialogResumenes.ClientSize = New System.Drawing.Size(400, 300)
         Me.PrintPreviewDialogResumenes.Enabled = True
-        Me.PrintPreviewDialogResumenes.Icon = CType(resources.GetObject("PrintPreviewDialogResumenes.Icon"), System.Drawing.Icon)
+        ' The form's .resx is not among the sources: without it the dialog keeps the default icon.
+        Try
+            Me.PrintPreviewDialogResumenes.Icon = CType(resources.GetObject("PrintPreviewDialogResumenes.Icon"), System.Drawing.Icon)
+        Catch ex As System.Resources.MissingManifestResourceException
+        End Try
         Me.PrintPreviewDialogResumenes.Location = New System.Drawing.Point(110, 145)
         Me.PrintPreviewDialogResumenes.MinimumSize = New System.Drawing.Size(375, 250)
         Me.PrintPreviewDialogResumenes.Name = "PrintPreviewDialogResumenes"

@@ -141,7 +141,7 @@ Public Class FormFichaColegiadosDocumentoCode
 
             ModoSeleccion()
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 m_frm.WinCheckBoxCompatibilidad.Visible = False
                 ' The signers checkbox moves into the slot of the hidden checkbox so no gap is
                 ' left.
@@ -194,7 +194,7 @@ Public Class FormFichaColegiadosDocumentoCode
                             oDTableResultadoFunciones = objArquitecto.DameEstatusColegial(oFilaColegiado("arq_colegiados.id_colegiado")).Tables("Estatus_Colegial")
                             If oDTableResultadoFunciones.Rows.Count > 0 Then
                                 'Si el colegiado está dado de baja por sancion o voluntariamente no pueden ejercer
-                                If oDTableResultadoFunciones.Rows(0)("id_estatus_colegial") <> CType(Constantes.TiposEstatusColegial.BAJA, Constantes.TiposEstatusColegial) Then
+                                If oDTableResultadoFunciones.Rows(0)("id_estatus_colegial") <> CType(ComponentesDeServidor.Constantes.TiposEstatusColegial.BAJA, ComponentesDeServidor.Constantes.TiposEstatusColegial) Then
                                     bExisteEstatusActivo = True
                                 End If
                             End If
@@ -301,7 +301,7 @@ Public Class FormFichaColegiadosDocumentoCode
             ' records with any status.
             dTableResultadosSinColumnasBasicas = objFiltrosPredefinidosServidor.ObtenerCuentaYResultadosPaginadosYParametrosOrdenacion _
                                                                             (iCuentaResultados, _
-                                                                            Constantes.TiposEntidadesBuscables.EXPEDIENTE, _
+                                                                            ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Expedientes, _
                                                                             sFiltro, _
                                                                             25, _
                                                                             1, _
@@ -320,7 +320,7 @@ Public Class FormFichaColegiadosDocumentoCode
                     dColumnasBasicas = New ArrayList(1)
                     dColumnasBasicas.Add(dTableResultadosSinColumnasBasicas.Rows(0))
 
-                    m_frm.LevantarElementosSeleccionados(Constantes.TiposEntidadesBuscables.EXPEDIENTE, dColumnasBasicas)
+                    m_frm.LevantarElementosSeleccionados(ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Expedientes, dColumnasBasicas)
                 Else
 
                     ResultadosBusqueda = New FormResultados
@@ -332,11 +332,11 @@ Public Class FormFichaColegiadosDocumentoCode
                     ResultadosBusqueda.buttonSelect.Visible = False
                     ResultadosBusqueda.buttonSearch.Visible = False
 
-                    ResultadosBusqueda.EntidadABuscar = Constantes.TiposEntidadesBuscables.EXPEDIENTE
+                    ResultadosBusqueda.EntidadABuscar = ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Expedientes
                     ResultadosBusqueda.TabbedForm = True
                     ResultadosBusqueda.MultipleSelection = False
                     ResultadosBusqueda.oWinPaginationDataGrid.RegisterCount = iCuentaResultados
-                    ResultadosBusqueda.BasicColumns = ResultadosBusqueda.DameColumnasBasicas(dTableResultadosSinColumnasBasicas, Constantes.TiposEntidadesBuscables.EXPEDIENTE)
+                    ResultadosBusqueda.BasicColumns = ResultadosBusqueda.DameColumnasBasicas(dTableResultadosSinColumnasBasicas, ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Expedientes)
 
                     AddHandler ResultadosBusqueda.DataSelected, AddressOf m_frm.LevantarElementosSeleccionados
                     AddHandler ResultadosBusqueda.PreviousPage, AddressOf Entidades.Utilidades.frmResultados_PaginarResultados
@@ -439,10 +439,10 @@ Public Class FormFichaColegiadosDocumentoCode
             ' when saving.
             If m_frm.WinCheckBoxPorcentajeEquitativo.Checked Then
                 m_frm.wintextBoxPorcentaje.Enabled = False
-                m_frm.wintextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.Blocked
+                m_frm.wintextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.None
             Else
                 m_frm.wintextBoxPorcentaje.Enabled = True
-                m_frm.wintextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.Editable
+                m_frm.wintextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.NotMandatory
             End If
 
         Catch ex As Generic.Log.LogSavedException
@@ -461,7 +461,7 @@ Public Class FormFichaColegiadosDocumentoCode
             bMostrarAviso = True
 
 
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 ' In TORNERA, closing before any architect was added asks first.
                 ' Answering No keeps the form open.
                 If Me.m_iColsIntroducidos = 0 Then
@@ -551,7 +551,7 @@ Public Class FormFichaColegiadosDocumentoCode
         Dim msgFunciones As String
         Dim dRowFila As DataRow
         Dim bEntradaEnVigorNuevoCalculoComplejidad As Boolean = True
-        Dim itipoColegiado As Constantes.TiposColegiados
+        Dim itipoColegiado As ComponentesDeServidor.Constantes.TiposColegiados
         Dim separador As String
         Dim dRowsSeleccionadas As DataTable
         Try
@@ -566,13 +566,13 @@ Public Class FormFichaColegiadosDocumentoCode
 
             ObtenerFunciones(bEntradaEnVigorNuevoCalculoComplejidad)
 
-            itipoColegiado = Constantes.TiposColegiados.COLEGIADO
+            itipoColegiado = ComponentesDeServidor.Constantes.TiposColegiados.COLEGIADO
             separador = ""
 
             If Not Me.m_dSetDatosColegiado Is Nothing Then
                 ' The architect type and "  Col. " plus id_colegiado_Actual are passed to the
                 ' picker. Without an architect, COLEGIADO and an empty suffix are used.
-                itipoColegiado = CType(m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_tipo_colegiado"), Constantes.TiposColegiados)
+                itipoColegiado = CType(m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_tipo_colegiado"), ComponentesDeServidor.Constantes.TiposColegiados)
                 separador = "  Col. " & m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_colegiado_Actual")
             End If
 
@@ -643,19 +643,19 @@ Public Class FormFichaColegiadosDocumentoCode
             If ComprobarCamposObligatorios() Then
 
                 'Comprobaciones especiales para TORNERA
-                If Constantes.TORNERA Then
+                If ComponentesDeServidor.Constantes.TORNERA Then
                     If Not m_dTableFunciones Is Nothing Then
                         ' This check runs only when the document's function catalog offers the
                         ' director-of-works function. For other document types the save goes
                         ' ahead without asking.
                         If Not m_dTableFunciones.Select("Tipos_documentos_funciones_colegiados.id_funcion=  " & _
-                                                         CStr(Constantes.TiposFuncionesColegiados.DIRECTOR_OBRA_EN_CASO_DE_ENCARGO_EDIFICACION_PREVIA)).Length = 0 Then
+                                                         CStr(ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.DirectorObra)).Length = 0 Then
 
                             ' Contains searches the comma-separated id string. Answering No
                             ' cancels the save and opens the function picker again so the
                             ' director of works can be added.
                             If Not (Me.m_iIdsFunciones.Contains(CStr(m_dTableFunciones.Select("Tipos_documentos_funciones_colegiados.id_funcion=  " & _
-                                                         CStr(Constantes.TiposFuncionesColegiados.DIRECTOR_OBRA_EN_CASO_DE_ENCARGO_EDIFICACION_PREVIA))(0)("Tipos_documentos_funciones_colegiados.id_funcion")))) Then
+                                                         CStr(ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.DirectorObra))(0)("Tipos_documentos_funciones_colegiados.id_funcion")))) Then
 
                                 objDocumento = New Documento
                                 oDsetComprobaciones = New DataSet
@@ -759,7 +759,7 @@ Public Class FormFichaColegiadosDocumentoCode
 
                     m_Resultados.buttonSearch.Visible = True
 
-                    m_Resultados.EntidadABuscar = Constantes.TiposEntidadesBuscables.COLEGIADO
+                    m_Resultados.EntidadABuscar = ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Arquitectos
                     ' Not tabbed. It is shown below as a modal dialog.
                     m_Resultados.TabbedForm = False
                     m_Resultados.MultipleSelection = False
@@ -810,7 +810,7 @@ Public Class FormFichaColegiadosDocumentoCode
 
     ' Objetivo: Recoge el registro seleccionado en el formulario de búsqueda
     'Parámetros de entrada: Entidad y resultado de búsqueda
-    Private Sub DataSelected(ByVal iEntidad As Constantes.TiposEntidadesBuscables, _
+    Private Sub DataSelected(ByVal iEntidad As ComponentesDeServidor.Constantes.TiposEntidadesBuscables, _
                              ByVal DataRowsCollection As ArrayList)
         Dim filaColegiado As DataRow
         Dim oDocumento As Documento
@@ -880,7 +880,7 @@ Public Class FormFichaColegiadosDocumentoCode
 
     'Objetivo: Mostrar el formulario de búsqueda avanzada
     'Parámetros de entrada: entidad a buscar
-    Friend Sub PanelBusquedaSencillaColegiados_MostrarBusquedaAvanzada(ByVal iEntidad As Constantes.TiposEntidadesBuscables)
+    Friend Sub PanelBusquedaSencillaColegiados_MostrarBusquedaAvanzada(ByVal iEntidad As ComponentesDeServidor.Constantes.TiposEntidadesBuscables)
         Try
             oGestorBusquedaAvanzada = New GestorBusquedaAvanzada(m_frm, iEntidad, EstadoDeUsuario.UsuarioConectado)
             oGestorBusquedaAvanzada.MostrarFiltros()
@@ -915,7 +915,7 @@ Public Class FormFichaColegiadosDocumentoCode
 
     'Objetivo: Trasladar el resultado seleccionado
     'Parámetros de entrada entidad elegida y resultados de búsqueda
-    Private Sub oGestorBusquedaAvanzada_DataSelected(ByVal iEntidadBuscable As Constantes.TiposEntidadesBuscables, _
+    Private Sub oGestorBusquedaAvanzada_DataSelected(ByVal iEntidadBuscable As ComponentesDeServidor.Constantes.TiposEntidadesBuscables, _
                                                      ByVal DataRowsCollection As System.Collections.ArrayList) Handles oGestorBusquedaAvanzada.DataSelected
         Try
             DataSelected(iEntidadBuscable, DataRowsCollection)
@@ -1085,7 +1085,7 @@ Public Class FormFichaColegiadosDocumentoCode
                     ' needs the compatibility checkbox to be checked before the architect is
                     ' loaded.
                     If m_frm.WinButtonAceptar.Enabled Then
-                        If Not Constantes.TORNERA Then
+                        If Not ComponentesDeServidor.Constantes.TORNERA Then
                             'Se muestran diferentes avisos
                             If Me.m_dSetDatosColegiado.Tables("InfoIncompatibilidades").Rows.Count > 0 Then
                                 For i = 0 To m_dSetDatosColegiado.Tables("InfoIncompatibilidades").Rows.Count - 1
@@ -1132,12 +1132,12 @@ Public Class FormFichaColegiadosDocumentoCode
                             'si el estatus laboral no es el de ejerciente
                             sCadena = ""
 
-                            If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_colegial") = CType(Constantes.TiposEstatusColegial.BAJA, Constantes.TiposEstatusColegial) Then
+                            If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_colegial") = CType(ComponentesDeServidor.Constantes.TiposEstatusColegial.BAJA, ComponentesDeServidor.Constantes.TiposEstatusColegial) Then
                                 sCadena = " - " & ResourcesPool.GetString("TextMensajeColegiadoDeBaja") & vbNewLine
                             End If
 
-                            If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") <> CType(Constantes.TiposEstatusLaboral.EJERCIENTE, Constantes.TiposEstatusLaboral) Then
-                                If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") = CType(Constantes.TiposEstatusLaboral.NOEJERCIENTE, Constantes.TiposEstatusLaboral) Then
+                            If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") <> CType(ComponentesDeServidor.Constantes.TiposEstatusLaboral.EJERCIENTE, ComponentesDeServidor.Constantes.TiposEstatusLaboral) Then
+                                If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") = CType(ComponentesDeServidor.Constantes.TiposEstatusLaboral.ActivoNoEjerciente, ComponentesDeServidor.Constantes.TiposEstatusLaboral) Then
                                     sCadena = sCadena & " - " & ResourcesPool.GetString("TextMensajeColegiadoActivoNoejerciente") & vbNewLine
                                 Else
                                     sCadena = sCadena & " - " & ResourcesPool.GetString("TextMensajeColegiadoNoActivo") & vbNewLine
@@ -1151,7 +1151,7 @@ Public Class FormFichaColegiadosDocumentoCode
                                 sCadena = sCadena & " - " & ResourcesPool.GetString("TextMensajeColegiadoMoroso") & vbNewLine
                             End If
 
-                            If m_dSetDatosColegiado.Tables("InfoDescuentosPersonales").Select("identificador_descuento=" & CStr(Constantes.tiposDescuentosPersonales.UNIVERSIDAD) & "").GetLength(0) > 0 Then
+                            If m_dSetDatosColegiado.Tables("InfoDescuentosPersonales").Select("identificador_descuento=" & CStr(ComponentesDeServidor.Constantes.iTiposConceptosEconomicos.TipoDescuentoUniversidad) & "").GetLength(0) > 0 Then
                                 sCadena = sCadena & " - " & ResourcesPool.GetString("TextMensajeColegiadoConvenioUniversidad") & vbNewLine
                             End If
 
@@ -1164,7 +1164,7 @@ Public Class FormFichaColegiadosDocumentoCode
 
                             'Mostramos aviso de que el tesorero ha bloqueado al colegiado para documentos.
                             'Solo ejecutamos esto para los casos distintos de TORNERA
-                            If Not Constantes.TORNERA Then
+                            If Not ComponentesDeServidor.Constantes.TORNERA Then
                                 If Me.m_dSetDatosColegiado.Tables("VisadoBloqueadoTesoreria") IsNot Nothing Then
                                     If Me.m_dSetDatosColegiado.Tables("VisadoBloqueadoTesoreria").Rows.Count > 0 Then
                                         sCadena &= " - " & ResourcesPool.GetString("TextMessageColegiadoBloqueadoTesoreriaParaDocumento")
@@ -1188,15 +1188,15 @@ Public Class FormFichaColegiadosDocumentoCode
                                         sCadena = ""
                                         If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows.Count > 0 AndAlso _
                                            Not Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_colegial") Is System.DBNull.Value Then
-                                            If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_colegial") = Constantes.TiposEstatusColegial.BAJA Then
+                                            If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_colegial") = ComponentesDeServidor.Constantes.TiposEstatusColegial.BAJA Then
                                                 sCadena = " - " & ResourcesPool.GetString("TextMensajeColegiadoDeBaja") & vbNewLine
                                             End If
                                         End If
 
                                         If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows.Count > 0 AndAlso _
                                             Not Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") Is System.DBNull.Value Then
-                                            If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") <> Constantes.TiposEstatusLaboral.EJERCIENTE Then
-                                                If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") = Constantes.TiposEstatusLaboral.NOEJERCIENTE Then
+                                            If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") <> ComponentesDeServidor.Constantes.TiposEstatusLaboral.EJERCIENTE Then
+                                                If Me.m_dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") = ComponentesDeServidor.Constantes.TiposEstatusLaboral.ActivoNoEjerciente Then
                                                     sCadena = sCadena & " - " & ResourcesPool.GetString("TextMensajeColegiadoActivoNoejerciente") & vbNewLine
                                                 Else
                                                     sCadena = sCadena & " - " & ResourcesPool.GetString("TextMensajeColegiadoNoActivo") & vbNewLine
@@ -1254,8 +1254,8 @@ Public Class FormFichaColegiadosDocumentoCode
         Dim oCacheBDCliente As New CacheBDCliente
         Dim dSetFunciones As DataSet
 
-        Dim itipoGrupo As Constantes.tiposGrupostematicos
-        Dim itipoAutorizacion As Constantes.tiposAutorizacionMunicipal
+        Dim itipoGrupo As ComponentesDeServidor.Constantes.tiposGrupostematicos
+        Dim itipoAutorizacion As ComponentesDeServidor.Constantes.tiposAutorizacionMunicipal
         Dim iTipoFase As Integer
 
         dSetFunciones = New DataSet
@@ -1402,7 +1402,7 @@ Public Class FormFichaColegiadosDocumentoCode
             ' A person has no firm members to choose from, so the signers checkbox is hidden.
             m_frm.WinCheckBoxColegiadosFirmantes.Visible = False
 
-            m_frm.UcDatosPersona1.ChangeDisplayMode(DisplayModes.Preview)
+            m_frm.UcDatosPersona1.ChangeDisplayMode(DisplayModes.View)
 
         Catch ex As Generic.Log.LogSavedException
             'Se propaga el error. No se registra en el log porque el error
@@ -1610,12 +1610,12 @@ Public Class FormFichaColegiadosDocumentoCode
     Private Sub SeleccionarValoresPorDefectoEnComponentes()
         Try
             ' Busqueda combos
-            m_frm.PanelBusquedaSencillaColegiados.EntidadABuscar = Constantes.TiposEntidadesBuscables.COLEGIADO
+            m_frm.PanelBusquedaSencillaColegiados.EntidadABuscar = ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Arquitectos
             m_frm.PanelBusquedaSencillaColegiados.HabilitaRetornoParaBuscar = True
             m_frm.UcDatosPersona1.WinCheckBoxArquitecto.Checked = True
             m_frm.WinCheckBoxPorcentajeEquitativo.Checked = True
             m_frm.WinCheckBoxColegiadosFirmantes.Visible = False
-            m_frm.UcDatosPersona1.ChangeDisplayMode(DisplayModes.Preview)
+            m_frm.UcDatosPersona1.ChangeDisplayMode(DisplayModes.View)
         Catch ex As Generic.Log.LogSavedException
             'Se propaga el error. No se registra en el log porque el error
             'original ya ha quedado registrado
@@ -1663,10 +1663,10 @@ Public Class FormFichaColegiadosDocumentoCode
             ' Locks the personal data in preview, keeps the characteristics editable, and
             ' disables Accept.
             m_frm.WinButtonAceptar.Enabled = False
-            m_frm.UcDatosPersona1.ChangeDisplayMode(DisplayModes.Preview)
-            m_frm.UcDatosOrganismo1.ChangeDisplayMode(DisplayModes.Preview)
-            m_frm.WinGroupCaracteristicasColegiado.ChangeDisplayMode(DisplayModes.Edition)
-            m_frm.WinCheckBoxPorcentajeEquitativo.ChangeDisplayMode(DisplayModes.Edition)
+            m_frm.UcDatosPersona1.ChangeDisplayMode(DisplayModes.View)
+            m_frm.UcDatosOrganismo1.ChangeDisplayMode(DisplayModes.View)
+            m_frm.WinGroupCaracteristicasColegiado.ChangeDisplayMode(DisplayModes.Edit)
+            m_frm.WinCheckBoxPorcentajeEquitativo.ChangeDisplayMode(DisplayModes.Edit)
         Catch ex As Generic.Log.LogSavedException
             'Se propaga el error. No se registra en el log porque el error
             'original ya ha quedado registrado
@@ -1856,7 +1856,7 @@ Public Class FormFichaColegiadosDocumentoCode
                 obj.DardeAltaColegiadoDeDocumento(m_iIdExpediente, m_iIdDocumento, iIdColegiado, m_iIdsFunciones, _
                                                   iPorcentaje, iIdGestionCobro, dTableDameColegiadosSociedad(), _
                                                   EstadoDeUsuario.CodigoDelegacion, m_frm.WinCheckBoxPorcentajeEquitativo.Checked, _
-                                                  EstadoDeUsuario.UsuarioConectado)
+                                                  New Object() {EstadoDeUsuario.UsuarioConectado})
 
                 ' This counter is what WinButtonCancelar_Click reads to decide whether to ask
                 ' before closing with no architects added.
@@ -1988,7 +1988,7 @@ Public Class FormFichaColegiadosDocumentoCode
                                                "Tipos_documentos_Funciones_colegiados", _
                                                "id_Funcion", _
                                                ResourcesPool.ActualLanguage, _
-                                               "Tipos_documentos_Funciones_colegiados.id_funcion>=" & CStr(Constantes.TiposFuncionesColegiados.DIRECTOR_PROFESIONAL_EN_SEGURIDAD_Y_SALUD), _
+                                               "Tipos_documentos_Funciones_colegiados.id_funcion>=" & CStr(ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.CoordinadorSeguridadSalud), _
                                                "Tipos_documentos_Funciones_colegiados.id_funcion")
 
             Else
@@ -1996,7 +1996,7 @@ Public Class FormFichaColegiadosDocumentoCode
                                                "Tipos_documentos_Funciones_colegiados", _
                                                "id_Funcion", _
                                                ResourcesPool.ActualLanguage, _
-                                               "Tipos_documentos_Funciones_colegiados.id_funcion<" & CStr(Constantes.TiposFuncionesColegiados.DIRECTOR_PROFESIONAL_EN_SEGURIDAD_Y_SALUD), _
+                                               "Tipos_documentos_Funciones_colegiados.id_funcion<" & CStr(ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.CoordinadorSeguridadSalud), _
                                                "Tipos_documentos_Funciones_colegiados.id_funcion")
             End If
 

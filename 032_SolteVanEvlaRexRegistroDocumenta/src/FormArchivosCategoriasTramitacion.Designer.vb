@@ -80,7 +80,7 @@ Partial Class FormArchivosCategoriasTramitacion
         '
         Me.ComboBoxTipoDocumentacionEntregada.AllowChangeColor = False
         Me.ComboBoxTipoDocumentacionEntregada.AutoComplete = False
-        Me.ComboBoxTipoDocumentacionEntregada.CurrentEditionMode = Gui.EditionModes.Query
+        Me.ComboBoxTipoDocumentacionEntregada.CurrentEditionMode = Gui.EditionModes.None
         Me.ComboBoxTipoDocumentacionEntregada.DisplayMember = Nothing
         Me.ComboBoxTipoDocumentacionEntregada.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.ComboBoxTipoDocumentacionEntregada.Items.AddRange(New Object() {"Obra non iniciada. Non se asume ningunha obra", "Entregarase certificación a maior brevidade", "Achégase certificación de obras asumidas"})
@@ -123,7 +123,7 @@ Partial Class FormArchivosCategoriasTramitacion
         'WinTextBoxObservaciones
         '
         Me.WinTextBoxObservaciones.AllowChangeColor = False
-        Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.Query
+        Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxObservaciones.DecimalNumber = CType(0, Decimal)
         Me.WinTextBoxObservaciones.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxObservaciones.Location = New System.Drawing.Point(192, 143)
@@ -309,7 +309,7 @@ Partial Class FormArchivosCategoriasTramitacion
         '
         Me.ComboBoxEntidadTramite.AllowChangeColor = False
         Me.ComboBoxEntidadTramite.AutoComplete = False
-        Me.ComboBoxEntidadTramite.CurrentEditionMode = Gui.EditionModes.Query
+        Me.ComboBoxEntidadTramite.CurrentEditionMode = Gui.EditionModes.None
         Me.ComboBoxEntidadTramite.DisplayMember = Nothing
         Me.ComboBoxEntidadTramite.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxEntidadTramite.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -158,7 +158,7 @@ Public Class FormArchivosCategoriasTramitacion
             ' This fixed title replaces the resource-keyed GroupBoxTramite title for the Traspaso
             ' type only. It has to run after SetResourceKeys or the keyed text would be written
             ' over it.
-            If Me.m_iIdTipoTramitacion = ComponentesDeServidor.Constantes.TiposCategoriasArchivos.Traspaso Then Me.GroupBoxTramite.text = "Tipo de Cese"
+            If Me.m_iIdTipoTramitacion = ComponentesDeServidor.Constantes.TiposCategoriasArchivos.RenunciasFunciones Then Me.GroupBoxTramite.text = "Tipo de Cese"
 
 
         Catch ex As Generic.Log.LogSavedException

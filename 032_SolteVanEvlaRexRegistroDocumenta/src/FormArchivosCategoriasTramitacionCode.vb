@@ -53,7 +53,7 @@ Public Class FormArchivosCategoriasTramitacionCode
     '
     Private m_iIdExpediente As Integer
     Private m_iIdDocumento As Integer
-    Private m_iIdTipotramitacion As Constantes.TiposCategoriasArchivos
+    Private m_iIdTipotramitacion As ComponentesDeServidor.Constantes.TiposCategoriasArchivos
     Friend m_sCodExpediente As String
     Private m_iIdObjetoAvisable As Integer
     Private m_iIdTipoDocumentoTitulo As Integer
@@ -79,7 +79,7 @@ Public Class FormArchivosCategoriasTramitacionCode
                    ByVal iIdDocumento As Integer, _
                    ByVal sCodExpediente As String, _
                    ByVal iIdObjetoAvisable As Integer, _
-                   ByVal iTipoTramitacion As Constantes.TiposCategoriasArchivos, _
+                   ByVal iTipoTramitacion As ComponentesDeServidor.Constantes.TiposCategoriasArchivos, _
                    ByVal iIdTipoDocumentoTitulo As Integer, _
                    ByVal iIdDelegacionTramite As Integer, _
                    ByRef frm As FormArchivosCategoriasTramitacion)
@@ -118,7 +118,7 @@ Public Class FormArchivosCategoriasTramitacionCode
                 m_bLenguajeCargado = True
                 m_iCurrentLanguage = Generic.Resources.ResourcesPool.ActualLanguage
                 '
-                If m_iIdTipotramitacion = Constantes.TiposCategoriasArchivos.Renuncias Then
+                If m_iIdTipotramitacion = ComponentesDeServidor.Constantes.TiposCategoriasArchivos.Renuncias Then
                     m_frmForm.GroupBoxTramite.Text = ""
                 End If
             End If
@@ -176,7 +176,7 @@ Public Class FormArchivosCategoriasTramitacionCode
                                                                                    oListConOpcionesActivadas, _
                                                                                    m_frmForm.checkboxAviso.Checked, _
                                                                                    IIf(m_frmForm.ComboBoxTipoDocumentacionEntregada.SelectedIndex <> -1, New Number(m_frmForm.ComboBoxTipoDocumentacionEntregada.SelectedIndex), New Number(Nothing)), _
-                                                                                   m_frmForm.WinTextBoxObservaciones.Text.Trim, EstadoDeUsuario.UsuarioConectado)
+                                                                                   m_frmForm.WinTextBoxObservaciones.Text.Trim, New Object() {EstadoDeUsuario.UsuarioConectado})
                     '
                 Else
 
@@ -186,7 +186,7 @@ Public Class FormArchivosCategoriasTramitacionCode
                                                                                    Nothing, _
                                                                                    m_frmForm.checkboxAviso.Checked, _
                                                                                    IIf(m_frmForm.ComboBoxTipoDocumentacionEntregada.SelectedIndex <> -1, New Number(m_frmForm.ComboBoxTipoDocumentacionEntregada.SelectedIndex), New Number(Nothing)), _
-                                                                                   m_frmForm.WinTextBoxObservaciones.Text.Trim, EstadoDeUsuario.UsuarioConectado)
+                                                                                   m_frmForm.WinTextBoxObservaciones.Text.Trim, New Object() {EstadoDeUsuario.UsuarioConectado})
 
                     '
                 End If
@@ -298,8 +298,8 @@ Public Class FormArchivosCategoriasTramitacionCode
                     ' Linking to the document structure is allowed only for electronic documents
                     ' with a complete submission. A paper document switches the form back to plain
                     ' file upload by unchecking CheckBoxEstrDoc.
-                    If oDocumento.DameValorCampoEnDocumento(m_iIdExpediente, m_iIdDocumento, "Id_Tratamiento_formato") = Constantes.TiposFormatos.Electrónico Then
-                        If oDocumento.DameValorCampoEnDocumento(m_iIdExpediente, m_iIdDocumento, "enviocompleto") = Constantes.TiposEnvio.Completo Then
+                    If oDocumento.DameValorCampoEnDocumento(m_iIdExpediente, m_iIdDocumento, "Id_Tratamiento_formato") = ComponentesDeServidor.Constantes.TiposFormatos.Electronico Then
+                        If oDocumento.DameValorCampoEnDocumento(m_iIdExpediente, m_iIdDocumento, "enviocompleto") = ComponentesDeServidor.Constantes.TiposEnvio.Completo Then
                             Dim oFormEstructuraDocumental As FormEstructuraDocumentalSeleccionArbol
                             oFormEstructuraDocumental = New FormEstructuraDocumentalSeleccionArbol(m_iIdExpediente, m_iIdDocumento, 1)
                             If oFormEstructuraDocumental.ShowDialog = Windows.Forms.DialogResult.OK Then
@@ -359,8 +359,8 @@ Public Class FormArchivosCategoriasTramitacionCode
         Dim frmAM As FormAvisosManuales
 
         Try
-            frmAM = New FormAvisosManuales(m_sCodExpediente, m_iIdExpediente, m_iIdDocumento, Constantes.ETipoSerie.SinDefinir, _
-                                           Constantes.EReceptoresAvisosManuales.SinDefinir, _
+            frmAM = New FormAvisosManuales(m_sCodExpediente, m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.Constantes.ETipoSerie.Ninguna, _
+                                           ComponentesDeServidor.Constantes.EReceptoresAvisosManuales.Otros, _
                                            m_frmForm.m_iIdTipoFormato, m_frmForm.m_iIdTipoDocumentoTitulo, m_frmForm.m_iIdDelegacionTramite)
             RaiseEvent FormShow(frmAM, True)
 
@@ -627,7 +627,7 @@ Public Class FormArchivosCategoriasTramitacionCode
                         Next
                     End If
 
-                    oDocumento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ConstantesRegistro.EstadosDocumento.RevAdm, EstadoDeUsuario.UsuarioConectado)
+                    oDocumento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ConstantesRegistro.EstadosDocumento.PendienteAprobadoAdministrativo, New Object() {EstadoDeUsuario.UsuarioConectado})
                     m_frmForm.WinMenuRevisionAdm.PictureVisible = True
                 End If
             Else
@@ -771,7 +771,7 @@ Public Class FormArchivosCategoriasTramitacionCode
             'Se activan y desactivan los controles dependiendo de los datos cargados 
             InicializarControles()
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 'solo se comprueba la primera autoria en tramitación
                 ComprobarPrimeraAutoria()
             End If
@@ -811,9 +811,9 @@ Public Class FormArchivosCategoriasTramitacionCode
 
         Try
 
-            If m_frmForm.m_iIdTipoTramitacion <> Constantes.TiposCategoriasArchivos.Renuncias Then
-                frmAM = New FormAvisosManuales(m_sCodExpediente & "," & m_iIdDocumento.ToString, m_iIdExpediente, m_iIdDocumento, Constantes.ETipoSerie.SinDefinir, _
-                                             Constantes.EReceptoresAvisosManuales.DevienteDeUnExpediente, Constantes.TiposFormatos.Papel, m_iIdTipoDocumentoTitulo, m_iIdDelegacionTramite)
+            If m_frmForm.m_iIdTipoTramitacion <> ComponentesDeServidor.Constantes.TiposCategoriasArchivos.Renuncias Then
+                frmAM = New FormAvisosManuales(m_sCodExpediente & "," & m_iIdDocumento.ToString, m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.Constantes.ETipoSerie.Ninguna, _
+                                             ComponentesDeServidor.Constantes.EReceptoresAvisosManuales.Otros, ComponentesDeServidor.Constantes.TiposFormatos.Papel, m_iIdTipoDocumentoTitulo, m_iIdDelegacionTramite)
                 RaiseEvent FormShow(frmAM, True)
             Else
                 GestionarAvisosRenuncias()
@@ -836,9 +836,9 @@ Public Class FormArchivosCategoriasTramitacionCode
             oDocumento = New Documento
             ' The state and the workflow entry are added together, and only when the document is
             ' not yet in DocumentoPuestoEnTramitado, so repeating the action adds nothing.
-            If Not oDocumento.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ConstantesRegistro.EstadosDocumento.DocumentoPuestoEnTramitado) Then
-                oDocumento.InsertarEstadoDocumento(Nothing, m_iIdDocumento, m_iIdExpediente, ConstantesRegistro.EstadosDocumento.DocumentoPuestoEnTramitado, EstadoDeUsuario.UsuarioConectado)
-                oDocumento.InsertarObjetoProceso(m_iIdDocumento, m_iIdExpediente, ConstantesRegistro.EstadosWorkflow.Pendientemodificaciontécnico, EstadoDeUsuario.UsuarioConectado)
+            If Not oDocumento.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ConstantesRegistro.EstadosDocumento.Tramitado) Then
+                oDocumento.InsertarEstadoDocumento(Nothing, m_iIdDocumento, m_iIdExpediente, ConstantesRegistro.EstadosDocumento.Tramitado, New Object() {EstadoDeUsuario.UsuarioConectado})
+                oDocumento.InsertarObjetoProceso(m_iIdDocumento, m_iIdExpediente, ConstantesRegistro.EstadosWorkflow.PendienteModificacionTecnica, New Object() {EstadoDeUsuario.UsuarioConectado})
 
             End If
         Catch ex As Generic.Log.LogSavedException
@@ -855,7 +855,7 @@ Public Class FormArchivosCategoriasTramitacionCode
         Dim oFormIncidenciaDocNuevo As FormIncidenciasDocumentoNuevo
 
         Try
-            oFormIncidenciaDocNuevo = New FormIncidenciasDocumentoNuevo(m_iIdExpediente, m_iIdDocumento, Constantes.TiposFormatos.Papel, m_iIdTipoDocumentoTitulo, m_iIdDelegacionTramite)
+            oFormIncidenciaDocNuevo = New FormIncidenciasDocumentoNuevo(m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.Constantes.TiposFormatos.Papel, m_iIdTipoDocumentoTitulo, m_iIdDelegacionTramite)
             oFormIncidenciaDocNuevo.CodigoDocumento = m_sCodExpediente
             ' Closing the incident form reloads this window so the incidents menu reflects the
             ' change.
@@ -885,9 +885,9 @@ Public Class FormArchivosCategoriasTramitacionCode
 
             ' Only CFO and Renuncias set sConfig. For any other category it stays Nothing,
             ' Path.Combine throws on a Nothing argument, and the load fails.
-            If m_iIdTipotramitacion = Constantes.TiposCategoriasArchivos.CFO Then
+            If m_iIdTipotramitacion = ComponentesDeServidor.Constantes.TiposCategoriasArchivos.CFO Then
                 sConfig = System.Configuration.ConfigurationSettings.AppSettings.Get("DirectorioDocumentacionCFO")
-            ElseIf m_iIdTipotramitacion = Constantes.TiposCategoriasArchivos.Renuncias Then
+            ElseIf m_iIdTipotramitacion = ComponentesDeServidor.Constantes.TiposCategoriasArchivos.Renuncias Then
                 sConfig = System.Configuration.ConfigurationSettings.AppSettings.Get("DirectorioDocumentacionRenuncias")
             End If
 
@@ -926,7 +926,7 @@ Public Class FormArchivosCategoriasTramitacionCode
             HabilitarBotones(False)
 
             ' A tarificado document disables Editar.
-            If oDocumento.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ConstantesRegistro.EstadosDocumento.tarificado) Then
+            If oDocumento.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ConstantesRegistro.EstadosDocumento.DatosEconomicosIntroducidos) Then
                 m_frmForm.WinMenuEditar.Enabled = False
             End If
 
@@ -937,7 +937,7 @@ Public Class FormArchivosCategoriasTramitacionCode
                 m_frmForm.WinMenuEditar.Enabled = True
             End If
 
-            m_frmForm.GroupBoxTramite.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_frmForm.GroupBoxTramite.ChangeDisplayMode(DisplayModes.View)
 
         Catch ex As Generic.Log.LogSavedException
             Throw ex
@@ -961,7 +961,7 @@ Public Class FormArchivosCategoriasTramitacionCode
             If Not m_frmForm.buttonGuardar.Enabled Then
 
                 'Se habilitan los botones
-                If Not oDocumento.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ConstantesRegistro.EstadosDocumento.tarificado) Then
+                If Not oDocumento.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ConstantesRegistro.EstadosDocumento.DatosEconomicosIntroducidos) Then
                     'el documento no ha sido tarificado se puede editar 
                     HabilitarBotones(True)
                 Else
@@ -1094,7 +1094,7 @@ Public Class FormArchivosCategoriasTramitacionCode
 
             ' Every filler called after this reads m_dSetDatosDocumento, so this must run first.
             ' SelectedValue is Nothing when the document has no colegiados.
-            m_dSetDatosDocumento = oDocumento.GetInfoTramitacion(m_iIdExpediente, m_iIdDocumento, ResourcesPool.ActualLanguage, Constantes.TiposCategoriasArchivos.Renuncias, m_frmForm.ComboBoxEntidadTramite.SelectedValue)
+            m_dSetDatosDocumento = oDocumento.GetInfoTramitacion(m_iIdExpediente, m_iIdDocumento, ResourcesPool.ActualLanguage, ComponentesDeServidor.Constantes.TiposCategoriasArchivos.Renuncias, m_frmForm.ComboBoxEntidadTramite.SelectedValue)
             ' Working on copies keeps the RowFilter changes made later on m_dtTiposArchivos and
             ' m_dtArchivos away from the tables inside m_dSetDatosDocumento.
             m_dtTiposArchivos = m_dSetDatosDocumento.Tables(TABLA_TIPOS_ARCHIVOS).Copy
@@ -1174,8 +1174,8 @@ Public Class FormArchivosCategoriasTramitacionCode
                 If drTiposRenuncias_Funciones.GetLength(0) > 0 Then
                     'las renuncias/funciones entregadas se visualizan mostrando el checked_box lleno 
                     m_frmForm.CheckedListBoxTiposRenuncia.SetItemCheckState(i, CheckState.Checked)
-                    'Si columna "id_tipo_renuncia_funcion" del datarow es igual Constantes.TiposRenunciasFunciones.Otros se rellena el campo observaciones  
-                    If drTiposRenuncias_Funciones(0)("id_tipo_renuncia_funcion") = Constantes.TiposRenunciasFunciones.Otros Then
+                    'Si columna "id_tipo_renuncia_funcion" del datarow es igual ComponentesDeServidor.Constantes.TiposRenunciasFunciones.Otros se rellena el campo observaciones  
+                    If drTiposRenuncias_Funciones(0)("id_tipo_renuncia_funcion") = ComponentesDeServidor.Constantes.TiposRenunciasFunciones.Otros Then
                         ' on hi ha opcions
                         m_frmForm.WinTextBoxObservaciones.Text = CType(drTiposRenuncias_Funciones(0)("observaciones"), String)
                     End If
@@ -1207,7 +1207,7 @@ Public Class FormArchivosCategoriasTramitacionCode
             ' buttonGuardar saves SelectedIndex back. The combo items must therefore stay in id
             ' order starting at 0: id 2 selects the third item. An id past the last item makes the
             ' SelectedIndex setter throw.
-            If m_frmForm.m_iIdTipoTramitacion = Constantes.TiposCategoriasArchivos.Renuncias Then
+            If m_frmForm.m_iIdTipoTramitacion = ComponentesDeServidor.Constantes.TiposCategoriasArchivos.Renuncias Then
                 'se muestra el combo de la documentación entregada
                 m_frmForm.ComboBoxTipoDocumentacionEntregada.Visible = True
 
@@ -1405,7 +1405,7 @@ Public Class FormArchivosCategoriasTramitacionCode
             End If
 
             'Descomprime archivo zip. se obtiene el archivo de la ruta donde se descomprimen los bytes del zip 
-            Utilidades.UnzipResponse(sPathToZip, sFullPathToWrite)
+            ComponentesDeServidor.Utilidades.UnzipResponse(sPathToZip, sFullPathToWrite)
 
             bResult = True
 

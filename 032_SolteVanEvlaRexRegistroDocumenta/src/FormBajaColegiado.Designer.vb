@@ -105,7 +105,7 @@ Partial Public Class FormBajaColegiado
         '
         Me.comboTipoBaja.AllowChangeColor = False
         Me.comboTipoBaja.AutoComplete = False
-        Me.comboTipoBaja.CurrentEditionMode = Gui.EditionModes.Change
+        Me.comboTipoBaja.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTipoBaja.DisplayMember = Nothing
         Me.comboTipoBaja.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoBaja.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -143,7 +143,7 @@ Public Class FormBajaColegiadoCode
             End If
 
             Dim oD As New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
-            oD.DarDeBajaColegiadoDeDocumento(m_iIdExpediente, m_iIdDocumento, iColegiado, m_frm.WinCheckBoxPasarAlHistorico.Checked, iTipoBaja, EstadoDeUsuario.UsuarioConectado)
+            oD.DarDeBajaColegiadoDeDocumento(m_iIdExpediente, m_iIdDocumento, iColegiado, m_frm.WinCheckBoxPasarAlHistorico.Checked, iTipoBaja, New Object() {EstadoDeUsuario.UsuarioConectado})
             ' The row is removed only after the server call returns. If that call throws, the
             ' list stays unchanged.
             m_frm.listViewColegiados.Items.RemoveAt(m_frm.listViewColegiados.SelectedIndices.Item(0))
@@ -208,9 +208,9 @@ Public Class FormBajaColegiadoCode
             If m_frm.WinCheckBoxPasarAlHistorico.Checked Then
                 ' The removal type can be edited only when archiving. The accept state is then
                 ' re-evaluated because its rule depends on this checkbox.
-                m_frm.comboTipoBaja.CurrentEditionMode = Gui.EditionModes.Writting
+                m_frm.comboTipoBaja.CurrentEditionMode = Gui.EditionModes.NotMandatory
             Else
-                m_frm.comboTipoBaja.CurrentEditionMode = Gui.EditionModes.NoWritting
+                m_frm.comboTipoBaja.CurrentEditionMode = Gui.EditionModes.None
             End If
             CheckEverythingSelected()
 

@@ -29,7 +29,7 @@ Partial Class FormBajaEncargante
     Private Sub InitializeComponent()
         Me.listViewEncargantes = New Gui.Forms.WinListView()
         Me.labelSeleccioneEncargante = New Gui.Forms.WinLabel()
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo()
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo()
         Me.buttonCancelar = New Gui.Forms.WinButton()
         Me.buttonAceptar = New Gui.Forms.WinButton()
         Me.WinCheckBoxPasarAlHistorico = New Gui.Forms.WinCheckBox()

@@ -209,12 +209,12 @@ Public Class FormBajaEncarganteCode
                 ' operation.
                 If CType(m_frm.listViewEncargantes.Items(m_frm.listViewEncargantes.SelectedItems.Item(0).Index).SubItems(iColumns.idRepresentante).Text(), Double) = 0 Then
                     iIdEncargante = CType(m_frm.listViewEncargantes.Items(m_frm.listViewEncargantes.SelectedItems.Item(0).Index).SubItems(iColumns.idEncargante).Text(), Integer)
-                    oDocs.DarDeBajaEncarganteDeDocumento(m_iIdExpediente, m_iIdDocumento, iIdEncargante, m_frm.WinCheckBoxPasarAlHistorico.Checked, EstadoDeUsuario.UsuarioConectado)
+                    oDocs.DarDeBajaEncarganteDeDocumento(m_iIdExpediente, m_iIdDocumento, iIdEncargante, m_frm.WinCheckBoxPasarAlHistorico.Checked, New Object() {EstadoDeUsuario.UsuarioConectado})
                 Else
                     iIdRepresentante = CType(m_frm.listViewEncargantes.Items(m_frm.listViewEncargantes.SelectedItems.Item(0).Index).SubItems(iColumns.idRepresentante).Text(), Integer)
                     ' The history check box only applies to clients; a representative is
                     ' removed without it.
-                    oDocs.DarDeBajaRepresentanteDeDocumento(m_iIdExpediente, m_iIdDocumento, iIdRepresentante, EstadoDeUsuario.UsuarioConectado)
+                    oDocs.DarDeBajaRepresentanteDeDocumento(m_iIdExpediente, m_iIdDocumento, iIdRepresentante, New Object() {EstadoDeUsuario.UsuarioConectado})
                 End If
 
                 ' The removed row is dropped from the list locally instead of reloading from

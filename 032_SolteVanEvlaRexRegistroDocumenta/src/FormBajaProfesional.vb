@@ -49,23 +49,23 @@ Public Class FormBajaProfesional
         Try
             Me.m_oFrmCode.OnLoad()
         Catch exLog As LogSavedException
-            Gui.Forms.WinMsgForm.ShowError(DefaultError, exLog.Message)
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError, exLog.Message)
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
-            Gui.Forms.WinMsgForm.ShowError(DefaultError)
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
 
     End Sub
 
-    Public Sub SetResourceKeys()
+    Public Sub SetResourceKeys() Implements IResourceKeys.SetResourceKeys
 
         Try
             Me.m_oFrmCode.SetResourceKeys()
         Catch exLog As LogSavedException
-            Gui.Forms.WinMsgForm.ShowError(DefaultError, exLog.Message)
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError, exLog.Message)
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
-            Gui.Forms.WinMsgForm.ShowError(DefaultError)
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
 
     End Sub
@@ -77,10 +77,10 @@ Public Class FormBajaProfesional
         Try
             Me.m_oFrmCode.CheckEverythingSelected()
         Catch exLog As LogSavedException
-            Gui.Forms.WinMsgForm.ShowError(DefaultError, exLog.Message)
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError, exLog.Message)
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
-            Gui.Forms.WinMsgForm.ShowError(DefaultError)
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub
 
@@ -88,10 +88,10 @@ Public Class FormBajaProfesional
         Try
             Me.m_oFrmCode.buttonAceptar_Click()
         Catch exLog As LogSavedException
-            Gui.Forms.WinMsgForm.ShowError(DefaultError, exLog.Message)
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError, exLog.Message)
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
-            Gui.Forms.WinMsgForm.ShowError(DefaultError)
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub
 
@@ -99,10 +99,10 @@ Public Class FormBajaProfesional
         Try
             Me.Close()
         Catch exLog As LogSavedException
-            Gui.Forms.WinMsgForm.ShowError(DefaultError, exLog.Message)
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError, exLog.Message)
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
-            Gui.Forms.WinMsgForm.ShowError(DefaultError)
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub
 
@@ -110,10 +110,10 @@ Public Class FormBajaProfesional
         Try
             Me.m_oFrmCode.CheckEverythingSelected()
         Catch exLog As LogSavedException
-            Gui.Forms.WinMsgForm.ShowError(DefaultError, exLog.Message)
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError, exLog.Message)
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
-            Gui.Forms.WinMsgForm.ShowError(DefaultError)
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub
 
@@ -226,7 +226,7 @@ Public Class FormBajaProfesionalCode
                 ' from its text to Integer.
                 Dim iIdProfesional As Integer = m_frm.listViewProfesionales.Items(m_frm.listViewProfesionales.SelectedItems(0).Index).SubItems(iColumns.idProfesional).Text
 
-                oDoc.DarDeBajaProfesionalDeDocumento(m_iIdExpediente, m_iIdDocumento, iIdProfesional, EstadoDeUsuario.UsuarioConectado)
+                oDoc.DarDeBajaProfesionalDeDocumento(m_iIdExpediente, m_iIdDocumento, iIdProfesional, New Object() {EstadoDeUsuario.UsuarioConectado})
                 ' The row is removed from the list only after the server call returns, so if the
                 ' removal fails the professional stays listed.
                 m_frm.listViewProfesionales.Items.RemoveAt(m_frm.listViewProfesionales.SelectedIndices.Item(0))

@@ -113,7 +113,7 @@ Partial Class FormCFOTramitacion
         '
         Me.WinComboBoxExp.AllowChangeColor = False
         Me.WinComboBoxExp.AutoComplete = False
-        Me.WinComboBoxExp.CurrentEditionMode = Gui.EditionModes.mdShow
+        Me.WinComboBoxExp.CurrentEditionMode = Gui.EditionModes.None
         Me.WinComboBoxExp.DisplayMember = Nothing
         Me.WinComboBoxExp.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxExp.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -175,7 +175,7 @@ Partial Class FormCFOTramitacion
         '
         Me.ComboBoxEntidadTramite.AllowChangeColor = False
         Me.ComboBoxEntidadTramite.AutoComplete = False
-        Me.ComboBoxEntidadTramite.CurrentEditionMode = Gui.EditionModes.mdShow
+        Me.ComboBoxEntidadTramite.CurrentEditionMode = Gui.EditionModes.None
         Me.ComboBoxEntidadTramite.DisplayMember = Nothing
         Me.ComboBoxEntidadTramite.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxEntidadTramite.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -332,7 +332,7 @@ Partial Class FormCFOTramitacion
         '
         Me.dtpFechaEmision.AllowChangeColor = False
         Me.dtpFechaEmision.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtpFechaEmision.CurrentEditionMode = Gui.EditionModes.mdShow
+        Me.dtpFechaEmision.CurrentEditionMode = Gui.EditionModes.None
         Me.dtpFechaEmision.CustomFormat = "dd/MM/yyyy hh:mm:ss"
         Me.dtpFechaEmision.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtpFechaEmision.Format = System.Windows.Forms.DateTimePickerFormat.Custom
@@ -345,7 +345,7 @@ Partial Class FormCFOTramitacion
         '
         Me.dtpFechaSolicitud.AllowChangeColor = False
         Me.dtpFechaSolicitud.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtpFechaSolicitud.CurrentEditionMode = Gui.EditionModes.mdShow
+        Me.dtpFechaSolicitud.CurrentEditionMode = Gui.EditionModes.None
         Me.dtpFechaSolicitud.CustomFormat = "dd/MM/yyyy hh:mm:ss"
         Me.dtpFechaSolicitud.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtpFechaSolicitud.Format = System.Windows.Forms.DateTimePickerFormat.Custom
@@ -404,7 +404,7 @@ Partial Class FormCFOTramitacion
         'txtPrecio
         '
         Me.txtPrecio.AllowChangeColor = False
-        Me.txtPrecio.CurrentEditionMode = Gui.EditionModes.mdShow
+        Me.txtPrecio.CurrentEditionMode = Gui.EditionModes.None
         Me.txtPrecio.DecimalNumber = 0
         Me.txtPrecio.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtPrecio.Location = New System.Drawing.Point(645, 101)
@@ -439,7 +439,7 @@ Partial Class FormCFOTramitacion
         '
         Me.ComboBoxEstadoDiligencia.AllowChangeColor = False
         Me.ComboBoxEstadoDiligencia.AutoComplete = False
-        Me.ComboBoxEstadoDiligencia.CurrentEditionMode = Gui.EditionModes.mdShow
+        Me.ComboBoxEstadoDiligencia.CurrentEditionMode = Gui.EditionModes.None
         Me.ComboBoxEstadoDiligencia.DisplayMember = Nothing
         Me.ComboBoxEstadoDiligencia.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxEstadoDiligencia.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -471,7 +471,7 @@ Partial Class FormCFOTramitacion
         '
         Me.ComboBoxEntidadDiligencia.AllowChangeColor = False
         Me.ComboBoxEntidadDiligencia.AutoComplete = False
-        Me.ComboBoxEntidadDiligencia.CurrentEditionMode = Gui.EditionModes.mdShow
+        Me.ComboBoxEntidadDiligencia.CurrentEditionMode = Gui.EditionModes.None
         Me.ComboBoxEntidadDiligencia.DisplayMember = Nothing
         Me.ComboBoxEntidadDiligencia.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxEntidadDiligencia.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -299,7 +299,7 @@ Public Class FormCFOTramitacion
         ' permissions only shows up in a newly opened form. Without the permission the whole
         ' group is left out and WinMenuDenegarDiligencia stays Nothing.
         If (SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara( _
-            SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.DenegarDiligencias)) Then
+            SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.GestionYRegistroDeDocumentos)) Then
 
             'Menu Denegar diligencia
             m_WXPPopup = New WinXPContextMenu
@@ -315,9 +315,9 @@ Public Class FormCFOTramitacion
         ' WinMenuCopiarArchivosCfodeEstructura stays Nothing when the user has neither
         ' permission.
         If SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara( _
-        SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.CopiarArchivosCfoAdocumentacion) Or _
+        SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.GestorDocumental) Or _
         SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara( _
-        SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.AsignarDocumentacion) Then
+        SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.GestionYRegistroDeDocumentos) Then
 
             m_WXPPopup = New WinXPContextMenu
             m_WXPPopup.ResourceKeyForText = "TextVacio"

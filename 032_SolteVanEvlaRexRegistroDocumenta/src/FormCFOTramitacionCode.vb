@@ -367,13 +367,13 @@ Public Class FormCFOTramitacionCode
                 m_frmFormCFOTramitacion.labelConfirmacion.Visible = False
                 m_frmFormCFOTramitacion.pictureConfirmacion.Visible = False
                 m_frmFormCFOTramitacion.WinMenuRevisionTortafen.Text = Generic.Resources.ResourcesPool.GetString("TextRevisionTORTAFEN")
-                objDoc.BorraEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.TecnicoTORTAFEN_Revisado, EstadoDeUsuario.UsuarioConectado)
+                objDoc.BorraEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AceptadoTecnico, New Object() {EstadoDeUsuario.UsuarioConectado})
             Else
                 iOK_TORTAFEN = 1
                 m_frmFormCFOTramitacion.labelConfirmacion.Visible = True
                 m_frmFormCFOTramitacion.pictureConfirmacion.Visible = True
                 m_frmFormCFOTramitacion.WinMenuRevisionTortafen.Text = Generic.Resources.ResourcesPool.GetString("TextQuitarRevisionTORTAFEN")
-                objDoc.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.TecnicoTORTAFEN_Revisado, EstadoDeUsuario.UsuarioConectado)
+                objDoc.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AceptadoTecnico, New Object() {EstadoDeUsuario.UsuarioConectado})
             End If
             ' Both the document state and the OK_Tortafen flag in the procedure (trámite) row
             ' are written, because each is read in a different place. Each caller of
@@ -445,7 +445,7 @@ Public Class FormCFOTramitacionCode
                 ' the copy without being asked. Only users with that permission see the
                 ' question, and they can cancel. Cancelling does not stop the request: it goes
                 ' ahead without copying.
-                If Not PermisosUsuario.TienePermisosPara(Funcionalidades.CFO_Modificar_Plano_Agrupacion) _
+                If Not PermisosUsuario.TienePermisosPara(Funcionalidades.GestionYRegistroDeDocumentos) _
                 OrElse WinMsgForm.ShowQuestion(Generic.Resources.ResourcesPool.GetString("TextMessageActualizarDocumentacionCFOdesdeEstructuraDocumental"), MessageBoxButtons.OKCancel) = DialogResult.OK Then
                     doc.CopiarArchivosDeCfoDeEstructuraDocumentalADocumentacion(m_iIdExpediente, m_iIdDocumento, True)
                 End If
@@ -458,7 +458,7 @@ Public Class FormCFOTramitacionCode
             ' stays stored, and neither Refrescar nor the menu change runs. The same constant
             ' is used both as the template id and, cast, as the series.
             objAviso.GeneraAvisoCanal(iIdEntidad, m_iIdExpediente,
-                                      m_iIdDocumento, ComponentesDeServidor.Constantes.ETipoCanal.EMail, ComponentesDeServidor.Constantes.ETipoFormatoAviso.HTML, CType(ID_PLANTILLA_AVISO_DILIGENCIA, ComponentesDeServidor.Constantes.ETipoSerie),
+                                      m_iIdDocumento, ComponentesDeServidor.Constantes.ETipoCanal.CorreoElectronico, ComponentesDeServidor.Constantes.ETipoFormatoAviso.HTML, CType(ID_PLANTILLA_AVISO_DILIGENCIA, ComponentesDeServidor.Constantes.ETipoSerie),
                                       ID_PLANTILLA_AVISO_DILIGENCIA, False, EstadoDeUsuario.UsuarioConectado)
             Refrescar()
 
@@ -512,7 +512,7 @@ Public Class FormCFOTramitacionCode
         Try
 
             'Formaremos la ruta del archivo a borrar físicamente.
-            If m_iTipoFormato = ComponentesDeServidor.Constantes.TiposFormatos.Texto Then
+            If m_iTipoFormato = ComponentesDeServidor.Constantes.TiposFormatos.Electronico Then
                 If m_frmFormCFOTramitacion.ListViewArchivos.SelectedItems.Count > 0 Then
                     If m_frmFormCFOTramitacion.ListViewArchivos.SelectedItems(0).SubItems.Count > 1 Then
                         Dim sNombreFichero As String = m_frmFormCFOTramitacion.ListViewArchivos.SelectedItems(0).SubItems(1).Text
@@ -780,7 +780,7 @@ Public Class FormCFOTramitacionCode
         Try
             ' Series -1, no receivers and the Texto format are passed whatever this document's
             ' own format is.
-            Dim frm As New Avisos.FormAvisosManuales(m_sCodExpediente + "," + m_iIdDocumento.ToString, m_iIdExpediente, m_iIdDocumento, CType(-1, ComponentesDeServidor.Constantes.ETipoSerie), ComponentesDeServidor.Constantes.EReceptoresAvisosManuales.Ninguno, ComponentesDeServidor.Constantes.TiposFormatos.Texto, m_iIdTipoDocumentoTitulo, m_iIdDelegacionTramite)
+            Dim frm As New Avisos.FormAvisosManuales(m_sCodExpediente + "," + m_iIdDocumento.ToString, m_iIdExpediente, m_iIdDocumento, CType(-1, ComponentesDeServidor.Constantes.ETipoSerie), ComponentesDeServidor.Constantes.EReceptoresAvisosManuales.Otros, ComponentesDeServidor.Constantes.TiposFormatos.Electronico, m_iIdTipoDocumentoTitulo, m_iIdDelegacionTramite)
             RaiseEvent FormShow(frm, True)
         Catch exSaved As Generic.Log.LogSavedException
             Throw exSaved
@@ -797,11 +797,11 @@ Public Class FormCFOTramitacionCode
             ' The error state and the Subsanado workflow step are added only when not already
             ' present, so they are not duplicated. The diligencia below is always inserted,
             ' with entity 0 and a fixed note.
-            If Not objDoc.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Validacion_Con_Errores) Then
-                objDoc.InsertarEstadoDocumento(Nothing, m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Validacion_Con_Errores, EstadoDeUsuario.UsuarioConectado)
-                objDoc.InsertarObjetoProceso(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.Subsanado, EstadoDeUsuario.UsuarioConectado)
+            If Not objDoc.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.enCorreccion) Then
+                objDoc.InsertarEstadoDocumento(Nothing, m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.enCorreccion, New Object() {EstadoDeUsuario.UsuarioConectado})
+                objDoc.InsertarObjetoProceso(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.Entregado, New Object() {EstadoDeUsuario.UsuarioConectado})
             End If
-            objDoc.InsertarCFODiligencia(Nothing, m_iIdExpediente, m_iIdDocumento, 0, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Emitido, "CFO tramitado con plataforma antigua", EstadoDeUsuario.UsuarioConectado)
+            objDoc.InsertarCFODiligencia(Nothing, m_iIdExpediente, m_iIdDocumento, 0, ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Emitida, "CFO tramitado con plataforma antigua", EstadoDeUsuario.UsuarioConectado)
             Refrescar()
         Catch exSaved As Generic.Log.LogSavedException
             Throw exSaved
@@ -819,7 +819,7 @@ Public Class FormCFOTramitacionCode
         Dim frmIncidencias As FormIncidenciasDocumentoNuevo
         Try
 
-            frmIncidencias = New FormIncidenciasDocumentoNuevo(m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.Constantes.TiposFormatos.Texto, m_iIdTipoDocumentoTitulo, m_iIdDelegacionTramite)
+            frmIncidencias = New FormIncidenciasDocumentoNuevo(m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.Constantes.TiposFormatos.Electronico, m_iIdTipoDocumentoTitulo, m_iIdDelegacionTramite)
             frmIncidencias.CodigoDocumento = m_sCodExpediente
             ' The handler reloads this screen when the incidents form closes, so the link
             ' colour and icon reflect changes made there.
@@ -977,11 +977,11 @@ Public Class FormCFOTramitacionCode
             m_frmFormCFOTramitacion.ListViewArchivos.Items.Clear()
             m_frmFormCFOTramitacion.ListViewDiligencia.Items.Clear()
             m_frmFormCFOTramitacion.ListViewVisado.Items.Clear()
-            m_frmFormCFOTramitacion.ComboBoxEntidadTramite.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-            m_frmFormCFOTramitacion.ComboBoxEntidadDiligencia.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-            m_frmFormCFOTramitacion.ComboBoxEstadoDiligencia.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+            m_frmFormCFOTramitacion.ComboBoxEntidadTramite.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmFormCFOTramitacion.ComboBoxEntidadDiligencia.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmFormCFOTramitacion.ComboBoxEstadoDiligencia.ChangeDisplayMode(Gui.DisplayModes.View)
             'SEGUN PERMISOS
-            If PermisosUsuario.TienePermisosPara(Funcionalidades.CFO_A_Gestionar_Por_TORTAFEN) Then
+            If PermisosUsuario.TienePermisosPara(Funcionalidades.GestionYRegistroDeDocumentos) Then
                 m_frmFormCFOTramitacion.WinMenuDenegarDiligencia.Enabled = False
                 m_frmFormCFOTramitacion.WinMenuEliminarSolicitud.Enabled = False
             End If
@@ -992,7 +992,7 @@ Public Class FormCFOTramitacionCode
             ' combination locks these controls.
             If m_iTipoTramitacion = FormCFOTramitacion.TiposTramitacionCFO.Tramite Then
                 Dim objDoc As New ComponentesDeServidor.RegistroDocumental.Documento
-                If Not objDoc.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Validado) Then 'Si se da el estado validado o superior ya no se pueden tocar.
+                If Not objDoc.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Correcta) Then 'Si se da el estado validado o superior ya no se pueden tocar.
                     If objDoc.ComprobarTratamientoFisicoDocumento(m_iIdExpediente, m_iIdDocumento) Then
                         ' Only the first diligencia row is considered.
                         If (m_dtDiligencia Is Nothing OrElse m_dtDiligencia.Rows.Count = 0 OrElse m_dtDiligencia.Rows(0)("Id_Estatus_Diligencia") = ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Denegada) Then
@@ -1010,7 +1010,7 @@ Public Class FormCFOTramitacionCode
                             m_frmFormCFOTramitacion.btnSubirArchivos.Enabled = False
                         End If
                     Else
-                        If objDoc.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Firmado_Fisicamente) AndAlso (m_dtDiligencia Is Nothing OrElse m_dtDiligencia.Rows.Count = 0 OrElse m_dtDiligencia.Rows(0)("Id_Estatus_Diligencia") = ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Denegada) Then
+                        If objDoc.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.DocFirmadoEnConforme) AndAlso (m_dtDiligencia Is Nothing OrElse m_dtDiligencia.Rows.Count = 0 OrElse m_dtDiligencia.Rows(0)("Id_Estatus_Diligencia") = ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Denegada) Then
                             'Diligencia no iniciada o denegada.
                             m_frmFormCFOTramitacion.WinMenuSolicitarDiligencia.Enabled = True
                             m_frmFormCFOTramitacion.GroupBoxSubidaArchivos.enabled = True
@@ -1044,7 +1044,7 @@ Public Class FormCFOTramitacionCode
                     m_frmFormCFOTramitacion.WinMenuPonerEnTramite.Enabled = False
 
                 End If
-                If m_dtDiligencia IsNot Nothing AndAlso m_dtDiligencia.Rows.Count > 0 AndAlso m_dtDiligencia.Rows(0)("Id_Estatus_Diligencia") = ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Emitido Then
+                If m_dtDiligencia IsNot Nothing AndAlso m_dtDiligencia.Rows.Count > 0 AndAlso m_dtDiligencia.Rows(0)("Id_Estatus_Diligencia") = ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Emitida Then
                     m_frmFormCFOTramitacion.WinMenuVerObservaciones.Enabled = True
                 Else
                     m_frmFormCFOTramitacion.WinMenuVerObservaciones.Enabled = False
@@ -1056,15 +1056,15 @@ Public Class FormCFOTramitacionCode
                 m_frmFormCFOTramitacion.txtPrecio.DecimalNumber = 0
                 m_frmFormCFOTramitacion.btnGuardarPrecio.Visible = False
                 If m_dtDiligencia IsNot Nothing AndAlso m_dtDiligencia.Rows.Count > 0 Then
-                    If m_dtDiligencia.Rows(0)("Id_Estatus_Diligencia") = ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Emitido Then
+                    If m_dtDiligencia.Rows(0)("Id_Estatus_Diligencia") = ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Emitida Then
                         If m_dtTramite IsNot Nothing AndAlso m_dtTramite.Rows.Count > 0 AndAlso m_dtTramite.Rows(0)("Precio") IsNot DBNull.Value Then
                             m_frmFormCFOTramitacion.labelPrecio.Visible = True
                             'SEGUN PERMISOS
-                            If PermisosUsuario.TienePermisosPara(Funcionalidades.CFO_Establecer_Precio) Then
-                                m_frmFormCFOTramitacion.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.Edition)
+                            If PermisosUsuario.TienePermisosPara(Funcionalidades.GestorEconomico) Then
+                                m_frmFormCFOTramitacion.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.Edit)
                                 m_frmFormCFOTramitacion.btnGuardarPrecio.Visible = True
                             Else
-                                m_frmFormCFOTramitacion.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+                                m_frmFormCFOTramitacion.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.View)
                             End If
                             m_frmFormCFOTramitacion.txtPrecio.Visible = True
                             m_frmFormCFOTramitacion.txtPrecio.DecimalNumber = m_dtTramite.Rows(0)("Precio")
@@ -1095,7 +1095,7 @@ Public Class FormCFOTramitacionCode
                 If m_dtDiligencia.Rows(0)("Fecha_Solicitada") IsNot DBNull.Value Then
                     m_frmFormCFOTramitacion.labelFechaSolicitud.Visible = True
                     m_frmFormCFOTramitacion.dtpFechaSolicitud.Visible = True
-                    m_frmFormCFOTramitacion.dtpFechaSolicitud.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+                    m_frmFormCFOTramitacion.dtpFechaSolicitud.ChangeDisplayMode(Gui.DisplayModes.View)
                     m_frmFormCFOTramitacion.dtpFechaSolicitud.Value = m_dtDiligencia.Rows(0)("Fecha_Solicitada")
                     m_frmFormCFOTramitacion.dtpFechaSolicitud.Text = m_dtDiligencia.Rows(0)("Fecha_Solicitada")
                     m_frmFormCFOTramitacion.GroupBoxTramite.text = Generic.Resources.ResourcesPool.GetString("TextTramiteCFO") + " a " + CStr(m_frmFormCFOTramitacion.dtpFechaSolicitud.Value)
@@ -1104,7 +1104,7 @@ Public Class FormCFOTramitacionCode
                 If m_dtDiligencia.Rows(0)("Fecha_Diligenciada") IsNot DBNull.Value Then
                     m_frmFormCFOTramitacion.labelFechaEmision.Visible = True
                     m_frmFormCFOTramitacion.dtpFechaEmision.Visible = True
-                    m_frmFormCFOTramitacion.dtpFechaEmision.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+                    m_frmFormCFOTramitacion.dtpFechaEmision.ChangeDisplayMode(Gui.DisplayModes.View)
                     m_frmFormCFOTramitacion.dtpFechaEmision.Value = m_dtDiligencia.Rows(0)("Fecha_Diligenciada")
                     m_frmFormCFOTramitacion.dtpFechaEmision.Text = m_dtDiligencia.Rows(0)("Fecha_Diligenciada")
                 End If
@@ -1140,7 +1140,7 @@ Public Class FormCFOTramitacionCode
     Private Sub CargarCombos()
         Try
             Dim objEntidad As New ComponentesDeServidor.Entidad
-            Dim dSetOrganismos As DataSet = objEntidad.dSetGetOrganismosSegunTipo(ComponentesDeServidor.Constantes.TiposOrganismos.ColegioDeAparejadores)
+            Dim dSetOrganismos As DataSet = objEntidad.dSetGetOrganismosSegunTipo(ComponentesDeServidor.Constantes.TiposOrganismos.ColegiosAparejadores)
 
             'AÑADIMOS A TORTAFEN:
             Dim objOrganismo As New ComponentesDeServidor.Entidades.Organismo
@@ -1266,7 +1266,7 @@ Public Class FormCFOTramitacionCode
             ' ids. DiligenciaCFO and Visado are left out, which means the general upload
             ' button can never store those two types. Visado files go through
             ' SubirArchivoVisado.
-            Dim drArray() As DataRow = m_dtTiposArchivos.Select("Id_Tipo_Archivo_CFO <> " & ComponentesDeServidor.Constantes.TiposArchivosCFO.DiligenciaCFO & " AND Id_Tipo_Archivo_CFO <> " & ComponentesDeServidor.Constantes.TiposArchivosCFO.Visado, "Orden ASC")
+            Dim drArray() As DataRow = m_dtTiposArchivos.Select("Id_Tipo_Archivo_CFO <> " & ComponentesDeServidor.Constantes.TiposArchivosCFO.Diligencia & " AND Id_Tipo_Archivo_CFO <> " & ComponentesDeServidor.Constantes.TiposArchivosCFO.Visado, "Orden ASC")
             For Each dr As DataRow In drArray
                 ' The checklist is bound to this copy, so its items are DataRowView objects.
                 ' btnSubrArchivo_Click reads Id_Tipo_Archivo_CFO from them by column name.
@@ -1325,12 +1325,12 @@ Public Class FormCFOTramitacionCode
                     End If
                     ' Types not listed in these cases get an item built but added to no list.
                     Select Case rowTipoArchivo("Id_Tipo_Archivo_Cfo")
-                        Case ComponentesDeServidor.Constantes.TiposArchivosCFO.Media_Proteccion_Interior, ComponentesDeServidor.Constantes.TiposArchivosCFO.Planos_Archivo, ComponentesDeServidor.Constantes.TiposArchivosCFO.Fotografias_previas_obras, ComponentesDeServidor.Constantes.TiposArchivosCFO.MemoriaFinalAmbiental, ComponentesDeServidor.Constantes.TiposArchivosCFO.Mapa_Urbanistico, ComponentesDeServidor.Constantes.TiposArchivosCFO.SolicitudFinObra
+                        Case ComponentesDeServidor.Constantes.TiposArchivosCFO.AnexoIII, ComponentesDeServidor.Constantes.TiposArchivosCFO.AnexoI, ComponentesDeServidor.Constantes.TiposArchivosCFO.AnexoII, ComponentesDeServidor.Constantes.TiposArchivosCFO.AnexoIII, ComponentesDeServidor.Constantes.TiposArchivosCFO.AnexoII, ComponentesDeServidor.Constantes.TiposArchivosCFO.Solicitud
 
                             'ListView archivos
 
                             m_frmFormCFOTramitacion.ListViewArchivos.Items.Add(lstViewItem)
-                        Case ComponentesDeServidor.Constantes.TiposArchivosCFO.DiligenciaCFO
+                        Case ComponentesDeServidor.Constantes.TiposArchivosCFO.Diligencia
 
                             m_frmFormCFOTramitacion.ListViewDiligencia.Items.Add(lstViewItem)
                         Case ComponentesDeServidor.Constantes.TiposArchivosCFO.Visado
@@ -1560,8 +1560,8 @@ Public Class FormCFOTramitacionCode
 
 
                 'SI NO TIENE PERMISO Y EL DOCUMENTO ESTÁ TITULADO, DESHABILITAMOS.
-                If PermisosUsuario.TienePermisosPara(Funcionalidades.CFO_A_Gestionar_Por_TORTAFEN) = False Then
-                    If objDoc.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Finalizado) Then
+                If PermisosUsuario.TienePermisosPara(Funcionalidades.GestionYRegistroDeDocumentos) = False Then
+                    If objDoc.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.FinalizadoTecnico) Then
                         m_frmFormCFOTramitacion.buttonAceptar.Enabled = False
                     End If
                 End If

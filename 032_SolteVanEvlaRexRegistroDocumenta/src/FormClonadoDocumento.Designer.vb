@@ -61,7 +61,7 @@ Partial Public Class FormClonadoDocumento
         Me.buttonAnadir = New Gui.Forms.WinButton()
         Me.comboFases = New Gui.Forms.WinComboBox()
         Me.checkSuperficies = New Gui.Forms.WinCheckBox()
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo()
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo()
         Me.buttonCancelar = New Gui.Forms.WinButton()
         Me.buttonGuardar = New Gui.Forms.WinButton()
         Me.comboTitulo = New Gui.Forms.WinComboBox()
@@ -163,7 +163,7 @@ Partial Public Class FormClonadoDocumento
         '
         Me.comboFases.AllowChangeColor = False
         Me.comboFases.AutoComplete = False
-        Me.comboFases.CurrentEditionMode = Gui.EditionModes.Add
+        Me.comboFases.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboFases.DisplayMember = Nothing
         Me.comboFases.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboFases.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -229,7 +229,7 @@ Partial Public Class FormClonadoDocumento
         '
         Me.comboTitulo.AllowChangeColor = False
         Me.comboTitulo.AutoComplete = True
-        Me.comboTitulo.CurrentEditionMode = Gui.EditionModes.Update
+        Me.comboTitulo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTitulo.DisplayMember = Nothing
         Me.comboTitulo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTitulo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -261,7 +261,7 @@ Partial Public Class FormClonadoDocumento
         '
         Me.dtPickerFechaEntrada.AllowChangeColor = False
         Me.dtPickerFechaEntrada.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtPickerFechaEntrada.CurrentEditionMode = Gui.EditionModes.Add
+        Me.dtPickerFechaEntrada.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtPickerFechaEntrada.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerFechaEntrada.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFechaEntrada.Location = New System.Drawing.Point(153, 48)
@@ -289,7 +289,7 @@ Partial Public Class FormClonadoDocumento
         'TextoBoxTituloComplementario
         '
         Me.TextoBoxTituloComplementario.AllowChangeColor = False
-        Me.TextoBoxTituloComplementario.CurrentEditionMode = Gui.EditionModes.Add
+        Me.TextoBoxTituloComplementario.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextoBoxTituloComplementario.DecimalNumber = 0R
         Me.TextoBoxTituloComplementario.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextoBoxTituloComplementario.Location = New System.Drawing.Point(512, 8)
@@ -584,7 +584,7 @@ Partial Public Class FormClonadoDocumento
         '
         Me.ComboBoxEntregadoEn.AllowChangeColor = False
         Me.ComboBoxEntregadoEn.AutoComplete = False
-        Me.ComboBoxEntregadoEn.CurrentEditionMode = Gui.EditionModes.Update
+        Me.ComboBoxEntregadoEn.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxEntregadoEn.DisplayMember = Nothing
         Me.ComboBoxEntregadoEn.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxEntregadoEn.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -148,7 +148,7 @@ Public Class FormClonadoDocumentoCode
             Me.m_iIdExpediente = m_frmFormClonado.IdExpediente
             Me.m_iIdDocumento = m_frmFormClonado.IdDocumento
 
-            Me.m_frmFormClonado.ChangeDisplayMode(DisplayModes.Insert)
+            Me.m_frmFormClonado.ChangeDisplayMode(DisplayModes.Edit)
 
             ' The entry date is set before CargarTablasTipos and RellenarComboTituloDocumento,
             ' because the title queries filter on it.
@@ -194,7 +194,7 @@ Public Class FormClonadoDocumentoCode
             ' The study edition keeps the entry date fixed and never shows attributes.
             If SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
                 m_frmFormClonado.Size = New Size(ANCHO_FRM_CONTRAIDO, ALTO_FRM_CONTRAIDO)
-                m_frmFormClonado.dtPickerFechaEntrada.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+                m_frmFormClonado.dtPickerFechaEntrada.ChangeDisplayMode(Gui.DisplayModes.View)
                 m_frmFormClonado.gridAtributos.Visible = False
 
             Else
@@ -253,7 +253,7 @@ Public Class FormClonadoDocumentoCode
                     ' drops the time of day.
                     Me.m_frmFormClonado.IdDocumentoClonado.Add(oDocumento.ClonarDocumento(Me.m_iIdExpediente, Me.m_iIdDocumento, ResourcesPool.ActualLanguage, New Generic.ServiceComponents.Number(Me.m_frmFormClonado.comboTitulo.SelectedValue), _
                                                 Me.m_frmFormClonado.comboTitulo.Text, Me.m_frmFormClonado.TextoBoxTituloComplementario.Text, CDate(Me.m_frmFormClonado.dtPickerFechaEntrada.Value.ToShortDateString), Me.m_dSetFases.Tables(TABLA_DOCUMENTOS_FASES_EDIFICACION), Me.m_dTableAtributos, CType(Me.m_frmFormClonado.checkSuperficies, CheckBox).Checked, Me.m_dTableDocumentosTiposModificaciones, _
-                                                CType(Me.m_frmFormClonado.ComboBoxEntregadoEn.SelectedValue, Integer), EstadoDeUsuario.UsuarioConectado))
+                                                CType(Me.m_frmFormClonado.ComboBoxEntregadoEn.SelectedValue, Integer), New Object() {EstadoDeUsuario.UsuarioConectado}))
 
 
                     Me.m_frmFormClonado.Cursor = Cursors.Default
@@ -533,12 +533,12 @@ Public Class FormClonadoDocumentoCode
 
                 ' Column indexes in the enum are zero-based, and grid columns are one-based,
                 ' which is why SetColHidden and SetColWidth below use the enum value plus 1.
-                .SetColumnCellType(iColumnasFases.Id_Expediente, WinDataGrid.CellTypes.ReadOnlyTextDisplay)
-                .SetColumnCellType(iColumnasFases.Id_Documento, WinDataGrid.CellTypes.ReadOnlyTextDisplay)
-                .SetColumnCellType(iColumnasFases.id_Fase, WinDataGrid.CellTypes.ListaAtributosSinEdicion)
-                .SetColumnCellType(iColumnasFases.Instalacion, WinDataGrid.CellTypes.BooeanoAtributo)
-                .SetColumnCellType(iColumnasFases.Porcentaje, WinDataGrid.CellTypes.Texto)
-                .SetColumnCellType(iColumnasFases.Grupo, WinDataGrid.CellTypes.ListaAtributosSinEdicion)
+                .SetColumnCellType(iColumnasFases.Id_Expediente, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnasFases.Id_Documento, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnasFases.id_Fase, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(iColumnasFases.Instalacion, WinDataGrid.CellTypes.CheckBox)
+                .SetColumnCellType(iColumnasFases.Porcentaje, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(iColumnasFases.Grupo, WinDataGrid.CellTypes.[Static])
 
 
                 .Binder.InternalColumns(iColumnasFases.Id_Expediente).StyleInfo.Clickable = False
@@ -679,7 +679,7 @@ Public Class FormClonadoDocumentoCode
         Try
             ' Runs only in insert mode with the box visible, so a hidden box never changes the
             ' value.
-            If Me.m_bLanzarEvento And m_frmFormClonado.CheckBoxITE.Visible And m_frmFormClonado.DisplayMode = DisplayModes.Insert Then
+            If Me.m_bLanzarEvento And m_frmFormClonado.CheckBoxITE.Visible And m_frmFormClonado.DisplayMode = DisplayModes.Edit Then
                 For iRow = 1 To m_frmFormClonado.gridAtributos.Binder.RecordCount
                     ' Only the attribute row whose id cell reads "4" is bound to the checkbox.
                     ' Its value cell is written as "1" or "0" and the search stops at the
@@ -1473,15 +1473,15 @@ Public Class FormClonadoDocumentoCode
 
                 .Bind(Me.m_dTableAtributos)
 
-                .SetColumnCellType(iColumnsAtributos.id_Expediente, WinDataGrid.CellTypes.ReadOnlyTextDisplay)
+                .SetColumnCellType(iColumnsAtributos.id_Expediente, WinDataGrid.CellTypes.[Static])
 
-                .SetColumnCellType(iColumnsAtributos.id_Documento, WinDataGrid.CellTypes.ReadOnlyTextDisplay)
+                .SetColumnCellType(iColumnsAtributos.id_Documento, WinDataGrid.CellTypes.[Static])
 
-                .SetColumnCellType(iColumnsAtributos.id_Atributo, WinDataGrid.CellTypes.ReadOnlyTextDisplay)
+                .SetColumnCellType(iColumnsAtributos.id_Atributo, WinDataGrid.CellTypes.[Static])
 
-                .SetColumnCellType(iColumnsAtributos.Nombre, WinDataGrid.CellTypes.ReadOnlyTextDisplay)
+                .SetColumnCellType(iColumnsAtributos.Nombre, WinDataGrid.CellTypes.[Static])
 
-                .SetColumnCellType(iColumnsAtributos.Valor, WinDataGrid.CellTypes.Texto)
+                .SetColumnCellType(iColumnsAtributos.Valor, WinDataGrid.CellTypes.TextBox)
 
                 ' Establecemos el ancho de las distintas columnas
 
@@ -2128,7 +2128,7 @@ Public Class FormClonadoDocumentoCode
                 ' only from the limit date on, only when the list is set, and never to users
                 ' with write permission.
                 If sDocsFisicosPermitidos <> "" AndAlso sDocsFisicosPermitidos.IndexOf(Me.m_frmFormClonado.comboTitulo.SelectedValue & ",") = -1 Then
-                    If Not Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Escritura) Then
+                    If Not Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.EdicionRegistro) Then
                         WinMsgForm.ShowError(ResourcesPool.GetString("TextMessageDocumentoFisicoNoPermitido"))
                         CType(Me.m_frmFormClonado, Windows.Forms.Form).Refresh()
                         bRes = False
@@ -2220,7 +2220,7 @@ Public Class FormClonadoDocumentoCode
     Private Sub PresentarCheckBoxAtributo()
 
         Try
-            If Me.m_frmFormClonado.DisplayMode = DisplayModes.Insert Then
+            If Me.m_frmFormClonado.DisplayMode = DisplayModes.Edit Then
                 Me.m_frmFormClonado.CheckBoxITE.BackColor = Me.m_frmFormClonado.gridAtributos.BackColor
                 Me.m_frmFormClonado.CheckBoxITE.Enabled = True
             Else

@@ -96,7 +96,7 @@ Partial Class FormClonadoExpediente
         '
         Me.dtPickerFechaEntrada.AllowChangeColor = False
         Me.dtPickerFechaEntrada.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.dtPickerFechaEntrada.CurrentEditionMode = Gui.EditionModes.Edit
+        Me.dtPickerFechaEntrada.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtPickerFechaEntrada.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerFechaEntrada.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFechaEntrada.Location = New System.Drawing.Point(392, 8)
@@ -124,7 +124,7 @@ Partial Class FormClonadoExpediente
         'TextBoxTitulo
         '
         Me.TextBoxTitulo.AllowChangeColor = False
-        Me.TextBoxTitulo.CurrentEditionMode = Gui.EditionModes.Edit
+        Me.TextBoxTitulo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxTitulo.DecimalNumber = CType(0, Long)
         Me.TextBoxTitulo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxTitulo.Location = New System.Drawing.Point(64, 40)
@@ -139,7 +139,7 @@ Partial Class FormClonadoExpediente
         'TextBoxCodigo
         '
         Me.TextBoxCodigo.AllowChangeColor = False
-        Me.TextBoxCodigo.CurrentEditionMode = Gui.EditionModes.Edit
+        Me.TextBoxCodigo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxCodigo.DecimalNumber = CType(0, Long)
         Me.TextBoxCodigo.Enabled = False
         Me.TextBoxCodigo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -212,7 +212,7 @@ Partial Class FormClonadoExpediente
         'textBoxCodigoArchivo
         '
         Me.textBoxCodigoArchivo.AllowChangeColor = False
-        Me.textBoxCodigoArchivo.CurrentEditionMode = Gui.EditionModes.Edit
+        Me.textBoxCodigoArchivo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxCodigoArchivo.DecimalNumber = CType(0, Long)
         Me.textBoxCodigoArchivo.Enabled = False
         Me.textBoxCodigoArchivo.Font = New System.Drawing.Font("Tahoma", 10.0!)

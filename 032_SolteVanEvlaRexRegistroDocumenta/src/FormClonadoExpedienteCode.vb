@@ -82,7 +82,7 @@ Public Class FormClonadoExpedienteCode
             oExpediente = New Expediente
 
             m_iIdExpediente = m_frmFormClonado.IdExpediente
-            m_frmFormClonado.ChangeDisplayMode(DisplayModes.FilterMode)
+            m_frmFormClonado.ChangeDisplayMode(DisplayModes.EditSelection)
 
             ' The working date must be set before the codes below are built, since both codes
             ' are derived from the entry date picker.
@@ -173,7 +173,7 @@ Public Class FormClonadoExpedienteCode
                         ' The copy takes the user's delegation, while the proposed codes used
                         ' the source record's delegation.
                         m_frmFormClonado.IdExpedienteClonado = oExpediente.ClonarExpediente(m_iIdExpediente, ResourcesPool.ActualLanguage, m_frmFormClonado.TextBoxCodigo.Text.Trim, m_frmFormClonado.textBoxCodigoArchivo.Text.Trim, _
-                                                                                            m_frmFormClonado.TextBoxTitulo.Text.Trim, m_frmFormClonado.dtPickerFechaEntrada.Value, oListaDoc, EstadoDeUsuario.CodigoDelegacion, m_frmFormClonado.checkSuperficies.Checked, EstadoDeUsuario.UsuarioConectado)
+                                                                                            m_frmFormClonado.TextBoxTitulo.Text.Trim, m_frmFormClonado.dtPickerFechaEntrada.Value, oListaDoc, EstadoDeUsuario.CodigoDelegacion, m_frmFormClonado.checkSuperficies.Checked, New Object() {EstadoDeUsuario.UsuarioConectado})
 
                         m_frmFormClonado.Cursor = System.Windows.Forms.Cursors.Default
 

@@ -54,7 +54,7 @@ Partial Class FormComunicacionesVisado
         Me.Labelquseacompanan = New Gui.Forms.WinLabel()
         Me.WinLabel1 = New Gui.Forms.WinLabel()
         Me.GroupBox2 = New System.Windows.Forms.GroupBox()
-        Me.panelBotones = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo()
+        Me.panelBotones = New SolteVan.EvlaRex.PanelRedondo()
         Me.btnCancelar = New Gui.Forms.WinButton()
         Me.btnAceptar = New Gui.Forms.WinButton()
         Me.panelBotones.SuspendLayout()

@@ -261,7 +261,7 @@ Public Class FormComunicacionesVisadoCode
                     ' Outside TORNERA, Aceptar is only enabled when a note row exists, so
                     ' Rows(0) is present. This call only marks the note reviewed, with empty texts
                     ' and estructura 0.
-                    oDOc.ActualizarDocumentoObservacion(CInt(m_dSet.Tables(0).Rows(0)("Id_Observacion")), m_frm.m_iIdExpediente, m_frm.m_iIdDocumento, 0, "", "", dTabla, True, UsuarioConectado)
+                    oDOc.ActualizarDocumentoObservacion(CInt(m_dSet.Tables(0).Rows(0)("Id_Observacion")), m_frm.m_iIdExpediente, m_frm.m_iIdDocumento, 0, "", "", dTabla, True, New Object() {EstadoDeUsuario.UsuarioConectado})
                     ' The form stays open in this branch, while the other branch closes it.
                     m_frm.chkRevisada.Checked = True
                     m_frm.btnAceptar.Enabled = False
@@ -272,18 +272,18 @@ Public Class FormComunicacionesVisadoCode
                         ' urgent mode reaches the delete.
                         If (m_frm.m_bModoVisadoUrgente AndAlso m_frm.UCHtmlEditTextoComunicacionVisadoUrgente.BodyText IsNot Nothing AndAlso m_frm.UCHtmlEditTextoComunicacionVisadoUrgente.BodyText.Trim <> "") OrElse (Not m_frm.m_bModoVisadoUrgente AndAlso m_frm.UCHtmlEditTextoComunicacionArchivo.BodyText IsNot Nothing AndAlso m_frm.UCHtmlEditTextoComunicacionArchivo.BodyText.Trim <> "") Then
                             ' Both editors' HTML is saved whichever mode is active.
-                            oDOc.ActualizarDocumentoObservacion(CInt(m_dSet.Tables(0).Rows(0)("Id_Observacion")), m_frm.m_iIdExpediente, m_frm.m_iIdDocumento, m_frm.m_iIdEstructura, m_frm.UCHtmlEditTextoComunicacionArchivo.DocumentHTML, m_frm.UCHtmlEditTextoComunicacionVisadoUrgente.DocumentHTML, dTabla, False, UsuarioConectado)
+                            oDOc.ActualizarDocumentoObservacion(CInt(m_dSet.Tables(0).Rows(0)("Id_Observacion")), m_frm.m_iIdExpediente, m_frm.m_iIdDocumento, m_frm.m_iIdEstructura, m_frm.UCHtmlEditTextoComunicacionArchivo.DocumentHTML, m_frm.UCHtmlEditTextoComunicacionVisadoUrgente.DocumentHTML, dTabla, False, New Object() {EstadoDeUsuario.UsuarioConectado})
                             m_iIdObservacion = CInt(m_dSet.Tables(0).Rows(0)("Id_Observacion"))
                             m_frm.DialogResult = Windows.Forms.DialogResult.OK
                         Else
-                            oDOc.EliminarDocumentoObservacion(CInt(m_dSet.Tables(0).Rows(0)("Id_Observacion")), UsuarioConectado)
+                            oDOc.EliminarDocumentoObservacion(CInt(m_dSet.Tables(0).Rows(0)("Id_Observacion")), New Object() {EstadoDeUsuario.UsuarioConectado})
                             m_iIdObservacion = 0
                             m_frm.DialogResult = Windows.Forms.DialogResult.No
                         End If
                     Else
                         ' With no stored note, a new note is inserted and its returned id is kept
                         ' for the caller.
-                        m_iIdObservacion = oDOc.InsertarDocumentoObservacion(m_frm.m_iIdExpediente, m_frm.m_iIdDocumento, m_frm.m_iIdEstructura, m_frm.UCHtmlEditTextoComunicacionArchivo.DocumentHTML, m_frm.UCHtmlEditTextoComunicacionVisadoUrgente.DocumentHTML, dTabla, UsuarioConectado)
+                        m_iIdObservacion = oDOc.InsertarDocumentoObservacion(m_frm.m_iIdExpediente, m_frm.m_iIdDocumento, m_frm.m_iIdEstructura, m_frm.UCHtmlEditTextoComunicacionArchivo.DocumentHTML, m_frm.UCHtmlEditTextoComunicacionVisadoUrgente.DocumentHTML, dTabla, New Object() {EstadoDeUsuario.UsuarioConectado})
                         m_frm.DialogResult = Windows.Forms.DialogResult.OK
                     End If
                     m_frm.Close()

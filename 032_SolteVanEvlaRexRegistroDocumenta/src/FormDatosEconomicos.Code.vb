@@ -73,7 +73,7 @@ Partial Public Class FormDatosEconomicosCode
                     .Binder.InternalColumns(i).StyleInfo.ReadOnly = True
 
                     'Poning el grid en prot Gui.Forms.WinDataGrid para que el estilo de selección sea distinto
-                    .SetColumnCellType(i, Gui.Forms.WinDataGrid.CellTypes.CellType_PortGrid)
+                    .SetColumnCellType(i, Gui.Forms.WinDataGrid.CellTypes.DropDownGrid)
                 Next
 
                 'Ocultamos las columnas que no necesitamos
@@ -136,7 +136,7 @@ Partial Public Class FormDatosEconomicosCode
                 .ResumeLayout()
 
                 'solo si este tortafen permite el envio y la recepcion se muestran los catachos
-                If Constantes.TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
 
                     If m_bConceptosEconomicosGenerados Then
                         .SetColWidth(20, 20, 20)
@@ -193,7 +193,7 @@ Partial Public Class FormDatosEconomicosCode
                     .Binder.InternalColumns(i).StyleInfo.ReadOnly = True
 
                     'Poning el grid en prot Gui.Forms.WinDataGrid para que el estilo de selección sea distinto
-                    .SetColumnCellType(i, Gui.Forms.WinDataGrid.CellTypes.CellType_PortGrid)
+                    .SetColumnCellType(i, Gui.Forms.WinDataGrid.CellTypes.DropDownGrid)
 
                 Next
 

@@ -70,7 +70,7 @@ Partial Class FormDatosEconomicos
         Me.labelAsemas = New Gui.Forms.WinLabel()
         Me.labelRepartoAportaciones = New Gui.Forms.WinLabel()
         Me.labelMinutas = New Gui.Forms.WinLabel()
-        Me.WinRoundPanel2 = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo()
+        Me.WinRoundPanel2 = New SolteVan.EvlaRex.PanelRedondo()
         Me.ButtonAceptar = New Gui.Forms.WinButton()
         Me.buttonCancelar = New Gui.Forms.WinButton()
         Me.buttonFinalizar = New Gui.Forms.WinButton()
@@ -455,7 +455,7 @@ Partial Class FormDatosEconomicos
         'textBoxHonorariosReales
         '
         Me.textBoxHonorariosReales.AllowChangeColor = False
-        Me.textBoxHonorariosReales.CurrentEditionMode = Gui.EditionModes.Static
+        Me.textBoxHonorariosReales.CurrentEditionMode = Gui.EditionModes.None
         Me.textBoxHonorariosReales.DecimalNumber = 0
         Me.textBoxHonorariosReales.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxHonorariosReales.Location = New System.Drawing.Point(272, 8)
@@ -506,7 +506,7 @@ Partial Class FormDatosEconomicos
         'textBoxHonorariosFinales
         '
         Me.textBoxHonorariosFinales.AllowChangeColor = False
-        Me.textBoxHonorariosFinales.CurrentEditionMode = Gui.EditionModes.Static
+        Me.textBoxHonorariosFinales.CurrentEditionMode = Gui.EditionModes.None
         Me.textBoxHonorariosFinales.DecimalNumber = 0
         Me.textBoxHonorariosFinales.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxHonorariosFinales.Location = New System.Drawing.Point(88, 8)

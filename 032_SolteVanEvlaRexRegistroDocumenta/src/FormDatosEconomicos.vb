@@ -362,7 +362,7 @@ Partial Public Class FormDatosEconomicos
 
                 ' The accept/withdraw group exists only for the PRESENCIAL format. With any other
                 ' format its six item fields stay Nothing.
-                If Me.m_oFormCode.m_iIdTipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.PRESENCIAL Then
+                If Me.m_oFormCode.m_iIdTipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.Fisico Then
                     '-------------------------------------------------------------------------------------------------------------------------
                     ' Menu contextual ACEPTADO - RETIRADO
                     '-------------------------------------------------------------------------------------------------------------------------
@@ -1333,7 +1333,7 @@ Partial Public Class FormDatosEconomicos
 
             ' The base refresh is not called. Outside Edition mode this method does nothing, and
             ' in Edition mode all refreshing goes through MenuRefrescar.
-            If Me.GroupInformacion.DisplayMode = Gui.DisplayModes.Edition Then
+            If Me.GroupInformacion.DisplayMode = Gui.DisplayModes.Edit Then
                 Me.Cursor = Cursors.WaitCursor
                 Me.MenuRefrescar(sender, e)
             End If

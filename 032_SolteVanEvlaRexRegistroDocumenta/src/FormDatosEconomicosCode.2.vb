@@ -293,7 +293,7 @@ Partial Public Class FormDatosEconomicosCode
 
     Friend Sub GridColegiadosInfo_CurrentCellControlLostFocus()
         Try
-            If m_oForm.GroupInformacion.DisplayMode = Gui.DisplayModes.EditMode And m_bLanzarEvento Then
+            If m_oForm.GroupInformacion.DisplayMode = Gui.DisplayModes.Edit And m_bLanzarEvento Then
                 Dim oCurrentCell As GridCurrentCell = m_oForm.GridColegiadosInfo.CurrentCell
 
                 If oCurrentCell.ColIndex = 7 Then ' Porcentaje Colegiado
@@ -337,7 +337,7 @@ Partial Public Class FormDatosEconomicosCode
 
     Friend Sub GridMinutasInfo_CurrentCellControlLostFocus()
         Try
-            If m_oForm.GroupInformacion.DisplayMode = Gui.DisplayModes.EditMode Then
+            If m_oForm.GroupInformacion.DisplayMode = Gui.DisplayModes.Edit Then
                 Dim oCurrentCell As GridCurrentCell = m_oForm.gridMinutasInfo.CurrentCell
 
                 ' Committed first so ComprobarFilaGridIntroducida and CompruebaImportesMinutas
@@ -362,7 +362,7 @@ Partial Public Class FormDatosEconomicosCode
 
     Friend Sub GridMinutasInfo_CurrentCellChanged()
         Try
-            If m_oForm.GroupInformacion.DisplayMode = Gui.DisplayModes.EditMode Then
+            If m_oForm.GroupInformacion.DisplayMode = Gui.DisplayModes.Edit Then
                 Dim oCurrentCell As GridCurrentCell
                 With m_oForm.gridMinutasInfo
 
@@ -437,7 +437,7 @@ Partial Public Class FormDatosEconomicosCode
 
     Friend Sub GridEncargantesInfo_CurrentCellControlLostFocus()
         Try
-            If m_oForm.GroupInformacion.DisplayMode = Gui.DisplayModes.EditMode Then
+            If m_oForm.GroupInformacion.DisplayMode = Gui.DisplayModes.Edit Then
                 Dim oCurrentCell As GridCurrentCell = m_oForm.gridEncargantesInfo.CurrentCell
 
                 If oCurrentCell.ColIndex = 6 Then ' Porcentaje Encargante

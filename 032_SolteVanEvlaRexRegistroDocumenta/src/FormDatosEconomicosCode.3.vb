@@ -199,7 +199,7 @@ Partial Public Class FormDatosEconomicosCode
         Try
             ' Redistribution applies only in Normal display mode. In any other mode the request is
             ' ignored without a message.
-            If m_oForm.GroupInformacion.DisplayMode = Gui.DisplayModes.Normal Then
+            If m_oForm.GroupInformacion.DisplayMode = Gui.DisplayModes.Edit Then
                 RedistribucionEquitativaColegiadosPorcentajes()
                 m_oForm.GridColegiadosInfo.Refresh()
             End If
@@ -214,7 +214,7 @@ Partial Public Class FormDatosEconomicosCode
 
     Friend Sub PorcentajesEncargantesEquitativos(sender As Object, e As EventArgs)
         Try
-            If m_oForm.GroupInformacion.DisplayMode = Gui.DisplayModes.Normal Then
+            If m_oForm.GroupInformacion.DisplayMode = Gui.DisplayModes.Edit Then
                 RedistribucionEquitativaEncargantesPorcentajes()
                 m_oForm.gridEncargantesInfo.Refresh()
             End If
@@ -262,7 +262,7 @@ Partial Public Class FormDatosEconomicosCode
                     oDocumento = New Documento
                     ' The state is written, with the connected user, before the screen changes. If
                     ' the insert throws, the flag stays False and the labels stay hidden.
-                    oDocumento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, EstadosDocumento.INFORMACION_ECONOMICA_CONFIRMADA, New String() {UsuarioConectado})
+                    oDocumento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, EstadosDocumento.DatosEconomicosIntroducidos, New String() {EstadoDeUsuario.UsuarioConectado})
                     m_oForm.pictureConfirmacion.Visible = True
                     m_oForm.labelConfirmacion.Visible = True
                     m_bInfoConfirmada = True
@@ -282,7 +282,7 @@ Partial Public Class FormDatosEconomicosCode
 
     Friend Sub MenuAvisosEncargante(sender As Object, e As EventArgs)
         Try
-            Dim oForm As New Avisos.FormAvisosManuales(m_oForm.DocumentoCodigo, m_iIdExpediente, m_iIdDocumento, ETipoSerie.ENCARGADOS, EReceptoresAvisosManuales.Encargante, m_oForm.TipoFormato, m_oForm.IdTituloDocumento, m_oForm.DelegacionTramite)
+            Dim oForm As New Avisos.FormAvisosManuales(m_oForm.DocumentoCodigo, m_iIdExpediente, m_iIdDocumento, ETipoSerie.Economico, EReceptoresAvisosManuales.Encargantes, m_oForm.TipoFormato, m_oForm.IdTituloDocumento, m_oForm.DelegacionTramite)
             RaiseEvent FormShow(oForm, True)
         Catch oExcept As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oExcept.Message)
@@ -295,7 +295,7 @@ Partial Public Class FormDatosEconomicosCode
 
     Friend Sub MenuAvisosColegiado(sender As Object, e As EventArgs)
         Try
-            Dim oForm As New Avisos.FormAvisosManuales(m_oForm.DocumentoCodigo, m_iIdExpediente, m_iIdDocumento, ETipoSerie.COLEGIADOS, EReceptoresAvisosManuales.Colegiado, m_oForm.TipoFormato, m_oForm.IdTituloDocumento, m_oForm.DelegacionTramite)
+            Dim oForm As New Avisos.FormAvisosManuales(m_oForm.DocumentoCodigo, m_iIdExpediente, m_iIdDocumento, ETipoSerie.Economico, EReceptoresAvisosManuales.Colegiados, m_oForm.TipoFormato, m_oForm.IdTituloDocumento, m_oForm.DelegacionTramite)
             RaiseEvent FormShow(oForm, True)
         Catch oExcept As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oExcept.Message)
@@ -398,7 +398,7 @@ Partial Public Class FormDatosEconomicosCode
             End With
             ' The delete-line link is shown only when TORNERA is set, the binder already
             ' has records and work opens in modal windows.
-            If TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 If m_oForm.gridMinutasInfo.Binder.RecordCount > 0 Then
                     If ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
                         m_oForm.WinLinkLabelEliminarLinea.Visible = True
@@ -421,7 +421,7 @@ Partial Public Class FormDatosEconomicosCode
         Try
             ' For COLEGIOS, the visado screen opens only when MostrarPantallaVisado allows it.
             ' Other formats than COLEGIOS and ARQUITECTOS open nothing.
-            If m_oForm.TipoFormato = TiposFormatos.COLEGIOS Then
+            If m_oForm.TipoFormato = TiposFormatos.Digital Then
                 oDocumento = New Documento
 
                 If Utilidades.MostrarPantallaVisado(m_iIdExpediente, m_iIdDocumento, m_oForm.IdTituloDocumento) Then
@@ -432,7 +432,7 @@ Partial Public Class FormDatosEconomicosCode
                 Else
 
                 End If
-            ElseIf m_oForm.TipoFormato = TiposFormatos.ARQUITECTOS Then
+            ElseIf m_oForm.TipoFormato = TiposFormatos.Digital Then
                 ' For ARQUITECTOS without technical approval, the expediente's document structure
                 ' opens instead of the visado screen.
                 If Not m_bAprobadoTecnico Then

@@ -147,8 +147,8 @@ Partial Class FormDatosEconomicosCode
 
                             oDocumento.InsertarEstadoDocumento(m_iIdDocumento,
                                                                 m_iIdExpediente,
-                                                                SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.DocumentoConfirmadoRevAdm,
-                                                                EstadoDeUsuario.UsuarioConectado)
+                                                                SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AprobadoAdministrativo,
+                                                                New Object() {EstadoDeUsuario.UsuarioConectado})
 
                             ' The tick is set only after the state insert returns. If the
                             ' insert throws, the menu keeps showing the review as unconfirmed.

@@ -426,7 +426,7 @@ ByVal sTituloAgrupadoParcial As String, ByVal sTituloAgrupadoTotal As String, By
 
 
             'Obtenemos los datos economicos
-            Me.m_oForm.GroupInformacion.ChangeDisplayMode(Gui.DisplayModes.Lines)
+            Me.m_oForm.GroupInformacion.ChangeDisplayMode(Gui.DisplayModes.Edit)
             Me.DameInformacionEconomica()
 
             Me.PresentarInformacion()

@@ -193,17 +193,17 @@ Partial Public Class FormDatosEconomicosCode
                 .EnableRemove = False
                 .Bind(m_dSetConceptosInfo.Tables("Conceptos_Economicos_Info_Colegiados"))
                 .Item(0, 6).Text = "TextColegiado"
-                .SetColumnCellType(0, WinDataGrid.CellTypes.TextBoxCellModel)
-                .SetColumnCellType(1, WinDataGrid.CellTypes.TextBoxCellModel)
-                .SetColumnCellType(3, WinDataGrid.CellTypes.TextBoxCellModel)
-                .SetColumnCellType(2, WinDataGrid.CellTypes.TextBoxCellModel)
-                .SetColumnCellType(4, WinDataGrid.CellTypes.TextBoxCellModel)
-                .SetColumnCellType(5, WinDataGrid.CellTypes.TextBoxCellModel)
-                .SetColumnCellType(6, WinDataGrid.CellTypes.DoubleTextBoxCellModel)
-                .SetColumnCellType(7, WinDataGrid.CellTypes.DropDownGridCellModel)
-                .SetColumnCellType(8, WinDataGrid.CellTypes.DropDownGridCellModel)
-                .SetColumnCellType(10, WinDataGrid.CellTypes.DropDownGridCellModel)
-                .SetColumnCellType(11, WinDataGrid.CellTypes.TextBoxCellModel)
+                .SetColumnCellType(0, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(1, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(3, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(2, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(4, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(5, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(6, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(7, WinDataGrid.CellTypes.DropDownGrid)
+                .SetColumnCellType(8, WinDataGrid.CellTypes.DropDownGrid)
+                .SetColumnCellType(10, WinDataGrid.CellTypes.DropDownGrid)
+                .SetColumnCellType(11, WinDataGrid.CellTypes.TextBox)
 
                 .Binder.InternalColumns(5).StyleInfo.Clickable = False
                 .Binder.InternalColumns(4).StyleInfo.Clickable = False
@@ -277,14 +277,14 @@ Partial Public Class FormDatosEconomicosCode
                 .EnableEdit = False
                 .EnableRemove = False
                 .Bind(m_dSetConceptosInfo.Tables("Conceptos_Economicos_Info_Encargantes"))
-                .SetColumnCellType(0, WinDataGrid.CellTypes.TextBoxCellModel)
-                .SetColumnCellType(1, WinDataGrid.CellTypes.TextBoxCellModel)
-                .SetColumnCellType(2, WinDataGrid.CellTypes.TextBoxCellModel)
-                .SetColumnCellType(4, WinDataGrid.CellTypes.TextBoxCellModel)
-                .SetColumnCellType(5, WinDataGrid.CellTypes.DoubleTextBoxCellModel)
+                .SetColumnCellType(0, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(1, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(2, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(4, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(5, WinDataGrid.CellTypes.TextBox)
                 ' Unlike the rest of this grid, the checkbox column is left clickable and
                 ' enabled, even though EnableEdit is False.
-                .SetColumnCellType(6, WinDataGrid.CellTypes.CheckBoxCellModel)
+                .SetColumnCellType(6, WinDataGrid.CellTypes.CheckBox)
                 .Binder.InternalColumns(6).StyleInfo.Clickable = True
                 .Binder.InternalColumns(6).StyleInfo.ReadOnly = False
                 .Binder.InternalColumns(6).StyleInfo.Enabled = True
@@ -325,9 +325,9 @@ Partial Public Class FormDatosEconomicosCode
                 .EnableEdit = False
                 .EnableRemove = True
                 .Bind(m_dTableMinutasInfo)
-                .SetColumnCellType(2, WinDataGrid.CellTypes.DoubleTextBoxCellModel)
-                .SetColumnCellType(3, WinDataGrid.CellTypes.DropDownGridCellModel)
-                .SetColumnCellType(4, WinDataGrid.CellTypes.TextBoxCellModel)
+                .SetColumnCellType(2, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(3, WinDataGrid.CellTypes.DropDownGrid)
+                .SetColumnCellType(4, WinDataGrid.CellTypes.TextBox)
                 .Binder.InternalColumns(2).StyleInfo.Format = FORMATO_GRID_CELDA_MONETARIA_EDICION
                 .Binder.InternalColumns(2).StyleInfo.ValidateValue.ErrorMessage = ResourcesPool.GetString("TextMessageImportePositivo")
                 ' Negative amounts are rejected with the localized "amount must be positive"
@@ -344,14 +344,14 @@ Partial Public Class FormDatosEconomicosCode
                 ' table, while the shown text comes from another column.
                 .Binder.InternalColumns(0).StyleInfo.CellValueType = Type.GetType("System.Int32")
                 .Binder.InternalColumns(0).StyleInfo.ExclusiveChoiceList = True
-                .Binder.InternalColumns(0).StyleInfo.CellType = WinDataGrid.CellTypes.DropDownGridCellModel.ToString
+                .Binder.InternalColumns(0).StyleInfo.CellType = WinDataGrid.CellTypes.DropDownGrid.ToString
 
                 .Binder.InternalColumns(1).StyleInfo.DataSource = m_dSetConceptosInfo.Tables("Conceptos_Economicos_Info_Encargantes")
                 .Binder.InternalColumns(1).StyleInfo.DisplayMember = m_dSetConceptosInfo.Tables("Conceptos_Economicos_Info_Encargantes").Columns(4).ColumnName
                 .Binder.InternalColumns(1).StyleInfo.ValueMember = m_dSetConceptosInfo.Tables("Conceptos_Economicos_Info_Encargantes").Columns(2).ColumnName
                 .Binder.InternalColumns(1).StyleInfo.CellValueType = Type.GetType("System.Int32")
                 .Binder.InternalColumns(1).StyleInfo.ExclusiveChoiceList = True
-                .Binder.InternalColumns(1).StyleInfo.CellType = WinDataGrid.CellTypes.DropDownGridCellModel.ToString
+                .Binder.InternalColumns(1).StyleInfo.CellType = WinDataGrid.CellTypes.DropDownGrid.ToString
 
                 .Binder.InternalColumns(3).StyleInfo.DataSource = m_dSetTipos.Tables(TIPOS_IRPF)
                 .Binder.InternalColumns(3).StyleInfo.DisplayMember = m_dSetTipos.Tables(TIPOS_IRPF).Columns(IRPF).ColumnName
@@ -396,9 +396,9 @@ Partial Public Class FormDatosEconomicosCode
                 .EnableEdit = False
                 .EnableRemove = False
                 .Bind(m_dSetConceptosInfo.Tables("Conceptos_Economicos_Documento_Editables"))
-                .SetColumnCellType(5, WinDataGrid.CellTypes.TextBoxCellModel)
-                .SetColumnCellType(6, WinDataGrid.CellTypes.DropDownGridCellModel)
-                .SetColumnCellType(7, WinDataGrid.CellTypes.DoubleTextBoxCellModel)
+                .SetColumnCellType(5, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(6, WinDataGrid.CellTypes.DropDownGrid)
+                .SetColumnCellType(7, WinDataGrid.CellTypes.TextBox)
                 .Binder.InternalColumns(6).StyleInfo.DataSource = m_dSetTipos.Tables(TIPOS_CONCEPTOS_ECONOMICOS)
                 .Binder.InternalColumns(6).StyleInfo.DisplayMember = m_dSetTipos.Tables(TIPOS_CONCEPTOS_ECONOMICOS).Columns(NOMBRE).ColumnName
                 .Binder.InternalColumns(6).StyleInfo.ValueMember = m_dSetTipos.Tables(TIPOS_CONCEPTOS_ECONOMICOS).Columns("Tipos_Conceptos_Economicos.Id_Tipo_Concepto").ColumnName

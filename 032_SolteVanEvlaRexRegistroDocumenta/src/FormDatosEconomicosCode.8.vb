@@ -344,7 +344,7 @@ Partial Public Class FormDatosEconomicosCode
                     ' An incomplete submission of a ConvenioEstudios filing leaves every
                     ' editing, confirming and generating action disabled.
                     If Me.m_oForm.EnvioCompleto = 0 AndAlso _
-                      Me.m_oForm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.ConvenioEstudios Then
+                      Me.m_oForm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.Papel Then
 
                         Me.m_oForm.WinMenuGenerarConceptos.Enabled = False
 
@@ -409,7 +409,7 @@ Partial Public Class FormDatosEconomicosCode
             ' Layout is suspended so the many visibility and enable changes are applied in one
             ' pass.
             Me.m_oForm.SuspendLayout()
-            Me.m_oForm.GroupInformacion.ChangeDisplayMode(DisplayModes.EditionMode)
+            Me.m_oForm.GroupInformacion.ChangeDisplayMode(DisplayModes.Edit)
 
             Me.ControlesModoEdicion()
             Me.m_oForm.ResumeLayout(True)
@@ -423,7 +423,7 @@ Partial Public Class FormDatosEconomicosCode
 
     Private Sub ControlesModoEdicion()
         Try
-            Me.m_oForm.textBoxHonorariosFinales.ChangeDisplayMode(DisplayModes.ConsultMode)
+            Me.m_oForm.textBoxHonorariosFinales.ChangeDisplayMode(DisplayModes.View)
 
             ' Once the info is confirmed, member shares can no longer be reset to equal parts.
             ' The other editing actions stay available.
@@ -461,7 +461,7 @@ Partial Public Class FormDatosEconomicosCode
                 Me.m_oForm.WinMenuDocumento.Enabled = False
 
                 If Not Me.m_oForm.WinMenuAceptar Is Nothing Then
-                    If Me.m_oForm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.DatosEconomicos Then
+                    If Me.m_oForm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.Numérico Then
                         Me.m_oForm.WinMenuAceptar.Enabled = False
                         Me.m_oForm.WinMenuRetirar.Enabled = False
                         Me.m_oForm.WinMenuRetirarAceptar.Enabled = False
@@ -498,10 +498,10 @@ Partial Public Class FormDatosEconomicosCode
     Private Sub ModoConsulta()
         Try
             Me.m_oForm.SuspendLayout()
-            Me.m_oForm.GroupInformacion.ChangeDisplayMode(DisplayModes.ConsultMode)
+            Me.m_oForm.GroupInformacion.ChangeDisplayMode(DisplayModes.View)
 
-            Me.m_oForm.textBoxHonorariosFinales.ChangeDisplayMode(DisplayModes.ConsultMode)
-            Me.m_oForm.textBoxHonorariosReales.ChangeDisplayMode(DisplayModes.ConsultMode)
+            Me.m_oForm.textBoxHonorariosFinales.ChangeDisplayMode(DisplayModes.View)
+            Me.m_oForm.textBoxHonorariosReales.ChangeDisplayMode(DisplayModes.View)
 
             Me.ControlesModoConsulta()
 
@@ -554,7 +554,7 @@ Partial Public Class FormDatosEconomicosCode
                         ' Only WinMenuAceptar is checked for Nothing. The other acceptance
                         ' items are assumed present whenever it is.
                         If Not Me.m_oForm.WinMenuAceptar Is Nothing Then
-                            If Me.m_oForm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.DatosEconomicos Then
+                            If Me.m_oForm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.Numérico Then
                                 Me.m_oForm.WinMenuAceptar.Enabled = True
                                 Me.m_oForm.WinMenuRetirar.Enabled = True
                                 Me.m_oForm.WinMenuRetirarAceptar.Enabled = True
@@ -568,7 +568,7 @@ Partial Public Class FormDatosEconomicosCode
                         Me.m_oForm.WinMenuAvisosColegiado.Enabled = False
 
                         If Not Me.m_oForm.WinMenuAceptar Is Nothing Then
-                            If Me.m_oForm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.DatosEconomicos Then
+                            If Me.m_oForm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.Numérico Then
                                 Me.m_oForm.WinMenuAceptar.Enabled = False
                                 Me.m_oForm.WinMenuRetirar.Enabled = False
                                 Me.m_oForm.WinMenuRetirarAceptar.Enabled = False

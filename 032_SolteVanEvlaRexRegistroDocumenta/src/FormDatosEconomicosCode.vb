@@ -209,7 +209,7 @@ Partial Public Class FormDatosEconomicosCode
             ' In study mode with a modal window, a document that is not a complete send opens
             ' straight into editing. The handler is called with Nothing for sender and e.
             If TORNERA = True AndAlso ValoresTrabajoUsuario.TrabajosEnVentanaModal = True Then
-                If m_oForm.EnvioCompleto <> TiposConstantes.Booleanos.Si Then
+                If m_oForm.EnvioCompleto <> ComponentesDeServidor.Constantes.Constantes_Booleanos.BooleanByte.[True] Then
                     EditarConceptosEconomicosInfoColegiados(Nothing, Nothing)
                 Else
 
@@ -331,7 +331,7 @@ Partial Public Class FormDatosEconomicosCode
             If iCod <> 0 Then
 
                 oDoc = New Documento()
-                oDoc.InsertarEstadoDocumento(m_oForm.IdDocumento, m_oForm.IdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.DocumentoRetirado, EstadoDeUsuario.UsuarioConectado)
+                oDoc.InsertarEstadoDocumento(m_oForm.IdDocumento, m_oForm.IdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Retirado, New Object() {EstadoDeUsuario.UsuarioConectado})
 
             End If
         Catch exLogSaved As LogSavedException

@@ -17,7 +17,7 @@ Partial Public Class FormDatosTecnicos
     ''' instance. That instance is created before InitializeComponent, so a grid event raised
     ''' while the designer code runs cannot reach a null m_oFrmCode.
     ''' </summary>
-    Public Sub New(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal sExpedienteCodigo As String, ByVal iIdTipoTrabajoDocumento As Integer, ByVal iFormatoDocumento As Constantes.TiposFormatos, ByVal iEnvioCompleto As Integer, ByVal iIdTituloDocumento As Integer, ByVal iIdDelegacionTramite As Integer)
+    Public Sub New(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal sExpedienteCodigo As String, ByVal iIdTipoTrabajoDocumento As Integer, ByVal iFormatoDocumento As ComponentesDeServidor.Constantes.TiposFormatos, ByVal iEnvioCompleto As Integer, ByVal iIdTituloDocumento As Integer, ByVal iIdDelegacionTramite As Integer)
         Try
             ' All spaces are removed, not only leading and trailing ones: "AB 12 X" is stored
             ' as "AB12X".
@@ -363,7 +363,7 @@ Partial Public Class FormDatosTecnicos
 #End Region
 
 
-    Private m_WinXPcontextMenu As WinXPContextMenuGroup
+    Protected m_WinXPcontextMenu As WinXPContextMenuGroup
     ''' <summary>
     ''' This is called from the constructor, so an override runs before a derived class's field
     ''' initialisers and constructor body. Groups are added in display order: navigation,

@@ -149,7 +149,7 @@ Partial Public Class FormDatosTecnicos
         'txtNumeroViviendas
         '
         Me.txtNumeroViviendas.AllowChangeColor = False
-        Me.txtNumeroViviendas.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtNumeroViviendas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtNumeroViviendas.DecimalNumber = 0R
         Me.txtNumeroViviendas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtNumeroViviendas.Location = New System.Drawing.Point(96, 24)
@@ -197,7 +197,7 @@ Partial Public Class FormDatosTecnicos
         'txtPEM
         '
         Me.txtPEM.AllowChangeColor = False
-        Me.txtPEM.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtPEM.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtPEM.DecimalNumber = 0R
         Me.txtPEM.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtPEM.Location = New System.Drawing.Point(416, 24)
@@ -212,7 +212,7 @@ Partial Public Class FormDatosTecnicos
         'txtNumeroViviendasAfectadas
         '
         Me.txtNumeroViviendasAfectadas.AllowChangeColor = False
-        Me.txtNumeroViviendasAfectadas.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtNumeroViviendasAfectadas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtNumeroViviendasAfectadas.DecimalNumber = 0R
         Me.txtNumeroViviendasAfectadas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtNumeroViviendasAfectadas.Location = New System.Drawing.Point(328, 24)
@@ -284,7 +284,7 @@ Partial Public Class FormDatosTecnicos
         'txtSuperficie
         '
         Me.txtSuperficie.AllowChangeColor = False
-        Me.txtSuperficie.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtSuperficie.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtSuperficie.DecimalNumber = 0R
         Me.txtSuperficie.Enabled = False
         Me.txtSuperficie.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -666,7 +666,7 @@ Partial Public Class FormDatosTecnicos
         'txtTiposInstalaciones
         '
         Me.txtTiposInstalaciones.AllowChangeColor = False
-        Me.txtTiposInstalaciones.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtTiposInstalaciones.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtTiposInstalaciones.DecimalNumber = 0R
         Me.txtTiposInstalaciones.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Italic, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.txtTiposInstalaciones.Location = New System.Drawing.Point(562, 76)
@@ -681,7 +681,7 @@ Partial Public Class FormDatosTecnicos
         'txtReformasParciales
         '
         Me.txtReformasParciales.AllowChangeColor = False
-        Me.txtReformasParciales.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtReformasParciales.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtReformasParciales.DecimalNumber = 0R
         Me.txtReformasParciales.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.txtReformasParciales.Location = New System.Drawing.Point(456, 60)
@@ -706,7 +706,7 @@ Partial Public Class FormDatosTecnicos
         'TxtElementosSingulares
         '
         Me.TxtElementosSingulares.AllowChangeColor = False
-        Me.TxtElementosSingulares.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.TxtElementosSingulares.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TxtElementosSingulares.DecimalNumber = 0R
         Me.TxtElementosSingulares.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.TxtElementosSingulares.ForeColor = System.Drawing.Color.Gray
@@ -723,7 +723,7 @@ Partial Public Class FormDatosTecnicos
         '
         Me.cmbElementosSingulares.AllowChangeColor = False
         Me.cmbElementosSingulares.AutoComplete = False
-        Me.cmbElementosSingulares.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.cmbElementosSingulares.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cmbElementosSingulares.DisplayMember = Nothing
         Me.cmbElementosSingulares.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cmbElementosSingulares.Font = New System.Drawing.Font("Tahoma", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -780,7 +780,7 @@ Partial Public Class FormDatosTecnicos
         'txtPrecio
         '
         Me.txtPrecio.AllowChangeColor = False
-        Me.txtPrecio.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtPrecio.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtPrecio.DecimalNumber = 0R
         Me.txtPrecio.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtPrecio.Location = New System.Drawing.Point(268, 24)
@@ -890,7 +890,7 @@ Partial Public Class FormDatosTecnicos
         '
         Me.comboMotivo.AllowChangeColor = False
         Me.comboMotivo.AutoComplete = True
-        Me.comboMotivo.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.comboMotivo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboMotivo.DisplayMember = Nothing
         Me.comboMotivo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboMotivo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -938,7 +938,7 @@ Partial Public Class FormDatosTecnicos
         'txtCdv
         '
         Me.txtCdv.AllowChangeColor = False
-        Me.txtCdv.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtCdv.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtCdv.DecimalNumber = 0R
         Me.txtCdv.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtCdv.Location = New System.Drawing.Point(96, 24)

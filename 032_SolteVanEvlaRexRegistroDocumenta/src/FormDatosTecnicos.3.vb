@@ -31,9 +31,9 @@ Partial Public Class FormDatosTecnicos
             If WinMsgForm.ShowQuestion("Indicarese que o documento está baremado, datos económicos confirmados e ten a revisión administrativa. ¿Desexa continuar?", MessageBoxButtons.YesNo) = DialogResult.Yes Then
                 ' The document and expedient ids come from the code object, so they must
                 ' already be loaded when this menu option is used.
-                oEstadosDocumento.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, m_oFrmCode.m_iIdExpediente, Constantes.EstadosDocumento.DATOS_TECNICOS_INFORMADOS, EstadoDeUsuario.UsuarioConectado)
-                oEstadosDocumento.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, m_oFrmCode.m_iIdExpediente, Constantes.EstadosDocumento.PAGO_INTERNO_CONFIRMADO, EstadoDeUsuario.UsuarioConectado)
-                oEstadosDocumento.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, m_oFrmCode.m_iIdExpediente, Constantes.EstadosDocumento.CONCEPTOS_ECONOMICOS_CONFIRMADOS, EstadoDeUsuario.UsuarioConectado)
+                oEstadosDocumento.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, m_oFrmCode.m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AprobadoTecnico, New Object() {EstadoDeUsuario.UsuarioConectado})
+                oEstadosDocumento.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, m_oFrmCode.m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Pagado, New Object() {EstadoDeUsuario.UsuarioConectado})
+                oEstadosDocumento.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, m_oFrmCode.m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.DatosEconomicosIntroducidos, New Object() {EstadoDeUsuario.UsuarioConectado})
             End If
 
         Catch ex As LogSavedException
@@ -81,7 +81,7 @@ Partial Public Class FormDatosTecnicos
             ' and the complexity group is enabled. The code object's own handler runs first,
             ' so the recalculation sees the state it leaves. VB's And evaluates both sides, so
             ' m_oWCMEditarSuperficies must be set before any of these events can fire.
-            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
 
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
@@ -94,7 +94,7 @@ Partial Public Class FormDatosTecnicos
     Private Sub chkEdificacion_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkEdificacion.CheckedChanged
         Try
             m_oFrmCode.chkEdificacion_CheckedChanged()
-            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
 
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
@@ -107,7 +107,7 @@ Partial Public Class FormDatosTecnicos
     Private Sub chkReformaParcial_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkReformaParcial.CheckedChanged
         Try
             m_oFrmCode.chkReformaParcial_CheckedChanged()
-            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
 
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
@@ -124,7 +124,7 @@ Partial Public Class FormDatosTecnicos
     Private Sub chkEsSupNoRequiereRevNormativa_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChkSuperficiesNoRequierenRevisionNormativa.CheckedChanged
         Try
             m_oFrmCode.ChkSuperficiesNoRequiereCambioNormativa_CheckedChanged()
-            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
 
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
@@ -137,7 +137,7 @@ Partial Public Class FormDatosTecnicos
     Private Sub chkReformaCompleta_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkReformaCompleta.CheckedChanged
         Try
             m_oFrmCode.chkreformaCompleta_CheckedChanged()
-            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
 
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
@@ -150,7 +150,7 @@ Partial Public Class FormDatosTecnicos
     Private Sub chkObraNueva_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkObraNueva.CheckedChanged
         Try
             m_oFrmCode.chkObraNueva_CheckedChanged()
-            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
 
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
@@ -178,7 +178,7 @@ Partial Public Class FormDatosTecnicos
             End If
             ' This runs while the handler is still detached, so any check state the
             ' recalculation changes in the list does not come back into this method.
-            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
             ' The handler must be attached again before returning, or later clicks on the list
             ' will no longer reach the code object.
             AddHandler checkedListDocumentacionVisada.ItemCheck, AddressOf checkedListDocumentacionVisada_ItemCheck
@@ -371,7 +371,7 @@ Partial Public Class FormDatosTecnicos
     ''' </summary>
     Private Sub rbtModificacionesSustanciales_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbtModificacionesSustanciales.CheckedChanged
         Try
-            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
 
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
@@ -384,7 +384,7 @@ Partial Public Class FormDatosTecnicos
 
     Private Sub rbtModificacionesNoSustanciales_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbtModificacionesNoSustanciales.CheckedChanged
         Try
-            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
 
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)

@@ -47,7 +47,7 @@ Partial Public Class FormDatosTecnicos
             ' The code object reacts to the check first; the complexity recalculation, when
             ' allowed, comes after it.
             m_oFrmCode.chkDemolicionParcial_CheckedChanged()
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.DesignMode Then Call m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.Edit Then Call m_oFrmCode.ActualizarDatosComplejidad()
         Catch oLogEx As Log.LogSavedException
             ' LogSavedException is already logged, so it is only shown with its message. Any
             ' other exception is first sent to the remote log, then shown with the default
@@ -71,7 +71,7 @@ Partial Public Class FormDatosTecnicos
             ' item at e.Index.
             If m_iIdTipoDocumentoTitulo = 53 Then
                 If (checkedListReformasParciales.SelectedValue IsNot Nothing) Then
-                    If (checkedListReformasParciales.SelectedValue = DatosTecnicos.TiposReformas.Multiple) OrElse (checkedListReformasParciales.SelectedValue = DatosTecnicos.TiposReformas.OTROS) Then
+                    If (checkedListReformasParciales.SelectedValue = DatosTecnicos.TiposReformas.ReformaInterior) OrElse (checkedListReformasParciales.SelectedValue = DatosTecnicos.TiposReformas.ReformaInterior) Then
                         e.NewValue = CheckState.Unchecked
                     End If
                 End If
@@ -89,12 +89,12 @@ Partial Public Class FormDatosTecnicos
             ' Complexity is recalculated only while the surfaces edit menu is disabled and the
             ' complexity group is in design mode. And is not short-circuit, so both sides are
             ' always evaluated.
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.DesignMode Then Call m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.Edit Then Call m_oFrmCode.ActualizarDatosComplejidad()
 
             AddHandler checkedListReformasParciales.ItemCheck, AddressOf checkedListReformasParciales_ItemCheck
 
             ''''Activamos/desactivamos la lista de Intalaciones según el Tipo de Reforma seleccionada
-            If (checkedListReformasParciales.SelectedItems.Count > 0) AndAlso (checkedListReformasParciales.SelectedValue = DatosTecnicos.TiposReformas.Multiple) AndAlso e.NewValue = CheckState.Checked Then
+            If (checkedListReformasParciales.SelectedItems.Count > 0) AndAlso (checkedListReformasParciales.SelectedValue = DatosTecnicos.TiposReformas.ReformaInterior) AndAlso e.NewValue = CheckState.Checked Then
                 For i As Integer = 0 To CheckedListTiposInstalaciones.Items.Count - 1
                     CheckedListTiposInstalaciones.SetItemChecked(i, False)
                 Next
@@ -126,7 +126,7 @@ Partial Public Class FormDatosTecnicos
     ''' </summary>
     Private Sub cmbElementosSingulares_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbElementosSingulares.SelectedIndexChanged
         Try
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.DesignMode Then Call m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.Edit Then Call m_oFrmCode.ActualizarDatosComplejidad()
         Catch oLogEx As Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oLogEx.Message)
         Catch ex As Exception
@@ -140,7 +140,7 @@ Partial Public Class FormDatosTecnicos
             m_oFrmCode.chkCambioUso_CheckedChanged()
             ' Same order as for partial demolition: the code object handles the change, then
             ' complexity is recalculated if allowed.
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.DesignMode Then Call m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.Edit Then Call m_oFrmCode.ActualizarDatosComplejidad()
         Catch oLogEx As Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oLogEx.Message)
         Catch ex As Exception
@@ -231,7 +231,7 @@ Partial Public Class FormDatosTecnicos
     ''' </summary>
     Private Sub chkDireccionVisada_CheckedChanged(sender As Object, e As EventArgs) Handles chkDireccionVisada.CheckedChanged
         Try
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.DesignMode Then Call m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.Edit Then Call m_oFrmCode.ActualizarDatosComplejidad()
         Catch oLogEx As Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oLogEx.Message)
         Catch ex As Exception
@@ -242,7 +242,7 @@ Partial Public Class FormDatosTecnicos
 
     Private Sub CheckedListElementosSingulares_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CheckedListElementosSingulares.SelectedIndexChanged
         Try
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.DesignMode Then Call m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.Edit Then Call m_oFrmCode.ActualizarDatosComplejidad()
         Catch oLogEx As Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oLogEx.Message)
         Catch ex As Exception
@@ -267,7 +267,7 @@ Partial Public Class FormDatosTecnicos
             ' Redraws the list so the forced check state shows at once.
             CheckedListTiposInstalaciones.Refresh()
 
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.DesignMode Then Call m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.Edit Then Call m_oFrmCode.ActualizarDatosComplejidad()
 
             AddHandler CheckedListTiposInstalaciones.ItemCheck, AddressOf CheckedListTiposInstalaciones_ItemCheck
         Catch oLogEx As Log.LogSavedException

@@ -22,7 +22,7 @@ Partial Public Class FormDatosTecnicosCode
 
                 'Queremos indicar que si ya esta la superficie introducida y se desmarca el campo de marcar las superficies no requieren revision normativa que todas las superficies
                 'sin baremar y no sin baremar pasen a no ser cero. De este sera necesario modificarla en el servidor.
-                If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Designing Then
+                If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then
                     Dim row As DataRow
 
                     For Each row In m_dtDatosTecnicosAdaptado.Rows

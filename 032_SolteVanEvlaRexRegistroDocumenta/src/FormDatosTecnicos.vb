@@ -77,14 +77,14 @@ Partial Public Class FormDatosTecnicos
     End Property
 
     ''' <summary>
-    ''' The format is passed through as Constantes.TiposFormatos, so callers work with the
+    ''' The format is passed through as ComponentesDeServidor.Constantes.TiposFormatos, so callers work with the
     ''' enumeration rather than a raw number.
     ''' </summary>
-    Public Property TipoFormato() As Constantes.TiposFormatos
+    Public Property TipoFormato() As ComponentesDeServidor.Constantes.TiposFormatos
         Get
             Return m_oFrmCode.m_iFormatoDocumento
         End Get
-        Set(ByVal value As Constantes.TiposFormatos)
+        Set(ByVal value As ComponentesDeServidor.Constantes.TiposFormatos)
             m_oFrmCode.m_iFormatoDocumento = value
         End Set
     End Property

@@ -34,7 +34,7 @@ Partial Public Class FormDatosTecnicosCode
 
         Try
             'Si estamos en Estudio las comprobaciones siempre serán ciertas. No es necesario que se calcule la complejidad
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 'Calculamos la complejidad
                 db = CalculaComplejidad()
 
@@ -574,8 +574,8 @@ Partial Public Class FormDatosTecnicosCode
         Try
             oDocumento = New ComponentesDeServidor.RegistroDocumental.Documento()
             ' The state is recorded under the connected user for this document and file.
-            oDocumento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.BaremacionConfirmada, _
-                EstadoDeUsuario.UsuarioConectado)
+            oDocumento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Baremado, _
+                New Object() {EstadoDeUsuario.UsuarioConectado})
 
         Catch exLog As LogSavedException
             Throw exLog
@@ -597,8 +597,8 @@ Partial Public Class FormDatosTecnicosCode
 
         Try
             oDocumento = New ComponentesDeServidor.RegistroDocumental.Documento()
-            oDocumento.BorraEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.BaremacionConfirmada, _
-                EstadoDeUsuario.UsuarioConectado)
+            oDocumento.BorraEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Baremado, _
+                New Object() {EstadoDeUsuario.UsuarioConectado})
 
         Catch exLog As LogSavedException
             Throw exLog
@@ -617,7 +617,7 @@ Partial Public Class FormDatosTecnicosCode
         Try
             Me.m_oFrm.labelConfirmacion.Visible = bMostrar
             Me.m_oFrm.pictureConfirmacion.Visible = bMostrar
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 ' In study mode the confirm menu is left as it is. Otherwise confirming is enabled
                 ' only while the fee calculation is not yet confirmed.
                 m_oFrm.m_oWCMConfirmarBaremacion.Enabled = (Not bMostrar)
@@ -726,7 +726,7 @@ Partial Public Class FormDatosTecnicosCode
     Private Sub ComprobarMenuDatosEconomicosVisado()
 
         Try
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 If m_bDocumentoDatosEconomicos = True Then
                     m_oFrm.m_oWCMDatosEconomicos.PictureVisible = True
                     m_oFrm.m_oWCMDatosEconomicos.Refresh()
@@ -813,7 +813,7 @@ Partial Public Class FormDatosTecnicosCode
                 ' disabled, Es_Reforma is set the same way on every line. It becomes 1 if any
                 ' reform is checked and 0 otherwise.
                 If (Not m_oFrm.m_oWCMEditarSuperficies.Enabled And _
-                    (m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Readable)) Then
+                    (m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.View)) Then
 
                     For Each r In m_dtDatosTecnicosAdaptado.Rows
                         ' Deleted rows are skipped because ADO.NET throws when the fields of a

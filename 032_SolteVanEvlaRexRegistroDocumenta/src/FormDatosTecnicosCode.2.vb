@@ -39,13 +39,13 @@ Partial Public Class FormDatosTecnicosCode
                 ' locks the reason, and non-numeric text leaves it untouched.
                 If m_oFrm.txtPrecioFinal.DecimalNumber <> m_oFrm.txtPrecio.DecimalNumber Then
 
-                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.Modificable)
+                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.NotMandatory)
                     m_oFrm.comboMotivo.SelectedValue = Nothing
                     m_oFrm.labelMotivo.Visible = True
 
                 Else
 
-                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.NoModificable)
+                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.None)
 
                 End If
 
@@ -80,7 +80,7 @@ Partial Public Class FormDatosTecnicosCode
                 ' Complexity is recalculated only while the surfaces are being edited, which is
                 ' when the edit-surfaces menu is disabled and the complexity group is in edit
                 ' mode.
-                If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.Modo_Editando Then
+                If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then
 
                     ActualizarDatosComplejidad()
 
@@ -100,11 +100,11 @@ Partial Public Class FormDatosTecnicosCode
 
             If m_oFrm.chkElementosSingulares.Checked Then
                 m_oFrm.CheckedListElementosSingulares.Visible = True
-                m_oFrm.cmbElementosSingulares.CurrentEditionMode = EditionModes.Modificable
+                m_oFrm.cmbElementosSingulares.CurrentEditionMode = EditionModes.NotMandatory
             Else
                 m_oFrm.cmbElementosSingulares.Visible = False
                 m_oFrm.CheckedListElementosSingulares.Visible = False
-                m_oFrm.cmbElementosSingulares.CurrentEditionMode = EditionModes.NoModificable
+                m_oFrm.cmbElementosSingulares.CurrentEditionMode = EditionModes.None
                 ' At least one of singular elements and building must stay checked, so unchecking
                 ' this one checks building.
                 If Not m_oFrm.chkEdificacion.Checked Then
@@ -198,7 +198,7 @@ Partial Public Class FormDatosTecnicosCode
                 ' Reform combined with new work while surfaces are being edited triggers a warning
                 ' about the reform column of the surfaces grid.
                 If m_oFrm.chkObraNueva.Checked Then
-                    If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.Modo_Editando Then
+                    If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then
 
                         WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageSuperficiesEsReforma"))
 
@@ -251,7 +251,7 @@ Partial Public Class FormDatosTecnicosCode
 
                 MostrarOcultarColumnaGridEsReforma()
                 If m_oFrm.chkObraNueva.Checked Then
-                    If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.Modo_Editando Then
+                    If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then
 
                         WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageSuperficiesEsReforma"))
 
@@ -298,7 +298,7 @@ Partial Public Class FormDatosTecnicosCode
             If m_oFrm.ChkSuperficiesNoRequierenRevisionNormativa.Checked Then
 
                 If m_oFrm.chkObraNueva.Checked Then
-                    If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.Modo_Editando Then
+                    If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then
 
                         WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageSuperficiesEsSupNoRequiereRevisionNormativa"))
 
@@ -326,7 +326,7 @@ Partial Public Class FormDatosTecnicosCode
                 End If
                 If m_oFrm.chkReformaCompleta.Checked Or m_oFrm.chkReformaParcial.Checked Then
 
-                    If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.Modo_Editando Then
+                    If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then
 
                         WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageSuperficiesEsReforma"))
 
@@ -473,7 +473,7 @@ Partial Public Class FormDatosTecnicosCode
         Try
 
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
 
                 If m_bDocumentoCobrado Then
 
@@ -494,7 +494,7 @@ Partial Public Class FormDatosTecnicosCode
             If bEditar Then
                 'Comprobamos si el usuario es CU y si el documento se ha enviado completo.
                 'Si es asi no puede editar.
-                If (Not Constantes.TORNERA OrElse EstadoDeUsuario.UsuarioConectado.ToLower() = "userwebcall") OrElse (Constantes.TORNERA And oDocumento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = Constantes.TipoSINO.No) Then
+                If (Not ComponentesDeServidor.Constantes.TORNERA OrElse EstadoDeUsuario.UsuarioConectado.ToLower() = "userwebcall") OrElse (ComponentesDeServidor.Constantes.TORNERA And oDocumento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = ComponentesDeServidor.RegistroDocumental.Constantes.TiposNumericosSINO.NO) Then
                     ModoEdicion()
 
                     ActualizarCheckedListDocumentacionVisada()
@@ -529,7 +529,7 @@ Partial Public Class FormDatosTecnicosCode
         Try
 
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
 
                 If m_bDocumentoCobrado Then
 
@@ -550,26 +550,26 @@ Partial Public Class FormDatosTecnicosCode
                     m_oFrm.m_oWCMrefrescar.Enabled = False
                     m_oFrm.panelBotones.Enabled = True
 
-                    m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.Modo_Editando)
+                    m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.Edit)
                     m_oFrm.labelMotivo.Visible = True
 
                     ' All four price fields are first put into no-data mode, and then only the one
                     ' the user may change is reopened.
-                    m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.Modo_Sin_Datos)
-                    m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.Modo_Sin_Datos)
-                    m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.Modo_Sin_Datos)
-                    m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.Modo_Sin_Datos)
+                    m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.View)
+                    m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.View)
+                    m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.View)
+                    m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.View)
 
                     ' A fixed price is edited through the final price. Otherwise the final CDV is
                     ' edited.
                     If (m_bPrecioFijo) Then
 
-                        m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.Modo_Editando)
-                        m_oFrm.txtPrecioFinal.CurrentEditionMode = EditionModes.Modificable
+                        m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.Edit)
+                        m_oFrm.txtPrecioFinal.CurrentEditionMode = EditionModes.NotMandatory
 
                     Else
 
-                        m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.Modo_Editando)
+                        m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.Edit)
 
                     End If
 

@@ -24,7 +24,7 @@ Partial Public Class FormDatosTecnicosCode
                         'No tiene que visar el documento
                     End If
                 End With
-            ElseIf m_iFormatoDocumento = TiposFormatos.ESTRUCTURADO Then
+            ElseIf m_iFormatoDocumento = TiposFormatos.Digital Then
                 ' A structured document that is not yet stamped opens the document structure
                 ' of the case. Once it is stamped, the stamping screen opens instead.
                 If (m_bDocumentoVisado = False) Then
@@ -42,7 +42,7 @@ Partial Public Class FormDatosTecnicosCode
             Throw exp
         Catch ex As Exception
             Dim logSaved As Boolean
-            logSaved = SaveErrorInRemoteLogFile(ex)
+            SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         Finally
         End Try
@@ -76,7 +76,7 @@ Partial Public Class FormDatosTecnicosCode
             Throw exp
         Catch ex As Exception
             Dim logSaved As Boolean
-            logSaved = SaveErrorInRemoteLogFile(ex)
+            SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         Finally
         End Try
@@ -98,7 +98,7 @@ Partial Public Class FormDatosTecnicosCode
             Throw exp
         Catch ex As Exception
             Dim logSaved As Boolean
-            logSaved = SaveErrorInRemoteLogFile(ex)
+            SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         Finally
         End Try
@@ -123,7 +123,7 @@ Partial Public Class FormDatosTecnicosCode
 
                 ' Complexity is recomputed here only when surface editing is off and the
                 ' complexity group is expanded.
-                If (m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Expanded) Then
+                If (m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.View) Then
                     ActualizarDatosComplejidad()
                 End If
 
@@ -138,7 +138,7 @@ Partial Public Class FormDatosTecnicosCode
             Throw exp
         Catch ex As Exception
             Dim logSaved As Boolean
-            logSaved = SaveErrorInRemoteLogFile(ex)
+            SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         Finally
         End Try
@@ -177,7 +177,7 @@ Partial Public Class FormDatosTecnicosCode
             Throw exp
         Catch ex As Exception
             Dim logSaved As Boolean
-            logSaved = SaveErrorInRemoteLogFile(ex)
+            SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         Finally
         End Try
@@ -192,7 +192,7 @@ Partial Public Class FormDatosTecnicosCode
             Throw exp
         Catch ex As Exception
             Dim logSaved As Boolean
-            logSaved = SaveErrorInRemoteLogFile(ex)
+            SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         End Try
     End Sub
@@ -205,7 +205,7 @@ Partial Public Class FormDatosTecnicosCode
             Throw exp
         Catch ex As Exception
             Dim logSaved As Boolean
-            logSaved = SaveErrorInRemoteLogFile(ex)
+            SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         Finally
         End Try
@@ -231,7 +231,7 @@ Partial Public Class FormDatosTecnicosCode
             Throw exp
         Catch ex As Exception
             Dim logSaved As Boolean
-            logSaved = SaveErrorInRemoteLogFile(ex)
+            SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         End Try
     End Sub
@@ -256,7 +256,7 @@ Partial Public Class FormDatosTecnicosCode
             Throw exp
         Catch ex As Exception
             Dim logSaved As Boolean
-            logSaved = SaveErrorInRemoteLogFile(ex)
+            SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         Finally
         End Try
@@ -277,7 +277,7 @@ Partial Public Class FormDatosTecnicosCode
             Throw exp
         Catch ex As Exception
             Dim logSaved As Boolean
-            logSaved = SaveErrorInRemoteLogFile(ex)
+            SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         Finally
         End Try

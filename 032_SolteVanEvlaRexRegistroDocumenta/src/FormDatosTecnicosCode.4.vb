@@ -19,7 +19,7 @@ Partial Public Class FormDatosTecnicosCode
 
         Try
 
-            If m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.Edition Then
+            If m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.NotMandatory Then
                 If m_oFrm.txtNumeroViviendasAfectadas.Text.Trim = "" AndAlso Not m_oFrm.txtNumeroViviendas.Text.Trim = "" Then
                     ' Affected dwellings are derived only while editing, when that box is blank
                     ' and the total is filled in, so the value written to

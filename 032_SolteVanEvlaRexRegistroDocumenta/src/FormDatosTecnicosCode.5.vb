@@ -213,7 +213,7 @@ Partial Public Class FormDatosTecnicosCode
     Try
 
       'Para el bloque final no se necesita el aviso
-      If Not Constantes.TORNERA And Not m_bBaremacionConfirmada Then
+      If Not ComponentesDeServidor.Constantes.TORNERA And Not m_bBaremacionConfirmada Then
 
         ' Each title gets a message in one branch only: 84 when a basic or execution project
         ' exists, and 83 when none exists.
@@ -221,7 +221,7 @@ Partial Public Class FormDatosTecnicosCode
 
           oDoc = New Documento
 
-          If oDoc.bComprobarSiExisteDocumentosConIdTitulos(m_iIdExpediente, TipoDocumentoTitulo.ProyectoBasicoOEjecucion) Then
+          If oDoc.bComprobarSiExisteDocumentosConIdTitulos(m_iIdExpediente, TiposDocumentoTitulo.ProyectoBasicoOEjecucion) Then
             'Mensaje
             If m_oFrm.IdTituloDocumento = 84 Then
               WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageExisteProyectoBasico"))

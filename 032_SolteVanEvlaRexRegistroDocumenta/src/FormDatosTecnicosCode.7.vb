@@ -212,9 +212,9 @@ Partial Public Class FormDatosTecnicosCode
             oGrid.SetRowHeight(0, 0, 35)
 
             ' Tipo elementos.
-            oGrid.SetColumnCellType(10, WinDataGrid.CellTypes.Combo)
-            oGrid.SetColumnCellType(11, WinDataGrid.CellTypes.Check)
-            oGrid.SetColumnCellType(12, WinDataGrid.CellTypes.Check)
+            oGrid.SetColumnCellType(10, WinDataGrid.CellTypes.ComboBox)
+            oGrid.SetColumnCellType(11, WinDataGrid.CellTypes.CheckBox)
+            oGrid.SetColumnCellType(12, WinDataGrid.CellTypes.CheckBox)
 
             ' Relativas a columnas
             oGrid.Binder.InternalColumns(9).StyleInfo.HorizontalAlignment = GridHorizontalAlignment.Center

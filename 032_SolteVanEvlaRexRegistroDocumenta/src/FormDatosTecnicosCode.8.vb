@@ -292,25 +292,25 @@ Partial Public Class FormDatosTecnicosCode
             ' The flag is set only while the mode switch runs. Finally clears it even when a
             ' step throws.
             m_bCambiandoAModoConsulta = True
-            m_oFrm.GroupBoxTiposModificaciones.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.CheckBoxModificacions.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.CheckBoxCambiosEdif.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.CheckBoxAdicional.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.CheckBoxCambiosNonEdif.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.GroupBoxTipoObra.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.GroupBoxDocumentacionParcial.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.groupDatos.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.GroupBoxComplejidad.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.txtSuperficie.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.txtCdv.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.txtCdvFinal.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.txtPrecioFinal.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.txtPEM.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.txtNumeroViviendas.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.txtNumeroViviendasAfectadas.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.txtSuperficie.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_oFrm.GridSuperficies.ChangeDisplayMode(Gui.DisplayModes.Query)
+            m_oFrm.GroupBoxTiposModificaciones.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.CheckBoxModificacions.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.CheckBoxCambiosEdif.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.CheckBoxAdicional.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.CheckBoxCambiosNonEdif.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.GroupBoxTipoObra.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.GroupBoxDocumentacionParcial.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.groupDatos.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.GroupBoxComplejidad.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.txtSuperficie.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.txtCdv.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.txtCdvFinal.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.txtPrecioFinal.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.txtPEM.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.txtNumeroViviendas.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.txtNumeroViviendasAfectadas.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.txtSuperficie.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.GridSuperficies.ChangeDisplayMode(Gui.DisplayModes.View)
             m_oFrm.GridSuperficies.EnableEdit = False
             m_oFrm.GridSuperficies.Enabled = True
             m_oFrm.GridSuperficies.EnableAddNew = False
@@ -351,8 +351,8 @@ Partial Public Class FormDatosTecnicosCode
             m_oFrm.txtReformasParciales.LabelDisplaymodeViewForeColor = Drawing.Color.Gray.R & "," & Drawing.Color.Gray.G & "," & Drawing.Color.Gray.B
             m_oFrm.txtTiposInstalaciones.LabelDisplaymodeViewForeColor = Drawing.Color.Gray.R & "," & Drawing.Color.Gray.G & "," & Drawing.Color.Gray.B
             m_oFrm.TxtElementosSingulares.LabelDisplaymodeViewForeColor = Drawing.Color.Gray.R & "," & Drawing.Color.Gray.G & "," & Drawing.Color.Gray.B
-            m_oFrm.comboMotivo.CurrentEditionMode = Gui.EditionModes.EasyQuery
-            m_oFrm.comboMotivo.ChangeDisplayMode(Gui.DisplayModes.Query)
+            m_oFrm.comboMotivo.CurrentEditionMode = Gui.EditionModes.NotMandatory
+            m_oFrm.comboMotivo.ChangeDisplayMode(Gui.DisplayModes.View)
             ' The combo is always hidden and disabled in query mode. Its text is cleared only
             ' when the singular-elements check is off.
             m_oFrm.cmbElementosSingulares.Visible = False
@@ -373,7 +373,7 @@ Partial Public Class FormDatosTecnicosCode
             End If
 
             If m_oFrm.chkDireccionVisada.Visible Then
-                m_oFrm.chkDireccionVisada.ChangeDisplayMode(Gui.DisplayModes.Query)
+                m_oFrm.chkDireccionVisada.ChangeDisplayMode(Gui.DisplayModes.View)
             End If
             If m_oFrm.GroupBoxTipoObra.Visible Then
                 m_oFrm.TxtElementosSingulares.Visible = m_oFrm.chkElementosSingulares.Checked
@@ -402,8 +402,8 @@ Partial Public Class FormDatosTecnicosCode
             ' processed. In TORNERA this command's state is left as it was.
             If Not ComponentesDeServidor.Constantes.TORNERA Then
                 'No es tortafen estudio
-                If (Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Registrar_Tramitación_tortafen) Or _
-                    Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Modificar_Baremaciones)) _
+                If (Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestionYRegistroDeDocumentos) Or _
+                    Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestorEconomico)) _
                 AndAlso m_bBaremacionConfirmada AndAlso Not m_bDocumentoTramitado Then
                     m_oFrm.m_oWCMDesconfirmarBaremacion.Enabled = True
                 Else

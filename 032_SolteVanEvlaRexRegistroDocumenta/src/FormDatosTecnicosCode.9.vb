@@ -30,39 +30,39 @@ Partial Public Class FormDatosTecnicosCode
         Try
 
             '*** Tipo de modificacion ***
-            m_oFrm.GroupBoxDocumentacionParcial.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            m_oFrm.GroupBoxDocumentacionParcial.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
             '*** Datos de redacción ***
-            m_oFrm.groupDatos.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            m_oFrm.groupDatos.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
             '*** Complejidad ***
-            m_oFrm.GroupBoxComplejidad.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            m_oFrm.GroupBoxComplejidad.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
-            m_oFrm.GroupBoxTiposModificaciones.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            m_oFrm.GroupBoxTiposModificaciones.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
             ' These calls come after the group's change, so consult mode is the last mode
             ' applied to these check boxes.
-            m_oFrm.CheckBoxNuevoDocumento.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
-            m_oFrm.CheckBoxModificacions.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
-            m_oFrm.CheckBoxCambiosEdif.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
-            m_oFrm.CheckBoxAdicional.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
-            m_oFrm.CheckBoxCambiosNonEdif.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
+            m_oFrm.CheckBoxNuevoDocumento.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.CheckBoxModificacions.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.CheckBoxCambiosEdif.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.CheckBoxAdicional.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_oFrm.CheckBoxCambiosNonEdif.ChangeDisplayMode(Gui.DisplayModes.View)
 
-            m_oFrm.GroupBoxTipoObra.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
-            m_oFrm.txtSuperficie.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
+            m_oFrm.GroupBoxTipoObra.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            m_oFrm.txtSuperficie.ChangeDisplayMode(Gui.DisplayModes.View)
             ' Rows(0) requires at least one title row. With an empty table the call throws,
             ' and the error is logged and rethrown as LogSavedException. With a fixed price
             ' only the final price can be edited; otherwise only the final Cdv can be edited.
             If m_dSetDatosTecnicos.Tables(TABLA_TIPOS_DOCUMENTOS_TITULOS).Rows(0).Item("Precio_Fijo") = 1 Then
-                m_oFrm.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
-                m_oFrm.txtPrecioFinal.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
-                m_oFrm.txtCdv.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
-                m_oFrm.txtCdvFinal.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
+                m_oFrm.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.View)
+                m_oFrm.txtPrecioFinal.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                m_oFrm.txtCdv.ChangeDisplayMode(Gui.DisplayModes.View)
+                m_oFrm.txtCdvFinal.ChangeDisplayMode(Gui.DisplayModes.View)
             Else
-                m_oFrm.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
-                m_oFrm.txtPrecioFinal.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
-                m_oFrm.txtCdv.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
-                m_oFrm.txtCdvFinal.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+                m_oFrm.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.View)
+                m_oFrm.txtPrecioFinal.ChangeDisplayMode(Gui.DisplayModes.View)
+                m_oFrm.txtCdv.ChangeDisplayMode(Gui.DisplayModes.View)
+                m_oFrm.txtCdvFinal.ChangeDisplayMode(Gui.DisplayModes.Edit)
             End If
 
             m_oFrm.cmbElementosSingulares.Visible = False
@@ -71,28 +71,28 @@ Partial Public Class FormDatosTecnicosCode
             m_oFrm.CheckedListElementosSingulares.ForeColor = Color.Black
 
             ' Edition is not allowed while the display stays in edit mode.
-            m_oFrm.comboMotivo.CurrentEditionMode = Gui.EditionModes.EditionNotAllowed
-            m_oFrm.comboMotivo.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            m_oFrm.comboMotivo.CurrentEditionMode = Gui.EditionModes.None
+            m_oFrm.comboMotivo.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
             ' This block must stay after the fixed-price branch. Under TORNERA it
             ' overrides those settings and makes all four price fields read-only.
-            If Constantes.TORNERA Then
-                m_oFrm.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
-                m_oFrm.txtPrecioFinal.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
-                m_oFrm.txtCdv.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
-                m_oFrm.txtCdvFinal.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
-                m_oFrm.comboMotivo.CurrentEditionMode = Gui.EditionModes.EditionNotAllowed
-                m_oFrm.comboMotivo.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
+            If ComponentesDeServidor.Constantes.TORNERA Then
+                m_oFrm.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.View)
+                m_oFrm.txtPrecioFinal.ChangeDisplayMode(Gui.DisplayModes.View)
+                m_oFrm.txtCdv.ChangeDisplayMode(Gui.DisplayModes.View)
+                m_oFrm.txtCdvFinal.ChangeDisplayMode(Gui.DisplayModes.View)
+                m_oFrm.comboMotivo.CurrentEditionMode = Gui.EditionModes.None
+                m_oFrm.comboMotivo.ChangeDisplayMode(Gui.DisplayModes.View)
                 m_oFrm.labelMotivo.Visible = False
             Else
                 m_oFrm.labelMotivo.Visible = True
             End If
 
-            m_oFrm.txtPEM.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
-            m_oFrm.txtNumeroViviendas.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
-            m_oFrm.txtNumeroViviendasAfectadas.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            m_oFrm.txtPEM.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            m_oFrm.txtNumeroViviendas.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            m_oFrm.txtNumeroViviendasAfectadas.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
-            m_oFrm.GridSuperficies.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            m_oFrm.GridSuperficies.ChangeDisplayMode(Gui.DisplayModes.Edit)
             ' The cast throws InvalidCastException if the grid is not a GridDataBoundGrid. Add
             ' and remove let the user insert and delete surface rows.
             CType(m_oFrm.GridSuperficies, GridDataBoundGrid).EnableEdit = True
@@ -111,7 +111,7 @@ Partial Public Class FormDatosTecnicosCode
             'Boton de baremacion
             m_oFrm.m_oWCMEliminarBaremacion.Enabled = False
             'Solicitamos añadir un campo "Motivo" en el apartado de complejidad de la pantalla de datos técnicos.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 ' Under TORNERA these two buttons keep their current state.
                 m_oFrm.m_oWCMConfirmarBaremacion.Enabled = False
                 m_oFrm.m_oWCMEditarCalculo.Enabled = False
@@ -156,7 +156,7 @@ Partial Public Class FormDatosTecnicosCode
             End If
 
             If m_oFrm.chkDireccionVisada.Visible Then
-                m_oFrm.chkDireccionVisada.ChangeDisplayMode(Gui.DisplayModes.ConsultMode)
+                m_oFrm.chkDireccionVisada.ChangeDisplayMode(Gui.DisplayModes.View)
             End If
 
             ' The Visible getter in Windows Forms is True only when the control and all its
@@ -243,11 +243,11 @@ Partial Public Class FormDatosTecnicosCode
         Try
             ComprobarCamposObligatoriosDatosTecnicos = True
 
-            If m_oFrm.txtNumeroViviendas.CurrentEditionMode = Gui.EditionModes.EditionIsObligatory And m_oFrm.txtNumeroViviendas.Text.Trim = "" Then
+            If m_oFrm.txtNumeroViviendas.CurrentEditionMode = Gui.EditionModes.Mandatory And m_oFrm.txtNumeroViviendas.Text.Trim = "" Then
                 ComprobarCamposObligatoriosDatosTecnicos = False
                 Gui.Forms.WinMsgForm.ShowError(ResourcesPool.GetString("TextMessageIntroducirNumeroViviendas"))
                 m_oFrm.txtNumeroViviendas.Focus()
-            ElseIf m_oFrm.txtPEM.CurrentEditionMode = Gui.EditionModes.EditionIsObligatory And m_oFrm.txtPEM.Text.Trim = "" Then
+            ElseIf m_oFrm.txtPEM.CurrentEditionMode = Gui.EditionModes.Mandatory And m_oFrm.txtPEM.Text.Trim = "" Then
                 ComprobarCamposObligatoriosDatosTecnicos = False
                 Gui.Forms.WinMsgForm.ShowError(ResourcesPool.GetString("TextMessageIntroducirPEM"))
                 m_oFrm.txtPEM.Focus()
@@ -289,7 +289,7 @@ Partial Public Class FormDatosTecnicosCode
             ' The reason is checked only when the price check has passed, which keeps it to
             ' one message per call. In edit mode the reason combo is set to EditionNotAllowed,
             ' so this check applies only when another part of the program makes it obligatory.
-            If ComprobarCamposObligatoriosCalculoComplejidad And m_oFrm.comboMotivo.CurrentEditionMode = Gui.EditionModes.EditionIsObligatory Then
+            If ComprobarCamposObligatoriosCalculoComplejidad And m_oFrm.comboMotivo.CurrentEditionMode = Gui.EditionModes.Mandatory Then
                 ' SelectedValue is Nothing when no item is selected.
                 If m_oFrm.comboMotivo.SelectedValue Is Nothing Then
                     ComprobarCamposObligatoriosCalculoComplejidad = False

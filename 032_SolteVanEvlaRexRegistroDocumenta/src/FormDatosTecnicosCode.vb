@@ -19,7 +19,7 @@ Public Class FormDatosTecnicosCode
 
     Friend m_oFrm As FormDatosTecnicos
 
-    Public Event FormShow()
+    Public Event FormShow As FormShowEventHandler
 
 #Region " Declaraciones "
     ''' --- Dataset que contiene las tablas de Memoria y Superficies que cuelgan de Documentos que guarda la info de Superficies ---------------------------------
@@ -45,7 +45,7 @@ Public Class FormDatosTecnicosCode
     Friend m_iIdExpediente As Integer
     Friend m_iIdDocumento As Integer
     Friend m_iIdTipoDocumentoTitulo As Integer
-    Friend m_iFormatoDocumento As Constantes.TiposFormatos
+    Friend m_iFormatoDocumento As ComponentesDeServidor.Constantes.TiposFormatos
     Friend m_iEnvioCompleto As Integer
     Friend m_iIdDelegacionTramite As Integer
 
@@ -177,7 +177,7 @@ Public Class FormDatosTecnicosCode
         End Try
     End Sub
 
-    Public Sub New(ByRef ofrmDatosTecnicos As FormDatosTecnicos, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdTipoDocumentoTitulo As Integer, ByVal iFormatoDocumento As Constantes.TiposFormatos, ByVal iEnvioCompleto As Integer, ByVal iIdDelegacionTramite As Integer, ByVal iIdTipoTrabajoDocumento As Integer)
+    Public Sub New(ByRef ofrmDatosTecnicos As FormDatosTecnicos, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdTipoDocumentoTitulo As Integer, ByVal iFormatoDocumento As ComponentesDeServidor.Constantes.TiposFormatos, ByVal iEnvioCompleto As Integer, ByVal iIdDelegacionTramite As Integer, ByVal iIdTipoTrabajoDocumento As Integer)
         MyBase.New()
 
         Try
@@ -250,7 +250,7 @@ Public Class FormDatosTecnicosCode
 
             HabilitacionForm()
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 ' In study mode the delegation permission check is skipped. It runs after
                 ' HabilitacionForm, so read-only mode for users without edit permission on the
                 ' processing delegation is the last state applied.
@@ -283,7 +283,7 @@ Public Class FormDatosTecnicosCode
             ' any letter case. Otherwise, in study mode, it goes ahead only when
             ' DameDocumentosEnvioCompleto returns 0 for this document. In every other case the
             ' complete-submission message is shown and nothing is saved.
-            If Not (Constantes.TORNERA AndAlso EstadoDeUsuario.UsuarioConectado.ToLower <> "userwebcall") OrElse Constantes.TORNERA And oDocumento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = 0 Then
+            If Not (ComponentesDeServidor.Constantes.TORNERA AndAlso EstadoDeUsuario.UsuarioConectado.ToLower <> "userwebcall") OrElse ComponentesDeServidor.Constantes.TORNERA And oDocumento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = 0 Then
 
                 Try
                     'Comprobamos que estemos en la última fila del grid de superficies ya que se estará insertando la fila en el dataset cuando se 
@@ -324,7 +324,7 @@ Public Class FormDatosTecnicosCode
                         ' The confirmation question is never asked in study mode, and only while
                         ' the scale is unconfirmed. Answering No leaves m_bBaremacionConfirmada
                         ' False, so the question comes back on the next successful save.
-                        If Not m_bBaremacionConfirmada And Not Constantes.TORNERA Then
+                        If Not m_bBaremacionConfirmada And Not ComponentesDeServidor.Constantes.TORNERA Then
                             If WinMsgForm.ShowQuestion(Generic.Resources.ResourcesPool.GetString("TextMessageConfirmarBaremacionAceptar"), MessageBoxButtons.YesNo) = DialogResult.Yes Then
                                 ' Actualizar el estado
                                 InsertarEstadoBaremacionConfirmada()
@@ -544,7 +544,7 @@ Public Class FormDatosTecnicosCode
                 Next iRow
 
                 ' FID.CAT-REDES-SEGURIDAD.1877. Facil edición grid superficies pasando por los campos. 
-                If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Consult Then
+                If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.View Then
                     ActualizarDatosComplejidad()
                 End If
             End With
@@ -562,7 +562,7 @@ Public Class FormDatosTecnicosCode
         Try
 
             ' FID.CAT-REDES-SEGURIDAD.1877. Facil edición grid superficies pasando por los campos. 
-            If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Consult Then
+            If Not m_oFrm.m_oWCMEditarSuperficies.Enabled And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.View Then
                 ActualizarDatosComplejidad()
             End If
         Catch ex As Generic.Log.LogSavedException
@@ -582,11 +582,11 @@ Public Class FormDatosTecnicosCode
                 ' A final value that differs from the computed one requires a motive, so the combo
                 ' becomes writable and is cleared. An equal value makes the combo read-only again.
                 If m_oFrm.txtCdvFinal.DecimalNumber <> m_oFrm.txtCdv.DecimalNumber Then
-                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.Writeable)
+                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.NotMandatory)
                     m_oFrm.comboMotivo.SelectedValue = Nothing
                     m_oFrm.labelMotivo.Visible = True
                 Else
-                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.ReadOnly)
+                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.None)
                 End If
                 ' The final price is always recomputed from the final value, whether or not a
                 ' motive is needed.

@@ -178,7 +178,7 @@ Partial Class FormDatosTecnicosEdificacion
         'textBoxPmbAplicacion
         '
         Me.textBoxPmbAplicacion.AllowChangeColor = False
-        Me.textBoxPmbAplicacion.CurrentEditionMode = Gui.EditionModes.NumberEditionMode
+        Me.textBoxPmbAplicacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxPmbAplicacion.DecimalNumber = 0
         Me.textBoxPmbAplicacion.Enabled = False
         Me.textBoxPmbAplicacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -194,7 +194,7 @@ Partial Class FormDatosTecnicosEdificacion
         'textBoxPmbEntrada
         '
         Me.textBoxPmbEntrada.AllowChangeColor = False
-        Me.textBoxPmbEntrada.CurrentEditionMode = Gui.EditionModes.NumberEditionMode
+        Me.textBoxPmbEntrada.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxPmbEntrada.DecimalNumber = 0
         Me.textBoxPmbEntrada.Enabled = False
         Me.textBoxPmbEntrada.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -210,7 +210,7 @@ Partial Class FormDatosTecnicosEdificacion
         'textboxPmbActual
         '
         Me.textboxPmbActual.AllowChangeColor = False
-        Me.textboxPmbActual.CurrentEditionMode = Gui.EditionModes.NumberEditionMode
+        Me.textboxPmbActual.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxPmbActual.DecimalNumber = 0
         Me.textboxPmbActual.Enabled = False
         Me.textboxPmbActual.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -317,7 +317,7 @@ Partial Class FormDatosTecnicosEdificacion
         '
         Me.comboMotivo.AllowChangeColor = False
         Me.comboMotivo.AutoComplete = True
-        Me.comboMotivo.CurrentEditionMode = Gui.EditionModes.ListEditionMode
+        Me.comboMotivo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboMotivo.DisplayMember = Nothing
         Me.comboMotivo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboMotivo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -331,7 +331,7 @@ Partial Class FormDatosTecnicosEdificacion
         'textboxHonorariosRec
         '
         Me.textboxHonorariosRec.AllowChangeColor = False
-        Me.textboxHonorariosRec.CurrentEditionMode = Gui.EditionModes.NumberEditionMode
+        Me.textboxHonorariosRec.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxHonorariosRec.DecimalNumber = 0
         Me.textboxHonorariosRec.Enabled = False
         Me.textboxHonorariosRec.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -398,7 +398,7 @@ Partial Class FormDatosTecnicosEdificacion
         'textboxHonorariosReales
         '
         Me.textboxHonorariosReales.AllowChangeColor = False
-        Me.textboxHonorariosReales.CurrentEditionMode = Gui.EditionModes.ListEditionMode
+        Me.textboxHonorariosReales.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxHonorariosReales.DecimalNumber = 0
         Me.textboxHonorariosReales.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxHonorariosReales.Location = New System.Drawing.Point(448, 24)
@@ -413,7 +413,7 @@ Partial Class FormDatosTecnicosEdificacion
         'textboxHonorariosFinales
         '
         Me.textboxHonorariosFinales.AllowChangeColor = False
-        Me.textboxHonorariosFinales.CurrentEditionMode = Gui.EditionModes.NumberEditionMode
+        Me.textboxHonorariosFinales.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxHonorariosFinales.DecimalNumber = 0
         Me.textboxHonorariosFinales.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxHonorariosFinales.Location = New System.Drawing.Point(272, 24)
@@ -447,7 +447,7 @@ Partial Class FormDatosTecnicosEdificacion
         '
         Me.comboTipoBaremacion.AllowChangeColor = False
         Me.comboTipoBaremacion.AutoComplete = True
-        Me.comboTipoBaremacion.CurrentEditionMode = Gui.EditionModes.ListEditionMode
+        Me.comboTipoBaremacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTipoBaremacion.DisplayMember = Nothing
         Me.comboTipoBaremacion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoBaremacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -513,7 +513,7 @@ Partial Class FormDatosTecnicosEdificacion
         'textboxCaAnual
         '
         Me.textboxCaAnual.AllowChangeColor = False
-        Me.textboxCaAnual.CurrentEditionMode = Gui.EditionModes.NumberEditionMode
+        Me.textboxCaAnual.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxCaAnual.DecimalNumber = 0
         Me.textboxCaAnual.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxCaAnual.Location = New System.Drawing.Point(48, 32)
@@ -528,7 +528,7 @@ Partial Class FormDatosTecnicosEdificacion
         'textboxCa
         '
         Me.textboxCa.AllowChangeColor = False
-        Me.textboxCa.CurrentEditionMode = Gui.EditionModes.NumberEditionMode
+        Me.textboxCa.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxCa.DecimalNumber = 0
         Me.textboxCa.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxCa.Location = New System.Drawing.Point(8, 32)
@@ -544,7 +544,7 @@ Partial Class FormDatosTecnicosEdificacion
         '
         Me.dtPickerFechaEntrada.AllowChangeColor = False
         Me.dtPickerFechaEntrada.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtPickerFechaEntrada.CurrentEditionMode = Gui.EditionModes.ListEditionMode
+        Me.dtPickerFechaEntrada.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtPickerFechaEntrada.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerFechaEntrada.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFechaEntrada.Location = New System.Drawing.Point(88, 32)
@@ -578,7 +578,7 @@ Partial Class FormDatosTecnicosEdificacion
         '
         Me.comboModulos.AllowChangeColor = False
         Me.comboModulos.AutoComplete = True
-        Me.comboModulos.CurrentEditionMode = Gui.EditionModes.ListEditionMode
+        Me.comboModulos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboModulos.DisplayMember = Nothing
         Me.comboModulos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboModulos.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -592,7 +592,7 @@ Partial Class FormDatosTecnicosEdificacion
         'textboxMcAnterior
         '
         Me.textboxMcAnterior.AllowChangeColor = False
-        Me.textboxMcAnterior.CurrentEditionMode = Gui.EditionModes.ListEditionMode
+        Me.textboxMcAnterior.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxMcAnterior.DecimalNumber = 0
         Me.textboxMcAnterior.Enabled = False
         Me.textboxMcAnterior.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -625,7 +625,7 @@ Partial Class FormDatosTecnicosEdificacion
         'textboxMcNegativo
         '
         Me.textboxMcNegativo.AllowChangeColor = False
-        Me.textboxMcNegativo.CurrentEditionMode = Gui.EditionModes.ListEditionMode
+        Me.textboxMcNegativo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxMcNegativo.DecimalNumber = 0
         Me.textboxMcNegativo.Enabled = False
         Me.textboxMcNegativo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -658,7 +658,7 @@ Partial Class FormDatosTecnicosEdificacion
         'textboxMcPositivo
         '
         Me.textboxMcPositivo.AllowChangeColor = False
-        Me.textboxMcPositivo.CurrentEditionMode = Gui.EditionModes.NumberEditionMode
+        Me.textboxMcPositivo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxMcPositivo.DecimalNumber = 0
         Me.textboxMcPositivo.Enabled = False
         Me.textboxMcPositivo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -846,7 +846,7 @@ Partial Class FormDatosTecnicosEdificacion
         '
         Me.textBoxMcNeg.AllowChangeColor = False
         Me.textBoxMcNeg.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom), System.Windows.Forms.AnchorStyles)
-        Me.textBoxMcNeg.CurrentEditionMode = Gui.EditionModes.ListEditionMode
+        Me.textBoxMcNeg.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxMcNeg.DecimalNumber = 0
         Me.textBoxMcNeg.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxMcNeg.Location = New System.Drawing.Point(610, 208)
@@ -863,7 +863,7 @@ Partial Class FormDatosTecnicosEdificacion
         '
         Me.textBoxSuperficie.AllowChangeColor = False
         Me.textBoxSuperficie.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom), System.Windows.Forms.AnchorStyles)
-        Me.textBoxSuperficie.CurrentEditionMode = Gui.EditionModes.ListEditionMode
+        Me.textBoxSuperficie.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxSuperficie.DecimalNumber = 0
         Me.textBoxSuperficie.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxSuperficie.Location = New System.Drawing.Point(354, 208)
@@ -880,7 +880,7 @@ Partial Class FormDatosTecnicosEdificacion
         '
         Me.textboxMcPos.AllowChangeColor = False
         Me.textboxMcPos.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom), System.Windows.Forms.AnchorStyles)
-        Me.textboxMcPos.CurrentEditionMode = Gui.EditionModes.ListEditionMode
+        Me.textboxMcPos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxMcPos.DecimalNumber = 0
         Me.textboxMcPos.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxMcPos.Location = New System.Drawing.Point(482, 208)
@@ -915,7 +915,7 @@ Partial Class FormDatosTecnicosEdificacion
         '
         Me.textboxNumeroViviendas.AllowChangeColor = False
         Me.textboxNumeroViviendas.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom), System.Windows.Forms.AnchorStyles)
-        Me.textboxNumeroViviendas.CurrentEditionMode = Gui.EditionModes.ListEditionMode
+        Me.textboxNumeroViviendas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNumeroViviendas.DecimalNumber = 0.0R
         Me.textboxNumeroViviendas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNumeroViviendas.Location = New System.Drawing.Point(162, 208)
@@ -967,7 +967,7 @@ Partial Class FormDatosTecnicosEdificacion
         '
         Me.TextBoxPem.AllowChangeColor = False
         Me.TextBoxPem.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom), System.Windows.Forms.AnchorStyles)
-        Me.TextBoxPem.CurrentEditionMode = Gui.EditionModes.ListEditionMode
+        Me.TextBoxPem.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxPem.DecimalNumber = 0
         Me.TextBoxPem.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxPem.Location = New System.Drawing.Point(42, 208)
@@ -983,7 +983,7 @@ Partial Class FormDatosTecnicosEdificacion
         '
         Me.textboxNumeroViviendasAfectadas.AllowChangeColor = False
         Me.textboxNumeroViviendasAfectadas.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom), System.Windows.Forms.AnchorStyles)
-        Me.textboxNumeroViviendasAfectadas.CurrentEditionMode = Gui.EditionModes.ListEditionMode
+        Me.textboxNumeroViviendasAfectadas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNumeroViviendasAfectadas.DecimalNumber = 0
         Me.textboxNumeroViviendasAfectadas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNumeroViviendasAfectadas.Location = New System.Drawing.Point(278, 208)

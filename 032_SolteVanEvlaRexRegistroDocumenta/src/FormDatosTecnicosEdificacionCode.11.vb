@@ -280,7 +280,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
             ' previous value.
             If Not m_bDocumentoDeModificado Then
                 BaremacionCalculoNormal()
-                m_iTipoBaremacion = TipoBaremacion.Normal
+                m_iTipoBaremacion = Utilidades.TipoBaremacion.Normal
                 Return True
             End If
 
@@ -695,7 +695,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
 
                 ' Outside ESTUDIO the form locks only for an unsent document in UCI format.
                 ' Confirmation of the baremación is not checked in this branch.
-                If m_oFrm.EnvioCompleto = 0 AndAlso m_oFrm.TipoFormato = TiposFormatos.UCI Then
+                If m_oFrm.EnvioCompleto = 0 AndAlso m_oFrm.TipoFormato = TiposFormatos.Digital Then
 
                     m_oFrm.m_oWCMEliminarBaremacion.Enabled = False
                     m_oFrm.m_oWCMModificarBaremacion.Enabled = False

@@ -11,7 +11,6 @@ Partial Public Class FormDatosTecnicosEdificacionCode
 
     ' PARA EL CALCULO DE DATOS BAREMACION
 
-    Private Property m_oFormWizardBaremacion As Generic.UtilityForms.FormWizard
 
 #End Region
 
@@ -330,11 +329,11 @@ Partial Public Class FormDatosTecnicosEdificacionCode
                     'El motivo vuelve a aparecer como editable cuando se pulsa el boton "editar honorarios"
                     m_oFrm.SuspendLayout()
                     If Not ComponentesDeServidor.Constantes.TORNERA Then
-                        m_oFrm.textboxHonorariosFinales.ChangeDisplayMode(Gui.DisplayModes.EditMode)
-                        m_oFrm.textboxHonorariosReales.ChangeDisplayMode(Gui.DisplayModes.EditMode)
-                        m_oFrm.comboMotivo.ChangeDisplayMode(Gui.DisplayModes.EditMode)
+                        m_oFrm.textboxHonorariosFinales.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                        m_oFrm.textboxHonorariosReales.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                        m_oFrm.comboMotivo.ChangeDisplayMode(Gui.DisplayModes.Edit)
                     Else
-                        m_oFrm.textboxHonorariosReales.ChangeDisplayMode(Gui.DisplayModes.EditMode)
+                        m_oFrm.textboxHonorariosReales.ChangeDisplayMode(Gui.DisplayModes.Edit)
                     End If
                     m_oFrm.buttonCancelar.Enabled = True
                     m_oFrm.buttonGuardar.Enabled = True
@@ -441,7 +440,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
                     m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.Mandatory)
                     m_oFrm.comboMotivo.SelectedValue = Nothing
                 Else
-                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.Optional)
+                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.NotMandatory)
                 End If
 
             End If

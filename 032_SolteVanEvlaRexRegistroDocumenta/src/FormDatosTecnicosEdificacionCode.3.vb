@@ -88,7 +88,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
                 ' The full-submission wording is used only in TORNERA builds with
                 ' EnvioCompleto = 1. And does not short-circuit, so EnvioCompleto is read in every
                 ' case.
-                If Constantes.TORNERA And m_oFrm.EnvioCompleto = 1 Then
+                If ComponentesDeServidor.Constantes.TORNERA And m_oFrm.EnvioCompleto = 1 Then
                     WinMsgForm.ShowMsg(ResourcesPool.GetString(Me.m_MESSAGE_BAREMACION_CAMBIO_MC_ENVIO_COMPLETO))
                 Else
 

@@ -168,7 +168,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
             If Gui.Forms.WinMsgForm.ShowQuestion(Generic.Resources.ResourcesPool.GetString(m_MESSAGE_EXPORTAR_SUPERFICIES_EXPEDIENTE), MessageBoxButtons.YesNo) = DialogResult.Yes Then
 
                 ' Exportamos las superficies
-                oEx.ImportarSuperficiesDocumento(m_iIdExpediente, m_iIdDocumento, EstadoDeUsuario.UsuarioConectado)
+                oEx.ImportarSuperficiesDocumento(m_iIdExpediente, m_iIdDocumento, New Object() {EstadoDeUsuario.UsuarioConectado})
 
                 ' Mensaje con superficies exportadas
                 Gui.Forms.WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString(m_MESSAGE_SUPERFICIES_EXPORTADAS))
@@ -333,36 +333,36 @@ Partial Public Class FormDatosTecnicosEdificacionCode
         Try
             Me.m_oFrm.SuspendLayout()
 
-            Me.m_oFrm.groupboxBaremacion.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            Me.m_oFrm.groupboxBaremacion.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
             ' Under TORNERA only textboxHonorariosReales becomes editable, not the
             ' whole honorarios group.
             If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
-                Me.m_oFrm.groupHonorarios.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+                Me.m_oFrm.groupHonorarios.ChangeDisplayMode(Gui.DisplayModes.Edit)
             Else
-                Me.m_oFrm.textboxHonorariosReales.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+                Me.m_oFrm.textboxHonorariosReales.ChangeDisplayMode(Gui.DisplayModes.Edit)
             End If
 
-            Me.m_oFrm.groupCoeficientes.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
-            Me.m_oFrm.groupfases.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
-            Me.m_oFrm.groupPresupuestos.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
-            Me.m_oFrm.GroupMcModulo.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            Me.m_oFrm.groupCoeficientes.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            Me.m_oFrm.groupfases.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            Me.m_oFrm.groupPresupuestos.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            Me.m_oFrm.GroupMcModulo.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
             'Grids
-            Me.m_oFrm.GridFases.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+            Me.m_oFrm.GridFases.ChangeDisplayMode(Gui.DisplayModes.View)
             ' The type of baremación and GridFases stay read-only even in edit mode.
-            Me.m_oFrm.comboTipoBaremacion.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+            Me.m_oFrm.comboTipoBaremacion.ChangeDisplayMode(Gui.DisplayModes.View)
 
             'Controles no editables
-            Me.m_oFrm.textboxMcPositivo.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+            Me.m_oFrm.textboxMcPositivo.ChangeDisplayMode(Gui.DisplayModes.View)
             ' These read-only settings come after the group calls, so they hold even if a
             ' group's mode change reaches its child controls.
-            Me.m_oFrm.textboxMcNegativo.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.textboxMcAnterior.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.textboxPmbActual.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.textBoxPmbEntrada.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.textBoxPmbAplicacion.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.textboxHonorariosRec.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+            Me.m_oFrm.textboxMcNegativo.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.textboxMcAnterior.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.textboxPmbActual.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.textBoxPmbEntrada.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.textBoxPmbAplicacion.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.textboxHonorariosRec.ChangeDisplayMode(Gui.DisplayModes.View)
 
             ' Cambia el estado de los botones y de las opciones
             Me.ControlesModoEdicionBaremacion()
@@ -385,13 +385,13 @@ Partial Public Class FormDatosTecnicosEdificacionCode
             Me.m_oFrm.SuspendLayout()
 
             ' Groupboxes
-            Me.m_oFrm.groupboxBaremacion.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+            Me.m_oFrm.groupboxBaremacion.ChangeDisplayMode(Gui.DisplayModes.View)
 
-            Me.m_oFrm.groupHonorarios.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.groupCoeficientes.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.groupfases.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.groupPresupuestos.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.GroupMcModulo.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+            Me.m_oFrm.groupHonorarios.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.groupCoeficientes.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.groupfases.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.groupPresupuestos.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.GroupMcModulo.ChangeDisplayMode(Gui.DisplayModes.View)
 
             'Controles, sólo controles de lectura
             Me.ControlesModoConsultaBaremacion()
@@ -468,7 +468,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
     ''' </summary>
     Private Sub ControlesModoConsultaBaremacion()
         Try
-            Me.m_oFrm.comboTipoBaremacion.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+            Me.m_oFrm.comboTipoBaremacion.ChangeDisplayMode(Gui.DisplayModes.View)
             Me.m_oFrm.panelBotones.Enabled = False
             Me.m_oFrm.dtPickerFechaEntrada.Visible = False
             Me.m_oFrm.labelPmbAplicacion.Visible = False
@@ -567,17 +567,17 @@ Partial Public Class FormDatosTecnicosEdificacionCode
             Me.m_oFrm.SuspendLayout()
 
             'Controles no editables
-            Me.m_oFrm.textboxNumeroViviendas.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.textboxNumeroViviendasAfectadas.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.TextBoxPem.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+            Me.m_oFrm.textboxNumeroViviendas.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.textboxNumeroViviendasAfectadas.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.TextBoxPem.ChangeDisplayMode(Gui.DisplayModes.View)
             ' Both grids become read-only regardless of which view is active.
-            Me.m_oFrm.GridSuperficies.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.GridSuperficiesPlanta.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+            Me.m_oFrm.GridSuperficies.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.GridSuperficiesPlanta.ChangeDisplayMode(Gui.DisplayModes.View)
 
             'Página Mcs Novación Modificada
-            Me.m_oFrm.textBoxSuperficie.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.textBoxMcNeg.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.textboxMcPos.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+            Me.m_oFrm.textBoxSuperficie.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.textBoxMcNeg.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.textboxMcPos.ChangeDisplayMode(Gui.DisplayModes.View)
 
             'Oculto el botón Guardar
             Me.m_oFrm.ButtonGuardarDatosTecnicos.Enabled = False
@@ -599,7 +599,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
             Me.m_oFrm.SuspendLayout()
 
             'Groupbox
-            Me.m_oFrm.GroupSuperficies.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+            Me.m_oFrm.GroupSuperficies.ChangeDisplayMode(Gui.DisplayModes.View)
             ' Layout resumes before the menu changes, since changing Enabled on menu items
             ' needs no layout suspension.
             Me.m_oFrm.ResumeLayout()
@@ -630,21 +630,21 @@ Partial Public Class FormDatosTecnicosEdificacionCode
             Me.m_oFrm.SuspendLayout()
 
             'Controles que se podrán modificar
-            Me.m_oFrm.textboxNumeroViviendas.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
-            Me.m_oFrm.textboxNumeroViviendasAfectadas.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
-            Me.m_oFrm.TextBoxPem.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
-            Me.m_oFrm.GridSuperficies.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            Me.m_oFrm.textboxNumeroViviendas.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            Me.m_oFrm.textboxNumeroViviendasAfectadas.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            Me.m_oFrm.TextBoxPem.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            Me.m_oFrm.GridSuperficies.ChangeDisplayMode(Gui.DisplayModes.Edit)
             ' New rows can be added in both grids; the consult methods shown do not turn
             ' EnableAddNew off again.
             Me.m_oFrm.GridSuperficies.EnableAddNew = True
-            Me.m_oFrm.GridSuperficiesPlanta.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            Me.m_oFrm.GridSuperficiesPlanta.ChangeDisplayMode(Gui.DisplayModes.Edit)
             Me.m_oFrm.GridSuperficiesPlanta.EnableAddNew = True
 
             'Casos que sólo se podrán consultar
-            Me.m_oFrm.textBoxSuperficie.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+            Me.m_oFrm.textBoxSuperficie.ChangeDisplayMode(Gui.DisplayModes.View)
             ' The superficie and Mc fields stay read-only even in edit mode.
-            Me.m_oFrm.textBoxMcNeg.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
-            Me.m_oFrm.textboxMcPos.ChangeDisplayMode(Gui.DisplayModes.ReadOnlyMode)
+            Me.m_oFrm.textBoxMcNeg.ChangeDisplayMode(Gui.DisplayModes.View)
+            Me.m_oFrm.textboxMcPos.ChangeDisplayMode(Gui.DisplayModes.View)
 
             'Guardar un documento Datos Técnicos
             Me.m_oFrm.ButtonGuardarDatosTecnicos.Enabled = True
@@ -670,13 +670,13 @@ Partial Public Class FormDatosTecnicosEdificacionCode
             Dim bCorrecto As Boolean = True
 
             ' Comprobar Textbox Núm. Viviendas
-            If Me.m_oFrm.textboxNumeroViviendas.CurrentEditionMode = Gui.EditionModes.Insert And _
+            If Me.m_oFrm.textboxNumeroViviendas.CurrentEditionMode = Gui.EditionModes.NotMandatory And _
                Me.m_oFrm.textboxNumeroViviendas.Text.Trim = "" Then
                 bCorrecto = False
                 Gui.Forms.WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString("TextMessageIntroducirNumeroViviendas"))
             Else
                 ' Comprobar Textbox PEM
-                If Me.m_oFrm.TextBoxPem.CurrentEditionMode = Gui.EditionModes.Insert And _
+                If Me.m_oFrm.TextBoxPem.CurrentEditionMode = Gui.EditionModes.NotMandatory And _
                    Me.m_oFrm.TextBoxPem.Text.Trim = "" Then
                     bCorrecto = False
                     Gui.Forms.WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString("TextMessageIntroducirPEM"))

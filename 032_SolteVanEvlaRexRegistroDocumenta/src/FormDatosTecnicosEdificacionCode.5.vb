@@ -82,7 +82,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
          End If
 
          ' The reason is only required while its combo is editable.
-         If (m_oFrm.comboMotivo.CurrentEditionMode = Gui.EditionModes.CanEdit) AndAlso (m_oFrm.comboMotivo.SelectedValue Is Nothing) Then
+         If (m_oFrm.comboMotivo.CurrentEditionMode = Gui.EditionModes.NotMandatory) AndAlso (m_oFrm.comboMotivo.SelectedValue Is Nothing) Then
             bTodoCorrecto = False
          End If
 
@@ -329,19 +329,19 @@ Partial Public Class FormDatosTecnicosEdificacionCode
 
             'El número de viviendas es obligatorio o no.
             If m_bObligatorioEspecificarViviendas Then
-               m_oFrm.textboxNumeroViviendas.CurrentEditionMode = Gui.EditionModes.CanEdit
+               m_oFrm.textboxNumeroViviendas.CurrentEditionMode = Gui.EditionModes.NotMandatory
                If TORNERA Then  'visado reducido
-                  m_oFrm.TextBoxPem.CurrentEditionMode = Gui.EditionModes.CanEdit
+                  m_oFrm.TextBoxPem.CurrentEditionMode = Gui.EditionModes.NotMandatory
                End If
             Else
-               m_oFrm.textboxNumeroViviendas.CurrentEditionMode = Gui.EditionModes.ReadOnly
+               m_oFrm.textboxNumeroViviendas.CurrentEditionMode = Gui.EditionModes.None
             End If
 
             'El número de PEM y viviendas es obligatorio o no.
             If m_bObligatorioEspecificarPEM Then
-               m_oFrm.TextBoxPem.CurrentEditionMode = Gui.EditionModes.CanEdit
+               m_oFrm.TextBoxPem.CurrentEditionMode = Gui.EditionModes.NotMandatory
             Else
-               m_oFrm.TextBoxPem.CurrentEditionMode = Gui.EditionModes.ReadOnly
+               m_oFrm.TextBoxPem.CurrentEditionMode = Gui.EditionModes.None
             End If
 
          End With
@@ -426,14 +426,14 @@ Partial Public Class FormDatosTecnicosEdificacionCode
             ' are applied again every time the grid is refilled.
             .Bind(dTable)
 
-            .SetColumnCellType(0, Gui.Forms.WinDataGrid.CellTypes.Currency)
-            .SetColumnCellType(1, Gui.Forms.WinDataGrid.CellTypes.Currency)
+            .SetColumnCellType(0, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+            .SetColumnCellType(1, Gui.Forms.WinDataGrid.CellTypes.TextBox)
             .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.ComboBox) 'oFase
             .SetColumnCellType(3, Gui.Forms.WinDataGrid.CellTypes.ComboBox) 'oFase
             .SetColumnCellType(4, Gui.Forms.WinDataGrid.CellTypes.CheckBox)
-            .SetColumnCellType(5, Gui.Forms.WinDataGrid.CellTypes.Currency)
-            .SetColumnCellType(6, Gui.Forms.WinDataGrid.CellTypes.Currency) 'Numero Viviendas
-            .SetColumnCellType(7, Gui.Forms.WinDataGrid.CellTypes.Currency) 'Numero Viviendas coef
+            .SetColumnCellType(5, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+            .SetColumnCellType(6, Gui.Forms.WinDataGrid.CellTypes.TextBox) 'Numero Viviendas
+            .SetColumnCellType(7, Gui.Forms.WinDataGrid.CellTypes.TextBox) 'Numero Viviendas coef
             .Binder.InternalColumns(7).StyleInfo.Format = FORMATO_GRID_CELDA_MONETARIA
             .Binder.InternalColumns(5).StyleInfo.Format = FORMATO_GRID_CELDA_MONETARIA
             .Binder.InternalColumns(6).StyleInfo.Format = FORMATO_GRID_CELDA_CoeficienteC

@@ -73,7 +73,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
             oDocumento = New ComponentesDeServidor.RegistroDocumental.Documento()
             ' Records the confirmed-valuation state for m_iIdDocumento within m_iIdExpediente,
             ' under the connected user.
-            oDocumento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Baremacion_confirmada, EstadoDeUsuario.UsuarioConectado)
+            oDocumento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Baremado, New Object() {EstadoDeUsuario.UsuarioConectado})
         Catch oEx As LogSavedException
             Throw oEx
         Catch ex As Exception

@@ -117,7 +117,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
 
             'Si el expediente es estudio y no es el usuario de call
             'comprobamos que no se insertan datos nuevos en un documento de envío completo
-            If Not (ComponentesDeServidor.Constantes.TORNERA AndAlso UsuarioConectado.ToLower <> "userwebcall") OrElse ComponentesDeServidor.Constantes.TORNERA And oDocumento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = 0 Then
+            If Not (ComponentesDeServidor.Constantes.TORNERA AndAlso EstadoDeUsuario.UsuarioConectado.ToLower <> "userwebcall") OrElse ComponentesDeServidor.Constantes.TORNERA And oDocumento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = 0 Then
 
                 'Comprobamos que los usos introducidos no sean 0 en ct y cu.
                 bContinuarInsertDocumentoDdtt = ComprobarUsos()
@@ -227,7 +227,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
                 If oTabla.Rows(0).RowState = DataRowState.Modified Then
                     ' Only a row that some assignment above has changed is sent. Saving twice
                     ' without changes makes no database call.
-                    oDatosTecnicos.UpdateDocumentoDatosTecnicos(m_dSetDatosTecnicos.Tables(DOCUMENTOS_DATOS_TECNICOS), UsuarioConectado)
+                    oDatosTecnicos.UpdateDocumentoDatosTecnicos(m_dSetDatosTecnicos.Tables(DOCUMENTOS_DATOS_TECNICOS), EstadoDeUsuario.UsuarioConectado)
                     ' Accepting the changes makes the saved values the new baseline. The next
                     ' save then compares against them, and a later RejectChanges does not undo
                     ' this save.
@@ -270,7 +270,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
 
                 ' The whole table is passed. After the Rows.Add above, the new row is the one
                 ' in Added state.
-                oDatosTecnicos.InsertDocumentoDatosTecnicos(m_dSetDatosTecnicos.Tables(DOCUMENTOS_DATOS_TECNICOS), UsuarioConectado)
+                oDatosTecnicos.InsertDocumentoDatosTecnicos(m_dSetDatosTecnicos.Tables(DOCUMENTOS_DATOS_TECNICOS), EstadoDeUsuario.UsuarioConectado)
 
                 m_dSetDatosTecnicos.Tables(DOCUMENTOS_DATOS_TECNICOS).AcceptChanges()
 
@@ -511,7 +511,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
 
                 .BeginUpdate(Syncfusion.Windows.Forms.BeginUpdateOptions.Invalidate)
 
-                .ChangeDisplayMode(Gui.DisplayModes.ViewMode)
+                .ChangeDisplayMode(Gui.DisplayModes.View)
 
                 .EnableAddNew = True
                 .EnableEdit = True
@@ -530,10 +530,10 @@ Partial Public Class FormDatosTecnicosEdificacionCode
                 .SetColumnCellType(10, WinDataGrid.CellTypes.ComboBox)
                 .SetColumnCellType(3, WinDataGrid.CellTypes.ComboBox)
 
-                .SetColumnCellType(5, WinDataGrid.CellTypes.NumericTextBox)
-                .SetColumnCellType(4, WinDataGrid.CellTypes.NumericTextBox)
-                .SetColumnCellType(6, WinDataGrid.CellTypes.NumericTextBox)
-                .SetColumnCellType(8, WinDataGrid.CellTypes.NumericTextBox)
+                .SetColumnCellType(5, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(4, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(6, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(8, WinDataGrid.CellTypes.TextBox)
 
                 .SetColumnCellType(7, WinDataGrid.CellTypes.TextBox)
                 .SetColumnCellType(9, WinDataGrid.CellTypes.TextBox)
@@ -634,7 +634,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
 
                 .BeginUpdate(Syncfusion.Windows.Forms.BeginUpdateOptions.Invalidate)
 
-                .ChangeDisplayMode(Gui.DisplayModes.ViewMode)
+                .ChangeDisplayMode(Gui.DisplayModes.View)
 
                 .EnableAddNew = True
                 .EnableEdit = True
@@ -654,9 +654,9 @@ Partial Public Class FormDatosTecnicosEdificacionCode
                 .SetColumnCellType(6, WinDataGrid.CellTypes.ComboBox)
                 .SetColumnCellType(1, WinDataGrid.CellTypes.ComboBox)
 
-                .SetColumnCellType(2, WinDataGrid.CellTypes.NumericTextBox)
-                .SetColumnCellType(3, WinDataGrid.CellTypes.NumericTextBox)
-                .SetColumnCellType(4, WinDataGrid.CellTypes.NumericTextBox)
+                .SetColumnCellType(2, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(3, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(4, WinDataGrid.CellTypes.TextBox)
                 .SetColumnCellType(5, WinDataGrid.CellTypes.TextBox)
 
                 'Configuración del tipo de planta

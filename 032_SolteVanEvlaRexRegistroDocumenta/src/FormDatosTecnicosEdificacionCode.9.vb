@@ -98,6 +98,54 @@ Partial Public Class FormDatosTecnicosEdificacionCode
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Switches the surfaces between the flat grid and the view by plants. SuperficiesTransformacion
+    ''' builds the plants tables from m_dSetSuperficies when entering that view and writes them back
+    ''' when leaving it.
+    ''' </summary>
+    Private Sub Transformar()
+        Try
+            If m_oSuperficiesTransformacion Is Nothing Then
+                m_oSuperficiesTransformacion = New ComponentesDeServidor.RegistroDocumental.SuperficiesTransformacion(m_dSetSuperficies, CByte(ResourcesPool.ActualLanguage), "DBCache")
+            End If
+            m_oSuperficiesTransformacion.TransformaVistaSuperficies(CByte(ResourcesPool.ActualLanguage))
+            m_bVistaPlantasActiva = Not m_bVistaPlantasActiva
+            If m_bVistaPlantasActiva Then
+                ConfiguracionGridSuperficiesPlanta()
+            Else
+                ConfiguracionGridSuperficies()
+            End If
+        Catch oEx As LogSavedException
+            Throw oEx
+        Catch oEx As Exception
+            LogClient.SaveErrorInRemoteLogFile(oEx)
+            Throw New LogSavedException
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Reads the surfaces of the document again and shows them in the view in use, with their totals.
+    ''' </summary>
+    Friend Sub RefrescarSuperficies()
+        Try
+            DameDocumentoSuperficies()
+            m_oSuperficiesTransformacion = Nothing
+            If m_bVistaPlantasActiva Then
+                ' The plants view is rebuilt from the fresh rows.
+                m_bVistaPlantasActiva = False
+                Transformar()
+            Else
+                ConfiguracionGridSuperficies()
+            End If
+            SumaMuestraSuperficiesTotales()
+        Catch oEx As LogSavedException
+            Throw oEx
+        Catch oEx As Exception
+            LogClient.SaveErrorInRemoteLogFile(oEx)
+            Throw New LogSavedException
+        End Try
+    End Sub
+
     Private Sub CargarTiposSuperficies()
         Dim oCache As CacheBDCliente
         Dim iIdIdioma As LanguagesClass.Languages

@@ -386,7 +386,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
 
             'hemos de mirar si hay algun dato con id_coeficienteCT o CU a null que este convertido, dado que en este caso
             'no estaria convertido 
-            If (Not m_bHaySuperficiesSinUsoCtCu) And TORNERA Then
+            If (Not m_bHaySuperficiesSinUsoCtCu) And ComponentesDeServidor.Constantes.TORNERA Then
                 ' Surfaces are only transformed when none lacks a Ct/Cu use coefficient. Under
                 ' TORNERA this happens for every user.
                 Transformar()
@@ -414,7 +414,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
             HabilitacionForm()
 
 
-            If Not (TORNERA) Then
+            If Not (ComponentesDeServidor.Constantes.TORNERA) Then
                 ' This runs after HabilitacionForm, so the read-only state for an office
                 ' without edit permission is applied last and is not overwritten. Under
                 ' TORNERA the office check is skipped.
@@ -557,7 +557,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
 
             ' Only the page-by-page and structured formats do anything. Any other format
             ' leaves the menu without effect.
-            If m_oFrm.TipoFormato = TiposFormatos.tfPaginaPagina Then
+            If m_oFrm.TipoFormato = TiposFormatos.Pdf Then
 
                 oDocumento = New Documento()
 
@@ -565,7 +565,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
                 ' has reached ConfirmarRevisionAdministrativa. Otherwise an error is shown.
                 If (oDocumento.ComprobarEstados(m_iIdExpediente, _
                             m_iIdDocumento, _
-                            EstadosDocumento.ConfirmarRevisionAdministrativa) = True) Then
+                            EstadosDocumento.ComprobacionAdministrativa) = True) Then
 
 
                     oForm = New FormVisado(m_iIdExpediente, m_iIdDocumento, m_oFrm.ExpedienteCodigo, True, m_oFrm.TipoFormato, m_oFrm.IdTituloDocumento, m_oFrm.DelegacionTramite)
@@ -575,7 +575,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
                     WinMsgForm.ShowError(ResourcesPool.GetString("TextVisadoRequiereConfirmarRevisionAdministrativa"))
                 End If
 
-            ElseIf m_oFrm.TipoFormato = TiposFormatos.tfEstructurado Then
+            ElseIf m_oFrm.TipoFormato = TiposFormatos.Digital Then
 
 
                 ' A structured document that is not yet certified opens the document structure

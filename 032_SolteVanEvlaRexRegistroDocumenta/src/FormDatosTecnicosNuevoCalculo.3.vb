@@ -25,7 +25,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
                     ByVal iIdDocumento As Integer,
                     ByVal sExpedienteCodigo As String,
                     ByVal iIdTipoTrabajoDocumento As Integer,
-                    ByVal iFormatoDocumento As Constantes.TiposFormatos,
+                    ByVal iFormatoDocumento As ComponentesDeServidor.Constantes.TiposFormatos,
                     ByVal iEnvioCompleto As Integer,
                     ByVal iIdTituloDocumento As Integer,
                     ByVal iIdDelegacionTramite As Integer)
@@ -204,7 +204,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
 
             ' Opcion para confirmar la baremacion
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
 
                 m_oWCMConfirmarBaremacion = oWCM.AddMenuItem("TextMenuConfirmarCalculoComplejidad", AddressOf ConfirmarCalculo)
 
@@ -229,7 +229,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
 
             ' Under TORNERA, m_oWCMVisar is never created and stays Nothing, while
             ' m_oWCMDatosEconomicos always exists.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
 
 
                 ' Opción para visar un documento

@@ -58,17 +58,17 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
                 ' method.
                 oCGestionDocumento.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, _
                                                                    m_oFrmCode.m_iIdExpediente, _
-                                                                   Constantes.EstadosDocumento.COD_Baremado, _
-                                                                   EstadoDeUsuario.UsuarioConectado)
+                                                                   ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Baremado, _
+                                                                   New Object() {EstadoDeUsuario.UsuarioConectado})
                 oCGestionDocumento.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, _
                                                                 m_oFrmCode.m_iIdExpediente, _
-                                                                Constantes.EstadosDocumento.Cod_aprobada_administrativamente, _
-                                                                EstadoDeUsuario.UsuarioConectado)
+                                                                ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AprobadoAdministrativo, _
+                                                                New Object() {EstadoDeUsuario.UsuarioConectado})
 
                 oCGestionDocumento.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, _
                                                      m_oFrmCode.m_iIdExpediente, _
-                                                     Constantes.EstadosDocumento.COD_DatosConfirmados, _
-                                                     EstadoDeUsuario.UsuarioConectado)
+                                                     ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.DatosEconomicosIntroducidos, _
+                                                     New Object() {EstadoDeUsuario.UsuarioConectado})
             End If
         Catch ex As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
@@ -116,7 +116,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
         Try
             Me.m_oFrmCode.chkElementosSingulares_CheckedChanged()
             'Si no hay CDV en grid de superficies volvemos a actualizar los datos de complejidad
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
         Catch ex As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
@@ -129,7 +129,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
         Try
             Me.m_oFrmCode.chkEdificacion_CheckedChanged()
             'Si no hay CDV en grid de superficies volvemos a actualizar los datos de complejidad
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
         Catch ex As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
@@ -142,7 +142,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
         Try
             Me.m_oFrmCode.chkReformaParcial_CheckedChanged()
             'Si no hay CDV en grid de superficies volvemos a actualizar los datos de complejidad
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
         Catch ex As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
@@ -155,7 +155,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
         Try
             Me.m_oFrmCode.ChkSuperficiesNoRequiereCambioNormativa_CheckedChanged()
             'Si no hay CDV en grid de superficies volvemos a actualizar los datos de complejidad
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
         Catch ex As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
@@ -168,7 +168,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
         Try
             Me.m_oFrmCode.chkreformaCompleta_CheckedChanged()
             'Si no hay CDV en grid de superficies volvemos a actualizar los datos de complejidad
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
         Catch ex As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
@@ -181,7 +181,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
         Try
             Me.m_oFrmCode.chkObraNueva_CheckedChanged()
             'Si no hay CDV en grid de superficies volvemos a actualizar los datos de complejidad
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
         Catch ex As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
@@ -211,7 +211,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
             End If
 
             'Si no hay CDV en grid de superficies volvemos a actualizar los datos de complejidad
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
 
             ' Reattached only after both the set and the recomputation, so neither can start a
             ' nested ItemCheck on this list.
@@ -423,7 +423,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
     Private Sub rbtModificacionesSustanciales_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtModificacionesSustanciales.CheckedChanged
         Try
             'CORE-1309 Actualizar datos de complejidad
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
         Catch ex As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
@@ -435,7 +435,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
     Private Sub rbtModificacionesNoSustanciales_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtModificacionesNoSustanciales.CheckedChanged
         Try
             'CORE-1309 Actualizar datos de complejidad
-            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Enabled Then m_oFrmCode.ActualizarDatosComplejidad()
+            If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
         Catch ex As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception

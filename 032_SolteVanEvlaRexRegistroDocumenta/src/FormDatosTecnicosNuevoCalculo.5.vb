@@ -22,8 +22,6 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
 
 #Region "propiedades de clase"
 
-    Public Property IdExpediente As Integer
-    Public Property IdDocumento As Integer
 
 #End Region
 
@@ -54,7 +52,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
             ' not at e.Index.
             If m_iIdTipoDocumentoTitulo = 53 Then
                 If (Me.checkedListReformasParciales.SelectedValue IsNot Nothing) Then
-                    If Me.checkedListReformasParciales.SelectedValue = DatosTecnicos.TiposReformas.REVOCA_ADAPTACION_LOCAL_POR_REFORMA_DEL_MISMO_AYTO OrElse Me.checkedListReformasParciales.SelectedValue = DatosTecnicos.TiposReformas.REVOCA_ADAPTACION_LOCAL_PARA_LEGALIZAR_REFORMA Then
+                    If Me.checkedListReformasParciales.SelectedValue = TiposReformasRevoca.REVOCA_ADAPTACION_LOCAL_POR_REFORMA_DEL_MISMO_AYTO OrElse Me.checkedListReformasParciales.SelectedValue = TiposReformasRevoca.REVOCA_ADAPTACION_LOCAL_PARA_LEGALIZAR_REFORMA Then
                         e.NewValue = CheckState.Unchecked
                     End If
                 End If
@@ -79,7 +77,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
             ' The handler is attached again before this block. Each SetItemChecked call below
             ' therefore raises CheckedListTiposInstalaciones_ItemCheck, which may recalculate
             ' complexity once per installation type.
-            If Me.checkedListReformasParciales.SelectedItems.Count > 0 AndAlso Me.checkedListReformasParciales.SelectedValue = DatosTecnicos.TiposReformasNuevoCalculo.Instalaciones AndAlso e.NewValue = CheckState.Checked Then
+            If Me.checkedListReformasParciales.SelectedItems.Count > 0 AndAlso Me.checkedListReformasParciales.SelectedValue = ComponentesDeServidor.RegistroDocumental.DatosTecnicos.TiposReformasNuevoCalculo.Instalaciones AndAlso e.NewValue = CheckState.Checked Then
                 Dim i As Integer
                 For i = 0 To Me.CheckedListTiposInstalaciones.Items.Count - 1
                     Me.CheckedListTiposInstalaciones.SetItemChecked(i, False)

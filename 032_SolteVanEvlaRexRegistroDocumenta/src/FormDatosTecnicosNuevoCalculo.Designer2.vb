@@ -70,9 +70,9 @@ Partial Class FormDatosTecnicosNuevoCalculo
         Me.txtCdv = New Gui.Forms.WinTextBox
         Me.ToolTipUsos = New System.Windows.Forms.ToolTip(Me.components)
         Me.chkDireccionVisada = New Gui.Forms.WinCheckBox
-        Me.PanelFinalizar = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.PanelFinalizar = New SolteVan.EvlaRex.PanelRedondo
         Me.buttonFinalizar = New Gui.Forms.WinButton
-        Me.panelBotones = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.panelBotones = New SolteVan.EvlaRex.PanelRedondo
         Me.buttonCancelar = New Gui.Forms.WinButton
         Me.buttonGuardar = New Gui.Forms.WinButton
         CType(Me.GridSuperficies, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -151,7 +151,7 @@ Partial Class FormDatosTecnicosNuevoCalculo
         'txtNumeroViviendas
         '
         Me.txtNumeroViviendas.AllowChangeColor = False
-        Me.txtNumeroViviendas.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtNumeroViviendas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtNumeroViviendas.DecimalNumber = 0
         Me.txtNumeroViviendas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtNumeroViviendas.Location = New System.Drawing.Point(96, 24)
@@ -199,7 +199,7 @@ Partial Class FormDatosTecnicosNuevoCalculo
         'txtPEM
         '
         Me.txtPEM.AllowChangeColor = False
-        Me.txtPEM.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtPEM.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtPEM.DecimalNumber = 0
         Me.txtPEM.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtPEM.Location = New System.Drawing.Point(416, 24)
@@ -214,7 +214,7 @@ Partial Class FormDatosTecnicosNuevoCalculo
         'txtNumeroViviendasAfectadas
         '
         Me.txtNumeroViviendasAfectadas.AllowChangeColor = False
-        Me.txtNumeroViviendasAfectadas.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtNumeroViviendasAfectadas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtNumeroViviendasAfectadas.DecimalNumber = 0
         Me.txtNumeroViviendasAfectadas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtNumeroViviendasAfectadas.Location = New System.Drawing.Point(328, 24)
@@ -286,7 +286,7 @@ Partial Class FormDatosTecnicosNuevoCalculo
         'txtSuperficie
         '
         Me.txtSuperficie.AllowChangeColor = False
-        Me.txtSuperficie.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtSuperficie.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtSuperficie.DecimalNumber = 0
         Me.txtSuperficie.Enabled = False
         Me.txtSuperficie.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -669,7 +669,7 @@ Partial Class FormDatosTecnicosNuevoCalculo
         'txtTiposInstalaciones
         '
         Me.txtTiposInstalaciones.AllowChangeColor = False
-        Me.txtTiposInstalaciones.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtTiposInstalaciones.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtTiposInstalaciones.DecimalNumber = 0
         Me.txtTiposInstalaciones.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Italic, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.txtTiposInstalaciones.Location = New System.Drawing.Point(610, 76)
@@ -684,7 +684,7 @@ Partial Class FormDatosTecnicosNuevoCalculo
         'txtReformasParciales
         '
         Me.txtReformasParciales.AllowChangeColor = False
-        Me.txtReformasParciales.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtReformasParciales.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtReformasParciales.DecimalNumber = 0
         Me.txtReformasParciales.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.txtReformasParciales.Location = New System.Drawing.Point(464, 60)
@@ -709,7 +709,7 @@ Partial Class FormDatosTecnicosNuevoCalculo
         'TxtElementosSingulares
         '
         Me.TxtElementosSingulares.AllowChangeColor = False
-        Me.TxtElementosSingulares.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.TxtElementosSingulares.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TxtElementosSingulares.DecimalNumber = 0
         Me.TxtElementosSingulares.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.TxtElementosSingulares.ForeColor = System.Drawing.Color.Gray
@@ -726,7 +726,7 @@ Partial Class FormDatosTecnicosNuevoCalculo
         '
         Me.cmbElementosSingulares.AllowChangeColor = False
         Me.cmbElementosSingulares.AutoComplete = False
-        Me.cmbElementosSingulares.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.cmbElementosSingulares.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cmbElementosSingulares.DisplayMember = Nothing
         Me.cmbElementosSingulares.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cmbElementosSingulares.Font = New System.Drawing.Font("Tahoma", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -768,7 +768,7 @@ Partial Class FormDatosTecnicosNuevoCalculo
         'txtPrecioFinal
         '
         Me.txtPrecioFinal.AllowChangeColor = False
-        Me.txtPrecioFinal.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.txtPrecioFinal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtPrecioFinal.DecimalNumber = 0
         Me.txtPrecioFinal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtPrecioFinal.Location = New System.Drawing.Point(268, 52)
@@ -783,7 +783,7 @@ Partial Class FormDatosTecnicosNuevoCalculo
         'txtPrecio
         '
         Me.txtPrecio.AllowChangeColor = False
-        Me.txtPrecio.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtPrecio.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtPrecio.DecimalNumber = 0
         Me.txtPrecio.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtPrecio.Location = New System.Drawing.Point(268, 24)
@@ -860,7 +860,7 @@ Partial Class FormDatosTecnicosNuevoCalculo
         'txtCdvFinal
         '
         Me.txtCdvFinal.AllowChangeColor = False
-        Me.txtCdvFinal.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.txtCdvFinal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtCdvFinal.DecimalNumber = 0
         Me.txtCdvFinal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtCdvFinal.Location = New System.Drawing.Point(96, 52)
@@ -893,7 +893,7 @@ Partial Class FormDatosTecnicosNuevoCalculo
         '
         Me.comboMotivo.AllowChangeColor = False
         Me.comboMotivo.AutoComplete = True
-        Me.comboMotivo.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.comboMotivo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboMotivo.DisplayMember = Nothing
         Me.comboMotivo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboMotivo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -941,7 +941,7 @@ Partial Class FormDatosTecnicosNuevoCalculo
         'txtCdv
         '
         Me.txtCdv.AllowChangeColor = False
-        Me.txtCdv.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.txtCdv.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtCdv.DecimalNumber = 0
         Me.txtCdv.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtCdv.Location = New System.Drawing.Point(96, 24)

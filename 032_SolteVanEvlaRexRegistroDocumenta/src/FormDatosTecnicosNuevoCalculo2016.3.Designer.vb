@@ -74,9 +74,9 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         Me.comboTipoTramiteMunicipal = New Gui.Forms.WinComboBox
         Me.labelTrabajoDe = New Gui.Forms.WinLabel
         Me.labelTramiteMunicipal = New Gui.Forms.WinLabel
-        Me.PanelFinalizar = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.PanelFinalizar = New SolteVan.EvlaRex.PanelRedondo
         Me.buttonFinalizar = New Gui.Forms.WinButton
-        Me.panelBotones = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.panelBotones = New SolteVan.EvlaRex.PanelRedondo
         Me.buttonCancelar = New Gui.Forms.WinButton
         Me.buttonGuardar = New Gui.Forms.WinButton
         CType(Me.GridSuperficies, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -160,7 +160,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         'txtNumeroViviendas
         '
         Me.txtNumeroViviendas.AllowChangeColor = False
-        Me.txtNumeroViviendas.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.txtNumeroViviendas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtNumeroViviendas.DecimalNumber = 0
         Me.txtNumeroViviendas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtNumeroViviendas.Location = New System.Drawing.Point(96, 24)
@@ -208,7 +208,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         'txtPEM
         '
         Me.txtPEM.AllowChangeColor = False
-        Me.txtPEM.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.txtPEM.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtPEM.DecimalNumber = 0
         Me.txtPEM.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtPEM.Location = New System.Drawing.Point(416, 24)
@@ -223,7 +223,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         'txtNumeroViviendasAfectadas
         '
         Me.txtNumeroViviendasAfectadas.AllowChangeColor = False
-        Me.txtNumeroViviendasAfectadas.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.txtNumeroViviendasAfectadas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtNumeroViviendasAfectadas.DecimalNumber = 0
         Me.txtNumeroViviendasAfectadas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtNumeroViviendasAfectadas.Location = New System.Drawing.Point(328, 24)
@@ -295,7 +295,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         'txtSuperficie
         '
         Me.txtSuperficie.AllowChangeColor = False
-        Me.txtSuperficie.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.txtSuperficie.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtSuperficie.DecimalNumber = 0
         Me.txtSuperficie.Enabled = False
         Me.txtSuperficie.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -471,7 +471,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         'textboxVolumenDemolicion
         '
         Me.textboxVolumenDemolicion.AllowChangeColor = False
-        Me.textboxVolumenDemolicion.CurrentEditionMode = Gui.EditionModes.Visible
+        Me.textboxVolumenDemolicion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxVolumenDemolicion.DecimalNumber = 0
         Me.textboxVolumenDemolicion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxVolumenDemolicion.Location = New System.Drawing.Point(324, 26)
@@ -487,7 +487,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         '
         Me.ComboBoxUsocaracteristico.AllowChangeColor = False
         Me.ComboBoxUsocaracteristico.AutoComplete = True
-        Me.ComboBoxUsocaracteristico.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.ComboBoxUsocaracteristico.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxUsocaracteristico.DisplayMember = Nothing
         Me.ComboBoxUsocaracteristico.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxUsocaracteristico.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -519,7 +519,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         'TextBoxEdificabilidad
         '
         Me.TextBoxEdificabilidad.AllowChangeColor = False
-        Me.TextBoxEdificabilidad.CurrentEditionMode = Gui.EditionModes.Visible
+        Me.TextBoxEdificabilidad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxEdificabilidad.DecimalNumber = 0
         Me.TextBoxEdificabilidad.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxEdificabilidad.Location = New System.Drawing.Point(218, 56)
@@ -551,7 +551,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         'TextboxSuperficiebruta
         '
         Me.TextboxSuperficiebruta.AllowChangeColor = False
-        Me.TextboxSuperficiebruta.CurrentEditionMode = Gui.EditionModes.Visible
+        Me.TextboxSuperficiebruta.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextboxSuperficiebruta.DecimalNumber = 0
         Me.TextboxSuperficiebruta.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextboxSuperficiebruta.Location = New System.Drawing.Point(218, 26)
@@ -621,7 +621,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         '
         Me.comboTipoTramite.AllowChangeColor = False
         Me.comboTipoTramite.AutoComplete = True
-        Me.comboTipoTramite.CurrentEditionMode = Gui.EditionModes.Visible
+        Me.comboTipoTramite.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTipoTramite.DisplayMember = Nothing
         Me.comboTipoTramite.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoTramite.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -800,7 +800,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         'txtPrecioFinal
         '
         Me.txtPrecioFinal.AllowChangeColor = False
-        Me.txtPrecioFinal.CurrentEditionMode = Gui.EditionModes.Visible
+        Me.txtPrecioFinal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtPrecioFinal.DecimalNumber = 0
         Me.txtPrecioFinal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtPrecioFinal.Location = New System.Drawing.Point(268, 52)
@@ -815,7 +815,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         'txtPrecio
         '
         Me.txtPrecio.AllowChangeColor = False
-        Me.txtPrecio.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.txtPrecio.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtPrecio.DecimalNumber = 0
         Me.txtPrecio.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtPrecio.Location = New System.Drawing.Point(268, 24)
@@ -875,7 +875,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         'txtCdvFinal
         '
         Me.txtCdvFinal.AllowChangeColor = False
-        Me.txtCdvFinal.CurrentEditionMode = Gui.EditionModes.Visible
+        Me.txtCdvFinal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtCdvFinal.DecimalNumber = 0
         Me.txtCdvFinal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtCdvFinal.Location = New System.Drawing.Point(96, 52)
@@ -908,7 +908,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         '
         Me.comboMotivo.AllowChangeColor = False
         Me.comboMotivo.AutoComplete = True
-        Me.comboMotivo.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.comboMotivo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboMotivo.DisplayMember = Nothing
         Me.comboMotivo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboMotivo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -957,7 +957,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         'txtCdv
         '
         Me.txtCdv.AllowChangeColor = False
-        Me.txtCdv.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.txtCdv.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtCdv.DecimalNumber = 0
         Me.txtCdv.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtCdv.Location = New System.Drawing.Point(96, 24)
@@ -1002,7 +1002,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         '
         Me.ComboFaseDocumentacion.AllowChangeColor = False
         Me.ComboFaseDocumentacion.AutoComplete = True
-        Me.ComboFaseDocumentacion.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.ComboFaseDocumentacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboFaseDocumentacion.DisplayMember = Nothing
         Me.ComboFaseDocumentacion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboFaseDocumentacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -1037,7 +1037,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         '
         Me.comboboxTipoGrupoObra.AllowChangeColor = False
         Me.comboboxTipoGrupoObra.AutoComplete = True
-        Me.comboboxTipoGrupoObra.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.comboboxTipoGrupoObra.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboboxTipoGrupoObra.DisplayMember = Nothing
         Me.comboboxTipoGrupoObra.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboboxTipoGrupoObra.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -1054,7 +1054,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         '
         Me.comboTipoTramiteMunicipal.AllowChangeColor = False
         Me.comboTipoTramiteMunicipal.AutoComplete = True
-        Me.comboTipoTramiteMunicipal.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.comboTipoTramiteMunicipal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTipoTramiteMunicipal.DisplayMember = Nothing
         Me.comboTipoTramiteMunicipal.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoTramiteMunicipal.Font = New System.Drawing.Font("Tahoma", 10.0!)

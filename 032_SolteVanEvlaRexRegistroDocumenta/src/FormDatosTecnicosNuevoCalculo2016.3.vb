@@ -45,9 +45,9 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
                 ' The three states are written in this order by separate calls with no shared
                 ' rollback here. If a later call throws, the earlier calls have already run and
                 ' the error goes to the catch below.
-                Call oDoc.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, m_oFrmCode.m_iIdExpediente, Constantes.EstadosDocumento.AprobadoADMITES, UsuarioConectado)
-                Call oDoc.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, m_oFrmCode.m_iIdExpediente, Constantes.EstadosDocumento.AprobadoECON2016, UsuarioConectado)
-                Call oDoc.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, m_oFrmCode.m_iIdExpediente, Constantes.EstadosDocumento.AprobadoUDT2016, UsuarioConectado)
+                Call oDoc.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, m_oFrmCode.m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AprobadoAdministrativo, New Object() {EstadoDeUsuario.UsuarioConectado})
+                Call oDoc.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, m_oFrmCode.m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.DatosEconomicosIntroducidos, New Object() {EstadoDeUsuario.UsuarioConectado})
+                Call oDoc.InsertarEstadoDocumento(m_oFrmCode.m_iIdDocumento, m_oFrmCode.m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AprobadoTecnico, New Object() {EstadoDeUsuario.UsuarioConectado})
 
             End If
         Catch ex As LogSavedException
@@ -92,6 +92,30 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
 
         Try
             Call m_oFrmCode.MenuEditarCalculo()
+        Catch ex As LogSavedException
+            Call WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
+        Catch ex As Exception
+            Call LogClient.SaveErrorInRemoteLogFile(ex)
+            Call WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    ''' <summary>Menu "edit/calculate" of the surfaces (TextEditarCalcular), done by the code object.</summary>
+    Protected Sub MenuEditar(ByVal sender As Object, ByVal e As System.EventArgs)
+        Try
+            Call m_oFrmCode.MenuEditar()
+        Catch ex As LogSavedException
+            Call WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
+        Catch ex As Exception
+            Call LogClient.SaveErrorInRemoteLogFile(ex)
+            Call WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    ''' <summary>Menu and link "add a use column" (TextAnadirColumnaCu), done by the code object.</summary>
+    Protected Sub MenuAnadirUsos(ByVal sender As Object, ByVal e As System.EventArgs)
+        Try
+            Call m_oFrmCode.MenuAnadirUsos()
         Catch ex As LogSavedException
             Call WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
@@ -283,7 +307,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
             ' Complexity is recalculated only while the edit-surfaces menu item is disabled and
             ' the complexity group is editable. In any other state a change of selection has no
             ' effect.
-            If Not m_oWCMEditarSuperficies.Enabled And Me.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Editable Then
+            If Not m_oWCMEditarSuperficies.Enabled And Me.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then
                 m_oFrmCode.ActualizarDatosComplejidad()
             End If
         Catch ex As LogSavedException
@@ -422,6 +446,138 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
         End Try
     End Sub
 
+
+#End Region
+
+#Region "Eventos del formulario y de la rejilla de superficies"
+
+    Private Sub GridSuperficies_CurrentCellChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles GridSuperficies.CurrentCellChanged
+        Try
+            ' Forwards changes of the current cell to the code object.
+            m_oFrmCode.GridSuperficies_CurrentCellChanged(sender, e)
+        Catch exc As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, exc.Message)
+        Catch exc As Exception
+            LogClient.SaveErrorInRemoteLogFile(exc)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    Private Sub GridSuperficies_CellMouseHover(ByVal sender As System.Object, ByVal e As Syncfusion.Windows.Forms.Grid.GridCellMouseEventArgs) Handles GridSuperficies.CellMouseHover
+        Try
+            ' Forwards hover over grid cells to the code object.
+            m_oFrmCode.GridSuperficies_CellMouseHover(sender, e)
+        Catch exc As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, exc.Message)
+        Catch exc As Exception
+            LogClient.SaveErrorInRemoteLogFile(exc)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    Private Sub GridSuperficies_CurrentCellKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles GridSuperficies.CurrentCellKeyPress
+        Try
+            ' The code object decides which keys a surface cell takes.
+            m_oFrmCode.GridSuperficies_CurrentCellKeyPress(sender, e)
+        Catch exc As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, exc.Message)
+        Catch exc As Exception
+            LogClient.SaveErrorInRemoteLogFile(exc)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    Private Sub FormDatosTecnicos_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        Try
+            ' All loading of data and controls is done by the code object.
+            m_oFrmCode.FormDatosTecnicos_Load()
+        Catch exc As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, exc.Message)
+        Catch exc As Exception
+            LogClient.SaveErrorInRemoteLogFile(exc)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    Private Sub FormDatosTecnicos_Closed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Closed
+        Try
+            'Libera todos los objetos contenidos en los distintos paneles
+            For Each ctl As Control In Me.Controls
+                If Not ctl Is Nothing Then
+                    ctl.Dispose()
+                End If
+            Next
+
+            ' Marking Tag as Closed keeps a repeated Closed event from collecting again.
+            If Me.Tag = "" Then GC.Collect()
+            Me.Tag = "Closed"
+        Catch exc As LogSavedException
+        Catch exc As Exception
+            LogClient.SaveErrorInRemoteLogFile(exc)
+        End Try
+    End Sub
+
+    Private Sub buttonFinalizar_Click(ByVal sender As Object, ByVal e As EventArgs) Handles buttonFinalizar.Click
+        Try
+            ' Finalizing is handled entirely by the code object.
+            m_oFrmCode.FormDatosTecnicos_Finalizar()
+        Catch exc As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, exc.Message)
+        Catch exc As Exception
+            LogClient.SaveErrorInRemoteLogFile(exc)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Funciones del botón derecho"
+
+    Protected Sub MenuIraExpediente(ByVal sender As Object, ByVal e As System.EventArgs)
+        Try
+            m_oFrmCode.MenuIrAExpediente()
+        Catch exc As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, exc.Message)
+        Catch exc As Exception
+            LogClient.SaveErrorInRemoteLogFile(exc)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    Protected Sub MenuIraDocumento(ByVal sender As Object, ByVal e As System.EventArgs)
+        Try
+            m_oFrmCode.MenuIrADocumento()
+        Catch exc As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, exc.Message)
+        Catch exc As Exception
+            LogClient.SaveErrorInRemoteLogFile(exc)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    Protected Sub MenuImportarSuperficies(ByVal sender As Object, ByVal e As System.EventArgs)
+        Try
+            m_oFrmCode.ImportarSuperficies()
+        Catch exc As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, exc.Message)
+        Catch exc As Exception
+            LogClient.SaveErrorInRemoteLogFile(exc)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    Public Sub MenuRefrescar(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Try
+            m_oFrmCode.Refrescar()
+            ' ModoConsulta runs only if Refrescar returns without throwing.
+            m_oFrmCode.ModoConsulta()
+        Catch exc As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, exc.Message)
+        Catch exc As Exception
+            LogClient.SaveErrorInRemoteLogFile(exc)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
 
 #End Region
 

@@ -44,7 +44,7 @@ Partial Class FormDatosTecnicosNuevoCalculo2016
     Friend WithEvents txtPEM As Gui.Forms.WinTextBox
     Friend WithEvents txtNumeroViviendasAfectadas As Gui.Forms.WinTextBox
     Friend WithEvents labelNumeroViviendasAfectadas As Gui.Forms.WinLabel
-    Friend WithEvents panelBotones As SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+    Friend WithEvents panelBotones As SolteVan.EvlaRex.PanelRedondo
     Public WithEvents buttonCancelar As Gui.Forms.WinButton
     Friend WithEvents groupboxsuperficies As Gui.Forms.WinGroupBox
     Friend WithEvents groupDatos As Gui.Forms.WinGroupBox

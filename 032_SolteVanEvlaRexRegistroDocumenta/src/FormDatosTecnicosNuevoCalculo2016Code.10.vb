@@ -62,7 +62,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
            Dim o As Documento
            Try
                o = New Documento
-               o.InsertarEstadoDocumento(Me.m_iIdDocumento, Me.m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.BaremacionConfirmada, EstadoDeUsuario.UsuarioConectado)
+               o.InsertarEstadoDocumento(Me.m_iIdDocumento, Me.m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Baremado, New Object() {EstadoDeUsuario.UsuarioConectado})
            Catch ex As LogSavedException
                Throw ex
            Catch ex As Exception
@@ -284,13 +284,13 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
 
        Friend Sub ActualizarDatosComplejidadParametrosDemolicionUrbanismo()
            Try
-               If Me.m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Demoliciones Then
+               If Me.m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Derrubo Then
                    ' Recalculates only once the demolition volume is numeric. Other calculation
                    ' types are not recalculated here.
                    If IsNumeric(Me.m_oFrm.textboxVolumenDemolicion.Text) Then
                        Me.ActualizarDatosComplejidad()
                    End If
-               ElseIf Me.m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.ParCoberturasEstablesPublicosSinEdif Or Me.m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.OrdenacionUrbanisticaNuevaPlanta Then
+               ElseIf Me.m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Urbanizacion Or Me.m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Planeamento Then
                    ' All three inputs must be usable before recalculating, so partial input does
                    ' not trigger a calculation.
                    If IsNumeric(Me.m_oFrm.TextboxSuperficiebruta.Text) And IsNumeric(Me.m_oFrm.TextBoxEdificabilidad.Text) And Not Me.m_oFrm.ComboBoxUsocaracteristico.SelectedValue Is Nothing Then
@@ -562,7 +562,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                If Not bTORTAFEN_ESTUDIO Then
 
                    'Si esta anulado y es nuevo calculo no se puede editar
-                   If Me.m_oFrm.EnvioCompleto = 0 AndAlso Me.m_oFrm.TipoFormato = ComponentesDeServidor.Constantes.TiposFormatos.Anulado Then
+                   If Me.m_oFrm.EnvioCompleto = 0 AndAlso Me.m_oFrm.TipoFormato = ComponentesDeServidor.Constantes.TiposFormatos.NoTramitado Then
                        Me.m_oFrm.m_oWCMEditarCalculo.Enabled = False
                        Me.m_oFrm.m_oWCMEditarSuperficies.Enabled = False
                        Me.m_oFrm.m_oWCMEliminarBaremacion.Enabled = False

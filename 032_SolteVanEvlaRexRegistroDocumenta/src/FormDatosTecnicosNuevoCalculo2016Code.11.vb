@@ -153,10 +153,10 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
 
             ' Only the demolition type gets a volume and only the planning types get planning
             ' data. Other types send neither.
-            If m_iTipoCalculo = Tipo_Calculo_Grupos_Tematicos.ROBO_CRT Then
+            If m_iTipoCalculo = Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable Then
                 m_oCalculoComplejidad.Derrubo_Volume_Edificacion_Demoler_Baleirar = m_oFrm.textboxVolumenDemolicion.DecimalNumber
-            ElseIf m_iTipoCalculo = Tipo_Calculo_Grupos_Tematicos.URBANISMO_Y_PROYECTO_URBANIZACION Or _
-                   m_iTipoCalculo = Tipo_Calculo_Grupos_Tematicos.URBANISMO Then
+            ElseIf m_iTipoCalculo = Tipo_Calculo_Grupos_Tematicos.Urbanizacion Or _
+                   m_iTipoCalculo = Tipo_Calculo_Grupos_Tematicos.Planeamento Then
                 m_oCalculoComplejidad.Urbanizacion_Planeamento_Edificabilidade = m_oFrm.TextBoxEdificabilidad.DecimalNumber
                 m_oCalculoComplejidad.Urbanizacion_Planeamento_Superficie_bruta_ambito = m_oFrm.TextboxSuperficiebruta.DecimalNumber
                 m_oCalculoComplejidad.Urbanizacion_Planeamento_Tipo_De_Edificabilidade = m_oFrm.ComboBoxUsocaracteristico.SelectedValue

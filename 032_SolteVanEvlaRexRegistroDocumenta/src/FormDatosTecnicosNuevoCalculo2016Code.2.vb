@@ -118,11 +118,11 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                 ' and clears it, so a new reason must be picked. When the two are equal again, the
                 ' reason goes back to optional.
                 If m_oFrm.txtCdvFinal.DecimalNumber <> m_oFrm.txtCdv.DecimalNumber Then
-                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.Required)
+                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.Mandatory)
                     m_oFrm.comboMotivo.SelectedValue = Nothing
                     m_oFrm.labelMotivo.Visible = True
                 Else
-                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.Editable)
+                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.NotMandatory)
                 End If
                 ' While m_bRefrescando is set, the final price is kept as loaded. Otherwise it is
                 ' recomputed from the final Cdv through CalculaCoste.
@@ -146,11 +146,11 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
             If IsNumeric(m_oFrm.txtPrecioFinal.Text) Then
                 'Comprobar que el precio final sea distinto del precio actual
                 If m_oFrm.txtPrecioFinal.DecimalNumber <> m_oFrm.txtPrecio.DecimalNumber Then
-                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.Required)
+                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.Mandatory)
                     m_oFrm.comboMotivo.SelectedValue = Nothing
                     m_oFrm.labelMotivo.Visible = True
                 Else
-                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.Editable)
+                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.NotMandatory)
                 End If
             End If
         Catch ex As LogSavedException
@@ -326,21 +326,21 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                     m_oFrm.panelBotones.Enabled = True
 
                     'Solo puede tocar el motivo de revisión, el resultado de la baremación y la cuota del Cdv.
-                    m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.Editable)
+                    m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.Edit)
                     m_oFrm.labelMotivo.Visible = True
-                    m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.Locked)
-                    m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.Locked)
-                    m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.Locked)
-                    m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.Locked)
+                    m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.View)
+                    m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.View)
+                    m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.View)
+                    m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.View)
 
                     ' With a fixed price only the final price can be typed, and it becomes
                     ' required. Otherwise only the final Cdv is typed, and the final price follows
                     ' from it when that box loses focus.
                     If Me.m_bPrecioFijo Then
-                        m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.Editable)
-                        m_oFrm.txtPrecioFinal.CurrentEditionMode = EditionModes.Required
+                        m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.Edit)
+                        m_oFrm.txtPrecioFinal.CurrentEditionMode = EditionModes.Mandatory
                     Else
-                        m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.Editable)
+                        m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.Edit)
                     End If
                 End If
             End If
@@ -439,14 +439,14 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
         Try
             ' For the visa-form format, the visa form opens only when MostrarPantallaVisado allows
             ' it. Otherwise nothing opens here.
-            If m_iFormatoDocumento = Constantes.TiposFormatos.VisadoFicha Then 'VISADO
+            If m_iFormatoDocumento = ComponentesDeServidor.Constantes.TiposFormatos.Tramitado Then 'VISADO
                 oDocumento = New ComponentesDeServidor.RegistroDocumental.Documento()
                 If MostrarPantallaVisado(m_iIdExpediente, m_iIdDocumento, m_iIdTipoDocumentoTitulo) Then 'se muestra la ficha de visado
                     oFormVisado = New FormVisado(m_iIdExpediente, m_iIdDocumento, m_oFrm.ExpedienteCodigo, True, m_iFormatoDocumento, m_iIdTipoDocumentoTitulo, m_iIdDelegacionTramite)
                     RaiseEvent FormShow(oFormVisado, True)
                 Else 'No se muestra la ficha de visado. Sólo se avisa de qué datos faltan
                 End If
-            ElseIf m_iFormatoDocumento = Constantes.TiposFormatos.EstructuraDocumental Then 'ESTRUCTURA
+            ElseIf m_iFormatoDocumento = ComponentesDeServidor.Constantes.TiposFormatos.Digital Then 'ESTRUCTURA
                 ' For the document-structure format, the structure form opens until the document
                 ' is visaed, and the visa form opens after that. Other formats open nothing.
                 If Not m_bDocumentoVisado Then 'no hay documento adjuntado en estructura visado

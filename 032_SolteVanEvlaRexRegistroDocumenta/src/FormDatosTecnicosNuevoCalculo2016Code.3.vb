@@ -202,7 +202,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
             ' CalculoViviendasAfectadasEnModificado when the total dwellings box has a value.
             ' This must run before ActualizarDatasetDatosTecnicosComplejidad reads the box, or
             ' the derived figure would not be saved.
-            If m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.Modify Then
+            If m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.NotMandatory Then
                 If m_oFrm.txtNumeroViviendasAfectadas.Text.Trim = "" Then
                     If m_oFrm.txtNumeroViviendas.Text.Trim <> "" Then
                         m_oFrm.txtNumeroViviendasAfectadas.Text = CStr(CalculoViviendasAfectadasEnModificado())
@@ -428,8 +428,8 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
         Try
             'Parametros para el calculo de uso principal
 
-            If (m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Urbanismo _
-               Or m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Planeamiento) Then
+            If (m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Planeamento _
+               Or m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Planeamento) Then
                 ' Existing parameter rows are matched by position, not by id_parametro. Row 0
                 ' takes the gross surface, row 1 the buildability and row 2 the characteristic
                 ' use, in the same order as the Add calls below. Once the table holds any row
@@ -443,7 +443,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                     dr = m_dSetDatosTecnicos.Tables("Baremacion_Parametros").NewRow
                     dr("Id_Expediente") = m_iIdExpediente
                     dr("Id_Documento") = m_iIdDocumento
-                    dr("id_parametro") = ComponentesDeServidor.RegistroDocumental.DatosTecnicos.ParametrosTrabajosUrbanismoYPlaneamiento.Superficie_Parcela
+                    dr("id_parametro") = ComponentesDeServidor.RegistroDocumental.DatosTecnicos.ParametrosTrabajosUrbanismoYPlaneamiento.SuperficieBruta
                     dr("Valor") = m_oFrm.TextboxSuperficiebruta.DecimalNumber
                     m_dSetDatosTecnicos.Tables("Baremacion_Parametros").Rows.Add(dr)
 
@@ -464,7 +464,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
             End If
 
             'Parametros para el calculo de demolicion total
-            If (m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Obras_Inmediatas_Demolicion_Total) Then
+            If (m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Derrubo) Then
                 ' Row 0 is taken to be the demolition volume, the only parameter added for
                 ' this calculation type.
                 If m_dSetDatosTecnicos.Tables("Baremacion_Parametros").Rows.Count > 0 Then
@@ -474,7 +474,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                     dr = m_dSetDatosTecnicos.Tables("Baremacion_Parametros").NewRow
                     dr("Id_Expediente") = m_iIdExpediente
                     dr("Id_Documento") = m_iIdDocumento
-                    dr("id_parametro") = ComponentesDeServidor.RegistroDocumental.DatosTecnicos.ParametrosTrabajosDemolicion.DemolicionVolumen
+                    dr("id_parametro") = ComponentesDeServidor.RegistroDocumental.DatosTecnicos.ParametrosTrabajosDemolicion.Volumen
                     dr("Valor") = m_oFrm.textboxVolumenDemolicion.DecimalNumber
                     m_dSetDatosTecnicos.Tables("Baremacion_Parametros").Rows.Add(dr)
                 End If

@@ -36,15 +36,15 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
     End Sub
     Private Sub Mensajes()
 
-        Dim objDocumento As RegistroDocumental.Documento
+        Dim objDocumento As ComponentesDeServidor.RegistroDocumental.Documento
 
         Try
 
             ' The messages are shown only outside study mode and before the fee calculation is
             ' confirmed.
-            If Not Constantes.TORNERA And m_bBaremacionConfirmada = False Then
+            If Not ComponentesDeServidor.Constantes.TORNERA And m_bBaremacionConfirmada = False Then
                 If m_oFrm.IdTituloDocumento = 83 Or m_oFrm.IdTituloDocumento = 84 Then
-                    objDocumento = New RegistroDocumental.Documento
+                    objDocumento = New ComponentesDeServidor.RegistroDocumental.Documento
                     ' The check is against title 34 on the same file. Title 84 warns when such a
                     ' document already exists, and title 83 warns when none does.
                     If objDocumento.bComprobarSiExisteDocumentosConIdTitulos(m_iIdExpediente, CStr(34)) Then
@@ -182,11 +182,11 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
     End Sub
     Private Sub CargaDataSetDatosTecnicos()
 
-        Dim oDatos As RegistroDocumental.DatosTecnicos
+        Dim oDatos As ComponentesDeServidor.RegistroDocumental.DatosTecnicos
 
         Try
             m_dSetDatosTecnicos = New DataSet
-            oDatos = New RegistroDocumental.DatosTecnicos()
+            oDatos = New ComponentesDeServidor.RegistroDocumental.DatosTecnicos()
             m_dSetDatosTecnicos = oDatos.GetTrabajosSuperficies(m_iIdExpediente, m_iIdDocumento, Generic.Resources.ResourcesPool.ActualLanguage)
 
             ' The title id is taken from the first document row on every reload, so it follows the
@@ -211,7 +211,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
         Dim objCache As New CacheBDCliente
         Dim x As Integer
         Dim sTablaTipoLicencia As String
-        Dim objDatosTecnicos As RegistroDocumental.DatosTecnicos
+        Dim objDatosTecnicos As ComponentesDeServidor.RegistroDocumental.DatosTecnicos
 
         Try
             m_dSetTipos = New DataSet
@@ -219,7 +219,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
             CargarCombo(TIPOS_MOTIVOS_HONORARIOS_MANUALES, "NOMBRE", "Tipos_Baremacion_Motivos_Honorarios_Manuales.Id_Motivo", m_oFrm.comboMotivo, m_dSetTipos)
             objCache.DameTabla(m_dSetTipos, TABLA_TIPOS_WIZARD_DOCUMENTOS_GRUPOS_TEMATICOS)
             objCache.DameTabla(m_dSetTipos, TABLA_TIPOS_COEFICIENTES)
-            objCache.DameTablaEnIdioma(m_dSetTipos, TABLA_TIPOS_FORMATOS, "Id_Formato", Generic.Resources.ResourcesPool.ActualLanguage, , "TIPOS_Formatos.Id_Formato")
+            objCache.DameTablaEnIdioma(m_dSetTipos, TABLA_TIPOS_FORMATOS, "Id_Formato", Generic.Resources.ResourcesPool.ActualLanguage, "", "TIPOS_Formatos.Id_Formato")
             RellenarComboTipoTramite()
             RellenarComboTiposGruposObra()
             RellenarComboTiposAutorizacionMunicipal()
@@ -359,9 +359,9 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
             ' Both bounds are strict. A floor type whose Fecha_Inicial equals the entry date is
             ' excluded, and so is one whose Fecha_Final equals it. A null Fecha_Final means the
             ' type is still in force.
-            sb.Append("(( Fecha_Inicial < " & Generic.Databases.Database("DBCache").QueryLiteral.FromDateTime(dtFechaEntrada) & " )")
+            sb.Append("(( Fecha_Inicial < " & Generic.Databases.Database.Item("DBCache").QueryLiteral.FromDateTime(dtFechaEntrada) & " )")
             sb.Append(" And( Fecha_Final Is NULL ")
-            sb.Append(" Or Fecha_Final > " & Generic.Databases.Database("DBCache").QueryLiteral.FromDateTime(dtFechaEntrada) & " ))")
+            sb.Append(" Or Fecha_Final > " & Generic.Databases.Database.Item("DBCache").QueryLiteral.FromDateTime(dtFechaEntrada) & " ))")
             sb.Append(" ORDER BY T.id_Tipo_Planta")
 
             Return sb.ToString

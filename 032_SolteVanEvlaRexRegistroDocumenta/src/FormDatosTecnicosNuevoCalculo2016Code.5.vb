@@ -234,19 +234,19 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                 .SetRowHeight(0, 0, 40)
 
                 'La columna del tipo de planta será de tipo cell type QuapliaCombo.
-                .SetColumnCellType(10, WinDataGrid.CellTypes.QuapliaCombo)
+                .SetColumnCellType(10, WinDataGrid.CellTypes.ComboBox)
                 'configuramos las columnas de modificacion del numero de plantas, para que sean editables
-                .SetColumnCellType(11, WinDataGrid.CellTypes.Integer)
+                .SetColumnCellType(11, WinDataGrid.CellTypes.TextBox)
 
-                .SetColumnCellType(14, WinDataGrid.CellTypes.Integer)
+                .SetColumnCellType(14, WinDataGrid.CellTypes.TextBox)
 
 
-                .SetColumnCellType(13, WinDataGrid.CellTypes.Integer)
+                .SetColumnCellType(13, WinDataGrid.CellTypes.TextBox)
 
-                .SetColumnCellType(12, WinDataGrid.CellTypes.Integer)
-                .SetColumnCellType(16, WinDataGrid.CellTypes.Integer)
+                .SetColumnCellType(12, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(16, WinDataGrid.CellTypes.TextBox)
 
-                .SetColumnCellType(15, WinDataGrid.CellTypes.Integer)
+                .SetColumnCellType(15, WinDataGrid.CellTypes.TextBox)
 
                 .Binder.InternalColumns(9).StyleInfo.HorizontalAlignment = GridHorizontalAlignment.Right
 

@@ -179,29 +179,29 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
             m_bCambiandoAModoConsulta = True
 
             'Modificaciones
-            m_oFrm.GroupBoxTiposModificaciones.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.CheckBoxModificacions.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.rbtModificacionesBasicas.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.CheckBoxRequerimientoMunicipal.ChangeDisplayMode(DisplayModes.Consult)
+            m_oFrm.GroupBoxTiposModificaciones.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.CheckBoxModificacions.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.rbtModificacionesBasicas.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.CheckBoxRequerimientoMunicipal.ChangeDisplayMode(DisplayModes.View)
 
-            m_oFrm.groupDatos.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.GroupBoxComplejidad.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.txtSuperficie.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.txtPEM.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.txtNumeroViviendas.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.txtNumeroViviendasAfectadas.ChangeDisplayMode(DisplayModes.Consult)
+            m_oFrm.groupDatos.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.GroupBoxComplejidad.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtSuperficie.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtPEM.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtNumeroViviendas.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtNumeroViviendasAfectadas.ChangeDisplayMode(DisplayModes.View)
             'Superficie
-            m_oFrm.txtSuperficie.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.GridSuperficies.ChangeDisplayMode(DisplayModes.Consult)
+            m_oFrm.txtSuperficie.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.GridSuperficies.ChangeDisplayMode(DisplayModes.View)
             m_oFrm.GridSuperficies.EnableEdit = False
             m_oFrm.GridSuperficies.Enabled = True
             m_oFrm.GridSuperficies.EnableAddNew = False
-            m_oFrm.checkboxDocumentacionParcialVisada.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.CheckBoxHayElementosSoloEnvolvente.ChangeDisplayMode(DisplayModes.Consult)
+            m_oFrm.checkboxDocumentacionParcialVisada.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.CheckBoxHayElementosSoloEnvolvente.ChangeDisplayMode(DisplayModes.View)
             m_oFrm.LinkLabelSoloEnvolvente.Visible = False
             'Botones
             m_oFrm.m_oWCMAnadirUsos.Enabled = False
@@ -228,12 +228,12 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                 End If
             End If
 
-            m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.ComboSelectionBox
-            m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.Consult)
+            m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.NotMandatory
+            m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.View)
 
-            m_oFrm.groupBoxCaracteristicas.ChangeDisplayMode(DisplayModes.Consult)
+            m_oFrm.groupBoxCaracteristicas.ChangeDisplayMode(DisplayModes.View)
 
-            m_oFrm.GroupBoxDatosNoEdificacion.ChangeDisplayMode(DisplayModes.Consult)
+            m_oFrm.GroupBoxDatosNoEdificacion.ChangeDisplayMode(DisplayModes.View)
             MostrarOcultarControlesSegunTipoCalculo(m_iTipoCalculo)
             m_oFrm.panelBotones.Enabled = False
             m_oFrm.WinLinkLabeInfo.Visible = False
@@ -254,13 +254,13 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
         Try
             m_oFrm.groupDatos.ChangeDisplayMode(DisplayModes.Edit)
             m_oFrm.GroupBoxComplejidad.ChangeDisplayMode(DisplayModes.Edit)
-            m_oFrm.GroupBoxTiposModificaciones.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.groupBoxCaracteristicas.ChangeDisplayMode(DisplayModes.Consult)
-            m_oFrm.txtSuperficie.ChangeDisplayMode(DisplayModes.Consult)
+            m_oFrm.GroupBoxTiposModificaciones.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.groupBoxCaracteristicas.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtSuperficie.ChangeDisplayMode(DisplayModes.View)
             ' Requires at least one row in DocumentosTitulos. If it is empty, Rows(0) throws, and
             ' the error reaches the caller as LogSavedException.
             If m_dSetDatosTecnicos.Tables(TABLA_TIPOS_DOCUMENTOS_TITULOS).Rows(0)("Precio_Fijo") = 1 Then
-                m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.Consult)
+                m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.View)
                 ' m_bEditandoCalculo is read here and below and reset to False at the end, so it
                 ' affects only this one call. It must be set just before calling.
                 If m_bEditandoCalculo Then
@@ -268,40 +268,40 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                     ' the final Cdv can be edited.
                     m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.Edit)
                 End If
-                m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.Consult)
-                m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.Consult)
+                m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.View)
             Else
                 'Precios Variables
-                m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.Consult)
-                m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.Consult)
-                m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.Consult)
+                m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.View)
                 If m_bEditandoCalculo Then
                     m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.Edit)
                 Else
-                    m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.Consult)
+                    m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.View)
                 End If
             End If
 
             'Buscamos el motivo que lo ha produciado
             If m_bEditandoCalculo Then
-                m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.ComboSelectionBox
+                m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.NotMandatory
                 m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.Edit)
             Else
-                m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.ComboSelectionBox
-                m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.Consult)
+                m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.NotMandatory
+                m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.View)
             End If
             ' This block runs after the price settings above and overrides them. In
             ' TORNERA all four price fields and the motive combo end up read-only,
             ' whatever Precio_Fijo says.
             If SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
                 ' No hay visado por lo tanto no podeos editar el tipo de cambio.
-                m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.Consult)
-                m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.Consult)
-                m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.Consult)
-                m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.Consult)
+                m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.View)
 
-                m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.ComboSelectionBox
-                m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.Consult)
+                m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.NotMandatory
+                m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.View)
                 m_oFrm.labelMotivo.Visible = False
             Else
                 If m_bEditandoCalculo Then

@@ -36,8 +36,8 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
             ' Garage/storage and annex-to-dwellings need buildability and gross area (empty or
             ' zero both count as missing) and a characteristic use. The inner Or does not
             ' short-circuit, so DecimalNumber is read even when Text is empty.
-            If Ok And (m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Garague_Trastero _
-            Or m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Anejo_Viviendas) _
+            If Ok And (m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable _
+            Or m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable) _
             AndAlso (m_oFrm.TextBoxEdificabilidad.Text = "" Or m_oFrm.TextBoxEdificabilidad.DecimalNumber = 0 _
            Or (m_oFrm.TextboxSuperficiebruta.Text = "" Or m_oFrm.TextboxSuperficiebruta.DecimalNumber = 0) Or m_oFrm.ComboBoxUsocaracteristico.SelectedValue Is Nothing) Then
 
@@ -60,7 +60,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
             End If
 
             ' For demolition a zero volume counts as missing, not just an empty box.
-            If Ok And m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Demolicio Then
+            If Ok And m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Derrubo Then
                 If (m_oFrm.textboxVolumenDemolicion.Text = "" Or m_oFrm.textboxVolumenDemolicion.DecimalNumber = 0) Then
                     Ok = False
 
@@ -74,7 +74,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
 
             ' A field only counts as required when its edit mode is ADD. RellenarControles
             ' sets the modes for dwellings and PEM.
-            If Ok And m_oFrm.txtNumeroViviendas.CurrentEditionMode = EditionModes.ADD And m_oFrm.txtNumeroViviendas.Text.Trim = "" Then
+            If Ok And m_oFrm.txtNumeroViviendas.CurrentEditionMode = EditionModes.NotMandatory And m_oFrm.txtNumeroViviendas.Text.Trim = "" Then
                 Ok = False
 
                 WinMsgForm.ShowError(ResourcesPool.GetString("TextMessageIntroducirNumeroViviendas"))
@@ -82,7 +82,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
 
                 Return Ok
 
-            ElseIf m_oFrm.txtPEM.CurrentEditionMode = EditionModes.ADD And m_oFrm.txtPEM.Text.Trim = "" Then
+            ElseIf m_oFrm.txtPEM.CurrentEditionMode = EditionModes.NotMandatory And m_oFrm.txtPEM.Text.Trim = "" Then
                 Ok = False
 
                 WinMsgForm.ShowError(ResourcesPool.GetString("TextMessageIntroducirPEM"))
@@ -129,7 +129,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
 
 
             'Esta en modo alta y esta sin rellenar el motivo del incremento
-            If Ok And m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.ADD AndAlso m_oFrm.comboMotivo.SelectedValue Is Nothing Then
+            If Ok And m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.NotMandatory AndAlso m_oFrm.comboMotivo.SelectedValue Is Nothing Then
                 Ok = False
                 WinMsgForm.ShowError(ResourcesPool.GetString("TextFaltanDatos"))
                 m_oFrm.comboMotivo.Focus()
@@ -137,7 +137,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
 
             'Comprobamos la consistencia para O.C. de demoliciones
 
-            If Ok And (m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Demolicio And (m_oFrm.textboxVolumenDemolicion.Text = "")) Then
+            If Ok And (m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Derrubo And (m_oFrm.textboxVolumenDemolicion.Text = "")) Then
                 Ok = False
                 WinMsgForm.ShowError(ResourcesPool.GetString("TextFaltanDatos"))
                 m_oFrm.textboxVolumenDemolicion.Focus()
@@ -173,7 +173,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                             ByVal NameColumnValueMember As String, _
                             ByRef Combo As WinComboBox, _
                             ByRef dSet As DataSet, _
-                            ByVal SelectedValue As String)
+                            Optional ByVal SelectedValue As String = Nothing)
 
 
 
@@ -394,7 +394,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                 ' No Visible = False is needed here because
                 ' MostrarOcultarControlesSegunTipoCalculo has already hidden surfaces when
                 ' they are not required.
-                If m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion Then
+                If m_iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable Then
                     If bTrabajoSuperficies = False Then
                         idesplazamiento += m_oFrm.groupDatos.Location.Y - m_oFrm.groupboxsuperficies.Location.Y
                     End If
@@ -419,30 +419,30 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
 
 
             If m_bObligatorioEspecificarViviendas Then
-                m_oFrm.txtNumeroViviendas.CurrentEditionMode = EditionModes.ADD
+                m_oFrm.txtNumeroViviendas.CurrentEditionMode = EditionModes.NotMandatory
                 If ComponentesDeServidor.Constantes.TORNERA Then
-                    m_oFrm.txtPEM.CurrentEditionMode = EditionModes.ADD
+                    m_oFrm.txtPEM.CurrentEditionMode = EditionModes.NotMandatory
                 End If
 
             Else
-                m_oFrm.txtNumeroViviendas.CurrentEditionMode = EditionModes.OFF
+                m_oFrm.txtNumeroViviendas.CurrentEditionMode = EditionModes.None
             End If
 
             'Segun sea una modificación sustancial se calcula
             If Not m_dSetDatosTecnicos Is Nothing AndAlso (m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_TIPOS_MODIFICACIONES).Rows.Count) > 0 AndAlso CType(m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_TIPOS_MODIFICACIONES).Rows(0).Item("Modificaciones"), Integer) = 1 _
                 AndAlso CType(m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_TIPOS_MODIFICACIONES).Rows(0).Item("Afectan_Edificacion"), Integer) = 1 _
                 AndAlso m_bObligatorioEspecificarViviendas Then
-                m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.ADD
+                m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.NotMandatory
             Else
-                m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.OFF
+                m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.None
             End If
 
             'Configurar si es obligatorio mostrar el campo PEM
             If Not m_bObligatorioEspecificarPEM Then
-                m_oFrm.txtPEM.CurrentEditionMode = EditionModes.OFF
+                m_oFrm.txtPEM.CurrentEditionMode = EditionModes.None
 
             Else
-                m_oFrm.txtPEM.CurrentEditionMode = EditionModes.ADD
+                m_oFrm.txtPEM.CurrentEditionMode = EditionModes.NotMandatory
 
             End If
 
@@ -467,34 +467,34 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
     Private Sub MostrarOcultarControlesSegunTipoCalculo(ByVal iTipoCalculo As SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos)
         Try
             If iTipoCalculo > 0 Then
-                m_oFrm.GroupBoxDatosNoEdificacion.Visible = Not (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion)
+                m_oFrm.GroupBoxDatosNoEdificacion.Visible = Not (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable)
 
                 ' Surfaces are shown only for building work, and only when the document title
                 ' requires them.
-                m_oFrm.groupboxsuperficies.Visible = bTrabajoRequiereSuperficies() And (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion)
+                m_oFrm.groupboxsuperficies.Visible = bTrabajoRequiereSuperficies() And (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable)
 
-                m_oFrm.labelVolumenDemolicion.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Demolicio)
-                m_oFrm.textboxVolumenDemolicion.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Demolicio)
+                m_oFrm.labelVolumenDemolicion.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Derrubo)
+                m_oFrm.textboxVolumenDemolicion.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Derrubo)
 
                 ' Garage/storage and annex-to-dwellings share the same three inputs: gross
                 ' area, buildability and characteristic use.
-                m_oFrm.LabelSuperficieBruta.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Garague_Trastero) _
-                                                      Or (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Anejo_Viviendas)
+                m_oFrm.LabelSuperficieBruta.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable) _
+                                                      Or (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable)
 
-                m_oFrm.labelEdificabilidad.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Garague_Trastero) _
-                                                     Or (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Anejo_Viviendas)
+                m_oFrm.labelEdificabilidad.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable) _
+                                                     Or (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable)
 
-                m_oFrm.LabelUsoCararcteristico.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Garague_Trastero) _
-                                                         Or (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Anejo_Viviendas)
+                m_oFrm.LabelUsoCararcteristico.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable) _
+                                                         Or (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable)
 
-                m_oFrm.ComboBoxUsocaracteristico.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Garague_Trastero) _
-                                                           Or (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Anejo_Viviendas)
+                m_oFrm.ComboBoxUsocaracteristico.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable) _
+                                                           Or (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable)
 
-                m_oFrm.TextboxSuperficiebruta.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Garague_Trastero) _
-                                                        Or (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Anejo_Viviendas)
+                m_oFrm.TextboxSuperficiebruta.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable) _
+                                                        Or (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable)
 
-                m_oFrm.TextBoxEdificabilidad.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Garague_Trastero) _
-                                                        Or (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Anejo_Viviendas)
+                m_oFrm.TextBoxEdificabilidad.Visible = (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable) _
+                                                        Or (iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable)
             End If
 
         Catch ex As LogSavedException
@@ -513,14 +513,14 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
         Try
             If m_dSetDatosTecnicos.Tables("Baremacion_Parametros").Rows.Count > 0 Then
 
-                If iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Demolicio Then
+                If iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Derrubo Then
                     m_oFrm.textboxVolumenDemolicion.Text = m_dSetDatosTecnicos.Tables("Baremacion_Parametros").Rows(0).Item("valor")
                 End If
                 ' Garage/storage and annex need at least three rows. With one or two rows,
                 ' Rows(1) or Rows(2) throws, even though the guard above only checks for more
                 ' than zero.
-                If iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Garague_Trastero _
-                Or iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Anejo_Viviendas Then
+                If iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable _
+                Or iTipoCalculo = ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos.Edificacion_Variable Then
                     m_oFrm.TextboxSuperficiebruta.Text = m_dSetDatosTecnicos.Tables("Baremacion_Parametros").Rows(0).Item("valor")
                     m_oFrm.TextBoxEdificabilidad.Text = m_dSetDatosTecnicos.Tables("Baremacion_Parametros").Rows(1).Item("valor")
                     m_oFrm.ComboBoxUsocaracteristico.SelectedValue = m_dSetDatosTecnicos.Tables("Baremacion_Parametros").Rows(2).Item("valor")

@@ -456,7 +456,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
             drArray = m_dSetTipos.Tables(TABLA_TIPOS_WIZARD_DOCUMENTOS_GRUPOS_TEMATICOS).Select(strBuscar)
             If drArray.Length > 0 Then
                 'Caso de un documento tipo minutas en archivo tramitado en Vigor
-                If m_oFrm.comboTipoTramite.SelectedValue = Constantes.tiposTramite.rexistro Then
+                If m_oFrm.comboTipoTramite.SelectedValue = ComponentesDeServidor.Constantes.tiposTramite.rexistro Then
                     'devolverá 1(tiene precio o complejidad fija) en un documento tipo rexistro de precio 0 
                     If drArray(0).Item("rexistro") IsNot DBNull.Value AndAlso drArray(0).Item("rexistro") <> 0 Or m_oFrm.IdTituloDocumento = 219 Then
                         bTieneComplejidadOPrecioFijo = True
@@ -464,7 +464,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                 End If
 
                 'caso de un documento tipo minutas en archivo tramitado en visado(se requiere visado)
-                If m_oFrm.comboTipoTramite.SelectedValue = Constantes.tiposTramite.visado Then
+                If m_oFrm.comboTipoTramite.SelectedValue = ComponentesDeServidor.Constantes.tiposTramite.visado Then
                     'devolverá 0(tiene precio o complejidad fijas) sólo cuando es 0 y por tanto permitimos su modificación
                     If drArray(0).Item("visado") IsNot DBNull.Value AndAlso drArray(0).Item("visado") <> 0 Then
                         bTieneComplejidadOPrecioFijo = True
@@ -483,11 +483,11 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
     ''' <summary>
     ''' Devuelve el tipo de cálculo del combo seleccionado, si no hay selección devuelve 0
     ''' </summary>
-    ''' <returns>Objeto del tipo Constantes.Tipo_Calculo_Grupos_Tematicos</returns>
+    ''' <returns>Objeto del tipo ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos</returns>
     ''' <remarks>
     ''' Fecha: 19/03/2010
     ''' </remarks>
-    Private Function bObtenerTipoCalculo() As Constantes.Tipo_Calculo_Grupos_Tematicos
+    Private Function bObtenerTipoCalculo() As ComponentesDeServidor.RegistroDocumental.Constantes.Tipo_Calculo_Grupos_Tematicos
         Try
             Dim drArray() As DataRow
             Dim strBuscar As String

@@ -570,6 +570,41 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Surface cells (the data columns from 18 on, grid column 19 on) take digits and one decimal
+    ''' comma: a typed '.' becomes the comma, a second separator and any other character are
+    ''' swallowed. Other cells take every key.
+    ''' </summary>
+    Friend Sub GridSuperficies_CurrentCellKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+        Dim oCurrentCell As GridCurrentCell
+        Dim oRenderer As Object
+        Dim sTexto As String
+        Dim iPosicion As Integer
+
+        Try
+            oCurrentCell = m_oFrm.GridSuperficies.CurrentCell
+            If oCurrentCell.ColIndex <= 18 OrElse Char.IsControl(e.KeyChar) OrElse Char.IsDigit(e.KeyChar) Then Return
+
+            e.Handled = True
+            If e.KeyChar = "."c OrElse e.KeyChar = ","c Then
+                ' The renderer is used late-bound: only the text box renderers have TextBox.
+                oRenderer = oCurrentCell.Renderer
+                sTexto = oRenderer.ControlText
+                If sTexto.IndexOf(",") = -1 Then
+                    iPosicion = oRenderer.TextBox.SelectionStart
+                    oRenderer.ControlText = sTexto.Substring(0, iPosicion) & "," & sTexto.Substring(iPosicion)
+                    oRenderer.TextBox.SelectionStart = iPosicion + 1
+                End If
+            End If
+
+        Catch ex As Log.LogSavedException
+            Throw ex
+        Catch ex As Exception
+            Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Throw New Log.LogSavedException
+        End Try
+    End Sub
+
     Friend Sub GridSuperficies_PrepareViewStyleInfo(ByVal sender As Object, ByVal e As Syncfusion.Windows.Forms.Grid.GridPrepareViewStyleInfoEventArgs)
         Dim oCurrentCell As GridCurrentCell
 

@@ -247,12 +247,12 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             ' Comprueba si el PEM es obligatorio
             m_bObligatorioEspecificarPEM = bCompruebaEsObligatorioPEMSegunTitulo(m_oFrm.IdTituloDocumento)
             If m_bObligatorioEspecificarViviendas Then
-                m_oFrm.txtNumeroViviendas.CurrentEditionMode = EditionModes.TextBox
+                m_oFrm.txtNumeroViviendas.CurrentEditionMode = EditionModes.NotMandatory
                 If SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
-                    m_oFrm.txtPEM.CurrentEditionMode = EditionModes.TextBox
+                    m_oFrm.txtPEM.CurrentEditionMode = EditionModes.NotMandatory
                 End If
             Else
-                m_oFrm.txtNumeroViviendas.CurrentEditionMode = EditionModes.ReadOnly
+                m_oFrm.txtNumeroViviendas.CurrentEditionMode = EditionModes.None
             End If
 
             ' Affected dwellings are editable only when three things hold: the document has
@@ -262,15 +262,15 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 AndAlso CInt(m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_TIPOS_MODIFICACIONES).Rows(0).Item("Modificaciones")) = 1 _
                 AndAlso CInt(m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_TIPOS_MODIFICACIONES).Rows(0).Item("Afectan_Edificacion")) = 1 _
                 AndAlso m_bObligatorioEspecificarViviendas Then
-                m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.TextBox
+                m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.NotMandatory
             Else
-                m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.ReadOnly
+                m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.None
             End If
             'CU_DR_TPDO-044 
             If m_bObligatorioEspecificarPEM Then
-                m_oFrm.txtPEM.CurrentEditionMode = EditionModes.TextBox
+                m_oFrm.txtPEM.CurrentEditionMode = EditionModes.NotMandatory
             Else
-                m_oFrm.txtPEM.CurrentEditionMode = EditionModes.ReadOnly
+                m_oFrm.txtPEM.CurrentEditionMode = EditionModes.None
             End If
 
 

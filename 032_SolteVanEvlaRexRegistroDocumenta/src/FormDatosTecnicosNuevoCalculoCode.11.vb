@@ -35,11 +35,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
 #Region "Declaraciones Constantes Globales"
 
 
-    Private Const KEY_DOCUMENTOS_PERMITEN_ELEMENTOS_SINGULARES As String = _
-    "DocumentosQuePermitenElementosSingulares"
 
-    Private Const KEY_REFORMAS_PARCIALES_NO_PERMITIDAS_EN_MEMORIAS_OBRA_MENORES As String = _
-    "TiposReformasParcialesNoPermitidasParaMemoriaObraMenores"
 
 #End Region
 
@@ -516,8 +512,8 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
         Try
             oDocumento = New Documento
             oDocumento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, _
-            ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.BaremacionConfir, _
-            EstadoDeUsuario.UsuarioConectado)
+            ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Baremado, _
+            New Object() {EstadoDeUsuario.UsuarioConectado})
 
         Catch ex As LogSavedException
             Throw ex
@@ -745,7 +741,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 m_oFrm.GridSuperficies.SetColHidden(12, 12, True)
 
                 ' Si no se están editando las superficies y el grupo de complejidad está en modo consulta
-                If Not m_oFrm.m_oWCMEditarSuperficies.Enabled AndAlso m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.ConsultaDatos Then
+                If Not m_oFrm.m_oWCMEditarSuperficies.Enabled AndAlso m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.View Then
 
                     ' Se marca o desmarca Es_Reforma en cada superficie según el tipo de reforma
                     For Each drSuperficie In m_dtDatosTecnicosAdaptado.Rows

@@ -41,7 +41,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 Me.m_oFrm.GridSuperficies.SetColHidden(13, 13, True)
                 ' Rows are rewritten only when surface editing is off and the complexity group
                 ' is in normal display.
-                If Not Me.m_oFrm.m_oWCMEditarSuperficies.Enabled And Me.m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Normal Then
+                If Not Me.m_oFrm.m_oWCMEditarSuperficies.Enabled And Me.m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then
                     For Each oRow As DataRow In Me.m_dtDatosTecnicosAdaptado.Rows
                         If Not oRow.RowState = DataRowState.Deleted Then
                             ' This branch runs only with the box unchecked, so every
@@ -287,8 +287,8 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             'Deshabilitamos todo si estatutaria menos envio ya hecho o baremación confirmada, 
             'no requiere control matiz estatutaria y envio ya hecho.
             If Not bEsEstudio Then
-                If m_oFrm.EnvioCompleto = EntidadTiposSINO.esSI AndAlso _
-                   m_oFrm.TipoFormato = ComponentesDeServidor.Constantes.TiposFormatos.TipoFormato3 Then
+                If m_oFrm.EnvioCompleto = ComponentesDeServidor.RegistroDocumental.Constantes.TiposNumericosSINO.SI AndAlso _
+                   m_oFrm.TipoFormato = ComponentesDeServidor.Constantes.TiposFormatos.Electronico Then
                     m_oFrm.m_oWCMEditarCalculo.Enabled = False
                     m_oFrm.m_oWCMEditarSuperficies.Enabled = False
                     m_oFrm.m_oWCMEliminarBaremacion.Enabled = False
@@ -305,7 +305,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 ' so this test always passes. Here the lock applies when the document is not
                 ' fully sent or the baremación is confirmed, and it also disables Guardar.
                 If bEsEstudio = bHabilitar Then
-                    If m_oFrm.EnvioCompleto = EntidadTiposSINO.esNO Or m_bBaremacionConfirmada Then
+                    If m_oFrm.EnvioCompleto = ComponentesDeServidor.RegistroDocumental.Constantes.TiposNumericosSINO.NO Or m_bBaremacionConfirmada Then
                         m_oFrm.m_oWCMEditarSuperficies.Enabled = False
                         m_oFrm.m_oWCMEliminarBaremacion.Enabled = False
                         m_oFrm.m_oWCMImportar.Enabled = False

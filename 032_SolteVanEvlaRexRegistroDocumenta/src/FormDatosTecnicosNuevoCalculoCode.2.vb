@@ -37,11 +37,11 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 ' clearing the combo. When they match, the combo is locked but keeps its current
                 ' value, and the label stays as it was.
                 If m_oFrm.txtCdvFinal.DecimalNumber <> m_oFrm.txtCdv.DecimalNumber Then
-                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.Edition)
+                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.NotMandatory)
                     m_oFrm.comboMotivo.SelectedValue = Nothing
                     m_oFrm.labelMotivo.Visible = True
                 Else
-                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.NoEdition)
+                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.None)
                 End If
                 ' The price is recomputed from the final value on every numeric exit, including
                 ' when it equals the calculated value. Non-numeric text leaves price, reason and
@@ -65,11 +65,11 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 ' This is the same reason rule as for the final value, but here nothing else is
                 ' recomputed from the price.
                 If m_oFrm.txtPrecioFinal.DecimalNumber <> m_oFrm.txtPrecio.DecimalNumber Then
-                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.Edition)
+                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.NotMandatory)
                     m_oFrm.comboMotivo.SelectedValue = Nothing
                     m_oFrm.labelMotivo.Visible = True
                 Else
-                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.NoEdition)
+                    m_oFrm.comboMotivo.ChangeEditionMode(Gui.EditionModes.None)
                 End If
             End If
         Catch ex As LogSavedException
@@ -91,7 +91,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             If (oCurrentCell.ColIndex = 10 Or oCurrentCell.ColIndex = 11 Or oCurrentCell.ColIndex = 6 Or oCurrentCell.ColIndex = 12 Or oCurrentCell.ColIndex >= 13) And Me.ComprobarFilaGridSuperficiesIntroducida(oCurrentCell.RowIndex) Then
                 ' This is the same pair of conditions the work-type handlers use to decide whether
                 ' surfaces are being edited. Outside that state nothing is recalculated.
-                If m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edition Then
+                If m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then
                     Me.ActualizarDatosComplejidad()
                 End If
             End If
@@ -107,12 +107,12 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
         Try
             If m_oFrm.chkElementosSingulares.Checked = True Then
                 m_oFrm.CheckedListElementosSingulares.Visible = True
-                m_oFrm.cmbElementosSingulares.CurrentEditionMode = EditionModes.Edition
+                m_oFrm.cmbElementosSingulares.CurrentEditionMode = EditionModes.NotMandatory
             Else
                 'tipo de elemeto simgular
                 m_oFrm.cmbElementosSingulares.Visible = False
                 m_oFrm.CheckedListElementosSingulares.Visible = False
-                m_oFrm.cmbElementosSingulares.CurrentEditionMode = EditionModes.NoEdition
+                m_oFrm.cmbElementosSingulares.CurrentEditionMode = EditionModes.None
                 'Activamos el checked de EDIFICACION
                 If m_oFrm.chkEdificacion.Checked = False Then
                     m_oFrm.chkEdificacion.Checked = True
@@ -195,7 +195,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
 
                 'MOSTRAR MENSAJE DE GUARDAR CAMBIOS DE SUPERFICIES SI EL USUARIO HA SELECCIONADO EL TIPO DE OBRA "OBRA NUEVA"
                 If m_oFrm.chkObraNueva.Checked = True Then
-                    If (m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edition) Then
+                    If (m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit) Then
                         WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageSuperficiesEsReforma"))
                     End If
                 End If
@@ -247,7 +247,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 Me.MostrarOcultarColumnaGridEsReforma()
                 'MOSTRAR MENSAJE DE GUARDAR CAMBIOS DE SUPERFICIES SI EL USUARIO HA SELECCIONADO EL TIPO DE OBRA "OBRA NUEVA"
                 If m_oFrm.chkObraNueva.Checked = True Then
-                    If (m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edition) Then
+                    If (m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit) Then
                         WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageSuperficiesEsReforma"))
                     End If
                 End If
@@ -290,7 +290,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 'Mostramos mensaje informativo si estamos en modo edicicion.
                 If m_oFrm.chkObraNueva.Checked Then
 
-                    If m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edition Then
+                    If m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then
                         WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageSuperficiesEsSupNoRequiereRevisionNormativa"))
                     End If
                 End If
@@ -312,7 +312,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 If m_oFrm.chkReformaParcial.Checked = False Then m_oFrm.chkCambioUso.Checked = False
                 'MOSTRAR MENSAJE DE GUARDAR CAMBIOS DE SUPERFICIES SI EL USUARIO HA SELECCIONADO EL TIPO DE OBRA "OBRA NUEVA"
                 If m_oFrm.chkReformaCompleta.Checked = True Or m_oFrm.chkReformaParcial.Checked = True Then
-                    If (m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edition) Then
+                    If (m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit) Then
                         WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageSuperficiesEsReforma"))
                     End If
                 End If
@@ -448,7 +448,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
         Dim bContinuarEditando As Boolean = True
         Try
             'Si estamos mostrando un documento pagado, pedir confirmacion para pasarlo a edicion
-            If Not Constantes.TORNERA AndAlso Me.m_bDocumentoCobrado Then
+            If Not ComponentesDeServidor.Constantes.TORNERA AndAlso Me.m_bDocumentoCobrado Then
                 If WinMsgForm.ShowQuestion(ResourcesPool.GetString("TextMessageBaremacionDocumentoCobrado"), MessageBoxButtons.YesNo) <> DialogResult.Yes Then
                     'La señora ha contestado que NO
                     m_oFrm.Refresh()
@@ -460,7 +460,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             Me.ConfigurarToolTip()
             If bContinuarEditando Then
                 ' En TORTAFEN estudio solo se puede editar con el usuario web o si no hay documentos de envio completo
-                If Not (Constantes.TORNERA AndAlso EstadoDeUsuario.UsuarioConectado.ToLower() <> "userwebcall") OrElse Constantes.TORNERA And o_Documento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = 0 Then
+                If Not (ComponentesDeServidor.Constantes.TORNERA AndAlso EstadoDeUsuario.UsuarioConectado.ToLower() <> "userwebcall") OrElse ComponentesDeServidor.Constantes.TORNERA And o_Documento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = 0 Then
                     Me.ModoEdicion()
                     'llenar las chekedlist con los datos obtenidos
                     Me.ActualizarCheckedListDocumentacionVisada()
@@ -495,7 +495,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
         Try
             ' In TORNERA no calculation field is opened for editing; only the
             ' delete-calculation item below is disabled.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
 
                 'Si estamos mostrando un documento pagado, pedir confirmacion para pasarlo a edicion
                 If m_bDocumentoCobrado Then
@@ -518,21 +518,21 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                     'Activamos las necesarias
                     m_oFrm.panelBotones.Enabled = True
                     'Modificamos los estados de los controles del género necesarios
-                    m_oFrm.comboMotivo.ChangeDisplayMode(Gui.DisplayModes.Edition)
+                    m_oFrm.comboMotivo.ChangeDisplayMode(Gui.DisplayModes.Edit)
                     m_oFrm.labelMotivo.Visible = True
-                    m_oFrm.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.NoEdition)
-                    m_oFrm.txtPrecioFinal.ChangeDisplayMode(Gui.DisplayModes.NoEdition)
-                    m_oFrm.txtCdv.ChangeDisplayMode(Gui.DisplayModes.NoEdition)
-                    m_oFrm.txtCdvFinal.ChangeDisplayMode(Gui.DisplayModes.NoEdition)
+                    m_oFrm.txtPrecio.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_oFrm.txtPrecioFinal.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_oFrm.txtCdv.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_oFrm.txtCdvFinal.ChangeDisplayMode(Gui.DisplayModes.View)
 
                     ' With a fixed price the final price is edited directly. Otherwise only the
                     ' final value is editable and the price follows from it through CalculaCoste
                     ' on lost focus.
                     If Me.m_bPrecioFijo Then
-                        m_oFrm.txtPrecioFinal.ChangeDisplayMode(Gui.DisplayModes.Edition)
-                        m_oFrm.txtPrecioFinal.CurrentEditionMode = Gui.EditionModes.Edition
+                        m_oFrm.txtPrecioFinal.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                        m_oFrm.txtPrecioFinal.CurrentEditionMode = Gui.EditionModes.NotMandatory
                     Else
-                        m_oFrm.txtCdvFinal.ChangeDisplayMode(Gui.DisplayModes.Edition)
+                        m_oFrm.txtCdvFinal.ChangeDisplayMode(Gui.DisplayModes.Edit)
                     End If
 
                 End If

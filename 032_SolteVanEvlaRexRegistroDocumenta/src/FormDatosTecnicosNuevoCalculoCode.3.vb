@@ -48,7 +48,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             ' Word documents open approval only if Utilidades.MostrarPantallaVisado allows it. XML
             ' forms not yet approved open the document structure screen instead. Any other format
             ' does nothing.
-            If m_iFormatoDocumento = TiposFormatos.WordDocument Then
+            If m_iFormatoDocumento = TiposFormatos.Electronico Then
                 oDocumento = New ComponentesDeServidor.RegistroDocumental.Documento
 
                 If Utilidades.MostrarPantallaVisado(m_iIdExpediente, m_iIdDocumento, m_iIdTipoDocumentoTitulo) Then
@@ -56,7 +56,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                     RaiseEvent FormShow(oFormVisado, True)
                 Else
                 End If
-            ElseIf m_iFormatoDocumento = TiposFormatos.XMLForm Then
+            ElseIf m_iFormatoDocumento = TiposFormatos.Electronico Then
                 If Not m_bDocumentoVisado Then
                     oFormEstructura = New FormEstructuraDocumental(m_iIdExpediente)
                     RaiseEvent FormShow(oFormEstructura, True)
@@ -116,7 +116,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 RefrescarSuperficies()
                 ModificarValoresSuperficiesImportadasParaCoherenciaConControlesEnPantalla()
                 'Actualiza los datos superficiales de complejidad con los datos de superficies
-                If m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.DisplayMode_View Then
+                If m_oFrm.m_oWCMEditarSuperficies.Enabled = False And m_oFrm.GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.View Then
                     ActualizarDatosComplejidad()
                 End If
                 ' AndAlso stops at the first failed check, so later checks never run and nothing

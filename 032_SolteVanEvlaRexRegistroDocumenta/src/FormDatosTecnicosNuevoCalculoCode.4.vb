@@ -53,7 +53,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
         Try
 
             'Miramos si se ha modificado el número de viviendas afectadas
-            If m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.[NoEdition] Then
+            If m_oFrm.txtNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.None Then
                 ' Fills the affected dwellings only when the box is not in edition mode, is empty,
                 ' and the dwellings count has a value. This must run before the value is copied
                 ' into Numero_Viviendas_Afectadas further down.

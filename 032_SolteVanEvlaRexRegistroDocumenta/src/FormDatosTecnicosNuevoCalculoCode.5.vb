@@ -97,7 +97,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
 
             oDatosTecnicos.GuardarDatosSupervisionTecnica(m_iIdExpediente, _
                                                           m_iIdDocumento, m_dSetDatosTecnicos, _
-                                                          EstadoDeUsuario.UsuarioConectado())
+                                                          EstadoDeUsuario.UsuarioConectado)
 
             ' Only the surfaces table is accepted locally after the save; the technical-data
             ' and fees tables keep their pending row states.

@@ -185,9 +185,9 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 m_oFrm.Refresh()
 
                 .SetRowHeight(0, 0, 35)
-                .SetColumnCellType(10, WinDataGrid.CellTypes.GridWinComboBox)
-                .SetColumnCellType(11, WinDataGrid.CellTypes.GridWinTextBox)
-                .SetColumnCellType(12, WinDataGrid.CellTypes.GridWinTextBox)
+                .SetColumnCellType(10, WinDataGrid.CellTypes.ComboBox)
+                .SetColumnCellType(11, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(12, WinDataGrid.CellTypes.TextBox)
 
                 .Binder.InternalColumns(9).StyleInfo.HorizontalAlignment = GridHorizontalAlignment.Right
                 .Binder.InternalColumns(11).StyleInfo.HorizontalAlignment = GridHorizontalAlignment.Right

@@ -2,7 +2,6 @@ Imports SolteVan.ComponentesDeServidor
 Imports SolteVan.ComponentesDeServidor.RegistroDocumental
 Imports SolteVan.EvlaRex.Entidades
 Imports System.Data.SqlClient
-Imports GUI = Gui
 Imports SolteVan.EvlaRex.GestionEconomica
 Imports SolteVan.ComponentesDeServidor.GestionEconomica
 Imports Generic.Log.Client
@@ -285,27 +284,27 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             ' True after an error.
             m_bCambiandoAModoConsulta = True
             'poner todos los controles de entrada de datos y de superficie en modo consulta
-            m_oFrm.GroupBoxTiposModificaciones.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.CheckBoxModificacions.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.CheckBoxCambiosEdif.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.CheckBoxAdicional.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.CheckBoxCambiosNonEdif.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.GroupBoxTipoObra.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.GroupBoxDocumentacionParcial.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.groupDatos.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.GroupBoxComplejidad.ChangeDisplayMode(DisplayModes.ViewMode)
+            m_oFrm.GroupBoxTiposModificaciones.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.CheckBoxModificacions.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.CheckBoxCambiosEdif.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.CheckBoxAdicional.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.CheckBoxCambiosNonEdif.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.GroupBoxTipoObra.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.GroupBoxDocumentacionParcial.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.groupDatos.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.GroupBoxComplejidad.ChangeDisplayMode(DisplayModes.View)
 
-            m_oFrm.txtSuperficie.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.txtPEM.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.txtNumeroViviendas.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.txtNumeroViviendasAfectadas.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_oFrm.txtSuperficie.ChangeDisplayMode(DisplayModes.ViewMode)
+            m_oFrm.txtSuperficie.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtPEM.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtNumeroViviendas.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtNumeroViviendasAfectadas.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.txtSuperficie.ChangeDisplayMode(DisplayModes.View)
 
-            m_oFrm.GridSuperficies.ChangeDisplayMode(DisplayModes.ViewMode)
+            m_oFrm.GridSuperficies.ChangeDisplayMode(DisplayModes.View)
             m_oFrm.GridSuperficies.EnableEdit = False
             m_oFrm.GridSuperficies.Enabled = True
             m_oFrm.GridSuperficies.EnableAddNew = False
@@ -313,7 +312,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             'deshabilitar añadir superficies
             m_oFrm.m_oWCMAnadirUsos.Enabled = False
             'deshabilitar editar superficies
-            If (Constantes.TORNERA AndAlso (m_oFrm.EnvioCompleto = 1 Or m_bBaremacionConfirmada)) Then
+            If (ComponentesDeServidor.Constantes.TORNERA AndAlso (m_oFrm.EnvioCompleto = 1 Or m_bBaremacionConfirmada)) Then
 
                 ' In the study build, surface editing is turned off once the submission is
                 ' complete (EnvioCompleto = 1) or the calculation is confirmed. Otherwise it
@@ -333,7 +332,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             ' Outside the study build, deleting the calculation is always enabled and editing
             ' only when one exists. In the study build, deleting depends only on whether the
             ' document is in process, and editing the calculation keeps its previous state.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 'habilitar cálculo sólo si hay baremación
                 m_oFrm.m_oWCMEditarCalculo.Enabled = m_bHayBaremacion
                 'habilitar eliminar cálculo
@@ -358,7 +357,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             m_oFrm.TxtElementosSingulares.LabelDisplaymodeViewForeColor = Color.Gray.R.ToString & "," & Color.Gray.G.ToString & "," & Color.Gray.B.ToString
 
             m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.None
-            m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.ViewMode)
+            m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.View)
             m_oFrm.cmbElementosSingulares.Visible = False
             m_oFrm.CheckedListElementosSingulares.ForeColor = Color.Gray
             m_oFrm.cmbElementosSingulares.Enabled = False
@@ -380,7 +379,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             End If
 
             'Ocultar checkbox de visada de dirección
-            If m_oFrm.chkDireccionVisada.Visible Then m_oFrm.chkDireccionVisada.ChangeDisplayMode(DisplayModes.ViewMode)
+            If m_oFrm.chkDireccionVisada.Visible Then m_oFrm.chkDireccionVisada.ChangeDisplayMode(DisplayModes.View)
 
             'Mostrar u ocultar los label y listas en función del tipo de obra
 

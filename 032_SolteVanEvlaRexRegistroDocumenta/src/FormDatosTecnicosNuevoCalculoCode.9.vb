@@ -27,36 +27,36 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
 
         Try
 
-            m_oFrm.GroupBoxDocumentacionParcial.ChangeDisplayMode(DisplayModes.EditMode)
-            m_oFrm.groupDatos.ChangeDisplayMode(DisplayModes.EditMode)
-            m_oFrm.GroupBoxComplejidad.ChangeDisplayMode(DisplayModes.EditMode)
-            m_oFrm.GroupBoxTiposModificaciones.ChangeDisplayMode(DisplayModes.EditMode)
+            m_oFrm.GroupBoxDocumentacionParcial.ChangeDisplayMode(DisplayModes.Edit)
+            m_oFrm.groupDatos.ChangeDisplayMode(DisplayModes.Edit)
+            m_oFrm.GroupBoxComplejidad.ChangeDisplayMode(DisplayModes.Edit)
+            m_oFrm.GroupBoxTiposModificaciones.ChangeDisplayMode(DisplayModes.Edit)
 
             ' The document-kind checkboxes stay read-only while editing, so the kind chosen
             ' earlier cannot change here.
-            m_oFrm.CheckBoxNuevoDocumento.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_oFrm.CheckBoxModificacions.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_oFrm.CheckBoxCambiosEdif.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_oFrm.CheckBoxAdicional.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_oFrm.CheckBoxCambiosNonEdif.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_oFrm.CheckBoxNuevoDocumento.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.CheckBoxModificacions.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.CheckBoxCambiosEdif.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.CheckBoxAdicional.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.CheckBoxCambiosNonEdif.ChangeDisplayMode(DisplayModes.View)
 
-            m_oFrm.GroupBoxTipoObra.ChangeDisplayMode(DisplayModes.EditMode)
-            m_oFrm.txtSuperficie.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_oFrm.GroupBoxTipoObra.ChangeDisplayMode(DisplayModes.Edit)
+            m_oFrm.txtSuperficie.ChangeDisplayMode(DisplayModes.View)
 
 
             ' Precio_Fijo = 1 leaves only txtPrecioFinal editable. Any other value leaves only
             ' txtCdvFinal editable. Row 0 of DocumentosTitulos must exist, or the handler
             ' below logs the error and throws LogSavedException.
             If m_dSetDatosTecnicos.Tables(TABLA_TIPOS_DOCUMENTOS_TITULOS).Rows(0)("Precio_Fijo") = 1 Then
-                m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.EditMode)
-                m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.Edit)
+                m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.View)
             Else
-                m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.EditMode)
+                m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.Edit)
             End If
 
             'elementos singularatextbox
@@ -70,29 +70,29 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
 
             ' The mode is set before the display mode. Study mode below changes only the
             ' display, so the combo keeps EditMode there as well.
-            m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.EditMode
-            m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.EditMode)
+            m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.NotMandatory
+            m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.Edit)
             ' Study mode overrides the Precio_Fijo choice above. All four price boxes and the
             ' motive combo become read-only. This block must stay after the Precio_Fijo block,
             ' or that block would make one final field editable again.
             If TORNERA Then
-                m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.EditMode
-                m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_oFrm.txtPrecio.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtPrecioFinal.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtCdv.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.txtCdvFinal.ChangeDisplayMode(DisplayModes.View)
+                m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.NotMandatory
+                m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.View)
                 m_oFrm.labelMotivo.Visible = False
             Else
                 m_oFrm.labelMotivo.Visible = True
             End If
 
 
-            m_oFrm.txtPEM.ChangeDisplayMode(DisplayModes.EditMode)
-            m_oFrm.txtNumeroViviendas.ChangeDisplayMode(DisplayModes.EditMode)
-            m_oFrm.txtNumeroViviendasAfectadas.ChangeDisplayMode(DisplayModes.EditMode)
+            m_oFrm.txtPEM.ChangeDisplayMode(DisplayModes.Edit)
+            m_oFrm.txtNumeroViviendas.ChangeDisplayMode(DisplayModes.Edit)
+            m_oFrm.txtNumeroViviendasAfectadas.ChangeDisplayMode(DisplayModes.Edit)
 
-            m_oFrm.GridSuperficies.ChangeDisplayMode(DisplayModes.EditMode)
+            m_oFrm.GridSuperficies.ChangeDisplayMode(DisplayModes.Edit)
 
             m_oFrm.GridSuperficies.EnableEdit = True
             m_oFrm.GridSuperficies.Enabled = True
@@ -168,7 +168,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             End If
 
             If m_oFrm.chkDireccionVisada.Visible Then
-                m_oFrm.chkDireccionVisada.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_oFrm.chkDireccionVisada.ChangeDisplayMode(DisplayModes.View)
             End If
 
 
@@ -314,7 +314,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                             ByVal NameColumnValueMember As String, _
                             ByRef Combo As WinComboBox, _
                             ByRef dSet As DataSet, _
-                            ByVal SelectedValue As String)
+                            Optional ByVal SelectedValue As String = Nothing)
         Try
             Combo.DataSource = dSet.Tables(NameTable)
             Combo.DisplayMember = dSet.Tables(NameTable).Columns(NameColumnDisplayMember).ColumnName

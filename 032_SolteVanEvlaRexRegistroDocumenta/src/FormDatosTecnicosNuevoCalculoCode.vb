@@ -50,7 +50,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
 
     Public Sub New(ByRef ofrmDatosTecnicos As FormDatosTecnicosNuevoCalculo, _
                    ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdTipoDocumentoTitulo As Integer, _
-                   ByVal iFormatoDocumento As Constantes.TiposFormatos, ByVal iEnvioCompleto As Integer, _
+                   ByVal iFormatoDocumento As ComponentesDeServidor.Constantes.TiposFormatos, ByVal iEnvioCompleto As Integer, _
                    ByVal iIdDelegacionTramite As Integer, ByVal iIdTipoTrabajoDocumento As Integer)
         Try
             m_oFrm = ofrmDatosTecnicos
@@ -63,7 +63,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             m_iIdDelegacionTramite = iIdDelegacionTramite
             m_iIdTipoTrabajoDocumento = iIdTipoTrabajoDocumento
             ' Built once per form from the title document type and the current language.
-            m_oCalculoComplejidad = New NuevoCalculoComplejidad(m_iIdTipoDocumentoTitulo, ResourcesPool.ActualLanguage, "DBCache", "DBCache")
+            m_oCalculoComplejidad = New NuevoCalculoComplejidad(m_iIdTipoDocumentoTitulo, CType(ResourcesPool.ActualLanguage, NuevoCalculoComplejidad.Idioma), "DBCache", "DBCache")
             m_iCurrentLanguage = ResourcesPool.ActualLanguage
         Catch ex As LogSavedException
             Throw ex
@@ -101,7 +101,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
     Friend m_iIdExpediente As Integer
     Friend m_iIdDocumento As Integer
     Friend m_iIdTipoDocumentoTitulo As Integer
-    Friend m_iFormatoDocumento As Constantes.TiposFormatos
+    Friend m_iFormatoDocumento As ComponentesDeServidor.Constantes.TiposFormatos
     Friend m_iEnvioCompleto As Integer
     Friend m_iIdDelegacionTramite As Integer
     Friend m_iIdTipoTrabajoDocumento As Integer
@@ -259,7 +259,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             HabilitacionForm()
 
             'Petición Cambio PSAT-2113  27/03/2018
-            If (TORNERA = False) Then
+            If (ComponentesDeServidor.Constantes.TORNERA = False) Then
 
                 ' Applied after HabilitacionForm, so users without edit rights in the
                 ' processing office stay read-only whatever HabilitacionForm enabled.
@@ -291,10 +291,10 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             ' Outside study mode, saving always proceeds. In study mode, user "userwebcall"
             ' (in any letter case) may always save. Any other user may save only when
             ' DameDocumentosEnvioCompleto returns 0 for this document.
-            If Not (TORNERA = True _
+            If Not (ComponentesDeServidor.Constantes.TORNERA = True _
             AndAlso EstadoDeUsuario.UsuarioConectado.ToLower() <> "userwebcall") _
             OrElse _
-            ((TORNERA = True) And (oDocumento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = 0)) Then
+            ((ComponentesDeServidor.Constantes.TORNERA = True) And (oDocumento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = 0)) Then
 
                 'Funcionalidad de guardado en caliente
                 Try
@@ -332,7 +332,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                         ' The data is already stored before this question. Answering No leaves
                         ' the assessment unconfirmed, so the question comes back on the next
                         ' save. It is never asked in study mode.
-                        If (Not Me.m_bBaremacionConfirmada And TORNERA = False) Then
+                        If (Not Me.m_bBaremacionConfirmada And ComponentesDeServidor.Constantes.TORNERA = False) Then
                             If (WinMsgForm.ShowQuestion(ResourcesPool.GetString("TextMessageConfirmarBaremacionAceptar"), MessageBoxButtons.YesNo) = System.Windows.Forms.DialogResult.Yes) Then
                                 Me.InsertarEstadoBaremacionConfirmada()
                                 Me.MostrarConfirmacionBaremacion(True)
@@ -553,7 +553,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             'Para que refresque los datos de complejidad la primera vez que se inserta una fila en el grid
             'Lo llamo desde rowinserting porque si no al meter la superfície pierde valores manuales introducidos
             'Cambia el evento desde el que se le llama
-            If Me.m_oFrm.m_oWCMEditarSuperficies.Enabled = False And Me.m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.UseTextbox Then
+            If Me.m_oFrm.m_oWCMEditarSuperficies.Enabled = False And Me.m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then
                 ActualizarDatosComplejidad()
             End If
         Catch ex As LogSavedException
@@ -569,7 +569,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
         Try
             ' Same condition as on row insertion. The complexity data is recalculated only
             ' while editing.
-            If Me.m_oFrm.m_oWCMEditarSuperficies.Enabled = False And Me.m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.UseTextbox Then
+            If Me.m_oFrm.m_oWCMEditarSuperficies.Enabled = False And Me.m_oFrm.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then
                 'Mantiene el resto de datos
                 ActualizarDatosComplejidad()
             End If

@@ -15,7 +15,7 @@ Partial Class FormDatosTecnicosOtrosTrabajos
         End If
         MyBase.Dispose(disposing)
     End Sub
-    Friend WithEvents panelBotones As SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+    Friend WithEvents panelBotones As SolteVan.EvlaRex.PanelRedondo
     Friend WithEvents buttonCancelar As Gui.Forms.WinButton
     Friend WithEvents buttonGuardar As WinButton
     Friend WithEvents labelTrabajo As Gui.Forms.WinLabel
@@ -51,7 +51,7 @@ Partial Class FormDatosTecnicosOtrosTrabajos
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.panelBotones = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo()
+        Me.panelBotones = New SolteVan.EvlaRex.PanelRedondo()
         Me.buttonFinalizar = New Gui.Forms.WinButton()
         Me.buttonCancelar = New Gui.Forms.WinButton()
         Me.buttonGuardar = New Gui.Forms.WinButton()
@@ -137,7 +137,7 @@ Partial Class FormDatosTecnicosOtrosTrabajos
         '
         Me.comboTrabajo.AllowChangeColor = False
         Me.comboTrabajo.AutoComplete = True
-        Me.comboTrabajo.CurrentEditionMode = Gui.EditionModes.Editable
+        Me.comboTrabajo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTrabajo.DisplayMember = Nothing
         Me.comboTrabajo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTrabajo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -241,7 +241,7 @@ Partial Class FormDatosTecnicosOtrosTrabajos
         'TextBoxPem
         '
         Me.TextBoxPem.AllowChangeColor = False
-        Me.TextBoxPem.CurrentEditionMode = Gui.EditionModes.Editable
+        Me.TextBoxPem.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxPem.DecimalNumber = CType(0, Double)
         Me.TextBoxPem.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxPem.Location = New System.Drawing.Point(408, 352)
@@ -255,7 +255,7 @@ Partial Class FormDatosTecnicosOtrosTrabajos
         'textboxNumeroViviendas
         '
         Me.textboxNumeroViviendas.AllowChangeColor = False
-        Me.textboxNumeroViviendas.CurrentEditionMode = Gui.EditionModes.Editable
+        Me.textboxNumeroViviendas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNumeroViviendas.DecimalNumber = CType(0, Double)
         Me.textboxNumeroViviendas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNumeroViviendas.Location = New System.Drawing.Point(536, 352)
@@ -269,7 +269,7 @@ Partial Class FormDatosTecnicosOtrosTrabajos
         'textboxNumeroViviendasAfectadas
         '
         Me.textboxNumeroViviendasAfectadas.AllowChangeColor = False
-        Me.textboxNumeroViviendasAfectadas.CurrentEditionMode = Gui.EditionModes.Editable
+        Me.textboxNumeroViviendasAfectadas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNumeroViviendasAfectadas.DecimalNumber = CType(0, Double)
         Me.textboxNumeroViviendasAfectadas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNumeroViviendasAfectadas.Location = New System.Drawing.Point(664, 352)
@@ -345,7 +345,7 @@ Partial Class FormDatosTecnicosOtrosTrabajos
         '
         Me.comboMotivo.AllowChangeColor = False
         Me.comboMotivo.AutoComplete = True
-        Me.comboMotivo.CurrentEditionMode = Gui.EditionModes.Editable
+        Me.comboMotivo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboMotivo.DisplayMember = Nothing
         Me.comboMotivo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboMotivo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -359,7 +359,7 @@ Partial Class FormDatosTecnicosOtrosTrabajos
         'textboxHonorariosReales
         '
         Me.textboxHonorariosReales.AllowChangeColor = False
-        Me.textboxHonorariosReales.CurrentEditionMode = Gui.EditionModes.Editable
+        Me.textboxHonorariosReales.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxHonorariosReales.DecimalNumber = CType(0, Double)
         Me.textboxHonorariosReales.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxHonorariosReales.Location = New System.Drawing.Point(440, 24)
@@ -409,7 +409,7 @@ Partial Class FormDatosTecnicosOtrosTrabajos
         'textboxHonorariosRec
         '
         Me.textboxHonorariosRec.AllowChangeColor = False
-        Me.textboxHonorariosRec.CurrentEditionMode = Gui.EditionModes.Readonly
+        Me.textboxHonorariosRec.CurrentEditionMode = Gui.EditionModes.None
         Me.textboxHonorariosRec.DecimalNumber = CType(0, Double)
         Me.textboxHonorariosRec.Enabled = False
         Me.textboxHonorariosRec.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -462,7 +462,7 @@ Partial Class FormDatosTecnicosOtrosTrabajos
         'textboxHonorariosFinales
         '
         Me.textboxHonorariosFinales.AllowChangeColor = False
-        Me.textboxHonorariosFinales.CurrentEditionMode = Gui.EditionModes.Readonly
+        Me.textboxHonorariosFinales.CurrentEditionMode = Gui.EditionModes.None
         Me.textboxHonorariosFinales.DecimalNumber = CType(0, Double)
         Me.textboxHonorariosFinales.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxHonorariosFinales.Location = New System.Drawing.Point(264, 24)

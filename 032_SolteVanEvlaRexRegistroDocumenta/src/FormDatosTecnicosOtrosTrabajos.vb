@@ -735,7 +735,7 @@ Public Class FormDatosTecnicosOtrosTrabajos
     ''' </summary>
     Public Overrides Sub RefrescarPantalla(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            If Me.DisplayMode = DisplayModes.EditionMode Then
+            If Me.DisplayMode = DisplayModes.Edit Then
                 Me.Cursor = Cursors.WaitCursor
                 ' MenuRefrescar catches and reports its own errors, so the catches below
                 ' seldom see one from this call.

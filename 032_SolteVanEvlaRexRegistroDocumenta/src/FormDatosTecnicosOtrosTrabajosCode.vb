@@ -439,9 +439,9 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
                 ' ComprobarCamposObligatorios enforces it. For example, reference 1000 and final
                 ' 900 require a motive.
                 If m_oFrm.textboxHonorariosFinales.DecimalNumber <> m_oFrm.textboxHonorariosRec.DecimalNumber Then
-                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.obligatory)
+                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.Mandatory)
                 Else
-                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.normal)
+                    m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.NotMandatory)
                 End If
             End If
         Catch ex As LogSavedException
@@ -616,7 +616,7 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
         Try
             If WinMsgForm.ShowQuestion(ResourcesPool.GetString(m_MESSAGE_CONFIRMAR_BAREMACION), MessageBoxButtons.YesNo) = DialogResult.Yes Then
                 oDoc = New Documento()
-                oDoc.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.confirmacion_baremacion, EstadoDeUsuario.UsuarioConectado)
+                oDoc.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Baremado, New Object() {EstadoDeUsuario.UsuarioConectado})
                 MostrarConfirmacionBaremacion(True)
                 m_bBaremacionConfirmada = True
                 ModoConsulta()
@@ -633,7 +633,7 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
         Try
             Dim bContinuar As Boolean = True
             ' Manual fees are reachable only from view mode with a saved job.
-            If m_oFrm.DisplayMode = DisplayModes.ModeView AndAlso m_bHayTrabajo Then
+            If m_oFrm.DisplayMode = DisplayModes.View AndAlso m_bHayTrabajo Then
                 If m_bDocumentoCobrado Then
                     If WinMsgForm.ShowQuestion(ResourcesPool.GetString(m_MESSAGE_BAREMACION_DOCUMENTO_COBRADO), MessageBoxButtons.YesNo) <> DialogResult.Yes Then
                         bContinuar = False
@@ -645,12 +645,12 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
                     ' In Estudio only the actual amount does, and only for a job that is not
                     ' priced.
                     If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
-                        m_oFrm.textboxHonorariosFinales.ChangeDisplayMode(DisplayModes.ModeEdit)
-                        m_oFrm.textboxHonorariosReales.ChangeDisplayMode(DisplayModes.ModeEdit)
-                        m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.ModeEdit)
+                        m_oFrm.textboxHonorariosFinales.ChangeDisplayMode(DisplayModes.Edit)
+                        m_oFrm.textboxHonorariosReales.ChangeDisplayMode(DisplayModes.Edit)
+                        m_oFrm.comboMotivo.ChangeDisplayMode(DisplayModes.Edit)
                     Else
                         If Not m_bCalculaPrecioyNoBases Then
-                            m_oFrm.textboxHonorariosReales.ChangeDisplayMode(DisplayModes.ModeEdit)
+                            m_oFrm.textboxHonorariosReales.ChangeDisplayMode(DisplayModes.Edit)
                         End If
                     End If
                 End If
@@ -677,9 +677,9 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
             ' The two boxes are compared by their text; an empty final amount leaves the motive
             ' optional.
             If m_oFrm.textboxHonorariosFinales.Text <> "" AndAlso m_oFrm.textboxHonorariosFinales.Text <> m_oFrm.textboxHonorariosRec.Text Then
-                m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.obligatory)
+                m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.Mandatory)
             Else
-                m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.normal)
+                m_oFrm.comboMotivo.ChangeEditionMode(EditionModes.NotMandatory)
             End If
         Catch ex As LogSavedException
             Throw ex
@@ -715,7 +715,7 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
             If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
                 ' Outside Estudio, an N_O document without a complete submission blocks every
                 ' assessment action and saving.
-                If m_oFrm.EnvioCompleto = 0 AndAlso m_oFrm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.N_O Then
+                If m_oFrm.EnvioCompleto = 0 AndAlso m_oFrm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.NoTramitado Then
                     m_oFrm.m_oWCMConfirmarBaremacion.Enabled = False
                     m_oFrm.m_oWCMModificarBaremacion.Enabled = False
                     m_oFrm.m_oWCMEliminarBaremacion.Enabled = False
@@ -777,7 +777,7 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
         Dim oEstruDoc As FormEstructuraDocumental
         Dim oDoc As Documento
         Try
-            If m_oFrm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.U Then
+            If m_oFrm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.Digital Then
                 oDoc = New Documento
                 ' For format U the visado form opens only when MostrarPantallaVisado allows it.
                 ' For N_O the document structure opens until the document is visado.
@@ -785,7 +785,7 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
                     oVisado = New FormVisado(m_iIdExpediente, m_iIdDocumento, m_oFrm.ExpedienteCodigo, True, m_oFrm.TipoFormato, m_oFrm.IdTituloDocumento, m_oFrm.DelegacionTramite)
                     RaiseEvent FormShow(oVisado, True)
                 End If
-            ElseIf m_oFrm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.N_O Then
+            ElseIf m_oFrm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.NoTramitado Then
                 If Not m_bDocumentoVisado Then
                     oEstruDoc = New FormEstructuraDocumental(m_iIdExpediente)
                     RaiseEvent FormShow(oEstruDoc, True)
@@ -810,7 +810,7 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
             m_oFrm.m_oWCMHonorariosManuales.Enabled = False
             m_oFrm.m_oWCMEliminarBaremacion.Enabled = False
             If Not m_oFrm.m_oWCMConfirmarBaremacion Is Nothing Then m_oFrm.m_oWCMConfirmarBaremacion.Enabled = False
-            m_oFrm.textboxHonorariosRec.ChangeDisplayMode(DisplayModes.ModeView)
+            m_oFrm.textboxHonorariosRec.ChangeDisplayMode(DisplayModes.View)
             m_oFrm.GroupDatosTecnicos.enabled = True
             m_oFrm.groupHonorarios.enabled = True
             m_oFrm.panelBotones.Enabled = True
@@ -838,15 +838,15 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
     Private Sub ModoEdicion()
         Try
             m_oFrm.SuspendLayout()
-            m_oFrm.comboTrabajo.ChangeDisplayMode(DisplayModes.ModeEdit)
+            m_oFrm.comboTrabajo.ChangeDisplayMode(DisplayModes.Edit)
 
-            m_oFrm.GroupDatosTecnicos.ChangeDisplayMode(DisplayModes.ModeEdit)
+            m_oFrm.GroupDatosTecnicos.ChangeDisplayMode(DisplayModes.Edit)
 
             ' In Estudio only the actual-fee box becomes editable in the fee group.
             If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
-                m_oFrm.groupHonorarios.ChangeDisplayMode(DisplayModes.ModeEdit)
+                m_oFrm.groupHonorarios.ChangeDisplayMode(DisplayModes.Edit)
             Else
-                m_oFrm.textboxHonorariosReales.ChangeDisplayMode(DisplayModes.ModeEdit)
+                m_oFrm.textboxHonorariosReales.ChangeDisplayMode(DisplayModes.Edit)
             End If
             ControlesModoEdicion()
             m_bEditado = True
@@ -867,7 +867,7 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
         Try
             m_oFrm.SuspendLayout()
             m_bLanzarEvento = False
-            m_oFrm.ChangeDisplayMode(DisplayModes.ModeView)
+            m_oFrm.ChangeDisplayMode(DisplayModes.View)
             ControlesModoConsulta()
             MostrarOcultarPrecioBases()
             m_bLanzarEvento = True
@@ -1029,11 +1029,11 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
         Try
             Dim bCorrecto As Boolean = True
             ' The first missing mandatory field decides the result.
-            If m_oFrm.textboxNumeroViviendas.CurrentEditionMode = EditionModes.obligatory And CType(m_oFrm.textboxNumeroViviendas.Text.Trim, String) = "" Then
+            If m_oFrm.textboxNumeroViviendas.CurrentEditionMode = EditionModes.Mandatory And CType(m_oFrm.textboxNumeroViviendas.Text.Trim, String) = "" Then
                 bCorrecto = False
-            ElseIf m_oFrm.TextBoxPem.CurrentEditionMode = EditionModes.obligatory And CType(m_oFrm.TextBoxPem.Text.Trim, String) = "" Then
+            ElseIf m_oFrm.TextBoxPem.CurrentEditionMode = EditionModes.Mandatory And CType(m_oFrm.TextBoxPem.Text.Trim, String) = "" Then
                 bCorrecto = False
-            ElseIf m_oFrm.textboxNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.obligatory And CType(m_oFrm.textboxNumeroViviendasAfectadas.Text.Trim, String) = "" Then
+            ElseIf m_oFrm.textboxNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.Mandatory And CType(m_oFrm.textboxNumeroViviendasAfectadas.Text.Trim, String) = "" Then
                 bCorrecto = False
             End If
             Return bCorrecto
@@ -1050,7 +1050,7 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
         Dim oDoc As Documento
         Try
             oDoc = New Documento()
-            oDoc.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.confirmacion_baremacion, EstadoDeUsuario.UsuarioConectado)
+            oDoc.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Baremado, New Object() {EstadoDeUsuario.UsuarioConectado})
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
@@ -1300,21 +1300,21 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
             m_bObligatorioEspecificarViviendasAfectadas = bCompruebaEsObligatorioViviendasAfectadasSegunTitulo(m_iIdTituloDocumento)
 
             If m_bObligatorioEspecificarPEM Then
-                m_oFrm.TextBoxPem.CurrentEditionMode = EditionModes.obligatory
+                m_oFrm.TextBoxPem.CurrentEditionMode = EditionModes.Mandatory
             Else
-                m_oFrm.TextBoxPem.CurrentEditionMode = EditionModes.normal
+                m_oFrm.TextBoxPem.CurrentEditionMode = EditionModes.NotMandatory
             End If
 
             If m_bObligatorioEspecificarViviendas Then
-                m_oFrm.textboxNumeroViviendas.CurrentEditionMode = EditionModes.obligatory
+                m_oFrm.textboxNumeroViviendas.CurrentEditionMode = EditionModes.Mandatory
             Else
-                m_oFrm.textboxNumeroViviendas.CurrentEditionMode = EditionModes.normal
+                m_oFrm.textboxNumeroViviendas.CurrentEditionMode = EditionModes.NotMandatory
             End If
 
             If m_bObligatorioEspecificarViviendasAfectadas Then
-                m_oFrm.textboxNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.obligatory
+                m_oFrm.textboxNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.Mandatory
             Else
-                m_oFrm.textboxNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.normal
+                m_oFrm.textboxNumeroViviendasAfectadas.CurrentEditionMode = EditionModes.NotMandatory
             End If
 
             ' In Estudio the motive label shows only when a motive is stored.
@@ -2019,7 +2019,7 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
             m_oFrm.textboxHonorariosRec.Text = ""
             m_oFrm.textboxHonorariosFinales.Text = ""
             m_oFrm.textboxHonorariosReales.Text = ""
-            m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.normal
+            m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.NotMandatory
             m_oFrm.comboMotivo.SelectedValue = Nothing
             m_iIdMotivo = ID_MOTIVO_EMPTY
         Catch ex As LogSavedException
@@ -2182,7 +2182,7 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
             If m_oFrm.comboTrabajo.SelectedIndex = -1 Then
                 bCorrecto = False
             End If
-            If m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.obligatory AndAlso m_oFrm.comboMotivo.SelectedValue Is Nothing Then
+            If m_oFrm.comboMotivo.CurrentEditionMode = EditionModes.Mandatory AndAlso m_oFrm.comboMotivo.SelectedValue Is Nothing Then
                 bCorrecto = False
             End If
             Return bCorrecto

@@ -155,7 +155,7 @@ Partial Class FormDocumentos
         'textBoxExpediente
         '
         Me.textBoxExpediente.AllowChangeColor = False
-        Me.textBoxExpediente.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.textBoxExpediente.CurrentEditionMode = Gui.EditionModes.None
         Me.textBoxExpediente.DecimalNumber = 0R
         Me.textBoxExpediente.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxExpediente.Location = New System.Drawing.Point(56, 36)
@@ -209,7 +209,7 @@ Partial Class FormDocumentos
         '
         Me.dtFechaVisado.AllowChangeColor = False
         Me.dtFechaVisado.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtFechaVisado.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.dtFechaVisado.CurrentEditionMode = Gui.EditionModes.None
         Me.dtFechaVisado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtFechaVisado.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtFechaVisado.Location = New System.Drawing.Point(250, 22)
@@ -222,7 +222,7 @@ Partial Class FormDocumentos
         '
         Me.ComboEstados.AllowChangeColor = False
         Me.ComboEstados.AutoComplete = True
-        Me.ComboEstados.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.ComboEstados.CurrentEditionMode = Gui.EditionModes.None
         Me.ComboEstados.DisplayMember = Nothing
         Me.ComboEstados.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboEstados.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -256,7 +256,7 @@ Partial Class FormDocumentos
         '
         Me.dtPickerFechaEntrada.AllowChangeColor = False
         Me.dtPickerFechaEntrada.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtPickerFechaEntrada.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.dtPickerFechaEntrada.CurrentEditionMode = Gui.EditionModes.None
         Me.dtPickerFechaEntrada.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerFechaEntrada.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFechaEntrada.Location = New System.Drawing.Point(80, 22)
@@ -284,7 +284,7 @@ Partial Class FormDocumentos
         'TextBoxUsuarioVisador
         '
         Me.TextBoxUsuarioVisador.AllowChangeColor = False
-        Me.TextBoxUsuarioVisador.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.TextBoxUsuarioVisador.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxUsuarioVisador.DecimalNumber = 0R
         Me.TextBoxUsuarioVisador.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxUsuarioVisador.Location = New System.Drawing.Point(629, 22)
@@ -317,7 +317,7 @@ Partial Class FormDocumentos
         '
         Me.comboTipoTramite.AllowChangeColor = False
         Me.comboTipoTramite.AutoComplete = True
-        Me.comboTipoTramite.CurrentEditionMode = Gui.EditionModes.Update
+        Me.comboTipoTramite.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTipoTramite.DisplayMember = Nothing
         Me.comboTipoTramite.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoTramite.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -381,7 +381,7 @@ Partial Class FormDocumentos
         '
         Me.comboTrabajoDe.AllowChangeColor = False
         Me.comboTrabajoDe.AutoComplete = True
-        Me.comboTrabajoDe.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.comboTrabajoDe.CurrentEditionMode = Gui.EditionModes.None
         Me.comboTrabajoDe.DisplayMember = Nothing
         Me.comboTrabajoDe.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTrabajoDe.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -415,7 +415,7 @@ Partial Class FormDocumentos
         '
         Me.ComboFaseDocumentacion.AllowChangeColor = False
         Me.ComboFaseDocumentacion.AutoComplete = True
-        Me.ComboFaseDocumentacion.CurrentEditionMode = Gui.EditionModes.Update
+        Me.ComboFaseDocumentacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboFaseDocumentacion.DisplayMember = Nothing
         Me.ComboFaseDocumentacion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboFaseDocumentacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -431,7 +431,7 @@ Partial Class FormDocumentos
         '
         Me.comboTratamiento.AllowChangeColor = False
         Me.comboTratamiento.AutoComplete = True
-        Me.comboTratamiento.CurrentEditionMode = Gui.EditionModes.Update
+        Me.comboTratamiento.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTratamiento.DisplayMember = Nothing
         Me.comboTratamiento.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTratamiento.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -475,7 +475,7 @@ Partial Class FormDocumentos
         Me.progressCaracteristicas.Size = New System.Drawing.Size(40, 139)
         Me.progressCaracteristicas.TabIndex = 9
         Me.progressCaracteristicas.TotalNumberOfSteps = 15
-        Me.progressCaracteristicas.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Automatic
+        Me.progressCaracteristicas.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Sequential
         '
         'treeTipologia
         '
@@ -489,7 +489,7 @@ Partial Class FormDocumentos
         Me.treeTipologia.NodeImages = Nothing
         Me.treeTipologia.ParentIdColumn = ""
         Me.treeTipologia.ResourceKeyForTooltip = Nothing
-        Me.treeTipologia.RootMode = Gui.Forms.WinTreeView.RootDescription.EMPTY
+        Me.treeTipologia.RootMode = Gui.Forms.WinTreeView.RootDescription.NullValueInTable
         Me.treeTipologia.RootNode = Nothing
         Me.treeTipologia.RootValue = Nothing
         Me.treeTipologia.Separator = "\"
@@ -524,7 +524,7 @@ Partial Class FormDocumentos
         'textBoxObservaciones
         '
         Me.textBoxObservaciones.AllowChangeColor = False
-        Me.textBoxObservaciones.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.textBoxObservaciones.CurrentEditionMode = Gui.EditionModes.None
         Me.textBoxObservaciones.DecimalNumber = 0R
         Me.textBoxObservaciones.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxObservaciones.Location = New System.Drawing.Point(124, 106)
@@ -558,7 +558,7 @@ Partial Class FormDocumentos
         '
         Me.comboTipoGrupoObra.AllowChangeColor = False
         Me.comboTipoGrupoObra.AutoComplete = True
-        Me.comboTipoGrupoObra.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.comboTipoGrupoObra.CurrentEditionMode = Gui.EditionModes.None
         Me.comboTipoGrupoObra.DisplayMember = Nothing
         Me.comboTipoGrupoObra.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoGrupoObra.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -611,7 +611,7 @@ Partial Class FormDocumentos
         '
         Me.comboTipoTramiteMunicipal.AllowChangeColor = False
         Me.comboTipoTramiteMunicipal.AutoComplete = True
-        Me.comboTipoTramiteMunicipal.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.comboTipoTramiteMunicipal.CurrentEditionMode = Gui.EditionModes.None
         Me.comboTipoTramiteMunicipal.DisplayMember = Nothing
         Me.comboTipoTramiteMunicipal.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoTramiteMunicipal.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -798,13 +798,13 @@ Partial Class FormDocumentos
         Me.progressProcesos.Size = New System.Drawing.Size(78, 148)
         Me.progressProcesos.TabIndex = 0
         Me.progressProcesos.TotalNumberOfSteps = 10
-        Me.progressProcesos.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Automatic
+        Me.progressProcesos.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Sequential
         '
         'comboCarpeta
         '
         Me.comboCarpeta.AllowChangeColor = False
         Me.comboCarpeta.AutoComplete = False
-        Me.comboCarpeta.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.comboCarpeta.CurrentEditionMode = Gui.EditionModes.None
         Me.comboCarpeta.DisplayMember = Nothing
         Me.comboCarpeta.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboCarpeta.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -876,7 +876,7 @@ Partial Class FormDocumentos
         '
         Me.comboTitulo.AllowChangeColor = False
         Me.comboTitulo.AutoComplete = True
-        Me.comboTitulo.CurrentEditionMode = Gui.EditionModes.Update
+        Me.comboTitulo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTitulo.DisplayMember = Nothing
         Me.comboTitulo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTitulo.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -902,7 +902,7 @@ Partial Class FormDocumentos
         'TextoBoxTituloComplementario
         '
         Me.TextoBoxTituloComplementario.AllowChangeColor = False
-        Me.TextoBoxTituloComplementario.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.TextoBoxTituloComplementario.CurrentEditionMode = Gui.EditionModes.None
         Me.TextoBoxTituloComplementario.DecimalNumber = 0R
         Me.TextoBoxTituloComplementario.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextoBoxTituloComplementario.Location = New System.Drawing.Point(574, 8)
@@ -1175,7 +1175,7 @@ Partial Class FormDocumentos
         'TextBoxExpedienteCodigoArchivo
         '
         Me.TextBoxExpedienteCodigoArchivo.AllowChangeColor = False
-        Me.TextBoxExpedienteCodigoArchivo.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.TextBoxExpedienteCodigoArchivo.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxExpedienteCodigoArchivo.DecimalNumber = 0R
         Me.TextBoxExpedienteCodigoArchivo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxExpedienteCodigoArchivo.Location = New System.Drawing.Point(148, 36)
@@ -1337,7 +1337,7 @@ Partial Class FormDocumentos
         '
         Me.ComboBoxEntregadoEn.AllowChangeColor = False
         Me.ComboBoxEntregadoEn.AutoComplete = False
-        Me.ComboBoxEntregadoEn.CurrentEditionMode = Gui.EditionModes.Update
+        Me.ComboBoxEntregadoEn.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.ComboBoxEntregadoEn.DisplayMember = Nothing
         Me.ComboBoxEntregadoEn.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxEntregadoEn.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -87,11 +87,11 @@ Partial Public Class FormDocumentos
         Try
 
             If Seguridad.Permisos.PermisosUsuario IsNot Nothing Then
-                bPermisoGestionYRegistroDeDocumentos = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestiónRegistroDeDocumentos)
+                bPermisoGestionYRegistroDeDocumentos = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionYRegistroDeDocumentos)
                 bPermisosGestorDocumental = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestorDocumental)
-                bPermisosAdministrador = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.Administrador)
-                bPermisosVisadoAdm = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.AccesoVisadoAdm)
-                bPermisosVisado = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.AccesoVisado)
+                bPermisosAdministrador = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.AdministradorGlobal)
+                bPermisosVisadoAdm = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.VisadoADM)
+                bPermisosVisado = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.Visado)
             Else
                 ' With no loaded user permissions, every flag is cleared, so nothing is granted by
                 ' default.
@@ -221,7 +221,7 @@ Partial Public Class FormDocumentos
 #End Region
 
 #Region "Menu"
-    Protected ReadOnly Property WinContextMenu() As WinPanel
+    Protected ReadOnly Property WinContextMenu() As WinPanel Implements IContextMenuProvider.WinContextMenu
         Get
             Return m_WXPContextMenuGroup
         End Get

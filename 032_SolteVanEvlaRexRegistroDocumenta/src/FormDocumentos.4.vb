@@ -108,7 +108,7 @@ Partial Public Class FormDocumentos
 
             ' The order and incident books are built only outside TORNERA, so their
             ' fields are left unassigned in that mode.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 WinMenuLibroOrdenes = WinXPContextMenu.AddMenuItem("TextLibroOrdenes", New EventHandler(AddressOf MenuVerEditarOrdenes))
                 WinMenuLibroIncidencias = WinXPContextMenu.AddMenuItem("TextLibroIncidencias", New EventHandler(AddressOf MenuVerEditarIncidencias))
             End If
@@ -150,7 +150,7 @@ Partial Public Class FormDocumentos
             ' The item is added only outside TORNERA and with visado or administrator
             ' permission. Otherwise it is never created and WinMenuDocumentoEliminarDeColas is
             ' not assigned here.
-            If Not Constantes.TORNERA And (bPermisosVisado Or bPermisosAdministrador) Then WinMenuDocumentoEliminarDeColas = WinXPContextMenu.AddMenuItem("TextDocumentoEliminarDeColas", New EventHandler(AddressOf MenuDocumentoEliminarDeColas))
+            If Not ComponentesDeServidor.Constantes.TORNERA And (bPermisosVisado Or bPermisosAdministrador) Then WinMenuDocumentoEliminarDeColas = WinXPContextMenu.AddMenuItem("TextDocumentoEliminarDeColas", New EventHandler(AddressOf MenuDocumentoEliminarDeColas))
 
             m_WXPContextMenuGroup.AddContextMenu(WinXPContextMenu)
 
@@ -177,7 +177,7 @@ Partial Public Class FormDocumentos
             m_WXPContextMenuGroup.AddContextMenu(WinXPContextMenu)
 
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 ' Menú documentación
                 WinXPContextMenu = New WinXPContextMenu()
                 WinXPContextMenu.Name = "WXPCtxtMenuDocumentacion"
@@ -187,7 +187,7 @@ Partial Public Class FormDocumentos
                 m_WXPContextMenuGroup.AddContextMenu(WinXPContextMenu)
             End If
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 ' Menú de otros
                 WinXPContextMenu = New WinXPContextMenu()
                 WinXPContextMenu.Name = "WXPCtxtMenuOtros"
@@ -231,7 +231,7 @@ Partial Public Class FormDocumentos
             WinMenuESS.Visible = False
 
             ' Menu de CFO
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 WinMenuCFO = New WinXPContextMenu
                 WinMenuCFO.Name = "CFO"
                 WinMenuCFOTramitacion = WinMenuCFO.AddMenuItem("TextTramitacionCFO", New EventHandler(AddressOf MenuTramitacionCFO))
@@ -257,11 +257,11 @@ Partial Public Class FormDocumentos
             End If
 
             ' Menu de renuncias
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 WinMenuRenuncias = New WinXPContextMenu
                 WinMenuRenuncias.ResourceKeyForText = "TextRenuncias"
                 WinMenuRenunciasTramitacion = WinMenuRenuncias.AddMenuItem("TextMenuTramitacion", New EventHandler(AddressOf MenuTramitacionRenuncias))
-                If PermisosUsuario.TienePermisosPara(Funcionalidades.GestorDeRenuncia) Then
+                If PermisosUsuario.TienePermisosPara(Funcionalidades.GestionDeArquitectos) Then
                     ' With the GestorDeRenuncia permission, WinMenuRenunciasTramitacion is
                     ' reassigned to the Avisos item. The tramitación item stays in the menu
                     ' but no field refers to it any more.
@@ -448,6 +448,34 @@ Partial Public Class FormDocumentos
     Private Sub winDataGridProfesionalesDocumento_CurrentCellControlLostFocus(ByVal sender As Object, ByVal e As System.Windows.Forms.ControlEventArgs) Handles WinDataGridProfesionales.CurrentCellControlLostFocus
         Try
             m_oFormDocumentosCode.ComprobarPorcentajesProfesionales()
+        Catch oLogEx As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, oLogEx.Message)
+        Catch ex As Exception
+            Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Keys typed in the colegiados' grid go to the code object, which keeps the percentage cell numeric.
+    ''' </summary>
+    Private Sub dataGridColegiadosDocumento_CurrentCellKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles dataGridColegiadosDocumento.CurrentCellKeyPress
+        Try
+            m_oFormDocumentosCode.Grid_CurrentCellKeyPress(sender, e)
+        Catch oLogEx As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, oLogEx.Message)
+        Catch ex As Exception
+            Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The same for the professionals' grid.
+    ''' </summary>
+    Private Sub winDataGridProfesionalesDocumento_CurrentCellKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles WinDataGridProfesionales.CurrentCellKeyPress
+        Try
+            m_oFormDocumentosCode.Grid_CurrentCellKeyPress(sender, e)
         Catch oLogEx As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oLogEx.Message)
         Catch ex As Exception

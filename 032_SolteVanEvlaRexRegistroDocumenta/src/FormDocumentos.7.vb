@@ -132,7 +132,7 @@ Partial Public Class FormDocumentos
     ''' </summary>
     Public Overrides Sub RefrescarPantalla(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            If MyBase.DisplayMode = Gui.DisplayModes.ExecutingTask Or  _
+            If MyBase.DisplayMode = Gui.DisplayModes.View Or  _
             ValoresTrabajoUsuario.TrabajosEnVentanaModal.Equals(True) Then
                 Me.Cursor = Cursors.WaitCursor
                 MenuRefrescar(sender, e)

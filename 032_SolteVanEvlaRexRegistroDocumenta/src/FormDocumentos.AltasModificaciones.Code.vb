@@ -103,7 +103,7 @@ Partial Public Class FormDocumentosCode
             End If
             If Not lIdTipologiaExpediente = -1 Then
                 SeleccionarNodoTipologias(lIdTipologiaExpediente)
-                m_frm.treeTipologia.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frm.treeTipologia.ChangeDisplayMode(DisplayModes.View)
                 m_frm.treeTipologia.Refresh()
                 If m_bNuevoModeloTrabajos Then
                     m_frm.treeTipologia.Visible = False
@@ -124,7 +124,7 @@ Partial Public Class FormDocumentosCode
                     m_frm.dtPickerFechaEntrada.Value = m_dSetDocumento.Tables("Documento").Rows(0).Item("fecha_entrada")
                     m_frm.dtPickerFechaEntrada.Refresh()
                     m_frm.dtPickerFechaEntrada.Visible = True
-                    m_frm.dtPickerFechaEntrada.ChangeDisplayMode(DisplayModes.ReadOnly)
+                    m_frm.dtPickerFechaEntrada.ChangeDisplayMode(DisplayModes.View)
                 End If
                 If m_dSetDocumento.Tables("Documento").Rows(0).Item("Titulo_Complementario") Is DBNull.Value Then
                     m_frm.TextoBoxTituloComplementario.Text = ""
@@ -212,9 +212,9 @@ Partial Public Class FormDocumentosCode
                 SeleccionarValoresPorDefecto()
                 If Not ComponentesDeServidor.Constantes.TORNERA Then
                     SeleccionarValoresTrabajoUsuario()
-                    RellenarComboTituloDocumento(DisplayModes.Editable)
+                    RellenarComboTituloDocumento(DisplayModes.Edit)
                 Else
-                    m_frm.comboTratamiento.SelectedValue = ComponentesDeServidor.Constantes.TiposFormatos.IMPRESO
+                    m_frm.comboTratamiento.SelectedValue = ComponentesDeServidor.Constantes.TiposFormatos.Papel
                 End If
             End If
             MoverGridColegiadosEncargantesParaVerProfesionales()
@@ -423,12 +423,12 @@ Partial Public Class FormDocumentosCode
 
                     .Bind(m_dSetDocumento.Tables("Colegiados"))
 
-                    .SetColumnCellType(0, Gui.Forms.WinDataGrid.CellTypes.Button)
-                    .SetColumnCellType(1, Gui.Forms.WinDataGrid.CellTypes.Button)
-                    .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.Button)
-                    .SetColumnCellType(3, Gui.Forms.WinDataGrid.CellTypes.UpDown)
+                    .SetColumnCellType(0, Gui.Forms.WinDataGrid.CellTypes.PushButton)
+                    .SetColumnCellType(1, Gui.Forms.WinDataGrid.CellTypes.PushButton)
+                    .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.PushButton)
+                    .SetColumnCellType(3, Gui.Forms.WinDataGrid.CellTypes.NumericUpDown)
                     .SetColumnCellType(4, Gui.Forms.WinDataGrid.CellTypes.ComboBox)
-                    .SetColumnCellType(5, Gui.Forms.WinDataGrid.CellTypes.Button)
+                    .SetColumnCellType(5, Gui.Forms.WinDataGrid.CellTypes.PushButton)
                     ' Column 3 gets a monetary format and is made editable, yet it is hidden
                     ' below.
                     .Binder.InternalColumns(3).StyleInfo.Format = FORMATO_GRID_CELDA_MONETARIA_EDICION
@@ -453,10 +453,10 @@ Partial Public Class FormDocumentosCode
 
                     ' In read-only form mode the whole grid becomes read-only. In editable mode
                     ' only column 4's editability depends on the work model and the title id.
-                    If m_frm.DisplayMode = DisplayModes.ReadOnly Then
-                        .ChangeDisplayMode(DisplayModes.ReadOnly)
+                    If m_frm.DisplayMode = DisplayModes.View Then
+                        .ChangeDisplayMode(DisplayModes.View)
                     Else
-                        If m_frm.DisplayMode = DisplayModes.Editable Then
+                        If m_frm.DisplayMode = DisplayModes.Edit Then
                             If m_bNuevoModeloTrabajos And Not m_frm.IdTituloDocumento = 219 Then
                                 .Binder.InternalColumns(4).StyleInfo.ReadOnly = True
                             Else

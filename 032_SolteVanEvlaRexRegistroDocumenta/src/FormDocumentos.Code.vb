@@ -21,7 +21,7 @@ Partial Public Class FormDocumentosCode
 
     Friend Sub WinDataGridProfesionales_CellClick(ByVal e As Syncfusion.Windows.Forms.Grid.GridCellClickEventArgs)
         Try
-            If m_frm.DisplayMode = Gui.DisplayModes.EditMode Then
+            If m_frm.DisplayMode = Gui.DisplayModes.Edit Then
                 ' Column 13 holds the function codes shown to the user, and column 12 holds the
                 ' matching function ids. The picker only opens when the new work model or the
                 ' professionals option is on, and only for a data row whose code cell is not
@@ -145,7 +145,7 @@ Partial Public Class FormDocumentosCode
     Friend Sub WinDataGridColegiadosDocumento_CellClick(ByVal e As Syncfusion.Windows.Forms.Grid.GridCellClickEventArgs)
         Try
 
-            If m_frm.DisplayMode = Gui.DisplayModes.EditMode Then
+            If m_frm.DisplayMode = Gui.DisplayModes.Edit Then
                 If e.RowIndex > 0 AndAlso e.ColIndex = 6 AndAlso m_frm.dataGridColegiadosDocumento(e.RowIndex, 6).Text <> "" Then
                     ' Functions can be edited here only in the old model, or when the document
                     ' title id is 219. Otherwise a message is shown instead.

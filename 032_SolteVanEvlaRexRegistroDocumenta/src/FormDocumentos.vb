@@ -25,12 +25,16 @@ Partial Public Class FormDocumentos
     ''' <summary>
     ''' Evento que se lanza cuando el formulario decide eliminar al documento del expediente
     ''' </summary>
-    Public Event EliminarDocumento As EliminarDocumentoEventHandler
+    Public Event EliminarDocumento As FormEstructuraDocumental.EliminarDocumentoEventHandler
     ''' <summary>
     ''' With no handler attached, a RaiseEvent of this event does nothing and throws nothing, so
     ''' the form may raise it whether or not a host has subscribed.
     ''' </summary>
     Public Event FormDocumentoAExplorador As FormDocumentoAExploradorEventHandler
+    Public Delegate Sub FormDocumentoAExploradorEventHandler(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal sExpCod As String, ByVal sCodExpArchivo As String, ByVal dSetDocumento As DataSet)
+    ''' <summary>Document title types the screen treats apart: the certificate of end of works (title 7) and the encargo.</summary>
+    Public Const TYPE_CERTIFICADO_FINAL_OBRA As Integer = 7
+    Public Const TYPE_DOCUMENTO_ENCARGO As Integer = ComponentesDeServidor.Constantes.TiposDeDocumento.Encargo
 
 #Region " Código generado por el Diseñador de Windows Forms "
 

@@ -467,7 +467,7 @@ Partial Public Class FormDocumentosCode
                     m_frm.m_oWCMEditarDatos.Enabled = True
                 End If
 
-            ElseIf (m_frm.EnvioCompleto = 0 AndAlso m_frm.TipoFormato = TiposFormatos.ProyectoMemoria) And Not PermisosUsuario.TienePermisosPara(Funcionalidades.CrearYModificarNuevosEncargos) Then
+            ElseIf (m_frm.EnvioCompleto = 0 AndAlso m_frm.TipoFormato = TiposFormatos.Digital) And Not PermisosUsuario.TienePermisosPara(Funcionalidades.EdicionRegistro) Then
                 m_frm.WinMenuVisar.Enabled = False
                 m_frm.m_oWCMEditarDatos.Enabled = False
                 If Not m_frm.m_oWCMEditarTitulo Is Nothing Then
@@ -486,7 +486,7 @@ Partial Public Class FormDocumentosCode
                 m_frm.WinMenuDocumentoEliminar.Enabled = False
                 ' Removing from queues stays available to users who have
                 ' EliminarDocumentosDeColas.
-                If Not m_frm.WinMenuDocumentoEliminarDeColas Is Nothing And Not PermisosUsuario.TienePermisosPara(Funcionalidades.EliminarDocumentosDeColas) Then
+                If Not m_frm.WinMenuDocumentoEliminarDeColas Is Nothing And Not PermisosUsuario.TienePermisosPara(Funcionalidades.GestionYRegistroDeDocumentos) Then
                     m_frm.WinMenuDocumentoEliminarDeColas.Enabled = False
                 End If
             End If
@@ -574,7 +574,7 @@ Partial Public Class FormDocumentosCode
             ComprobarPorcentajesProfesionales()
 
             ' ATENCION si se modifica esto hay que modificarlo igualmente en la seccion de close (del codigo) cuando hace el abandonar 
-            If iDisplayMode = DisplayModes.Browse Then
+            If iDisplayMode = DisplayModes.View Then
                 m_frm.dtFechaVisado.Visible = False
             Else
                 ' Browse mode leaves the buttons as they were. Every other mode re-enables the

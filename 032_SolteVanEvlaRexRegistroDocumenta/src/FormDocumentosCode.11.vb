@@ -31,7 +31,7 @@ Partial Public Class FormDocumentosCode
             sMsg = ResourcesPool.GetString("TextMessageEliminarDocumento")
             ' Encargos get their own confirmation text. Every other title uses the generic
             ' one.
-            If m_frm.IdTituloDocumento = Constantes.TituloDocumento.EncargoEnc Then
+            If m_frm.IdTituloDocumento = ComponentesDeServidor.Constantes.TiposDeDocumento.Encargo Then
                 sMsg = ResourcesPool.GetString("TextMessageEliminarEncargo")
             End If
 
@@ -50,14 +50,14 @@ Partial Public Class FormDocumentosCode
                 ' still exist. They are used only when the delete returns 1, to remove the
                 ' physical files and folders.
                 Dim dRutasImagenes As New DataSet
-                dRutasImagenes = oDoc.ObtenerRutasFicherosFisicos(Me.IdExpediente, SolteVan.ComponentesDeServidor.Constantes.TipoGestionDocumental.GestionDocumental, Me.IdDocumento)
+                dRutasImagenes = oDoc.ObtenerRutasFicherosFisicos(Me.IdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.TiposBorrado.BorradoDeDocumento, Me.IdDocumento)
 
 
                 ' The override path exists only for the user "userwebcall" in the study build,
                 ' or for users with AccesoSeparatasEIPS in the other build. Passing True to
                 ' BorrarDocumento skips the server checks. Answering No to the second question
                 ' does not cancel: the normal checked delete still runs.
-                If (Constantes.TORNERA And EstadoDeUsuario.UsuarioConectado.ToLower = "userwebcall") Or (Not Constantes.TORNERA AndAlso Permisos.PermisosUsuario.TienePermisosPara(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.AccesoSeparatasEIPS)) Then
+                If (ComponentesDeServidor.Constantes.TORNERA And EstadoDeUsuario.UsuarioConectado.ToLower = "userwebcall") Or (Not ComponentesDeServidor.Constantes.TORNERA AndAlso SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.GestorDocumental)) Then
                     If WinMsgForm.ShowQuestion("¿Estás seguro de borrar el documento sin hacer comprobaciones haciendo uso de tu condición de administrador?", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
                         'se borra el documento sin comprobraciones (Gestión especial para el Administrador)
                         iRes = oDoc.BorrarDocumento(Me.IdExpediente, Me.IdDocumento, True)
@@ -93,7 +93,7 @@ Partial Public Class FormDocumentosCode
                     WinMsgForm.ShowError(ResourcesPool.GetString("TextHayTrabajosCreadosapartirEncargo"))
                 ElseIf iRes = 1 Then
                     'desde la BBDD hay que borrar el directorio físico del documento
-                    oDoc.BorrarDocumentosYCarpetasFisicos(dRutasImagenes, m_frm.textBoxExpediente.Text.Trim, Constantes.TipoGestionDocumental.GestionDocumental, Me.IdDocumento, False)
+                    oDoc.BorrarDocumentosYCarpetasFisicos(dRutasImagenes, m_frm.textBoxExpediente.Text.Trim, ComponentesDeServidor.RegistroDocumental.Constantes.TiposBorrado.BorradoDeDocumento, Me.IdDocumento, False)
                     m_frm.Cursor = Cursors.Default
                     ' On success the form is closed and disposed here, so callers must not
                     ' touch the form after a result of 1.
@@ -143,7 +143,7 @@ Partial Public Class FormDocumentosCode
                     m_frm.Cursor = Cursors.WaitCursor
                     m_frm.Refresh()
 
-                    oDoc.BorrarDocumentoDeWorkflow(Me.IdExpediente, Me.IdDocumento, EstadoDeUsuario.UsuarioConectado)
+                    oDoc.BorrarDocumentoDeWorkflow(Me.IdExpediente, Me.IdDocumento, New Object() {EstadoDeUsuario.UsuarioConectado})
                     ' Provisional economic concepts are removed only outside the study build.
                     ' In the study build only the workflow entry is deleted.
                     If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
@@ -298,12 +298,50 @@ Partial Public Class FormDocumentosCode
     End Sub
 
     ''' <summary>
+    ''' Keys typed in the participants' grids: the percentage cell (bound to "porcentaje") takes
+    ''' digits and one decimal comma, a typed '.' becoming the comma; a second separator and any other
+    ''' character are swallowed. Other cells take every key.
+    ''' </summary>
+    Friend Sub Grid_CurrentCellKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+        Dim oGrid As WinDataGrid
+        Dim oRenderer As Object
+        Dim sTexto As String
+        Dim iCampo As Integer
+        Dim iPosicion As Integer
+
+        Try
+            oGrid = CType(sender, WinDataGrid)
+            iCampo = oGrid.Binder.ColIndexToField(oGrid.CurrentCell.ColIndex)
+            If iCampo < 0 OrElse iCampo >= oGrid.Binder.InternalColumns.Count Then Return
+            If String.Compare(oGrid.Binder.InternalColumns(iCampo).MappingName, "porcentaje", True) <> 0 Then Return
+            If Char.IsControl(e.KeyChar) OrElse Char.IsDigit(e.KeyChar) Then Return
+
+            e.Handled = True
+            If e.KeyChar = "."c OrElse e.KeyChar = ","c Then
+                ' The renderer is used late-bound: only the text box renderers have TextBox.
+                oRenderer = oGrid.CurrentCell.Renderer
+                sTexto = oRenderer.ControlText
+                If sTexto.IndexOf(",") = -1 Then
+                    iPosicion = oRenderer.TextBox.SelectionStart
+                    oRenderer.ControlText = sTexto.Substring(0, iPosicion) & "," & sTexto.Substring(iPosicion)
+                    oRenderer.TextBox.SelectionStart = iPosicion + 1
+                End If
+            End If
+        Catch ex As Log.LogSavedException
+            Throw ex
+        Catch ex As Exception
+            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Throw New Log.LogSavedException
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Método llamado cuando cambia la visibilidad de la interfaz del usuario; si es visible y está en edición actualiza los datos.
     ''' </summary>
     Friend Sub OnVisibleChanged()
         Try
             If m_frm.Visible Then
-                If m_frm.DisplayMode = DisplayModes.Edition Then
+                If m_frm.DisplayMode = DisplayModes.Edit Then
                     'Reaquitectos
                     ComprobarPorcentajesEncargantes()
 
@@ -335,7 +373,7 @@ Partial Public Class FormDocumentosCode
             ' through CompruebaSiMostrarDocumentosAnulados, and the first remaining row is
             ' taken. -1 means there is no next document, and the form stays on the current
             ' one.
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 iDoc = oDoc.CompruebaDocumentoSiguiente(m_frm.IdExpediente, m_frm.IdDocumento)
             Else
                 Dim dt As DataTable = oDoc.CompruebaDocumentoSiguienteDatos(m_frm.IdExpediente, m_frm.IdDocumento)
@@ -377,7 +415,7 @@ Partial Public Class FormDocumentosCode
 
             ' Same lookup as NextDocumento but in the other direction. -1 leaves the current
             ' document shown.
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 iDoc = oDoc.CompruebaDocumentoAnterior(m_frm.IdExpediente, m_frm.IdDocumento)
             Else
                 Dim dt As DataTable = oDoc.CompruebaDocumentoAnteriorDatos(m_frm.IdExpediente, m_frm.IdDocumento)
@@ -423,7 +461,7 @@ Partial Public Class FormDocumentosCode
 
             If iIdTipoTrabajo > 0 Then
                 Select Case iIdTipoTrabajo
-                    Case Constantes.TipoTrabajo.ET
+                    Case ComponentesDeServidor.Constantes.TiposTrabajos.ESTUDIOSEGURIDADYSALUD
                         m_frm.WinMenuESS.Visible = True
 
                         ' The menu is placed 10 pixels below the fourth entry of the context
@@ -528,9 +566,9 @@ Partial Public Class FormDocumentosCode
             iIdTipoDoc = CType(m_dSetDocumento.Tables("Documento").Rows(0).Item("Id_Tipo_Documento_Titulo"), Int32)
             'Si es igual a cuadro de mandos, tipo tramitación visado colegiados
             If iIdTipoDoc = 95 Then
-                typeTram = FormCFOTramitacion.TiposTramitacionCFO.Preaviso
+                typeTram = FormCFOTramitacion.TiposTramitacionCFO.Diligencia
             Else
-                typeTram = FormCFOTramitacion.TiposTramitacionCFO.Documentación
+                typeTram = FormCFOTramitacion.TiposTramitacionCFO.Tramite
             End If
 
             iIdUnicoAvisable = CType(m_dSetDocumento.Tables("Documento").Rows(0).Item("Id_Objeto_Unico_Avisable"), Int32)
@@ -560,11 +598,11 @@ Partial Public Class FormDocumentosCode
             Dim iIdTipoDoc As Int32
             Dim iIdUnicoAvisable As Int32
             Dim sExp As String
-            Dim typeTram As Constantes.TiposCategoriasArchivos
+            Dim typeTram As ComponentesDeServidor.Constantes.TiposCategoriasArchivos
             Dim frmJustificante As FormArchivosCategoriasTramitacion
 
             iIdTipoDoc = CType(m_dSetDocumento.Tables("Documento").Rows(0).Item("Id_Tipo_Documento_Titulo"), Int32)
-            typeTram = Constantes.TiposCategoriasArchivos.Renuncia
+            typeTram = ComponentesDeServidor.Constantes.TiposCategoriasArchivos.Renuncias
 
             iIdUnicoAvisable = CType(m_dSetDocumento.Tables("Documento").Rows(0).Item("Id_Objeto_Unico_Avisable"), Int32)
             ' Trimmed the same way as in MenuTramitacionCFO. The category is always Renuncia.
@@ -650,7 +688,7 @@ Partial Public Class FormDocumentosCode
             'y hay miedo que cuando marcas el ITE en false, al seleccionar el documento, el ITE vuelve a estar en true. Por eso se ha modificado este
             'evento para que se lance únicamente si el usuario toco el check de ITE. Por eso se da valor a la variable m_bLanzarEvento cuando
             'el usuario toca el check de ITE. 
-            If m_bLanzarEvento And m_frm.CheckBoxITE.Visible And m_frm.DisplayMode = DisplayModes.Edition Then
+            If m_bLanzarEvento And m_frm.CheckBoxITE.Visible And m_frm.DisplayMode = DisplayModes.Edit Then
 
                 ' Grid rows are read from 1 to RecordCount. The row whose column 3 reads "4"
                 ' gets "1" or "0" in column 5 to match the checkbox. Only the first such row

@@ -432,7 +432,7 @@ Partial Public Class FormDocumentosCode
                     If (m_dSetDocumento.Tables("Documento").Rows.Count > 0) Then
                         ' A DBNull origin leaves the label with its previous text and visibility.
                         If Not m_dSetDocumento.Tables("Documento").Rows(0)("Id_Aplicacion_origen") Is System.DBNull.Value Then
-                            If (m_dSetDocumento.Tables("Documento").Rows(0)("Id_Aplicacion_origen") = Constantes.TiposAplicacionesOrigen.Web) Then
+                            If (m_dSetDocumento.Tables("Documento").Rows(0)("Id_Aplicacion_origen") = ComponentesDeServidor.Constantes.TiposAplicacionesOrigen.Web) Then
                                 m_frm.labelorigen.Text = "Web"
                                 m_frm.labelorigen.Visible = True
                             Else

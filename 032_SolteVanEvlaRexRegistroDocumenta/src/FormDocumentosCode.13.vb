@@ -143,7 +143,7 @@ Partial Public Class FormDocumentosCode
                             Me.m_frm.WinMenuDocumentacion.Refresh()
                         Else
                             Me.m_frm.WinMenuDocumentacion.PictureVisible = False
-                            Me.m_frm.WinMenuDocumentacion.EnabledLinkColor = ColorStringToRGB(ColoresDeUsuario.ColorMenuContextualLabel)
+                            Me.m_frm.WinMenuDocumentacion.EnabledLinkColor = Generic.ServiceComponents.Utilities.ColorStringToRGB(ColoresDeUsuario.ColorMenuContextualLabel)
                             Me.m_frm.WinMenuDocumentacion.Refresh()
                         End If
                     End If
@@ -167,7 +167,7 @@ Partial Public Class FormDocumentosCode
                 Me.m_frm.WinMenuDocumentacionFisica.EnabledLinkColor = Color.FromArgb(255, 0, 0)
                 Me.m_frm.WinMenuDocumentacionFisica.Refresh()
             Else
-                Me.m_frm.WinMenuDocumentacionFisica.EnabledLinkColor = ColorStringToRGB(ColoresDeUsuario.ColorMenuContextualLabel)
+                Me.m_frm.WinMenuDocumentacionFisica.EnabledLinkColor = Generic.ServiceComponents.Utilities.ColorStringToRGB(ColoresDeUsuario.ColorMenuContextualLabel)
                 Me.m_frm.WinMenuDocumentacionFisica.Refresh()
             End If
             Me.m_frm.WinMenuDocumentacionFisica.Enabled = True
@@ -218,8 +218,8 @@ Partial Public Class FormDocumentosCode
                 ' Clearing the flag first makes later closes skip this block, so the dataset is
                 ' reloaded and refilled once.
                 Me.m_frm.bEsDocumentoNuevo = False
-                Me.m_frm.ChangeDisplayMode(DisplayModes.EditReadMode)
-                Me.m_frm.TextoBoxTituloComplementario.ChangeDisplayMode(DisplayModes.EditReadMode)
+                Me.m_frm.ChangeDisplayMode(DisplayModes.Edit)
+                Me.m_frm.TextoBoxTituloComplementario.ChangeDisplayMode(DisplayModes.Edit)
                 'Creamos las relaciones en el grid
                 Me.RellenarControlesDocumento()
                 Me.m_frm.dtFechaVisado.Visible = False
@@ -241,12 +241,12 @@ Partial Public Class FormDocumentosCode
                 'Actualizamos el dataset
                 Me.m_oDocumento.DameDocumentoInfoFinIntroduccionNuevoDocumento(ResourcesPool.ActualLanguage, Me.m_iIdExpediente, Me.m_iIdDocumento, Me.m_dSetDocumento)
                 Me.m_frm.bEsDocumentoNuevo = False
-                Me.m_frm.ChangeDisplayMode(DisplayModes.EditReadMode)
+                Me.m_frm.ChangeDisplayMode(DisplayModes.Edit)
                 'Creamos las relaciones en el grid
                 RellenarControlesDocumento()
                 ' The display mode is applied again after the refill, so read mode is the final
                 ' state.
-                m_frm.ChangeDisplayMode(DisplayModes.EditReadMode)
+                m_frm.ChangeDisplayMode(DisplayModes.Edit)
                 Me.m_frm.dtFechaVisado.Visible = False
                 Me.DeshabilitarBotones()
             End If
@@ -267,10 +267,10 @@ Partial Public Class FormDocumentosCode
                 'Actualizamos el dataset
                 Me.m_oDocumento.DameDocumentoInfoFinIntroduccionNuevoDocumento(ResourcesPool.ActualLanguage, Me.m_iIdExpediente, Me.m_iIdDocumento, Me.m_dSetDocumento)
                 Me.m_frm.bEsDocumentoNuevo = False
-                Me.m_frm.ChangeDisplayMode(DisplayModes.EditReadMode)
+                Me.m_frm.ChangeDisplayMode(DisplayModes.Edit)
                 'Creamos las relaciones en el grid
                 RellenarControlesDocumento()
-                m_frm.ChangeDisplayMode(DisplayModes.EditReadMode)
+                m_frm.ChangeDisplayMode(DisplayModes.Edit)
                 Me.m_frm.dtFechaVisado.Visible = False
                 Me.DeshabilitarBotones()
             End If
@@ -293,11 +293,11 @@ Partial Public Class FormDocumentosCode
                 Me.m_oDocumento.DameDocumentoInfoFinIntroduccionNuevoDocumento(ResourcesPool.ActualLanguage, Me.m_iIdExpediente, Me.m_iIdDocumento, Me.m_dSetDocumento)
 
                 Me.m_frm.bEsDocumentoNuevo = False
-                Me.m_frm.ChangeDisplayMode(DisplayModes.EditReadMode)
+                Me.m_frm.ChangeDisplayMode(DisplayModes.Edit)
                 'Creamos las relaciones en el grid
                 RellenarControlesDocumento()
-                Me.m_frm.TextoBoxTituloComplementario.ChangeDisplayMode(DisplayModes.EditReadMode)
-                m_frm.ChangeDisplayMode(DisplayModes.EditReadMode)
+                Me.m_frm.TextoBoxTituloComplementario.ChangeDisplayMode(DisplayModes.Edit)
+                m_frm.ChangeDisplayMode(DisplayModes.Edit)
                 Me.m_frm.dtFechaVisado.Visible = False
                 Me.DeshabilitarBotones()
                 Me.m_frm.Refresh()
@@ -320,8 +320,8 @@ Partial Public Class FormDocumentosCode
                 Me.m_oDocumento.DameDocumentoInfoFinIntroduccionNuevoDocumento(ResourcesPool.ActualLanguage, Me.m_iIdExpediente, Me.m_iIdDocumento, Me.m_dSetDocumento)
 
                 Me.m_frm.bEsDocumentoNuevo = False
-                Me.m_frm.TextoBoxTituloComplementario.ChangeDisplayMode(DisplayModes.EditReadMode)
-                Me.m_frm.ChangeDisplayMode(DisplayModes.EditReadMode)
+                Me.m_frm.TextoBoxTituloComplementario.ChangeDisplayMode(DisplayModes.Edit)
+                Me.m_frm.ChangeDisplayMode(DisplayModes.Edit)
                 'Creamos las relaciones en el grid
                 RellenarControlesDocumento()
                 Me.m_frm.dtFechaVisado.Visible = False
@@ -364,7 +364,7 @@ Partial Public Class FormDocumentosCode
         Try
             m_bModoNuevosTitulos = False
 
-            Me.m_frm.comboTrabajoDe.ChangeDisplayMode(DisplayModes.EditReadMode)
+            Me.m_frm.comboTrabajoDe.ChangeDisplayMode(DisplayModes.Edit)
 
             If Me.m_frm.bEsDocumentoNuevo = True Then
                 Me.m_frm.comboTitulo.AutoComplete = True
@@ -414,7 +414,7 @@ Partial Public Class FormDocumentosCode
         ' se rellenan los campos derechos en modo lectura y se muestran los cargo y posición. (Caso Peligro)
         Try
             ' Clicks are ignored in edit mode.
-            If m_frm.DisplayMode = DisplayModes.EditMode Then Exit Sub
+            If m_frm.DisplayMode = DisplayModes.Edit Then Exit Sub
             ' Grid row 0 is the header, so grid row n maps to table row n - 1. This needs the grid
             ' rows in the same order as the Encargantes table.
             If e.RowIndex > 0 Then

@@ -128,8 +128,8 @@ Partial Public Class FormDocumentosCode
                         ' The state is stored before the menu flag is set. If the insert
                         ' throws, the flag stays off and the form still shows the revision as
                         ' unconfirmed.
-                        deDoc.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, EstadosDocumento.RevisionAdministrativaConfirmada,
-                                                        EstadoDeUsuario.UsuarioConectado)
+                        deDoc.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, EstadosDocumento.AprobadoAdministrativo,
+                                                        New Object() {EstadoDeUsuario.UsuarioConectado})
                         ' This flag marks the revision as confirmed on screen. While it is on,
                         ' later calls skip the question, because the dataset column checked
                         ' above is not updated here.
@@ -331,7 +331,7 @@ Partial Public Class FormDocumentosCode
             m_frm.GroupboxColegiadosEncargantes.Visible = bMostrar
             ' The technical data list stays hidden in TORNERA even when bMostrar is
             ' True.
-            m_frm.listViewDatosTecnicos.Visible = bMostrar And Not TORNERA
+            m_frm.listViewDatosTecnicos.Visible = bMostrar And Not ComponentesDeServidor.Constantes.TORNERA
             m_frm.labelProcesos.Visible = bMostrar
             m_frm.progressProcesos.Visible = bMostrar
 
@@ -349,8 +349,8 @@ Partial Public Class FormDocumentosCode
         Try
 
             'El last tiene la posibilidad de no mostrarse aunque exista atributo en el servidor
-            If TORNERA AndAlso
-                    (m_frm.TipoFormato = TiposFormatos.NMC Or m_frm.IdDocumento = -1) AndAlso
+            If ComponentesDeServidor.Constantes.TORNERA AndAlso
+                    (m_frm.TipoFormato = TiposFormatos.Numérico Or m_frm.IdDocumento = -1) AndAlso
                     Not m_dSetDocumento Is Nothing AndAlso
                     Not m_dSetDocumento.Tables("ConvenioAdministracion") Is Nothing AndAlso
                     m_dSetDocumento.Tables("ConvenioAdministracion").Rows.Count > 0 AndAlso
@@ -359,8 +359,8 @@ Partial Public Class FormDocumentosCode
                 m_frm.CheckBoxEnvioAdministracion.Visible = True
                 ' In read-only mode the check is switched to edit display but disabled, so its
                 ' value is visible and cannot be changed.
-                If m_frm.DisplayMode = DisplayModes.ReadOnlyMode Then
-                    m_frm.CheckBoxEnvioAdministracion.ChangeDisplayMode(DisplayModes.EditMode)
+                If m_frm.DisplayMode = DisplayModes.View Then
+                    m_frm.CheckBoxEnvioAdministracion.ChangeDisplayMode(DisplayModes.Edit)
                     m_frm.CheckBoxEnvioAdministracion.Enabled = False
                 Else
                     m_frm.CheckBoxEnvioAdministracion.Enabled = True
@@ -385,7 +385,7 @@ Partial Public Class FormDocumentosCode
 
             ' Outside TORNERA the check is always hidden, but Checked still carries
             ' the stored value of an existing document.
-            If Not TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 'Check oculto
                 m_frm.CheckBoxEnvioAdministracion.Visible = False
                 'Pero se lee el valor:
@@ -415,7 +415,7 @@ Partial Public Class FormDocumentosCode
 
         Try
 
-            If Not TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 Dim sCodigoEntrega As String
                 ' The code of delegation 9 is compared with the first two characters of the
                 ' archive code.
@@ -534,13 +534,13 @@ Partial Public Class FormDocumentosCode
                 ' The textbox is hidden when it is empty, when it equals the file number up to
                 ' its first comma, or in TORNERA. With "A12, B" and "A12" it is
                 ' hidden.
-                If m_frm.TextBoxExpedienteCodigoArchivo.Text.Trim = "" Or m_frm.TextBoxExpedienteCodigoArchivo.Text.Trim = m_frm.textBoxExpediente.Text.Substring(0, m_frm.textBoxExpediente.Text.IndexOf(",")).Trim Or TORNERA Then
+                If m_frm.TextBoxExpedienteCodigoArchivo.Text.Trim = "" Or m_frm.TextBoxExpedienteCodigoArchivo.Text.Trim = m_frm.textBoxExpediente.Text.Substring(0, m_frm.textBoxExpediente.Text.IndexOf(",")).Trim Or ComponentesDeServidor.Constantes.TORNERA Then
                     m_frm.TextBoxExpedienteCodigoArchivo.Visible = False
                 Else
                     m_frm.TextBoxExpedienteCodigoArchivo.Visible = True
                 End If
             Else
-                If m_frm.TextBoxExpedienteCodigoArchivo.Text.Trim = "" Or m_frm.TextBoxExpedienteCodigoArchivo.Text.Trim = m_frm.textBoxExpediente.Text.Trim Or TORNERA Then
+                If m_frm.TextBoxExpedienteCodigoArchivo.Text.Trim = "" Or m_frm.TextBoxExpedienteCodigoArchivo.Text.Trim = m_frm.textBoxExpediente.Text.Trim Or ComponentesDeServidor.Constantes.TORNERA Then
                     m_frm.TextBoxExpedienteCodigoArchivo.Visible = False
                 Else
                     m_frm.TextBoxExpedienteCodigoArchivo.Visible = True

@@ -375,7 +375,7 @@ Partial Public Class FormDocumentosCode
 
                 ' If the group has no row, indexing (0) throws, and a value above 255 makes CByte
                 ' overflow; both end as a logged LogSavedException.
-                If (ds.Tables("Tipos_Wizard_Grupos_Raiz_Tematicos").Select("Id_tipo_grupo_tematico=" & CByte(iIdGrupoTematico))(0)("id_tipo_grupo_raiz")) = SolteVan.ComponentesDeServidor.Constantes.tiposGruposRaiz.TiposObras Then
+                If (ds.Tables("Tipos_Wizard_Grupos_Raiz_Tematicos").Select("Id_tipo_grupo_tematico=" & CByte(iIdGrupoTematico))(0)("id_tipo_grupo_raiz")) = SolteVan.ComponentesDeServidor.Constantes.tiposGruposRaiz.Obras Then
                     bEnc = True
                 End If
 

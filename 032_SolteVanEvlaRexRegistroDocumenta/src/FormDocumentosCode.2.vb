@@ -59,24 +59,24 @@ Partial Public Class FormDocumentosCode
             ' agree.
             Me.PresentarCheckBoxAtributo()
 
-            If iMode = DisplayModes.EditMode Then
+            If iMode = DisplayModes.Edit Then
 
                 If m_bActivarTraza = True Then
                     ' Inside this branch m_bActivarTraza is True, so the last term never holds.
                     ' The title stays editable only for a new document or, outside Estudio, for
                     ' Soporte format. And binds tighter than Or here.
-                    If (m_frm.bEsDocumentoNuevo = True Or (TORNERA = False And m_frm.TipoFormato = TiposFormatos.Soporte Or (TORNERA = False And m_bActivarTraza = False))) Then
-                        RellenarComboTituloDocumento(DisplayModes.EditMode)
+                    If (m_frm.bEsDocumentoNuevo = True Or (TORNERA = False And m_frm.TipoFormato = TiposFormatos.Fisico Or (TORNERA = False And m_bActivarTraza = False))) Then
+                        RellenarComboTituloDocumento(DisplayModes.Edit)
                     Else
-                        m_frm.comboTitulo.ChangeDisplayMode(DisplayModes.ViewMode)
+                        m_frm.comboTitulo.ChangeDisplayMode(DisplayModes.View)
                     End If
                 Else
                     ' Without traceability, the title can be changed only under the old work
                     ' model.
                     If m_bNuevoModeloTrabajos = False Then
-                        RellenarComboTituloDocumento(DisplayModes.EditMode)
+                        RellenarComboTituloDocumento(DisplayModes.Edit)
                     Else
-                        m_frm.comboTitulo.ChangeDisplayMode(DisplayModes.ViewMode)
+                        m_frm.comboTitulo.ChangeDisplayMode(DisplayModes.View)
                     End If
                 End If
 
@@ -85,27 +85,27 @@ Partial Public Class FormDocumentosCode
                 m_frm.WinDataGridProfesionales.ShowHandCursor = False
 
                 ' Even in edit mode these fields are left read-only.
-                m_frm.WinDataGridProfesionales.ChangeDisplayMode(DisplayModes.ViewMode)
-                m_frm.ComboEstados.ChangeDisplayMode(DisplayModes.ViewMode)
-                m_frm.TextBoxUsuarioVisador.ChangeDisplayMode(DisplayModes.ViewMode)
-                m_frm.groupBoxSituacion.ChangeDisplayMode(DisplayModes.EditMode)
+                m_frm.WinDataGridProfesionales.ChangeDisplayMode(DisplayModes.View)
+                m_frm.ComboEstados.ChangeDisplayMode(DisplayModes.View)
+                m_frm.TextBoxUsuarioVisador.ChangeDisplayMode(DisplayModes.View)
+                m_frm.groupBoxSituacion.ChangeDisplayMode(DisplayModes.Edit)
                 ' Sacamos a la invesa
-                m_frm.textBoxExpediente.ChangeDisplayMode(DisplayModes.ViewMode)
-                m_frm.TextBoxExpedienteCodigoArchivo.ChangeDisplayMode(DisplayModes.ViewMode)
+                m_frm.textBoxExpediente.ChangeDisplayMode(DisplayModes.View)
+                m_frm.TextBoxExpedienteCodigoArchivo.ChangeDisplayMode(DisplayModes.View)
 
-                m_frm.treeTipologia.ChangeDisplayMode(DisplayModes.ViewMode)
+                m_frm.treeTipologia.ChangeDisplayMode(DisplayModes.View)
                 ' Sociedades
                 ' Y Tb trabajo de grupo temático
-                m_frm.comboTrabajoDe.ChangeDisplayMode(DisplayModes.ViewMode)
+                m_frm.comboTrabajoDe.ChangeDisplayMode(DisplayModes.View)
 
                 'sólo el estudio
-                If Constantes.TORNERA = True Then
+                If ComponentesDeServidor.Constantes.TORNERA = True Then
                     ' a extinguir con estructura documental
-                    m_frm.comboCarpeta.ChangeDisplayMode(DisplayModes.ViewMode)
-                    m_frm.dtPickerFechaEntrada.ChangeDisplayMode(DisplayModes.ViewMode)
+                    m_frm.comboCarpeta.ChangeDisplayMode(DisplayModes.View)
+                    m_frm.dtPickerFechaEntrada.ChangeDisplayMode(DisplayModes.View)
                 End If
                 ' Esta es la referencia del trabajo !!! comboCategoria CGT com arg a extinguir
-                m_frm.comboTratamiento.ChangeDisplayMode(DisplayModes.ViewMode)
+                m_frm.comboTratamiento.ChangeDisplayMode(DisplayModes.View)
 
                 ' A new document has no stored record yet, so every menu that works on a stored
                 ' document is closed.
@@ -183,40 +183,40 @@ Partial Public Class FormDocumentosCode
                     End If
 
                     'Caso 4534
-                    If Constantes.TORNERA = True Then
+                    If ComponentesDeServidor.Constantes.TORNERA = True Then
                         ' Caso 4534 rule: the tramite type stays editable while the workflow id is
                         ' negative, or while it is positive, not yet visado and presented at the
                         ' Colegio. A workflow id of exactly 0 falls to the view branch. Only
                         ' Rows(0) is examined.
                         If m_dSetDocumento.Tables("documento") IsNot Nothing AndAlso _
                            m_dSetDocumento.Tables("documento").Rows(0).Item("id_objeto_unico_workflow") < 0 Then
-                            m_frm.comboTipoTramite.ChangeDisplayMode(DisplayModes.EditMode)
+                            m_frm.comboTipoTramite.ChangeDisplayMode(DisplayModes.Edit)
                         ElseIf (m_dSetDocumento.Tables("documento") IsNot Nothing AndAlso _
                                m_dSetDocumento.Tables("documento").Rows(0).Item("id_objeto_unico_workflow") > 0 AndAlso _
                                 m_dSetDocumento.Tables("documento").Rows(0).Item("fecha_visado") Is DBNull.Value AndAlso _
-                                m_dSetDocumento.Tables("documento").Rows(0).Item("id_visado_tramite") = tiposTramite.PresentadoEnColegio) Then 'Colegio
+                                m_dSetDocumento.Tables("documento").Rows(0).Item("id_visado_tramite") = tiposTramite.PresentadoTORTAFEN) Then 'Colegio
 
-                            m_frm.comboTipoTramite.ChangeDisplayMode(DisplayModes.EditMode)
+                            m_frm.comboTipoTramite.ChangeDisplayMode(DisplayModes.Edit)
                         Else
-                            m_frm.comboTipoTramite.ChangeDisplayMode(DisplayModes.ViewMode)
+                            m_frm.comboTipoTramite.ChangeDisplayMode(DisplayModes.View)
 
                             'aparece el ComboTipoTramite
-                            m_frm.GroupBoxNuevoCalculoTiposModificaciones.ChangeDisplayMode(DisplayModes.ViewMode)
+                            m_frm.GroupBoxNuevoCalculoTiposModificaciones.ChangeDisplayMode(DisplayModes.View)
                             ' Only in this locked branch, the requirement checkbox is reopened
                             ' when a basic or substantial modification is selected.
                             If m_frm.rbtNuevoCalculoModificacionesBasicas.Checked = True Or m_frm.rbtNuevoCalculoModificacionesSustanciales.Checked = True Then
-                                m_frm.CheckBoxRequerimientoMunicipal.ChangeDisplayMode(DisplayModes.EditMode)
+                                m_frm.CheckBoxRequerimientoMunicipal.ChangeDisplayMode(DisplayModes.Edit)
                             End If
                         End If
                     Else 'Caso EvlaRex
-                        m_frm.comboTipoTramite.ChangeDisplayMode(DisplayModes.ViewMode)
+                        m_frm.comboTipoTramite.ChangeDisplayMode(DisplayModes.View)
                     End If
 
                     ' Tema MAD.
                     ' Solo se va a permitir que en un Estudio (texto menu) se puedan dar todo tipo de altas, 
                     ' el resto de permisos para clonar los debe obviar.
                     '
-                    If (Constantes.TORNERA = False Or m_bActivarProfesionales = True Or m_bActivarTraza = True) And Not Me.m_frm.m_oMenuAltaProfesional Is Nothing Then
+                    If (ComponentesDeServidor.Constantes.TORNERA = False Or m_bActivarProfesionales = True Or m_bActivarTraza = True) And Not Me.m_frm.m_oMenuAltaProfesional Is Nothing Then
 
                         If ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(m_frm.IdTituloDocumento) = True Then
                             Me.m_frm.m_oMenuAltaProfesional.Enabled = True
@@ -231,7 +231,7 @@ Partial Public Class FormDocumentosCode
 
                     ' These two titles always get the alta menu, whatever the checks above
                     ' decided.
-                    If m_frm.IdTituloDocumento = TiposdeDocumentos.CodigoTecnicoContratado Or m_frm.IdTituloDocumento = TiposdeDocumentos.CertificadoParcialDeObra Then
+                    If m_frm.IdTituloDocumento = TiposDocumentoTitulo.CodigoTecnicoContratado Or m_frm.IdTituloDocumento = TiposDocumentoTitulo.CertificadoParcialDeObra Then
                         Me.m_frm.m_oMenuAltaProfesional.Enabled = True
                     End If
 
@@ -264,7 +264,7 @@ Partial Public Class FormDocumentosCode
                         End If
 
 
-                        If Constantes.TORNERA = False Or m_bActivarProfesionales = True Or m_bActivarTraza = True Then
+                        If ComponentesDeServidor.Constantes.TORNERA = False Or m_bActivarProfesionales = True Or m_bActivarTraza = True Then
                             If Not Me.m_frm.m_oMenuBajaProfesional Is Nothing Then
 
                                 If (Not m_dSetDocumento.Tables("Profesionales") Is Nothing) AndAlso (m_dSetDocumento.Tables("Profesionales").Rows.Count > 0) Then
@@ -285,7 +285,7 @@ Partial Public Class FormDocumentosCode
                         End If
 
                         'REP80
-                        If Constantes.TORNERA = False Or m_bActivarTraza = True Or m_bActivarProfesionales = True Then
+                        If ComponentesDeServidor.Constantes.TORNERA = False Or m_bActivarTraza = True Or m_bActivarProfesionales = True Then
                             m_frm.m_oMenuBajaProfesional.Enabled = False
                         End If
 
@@ -339,7 +339,7 @@ Partial Public Class FormDocumentosCode
 
             Else
                 'modo vista
-                RellenarComboTituloDocumento(DisplayModes.ViewMode)
+                RellenarComboTituloDocumento(DisplayModes.View)
 
                 m_frm.winDataGridEncargantesDocumento.ShowHandCursor = True
                 m_frm.dataGridColegiadosDocumento.ShowHandCursor = True
@@ -349,7 +349,7 @@ Partial Public Class FormDocumentosCode
                     ' Outside Estudio, editing data and title needs a complete submission, Soporte
                     ' format or the professionals permission. Even then it follows
                     ' bPermisoGestionYRegistroDeDocumentos.
-                    If m_frm.EnvioCompleto = 1 Or m_frm.TipoFormato = TiposFormatos.Soporte OrElse Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.gestionarycrearprofesionales) Then
+                    If m_frm.EnvioCompleto = 1 Or m_frm.TipoFormato = TiposFormatos.Fisico OrElse Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestionDeArquitectos) Then
 
                         m_frm.m_oWCMEditarDatos.Enabled = m_frm.bPermisoGestionYRegistroDeDocumentos
                         If Not Me.m_frm.m_oWCMEditarTitulo Is Nothing Then
@@ -426,10 +426,10 @@ Partial Public Class FormDocumentosCode
                 m_frm.ButtonGuardar.Enabled = False
                 m_frm.ButtonCancelar.Enabled = False
 
-                m_frm.textBoxObservaciones.ChangeDisplayMode(DisplayModes.ViewMode)
+                m_frm.textBoxObservaciones.ChangeDisplayMode(DisplayModes.View)
 
                 ' Task 4443
-                m_frm.TextoBoxTituloComplementario.ChangeDisplayMode(DisplayModes.ViewMode)
+                m_frm.TextoBoxTituloComplementario.ChangeDisplayMode(DisplayModes.View)
 
                 'REP 84 
                 If m_bNuevoModeloTrabajos = True And m_frm.IdTituloDocumento <> 219 Then
@@ -466,9 +466,9 @@ Partial Public Class FormDocumentosCode
             ' The municipal tramite, work group and phase combos end in view mode whatever iMode
             ' was, because these calls run after both branches.
             Me.OcultarMostrarTipologiasTramitacionMunicipalTipoTrabajo()
-            m_frm.comboTipoTramiteMunicipal.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_frm.comboTipoGrupoObra.ChangeDisplayMode(DisplayModes.ViewMode)
-            m_frm.ComboFaseDocumentacion.ChangeDisplayMode(DisplayModes.ViewMode)
+            m_frm.comboTipoTramiteMunicipal.ChangeDisplayMode(DisplayModes.View)
+            m_frm.comboTipoGrupoObra.ChangeDisplayMode(DisplayModes.View)
+            m_frm.ComboFaseDocumentacion.ChangeDisplayMode(DisplayModes.View)
 
             ' The technical data list is shown only outside Estudio.
             m_frm.listViewDatosTecnicos.Visible = (Not TORNERA)
@@ -537,7 +537,7 @@ Partial Public Class FormDocumentosCode
         Try
             ' The background matches the attributes grid in both modes; only Enabled follows the
             ' form's mode. BringToFront and Refresh keep it drawn above overlapping controls.
-            If m_frm.DisplayMode = DisplayModes.EditMode Then
+            If m_frm.DisplayMode = DisplayModes.Edit Then
                 m_frm.CheckBoxITE.BackColor = m_frm.gridAtributos.BackColor
                 m_frm.CheckBoxITE.Enabled = True
 
@@ -595,7 +595,7 @@ Partial Public Class FormDocumentosCode
             ' Propagation happens only when the selected row's firm type is SLCorporative, SLP or
             ' SLDomestic and its flag in column 5 is "1"; unchecking a row is never propagated.
             ' The rows that follow are those whose column 9 equals the selected row's column 1.
-            If (iFirmaSolidariaSociedad = Constantes.TiposSociedadesArquitecto.SLCorporative Or iFirmaSolidariaSociedad = Constantes.TiposSociedadesArquitecto.SLP Or iFirmaSolidariaSociedad = Constantes.TiposSociedadesArquitecto.SLDomestic) And lwinDatagrid(iFilaSeleccionada, 5).Text = "1" Then
+            If (iFirmaSolidariaSociedad = ComponentesDeServidor.Constantes.TiposColegiados.SociedadProfesional Or iFirmaSolidariaSociedad = ComponentesDeServidor.Constantes.TiposColegiados.SLP Or iFirmaSolidariaSociedad = ComponentesDeServidor.Constantes.TiposColegiados.SociedadMultidisciplinar) And lwinDatagrid(iFilaSeleccionada, 5).Text = "1" Then
                 ' Grid rows are addressed from 1 to RecordCount. Example: selected row 2 has id
                 ' "77" and flag "1"; rows 3 and 4, with "77" in column 9, become "1", and then row
                 ' 2 itself is reset to "0".

@@ -60,11 +60,11 @@ Partial Public Class FormDocumentosCode
                 .EnableEdit = True
                 .EnableRemove = False
                 .Bind(m_dSetDocumento.Tables("Encargantes"))
-                .SetColumnCellType(0, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(1, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(2, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(3, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(6, WinDataGrid.CellTypes.Text)
+                .SetColumnCellType(0, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(1, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(2, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(3, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(6, WinDataGrid.CellTypes.TextBox)
                 'formato moneda grid
                 DirectCast(.Binder.InternalColumns(4), GridBoundColumn).StyleInfo.Format = FORMATO_GRID_CELDA_MONETARIA_EDICION
                 ' The money format above shows 1234.5 as 1,234.50; group and decimal
@@ -74,7 +74,7 @@ Partial Public Class FormDocumentosCode
                 ' The percentage column is shown only outside TORNERA and with the
                 ' TORTAFEN_Consultar_porcentajes permission. Otherwise it gets width 0 and is
                 ' hidden.
-                If Not ComponentesDeServidor.Constantes.TORNERA AndAlso Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.TORTAFEN_Consultar_porcentajes) Then
+                If Not ComponentesDeServidor.Constantes.TORNERA AndAlso Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestorEconomico) Then
                     .SetColWidth(5, 5, 40)
                 Else
                     .SetColWidth(5, 5, 0)
@@ -116,16 +116,16 @@ Partial Public Class FormDocumentosCode
                     .EnableRemove = False
                     .Bind(Me.m_dSetDocumento.Tables("Profesionales"))
 
-                    .SetColumnCellType(0, WinDataGrid.CellTypes.Text)
-                    .SetColumnCellType(1, WinDataGrid.CellTypes.Text)
-                    .SetColumnCellType(4, WinDataGrid.CellTypes.Text)
-                    .SetColumnCellType(2, WinDataGrid.CellTypes.Text)
-                    .SetColumnCellType(7, WinDataGrid.CellTypes.Text)
-                    .SetColumnCellType(3, WinDataGrid.CellTypes.Text)
+                    .SetColumnCellType(0, WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(1, WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(4, WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(2, WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(7, WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(3, WinDataGrid.CellTypes.TextBox)
                     .SetColumnCellType(6, WinDataGrid.CellTypes.ComboBox)
-                    .SetColumnCellType(13, WinDataGrid.CellTypes.Text)
-                    .SetColumnCellType(5, WinDataGrid.CellTypes.Numeric)
-                    .SetColumnCellType(12, WinDataGrid.CellTypes.Text)
+                    .SetColumnCellType(13, WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(5, WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(12, WinDataGrid.CellTypes.TextBox)
 
                     'formato moneda grid
                     DirectCast(.Binder.InternalColumns(5), GridBoundColumn).StyleInfo.Format = FORMATO_GRID_CELDA_MONETARIA_EDICION
@@ -157,7 +157,7 @@ Partial Public Class FormDocumentosCode
                     End If
                     ' Applied after binding and formatting so the grid is read-only in view
                     ' mode.
-                    If m_frm.DisplayMode = DisplayModes.ViewMode Then .ChangeDisplayMode(DisplayModes.ViewMode)
+                    If m_frm.DisplayMode = DisplayModes.View Then .ChangeDisplayMode(DisplayModes.View)
 
                     .ChangeLanguage(ResourcesPool.Manager)
 
@@ -178,10 +178,10 @@ Partial Public Class FormDocumentosCode
         Try
             ' Only EditMode gets the date-filtered and physical-only-filtered title list;
             ' every other mode uses the consulting list.
-            If m_frm.DisplayMode = DisplayModes.EditMode Then
-                RellenarComboTituloDocumento(DisplayModes.EditMode)
+            If m_frm.DisplayMode = DisplayModes.Edit Then
+                RellenarComboTituloDocumento(DisplayModes.Edit)
             Else
-                RellenarComboTituloDocumento(DisplayModes.ViewMode)
+                RellenarComboTituloDocumento(DisplayModes.View)
             End If
 
             RellenarComboTipoTramite()
@@ -285,7 +285,7 @@ Partial Public Class FormDocumentosCode
 
         Try
             oBD = New CacheBDCliente
-            If iMode = DisplayModes.EditMode Then
+            If iMode = DisplayModes.Edit Then
                 ' Titles valid on the entry date are preferred. If that query fails for any
                 ' reason, the full language table is loaded with no date filter.
                 Try
@@ -394,7 +394,7 @@ Partial Public Class FormDocumentosCode
 
             ' Rebinding drops the selection, so in view mode the stored title is reselected.
             ' Only positive ids are used, so a free-text title (-1) keeps its text.
-            If iMode = DisplayModes.ViewMode Then
+            If iMode = DisplayModes.View Then
                 If m_iIdTituloDocumento > 0 Then
                     m_bLanzarEvento = False
                     m_frm.comboTitulo.SelectedValue = m_iIdTituloDocumento

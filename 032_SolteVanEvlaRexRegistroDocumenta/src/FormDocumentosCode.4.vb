@@ -83,19 +83,19 @@ Partial Public Class FormDocumentosCode
                         ' The checks run in this order: mandatory certification, mandatory
                         ' registration, registration not enabled, certification not enabled. The
                         ' first one that fails shows its message and blocks the rest.
-                        If (drFila(0)("visado_obrigatorio") = 1 And m_frm.comboTipoTramite.SelectedValue <> Constantes.tiposTramite.Visado) Then
+                        If (drFila(0)("visado_obrigatorio") = 1 And m_frm.comboTipoTramite.SelectedValue <> ComponentesDeServidor.Constantes.tiposTramite.Visado) Then
                             bPermitido = False
                             WinMsgForm.ShowError(" Para este tipo de " + ResourcesPool.GetString("Textdocumento") + " o trámite debe ser visado")
                         End If
-                        If (bPermitido AndAlso drFila(0)("rexistro_obrigatorio") = 1 And m_frm.comboTipoTramite.SelectedValue <> Constantes.tiposTramite.Registro) Then
+                        If (bPermitido AndAlso drFila(0)("rexistro_obrigatorio") = 1 And m_frm.comboTipoTramite.SelectedValue <> ComponentesDeServidor.Constantes.tiposTramite.Registro) Then
                             bPermitido = False
                             WinMsgForm.ShowError(" Para este tipo de " + ResourcesPool.GetString("Textdocumento") + " o trámite debe ser " + ResourcesPool.GetString("TextRegistro"))
                         End If
-                        If (bPermitido AndAlso drFila(0)("rexistro") Is DBNull.Value And m_frm.comboTipoTramite.SelectedValue = Constantes.tiposTramite.Registro) Then
+                        If (bPermitido AndAlso drFila(0)("rexistro") Is DBNull.Value And m_frm.comboTipoTramite.SelectedValue = ComponentesDeServidor.Constantes.tiposTramite.Registro) Then
                             bPermitido = False
                             WinMsgForm.ShowError("Para este tipo de " + ResourcesPool.GetString("Textdocumento") + " " + ResourcesPool.GetString("TextRegistro").ToLower() + " " + ResourcesPool.GetString("TextNo").ToLower() + " habilitado ")
                         End If
-                        If (bPermitido AndAlso drFila(0)("visado") Is DBNull.Value And m_frm.comboTipoTramite.SelectedValue = Constantes.tiposTramite.Visado) Then
+                        If (bPermitido AndAlso drFila(0)("visado") Is DBNull.Value And m_frm.comboTipoTramite.SelectedValue = ComponentesDeServidor.Constantes.tiposTramite.Visado) Then
                             bPermitido = False
                             WinMsgForm.ShowError("Para este tipo de " + ResourcesPool.GetString("Textdocumento") + " visado " + ResourcesPool.GetString("TextNo").ToLower() + " habilitado ")
                         End If
@@ -105,7 +105,7 @@ Partial Public Class FormDocumentosCode
                         ' Any other change of procedure against the stored id_visado_tramite
                         ' passes without a prompt.
                         If (bPermitido AndAlso m_frm.comboTipoTramite.SelectedValue <> m_dSetDocumento.Tables("documento").Rows(0)("id_visado_tramite")) Then
-                            If (m_dSetDocumento.Tables("documento").Rows(0)("id_visado_tramite") = Constantes.tiposTramite.Registro AndAlso m_frm.comboTipoTramite.SelectedValue = Constantes.tiposTramite.Visado) Then
+                            If (m_dSetDocumento.Tables("documento").Rows(0)("id_visado_tramite") = ComponentesDeServidor.Constantes.tiposTramite.Registro AndAlso m_frm.comboTipoTramite.SelectedValue = ComponentesDeServidor.Constantes.tiposTramite.Visado) Then
                                 ' En caso de cambiar el documento de registro a visado, se debe eliminar la baremación, en caso de que la hubiera
                                 If WinMsgForm.ShowQuestion(ResourcesPool.GetString("TextMessageCambioTramiteDeRegistroAVisado"), MessageBoxButtons.YesNo) = DialogResult.Yes Then
                                     m_frm.Refresh()
@@ -156,7 +156,7 @@ Partial Public Class FormDocumentosCode
                             m_frm.dtFechaVisado.Value = CDate(m_dSetDocumento.Tables("Documento").Rows(0)("fecha_visado"))
                             ' Changing the certification date needs both document manager
                             ' permissions and a document in Word format.
-                            If m_frm.WinMenuCambioFechaVisado IsNot Nothing Then m_frm.WinMenuCambioFechaVisado.Enabled = (m_frm.bPermisosGestorDocumental And m_frm.TipoFormato = Constantes.TiposFormatos.Word)
+                            If m_frm.WinMenuCambioFechaVisado IsNot Nothing Then m_frm.WinMenuCambioFechaVisado.Enabled = (m_frm.bPermisosGestorDocumental And m_frm.TipoFormato = ComponentesDeServidor.Constantes.TiposFormatos.Electronico)
                         End If
                     End If
                 End If
@@ -185,7 +185,7 @@ Partial Public Class FormDocumentosCode
                         ' The reviewer name is cleared first. It is only filled when
                         ' TORNERA is False and the stored name is not null.
                         m_frm.TextBoxUsuarioVisador.Text = ""
-                        If Constantes.TORNERA = False Then
+                        If ComponentesDeServidor.Constantes.TORNERA = False Then
                             If Not m_dSetDocumento.Tables("Visador").Rows(0)("Id_nombre_usuario") Is DBNull.Value Then
                                 m_frm.TextBoxUsuarioVisador.Text = CType(m_dSetDocumento.Tables("Visador").Rows(0)("Id_nombre_usuario"), String).Trim()
                             End If
@@ -200,8 +200,8 @@ Partial Public Class FormDocumentosCode
             End If
             ' Both controls end read-only on every path, including when the Visador table is
             ' missing.
-            m_frm.ComboEstados.ChangeDisplayMode(DisplayModes.ConsultMode)
-            m_frm.TextBoxUsuarioVisador.ChangeDisplayMode(DisplayModes.ConsultMode)
+            m_frm.ComboEstados.ChangeDisplayMode(DisplayModes.View)
+            m_frm.TextBoxUsuarioVisador.ChangeDisplayMode(DisplayModes.View)
         Catch exnew As Log.LogSavedException
             Throw exnew
         Catch ex As Exception
@@ -229,7 +229,7 @@ Partial Public Class FormDocumentosCode
 
                     ' For a final work certificate the stored flags are overridden, and only "new
                     ' document" is left checked.
-                    If Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(CInt(m_dSetDocumento.Tables("Documento").Rows(0)("Id_Tipo_Documento_Titulo"))) = True Then
+                    If ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(CInt(m_dSetDocumento.Tables("Documento").Rows(0)("Id_Tipo_Documento_Titulo"))) = True Then
                         m_frm.CheckBoxModificacions.Visible = False
                         m_frm.CheckBoxModificacions.Checked = False
                         m_frm.CheckBoxNuevoDocumento.Checked = True
@@ -300,7 +300,7 @@ Partial Public Class FormDocumentosCode
 
                     ' This is the same override as in the older layout, extended to title 219. The
                     ' modifications box is also disabled here.
-                    If (Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(CInt(m_dSetDocumento.Tables("Documento").Rows(0)("Id_Tipo_Documento_Titulo"))) Or m_dSetDocumento.Tables("Documento").Rows(0)("Id_Tipo_Documento_Titulo") = 219) Then
+                    If (ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(CInt(m_dSetDocumento.Tables("Documento").Rows(0)("Id_Tipo_Documento_Titulo"))) Or m_dSetDocumento.Tables("Documento").Rows(0)("Id_Tipo_Documento_Titulo") = 219) Then
                         m_frm.CheckBoxNuevoCalculoModificaciones.Visible = False
                         m_frm.CheckBoxNuevoCalculoModificaciones.Checked = False
                         m_frm.checkBoxNuevoCalculoNuevoDocumento.Checked = True

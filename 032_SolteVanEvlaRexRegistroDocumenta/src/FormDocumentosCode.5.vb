@@ -252,10 +252,10 @@ Partial Public Class FormDocumentosCode
             xListView.EnableRemove = False
             ' Columns 0 to 3 get the control cell type, and 1 to 3 are hidden below. Of those
             ' four, only column 0 stays visible, next to columns 4 and 5.
-            xListView.SetColumnCellType(0, WinDataGrid.CellTypes.gcControl)
-            xListView.SetColumnCellType(1, WinDataGrid.CellTypes.gcControl)
-            xListView.SetColumnCellType(2, WinDataGrid.CellTypes.gcControl)
-            xListView.SetColumnCellType(3, WinDataGrid.CellTypes.gcControl)
+            xListView.SetColumnCellType(0, WinDataGrid.CellTypes.GridListControl)
+            xListView.SetColumnCellType(1, WinDataGrid.CellTypes.GridListControl)
+            xListView.SetColumnCellType(2, WinDataGrid.CellTypes.GridListControl)
+            xListView.SetColumnCellType(3, WinDataGrid.CellTypes.GridListControl)
             xListView.SetColWidth(4, 4, 84)
             xListView.SetColWidth(5, 5, 42)
             xListView.SetColHidden(1, 3, True)
@@ -379,7 +379,7 @@ Partial Public Class FormDocumentosCode
             ' orden, so step i is row i. With no such phases the bar has zero steps and the
             ' loop is skipped.
             m_frm.progressCaracteristicas.TotalNumberOfSteps = dSetFases.Tables("tipos_fases_edificacion").Rows.Count
-            m_frm.progressCaracteristicas.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.gcNumeric
+            m_frm.progressCaracteristicas.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Sequential
             If dSetFases.Tables("tipos_fases_edificacion").Rows.Count > 0 Then
                 For iContFases = 0 To dSetFases.Tables("tipos_fases_edificacion").Rows.Count - 1
                     ' A null nombre_corto leaves the step text as it was.
@@ -476,7 +476,7 @@ Partial Public Class FormDocumentosCode
                 ' There is one step per state row of the cache, in cached order. Step i lights
                 ' when the document's EstadosDocumento holds the same id.
                 m_frm.progressProcesos.TotalNumberOfSteps = dt.Rows.Count
-                m_frm.progressProcesos.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.gcNumeric
+                m_frm.progressProcesos.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Sequential
                 If dt.Rows.Count > 0 Then
                     Dim iContEstados As Integer
                     Dim nombreCorto As String

@@ -34,12 +34,12 @@ Partial Public Class FormDocumentosCode
             ' both refusals here stay silent.
             If m_bDocumentoAlmacenado Then
                 ' Mensaje de error, no se puede editar un documento almacenado
-                If Not TORNERA OrElse (ValoresTrabajoUsuario.TrabajosEnVentanaModal = False) Then ShowError(ResourcesPool.GetString("TextErrorEdicionDocYaAlmacenado"))
+                If Not ComponentesDeServidor.Constantes.TORNERA OrElse (ValoresTrabajoUsuario.TrabajosEnVentanaModal = False) Then ShowError(ResourcesPool.GetString("TextErrorEdicionDocYaAlmacenado"))
             Else
                 ConfigurarToolTip()
 
                 'Problema 1538
-                If Not ((m_frm.bEsDocumentoNuevo = False) And TORNERA AndAlso (EstadoDeUsuario.UsuarioConectado.ToLower = "userwebcall") = False) OrElse (TORNERA And (oDocumento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = 0)) Then
+                If Not ((m_frm.bEsDocumentoNuevo = False) And ComponentesDeServidor.Constantes.TORNERA AndAlso (EstadoDeUsuario.UsuarioConectado.ToLower = "userwebcall") = False) OrElse (ComponentesDeServidor.Constantes.TORNERA And (oDocumento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = 0)) Then
                     ' Editing is allowed unless this is an existing document, TORNERA is
                     ' on and the connected user is not userwebcall. In that one case, editing goes
                     ' ahead only if the server reports zero fully sent documents for this
@@ -47,7 +47,7 @@ Partial Public Class FormDocumentosCode
                     ' OrElse stops once the first part is true.
                     EdicionDocumento()
                 Else
-                    If Not TORNERA OrElse (ValoresTrabajoUsuario.TrabajosEnVentanaModal = False) Then ShowMsg(ResourcesPool.GetString("TextMessageDocumentoEnvioCompleto"))
+                    If Not ComponentesDeServidor.Constantes.TORNERA OrElse (ValoresTrabajoUsuario.TrabajosEnVentanaModal = False) Then ShowMsg(ResourcesPool.GetString("TextMessageDocumentoEnvioCompleto"))
                 End If
 
             End If
@@ -87,7 +87,7 @@ Partial Public Class FormDocumentosCode
 
             ' modificamos el estado del formulario 
             '   ( mostramos los datos editables, y activamos los botones)
-            m_frm.ChangeDisplayMode(Gui.DisplayModes.AddMode)
+            m_frm.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
             '' Editamos los datos del formulario
             '' ==================================
@@ -129,15 +129,15 @@ Partial Public Class FormDocumentosCode
             End If
 
             ' El trabajo "de" debe estar disable, porque esta configurado en el alta del trabajo
-            m_frm.comboTrabajoDe.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+            m_frm.comboTrabajoDe.ChangeDisplayMode(Gui.DisplayModes.View)
 
             ' El estado del documento ? Es de sólo lectura para asignar los estados existe el tratamiento de estados de documento
-            m_frm.ComboEstados.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+            m_frm.ComboEstados.ChangeDisplayMode(Gui.DisplayModes.View)
 
-            m_frm.TextBoxUsuarioVisador.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+            m_frm.TextBoxUsuarioVisador.ChangeDisplayMode(Gui.DisplayModes.View)
 
             ' El arbol de tipología debe permanecer en el estado original
-            m_frm.treeTipologia.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+            m_frm.treeTipologia.ChangeDisplayMode(Gui.DisplayModes.View)
 
             ' Botones
             ' =======
@@ -160,7 +160,7 @@ Partial Public Class FormDocumentosCode
 
             '' Pasamos el formulario a modo de Edición
             '' =================================================
-            m_frm.dtFechaVisado.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+            m_frm.dtFechaVisado.ChangeDisplayMode(Gui.DisplayModes.View)
 
             ' The visado date picker is hidden in edit mode, whatever its display mode.
             m_frm.dtFechaVisado.Visible = False
@@ -188,12 +188,12 @@ Partial Public Class FormDocumentosCode
                 m_frm.WinMenuDocumentacion.Enabled = False
             End If
 
-            If TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 ' Title 95 is locked read-only in edit mode outside TORNERA. The combo is
                 ' refilled in ReadMode before the lock.
                 If m_iIdTituloDocumento = 95 Then
-                    RellenarComboTituloDocumento(Gui.DisplayModes.ReadMode)
-                    m_frm.comboTitulo.ChangeDisplayMode(Gui.DisplayModes.ReadMode) '' problema 437
+                    RellenarComboTituloDocumento(Gui.DisplayModes.View)
+                    m_frm.comboTitulo.ChangeDisplayMode(Gui.DisplayModes.View) '' problema 437
                 End If
             End If
 
@@ -206,7 +206,7 @@ Partial Public Class FormDocumentosCode
             ' Outside TORNERA, a user with ModificarNumeroDOFIC keeps both
             ' new-calculation checkboxes enabled. Everyone else loses them for final-work
             ' certificates, title 219, or modification-only jobs.
-            If TORNERA = False AndAlso PermisosUsuario.TienePermisosPara(Funcionalidades.ModificarNumeroDOFIC) Then
+            If ComponentesDeServidor.Constantes.TORNERA = False AndAlso PermisosUsuario.TienePermisosPara(Funcionalidades.EdicionRegistro) Then
             Else
                 If SolteVan.ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(CInt(m_dSetDocumento.Tables("Documento").Rows(0).Item("Id_Tipo_Documento_Titulo"))) Or m_dSetDocumento.Tables("Documento").Rows(0).Item("Id_Tipo_Documento_Titulo") = 219 OrElse bTrabajoSoloModificaciones() Then
                     m_frm.checkBoxNuevoCalculoNuevoDocumento.Enabled = False
@@ -237,7 +237,7 @@ Partial Public Class FormDocumentosCode
             Else
 
                 '' Problema 1538
-                If Not ((m_frm.bEsDocumentoNuevo = False) And TORNERA AndAlso (EstadoDeUsuario.UsuarioConectado.ToLower = "userwebcall") = False) OrElse (TORNERA And (oDocumento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = 0)) Then
+                If Not ((m_frm.bEsDocumentoNuevo = False) And ComponentesDeServidor.Constantes.TORNERA AndAlso (EstadoDeUsuario.UsuarioConectado.ToLower = "userwebcall") = False) OrElse (ComponentesDeServidor.Constantes.TORNERA And (oDocumento.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = 0)) Then
 
                     ''' *************************************************************
                     ' Ponemos la pantalla en modo edición Documento
@@ -248,14 +248,14 @@ Partial Public Class FormDocumentosCode
                     m_frm.m_oWCMEditarDatos.Enabled = False
 
                     ' el título debe estar habilitado.
-                    m_frm.comboTitulo.ChangeDisplayMode(Gui.DisplayModes.AddMode)
+                    m_frm.comboTitulo.ChangeDisplayMode(Gui.DisplayModes.Edit)
                     ' The title combo is switched to AddMode before it is filled, so the editable
                     ' list is the one loaded.
-                    RellenarComboTituloDocumento(Gui.DisplayModes.AddMode)
+                    RellenarComboTituloDocumento(Gui.DisplayModes.Edit)
 
-                    m_frm.GroupBoxTipoDocumento.ChangeDisplayMode(Gui.DisplayModes.AddMode)
+                    m_frm.GroupBoxTipoDocumento.ChangeDisplayMode(Gui.DisplayModes.Edit)
                     '' aprovechamos para hacer editable todos los tipos de Modificaciones
-                    m_frm.GroupBoxNuevoCalculoTiposModificaciones.ChangeDisplayMode(Gui.DisplayModes.AddMode)
+                    m_frm.GroupBoxNuevoCalculoTiposModificaciones.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
                     'Deshabilitamos los Menu del Colegiado Encargante
                     DisabledMenusColegiadosEncargantes()
@@ -279,7 +279,7 @@ Partial Public Class FormDocumentosCode
                     m_frm.WinMenuEstructuraDocumental.Enabled = False
                     m_frm.WinMenuDocumentoEliminar.Enabled = False
 
-                    If TORNERA = False Then
+                    If ComponentesDeServidor.Constantes.TORNERA = False Then
                         m_frm.WinMenuRevisionAdm.Enabled = False
                     End If
 
@@ -292,7 +292,7 @@ Partial Public Class FormDocumentosCode
                     m_frm.WinMenuDocumentoAnterior.Enabled = False
                     m_frm.WinMenuRefrescar.Enabled = False
 
-                    If TORNERA = False Then
+                    If ComponentesDeServidor.Constantes.TORNERA = False Then
                         ' Menus Baja Social
                         m_frm.WinMenuEditarEstadosDocumentos.Enabled = False
 
@@ -336,15 +336,15 @@ Partial Public Class FormDocumentosCode
                     End If
 
                     ' El trabajo "de" debe estar disable, porque esta configurado en el alta del trabajo
-                    m_frm.comboTrabajoDe.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+                    m_frm.comboTrabajoDe.ChangeDisplayMode(Gui.DisplayModes.View)
 
                     ' El estado del documento ? Es de sólo lectura para asignar los estados existe el tratamiento de estados de documento
-                    m_frm.ComboEstados.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+                    m_frm.ComboEstados.ChangeDisplayMode(Gui.DisplayModes.View)
 
-                    m_frm.TextBoxUsuarioVisador.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+                    m_frm.TextBoxUsuarioVisador.ChangeDisplayMode(Gui.DisplayModes.View)
 
                     ' El arbol de tipología debe permanecer en el estado original
-                    m_frm.treeTipologia.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+                    m_frm.treeTipologia.ChangeDisplayMode(Gui.DisplayModes.View)
 
                     ' Botones
                     ' =======
@@ -367,7 +367,7 @@ Partial Public Class FormDocumentosCode
 
                     '' Pasamos el formulario a modo de Edición
                     '' =================================================
-                    m_frm.dtFechaVisado.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+                    m_frm.dtFechaVisado.ChangeDisplayMode(Gui.DisplayModes.View)
 
                     m_frm.dtFechaVisado.Visible = False
 
@@ -421,7 +421,7 @@ Partial Public Class FormDocumentosCode
 
             ' In a modal TORNERA window, cancelling just closes the form without
             ' reloading. The Finally block still resets m_bCancelando.
-            If TORNERA AndAlso ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
+            If ComponentesDeServidor.Constantes.TORNERA AndAlso ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
                 m_frm.Close()
                 Return
             End If
@@ -469,7 +469,7 @@ Partial Public Class FormDocumentosCode
 
                 ' Rellenamos los controles con el documento seleccionado (Tabs Colegiados y Encargantes, Atributos)
                 '---------------------------------------------------------------------------------------------------
-                m_frm.ChangeDisplayMode(Gui.DisplayModes.ReadMode)
+                m_frm.ChangeDisplayMode(Gui.DisplayModes.View)
 
                 ' Rellenamos los controles con los datos de la base de datos
                 RellenarControlesDocumento()
@@ -481,7 +481,7 @@ Partial Public Class FormDocumentosCode
                 m_frm.ResumeLayout(True)
             End If
             ' This runs after both branches: the data list is hidden only under TORNERA.
-            m_frm.listViewDatosTecnicos.Visible = Not TORNERA
+            m_frm.listViewDatosTecnicos.Visible = Not ComponentesDeServidor.Constantes.TORNERA
         Catch ex As LogSavedException
             ' The wait cursor may still be set if DameDocumento failed, so both Catch branches
             ' restore it.
@@ -741,7 +741,7 @@ Partial Public Class FormDocumentosCode
                         'y Nom_Documento_Publico, ambas con un nombre de permiso cualquiera
                         'Este tipo de documentos necesita de tener un permiso específico de FINALES_OBRA + el permiso
                         'especial de DOCUMENTOS_ASIGNABLES_DOFICH.
-                        If PermisosUsuario.TienePermisosPara(Funcionalidades.Documentos_Asignables_DOFICH) = False Then
+                        If PermisosUsuario.TienePermisosPara(Funcionalidades.GestionYRegistroDeDocumentos) = False Then
                             ShowError(ResourcesPool.GetString("TextMessageDocumentoFisicoNoPermitido"))
                             m_frm.Refresh()
                             bRdo = False

@@ -33,7 +33,6 @@ Partial Class FormDocumentosCode
     ''' Title id saved when the typed title text matches no entry in the title list. Stored rows
     ''' holding it are also skipped by the title-change check below.
     ''' </summary>
-    Const CODIGO_TIPO_DOCUMENTO_TITULO_INEXISTENTE As Int32 = -99
 
 #Region "Codigo"
     ''' <summary>
@@ -46,18 +45,18 @@ Partial Class FormDocumentosCode
                 If WinMsgForm.ShowQuestion(ResourcesPool.GetString("TextMessageCambiarFechaVisadoImplicaRegenerarCertificado"), MessageBoxButtons.YesNo) = DialogResult.Yes Then
                     ' The date is marked first so that the certificate regenerated next is
                     ' built from the new date.
-                    m_oDocumento.MarcarDocumentoVisado(m_frm.IdExpediente, m_frm.IdDocumento, m_frm.dtFechaVisado.Value, EstadoDeUsuario.UsuarioConectado)
+                    m_oDocumento.MarcarDocumentoVisado(m_frm.IdExpediente, m_frm.IdDocumento, m_frm.dtFechaVisado.Value, New Object() {EstadoDeUsuario.UsuarioConectado})
                     Me.m_frm.Cursor = Cursors.WaitCursor
                     m_frm.SuspendLayout()
                     ' Needs a loaded Documento row with a non-null id_Sello. Otherwise the
                     ' cast fails and the error is logged and rethrown.
-                    m_oDocumento.ReGenerarCertificado(m_iIdExpediente, m_iIdDocumento, CType(Me.m_dSetDocumento.Tables("Documento").Rows(0)("id_Sello"), Integer), "", EstadoDeUsuario.UsuarioConectado)
+                    m_oDocumento.ReGenerarCertificado(m_iIdExpediente, m_iIdDocumento, CType(Me.m_dSetDocumento.Tables("Documento").Rows(0)("id_Sello"), Integer), "", New Object() {EstadoDeUsuario.UsuarioConectado})
                     DeshabilitarBotones()
                     ' Reloads the visado info into the dataset before the label is refilled
                     ' from it.
                     m_oDocumento.DameDocumentoInfoVisado(Me.m_frm.IdExpediente, Me.m_frm.IdDocumento, Me.m_dSetDocumento)
                     RellenarLabelFechaVisado()
-                    m_frm.ChangeDisplayMode(DisplayModes.ReadOnly)
+                    m_frm.ChangeDisplayMode(DisplayModes.View)
                     m_frm.dtFechaVisado.Visible = False
                     m_frm.ResumeLayout(True)
                 End If
@@ -102,7 +101,7 @@ Partial Class FormDocumentosCode
                 End If
                 ' Whether a physical document is allowed is checked only for a new document in
                 ' title format, or for an existing one whose title was changed.
-                If (Me.m_frm.bEsDocumentoNuevo = True And Me.m_frm.comboTratamiento.SelectedValue = ComponentesDeServidor.Constantes.TiposFormatos.Titulos) OrElse _
+                If (Me.m_frm.bEsDocumentoNuevo = True And Me.m_frm.comboTratamiento.SelectedValue = ComponentesDeServidor.Constantes.TiposFormatos.Papel) OrElse _
                     (Me.m_frm.bEsDocumentoNuevo = False AndAlso Me.m_frm.comboTitulo.SelectedValue <> m_frm.IdTituloDocumento) Then
                     If ComprobarDocumentoFisicoPermitido() = False Then
                         MandarFormEnModoNuevo = False
@@ -279,20 +278,20 @@ Partial Class FormDocumentosCode
                         Me.m_dSetDocumento = Me.m_oDocumento.GuardarDocumentoNuevo(Me.m_iIdExpediente, Me.m_frm.comboTratamiento.SelectedValue, _
                                                                                        iidTitulo, Me.m_frm.comboTitulo.Text, _
                                                                                        Me.m_frm.TextoBoxTituloComplementario.Text, _
-                                                                                       Me.m_frm.textBoxObservaciones.Text, CType(Me.m_frm.comboTrabajoDe.SelectedValue, Constantes.TiposTrabajos), _
-                                                                                       CType(Me.m_frm.comboTipoTramite.SelectedValue, Constantes.TiposTramites), _
+                                                                                       Me.m_frm.textBoxObservaciones.Text, CType(Me.m_frm.comboTrabajoDe.SelectedValue, ComponentesDeServidor.Constantes.TiposTrabajos), _
+                                                                                       CType(Me.m_frm.comboTipoTramite.SelectedValue, ComponentesDeServidor.Constantes.tiposTramite), _
                                                                                        CType(Me.m_frm.dtPickerFechaEntrada.Value, Date), Me.m_frm.comboCarpeta.SelectedValue, sNombreCarpeta, Me.m_dSetDocumento, _
                                                                                        EstadoDeUsuario.CodigoDelegacion, CByte(IIf(Me.m_frm.CheckBoxEnvioAdministracion.Checked, 1, 0)), _
-                                                                                       EstadoDeUsuario.UsuarioConectado, ResourcesPool.ActualLanguage)
+                                                                                       New Object() {EstadoDeUsuario.UsuarioConectado}, ResourcesPool.ActualLanguage)
                     Else ' se actualiza el documento por que ya exisitia
                         Me.m_dSetDocumento = Me.m_oDocumento.ActualizarDocumento(Me.m_iIdExpediente, Me.m_iIdDocumento, Me.m_frm.comboTratamiento.SelectedValue, _
                                                                                      iidTitulo, Me.m_frm.comboTitulo.Text, _
                                                                                      Me.m_frm.TextoBoxTituloComplementario.Text, _
-                                                                                     Me.m_frm.textBoxObservaciones.Text, CType(Me.m_frm.comboTrabajoDe.SelectedValue, Constantes.TiposTrabajos), _
-                                                                                     CType(Me.m_frm.comboTipoTramite.SelectedValue, Constantes.TiposTramites), _
+                                                                                     Me.m_frm.textBoxObservaciones.Text, CType(Me.m_frm.comboTrabajoDe.SelectedValue, ComponentesDeServidor.Constantes.TiposTrabajos), _
+                                                                                     CType(Me.m_frm.comboTipoTramite.SelectedValue, ComponentesDeServidor.Constantes.tiposTramite), _
                                                                                      CType(Me.m_frm.dtPickerFechaEntrada.Value, Date), CInt(Me.m_frm.comboCarpeta.SelectedValue), sNombreCarpeta, Me.m_dSetDocumento, _
                                                                                      EstadoDeUsuario.CodigoDelegacion, CByte(IIf(Me.m_frm.CheckBoxEnvioAdministracion.Checked, 1, 0)), _
-                                                                                     EstadoDeUsuario.UsuarioConectado, ResourcesPool.ActualLanguage)
+                                                                                     New Object() {EstadoDeUsuario.UsuarioConectado}, ResourcesPool.ActualLanguage)
                     End If
                     ' For a new document this is where its id first becomes known.
                     Me.m_iIdDocumento = CType(Me.m_dSetDocumento.Tables("Documento").Rows(0).Item("id_doc"), Integer)
@@ -332,7 +331,7 @@ Partial Class FormDocumentosCode
                     Else
                         m_frm.Cursor = Cursors.Default
                         m_frm.bEsDocumentoNuevo = False
-                        m_frm.ChangeDisplayMode(DisplayModes.ReadOnly)
+                        m_frm.ChangeDisplayMode(DisplayModes.View)
                         RellenarControlesDocumento()
                         m_frm.dtFechaVisado.Visible = False
                         DeshabilitarBotones()

@@ -97,7 +97,7 @@ Partial Public Class FormDocumentosCode
 		Try
 			Dim frmLibroIncidencias As New FormIncidenciasDocumentoNuevo(m_iIdExpediente, m_iIdDocumento, Me.TipoFormato, Me.m_iIdTituloDocumento, Me.m_frm.IdDelegacionTramite)
 			frmLibroIncidencias.CodigoDocumento = Me.m_sCodigoDocumento
-			If Not Constantes.TORNERA Then
+			If Not ComponentesDeServidor.Constantes.TORNERA Then
 				If Not m_frm.bEsDocumentoNuevo Then
 					' The incidents menu is refreshed on close only for existing documents
 					' outside TORNERA.
@@ -155,7 +155,7 @@ Partial Public Class FormDocumentosCode
 
 				' Both modes set the same before-close action. Only TORNERA also
 				' opens the document structure when the screen finishes.
-				If Constantes.TORNERA Then
+				If ComponentesDeServidor.Constantes.TORNERA Then
 					frmDatosEc.BeforeCloseActionDelegate = AddressOf m_frm.EditandoDatosEconomicosNuevoDocumento
 					frmDatosEc.FinalizingDelegate = AddressOf MostrarEstructuraDocumental
 				Else
@@ -184,7 +184,7 @@ Partial Public Class FormDocumentosCode
 		Dim documentoAPIGD As Documento = Nothing
 		Try
 			' Only these two format types are handled; any other format does nothing.
-			If m_frm.TipoFormato = Constantes.TiposFormatos.TiposFormatoTotuSO Then
+			If m_frm.TipoFormato = ComponentesDeServidor.Constantes.TiposFormatos.Fisico Then
 				documentoAPIGD = New Documento()
 
 				If Utilidades.MostrarPantallaVisado(m_iIdExpediente, m_iIdDocumento, m_frm.IdTituloDocumento) Then
@@ -201,7 +201,7 @@ Partial Public Class FormDocumentosCode
 					End If
 				End If
 
-			ElseIf m_frm.TipoFormato = Constantes.TiposFormatos.TiposFormatosEyN Then
+			ElseIf m_frm.TipoFormato = ComponentesDeServidor.Constantes.TiposFormatos.Electronico Then
 				' With no stamping user, the document structure opens instead of the stamp
 				' screen.
 				If m_frm.TextBoxUsuarioVisador.Text.Trim() = "" Then
@@ -252,7 +252,7 @@ Partial Public Class FormDocumentosCode
 
 				Else
 					' Without document manager permission the date stays read-only and hidden.
-					m_frm.dtFechaVisado.ChangeDisplayMode(DisplayModes.ReadOnly)
+					m_frm.dtFechaVisado.ChangeDisplayMode(DisplayModes.View)
 					m_frm.dtFechaVisado.Visible = False
 				End If
 				m_frm.SuspendLayout()
@@ -275,7 +275,7 @@ Partial Public Class FormDocumentosCode
 			If Not m_frm.bEsDocumentoNuevo Then
 			Else
 				' Close callbacks for a new document are wired only in TORNERA mode.
-				If Constantes.TORNERA Then
+				If ComponentesDeServidor.Constantes.TORNERA Then
 					frmDocumentoEstructura.BeforeCloseActionDelegate = AddressOf m_frm.EditandoEstrDocNuevoDocumento
 					AddHandler frmDocumentoEstructura.Closed, AddressOf m_frm.CerrarAltaEstructuraDocumentalNuevoDocumento
 					frmDocumentoEstructura.Tag = m_iIdDocumento.ToString()
@@ -309,7 +309,7 @@ Partial Public Class FormDocumentosCode
 
 	Friend Sub GestionarAvisosRenuncias()
 		Try
-			Dim avisos As New SolteVan.EvlaRex.Avisos.FormAvisosManuales(m_frm.textBoxExpediente.Text, m_iIdExpediente, m_iIdDocumento, Constantes.ETipoSerie.Todos, Constantes.EReceptoresAvisosManuales.Todos, m_frm.TipoFormato, m_frm.IdTituloDocumento, m_frm.IdDelegacionTramite)
+			Dim avisos As New SolteVan.EvlaRex.Avisos.FormAvisosManuales(m_frm.textBoxExpediente.Text, m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.Constantes.ETipoSerie.Todas, ComponentesDeServidor.Constantes.EReceptoresAvisosManuales.Otros, m_frm.TipoFormato, m_frm.IdTituloDocumento, m_frm.IdDelegacionTramite)
 			RaiseEvent FormShow(avisos, True)
 		Catch ex As LogSavedException
 			Throw ex
@@ -342,7 +342,7 @@ Partial Public Class FormDocumentosCode
 			frmNuevaFaseESS.FechaEntrada = m_frm.dtPickerFechaEntrada.Value
 			frmNuevaFaseESS.FechaVisado = m_frm.labelMuestraFechaVisado.Text
 			' Opening a new safety phase locks the work type so it cannot change afterwards.
-			m_frm.comboTrabajoDe.ChangeDisplayMode(DisplayModes.ReadOnly)
+			m_frm.comboTrabajoDe.ChangeDisplayMode(DisplayModes.View)
 			m_bTipoTrabajoYahaSidoSeleccionado = True
 			RaiseEvent FormShow(frmNuevaFaseESS, True)
 		Catch ex As LogSavedException

@@ -152,8 +152,8 @@ Partial Public Class FormDocumentosCode
                     ' CertificadoDeNoExistenciaSinEfecto. Outside TORNERA, the title
                     ' DireccionObras or the user "usercoag" also allows it. Exit Sub still runs
                     ' Finally, which restores the cursor set above.
-                    If Not m_frm.IdTituloDocumento = CLng(TiposDeTrabajoTituloDocumento.CertificadoDeNoExistenciaSinEfecto) _
-                    And Not (TORNERA = False And m_frm.IdTituloDocumento = CLng(TiposDeTrabajoTituloDocumento.DireccionObras)) _
+                    If Not m_frm.IdTituloDocumento = CLng(TiposDocumentoTitulo.CertificadoDeNoExistenciaSinEfecto) _
+                    And Not (TORNERA = False And m_frm.IdTituloDocumento = CLng(TiposDocumentoTitulo.DireccionObras)) _
                     And Not ((TORNERA = False) And EstadoDeUsuario.UsuarioConectado.ToLower() = "usercoag") Then
                         WinMsgForm.ShowMsg(Resources.ResourcesPool.GetString("TextEditarcolegiadosEncargantesHacefaltaComunicacionEncargo"))
                         Exit Sub
@@ -230,7 +230,7 @@ Partial Public Class FormDocumentosCode
             ' for DireccionObras or "usercoag". It runs before the cursor change and before the
             ' submission check.
             If m_bNuevoModeloTrabajos Then
-                If Not m_frm.IdTituloDocumento = CLng(TiposDeTrabajoTituloDocumento.CertificadoDeNoExistenciaSinEfecto) Then
+                If Not m_frm.IdTituloDocumento = CLng(TiposDocumentoTitulo.CertificadoDeNoExistenciaSinEfecto) Then
                     WinMsgForm.ShowMsg(Resources.ResourcesPool.GetString("TextEditarcolegiadosEncargantesHacefaltaComunicacionEncargo"))
                     Exit Sub
                 End If
@@ -432,8 +432,8 @@ Partial Public Class FormDocumentosCode
             oDoc = New Documento
             If (m_frm.bEsDocumentoNuevo = True Or TORNERA = False) OrElse EstadoDeUsuario.UsuarioConectado.ToLower() = "userwebcall" OrElse (TORNERA And oDoc.DameDocumentosEnvioCompleto(m_iIdExpediente, m_iIdDocumento) = 0) Then
                 If m_bNuevoModeloTrabajos Then
-                    If Not m_frm.IdTituloDocumento = CLng(TiposDeTrabajoTituloDocumento.CertificadoDeNoExistenciaSinEfecto) _
-                    AndAlso Not (TORNERA = False And m_frm.IdTituloDocumento = CLng(TiposDeTrabajoTituloDocumento.DireccionObras)) _
+                    If Not m_frm.IdTituloDocumento = CLng(TiposDocumentoTitulo.CertificadoDeNoExistenciaSinEfecto) _
+                    AndAlso Not (TORNERA = False And m_frm.IdTituloDocumento = CLng(TiposDocumentoTitulo.DireccionObras)) _
                     AndAlso Not ((TORNERA = False) And EstadoDeUsuario.UsuarioConectado.ToLower() = "usercoag") Then
                         WinMsgForm.ShowMsg(Resources.ResourcesPool.GetString("TextEditarcolegiadosEncargantesHacefaltaComunicacionEncargo"))
                         Exit Sub
@@ -493,8 +493,8 @@ Partial Public Class FormDocumentosCode
                 ' CertificadoDeNoExistenciaSinEfecto, or by users holding the
                 ' EditarColegiadosEncargantes permission.
                 If m_bNuevoModeloTrabajos _
-                And Not m_frm.IdTituloDocumento = CLng(TiposDeTrabajoTituloDocumento.CertificadoDeNoExistenciaSinEfecto) _
-                And Not SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.EditarColegiadosEncargantes) Then
+                And Not m_frm.IdTituloDocumento = CLng(TiposDocumentoTitulo.CertificadoDeNoExistenciaSinEfecto) _
+                And Not SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.EdicionRegistro) Then
 
                     WinMsgForm.ShowMsg(Resources.ResourcesPool.GetString("TextEditarcolegiadosEncargantesHacefaltaComunicacionEncargo"))
                     Exit Sub

@@ -264,11 +264,11 @@ Partial Public Class FormDocumentosCode
 
                 If m_frm.bEsDocumentoNuevo = False Then
                     'Estamos modificando un documento
-                    m_frm.ChangeDisplayMode(DisplayModes.EditMode)
+                    m_frm.ChangeDisplayMode(DisplayModes.Edit)
                 Else
                     'Estamos creando un nuevo documento
-                    m_frm.winDataGridEncargantesDocumento.ChangeDisplayMode(DisplayModes.EditMode)
-                    m_frm.dataGridColegiadosDocumento.ChangeDisplayMode(DisplayModes.EditMode)
+                    m_frm.winDataGridEncargantesDocumento.ChangeDisplayMode(DisplayModes.Edit)
+                    m_frm.dataGridColegiadosDocumento.ChangeDisplayMode(DisplayModes.Edit)
                 End If
 
                 If m_frm.bEsDocumentoNuevo = True Then
@@ -295,7 +295,7 @@ Partial Public Class FormDocumentosCode
                 m_frm.ResumeLayout(True)
 
                 'Hay que ocultar los tipos de trabajo.
-                If Constantes.TORNERA And m_bNuevoModeloTrabajos = False Then
+                If ComponentesDeServidor.Constantes.TORNERA And m_bNuevoModeloTrabajos = False Then
                     'para los estudios esto no hay que mostrarlo
                     m_frm.comboTipoTramite.Visible = False
                     m_frm.labelTipoTramite.Visible = False
@@ -305,7 +305,7 @@ Partial Public Class FormDocumentosCode
                 'necesitamos permisos tanto si es nuevo como si
                 'está ya insertado
                 'para los estudios se puede insertar cualquier documento
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
                     ' The office permission check only applies to an existing document that was
                     ' actually found. A new document is checked later against the office taken
                     ' from its archive code.
@@ -327,7 +327,7 @@ Partial Public Class FormDocumentosCode
                 'Habilita o deshabilita sucesivamente el menú del tree view.
                 HabilitacionMenu()
 
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
                     'Comprobar si se trata de un trabajo interdelegacional
                     ComprobarInterterritorial()
                     If m_frm.bEsDocumentoNuevo Then
@@ -348,7 +348,7 @@ Partial Public Class FormDocumentosCode
                 ' above, before the office and interterritorial checks.
                 ComprobarMostrarEnvioAdministracion()
 
-                If Constantes.TORNERA AndAlso ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
+                If ComponentesDeServidor.Constantes.TORNERA AndAlso ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
                     'Solo si clicamos el menú contextual sobre alguno de los colegiados nos aseguramos de tener
                     'permisos de edición
                     'en estudios, si el perfil es de consulta lo primero que nos salta es el error de que no tenemos permisos
@@ -379,7 +379,7 @@ Partial Public Class FormDocumentosCode
                     'En modo edición se habilita el botón de cambio de registro
                     'sólo en el caso de que sea un encargo y el documento no esté totalmente firmado por el 
                     'técnico responsable, siempre que no esté en modo consulta.
-                    If Constantes.TORNERA AndAlso m_frm.IdTituloDocumento = FormDocumentos.TYPE_DOCUMENTO_ENCARGO AndAlso
+                    If ComponentesDeServidor.Constantes.TORNERA AndAlso m_frm.IdTituloDocumento = FormDocumentos.TYPE_DOCUMENTO_ENCARGO AndAlso
                        (m_frm.IdObjetoUnicoWorkflow < 0 Or m_frm.EnvioCompleto = 0) AndAlso
                        ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
                         m_frm.WinLinkLabelCambiartipoEncargo.Visible = True
@@ -392,7 +392,7 @@ Partial Public Class FormDocumentosCode
 
                 End If
 
-                If Constantes.TORNERA Then
+                If ComponentesDeServidor.Constantes.TORNERA Then
                     ' In studios the technical data list is hidden and moved behind, at the height
                     ' of the observations box.
                     m_frm.listViewDatosTecnicos.Visible = False
@@ -478,7 +478,7 @@ Partial Public Class FormDocumentosCode
                 'En vez de mostrar el control de información de resultados de comprobacion, haremos su 
                 ' pareja. Un control de tipo progress.
                 m_frm.progressCaracteristicas.Visible = False
-                If Constantes.TORNERA AndAlso ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
+                If ComponentesDeServidor.Constantes.TORNERA AndAlso ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
                     ' A width of 0 hides the visa user box without changing its Visible state, and
                     ' the agents box takes the width of the calculation group.
                     m_frm.TextBoxUsuarioVisador.Width = 0

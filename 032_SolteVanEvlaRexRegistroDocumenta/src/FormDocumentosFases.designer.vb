@@ -94,7 +94,7 @@ Partial Class FormDocumentosFases
         '
         Me.comboFases.AutoComplete = False
         Me.comboFases.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.comboFases.CurrentEditionMode = Gui.EditionModes.NotUpdateValues
+        Me.comboFases.CurrentEditionMode = Gui.EditionModes.None
         Me.comboFases.DisplayMember = Nothing
         Me.comboFases.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboFases.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -62,7 +62,7 @@ Public Class FormDocumentosFases
             ' exception is logged remotely first, and the user sees only the default error text.
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         End Try
     End Sub
@@ -81,7 +81,7 @@ Public Class FormDocumentosFases
         Catch ex As LogSavedException
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         End Try
     End Sub
@@ -92,7 +92,7 @@ Public Class FormDocumentosFases
         Catch ex As LogSavedException
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         End Try
     End Sub
@@ -103,7 +103,7 @@ Public Class FormDocumentosFases
         Catch ex As LogSavedException
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         End Try
     End Sub
@@ -118,7 +118,7 @@ Public Class FormDocumentosFases
         Catch ex As LogSavedException
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         End Try
     End Sub
@@ -129,7 +129,7 @@ Public Class FormDocumentosFases
         Catch ex As LogSavedException
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         End Try
     End Sub
@@ -140,7 +140,7 @@ Public Class FormDocumentosFases
         Catch ex As LogSavedException
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         End Try
     End Sub
@@ -151,7 +151,7 @@ Public Class FormDocumentosFases
         Catch ex As LogSavedException
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         End Try
     End Sub
@@ -166,7 +166,7 @@ Public Class FormDocumentosFases
         Catch ex As LogSavedException
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         End Try
     End Sub
@@ -202,7 +202,7 @@ Public Class FormDocumentosFases
         Catch ex As LogSavedException
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         End Try
     End Sub
@@ -213,7 +213,7 @@ Public Class FormDocumentosFases
         Catch ex As LogSavedException
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         End Try
     End Sub

@@ -135,7 +135,7 @@ Public Class FormDocumentosFasesCode
 
         Try
             'Ponemos el modo de pantalla como modo consulta
-            Me.m_frmFormDocumentosFases.ChangeDisplayMode(Gui.DisplayModes.Query)
+            Me.m_frmFormDocumentosFases.ChangeDisplayMode(Gui.DisplayModes.View)
 
             'Obtenemos las propiedades de la pantalla
             m_iIdExpediente = m_frmFormDocumentosFases.IdExpediente
@@ -172,7 +172,7 @@ Public Class FormDocumentosFasesCode
                 'SE PUEDE MODIFICAR
                 If m_bBaremacionEdificacionConfirmada = False And m_bBaremacionEdificacionEliminada = False And m_bBaremacionEdificacionEfectosCobrados = False Then
                     If m_iArrayFasesHonorarios.Count > 0 Then
-                        If WinMsgForm.ShowQuestion(Resources.ResourcesPool.GetString(m_MESSAGE_FASES_EXISTE_BAREMACION), System.Windows.Forms.MessageBoxButtons.OKCancel) = System.Windows.Forms.DialogResult.OK Then
+                        If WinMsgForm.ShowQuestion(Generic.Resources.ResourcesPool.GetString(m_MESSAGE_FASES_EXISTE_BAREMACION), System.Windows.Forms.MessageBoxButtons.OKCancel) = System.Windows.Forms.DialogResult.OK Then
                             Dim DatosTecnicos As New ComponentesDeServidor.RegistroDocumental.DatosTecnicos
                             DatosTecnicos.EliminaBaremacionEdificacion(m_iIdExpediente, m_iIdDocumento, EstadoDeUsuario.UsuarioConectado)
                             ' Once deleted, later saves in this instance are not asked again about
@@ -189,10 +189,10 @@ Public Class FormDocumentosFasesCode
                 ' Collected fees always block the save. A confirmed calculation may still be
                 ' deleted, but only after the user accepts.
                 If m_bBaremacionEdificacionEfectosCobrados = True Then
-                    WinMsgForm.ShowMsg(Resources.ResourcesPool.GetString(m_MESSAGE_FASES_BAREMACION_EFECTOS_COBRADOS))
+                    WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString(m_MESSAGE_FASES_BAREMACION_EFECTOS_COBRADOS))
                     m_bPodemosModificar = False
                 ElseIf m_bBaremacionEdificacionConfirmada = True Then
-                    If WinMsgForm.ShowQuestion(Resources.ResourcesPool.GetString(m_MESSAGE_FASES_BAREMACION_CONFIRMADA), System.Windows.Forms.MessageBoxButtons.OKCancel) = System.Windows.Forms.DialogResult.OK Then
+                    If WinMsgForm.ShowQuestion(Generic.Resources.ResourcesPool.GetString(m_MESSAGE_FASES_BAREMACION_CONFIRMADA), System.Windows.Forms.MessageBoxButtons.OKCancel) = System.Windows.Forms.DialogResult.OK Then
                         Dim DatosTecnicos As New ComponentesDeServidor.RegistroDocumental.DatosTecnicos
                         DatosTecnicos.EliminaBaremacionEdificacion(m_iIdExpediente, m_iIdDocumento, EstadoDeUsuario.UsuarioConectado)
                         m_bBaremacionEdificacionEliminada = True
@@ -324,7 +324,7 @@ Public Class FormDocumentosFasesCode
                         If IsNumeric(m_CurrentCell.Renderer.ControlValue) Then
                             'Comprobamos que los valores:
                             If ValidaDatos(m_CurrentCell.Renderer.ControlValue, "Double", PORCENTAJE_MINIMO_FASE, PORCENTAJE_MAXIMO_FASE) = False Then
-                                WinMsgForm.ShowMsg(Resources.ResourcesPool.GetString(m_MESSAGE_FASES_PORCENTAJE_INCORRECTO))
+                                WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString(m_MESSAGE_FASES_PORCENTAJE_INCORRECTO))
                                 m_CurrentCell.HasControlFocus = True
                             End If
                         End If
@@ -353,7 +353,7 @@ Public Class FormDocumentosFasesCode
             ' Only collected fees make m_bPodemosModificar False at this point, which is why the
             ' collected-fees message is shown.
             If Not m_bPodemosModificar Then
-                WinMsgForm.ShowMsg(Resources.ResourcesPool.GetString(m_MESSAGE_FASES_BAREMACION_EFECTOS_COBRADOS))
+                WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString(m_MESSAGE_FASES_BAREMACION_EFECTOS_COBRADOS))
             End If
 
             If m_bPodemosModificar = True _
@@ -381,7 +381,7 @@ Public Class FormDocumentosFasesCode
                     CType(m_frmFormDocumentosFases.gridfases, WinDataGrid).EnableAddNew = False
                     CType(m_frmFormDocumentosFases.gridfases, WinDataGrid).EndUpdate(True)
                 Else
-                    WinMsgForm.ShowMsg(Resources.ResourcesPool.GetString("TextMensajeFaseExistente"))
+                    WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString("TextMensajeFaseExistente"))
                 End If
             End If
 
@@ -530,15 +530,15 @@ Public Class FormDocumentosFasesCode
 
             m_Grid.Binder.DataSource = m_dSetFases.Tables(TABLA_DOCUMENTOS_FASES_EDIFICACION)
 
-            m_Grid.SetColumnCellType(iColumnasFases.Id_Expediente, WinDataGrid.CellTypes.None)
-            m_Grid.SetColumnCellType(iColumnasFases.Id_Documento, WinDataGrid.CellTypes.None)
-            m_Grid.SetColumnCellType(iColumnasFases.id_Fase, WinDataGrid.CellTypes.Combo)
+            m_Grid.SetColumnCellType(iColumnasFases.Id_Expediente, WinDataGrid.CellTypes.TextBox)
+            m_Grid.SetColumnCellType(iColumnasFases.Id_Documento, WinDataGrid.CellTypes.TextBox)
+            m_Grid.SetColumnCellType(iColumnasFases.id_Fase, WinDataGrid.CellTypes.ComboBox)
 
             m_Grid.SetColumnCellType(iColumnasFases.Instalacion, WinDataGrid.CellTypes.CheckBox)
             m_Grid.SetColumnCellType(iColumnasFases.Porcentaje, WinDataGrid.CellTypes.Textbox)
             ' Phase and group are shown as read-only combos, so they display names for the stored
             ' ids and cannot be changed in the grid.
-            m_Grid.SetColumnCellType(iColumnasFases.Grupo, WinDataGrid.CellTypes.Combo)
+            m_Grid.SetColumnCellType(iColumnasFases.Grupo, WinDataGrid.CellTypes.ComboBox)
             'Deshabilitamos las columnas
             m_Grid.Binder.InternalColumns(iColumnasFases.Id_Expediente).StyleInfo.Clickable = False
             m_Grid.Binder.InternalColumns(iColumnasFases.Id_Documento).StyleInfo.Clickable = False

@@ -128,7 +128,7 @@ Partial Class FormDocumentosReSincronizar
         '
         Me.WinDateTimePickerFecha.AllowChangeColor = False
         Me.WinDateTimePickerFecha.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFecha.CurrentEditionMode = Gui.EditionModes.Enabled_Editable
+        Me.WinDateTimePickerFecha.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFecha.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFecha.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFecha.Location = New System.Drawing.Point(248, 8)

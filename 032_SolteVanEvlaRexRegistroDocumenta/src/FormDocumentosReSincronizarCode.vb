@@ -54,7 +54,7 @@ Public Class FormDocumentosReSincronizarCode
             ' is logged remotely once and then replaced, so callers do not log it again.
             Throw oExcepcion
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
     End Sub
@@ -68,7 +68,7 @@ Public Class FormDocumentosReSincronizarCode
         Dim PeriodoVisualizacionColasVisados As Double
         Try
             'muestro todas las pestanas del form
-            m_oForm.ChangeDisplayMode(Gui.DisplayModes.EditMode)
+            m_oForm.ChangeDisplayMode(Gui.DisplayModes.Edit)
             ' The date filter applies only in the global view and only when the setting is
             ' numeric. For example, a setting of 7 starts the picker 7 days before now.
             If m_iIdExpediente <= 0 And IsNumeric(System.Configuration.ConfigurationSettings.AppSettings("PeriodoVisualizacionColasVisados")) Then
@@ -94,7 +94,7 @@ Public Class FormDocumentosReSincronizarCode
         Catch oExcepcion As LogSavedException
             Throw oExcepcion
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
     End Sub
@@ -108,7 +108,7 @@ Public Class FormDocumentosReSincronizarCode
         Catch oExcepcion As LogSavedException
             Throw oExcepcion
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
     End Sub
@@ -125,7 +125,7 @@ Public Class FormDocumentosReSincronizarCode
             'Deshabilitar update formulario
             oGrid.BeginUpdate(BeginUpdateOptions.Invalidate)
             'Mostrar datagrid en modo edicion
-            oGrid.ChangeDisplayMode(Gui.DisplayModes.EditMode)
+            oGrid.ChangeDisplayMode(Gui.DisplayModes.Edit)
             m_oForm.GridDocumentosReSincronizar.Bind(m_dSetDocumentosReSincronizar.Tables("DocumentosReSincronizar"))
             'Si hay expediente en curso se muestran los documentos del expediente
             If Not m_iIdExpediente <= 0 Then
@@ -135,12 +135,12 @@ Public Class FormDocumentosReSincronizarCode
                 'Añadimos estados y ponemos al nuevo documento como estado pendiente
                 'Definimos el tipo de celda para las columnas
 
-                oGrid.SetColumnCellType(Columnas.id_Expediente, WinDataGrid.CellTypes.Numeric)
+                oGrid.SetColumnCellType(Columnas.id_Expediente, WinDataGrid.CellTypes.TextBox)
                 oGrid.SetColumnCellType(Columnas.id_Documento, WinDataGrid.CellTypes.ComboBox)
-                oGrid.SetColumnCellType(Columnas.Documento_Codigo, WinDataGrid.CellTypes.Numeric)
+                oGrid.SetColumnCellType(Columnas.Documento_Codigo, WinDataGrid.CellTypes.TextBox)
                 oGrid.SetColumnCellType(Columnas.id_Estado, WinDataGrid.CellTypes.ComboBox)
-                oGrid.SetColumnCellType(Columnas.Fecha_marcado, WinDataGrid.CellTypes.Numeric)
-                oGrid.SetColumnCellType(Columnas.id_colegiado, WinDataGrid.CellTypes.Numeric)
+                oGrid.SetColumnCellType(Columnas.Fecha_marcado, WinDataGrid.CellTypes.TextBox)
+                oGrid.SetColumnCellType(Columnas.id_colegiado, WinDataGrid.CellTypes.TextBox)
 
                 ' Asigna un Control Combobox a las celdas de una Columna
                 oGrid.Binder.InternalColumns(Columnas.id_Documento).StyleInfo.DataSource = m_dSetDocumentosReSincronizar.Tables("Documentos")
@@ -181,12 +181,12 @@ Public Class FormDocumentosReSincronizarCode
                 oGrid.EnableRemove = True
                 'Se cargan los estados de documentacion y el grid de los documentos entregabdo del form
                 'Definimos el tipo de celda para las columnas
-                oGrid.SetColumnCellType(Columnas.id_Expediente, WinDataGrid.CellTypes.Text)
-                oGrid.SetColumnCellType(Columnas.id_Documento, WinDataGrid.CellTypes.Text)
-                oGrid.SetColumnCellType(Columnas.Documento_Codigo, WinDataGrid.CellTypes.Numeric)
+                oGrid.SetColumnCellType(Columnas.id_Expediente, WinDataGrid.CellTypes.TextBox)
+                oGrid.SetColumnCellType(Columnas.id_Documento, WinDataGrid.CellTypes.TextBox)
+                oGrid.SetColumnCellType(Columnas.Documento_Codigo, WinDataGrid.CellTypes.TextBox)
                 oGrid.SetColumnCellType(Columnas.id_Estado, WinDataGrid.CellTypes.ComboBox)
-                oGrid.SetColumnCellType(Columnas.Fecha_marcado, WinDataGrid.CellTypes.Numeric)
-                oGrid.SetColumnCellType(Columnas.id_colegiado, WinDataGrid.CellTypes.Text)
+                oGrid.SetColumnCellType(Columnas.Fecha_marcado, WinDataGrid.CellTypes.TextBox)
+                oGrid.SetColumnCellType(Columnas.id_colegiado, WinDataGrid.CellTypes.TextBox)
 
                 ' Asigna un Control Combobox a las celdas de una Columna
                 oGrid.Binder.InternalColumns(Columnas.id_Estado).StyleInfo.DataSource = m_dSetDocumentosReSincronizar.Tables("DocumentosEstadosReSincronizar")
@@ -220,7 +220,7 @@ Public Class FormDocumentosReSincronizarCode
         Catch oExcepcion As LogSavedException
             Throw oExcepcion
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
     End Sub
@@ -262,7 +262,7 @@ Public Class FormDocumentosReSincronizarCode
                 m_oForm.Cursor = Windows.Forms.Cursors.WaitCursor
                 ' The whole table is sent with its row states, so AcceptChanges must come after
                 ' the save, or the server would get no changes.
-                oDocumento.ActualizaDocumentosResincronizacion(m_dSetDocumentosReSincronizar.Tables("DocumentosReSincronizar"), EstadoDeUsuario.UsuarioConectado)
+                oDocumento.ActualizaDocumentosResincronizacion(m_dSetDocumentosReSincronizar.Tables("DocumentosReSincronizar"), New Object() {EstadoDeUsuario.UsuarioConectado})
                 'Aceptamos los datos en el dataset
                 m_dSetDocumentosReSincronizar.Tables("DocumentosReSincronizar").AcceptChanges()
                 '--------------------------
@@ -276,7 +276,7 @@ Public Class FormDocumentosReSincronizarCode
             Throw oExcepcion
         Catch ex As Exception
             m_oForm.Cursor = Windows.Forms.Cursors.Default
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         Finally
             oDocumento = Nothing
@@ -294,7 +294,7 @@ Public Class FormDocumentosReSincronizarCode
             Throw oExcepcion
         Catch ex As Exception
             m_oForm.Cursor = Windows.Forms.Cursors.Default
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         Finally
 
@@ -318,7 +318,7 @@ Public Class FormDocumentosReSincronizarCode
         Catch oExcepcion As LogSavedException
             Throw oExcepcion
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         Finally
             oDoc = Nothing
@@ -337,7 +337,7 @@ Public Class FormDocumentosReSincronizarCode
         Catch oExcepcion As LogSavedException
             Throw oExcepcion
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
     End Sub
@@ -354,7 +354,7 @@ Public Class FormDocumentosReSincronizarCode
         Catch oExcepcion As LogSavedException
             Throw oExcepcion
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
     End Sub
@@ -384,7 +384,7 @@ Public Class FormDocumentosReSincronizarCode
         Catch oExcepcion As LogSavedException
             Throw oExcepcion
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
     End Sub
@@ -416,7 +416,7 @@ Public Class FormDocumentosReSincronizarCode
         Catch oExcepcion As LogSavedException
             Throw oExcepcion
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
         Return bAux
@@ -454,7 +454,7 @@ Public Class FormDocumentosReSincronizarCode
         Catch oExcepcion As LogSavedException
             Throw oExcepcion
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
         Return bAux
@@ -491,7 +491,7 @@ Public Class FormDocumentosReSincronizarCode
         Catch oExcepcion As LogSavedException
             Throw oExcepcion
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
         Return bAux
@@ -526,7 +526,7 @@ Public Class FormDocumentosReSincronizarCode
         Catch oExcepcion As LogSavedException
             Throw oExcepcion
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
         Return bAux
@@ -570,7 +570,7 @@ Public Class FormDocumentosReSincronizarCode
             ' rethrown.
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oExcepcion.Message)
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub
@@ -615,7 +615,7 @@ Public Class FormDocumentosReSincronizarCode
         Catch oExcepcion As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oExcepcion.Message)
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub

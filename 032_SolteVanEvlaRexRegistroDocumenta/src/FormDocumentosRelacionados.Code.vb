@@ -44,11 +44,11 @@ Public Class FormDocumentosRelacionadosCode
             ' documents that are already related.
             RellenarListViewDocRelacionados()
 
-            m_frm.textDocumento.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+            m_frm.textDocumento.ChangeDisplayMode(Gui.DisplayModes.View)
             ' Shows the case file code and the document id separated by a comma; for id 57 the
             ' text ends in ",57".
             m_frm.textDocumento.Text = m_dSetDocumentosExpediente.Tables("Expediente").Rows(0).Item("expediente_codigo") & "," & m_iIdDocumento
-            m_frm.textDocumento.ChangeDisplayMode(Gui.DisplayModes.Normal)
+            m_frm.textDocumento.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
             ' Eliminar stays disabled until an item in the list is selected.
             m_frm.buttonEliminar.Enabled = False

@@ -87,7 +87,7 @@ Partial Class FormDocumentosRelacionados
         'textDocumento
         '
         Me.textDocumento.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textDocumento.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.textDocumento.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textDocumento.DecimalNumber = 0
         Me.textDocumento.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textDocumento.Location = New System.Drawing.Point(145, 10)
@@ -103,7 +103,7 @@ Partial Class FormDocumentosRelacionados
         '
         Me.comboRelaciones.AutoComplete = False
         Me.comboRelaciones.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.comboRelaciones.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.comboRelaciones.CurrentEditionMode = Gui.EditionModes.None
         Me.comboRelaciones.DisplayMember = Nothing
         Me.comboRelaciones.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboRelaciones.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -142,7 +142,7 @@ Partial Class FormDocumentosRelacionados
         '
         Me.comboDocumentos.AutoComplete = False
         Me.comboDocumentos.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.comboDocumentos.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.comboDocumentos.CurrentEditionMode = Gui.EditionModes.None
         Me.comboDocumentos.DisplayMember = Nothing
         Me.comboDocumentos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboDocumentos.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -87,7 +87,7 @@ Partial Public Class FormDocumentosTitulares
         InitializeComponent()
         ' This must follow InitializeComponent, because the buttons it sets keys on are created
         ' there and are Nothing before it.
-        Me.SetResourceKeys()
+        Me.IResourceKeys_Handle()
         Me.InitWXPContextMenu()
 
         'Creación del Code behind siempre después del InitializeComponent()

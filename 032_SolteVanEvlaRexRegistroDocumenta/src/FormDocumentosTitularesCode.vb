@@ -61,7 +61,7 @@ Public Class FormDocumentosTitularesCode
       Try
 
       
-         m_oForm.ChangeDisplayMode(DisplayModes.EditionMode)
+         m_oForm.ChangeDisplayMode(DisplayModes.Edit)
 
          ' The data set must be loaded before the grid is configured, since the configuration
          ' binds its tables.
@@ -72,8 +72,8 @@ Public Class FormDocumentosTitularesCode
          m_oForm.Text = Generic.Resources.ResourcesPool.GetString("TextDocumentosTitulares") + " " + m_oForm.ExpedienteCodigo
 
          ' Si tiene permiso de ver el visado permite acceder al documento.
-         If PermisosUsuario.TienePermisosPara(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.AccederAVisadosEncargosHonorarios) _
-             Or PermisosUsuario.TienePermisosPara(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.ModificarTitularDocumento) Then
+         If PermisosUsuario.TienePermisosPara(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.Visado) _
+             Or PermisosUsuario.TienePermisosPara(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.EdicionRegistro) Then
             ' Either of the two permissions is enough to enable saving. Users with neither get a
             ' disabled button.
             m_oForm.buttonGuardar.Enabled = True
@@ -113,7 +113,7 @@ Public Class FormDocumentosTitularesCode
             Dim sUsuarios As String = "UsuariosConFuncionalidad"
             ' Repainting is held back until EndUpdate(True) at the end of the block.
             .BeginUpdate(Syncfusion.Windows.Forms.BeginUpdateOptions.Invalidate)
-            .ChangeDisplayMode(DisplayModes.EditionMode)
+            .ChangeDisplayMode(DisplayModes.Edit)
             .EnableAddNew = True
             .EnableEdit = True
             .EnableRemove = True
@@ -122,13 +122,13 @@ Public Class FormDocumentosTitularesCode
             ' refer to the bound columns.
             m_oForm.GridDocumentosTitulares.Bind(m_dSetDocumentosTitulares.Tables("DocumentosTitulares"))
 
-            .SetColumnCellType(Columnas.Fecha_Visado, WinDataGrid.CellTypes.Label)
+            .SetColumnCellType(Columnas.Fecha_Visado, WinDataGrid.CellTypes.[Static])
 
-            .SetColumnCellType(Columnas.id_objeto_Workflow, WinDataGrid.CellTypes.ComboBoxCellType)
-            .SetColumnCellType(Columnas.id_entidad_visador, WinDataGrid.CellTypes.ComboBoxCellType)
-            .SetColumnCellType(Columnas.id_Entidad_Titular, WinDataGrid.CellTypes.ComboBoxCellType)
-            .SetColumnCellType(Columnas.Fecha_Inicial, WinDataGrid.CellTypes.Date)
-            .SetColumnCellType(Columnas.Fecha_Final, WinDataGrid.CellTypes.Date)
+            .SetColumnCellType(Columnas.id_objeto_Workflow, WinDataGrid.CellTypes.ComboBox)
+            .SetColumnCellType(Columnas.id_entidad_visador, WinDataGrid.CellTypes.ComboBox)
+            .SetColumnCellType(Columnas.id_Entidad_Titular, WinDataGrid.CellTypes.ComboBox)
+            .SetColumnCellType(Columnas.Fecha_Inicial, WinDataGrid.CellTypes.MonthCalendar)
+            .SetColumnCellType(Columnas.Fecha_Final, WinDataGrid.CellTypes.MonthCalendar)
 
             ' InternalColumns(1) is the document column, id_objeto_Workflow. It displays Titulo
             ' and stores id_objeto_unico_Workflow.

@@ -134,7 +134,7 @@ Public Class FormEditorIncidencias
 
 #Region " Métodos públicos "
 
-    Public Sub SetResourceKeys()
+    Public Sub SetResourceKeys() Implements Generic.Resources.IResourceKeys.SetResourceKeys
 
         Try
 

@@ -46,9 +46,9 @@ Public Class FormEstadosDocumentoCode
 
             CargarCombos()
 
-            Dim bTieneSoloPermisosDeConsulta As Boolean = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.CambioEstadoDocumentoACerraduraSinIntervencionApoderado)
+            Dim bTieneSoloPermisosDeConsulta As Boolean = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.EdicionRegistro)
             Dim bEsComponenteDeEstadosRegistral As Boolean = _
-                Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.CambioEstadoDocumentoACerraduraSinRevisionRegistral)
+                Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.EdicionRegistro)
             ' The remove button is shown only to users holding either of the two permissions also
             ' checked in CargarComboTiposEstadosDocumento. The add button is not hidden here.
             If (bTieneSoloPermisosDeConsulta Or bEsComponenteDeEstadosRegistral) Then
@@ -137,9 +137,9 @@ Public Class FormEstadosDocumentoCode
 
         Try
 
-            bTieneSoloPermisosDeConsulta = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.CambioEstadoDocumentoACerraduraSinIntervencionApoderado)
+            bTieneSoloPermisosDeConsulta = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.EdicionRegistro)
             bEsComponenteDeEstadosRegistral = _
-                Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.CambioEstadoDocumentoACerraduraSinRevisionRegistral)
+                Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.EdicionRegistro)
 
             cacheBD = New CacheBDCliente()
             cacheBD.DameTablaEnIdioma(m_dSetTipos, "TIPOS_ESTADOS_DOCUMENTO", "Id_Estado_Documento", Generic.Resources.ResourcesPool.ActualLanguage)
@@ -207,7 +207,7 @@ Public Class FormEstadosDocumentoCode
                                                     Generic.Resources.ResourcesPool.ActualLanguage)
             m_frm.Estados_Documento.Items.Clear()
 
-            bTieneSoloPermisosDeConsulta = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.CambioEstadoDocumentoACerraduraSinIntervencionApoderado)
+            bTieneSoloPermisosDeConsulta = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.EdicionRegistro)
             ' Each entry shows the start date, state name and last modifying user, separated by
             ' three spaces. Value holds the state id that BorrarEstado sends to the server. A null
             ' Fecha_Inicial makes CDate throw, and the error is logged and rethrown.

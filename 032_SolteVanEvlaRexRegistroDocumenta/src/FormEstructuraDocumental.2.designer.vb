@@ -2,10 +2,6 @@ Partial Public Class FormEstructuraDocumental
     Inherits Gui.Forms.WinForm
     Implements Gui.Forms.IContextMenuProvider, Generic.Resources.IResourceKeys, ISolapa
 
-    Private m_MenuEnvioCompleto As New Gui.Forms.WinXPContextMenuItem()
-    Private m_MenuDeshacerRetencion As New Gui.Forms.WinXPContextMenuItem()
-    Private m_MenuRetenerDocumento As New Gui.Forms.WinXPContextMenuItem()
-    Private m_MenuVisadoUrgente As New Gui.Forms.WinXPContextMenuItem()
 
     Public Property BeforeCloseActionDelegate() As FormEstructuraDocumental.BeforeCloseAction
         Get
@@ -25,8 +21,8 @@ Partial Public Class FormEstructuraDocumental
         cronometro.Start()
         InitializeComponent()
         m_iIdExpediente = iIdExpediente
-        textBoxExpediente.ChangeDisplayMode(Gui.DisplayModes.[ReadOnly])
-        TextBoxTitulo.ChangeDisplayMode(Gui.DisplayModes.[ReadOnly])
+        textBoxExpediente.ChangeDisplayMode(Gui.DisplayModes.View)
+        TextBoxTitulo.ChangeDisplayMode(Gui.DisplayModes.View)
         CommonInit()
         cronometro.Stop("FormEstructuraDocumental.Carga de la pantalla")
     End Sub
@@ -37,8 +33,8 @@ Partial Public Class FormEstructuraDocumental
         InitializeComponent()
         m_iIdExpediente = iIdExpediente
         m_iIdDocumento = iIdDocumento
-        textBoxExpediente.ChangeDisplayMode(Gui.DisplayModes.[ReadOnly])
-        TextBoxTitulo.ChangeDisplayMode(Gui.DisplayModes.[ReadOnly])
+        textBoxExpediente.ChangeDisplayMode(Gui.DisplayModes.View)
+        TextBoxTitulo.ChangeDisplayMode(Gui.DisplayModes.View)
         CommonInit()
         cronometro.Stop("FormEstructuraDocumental.Carga de la pantalla")
     End Sub

@@ -172,7 +172,7 @@ Partial Class FormEstructuraDocumental
         'textBoxExpediente
         '
         Me.textBoxExpediente.AllowChangeColor = False
-        Me.textBoxExpediente.CurrentEditionMode = Gui.EditionModes.Edit
+        Me.textBoxExpediente.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxExpediente.DecimalNumber = 0R
         Me.textBoxExpediente.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxExpediente.Location = New System.Drawing.Point(91, 18)
@@ -280,7 +280,7 @@ Partial Class FormEstructuraDocumental
         Me.treeEstructura.NodeImages = Me.ImageListIconos
         Me.treeEstructura.ParentIdColumn = ""
         Me.treeEstructura.ResourceKeyForTooltip = Nothing
-        Me.treeEstructura.RootMode = Gui.Forms.WinTreeView.RootDescription.None
+        Me.treeEstructura.RootMode = Gui.Forms.WinTreeView.RootDescription.NullValueInTable
         Me.treeEstructura.RootNode = Nothing
         Me.treeEstructura.RootValue = Nothing
         Me.treeEstructura.SelectedImageIndex = 0
@@ -333,7 +333,7 @@ Partial Class FormEstructuraDocumental
         '
         Me.TextBoxTitulo.AllowChangeColor = False
         Me.TextBoxTitulo.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right
-        Me.TextBoxTitulo.CurrentEditionMode = Gui.EditionModes.Edit
+        Me.TextBoxTitulo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxTitulo.DecimalNumber = 0R
         Me.TextBoxTitulo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxTitulo.Location = New System.Drawing.Point(91, 48)
@@ -366,7 +366,7 @@ Partial Class FormEstructuraDocumental
         'textBoxExpedienteArchivo
         '
         Me.textBoxExpedienteArchivo.AllowChangeColor = False
-        Me.textBoxExpedienteArchivo.CurrentEditionMode = Gui.EditionModes.Edit
+        Me.textBoxExpedienteArchivo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxExpedienteArchivo.DecimalNumber = 0R
         Me.textBoxExpedienteArchivo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxExpedienteArchivo.Location = New System.Drawing.Point(162, 18)
@@ -827,7 +827,7 @@ Partial Class FormEstructuraDocumental
         '
         Me.TextBoxInfoEstado.AllowChangeColor = False
         Me.TextBoxInfoEstado.Anchor = System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right
-        Me.TextBoxInfoEstado.CurrentEditionMode = Gui.EditionModes.View
+        Me.TextBoxInfoEstado.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxInfoEstado.DecimalNumber = 0R
         Me.TextBoxInfoEstado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxInfoEstado.Location = New System.Drawing.Point(49, 10)
@@ -843,7 +843,7 @@ Partial Class FormEstructuraDocumental
         'textboxFechaVisado
         '
         Me.textboxFechaVisado.AllowChangeColor = False
-        Me.textboxFechaVisado.CurrentEditionMode = Gui.EditionModes.View
+        Me.textboxFechaVisado.CurrentEditionMode = Gui.EditionModes.None
         Me.textboxFechaVisado.DecimalNumber = 0R
         Me.textboxFechaVisado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxFechaVisado.Location = New System.Drawing.Point(207, 10)
@@ -860,7 +860,7 @@ Partial Class FormEstructuraDocumental
         'TextBoxFechaEntrada
         '
         Me.TextBoxFechaEntrada.AllowChangeColor = False
-        Me.TextBoxFechaEntrada.CurrentEditionMode = Gui.EditionModes.View
+        Me.TextBoxFechaEntrada.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxFechaEntrada.DecimalNumber = 0R
         Me.TextBoxFechaEntrada.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxFechaEntrada.Location = New System.Drawing.Point(67, 10)
@@ -1497,7 +1497,7 @@ Partial Class FormEstructuraDocumental
         Me.ProgressBarWorking.Size = New System.Drawing.Size(259, 21)
         Me.ProgressBarWorking.TabIndex = 0
         Me.ProgressBarWorking.TotalNumberOfSteps = 30
-        Me.ProgressBarWorking.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Normal
+        Me.ProgressBarWorking.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Sequential
         '
         'WinCheckBoxVistaDocumentos
         '

@@ -16,7 +16,7 @@ Imports ComponentesServidor = SolteVan.ComponentesDeServidor
 
 Partial Public Class FormEstructuraDocumental
     Inherits WinForm
-    Implements IContextMenuProvider, IResourceKeys, EvlaRex.Seguridad.ISolapa
+    Implements IContextMenuProvider, IResourceKeys, ISolapa
 
 
 #Region " Eventos "

@@ -234,7 +234,7 @@ Partial Public Class FormEstructuraDocumental
     End Sub
     Public Overridable Sub m_MenuIrAIncidencias_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
-            m_oFrmCode.MuestraIncidencias(TiposIncidencias.Documentales)
+            m_oFrmCode.MuestraIncidencias(TiposIncidencias.IncidenciasAdministrativas)
         Catch exLog As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, exLog.Message)
         Catch ex As System.Exception

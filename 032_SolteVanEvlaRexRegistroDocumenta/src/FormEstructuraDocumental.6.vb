@@ -26,7 +26,7 @@ Imports SolteVan.EvlaRex.Arquitectos
 Partial Public Class FormEstructuraDocumental
     Inherits WinForm
     Implements IContextMenuProvider
-    Implements IResourceKeys
+    Implements Generic.Resources.IResourceKeys
     Implements ISolapa
 
     ''' <summary>
@@ -207,7 +207,7 @@ Partial Public Class FormEstructuraDocumental
 
 #Region "Implements IResourceKeys"
 
-    Public Sub SetResourceKeys() Implements IResourceKeys.SetResourceKeys
+    Public Sub SetResourceKeys() Implements Generic.Resources.IResourceKeys.SetResourceKeys
         Try
 
             ' The key "TextEstDoc" is also read in ActualizarTituloSolapa, so renaming it means

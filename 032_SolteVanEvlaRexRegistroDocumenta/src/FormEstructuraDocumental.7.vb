@@ -202,7 +202,7 @@ Partial Public Class FormEstructuraDocumental
                ' with EnvioCompleto = 0. When it is not set, drag is allowed outside the thematic
                ' view, requires the FirmarYComprimir permission, and only for files with
                ' EnvioCompleto = 1.
-               If (SolteVan.ComponentesDeServidor.Constantes.TORNERA And rbtVistaTematica.Checked = False And Me.bModoHistorico = False) Or (Not SolteVan.ComponentesDeServidor.Constantes.TORNERA AndAlso Not bModoVistatematica AndAlso PermisosUsuario.TienePermisosPara(Funcionalidades.FirmarYComprimir)) Then
+               If (SolteVan.ComponentesDeServidor.Constantes.TORNERA And rbtVistaTematica.Checked = False And Me.bModoHistorico = False) Or (Not SolteVan.ComponentesDeServidor.Constantes.TORNERA AndAlso Not bModoVistatematica AndAlso PermisosUsuario.TienePermisosPara(Funcionalidades.GestorDocumental)) Then
                    If ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.TipoNodo) = TipoNodo.Fichero AndAlso ((SolteVan.ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 0) Or (Not SolteVan.ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 1)) Then
                        ' A move carries a single node, so a multi-selection is refused with a
                        ' message instead of moving only the first item.

@@ -30,9 +30,9 @@ Partial Public Class FormEstructuraDocumentalCode
         Try
             ' Si estamos en modo TORNERA, desplegamos todo el nodo seleccionado
             ' Comprobamos que solo se ejecute esta parte de codigo una vez.
-            If (Constantes.TORNERA AndAlso Not m_bFormLoad) Or _
+            If (ComponentesDeServidor.Constantes.TORNERA AndAlso Not m_bFormLoad) Or _
                 IsNumeric(m_frm.Tag) Or _
-                (Not Constantes.TORNERA And Not m_bFormLoad And Not m_frm.m_iIdDocumento <= 0) Then
+                (Not ComponentesDeServidor.Constantes.TORNERA And Not m_bFormLoad And Not m_frm.m_iIdDocumento <= 0) Then
                 ' A numeric Tag overrides the stored document id. The Finally clears Tag, so that
                 ' id is used for one activation only.
                 If IsNumeric(m_frm.Tag) Then
@@ -112,7 +112,7 @@ Partial Public Class FormEstructuraDocumentalCode
         ' TORNERA mode after OK; the other branch leaves it False.
         Dim oFormComVisado As FormComunicacionesVisado
         Try
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 oFormComVisado = New FormComunicacionesVisado(m_frm.m_iIdExpediente, CInt(m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDocumento)), CBool(m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.EnvioCompleto)), False)
                 oFormComVisado.ChangeLanguage(Resources.ResourcesPool.Manager)
                 oFormComVisado.ChangeColor()
@@ -243,7 +243,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 End If
                 m_frm.m_oMenuComunicacionesVisado.Refresh()
                 m_frm.m_oMenuComunicacionesVisado.Enabled = True
-            ElseIf Not Constantes.TORNERA AndAlso m_frm.bModoHistorico AndAlso eTipoNodo = TipoNodo.Carpeta AndAlso ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode.Parent, TipoAtributos.TipoNodo) = TipoNodo.Documento Then
+            ElseIf Not ComponentesDeServidor.Constantes.TORNERA AndAlso m_frm.bModoHistorico AndAlso eTipoNodo = TipoNodo.Carpeta AndAlso ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode.Parent, TipoAtributos.TipoNodo) = TipoNodo.Documento Then
                 ' Comprobamos si es necesaria enviar comunicación de visado
                 bNecesitaComunicacionVisado = Me.bNecesitaComunicacionVisado(m_frm.treeEstructura.SelectedNode)
 
@@ -292,7 +292,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                 m_frm.m_oMenuComunicacionesVisado.EnabledLinkColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorMenuContextualLabel)
                 If iExisteComunicacionVisado <> 0 And Not ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.Visado) Then
-                    If Constantes.TORNERA Then
+                    If ComponentesDeServidor.Constantes.TORNERA Then
                         m_frm.m_MenuVisadoUrgente.EnabledLinkColor = Color.Red
                     Else
                         m_frm.m_MenuVisadoUrgente.EnabledLinkColor = Color.FromArgb(234, 165, 36)
@@ -308,7 +308,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 End If
                 m_frm.m_MenuVisadoUrgente.Refresh()
                 m_frm.m_MenuVisadoUrgente.Enabled = True
-            ElseIf Not Constantes.TORNERA AndAlso m_frm.bModoHistorico AndAlso eTipoNodo = TipoNodo.Carpeta AndAlso ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode.Parent, TipoAtributos.TipoNodo) = TipoNodo.Documento Then
+            ElseIf Not ComponentesDeServidor.Constantes.TORNERA AndAlso m_frm.bModoHistorico AndAlso eTipoNodo = TipoNodo.Carpeta AndAlso ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode.Parent, TipoAtributos.TipoNodo) = TipoNodo.Documento Then
                 ' Comprobamos si es necesaria enviar comunicación de visado
                 iExisteComunicacionVisado = Me.iExisteComunicacionVisadoUrgente(m_frm.treeEstructura.SelectedNode)
 
@@ -480,7 +480,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     entGenerica = New EntidadGenerica
                     ' The cadastral parcel map takes priority. An empty URL from the service falls
                     ' back to an address search.
-                    sUrlMapa = entGenerica.GetUrlMapaReferenciaCatastral(sRefCatastral, Constantes.TiposMapasReferenciaCatastral.parcela)
+                    sUrlMapa = entGenerica.GetUrlMapaReferenciaCatastral(sRefCatastral, ComponentesDeServidor.Constantes.TiposMapasReferenciaCatastral.GoolZoom)
                     If sUrlMapa = "" Then
                         sUrlMapa = "http://maps.google.es/maps?hl=es&q=" + sDireccion
                     End If

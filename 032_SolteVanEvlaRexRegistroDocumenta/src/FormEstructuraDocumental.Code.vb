@@ -202,14 +202,14 @@ Partial Public Class FormEstructuraDocumentalCode
                     .m_MenuFirmasDocumento.Enabled = False
                 End If
 
-                If Not Constantes.TORNERA And Not .m_MenuDocumentacionFisica Is Nothing Then
+                If Not ComponentesDeServidor.Constantes.TORNERA And Not .m_MenuDocumentacionFisica Is Nothing Then
                     .m_MenuDocumentacionFisica.Enabled = False
                     If Not .WinMenuCFO Is Nothing Then
                         .WinMenuCFOTramitacion.Enabled = False
                     End If
                 End If
 
-                If Not Constantes.TORNERA And Not .m_MenuEnRevision Is Nothing Then
+                If Not ComponentesDeServidor.Constantes.TORNERA And Not .m_MenuEnRevision Is Nothing Then
                     .m_MenuEnRevision.Enabled = False
                 End If
 
@@ -257,7 +257,7 @@ Partial Public Class FormEstructuraDocumentalCode
             With m_frm
                 ' In this mode the generate compendium option follows the same enabled state as
                 ' export.
-                If Constantes.TORNERA Then
+                If ComponentesDeServidor.Constantes.TORNERA Then
                     'Hemos cambiado la función de Exportar a Disco a que saque un Compendio
                     .m_MenuExportarADisco.Enabled = (Not .bModoVistatematica And Not .bModoHistorico)
                     .m_MenuGenerarCompendioTorneRa.Enabled = .m_MenuExportarADisco.Enabled
@@ -297,7 +297,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                 .m_MenuAbrirCompendio.Enabled = (Not .bModoVistatematica And Not .bModoHistorico)
                 .m_MenuGenerarCompendio.Enabled = (Not .bModoVistatematica And Not .bModoHistorico)
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
                     'Comprobamos si existe el Compendio del trabajo
                     .Cursor = Cursors.WaitCursor
                     If System.IO.File.Exists(DameRutaCompendio()) Then
@@ -351,7 +351,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     .m_MenuCompararVersiones.Enabled = (Not bVisado And Not .bModoHistorico And Not .bModoVistatematica)
                 End If
 
-                If Not Constantes.TORNERA And Not .m_MenuDocumentacionFisica Is Nothing Then
+                If Not ComponentesDeServidor.Constantes.TORNERA And Not .m_MenuDocumentacionFisica Is Nothing Then
                     ' Red marks a document that has physical documentation.
                     If .ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.DocumentacionFisica) Then
                         .m_MenuDocumentacionFisica.EnabledLinkColor = Color.Red
@@ -361,14 +361,14 @@ Partial Public Class FormEstructuraDocumentalCode
                     .m_MenuDocumentacionFisica.Enabled = True
                 End If
 
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
                     Me.ComprobarMenuCFO()
                 End If
 
                 ' This is the final decision for m_MenuAniadirDirectorio and overrides whatever
                 ' the complete and incomplete branches above set. It is enabled only when the
                 ' document is visado and the user has the VisarDoc permission.
-                If Not Constantes.TORNERA AndAlso PermisosUsuario.TienePermisosPara(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.VisarDoc) And .ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.Visado) Then
+                If Not ComponentesDeServidor.Constantes.TORNERA AndAlso PermisosUsuario.TienePermisosPara(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.Visado) And .ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.Visado) Then
                     If Not (.m_MenuAniadirDirectorio Is Nothing) Then
                         .m_MenuAniadirDirectorio.Enabled = True
                     End If
@@ -377,7 +377,7 @@ Partial Public Class FormEstructuraDocumentalCode
                         .m_MenuAniadirDirectorio.Enabled = False
                     End If
                 End If
-                If Not Constantes.TORNERA And Not .m_MenuEnRevision Is Nothing Then
+                If Not ComponentesDeServidor.Constantes.TORNERA And Not .m_MenuEnRevision Is Nothing Then
                     ' Only complete documents that are not yet visado can be put under review. In
                     ' every other case the option and its picture are both turned off.
                     If bNodoCompleto AndAlso Not bVisado Then

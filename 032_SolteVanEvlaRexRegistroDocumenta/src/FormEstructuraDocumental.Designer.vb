@@ -20,11 +20,11 @@ Partial Public Class FormEstructuraDocumental
 
     Public WithEvents m_oContextMenu As Gui.Forms.WinXPContextMenuGroup
     Public WithEvents m_MenuCrearEstructuraBasica As Gui.Forms.WinXPContextMenuItem
-    Public WithEvents m_MenuEnvioCompleto As Gui.Forms.WinXPContextMenuItem
-    Public WithEvents m_MenuDeshacerRetencion As Gui.Forms.WinXPContextMenuItem
+    Public WithEvents m_MenuEnvioCompleto As New Gui.Forms.WinXPContextMenuItem
+    Public WithEvents m_MenuDeshacerRetencion As New Gui.Forms.WinXPContextMenuItem
     Public WithEvents m_MenuAniadirDirectorio As Gui.Forms.WinXPContextMenuItem
-    Public WithEvents m_MenuRetenerDocumento As Gui.Forms.WinXPContextMenuItem
-    Public WithEvents m_MenuVisadoUrgente As Gui.Forms.WinXPContextMenuItem
+    Public WithEvents m_MenuRetenerDocumento As New Gui.Forms.WinXPContextMenuItem
+    Public WithEvents m_MenuVisadoUrgente As New Gui.Forms.WinXPContextMenuItem
     Public WithEvents m_MenuGestionarDirectoriosFasesTemporales As Gui.Forms.WinXPContextMenuItem
     Public WithEvents m_MenuBorrarDirectorio As Gui.Forms.WinXPContextMenuItem
     Public WithEvents m_MenuBorrarDirectorioFaseTemporal As Gui.Forms.WinXPContextMenuItem

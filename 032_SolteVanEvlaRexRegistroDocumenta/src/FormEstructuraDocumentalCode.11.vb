@@ -49,7 +49,7 @@ Partial Public Class FormEstructuraDocumentalCode
                                  TipoAtributos.EstructuraIdTipoEstructura, _
                                  False, _
                                  GetType(TiposEstructuras), _
-                                 TiposEstructuras.DirectorioDocumento)
+                                 TiposEstructuras.Directorio)
 
 
             ' This has to run before the increment below, or the node would get the next counter
@@ -123,7 +123,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' Expands the parent so the new folder can be seen.
             oNodoSeleccionado.Expand()
 
-            AsignarAtributoANodo(oNodoNuevo, "IdTipoEstructura", TipoAtributos.EstructuraIdTipoEstructura, False, GetType(TiposEstructuras), TiposEstructuras.CarpetaDocumento)
+            AsignarAtributoANodo(oNodoNuevo, "IdTipoEstructura", TipoAtributos.EstructuraIdTipoEstructura, False, GetType(TiposEstructuras), TiposEstructuras.Directorio)
 
             AnhadirNodoAtributosDeEstructuraDirectorio(oNodoNuevo, drowDirectorio)
 
@@ -162,7 +162,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
             Dim iTipoTramitacionCFO As Integer
             ' The processing type is 1 only for a CFO title type. Every other title type gives 0.
-            If iTipoTituloDoc = TiposTitulosDocumentos.CFO Then iTipoTramitacionCFO = 1 Else iTipoTramitacionCFO = 0
+            If iTipoTituloDoc = TiposTitulosDocumentos.TrabajoSinProducto Then iTipoTramitacionCFO = 1 Else iTipoTramitacionCFO = 0
             Dim iIdObjetoAvisable As Integer = doc.iGetObjetoAvisable(Nothing, iIdObjetoWF)
             Dim sExpediente As String = m_frm.textBoxExpediente.Text
 
@@ -355,7 +355,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 ' 17/03/2005 - ENH38
                 If ObtenerValorAtributoEnNodo(oNodoNuevo, _
                                               TipoAtributos.DocumentoDeModicacionesDeDocumentacionPreviaVisada) = 0 _
-                    And Not ObtenerValorAtributoEnNodo(oNodoNuevo, TipoAtributos.IdVisadoTramite) = Constantes.tiposTramite.ModificacionPostAdm2018 Then
+                    And Not ObtenerValorAtributoEnNodo(oNodoNuevo, TipoAtributos.IdVisadoTramite) = ComponentesDeServidor.Constantes.tiposTramite.Normal Then
                     ' archivo_requerido is taken from the row only when the node is not a
                     ' modification of previously stamped documentation and its procedure is not
                     ' ModificacionPostAdm2018. In every other case it is 0. Both conditions are

@@ -38,7 +38,7 @@ Partial Public Class FormEstructuraDocumentalCode
         ' listViewDetalles is shown again.
         Try
 
-            If ObtenerValorAtributoEnNodo(otreeNodeFichero, TipoAtributos.TipoNodo) = Constantes.TipoNodo.Fichero Then
+            If ObtenerValorAtributoEnNodo(otreeNodeFichero, TipoAtributos.TipoNodo) = TipoNodo.Fichero Then
 
                 m_frm.groupArchivos.text = " Detalles "
 
@@ -176,8 +176,8 @@ Partial Public Class FormEstructuraDocumentalCode
     ''' or no new-model document.
     ''' </summary>
     Private Function ComprobarTipoExpedienteEnNuevoModelo() As String
-        Dim iIdtipogrupotematico As Constantes.tiposGrupostematicos
-        Dim iIdTipoTramitacionMunicipal As Constantes.tiposAutorizacionMunicipal
+        Dim iIdtipogrupotematico As ComponentesDeServidor.Constantes.tiposGrupostematicos
+        Dim iIdTipoTramitacionMunicipal As ComponentesDeServidor.Constantes.tiposAutorizacionMunicipal
         Dim iIdEncomendaExpedienteEncuestaTrabajoProfesional As Integer
         Dim strDescripcion As String = ""
 
@@ -229,18 +229,18 @@ Partial Public Class FormEstructuraDocumentalCode
                 Next
                 ' The description is cleared first, so a file without new-model documents
                 ' keeps an empty TipologiaTrabajo rather than an earlier value.
-                AsignarAtributoANodo(m_frm.treeEstructura.Nodes(0), "TipologiaTrabajo", Constantes.TipoAtributos.TipologiaTrabajo, True, GetType(String), "")
+                AsignarAtributoANodo(m_frm.treeEstructura.Nodes(0), "TipologiaTrabajo", TipoAtributos.TipologiaTrabajo, True, GetType(String), "")
 
                 If m_bHayDocumentosNuevoModelo = True Then
 
                     strDescripcion = DameTipoEncomenda(iIdtipogrupotematico, iIdTipoTramitacionMunicipal)
 
 
-                    AsignarAtributoANodo(m_frm.treeEstructura.Nodes(0), "IdGrupoObra", Constantes.TipoAtributos.IdTipoGrupoTematico, True, GetType(Short), iIdtipogrupotematico)
-                    AsignarAtributoANodo(m_frm.treeEstructura.Nodes(0), "TipologiaTrabajo", Constantes.TipoAtributos.TipologiaTrabajo, True, GetType(String), strDescripcion)
+                    AsignarAtributoANodo(m_frm.treeEstructura.Nodes(0), "IdGrupoObra", TipoAtributos.IdTipoGrupoTematico, True, GetType(Short), iIdtipogrupotematico)
+                    AsignarAtributoANodo(m_frm.treeEstructura.Nodes(0), "TipologiaTrabajo", TipoAtributos.TipologiaTrabajo, True, GetType(String), strDescripcion)
 
 
-                    AsignarAtributoANodo(m_frm.treeEstructura.Nodes(0), "IdDocEncomenda", Constantes.TipoAtributos.IdDocEncomenda, True, GetType(String), iIdEncomendaExpedienteEncuestaTrabajoProfesional)
+                    AsignarAtributoANodo(m_frm.treeEstructura.Nodes(0), "IdDocEncomenda", TipoAtributos.IdDocEncomenda, True, GetType(String), iIdEncomendaExpedienteEncuestaTrabajoProfesional)
 
                     m_frm.WinLinkLabeInfo.Text = strDescripcion
                     m_frm.WinLinkLabeInfo.LinkColor = Drawing.Color.Gray
@@ -275,7 +275,7 @@ Partial Public Class FormEstructuraDocumentalCode
     ''' tables in the current language. A missing id makes Select return no rows, and indexing
     ''' (0) then throws, which is logged and rethrown as LogSavedException.
     ''' </summary>
-    Private Function DameTipoEncomenda(ByVal iIdtipogrupotematico As Constantes.tiposGrupostematicos, ByVal iIdTipotramitacionMunicipal As Constantes.tiposAutorizacionMunicipal) As String
+    Private Function DameTipoEncomenda(ByVal iIdtipogrupotematico As ComponentesDeServidor.Constantes.tiposGrupostematicos, ByVal iIdTipotramitacionMunicipal As ComponentesDeServidor.Constantes.tiposAutorizacionMunicipal) As String
         Dim ds As New DataSet
         Dim oCache As CacheBDCliente
         Dim strDescripcion As String
@@ -444,7 +444,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
 
             ' Comprobado para la O.2678
-            If (ObtenerValorAtributoEnNodo(oTreeNodeArchivo, TipoAtributos.Visado) Or ObtenerValorAtributoEnNodo(oTreeNodeArchivo, TipoAtributos.ImportadaVersionProcedencia) Or Not TORNERA) AndAlso ObtenerValorAtributoEnNodo(oTreeNodeArchivo, TipoAtributos.TipoFirma) = Constantes.TiposFirma.FirmaEnTrafico Then
+            If (ObtenerValorAtributoEnNodo(oTreeNodeArchivo, TipoAtributos.Visado) Or ObtenerValorAtributoEnNodo(oTreeNodeArchivo, TipoAtributos.ImportadaVersionProcedencia) Or Not TORNERA) AndAlso ObtenerValorAtributoEnNodo(oTreeNodeArchivo, TipoAtributos.TipoFirma) = ComponentesDeServidor.Constantes.TiposFirma.PorFuera Then
                 ' The evaluated table is cached on the node, so the server file is read only
                 ' on the first selection of this node.
                 If ObtenerValorAtributoEnNodo(oTreeNodeArchivo, TipoAtributos.DatosFirmasEvaluadasArchivo) Is Nothing Then
@@ -463,7 +463,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     dTablaFirmas = firmasCert.GetCertificadosArchivoGenerico(strRutacomprobacionfirma)
                     ' The attribute is set even when the returned table is Nothing, so later
                     ' selections rely on the same check against Nothing.
-                    AsignarAtributoANodo(oTreeNodeArchivo, "DatosFirmasEvaluadasArchivo", Constantes.TipoAtributos.DatosFirmasEvaluadasArchivo, False, GetType(DataTable), dTablaFirmas)
+                    AsignarAtributoANodo(oTreeNodeArchivo, "DatosFirmasEvaluadasArchivo", TipoAtributos.DatosFirmasEvaluadasArchivo, False, GetType(DataTable), dTablaFirmas)
                     m_frm.Cursor = Cursors.Default
                 End If
 

@@ -108,7 +108,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     If Isnull(ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.TipologiaTrabajo)) <> "" Then
                         m_frm.LabelContenido.Visible = False
                         m_frm.WinLinkLabelTipoEncomenda.Visible = True
-                        m_frm.WinLinkLabelTipoEncomenda.LinkColor = ColorStringToRGB(ColoresDeUsuario.ColorLabel)
+                        m_frm.WinLinkLabelTipoEncomenda.LinkColor = Generic.ServiceComponents.Utilities.ColorStringToRGB(ColoresDeUsuario.ColorLabel)
 
                         '1=Inglés
                         m_frm.WinLinkLabelTipoEncomenda.Text = "Encomenda"
@@ -181,7 +181,7 @@ Partial Public Class FormEstructuraDocumentalCode
                             m_frm.WinLinkLabelTipoEncomenda.Text = "Encargo de:"
                         End If
                         m_frm.WinLinkLabelTipoEncomenda.Visible = True
-                        m_frm.WinLinkLabelTipoEncomenda.LinkColor = ColorStringToRGB(ColoresDeUsuario.ColorLabel)
+                        m_frm.WinLinkLabelTipoEncomenda.LinkColor = Generic.ServiceComponents.Utilities.ColorStringToRGB(ColoresDeUsuario.ColorLabel)
                         m_frm.WinLinkLabelTipoEncomenda.Font = m_FontBold
                         m_frm.WinLinkLabeInfo.LinkColor = Color.Gray
                         m_frm.WinLinkLabeInfo.Left = m_frm.WinLinkLabelTipoEncomenda.Left + m_frm.WinLinkLabelTipoEncomenda.Width + 4
@@ -233,7 +233,7 @@ Partial Public Class FormEstructuraDocumentalCode
                         m_frm.LabelContenido.Visible = False
                         ' Aligned 3 pixels to the right of the hidden content label.
                         m_frm.WinLinkLabeInfo.Left = m_frm.LabelContenido.Left + 3
-                        m_frm.WinLinkLabeInfo.LinkColor = ColorStringToRGB(ColoresDeUsuario.ColorLabel)
+                        m_frm.WinLinkLabeInfo.LinkColor = Generic.ServiceComponents.Utilities.ColorStringToRGB(ColoresDeUsuario.ColorLabel)
                         m_frm.WinLinkLabeInfo.LinkBehavior = LinkBehavior.AlwaysUnderline
                         m_frm.WinLinkLabeInfo.Text = ResourcesPool.GetString("Textcontenido")
                         m_frm.WinLinkLabelTipoEncomenda.Visible = False

@@ -241,8 +241,8 @@ Partial Public Class FormEstructuraDocumentalCode
                         End If
                         m_frm.textboxFechaVisado.Visible = m_frm.labelFechaVisado.Visible
 
-                        If m_frm.TextBoxFechaEntrada.Visible Then m_frm.TextBoxFechaEntrada.ChangeDisplayMode(DisplayModes.ViewOnly)
-                        If m_frm.textboxFechaVisado.Visible Then m_frm.textboxFechaVisado.ChangeDisplayMode(DisplayModes.ViewOnly)
+                        If m_frm.TextBoxFechaEntrada.Visible Then m_frm.TextBoxFechaEntrada.ChangeDisplayMode(DisplayModes.View)
+                        If m_frm.textboxFechaVisado.Visible Then m_frm.textboxFechaVisado.ChangeDisplayMode(DisplayModes.View)
                     End If
 
 
@@ -254,7 +254,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     m_frm.TextBoxInfoEstado.Left = m_frm.labelInfoDocumentoEstado.Left + m_frm.labelInfoDocumentoEstado.Width
                     m_frm.TextBoxInfoEstado.Text = DameEstadoDocumentoEnNodo(m_frm.treeEstructura.SelectedNode)
 
-                    m_frm.TextBoxInfoEstado.ChangeDisplayMode(DisplayModes.ViewOnly)
+                    m_frm.TextBoxInfoEstado.ChangeDisplayMode(DisplayModes.View)
 
                     m_frm.labelInfoDocumentoEstado.Text = ResourcesPool.GetString("Textestado")
 
@@ -273,7 +273,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     m_frm.labelInfoDocumentoEstado.Text = ResourcesPool.GetString("TextFirmasRequeridas")
                     m_frm.labelInfoDocumentoEstado.Width = CONST_ANCHO5_COLUMNA_LISTVIEW
                     m_frm.TextBoxInfoEstado.Left = m_frm.labelInfoDocumentoEstado.Left + m_frm.labelInfoDocumentoEstado.Width
-                    m_frm.TextBoxInfoEstado.ChangeDisplayMode(DisplayModes.ViewOnly)
+                    m_frm.TextBoxInfoEstado.ChangeDisplayMode(DisplayModes.View)
 
                     Dim iIdGrupoDocumental As Integer
                     ' The group id comes from the file's parent folder; any failure reading it
@@ -308,7 +308,7 @@ Partial Public Class FormEstructuraDocumentalCode
                             m_frm.TextBoxInfoEstado.Text = ""
                         End If
                     End If
-                    m_frm.TextBoxInfoEstado.ChangeDisplayMode(DisplayModes.ViewOnly)
+                    m_frm.TextBoxInfoEstado.ChangeDisplayMode(DisplayModes.View)
 
                     m_frm.labelFechaEntrada.Visible = False
                     m_frm.labelFechaVisado.Visible = False
@@ -322,7 +322,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     m_frm.labelInfoDocumentoEstado.Visible = True
                     m_frm.TextBoxInfoEstado.Text = ""
                     m_frm.TextBoxInfoEstado.Left = m_frm.labelInfoDocumentoEstado.Left + m_frm.labelInfoDocumentoEstado.Width
-                    m_frm.TextBoxInfoEstado.ChangeDisplayMode(DisplayModes.ViewOnly)
+                    m_frm.TextBoxInfoEstado.ChangeDisplayMode(DisplayModes.View)
                     ' The text box stays hidden for a project; its Left still anchors the link
                     ' label and the cadastre picture.
                     m_frm.TextBoxInfoEstado.Visible = False
@@ -375,7 +375,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     m_frm.labelInfoDocumentoEstado.Width = CONST_ANCHO5_COLUMNA_LISTVIEW
                     m_frm.labelInfoDocumentoEstado.Visible = True
                     m_frm.TextBoxInfoEstado.Left = m_frm.labelInfoDocumentoEstado.Left + m_frm.labelInfoDocumentoEstado.Width
-                    m_frm.TextBoxInfoEstado.ChangeDisplayMode(DisplayModes.ViewOnly)
+                    m_frm.TextBoxInfoEstado.ChangeDisplayMode(DisplayModes.View)
                     ' Required signatures are listed only for folders of the new document model
                     ' with a group id that is present and not empty. Most attributes come from the
                     ' folder itself, the agents from the enclosing document.

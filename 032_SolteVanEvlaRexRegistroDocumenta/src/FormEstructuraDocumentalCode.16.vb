@@ -39,7 +39,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 ' Retirado is checked before PreparadoParaRetirar, so a withdrawn document never
                 ' shows as ready to withdraw. Both modes give 25.
                 If ObtenerValorAtributoEnNodo(TNode, TipoAtributos.Retirado) Then
-                    If Not Constantes.TORNERA Then
+                    If Not ComponentesDeServidor.Constantes.TORNERA Then
                         IdEstado = DOCUMENTO_RETIRADO_INDEX 'de momento esta retirado
                     Else
                         IdEstado = DOCUMENTO_RETIRADO_INDEX 'de momento retirado
@@ -59,12 +59,12 @@ Partial Public Class FormEstructuraDocumentalCode
                         ' Select below.
                         IdEstado = 24
 
-                    ElseIf (Constantes.TORNERA And (ObtenerValorAtributoEnNodo(TNode, TipoAtributos.PendienteAprobadoTecnico))) Then
+                    ElseIf (ComponentesDeServidor.Constantes.TORNERA And (ObtenerValorAtributoEnNodo(TNode, TipoAtributos.PendienteAprobadoTecnico))) Then
                         ' 26 is the value of DOCUMENTO_CORREGIDO_ENVIO_CERRADO_INDEX, matched in
                         ' the Select below.
                         IdEstado = 26
 
-                    ElseIf ((Constantes.TORNERA _
+                    ElseIf ((ComponentesDeServidor.Constantes.TORNERA _
                                 And Not ObtenerValorAtributoEnNodo(TNode, TipoAtributos.PendienteAprobadoTecnico) _
                                 And Not ObtenerValorAtributoEnNodo(TNode, TipoAtributos.PendienteModificacionTecnica)) _
                             And ObtenerValorAtributoEnNodo(TNode, TipoAtributos.IdObjetoUnicoWorkflow) > 0) Then
@@ -95,13 +95,13 @@ Partial Public Class FormEstructuraDocumentalCode
                 Case DOCUMENTO_EDITABLE
                     Return Generic.Resources.ResourcesPool.GetString("TextEnvioAbierto")
                 Case DOCUMENTO_NO_EDITABLE
-                    If Constantes.TORNERA Then
+                    If ComponentesDeServidor.Constantes.TORNERA Then
                         Return Generic.Resources.ResourcesPool.GetString("TextPreparadoTorneRa")
                     Else
                         Return Generic.Resources.ResourcesPool.GetString("TextPendienteAprobadoTecnico")
                     End If
                 Case 2
-                    If Constantes.TORNERA Then
+                    If ComponentesDeServidor.Constantes.TORNERA Then
                         Return Generic.Resources.ResourcesPool.GetString("TextPendenteModificacionTecnicaEnvioAbierto")
                     Else
                         Return Generic.Resources.ResourcesPool.GetString("TextPendienteModificacionesTecnicas")
@@ -109,7 +109,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 Case DOCUMENTO_RETENIDO_ENVIO_CERRADO
                     Return Generic.Resources.ResourcesPool.GetString("TextPendenteModificacionTecnicaPreparadoTorneRa")
                 Case DOCUMENTO_CORREGIDO_ENVIO_CERRADO_INDEX
-                    If Constantes.TORNERA Then
+                    If ComponentesDeServidor.Constantes.TORNERA Then
                         Return Generic.Resources.ResourcesPool.GetString("TextEnviadoTorneRa")
                     Else
                         Return Generic.Resources.ResourcesPool.GetString("TextPendienteAprobadoTecnicoRet")
@@ -121,7 +121,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     ' later, so the value is returned when the function ends. In study mode the
                     ' next line overrides it.
                     DameEstadoDocumentoEnNodo = Generic.Resources.ResourcesPool.GetString("TextAprobadoTecnico")
-                    If Constantes.TORNERA Then
+                    If ComponentesDeServidor.Constantes.TORNERA Then
                         DameEstadoDocumentoEnNodo = Generic.Resources.ResourcesPool.GetString("TextAprobadoTecnicoPendienteRetirar")
                     End If
                 Case 25
@@ -256,7 +256,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' closed submission as 26.
             AsignarAtributoANodo(oNodeTmp, "Id_Expediente", TipoAtributos.IdObjetoUnicoWorkflow, True, GetType(Boolean), dRowViewDocumentos("Id_Objeto_Unico_Workflow"))
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
 
 
                 ' En_Revision is only attached outside study mode.
@@ -264,18 +264,18 @@ Partial Public Class FormEstructuraDocumentalCode
                                      dRowViewDocumentos("En_Revision"))
             End If
             'Estado de documento:
-            If dTableEstados.Select("id_Documento=" & iIdDocumento.ToString & " And id_Estado_Documento=" & Estados_Documento.Visado).GetLength(0) > 0 OrElse Not dRowViewDocumentos("fecha_visado") Is DBNull.Value Then
+            If dTableEstados.Select("id_Documento=" & iIdDocumento.ToString & " And id_Estado_Documento=" & ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Visado).GetLength(0) > 0 OrElse Not dRowViewDocumentos("fecha_visado") Is DBNull.Value Then
                 AsignarAtributoANodo(oNodeTmp, "Visado", TipoAtributos.Visado, True, GetType(Boolean), True)
             Else
-                If dTableEstados.Select("id_Documento=" & iIdDocumento.ToString & " And id_Estado_Documento=" & Estados_Documento.Presentado).GetLength(0) > 0 Then
+                If dTableEstados.Select("id_Documento=" & iIdDocumento.ToString & " And id_Estado_Documento=" & ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Entregado).GetLength(0) > 0 Then
                     AsignarAtributoANodo(oNodeTmp, "Visado", TipoAtributos.Visado, True, GetType(Boolean), False)
                 End If
                 ' The pending flags are only ever set True, never False. When no matching state
                 ' row exists, the attribute stays unset.
-                If dTableEstados.Select("id_Documento=" & iIdDocumento.ToString & " And id_Estado_Documento=" & Estados_Documento.PendienteModificacionTecnica).GetLength(0) > 0 Then
+                If dTableEstados.Select("id_Documento=" & iIdDocumento.ToString & " And id_Estado_Documento=" & ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PendienteModificacionTecnica).GetLength(0) > 0 Then
                     AsignarAtributoANodo(oNodeTmp, "Visado", TipoAtributos.PendienteModificacionTecnica, True, GetType(Boolean), True)
                 End If
-                If dTableEstados.Select("id_Documento=" & iIdDocumento.ToString & " And id_Estado_Documento=" & Estados_Documento.PendienteAprobadoTecnico).GetLength(0) > 0 Then
+                If dTableEstados.Select("id_Documento=" & iIdDocumento.ToString & " And id_Estado_Documento=" & ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PendienteAprobadoTecnico).GetLength(0) > 0 Then
                     AsignarAtributoANodo(oNodeTmp, "Visado", TipoAtributos.PendienteAprobadoTecnico, True, GetType(Boolean), True)
                 End If
             End If
@@ -295,7 +295,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 AsignarAtributoANodo(oNodeTmp, "Visado", TipoAtributos.PreparadoParaRetirar, True, GetType(Boolean), False)
             End If
 
-            If dTableEstados.Select("id_Documento=" & iIdDocumento.ToString & " And id_Estado_Documento=" & Estados_Documento.Retirado).GetLength(0) > 0 Then
+            If dTableEstados.Select("id_Documento=" & iIdDocumento.ToString & " And id_Estado_Documento=" & ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Retirado).GetLength(0) > 0 Then
                 AsignarAtributoANodo(oNodeTmp, "Visado", TipoAtributos.Retirado, True, GetType(Boolean), True)
 
             Else
@@ -309,7 +309,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 AsignarAtributoANodo(oNodeTmp, "Incidencias", TipoAtributos.Incidencias, False, GetType(Boolean), False)
             End If
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 ' When the table is Nothing or has no row for this document, the flag is False. In
                 ' study mode the attribute is never set.
                 If Not dTableDocumentacionFisica Is Nothing AndAlso dTableDocumentacionFisica.Select("Doc = " & iIdDocumento.ToString).GetLength(0) > 0 Then

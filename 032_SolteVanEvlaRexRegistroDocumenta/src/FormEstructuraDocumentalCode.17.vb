@@ -55,7 +55,7 @@ Partial Public Class FormEstructuraDocumentalCode
             For Each oRowRama In m_frm.m_dSetTipos.Tables("tipos_tp_ramas").Rows
                 ' GestionAparatos is excluded here and handled in the loop below. An
                 ' iIdTipoRama of 0 means all branch types.
-                If oRowRama("id_tipo_rama") <> ComponentesDeServidor.Constantes.TiposRamas.GestionAparatos And (iIdTipoRama = 0 Or oRowRama("id_tipo_rama") = iIdTipoRama) Then
+                If oRowRama("id_tipo_rama") <> ComponentesDeServidor.Constantes.TiposRamas.Instalaciones And (iIdTipoRama = 0 Or oRowRama("id_tipo_rama") = iIdTipoRama) Then
                     Dim oRowsAgrupaciones() As DataRow = oTableRamas.Select("id_tipo_rama=" & oRowRama("id_tipo_rama"))
 
                     If oRowsAgrupaciones.GetLength(0) > 0 Then
@@ -116,7 +116,7 @@ Partial Public Class FormEstructuraDocumentalCode
             For Each oRowRama In oTableRamas.Rows
                 ' iIdTipoRama compared with Nothing is a comparison with 0, so with no filter
                 ' every GestionAparatos branch is added.
-                If (oRowRama("id_tipo_rama") = ComponentesDeServidor.Constantes.TiposRamas.GestionAparatos And (iIdTipoRama = Nothing Or (oRowRama("id_tipo_rama") = iIdTipoRama And oRowRama("id_rama") = iIdRama))) Then
+                If (oRowRama("id_tipo_rama") = ComponentesDeServidor.Constantes.TiposRamas.Instalaciones And (iIdTipoRama = Nothing Or (oRowRama("id_tipo_rama") = iIdTipoRama And oRowRama("id_rama") = iIdRama))) Then
                     If iIdRama = 0 Then
                         Dim oRowsDocumentos() As DataRow = m_dSetExpediente.Tables("TpRamasDocumentos").Select("id_rama=" & oRowRama("id_rama"))
                         oNodoSeccion = oNodeExp.Nodes.Add(oRowsDocumentos(0)("titulo").ToString)
@@ -176,7 +176,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' row, in branch type order.
             dt = dvRamas.ToTable(True, "Nombre_Rama", "id_version", "id_rama", "id_tipo_rama")
             For Each oRow In dt.Rows
-                If oRow("id_tipo_rama") = ComponentesDeServidor.Constantes.TiposRamas.GestionAparatos Then
+                If oRow("id_tipo_rama") = ComponentesDeServidor.Constantes.TiposRamas.Instalaciones Then
                     oRowsDocumentos = m_dSetExpediente.Tables("TpRamasDocumentos").Select("id_rama=" & oRow("id_rama"))
                     oNodoRaiz = oNodeExp.Nodes.Add(oRowsDocumentos(0)("titulo").ToString)
                 Else

@@ -300,7 +300,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' Outside the initial XML load, the file is inserted as a sibling at the selected
             ' node's index. This pushes the selected node down one place. Attributes are then
             ' inherited from the shared parent, not from the selected node.
-            If Not iIdTipoAccion = TiposAcciones.AniadirEstructura Then
+            If Not iIdTipoAccion = TiposAcciones.Agregar Then
 
                 ' DOCUMENTACION ASOCIADA A LA SECCION Y DOCUMENTACIÓN TEMÁTICA (Secciones y directorios)
                 oNodoHijo = oNodoSeleccionado.Parent.Nodes.Insert(oNodoSeleccionado.Index, _
@@ -312,7 +312,7 @@ Partial Public Class FormEstructuraDocumentalCode
             End If
 
             'Tratamiento para pasar los atributos del padre si procede
-            If iIdTipoAccion = TiposAcciones.AniadirEstructura Then
+            If iIdTipoAccion = TiposAcciones.Agregar Then
                 'Genera la estructura de carga inicial
                 colAtributos = oNodoSeleccionado.Tag
             Else
@@ -331,14 +331,14 @@ Partial Public Class FormEstructuraDocumentalCode
             End If
 
             'Si lo estamos leyendo del XML tratamiento como fichero
-            If iIdTipoAccion = TiposAcciones.AniadirEstructura Then AsignarAtributoANodo(oNodoHijo, "EstructuraDocumentalIdEstructura", TipoAtributos.EstructuraIdEstructura, _
+            If iIdTipoAccion = TiposAcciones.Agregar Then AsignarAtributoANodo(oNodoHijo, "EstructuraDocumentalIdEstructura", TipoAtributos.EstructuraIdEstructura, _
                                                                                          False, GetType(Integer), Nothing)
 
             AsignarAtributoANodo(oNodoHijo, "RutaFichero", TipoAtributos.ArchivoRutaCliente, _
                                  False, GetType(String), sNombreFileOrigen)
 
             ' Every action except EliminarFichero marks the file to be uploaded.
-            If Not iIdTipoAccion = TiposAcciones.EliminarFichero Then
+            If Not iIdTipoAccion = TiposAcciones.Eliminar Then
                 AsignarAtributoANodo(oNodoHijo, "SubirAServidor", TipoAtributos.ArchivoSubirAServidor, _
                                  False, GetType(Boolean), True)
 
@@ -370,7 +370,7 @@ Partial Public Class FormEstructuraDocumentalCode
             m_iContadorNodos += 1
             AsignarAtributoANodo(oNodoHijo, "TipoDeNodo", TipoAtributos.TipoNodo, _
                                  False, GetType(TipoNodo), TipoNodo.Fichero)
-            AsignarAtributoANodo(oNodoHijo, "IdTipoEstructura", TipoAtributos.EstructuraIdTipoEstructura, False, GetType(ComponentesDeServidor.RegistroDocumental.TiposEstructuras), ComponentesDeServidor.RegistroDocumental.TiposEstructuras.AsociadasSeccion)
+            AsignarAtributoANodo(oNodoHijo, "IdTipoEstructura", TipoAtributos.EstructuraIdTipoEstructura, False, GetType(ComponentesDeServidor.RegistroDocumental.TiposEstructuras), ComponentesDeServidor.RegistroDocumental.TiposEstructuras.Directorio)
             AsignarAtributoANodo(oNodoHijo, "FechaInicial", TipoAtributos.EstructuraFechaInicial, False, GetType(Date), Now)
 
             'Pongo aquí la comprobación para poder incluir la firma
@@ -406,7 +406,7 @@ Partial Public Class FormEstructuraDocumentalCode
             AsignarAtributoANodo(oNodoHijo, "IdTipoAccion", TipoAtributos.IdTipoAccion, _
                                  False, GetType(Integer), iIdTipoAccion)
             AsignarAtributoANodo(oNodoHijo, "Forecolor", TipoAtributos.ForeColor, False, GetType(Color()), m_colorNodoNormal)
-            AsignarAtributoANodo(oNodoHijo, "EstatusTraza", TipoAtributos.EstatusTraza, False, GetType(ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Nuevo)
+            AsignarAtributoANodo(oNodoHijo, "EstatusTraza", TipoAtributos.EstatusTraza, False, GetType(ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Anhadida)
 
 
             'si es un fichero y estamos en una fase temporal añadimos el id de la fase, hay que hacerlo

@@ -283,7 +283,7 @@ Partial Public Class FormEstructuraDocumentalCode
                             End If
 
 
-                        Case TiposEstructuras.CarpetaGD
+                        Case TiposEstructuras.Directorio
 
                             newNode = oNodo.Nodes.Add(oRow("titulo"))
                             oTipoNodo = TipoNodo.Directorio
@@ -329,7 +329,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                                     Dim oDataTableAcciones As DataTable
 
-                                    oDataTableAcciones = oEstructuraesDocumental.DameAccionesDeEstructura(CInt(oRow.Item("id_estructura")), SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.RegenerarDoc).Tables(0)
+                                    oDataTableAcciones = oEstructuraesDocumental.DameAccionesDeEstructura(CInt(oRow.Item("id_estructura")), SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Restaurar).Tables(0)
 
                                     If oDataTableAcciones.Rows.Count > 0 Then
                                         'Hay que traerse todos los nodos cuya estructura previa sea la de oRow
@@ -360,14 +360,14 @@ Partial Public Class FormEstructuraDocumentalCode
                             newNode.ForeColor = m_colorNodoFichero
 
 
-                        Case TiposEstructuras.PRF
+                        Case TiposEstructuras.Fichero
 
                             newNode = oNodo.Nodes.Add(oRow("titulo"))
                             oTipoNodo = TipoNodo.Fichero
                             newNode.ForeColor = m_colorNodoFichero
                             newNode.BackColor = m_colorFondoNodoBasico
 
-                        Case TiposEstructuras.Carpeta
+                        Case TiposEstructuras.Directorio
 
                             ' A numeric title is a delivery timestamp. If formatting throws,
                             ' for example on a title shorter than 12 characters,

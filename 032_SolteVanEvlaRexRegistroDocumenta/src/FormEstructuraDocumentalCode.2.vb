@@ -27,7 +27,7 @@ Partial Public Class FormEstructuraDocumentalCode
     ''' Converting through a short date string drops the time part. At 15:30 on a given day this
     ''' gives midnight at the start of the next day.
     ''' </summary>
-    Dim m_dtFechaFiltroDocTematica As Date = Now.AddDays(1).ToShortDateString
+    Friend m_dtFechaFiltroDocTematica As Date = Now.AddDays(1).ToShortDateString
 
     ''' <summary>
     ''' Bitmaps are added to ImageListIconos in this order. Each name becomes an image key and its
@@ -83,7 +83,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
             ' In TORNERA mode the full load is deferred to FormEstructuraDocumental_Load,
             ' and only the context menu is built here.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 OnLoad(True)
             Else
                 BuildContextMenu()
@@ -170,7 +170,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 m_frm.listViewDetalles.Refresh()
 
                 '28/09/2016
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
 
                     '09/11/2007
                     If Not PermisosUsuario.TienePermisosEdicionDelegacion(m_frm.textBoxExpedienteArchivo.Text) Then
@@ -194,7 +194,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                 InsertarColumnasFechasVigenciaCertificado()
 
-                If Constantes.TORNERA Then
+                If ComponentesDeServidor.Constantes.TORNERA Then
 
                     If Not ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
                         m_frm.WinLinkLabelTipoEncomenda.Font = m_FontNormal
@@ -284,7 +284,7 @@ Partial Public Class FormEstructuraDocumentalCode
             m_frm.treeEstructura.Refresh()
 
             ' This is where the load deferred by the constructor runs in TORNERA mode.
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 OnLoad(True)
             End If
 
@@ -397,7 +397,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' complete. When it is missing, only an error is shown, with a different message per
             ' mode, and loading continues.
             If Not m_frm.m_dSetTipos.Tables("TIPOS_Grupos_documentales_documentacion").Columns.Contains("Permite_anexar_archivos") Then
-                If Constantes.TORNERA Then
+                If ComponentesDeServidor.Constantes.TORNERA Then
                     WinMsgForm.ShowError(ResourcesPool.GetString("TextMessageFaltanTipos"))
                 Else
                     WinMsgForm.ShowError(ResourcesPool.GetString("TextMessageFaltanTiposCX"))

@@ -238,14 +238,14 @@ Partial Public Class FormEstructuraDocumentalCode
                             oNodotmp.ForeColor = m_colorNodoEstructuraImportada
                             AsignarAtributoANodo(oNodotmp, "EstatusTraza", TipoAtributos.EstatusTraza, _
                             False, GetType(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), _
-                            SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.EstructuraImportada)
+                            SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Importada)
 
                         Else '=> Esta estructura con nodos ficheros no importados en su última versión y presencia en dataset de acciones sobre estructura activa como estructura original
                             '------------------------------------------------------------------------------------------------------------
                             oNodotmp.ForeColor = m_colorNodoEstructuraSustituyendoImportada
                             AsignarAtributoANodo(oNodotmp, "EstatusTraza", TipoAtributos.EstatusTraza, _
                             False, GetType(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), _
-                            SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.EstructuraSustituyendoImportada)
+                            SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.SustituyendoImportada)
 
 
                         End If
@@ -255,14 +255,14 @@ Partial Public Class FormEstructuraDocumentalCode
                         ' below.
                         AsignarAtributoANodo(oNodotmp, "EstatusTraza", TipoAtributos.EstatusTraza, _
                             False, GetType(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), _
-                            SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.EstructuraOriginal)
+                            SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Importada)
 
                     End If
 
                 Else 'Estructura con estado Visado original
                     AsignarAtributoANodo(oNodotmp, "EstatusTraza", TipoAtributos.EstatusTraza, _
                         False, GetType(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), _
-                        SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.EstructuraVisadaOriginal)
+                        SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Tramitada)
                 End If
 
                 ' Later steps overwrite ForeColor in this order: the trace colour above, this
@@ -307,7 +307,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     If ObtenerValorAtributoEnNodo(oNodotmp, TipoAtributos.EnvioCompleto) = 0 Then
 
                         If Not drowActual("Fecha_Final") Is DBNull.Value Then
-                            If dviewAcciones(iFichero).Row("id_tipo_accion") = SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Excluir_Estructura Then
+                            If dviewAcciones(iFichero).Row("id_tipo_accion") = SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Excluir Then
                                 ' Exclusion and replacement only recolour a structure that has
                                 ' a Fecha_Final; without one it keeps its earlier colour and
                                 ' status. If several current actions match, the last one in
@@ -316,14 +316,14 @@ Partial Public Class FormEstructuraDocumentalCode
 
                                 AsignarAtributoANodo(oNodotmp, "EstatusTraza", TipoAtributos.EstatusTraza, _
                                 False, GetType(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), _
-                                SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.EstructuraExcluida)
+                                SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Excluida)
 
-                            ElseIf dviewAcciones(iFichero).Row("id_tipo_accion") = SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Sustituir_Estructura Then
+                            ElseIf dviewAcciones(iFichero).Row("id_tipo_accion") = SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Sustituir Then
                                 oNodotmp.ForeColor = m_colorNodoEstructuraQueSustituyoImportadaEnAnteriorEntregaYEstaExcluidaTrasRestaurarImportadaEnActualEntrega
 
                                 AsignarAtributoANodo(oNodotmp, "EstatusTraza", TipoAtributos.EstatusTraza, _
                                 False, GetType(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), _
-                                SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.EstructuraQueSustituyoImportadaEnAnteriorEntregaYEstaExcluidaTrasRestaurarImportadaEnActualEntrega)
+                                SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Sustituyo_Importada_En_Anterior_Entrega_Y_Ahora_Esta_Excluida_Tras_Restaurar_Importada_En_Actual_Entrega)
 
                             Else
                                 '=====> 04/07/2007 Incorporado Restaurar_Estructura no implica marcar el nodo con un color
@@ -353,13 +353,13 @@ Partial Public Class FormEstructuraDocumentalCode
                 For iFichero = 0 To dviewAcciones.Count - 1
                     If ObtenerValorAtributoEnNodo(oNodotmp, TipoAtributos.EnvioCompleto) = 0 Then
                         If Not drowActual("Fecha_Final") Is DBNull.Value Then
-                            If dviewAcciones(iFichero).Row("id_tipo_accion") = SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Sustituir_Estructura Then
+                            If dviewAcciones(iFichero).Row("id_tipo_accion") = SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Sustituir Then
                                 ' Runs after the current-action loop, so a structure replaced
                                 ' by another ends with this colour and status even if one of
                                 ' its own actions had set a different one.
                                 oNodotmp.ForeColor = m_colorNodoEstructuraSustituida
 
-                                AsignarAtributoANodo(oNodotmp, "EstatusTraza", TipoAtributos.EstatusTraza, False, GetType(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.EstructuraSustituida)
+                                AsignarAtributoANodo(oNodotmp, "EstatusTraza", TipoAtributos.EstatusTraza, False, GetType(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Sustituida)
 
                             End If
                         End If
@@ -380,7 +380,7 @@ Partial Public Class FormEstructuraDocumentalCode
                             oNodotmp.ForeColor = m_colorNodoEstructuraQueSustituyoImportadaEnAnteriorEntregaYEstaExcluidaTrasRestaurarImportadaEnActualEntrega
                             AsignarAtributoANodo(oNodotmp, "EstatusTraza", TipoAtributos.EstatusTraza, _
                             False, GetType(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), _
-                            SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.EstructuraQueSustituyoImportadaEnAnteriorEntregaYEstaExcluidaTrasRestaurarImportadaEnActualEntrega)
+                            SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Sustituyo_Importada_En_Anterior_Entrega_Y_Ahora_Esta_Excluida_Tras_Restaurar_Importada_En_Actual_Entrega)
 
                         End If
                     End If
@@ -482,7 +482,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     ' element decide the type. With none of them, the type is Ninguno and
                     ' DatosFirmasArchivo is Nothing, whatever the current certificates are.
                     AsignarAtributoANodo(oNodoTmp, "TipoFirma", TipoAtributos.TipoFirma, False, _
-                          GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.FirmaBaseDeDatos)
+                          GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.PorFuera)
                     AsignarAtributoANodo(oNodoTmp, "DatosFirmasArchivo", TipoAtributos.DatosFirmasArchivo, False, GetType(DataTable), dtDatosFirmasArchivo)
 
                 Else
@@ -495,12 +495,12 @@ Partial Public Class FormEstructuraDocumentalCode
                     If Not dviewCertFirmaNuevos Is Nothing AndAlso dviewCertFirmaNuevos.Count > 0 Then
                         dtDatosFirmasArchivo = Me.CreaTablaFirmasDesdeBd(dviewCertFirmaNuevos)
                         AsignarAtributoANodo(oNodoTmp, "TipoFirma", TipoAtributos.TipoFirma, False, _
-                               GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.FirmaArchivo)
+                               GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.PorDentro)
                         AsignarAtributoANodo(oNodoTmp, "DatosFirmasArchivo", TipoAtributos.DatosFirmasArchivo, False, GetType(DataTable), dtDatosFirmasArchivo)
 
                     Else
                         AsignarAtributoANodo(oNodoTmp, "TipoFirma", TipoAtributos.TipoFirma, False, _
-                               GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.Ninguno)
+                               GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.Ninguna)
                         AsignarAtributoANodo(oNodoTmp, "DatosFirmasArchivo", TipoAtributos.DatosFirmasArchivo, False, GetType(DataTable), Nothing)
 
                     End If
@@ -549,10 +549,10 @@ Partial Public Class FormEstructuraDocumentalCode
 
             If Not dtFirmas Is Nothing AndAlso dtFirmas.Rows.Count > 0 Then
                 AsignarAtributoANodo(oNodoFichero, "TipoFirma", TipoAtributos.TipoFirma, False, _
-                     GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.FirmaArchivo)
+                     GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.PorDentro)
             Else
                 AsignarAtributoANodo(oNodoFichero, "TipoFirma", TipoAtributos.TipoFirma, False, _
-                    GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.Ninguno)
+                    GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.Ninguna)
             End If
 
         Catch ex As LogSavedException
@@ -596,11 +596,11 @@ Partial Public Class FormEstructuraDocumentalCode
 
                 dtDatosFirmasArchivo = Me.CreaTablaFirmasDesdeArchivo(dtDatosCertificadosArchivo)
                 AsignarAtributoANodo(oNodoNuevo, "TipoFirma", TipoAtributos.TipoFirma, False, _
-                       GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.FirmaArchivo)
+                       GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.PorDentro)
                 AsignarAtributoANodo(oNodoNuevo, "DatosFirmasArchivo", TipoAtributos.DatosFirmasArchivo, False, GetType(DataTable), dtDatosFirmasArchivo)
             Else
                 AsignarAtributoANodo(oNodoNuevo, "TipoFirma", TipoAtributos.TipoFirma, False, _
-                      GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.Ninguno)
+                      GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.Ninguna)
                 AsignarAtributoANodo(oNodoNuevo, "DatosFirmasArchivo", TipoAtributos.DatosFirmasArchivo, False, GetType(DataTable), Nothing)
             End If
 

@@ -78,7 +78,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' callers see a single exception type.
             Throw ex
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         Finally
         End Try
@@ -136,7 +136,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         Finally
         End Try
@@ -162,7 +162,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         Finally
             ' Return has already evaluated the table before Finally runs, so clearing the
@@ -245,7 +245,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 AsignarAtributoANodo(oNodoTmp, "DirectorioProporcionTamanhoArchivos", TipoAtributos.DirectorioProporcionTamanhoArchivos, True, GetType(System.Double), 1)
             End If
             'Segun el tipo de certificado
-            If Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(ObtenerValorAtributoEnNodo(oNodoTmp, TipoAtributos.IdTipoTituloDocumento)) Then
+            If ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(ObtenerValorAtributoEnNodo(oNodoTmp, TipoAtributos.IdTipoTituloDocumento)) Then
                 ' Only the first matching row is used.
                 dr = m_frm.m_dSetTipos.Tables("Tipos_Grupos_Documentales_Documentacion").Select(" Id_documentacion= " & iIdDocumentacion)
                 If dr.GetLength(0) > 0 Then
@@ -257,7 +257,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Catch oEx As LogSavedException
             Throw oEx
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
     End Sub
@@ -309,7 +309,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
         ' The Integer becomes the Boolean result: -1 gives True and 0 gives False.
@@ -360,7 +360,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                 ' The confirmation message is not shown when TORNERA is set; the rest
                 ' of the save runs the same either way.
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
                     WinMsgForm.ShowMsg(ResourcesPool.GetString(KEY_MENSAJE_GUARDAR_OK))
                 End If
 
@@ -382,7 +382,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Catch errorImprevisto As LogSavedException
             Throw errorImprevisto
         Catch ex As Exception
-            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         Finally
             ' The cursor is restored in Finally, so it also resets when the save throws.

@@ -98,7 +98,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                     Continue For
                 End If
-                If ObtenerValorAtributoEnNodo(nodoFichero, TipoAtributos.Formato) = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.TratamientoFormatoDocumento.Electronico Then
+                If ObtenerValorAtributoEnNodo(nodoFichero, TipoAtributos.Formato) = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.TratamientoFormatoDocumento.Digital Then
                     Dim nodoFormato As TreeNode
                     nodoFormato = nodoFichero
                     ' Walks up to the case-file node, so the file node must be a
@@ -376,7 +376,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 ' Both file structure types go to GenerarXMLFichero. Any other non-directory
                 ' structure is transparent, and its children's XML is returned without a
                 ' wrapping element.
-                If tipoEstructura = TiposEstructuras.udFichero OrElse tipoEstructura = TiposEstructuras.udFicheroAdministrativo Then
+                If tipoEstructura = TiposEstructuras.Fichero OrElse tipoEstructura = TiposEstructuras.FicheroBasico Then
                     GenerarXMLEstructuras = m_frm.GenerarXMLFichero(oNodo)
                 Else
 

@@ -98,8 +98,8 @@ Partial Public Class FormEstructuraDocumentalCode
             Dim oTipoFirma As Object = ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.TipoFirma)
             ' A missing signature type is treated as client-side signing. The new-signatures
             ' attribute is only added for the other types.
-            If oTipoFirma Is Nothing OrElse oTipoFirma = TiposFirma.FirmaEnCliente Then
-                sCabeceraFich += " TIPOFIRMA=""" & TiposFirma.FirmaEnCliente & """"
+            If oTipoFirma Is Nothing OrElse oTipoFirma = TiposFirma.PorFuera Then
+                sCabeceraFich += " TIPOFIRMA=""" & TiposFirma.PorFuera & """"
             Else
                 If Not ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado) Is Nothing Then
                     If Not ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado) Is DBNull.Value Then

@@ -165,17 +165,17 @@ Partial Public Class FormEstructuraDocumentalCode
             ' Items in process and items deleted in this version both read as excluded. Any status
             ' not listed here, including none, reads as processed.
             Select Case EstatusTraza
-                Case Constantes.EstatusTraza.Anhadido
+                Case ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Anhadida
                     Return ResourcesPool.GetString("TextAnhadido")
-                Case Constantes.EstatusTraza.ImportadoVersionAnterior
+                Case ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Importada
                     Return ResourcesPool.GetString("TextImportadoVersionAnterior")
-                Case Constantes.EstatusTraza.SustituyeImportadoVersionAct
+                Case ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.SustituyendoImportada
                     Return ResourcesPool.GetString("TextSustituyeImportado")
-                Case Constantes.EstatusTraza.SustituidoEnVersionActual
+                Case ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Sustituida
                     Return ResourcesPool.GetString("TextSustituido")
-                Case Constantes.EstatusTraza.ExpedienteEnTramitacion
+                Case ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Tramitada
                     Return ResourcesPool.GetString("TextExcluido")
-                Case Constantes.EstatusTraza.BorradoEnVersionActual
+                Case ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Excluida
                     Return ResourcesPool.GetString("TextExcluido")
                 Case Else
                     Return ResourcesPool.GetString("Texttramitado")
@@ -306,7 +306,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 oAtributoVerificadoIncorrecto = New AtributoEstructuraDocumental
                 oAtributoVerificadoIncorrecto.TipoDeAtributo = TipoAtributos.ArchivoEstatusVerificado
                 oAtributoVerificadoIncorrecto.TipoValor = GetType(TiposEstadoVerificado)
-                oAtributoVerificadoIncorrecto.Valor = TiposEstadoVerificado.Incorrecto
+                oAtributoVerificadoIncorrecto.Valor = TiposEstadoVerificado.Revisado
                 oAtributoVerificadoIncorrecto.Nombre = "Verificado"
                 oAtributoVerificadoIncorrecto.Heredable = True
                 AsignarAtributoANodo(oAtributoVerificadoIncorrecto, oNodoActual)
@@ -362,7 +362,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' This forces the control and its handle to exist before its properties are set, even
             ' while the panel is still hidden.
             m_frm.ProgressBarWorking.CreateControl()
-            m_frm.ProgressBarWorking.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Stepped
+            m_frm.ProgressBarWorking.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Sequential
             m_frm.ProgressBarWorking.BorderStyle = BorderStyle.None
 
             ' The step count is capped at NSTEPS. For example, 250 items give 40 steps and 12 give

@@ -59,7 +59,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                 ' Only final-work certificates go through this warning. When it returns False,
                 ' none of the later checks run and 0 is returned.
-                If Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(CInt(ObtenerValorAtributoEnNodo(atnDocumento, TipoAtributos.IdTipoTituloDocumento))) = True Then
+                If ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(CInt(ObtenerValorAtributoEnNodo(atnDocumento, TipoAtributos.IdTipoTituloDocumento))) = True Then
                     Dim iIdGrupoDocumental As Integer = DameIdGrupoDocumentalDeNodosCarpetasEnNodoDocumento(m_frm.treeEstructura.SelectedNode)
                     bEncontrada = AdvertirFuncionesNoInformadas(atnDocumento, iIdGrupoDocumental, TOP_MINIMO_LISTVIEWDETALLES)
                 End If
@@ -613,7 +613,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' And does not short-circuit, so the confirmation is shown even when no node is
             ' selected. Nothing further happens in that case.
             If Not atnDocumento Is Nothing And WinMsgForm.ShowQuestion("¿Está seguro de anular retención?", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
-                bCandado = docDocumento.ComprobarEstados(m_frm.m_iIdExpediente, CType(ObtenerValorAtributoEnNodo(atnDocumento, TipoAtributos.IdDocumento), Integer), Global.SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Candado)
+                bCandado = docDocumento.ComprobarEstados(m_frm.m_iIdExpediente, CType(ObtenerValorAtributoEnNodo(atnDocumento, TipoAtributos.IdDocumento), Integer), Global.SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Retenido)
                 If bCandado Then
                     m_frm.Cursor = Cursors.WaitCursor
                     ' The tree is reloaded afterwards so the node reflects the state stored on

@@ -499,7 +499,7 @@ Partial Public Class FormEstructuraDocumentalCode
                         formCertCliente = New Seguridad.FormCertificadosCliente(id_expediente, id_documento, dTableFuncionesCarpetasAFirmar, bCarpetaAEnviarTortafen, bFirmasDeCliente)
 
                     Else
-                        formCertCliente = New Seguridad.FormCertificadosCliente(id_expediente, id_documento, dSetCol, bEsTipoFicheroFirmadoPorTodos)
+                        formCertCliente = New Seguridad.FormCertificadosCliente(id_expediente, id_documento, dSetCol)
                     End If
 
                     formCertCliente.ChangeLanguage(ResourcesPool.Manager)

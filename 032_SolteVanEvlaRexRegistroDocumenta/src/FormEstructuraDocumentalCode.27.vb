@@ -325,7 +325,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Try
             sRutaArchivo = sDameRutaFichero(oNodoFichero)
             ' Files whose format is not Atributos are skipped and get no result in dtArchivos.
-            If ObtenerValorAtributoEnNodo(oNodoFichero, TipoAtributos.Formato) = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.TratamientoFormatoDocumento.Atributos Then
+            If ObtenerValorAtributoEnNodo(oNodoFichero, TipoAtributos.Formato) = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.TratamientoFormatoDocumento.Digital Then
                 ' 1.- Existe el archivo?
                 If IO.File.Exists(sRutaArchivo) Then
                     ' 2.- El archivo está en uso?
@@ -381,12 +381,12 @@ Partial Public Class FormEstructuraDocumentalCode
                                         ' NoFirmadoArchivoNoProtegido. A successful signature
                                         ' writes no Resultado_Firma, so the row keeps the value it
                                         ' already had.
-                                        dtArchivos.Select("Id_Archivo = " & iIdArchivo)(0).Item("Resultado_Firma") = SolteVan.ComponentesDeServidor.Constantes.TiposResultadosFirma.NoFirmadoArchivoNoProtegido
+                                        dtArchivos.Select("Id_Archivo = " & iIdArchivo)(0).Item("Resultado_Firma") = SolteVan.ComponentesDeServidor.Constantes.TiposResultadosFirma.ArchivoProtegido
                                     End If
                                 Else
                                     ' Existing signatures that fail the integrity check block a
                                     ' new signature.
-                                    dtArchivos.Select("Id_Archivo = " & iIdArchivo)(0).Item("Resultado_Firma") = SolteVan.ComponentesDeServidor.Constantes.TiposResultadosFirma.FirmasIncorrectasArchivoProtegido
+                                    dtArchivos.Select("Id_Archivo = " & iIdArchivo)(0).Item("Resultado_Firma") = SolteVan.ComponentesDeServidor.Constantes.TiposResultadosFirma.FirmasArchivoNoCumplenIntegridad
                                 End If
                             End If
                         End If

@@ -37,9 +37,9 @@ Partial Public Class FormEstructuraDocumentalCode
                 ' Outside study mode the thematic view must be off and the user needs the
                 ' move/copy/paste permission. And/Or do not short-circuit, so every attribute
                 ' lookup runs even when a mode flag already decides.
-                If ((Constantes.TORNERA And Not m_frm.rbtVistaTematica.Checked And Not m_frm.bModoHistorico) And
+                If ((ComponentesDeServidor.Constantes.TORNERA And Not m_frm.rbtVistaTematica.Checked And Not m_frm.bModoHistorico) And
                     (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EstructuraIdEstructura) > 0)) Or
-                    (Not Constantes.TORNERA AndAlso Not m_frm.bModoVistatematica AndAlso Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.EjecutarAccionesGestorDocumental_MoverCopiarPegarDocumentos)) Then
+                    (Not ComponentesDeServidor.Constantes.TORNERA AndAlso Not m_frm.bModoVistatematica AndAlso Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestorDocumental)) Then
 
 
                     ' Accepted nodes are a folder that allows attachments (flag 1, or the
@@ -48,7 +48,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     ' otherwise.
                     If (((ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.TipoNodo) = TipoNodo.Directorio) AndAlso (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.DirectorioPermiteAnexarArchivos) = 1 Or (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.DirectorioPermiteAnexarArchivos) Is Nothing))) Or
                    (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.TipoNodo) = TipoNodo.Fichero) Or
-                   (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal)) AndAlso ((Constantes.TORNERA And (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 0)) Or (Not Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 1)) Then
+                   (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal)) AndAlso ((ComponentesDeServidor.Constantes.TORNERA And (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 0)) Or (Not ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 1)) Then
                         e.Effect = DragDropEffects.Move
                     Else
                         e.Effect = DragDropEffects.None
@@ -63,10 +63,10 @@ Partial Public Class FormEstructuraDocumentalCode
                 sender.selectednode = objNode
                 ' External files are accepted only in study mode, outside the thematic and
                 ' historic views, with the same node rules as above plus the extension check.
-                If Constantes.TORNERA And Not m_frm.rbtVistaTematica.Checked And Not m_frm.bModoHistorico Then
+                If ComponentesDeServidor.Constantes.TORNERA And Not m_frm.rbtVistaTematica.Checked And Not m_frm.bModoHistorico Then
                     If (((ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.TipoNodo) = TipoNodo.Directorio) AndAlso (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.DirectorioPermiteAnexarArchivos) = 1 Or (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.DirectorioPermiteAnexarArchivos) Is Nothing))) Or
                    (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.TipoNodo) = TipoNodo.Fichero) Or
-                   (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal)) AndAlso ((Constantes.TORNERA And (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 0)) Or (Not Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 1)) AndAlso ComprobarExtensionFicherosDragAnDrop(e) Then
+                   (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal)) AndAlso ((ComponentesDeServidor.Constantes.TORNERA And (ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 0)) Or (Not ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 1)) AndAlso ComprobarExtensionFicherosDragAnDrop(e) Then
 
 
                         ' Only file-drop data gets Move; any other external format is refused.
@@ -118,8 +118,8 @@ Partial Public Class FormEstructuraDocumentalCode
             If e.Data.GetDataPresent("System.Windows.Forms.TreeNode", True) Then
 
                 If ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.IdDocumento) = ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.IdDocumento) AndAlso
-                    ((((ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Directorio) AndAlso (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) = 1 Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) Is Nothing))) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Fichero) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal)) AndAlso ((Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 0) Or (Not Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 1))) AndAlso
-                    ((Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 0) Or (Not Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 1)) Then
+                    ((((ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Directorio) AndAlso (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) = 1 Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) Is Nothing))) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Fichero) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal)) AndAlso ((ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 0) Or (Not ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 1))) AndAlso
+                    ((ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 0) Or (Not ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 1)) Then
 
                     ' The ancestor walk runs only when the hovered node changes. Hovering over
                     ' the current selection goes straight to Move.
@@ -177,8 +177,8 @@ Partial Public Class FormEstructuraDocumentalCode
                 End If
 
                 If ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.IdDocumento) = ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.IdDocumento) AndAlso
-                    ((((ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Directorio) AndAlso (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) = 1 Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) Is Nothing))) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Fichero) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal)) AndAlso ((Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 0) Or (Not Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 1))) AndAlso
-                    ((Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 0) Or (Not Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 1)) AndAlso
+                    ((((ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Directorio) AndAlso (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) = 1 Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) Is Nothing))) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Fichero) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal)) AndAlso ((ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 0) Or (Not ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 1))) AndAlso
+                    ((ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 0) Or (Not ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 1)) AndAlso
                     ComprobarExtensionFicherosDragAnDrop(e) Then
                     If objTargetNode IsNot tr.SelectedNode Then
                         ' Ahora obtenemos el objeto (TreeNode) arrastrado.
@@ -267,8 +267,8 @@ Partial Public Class FormEstructuraDocumentalCode
             '   VALIDACIONES DEL TARGET
             '*******************************
             If ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.IdDocumento) = ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.IdDocumento) AndAlso
-                ((((ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Directorio) AndAlso (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) = 1 Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) Is Nothing))) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Fichero) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal)) AndAlso ((Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 0) Or (Not Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 1))) AndAlso
-                ((Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 0) Or (Not Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 1)) AndAlso
+                ((((ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Directorio) AndAlso (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) = 1 Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) Is Nothing))) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Fichero) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal)) AndAlso ((ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 0) Or (Not ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 1))) AndAlso
+                ((ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 0) Or (Not ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 1)) AndAlso
                 ComprobarExtensionFicherosDragAnDrop(e) Then
                 If objTargetNode IsNot tr.SelectedNode Then
                     ' Ahora obtenemos el objeto (TreeNode) arrastrado.

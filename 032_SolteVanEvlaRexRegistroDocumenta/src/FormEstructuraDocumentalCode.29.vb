@@ -115,7 +115,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                 ' Outside studio mode a tree node drop moves the node and its server path. In
                 ' studio mode the file is re-added from a temp copy and the old node is deleted.
-                If Constantes.TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     'Hacemos una reasignación de la estructura del nodo del Dragdrop
                     bSucess = InsertarNodoDrag(DirectCast(objControl, MultiSelectTreeview).SelectedNode, targetNode, DropNode)
                     DesplegarInfoEstadoDeDocumentoODirectorioOFichero()
@@ -165,7 +165,7 @@ Partial Public Class FormEstructuraDocumentalCode
                             ' The new node is built from the temp copy. The original is removed
                             ' only if a node came back, so a failed add leaves the source in
                             ' place.
-                            nuevoNodoHijo = AniadirFichero(targetNode, sRutaOrigenAnhadirFicheroRemoto, sRutaOrigenTemporal, Constantes.TiposAcciones.AnhadirFichero)
+                            nuevoNodoHijo = AniadirFichero(targetNode, sRutaOrigenAnhadirFicheroRemoto, sRutaOrigenTemporal, ComponentesDeServidor.Constantes.TiposAcciones.Agregar)
 
                             If Not nuevoNodoHijo Is Nothing Then
                                 BorrarNodoFichero(DropNode)
@@ -220,32 +220,32 @@ Partial Public Class FormEstructuraDocumentalCode
     ''' <returns>True o False dependiendo si ha habido error o no</returns>
     ''' <remarks></remarks>
     Private Function InsertarArchivoDragDrop(ByVal oNodoTmp As TreeNode, ByVal s() As String) As Boolean
-        Dim iAccion As Constantes.TiposAcciones
+        Dim iAccion As ComponentesDeServidor.Constantes.TiposAcciones
         Dim strMensaje As String
         Try
 
 
-            iAccion = Constantes.TiposAcciones.AnhadirFichero
+            iAccion = ComponentesDeServidor.Constantes.TiposAcciones.Agregar
 
             ' Dropping on a file asks whether to replace it. "No" adds the files to its folder
             ' instead.
             If ObtenerValorAtributoEnNodo(oNodoTmp, TipoAtributos.TipoNodo) = TipoNodo.Fichero Then
-                If Generic.Resources.ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Castellano Then
+                If Generic.Resources.ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Spanish Then
                     strMensaje = "¿Quiere sustituir " & oNodoTmp.Text & " por los archivos seleccionados?."
-                ElseIf Generic.Resources.ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Gallego Then
+                ElseIf Generic.Resources.ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Galician Then
                     strMensaje = "¿Quere sustituir " & oNodoTmp.Text & " polos arquivos seleccionados?."
                 End If
                 If Gui.Forms.WinMsgForm.ShowQuestion(strMensaje, MessageBoxButtons.YesNo) = DialogResult.Yes Then
-                    iAccion = Constantes.TiposAcciones.SustituirFichero
+                    iAccion = ComponentesDeServidor.Constantes.TiposAcciones.Sustituir
                 Else
                     oNodoTmp = oNodoTmp.Parent
                 End If
             End If
 
-            If iAccion = Constantes.TiposAcciones.AnhadirFichero Then
+            If iAccion = ComponentesDeServidor.Constantes.TiposAcciones.Agregar Then
                 '14jul2008 cambio propuesto
                 Return AnhadirFichero_Click(s.Length, s, oNodoTmp)
-            ElseIf iAccion = Constantes.TiposAcciones.SustituirFichero Then
+            ElseIf iAccion = ComponentesDeServidor.Constantes.TiposAcciones.Sustituir Then
                 ' Replacement is given only the file list, not oNodoTmp.
                 Return SustituirFichero_Click(s.Length, s)
             End If
@@ -333,7 +333,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
 
             'Si el destino se el nodo "EDI Vol0" o no es carpeta, no se hace nada
-            If ((ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.TipoNodo) = TipoNodo.Directorio AndAlso (ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.DirectorioPermiteAnexarArchivos) = 1 Or ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.DirectorioPermiteAnexarArchivos) Is Nothing)) Or ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.TipoNodo) = TipoNodo.Fichero Or ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal) AndAlso ((Constantes.TORNERA And ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.EnvioCompleto) = 0) Or (Not Constantes.TORNERA And ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.EnvioCompleto) = 1)) AndAlso ((Constantes.TORNERA And ObtenerValorAtributoEnNodo(SelectedNode, TipoAtributos.EnvioCompleto) = 0) Or (Not Constantes.TORNERA And ObtenerValorAtributoEnNodo(SelectedNode, TipoAtributos.EnvioCompleto) = 1)) Then
+            If ((ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.TipoNodo) = TipoNodo.Directorio AndAlso (ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.DirectorioPermiteAnexarArchivos) = 1 Or ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.DirectorioPermiteAnexarArchivos) Is Nothing)) Or ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.TipoNodo) = TipoNodo.Fichero Or ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal) AndAlso ((ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.EnvioCompleto) = 0) Or (Not ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(targetnode, TipoAtributos.EnvioCompleto) = 1)) AndAlso ((ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(SelectedNode, TipoAtributos.EnvioCompleto) = 0) Or (Not ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(SelectedNode, TipoAtributos.EnvioCompleto) = 1)) Then
                 Dim iIndiceInicioDropTarget As Integer
 
                 ' Remembers the dropped-on file's position so the moved node is inserted there in
@@ -366,7 +366,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     ' Equal relative paths mean a reorder inside the same folder. No server file
                     ' is touched and the return value stays False even though the tree changed.
                     If strRutaRelativaOrigen <> strRutaRelativaDestino Then
-                        If Not constantes.TORNERA Then
+                        If Not ComponentesDeServidor.Constantes.TORNERA Then
                             If m_frm.bModoHistorico Then
                                 ' In historic mode the delivery-folder prefix and colons are
                                 ' stripped so both relative paths match the stored server paths.

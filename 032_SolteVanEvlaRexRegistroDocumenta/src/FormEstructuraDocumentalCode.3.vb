@@ -346,13 +346,13 @@ Partial Public Class FormEstructuraDocumentalCode
 
             'Borrado de entrega 
             If Not ComponentesDeServidor.Constantes.TORNERA And _
-                    (Permisos.Funcionalidades.DeshacerRetenciondocumento Or Permisos.Funcionalidades.BorrarEntrega) Then
+                    (Permisos.Funcionalidades.Visado Or Permisos.Funcionalidades.GestorDocumental) Then
 
                 m_frm.m_MenuDeshacerRetencion = oGroupSituacionYEnvio.AddMenuItem("TextMenuDeshacerRetencion", AddressOf m_frm.m_MenuCerrarEntrega_Click)
                 m_frm.m_MenuDeshacerRetencion.Enabled = False
             End If
 
-            If Not ComponentesDeServidor.Constantes.TORNERA And Permisos.Funcionalidades.BorrarEntrega Then
+            If Not ComponentesDeServidor.Constantes.TORNERA And Permisos.Funcionalidades.GestorDocumental Then
                 m_frm.m_MenuBorrarEntrega = oGroupSituacionYEnvio.AddMenuItem("TextMenuBorrarEntrega", AddressOf m_frm.m_MenuBorrarEntrega_Click)
                 m_frm.m_MenuBorrarEntrega.Enabled = False
             End If
@@ -363,7 +363,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
             If Not ComponentesDeServidor.Constantes.TORNERA Then
                 'Cuarto grupo. añadir y borrar fichero 
-                If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Aniadirficheros) Then
+                If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestorDocumental) Then
 
                     Dim oGroupFich As New Gui.Forms.WinXPContextMenu
                     oGroupFich.ResourceKeyForText = "TextFichero"
@@ -505,7 +505,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' Manual sealing needs either the Sellador or the SellarOperador permission, and
             ' only outside the Estudio edition.
             If Not ComponentesDeServidor.Constantes.TORNERA Then
-                If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Sellador) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.SellarOperador) Then
+                If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.VisadoDigital) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.VisadoDigital) Then
                     m_frm.m_MenuSelladorManual = oGroupSelladorManual.AddMenuItem("TextSellarManual", AddressOf m_frm.MenuSellar)
                 End If
             End If

@@ -113,7 +113,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' list is read.
             iTipoFirma = CType(ObtenerValorAtributoEnNodo(oNodoFichero, TipoAtributos.TipoFirma), ComponentesDeServidor.Constantes.TiposFirma)
             ' Ahora comprobamos si el certificado es de final de obra.
-            If iTipoFirma = ComponentesDeServidor.Constantes.TiposFirma.FirmaFin Or
+            If iTipoFirma = ComponentesDeServidor.Constantes.TiposFirma.PorDentro Or
                         (SolteVan.ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(CInt(ObtenerValorAtributoEnNodo(oNodoFichero, TipoAtributos.IdTipoTituloDocumento)))) Then
                 Return bFicheroFirmadoPorTodosPorDentro(oNodoFichero, bComprobarFirmasInternas)
             End If
@@ -385,9 +385,9 @@ Partial Public Class FormEstructuraDocumentalCode
 						If ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.TipoFirma) IsNot Nothing Then
 							iTipoFirma = CType(ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.TipoFirma), ComponentesDeServidor.Constantes.TiposFirma)
 						Else
-							iTipoFirma = ComponentesDeServidor.Constantes.TiposFirma.FirmaNormal
+							iTipoFirma = ComponentesDeServidor.Constantes.TiposFirma.PorDentro
 						End If
-						If iTipoFirma = ComponentesDeServidor.Constantes.TiposFirma.FirmaFin Then
+						If iTipoFirma = ComponentesDeServidor.Constantes.TiposFirma.PorDentro Then
 							dtFirmas = CType(ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.DatosFirmasArchivo), DataTable)
 							If Not m_frm.bModoVistatematica Then
 								' Se busca el documento del archivo seleccionado

@@ -65,7 +65,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 End If
             End If
 
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 If m_frm.m_MenuEliminarTrabajo IsNot Nothing Then
                     m_frm.m_MenuEliminarTrabajo.Enabled = False
                 End If
@@ -140,7 +140,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                 ' Index directories keep the delete item off. Any other directory can be
                 ' deleted, but its files cannot be deleted from here.
-                If ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstructuraIdTipoEstructura) = TiposEstructuras.Indice Then
+                If ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstructuraIdTipoEstructura) = TiposEstructuras.Fichero Then
                     If m_frm.m_MenuBorrarDirectorio IsNot Nothing Then
                         m_frm.m_MenuBorrarDirectorio.Enabled = False
                     End If
@@ -163,7 +163,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     ' Files can be attached only when the directory allows it and estudio mode
                     ' is on. Outside estudio mode the permission block further down may still
                     ' enable this item.
-                    m_frm.m_MenuAniadirFichero.Enabled = (ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.DirectorioPermiteAnexarArchivos) And Constantes.TORNERA)
+                    m_frm.m_MenuAniadirFichero.Enabled = (ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.DirectorioPermiteAnexarArchivos) And ComponentesDeServidor.Constantes.TORNERA)
                 End If
                 m_frm.m_MenuVerificarVerificado.Enabled = False
                 m_frm.m_MenuVerificarIncorrecto.Enabled = False
@@ -182,7 +182,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' This must come after the index-type branch. In estudio mode the "userwebcall"
             ' user may delete any directory, including index directories and completed
             ' submissions, which the earlier rules block.
-            If Constantes.TORNERA AndAlso EstadoDeUsuario.UsuarioConectado = "userwebcall" Then
+            If ComponentesDeServidor.Constantes.TORNERA AndAlso EstadoDeUsuario.UsuarioConectado = "userwebcall" Then
                 If m_frm.m_MenuBorrarDirectorio IsNot Nothing Then
                     m_frm.m_MenuBorrarDirectorio.Enabled = True
                 End If
@@ -203,14 +203,14 @@ Partial Public Class FormEstructuraDocumentalCode
 
             ' Outside estudio mode, physical documentation is a case-level action and is only
             ' enabled on the case node.
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 If m_frm.m_MenuDocumentacionFisica IsNot Nothing Then
                     m_frm.m_MenuDocumentacionFisica.Enabled = False
                 End If
             End If
 
             'POSIBILIDAD DE MARCAR COMO "EN REVISIÓN" UN DIRECTORIO PARA COLABORACIÓN DEL ESTUDIO EN UN TEXTO DEL PROYECTO
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 ' Revision marking needs a complete submission that is not yet approved. The
                 ' picture shows the current EnRevision state.
                 If Not m_frm.m_MenuEnRevision Is Nothing Then
@@ -239,7 +239,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' whatever the submission state, while deleting files stays off. This block runs
             ' after every other directory rule so it has the last word; moving it earlier
             ' would let the branches above undo it.
-            If Constantes.TORNERA = False AndAlso (EstadoDeUsuario.UsuarioConectado = "usercoag" Or PermisosUsuario.TienePermisosPara(Funcionalidades.EliminacionDirectorios)) Then
+            If ComponentesDeServidor.Constantes.TORNERA = False AndAlso (EstadoDeUsuario.UsuarioConectado = "usercoag" Or PermisosUsuario.TienePermisosPara(Funcionalidades.GestorDocumental)) Then
                 If Not m_frm.m_MenuBorrarDirectorio Is Nothing Then
                     m_frm.m_MenuBorrarDirectorio.Enabled = True
                 End If
@@ -320,7 +320,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
             End If
 
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 If m_frm.m_MenuEliminarTrabajo IsNot Nothing Then
                     m_frm.m_MenuEliminarTrabajo.Enabled = False
                 End If
@@ -392,14 +392,14 @@ Partial Public Class FormEstructuraDocumentalCode
                 End If
             End If
 
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 If m_frm.m_MenuDocumentacionFisica IsNot Nothing Then
                     m_frm.m_MenuDocumentacionFisica.Enabled = False
                 End If
             End If
 
             'POSIBILIDAD DE MARCAR COMO "EN REVISIÓN" UN DIRECTORIO PARA COLABORACIÓN DEL ESTUDIO EN UN TEXTO DEL PROYECTO
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 If m_frm.m_MenuEnRevision IsNot Nothing Then
                     If bEnvioCompleto AndAlso Not bVisado Then
                         m_frm.m_MenuEnRevision.Enabled = True
@@ -422,7 +422,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' This must follow the defaults above, which switch both file items off. For
             ' "usercoag" or a holder of the EliminacionDirectorios permission outside estudio
             ' mode, a file can be deleted but nothing can be added under it.
-            If Constantes.TORNERA = False AndAlso (EstadoDeUsuario.UsuarioConectado = "usercoag" Or PermisosUsuario.TienePermisosPara(Funcionalidades.EliminacionDirectorios)) Then
+            If ComponentesDeServidor.Constantes.TORNERA = False AndAlso (EstadoDeUsuario.UsuarioConectado = "usercoag" Or PermisosUsuario.TienePermisosPara(Funcionalidades.GestorDocumental)) Then
                 If m_frm.m_MenuAniadirFichero IsNot Nothing Then
                     m_frm.m_MenuAniadirFichero.Enabled = False
                 End If
@@ -448,7 +448,7 @@ Partial Public Class FormEstructuraDocumentalCode
     ''' </summary>
     Private Sub InicializarMenuExpediente(ByVal oNodoSeleccionado As TreeNode)
         Try
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 m_frm.m_MenuNuevoDocumento.Enabled = True
                 m_frm.m_MenuNuevaEncomenda.Enabled = True
                 m_frm.m_MenuIrAExpediente.Enabled = True
@@ -528,7 +528,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     m_frm.m_MenuCompararVersiones.Enabled = False
                 End If
             End If
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 If m_frm.m_MenuDocumentacionFisica IsNot Nothing Then
                     ' Red marks a case that has physical documentation. Otherwise the user's
                     ' configured context-menu label colour is used.
@@ -545,7 +545,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 End If
             End If
 
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 If m_frm.m_MenuEnRevision IsNot Nothing Then
                     m_frm.m_MenuEnRevision.Enabled = False
                     m_frm.m_MenuEnRevision.PictureVisible = False
@@ -574,7 +574,7 @@ Partial Public Class FormEstructuraDocumentalCode
     Private Sub ComprobarMenuCFO()
         Dim iTipoDoc As Integer
         Try
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 If Not m_frm.WinMenuCFO Is Nothing Then
                     iTipoDoc = CInt(m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoTituloDocumento))
 
@@ -607,7 +607,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Dim bRes As Boolean = False
         Try
 
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 If m_dSetExpediente IsNot Nothing Then
 
                     'Comprobar si alguno de los documentos es de Certificado Final de Obra

@@ -83,7 +83,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Try
             Dim item As ListViewItem
             If m_frm.listViewDetalles.SelectedItems.Count > 0 Then
-                Dim tFormato As Constantes.TratamientoFormatoDocumento
+                Dim tFormato As ComponentesDeServidor.RegistroDocumental.Constantes.TratamientoFormatoDocumento
                 Dim oIdFichero As Object
                 Dim iIdFichero As Integer
 
@@ -91,7 +91,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 tFormato = ObtenerValorAtributoEnListView(item, TipoAtributos.Formato)
 
                 'NO EXISTE INFO EN ESTRUCTURA PARA CARPETAS. SI EXISTE PARA DOCUMENTOS
-                If tFormato = Constantes.TratamientoFormatoDocumento.Documento Then
+                If tFormato = ComponentesDeServidor.RegistroDocumental.Constantes.TratamientoFormatoDocumento.Digital Then
                     oIdFichero = ObtenerValorAtributoEnListView(item, TipoAtributos.ArchivoIdArchivo)
 
                     If Not oIdFichero Is Nothing Then
@@ -307,7 +307,7 @@ Partial Public Class FormEstructuraDocumentalCode
                         bEstaRestringido = True
                     Case Else
                         ' Other node types are restricted only in Tradicional structures.
-                        bEstaRestringido = tipoEstructura = TiposEstructuras.Tradicional
+                        bEstaRestringido = tipoEstructura = TiposEstructuras.Directorio
                 End Select
 
             Else
@@ -363,7 +363,7 @@ Partial Public Class FormEstructuraDocumentalCode
     End Function
 
 
-    Friend Sub MuestraIncidencias(ByVal iTipoIncidencias As Constantes.TiposIncidencias)
+    Friend Sub MuestraIncidencias(ByVal iTipoIncidencias As ComponentesDeServidor.RegistroDocumental.Constantes.TiposIncidencias)
 
         Try
 
@@ -417,12 +417,12 @@ Partial Public Class FormEstructuraDocumentalCode
 
                 ' The physical paths are read before the record is deleted. They are used further
                 ' down only when the delete returns 1.
-                dSetArchivos = Documento.ObtenerRutasFicherosFisicos(m_frm.m_iIdExpediente, Constantes.TipoIncidencia.Expediente, iIdDocumento)
+                dSetArchivos = Documento.ObtenerRutasFicherosFisicos(m_frm.m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.TiposBorrado.BorradoDeDocumento, iIdDocumento)
 
                 ' Deleting without checks is offered only to the "userwebcall" user
                 ' (case-insensitive) when TORNERA is on, or to holders of DocumentosAdmin
                 ' when it is off. Declining the second question still deletes, with checks.
-                If (SolteVan.ComponentesDeServidor.Constantes.TORNERA And EstadoDeUsuario.UsuarioConectado.ToLower = "userwebcall") Or (Not ComponentesDeServidor.Constantes.TORNERA AndAlso PermisosUsuario.TienePermisosPara(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.DocumentosAdmin)) Then
+                If (SolteVan.ComponentesDeServidor.Constantes.TORNERA And EstadoDeUsuario.UsuarioConectado.ToLower = "userwebcall") Or (Not ComponentesDeServidor.Constantes.TORNERA AndAlso PermisosUsuario.TienePermisosPara(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.GestionYRegistroDeDocumentos)) Then
                     If WinMsgForm.ShowQuestion("¿Estás seguro de borrar el documento sin hacer comprobaciones haciendo uso de tu condición de administrador?", System.Windows.Forms.MessageBoxButtons.YesNo) = DialogResult.Yes Then
                         resultado = Documento.BorrarDocumento(m_frm.m_iIdExpediente, iIdDocumento, True)
                     Else
@@ -439,7 +439,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     Try
                         ' The result is not used. Any exception is swallowed, so the delete
                         ' outcome below is still reported.
-                        exandidade = mejoraServicioWebTortafen.Ejecutar(GetType(Documento).Name, "GetPreviousSecuenciaDocumentoEnExpediente", -1, -1, m_frm.m_iIdExpediente.ToString, iIdDocumento)
+                        exandidade = mejoraServicioWebTortafen.Ejecutar(GetType(Documento).Name, "GetPreviousSecuenciaDocumentoEnExpediente", -1, -1, New Object() {m_frm.m_iIdExpediente.ToString, iIdDocumento})
                     Catch ex As Exception
 
                     End Try
@@ -470,7 +470,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     Try
                         ' Failures removing physical files are ignored, and the node is removed
                         ' anyway.
-                        Documento.BorrarDocumentosYCarpetasFisicos(dSetArchivos, m_frm.textBoxExpediente.Text.Trim, Constantes.TipoIncidencia.Expediente, iIdDocumento, False)
+                        Documento.BorrarDocumentosYCarpetasFisicos(dSetArchivos, m_frm.textBoxExpediente.Text.Trim, ComponentesDeServidor.RegistroDocumental.Constantes.TiposBorrado.BorradoDeDocumento, iIdDocumento, False)
                     Catch ex As Exception
 
                     End Try

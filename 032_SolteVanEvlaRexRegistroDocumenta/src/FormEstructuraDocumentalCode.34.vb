@@ -212,31 +212,31 @@ Partial Public Class FormEstructuraDocumentalCode
             iVerificadoDoc = -1
           End If
 
-          Select Case CType(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.EstructuraIdDocumentacion), SolteVan.ComponentesDeServidor.Constantes.TiposDocumentosDirectorio)
-            Case SolteVan.ComponentesDeServidor.Constantes.TiposDocumentosDirectorio.Memoria
+          Select Case CType(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.EstructuraIdDocumentacion), TiposDocumentosDirectorio)
+            Case TiposDocumentosDirectorio.Memoria
               Select Case iVerificadoDoc
                 Case -1 : iIndex = 8
                 Case 0 : iIndex = 9
                 Case 1 : iIndex = MEMORIA_VERIFICADO_OK_INDEX
 
               End Select
-            Case SolteVan.ComponentesDeServidor.Constantes.TiposDocumentosDirectorio.Plano
+            Case TiposDocumentosDirectorio.Plano
               Select Case iVerificadoDoc
                 Case -1 : iIndex = PLANO_INDEX
                 Case 0 : iIndex = PLANO_VERIFICADO_KO_INDEX
                 Case 1 : iIndex = PLANO_VERIFICADO_OK_INDEX
 
               End Select
-            Case SolteVan.ComponentesDeServidor.Constantes.TiposDocumentosDirectorio.Presupuesto
+            Case TiposDocumentosDirectorio.Presupuesto
               Select Case iVerificadoDoc
                 Case -1 : iIndex = PRESUPUESTO_INDEX
                 Case 0 : iIndex = PRESUPUESTO_VERIFICADO_KO_INDEX
                 Case 1 : iIndex = PRESUPUESTO_VERIFICADO_OK_INDEX
 
               End Select
-            Case SolteVan.ComponentesDeServidor.Constantes.TiposDocumentosDirectorio.ZonaTORTAFEN
+            Case TiposDocumentosDirectorio.ZonaTORTAFEN
               iIndex = CARPETA_TORTAFEN
-            Case SolteVan.ComponentesDeServidor.Constantes.TiposDocumentosDirectorio.PAPELERA
+            Case TiposDocumentosDirectorio.PAPELERA
               iIndex = PAPELERA
             Case Else
               iIndex = OTRO_DOCUMENTO_INDEX
@@ -294,14 +294,14 @@ Partial Public Class FormEstructuraDocumentalCode
             ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ImportadaVersionProcedencia) = 1 Then
             ' Telematic verification and imported versions share icon 7, whatever the signature
             ' state.
-            If ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ArchivoEstatusVerificado) = TiposEstadoVerificado.Verificado_Telematico Or ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ImportadaVersionProcedencia) = 1 Then
+            If ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ArchivoEstatusVerificado) = TiposEstadoVerificado.Verificado Or ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ImportadaVersionProcedencia) = 1 Then
               iIndex = 7
-            ElseIf ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ArchivoEstatusVerificado) = TiposEstadoVerificado.Verificador_OK Then
+            ElseIf ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ArchivoEstatusVerificado) = TiposEstadoVerificado.Verificado Then
               iIndex = 6
             Else
 
               Select Case CType(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.TipoFirma), SolteVan.ComponentesDeServidor.Constantes.TiposFirma)
-                Case SolteVan.ComponentesDeServidor.Constantes.TiposFirma.Particular
+                Case SolteVan.ComponentesDeServidor.Constantes.TiposFirma.PorFuera
                   If ObtenerValorAtributoEnNodo(tNode, TipoAtributos.IdCertificadosDeFirmaActuales) IsNot Nothing Then
                     If bFicheroFirmadoPorTodos(tNode, False) Then
                       iIndex = FICHERO_FIRMADO_POR_TODOS
@@ -311,7 +311,7 @@ Partial Public Class FormEstructuraDocumentalCode
                   Else
                     iIndex = 5
                   End If
-                Case SolteVan.ComponentesDeServidor.Constantes.TiposFirma.Requerida
+                Case SolteVan.ComponentesDeServidor.Constantes.TiposFirma.PorDentro
 
                   If ObtenerValorAtributoEnNodo(tNode, TipoAtributos.DatosFirmasArchivo) IsNot Nothing Then
                     dt = CType(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.DatosFirmasArchivo), DataTable)
@@ -335,7 +335,7 @@ Partial Public Class FormEstructuraDocumentalCode
                   Else
                     iIndex = 5
                   End If
-                Case SolteVan.ComponentesDeServidor.Constantes.TiposFirma.SinDefinir
+                Case SolteVan.ComponentesDeServidor.Constantes.TiposFirma.SinFirma
                   iIndex = 5
                 Case Else
                   iIndex = 5
@@ -344,7 +344,7 @@ Partial Public Class FormEstructuraDocumentalCode
             End If
           Else
             Select Case CType(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.TipoFirma), SolteVan.ComponentesDeServidor.Constantes.TiposFirma)
-              Case SolteVan.ComponentesDeServidor.Constantes.TiposFirma.Particular
+              Case SolteVan.ComponentesDeServidor.Constantes.TiposFirma.PorFuera
                 If ObtenerValorAtributoEnNodo(tNode, TipoAtributos.IdCertificadosDeFirmaActuales) IsNot Nothing Then
                   If bFicheroFirmadoPorTodos(tNode, False) Then
                     iIndex = FICHERO_FIRMADO_POR_TODOS
@@ -352,7 +352,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     iIndex = FICHERO_FIRMADO
                   End If
                 End If
-              Case SolteVan.ComponentesDeServidor.Constantes.TiposFirma.Requerida
+              Case SolteVan.ComponentesDeServidor.Constantes.TiposFirma.PorDentro
 
                 If ObtenerValorAtributoEnNodo(tNode, TipoAtributos.DatosFirmasArchivo) IsNot Nothing Then
                   dt = CType(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.DatosFirmasArchivo), DataTable)
@@ -373,7 +373,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 Else
                   iIndex = 5
                 End If
-              Case SolteVan.ComponentesDeServidor.Constantes.TiposFirma.SinDefinir
+              Case SolteVan.ComponentesDeServidor.Constantes.TiposFirma.SinFirma
                 iIndex = 5
               Case Else
                 iIndex = 5

@@ -375,7 +375,7 @@ Partial Public Class FormEstructuraDocumentalCode
 						If Isnull(drDoc(0)("id_tipo_documento_titulo"), CStr(-99)) = ObtenerValorAtributoEnNodo(tNodeActual, TipoAtributos.IdTipoTituloDocumento) Then
 
 							Dim dvDoc As DataView = New DataView(m_dSetExpediente.Tables("documentos"))
-							dvDoc.RowFilter = "id_documento = " & QueryLiteral.FromNumber(idDoc)
+							dvDoc.RowFilter = "id_documento = " & Generic.Databases.Database.QueryLiteral.FromNumber(idDoc)
 
 							' Actualizamos los atributos de titulo, títulos específicos, ...
 							Me.AnadirInformaciondeDocumentoANodoDocumento(tNodeActual, idDoc, dvDoc(0), m_dSetExpediente.Tables("estados_Documentos"), m_dSetExpediente.Tables("incidencias"), Nothing)

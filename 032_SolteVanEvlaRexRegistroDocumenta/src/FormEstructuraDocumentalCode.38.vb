@@ -76,10 +76,10 @@ Partial Public Class FormEstructuraDocumentalCode
                     ' PrimeroNoEstaFirmado.
                     If iIdDocumentacion = 8 Then
                         filaArchivo.Item("Valor_Firmar") = 0
-                        filaArchivo.Item("Resultado_firma") = TiposResultadosFirma.NoPermitirElementosFirmadosCOADES
+                        filaArchivo.Item("Resultado_firma") = TiposResultadosFirma.YaFirmado
                     Else
                         filaArchivo.Item("Valor_Firmar") = 1
-                        filaArchivo.Item("Resultado_firma") = TiposResultadosFirma.PrimeroNoEstaFirmado
+                        filaArchivo.Item("Resultado_firma") = TiposResultadosFirma.AgenteSinFuncionRequerida
                     End If
                     ' Valor_Firmar_Mostrar = 0 keeps rows from this branch out of the dialog,
                     ' so their Valor_Firmar is returned as set here.
@@ -107,8 +107,8 @@ Partial Public Class FormEstructuraDocumentalCode
                     Dim resultadofirma As TiposResultadosFirma
                     'comprobar si se permite archivo no firmado
                     If m_frm.m_dSetTipos.Tables("Tipos_Grupos_Documentales_Documentacion").Select(strSelectFuncionFirma)(0).Item("Permitir_Archivos_No_Firmados") = 1 Then
-                        valorFirmar = TiposRequerimientosFirmaAchivosFuncion.NoFirmar
-                        resultadofirma = TiposResultadosFirma.NoPermitirElementosFirmadosCOADES
+                        valorFirmar = TiposRequerimientosFirmaAchivosFuncion.NoPuede
+                        resultadofirma = TiposResultadosFirma.YaFirmado
                     Else
 
                         'comprobar si puede firmar
@@ -161,7 +161,7 @@ Partial Public Class FormEstructuraDocumentalCode
                         ' row for iIdEntidad. That True leads to NoFirmar with
                         ' PendienteDeFirmarPorParteDeAgenteActual. A Nothing or empty table
                         ' leaves it False.
-                        firmasArchivo = entidad.GetFirmasNuevasArchivo(iIdArchivo)
+                        firmasArchivo = entidad.GetFirmasNuevasArchivo(Nothing, iIdArchivo)
                         puedeFirmar = False
                         If Not firmasArchivo Is Nothing Then
                             If (firmasArchivo.Rows.Count > 0) Then
@@ -183,30 +183,30 @@ Partial Public Class FormEstructuraDocumentalCode
                                 ' gives NoFirmar.
                                 For Each filaFuncion In filasFuncion
 
-                                    If filaFuncion.Item("Firma") = TiposRequerimientosFirmaAchivosFuncion.NoFirmar Then
+                                    If filaFuncion.Item("Firma") = TiposRequerimientosFirmaAchivosFuncion.NoPuede Then
                                         'ese elemento está firmado
-                                        valorFirmar = TiposRequerimientosFirmaAchivosFuncion.NoFirmar
+                                        valorFirmar = TiposRequerimientosFirmaAchivosFuncion.NoPuede
                                         Exit For
-                                    ElseIf filaFuncion.Item("Firma") = TiposRequerimientosFirmaAchivosFuncion.YaFirmar Then 'esta en fase de aprobacion
-                                        valorFirmar = TiposRequerimientosFirmaAchivosFuncion.YaFirmar
-                                    ElseIf filaFuncion.Item("Firma") = TiposRequerimientosFirmaAchivosFuncion.YaFirmarOtros Then 'esta en fase de revision
-                                        valorFirmar = TiposRequerimientosFirmaAchivosFuncion.YaFirmarOtros
+                                    ElseIf filaFuncion.Item("Firma") = TiposRequerimientosFirmaAchivosFuncion.DebenTodosConAlmenosUnaFuncion Then 'esta en fase de aprobacion
+                                        valorFirmar = TiposRequerimientosFirmaAchivosFuncion.DebenTodosConAlmenosUnaFuncion
+                                    ElseIf filaFuncion.Item("Firma") = TiposRequerimientosFirmaAchivosFuncion.DebenTodosConTodaslasFunciones Then 'esta en fase de revision
+                                        valorFirmar = TiposRequerimientosFirmaAchivosFuncion.DebenTodosConTodaslasFunciones
                                     Else
                                         ' Equals compares this DataRow with the array's last
                                         ' element, which is true only on the final row.
                                         If filaFuncion.Equals(filasFuncion(filasFuncion.Length - 1)) = True Then
-                                            valorFirmar = TiposRequerimientosFirmaAchivosFuncion.PresentarParaFirmar
+                                            valorFirmar = TiposRequerimientosFirmaAchivosFuncion.Puede
                                         End If
                                     End If
                                 Next filaFuncion
                             Else
-                                valorFirmar = TiposRequerimientosFirmaAchivosFuncion.NoFirmar
-                                resultadofirma = TiposResultadosFirma.SinFirmaPorParteDeSuAgenteCreador
+                                valorFirmar = TiposRequerimientosFirmaAchivosFuncion.NoPuede
+                                resultadofirma = TiposResultadosFirma.AgenteSinFuncionRequerida
                             End If
                         Else
-                            valorFirmar = TiposRequerimientosFirmaAchivosFuncion.NoFirmar
+                            valorFirmar = TiposRequerimientosFirmaAchivosFuncion.NoPuede
                             'Debe seleccionar firmar en el panel de firmas
-                            resultadofirma = TiposResultadosFirma.PendienteDeFirmarPorParteDeAgenteActual
+                            resultadofirma = TiposResultadosFirma.AgenteSinFuncionRequerida
                         End If
                     End If
                     filaArchivo = dtArchivos.NewRow
@@ -222,21 +222,21 @@ Partial Public Class FormEstructuraDocumentalCode
                     ' Valor_Firmar = 1 means signed without asking. Valor_Firmar_Mostrar = 1
                     ' means the row is offered in the dialog, unchecked.
                     Select Case valorFirmar
-                        Case -1, TiposRequerimientosFirmaAchivosFuncion.NoFirmar
+                        Case -1, TiposRequerimientosFirmaAchivosFuncion.NoPuede
                             filaArchivo.Item("Valor_Firmar") = 0
                             filaArchivo.Item("Valor_Firmar_Mostrar") = 0
                             filaArchivo.Item("Resultado_Firma") = resultadofirma
-                        Case TiposRequerimientosFirmaAchivosFuncion.PresentarParaFirmar
+                        Case TiposRequerimientosFirmaAchivosFuncion.Puede
                             filaArchivo.Item("Valor_Firmar") = 0
                             filaArchivo.Item("Valor_Firmar_Mostrar") = 1
-                        Case TiposRequerimientosFirmaAchivosFuncion.YaFirmar
+                        Case TiposRequerimientosFirmaAchivosFuncion.DebenTodosConAlmenosUnaFuncion
                             filaArchivo.Item("Valor_Firmar") = 1
                             filaArchivo.Item("Valor_Firmar_Mostrar") = 0
-                            filaArchivo.Item("Resultado_Firma") = TiposResultadosFirma.PrimeroNoEstaFirmado
-                        Case TiposRequerimientosFirmaAchivosFuncion.YaFirmarOtros
+                            filaArchivo.Item("Resultado_Firma") = TiposResultadosFirma.AgenteSinFuncionRequerida
+                        Case TiposRequerimientosFirmaAchivosFuncion.DebenTodosConTodaslasFunciones
                             filaArchivo.Item("Valor_Firmar") = 1
                             filaArchivo.Item("Valor_Firmar_Mostrar") = 0
-                            filaArchivo.Item("Resultado_Firma") = TiposResultadosFirma.PrimeroNoEstaFirmado
+                            filaArchivo.Item("Resultado_Firma") = TiposResultadosFirma.AgenteSinFuncionRequerida
                     End Select
                     dtArchivos.Rows.Add(filaArchivo)
                 End If
@@ -418,9 +418,9 @@ Partial Public Class FormEstructuraDocumentalCode
                             ' Valor_Firmar was added without a type, so it holds strings. This
                             ' comparison with 0 relies on late-bound conversion.
                             If filaArch.Item("Valor_Firmar") = 0 Then
-                                filaArch.Item("Resultado_firma") = TiposResultadosFirma.NoSeFirmaPorPeticionDeAgente
+                                filaArch.Item("Resultado_firma") = TiposResultadosFirma.AgenteNoFirmaDocTecnico
                             Else
-                                filaArch.Item("Resultado_firma") = TiposResultadosFirma.PrimeroNoEstaFirmado
+                                filaArch.Item("Resultado_firma") = TiposResultadosFirma.AgenteSinFuncionRequerida
 
                             End If
                         End If

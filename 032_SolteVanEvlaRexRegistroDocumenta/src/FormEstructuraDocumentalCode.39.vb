@@ -229,7 +229,7 @@ Partial Public Class FormEstructuraDocumentalCode
                             If bEncontrado = True Then
                                 If Not bFirmadoPorTodos Then
                                     bFirmadoPorTodos = False
-                                    If drFuncCarpRow("firma") = SolteVan.ComponentesDeServidor.Constantes.TiposRequerimientosFirmaAchivosFuncion.Debe Then
+                                    If drFuncCarpRow("firma") = SolteVan.ComponentesDeServidor.Constantes.TiposRequerimientosFirmaAchivosFuncion.FirmaObligatoria Then
                                         ' At the Debe level one missing holder is enough, so the
                                         ' remaining agent tables are not scanned.
                                         Exit For
@@ -243,14 +243,14 @@ Partial Public Class FormEstructuraDocumentalCode
                         ' level this fails the file and stops checking.
                         If Not bEncontrado Then
                             bFirmadoPorTodos = False
-                            If drFuncCarpRow("firma") = SolteVan.ComponentesDeServidor.Constantes.TiposRequerimientosFirmaAchivosFuncion.Debe Then
+                            If drFuncCarpRow("firma") = SolteVan.ComponentesDeServidor.Constantes.TiposRequerimientosFirmaAchivosFuncion.FirmaObligatoria Then
                                 bFirmasValidas = False
                                 Exit For
                             End If
                         End If
                         If Not bFirmadoPorTodos Then
                             bFirmasValidas = False
-                            If drFuncCarpRow("firma") = SolteVan.ComponentesDeServidor.Constantes.TiposRequerimientosFirmaAchivosFuncion.Debe Then
+                            If drFuncCarpRow("firma") = SolteVan.ComponentesDeServidor.Constantes.TiposRequerimientosFirmaAchivosFuncion.FirmaObligatoria Then
                                 Exit For
                             End If
                         End If
@@ -259,7 +259,7 @@ Partial Public Class FormEstructuraDocumentalCode
                             ' valid and ends the loop, overriding failures of functions checked
                             ' before it, so the order Select returns the rows in decides the
                             ' outcome.
-                            If drFuncCarpRow("firma") = SolteVan.ComponentesDeServidor.Constantes.TiposRequerimientosFirmaAchivosFuncion.debera Then
+                            If drFuncCarpRow("firma") = SolteVan.ComponentesDeServidor.Constantes.TiposRequerimientosFirmaAchivosFuncion.FirmaObligatoria Then
                                 bFirmasValidas = True
                                 Exit For
                             End If

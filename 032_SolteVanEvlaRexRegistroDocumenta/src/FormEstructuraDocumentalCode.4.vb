@@ -235,7 +235,7 @@ Partial Public Class FormEstructuraDocumentalCode
                                 ' Set after the heritable copies, so these are the last values
                                 ' assigned to the new node.
                                 AsignarAtributoANodo(miNodo, "TipoDeNodo", SolteVan.EvlaRex.RegistroDocumental.TipoAtributos.TipoNodo, False, GetType(SolteVan.EvlaRex.RegistroDocumental.TipoNodo), SolteVan.EvlaRex.RegistroDocumental.TipoNodo.Directorio)
-                                AsignarAtributoANodo(miNodo, "IdTipoEstructura", SolteVan.EvlaRex.RegistroDocumental.TipoAtributos.EstructuraIdTipoEstructura, False, GetType(SolteVan.ComponentesDeServidor.RegistroDocumental.TiposEstructuras), SolteVan.ComponentesDeServidor.RegistroDocumental.TiposEstructuras.TemporalOficial)
+                                AsignarAtributoANodo(miNodo, "IdTipoEstructura", SolteVan.EvlaRex.RegistroDocumental.TipoAtributos.EstructuraIdTipoEstructura, False, GetType(SolteVan.ComponentesDeServidor.RegistroDocumental.TiposEstructuras), SolteVan.ComponentesDeServidor.RegistroDocumental.TiposEstructuras.DirectorioBasico)
                                 AsignarAtributoANodo(miNodo, "IdDocumentacion", SolteVan.EvlaRex.RegistroDocumental.TipoAtributos.EstructuraIdDocumentacion, True, GetType(System.Int32), m_WinXPContextMenuItem.Tag)
                                 ' The counter gives each directory added in this session a
                                 ' distinct client id; it is incremented only after use.
@@ -401,7 +401,7 @@ Partial Public Class FormEstructuraDocumentalCode
                             ' the outer loop stops.
                             Do While Not (miRecorridoDentro Is Nothing)
                                 If ObtenerValorAtributoEnNodo(miRecorridoDentro, TipoAtributos.TipoNodo) = TipoNodo.Fichero Then
-                                    AsignarAtributoANodo(miRecorridoDentro, "IDTIPOACCION", SolteVan.EvlaRex.RegistroDocumental.TipoAtributos.IdTipoAccion, False, GetType(System.Byte), SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Eliminado)
+                                    AsignarAtributoANodo(miRecorridoDentro, "IDTIPOACCION", SolteVan.EvlaRex.RegistroDocumental.TipoAtributos.IdTipoAccion, False, GetType(System.Byte), SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Eliminar)
                                     BorrarNodoFichero(miRecorridoDentro)
                                     ' The function name holds the count of deleted files returned
                                     ' to the caller.
@@ -466,7 +466,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                             ' Marked as Eliminado before the node leaves the tree, so the deletion
                             ' list receives it with that action.
-                            AsignarAtributoANodo(oNodoSeleccionado, "IDTIPOACCION", SolteVan.EvlaRex.RegistroDocumental.TipoAtributos.IdTipoAccion, False, GetType(System.Byte), SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Eliminado)
+                            AsignarAtributoANodo(oNodoSeleccionado, "IDTIPOACCION", SolteVan.EvlaRex.RegistroDocumental.TipoAtributos.IdTipoAccion, False, GetType(System.Byte), SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Eliminar)
 
                             BorrarNodoFichero(oNodoSeleccionado)
                             If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
@@ -475,7 +475,7 @@ Partial Public Class FormEstructuraDocumentalCode
                                 ' deleted at once, using attributes still held by the removed
                                 ' node. Path.Combine returns the second path unchanged if it is
                                 ' rooted.
-                                OoEstructuraDocumental.BorrarEstructuraPorId(ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstructuraIdEstructura), EstadoDeUsuario.UsuarioConectado)
+                                OoEstructuraDocumental.BorrarEstructuraPorId(ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstructuraIdEstructura), New Object() {EstadoDeUsuario.UsuarioConectado})
                                 OoEstructuraDocumental.EliminarArchivo(Path.Combine(OoEstructuraDocumental.DameRutaBaseEstructuraDocumental, ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.ArchivoRutaServidor)))
                             End If
 

@@ -286,7 +286,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     Dim oRowFuncion As DataRow
                     oRowFuncion = dtFunciones.NewRow
                     oRowFuncion("Id_Funcion") = iIdFuncion
-                    oRowFuncion("Firma") = TiposRequerimientosFirmaAchivosFuncion.OblioatorioPorArchivoPrev
+                    oRowFuncion("Firma") = TiposRequerimientosFirmaAchivosFuncion.FirmaObligatoria
                     oRowFuncion("Nombre") = m_frm.m_dSetTipos.Tables("Tipos_Documentos_Funciones_Colegiados").Select("Tipos_Documentos_Funciones_Colegiados.Id_Funcion = " & 30)(0).Item("Nombre")
                     oRowFuncion("Codigo") = m_frm.m_dSetTipos.Tables("Tipos_Documentos_Funciones_Colegiados").Select("Tipos_Documentos_Funciones_Colegiados.Id_Funcion = " & 30)(0).Item("Codigo")
                     For Each oTable As DataTable In dSetAgentesDocumento.Tables
@@ -424,7 +424,7 @@ Partial Public Class FormEstructuraDocumentalCode
     ''' <summary>
     ''' Base list first, then the owner filter. dSetAgentes must contain a "Colegiados" table.
     ''' </summary>
-    Private Function GetFuncionesCarpeta(ByVal iIdGrupoDocumental As Integer, ByVal iIdDocumentacion As Integer, ByVal bModificado As Boolean, ByVal dSetAgentes As DataSet, ByVal iVisadoTramite As Constantes.tiposTramite) As DataTable
+    Private Function GetFuncionesCarpeta(ByVal iIdGrupoDocumental As Integer, ByVal iIdDocumentacion As Integer, ByVal bModificado As Boolean, ByVal dSetAgentes As DataSet, ByVal iVisadoTramite As ComponentesDeServidor.Constantes.tiposTramite) As DataTable
         Dim sSIFsfuncionesTortafen As String = ""
         Try
             Dim dtFunciones As DataTable
@@ -457,18 +457,18 @@ Partial Public Class FormEstructuraDocumentalCode
                 For Each dr In dTableFirmaFuncionesRequeridasCarpeta.Rows
                     If sFunciones <> "" Then
                         Select Case dr.Item("firma")
-                            Case TiposRequerimientosFirmaAchivosFuncion.ObligatorioArchivo
+                            Case TiposRequerimientosFirmaAchivosFuncion.FirmaObligatoria
                                 ' For example, A (ObligatorioArchivo) followed by B and C
                                 ' (ObligatorioFinCarpeta) gives "A, B, C" when unmodified and
                                 ' "A  | B  | C" when modified.
                                 sFunciones = sFunciones & " | " & dr("Nombre")
-                            Case TiposRequerimientosFirmaAchivosFuncion.ObligatorioFinCarpeta
+                            Case TiposRequerimientosFirmaAchivosFuncion.FirmaObligatoria
                                 If bModificado = False Then
                                     sFunciones = sFunciones & ", " & dr("Nombre")
                                 Else
                                     sFunciones = sFunciones & "  | " & dr("Nombre")
                                 End If
-                            Case TiposRequerimientosFirmaAchivosFuncion.OblioatorioPorArchivoPrev
+                            Case TiposRequerimientosFirmaAchivosFuncion.FirmaObligatoria
                                 'anyadir 20/02/2014
                                 sFunciones = sFunciones & ", " & dr("Nombre")
                         End Select

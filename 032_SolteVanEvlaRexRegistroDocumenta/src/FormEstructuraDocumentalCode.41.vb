@@ -130,7 +130,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 frmMensaje.ChangeLanguage(ResourcesPool.Manager)
                 ' Only Cancel stops the submission; any other result leaves the return value
                 ' at True.
-                If frmMensaje.ShowDialog = DialogResult.Cancel Then
+                If frmMensaje.ShowDialog = System.Windows.Forms.DialogResult.Cancel Then
                     Return False
                 End If
             End If

@@ -42,7 +42,6 @@ Partial Public Class FormEstructuraDocumentalCode
 
 #Region "Constantes"
 
-    Private Const TOP_MINIMO_LISTVIEWDETALLES As Int32 = 32
 
 #End Region
 
@@ -215,16 +214,16 @@ Partial Public Class FormEstructuraDocumentalCode
 
             GetFuncionesCarpetaSeleccionadaParaMostrarCertificadosDeFirma(iIdDocumentacion, New Number(IIf(iGrupoDocumentalDocInexistente = 0, Nothing, iGrupoDocumentalDocInexistente)), iEstadoDocumentoModificacionDeDocumentacionPrevia, Me.m_frm.treeEstructura.SelectedNode.GetNodeCount(False), dsetAgentesDocumento, dtblProfDocumento, False, bColAgentesVacio)
 
-            If Me.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdVisadoTramite) = Constantes.tiposTramite.Visado Then
+            If Me.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdVisadoTramite) = ComponentesDeServidor.Constantes.tiposTramite.Visado Then
                 GetFuncionesCarpetaSeleccionadaParaMostrarCertificadosDeFirmaExcepciones(iIdDocumentacion, New Number(iGrupoDocumentalDocInexistente), iEstadoDocumentoModificacionDeDocumentacionPrevia, dsetAgentesDocumento, dtblProfDocumento)
             End If
 
             For Each rwFuncion In dfncns.Rows
-                If rwFuncion.Item("firma") >= TiposRequerimientosFirmaAchivosFuncion.RequiereFirmaParaVisadoFichero Then
+                If rwFuncion.Item("firma") >= TiposRequerimientosFirmaAchivosFuncion.FirmaRQEnColegioO1Colegiado Then
                     ' A function counts as covered only when the document's professionals
                     ' include a row for it whose firma meets the visado requirement and whose
                     ' nifs is not empty.
-                    If dtblProfDocumento.Select("firma >= " & TiposRequerimientosFirmaAchivosFuncion.RequiereFirmaParaVisadoFichero _
+                    If dtblProfDocumento.Select("firma >= " & TiposRequerimientosFirmaAchivosFuncion.FirmaRQEnColegioO1Colegiado _
                                                         & " And " & "id_funcion = " & rwFuncion.Item("id_funcion") _
                                                         & " And nifs<>''" & "").GetLength(0) = 0 Then
 
@@ -242,7 +241,7 @@ Partial Public Class FormEstructuraDocumentalCode
                         End If
                     End If
 
-                ElseIf rwFuncion.Item("firma") = TiposRequerimientosFirmaAchivosFuncion.RequiereFirmaParaVisadoFichero Then
+                ElseIf rwFuncion.Item("firma") = TiposRequerimientosFirmaAchivosFuncion.FirmaRQEnColegioO1Colegiado Then
                     bHayUnoExclusivoArqui = False
                     bHayUnoVacioColegiados = False
                     sNombresFunciones = ""
@@ -554,7 +553,7 @@ Partial Public Class FormEstructuraDocumentalCode
                         sNombreFileCortado = Utilidades.RemoveDiacriticsAndOthers(sDocument)
 
                         ' AñadirFichero
-                        Me.AniadirFichero(oNodoActual, sNombreFileCortado, sDocument, Constantes.TiposAcciones.Anhadir)
+                        Me.AniadirFichero(oNodoActual, sNombreFileCortado, sDocument, ComponentesDeServidor.Constantes.TiposAcciones.Agregar)
 
                         bAdded = True
                         ' Outside TORNERA each file is also sent to the server right

@@ -163,7 +163,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                         sNombreFichero = sFichero
 
-                        oNodoFichero = AniadirFichero(oNodoSeleccionado, sNombreFichero, sFichero, ComponentesDeServidor.Constantes.TiposAcciones.AniadirFichero)
+                        oNodoFichero = AniadirFichero(oNodoSeleccionado, sNombreFichero, sFichero, ComponentesDeServidor.Constantes.TiposAcciones.Agregar)
 
                         AsignarAtributoANodo(oNodoFichero, _
                             "ImportadaVersionProcedencia", TipoAtributos.ImportadaVersionProcedencia, False, _
@@ -175,7 +175,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                         AsignarAtributoANodo(oNodoFichero, _
                            "IdTipoAccion", TipoAtributos.IdTipoAccion, False, _
-                           GetType(String), ComponentesDeServidor.Constantes.TiposAcciones.AniadirFichero)
+                           GetType(String), ComponentesDeServidor.Constantes.TiposAcciones.Agregar)
 
                         AsignarAtributoANodo(oNodoFichero, _
                             "EstructuraIdEstructuraPadre", TipoAtributos.EstructuraIdEstructuraPadre, False, _
@@ -199,7 +199,7 @@ Partial Public Class FormEstructuraDocumentalCode
                                     ObtenerValorAtributoEnNodo(oNodoFichero, TipoAtributos.EstructuraIdEstructura), _
                                     oNodoFichero.Text, _
                                     oNodoSeleccionado.Text, _
-                                    ComponentesDeServidor.Constantes.TiposAcciones.AniadirFichero, _
+                                    ComponentesDeServidor.Constantes.TiposAcciones.Agregar, _
                                     ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstructuraIdEstructura), _
                                     ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstructuraIdEstructuraOriginal), _
                                     Nothing, ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.ArchivoRutaServidor))
@@ -232,7 +232,7 @@ Partial Public Class FormEstructuraDocumentalCode
                                             dRow("id_estructura"), _
                                             dRow("titulo"), _
                                             dRow("titulo_anterior"), _
-                                            ComponentesDeServidor.Constantes.TiposAcciones.AniadirFichero, _
+                                            ComponentesDeServidor.Constantes.TiposAcciones.Agregar, _
                                             dRow("id_estructura_anterior"), _
                                             dRow("id_estructura_original"), _
                                             IIf(dRow("Fecha_Final") Is DBNull.Value, Nothing, dRow("Fecha_Final")), dRow("Ruta_Anterior"))
@@ -249,7 +249,7 @@ Partial Public Class FormEstructuraDocumentalCode
                             ' selected node, not on every selected node.
                             AsignarAtributoANodo(oNodoSeleccionado, _
                                 "IdTipoAccion", TipoAtributos.IdTipoAccion, False, _
-                                GetType(String), ComponentesDeServidor.Constantes.TiposAcciones.AniadirFichero)
+                                GetType(String), ComponentesDeServidor.Constantes.TiposAcciones.Agregar)
                         End If
 
 
@@ -268,11 +268,11 @@ Partial Public Class FormEstructuraDocumentalCode
                             AsignarAtributoANodo(oNodoFichero, "EstructurasIdsEstructurasAnteriores", TipoAtributos.EstructurasIdsEstructurasAnteriores, False, GetType(String), arCarpetasOrigen)
                             oNodoFichero.ForeColor = m_colorNodoEstructuraSustituyendoImportada
                             AsignarAtributoANodo(oNodoFichero, "Forecolor", TipoAtributos.ForeColor, False, GetType(Color()), m_colorNodoEstructuraSustituyendoImportada)
-                            AsignarAtributoANodo(oNodoFichero, "EstatusTraza", TipoAtributos.EstatusTraza, False, GetType(ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.ArchivoImportado_Sustituido)
+                            AsignarAtributoANodo(oNodoFichero, "EstatusTraza", TipoAtributos.EstatusTraza, False, GetType(ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Sustituida)
                         Else
                             oNodoFichero.ForeColor = m_colorNodoNormal
                             AsignarAtributoANodo(oNodoFichero, "Forecolor", TipoAtributos.ForeColor, False, GetType(Color()), m_colorNodoNormal)
-                            AsignarAtributoANodo(oNodoFichero, "EstatusTraza", TipoAtributos.EstatusTraza, False, GetType(ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.ArchivoAniadido)
+                            AsignarAtributoANodo(oNodoFichero, "EstatusTraza", TipoAtributos.EstatusTraza, False, GetType(ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza), ComponentesDeServidor.RegistroDocumental.Constantes.EstatusTraza.Anhadida)
                         End If
 
                         iContadorFichero += 1

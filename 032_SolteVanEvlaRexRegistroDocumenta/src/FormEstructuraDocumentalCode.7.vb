@@ -127,15 +127,15 @@ Partial Public Class FormEstructuraDocumentalCode
 
         Try
             Select Case iIdGrupoTematico
-                Case tipoObras
+                Case SolteVan.ComponentesDeServidor.Constantes.tiposGrupostematicos.Construccion
                     sRef = "imgasistenteconstruccion"
                 Case demoliciones
                     sRef = "imgAsistenteDemolicion"
-                Case obrasEdificacion
+                Case SolteVan.ComponentesDeServidor.Constantes.tiposGrupostematicos.GT_EDIFICACION
                     sRef = "imgasistenteconstruccion"
                 Case otrosTrabajos
                     sRef = "imgAsistenteotrostrabajos"
-                Case urbanismo
+                Case SolteVan.ComponentesDeServidor.Constantes.tiposGrupostematicos.Urbanizacion
                     sRef = "imgAsistenteurbanismo"
                 Case planeamiento
                     sRef = "imgAsistenteurbanismo"
@@ -196,9 +196,9 @@ Partial Public Class FormEstructuraDocumentalCode
                 ' Only ActualizarDesde and Excluír set Accion. For any other action type the
                 ' column is left unset. Excluír also blanks the title.
                 Select Case dtrowAux.Item("Id_tipo_accion")
-                    Case ComponentesDeServidor.Constantes.TiposAcciones.ActualizarDesde
+                    Case ComponentesDeServidor.Constantes.TiposAcciones.Restaurar
                         dtrowAux("Accion") = "   " + ResourcesPool.GetString("TextSustituyeA")
-                    Case ComponentesDeServidor.Constantes.TiposAcciones.Excluír
+                    Case ComponentesDeServidor.Constantes.TiposAcciones.Excluir
                         dtrowAux("Accion") = "   Excluír"
                         dtrowAux("Titulo") = ""
                 End Select
@@ -233,7 +233,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Dim objExpediente As New ComponentesDeServidor.RegistroDocumental.Expediente
         Dim dsAvisosConsulta As DataSet
         Try
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 If Not m_dSetExpediente.Tables("consulta") Is Nothing AndAlso m_dSetExpediente.Tables("consulta").Rows.Count > 0 Then
                     m_frm.m_MenuAsesoria.EnabledLinkColor = Color.Red
                     m_frm.m_MenuAsesoria.Enabled = True
@@ -267,9 +267,9 @@ Partial Public Class FormEstructuraDocumentalCode
             dtrowAux("titulo") = sTitulo
             dtrowAux("titulo_anterior") = sTituloAnterior
             Select Case dtrowAux.Item("Id_tipo_accion")
-                Case ComponentesDeServidor.Constantes.TiposAcciones.ActualizarDesde
+                Case ComponentesDeServidor.Constantes.TiposAcciones.Restaurar
                     dtrowAux("Accion") = " " + ResourcesPool.GetString("TextSustituyeA")
-                Case ComponentesDeServidor.Constantes.TiposAcciones.Excluír
+                Case ComponentesDeServidor.Constantes.TiposAcciones.Excluir
                     dtrowAux("Accion") = " Excluír"
                     dtrowAux("Titulo") = ""
             End Select

@@ -24,7 +24,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Try
 
             ' antes comprobamos que la ultima entrega no esté firmada
-            If ocDocumento.ComprobarEstados(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.Firmado) Then
+            If ocDocumento.ComprobarEstados(iIdExpediente, iIdDocumento, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.DocFirmadoEnConforme) Then
 
                 ' comprobamos que el que intenta bloquear es el propietario o preguntamos si quiere hacerlo
                 If ocDocumento.GetWorkflowTitularidadVisadorObjeto(iIdExpediente, iIdDocumento) = EstadoDeUsuario.IdEntidadUsuario OrElse _

@@ -29,7 +29,7 @@ Partial Class FormEstructuraDocumentalConfirmacionIncorporacionArchivos
         Dim GridBaseStyle3 As Syncfusion.Windows.Forms.Grid.GridBaseStyle = New Syncfusion.Windows.Forms.Grid.GridBaseStyle()
         Dim GridBaseStyle4 As Syncfusion.Windows.Forms.Grid.GridBaseStyle = New Syncfusion.Windows.Forms.Grid.GridBaseStyle()
         Dim GridStyleInfo1 As Syncfusion.Windows.Forms.Grid.GridStyleInfo = New Syncfusion.Windows.Forms.Grid.GridStyleInfo()
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo()
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo()
         Me.WinButtonAceptar = New Gui.Forms.WinButton()
         Me.winButtonCancelar = New Gui.Forms.WinButton()
         Me.ImageListIconos = New System.Windows.Forms.ImageList(Me.components)
@@ -226,7 +226,7 @@ Partial Class FormEstructuraDocumentalConfirmacionIncorporacionArchivos
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.PanelRedondo
     Friend WithEvents WinButtonAceptar As Gui.Forms.WinButton
     Friend WithEvents winButtonCancelar As Gui.Forms.WinButton
     Friend WithEvents ImageListIconos As System.Windows.Forms.ImageList

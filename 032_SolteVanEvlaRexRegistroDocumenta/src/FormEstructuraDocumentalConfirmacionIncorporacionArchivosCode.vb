@@ -140,7 +140,7 @@ Public Class FormEstructuraDocumentalConfirmacionIncorporacionArchivosCode
         Dim dataRow As DataRow
 
         Try
-            Dim reconocimientoArchivosEstructura As New Reconocimiento_Archivos_Estructura("DBCache", Me.m_oFrm.m_IdTipoDocumentoTitulo, Me.m_oFrm.m_dTableArchivos)
+            Dim reconocimientoArchivosEstructura As New ComponentesDeServidor.RegistroDocumental.Reconocimiento_Archivos_Estructura("DBCache", Me.m_oFrm.m_IdTipoDocumentoTitulo, Me.m_oFrm.m_dTableArchivos)
             reconocimientoArchivosEstructura.Identifica()
 
             Dim dTableArchivos As DataTable = reconocimientoArchivosEstructura.dSetArchivosReconocimiento.Tables("Archivos")
@@ -204,18 +204,18 @@ Public Class FormEstructuraDocumentalConfirmacionIncorporacionArchivosCode
             WinDataGrid_Archivos.EnableRemove = True
             WinDataGrid_Archivos.EnableEdit = True
 
-            WinDataGrid_Archivos.ChangeDisplayMode(DisplayModes.CellSelect)
+            WinDataGrid_Archivos.ChangeDisplayMode(DisplayModes.Edit)
 
             WinDataGrid_Archivos.BorderStyle = BorderStyle.FixedSingle
 
             WinDataGrid_Archivos.SetColWidth(ColumnasArchivos.nombre_archivo, ColumnasArchivos.nombre_archivo, 20)
-            WinDataGrid_Archivos.SetColumnCellType(ColumnasArchivos.nombre_archivo, WinDataGrid.CellTypes.Button)
-            WinDataGrid_Archivos.SetColumnCellType(ColumnasArchivos.Id_Documentacion, WinDataGrid.CellTypes.Button)
-            WinDataGrid_Archivos.SetColumnCellType(ColumnasArchivos.Id_Documentacion_padre, WinDataGrid.CellTypes.Button)
-            WinDataGrid_Archivos.SetColumnCellType(ColumnasArchivos.CarpetaPadre, WinDataGrid.CellTypes.Button)
-            WinDataGrid_Archivos.SetColumnCellType(ColumnasArchivos.CarpetaHija, WinDataGrid.CellTypes.Button)
+            WinDataGrid_Archivos.SetColumnCellType(ColumnasArchivos.nombre_archivo, WinDataGrid.CellTypes.PushButton)
+            WinDataGrid_Archivos.SetColumnCellType(ColumnasArchivos.Id_Documentacion, WinDataGrid.CellTypes.PushButton)
+            WinDataGrid_Archivos.SetColumnCellType(ColumnasArchivos.Id_Documentacion_padre, WinDataGrid.CellTypes.PushButton)
+            WinDataGrid_Archivos.SetColumnCellType(ColumnasArchivos.CarpetaPadre, WinDataGrid.CellTypes.PushButton)
+            WinDataGrid_Archivos.SetColumnCellType(ColumnasArchivos.CarpetaHija, WinDataGrid.CellTypes.PushButton)
             WinDataGrid_Archivos.SetColumnCellType(ColumnasArchivos.Todas, WinDataGrid.CellTypes.ComboBox)
-            WinDataGrid_Archivos.SetColumnCellType(ColumnasArchivos.Imagen, WinDataGrid.CellTypes.Button)
+            WinDataGrid_Archivos.SetColumnCellType(ColumnasArchivos.Imagen, WinDataGrid.CellTypes.PushButton)
 
             ' Binder column 8 is Todas. Its list must be the table built in
             ' CargarTiposTrabajosDocumentacionPadre for the same type and language, or the

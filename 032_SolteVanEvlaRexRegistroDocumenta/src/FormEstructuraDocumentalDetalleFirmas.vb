@@ -198,7 +198,7 @@ Public Class FormEstructuraDocumentalDetalleFirmas
             Dim iAfectados As Integer
             ' Either permission is enough. Without one, nothing is written and only a message is
             ' shown.
-            If PermisosUsuario.TienePermisosPara(Funcionalidades.RevisarFirmas) Or PermisosUsuario.TienePermisosPara(Funcionalidades.Administrador) Then
+            If PermisosUsuario.TienePermisosPara(Funcionalidades.GestorDocumental) Or PermisosUsuario.TienePermisosPara(Funcionalidades.AdministradorGlobal) Then
                 If WinMsgForm.ShowQuestion("¿Está seguro de obviar este certificado en control?", System.Windows.Forms.MessageBoxButtons.YesNo) = System.Windows.Forms.DialogResult.Yes Then
                     ' Unticked, the exclusion applies to this file only, matched by file id and
                     ' serial. Ticked, it applies to every file under the same expediente,

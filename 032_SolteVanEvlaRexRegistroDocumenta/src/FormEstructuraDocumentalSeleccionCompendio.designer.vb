@@ -21,7 +21,7 @@ Imports Gui.Forms
     'Do not modify it using the code editor.
     <Global.System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo()
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo()
         Me.WinButtonAceptar = New Gui.Forms.WinButton()
         Me.winButtonCancelar = New Gui.Forms.WinButton()
         Me.rbtFicheros = New Gui.Forms.WinRadioButton()

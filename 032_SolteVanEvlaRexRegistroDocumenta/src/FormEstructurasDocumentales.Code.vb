@@ -358,7 +358,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                         GetFuncionesCarpetaExcepciones(oDtFunciones, dSet.Tables("colegiados"), iIdVisadotramite)
 
-                        sCadena = "Id_Estructura_Padre = " & filaWorkflow("Id_Estructura") & " And Id_Tipo_Estructura= " & TiposEstructuras.Documentacion
+                        sCadena = "Id_Estructura_Padre = " & filaWorkflow("Id_Estructura") & " And Id_Tipo_Estructura= " & TiposEstructuras.Entrega
                         filas = dSet.Tables("Firmas").Select(sCadena)
 
                         For Each fila In filas
@@ -398,9 +398,9 @@ Partial Public Class FormEstructuraDocumentalCode
                                         ' required only for documents that modify previously
                                         ' approved documentation.
                                         If bDocModificado Then
-                                            sCadena = "Id_Grupo_Documental = " & filaWorkflow("Id_Grupo_Documental") & " And Id_Documentacion = " & filaWorkflow("Id_Documentacion") & " And Firma >= " & TiposRequerimientosFirmaAchivosFuncion.FirmaOpcional
+                                            sCadena = "Id_Grupo_Documental = " & filaWorkflow("Id_Grupo_Documental") & " And Id_Documentacion = " & filaWorkflow("Id_Documentacion") & " And Firma >= " & TiposRequerimientosFirmaAchivosFuncion.Puede
                                         Else
-                                            sCadena = "Id_Grupo_Documental = " & filaWorkflow("Id_Grupo_Documental") & " And Id_Documentacion = " & filaWorkflow("Id_Documentacion") & " And Firma >= " & TiposRequerimientosFirmaAchivosFuncion.FirmaOpcional & " And aplicacion_modificados=0"
+                                            sCadena = "Id_Grupo_Documental = " & filaWorkflow("Id_Grupo_Documental") & " And Id_Documentacion = " & filaWorkflow("Id_Documentacion") & " And Firma >= " & TiposRequerimientosFirmaAchivosFuncion.Puede & " And aplicacion_modificados=0"
 
                                         End If
 
@@ -516,7 +516,7 @@ Partial Public Class FormEstructuraDocumentalCode
                                             ' found on earlier rows. The outcome therefore depends
                                             ' on the order of aFilasFirmas.
                                             If bResultFuncion Then
-                                                If filaFirma("firma") = TiposRequerimientosFirmaAchivosFuncion.FirmaOpcional Then
+                                                If filaFirma("firma") = TiposRequerimientosFirmaAchivosFuncion.Puede Then
                                                     bFirmadoArchivo = True
                                                     Exit For
                                                 End If
@@ -583,7 +583,7 @@ Partial Public Class FormEstructuraDocumentalCode
     ''' </summary>
     Private Function ComprobarSiHayExcepcionParaLaFuncion(ByVal dtFuncionesCarpeta As DataTable, ByVal iIdVisadoTramite As tiposTramite, ByVal iIdFuncion As Integer) As Boolean
         Try
-            If iIdVisadoTramite = tiposTramite.Visarse Then
+            If iIdVisadoTramite = tiposTramite.Visado Then
                 'comprobamos si hay que aplicar excepcion
                 If dtFuncionesCarpeta.Select("id_funcion=" & iIdFuncion).Length = 0 Then
                     Return True

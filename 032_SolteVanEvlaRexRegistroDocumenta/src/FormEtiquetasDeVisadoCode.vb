@@ -118,7 +118,7 @@ Public Class FormEtiquetasDeVisadoCode
 
 		Try
 
-			If Constantes.TORNERA = False Then
+			If ComponentesDeServidor.Constantes.TORNERA = False Then
 				Dim cache As CacheBDCliente = New CacheBDCliente
 				Dim dSet As DataSet = New DataSet
 				' The office's delegation code is read from the CodDelegacionDigital app
@@ -378,7 +378,7 @@ Public Class FormEtiquetasDeVisadoCode
 					.WinContextMenu.Item(EDITAR_INDEX).Item(1).Enabled = False
 				End If
 				.RecordNavigationControlEtiquetas.AllowAddNew = False
-				.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+				.ChangeDisplayMode(Gui.DisplayModes.View)
 			End With
 		Catch ex As Generic.Log.LogSavedException
 			Throw
@@ -907,7 +907,7 @@ Public Class FormEtiquetasDeVisadoCode
 
 			' Layout is suspended while the display mode changes, so the controls redraw once.
 			tFrm.SuspendLayout()
-			tFrm.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+			tFrm.ChangeDisplayMode(Gui.DisplayModes.View)
 
 			tFrm.ResumeLayout()
 
@@ -918,7 +918,7 @@ Public Class FormEtiquetasDeVisadoCode
 				' Menu sub-items 0, 1 and 2 match EDITAR_INDEX, IMPRIMIR_INDEX and
 				' ELIMINAR_INDEX. In TORNERA mode, delete is enabled only when
 				' m_iIdEtiqueta is below zero.
-				If (m_iIdEtiqueta < 0) Or (Constantes.TORNERA = False) Then
+				If (m_iIdEtiqueta < 0) Or (ComponentesDeServidor.Constantes.TORNERA = False) Then
 					m_frmMeFormEtiquetasDeVisado.WinContextMenu.Item(EDITAR_INDEX).Item(ELIMINAR_INDEX).Enabled = True
 				End If
 				m_frmMeFormEtiquetasDeVisado.WinContextMenu.Item(EDITAR_INDEX).Item(0).Enabled = True
@@ -930,7 +930,7 @@ Public Class FormEtiquetasDeVisadoCode
 
 			' This runs after the row-count branch, so in TORNERA mode item 1 is
 			' always disabled.
-			If Constantes.TORNERA Then
+			If ComponentesDeServidor.Constantes.TORNERA Then
 				m_frmMeFormEtiquetasDeVisado.WinContextMenu.Item(EDITAR_INDEX).Item(1).Enabled = False
 			End If
 
@@ -974,9 +974,9 @@ Public Class FormEtiquetasDeVisadoCode
 			m_frmMeFormEtiquetasDeVisado.WinContextMenu.Item(EDITAR_INDEX).Item(1).Enabled = False
 			m_frmMeFormEtiquetasDeVisado.WinContextMenu.Item(EDITAR_INDEX).Item(2).Enabled = False
 
-			m_frmMeFormEtiquetasDeVisado.ChangeDisplayMode(Gui.DisplayModes.EditOrNew)
+			m_frmMeFormEtiquetasDeVisado.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
-			If Constantes.TORNERA Then
+			If ComponentesDeServidor.Constantes.TORNERA Then
 				m_frmMeFormEtiquetasDeVisado.WinContextMenu.Item(EDITAR_INDEX).Item(1).Enabled = False
 			End If
 
@@ -1000,7 +1000,7 @@ Public Class FormEtiquetasDeVisadoCode
 		Dim bEditDelegacion As Boolean
 
 		Try
-			If Not Constantes.TORNERA Then
+			If Not ComponentesDeServidor.Constantes.TORNERA Then
 				' Edit rights are checked against the same two-character prefix of the
 				' expediente code. This check is skipped in TORNERA mode.
 				bEditDelegacion = Seguridad.Permisos.PermisosUsuario.TienePermisosEdicionDelegacion(m_frmMeFormEtiquetasDeVisado.CodigoExpediente.Substring(0, 2))

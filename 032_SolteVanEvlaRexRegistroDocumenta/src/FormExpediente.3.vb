@@ -92,9 +92,9 @@ Partial Public Class FormExpediente
 			' With no permission object, both document flags are granted. The administration
 			' flag is not touched here, so it keeps whatever value it already had.
 			If Permisos.PermisosUsuario Is Nothing = False Then
-				m_bPermisoGestionYRegistroDeDocumentos = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.ModificarDatosExpedientes)
-				m_bPermisosGestorDocumental = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.AccesoGestorDocumental)
-				m_bPermisosAdministracion = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Administracion)
+				m_bPermisoGestionYRegistroDeDocumentos = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.EdicionRegistro)
+				m_bPermisosGestorDocumental = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestorDocumental)
+				m_bPermisosAdministracion = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.AdministradorGlobal)
 			Else
 				m_bPermisoGestionYRegistroDeDocumentos = True
 				m_bPermisosGestorDocumental = True
@@ -177,7 +177,7 @@ Partial Public Class FormExpediente
 
 			' When TORNERA is set, this section keeps only edit data, site address,
 			' technical summary, both histories and delete.
-			If Not Constantes.TORNERA Then
+			If Not ComponentesDeServidor.Constantes.TORNERA Then
 				WinMenuEditarIncidencias = WXPCtxtMenu.AddMenuItem("TextLibroIncidencias", AddressOf MenuVerEditarIncidencias)
 				WinMenuEditarIncidencias.Enabled = m_bPermisoGestionYRegistroDeDocumentos
 
@@ -191,12 +191,12 @@ Partial Public Class FormExpediente
 				WinMenuExpedientesRelacionados.ResourceKeyForPicture = "imgPequeExpediente"
 			End If
 
-			If Not Constantes.TORNERA Then
+			If Not ComponentesDeServidor.Constantes.TORNERA Then
 				WinMenuClonarExpediente = WXPCtxtMenu.AddMenuItem("TextClonarExpediente", AddressOf MenuClonarExpediente)
 				WinMenuClonarExpediente.Enabled = m_bPermisoGestionYRegistroDeDocumentos
 			End If
 
-			If Not Constantes.TORNERA Then
+			If Not ComponentesDeServidor.Constantes.TORNERA Then
 				WinMenuExpedientesSuperficies = WXPCtxtMenu.AddMenuItem("TextSuperficies", AddressOf MenuVerExpedientesSuperficies)
 				WinMenuExpedientesSuperficies.Enabled = m_bPermisoGestionYRegistroDeDocumentos
 			End If
@@ -206,7 +206,7 @@ Partial Public Class FormExpediente
 			WinMenuHistorialColegiados = WXPCtxtMenu.AddMenuItem("TextHistorialColegiados", AddressOf MenuHistorialColegiados)
 			WinMenuHistorialEncargantes = WXPCtxtMenu.AddMenuItem("TextHistorialEncargantes", AddressOf MenuHistorialEncargantes)
 
-			If Not Constantes.TORNERA Then
+			If Not ComponentesDeServidor.Constantes.TORNERA Then
 				WinMenuIncidenciasAntiguas = WXPCtxtMenu.AddMenuItem("TextIncidenciasAntiguas", AddressOf MenuIncidenciasAntiguas)
 				WinMenuIncidenciasAntiguas.Enabled = m_bPermisoGestionYRegistroDeDocumentos
 
@@ -217,18 +217,18 @@ Partial Public Class FormExpediente
 			WinMenuExpedienteEliminar = WXPCtxtMenu.AddMenuItem("TextExpedienteEliminar", AddressOf MenuExpedienteEliminar)
 			WinMenuExpedienteEliminar.Enabled = m_bPermisoGestionYRegistroDeDocumentos
 
-			If Not Constantes.TORNERA Then
+			If Not ComponentesDeServidor.Constantes.TORNERA Then
 				WinMenuDocumentosTitulares = WXPCtxtMenu.AddMenuItem("TextMenuDocumentosTitulares", AddressOf MenuMostrarDocumentosTitulares)
 				WinMenuDocumentosTitulares.Enabled = m_bPermisoGestionYRegistroDeDocumentos
-				WinMenuDocumentosTitulares.Enabled = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.DadoeAdministrado)
+				WinMenuDocumentosTitulares.Enabled = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.AdministradorGlobal)
 
 			End If
 
-			If Not Constantes.TORNERA Then
+			If Not ComponentesDeServidor.Constantes.TORNERA Then
 				' Obras del encargante en el municipio
 				WinMenuObrasEncarganteMunicipio = WXPCtxtMenu.AddMenuItem("TextMenuObrasEncarganteMunicipio", AddressOf MenuMostrarObrasEncarganteMunicipio)
 				WinMenuObrasEncarganteMunicipio.Enabled = m_bPermisoGestionYRegistroDeDocumentos
-				WinMenuObrasEncarganteMunicipio.Enabled = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.DadoeAdministrado)
+				WinMenuObrasEncarganteMunicipio.Enabled = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.AdministradorGlobal)
 
 				WinMenuAvisosExpedientes = WXPCtxtMenu.AddMenuItem("TextAvisos", AddressOf MenuMostraravisos)
 
@@ -246,7 +246,7 @@ Partial Public Class FormExpediente
 			m_WXPcontextMenu.AddContextMenu(WXPCtxtMenu)
 
 			' +++ SeCCION Menu de documentacion
-			If Not Constantes.TORNERA Then
+			If Not ComponentesDeServidor.Constantes.TORNERA Then
 
 				' The whole documentation section is left out when TORNERA is set.
 				WXPCtxtMenu = New WinXPContextMenu
@@ -264,7 +264,7 @@ Partial Public Class FormExpediente
 			WXPCtxtMenu = New WinXPContextMenu
 			WXPCtxtMenu.ResourceKeyForText = "TextVacio"
 
-			If Not Constantes.TORNERA Then
+			If Not ComponentesDeServidor.Constantes.TORNERA Then
 
 				WinMenuExpedienteSiguiente = WXPCtxtMenu.AddMenuItem("TextExpedienteSiguiente", AddressOf MenuNextExpediente)
 				WinMenuExpedienteSiguiente.ResourceKeyForPicture = "imgFlechaIzquierdaPeque"
@@ -291,7 +291,7 @@ Partial Public Class FormExpediente
 			m_WXPcontextMenu.AddContextMenu(WXPCtxtMenu)
 
 
-			If Not Constantes.TORNERA Then
+			If Not ComponentesDeServidor.Constantes.TORNERA Then
 
 				' The administration section needs three conditions together: TORNERA
 				' not set, administration permission, and the user's delegation equal to

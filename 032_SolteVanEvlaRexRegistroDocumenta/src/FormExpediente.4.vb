@@ -11,14 +11,6 @@ Partial Public Class FormExpediente
 
 #End Region
 
-    ''' <summary>
-    ''' This auto-property has its own backing field, separate from m_iIdExpediente. The guards
-    ''' and navigation events below read the field, while delete and document events read this
-    ''' property.
-    ''' </summary>
-    Public Property IdExpediente() As Integer
-    Public Property CodigoExpediente() As String
-    Public Property CodigoArchivoExpediente() As String
 
     Protected Sub MenuExpedienteEliminar(ByVal sender As Object, ByVal e As System.EventArgs)
         Try

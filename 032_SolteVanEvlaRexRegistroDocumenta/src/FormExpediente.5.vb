@@ -103,7 +103,7 @@ Partial Public Class FormExpediente
         Try
             ' Data is reloaded only in Browse mode. In any other mode the call does nothing, so
             ' data being edited is not overwritten.
-            If Me.DisplayMode = Gui.DisplayModes.Browse Then
+            If Me.DisplayMode = Gui.DisplayModes.View Then
                 Cursor = Cursors.WaitCursor
                 Refrescar(sender, e)
             End If

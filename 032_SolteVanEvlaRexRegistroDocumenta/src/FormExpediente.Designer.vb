@@ -185,7 +185,7 @@ Partial Class FormExpediente
            '
            Me.WinComboBoxEstado.AllowChangeColor = False
            Me.WinComboBoxEstado.AutoComplete = False
-           Me.WinComboBoxEstado.CurrentEditionMode = Gui.EditionModes.Editable
+           Me.WinComboBoxEstado.CurrentEditionMode = Gui.EditionModes.NotMandatory
            Me.WinComboBoxEstado.DisplayMember = Nothing
            Me.WinComboBoxEstado.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
            Me.WinComboBoxEstado.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -201,7 +201,7 @@ Partial Class FormExpediente
            '
            Me.WinDateTimePickerEntrada.AllowChangeColor = False
            Me.WinDateTimePickerEntrada.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-           Me.WinDateTimePickerEntrada.CurrentEditionMode = Gui.EditionModes.Required
+           Me.WinDateTimePickerEntrada.CurrentEditionMode = Gui.EditionModes.Mandatory
            Me.WinDateTimePickerEntrada.Font = New System.Drawing.Font("Tahoma", 10.0!)
            Me.WinDateTimePickerEntrada.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
            Me.WinDateTimePickerEntrada.Location = New System.Drawing.Point(298, 20)
@@ -250,7 +250,7 @@ Partial Class FormExpediente
            Me.WinDateTimePickerCierre.AllowChangeColor = False
            Me.WinDateTimePickerCierre.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
            Me.WinDateTimePickerCierre.Checked = False
-           Me.WinDateTimePickerCierre.CurrentEditionMode = Gui.EditionModes.Editable
+           Me.WinDateTimePickerCierre.CurrentEditionMode = Gui.EditionModes.NotMandatory
            Me.WinDateTimePickerCierre.Font = New System.Drawing.Font("Tahoma", 10.0!)
            Me.WinDateTimePickerCierre.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
            Me.WinDateTimePickerCierre.Location = New System.Drawing.Point(350, 235)
@@ -375,12 +375,12 @@ Partial Class FormExpediente
            Me.WinProgressBarFases.Size = New System.Drawing.Size(50, 110)
            Me.WinProgressBarFases.TabIndex = 32
            Me.WinProgressBarFases.TotalNumberOfSteps = 5
-           Me.WinProgressBarFases.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Continuous
+           Me.WinProgressBarFases.WorkingMode = Gui.Forms.WinProgressBar.ProgressWorkingMode.Sequential
            '
            'WinTextBoxObservaciones
            '
            Me.WinTextBoxObservaciones.AllowChangeColor = False
-           Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.Editable
+           Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.NotMandatory
            Me.WinTextBoxObservaciones.DecimalNumber = 0R
            Me.WinTextBoxObservaciones.Font = New System.Drawing.Font("Tahoma", 10.0!)
            Me.WinTextBoxObservaciones.Location = New System.Drawing.Point(115, 109)
@@ -738,7 +738,7 @@ Partial Class FormExpediente
            'WinTextBoxCodigoEstudio
            '
            Me.WinTextBoxCodigoEstudio.AllowChangeColor = False
-           Me.WinTextBoxCodigoEstudio.CurrentEditionMode = Gui.EditionModes.Editable
+           Me.WinTextBoxCodigoEstudio.CurrentEditionMode = Gui.EditionModes.NotMandatory
            Me.WinTextBoxCodigoEstudio.DecimalNumber = 0R
            Me.WinTextBoxCodigoEstudio.Font = New System.Drawing.Font("Tahoma", 10.0!)
            Me.WinTextBoxCodigoEstudio.Location = New System.Drawing.Point(725, 10)
@@ -931,7 +931,7 @@ Partial Class FormExpediente
            'WinTextBoxAntecedente
            '
            Me.WinTextBoxAntecedente.AllowChangeColor = False
-           Me.WinTextBoxAntecedente.CurrentEditionMode = Gui.EditionModes.Editable
+           Me.WinTextBoxAntecedente.CurrentEditionMode = Gui.EditionModes.NotMandatory
            Me.WinTextBoxAntecedente.DecimalNumber = 0R
            Me.WinTextBoxAntecedente.Font = New System.Drawing.Font("Tahoma", 10.0!)
            Me.WinTextBoxAntecedente.Location = New System.Drawing.Point(300, 20)

@@ -23,7 +23,7 @@ Partial Class FormExpedienteCode
             ' reached.
             Me.m_frmMeFormExpediente.SuspendLayout()
             'Modificamos los controles creados dinamicamente
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 ' Outside TORNERA these grids are always put in view mode, whatever
                 ' iMode is, and the list views are refilled from them.
                 Me.m_frmMeFormExpediente.dataGridEncargantes.ChangeDisplayMode(Gui.DisplayModes.View)
@@ -51,7 +51,7 @@ Partial Class FormExpedienteCode
             Me.m_frmMeFormExpediente.WinComboBoxClaseEncargo.Visible = False
             Me.m_frmMeFormExpediente.WinLabelClaseEncargo.Visible = False
 
-            If Constantes.TORNERA = True Then
+            If ComponentesDeServidor.Constantes.TORNERA = True Then
                 Me.m_frmMeFormExpediente.WinDateTimePickerEntrada.ChangeDisplayMode(Gui.DisplayModes.View)
                 Me.m_frmMeFormExpediente.WinDateTimePickerCierre.ChangeDisplayMode(Gui.DisplayModes.View)
                 Me.m_frmMeFormExpediente.WinComboBoxEstado.ChangeDisplayMode(Gui.DisplayModes.View)
@@ -91,7 +91,7 @@ Partial Class FormExpedienteCode
                 Me.m_frmMeFormExpediente.WinMenuExpedienteAnterior.Enabled = False
 
 
-                If Constantes.TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     Me.m_frmMeFormExpediente.WinMenuResumenDatosTecnicos.Enabled = False
                     Me.m_frmMeFormExpediente.WinMenuEditarIncidencias.Enabled = False
                     Me.m_frmMeFormExpediente.WinMenuEditarOrdenes.Enabled = False
@@ -147,7 +147,7 @@ Partial Class FormExpedienteCode
                 ' In view mode the panel is disabled, so its contents cannot be changed.
                 Me.m_frmMeFormExpediente.WinRoundPanel1.Enabled = False
 
-                If Constantes.TORNERA = False Then
+                If ComponentesDeServidor.Constantes.TORNERA = False Then
                     Me.m_frmMeFormExpediente.WinMenuResumenDatosTecnicos.Enabled = True
                     Me.m_frmMeFormExpediente.WinMenuEditarIncidencias.Enabled = True
                     Me.m_frmMeFormExpediente.WinMenuEditarOrdenes.Enabled = True
@@ -192,7 +192,7 @@ Partial Class FormExpedienteCode
 
             ' These fields are locked only in TORNERA mode once there are visa
             ' documents. Otherwise they are enabled in both view and edit mode.
-            If bHayDocumentosVisados() = True And Constantes.TORNERA = True Then
+            If bHayDocumentosVisados() = True And ComponentesDeServidor.Constantes.TORNERA = True Then
                 Me.m_frmMeFormExpediente.WinTextBoxAntecedente.Enabled = False
                 Me.m_frmMeFormExpediente.ComboBoxAlmacen.Enabled = False
             Else
@@ -202,7 +202,7 @@ Partial Class FormExpedienteCode
 
 
             ' In TORNERA mode the archive code is never shown.
-            If Constantes.TORNERA = True Then
+            If ComponentesDeServidor.Constantes.TORNERA = True Then
                 Me.m_frmMeFormExpediente.labelCodigoArchivo.Visible = False
                 Me.m_frmMeFormExpediente.WinTextBoxCodigoArchivo.Visible = False
             End If
@@ -328,7 +328,7 @@ Partial Class FormExpedienteCode
             Dim objExpediente As Expediente = New Expediente
             Dim iLong As Integer
 
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 iLong = objExpediente.CompruebaExpedienteSiguiente(m_frmMeFormExpediente.CodigoExpediente)
             Else
                 iLong = objExpediente.CompruebaExpedienteSiguienteTorneRa(m_frmMeFormExpediente.m_iIdExpediente)
@@ -365,7 +365,7 @@ Partial Class FormExpedienteCode
             Dim objExpediente As Expediente = New Expediente
             Dim sCodigo As String
 
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 sCodigo = objExpediente.CompruebaExpedienteAnterior(m_frmMeFormExpediente.CodigoExpediente)
             Else
                 sCodigo = objExpediente.CompruebaExpedienteAnteriorTorneRa(m_frmMeFormExpediente.m_iIdExpediente)
@@ -396,7 +396,7 @@ Partial Class FormExpedienteCode
 
             ' In TORNERA mode this does nothing at all, not even the not-found
             ' message. The archive menu items are only managed outside that mode.
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
 
                 sCodigo = objExpediente.CompruebaExpedienteAnteriorEnArchivo(m_frmMeFormExpediente.CodigoArchivoExpediente)
 
@@ -429,7 +429,7 @@ Partial Class FormExpedienteCode
 
             ' Archive navigation starts from the archive code, not the record code, and it
             ' only runs outside TORNERA.
-            If Constantes.TORNERA = False Then
+            If ComponentesDeServidor.Constantes.TORNERA = False Then
                 sCodigo = objExpediente.CompruebaExpedienteSiguienteEnArchivo(m_frmMeFormExpediente.CodigoArchivoExpediente)
                 If sCodigo <> -1 Then
                     ' el siguiente expediente existe
@@ -575,5 +575,41 @@ Partial Class FormExpedienteCode
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' The checks before saving an expediente, as the clone screen makes them: the title is required,
+    ''' the code too under TORNERA (a missing one gives TextFaltanDatos), and the entry date may not be
+    ''' later than today (TextFechaEntradaPosteriorFechaActual). True when all pass.
+    ''' </summary>
+    Private Function ComprobarCamposObligatorios() As Boolean
+        Dim bCorrecto As Boolean
+
+        Try
+            bCorrecto = True
+
+            If m_frmMeFormExpediente.WinTextBoxTitulo.Text.Trim = "" Then
+                bCorrecto = False
+            End If
+            If ComponentesDeServidor.Constantes.TORNERA AndAlso m_frmMeFormExpediente.WinTextBoxCodigo.Text.Trim = "" Then
+                bCorrecto = False
+            End If
+            If Not bCorrecto Then
+                WinMsgForm.ShowError(ResourcesPool.GetString("TextFaltanDatos"))
+            End If
+
+            If CDate(m_frmMeFormExpediente.WinDateTimePickerEntrada.Value.ToShortDateString) > CDate(Now.ToShortDateString) Then
+                WinMsgForm.ShowMsg(ResourcesPool.GetString("TextFechaEntradaPosteriorFechaActual"))
+                bCorrecto = False
+            End If
+
+            Return bCorrecto
+
+        Catch oEx As Generic.Log.LogSavedException
+            Throw oEx
+        Catch ex As Exception
+            Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Throw New Generic.Log.LogSavedException
+        End Try
+    End Function
 
 End Class

@@ -34,7 +34,7 @@ Partial Public Class FormExpedienteCode
                 ' Outside estudio mode, a click on column 1 shows a message instead of opening
                 ' the architect. Any other column, or any column in estudio mode, opens the
                 ' architect.
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
                     'Puedo pinchar por sí es un colegiado o un integrante
                     If CType(e, GridCellCancelEventArgs).ColIndex = 1 Then
                         WinMsgForm.ShowMsg(Resources.ResourcesPool.GetString("TextOperacionNavision"))
@@ -110,7 +110,7 @@ Partial Public Class FormExpedienteCode
                 Dim sReferenciaCatastral As String = m_frmMeFormExpediente.WinListViewDirecciones.Items(m_frmMeFormExpediente.WinListViewDirecciones.SelectedItems(0).Index).SubItems(6).Text
                 If sReferenciaCatastral <> "" Then
                     Dim entidadgenerica As New EntidadGenerica
-                    sMapa = entidadgenerica.GetUrlMapaReferenciaCatastral(sReferenciaCatastral, Constantes.TiposMapasReferenciaCatastral.Geopisteo)
+                    sMapa = entidadgenerica.GetUrlMapaReferenciaCatastral(sReferenciaCatastral, ComponentesDeServidor.Constantes.TiposMapasReferenciaCatastral.GoogleMaps)
                 Else
                     ' Without a cadastral reference, the map search text is the fixed region
                     ' prefix, then column 2, then column 0, separated by spaces. For example,
@@ -171,7 +171,7 @@ Partial Public Class FormExpedienteCode
                 ' in either makes the Integer conversion throw, which is logged and rethrown.
                 Dim iCodigoEntidad As Integer = m_dSetExpediente.Tables("Encargantes").Rows(CType(e, GridCellCancelEventArgs).RowIndex - 1)(ID_ENTIDAD)
                 Dim iTipoOrganismo As Integer = m_dSetExpediente.Tables("Encargantes").Rows(CType(e, GridCellCancelEventArgs).RowIndex - 1)(ID_TIPO_ORGANISMO)
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
                     ' Puedo pinchar por sí es un colegiado o un integrante
                     If CType(e, GridCellCancelEventArgs).ColIndex = 1 Then
                         WinMsgForm.ShowMsg(Resources.ResourcesPool.GetString("TextOperacionNavision"))
@@ -342,7 +342,7 @@ Partial Public Class FormExpedienteCode
             'Dos posibles colores para la letra.
             '   Negro: significa que no hay ninguna consulta de asesoría vinculada hasta el momento
             '   Rojo: significaque ya hay consultas de asesoríavinculadas
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 ' Red is used when the "consulta" table has rows. The menu is enabled in both
                 ' branches, so only the colour changes.
                 If (Not m_dSetExpediente Is Nothing AndAlso
@@ -420,7 +420,7 @@ Partial Public Class FormExpedienteCode
         Try
             ' Layout is suspended so the switch to edit mode lays the controls out once.
             m_frmMeFormExpediente.SuspendLayout()
-            m_frmMeFormExpediente.ChangeDisplayMode(Gui.DisplayModes.EditModeEnabled)
+            m_frmMeFormExpediente.ChangeDisplayMode(Gui.DisplayModes.Edit)
             Me.m_frmMeFormExpediente.ResumeLayout()
         Catch oExc As LogSavedException
             Throw oExc
@@ -437,7 +437,7 @@ Partial Public Class FormExpedienteCode
             If m_frmMeFormExpediente.IdExpediente = -1 Then
                 WinMsgForm.ShowError(Resources.ResourcesPool.GetString("TextCondicionEditar"))
             Else
-                Dim frm As FormDirecciones = New FormDirecciones(m_frmMeFormExpediente.IdExpediente, Constantes.AgrupadoresTipos.ExpedienteTortafen, False)
+                Dim frm As FormDirecciones = New FormDirecciones(m_frmMeFormExpediente.IdExpediente, ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente, False)
                 frm.ChangeLanguage(Resources.ResourcesPool.Manager)
                 frm.ChangeColor()
                 ' The dialog is modal. Addresses are then reloaded and rebound because the
@@ -516,7 +516,7 @@ Partial Public Class FormExpedienteCode
                 ' Documents can be created here only in estudio mode, or when the configured
                 ' CodDelegacionDigital differs from the connected user's delegation. Otherwise
                 ' the user is told digital documents cannot be created.
-                If Constantes.TORNERA OrElse ConfigurationSettings.AppSettings.Item("CodDelegacionDigital") <> EstadoDeUsuario.CodigoDelegacion Then
+                If ComponentesDeServidor.Constantes.TORNERA OrElse ConfigurationSettings.AppSettings.Item("CodDelegacionDigital") <> EstadoDeUsuario.CodigoDelegacion Then
                     If Utilidades.ComprobarNuevasTablasTipos() Then
                         If m_frmMeFormExpediente.bNuevoModeloTrabajos Then
                             ' The check that follows reads Documentos_Expediente from

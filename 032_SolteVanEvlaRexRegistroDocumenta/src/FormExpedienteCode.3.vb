@@ -26,7 +26,7 @@ Partial Public Class FormExpedienteCode
             ' The delegation check and the permission check use Or, not OrElse, so both run
             ' whenever TORNERA is false. A non-numeric CodDelegacionDigital setting
             ' then throws, and it is logged like any other error.
-            If TortafenConstantes.TORNERA OrElse (CDbl(System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital")) <> EstadoDeUsuario.CodigoDelegacion Or TortafenPermisos.PermisosUsuario.TienePermisosPara(TortafenPermisos.Funcionalidades.ANNADIR_DOCUMENTOS)) Then
+            If TortafenConstantes.TORNERA OrElse (CDbl(System.Configuration.ConfigurationSettings.AppSettings("CodDelegacionDigital")) <> EstadoDeUsuario.CodigoDelegacion Or TortafenPermisos.PermisosUsuario.TienePermisosPara(TortafenPermisos.Funcionalidades.GestionYRegistroDeDocumentos)) Then
 
                 ' At least one address must exist before a document can be created.
                 If m_frmMeFormExpediente.WinListViewDirecciones.Items.Count > 0 Then
@@ -321,8 +321,8 @@ Partial Public Class FormExpedienteCode
             Dim avisosNew As New FormAvisosManuales(m_frmMeFormExpediente.CodigoExpediente,
                                                     m_frmMeFormExpediente.IDExpediente,
                                                     EAccionesAvisosManuales.NUEVO,
-                                                    TortafenConstantes.ETipoSerie.Todos,
-                                                    TortafenConstantes.EReceptoresAvisosManuales.AMBOS,
+                                                    TortafenConstantes.ETipoSerie.Todas,
+                                                    TortafenConstantes.EReceptoresAvisosManuales.Otros,
                                                     intTipoFormato, -1, intCodDelegacion)
 
 
@@ -379,7 +379,7 @@ Partial Public Class FormExpedienteCode
         Dim dTableDocSel As DataTable
         Dim dSetDocs As DataSet
         Try
-            dSetDocs = doc.DameDocumentosCuyoEstado(m_frmMeFormExpediente.IDExpediente, RDConstantes.EstadosDocumento.ABANDONADO, Nothing, {RDConstantes.EstadosDocumento.PDTE_RECUPERAR_ARCHIVO}, "", "")
+            dSetDocs = doc.DameDocumentosCuyoEstado(m_frmMeFormExpediente.IDExpediente, RDConstantes.EstadosDocumento.Renunciado, Nothing, {RDConstantes.EstadosDocumento.EsperandoARecuperarAlmacen}, "", "")
             ' With no candidate documents, a message is shown instead of the picker.
             If dSetDocs.Tables("Documentos").Rows.Count > 0 Then
                 teks = ResourcesPool.GetString("TextDocumentosDeExpedienteAlmacenadosEnArchivo")
@@ -418,16 +418,16 @@ Partial Public Class FormExpedienteCode
                             ' stay applied and the loop stops for the remaining documents.
                             doc.InsertarEstadoDocumento(dTableDocSel.Rows(i)(ID_DOCUMENTO),
                                                         dTableDocSel.Rows(i)("id_expediente"),
-                                                        RDConstantes.EstadosDocumento.PDTE_RECUPERAR_ARCHIVO,
-                                                        EstadoDeUsuario.UsuarioConectado)
+                                                        RDConstantes.EstadosDocumento.EsperandoARecuperarAlmacen,
+                                                        New Object() {EstadoDeUsuario.UsuarioConectado})
                             doc.BorrarObjetoProceso(dTableDocSel.Rows(i)(ID_DOCUMENTO),
                                                     dTableDocSel.Rows(i)("id_expediente"),
-                                                    RDConstantes.EstadosWorkflow.Abandono_Doc,
-                                                    EstadoDeUsuario.UsuarioConectado)
+                                                    RDConstantes.EstadosWorkflow.Retirado,
+                                                    New Object() {EstadoDeUsuario.UsuarioConectado})
                             doc.InsertarObjetoProceso(dTableDocSel.Rows(i)(ID_DOCUMENTO),
                                                         dTableDocSel.Rows(i)("id_expediente"),
-                                                        RDConstantes.EstadosWorkflow.RECUPERADO,
-                                                        EstadoDeUsuario.UsuarioConectado)
+                                                        RDConstantes.EstadosWorkflow.Entregado,
+                                                        New Object() {EstadoDeUsuario.UsuarioConectado})
                         End If
                     Next
                 End If

@@ -165,7 +165,7 @@ Partial Public Class FormExpedienteCode
 
             ' Code and title are trimmed. Antecedente and archive code are sent in upper case.
             ' Observaciones goes as typed. A missing closing date goes as Date.MinValue.
-            IdExpediente = oExpedente.InsertExpediente(m_frmMeFormExpediente.WinTextBoxCodigo.Text.Trim(), m_frmMeFormExpediente.WinTextBoxCodigoEstudio.Text.Trim(), CInt(Me.m_frmMeFormExpediente.WinComboBoxClaseEncargo.SelectedValue), New Number(Me.m_frmMeFormExpediente.WinComboBoxTipoTrabajo.SelectedValue), CInt(Me.m_frmMeFormExpediente.WinComboBoxEstado.SelectedValue), m_frmMeFormExpediente.WinDateTimePickerEntrada.Value, dtCierre, m_frmMeFormExpediente.WinTextBoxTitulo.Text.Trim(), m_frmMeFormExpediente.WinTextBoxObservaciones.Text, CStr(m_frmMeFormExpediente.WinComboTreeTipoEncargante.SelectedNode.Tag), CInt(m_frmMeFormExpediente.WinComboBoxTarifas.SelectedValue), CInt(CStr(Me.m_frmMeFormExpediente.WinComboTreeTipologia.SelectedNode.Tag)), m_dSetExpediente.Tables("Atributos"), CInt(m_frmMeFormExpediente.ComboBoxAlmacen.SelectedValue), m_frmMeFormExpediente.WinTextBoxAntecedente.Text.ToUpper, m_frmMeFormExpediente.WinTextBoxCodigoArchivo.Text.ToUpper, EstadoDeUsuario.UsuarioConectado)
+            IdExpediente = oExpedente.InsertExpediente(m_frmMeFormExpediente.WinTextBoxCodigo.Text.Trim(), m_frmMeFormExpediente.WinTextBoxCodigoEstudio.Text.Trim(), CInt(Me.m_frmMeFormExpediente.WinComboBoxClaseEncargo.SelectedValue), New Number(Me.m_frmMeFormExpediente.WinComboBoxTipoTrabajo.SelectedValue), CInt(Me.m_frmMeFormExpediente.WinComboBoxEstado.SelectedValue), m_frmMeFormExpediente.WinDateTimePickerEntrada.Value, dtCierre, m_frmMeFormExpediente.WinTextBoxTitulo.Text.Trim(), m_frmMeFormExpediente.WinTextBoxObservaciones.Text, CStr(m_frmMeFormExpediente.WinComboTreeTipoEncargante.SelectedNode.Tag), CInt(m_frmMeFormExpediente.WinComboBoxTarifas.SelectedValue), CInt(CStr(Me.m_frmMeFormExpediente.WinComboTreeTipologia.SelectedNode.Tag)), m_dSetExpediente.Tables("Atributos"), CInt(m_frmMeFormExpediente.ComboBoxAlmacen.SelectedValue), m_frmMeFormExpediente.WinTextBoxAntecedente.Text.ToUpper, m_frmMeFormExpediente.WinTextBoxCodigoArchivo.Text.ToUpper, New Object() {EstadoDeUsuario.UsuarioConectado})
             ' -1 means no case was inserted. In that case the form keeps its new-case state
             ' and nothing below runs.
             If Not IdExpediente = -1 Then
@@ -174,12 +174,12 @@ Partial Public Class FormExpedienteCode
 
                 'Esto es para que no salgan letreros de (Nuevo documento, nuevo expediente)
                 EstablecerPropiedadesFormulario("existente")
-                m_frmMeFormExpediente.ChangeDisplayMode(DisplayModes.Insert)
+                m_frmMeFormExpediente.ChangeDisplayMode(DisplayModes.Edit)
                 m_frmMeFormExpediente.MenuEditarDirecciones(Nothing, Nothing)
                 m_frmMeFormExpediente.Refresh()
 
                 'Si es estudio, y hay al menos una dirección cargo su carpeta fisica
-                If Constantes.TORNERA Then
+                If ComponentesDeServidor.Constantes.TORNERA Then
                     If m_frmMeFormExpediente.WinListViewDirecciones.Items.Count > 0 Then
                         ' The Tag marks the form as a just-created case before the document
                         ' structure opens. It is set only when at least one address exists.
@@ -402,7 +402,7 @@ Partial Public Class FormExpedienteCode
                     dt = Date.MinValue
                 End If
                 oExpediente = New Expediente
-                oExpediente.UpdateExpediente(m_frmMeFormExpediente.IdExpediente, m_frmMeFormExpediente.WinTextBoxCodigoEstudio.Text.Trim(), CInt(Me.m_frmMeFormExpediente.WinComboBoxClaseEncargo.SelectedValue), New Number(Me.m_frmMeFormExpediente.WinComboBoxTipoTrabajo.SelectedValue), CInt(Me.m_frmMeFormExpediente.WinComboBoxEstado.SelectedValue), m_frmMeFormExpediente.WinDateTimePickerEntrada.Value, dt, m_frmMeFormExpediente.WinTextBoxTitulo.Text.Trim(), m_frmMeFormExpediente.WinTextBoxObservaciones.Text, CStr(m_frmMeFormExpediente.WinComboTreeTipoEncargante.SelectedNode.Tag), CInt(m_frmMeFormExpediente.WinComboBoxTarifas.SelectedValue), CInt(Me.m_frmMeFormExpediente.WinComboTreeTipologia.SelectedNode.Tag), m_dSetExpediente.Tables("Atributos"), CInt(m_frmMeFormExpediente.ComboBoxAlmacen.SelectedValue), m_frmMeFormExpediente.WinTextBoxAntecedente.Text.ToUpper, EstadoDeUsuario.UsuarioConectado)
+                oExpediente.UpdateExpediente(m_frmMeFormExpediente.IdExpediente, m_frmMeFormExpediente.WinTextBoxCodigoEstudio.Text.Trim(), CInt(Me.m_frmMeFormExpediente.WinComboBoxClaseEncargo.SelectedValue), New Number(Me.m_frmMeFormExpediente.WinComboBoxTipoTrabajo.SelectedValue), CInt(Me.m_frmMeFormExpediente.WinComboBoxEstado.SelectedValue), m_frmMeFormExpediente.WinDateTimePickerEntrada.Value, dt, m_frmMeFormExpediente.WinTextBoxTitulo.Text.Trim(), m_frmMeFormExpediente.WinTextBoxObservaciones.Text, CStr(m_frmMeFormExpediente.WinComboTreeTipoEncargante.SelectedNode.Tag), CInt(m_frmMeFormExpediente.WinComboBoxTarifas.SelectedValue), CInt(Me.m_frmMeFormExpediente.WinComboTreeTipologia.SelectedNode.Tag), m_dSetExpediente.Tables("Atributos"), CInt(m_frmMeFormExpediente.ComboBoxAlmacen.SelectedValue), m_frmMeFormExpediente.WinTextBoxAntecedente.Text.ToUpper, New Object() {EstadoDeUsuario.UsuarioConectado})
 
                 ' Accepting the changes makes the saved values the new Original versions, so
                 ' the next save compares against them. It runs only after a successful update.
@@ -436,7 +436,7 @@ Partial Public Class FormExpedienteCode
 
             ' The advisory query runs only when TORNERA is off. If it fails, the case
             ' still loads, only without the added table.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 Try
                     ' Needs expediente_codigo from row 0 of Expediente.
                     dsExpLiqProv = oExpediente.dSetConsultasAsesoriaExpediente(CStr(m_dSetExpediente.Tables("Expediente").Rows(0)("expediente_codigo")), EstadoDeUsuario.UsuarioConectado, EstadoDeUsuario.UsuarioConectadoClave)
@@ -462,7 +462,7 @@ Partial Public Class FormExpedienteCode
 
     Private Function ComprobarTipoExpedienteEnNuevoModelo() As String
         Dim drDoc As DataRow
-        Dim iIdtipogrupotematico As Constantes.tiposGrupostematicos
+        Dim iIdtipogrupotematico As ComponentesDeServidor.Constantes.tiposGrupostematicos
         Dim iIdTipotramitacionMunicipal As tiposAutorizacionMunicipal
         Dim strTipoExpediente As String = ""
 
@@ -528,7 +528,7 @@ Partial Public Class FormExpedienteCode
         Return strTipoExpediente
     End Function
 
-    Private Function DameTipoExpediente(ByVal iIdtipogrupotematico As Constantes.tiposGrupostematicos, ByVal iIdTipotramitacionMunicipal As tiposAutorizacionMunicipal) As String
+    Private Function DameTipoExpediente(ByVal iIdtipogrupotematico As ComponentesDeServidor.Constantes.tiposGrupostematicos, ByVal iIdTipotramitacionMunicipal As tiposAutorizacionMunicipal) As String
 
         Dim strTipoExpediente As String
         Dim dsTipos As New DataSet

@@ -594,7 +594,7 @@ Partial Public Class FormExpedienteCode
 			grdColAtributos.StyleInfo.ValueMember = TIPOS_EXPEDIENTES_ATRIBUTOS + ".id_atributo"
 			grdColAtributos.StyleInfo.DisplayMember = NOMBRE
 			grdColAtributos.StyleInfo.CellValueType = GetType(Integer)
-			grdColAtributos.StyleInfo.CellType = Gui.Forms.WinDataGrid.CellTypes.ComboBoxCellModel.ToString
+			grdColAtributos.StyleInfo.CellType = Gui.Forms.WinDataGrid.CellTypes.ComboBox.ToString
 			grdColAtributos.StyleInfo.ShowButtons = Syncfusion.Windows.Forms.Grid.GridShowButtons.Hide
 			grdColAtributos.StyleInfo.ReadOnly = True
 			grdColAtributos.StyleInfo.Enabled = False
@@ -608,7 +608,7 @@ Partial Public Class FormExpedienteCode
 			' strings "1" and "0", not booleans.
 			grdColValores.StyleInfo.CheckBoxOptions.CheckedValue = "1"
 			grdColValores.StyleInfo.CheckBoxOptions.UncheckedValue = "0"
-			grdColValores.StyleInfo.CellType = Gui.Forms.WinDataGrid.CellTypes.CheckBoxModel.ToString
+			grdColValores.StyleInfo.CellType = Gui.Forms.WinDataGrid.CellTypes.CheckBox.ToString
 			grdColValores.StyleInfo.CellValueType = GetType(String)
 			grdColValores.StyleInfo.ReadOnly = False
 

@@ -91,7 +91,7 @@ Partial Public Class FormExpedienteCode
             ' The step count follows the row count. With no rows it becomes 0 and the loop and
             ' refresh are skipped.
             m_frmMeFormExpediente.WinProgressBarFases.TotalNumberOfSteps = dSetFases.Tables("FasesTodas").Rows.Count
-            m_frmMeFormExpediente.WinProgressBarFases.WorkingMode = WinProgressBar.ProgressWorkingMode.Text
+            m_frmMeFormExpediente.WinProgressBarFases.WorkingMode = WinProgressBar.ProgressWorkingMode.Sequential
             If dSetFases.Tables("FasesTodas").Rows.Count > 0 Then
                 For iCont = 0 To dSetFases.Tables("FasesTodas").Rows.Count - 1
                     ' A phase whose short name is null keeps the bar's default text at that step.
@@ -143,7 +143,7 @@ Partial Public Class FormExpedienteCode
             End If
 
             m_frmMeFormExpediente.WinProgressBarFases.TotalNumberOfSteps = dSetFases.Tables(0).Rows.Count
-            m_frmMeFormExpediente.WinProgressBarFases.WorkingMode = WinProgressBar.ProgressWorkingMode.Text
+            m_frmMeFormExpediente.WinProgressBarFases.WorkingMode = WinProgressBar.ProgressWorkingMode.Sequential
 
             If dSetFases.Tables(0).Rows.Count > 0 Then
                 For iCont = 0 To dSetFases.Tables(0).Rows.Count - 1
@@ -332,7 +332,7 @@ Partial Public Class FormExpedienteCode
                         'Generales
                         If m_dSetExpediente.Tables("Documentos").Rows(i).Item("Fecha_Visado") Is System.DBNull.Value Then
                             If CBool(m_dSetExpediente.Tables("Documentos").Rows(i).Item("retenido")) Then
-                                If m_dSetExpediente.Tables("Documentos").Rows(i).Item("id_tratamiento_formato") = ComponentesDeServidor.RegistroDocumental.Constantes.TratamientoFormatoDocumento.ADMINInformacion Then
+                                If m_dSetExpediente.Tables("Documentos").Rows(i).Item("id_tratamiento_formato") = ComponentesDeServidor.RegistroDocumental.Constantes.TratamientoFormatoDocumento.Fisico Then
                                     If m_dSetExpediente.Tables("Documentos").Rows(i).Item("enviocompleto") = 1 Then
                                         m_frmMeFormExpediente.WinListViewDocumentos.Items.Item(i).ImageIndex = 4 'Puesto a disposición y se ha retenido el doc (DocAdminParaUsoInterno)
                                     Else

@@ -254,10 +254,10 @@ Partial  Public Class FormExpedienteCode
 
                     .BorderStyle = BorderStyle.FixedSingle
 
-                    .SetColumnCellType(0, WinDataGrid.CellTypes.Text)
-                    .SetColumnCellType(1, WinDataGrid.CellTypes.Text)
-                    .SetColumnCellType(2, WinDataGrid.CellTypes.Text)
-                    .SetColumnCellType(3, WinDataGrid.CellTypes.Text)
+                    .SetColumnCellType(0, WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(1, WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(2, WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(3, WinDataGrid.CellTypes.TextBox)
 
 
                     ' Column 4 gets width 0 and every column from 4 to the end is hidden, so
@@ -310,9 +310,9 @@ Partial  Public Class FormExpedienteCode
                     .BorderStyle = BorderStyle.FixedSingle
 
 
-                    .SetColumnCellType(0, WinDataGrid.CellTypes.Text)
-                    .SetColumnCellType(1, WinDataGrid.CellTypes.Text)
-                    .SetColumnCellType(2, WinDataGrid.CellTypes.Text)
+                    .SetColumnCellType(0, WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(1, WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(2, WinDataGrid.CellTypes.TextBox)
 
                     .Binder.InternalColumns.Item(0).StyleInfo.HorizontalAlignment = GridHorizontalAlignment.Center
 

@@ -98,7 +98,7 @@ Partial Public Class FormExpedienteCode
                                                                               CByte(iIdGrupoTematico), _
                                                                               Generic.Resources.ResourcesPool.ActualLanguage, _
                                                                               bCopiarColegiadosDeEncomenda, _
-                                                                              EstadoDeUsuario.UsuarioConectado)
+                                                                              New Object() {EstadoDeUsuario.UsuarioConectado})
 
             ' The wizard is disposed here, so nothing after this line may use it.
             m_oFormAsistenteDocNuevo.Close()

@@ -194,7 +194,7 @@ Partial Public Class FormExpedienteCode
                 ' The display mode is switched only after the controls are filled.
                 ' SuspendLayout and ResumeLayout stop the form from redrawing for each control
                 ' change.
-                m_frmMeFormExpediente.ChangeDisplayMode(DisplayModes.Consulta)
+                m_frmMeFormExpediente.ChangeDisplayMode(DisplayModes.View)
                 m_frmMeFormExpediente.ResumeLayout()
 
                 EstablecerPropiedadesFormulario("existente")
@@ -212,11 +212,11 @@ Partial Public Class FormExpedienteCode
                 End If
                 ' ToShortDateString followed by CType drops the time of day. The generated
                 ' code then depends only on the entry date and the user's office code.
-                m_frmMeFormExpediente.CodigoExpediente = objExpediente.GetCodigoGeneralNuevoExpediente(CType(m_frmMeFormExpediente.WinDateTimePickerEntrada.Value.ToShortDateString, Date), Seguridad.EstadoDeUsuario.CodigoDelegacion)
+                m_frmMeFormExpediente.CodigoExpediente = objExpediente.GetCodigoGeneralNuevoExpediente(CType(m_frmMeFormExpediente.WinDateTimePickerEntrada.Value.ToShortDateString, Date), EvlaRex.EstadoDeUsuario.CodigoDelegacion)
                 m_frmMeFormExpediente.WinTextBoxCodigo.Text = m_frmMeFormExpediente.CodigoExpediente
                 ' The archive code must be set here, before ComprobarHabilitacionPermisosMenu
                 ' runs, because that method reads its first two characters as the office code.
-                m_frmMeFormExpediente.CodigoArchivoExpediente = objExpediente.GetCodigoArchivoNuevoExpediente(CType(m_frmMeFormExpediente.WinDateTimePickerEntrada.Value.ToShortDateString, Date), Seguridad.EstadoDeUsuario.CodigoDelegacion)
+                m_frmMeFormExpediente.CodigoArchivoExpediente = objExpediente.GetCodigoArchivoNuevoExpediente(CType(m_frmMeFormExpediente.WinDateTimePickerEntrada.Value.ToShortDateString, Date), EvlaRex.EstadoDeUsuario.CodigoDelegacion)
                 m_frmMeFormExpediente.WinTextBoxCodigoArchivo.Text = m_frmMeFormExpediente.CodigoArchivoExpediente
                 m_frmMeFormExpediente.ComboBoxAlmacen.SelectedValue = 0 '0 = sin almacen
                 If Not ComponentesDeServidor.Constantes.TORNERA Then
@@ -242,7 +242,7 @@ Partial Public Class FormExpedienteCode
                 ' que pondra los controles en modo edicion
 
                 m_frmMeFormExpediente.SuspendLayout()
-                m_frmMeFormExpediente.ChangeDisplayMode(DisplayModes.Edicion)
+                m_frmMeFormExpediente.ChangeDisplayMode(DisplayModes.Edit)
                 m_frmMeFormExpediente.ResumeLayout()
                 ' The work-type combo is always hidden for new files. For existing files,
                 ' MostrarOcultarTipoTrabajoSegunnuevomodelo decides.
@@ -393,8 +393,8 @@ Partial Public Class FormExpedienteCode
                 ' disabled when the user belongs to that configured office and the file's
                 ' archive code belongs to another office.
                 If Not m_frmMeFormExpediente.WinMenuDocumentosResincronizar Is Nothing AndAlso _
-                    CDbl(System.Configuration.ConfigurationSettings.AppSettings.Item("CodDelegacionDigital")) = Seguridad.EstadoDeUsuario.CodigoDelegacion And _
-                    codDelegacion <> Seguridad.EstadoDeUsuario.DelegacionCodigo Then
+                    CDbl(System.Configuration.ConfigurationSettings.AppSettings.Item("CodDelegacionDigital")) = EvlaRex.EstadoDeUsuario.CodigoDelegacion And _
+                    codDelegacion <> EvlaRex.EstadoDeUsuario.DelegacionCodigo Then
                     m_frmMeFormExpediente.WinMenuDocumentosResincronizar.Enabled = False
                 End If
             End If

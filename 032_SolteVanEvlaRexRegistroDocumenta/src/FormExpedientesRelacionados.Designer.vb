@@ -79,7 +79,7 @@ Partial Public Class FormExpedientesRelacionados
 		'WinTextBoxExpediente
 		'
 		Me.WinTextBoxExpediente.AllowChangeColor = false
-		Me.WinTextBoxExpediente.CurrentEditionMode = Gui.EditionModes.Disabled
+		Me.WinTextBoxExpediente.CurrentEditionMode = Gui.EditionModes.None
 		Me.WinTextBoxExpediente.DecimalNumber = 0R
 		Me.WinTextBoxExpediente.Font = New System.Drawing.Font("Tahoma", 10!)
 		Me.WinTextBoxExpediente.Location = New System.Drawing.Point(152, 229)
@@ -111,7 +111,7 @@ Partial Public Class FormExpedientesRelacionados
 		'WinTextBoxExpRelacionado
 		'
 		Me.WinTextBoxExpRelacionado.AllowChangeColor = false
-		Me.WinTextBoxExpRelacionado.CurrentEditionMode = Gui.EditionModes.Disabled
+		Me.WinTextBoxExpRelacionado.CurrentEditionMode = Gui.EditionModes.None
 		Me.WinTextBoxExpRelacionado.DecimalNumber = 0R
 		Me.WinTextBoxExpRelacionado.Font = New System.Drawing.Font("Tahoma", 10!)
 		Me.WinTextBoxExpRelacionado.Location = New System.Drawing.Point(152, 261)
@@ -145,7 +145,7 @@ Partial Public Class FormExpedientesRelacionados
 		'
 		Me.WinComboBoxTiposRelacion.AllowChangeColor = false
 		Me.WinComboBoxTiposRelacion.AutoComplete = false
-		Me.WinComboBoxTiposRelacion.CurrentEditionMode = Gui.EditionModes.Insertion
+		Me.WinComboBoxTiposRelacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
 		Me.WinComboBoxTiposRelacion.DisplayMember = Nothing
 		Me.WinComboBoxTiposRelacion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
 		Me.WinComboBoxTiposRelacion.Font = New System.Drawing.Font("Tahoma", 10!)
@@ -176,7 +176,7 @@ Partial Public Class FormExpedientesRelacionados
 		'WinTextBoxObservaciones
 		'
 		Me.WinTextBoxObservaciones.AllowChangeColor = false
-		Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.Insertion
+		Me.WinTextBoxObservaciones.CurrentEditionMode = Gui.EditionModes.NotMandatory
 		Me.WinTextBoxObservaciones.DecimalNumber = 0R
 		Me.WinTextBoxObservaciones.Font = New System.Drawing.Font("Tahoma", 10!)
 		Me.WinTextBoxObservaciones.HideSelection = false

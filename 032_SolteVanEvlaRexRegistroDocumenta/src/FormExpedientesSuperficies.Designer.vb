@@ -57,7 +57,7 @@ Partial Class FormExpedientesSuperficies
         Me.radioActuales = New Gui.Forms.WinRadioButton
         Me.WinGroupBox1 = New Gui.Forms.WinGroupBox
         Me.WinDataGrid1 = New Gui.Forms.WinDataGrid
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo
         Me.buttonGuardar = New Gui.Forms.WinButton
         Me.GridSuperficies = New Gui.Forms.WinDataGrid
         Me.GridSuperficiesPlanta = New Gui.Forms.WinDataGrid
@@ -66,7 +66,7 @@ Partial Class FormExpedientesSuperficies
         Me.textboxHonReales = New Gui.Forms.WinTextBox
         Me.textboxHonFinales = New Gui.Forms.WinTextBox
         Me.textboxHonRec = New Gui.Forms.WinTextBox
-        Me.WinRoundPanel2 = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.WinRoundPanel2 = New SolteVan.EvlaRex.PanelRedondo
         Me.buttonAceptar = New Gui.Forms.WinButton
         Me.buttonCancelar = New Gui.Forms.WinButton
         Me.LabelSuperficie = New Gui.Forms.WinLabel
@@ -326,7 +326,7 @@ Partial Class FormExpedientesSuperficies
         'textBoxSuperficie
         '
         Me.textBoxSuperficie.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textBoxSuperficie.CurrentEditionMode = Gui.EditionModes.SupportTextCutAndCopyActions
+        Me.textBoxSuperficie.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxSuperficie.DecimalNumber = 0R
         Me.textBoxSuperficie.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxSuperficie.Location = New System.Drawing.Point(640, 24)
@@ -342,7 +342,7 @@ Partial Class FormExpedientesSuperficies
         'textboxHonReales
         '
         Me.textboxHonReales.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxHonReales.CurrentEditionMode = Gui.EditionModes.SupportTextCutAndCopyActions
+        Me.textboxHonReales.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxHonReales.DecimalNumber = 0R
         Me.textboxHonReales.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxHonReales.Location = New System.Drawing.Point(416, 88)
@@ -358,7 +358,7 @@ Partial Class FormExpedientesSuperficies
         'textboxHonFinales
         '
         Me.textboxHonFinales.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxHonFinales.CurrentEditionMode = Gui.EditionModes.SupportTextCutAndCopyActions
+        Me.textboxHonFinales.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxHonFinales.DecimalNumber = 0R
         Me.textboxHonFinales.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxHonFinales.Location = New System.Drawing.Point(416, 56)
@@ -374,7 +374,7 @@ Partial Class FormExpedientesSuperficies
         'textboxHonRec
         '
         Me.textboxHonRec.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxHonRec.CurrentEditionMode = Gui.EditionModes.SupportTextCutAndCopyActions
+        Me.textboxHonRec.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxHonRec.DecimalNumber = 0R
         Me.textboxHonRec.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxHonRec.Location = New System.Drawing.Point(416, 24)
@@ -513,7 +513,7 @@ Partial Class FormExpedientesSuperficies
         'textboxNumeroViviendas
         '
         Me.textboxNumeroViviendas.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxNumeroViviendas.CurrentEditionMode = Gui.EditionModes.SupportTextCutAndCopyActions
+        Me.textboxNumeroViviendas.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxNumeroViviendas.DecimalNumber = 0R
         Me.textboxNumeroViviendas.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxNumeroViviendas.Location = New System.Drawing.Point(104, 88)
@@ -562,7 +562,7 @@ Partial Class FormExpedientesSuperficies
         'textboxPEM
         '
         Me.textboxPEM.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxPEM.CurrentEditionMode = Gui.EditionModes.SupportTextCutAndCopyActions
+        Me.textboxPEM.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxPEM.DecimalNumber = 0R
         Me.textboxPEM.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxPEM.Location = New System.Drawing.Point(104, 56)
@@ -577,7 +577,7 @@ Partial Class FormExpedientesSuperficies
         'textboxPMb
         '
         Me.textboxPMb.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textboxPMb.CurrentEditionMode = Gui.EditionModes.SupportTextCutAndCopyActions
+        Me.textboxPMb.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textboxPMb.DecimalNumber = 0R
         Me.textboxPMb.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxPMb.Location = New System.Drawing.Point(104, 24)

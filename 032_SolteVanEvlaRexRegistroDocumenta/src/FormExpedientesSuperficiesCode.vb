@@ -320,11 +320,11 @@ Public Class FormExpedientesSuperficiesCode
             ' The delegation check applies only when TORNERA is False. It runs last
             ' so ControlesModoConsultaDelegacion overrides the panel and buttons that
             ' ModoEdicion and the presentation mode have just enabled.
-            If Not TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 ' The first two characters of CodigoExpediente select the delegation. A code
                 ' shorter than two characters makes Substring throw, which ends as a
                 ' LogSavedException and stops the load.
-                If (Not TienePermisosEdicionDelegacion(m_frmFormExpedientesSuperficies.CodigoExpediente.Substring(0, 2))) Then
+                If (Not Permisos.PermisosUsuario.TienePermisosEdicionDelegacion(m_frmFormExpedientesSuperficies.CodigoExpediente.Substring(0, 2))) Then
                     ControlesModoConsultaDelegacion()
                 End If
             End If
@@ -781,6 +781,26 @@ Public Class FormExpedientesSuperficiesCode
     ''' Called when the view radio buttons change. If none of the three is checked, nothing
     ''' happens.
     ''' </summary>
+    ''' <summary>
+    ''' The Transformar button switches the current surfaces between the flat grid and the view by
+    ''' plants (SuperficiesTransformacion builds and writes back the plants tables), then shows the view.
+    ''' </summary>
+    Friend Sub buttonTransformar_click()
+        Try
+            If m_oSuperficiesTransformacion Is Nothing Then
+                m_oSuperficiesTransformacion = New SuperficiesTransformacion(m_dSetSuperficies, CByte(ResourcesPool.ActualLanguage), "DBCache")
+            End If
+            m_oSuperficiesTransformacion.TransformaVistaSuperficies(CByte(ResourcesPool.ActualLanguage))
+            m_bVistaPlantasActiva = Not m_bVistaPlantasActiva
+            ModoPresentacionVistaSuperficies()
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            SaveErrorInRemoteLogFile(ex)
+            Throw New LogSavedException()
+        End Try
+    End Sub
+
     Friend Sub SeleccionaModoPresentacion()
         Try
             If m_frmFormExpedientesSuperficies.radioActuales.Checked Then
@@ -974,17 +994,17 @@ Public Class FormExpedientesSuperficiesCode
                 ' presentation change starts from the full table and then applies m_sFiltro.
                 .Binder.DataSource = New DataView(m_dSetSuperficies.Tables(TABLA_SUPERFICIES))
 
-                .SetColumnCellType(iColumnasSuperficies.Id_Superficie, WinDataGrid.CellTypes.Text) 'Superficie
-                .SetColumnCellType(iColumnasSuperficies.Id_Expediente, WinDataGrid.CellTypes.Text) 'Expediente
-                .SetColumnCellType(iColumnasSuperficies.Id_Historico, WinDataGrid.CellTypes.Text) 'Historico
+                .SetColumnCellType(iColumnasSuperficies.Id_Superficie, WinDataGrid.CellTypes.TextBox) 'Superficie
+                .SetColumnCellType(iColumnasSuperficies.Id_Expediente, WinDataGrid.CellTypes.TextBox) 'Expediente
+                .SetColumnCellType(iColumnasSuperficies.Id_Historico, WinDataGrid.CellTypes.TextBox) 'Historico
                 .SetColumnCellType(iColumnasSuperficies.Id_Tipo_Superficie, WinDataGrid.CellTypes.ComboBox)
-                .SetColumnCellType(iColumnasSuperficies.Numero_Plantas, WinDataGrid.CellTypes.Numeric)
-                .SetColumnCellType(iColumnasSuperficies.Planta, WinDataGrid.CellTypes.Numeric)
+                .SetColumnCellType(iColumnasSuperficies.Numero_Plantas, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(iColumnasSuperficies.Planta, WinDataGrid.CellTypes.TextBox)
                 .SetColumnCellType(iColumnasSuperficies.Id_Tipo_Planta, WinDataGrid.CellTypes.ComboBox)
                 .SetColumnCellType(iColumnasSuperficies.Id_Coeficiente_Uso_Ct, WinDataGrid.CellTypes.ComboBox)
                 .SetColumnCellType(iColumnasSuperficies.Id_Coeficiente_Uso_Cu, WinDataGrid.CellTypes.ComboBox)
-                .SetColumnCellType(iColumnasSuperficies.Ct, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(iColumnasSuperficies.Cu, WinDataGrid.CellTypes.Text)
+                .SetColumnCellType(iColumnasSuperficies.Ct, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(iColumnasSuperficies.Cu, WinDataGrid.CellTypes.TextBox)
                 .SetColumnCellType(iColumnasSuperficies.Doc, WinDataGrid.CellTypes.ComboBox)
                 .SetColumnCellType(iColumnasSuperficies.Id_Operacion, WinDataGrid.CellTypes.ComboBox)
 
@@ -1099,12 +1119,12 @@ Public Class FormExpedientesSuperficiesCode
 
                 .BeginUpdate()
 
-                .SetColumnCellType(iColumnasSuperficiesPlanta.Fila, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(iColumnasSuperficiesPlanta.Numero_Plantas, WinDataGrid.CellTypes.Numeric)
-                .SetColumnCellType(iColumnasSuperficiesPlanta.Planta, WinDataGrid.CellTypes.Numeric)
+                .SetColumnCellType(iColumnasSuperficiesPlanta.Fila, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(iColumnasSuperficiesPlanta.Numero_Plantas, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(iColumnasSuperficiesPlanta.Planta, WinDataGrid.CellTypes.TextBox)
                 .SetColumnCellType(iColumnasSuperficiesPlanta.Id_Tipo_Planta, WinDataGrid.CellTypes.ComboBox)
                 .SetColumnCellType(iColumnasSuperficiesPlanta.Id_Coeficiente_Uso_Ct, WinDataGrid.CellTypes.ComboBox)
-                .SetColumnCellType(iColumnasSuperficiesPlanta.Ct, WinDataGrid.CellTypes.Text)
+                .SetColumnCellType(iColumnasSuperficiesPlanta.Ct, WinDataGrid.CellTypes.TextBox)
 
                 ' cargar diferentes combos de la pantalla Expedientes > Superficies
 
@@ -1216,7 +1236,7 @@ Public Class FormExpedientesSuperficiesCode
 
                     ' AcceptChanges after the server call makes these values the baseline that
                     ' buttonCancelar restores.
-                    oDatosTecnicos.UpdateExpedienteDatosTecnicos(m_dSetExpedienteDatosTecnicos, UsuarioConectado)
+                    oDatosTecnicos.UpdateExpedienteDatosTecnicos(m_dSetExpedienteDatosTecnicos, EstadoDeUsuario.UsuarioConectado)
                     m_dSetExpedienteDatosTecnicos.AcceptChanges()
 
 
@@ -1249,7 +1269,7 @@ Public Class FormExpedientesSuperficiesCode
 
                     ' The row was added to the table before this call, so the DataSet passed
                     ' carries it as Added.
-                    oDatosTecnicos.InsertExpedienteDatosTecnicos(m_dSetExpedienteDatosTecnicos, UsuarioConectado)
+                    oDatosTecnicos.InsertExpedienteDatosTecnicos(m_dSetExpedienteDatosTecnicos, EstadoDeUsuario.UsuarioConectado)
                     m_dSetExpedienteDatosTecnicos.AcceptChanges()
 
                     ' From now on saves update row 0 instead of inserting a second row.
@@ -1283,7 +1303,7 @@ Public Class FormExpedientesSuperficiesCode
             'Utilizar la document table desde la clase oTablesManagerData e intentar la llamada de NewSave().
             oTablesManagerData.dTable = CType(m_frmFormExpedientesSuperficies.GridSuperficies.Binder.DataSource, DataView).Table
             ' The connected user is passed as the audit value for the save.
-            oTablesManagerData.AuditDBValues = New Object() {UsuarioConectado}
+            oTablesManagerData.AuditDBValues = New Object() {EstadoDeUsuario.UsuarioConectado}
             oTablesManagerData.SaveTable("DBCentral")
 
         Catch ex As LogSavedException
@@ -1984,13 +2004,13 @@ Public Class FormExpedientesSuperficiesCode
         Try
             ' pasar al FORM en modo consulta
             m_frmFormExpedientesSuperficies.SuspendLayout()
-            m_frmFormExpedientesSuperficies.ChangeDisplayMode(Gui.DisplayModes.Query)
+            m_frmFormExpedientesSuperficies.ChangeDisplayMode(Gui.DisplayModes.View)
 
             ' pasar el grupo de radio-buttons en modo consulta
-            m_frmFormExpedientesSuperficies.groupVer.ChangeDisplayMode(Gui.DisplayModes.Normal)
+            m_frmFormExpedientesSuperficies.groupVer.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
             ' pasar el GRID en modo sólo lectura
-            m_frmFormExpedientesSuperficies.GridSuperficies.ChangeDisplayMode(Gui.DisplayModes.Normal)
+            m_frmFormExpedientesSuperficies.GridSuperficies.ChangeDisplayMode(Gui.DisplayModes.Edit)
             m_frmFormExpedientesSuperficies.ResumeLayout()
 
             ' en caso que sea modo sólo consulta, bloquear edición de los datos técnicos
@@ -2012,7 +2032,7 @@ Public Class FormExpedientesSuperficiesCode
     Private Sub ControlesModoConsultaDelegacion()
         Try
             ' pasar el GRID en modo sólo lectura
-            m_frmFormExpedientesSuperficies.GridSuperficies.ChangeDisplayMode(Gui.DisplayModes.Query)
+            m_frmFormExpedientesSuperficies.GridSuperficies.ChangeDisplayMode(Gui.DisplayModes.View)
 
 
             ' en caso que sea modo sólo consulta, bloquear edición de los datos técnicos
@@ -2028,9 +2048,9 @@ Public Class FormExpedientesSuperficiesCode
 
             m_frmFormExpedientesSuperficies.WinRoundPanel1.Enabled = False
 
-            m_frmFormExpedientesSuperficies.textboxPEM.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_frmFormExpedientesSuperficies.textboxPMb.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_frmFormExpedientesSuperficies.textboxNumeroViviendas.ChangeDisplayMode(Gui.DisplayModes.Query)
+            m_frmFormExpedientesSuperficies.textboxPEM.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmFormExpedientesSuperficies.textboxPMb.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmFormExpedientesSuperficies.textboxNumeroViviendas.ChangeDisplayMode(Gui.DisplayModes.View)
 
         Catch ex As LogSavedException
             Throw ex
@@ -2049,10 +2069,10 @@ Public Class FormExpedientesSuperficiesCode
         Try
             ' pasar los importes calculados a modo consulta
             m_frmFormExpedientesSuperficies.SuspendLayout()
-            m_frmFormExpedientesSuperficies.textboxHonRec.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_frmFormExpedientesSuperficies.textboxHonFinales.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_frmFormExpedientesSuperficies.textboxHonReales.ChangeDisplayMode(Gui.DisplayModes.Query)
-            m_frmFormExpedientesSuperficies.textBoxSuperficie.ChangeDisplayMode(Gui.DisplayModes.Query)
+            m_frmFormExpedientesSuperficies.textboxHonRec.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmFormExpedientesSuperficies.textboxHonFinales.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmFormExpedientesSuperficies.textboxHonReales.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmFormExpedientesSuperficies.textBoxSuperficie.ChangeDisplayMode(Gui.DisplayModes.View)
             m_frmFormExpedientesSuperficies.ResumeLayout()
 
             ' habilitar la edición de los datos técnicos

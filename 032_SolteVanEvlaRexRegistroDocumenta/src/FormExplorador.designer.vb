@@ -18,7 +18,7 @@ Partial Class FormExplorador
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.  
     'Do not modify it using the code editor.
-    Friend WithEvents UcExploradorExpedientes1 As UcExploradorExpedientes
+    Protected Friend WithEvents UcExploradorExpedientes1 As UcExploradorExpedientes
     <System.Diagnostics.DebuggerStepThrough()> _
    Private Sub InitializeComponent()
         Me.UcExploradorExpedientes1 = New UcExploradorExpedientes()
@@ -33,12 +33,12 @@ Partial Class FormExplorador
                     Or System.Windows.Forms.AnchorStyles.Right),System.Windows.Forms.AnchorStyles)
         Me.UcExploradorExpedientes1.BackColor = System.Drawing.Color.FromArgb(CType(CType(251,Byte),Integer), CType(CType(251,Byte),Integer), CType(CType(253,Byte),Integer))
         Me.UcExploradorExpedientes1.Location = New System.Drawing.Point(0, 0)
-        Me.UcExploradorExpedientes1.Modo = Entidades.ModoExpedientesDocumentos.Arquitecto
+        Me.UcExploradorExpedientes1.Modo = UcExploradorExpedientes.TiposModo.Expedientes
         Me.UcExploradorExpedientes1.Name = "UcExploradorExpedientes1"
         Me.UcExploradorExpedientes1.RightToLeft = System.Windows.Forms.RightToLeft.Yes
         Me.UcExploradorExpedientes1.Size = New System.Drawing.Size(376, 570)
         Me.UcExploradorExpedientes1.TabIndex = 32
-        Me.UcExploradorExpedientes1.TipoExplorador = Entidades.TipoExploradorExpedientePistaPapelesEnum.ExploradorTortafen
+        Me.UcExploradorExpedientes1.TipoExplorador = UcExploradorExpedientes.TiposExplorador.Mdi
         '
         'FormExplorador
         '

@@ -82,7 +82,7 @@ Public Class FormExplorador
             ' The designer sets ExploradorTortafen. Switching to ExploradorFlotante here, before
             ' the docked explorer's content is imported, also makes ChangeLanguage take its else
             ' branch and give this window a blank title.
-            UcExploradorExpedientes1.TipoExplorador = TipoExploradorExpedientePistaPapelesEnum.ExploradorFlotante
+            UcExploradorExpedientes1.TipoExplorador = UcExploradorExpedientes.TiposExplorador.Flotante
 
             ' ucExploradorexpedientesMdi is the docked instance whose content is imported into
             ' this window's explorer.
@@ -126,14 +126,14 @@ Public Class FormExplorador
 
             ' Only the docked explorer gets a localized title, chosen by Modo. A Modo other than
             ' Arquitecto or VisadoDigital leaves Text as it was.
-            If UcExploradorExpedientes1.TipoExplorador = Entidades.TipoExploradorExpedientePistaPapelesEnum.ExploradorTortafen Then
+            If UcExploradorExpedientes1.TipoExplorador = UcExploradorExpedientes.TiposExplorador.Mdi Then
 
                 'políglota
-                If UcExploradorExpedientes1.Modo = Entidades.ModoExpedientesDocumentos.Arquitecto Then
+                If UcExploradorExpedientes1.Modo = UcExploradorExpedientes.TiposModo.Expedientes Then
 
                     Me.Text = ResourcesPool.GetString("TextExploradorExpedientes")
 
-                ElseIf UcExploradorExpedientes1.Modo = Entidades.ModoExpedientesDocumentos.VisadoDigital Then
+                ElseIf UcExploradorExpedientes1.Modo = UcExploradorExpedientes.TiposModo.GestionVisado Then
 
                     Me.Text = ResourcesPool.GetString("TextExploradorGestionVisado")
 
@@ -164,14 +164,14 @@ Public Class FormExplorador
     ''' </summary>
     Protected Friend Overridable Sub FormExplorador_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
-            If UcExploradorExpedientes1.Modo = ModoExpedientesDocumentos.Arquitecto Then
+            If UcExploradorExpedientes1.Modo = UcExploradorExpedientes.TiposModo.Expedientes Then
 
                 If UcExploradorExpedientes1.TreeView.SelectedNode Is Nothing Then
                     UcExploradorExpedientes1.WinTextBoxCodExp.Focus()
                 Else
 
                 End If
-            ElseIf UcExploradorExpedientes1.Modo = ModoExpedientesDocumentos.VisadoDigital Then
+            ElseIf UcExploradorExpedientes1.Modo = UcExploradorExpedientes.TiposModo.GestionVisado Then
                 If UcExploradorExpedientes1.TreeViewDocs.SelectedNode IsNot Nothing Then
 
                 End If
@@ -467,7 +467,7 @@ Public Class FormExplorador
             Cursor = Cursors.WaitCursor
             ' Arquitecto mode opens the structure for the whole case; any other mode also passes
             ' the node's document id.
-            If UcExploradorExpedientes1.Modo = ModoExpedientesDocumentos.Arquitecto Then
+            If UcExploradorExpedientes1.Modo = UcExploradorExpedientes.TiposModo.Expedientes Then
                 lngIdExpediente = UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdExpediente)
                 form = New FormEstructuraDocumental(lngIdExpediente)
                 MostrarFormulario(form, True)
@@ -676,7 +676,7 @@ Public Class FormExplorador
 
             ' The series is passed as SinDefinir and the receivers value as zero; neither is read
             ' from the node.
-            form = New Avisos.FormAvisosManuales(strCodigoExpDoc, intIdExpediente, intIdDocumento, Constantes.ETipoSerie.SinDefinir, CType(0, Constantes.EReceptoresAvisosManuales), intIdFormato, intIdTipoDocumentoTitulo, ideDelegacion)
+            form = New Avisos.FormAvisosManuales(strCodigoExpDoc, intIdExpediente, intIdDocumento, ComponentesDeServidor.Constantes.ETipoSerie.Ninguna, CType(0, ComponentesDeServidor.Constantes.EReceptoresAvisosManuales), intIdFormato, intIdTipoDocumentoTitulo, ideDelegacion)
 
             MostrarFormulario(form, True)
 

@@ -65,7 +65,7 @@ Partial Public Class FormFaseSeguridadySalud
         Me.gridColegiados = New Gui.Forms.WinDataGrid
         Me.labelOtrosAutores = New Gui.Forms.WinLabel
         Me.labelColegiados = New Gui.Forms.WinLabel
-        Me.panelBotones = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.panelBotones = New SolteVan.EvlaRex.PanelRedondo
         Me.ButtonCancelar = New Gui.Forms.WinButton
         Me.buttonGuardar = New Gui.Forms.WinButton
         Me.groupParticipantes = New Gui.Forms.WinGroupBox
@@ -107,7 +107,7 @@ Partial Public Class FormFaseSeguridadySalud
         'TextBoxOrden
         '
         Me.TextBoxOrden.AllowChangeColor = False
-        Me.TextBoxOrden.CurrentEditionMode = Gui.EditionModes.View
+        Me.TextBoxOrden.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxOrden.DecimalNumber = 0
         Me.TextBoxOrden.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxOrden.Location = New System.Drawing.Point(608, 72)
@@ -139,7 +139,7 @@ Partial Public Class FormFaseSeguridadySalud
         'textFechaVisado
         '
         Me.textFechaVisado.AllowChangeColor = False
-        Me.textFechaVisado.CurrentEditionMode = Gui.EditionModes.View
+        Me.textFechaVisado.CurrentEditionMode = Gui.EditionModes.None
         Me.textFechaVisado.DecimalNumber = 0
         Me.textFechaVisado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textFechaVisado.Location = New System.Drawing.Point(152, 48)
@@ -155,7 +155,7 @@ Partial Public Class FormFaseSeguridadySalud
         '
         Me.dtPickerMuestraFechaEntrada.AllowChangeColor = False
         Me.dtPickerMuestraFechaEntrada.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtPickerMuestraFechaEntrada.CurrentEditionMode = Gui.EditionModes.View
+        Me.dtPickerMuestraFechaEntrada.CurrentEditionMode = Gui.EditionModes.None
         Me.dtPickerMuestraFechaEntrada.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerMuestraFechaEntrada.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerMuestraFechaEntrada.Location = New System.Drawing.Point(152, 24)
@@ -166,7 +166,7 @@ Partial Public Class FormFaseSeguridadySalud
         'rtextTextoDescriptivo
         '
         Me.rtextTextoDescriptivo.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.rtextTextoDescriptivo.CurrentEditionMode = Gui.EditionModes.View
+        Me.rtextTextoDescriptivo.CurrentEditionMode = Gui.EditionModes.None
         Me.rtextTextoDescriptivo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.rtextTextoDescriptivo.Location = New System.Drawing.Point(152, 136)
         Me.rtextTextoDescriptivo.Name = "rtextTextoDescriptivo"
@@ -196,7 +196,7 @@ Partial Public Class FormFaseSeguridadySalud
         '
         Me.comboResponsable.AllowChangeColor = False
         Me.comboResponsable.AutoComplete = False
-        Me.comboResponsable.CurrentEditionMode = Gui.EditionModes.EditNotAllowed
+        Me.comboResponsable.CurrentEditionMode = Gui.EditionModes.None
         Me.comboResponsable.DisplayMember = Nothing
         Me.comboResponsable.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboResponsable.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -228,7 +228,7 @@ Partial Public Class FormFaseSeguridadySalud
         '
         Me.comboTipoFase.AllowChangeColor = False
         Me.comboTipoFase.AutoComplete = False
-        Me.comboTipoFase.CurrentEditionMode = Gui.EditionModes.EditNotAllowed
+        Me.comboTipoFase.CurrentEditionMode = Gui.EditionModes.None
         Me.comboTipoFase.DisplayMember = Nothing
         Me.comboTipoFase.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoFase.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -441,7 +441,7 @@ Partial Public Class FormFaseSeguridadySalud
         'textCodigoExpediente
         '
         Me.textCodigoExpediente.AllowChangeColor = False
-        Me.textCodigoExpediente.CurrentEditionMode = Gui.EditionModes.View
+        Me.textCodigoExpediente.CurrentEditionMode = Gui.EditionModes.None
         Me.textCodigoExpediente.DecimalNumber = 0
         Me.textCodigoExpediente.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textCodigoExpediente.Location = New System.Drawing.Point(96, 16)
@@ -456,7 +456,7 @@ Partial Public Class FormFaseSeguridadySalud
         'textDocumento
         '
         Me.textDocumento.AllowChangeColor = False
-        Me.textDocumento.CurrentEditionMode = Gui.EditionModes.View
+        Me.textDocumento.CurrentEditionMode = Gui.EditionModes.None
         Me.textDocumento.DecimalNumber = 0
         Me.textDocumento.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textDocumento.Location = New System.Drawing.Point(312, 16)

@@ -391,7 +391,7 @@ Public Class FormFaseSeguridadySaludCode
             m_frmFormFases.textDocumento.Text = m_frmFormFases.NombreDocumento
             m_frmFormFases.textFechaVisado.Text = m_frmFormFases.FechaVisado
             m_frmFormFases.dtPickerMuestraFechaEntrada.Value = m_frmFormFases.FechaEntrada
-            m_frmFormFases.dtPickerMuestraFechaEntrada.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_frmFormFases.dtPickerMuestraFechaEntrada.ChangeDisplayMode(DisplayModes.View)
             m_frmFormFases.TextBoxOrden.Text = CStr(m_frmFormFases.NumeroOrden())
             RellenarComboTipoFase()
             RellenarComboTipoAutor()
@@ -450,7 +450,7 @@ Public Class FormFaseSeguridadySaludCode
                     .ReadOnly = True
                 End With
                 'Cambiamos la columna porcentaje a CellType numérica.
-                .SetColumnCellType(Columnas_Colegiado.Porcentaje, WinDataGrid.CellTypes.NumericCell)
+                .SetColumnCellType(Columnas_Colegiado.Porcentaje, WinDataGrid.CellTypes.TextBox)
                 'Establecemos los valores mínimos y máximos de la columna
                 With .Binder.InternalColumns(Columnas_Colegiado.Porcentaje)
                     With .StyleInfo
@@ -467,9 +467,9 @@ Public Class FormFaseSeguridadySaludCode
                 .Binder.InternalColumns(Columnas_Colegiado.Id_Colegiado).StyleInfo.Clickable = False
                 .Binder.InternalColumns(Columnas_Colegiado.nif).StyleInfo.Clickable = False
                 .Binder.InternalColumns(Columnas_Colegiado.Nombre).StyleInfo.Clickable = False
-                .SetColumnCellType(Columnas_Colegiado.Id_Colegiado, WinDataGrid.CellTypes.TextBoxCell)
-                .SetColumnCellType(Columnas_Colegiado.nif, WinDataGrid.CellTypes.TextBoxCell)
-                .SetColumnCellType(Columnas_Colegiado.Nombre, WinDataGrid.CellTypes.TextBoxCell)
+                .SetColumnCellType(Columnas_Colegiado.Id_Colegiado, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas_Colegiado.nif, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(Columnas_Colegiado.Nombre, WinDataGrid.CellTypes.TextBox)
 
                 'Cambiar el idioma de las cabeceras de las columnas.
                 .ChangeLanguage(ResourcesPool.Manager)
@@ -512,7 +512,7 @@ Public Class FormFaseSeguridadySaludCode
                     .ColWidths(Columnas_Autores.Id_Tipo_Autor + 1) = Ancho_Columnas_Autores.Id_Tipo_Autor
                 End With
 
-                .SetColumnCellType(Columnas_Autores.Id_Tipo_Autor, WinDataGrid.CellTypes.ComboBoxCellType)
+                .SetColumnCellType(Columnas_Autores.Id_Tipo_Autor, WinDataGrid.CellTypes.ComboBox)
 
                 With .Binder.InternalColumns(Columnas_Autores.Id_Tipo_Autor)
                     With .StyleInfo
@@ -610,7 +610,7 @@ Public Class FormFaseSeguridadySaludCode
                     ' throws, the pending changes stay in dSetFase for another attempt.
                     dSetFase.AcceptChanges()
 
-                    m_frmFormFases.ChangeDisplayMode(DisplayModes.ReadOnly)
+                    m_frmFormFases.ChangeDisplayMode(DisplayModes.View)
                     With CType(m_frmFormFases.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(0)
                         .Item(OpcionesMenu.EditarFase).Enabled = True
                         .Item(OpcionesMenu.AgregarAutor).Enabled = False
@@ -642,7 +642,7 @@ Public Class FormFaseSeguridadySaludCode
                         .Item(OpcionesMenu.refrescar).Enabled = False
                     End With
                     DeshabilitarBotones()
-                    m_frmFormFases.ChangeDisplayMode(DisplayModes.ReadOnly)
+                    m_frmFormFases.ChangeDisplayMode(DisplayModes.View)
                 End If
 
                 ' After either kind of save a stored order number exists, so the order field
@@ -674,7 +674,7 @@ Public Class FormFaseSeguridadySaludCode
             End If
             RaiseEvent FormShow(CType(m_oFormWizardColegiados, WinForm), False)
 
-            m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.Edition)
+            m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.Edit)
 
             HabilitarBotones()
 
@@ -696,7 +696,7 @@ Public Class FormFaseSeguridadySaludCode
             m_oFormWizardOtrosAutores = Utilidades.GetWizardAutorSS(dSetFase.Tables(TABLA_TIPOS_AUTORES))
             RaiseEvent FormShow(CType(m_oFormWizardOtrosAutores, WinForm), False)
 
-            m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.Edition)
+            m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.Edit)
 
             HabilitarBotones()
 
@@ -720,9 +720,9 @@ Public Class FormFaseSeguridadySaludCode
                 m_frmFormFases.comboResponsable.SelectedValue = dSetFase.Tables(TABLA_FASE).Rows(0)(Columnas_Fase.id_tipo_autor)
                 m_frmFormFases.rtextTextoDescriptivo.Text = CStr(dSetFase.Tables(TABLA_FASE).Rows(0)(Columnas_Fase.texto_descriptivo))
 
-                m_frmFormFases.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_frmFormFases.groupDatosGeneralesESS.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmFormFases.ChangeDisplayMode(DisplayModes.View)
+                m_frmFormFases.groupDatosGeneralesESS.ChangeDisplayMode(DisplayModes.View)
+                m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.View)
 
                 With CType(m_frmFormFases.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(0)
                     .Item(OpcionesMenu.EditarFase).Enabled = True
@@ -740,14 +740,14 @@ Public Class FormFaseSeguridadySaludCode
                 ' selection. SeleccionarValores must therefore run after it, or the stored
                 ' phase type and responsible party would not show.
                 RellenarControles()
-                m_frmFormFases.TextBoxOrden.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmFormFases.TextBoxOrden.ChangeDisplayMode(DisplayModes.View)
                 SeleccionarValores()
             Else
                 ' For a new phase, general data can be edited while the participant grids stay
                 ' read-only until the phase exists.
-                m_frmFormFases.ChangeDisplayMode(DisplayModes.Edition)
-                m_frmFormFases.groupDatosGeneralesESS.ChangeDisplayMode(DisplayModes.Edition)
-                m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmFormFases.ChangeDisplayMode(DisplayModes.Edit)
+                m_frmFormFases.groupDatosGeneralesESS.ChangeDisplayMode(DisplayModes.Edit)
+                m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.View)
 
                 With CType(m_frmFormFases.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(0)
                     .Item(OpcionesMenu.EditarFase).Enabled = False
@@ -764,9 +764,9 @@ Public Class FormFaseSeguridadySaludCode
                 m_frmFormFases.LabelOrden.Visible = False
             End If
 
-            m_frmFormFases.textCodigoExpediente.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_frmFormFases.textDocumento.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_frmFormFases.textFechaVisado.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_frmFormFases.textCodigoExpediente.ChangeDisplayMode(DisplayModes.View)
+            m_frmFormFases.textDocumento.ChangeDisplayMode(DisplayModes.View)
+            m_frmFormFases.textFechaVisado.ChangeDisplayMode(DisplayModes.View)
 
             'Si es un agente de tortafen
             If (Not SolteVan.ComponentesDeServidor.Constantes.TORNERA) Then
@@ -829,17 +829,17 @@ Public Class FormFaseSeguridadySaludCode
             ' Layout is suspended while many controls change mode and is resumed once at the
             ' end.
             m_frmFormFases.SuspendLayout()
-            m_frmFormFases.groupDatosGeneralesESS.ChangeDisplayMode(DisplayModes.Edition)
-            m_frmFormFases.dtPickerMuestraFechaEntrada.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_frmFormFases.textFechaVisado.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.Edition)
+            m_frmFormFases.groupDatosGeneralesESS.ChangeDisplayMode(DisplayModes.Edit)
+            m_frmFormFases.dtPickerMuestraFechaEntrada.ChangeDisplayMode(DisplayModes.View)
+            m_frmFormFases.textFechaVisado.ChangeDisplayMode(DisplayModes.View)
+            m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.Edit)
             ' The phase type stays fixed while an existing phase is edited. Only the
             ' responsible party, the text and the participants change.
-            m_frmFormFases.comboTipoFase.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_frmFormFases.comboTipoFase.ChangeDisplayMode(DisplayModes.View)
             m_frmFormFases.panelBotones.Enabled = True
-            m_frmFormFases.TextBoxOrden.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_frmFormFases.textCodigoExpediente.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_frmFormFases.textDocumento.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_frmFormFases.TextBoxOrden.ChangeDisplayMode(DisplayModes.View)
+            m_frmFormFases.textCodigoExpediente.ChangeDisplayMode(DisplayModes.View)
+            m_frmFormFases.textDocumento.ChangeDisplayMode(DisplayModes.View)
 
             With CType(m_frmFormFases.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(0)
                 .Item(OpcionesMenu.EditarFase).Enabled = False
@@ -961,7 +961,7 @@ Public Class FormFaseSeguridadySaludCode
                 iId = CInt(dRow("Id_Colegiado_Actual"))
                 ' The share comes from the wizard choice as a whole, not from each selected
                 ' row.
-                fPorcentaje = CSng(hChoice(WizardColegiadoSS.STR_PORCENTAJE))
+                fPorcentaje = CSng(hChoice(Utilidades.KEY_PORCENTAJE))
             Next
             AñadirFiladSetColegiados(dRow, fPorcentaje)
             m_frmFormFases.gridColegiados.Refresh()
@@ -1011,9 +1011,9 @@ Public Class FormFaseSeguridadySaludCode
                 m_frmFormFases.comboResponsable.SelectedValue = dSetFase.Tables(TABLA_FASE).Rows(0)(Columnas_Fase.id_tipo_autor)
                 m_frmFormFases.rtextTextoDescriptivo.Text = CStr(dSetFase.Tables(TABLA_FASE).Rows(0)(Columnas_Fase.texto_descriptivo))
 
-                m_frmFormFases.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_frmFormFases.groupDatosGeneralesESS.ChangeDisplayMode(DisplayModes.ReadOnly)
-                m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmFormFases.ChangeDisplayMode(DisplayModes.View)
+                m_frmFormFases.groupDatosGeneralesESS.ChangeDisplayMode(DisplayModes.View)
+                m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.View)
 
                 With CType(m_frmFormFases.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(0)
                     .Item(OpcionesMenu.EditarFase).Enabled = True
@@ -1027,15 +1027,15 @@ Public Class FormFaseSeguridadySaludCode
                 ' The combos are rebound here, which drops the values chosen a few lines
                 ' above. SeleccionarValores below puts them back, so keep that order.
                 RellenarControles()
-                m_frmFormFases.TextBoxOrden.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmFormFases.TextBoxOrden.ChangeDisplayMode(DisplayModes.View)
                 SeleccionarValores()
 
             Else
                 ' A new phase starts with every menu option off. Only the save and cancel
                 ' panel is enabled.
-                m_frmFormFases.ChangeDisplayMode(DisplayModes.Edition)
-                m_frmFormFases.groupDatosGeneralesESS.ChangeDisplayMode(DisplayModes.Edition)
-                m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.ReadOnly)
+                m_frmFormFases.ChangeDisplayMode(DisplayModes.Edit)
+                m_frmFormFases.groupDatosGeneralesESS.ChangeDisplayMode(DisplayModes.Edit)
+                m_frmFormFases.groupParticipantes.ChangeDisplayMode(DisplayModes.View)
 
                 With CType(m_frmFormFases.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(0)
                     .Item(OpcionesMenu.EditarFase).Enabled = False
@@ -1052,9 +1052,9 @@ Public Class FormFaseSeguridadySaludCode
                 m_frmFormFases.LabelOrden.Visible = False
             End If
 
-            m_frmFormFases.textCodigoExpediente.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_frmFormFases.textDocumento.ChangeDisplayMode(DisplayModes.ReadOnly)
-            m_frmFormFases.textFechaVisado.ChangeDisplayMode(DisplayModes.ReadOnly)
+            m_frmFormFases.textCodigoExpediente.ChangeDisplayMode(DisplayModes.View)
+            m_frmFormFases.textDocumento.ChangeDisplayMode(DisplayModes.View)
+            m_frmFormFases.textFechaVisado.ChangeDisplayMode(DisplayModes.View)
 
             'Si es un agente de tortafen
             If (Not SolteVan.ComponentesDeServidor.Constantes.TORNERA) Then

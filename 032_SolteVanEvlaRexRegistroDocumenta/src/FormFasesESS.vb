@@ -242,7 +242,7 @@ Partial Public Class FormFasesESS
         Try
             ' Only forms in Update display mode are refreshed. In other modes this call does
             ' nothing.
-            If Me.DisplayMode = Gui.DisplayModes.Update Then
+            If Me.DisplayMode = Gui.DisplayModes.Edit Then
                 Me.Cursor = Cursors.WaitCursor
                 Me.Refrescar(sender, e)
             End If

@@ -120,7 +120,7 @@ Public Class FormFasesESSCode
             '' Configurar ListView
             ConfiguracionListView()
             '' Modo de visualización del formulario
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 ' Reads the handling office from the first row of "DelegacionTramite", so the
                 ' loaded dataset must hold that table with at least one row.
                 If Not Permisos.PermisosUsuario.TienePermisosEdicionDelegacion(m_dSetFases.Tables("DelegacionTramite").Rows(0).Item("id_delegacion_tramite")) Then
@@ -150,7 +150,7 @@ Public Class FormFasesESSCode
             '' Configurar ListView
             ConfiguracionListView()
             '' Modo de visualización del formulario
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 If Not Permisos.PermisosUsuario.TienePermisosEdicionDelegacion(m_dSetFases.Tables("DelegacionTramite").Rows(0).Item("id_delegacion_tramite")) Then
                     ControlesModoConsultaDelegacion()
                 End If
@@ -309,7 +309,7 @@ Public Class FormFasesESSCode
             ' Read-only mode for users without edit rights on the handling office: the context
             ' menu is turned off and the form switches to Query display.
             Me.m_frmESS.WinContextMenu.Enabled = False
-            Me.m_frmESS.ChangeDisplayMode(DisplayModes.Query)
+            Me.m_frmESS.ChangeDisplayMode(DisplayModes.View)
         Catch ex1 As LogSavedException
             Throw ex1
         Catch ex As Exception

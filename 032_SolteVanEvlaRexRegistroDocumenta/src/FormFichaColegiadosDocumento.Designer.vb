@@ -132,7 +132,7 @@ Partial Class FormFichaColegiadosDocumento
         '
         Me.wincomboGestionCobro.AllowChangeColor = False
         Me.wincomboGestionCobro.AutoComplete = False
-        Me.wincomboGestionCobro.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.wincomboGestionCobro.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.wincomboGestionCobro.DisplayMember = Nothing
         Me.wincomboGestionCobro.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.wincomboGestionCobro.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -166,7 +166,7 @@ Partial Class FormFichaColegiadosDocumento
         'wintextBoxPorcentaje
         '
         Me.wintextBoxPorcentaje.AllowChangeColor = False
-        Me.wintextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.wintextBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.wintextBoxPorcentaje.DecimalNumber = 0.0R
         Me.wintextBoxPorcentaje.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.wintextBoxPorcentaje.Location = New System.Drawing.Point(168, 56)

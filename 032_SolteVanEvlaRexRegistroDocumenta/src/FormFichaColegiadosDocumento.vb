@@ -29,7 +29,7 @@ Public Class FormFichaColegiadosDocumento
     Public Delegate Sub FinalizingAction()
 
 #Region "Propiedades"
-    Public Event ElementosSelecionados(ByVal iEntidadBuscada As Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As ArrayList) Implements IBuscador.ElementosSelecionados
+    Public Event ElementosSelecionados(ByVal iEntidadBuscada As ComponentesDeServidor.Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As ArrayList) Implements IBuscador.ElementosSelecionados
 
     ''' <summary>
     ''' Friend, so code in the same assembly can read or set these directly without going through
@@ -229,7 +229,7 @@ Public Class FormFichaColegiadosDocumento
     End Property
 
 
-    Protected Overridable Sub InitWXPContextMenu() Implements Gui.Forms.IContextMenuProvider.InitWXPContextMenu
+    Protected Overridable Sub InitWXPContextMenu()
         Try
             Me.m_frmCode.InitWXPContextMenu()
 
@@ -344,7 +344,7 @@ Public Class FormFichaColegiadosDocumento
     ''' </summary>
     ''' <param name="iEntidadBuscada">Código de entidad del buscador. En esta habra el tipo de entidad buscada</param>
     ''' <param name="DataRowsCollection">Lista con los seleccionados en el buscador</param>
-    Friend Overloads Sub LevantarElementosSeleccionados(ByVal iEntidadBuscada As Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As ArrayList) Implements Gui.IBuscador.LevantarElementosSeleccionados
+    Friend Overloads Sub LevantarElementosSeleccionados(ByVal iEntidadBuscada As ComponentesDeServidor.Constantes.TiposEntidadesBuscables, ByVal DataRowsCollection As ArrayList) Implements IBuscador.LevantarElementosSeleccionados
         Try
             RaiseEvent ElementosSelecionados(iEntidadBuscada, DataRowsCollection)
 

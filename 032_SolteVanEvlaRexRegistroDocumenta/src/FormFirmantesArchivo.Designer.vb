@@ -74,7 +74,7 @@ Partial Class FormFirmantesArchivo
         'WinTextBoxFichero
         '
         Me.WinTextBoxFichero.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinTextBoxFichero.CurrentEditionMode = Gui.EditionModes.AllowAllEditionModes
+        Me.WinTextBoxFichero.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxFichero.DecimalNumber = 0R
         Me.WinTextBoxFichero.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxFichero.Location = New System.Drawing.Point(136, 8)

@@ -151,7 +151,7 @@ Public Class FormFirmantesArchivo
         Try
 
             'Indico que el control (textbox) no edita, es decir, carece de barra de scroll.
-            Me.WinTextBoxFichero.ChangeDisplayMode(Gui.DisplayModes.ModeNoEdit)
+            Me.WinTextBoxFichero.ChangeDisplayMode(Gui.DisplayModes.View)
 
             ' The helper must already exist here. It is created in the constructors that take
             ' arguments.

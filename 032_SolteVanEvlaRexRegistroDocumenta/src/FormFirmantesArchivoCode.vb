@@ -41,7 +41,7 @@ Public Class FormFirmantesArchivoCode
             m_sNombreArchivo = sNombreArchivo
             m_sIdCertificadosDeFirmaActuales = sIdCertificadosDeFirmaActuales
             m_sIdCertificadosDeFirmaTotales = sIdCertificadosDeFirmaTotales
-            m_iTipoFirma = ComponentesDeServidor.Constantes.TiposFirma.FirmaDeCertificado
+            m_iTipoFirma = ComponentesDeServidor.Constantes.TiposFirma.PorDentro
 
         Catch oLogEx As LogSavedException
             Throw oLogEx
@@ -70,7 +70,7 @@ Public Class FormFirmantesArchivoCode
             Else
                 m_dtFirmas = Nothing
             End If
-            m_iTipoFirma = ComponentesDeServidor.Constantes.TiposFirma.FirmaDePersona
+            m_iTipoFirma = ComponentesDeServidor.Constantes.TiposFirma.PorFuera
         Catch oLogEx As LogSavedException
             Throw oLogEx
         Catch ex As Exception
@@ -116,7 +116,7 @@ Public Class FormFirmantesArchivoCode
             Dim sNoFirmado As String = Resources.ResourcesPool.GetString("TextNoFirmado")
 
             'Generamos los objetos para el tipo firma de colegiado.
-            If Me.m_iTipoFirma = ComponentesDeServidor.Constantes.TiposFirma.FirmaDeCertificado Then
+            If Me.m_iTipoFirma = ComponentesDeServidor.Constantes.TiposFirma.PorDentro Then
                 'Obtenemos los firmantes del archivo
                 If Not Me.m_sIdCertificadosDeFirmaTotales Is Nothing Then
                     Dim oEstructura As New EstructuraDocumental

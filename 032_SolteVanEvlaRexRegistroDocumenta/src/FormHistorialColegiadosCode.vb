@@ -174,7 +174,7 @@ Public Class FormHistorialColegiadosCode
 
             ' When TORNERA is set, the reason column keeps the width it got from
             ' binding.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 m_frmHistorial.listViewColegiados.Columns(ColumnasListView.Motivo).Width = 100
             End If
         Catch ex As LogSavedException

@@ -47,10 +47,10 @@ Public Class FormHistorialEncargantesCode
             ' ORGANISMO opens nothing.
             Select Case CType(m_dSetHistorial.Tables(TABLA_ENCARGANTES).Rows(m_frmHistorial.listViewEncargantes.SelectedItems(0).Index)(ColumnasListView.tipo_entidad), Integer)
 
-                Case Comunes.eTipoEntidad.PERSONA
+                Case ComponentesDeServidor.Constantes.AgrupadoresTipos.Persona
                     Dim frmFichaPersona As New FormFichaPersona(idEntidad)
                     RaiseEvent FormShow(frmFichaPersona, True)
-                Case Comunes.eTipoEntidad.ORGANISMO
+                Case ComponentesDeServidor.Constantes.AgrupadoresTipos.Organismo
                     Dim frmFichaOrganismo As New FormFichaOrganismo(idEntidad)
                     RaiseEvent FormShow(frmFichaOrganismo, True)
             End Select

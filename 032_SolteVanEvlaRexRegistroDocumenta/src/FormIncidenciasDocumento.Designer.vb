@@ -45,7 +45,7 @@ Partial Public Class FormIncidenciasDocumento
         Me.comboTreeIncidencia = New Gui.Forms.WinComboTree
         Me.labelTextoIncidencia = New Gui.Forms.WinLabel
         Me.labelIncidenciasSeleccionadas = New Gui.Forms.WinLabel
-        Me.panelBotones = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.panelBotones = New SolteVan.EvlaRex.PanelRedondo
         Me.buttonCancelar = New Gui.Forms.WinButton
         Me.buttonAceptar = New Gui.Forms.WinButton
         Me.buttonEliminar = New Gui.Forms.WinButton
@@ -83,7 +83,7 @@ Partial Public Class FormIncidenciasDocumento
         Me.comboTreeIncidencia.AutoComplete = False
         Me.comboTreeIncidencia.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
         Me.comboTreeIncidencia.CollapseItemsOnDropDown = False
-        Me.comboTreeIncidencia.CurrentEditionMode = Gui.EditionModes.Selection
+        Me.comboTreeIncidencia.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTreeIncidencia.DisplayMember = Nothing
         Me.comboTreeIncidencia.DropDownHeight = 400
         Me.comboTreeIncidencia.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList

@@ -387,11 +387,11 @@ Public Class FormIncidenciasDocumentoCode
             CBCliente.DameTablaSelect(m_dSetTiposIncidencias, "TIPOS_Incidencias", GeneraConsultaIncidencias())          'idioma
 
             'En los nodos guardar la clave del elemento y el tipo: t de tipos, G de grupos
-            If m_iTipoIncidencias = ComponentesDeServidor.RegistroDocumental.Constantes.TiposIncidencias.AMBITO_ADMINISTRATIVO Then
+            If m_iTipoIncidencias = ComponentesDeServidor.RegistroDocumental.Constantes.TiposIncidencias.IncidenciasAdministrativas Then
                 ' Administrative scope keeps AmbitoAdministrativo=1 and technical scope keeps
                 ' 0. Any other value shows every type.
                 dRowsTipoIncidencia = m_dSetTiposIncidencias.Tables("TIPOS_Incidencias").Select("AmbitoAdministrativo=1")
-            ElseIf m_iTipoIncidencias = ComponentesDeServidor.RegistroDocumental.Constantes.TiposIncidencias.AMBITO_TECNICO Then
+            ElseIf m_iTipoIncidencias = ComponentesDeServidor.RegistroDocumental.Constantes.TiposIncidencias.IncidenciasTecnicas Then
                 dRowsTipoIncidencia = m_dSetTiposIncidencias.Tables("TIPOS_Incidencias").Select("AmbitoAdministrativo=0")
             Else
                 dRowsTipoIncidencia = m_dSetTiposIncidencias.Tables("TIPOS_Incidencias").Select("1=1")
@@ -725,7 +725,7 @@ Public Class FormIncidenciasDocumentoCode
         Dim frm As FormAvisosManuales
 
         Try
-            frm = New FormAvisosManuales(m_frm.CodigoDocumento, m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.ETipoSerie.Documento, ComponentesDeServidor.EReceptoresAvisosManuales.TODOS, CType(m_frm.m_iIdTipoFormato, ComponentesDeServidor.TiposFormatos))
+            frm = New FormAvisosManuales(m_frm.CodigoDocumento, m_iIdExpediente, m_iIdDocumento, ComponentesDeServidor.ETipoSerie.Incidencia, ComponentesDeServidor.EReceptoresAvisosManuales.Otros, CType(m_frm.m_iIdTipoFormato, ComponentesDeServidor.TiposFormatos))
 
             ' The parent shows the form, so this class neither shows it nor disposes of it.
             RaiseEvent FormShow(frm, True)
@@ -937,11 +937,11 @@ Public Class FormIncidenciasDocumentoCode
                     End If
                 Next
                 If bRetener Then
-                    documento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PENDIENTE_MODIFICACION_ADMINISTRATIVA, EstadoDeUsuario.UsuarioConectado)
+                    documento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PendienteModificacionAdministrativa, New Object() {EstadoDeUsuario.UsuarioConectado})
                 Else
                     ' When no active administrative incidence retains the document, each save
                     ' removes the administrative pending state.
-                    documento.BorraEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PENDIENTE_MODIFICACION_ADMINISTRATIVA, EstadoDeUsuario.UsuarioConectado)
+                    documento.BorraEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PendienteModificacionAdministrativa, New Object() {EstadoDeUsuario.UsuarioConectado})
                 End If
 
                 ' MarcarDocumentoRetenido acts only when the document is not yet flagged as
@@ -1109,7 +1109,7 @@ Public Class FormIncidenciasDocumentoCode
             If ComponentesDeServidor.Constantes.TORNERA Then
                 m_frm.ChangeDisplayMode(DisplayModes.View)
                 m_frm.comboTreeIncidencia.ChangeDisplayMode(DisplayModes.Edit)
-                m_frm.comboTreeIncidencia.CurrentEditionMode = EditionModes.View
+                m_frm.comboTreeIncidencia.CurrentEditionMode = EditionModes.None
 
                 m_frm.UCHtmlEditTextoIncidencia.Enabled = False
                 m_frm.RichTextVisualizador.ReadOnly = True
@@ -1143,7 +1143,7 @@ Public Class FormIncidenciasDocumentoCode
 
         Try
             Documento = New ComponentesDeServidor.RegistroDocumental.Documento
-            Documento.InsertarEstadoDocumento(iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.RETENIDO, EstadoDeUsuario.UsuarioConectado)
+            Documento.InsertarEstadoDocumento(iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.RETENIDO, New Object() {EstadoDeUsuario.UsuarioConectado})
         Catch ex As Generic.Log.LogSavedException
             Throw ex
         Catch ex As Exception
@@ -1161,7 +1161,7 @@ Public Class FormIncidenciasDocumentoCode
             Documento = New ComponentesDeServidor.RegistroDocumental.Documento
             ' Inserts a NO_RETENIDO state, so the history keeps both the retention and its
             ' release.
-            Documento.InsertarEstadoDocumento(iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.NO_RETENIDO, EstadoDeUsuario.UsuarioConectado)
+            Documento.InsertarEstadoDocumento(iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Retenido, New Object() {EstadoDeUsuario.UsuarioConectado})
         Catch ex As Generic.Log.LogSavedException
             Throw ex
         Catch ex As Exception

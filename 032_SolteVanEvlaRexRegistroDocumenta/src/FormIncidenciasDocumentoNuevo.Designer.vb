@@ -36,7 +36,7 @@ Partial Class FormIncidenciasDocumentoNuevo
         Me.labelUsuarioRevisorAdm = New Gui.Forms.WinLabel
         Me.treeGrupos = New Gui.Forms.WinTreeView
         Me.panelTreeGrupos = New System.Windows.Forms.Panel
-        Me.panelBotonesIncidencias = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.panelBotonesIncidencias = New SolteVan.EvlaRex.PanelRedondo
         Me.btnCancelar = New Gui.Forms.WinButton
         Me.btnAceptar = New Gui.Forms.WinButton
         Me.ImageListIconosGrupos = New System.Windows.Forms.ImageList(Me.components)
@@ -95,7 +95,7 @@ Partial Class FormIncidenciasDocumentoNuevo
         Me.treeGrupos.NodeImages = Nothing
         Me.treeGrupos.ParentIdColumn = ""
         Me.treeGrupos.ResourceKeyForTooltip = Nothing
-        Me.treeGrupos.RootMode = Gui.Forms.WinTreeView.RootDescription.Value
+        Me.treeGrupos.RootMode = Gui.Forms.WinTreeView.RootDescription.ChosenValueInTable
         Me.treeGrupos.RootNode = Nothing
         Me.treeGrupos.RootValue = Nothing
         Me.treeGrupos.SelectedImageIndex = -1

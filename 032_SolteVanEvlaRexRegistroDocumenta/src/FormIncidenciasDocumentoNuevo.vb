@@ -91,7 +91,7 @@ Partial Public Class FormIncidenciasDocumentoNuevo
     ''' before SetResourceKeys, because SetResourceKeys calls straight into m_frmCode. If m_frmCode
     ''' were still Nothing there, the call would throw and show the default error.
     ''' </summary>
-    Public Sub New(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal TipoFormato As Constantes.TiposFormatos, ByVal iIdTipoDocumentoTitulo As Integer, ByVal iIdDelegacionTramite As Integer)
+    Public Sub New(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal TipoFormato As ComponentesDeServidor.Constantes.TiposFormatos, ByVal iIdTipoDocumentoTitulo As Integer, ByVal iIdDelegacionTramite As Integer)
         MyBase.New()
 
         Try
@@ -135,7 +135,7 @@ Partial Public Class FormIncidenciasDocumentoNuevo
     ''' <summary>
     ''' The format type is stored as given, and this form applies no checks to it.
     ''' </summary>
-    Friend m_oTipoFormato As Constantes.TiposFormatos
+    Friend m_oTipoFormato As ComponentesDeServidor.Constantes.TiposFormatos
 
     'Aquí hay que definir un evento que avise a la pantalla del explorador, para que se vaya a un determinado documento
     Public Event FormFocoIncidenciasAExplorador(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal sFormName As String)
@@ -511,7 +511,7 @@ Partial Public Class FormIncidenciasDocumentoNuevo
 
             ' Loads the tramitación state only outside TORNERA, matching the menus that
             ' are built only in that mode.
-            If Not Constantes.TORNERA Then m_frmCode.DameInfoControlesTramitacion()
+            If Not ComponentesDeServidor.Constantes.TORNERA Then m_frmCode.DameInfoControlesTramitacion()
         Catch ex As Generic.Log.LogSavedException
             Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
@@ -662,7 +662,7 @@ Partial Public Class FormIncidenciasDocumentoNuevo
             ' When TORNERA is set, WinMenuGuardarRapido, WinMenuVisar and
             ' WinMenuRefrescar are never created and stay Nothing. Any code that touches them has
             ' to check for Nothing first.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 WinMenuGuardarRapido = oContextMenuIncidencias.AddMenuItem("TextShortCutGuardarIncidencias", AddressOf GuardarRapido)
                 WinMenuGuardarRapido.Enabled = True
             End If
@@ -711,7 +711,7 @@ Partial Public Class FormIncidenciasDocumentoNuevo
 
             m_WXPContextMenu.AddContextMenu(oWXPContextMenuIdioma)
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 Dim oContextMenuVerificacion As New WinXPContextMenu
                 oContextMenuVerificacion.ResourceKeyForText = "TextMenuTramitacion"
 

@@ -190,8 +190,8 @@ Class FormIncidenciasDocumentoNuevoCode
         ' Catalogue Tipo values match the menu: 1 technical, 2 administrative, 3 all. Users with
         ' neither approval permission are limited to administrative incidents. Study mode always
         ' shows all.
-        If Not oPermisos.TienePermisosPara(Permisos.Funcionalidades.VisadoTecnico) AndAlso _
-                Not (oPermisos.TienePermisosPara(Permisos.Funcionalidades.VisadoAdministrativo)) Then
+        If Not oPermisos.TienePermisosPara(Permisos.Funcionalidades.Visado) AndAlso _
+                Not (oPermisos.TienePermisosPara(Permisos.Funcionalidades.VisadoADM)) Then
 
           m_frm.UcCatalogoIncidencias.Tipo = 2
           m_frm.WinMenuTipoAdministrativas.PictureVisible = True
@@ -582,7 +582,7 @@ Class FormIncidenciasDocumentoNuevoCode
   Friend Sub GestionarAvisosManuales()
     Try
 
-      Dim frm As WinForm = New FormAvisosManuales(m_frm.CodigoDocumento, m_iIdExpediente, m_iIdDocumento, ETipoSerie.Serie2, EReceptoresAvisosManuales.Colegiado, m_frm.m_oTipoFormato, m_frm.m_iIdTipoDocumentoTitulo, m_frm.m_iIdDelegacionTramite)
+      Dim frm As WinForm = New FormAvisosManuales(m_frm.CodigoDocumento, m_iIdExpediente, m_iIdDocumento, ETipoSerie.Incidencia, EReceptoresAvisosManuales.Colegiados, m_frm.m_oTipoFormato, m_frm.m_iIdTipoDocumentoTitulo, m_frm.m_iIdDelegacionTramite)
       RaiseEvent FormShow(frm, True)
 
     Catch ex As LogSavedException
@@ -641,7 +641,7 @@ Class FormIncidenciasDocumentoNuevoCode
 
         End If
 
-      ElseIf m_frm.m_oTipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.CarpetaCatastroORU Then
+      ElseIf m_frm.m_oTipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.Digital Then
 
         frmE = New FormEstructuraDocumental(m_iIdExpediente)
         RaiseEvent FormShow(frmE, True)
@@ -1635,7 +1635,7 @@ Class FormIncidenciasDocumentoNuevoCode
           Else
             If WinMsgForm.ShowQuestion(ResourcesPool.GetString("TextConfirmarRevisionAdministrativa"), MessageBoxButtons.OKCancel) = DialogResult.OK Then
               oDocumento = New Documento
-              oDocumento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.RevisadoAdministrativamente, EstadoDeUsuario.UsuarioConectado)
+              oDocumento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AprobadoAdministrativo, New Object() {EstadoDeUsuario.UsuarioConectado})
               DameInfoControlesTramitacion()
               ' Once confirmed, further calls on this instance do nothing.
               m_bRevisadoAdministrativo = True

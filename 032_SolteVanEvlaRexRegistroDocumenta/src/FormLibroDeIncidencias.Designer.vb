@@ -46,7 +46,7 @@ Partial Class FormLibroDeIncidencias
     Friend WithEvents WinDateTimePickerPresentacion As Gui.Forms.WinDateTimePicker
     Friend WithEvents WinDateTimePickerAprobacion As Gui.Forms.WinDateTimePicker
     Friend WithEvents PrintPreviewDialog1 As System.Windows.Forms.PrintPreviewDialog
-    Protected Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+    Protected Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.PanelRedondo
     Protected Friend WithEvents RecordNavigationControlIncidencias As Syncfusion.Windows.Forms.RecordNavigationControl
     Friend WithEvents WinLabelSituacion As Gui.Forms.WinLabel
     Friend WithEvents WinLabelMunicipio As Gui.Forms.WinLabel
@@ -89,7 +89,7 @@ Partial Class FormLibroDeIncidencias
         Me.WinDateTimePickerPresentacion = New Gui.Forms.WinDateTimePicker()
         Me.WinDateTimePickerAprobacion = New Gui.Forms.WinDateTimePicker()
         Me.RecordNavigationControlIncidencias = New Syncfusion.Windows.Forms.RecordNavigationControl()
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo()
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo()
         Me.PrintPreviewDialog1 = New System.Windows.Forms.PrintPreviewDialog()
         Me.WinLabelSituacion = New Gui.Forms.WinLabel()
         Me.WinLabelMunicipio = New Gui.Forms.WinLabel()
@@ -121,7 +121,7 @@ Partial Class FormLibroDeIncidencias
         'WinTextBoxTitulo
         '
         Me.WinTextBoxTitulo.AllowChangeColor = False
-        Me.WinTextBoxTitulo.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinTextBoxTitulo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxTitulo.DecimalNumber = 0.0R
         Me.WinTextBoxTitulo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxTitulo.Location = New System.Drawing.Point(96, 15)
@@ -153,7 +153,7 @@ Partial Class FormLibroDeIncidencias
         'WinTextBoxAutorPlanSeguridad
         '
         Me.WinTextBoxAutorPlanSeguridad.AllowChangeColor = False
-        Me.WinTextBoxAutorPlanSeguridad.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinTextBoxAutorPlanSeguridad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxAutorPlanSeguridad.DecimalNumber = 0.0R
         Me.WinTextBoxAutorPlanSeguridad.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxAutorPlanSeguridad.Location = New System.Drawing.Point(170, 110)
@@ -219,7 +219,7 @@ Partial Class FormLibroDeIncidencias
         'WinTextBoxNumero
         '
         Me.WinTextBoxNumero.AllowChangeColor = False
-        Me.WinTextBoxNumero.CurrentEditionMode = Gui.EditionModes.Required
+        Me.WinTextBoxNumero.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinTextBoxNumero.DecimalNumber = 0.0R
         Me.WinTextBoxNumero.Enabled = False
         Me.WinTextBoxNumero.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -268,7 +268,7 @@ Partial Class FormLibroDeIncidencias
         'WinTextBoxColegio
         '
         Me.WinTextBoxColegio.AllowChangeColor = False
-        Me.WinTextBoxColegio.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinTextBoxColegio.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxColegio.DecimalNumber = 0.0R
         Me.WinTextBoxColegio.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxColegio.Location = New System.Drawing.Point(170, 325)
@@ -283,7 +283,7 @@ Partial Class FormLibroDeIncidencias
         'WinTextBoxDelegacion
         '
         Me.WinTextBoxDelegacion.AllowChangeColor = False
-        Me.WinTextBoxDelegacion.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinTextBoxDelegacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxDelegacion.DecimalNumber = 0.0R
         Me.WinTextBoxDelegacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxDelegacion.Location = New System.Drawing.Point(170, 350)
@@ -315,7 +315,7 @@ Partial Class FormLibroDeIncidencias
         'WinTextBoxCoordinadorSS
         '
         Me.WinTextBoxCoordinadorSS.AllowChangeColor = False
-        Me.WinTextBoxCoordinadorSS.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinTextBoxCoordinadorSS.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxCoordinadorSS.DecimalNumber = 0.0R
         Me.WinTextBoxCoordinadorSS.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxCoordinadorSS.Location = New System.Drawing.Point(170, 135)
@@ -364,7 +364,7 @@ Partial Class FormLibroDeIncidencias
         'WinTextBoxAutoridaLR
         '
         Me.WinTextBoxAutoridaLR.AllowChangeColor = False
-        Me.WinTextBoxAutoridaLR.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinTextBoxAutoridaLR.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxAutoridaLR.DecimalNumber = 0.0R
         Me.WinTextBoxAutoridaLR.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxAutoridaLR.Location = New System.Drawing.Point(170, 185)
@@ -379,7 +379,7 @@ Partial Class FormLibroDeIncidencias
         'WinTextBoxDireccionF
         '
         Me.WinTextBoxDireccionF.AllowChangeColor = False
-        Me.WinTextBoxDireccionF.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinTextBoxDireccionF.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxDireccionF.DecimalNumber = 0.0R
         Me.WinTextBoxDireccionF.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxDireccionF.Location = New System.Drawing.Point(170, 210)
@@ -411,7 +411,7 @@ Partial Class FormLibroDeIncidencias
         'WinTextBoxConstructor
         '
         Me.WinTextBoxConstructor.AllowChangeColor = False
-        Me.WinTextBoxConstructor.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinTextBoxConstructor.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxConstructor.DecimalNumber = 0.0R
         Me.WinTextBoxConstructor.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxConstructor.Location = New System.Drawing.Point(170, 235)
@@ -460,7 +460,7 @@ Partial Class FormLibroDeIncidencias
         'WinTextBoxPropiedad
         '
         Me.WinTextBoxPropiedad.AllowChangeColor = False
-        Me.WinTextBoxPropiedad.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinTextBoxPropiedad.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxPropiedad.DecimalNumber = 0.0R
         Me.WinTextBoxPropiedad.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxPropiedad.Location = New System.Drawing.Point(170, 260)
@@ -475,7 +475,7 @@ Partial Class FormLibroDeIncidencias
         'WinTextBoxOficinaSP
         '
         Me.WinTextBoxOficinaSP.AllowChangeColor = False
-        Me.WinTextBoxOficinaSP.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinTextBoxOficinaSP.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxOficinaSP.DecimalNumber = 0.0R
         Me.WinTextBoxOficinaSP.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxOficinaSP.Location = New System.Drawing.Point(170, 375)
@@ -515,7 +515,7 @@ Partial Class FormLibroDeIncidencias
         '
         Me.WinDateTimePickerFecha.AllowChangeColor = False
         Me.WinDateTimePickerFecha.BackColor = System.Drawing.Color.FromArgb(252, 221, 180)
-        Me.WinDateTimePickerFecha.CurrentEditionMode = Gui.EditionModes.Required
+        Me.WinDateTimePickerFecha.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.WinDateTimePickerFecha.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFecha.Format = System.Windows.Forms.DateTimePickerFormat.Short
         Me.WinDateTimePickerFecha.Location = New System.Drawing.Point(480, 300)
@@ -528,7 +528,7 @@ Partial Class FormLibroDeIncidencias
         '
         Me.WinDateTimePickerPresentacion.AllowChangeColor = False
         Me.WinDateTimePickerPresentacion.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
-        Me.WinDateTimePickerPresentacion.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinDateTimePickerPresentacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerPresentacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerPresentacion.Format = System.Windows.Forms.DateTimePickerFormat.Short
         Me.WinDateTimePickerPresentacion.Location = New System.Drawing.Point(170, 160)
@@ -541,7 +541,7 @@ Partial Class FormLibroDeIncidencias
         '
         Me.WinDateTimePickerAprobacion.AllowChangeColor = False
         Me.WinDateTimePickerAprobacion.BackColor = System.Drawing.Color.FromArgb(255, 255, 255)
-        Me.WinDateTimePickerAprobacion.CurrentEditionMode = Gui.EditionModes.NotRequired
+        Me.WinDateTimePickerAprobacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerAprobacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerAprobacion.Format = System.Windows.Forms.DateTimePickerFormat.Short
         Me.WinDateTimePickerAprobacion.Location = New System.Drawing.Point(445, 160)

@@ -163,7 +163,7 @@ Public Class FormLibroDeIncidenciasCode
 
         Try
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 Dim BDCache As New CacheBDCliente
                 Dim dSet As New DataSet
                 ' If no row matches CodDelegacionDigital, m_sDelegacionCodigo keeps its
@@ -319,7 +319,7 @@ Public Class FormLibroDeIncidenciasCode
     Friend Sub Imprimir()
 
         Try
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 If m_frmMeFormLibroDeIncidencias.checkBoxImpreso.Checked = False Then
                     If WinMsgForm.ShowQuestion(ResourcesPool.GetString("TextMessageDeseaMarcarLibroIncidenciasComoImpreso"), MessageBoxButtons.YesNo) = DialogResult.Yes Then
                         m_frmMeFormLibroDeIncidencias.Refresh()
@@ -428,22 +428,22 @@ Public Class FormLibroDeIncidenciasCode
                 .WinButtonGuardar.Enabled = False
                 .WinButtonCancelar.Enabled = False
 
-                .WinContextMenu.Item(EDITAR_INDEX).Item(0).Enabled = False
-                .WinContextMenu.Item(EDITAR_INDEX).Item(2).Enabled = False
+                CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(0).Enabled = False
+                CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(2).Enabled = False
 
                 ' The first two characters of CodigoArchivoExpediente are compared with the
                 ' delegation code read at load. Substring throws if the code is shorter than
                 ' two characters. A Nothing m_sDelegacionCodigo compares as an empty string
                 ' and never matches a two-character prefix.
                 If .CodigoArchivoExpediente.Substring(0, 2) = m_sDelegacionCodigo Then
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(1).Enabled = True
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(1).Enabled = True
                 Else
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(1).Enabled = False
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(1).Enabled = False
                 End If
 
                 .RecordNavigationControlIncidencias.AllowAddNew = False
 
-                .ChangeDisplayMode(DisplayModes.ReadOnly)
+                .ChangeDisplayMode(DisplayModes.View)
 
             End With
 
@@ -904,12 +904,12 @@ Public Class FormLibroDeIncidenciasCode
     Private Sub CargarColegioDelegacion()
 
         Dim dSet As DataSet
-        Dim oBDCache As Client.CacheBDCliente
+        Dim oBDCache As CacheBDCliente
 
         Try
 
             dSet = New DataSet
-            oBDCache = New Client.CacheBDCliente
+            oBDCache = New CacheBDCliente
 
             oBDCache.DameTabla(dSet, "Datos_Entidades_Organismos", "id_entidad=" & 0 & " or id_entidad=" & EstadoDeUsuario.CodigoDelegacion)
 
@@ -996,8 +996,8 @@ Public Class FormLibroDeIncidenciasCode
                 ' WINDOWS FORMS
                 .SuspendLayout()
 
-                .ChangeDisplayMode(DisplayModes.ReadOnly)
-                .checkBoxImpreso.ChangeDisplayMode(DisplayModes.ReadOnly)
+                .ChangeDisplayMode(DisplayModes.View)
+                .checkBoxImpreso.ChangeDisplayMode(DisplayModes.View)
                 .checkBoxImpreso.Enabled = False
                 .ResumeLayout()
 
@@ -1005,22 +1005,22 @@ Public Class FormLibroDeIncidenciasCode
                 .WinButtonCancelar.Enabled = False
 
                 If m_iNumRows > 0 Then
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(1).Enabled = True
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(1).Enabled = True
                     ' Item 2 is enabled outside TORNERA, or for a negative id. When
                     ' neither holds, it keeps whatever state it had before.
-                    If (m_iIdIncidencia < 0) Or Not Constantes.TORNERA Then
-                        .WinContextMenu.Item(EDITAR_INDEX).Item(2).Enabled = True
+                    If (m_iIdIncidencia < 0) Or Not ComponentesDeServidor.Constantes.TORNERA Then
+                        CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(2).Enabled = True
                     End If
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(0).Enabled = True
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(0).Enabled = True
                 Else
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(1).Enabled = False
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(2).Enabled = False
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(0).Enabled = False
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(1).Enabled = False
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(2).Enabled = False
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(0).Enabled = False
                 End If
 
                 ' Under TORNERA, item 1 stays disabled even when rows exist.
-                If Constantes.TORNERA Then
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(1).Enabled = False
+                If ComponentesDeServidor.Constantes.TORNERA Then
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(1).Enabled = False
                 End If
 
                 ' WINDOWS FORMS
@@ -1053,22 +1053,22 @@ Public Class FormLibroDeIncidenciasCode
                 ' WINDOWS FORMS
                 .SuspendLayout()
                 ' CONTEXT MENU
-                .WinContextMenu.Item(EDITAR_INDEX).Item(0).Enabled = False
-                .WinContextMenu.Item(EDITAR_INDEX).Item(1).Enabled = False
-                .WinContextMenu.Item(EDITAR_INDEX).Item(2).Enabled = False
+                CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(0).Enabled = False
+                CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(1).Enabled = False
+                CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(2).Enabled = False
                 ' WINDOWS FORMS
                 .ChangeDisplayMode(DisplayModes.Edit)
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
                     .checkBoxImpreso.Enabled = True
                 End If
 
-                If Constantes.TORNERA Then
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(1).Enabled = False
+                If ComponentesDeServidor.Constantes.TORNERA Then
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(1).Enabled = False
                 End If
 
                 ' A book already marked as printed keeps its date read-only while editing.
                 If .checkBoxImpreso.Checked Then
-                    .WinDateTimePickerFecha.ChangeDisplayMode(DisplayModes.ReadOnly)
+                    .WinDateTimePickerFecha.ChangeDisplayMode(DisplayModes.View)
                 Else
                     .WinDateTimePickerFecha.ChangeDisplayMode(DisplayModes.Edit)
                 End If
@@ -1099,7 +1099,7 @@ Public Class FormLibroDeIncidenciasCode
 
         Try
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 ' The delegation is identified by the first two characters of
                 ' CodigoArchivoExpediente. Under TORNERA no restriction is applied.
                 If Not Seguridad.Permisos.PermisosUsuario.TienePermisosEdicionDelegacion(m_frmMeFormLibroDeIncidencias.CodigoArchivoExpediente.Substring(0, 2)) Then

@@ -182,7 +182,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'TextBoxTitulo
         '
         Me.TextBoxTitulo.AllowChangeColor = False
-        Me.TextBoxTitulo.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.TextBoxTitulo.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxTitulo.DecimalNumber = 0.0R
         Me.TextBoxTitulo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxTitulo.Location = New System.Drawing.Point(88, 29)
@@ -336,7 +336,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'txtMotivoAnulacion
         '
         Me.txtMotivoAnulacion.AllowChangeColor = False
-        Me.txtMotivoAnulacion.CurrentEditionMode = Gui.EditionModes.Insert
+        Me.txtMotivoAnulacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtMotivoAnulacion.DecimalNumber = 0.0R
         Me.txtMotivoAnulacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtMotivoAnulacion.Location = New System.Drawing.Point(126, 45)
@@ -370,7 +370,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         '
         Me.cmbEstatus.AllowChangeColor = False
         Me.cmbEstatus.AutoComplete = False
-        Me.cmbEstatus.CurrentEditionMode = Gui.EditionModes.Insert
+        Me.cmbEstatus.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cmbEstatus.DisplayMember = Nothing
         Me.cmbEstatus.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cmbEstatus.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -405,7 +405,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         '
         Me.WinDateTimePickerFecha.AllowChangeColor = False
         Me.WinDateTimePickerFecha.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.WinDateTimePickerFecha.CurrentEditionMode = Gui.EditionModes.Browse
+        Me.WinDateTimePickerFecha.CurrentEditionMode = Gui.EditionModes.None
         Me.WinDateTimePickerFecha.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerFecha.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerFecha.Location = New System.Drawing.Point(388, 18)
@@ -470,7 +470,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'WinTextBoxAutoridaLR
         '
         Me.WinTextBoxAutoridaLR.AllowChangeColor = False
-        Me.WinTextBoxAutoridaLR.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.WinTextBoxAutoridaLR.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxAutoridaLR.DecimalNumber = 0.0R
         Me.WinTextBoxAutoridaLR.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxAutoridaLR.Location = New System.Drawing.Point(156, 323)
@@ -561,7 +561,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'WinTextBoxDelegacion
         '
         Me.WinTextBoxDelegacion.AllowChangeColor = False
-        Me.WinTextBoxDelegacion.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.WinTextBoxDelegacion.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxDelegacion.DecimalNumber = 0.0R
         Me.WinTextBoxDelegacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxDelegacion.Location = New System.Drawing.Point(388, 376)
@@ -577,7 +577,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         '
         Me.cmbFormato.AllowChangeColor = False
         Me.cmbFormato.AutoComplete = False
-        Me.cmbFormato.CurrentEditionMode = Gui.EditionModes.Browse
+        Me.cmbFormato.CurrentEditionMode = Gui.EditionModes.None
         Me.cmbFormato.DisplayMember = Nothing
         Me.cmbFormato.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cmbFormato.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -610,7 +610,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'WinTextBoxAutorPlanSeguridad
         '
         Me.WinTextBoxAutorPlanSeguridad.AllowChangeColor = False
-        Me.WinTextBoxAutorPlanSeguridad.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.WinTextBoxAutorPlanSeguridad.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxAutorPlanSeguridad.DecimalNumber = 0.0R
         Me.WinTextBoxAutorPlanSeguridad.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxAutorPlanSeguridad.Location = New System.Drawing.Point(156, 299)
@@ -676,7 +676,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'WinTextBoxCoordinadorSSObra
         '
         Me.WinTextBoxCoordinadorSSObra.AllowChangeColor = False
-        Me.WinTextBoxCoordinadorSSObra.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.WinTextBoxCoordinadorSSObra.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxCoordinadorSSObra.DecimalNumber = 0.0R
         Me.WinTextBoxCoordinadorSSObra.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxCoordinadorSSObra.Location = New System.Drawing.Point(156, 196)
@@ -725,7 +725,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'WinTextBoxDireccionF
         '
         Me.WinTextBoxDireccionF.AllowChangeColor = False
-        Me.WinTextBoxDireccionF.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.WinTextBoxDireccionF.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxDireccionF.DecimalNumber = 0.0R
         Me.WinTextBoxDireccionF.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxDireccionF.Location = New System.Drawing.Point(156, 100)
@@ -792,7 +792,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'WinTextBoxConstructor
         '
         Me.WinTextBoxConstructor.AllowChangeColor = False
-        Me.WinTextBoxConstructor.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.WinTextBoxConstructor.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxConstructor.DecimalNumber = 0.0R
         Me.WinTextBoxConstructor.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxConstructor.Location = New System.Drawing.Point(156, 148)
@@ -824,7 +824,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'TextBoxPropietarios
         '
         Me.TextBoxPropietarios.AllowChangeColor = False
-        Me.TextBoxPropietarios.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.TextBoxPropietarios.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxPropietarios.DecimalNumber = 0.0R
         Me.TextBoxPropietarios.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxPropietarios.Location = New System.Drawing.Point(156, 124)
@@ -840,7 +840,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         '
         Me.WinDateTimePickerPresentacion.AllowChangeColor = False
         Me.WinDateTimePickerPresentacion.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerPresentacion.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.WinDateTimePickerPresentacion.CurrentEditionMode = Gui.EditionModes.None
         Me.WinDateTimePickerPresentacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerPresentacion.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerPresentacion.Location = New System.Drawing.Point(156, 349)
@@ -853,7 +853,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         '
         Me.WinDateTimePickerAprobacion.AllowChangeColor = False
         Me.WinDateTimePickerAprobacion.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerAprobacion.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.WinDateTimePickerAprobacion.CurrentEditionMode = Gui.EditionModes.None
         Me.WinDateTimePickerAprobacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinDateTimePickerAprobacion.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.WinDateTimePickerAprobacion.Location = New System.Drawing.Point(477, 349)
@@ -882,7 +882,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'TextBoxNumero
         '
         Me.TextBoxNumero.AllowChangeColor = False
-        Me.TextBoxNumero.CurrentEditionMode = Gui.EditionModes.Browse
+        Me.TextBoxNumero.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxNumero.DecimalNumber = 0.0R
         Me.TextBoxNumero.Enabled = False
         Me.TextBoxNumero.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -897,7 +897,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'WinTextBoxColegio
         '
         Me.WinTextBoxColegio.AllowChangeColor = False
-        Me.WinTextBoxColegio.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.WinTextBoxColegio.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxColegio.DecimalNumber = 0.0R
         Me.WinTextBoxColegio.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxColegio.Location = New System.Drawing.Point(156, 376)
@@ -930,7 +930,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'txtMotivoSolicitud
         '
         Me.txtMotivoSolicitud.AllowChangeColor = False
-        Me.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.None
         Me.txtMotivoSolicitud.DecimalNumber = 0.0R
         Me.txtMotivoSolicitud.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtMotivoSolicitud.Location = New System.Drawing.Point(156, 52)
@@ -965,7 +965,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         '
         Me.TextBoxProyectista.AllowChangeColor = False
         Me.TextBoxProyectista.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
-        Me.TextBoxProyectista.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.TextBoxProyectista.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxProyectista.DecimalNumber = 0.0R
         Me.TextBoxProyectista.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxProyectista.Location = New System.Drawing.Point(156, 172)
@@ -997,7 +997,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'TextBoxNumeroAnual
         '
         Me.TextBoxNumeroAnual.AllowChangeColor = False
-        Me.TextBoxNumeroAnual.CurrentEditionMode = Gui.EditionModes.Browse
+        Me.TextBoxNumeroAnual.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxNumeroAnual.DecimalNumber = 0.0R
         Me.TextBoxNumeroAnual.Enabled = False
         Me.TextBoxNumeroAnual.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -1031,7 +1031,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         '
         Me.TextBoxDirectorEjecucion.AllowChangeColor = False
         Me.TextBoxDirectorEjecucion.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
-        Me.TextBoxDirectorEjecucion.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.TextBoxDirectorEjecucion.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxDirectorEjecucion.DecimalNumber = 0.0R
         Me.TextBoxDirectorEjecucion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxDirectorEjecucion.Location = New System.Drawing.Point(156, 76)
@@ -1046,7 +1046,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'WinTextBoxOficinaSP
         '
         Me.WinTextBoxOficinaSP.AllowChangeColor = False
-        Me.WinTextBoxOficinaSP.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.WinTextBoxOficinaSP.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxOficinaSP.DecimalNumber = 0.0R
         Me.WinTextBoxOficinaSP.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxOficinaSP.Location = New System.Drawing.Point(156, 400)
@@ -1061,7 +1061,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'WinTextBoxCoordinadorSSProyecto
         '
         Me.WinTextBoxCoordinadorSSProyecto.AllowChangeColor = False
-        Me.WinTextBoxCoordinadorSSProyecto.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.WinTextBoxCoordinadorSSProyecto.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxCoordinadorSSProyecto.DecimalNumber = 0.0R
         Me.WinTextBoxCoordinadorSSProyecto.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxCoordinadorSSProyecto.Location = New System.Drawing.Point(156, 220)
@@ -1149,7 +1149,7 @@ Partial Class FormLibroDeIncidenciasNuevo
         'WinTextBoxAutorSSproyecto
         '
         Me.WinTextBoxAutorSSproyecto.AllowChangeColor = False
-        Me.WinTextBoxAutorSSproyecto.CurrentEditionMode = Gui.EditionModes.[ReadOnly]
+        Me.WinTextBoxAutorSSproyecto.CurrentEditionMode = Gui.EditionModes.None
         Me.WinTextBoxAutorSSproyecto.DecimalNumber = 0.0R
         Me.WinTextBoxAutorSSproyecto.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.WinTextBoxAutorSSproyecto.Location = New System.Drawing.Point(156, 244)

@@ -173,11 +173,11 @@ Public Class FormLibroDeIncidenciasNuevo
 
 #Region " Context Menu "
 
-    Public Function get_WinContextMenu() As WinPanel Implements IContextMenuProvider.get_WinContextMenu
-
+    Public ReadOnly Property WinContextMenu() As WinPanel Implements IContextMenuProvider.WinContextMenu
+        Get
         Return m_WXPcontextMenu
-
-    End Function
+        End Get
+    End Property
 
     ''' <summary>
     ''' These item fields are filled in by InitWXPContextMenu. They stay Nothing when the
@@ -288,7 +288,7 @@ Public Class FormLibroDeIncidenciasNuevo
             ' When no user permissions are loaded at all, the flag defaults to True. If the check
             ' itself throws, m_bPermiso keeps its default of False and the error is shown.
             If Not Permisos.PermisosUsuario Is Nothing Then
-                m_bPermiso = Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.RegistroDocumental)
+                m_bPermiso = Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionYRegistroDeDocumentos)
             Else
                 m_bPermiso = True
             End If

@@ -126,9 +126,9 @@ Public Class FormLibroDeIncidenciasNuevoCode
 			m_frmMeFormLibroDeIncidencias.WinButtonGuardar.Visible = False
 			m_frmMeFormLibroDeIncidencias.WinButtonCancelar.Visible = False
 			m_frmMeFormLibroDeIncidencias.labelAdvertencia.ForeColor = Color.Red
-			m_frmMeFormLibroDeIncidencias.TextBoxNumeroAnual.ChangeDisplayMode(DisplayModes.ReadOnly)
-			m_frmMeFormLibroDeIncidencias.TextBoxTitulo.ChangeDisplayMode(DisplayModes.ReadOnly)
-			m_frmMeFormLibroDeIncidencias.TextBoxNumero.ChangeDisplayMode(DisplayModes.ReadOnly)
+			m_frmMeFormLibroDeIncidencias.TextBoxNumeroAnual.ChangeDisplayMode(DisplayModes.View)
+			m_frmMeFormLibroDeIncidencias.TextBoxTitulo.ChangeDisplayMode(DisplayModes.View)
+			m_frmMeFormLibroDeIncidencias.TextBoxNumero.ChangeDisplayMode(DisplayModes.View)
 			Dim oExpediente As New Expediente
 			m_dSetDatosLO = New DataSet
 			' The DataSet is replaced on every load. Refrescar therefore throws away anything
@@ -248,13 +248,13 @@ Public Class FormLibroDeIncidenciasNuevoCode
 					oRow = m_dSetDatosLO.Tables("LibrosIncidencias").Select("Id_Documento = " & m_iIdDocumentoAComprobar)(0)
 					If Not oRow("Estado") Is DBNull.Value Then
 						Select Case CInt(oRow("Estado"))
-							Case TiposEstadosLibroIncidencias.Solicitado
+							Case TiposEstadosLibroIncidencias.Borrador
 								m_frmMeFormLibroDeIncidencias.WinMenuEditar.Enabled = True
 								m_frmMeFormLibroDeIncidencias.WinMenuRecepcionar.Enabled = False
 								m_frmMeFormLibroDeIncidencias.WinMenuAnular.Enabled = False
 								m_frmMeFormLibroDeIncidencias.WinMenuMarcarImpreso.Enabled = False
 								m_frmMeFormLibroDeIncidencias.WinMenuImprimirPegatinas.Enabled = False
-							Case TiposEstadosLibroIncidencias.SolicitudRevisado
+							Case TiposEstadosLibroIncidencias.BorradorConfirmado
 								m_frmMeFormLibroDeIncidencias.WinMenuEditar.Enabled = True
 								m_frmMeFormLibroDeIncidencias.WinMenuRecepcionar.Enabled = False
 								m_frmMeFormLibroDeIncidencias.WinMenuAnular.Enabled = False
@@ -371,19 +371,19 @@ Public Class FormLibroDeIncidenciasNuevoCode
 				' A book with no Id_Tipo_Formato is shown as physical. Any value other than
 				' FormatoFisico is shown as digital.
 				If Not oRowLibro("Id_Tipo_Formato") Is DBNull.Value Then
-					If oRowLibro("Id_Tipo_Formato") = TiposFormatos.FormatoFisico Then
-						oRowTable("Formato") = TiposFormatos.FormatoFisico
+					If oRowLibro("Id_Tipo_Formato") = TiposFormatos.Fisico Then
+						oRowTable("Formato") = TiposFormatos.Fisico
 					Else
-						oRowTable("Formato") = TiposFormatos.FormatoDigital
+						oRowTable("Formato") = TiposFormatos.Digital
 					End If
 				Else
-					oRowTable("Formato") = TiposFormatos.FormatoFisico
+					oRowTable("Formato") = TiposFormatos.Fisico
 				End If
 				If Not oRowLibro("Estado") Is DBNull.Value Then
 					Select Case CInt(oRowLibro("Estado"))
-						Case TiposEstadosLibroIncidencias.Solicitado
+						Case TiposEstadosLibroIncidencias.Borrador
 							oRowTable("Estado") = ResourcesPool.GetString("TextSolicitado")
-						Case TiposEstadosLibroIncidencias.SolicitudRevisado
+						Case TiposEstadosLibroIncidencias.BorradorConfirmado
 							oRowTable("Estado") = ResourcesPool.GetString("TextSolicitudRevisado")
 						Case TiposEstadosLibroIncidencias.Emitido
 							oRowTable("Estado") = ResourcesPool.GetString("TextEmitido")
@@ -432,27 +432,27 @@ Public Class FormLibroDeIncidenciasNuevoCode
 		Try
 			Select Case m_iEstadoForm
 				Case TiposEstadosForm.Consulta
-					m_frmMeFormLibroDeIncidencias.cmbFormato.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerAprobacion.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerFecha.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerPresentacion.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorPlanSeguridad.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxColegio.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxDelegacion.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxConstructor.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxOficinaSP.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.TextBoxPropietarios.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutoridaLR.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSProyecto.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorSSproyecto.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.TextBoxProyectista.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.TextBoxDirectorEjecucion.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.cmbEstatus.ChangeDisplayMode(DisplayModes.ReadOnly)
+					m_frmMeFormLibroDeIncidencias.cmbFormato.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerAprobacion.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerFecha.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerPresentacion.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorPlanSeguridad.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxColegio.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxDelegacion.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxConstructor.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxOficinaSP.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.TextBoxPropietarios.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutoridaLR.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSProyecto.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorSSproyecto.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.TextBoxProyectista.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.TextBoxDirectorEjecucion.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.cmbEstatus.ChangeDisplayMode(DisplayModes.View)
 
-					m_frmMeFormLibroDeIncidencias.checkBoxImpreso.ChangeDisplayMode(DisplayModes.ReadOnly)
+					m_frmMeFormLibroDeIncidencias.checkBoxImpreso.ChangeDisplayMode(DisplayModes.View)
 					m_frmMeFormLibroDeIncidencias.WinButtonGuardar.Enabled = False
 					m_frmMeFormLibroDeIncidencias.WinButtonCancelar.Enabled = False
 					m_frmMeFormLibroDeIncidencias.LabelEnlaceArchivo.Visible = False
@@ -461,45 +461,45 @@ Public Class FormLibroDeIncidenciasNuevoCode
 					m_frmMeFormLibroDeIncidencias.WinMenuEliminar.Enabled = False
 					m_frmMeFormLibroDeIncidencias.WinMenuImprimirPegatinas.Enabled = False
 					m_frmMeFormLibroDeIncidencias.WinMenuMarcarImpreso.Enabled = False
-					m_frmMeFormLibroDeIncidencias.txtMotivoAnulacion.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.cmbEstatus.CurrentEditionMode = EditionModes.ReadOnly
+					m_frmMeFormLibroDeIncidencias.txtMotivoAnulacion.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.cmbEstatus.CurrentEditionMode = EditionModes.None
 					m_frmMeFormLibroDeIncidencias.cmbEstatus.SelectedValue = Nothing
 					m_frmMeFormLibroDeIncidencias.labelAdvertencia.Visible = False
 					m_frmMeFormLibroDeIncidencias.WinButtonGuardar.Visible = False
 					m_frmMeFormLibroDeIncidencias.WinButtonCancelar.Visible = False
 					m_frmMeFormLibroDeIncidencias.WinMenuRefrescar.Enabled = True
 				Case TiposEstadosForm.EditarNuevoFisico
-					m_frmMeFormLibroDeIncidencias.cmbFormato.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerAprobacion.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerFecha.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerPresentacion.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSProyecto.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorSSproyecto.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.TextBoxProyectista.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.TextBoxDirectorEjecucion.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorPlanSeguridad.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutoridaLR.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxColegio.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxConstructor.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxOficinaSP.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.TextBoxPropietarios.ChangeDisplayMode(DisplayModes.EditableOnNew)
+					m_frmMeFormLibroDeIncidencias.cmbFormato.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerAprobacion.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerFecha.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerPresentacion.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSProyecto.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorSSproyecto.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.TextBoxProyectista.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.TextBoxDirectorEjecucion.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorPlanSeguridad.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutoridaLR.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxColegio.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxConstructor.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxOficinaSP.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.TextBoxPropietarios.ChangeDisplayMode(DisplayModes.Edit)
 					' The request reason is EditableOnNew when the case file already has
 					' books, and EditableOnOldAndNew otherwise. ComprobarCamposObligatorios
 					' requires the reason only in the EditableOnNew mode. So a reason is
 					' required only when the case file already has books.
 					If m_dSetDatosLO.Tables("LibrosIncidencias").Rows.Count > 0 Then
-						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.EditableOnNew
+						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.NotMandatory
 					Else
-						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.EditableOnOldAndNew
+						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.NotMandatory
 					End If
 
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.CurrentEditionMode = EditionModes.EditableOnNew
-					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.CurrentEditionMode = EditionModes.ReadOnly
-					m_frmMeFormLibroDeIncidencias.cmbEstatus.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.checkBoxImpreso.ChangeDisplayMode(DisplayModes.ReadOnly)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.CurrentEditionMode = EditionModes.NotMandatory
+					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.CurrentEditionMode = EditionModes.None
+					m_frmMeFormLibroDeIncidencias.cmbEstatus.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.checkBoxImpreso.ChangeDisplayMode(DisplayModes.View)
 					m_frmMeFormLibroDeIncidencias.WinButtonGuardar.Enabled = True
 					m_frmMeFormLibroDeIncidencias.WinButtonCancelar.Enabled = True
 					m_frmMeFormLibroDeIncidencias.LabelEnlaceArchivo.Visible = False
@@ -509,42 +509,42 @@ Public Class FormLibroDeIncidenciasNuevoCode
 					m_frmMeFormLibroDeIncidencias.WinMenuImprimirPegatinas.Enabled = False
 					m_frmMeFormLibroDeIncidencias.WinMenuMarcarImpreso.Enabled = False
 					m_frmMeFormLibroDeIncidencias.cmbEstatus.SelectedValue = 0
-					m_frmMeFormLibroDeIncidencias.txtMotivoAnulacion.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.cmbEstatus.CurrentEditionMode = EditionModes.ReadOnly
+					m_frmMeFormLibroDeIncidencias.txtMotivoAnulacion.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.cmbEstatus.CurrentEditionMode = EditionModes.None
 					m_frmMeFormLibroDeIncidencias.labelAdvertencia.Visible = True
 					m_frmMeFormLibroDeIncidencias.WinButtonGuardar.Visible = True
 					m_frmMeFormLibroDeIncidencias.WinButtonCancelar.Visible = True
 					m_frmMeFormLibroDeIncidencias.WinMenuRefrescar.Enabled = False
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.CurrentEditionMode = EditionModes.EditableOnNew
-					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.CurrentEditionMode = EditionModes.ReadOnly
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.CurrentEditionMode = EditionModes.NotMandatory
+					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.CurrentEditionMode = EditionModes.None
 				Case TiposEstadosForm.EditarExistenteFisico
-					m_frmMeFormLibroDeIncidencias.cmbFormato.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerAprobacion.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerFecha.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorPlanSeguridad.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxColegio.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxDelegacion.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxConstructor.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxOficinaSP.ChangeDisplayMode(DisplayModes.ReadOnly)
+					m_frmMeFormLibroDeIncidencias.cmbFormato.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerAprobacion.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerFecha.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorPlanSeguridad.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxColegio.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxDelegacion.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxConstructor.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxOficinaSP.ChangeDisplayMode(DisplayModes.View)
 
-					m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.ChangeDisplayMode(DisplayModes.EditableOnNew)
+					m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.ChangeDisplayMode(DisplayModes.Edit)
 					If m_dSetDatosLO.Tables("LibrosIncidencias").Rows.Count > 0 Then
-						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.EditableOnNew
+						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.NotMandatory
 					Else
-						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.EditableOnOldAndNew
+						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.NotMandatory
 					End If
 
-					m_frmMeFormLibroDeIncidencias.TextBoxPropietarios.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutoridaLR.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerPresentacion.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.cmbEstatus.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.checkBoxImpreso.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSProyecto.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorSSproyecto.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.TextBoxProyectista.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.TextBoxDirectorEjecucion.ChangeDisplayMode(DisplayModes.EditableOnNew)
+					m_frmMeFormLibroDeIncidencias.TextBoxPropietarios.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutoridaLR.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerPresentacion.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.cmbEstatus.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.checkBoxImpreso.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSProyecto.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorSSproyecto.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.TextBoxProyectista.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.TextBoxDirectorEjecucion.ChangeDisplayMode(DisplayModes.Edit)
 					m_frmMeFormLibroDeIncidencias.WinButtonGuardar.Enabled = True
 					m_frmMeFormLibroDeIncidencias.WinButtonCancelar.Enabled = True
 					m_frmMeFormLibroDeIncidencias.LabelEnlaceArchivo.Visible = False
@@ -552,41 +552,41 @@ Public Class FormLibroDeIncidenciasNuevoCode
 					m_frmMeFormLibroDeIncidencias.WinMenuEliminar.Enabled = False
 					m_frmMeFormLibroDeIncidencias.WinMenuImprimirPegatinas.Enabled = False
 					m_frmMeFormLibroDeIncidencias.WinMenuMarcarImpreso.Enabled = False
-					m_frmMeFormLibroDeIncidencias.txtMotivoAnulacion.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.cmbEstatus.CurrentEditionMode = EditionModes.EditableOnOldAndNew
+					m_frmMeFormLibroDeIncidencias.txtMotivoAnulacion.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.cmbEstatus.CurrentEditionMode = EditionModes.NotMandatory
 					m_frmMeFormLibroDeIncidencias.labelAdvertencia.Visible = True
 					m_frmMeFormLibroDeIncidencias.WinButtonGuardar.Visible = True
 					m_frmMeFormLibroDeIncidencias.WinButtonCancelar.Visible = True
 					m_frmMeFormLibroDeIncidencias.WinMenuRefrescar.Enabled = False
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.CurrentEditionMode = EditionModes.EditableOnNew
-					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.CurrentEditionMode = EditionModes.ReadOnly
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.CurrentEditionMode = EditionModes.NotMandatory
+					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.CurrentEditionMode = EditionModes.None
 				Case TiposEstadosForm.EditarNuevoDigital
-					m_frmMeFormLibroDeIncidencias.cmbFormato.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerFecha.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSProyecto.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorSSproyecto.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.TextBoxProyectista.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.TextBoxDirectorEjecucion.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorPlanSeguridad.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxColegio.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxDelegacion.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxConstructor.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxOficinaSP.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.TextBoxPropietarios.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutoridaLR.ChangeDisplayMode(DisplayModes.ReadOnly)
+					m_frmMeFormLibroDeIncidencias.cmbFormato.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerFecha.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSProyecto.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorSSproyecto.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.TextBoxProyectista.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.TextBoxDirectorEjecucion.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorPlanSeguridad.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxColegio.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxDelegacion.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxConstructor.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxOficinaSP.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.TextBoxPropietarios.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutoridaLR.ChangeDisplayMode(DisplayModes.View)
 
-					m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.ChangeDisplayMode(DisplayModes.EditableOnNew)
+					m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.ChangeDisplayMode(DisplayModes.Edit)
 					If m_dSetDatosLO.Tables("LibrosIncidencias").Rows.Count > 0 Then
-						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.EditableOnNew
+						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.NotMandatory
 					Else
-						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.EditableOnOldAndNew
+						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.NotMandatory
 					End If
 
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerFecha.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.cmbEstatus.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.checkBoxImpreso.ChangeDisplayMode(DisplayModes.ReadOnly)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerFecha.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.cmbEstatus.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.checkBoxImpreso.ChangeDisplayMode(DisplayModes.View)
 					m_frmMeFormLibroDeIncidencias.WinButtonGuardar.Enabled = True
 					m_frmMeFormLibroDeIncidencias.WinButtonCancelar.Enabled = True
 					m_frmMeFormLibroDeIncidencias.LabelEnlaceArchivo.Visible = False
@@ -596,45 +596,45 @@ Public Class FormLibroDeIncidenciasNuevoCode
 					m_frmMeFormLibroDeIncidencias.WinMenuImprimirPegatinas.Enabled = False
 					m_frmMeFormLibroDeIncidencias.WinMenuMarcarImpreso.Enabled = False
 					m_frmMeFormLibroDeIncidencias.cmbEstatus.SelectedValue = Nothing
-					m_frmMeFormLibroDeIncidencias.txtMotivoAnulacion.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.cmbEstatus.CurrentEditionMode = EditionModes.ReadOnly
+					m_frmMeFormLibroDeIncidencias.txtMotivoAnulacion.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.cmbEstatus.CurrentEditionMode = EditionModes.None
 					m_frmMeFormLibroDeIncidencias.labelAdvertencia.Visible = True
 					m_frmMeFormLibroDeIncidencias.WinButtonGuardar.Visible = True
 					m_frmMeFormLibroDeIncidencias.WinButtonCancelar.Visible = True
 					m_frmMeFormLibroDeIncidencias.WinMenuRefrescar.Enabled = False
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.CurrentEditionMode = EditionModes.EditableOnNew
-					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.CurrentEditionMode = EditionModes.ReadOnly
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.CurrentEditionMode = EditionModes.NotMandatory
+					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.CurrentEditionMode = EditionModes.None
 				Case TiposEstadosForm.EditarExistenteDigital
-					m_frmMeFormLibroDeIncidencias.cmbFormato.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerPresentacion.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerAprobacion.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorPlanSeguridad.ChangeDisplayMode(DisplayModes.ReadOnly)
+					m_frmMeFormLibroDeIncidencias.cmbFormato.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerPresentacion.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerAprobacion.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorPlanSeguridad.ChangeDisplayMode(DisplayModes.View)
 
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSProyecto.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorSSproyecto.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.TextBoxProyectista.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.TextBoxDirectorEjecucion.ChangeDisplayMode(DisplayModes.EditableOnNew)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSProyecto.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutorSSproyecto.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.TextBoxProyectista.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.TextBoxDirectorEjecucion.ChangeDisplayMode(DisplayModes.Edit)
 
-					m_frmMeFormLibroDeIncidencias.WinTextBoxColegio.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxConstructor.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxOficinaSP.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.TextBoxPropietarios.ChangeDisplayMode(DisplayModes.EditableOnNew)
-					m_frmMeFormLibroDeIncidencias.WinTextBoxAutoridaLR.ChangeDisplayMode(DisplayModes.ReadOnly)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxColegio.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxConstructor.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxOficinaSP.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.TextBoxPropietarios.ChangeDisplayMode(DisplayModes.Edit)
+					m_frmMeFormLibroDeIncidencias.WinTextBoxAutoridaLR.ChangeDisplayMode(DisplayModes.View)
 
-					m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.ChangeDisplayMode(DisplayModes.EditableOnNew)
+					m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.ChangeDisplayMode(DisplayModes.Edit)
 					' For existing digital books the rule differs. The reason becomes
 					' EditableOnNew only when some book has a numeric Estado below Solicitado.
-					If m_dSetDatosLO.Tables("LibrosIncidencias").Select("Estado < " & TiposEstadosLibroIncidencias.Solicitado).Length > 0 Then
-						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.EditableOnNew
+					If m_dSetDatosLO.Tables("LibrosIncidencias").Select("Estado < " & TiposEstadosLibroIncidencias.Borrador).Length > 0 Then
+						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.NotMandatory
 					Else
-						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.EditableOnOldAndNew
+						m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.NotMandatory
 					End If
 
-					m_frmMeFormLibroDeIncidencias.WinDateTimePickerPresentacion.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.cmbEstatus.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.checkBoxImpreso.ChangeDisplayMode(DisplayModes.ReadOnly)
+					m_frmMeFormLibroDeIncidencias.WinDateTimePickerPresentacion.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.cmbEstatus.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.checkBoxImpreso.ChangeDisplayMode(DisplayModes.View)
 					m_frmMeFormLibroDeIncidencias.WinButtonGuardar.Enabled = True
 					m_frmMeFormLibroDeIncidencias.WinButtonCancelar.Enabled = True
 					m_frmMeFormLibroDeIncidencias.LabelEnlaceArchivo.Visible = False
@@ -642,22 +642,22 @@ Public Class FormLibroDeIncidenciasNuevoCode
 					m_frmMeFormLibroDeIncidencias.WinMenuEliminar.Enabled = False
 					m_frmMeFormLibroDeIncidencias.WinMenuImprimirPegatinas.Enabled = False
 					m_frmMeFormLibroDeIncidencias.WinMenuMarcarImpreso.Enabled = False
-					m_frmMeFormLibroDeIncidencias.txtMotivoAnulacion.ChangeDisplayMode(DisplayModes.ReadOnly)
-					m_frmMeFormLibroDeIncidencias.cmbEstatus.CurrentEditionMode = EditionModes.EditableOnOldAndNew
+					m_frmMeFormLibroDeIncidencias.txtMotivoAnulacion.ChangeDisplayMode(DisplayModes.View)
+					m_frmMeFormLibroDeIncidencias.cmbEstatus.CurrentEditionMode = EditionModes.NotMandatory
 					m_frmMeFormLibroDeIncidencias.labelAdvertencia.Visible = True
 					m_frmMeFormLibroDeIncidencias.WinButtonGuardar.Visible = True
 					m_frmMeFormLibroDeIncidencias.WinButtonCancelar.Visible = True
 					m_frmMeFormLibroDeIncidencias.WinMenuRefrescar.Enabled = False
-					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.CurrentEditionMode = EditionModes.EditableOnNew
-					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.CurrentEditionMode = EditionModes.ReadOnly
+					m_frmMeFormLibroDeIncidencias.WinTextBoxCoordinadorSSObra.CurrentEditionMode = EditionModes.NotMandatory
+					m_frmMeFormLibroDeIncidencias.WinTextBoxDireccionF.CurrentEditionMode = EditionModes.None
 			End Select
 			' Whatever the state, the cancellation reason, the state combo and the printed
 			' check end up read-only. Those values change only through MenuAnular,
 			' MenuRecepcionar, MenuMarcarImpreso and ImprimirPegatinas.
 			OcultarControlesAntiguos()
-			m_frmMeFormLibroDeIncidencias.txtMotivoAnulacion.ChangeDisplayMode(DisplayModes.ReadOnly)
-			m_frmMeFormLibroDeIncidencias.cmbEstatus.ChangeDisplayMode(DisplayModes.ReadOnly)
-			m_frmMeFormLibroDeIncidencias.checkBoxImpreso.ChangeDisplayMode(DisplayModes.ReadOnly)
+			m_frmMeFormLibroDeIncidencias.txtMotivoAnulacion.ChangeDisplayMode(DisplayModes.View)
+			m_frmMeFormLibroDeIncidencias.cmbEstatus.ChangeDisplayMode(DisplayModes.View)
+			m_frmMeFormLibroDeIncidencias.checkBoxImpreso.ChangeDisplayMode(DisplayModes.View)
 		Catch etd As Generic.Log.LogSavedException
 			Throw etd
 		Catch ex As Exception
@@ -911,13 +911,13 @@ Public Class FormLibroDeIncidenciasNuevoCode
 			oDtTabla.Columns.Add("Descripcion", System.Type.GetType("System.String"))
 
 			oDwFila = oDtTabla.NewRow
-			oDwFila("Id") = TiposFormatos.FormatoFisico
-			oDwFila("Descripcion") = TiposFormatos.FormatoFisico
+			oDwFila("Id") = TiposFormatos.Fisico
+			oDwFila("Descripcion") = TiposFormatos.Fisico
 			oDtTabla.Rows.Add(oDwFila)
 
 			oDwFila = oDtTabla.NewRow
-			oDwFila("Id") = TiposFormatos.FormatoDigital
-			oDwFila("Descripcion") = TiposFormatos.FormatoDigital
+			oDwFila("Id") = TiposFormatos.Digital
+			oDwFila("Descripcion") = TiposFormatos.Digital
 			oDtTabla.Rows.Add(oDwFila)
 
 			m_frmMeFormLibroDeIncidencias.cmbFormato.DataSource = oDtTabla
@@ -927,12 +927,12 @@ Public Class FormLibroDeIncidenciasNuevoCode
 			oDtTabla.Rows.Clear()
 			'Estado
 			oDwFila = oDtTabla.NewRow
-			oDwFila("Id") = TiposEstadosLibroIncidencias.Solicitado
+			oDwFila("Id") = TiposEstadosLibroIncidencias.Borrador
 			oDwFila("Descripcion") = ResourcesPool.GetString("TextSolicitado")
 			oDtTabla.Rows.Add(oDwFila)
 
 			oDwFila = oDtTabla.NewRow
-			oDwFila("Id") = TiposEstadosLibroIncidencias.SolicitudRevisado
+			oDwFila("Id") = TiposEstadosLibroIncidencias.BorradorConfirmado
 			oDwFila("Descripcion") = ResourcesPool.GetString("TextSolicitudRevisado")
 			oDtTabla.Rows.Add(oDwFila)
 
@@ -984,7 +984,7 @@ Public Class FormLibroDeIncidenciasNuevoCode
 			End If
 			m_frmMeFormLibroDeIncidencias.TextBoxNumero.Text = Libro
 			m_frmMeFormLibroDeIncidencias.TextBoxNumeroAnual.Text = drDatos(CAMPO_NUM_ORD_ANUAL)
-			m_frmMeFormLibroDeIncidencias.cmbFormato.SelectedValue = IIf(drDatos("Id_Tipo_Formato") Is DBNull.Value, TiposFormatos.FormatoFisico, drDatos("Id_Tipo_Formato"))
+			m_frmMeFormLibroDeIncidencias.cmbFormato.SelectedValue = IIf(drDatos("Id_Tipo_Formato") Is DBNull.Value, TiposFormatos.Fisico, drDatos("Id_Tipo_Formato"))
 			If Not IsDBNull(drDatos(CAMPO_TITULO)) Then m_frmMeFormLibroDeIncidencias.TextBoxTitulo.Text = drDatos(CAMPO_TITULO)
 
 			If IsDBNull(drDatos(CAMPO_FECHA)) Then
@@ -1027,7 +1027,7 @@ Public Class FormLibroDeIncidenciasNuevoCode
 
 			' The PDF link is shown only for digital books with a stored file. Its Tag carries
 			' Id_Archivo, which LabelEnlaceArchivo_LinkClicked sends to the server.
-			If drDatos("Id_Tipo_Formato") IsNot DBNull.Value AndAlso drDatos("Id_Tipo_Formato") = TiposFormatos.FormatoDigital AndAlso Not drDatos("Id_Archivo") Is DBNull.Value Then
+			If drDatos("Id_Tipo_Formato") IsNot DBNull.Value AndAlso drDatos("Id_Tipo_Formato") = TiposFormatos.Digital AndAlso Not drDatos("Id_Archivo") Is DBNull.Value Then
 				m_frmMeFormLibroDeIncidencias.LabelEnlaceArchivo.Text = "LibroIncidencias_" & drDatos("Codigo") & ".pdf"
 				m_frmMeFormLibroDeIncidencias.LabelEnlaceArchivo.Tag = drDatos("Id_Archivo")
 				m_frmMeFormLibroDeIncidencias.picIconoPdf.Visible = True
@@ -1122,7 +1122,7 @@ Public Class FormLibroDeIncidenciasNuevoCode
 				m_frmMeFormLibroDeIncidencias.cmbFormato.Focus()
 				Return False
 			End If
-			If m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.Text = "" AndAlso m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.EditableOnNew Then
+			If m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.Text = "" AndAlso m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.CurrentEditionMode = EditionModes.NotMandatory Then
 				WinMsgForm.ShowError(ResourcesPool.GetString("TextFaltandatos"))
 				m_frmMeFormLibroDeIncidencias.txtMotivoSolicitud.Focus()
 				Return False
@@ -1277,7 +1277,7 @@ Public Class FormLibroDeIncidenciasNuevoCode
 				CInt(m_dSetDatosLO.Tables("LibrosIncidencias").Select("Id_incidencia = " & iIdIncidencia)(0)("Estado")), _
 				m_frmMeFormLibroDeIncidencias.checkBoxImpreso.Checked, _
 				m_frmMeFormLibroDeIncidencias.txtMotivoAnulacion.Text, m_dSetDatosLO, _
-				EstadoDeUsuario.UsuarioConectado)
+				New Object() {EstadoDeUsuario.UsuarioConectado})
 				Refrescar()
 				' Reselects by index. This matches the same book only while the reload returns
 				' the same rows in the same Fecha DESC order.
@@ -1346,7 +1346,7 @@ Public Class FormLibroDeIncidenciasNuevoCode
 				i = DgView.SelectedRows(0).Index
 				If m_dSetDatosLO.Tables("LibrosIncidencias") IsNot Nothing AndAlso m_dSetDatosLO.Tables("LibrosIncidencias").Rows.Count > 0 Then
 					If i >= 0 AndAlso i < DgView.Rows.Count - 1 Then
-						If DgView.Rows(i).Cells("Formato").Value = TiposFormatos.FormatoFisico.ToString Then
+						If DgView.Rows(i).Cells("Formato").Value = TiposFormatos.Fisico.ToString Then
 							Return False
 						Else
 							Return True
@@ -1380,7 +1380,7 @@ Public Class FormLibroDeIncidenciasNuevoCode
 				If m_dSetDatosLO.Tables("LibrosIncidencias") IsNot Nothing AndAlso m_dSetDatosLO.Tables("LibrosIncidencias").Rows.Count > 0 Then
 					If m_iEstadoForm = TiposEstadosForm.Consulta Then
 						If i >= 0 AndAlso i < DgView.Rows.Count - 1 Then
-							If DgView.Rows(i).Cells("Formato").Value IsNot DBNull.Value AndAlso DgView.Rows(i).Cells("Formato").Value = TiposFormatos.FormatoFisico.ToString Then
+							If DgView.Rows(i).Cells("Formato").Value IsNot DBNull.Value AndAlso DgView.Rows(i).Cells("Formato").Value = TiposFormatos.Fisico.ToString Then
 								m_iEstadoForm = TiposEstadosForm.Consulta
 							Else
 								m_iEstadoForm = TiposEstadosForm.Consulta
@@ -1563,11 +1563,11 @@ Public Class FormLibroDeIncidenciasNuevoCode
 			m_frmMeFormLibroDeIncidencias.IdExpediente, _
 			Libro, _
 			Nothing, _
-			TiposEstadosLibroIncidencias.SolicitudRevisado, _
+			TiposEstadosLibroIncidencias.BorradorConfirmado, _
 			CInt(m_dSetDatosLO.Tables("LibrosIncidencias").Select("Id_incidencia = " & Libro)(0)("Estado")), _
 			bImpreso, _
 			"", Nothing, _
-			EstadoDeUsuario.UsuarioConectado)
+			New Object() {EstadoDeUsuario.UsuarioConectado})
 		Catch etd As Generic.Log.LogSavedException
 			Throw etd
 		Catch ex As Exception
@@ -1611,7 +1611,7 @@ Public Class FormLibroDeIncidenciasNuevoCode
 				i = DgView.SelectedRows(0).Index
 				If m_dSetDatosLO.Tables("LibrosIncidencias") IsNot Nothing AndAlso m_dSetDatosLO.Tables("LibrosIncidencias").Rows.Count > 0 Then
 					If i >= 0 AndAlso i < DgView.Rows.Count - 1 Then
-						If DgView.Rows(i).Cells("Formato").Value = TiposFormatos.FormatoFisico.ToString Then
+						If DgView.Rows(i).Cells("Formato").Value = TiposFormatos.Fisico.ToString Then
 							m_iEstadoForm = TiposEstadosForm.EditarExistenteFisico
 						Else
 							m_iEstadoForm = TiposEstadosForm.EditarExistenteDigital
@@ -1662,7 +1662,7 @@ Public Class FormLibroDeIncidenciasNuevoCode
 						m_frmMeFormLibroDeIncidencias.IdExpediente, iIdIncidencia, dtFechaRecepcion, TiposEstadosLibroIncidencias.Recepcionado, _
 						CInt(m_dSetDatosLO.Tables("LibrosIncidencias").Select("Id_incidencia = " & iIdIncidencia)(0)("Estado")), bImpreso, _
 						"", Nothing, _
-						EstadoDeUsuario.UsuarioConectado)
+						New Object() {EstadoDeUsuario.UsuarioConectado})
 
 				'Refrescamos
 				Refrescar()
@@ -1714,7 +1714,7 @@ Public Class FormLibroDeIncidenciasNuevoCode
 						m_frmMeFormLibroDeIncidencias.IdExpediente, iIdIncidencia, Nothing, TiposEstadosLibroIncidencias.Anulado,
 						CInt(m_dSetDatosLO.Tables("LibrosIncidencias").Select("Id_incidencia = " & iIdIncidencia)(0)("Estado")), bImpreso,
 						sMotivoAnulacion, Nothing,
-						EstadoDeUsuario.UsuarioConectado)
+						New Object() {EstadoDeUsuario.UsuarioConectado})
 				Refrescar()
 				m_frmMeFormLibroDeIncidencias.GridLibros.Rows(iPosicionLibro).Selected = True
 			End If
@@ -1777,7 +1777,7 @@ Public Class FormLibroDeIncidenciasNuevoCode
 						Nothing, iEstado, iEstado, _
 						bImpreso, _
 						"", Nothing, _
-						EstadoDeUsuario.UsuarioConectado)
+						New Object() {EstadoDeUsuario.UsuarioConectado})
 
 				Refrescar()
 				m_frmMeFormLibroDeIncidencias.GridLibros.Rows(iPosicionLibro).Selected = True
@@ -1817,7 +1817,7 @@ Public Class FormLibroDeIncidenciasNuevoCode
 							CInt(m_dSetDatosLO.Tables("LibrosIncidencias").Select("Id_incidencia = " & iIdLibroIncidencia)(0)("Estado")),
 							m_frmMeFormLibroDeIncidencias.checkBoxImpreso.Checked, _
 							"", Nothing, _
-							EstadoDeUsuario.UsuarioConectado)
+							New Object() {EstadoDeUsuario.UsuarioConectado})
 
 							Refrescar()
 							m_frmMeFormLibroDeIncidencias.GridLibros.Rows(iPosicionLibro).Selected = True
@@ -1867,12 +1867,12 @@ Public Class FormLibroDeIncidenciasNuevoCode
 						' A book still in Solicitado is moved to SolicitudRevisado before the
 						' document state is inserted. After that, the book and the document
 						' agree.
-						If iEstadoLibro = TiposEstadosLibroIncidencias.Solicitado Then
+						If iEstadoLibro = TiposEstadosLibroIncidencias.Borrador Then
 							'Si el libro está solicitado se confirma el borrador
 							MenuConfirmarBorrador()
 						End If
 						'Insertamos el estado de documento APROBADO_ADMINISTRATIVAMENTE
-						odocumento.InsertarEstadoDocumento(iDocumento, m_frmMeFormLibroDeIncidencias.IdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.APROBADO_ADMINISTRATIVAMENTE, New Object() {EstadoDeUsuario.UsuarioConectado})
+						odocumento.InsertarEstadoDocumento(iDocumento, m_frmMeFormLibroDeIncidencias.IdExpediente, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AprobadoAdministrativo, New Object() {EstadoDeUsuario.UsuarioConectado})
 						m_frmMeFormLibroDeIncidencias.WinMenuRevisionAdm.PictureVisible = True
 						m_bRevisadoAdministrativo = True
 					End If
@@ -1936,7 +1936,7 @@ Public Class FormLibroDeIncidenciasNuevoCode
 						rDelegacionTramite = odocumento.DameDelegacionTramite(m_frmMeFormLibroDeIncidencias.IdExpediente, iIdDocumento)
 						iIdDelegacion = rDelegacionTramite.Rows(0)("Id_Delegacion_Tramite")
 						Idtitulodocumento = odocumento.iDameIdTituloDocumento(m_frmMeFormLibroDeIncidencias.IdExpediente, iIdDocumento)
-						oFormVisado = New FormVisado(m_frmMeFormLibroDeIncidencias.IdExpediente, iIdDocumento, NumColegiadosActuacion, True, TiposFormatos.FormatoDigital, Idtitulodocumento, iIdDelegacion)
+						oFormVisado = New FormVisado(m_frmMeFormLibroDeIncidencias.IdExpediente, iIdDocumento, NumColegiadosActuacion, True, TiposFormatos.Digital, Idtitulodocumento, iIdDelegacion)
 						RaiseEvent FormShow(oFormVisado, True)
 					End If
 				End If

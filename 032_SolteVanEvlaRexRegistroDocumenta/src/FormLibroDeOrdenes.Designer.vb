@@ -25,7 +25,7 @@ Partial Class FormLibroDeOrdenes
     Friend WithEvents LabelFFinalizacion As Gui.Forms.WinLabel
     Friend WithEvents WinButtonGuardar As Gui.Forms.WinButton
     Friend WithEvents WinButtonCancelar As Gui.Forms.WinButton
-    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.PanelRedondo
     Friend WithEvents TextboxCodigoExpediente As Gui.Forms.WinTextBox
     Friend WithEvents LabelFExpedicion As Gui.Forms.WinLabel
     Friend WithEvents LabelFInicio As Gui.Forms.WinLabel
@@ -71,7 +71,7 @@ Partial Class FormLibroDeOrdenes
         Me.DateTimePickerFExpedicion = New Gui.Forms.WinDateTimePicker
         Me.DateTimePickerFInicio = New Gui.Forms.WinDateTimePicker
         Me.RecordNavigationControlLOrdenes = New Syncfusion.Windows.Forms.RecordNavigationControl
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo
         Me.TextboxCodigoExpediente = New Gui.Forms.WinTextBox
         Me.LabelCodigoExpediente = New Gui.Forms.WinLabel
         Me.TextBoxPropietario = New Gui.Forms.WinTextBox
@@ -109,7 +109,7 @@ Partial Class FormLibroDeOrdenes
         'TextBoxTitulo
         '
         Me.TextBoxTitulo.AllowChangeColor = False
-        Me.TextBoxTitulo.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.TextBoxTitulo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxTitulo.DecimalNumber = 0
         Me.TextBoxTitulo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxTitulo.Location = New System.Drawing.Point(88, 56)
@@ -176,7 +176,7 @@ Partial Class FormLibroDeOrdenes
         'TextBoxNumero
         '
         Me.TextBoxNumero.AllowChangeColor = False
-        Me.TextBoxNumero.CurrentEditionMode = Gui.EditionModes.Browsing
+        Me.TextBoxNumero.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxNumero.DecimalNumber = 0
         Me.TextBoxNumero.Enabled = False
         Me.TextBoxNumero.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -209,7 +209,7 @@ Partial Class FormLibroDeOrdenes
         'TextBoxAparejador
         '
         Me.TextBoxAparejador.AllowChangeColor = False
-        Me.TextBoxAparejador.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.TextBoxAparejador.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxAparejador.DecimalNumber = 0
         Me.TextBoxAparejador.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxAparejador.Location = New System.Drawing.Point(136, 184)
@@ -242,7 +242,7 @@ Partial Class FormLibroDeOrdenes
         'TextBoxConstructor
         '
         Me.TextBoxConstructor.AllowChangeColor = False
-        Me.TextBoxConstructor.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.TextBoxConstructor.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxConstructor.DecimalNumber = 0
         Me.TextBoxConstructor.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxConstructor.Location = New System.Drawing.Point(136, 208)
@@ -275,7 +275,7 @@ Partial Class FormLibroDeOrdenes
         'TextBoxArquitecto
         '
         Me.TextBoxArquitecto.AllowChangeColor = False
-        Me.TextBoxArquitecto.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.TextBoxArquitecto.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxArquitecto.DecimalNumber = 0
         Me.TextBoxArquitecto.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxArquitecto.Location = New System.Drawing.Point(136, 232)
@@ -333,7 +333,7 @@ Partial Class FormLibroDeOrdenes
         '
         Me.DateTimePickerFExpedicion.AllowChangeColor = False
         Me.DateTimePickerFExpedicion.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.DateTimePickerFExpedicion.CurrentEditionMode = Gui.EditionModes.Browsing
+        Me.DateTimePickerFExpedicion.CurrentEditionMode = Gui.EditionModes.None
         Me.DateTimePickerFExpedicion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.DateTimePickerFExpedicion.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.DateTimePickerFExpedicion.Location = New System.Drawing.Point(136, 136)
@@ -346,7 +346,7 @@ Partial Class FormLibroDeOrdenes
         '
         Me.DateTimePickerFInicio.AllowChangeColor = False
         Me.DateTimePickerFInicio.BackColor = System.Drawing.Color.FromArgb(CType(255, Byte), CType(255, Byte), CType(255, Byte))
-        Me.DateTimePickerFInicio.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.DateTimePickerFInicio.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.DateTimePickerFInicio.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.DateTimePickerFInicio.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.DateTimePickerFInicio.Location = New System.Drawing.Point(488, 136)
@@ -386,7 +386,7 @@ Partial Class FormLibroDeOrdenes
         'TextboxCodigoExpediente
         '
         Me.TextboxCodigoExpediente.AllowChangeColor = False
-        Me.TextboxCodigoExpediente.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.TextboxCodigoExpediente.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextboxCodigoExpediente.DecimalNumber = 0
         Me.TextboxCodigoExpediente.Enabled = False
         Me.TextboxCodigoExpediente.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -419,7 +419,7 @@ Partial Class FormLibroDeOrdenes
         'TextBoxPropietario
         '
         Me.TextBoxPropietario.AllowChangeColor = False
-        Me.TextBoxPropietario.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.TextBoxPropietario.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxPropietario.DecimalNumber = 0
         Me.TextBoxPropietario.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxPropietario.Location = New System.Drawing.Point(136, 256)
@@ -507,7 +507,7 @@ Partial Class FormLibroDeOrdenes
         'TextBoxCoordinadorSS
         '
         Me.TextBoxCoordinadorSS.AllowChangeColor = False
-        Me.TextBoxCoordinadorSS.CurrentEditionMode = Gui.EditionModes.Editing
+        Me.TextBoxCoordinadorSS.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxCoordinadorSS.DecimalNumber = 0
         Me.TextBoxCoordinadorSS.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxCoordinadorSS.Location = New System.Drawing.Point(136, 280)
@@ -541,7 +541,7 @@ Partial Class FormLibroDeOrdenes
         '
         Me.DateTimePickerFLicencia.AllowChangeColor = False
         Me.DateTimePickerFLicencia.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.DateTimePickerFLicencia.CurrentEditionMode = Gui.EditionModes.Browsing
+        Me.DateTimePickerFLicencia.CurrentEditionMode = Gui.EditionModes.None
         Me.DateTimePickerFLicencia.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.DateTimePickerFLicencia.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.DateTimePickerFLicencia.Location = New System.Drawing.Point(136, 160)
@@ -554,7 +554,7 @@ Partial Class FormLibroDeOrdenes
         '
         Me.DateTimePickerFFinalizacion.AllowChangeColor = False
         Me.DateTimePickerFFinalizacion.BackColor = System.Drawing.Color.FromArgb(CType(252, Byte), CType(221, Byte), CType(180, Byte))
-        Me.DateTimePickerFFinalizacion.CurrentEditionMode = Gui.EditionModes.Browsing
+        Me.DateTimePickerFFinalizacion.CurrentEditionMode = Gui.EditionModes.None
         Me.DateTimePickerFFinalizacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.DateTimePickerFFinalizacion.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.DateTimePickerFFinalizacion.Location = New System.Drawing.Point(488, 160)

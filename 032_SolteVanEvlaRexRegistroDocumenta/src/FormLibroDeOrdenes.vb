@@ -148,7 +148,7 @@ Public Class FormLibroDeOrdenes
             ' When no user permissions are loaded, the form grants the LibroDeOrdenes
             ' functionality instead of denying it.
             If Not Permisos.PermisosUsuario Is Nothing Then
-                m_bPermiso = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.LibroDeOrdenes)
+                m_bPermiso = Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestionYRegistroDeDocumentos)
             Else
                 m_bPermiso = True
             End If

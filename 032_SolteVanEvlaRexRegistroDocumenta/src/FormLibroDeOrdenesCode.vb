@@ -171,7 +171,7 @@ Public Class FormLibroDeOrdenesCode
                 ' Without general permission, the whole form is set read-only after ModoConsulta
                 ' has set its state.
                 If Not m_frmMeFormLibroDeOrdenes.bPermiso Then
-                    m_frmMeFormLibroDeOrdenes.ChangeDisplayMode(DisplayModes.ReadOnly)
+                    m_frmMeFormLibroDeOrdenes.ChangeDisplayMode(DisplayModes.View)
                 End If
 
             End With
@@ -737,7 +737,7 @@ Public Class FormLibroDeOrdenesCode
             'DataSet que se va a usar para atacar la BBDD del servidor central
             m_dSetLibroOrdenes = New DataSet
             m_dSetLibroOrdenes.Tables.Add(oTablesManagerServer.GetTable _
-                (Databases.DBCentral, TABLA_LIBRO_ORDENES, m_oTablesManagerData.Tables, _
+                ("DBCentral", TABLA_LIBRO_ORDENES, m_oTablesManagerData.Tables, _
                 m_oTablesManagerData.TablesOnlyForFilter, _
                  m_oTablesManagerData.Columns, _
                  m_oTablesManagerData.ColumnsOnlyForFilter))
@@ -921,7 +921,7 @@ Public Class FormLibroDeOrdenesCode
                 dRow(CAMPO_IMPRESION) = IIf(m_frmMeFormLibroDeOrdenes.checkBoxImpreso.Checked = True, 1, 0)
 
                 'Modificamos el valor en la BD
-                m_oTablesManagerData.SaveTable(Databases.DBCentral)
+                m_oTablesManagerData.SaveTable("DBCentral")
 
             End If
         Catch ex As Generic.Log.LogSavedException
@@ -939,21 +939,21 @@ Public Class FormLibroDeOrdenesCode
             ModoConsulta()
 
             'XP-menú contextual
-            m_frmMeFormLibroDeOrdenes. _
-                WinContextMenu.Item(EDITAR_INDEX).Item(EDITAR_INDEX).Enabled = False
-            m_frmMeFormLibroDeOrdenes. _
-                WinContextMenu.Item(EDITAR_INDEX).Item(ELIMINAR_INDEX).Enabled = False
+            CType(m_frmMeFormLibroDeOrdenes. _
+                WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(EDITAR_INDEX).Enabled = False
+            CType(m_frmMeFormLibroDeOrdenes. _
+                WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(ELIMINAR_INDEX).Enabled = False
 
             ' The first two characters of the file code are compared with this office's code, so
             ' print stays available only for files of the own office. When no office code was
             ' loaded, m_sDelegacionCodigo is Nothing, which VB compares as an empty string, so
             ' print is disabled. A file code shorter than two characters makes Substring throw.
             If m_frmMeFormLibroDeOrdenes.CodigoArchivoExpediente.Substring(0, 2) = m_sDelegacionCodigo Then
-                m_frmMeFormLibroDeOrdenes. _
-                    WinContextMenu.Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = True
+                CType(m_frmMeFormLibroDeOrdenes. _
+                    WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = True
             Else
-                m_frmMeFormLibroDeOrdenes. _
-                    WinContextMenu.Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = False
+                CType(m_frmMeFormLibroDeOrdenes. _
+                    WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = False
             End If
 
             'Navigation bar
@@ -1267,7 +1267,7 @@ Public Class FormLibroDeOrdenesCode
                 m_oTablesManagerData.dTable.Rows.Add(dRow)
 
                 'Insertamos el Registro en la bbdd
-                m_oTablesManagerData.SaveTable(Databases.DBCentral)
+                m_oTablesManagerData.SaveTable("DBCentral")
 
                 'Cambiando el record máximo de la navigation bar
                 m_frmMeFormLibroDeOrdenes.RecordNavigationControlLOrdenes.MaxRecord = _
@@ -1364,10 +1364,10 @@ Public Class FormLibroDeOrdenesCode
             With m_frmMeFormLibroDeOrdenes
                 .SuspendLayout()
 
-                .ChangeDisplayMode(DisplayModes.ReadOnly)
+                .ChangeDisplayMode(DisplayModes.View)
 
                 With .checkBoxImpreso
-                    .ChangeDisplayMode(DisplayModes.ReadOnly)
+                    .ChangeDisplayMode(DisplayModes.View)
                     .Enabled = False
                 End With
 
@@ -1377,30 +1377,30 @@ Public Class FormLibroDeOrdenesCode
                 ' With no rows, edit, delete and print are all disabled.
                 If m_iNumRows > 0 Then
 
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(EDITAR_INDEX).Enabled = True
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(EDITAR_INDEX).Enabled = True
 
                     'Se puede borrar si la orden es ficticia o no se usa la tabla de estudio
                     If (m_iIdOrden < 0) Or (SolteVan.ComponentesDeServidor.Constantes.TORNERA = False) Then
 
-                        .WinContextMenu.Item(EDITAR_INDEX).Item(ELIMINAR_INDEX).Enabled = True
+                        CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(ELIMINAR_INDEX).Enabled = True
 
                     End If
 
-                    m_frmMeFormLibroDeOrdenes.WinContextMenu.Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = True
+                    CType(m_frmMeFormLibroDeOrdenes.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = True
 
 
                 Else
 
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(EDITAR_INDEX).Enabled = False
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(ELIMINAR_INDEX).Enabled = False
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = False
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(EDITAR_INDEX).Enabled = False
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(ELIMINAR_INDEX).Enabled = False
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = False
 
                 End If
 
 
                 'IMPORTANTE: no hay libro de ordenes en Estudio
                 If SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = False
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = False
                 End If
 
                 .WinButtonGuardar.Enabled = False
@@ -1425,18 +1425,18 @@ Public Class FormLibroDeOrdenesCode
         Try
             With m_frmMeFormLibroDeOrdenes
                 .SuspendLayout()
-                .WinContextMenu.Item(EDITAR_INDEX).Item(EDITAR_INDEX).Enabled = False
+                CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(EDITAR_INDEX).Enabled = False
 
                 'IMPORTANTE: no hay libro de ordenes en Estudio
-                .WinContextMenu.Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = False
+                CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = False
                 If SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
-                    .WinContextMenu.Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = False
+                    CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(IMPRIMIR_INDEX).Enabled = False
                 End If
 
-                .WinContextMenu.Item(EDITAR_INDEX).Item(ELIMINAR_INDEX).Enabled = False
-                .ChangeDisplayMode(DisplayModes.EditionMode)
+                CType(.WinContextMenu, Gui.Forms.WinXPContextMenuGroup).Item(EDITAR_INDEX).Item(ELIMINAR_INDEX).Enabled = False
+                .ChangeDisplayMode(DisplayModes.Edit)
                 ' The file code box stays read-only in edit mode.
-                .TextboxCodigoExpediente.ChangeDisplayMode(DisplayModes.ReadOnly)
+                .TextboxCodigoExpediente.ChangeDisplayMode(DisplayModes.View)
 
                 'IMPORTANTE: no hay libro de ordenes en Estudio
                 If (SolteVan.ComponentesDeServidor.Constantes.TORNERA = False) Then
@@ -1446,9 +1446,9 @@ Public Class FormLibroDeOrdenesCode
 
                 ' Once an order is marked as printed, its expedition date is locked in edit mode.
                 If .checkBoxImpreso.Checked = True Then
-                    .DateTimePickerFExpedicion.ChangeDisplayMode(DisplayModes.ReadOnly)
+                    .DateTimePickerFExpedicion.ChangeDisplayMode(DisplayModes.View)
                 Else
-                    .DateTimePickerFExpedicion.ChangeDisplayMode(DisplayModes.EditionMode)
+                    .DateTimePickerFExpedicion.ChangeDisplayMode(DisplayModes.Edit)
                 End If
 
                 ' Navigation is disabled while editing so the current index cannot change before

@@ -114,7 +114,7 @@ Partial Class FormLibroDeOrdenesNuevo
         'TextBoxTitulo
         '
         Me.TextBoxTitulo.AllowChangeColor = False
-        Me.TextBoxTitulo.CurrentEditionMode = Gui.EditionModes.TextBoxForUpperCase
+        Me.TextBoxTitulo.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxTitulo.DecimalNumber = 0.0R
         Me.TextBoxTitulo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxTitulo.Location = New System.Drawing.Point(88, 29)
@@ -291,7 +291,7 @@ Partial Class FormLibroDeOrdenesNuevo
         'TextBoxNumero
         '
         Me.TextBoxNumero.AllowChangeColor = False
-        Me.TextBoxNumero.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.TextBoxNumero.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxNumero.DecimalNumber = 0.0R
         Me.TextBoxNumero.Enabled = False
         Me.TextBoxNumero.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -307,7 +307,7 @@ Partial Class FormLibroDeOrdenesNuevo
         '
         Me.TextBoxProyectista.AllowChangeColor = False
         Me.TextBoxProyectista.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
-        Me.TextBoxProyectista.CurrentEditionMode = Gui.EditionModes.TextBoxForUpperCase
+        Me.TextBoxProyectista.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxProyectista.DecimalNumber = 0.0R
         Me.TextBoxProyectista.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxProyectista.Location = New System.Drawing.Point(126, 233)
@@ -350,7 +350,7 @@ Partial Class FormLibroDeOrdenesNuevo
         'txtMotivoSolicitud
         '
         Me.txtMotivoSolicitud.AllowChangeColor = False
-        Me.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.TextBoxForUpperCase
+        Me.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtMotivoSolicitud.DecimalNumber = 0.0R
         Me.txtMotivoSolicitud.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtMotivoSolicitud.Location = New System.Drawing.Point(126, 65)
@@ -398,7 +398,7 @@ Partial Class FormLibroDeOrdenesNuevo
         'txtNumOrden
         '
         Me.txtNumOrden.AllowChangeColor = False
-        Me.txtNumOrden.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.txtNumOrden.CurrentEditionMode = Gui.EditionModes.None
         Me.txtNumOrden.DecimalNumber = 0.0R
         Me.txtNumOrden.Enabled = False
         Me.txtNumOrden.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -431,7 +431,7 @@ Partial Class FormLibroDeOrdenesNuevo
         '
         Me.cmbFormato.AllowChangeColor = False
         Me.cmbFormato.AutoComplete = False
-        Me.cmbFormato.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.cmbFormato.CurrentEditionMode = Gui.EditionModes.None
         Me.cmbFormato.DisplayMember = Nothing
         Me.cmbFormato.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cmbFormato.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -466,7 +466,7 @@ Partial Class FormLibroDeOrdenesNuevo
         '
         Me.DateTimePickerFFinalizacion.AllowChangeColor = False
         Me.DateTimePickerFFinalizacion.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.DateTimePickerFFinalizacion.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.DateTimePickerFFinalizacion.CurrentEditionMode = Gui.EditionModes.None
         Me.DateTimePickerFFinalizacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.DateTimePickerFFinalizacion.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.DateTimePickerFFinalizacion.Location = New System.Drawing.Point(478, 89)
@@ -479,7 +479,7 @@ Partial Class FormLibroDeOrdenesNuevo
         '
         Me.DateTimePickerFLicencia.AllowChangeColor = False
         Me.DateTimePickerFLicencia.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.DateTimePickerFLicencia.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.DateTimePickerFLicencia.CurrentEditionMode = Gui.EditionModes.None
         Me.DateTimePickerFLicencia.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.DateTimePickerFLicencia.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.DateTimePickerFLicencia.Location = New System.Drawing.Point(478, 113)
@@ -528,7 +528,7 @@ Partial Class FormLibroDeOrdenesNuevo
         '
         Me.TextBoxCoordinadorSS.AllowChangeColor = False
         Me.TextBoxCoordinadorSS.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
-        Me.TextBoxCoordinadorSS.CurrentEditionMode = Gui.EditionModes.TextBoxForUpperCase
+        Me.TextBoxCoordinadorSS.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxCoordinadorSS.DecimalNumber = 0.0R
         Me.TextBoxCoordinadorSS.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxCoordinadorSS.Location = New System.Drawing.Point(126, 257)
@@ -562,7 +562,7 @@ Partial Class FormLibroDeOrdenesNuevo
         '
         Me.TextBoxPropietario.AllowChangeColor = False
         Me.TextBoxPropietario.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
-        Me.TextBoxPropietario.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.TextBoxPropietario.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxPropietario.DecimalNumber = 0.0R
         Me.TextBoxPropietario.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxPropietario.Location = New System.Drawing.Point(126, 209)
@@ -578,7 +578,7 @@ Partial Class FormLibroDeOrdenesNuevo
         '
         Me.DateTimePickerFInicio.AllowChangeColor = False
         Me.DateTimePickerFInicio.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.DateTimePickerFInicio.CurrentEditionMode = Gui.EditionModes.ReadAndWrite
+        Me.DateTimePickerFInicio.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.DateTimePickerFInicio.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.DateTimePickerFInicio.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.DateTimePickerFInicio.Location = New System.Drawing.Point(126, 113)
@@ -591,7 +591,7 @@ Partial Class FormLibroDeOrdenesNuevo
         '
         Me.DateTimePickerFExpedicion.AllowChangeColor = False
         Me.DateTimePickerFExpedicion.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.DateTimePickerFExpedicion.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.DateTimePickerFExpedicion.CurrentEditionMode = Gui.EditionModes.None
         Me.DateTimePickerFExpedicion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.DateTimePickerFExpedicion.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.DateTimePickerFExpedicion.Location = New System.Drawing.Point(126, 89)
@@ -622,7 +622,7 @@ Partial Class FormLibroDeOrdenesNuevo
         '
         Me.TextBoxArquitecto.AllowChangeColor = False
         Me.TextBoxArquitecto.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
-        Me.TextBoxArquitecto.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.TextBoxArquitecto.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxArquitecto.DecimalNumber = 0.0R
         Me.TextBoxArquitecto.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxArquitecto.Location = New System.Drawing.Point(126, 185)
@@ -657,7 +657,7 @@ Partial Class FormLibroDeOrdenesNuevo
         '
         Me.TextBoxConstructor.AllowChangeColor = False
         Me.TextBoxConstructor.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
-        Me.TextBoxConstructor.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.TextBoxConstructor.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxConstructor.DecimalNumber = 0.0R
         Me.TextBoxConstructor.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxConstructor.Location = New System.Drawing.Point(126, 161)
@@ -691,7 +691,7 @@ Partial Class FormLibroDeOrdenesNuevo
         '
         Me.TextBoxAparejador.AllowChangeColor = False
         Me.TextBoxAparejador.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
-        Me.TextBoxAparejador.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.TextBoxAparejador.CurrentEditionMode = Gui.EditionModes.None
         Me.TextBoxAparejador.DecimalNumber = 0.0R
         Me.TextBoxAparejador.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxAparejador.Location = New System.Drawing.Point(126, 137)
@@ -800,7 +800,7 @@ Partial Class FormLibroDeOrdenesNuevo
         'txtMotivoAnulacion
         '
         Me.txtMotivoAnulacion.AllowChangeColor = False
-        Me.txtMotivoAnulacion.CurrentEditionMode = Gui.EditionModes.ReadAndWrite
+        Me.txtMotivoAnulacion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtMotivoAnulacion.DecimalNumber = 0.0R
         Me.txtMotivoAnulacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtMotivoAnulacion.Location = New System.Drawing.Point(126, 45)
@@ -834,7 +834,7 @@ Partial Class FormLibroDeOrdenesNuevo
         '
         Me.cmbEstatus.AllowChangeColor = False
         Me.cmbEstatus.AutoComplete = False
-        Me.cmbEstatus.CurrentEditionMode = Gui.EditionModes.ReadAndWrite
+        Me.cmbEstatus.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cmbEstatus.DisplayMember = Nothing
         Me.cmbEstatus.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cmbEstatus.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -869,7 +869,7 @@ Partial Class FormLibroDeOrdenesNuevo
         '
         Me.DateTimePickerFRecepcion.AllowChangeColor = False
         Me.DateTimePickerFRecepcion.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.DateTimePickerFRecepcion.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.DateTimePickerFRecepcion.CurrentEditionMode = Gui.EditionModes.None
         Me.DateTimePickerFRecepcion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.DateTimePickerFRecepcion.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.DateTimePickerFRecepcion.Location = New System.Drawing.Point(396, 21)
@@ -948,7 +948,7 @@ Partial Class FormLibroDeOrdenesNuevo
         'TextBoxDatosCSACE
         '
         Me.TextBoxDatosCSACE.AllowChangeColor = False
-        Me.TextBoxDatosCSACE.CurrentEditionMode = Gui.EditionModes.ReadAndWrite
+        Me.TextBoxDatosCSACE.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxDatosCSACE.DecimalNumber = 0.0R
         Me.TextBoxDatosCSACE.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxDatosCSACE.Location = New System.Drawing.Point(12, 650)

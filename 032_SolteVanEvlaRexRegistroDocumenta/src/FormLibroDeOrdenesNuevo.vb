@@ -285,7 +285,7 @@ Partial Public Class FormLibroDeOrdenesNuevo : Inherits WinForm : Implements IRe
             ' With no permission object loaded, the user is granted the function. With one loaded,
             ' it answers for TramitarExpediente_RegistroDocumental.
             If Seguridad.Permisos.PermisosUsuario IsNot Nothing Then
-                Me.m_bPermiso = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.TramitarExpediente_RegistroDocumental)
+                Me.m_bPermiso = Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.GestionYRegistroDeDocumentos)
             Else
                 Me.m_bPermiso = True
             End If

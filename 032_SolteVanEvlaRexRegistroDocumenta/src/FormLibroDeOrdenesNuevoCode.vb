@@ -126,9 +126,9 @@ Public Class FormLibroDeOrdenesNuevoCode
             m_frmMeFormLibroDeOrdenes.DateTimePickerFFinalizacion.Visible = False
             m_frmMeFormLibroDeOrdenes.labelAdvertencia.ForeColor = Drawing.Color.Red
 
-            m_frmMeFormLibroDeOrdenes.TextBoxNumero.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-            m_frmMeFormLibroDeOrdenes.TextBoxTitulo.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-            m_frmMeFormLibroDeOrdenes.txtNumOrden.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+            m_frmMeFormLibroDeOrdenes.TextBoxNumero.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmMeFormLibroDeOrdenes.TextBoxTitulo.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmMeFormLibroDeOrdenes.txtNumOrden.ChangeDisplayMode(Gui.DisplayModes.View)
 
             Dim oExpediente As New SolteVan.ComponentesDeServidor.RegistroDocumental.Expediente
             m_dSetDatosLO = New DataSet
@@ -285,14 +285,14 @@ Public Class FormLibroDeOrdenesNuevoCode
                     Dim oRowAuxLibro As DataRow = m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Documento = " & iIdDocumento)(0)
                     If Not oRowAuxLibro("Estado") Is DBNull.Value Then
                         Select Case CInt(oRowAuxLibro("Estado"))
-                            Case TiposEstadosLibroOrdenes.Solicitado
+                            Case TiposEstadosLibroOrdenes.Borrador
                                 m_frmMeFormLibroDeOrdenes.WinMenuEditar.Enabled = (True)
                                 m_frmMeFormLibroDeOrdenes.WinMenuRecepcionar.Enabled = (False)
                                 m_frmMeFormLibroDeOrdenes.WinMenuAnular.Enabled = (False)
                                 m_frmMeFormLibroDeOrdenes.WinMenuMarcarImpreso.Enabled = (False)
                                 m_frmMeFormLibroDeOrdenes.WinMenuImprimirPegatinas.Enabled = (False)
 
-                            Case TiposEstadosLibroOrdenes.SolicitudRevisada
+                            Case TiposEstadosLibroOrdenes.BorradorConfirmado
                                 m_frmMeFormLibroDeOrdenes.WinMenuEditar.Enabled = (True)
                                 m_frmMeFormLibroDeOrdenes.WinMenuRecepcionar.Enabled = (False)
                                 m_frmMeFormLibroDeOrdenes.WinMenuAnular.Enabled = (False)
@@ -437,9 +437,9 @@ Public Class FormLibroDeOrdenesNuevoCode
                 ' the "indeterminado" text.
                 If Not oRowLibro("Estado") Is DBNull.Value Then
                     Select Case CInt(oRowLibro("Estado"))
-                        Case TiposEstadosLibroOrdenes.Solicitado
+                        Case TiposEstadosLibroOrdenes.Borrador
                             oRowElemento("Estado") = ResourcesPool.GetString("TextSolicitado")
-                        Case TiposEstadosLibroOrdenes.SolicitudRevisada
+                        Case TiposEstadosLibroOrdenes.BorradorConfirmado
                             oRowElemento("Estado") = ResourcesPool.GetString("TextSolicitudRevisado")
                         Case TiposEstadosLibroOrdenes.Emitido
                             oRowElemento("Estado") = ResourcesPool.GetString("TextEmitido")
@@ -491,19 +491,19 @@ Public Class FormLibroDeOrdenesNuevoCode
         Try
             Select Case m_iEstadoForm
                 Case TiposEstadosForm.Consulta
-                    m_frmMeFormLibroDeOrdenes.cmbFormato.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFExpedicion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFInicio.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.TextBoxAparejador.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.TextBoxArquitecto.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.TextBoxConstructor.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.TextBoxProyectista.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.TextBoxPropietario.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.TextBoxCoordinadorSS.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFRecepcion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.cmbEstatus.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.checkBoxImpreso.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+                    m_frmMeFormLibroDeOrdenes.cmbFormato.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFExpedicion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFInicio.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.TextBoxAparejador.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.TextBoxArquitecto.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.TextBoxConstructor.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.TextBoxProyectista.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.TextBoxPropietario.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.TextBoxCoordinadorSS.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFRecepcion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.cmbEstatus.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.checkBoxImpreso.ChangeDisplayMode(Gui.DisplayModes.View)
                     m_frmMeFormLibroDeOrdenes.WinButtonGuardar.Enabled = (False)
                     m_frmMeFormLibroDeOrdenes.WinButtonCancelar.Enabled = (False)
                     m_frmMeFormLibroDeOrdenes.LabelEnlaceArchivo.Visible = (False)
@@ -512,8 +512,8 @@ Public Class FormLibroDeOrdenesNuevoCode
                     m_frmMeFormLibroDeOrdenes.WinMenuEliminar.Enabled = (False)
                     m_frmMeFormLibroDeOrdenes.WinMenuImprimirPegatinas.Enabled = (False)
                     m_frmMeFormLibroDeOrdenes.WinMenuMarcarImpreso.Enabled = (False)
-                    m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.cmbEstatus.CurrentEditionMode = Gui.EditionModes.ReadOnly
+                    m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.cmbEstatus.CurrentEditionMode = Gui.EditionModes.None
                     m_frmMeFormLibroDeOrdenes.cmbEstatus.SelectedValue = Nothing
                     m_frmMeFormLibroDeOrdenes.DateTimePickerFExpedicion.Checked = False
                     m_frmMeFormLibroDeOrdenes.labelAdvertencia.Visible = False
@@ -525,26 +525,26 @@ Public Class FormLibroDeOrdenesNuevoCode
 
                 Case TiposEstadosForm.EditarNuevoFisico
 
-                    m_frmMeFormLibroDeOrdenes.cmbFormato.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFExpedicion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFInicio.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxAparejador.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxArquitecto.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxConstructor.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxProyectista.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxPropietario.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
+                    m_frmMeFormLibroDeOrdenes.cmbFormato.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFExpedicion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFInicio.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxAparejador.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxArquitecto.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxConstructor.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxProyectista.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxPropietario.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.ChangeDisplayMode(Gui.DisplayModes.Edit)
                     ' For a new book the request reason can be edited freely only while the
                     ' project has no books yet. Once any exist it is set to BlockEdition.
                     If m_dSetDatosLO.Tables("LibrosOrdenes").Rows.Count > 0 Then
-                        m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.BlockEdition
+                        m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.None
                     Else
-                        m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.ReadWrite
+                        m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.NotMandatory
                     End If
-                    m_frmMeFormLibroDeOrdenes.TextBoxCoordinadorSS.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFRecepcion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.cmbEstatus.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.checkBoxImpreso.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+                    m_frmMeFormLibroDeOrdenes.TextBoxCoordinadorSS.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFRecepcion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.cmbEstatus.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.checkBoxImpreso.ChangeDisplayMode(Gui.DisplayModes.View)
 
                     m_frmMeFormLibroDeOrdenes.WinButtonGuardar.Enabled = (True)
                     m_frmMeFormLibroDeOrdenes.WinButtonCancelar.Enabled = (True)
@@ -557,8 +557,8 @@ Public Class FormLibroDeOrdenesNuevoCode
 
                     m_frmMeFormLibroDeOrdenes.cmbEstatus.SelectedValue = 0
 
-                    m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.cmbEstatus.CurrentEditionMode = Gui.EditionModes.ReadOnly
+                    m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.cmbEstatus.CurrentEditionMode = Gui.EditionModes.None
 
                     m_frmMeFormLibroDeOrdenes.labelAdvertencia.Visible = True
                     m_frmMeFormLibroDeOrdenes.WinButtonGuardar.Visible = True
@@ -568,19 +568,19 @@ Public Class FormLibroDeOrdenesNuevoCode
 
                 Case TiposEstadosForm.EditarExistenteFisico
 
-                    m_frmMeFormLibroDeOrdenes.cmbFormato.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFExpedicion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFInicio.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxAparejador.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxArquitecto.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxConstructor.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxPropietario.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxProyectista.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxCoordinadorSS.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFRecepcion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.cmbEstatus.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.checkBoxImpreso.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+                    m_frmMeFormLibroDeOrdenes.cmbFormato.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFExpedicion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFInicio.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxAparejador.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxArquitecto.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxConstructor.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxPropietario.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxProyectista.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxCoordinadorSS.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFRecepcion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.cmbEstatus.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.checkBoxImpreso.ChangeDisplayMode(Gui.DisplayModes.View)
 
                     m_frmMeFormLibroDeOrdenes.WinButtonGuardar.Enabled = (True)
                     m_frmMeFormLibroDeOrdenes.WinButtonCancelar.Enabled = (True)
@@ -589,8 +589,8 @@ Public Class FormLibroDeOrdenesNuevoCode
                     m_frmMeFormLibroDeOrdenes.WinMenuEliminar.Enabled = (False)
                     m_frmMeFormLibroDeOrdenes.WinMenuImprimirPegatinas.Enabled = (False)
                     m_frmMeFormLibroDeOrdenes.WinMenuMarcarImpreso.Enabled = (False)
-                    m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.cmbEstatus.CurrentEditionMode = Gui.EditionModes.ReadWrite
+                    m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.cmbEstatus.CurrentEditionMode = Gui.EditionModes.NotMandatory
 
                     m_frmMeFormLibroDeOrdenes.labelAdvertencia.Visible = True
                     m_frmMeFormLibroDeOrdenes.WinButtonGuardar.Visible = True
@@ -600,24 +600,24 @@ Public Class FormLibroDeOrdenesNuevoCode
 
                 Case TiposEstadosForm.EditarNuevoDigital
 
-                    m_frmMeFormLibroDeOrdenes.cmbFormato.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFExpedicion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFInicio.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxAparejador.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxArquitecto.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxConstructor.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxPropietario.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxProyectista.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxCoordinadorSS.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
+                    m_frmMeFormLibroDeOrdenes.cmbFormato.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFExpedicion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFInicio.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxAparejador.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxArquitecto.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxConstructor.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxPropietario.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxProyectista.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxCoordinadorSS.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.ChangeDisplayMode(Gui.DisplayModes.Edit)
                     If m_dSetDatosLO.Tables("LibrosOrdenes").Rows.Count > 0 Then
-                        m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.BlockEdition
+                        m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.None
                     Else
-                        m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.ReadWrite
+                        m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.NotMandatory
                     End If
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFRecepcion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.cmbEstatus.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.checkBoxImpreso.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFRecepcion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.cmbEstatus.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.checkBoxImpreso.ChangeDisplayMode(Gui.DisplayModes.View)
 
                     m_frmMeFormLibroDeOrdenes.WinButtonGuardar.Enabled = (True)
                     m_frmMeFormLibroDeOrdenes.WinButtonCancelar.Enabled = (True)
@@ -629,8 +629,8 @@ Public Class FormLibroDeOrdenesNuevoCode
                     m_frmMeFormLibroDeOrdenes.WinMenuMarcarImpreso.Enabled = (False)
 
                     m_frmMeFormLibroDeOrdenes.cmbEstatus.SelectedValue = Nothing
-                    m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.cmbEstatus.CurrentEditionMode = Gui.EditionModes.ReadOnly
+                    m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.cmbEstatus.CurrentEditionMode = Gui.EditionModes.None
                     m_frmMeFormLibroDeOrdenes.labelAdvertencia.Visible = True
                     m_frmMeFormLibroDeOrdenes.WinButtonGuardar.Visible = True
                     m_frmMeFormLibroDeOrdenes.WinButtonCancelar.Visible = True
@@ -639,27 +639,27 @@ Public Class FormLibroDeOrdenesNuevoCode
 
                 Case TiposEstadosForm.EditarExistenteDigital
 
-                    m_frmMeFormLibroDeOrdenes.cmbFormato.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
+                    m_frmMeFormLibroDeOrdenes.cmbFormato.ChangeDisplayMode(Gui.DisplayModes.Edit)
                     ' Only an existing digital book lets the expedition date be edited.
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFExpedicion.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFInicio.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxAparejador.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxArquitecto.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxConstructor.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxPropietario.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxProyectista.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.TextBoxCoordinadorSS.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
-                    m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.ChangeDisplayMode(Gui.DisplayModes.ReadWrite)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFExpedicion.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFInicio.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxAparejador.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxArquitecto.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxConstructor.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxPropietario.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxProyectista.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.TextBoxCoordinadorSS.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                    m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.ChangeDisplayMode(Gui.DisplayModes.Edit)
                     ' Here the request reason is blocked when any book has a stored state
                     ' numerically below Solicitado.
-                    If m_dSetDatosLO.Tables("LibrosOrdenes").Select("Estado < " & TiposEstadosLibroOrdenes.Solicitado).Length > 0 Then
-                        m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.BlockEdition
+                    If m_dSetDatosLO.Tables("LibrosOrdenes").Select("Estado < " & TiposEstadosLibroOrdenes.Borrador).Length > 0 Then
+                        m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.None
                     Else
-                        m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.ReadWrite
+                        m_frmMeFormLibroDeOrdenes.txtMotivoSolicitud.CurrentEditionMode = Gui.EditionModes.NotMandatory
                     End If
-                    m_frmMeFormLibroDeOrdenes.DateTimePickerFRecepcion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.cmbEstatus.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.checkBoxImpreso.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+                    m_frmMeFormLibroDeOrdenes.DateTimePickerFRecepcion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.cmbEstatus.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.checkBoxImpreso.ChangeDisplayMode(Gui.DisplayModes.View)
 
                     m_frmMeFormLibroDeOrdenes.WinButtonGuardar.Enabled = (True)
                     m_frmMeFormLibroDeOrdenes.WinButtonCancelar.Enabled = (True)
@@ -668,8 +668,8 @@ Public Class FormLibroDeOrdenesNuevoCode
                     m_frmMeFormLibroDeOrdenes.WinMenuEliminar.Enabled = (False)
                     m_frmMeFormLibroDeOrdenes.WinMenuImprimirPegatinas.Enabled = (False)
                     m_frmMeFormLibroDeOrdenes.WinMenuMarcarImpreso.Enabled = (False)
-                    m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-                    m_frmMeFormLibroDeOrdenes.cmbEstatus.CurrentEditionMode = Gui.EditionModes.ReadWrite
+                    m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormLibroDeOrdenes.cmbEstatus.CurrentEditionMode = Gui.EditionModes.NotMandatory
                     m_frmMeFormLibroDeOrdenes.labelAdvertencia.Visible = True
                     m_frmMeFormLibroDeOrdenes.WinButtonGuardar.Visible = True
                     m_frmMeFormLibroDeOrdenes.WinButtonCancelar.Visible = True
@@ -686,10 +686,10 @@ Public Class FormLibroDeOrdenesNuevoCode
             ' Whatever the mode, these four fields are never typed into. Annulment reason,
             ' reception date, state and printed flag change only through the menu actions that
             ' call ModificarDatosLibroOrdenes.
-            m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-            m_frmMeFormLibroDeOrdenes.DateTimePickerFRecepcion.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-            m_frmMeFormLibroDeOrdenes.cmbEstatus.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
-            m_frmMeFormLibroDeOrdenes.checkBoxImpreso.ChangeDisplayMode(Gui.DisplayModes.ReadOnly)
+            m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmMeFormLibroDeOrdenes.DateTimePickerFRecepcion.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmMeFormLibroDeOrdenes.cmbEstatus.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmMeFormLibroDeOrdenes.checkBoxImpreso.ChangeDisplayMode(Gui.DisplayModes.View)
 
         Catch ex As LogSavedException
             Throw ex
@@ -946,11 +946,11 @@ Public Class FormLibroDeOrdenesNuevoCode
             'Estados del Libro de Ordenes
             oDataTableCombos.Rows.Clear()
             oRow = oDataTableCombos.NewRow
-            oRow("Id") = TiposEstadosLibroOrdenes.Solicitado
+            oRow("Id") = TiposEstadosLibroOrdenes.Borrador
             oRow("Descripcion") = ResourcesPool.GetString("TextSolicitado")
             oDataTableCombos.Rows.Add(oRow)
             oRow = oDataTableCombos.NewRow
-            oRow("Id") = TiposEstadosLibroOrdenes.SolicitudRevisada
+            oRow("Id") = TiposEstadosLibroOrdenes.BorradorConfirmado
             oRow("Descripcion") = ResourcesPool.GetString("TextSolicitudRevisado")
             oDataTableCombos.Rows.Add(oRow)
             oRow = oDataTableCombos.NewRow
@@ -1037,7 +1037,7 @@ Public Class FormLibroDeOrdenesNuevoCode
             ' The designer box is filled only for a known format other than Digital_CSAE.
             ' Otherwise it keeps its previous text.
             If (Not oRowAuxLibro("Id_Tipo_Formato") Is DBNull.Value) AndAlso _
-                Not oRowAuxLibro("Id_Tipo_Formato") = TiposFormatosLO.Digital_CSAE Then
+                Not oRowAuxLibro("Id_Tipo_Formato") = TiposFormatosLO.Digital Then
                 m_frmMeFormLibroDeOrdenes.TextBoxProyectista.Text = IIf(oRowAuxLibro("Proyectista") Is DBNull.Value, "", oRowAuxLibro("Proyectista"))
             End If
 
@@ -1368,7 +1368,7 @@ Public Class FormLibroDeOrdenesNuevoCode
                                                        Nothing, _
                                                        m_frmMeFormLibroDeOrdenes.cmbEstatus.SelectedValue, _
                                                        m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & iOrden)(0)("Estado"), _
-                                                       m_frmMeFormLibroDeOrdenes.checkBoxImpreso.Checked, m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.Text, m_dSetDatosLO, EstadoDeUsuario.UsuarioConectado)
+                                                       m_frmMeFormLibroDeOrdenes.checkBoxImpreso.Checked, m_frmMeFormLibroDeOrdenes.txtMotivoAnulacion.Text, m_dSetDatosLO, New Object() {EstadoDeUsuario.UsuarioConectado})
                 Refrescar()
                 ' Reselects the row that was edited, since the reload selected the first one.
                 m_frmMeFormLibroDeOrdenes.GridLibros.Rows(indice).Selected = True
@@ -1813,9 +1813,9 @@ Public Class FormLibroDeOrdenesNuevoCode
             oExpediente.ModificarDatosLibroOrdenes(m_frmMeFormLibroDeOrdenes.IdExpediente, _
                                                    iOrden, _
                                                    Nothing, _
-                                                   TiposEstadosLibroOrdenes.SolicitudRevisada, _
+                                                   TiposEstadosLibroOrdenes.BorradorConfirmado, _
                                                    m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & iOrden)(0)("Estado"), _
-                                                   bImpreso, "", Nothing, EstadoDeUsuario.UsuarioConectado)
+                                                   bImpreso, "", Nothing, New Object() {EstadoDeUsuario.UsuarioConectado})
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
@@ -1876,7 +1876,7 @@ Public Class FormLibroDeOrdenesNuevoCode
             ' A Digital_CSAE format in the combo overrides the mode chosen from the grid. That
             ' mode has no branch in CambiarEstadoForm, so only the common read-only settings
             ' are applied.
-            If m_frmMeFormLibroDeOrdenes.cmbFormato.SelectedValue = TiposFormatosLO.Digital_CSAE Then
+            If m_frmMeFormLibroDeOrdenes.cmbFormato.SelectedValue = TiposFormatosLO.Digital Then
                 m_iEstadoForm = TiposEstadosForm.EditarExistenteDigitalIXMEVIO
             End If
             CambiarEstadoForm()
@@ -1926,7 +1926,7 @@ Public Class FormLibroDeOrdenesNuevoCode
                 oExpediente.ModificarDatosLibroOrdenes(m_frmMeFormLibroDeOrdenes.IdExpediente, iOrden, dtFechaRecepcion, _
                                                        TiposEstadosLibroOrdenes.Recepcionado, m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & iOrden)(0)("Estado"), _
                                                        bImpreso, _
-                                                       "", Nothing, EstadoDeUsuario.UsuarioConectado)
+                                                       "", Nothing, New Object() {EstadoDeUsuario.UsuarioConectado})
                 Refrescar()
                 m_frmMeFormLibroDeOrdenes.GridLibros.Rows(iIndice).Selected = True
             End If
@@ -1973,7 +1973,7 @@ Public Class FormLibroDeOrdenesNuevoCode
                 oExpediente = New SolteVan.ComponentesDeServidor.RegistroDocumental.Expediente()
                 ' The book becomes Anulado with the reason given, keeping its stored printed
                 ' flag.
-                oExpediente.ModificarDatosLibroOrdenes(m_frmMeFormLibroDeOrdenes.IdExpediente, iOrden, Nothing, TiposEstadosLibroOrdenes.Anulado, m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & iOrden)(0)("Estado"), bImpreso, sMotivoAnulacion, Nothing, EstadoDeUsuario.UsuarioConectado)
+                oExpediente.ModificarDatosLibroOrdenes(m_frmMeFormLibroDeOrdenes.IdExpediente, iOrden, Nothing, TiposEstadosLibroOrdenes.Anulado, m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & iOrden)(0)("Estado"), bImpreso, sMotivoAnulacion, Nothing, New Object() {EstadoDeUsuario.UsuarioConectado})
                 Refrescar()
                 m_frmMeFormLibroDeOrdenes.GridLibros.Rows(indice).Selected = True
             End If
@@ -2049,7 +2049,7 @@ Public Class FormLibroDeOrdenesNuevoCode
                 oExpediente = New SolteVan.ComponentesDeServidor.RegistroDocumental.Expediente()
                 ' The current state is sent as both the new and the previous value, so only
                 ' the printed flag changes.
-                oExpediente.ModificarDatosLibroOrdenes(m_frmMeFormLibroDeOrdenes.IdExpediente, iOrden, Nothing, iEstadoActual, iEstadoActual, bImpreso, "", Nothing, EstadoDeUsuario.UsuarioConectado)
+                oExpediente.ModificarDatosLibroOrdenes(m_frmMeFormLibroDeOrdenes.IdExpediente, iOrden, Nothing, iEstadoActual, iEstadoActual, bImpreso, "", Nothing, New Object() {EstadoDeUsuario.UsuarioConectado})
 
                 Refrescar()
                 m_frmMeFormLibroDeOrdenes.GridLibros.Rows(iIndice).Selected = True
@@ -2072,7 +2072,7 @@ Public Class FormLibroDeOrdenesNuevoCode
         Try
             ' When TORNERA is set, labels print without asking about or storing the
             ' printed flag.
-            If Not TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 If Not m_frmMeFormLibroDeOrdenes.checkBoxImpreso.Checked Then
                     If WinMsgForm.ShowQuestion(ResourcesPool.GetString("TextMessageDeseaMarcarLibroOrdenesComoImpreso"), Windows.Forms.MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
                         ' Repaints the form so the closed question box disappears before the
@@ -2088,7 +2088,7 @@ Public Class FormLibroDeOrdenesNuevoCode
 
                             iIndice = m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Index
                             Dim oExpediente As New SolteVan.ComponentesDeServidor.RegistroDocumental.Expediente()
-                            oExpediente.ModificarDatosLibroOrdenes(m_frmMeFormLibroDeOrdenes.IdExpediente, iOrden, Nothing, -1, m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & iOrden)(0)("Estado"), m_frmMeFormLibroDeOrdenes.checkBoxImpreso.Checked, "", Nothing, EstadoDeUsuario.UsuarioConectado)
+                            oExpediente.ModificarDatosLibroOrdenes(m_frmMeFormLibroDeOrdenes.IdExpediente, iOrden, Nothing, -1, m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & iOrden)(0)("Estado"), m_frmMeFormLibroDeOrdenes.checkBoxImpreso.Checked, "", Nothing, New Object() {EstadoDeUsuario.UsuarioConectado})
 
                             Refrescar()
                             m_frmMeFormLibroDeOrdenes.GridLibros.Rows(iIndice).Selected = True
@@ -2150,14 +2150,14 @@ Public Class FormLibroDeOrdenesNuevoCode
                                                MessageBoxButtons.OKCancel) = Windows.Forms.DialogResult.OK Then
                         ' A book still in Solicitado is first moved to SolicitudRevisada. Only
                         ' then is the administrative-approval state recorded on the document.
-                        If iEstadoLibro = TiposEstadosLibroOrdenes.Solicitado Then
+                        If iEstadoLibro = TiposEstadosLibroOrdenes.Borrador Then
                             ' si el libro está solicitado, se pasa a confirmar borrador 
                             MenuConfirmarBorrador()
                         End If
                         oDocumento.InsertarEstadoDocumento(iIdDocumento, _
                                                            m_frmMeFormLibroDeOrdenes.IdExpediente, _
                                                            SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AprobadoAdministrativo, _
-                                                           EstadoDeUsuario.UsuarioConectado)
+                                                           New Object() {EstadoDeUsuario.UsuarioConectado})
                         m_frmMeFormLibroDeOrdenes.WinMenuRevisionAdm.PictureVisible = True
                         m_bRevisadoAdministrativo = True
                     End If
@@ -2212,7 +2212,7 @@ Public Class FormLibroDeOrdenesNuevoCode
             If Not m_bAprobadoTecnico Then
 
                 ' OrElse skips the mandatory-field check entirely for a Digital_CSAE format.
-                If m_frmMeFormLibroDeOrdenes.cmbFormato.SelectedValue = TiposFormatosLO.Digital_CSAE OrElse ComprobarCamposObligatorios() Then
+                If m_frmMeFormLibroDeOrdenes.cmbFormato.SelectedValue = TiposFormatosLO.Digital OrElse ComprobarCamposObligatorios() Then
 
                     m_frmMeFormLibroDeOrdenes.Cursor = Cursors.WaitCursor
 

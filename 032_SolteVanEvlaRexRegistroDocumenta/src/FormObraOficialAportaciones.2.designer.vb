@@ -52,7 +52,7 @@ Partial Class FormObraOficialAportaciones
         Me.textboxHonorariosReales = New Gui.Forms.WinTextBox
         Me.textboxHonorariosFinales = New Gui.Forms.WinTextBox
         Me.labelConfirmacion = New Gui.Forms.WinLabel
-        Me.panelBotones = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.panelBotones = New SolteVan.EvlaRex.PanelRedondo
         Me.buttonFinalizar = New Gui.Forms.WinButton
         Me.buttonGuardar = New Gui.Forms.WinButton
         Me.buttonCancelar = New Gui.Forms.WinButton

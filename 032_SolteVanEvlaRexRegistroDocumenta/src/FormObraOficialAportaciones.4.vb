@@ -18,12 +18,6 @@ Partial Public Class FormObraOficialAportaciones
 
 #Region "--- Atributos ---"
 
-    ''' <summary>
-    ''' These are sent to the explorer each time the form is activated. They stay 0 unless set
-    ''' before the form is shown.
-    ''' </summary>
-    Public Property IdExpediente As Integer
-    Public Property IdDocumento As Integer
 
 #End Region
 
@@ -387,7 +381,7 @@ Partial Public Class FormObraOficialAportaciones
         Try
             ' Refreshing only happens in EditMode. In any other display mode the call does nothing
             ' except reset the cursor.
-            If (DisplayMode = Gui.DisplayModes.EditMode) Then
+            If (DisplayMode = Gui.DisplayModes.Edit) Then
                 Me.Cursor = Cursors.WaitCursor
                 Menurefrescar(sender, e)
             End If

@@ -111,11 +111,11 @@ Partial Public Class FormObraOficialAportaciones
         End Set
     End Property
 
-    Public Property TipoFormato() As Constantes.TiposFormatos
+    Public Property TipoFormato() As ComponentesDeServidor.Constantes.TiposFormatos
         Get
             Return m_oFormCode.m_iIdTipoFormato
         End Get
-        Set(ByVal value As Constantes.TiposFormatos)
+        Set(ByVal value As ComponentesDeServidor.Constantes.TiposFormatos)
             m_oFormCode.m_iIdTipoFormato = value
         End Set
     End Property
@@ -155,7 +155,7 @@ Partial Public Class FormObraOficialAportaciones
 
 #Region "Constructor"
 
-    Public Sub New(ByVal IdExpediente As Integer, ByVal IdDocumento As Integer, ByVal sExpedienteCodigo As String, ByVal iIdTipoTrabajoDocumento As Integer, ByVal iFormatoDocumento As Constantes.TiposFormatos, ByVal iEnvioCompleto As Integer, ByVal iIdTituloDocumento As Integer, ByVal iIdDelegacionTramite As Integer)
+    Public Sub New(ByVal IdExpediente As Integer, ByVal IdDocumento As Integer, ByVal sExpedienteCodigo As String, ByVal iIdTipoTrabajoDocumento As Integer, ByVal iFormatoDocumento As ComponentesDeServidor.Constantes.TiposFormatos, ByVal iEnvioCompleto As Integer, ByVal iIdTituloDocumento As Integer, ByVal iIdDelegacionTramite As Integer)
 
         MyBase.New()
 

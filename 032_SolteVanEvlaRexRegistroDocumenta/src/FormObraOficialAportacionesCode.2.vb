@@ -6,7 +6,6 @@ Imports SolteVan.ComponentesDeServidor
 
 Partial Public Class FormObraOficialAportacionesCode
 
-    Const PORCEN_IVA As Double = 16.0
 
 
 #Region "Control del formulario"
@@ -385,15 +384,15 @@ Partial Public Class FormObraOficialAportacionesCode
                     ' Layout is suspended so the several display-mode changes redraw only once.
                     m_oFrm.SuspendLayout()
 
-                    If Not Constantes.TORNERA Then
+                    If Not ComponentesDeServidor.Constantes.TORNERA Then
                         ' Modo Edición de todos los controles relativos a Baremación (menos la hr)
-                        m_oFrm.textboxHonorariosFinales.ChangeDisplayMode(Gui.DisplayModes.Edition)
-                        m_oFrm.textboxHonorariosReales.ChangeDisplayMode(Gui.DisplayModes.Edition)
-                        m_oFrm.comboMotivo.ChangeDisplayMode(Gui.DisplayModes.Edition)
+                        m_oFrm.textboxHonorariosFinales.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                        m_oFrm.textboxHonorariosReales.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                        m_oFrm.comboMotivo.ChangeDisplayMode(Gui.DisplayModes.Edit)
                     Else
                         ' Edición sólo para User.Webcall
                         ' [PE4902] como la textboxHonorariosReales no tiene Enable no funciona
-                        m_oFrm.textboxHonorariosReales.ChangeDisplayMode(Gui.DisplayModes.Edition)
+                        m_oFrm.textboxHonorariosReales.ChangeDisplayMode(Gui.DisplayModes.Edit)
                     End If
 
                     m_oFrm.buttonCancelar.Enabled = True

@@ -167,9 +167,9 @@ Partial Public Class FormObraOficialAportacionesCode
     Friend Sub checkboxAnulado_CheckedChanged()
         Try
             If m_oFrm.checkboxAnulado.Checked Then
-                m_oFrm.textboxRazones.CurrentEditionMode = Gui.EditionModes.Read
+                m_oFrm.textboxRazones.CurrentEditionMode = Gui.EditionModes.None
             Else
-                m_oFrm.textboxRazones.CurrentEditionMode = Gui.EditionModes.Edit
+                m_oFrm.textboxRazones.CurrentEditionMode = Gui.EditionModes.NotMandatory
             End If
 
         Catch exLog As Generic.Log.LogSavedException

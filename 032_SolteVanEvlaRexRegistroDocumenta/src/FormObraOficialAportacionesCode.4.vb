@@ -13,12 +13,9 @@ Partial Public Class FormObraOficialAportacionesCode
     ''' These are percentages, divided by 100 in CalcularPmb: 22 with an administrative file, 19
     ''' without.
     ''' </summary>
-    Const PORCEN_EXPEDIENTE_ADMIN As Double = 22.0
-    Const PORCEN_EXPEDIENTE_NO_ADMIN As Double = 19.0
     ''' <summary>
     ''' CalcularPmb uses this for non-social housing. CalcularHr does not read it.
     ''' </summary>
-    Const PORCEN_IVA As Double = 16.0
 
 #Region "Grabar"
 
@@ -305,13 +302,13 @@ Partial Public Class FormObraOficialAportacionesCode
             ' Divides by 1 plus both percentages together. With Pc 1350, not admin (19) and 16%
             ' VAT, that is 1350 / 1.35 = 1000.00. As admin (22) with social-housing 4%, it is 1350
             ' / 1.26 = 1071.43.
-            CalcularPmb = Round(Pem / (1 + (PorcenExpedienteAdmin / 100) + (PorcenIVA / 100)), 2)
+            CalcularPmb = Math.Round(Pem / (1 + (PorcenExpedienteAdmin / 100) + (PorcenIVA / 100)), 2)
 
             ' Si la baremación es Pem / Hc cogemos la Pmb (el Pem actual) y le multiplicamos el factor
             If m_iTipo = FormObraOficialAportacionesCode.iTiposBaremacion.PcHr Then
                 ' Applied only to PcHr and after the first rounding, so the result is rounded
                 ' twice. For example, 1000.00 with a factor of 1.1 gives 1100.00.
-                CalcularPmb = Round(CalcularPmb * m_dFactorBaremoObraOficialPcHc, 2)
+                CalcularPmb = Math.Round(CalcularPmb * m_dFactorBaremoObraOficialPcHc, 2)
             End If
         Catch oEx As Generic.Log.LogSavedException
             Throw oEx
@@ -482,8 +479,8 @@ Partial Public Class FormObraOficialAportacionesCode
                 m_oFrm.dtPickerFechaEntrada.Value = dTable.Rows(0).Item("FECHA")
 
                 ' Ca and CaAnual come from the fields, not from this table.
-                m_oFrm.textboxCa.Text = Round(m_dCa, 2)
-                m_oFrm.textboxCaAnual.Text = Round(m_dCaAnual, 2)
+                m_oFrm.textboxCa.Text = Math.Round(m_dCa, 2)
+                m_oFrm.textboxCaAnual.Text = Math.Round(m_dCaAnual, 2)
 
                 'Calculamos los campos automáticos para guardar su valor en el momento de grabar
                 m_oFrm.textboxhr.DecimalNumber = CalcularHr()
@@ -509,8 +506,8 @@ Partial Public Class FormObraOficialAportacionesCode
                 ' A new record takes the current date and time as its entry date.
                 m_oFrm.dtPickerFechaEntrada.Value = Now
 
-                m_oFrm.textboxCa.Text = Round(m_dCa, 2)
-                m_oFrm.textboxCaAnual.Text = Round(m_dCaAnual, 2)
+                m_oFrm.textboxCa.Text = Math.Round(m_dCa, 2)
+                m_oFrm.textboxCaAnual.Text = Math.Round(m_dCaAnual, 2)
 
             End If
 

@@ -470,14 +470,14 @@ Partial Public Class FormObraOficialAportacionesCode
             oGrid.Bind(dTable)
             ' Cell types and formats are set by column position. They follow the column order of
             ' the bound result table.
-            oGrid.SetColumnCellType(0, Gui.Forms.WinDataGrid.CellTypes.String)
-            oGrid.SetColumnCellType(1, Gui.Forms.WinDataGrid.CellTypes.String)
+            oGrid.SetColumnCellType(0, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+            oGrid.SetColumnCellType(1, Gui.Forms.WinDataGrid.CellTypes.TextBox)
             oGrid.SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.ComboBox)
             oGrid.SetColumnCellType(3, Gui.Forms.WinDataGrid.CellTypes.ComboBox)
-            oGrid.SetColumnCellType(4, Gui.Forms.WinDataGrid.CellTypes.Number)
-            oGrid.SetColumnCellType(5, Gui.Forms.WinDataGrid.CellTypes.String)
-            oGrid.SetColumnCellType(6, Gui.Forms.WinDataGrid.CellTypes.String)
-            oGrid.SetColumnCellType(7, Gui.Forms.WinDataGrid.CellTypes.String)
+            oGrid.SetColumnCellType(4, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+            oGrid.SetColumnCellType(5, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+            oGrid.SetColumnCellType(6, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+            oGrid.SetColumnCellType(7, Gui.Forms.WinDataGrid.CellTypes.TextBox)
 
             oGrid.Binder.InternalColumns(7).StyleInfo.Format = FORMATO_GRID_CELDA_MONETARIA
             oGrid.Binder.InternalColumns(5).StyleInfo.Format = FORMATO_GRID_CELDA_MONETARIA
@@ -623,7 +623,7 @@ Partial Public Class FormObraOficialAportacionesCode
             oBDDocumento = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
             ' The state is recorded for the connected user. The document and the dossier must
             ' already exist.
-            oBDDocumento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.BaremacionConfirmada, New String() {EstadoDeUsuario.UsuarioConectado})
+            oBDDocumento.InsertarEstadoDocumento(m_iIdDocumento, m_iIdExpediente, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Baremado, New String() {EstadoDeUsuario.UsuarioConectado})
         Catch elaEx As LogSavedException
             Throw elaEx
         Catch ex As Exception

@@ -6,9 +6,6 @@ Partial Public Class FormObraOficialAportacionesCode
     ''' <summary>
     ''' Percent values, stored as they are, not as fractions.
     ''' </summary>
-    Private Const PORCEN_EXPEDIENTE_ADMIN As Double = 22.0#
-    Private Const PORCEN_EXPEDIENTE_NO_ADMIN As Double = 19.0#
-    Private Const PORCEN_IVA As Double = 16.0#
 
 
     ''' <summary>

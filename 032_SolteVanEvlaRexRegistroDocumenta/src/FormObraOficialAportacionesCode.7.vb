@@ -242,7 +242,7 @@ Partial Public Class FormObraOficialAportacionesCode
             If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
                 ' Outside TORNERA, commands are locked only while nothing has been sent
                 ' (EnvioCompleto = 0) and the format is the definitive one.
-                If (m_oFrm.EnvioCompleto = 0 AndAlso m_oFrm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.FormatoDefinitivo) Then
+                If (m_oFrm.EnvioCompleto = 0 AndAlso m_oFrm.TipoFormato = SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.Tramitado) Then
                     m_oFrm.m_oWCMEliminarBaremacion.Enabled = False
                     m_oFrm.m_oWCMModificarBaremacion.Enabled = False
                     m_oFrm.m_oWCMHonorariosManuales.Enabled = False
@@ -377,9 +377,9 @@ Partial Public Class FormObraOficialAportacionesCode
             m_oFrm.groupPc.ChangeDisplayMode(DisplayModes.Edit)
 
             ' hr and Pmb stay in Browse mode while the surrounding groups switch to Edit.
-            m_oFrm.textboxhr.ChangeDisplayMode(DisplayModes.Browse)
+            m_oFrm.textboxhr.ChangeDisplayMode(DisplayModes.View)
 
-            m_oFrm.textboxPmb.ChangeDisplayMode(DisplayModes.Browse)
+            m_oFrm.textboxPmb.ChangeDisplayMode(DisplayModes.View)
 
             ' Exactly one calc button is visible. Each button is brought to front and its label
             ' sent back so the button stays on top of the label it overlaps.
@@ -435,13 +435,13 @@ Partial Public Class FormObraOficialAportacionesCode
         Try
             m_oFrm.SuspendLayout()
 
-            m_oFrm.radioA.ChangeDisplayMode(DisplayModes.Browse)
-            m_oFrm.radioB.ChangeDisplayMode(DisplayModes.Browse)
-            m_oFrm.radioC.ChangeDisplayMode(DisplayModes.Browse)
-            m_oFrm.groupCoeficientes.ChangeDisplayMode(DisplayModes.Browse)
-            m_oFrm.groupPc.ChangeDisplayMode(DisplayModes.Browse)
-            m_oFrm.checkBoxAdmin.ChangeDisplayMode(DisplayModes.Browse)
-            m_oFrm.checkboxVivSocial.ChangeDisplayMode(DisplayModes.Browse)
+            m_oFrm.radioA.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.radioB.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.radioC.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.groupCoeficientes.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.groupPc.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.checkBoxAdmin.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.checkboxVivSocial.ChangeDisplayMode(DisplayModes.View)
             m_oFrm.buttonCalcHr.Visible = False
             m_oFrm.buttonCalcPMb.Visible = False
 
@@ -460,7 +460,7 @@ Partial Public Class FormObraOficialAportacionesCode
     Private Sub ModoConsultaDatosTecnicosestados()
         Try
             m_oFrm.SuspendLayout()
-            m_oFrm.groupBoxEstado.ChangeDisplayMode(DisplayModes.Browse)
+            m_oFrm.groupBoxEstado.ChangeDisplayMode(DisplayModes.View)
             m_oFrm.ResumeLayout()
         Catch ex As LogSavedException
             Throw ex
@@ -490,15 +490,15 @@ Partial Public Class FormObraOficialAportacionesCode
             m_oFrm.groupPresupuestos.ChangeDisplayMode(DisplayModes.Edit)
 
             ' The phase grid and the Pmb and received-fees boxes stay read-only even in edit mode.
-            m_oFrm.GridFases.ChangeDisplayMode(DisplayModes.Browse)
+            m_oFrm.GridFases.ChangeDisplayMode(DisplayModes.View)
 
 
-            m_oFrm.textBoxPmbEntrada.ChangeDisplayMode(DisplayModes.Browse)
-            m_oFrm.textBoxPmbAplicacion.ChangeDisplayMode(DisplayModes.Browse)
+            m_oFrm.textBoxPmbEntrada.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.textBoxPmbAplicacion.ChangeDisplayMode(DisplayModes.View)
 
-            m_oFrm.textboxPmbActual.ChangeDisplayMode(DisplayModes.Browse)
+            m_oFrm.textboxPmbActual.ChangeDisplayMode(DisplayModes.View)
 
-            m_oFrm.textboxHonorariosRec.ChangeDisplayMode(DisplayModes.Browse)
+            m_oFrm.textboxHonorariosRec.ChangeDisplayMode(DisplayModes.View)
 
             ' Runs inside the suspended layout so the command changes are applied in one redraw.
             ControlesModoEdicionBaremacion()
@@ -526,7 +526,7 @@ Partial Public Class FormObraOficialAportacionesCode
                 m_oFrm.textboxHonorariosReales.ChangeDisplayMode(DisplayModes.Edit)
             End If
 
-            m_oFrm.textboxHonorariosRec.ChangeDisplayMode(DisplayModes.Browse)
+            m_oFrm.textboxHonorariosRec.ChangeDisplayMode(DisplayModes.View)
 
             ControlesModoEdicionBaremacion()
 
@@ -549,12 +549,12 @@ Partial Public Class FormObraOficialAportacionesCode
             m_oFrm.SuspendLayout()
 
 
-            m_oFrm.groupHonorarios.ChangeDisplayMode(DisplayModes.Browse)
+            m_oFrm.groupHonorarios.ChangeDisplayMode(DisplayModes.View)
 
-            m_oFrm.panelBotones.ChangeDisplayMode(DisplayModes.Browse)
+            m_oFrm.panelBotones.ChangeDisplayMode(DisplayModes.View)
 
-            m_oFrm.groupfases.ChangeDisplayMode(DisplayModes.Browse)
-            m_oFrm.groupPresupuestos.ChangeDisplayMode(DisplayModes.Browse)
+            m_oFrm.groupfases.ChangeDisplayMode(DisplayModes.View)
+            m_oFrm.groupPresupuestos.ChangeDisplayMode(DisplayModes.View)
 
             ControlesModoConsultaBaremacion()
 

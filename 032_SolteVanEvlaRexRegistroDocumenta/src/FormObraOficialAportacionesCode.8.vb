@@ -40,7 +40,7 @@ Partial Public Class FormObraOficialAportacionesCode
             Me.m_oFrm.m_oWCMHonorariosManuales.Enabled = False
             Me.m_oFrm.m_oWCMModificarBaremacion.Enabled = False
 
-            Me.m_oFrm.ChangeDisplayMode(DisplayModes.ConsultaDatosPrincipales)
+            Me.m_oFrm.ChangeDisplayMode(DisplayModes.View)
 
             'Tal y como estan pensados los estados posibles del expediente y las acciones a realizar, miraremos 
             'cuando cargar el tipo de baremacion en modo consulta o edicion.  
@@ -70,15 +70,15 @@ Partial Public Class FormObraOficialAportacionesCode
             m_bObligatorioEspecificarPEM = bCompruebaEsObligatorioPEMSegunTitulo(m_iIdTituloDocumento)
 
             If m_bObligatorioEspecificarPEM Then
-                m_oFrm.TextBoxPem.CurrentEditionMode = EditionModes.Edition
+                m_oFrm.TextBoxPem.CurrentEditionMode = EditionModes.NotMandatory
             Else
-                m_oFrm.TextBoxPem.CurrentEditionMode = EditionModes.NoEdition
+                m_oFrm.TextBoxPem.CurrentEditionMode = EditionModes.None
             End If
 
             If m_bObligatorioEspecificarViviendas Then
-                m_oFrm.textboxNumeroViviendas.CurrentEditionMode = EditionModes.Edition
+                m_oFrm.textboxNumeroViviendas.CurrentEditionMode = EditionModes.NotMandatory
             Else
-                m_oFrm.textboxNumeroViviendas.CurrentEditionMode = EditionModes.NoEdition
+                m_oFrm.textboxNumeroViviendas.CurrentEditionMode = EditionModes.None
             End If
 
         Catch exLog As LogSavedException

@@ -184,7 +184,7 @@ Partial Public Class FormObraOficialAportacionesCode
                 ModoEdicionDatosTecnicosObraOficial()
                 ModoEdicionDatosTecnicosEstados()
                 VisibilidadTextboxsLabelsChecksParaCalculoSegunTipoBaremacion()
-                m_oFrm.groupCoeficientes.ChangeDisplayMode(Gui.DisplayModes.EditAllwaysMode)
+                m_oFrm.groupCoeficientes.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 ModoEdicionBaremacion()
             End If
 
@@ -326,15 +326,15 @@ Partial Public Class FormObraOficialAportacionesCode
             ' state; otherwise an error is shown. A TFEstructuras document opens the structure
             ' screen until it is approved, and the approval screen after that. Any other format
             ' does nothing.
-            If m_oFrm.TipoFormato = ComponentesDeServidor.Constantes.TiposFormatos.TFVisar Then
+            If m_oFrm.TipoFormato = ComponentesDeServidor.Constantes.TiposFormatos.Tramitado Then
                 oDocumento = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
-                If oDocumento.ComprobarEstados(Me.m_iIdExpediente, Me.m_iIdDocumento, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.AutorizadoVisar) Then
+                If oDocumento.ComprobarEstados(Me.m_iIdExpediente, Me.m_iIdDocumento, SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.Visado) Then
                     oFrmVisar = New FormVisado(Me.m_iIdExpediente, Me.m_iIdDocumento, m_oFrm.ExpedienteCodigo, True, m_oFrm.TipoFormato, m_oFrm.IdTituloDocumento, m_oFrm.DelegacionTramite)
                     RaiseEvent FormShow(oFrmVisar, True)
                 Else
                     Gui.Forms.WinMsgForm.ShowError(ResourcesPool.GetString("TextVisadoRequiereConfirmarRevisionAdministrativa"))
                 End If
-            ElseIf m_oFrm.TipoFormato = ComponentesDeServidor.Constantes.TiposFormatos.TFEstructuras Then
+            ElseIf m_oFrm.TipoFormato = ComponentesDeServidor.Constantes.TiposFormatos.Digital Then
                 If Not m_bDocumentoVisado Then
                     oFrmEstructuraDoc = New FormEstructuraDocumental(Me.m_iIdExpediente)
                     RaiseEvent FormShow(oFrmEstructuraDoc, True)
@@ -387,7 +387,7 @@ Partial Public Class FormObraOficialAportacionesCode
                 m_oFrm.ExpedienteCodigo = m_oFrm.ExpedienteCodigo.Substring(0, m_oFrm.ExpedienteCodigo.IndexOf(",")) & ", " & m_oFrm.IdDocumento.ToString()
 
                 '' Abrimos el formulario correspondiente al tipo de trabajo del documento.
-                If dtbSigDoc.Rows(0).Item("id_tipo_trabajo") = SolteVan.ComponentesDeServidor.Constantes.TiposTrabajos.DocumentoODE Then
+                If dtbSigDoc.Rows(0).Item("id_tipo_trabajo") = SolteVan.ComponentesDeServidor.Constantes.TiposTrabajos.CERTIFICADOS_FINALES_OBRA Then
 
                     m_oFrm.FormId = "ObraOficialAportaciones " & m_oFrm.IdExpediente.ToString() & "," & m_oFrm.IdDocumento.ToString()
                     m_oFrm.Text = ResourcesPool.GetString("TextDocDatosTecnicos") & " (" & m_oFrm.ExpedienteCodigo & ")"
@@ -444,7 +444,7 @@ Partial Public Class FormObraOficialAportacionesCode
                 m_oFrm.ExpedienteCodigo = m_oFrm.ExpedienteCodigo.Substring(0, m_oFrm.ExpedienteCodigo.IndexOf(",")) & ", " & m_oFrm.IdDocumento.ToString()
 
                 '' Abrimos el formulario correspondiente al tipo de trabajo del documento.
-                If dtbAntDoc.Rows(0).Item("id_tipo_trabajo") = SolteVan.ComponentesDeServidor.Constantes.TiposTrabajos.DocumentoODE Then
+                If dtbAntDoc.Rows(0).Item("id_tipo_trabajo") = SolteVan.ComponentesDeServidor.Constantes.TiposTrabajos.CERTIFICADOS_FINALES_OBRA Then
 
                     m_oFrm.FormId = "ObraOficialAportaciones " & m_oFrm.IdExpediente.ToString() & "," & m_oFrm.IdDocumento.ToString()
                     m_oFrm.Text = ResourcesPool.GetString("TextDocDatosTecnicos") & " (" & m_oFrm.ExpedienteCodigo & ")"

@@ -31,7 +31,7 @@ Partial Public Class FormResenas
         Dim BaseStyle1 As Syncfusion.Windows.Forms.Grid.GridStyleInfo = New Syncfusion.Windows.Forms.Grid.GridStyleInfo()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FormResenas))
         Me.GridResenas = New Gui.Forms.WinDataGrid()
-        Me.panelBotones = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo()
+        Me.panelBotones = New SolteVan.EvlaRex.PanelRedondo()
         Me.buttonGuardar = New Gui.Forms.WinButton()
         Me.labelResena = New Gui.Forms.WinLabel()
         CType(Me.GridResenas, System.ComponentModel.ISupportInitialize).BeginInit()

@@ -159,7 +159,7 @@ Try
 ' Layout is suspended while the display mode and control states change, so the
 ' form is laid out once at ResumeLayout.
 m_oForm.SuspendLayout()
-            m_oForm.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            m_oForm.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
 ControlesModoEdicion()
 
@@ -183,7 +183,7 @@ Private Sub ModoConsulta()
 Try
 m_oForm.SuspendLayout()
 
-            m_oForm.ChangeDisplayMode(Gui.DisplayModes.QueryMode)
+            m_oForm.ChangeDisplayMode(Gui.DisplayModes.View)
             m_oForm.panelBotones.Enabled = True
 m_oForm.buttonGuardar.Enabled = False
 
@@ -220,16 +220,16 @@ oGrid.EnableEdit = True
             oGrid.Bind(m_oForm.dTableColegiados)
 
 'Establece los cell types de las columnas
-oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.id_expediente), Gui.Forms.WinDataGrid.CellTypes.IntegerReadOnly)
-oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.id_Documento), Gui.Forms.WinDataGrid.CellTypes.IntegerReadOnly)
-oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.id_tipo_Colegiado), Gui.Forms.WinDataGrid.CellTypes.IntegerReadOnly)
-oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.id_entidad), Gui.Forms.WinDataGrid.CellTypes.IntegerReadOnly)
-oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.id_Colegiado), Gui.Forms.WinDataGrid.CellTypes.IntegerReadOnly)
-oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.Nombre), Gui.Forms.WinDataGrid.CellTypes.StringReadOnly)
-            oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.Porcentaje), Gui.Forms.WinDataGrid.CellTypes.IntegerReadOnly)
-oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.id_Gestion_cobro), Gui.Forms.WinDataGrid.CellTypes.IntegerReadOnly)
-            oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.Id_Irpf), Gui.Forms.WinDataGrid.CellTypes.IntegerReadOnly)
-            oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.Resena), Gui.Forms.WinDataGrid.CellTypes.StringReadOnly)
+oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.id_expediente), Gui.Forms.WinDataGrid.CellTypes.[Static])
+oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.id_Documento), Gui.Forms.WinDataGrid.CellTypes.[Static])
+oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.id_tipo_Colegiado), Gui.Forms.WinDataGrid.CellTypes.[Static])
+oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.id_entidad), Gui.Forms.WinDataGrid.CellTypes.[Static])
+oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.id_Colegiado), Gui.Forms.WinDataGrid.CellTypes.[Static])
+oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.Nombre), Gui.Forms.WinDataGrid.CellTypes.[Static])
+            oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.Porcentaje), Gui.Forms.WinDataGrid.CellTypes.[Static])
+oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.id_Gestion_cobro), Gui.Forms.WinDataGrid.CellTypes.[Static])
+            oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.Id_Irpf), Gui.Forms.WinDataGrid.CellTypes.[Static])
+            oGrid.SetColumnCellType(CInt(iColumnsColegiadosInfo.Resena), Gui.Forms.WinDataGrid.CellTypes.[Static])
 
             'Columna Nombre de solo lectura
             oGrid.Binder.InternalColumns(CInt(iColumnsColegiadosInfo.Nombre)).StyleInfo.Clickable = False

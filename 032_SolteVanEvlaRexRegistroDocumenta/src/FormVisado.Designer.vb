@@ -5,7 +5,7 @@ Partial Class FormVisado
     Friend WithEvents dateTimePickerVisado As Gui.Forms.WinDateTimePicker
     Friend WithEvents comboTipoSello As Gui.Forms.WinComboBox
     Friend WithEvents labelTipoVisadoMotivo As Gui.Forms.WinLabel
-    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.PanelRedondo
     Friend WithEvents buttonAceptar As Gui.Forms.WinButton
     Friend WithEvents buttonCancelar As Gui.Forms.WinButton
     Friend WithEvents treeTiposVisadoMotivo As Gui.Forms.WinTreeView
@@ -26,7 +26,7 @@ Partial Class FormVisado
         Me.comboTipoSello = New Gui.Forms.WinComboBox
         Me.labelTipoVisadoMotivo = New Gui.Forms.WinLabel
         Me.treeTiposVisadoMotivo = New Gui.Forms.WinTreeView
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo
         Me.buttonCancelar = New Gui.Forms.WinButton
         Me.buttonAceptar = New Gui.Forms.WinButton
         Me.labelInfoVisado = New Gui.Forms.WinLabel
@@ -54,7 +54,7 @@ Partial Class FormVisado
         '
         Me.dateTimePickerVisado.AllowChangeColor = False
         Me.dateTimePickerVisado.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.dateTimePickerVisado.CurrentEditionMode = Gui.EditionModes.TotalEdition
+        Me.dateTimePickerVisado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dateTimePickerVisado.CustomFormat = "dd/MM/yyyy"
         Me.dateTimePickerVisado.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dateTimePickerVisado.Format = System.Windows.Forms.DateTimePickerFormat.Custom
@@ -84,7 +84,7 @@ Partial Class FormVisado
         '
         Me.comboTipoSello.AllowChangeColor = False
         Me.comboTipoSello.AutoComplete = False
-        Me.comboTipoSello.CurrentEditionMode = Gui.EditionModes.IsReadonly
+        Me.comboTipoSello.CurrentEditionMode = Gui.EditionModes.None
         Me.comboTipoSello.DisplayMember = Nothing
         Me.comboTipoSello.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoSello.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -124,7 +124,7 @@ Partial Class FormVisado
         Me.treeTiposVisadoMotivo.NodeImages = Nothing
         Me.treeTiposVisadoMotivo.ParentIdColumn = ""
         Me.treeTiposVisadoMotivo.ResourceKeyForTooltip = Nothing
-        Me.treeTiposVisadoMotivo.RootMode = Gui.Forms.WinTreeView.RootDescription.None
+        Me.treeTiposVisadoMotivo.RootMode = Gui.Forms.WinTreeView.RootDescription.NullValueInTable
         Me.treeTiposVisadoMotivo.RootNode = Nothing
         Me.treeTiposVisadoMotivo.RootValue = Nothing
         Me.treeTiposVisadoMotivo.Separator = "\"

@@ -257,7 +257,7 @@ Partial Public Class FormVisadoCode
 				m_oMenuDesvisar = oWXPMenu.AddMenuItem("TextAnularVisado", New system.EventHandler(AddressOf AnularVisado))
 				' Regeneration is offered only for a document found already visado (Aceptar
 				' disabled) and only to users with either permission.
-				If (Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.ComprobarAnularVisadoCertificadoFinal) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GenerarCertificados)) And Not m_frm.buttonAceptar.Enabled Then
+				If (Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Visado) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.VisadoDigital)) And Not m_frm.buttonAceptar.Enabled Then
 					m_oMenuReGenerarCertificado = oWXPMenu.AddMenuItem("TextGenerarCertificado", New system.EventHandler(AddressOf Me.m_MenuGenerarCertificado_Click))
 				End If
 				m_oWXPContextMenu.AddContextMenu(oWXPMenu)
@@ -427,7 +427,7 @@ Partial Public Class FormVisadoCode
 			If Me.ComprobarCamposRellenos Then
 
 				' Either permission is enough; the empty branch is the allowed path.
-				If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.ComprobarAnularVisadoCertificadoFinal) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.gestVisado_VisalRexistro) Then
+				If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Visado) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Visado) Then
 				Else
 					WinMsgForm.ShowTokenWindow("Sin permisos para Visado-Rexistro.")
 					Exit Sub
@@ -561,7 +561,7 @@ Partial Public Class FormVisadoCode
 					For ind As Integer = 0 To dsDatosVisado.Tables("InfoSanciones").Rows.Count - 1
 						' A final-works prohibition sanction blocks outright. Any other
 						' sanction only needs confirmation.
-						If dsDatosVisado.Tables("Infosanciones").Rows(ind).Item("id_tipo_sancion") = TiposSancionesColegiado.ProhibicionFinalDeObra Then bHaySanciones = True
+						If dsDatosVisado.Tables("Infosanciones").Rows(ind).Item("id_tipo_sancion") = TiposSancionesColegiado.Impidevisado Then bHaySanciones = True
 						sSancionesEncontradas = sSancionesEncontradas & dsDatosVisado.Tables("InfoSanciones").Rows(ind).Item("Descripcion").ToString & ", "
 					Next
 				End If
@@ -596,8 +596,8 @@ Partial Public Class FormVisadoCode
 					For ind As Integer = 0 To dsDatosVisado.Tables("Infoavisos").Rows.Count - 1
 						' Only company-settlement and architect-without-ITE notices are
 						' collected; other notice types are ignored here.
-						If dsDatosVisado.Tables("Infoavisos").Rows(ind).Item("id_tipo_aviso") = TiposAvisosColegiado.FaltaLiquidacionSociedad Then sAvisosEncontrados = sAvisosEncontrados & dsDatosVisado.Tables("InfoAvisos").Rows(ind).Item("Descripcion").ToString & ", "
-						If dsDatosVisado.Tables("Infoavisos").Rows(ind).Item("id_tipo_aviso") = TiposAvisosColegiado.ArquitectoSinITE Then
+						If dsDatosVisado.Tables("Infoavisos").Rows(ind).Item("id_tipo_aviso") = TiposAvisosColegiado.ImpideVisado Then sAvisosEncontrados = sAvisosEncontrados & dsDatosVisado.Tables("InfoAvisos").Rows(ind).Item("Descripcion").ToString & ", "
+						If dsDatosVisado.Tables("Infoavisos").Rows(ind).Item("id_tipo_aviso") = TiposAvisosColegiado.ImpideVisado Then
 							bHayArquitectoSinITE = True
 							sAvisosEncontrados = sAvisosEncontrados & dsDatosVisado.Tables("InfoAvisos").Rows(ind).Item("Descripcion").ToString & ", "
 						End If
@@ -651,7 +651,7 @@ Partial Public Class FormVisadoCode
 						' Blocks when a member is in Baja status or has a labour status other
 						' than Desempleado or Europa.
 						If dsDatosVisado.Tables("Colegiados").Rows(nInd).Item("id_Estatus_colegial") = TiposEstatusColegial.Baja Or _
-							(dsDatosVisado.Tables("Colegiados").Rows(nInd).Item("id_Estatus_laboral") <> TiposEstatusLaboral.Desempleado And dsDatosVisado.Tables("Colegiados").Rows(nInd).Item("id_Estatus_laboral") <> TiposEstatusLaboral.Europa) Then
+							(dsDatosVisado.Tables("Colegiados").Rows(nInd).Item("id_Estatus_laboral") <> TiposEstatusLaboral.Desempleado And dsDatosVisado.Tables("Colegiados").Rows(nInd).Item("id_Estatus_laboral") <> TiposEstatusLaboral.Activo) Then
 							bHayColegiadoDeBaja = True
 							sNIFentrada = sNIFentrada & dsDatosVisado.Tables("Colegiados").Rows(nInd).Item("id_colegiado") & ", "
 						End If
@@ -730,7 +730,7 @@ Partial Public Class FormVisadoCode
 					' CFO_Diligencia table present, are checked. A missing diligence row, or a
 					' status other than Cerrada, blocks.
 					If dtFechaEntrada >= nLastDay AndAlso drFila("id_tipo_documento_titulo") IsNot DBNull.Value AndAlso SolteVan.ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(drFila("id_tipo_documento_titulo")) AndAlso dsDatosVisado.Tables("CFO_Diligencia") IsNot Nothing Then
-						If dsDatosVisado.Tables("CFO_Diligencia").Rows.Count = 0 OrElse (dsDatosVisado.Tables("CFO_Diligencia").Rows.Count > 0 AndAlso dsDatosVisado.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> TiposEstadosCFODiligencia.Cerrada) Then
+						If dsDatosVisado.Tables("CFO_Diligencia").Rows.Count = 0 OrElse (dsDatosVisado.Tables("CFO_Diligencia").Rows.Count > 0 AndAlso dsDatosVisado.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") <> TiposEstadosCFODiligencia.Utilizada) Then
 							bFechaEntradaSuperada = True
 							WinMsgForm.ShowError(cMensaje2 + ResourcesPool.GetString("TextMessageVisadoPendienteDiligencia"))
 						End If
@@ -739,7 +739,7 @@ Partial Public Class FormVisadoCode
 
 				'Control de aviso para tramite sin documento Comunicacio de encargo aprobado
 				If drFila("id_tipo_documento_titulo") = 95 AndAlso dsDatosVisado.Tables("CFO_Diligencia") IsNot Nothing AndAlso _
-				  dsDatosVisado.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") = TiposEstadosCFODiligencia.Aprobada AndAlso _
+				  dsDatosVisado.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") = TiposEstadosCFODiligencia.Diligenciado AndAlso _
 				  (dsDatosVisado.Tables("CFO_Diligencia").Rows(0)("Delegada") Is DBNull.Value OrElse _
 				  (dsDatosVisado.Tables("CFO_Diligencia").Rows(0)("Delegada") IsNot DBNull.Value AndAlso dsDatosVisado.Tables("CFO_Diligencia").Rows(0)("Delegada") = 0)) Then
 					' Reached for that title type when the diligence is Aprobada but Delegada
@@ -853,8 +853,8 @@ Partial Public Class FormVisadoCode
 			oSeguridad = New AdminSeguridad
 			' Visar_DenegarVisado reads both fields to decide, per document, who may sign.
 			' They are set only here, so this must run before that call.
-			m_bUsuarioTienePermisosVisado = oSeguridad.bCompruebaFuncionalidadUsuario(EstadoDeUsuario.UsuarioConectado, Permisos.Funcionalidades.gestVisado_VisalRexistro)
-			m_bUsuarioTienePermisosADM = oSeguridad.bCompruebaFuncionalidadUsuario(EstadoDeUsuario.UsuarioConectado, Permisos.Funcionalidades.gestVisado_VisalRexistroADM)
+			m_bUsuarioTienePermisosVisado = oSeguridad.bCompruebaFuncionalidadUsuario(EstadoDeUsuario.UsuarioConectado, Permisos.Funcionalidades.Visado)
+			m_bUsuarioTienePermisosADM = oSeguridad.bCompruebaFuncionalidadUsuario(EstadoDeUsuario.UsuarioConectado, Permisos.Funcionalidades.VisadoADM)
 
 			m_frm.Cursor = Cursors.WaitCursor
 			oDoc = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
@@ -918,7 +918,7 @@ Partial Public Class FormVisadoCode
 		Try
 			' Denial goes through the same path as approval, with DenegacionVisado as the
 			' state.
-			Me.Visar_DenegarVisado(Me.m_iIdExpediente, Me.m_iIdDocumento, m_sTituloDocumento, EstadosDocumento.DenegacionVisado, KEY_DENEGACION_VISADO_OK)
+			Me.Visar_DenegarVisado(Me.m_iIdExpediente, Me.m_iIdDocumento, m_sTituloDocumento, EstadosDocumento.NoAprobadoTecnico, KEY_DENEGACION_VISADO_OK)
 
 		Catch exLog As LogSavedException
 			Throw exLog
@@ -947,7 +947,7 @@ Partial Public Class FormVisadoCode
 			Dim dsDatosVisado As DataSet = oDoc.dSetInfoVisado(iIdExpediente, iIdDocumento)
 
 			sCadena = sCodigo + " " & vbNewLine & ResourcesPool.GetString("TextMessageExistenOtrosDocumentosPendientesVisado")
-			Dim frmSeleccionDocumentos As New FormSeleccionElementos(dsDatosVisado.Tables("DocumentosPendientesVisar"), True, sCadena, " ")
+			Dim frmSeleccionDocumentos As New FormSeleccionElementos(dsDatosVisado.Tables("DocumentosPendientesVisar"), True, sCadena, {" "})
 			frmSeleccionDocumentos.ChangeLanguage(ResourcesPool.Manager)
 			' These columns are hidden, not dropped. The loop below still reads visaADM,
 			' interterritorial, id_visado_tramite, id_expediente and id_tipo_documento_titulo
@@ -1014,7 +1014,7 @@ Partial Public Class FormVisadoCode
 								If oDoc.iDameIdTituloDocumento(m_dTableDocumentosVisarEnExpediente.Rows(i)("id_expediente"), m_dTableDocumentosVisarEnExpediente.Rows(i)("id_documento")) = 225 Then
 									'Según DT, sólo Libro Pedidos
 									oExp = New Expediente
-									If oExp.GetFormatoLibroOrdenes(m_dTableDocumentosVisarEnExpediente.Rows(i)("id_expediente"), m_dTableDocumentosVisarEnExpediente.Rows(i)("id_documento")) = TiposFormatos.libroordenes Then
+									If oExp.GetFormatoLibroOrdenes(m_dTableDocumentosVisarEnExpediente.Rows(i)("id_expediente"), m_dTableDocumentosVisarEnExpediente.Rows(i)("id_documento")) = TiposFormatos.Digital Then
 										sRespuesta = oExp.SolicitarLOCSCAE(iIdExpediente, iIdDocumento)
 										If sRespuesta <> "OK" Then
 											WinMsgForm.ShowError("Trab. LO " & m_dTableDocumentosVisarEnExpediente.Rows(i)("id_documento").ToString & " " & sRespuesta)
@@ -1026,11 +1026,11 @@ Partial Public Class FormVisadoCode
 								If bSaltarDocumento Then
 									' These tramite types override the chosen seal: FinalFase2
 									' uses Certificado and VisadoROC uses ConDobleCara.
-									If m_dTableDocumentosVisarEnExpediente.Rows(i)("id_visado_tramite") = tiposTramite.FinalFase2 Then
-										iIdSello = TiposSelloEnEstampador.Certificado
+									If m_dTableDocumentosVisarEnExpediente.Rows(i)("id_visado_tramite") = tiposTramite.Normal Then
+										iIdSello = TiposSelloEnEstampador.SelloVisado
 									End If
-									If m_dTableDocumentosVisarEnExpediente.Rows(i)("id_visado_tramite") = tiposTramite.VisadoROC Then
-										iIdSello = TiposSelloEnEstampador.ConDobleCara
+									If m_dTableDocumentosVisarEnExpediente.Rows(i)("id_visado_tramite") = tiposTramite.Visado Then
+										iIdSello = TiposSelloEnEstampador.SelloEnlace
 									End If
 									'Visado Digital
 									sResultado = oDoc.Visar(m_dTableDocumentosVisarEnExpediente.Rows(i)("id_expediente"), _
@@ -1289,9 +1289,35 @@ Partial Public Class FormVisadoCode
 		End Try
 	End Sub
 
+	''' <summary>
+	''' Cancels the visado of the document after asking (Documento.AnularVisado). A refused cancellation
+	''' (a negative code: charged concepts, later documents, consolidated files, ...) is shown with its code;
+	''' a done one closes the screen.
+	''' </summary>
+	Private Sub AnularVisado(ByVal sender As System.Object, ByVal e As System.EventArgs)
+		Dim oDoc As SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
+		Dim iResultado As Integer
+		Try
+			If WinMsgForm.ShowQuestion(ResourcesPool.GetString("TextAnularVisado"), MessageBoxButtons.YesNo) <> DialogResult.Yes Then Exit Sub
+
+			oDoc = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
+			iResultado = oDoc.AnularVisado(m_iIdExpediente, m_iIdDocumento, New Object() {EstadoDeUsuario.UsuarioConectado})
+			If iResultado < 0 Then
+				WinMsgForm.ShowError(ResourcesPool.GetString("TextAnularVisado") & " (" & iResultado.ToString & ")")
+			Else
+				m_frm.Close()
+			End If
+		Catch exLog As LogSavedException
+			WinMsgForm.ShowError(ResourcesPool.DefaultError, exLog.Message)
+		Catch ex As Exception
+			LogClient.SaveErrorInRemoteLogFile(ex)
+			WinMsgForm.ShowError(ResourcesPool.DefaultError)
+		End Try
+	End Sub
+
 	Private Sub MuestraIncidencias(ByVal sender As System.Object, ByVal e As System.EventArgs)
 		Try
-			MuestraIncidencias(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.TiposIncidencias.Todas)
+			MuestraIncidencias(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.TiposIncidencias.IncidenciasAdministrativasYTecnicas)
 		Catch exLog As LogSavedException
 			' Menu handlers end the exception chain: errors are shown to the user, not
 			' rethrown.
@@ -1304,7 +1330,7 @@ Partial Public Class FormVisadoCode
 
 	Private Sub MuestraIncidenciasAdm(ByVal sender As System.Object, ByVal e As System.EventArgs)
 		Try
-			MuestraIncidencias(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.TiposIncidencias.Administrativa)
+			MuestraIncidencias(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.TiposIncidencias.IncidenciasAdministrativas)
 		Catch exLog As LogSavedException
 			WinMsgForm.ShowError(ResourcesPool.DefaultError, exLog.Message)
 		Catch ex As Exception
@@ -1315,7 +1341,7 @@ Partial Public Class FormVisadoCode
 
 	Private Sub MuestraIncidenciasTec(ByVal sender As System.Object, ByVal e As System.EventArgs)
 		Try
-			MuestraIncidencias(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.TiposIncidencias.Tecnica)
+			MuestraIncidencias(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.TiposIncidencias.IncidenciasTecnicas)
 		Catch exLog As LogSavedException
 			WinMsgForm.ShowError(ResourcesPool.DefaultError, exLog.Message)
 		Catch ex As Exception
@@ -1346,7 +1372,7 @@ Partial Public Class FormVisadoCode
 			oDoc.DarDeBajaIncidenciaDeDocumento(iIdExpediente, iIdDocumento, dtFechaDesactivacion, EstadoDeUsuario.UsuarioConectado)
 			' After the incidences are closed, the IncVisadoCancelada state is recorded for
 			' the document.
-			oDoc.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, EstadosDocumento.IncVisadoCancelada, New String() {EstadoDeUsuario.UsuarioConectado})
+			oDoc.InsertarEstadoDocumento(iIdDocumento, iIdExpediente, EstadosDocumento.VisadoObservaciones, New String() {EstadoDeUsuario.UsuarioConectado})
 
 		Catch exLog As LogSavedException
 			Throw exLog
@@ -1379,7 +1405,7 @@ Partial Public Class FormVisadoCode
 
 			' Any of the three permissions allows regeneration. Without them, the token window
 			' is shown and nothing else happens.
-			If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.ComprobarAnularVisadoCertificadoFinal) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GenerarCertificados) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.gestVisado_VisalRexistro) Then
+			If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Visado) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.VisadoDigital) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Visado) Then
 			Else
 				WinMsgForm.ShowTokenWindow("Sin permisos")
 				Exit Sub
@@ -1457,7 +1483,7 @@ Partial Public Class FormVisadoCode
 
 			' Without permission, execution continues with bSepuedeGenerarCertificado False.
 			' After the field and visado checks, that ends in the token-needed error.
-			If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.ComprobarAnularVisadoCertificadoFinal) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.gestVisado_VisalRexistro) Then
+			If Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Visado) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Visado) Then
 				bSepuedeGenerarCertificado = True
 			Else
 				WinMsgForm.ShowTokenWindow("Sin permisos")
@@ -1565,9 +1591,9 @@ Partial Public Class FormVisadoCode
 			' Whatever the branches above chose, the seal ends as ConDobleCara, or as
 			' Certificado when the document's id_visado_tramite is FinalFase2, and the combo
 			' is left disabled.
-			m_frm.comboTipoSello.SelectedValue = TiposSelloEnEstampador.ConDobleCara
-			If oDoc.DameValorCampoEnDocumento(Me.m_iIdExpediente, Me.m_iIdDocumento, "id_visado_tramite") = tiposTramite.FinalFase2 Then
-				m_frm.comboTipoSello.SelectedValue = TiposSelloEnEstampador.Certificado
+			m_frm.comboTipoSello.SelectedValue = TiposSelloEnEstampador.SelloEnlace
+			If oDoc.DameValorCampoEnDocumento(Me.m_iIdExpediente, Me.m_iIdDocumento, "id_visado_tramite") = tiposTramite.Normal Then
+				m_frm.comboTipoSello.SelectedValue = TiposSelloEnEstampador.SelloVisado
 			End If
 
 			m_frm.comboTipoSello.Enabled = False

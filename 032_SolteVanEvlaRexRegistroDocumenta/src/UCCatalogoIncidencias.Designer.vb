@@ -69,7 +69,7 @@ Partial Class UCCatalogoIncidencias
         'txtFiltro
         '
         Me.txtFiltro.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.txtFiltro.CurrentEditionMode = Gui.EditionModes.Normal
+        Me.txtFiltro.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtFiltro.DecimalNumber = CType(0, Double)
         Me.txtFiltro.Font = New System.Drawing.Font("Tahoma", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.txtFiltro.Location = New System.Drawing.Point(128, 2)

@@ -1645,13 +1645,13 @@ Public Class UCCatalogoIncidencias
                 .Model.ColCount = NUMERO_COLUMNAS_POR_GRUPO * NUMERO_COLUMNAS_GRID
 
                 For iColumna = 0 To NUMERO_COLUMNAS_GRID - 1
-                    .SetColumnCellType(1 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.ImageHeaderCell)
-                    .SetColumnCellType(2 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.ImageHeaderCell)
-                    .SetColumnCellType(3 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.ImageHeaderCell)
-                    .SetColumnCellType(0 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.ImageHeaderCell)
-                    .SetColumnCellType(4 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.ImageHeaderCell)
-                    .SetColumnCellType(5 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.ImageHeaderCell)
-                    .SetColumnCellType(6 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.ImageHeaderCell)
+                    .SetColumnCellType(1 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.Header)
+                    .SetColumnCellType(2 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.Header)
+                    .SetColumnCellType(3 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.Header)
+                    .SetColumnCellType(0 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.Header)
+                    .SetColumnCellType(4 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.Header)
+                    .SetColumnCellType(5 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.Header)
+                    .SetColumnCellType(6 + NUMERO_COLUMNAS_POR_GRUPO * iColumna, Gui.Forms.WinDataGrid.CellTypes.Header)
                     .Model.ColWidths(2 + NUMERO_COLUMNAS_POR_GRUPO * iColumna) = 16
                     .Model.ColStyles.Item(2 + NUMERO_COLUMNAS_POR_GRUPO * iColumna).ReadOnly = True
                     .Model.ColWidths(3 + NUMERO_COLUMNAS_POR_GRUPO * iColumna) = 0

@@ -492,8 +492,8 @@ Public Class UCIncidenciasDocumento
 
                 ' Users holding neither permission still save their notes, but the document status
                 ' is left as it is.
-                If PermisosUsuario.TienePermisosPara(Funcionalidades.REGISTRO_VISADO_RETENER_DOCUMENTO) _
-                Or PermisosUsuario.TienePermisosPara(Funcionalidades.REGISTRO_VISADO_PERMISO_CALCULO_ESTUDIO) Then
+                If PermisosUsuario.TienePermisosPara(Funcionalidades.Visado) _
+                Or PermisosUsuario.TienePermisosPara(Funcionalidades.Visado) Then
                     If bHayCambiosRetenido Then
                         Me.MarcarDocumentoRetenido(iIdTipoDocumentoTitulo)
                     Else
@@ -696,8 +696,8 @@ Public Class UCIncidenciasDocumento
                     End If
                 Next
 
-                If PermisosUsuario.TienePermisosPara(Funcionalidades.REGISTRO_VISADO_RETENER_DOCUMENTO) _
-                Or PermisosUsuario.TienePermisosPara(Funcionalidades.REGISTRO_VISADO_PERMISO_CALCULO_ESTUDIO) Then
+                If PermisosUsuario.TienePermisosPara(Funcionalidades.Visado) _
+                Or PermisosUsuario.TienePermisosPara(Funcionalidades.Visado) Then
                     If bHayCambios Then
                         Me.MarcarDocumentoRetenido(iIdTipoDocumentoTitulo)
                     Else
@@ -1217,7 +1217,7 @@ Public Class UCIncidenciasDocumento
 
                     'Dialogo si, no
                     If oDocumentosRD.ComprobarEstados(m_iIdExpediente, m_iIdDocumento, _
-                    DirectCast(ComRegDoc.Constantes.EstadosDocumento.ESTADO_DOCUMENTO_PENDIENTE_CALCULAR_ESTUDIO_SI, ComRegDoc.Constantes.EstadosDocumento)) Then
+                    DirectCast(ComRegDoc.Constantes.EstadosDocumento.PendienteBaremacion, ComRegDoc.Constantes.EstadosDocumento)) Then
                         'Si NO tiene el estado NO calcular Estudio se le puede permitir que si
                         If WinMsgForm.ShowQuestion(ResourcesPool.GetString("TextMessagePemitirCalculoDatosTecnicosEstudio"), MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
                             dTableSeleccionados.Rows(0).Item("Permitir_Calculo_Estudio") = True
@@ -1227,7 +1227,7 @@ Public Class UCIncidenciasDocumento
                     If ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(iIdTipoDocumentoTitulo) Then
                         eEstadoDiligencia = oDocumentosRD.ConsultarEstadoCFODiligencia(m_iIdExpediente, m_iIdDocumento)
 
-                        If eEstadoDiligencia = ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.PendienteEntregaPorColegiado Then
+                        If eEstadoDiligencia = ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Solicitada Then
                             dTableSeleccionados.Rows(0).Item("Delegar_Diligencia") = 0
                         Else
                             dTableSeleccionados.Rows(0).Item("Delegar_Diligencia") = 0
@@ -1249,13 +1249,13 @@ Public Class UCIncidenciasDocumento
                             ' A final-work certificate whose diligence is pending return is not
                             ' held back, and an error is shown. One pending delivery has its
                             ' diligence reset to NINGUNO before being held back.
-                            If eEstadoDiligencia = ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.PendienteDevolverGIC Then
+                            If eEstadoDiligencia = ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Pendiente Then
                                 bPreguntar = False
                                 WinMsgForm.ShowError(ResourcesPool.GetString("TextDiligenciaNoContestada"))
-                            ElseIf eEstadoDiligencia = ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.PendienteEntregaPorColegiado Then
+                            ElseIf eEstadoDiligencia = ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.Solicitada Then
                                 Dim oDocumento2 As New ComRegDoc.Documento
 
-                                oDocumento2.ActualizarCFODiligencia(Nothing, CInt(dTableSeleccionados.Rows(iIndice).Item("id_expediente")), CInt(dTableSeleccionados.Rows(iIndice).Item("id_documento")), ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.NINGUNO _
+                                oDocumento2.ActualizarCFODiligencia(Nothing, CInt(dTableSeleccionados.Rows(iIndice).Item("id_expediente")), CInt(dTableSeleccionados.Rows(iIndice).Item("id_documento")), ComponentesDeServidor.Constantes.TiposEstadosCFODiligencia.NoCreada _
                                                                                 , VALOR_NO_VALIDO, VALOR_NO_VALIDO, "", VALOR_NO_VALIDO _
                                                                                 , CInt(dTableSeleccionados.Rows(iIndice).Item("Delegar_Diligencia")), EstadoDeUsuario.UsuarioConectado)
 
@@ -1271,8 +1271,8 @@ Public Class UCIncidenciasDocumento
                             ' BorraEstadoDocumento also takes the document id first and the file
                             ' id second. Both states are removed only when the row's
                             ' Permitir_Calculo_Estudio equals 1.
-                            oDocumentosRD.BorraEstadoDocumento(CInt(dTableSeleccionados.Rows(iIndice).Item("id_documento")), CInt(dTableSeleccionados.Rows(iIndice).Item("id_expediente")), DirectCast(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.ESTADO_DOCUMENTO_PENDIENTE_CALCULAR_ESTUDIO_SI, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento), EstadoDeUsuario.UsuarioConectado)
-                            oDocumentosRD.BorraEstadoDocumento(CInt(dTableSeleccionados.Rows(iIndice).Item("id_documento")), CInt(dTableSeleccionados.Rows(iIndice).Item("id_expediente")), DirectCast(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.DOCUMENTO_FIRMADO_DIGITALMENTE_COLEGIADO, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento), EstadoDeUsuario.UsuarioConectado)
+                            oDocumentosRD.BorraEstadoDocumento(CInt(dTableSeleccionados.Rows(iIndice).Item("id_documento")), CInt(dTableSeleccionados.Rows(iIndice).Item("id_expediente")), DirectCast(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.PendienteBaremacion, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento), New Object() {EstadoDeUsuario.UsuarioConectado})
+                            oDocumentosRD.BorraEstadoDocumento(CInt(dTableSeleccionados.Rows(iIndice).Item("id_documento")), CInt(dTableSeleccionados.Rows(iIndice).Item("id_expediente")), DirectCast(ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.DocFirmadoEnConforme, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento), New Object() {EstadoDeUsuario.UsuarioConectado})
                         End If
                         ' Only the row for this document updates the label, picture and
                         ' m_bDocumentoRetenido.
@@ -1403,7 +1403,7 @@ Public Class UCIncidenciasDocumento
             ' This call takes the document id before the file id, while
             ' InsertarEstadoDocumentoRetenido takes the file id first. Releasing is recorded by
             ' writing the ELIMINADO state through an insert call, not through a delete call.
-            oDocumentosRD.InsertarEstadoDocumento(iIdDocumento, m_iIdExpediente, ComRegDoc.Constantes.EstadosDocumento.ESTADO_DOCUMENTO_PENDIENTE_MODIFICACION_TECNICA_ELIMINADO, _
+            oDocumentosRD.InsertarEstadoDocumento(iIdDocumento, m_iIdExpediente, ComRegDoc.Constantes.EstadosDocumento.PendienteModificacionTecnica, _
             New String() {EstadoDeUsuario.UsuarioConectado})
         Catch ex As LogSavedException
             Throw (ex)
@@ -1508,7 +1508,7 @@ Public Class UCIncidenciasDocumento
             ' Study mode makes the control read-only and hides the edit buttons. Zoom stays
             ' available.
             If ComponentesDeServidor.Constantes.TORNERA Then
-                Me.ChangeDisplayMode(DisplayModes.ReadOnly)
+                Me.ChangeDisplayMode(DisplayModes.View)
 
                 btnActivar.Enabled = False
                 btnDesactivar.Enabled = False

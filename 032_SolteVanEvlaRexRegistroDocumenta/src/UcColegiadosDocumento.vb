@@ -19,7 +19,7 @@ Public Class UcColegiadosDocumento
     Private m_iIdExpediente As Integer
     Private m_iIdDocumento As Integer
     Private m_dTableColegiados As DataTable
-    Private m_iModoDisplay As DisplayModes = DisplayModes.Normal
+    Private m_iModoDisplay As DisplayModes = DisplayModes.Edit
     Private m_iIdTipoGrupoTematico As ComponentesDeServidor.Constantes.tiposGrupostematicos
     Private m_iIdTipoAutorizacionMunicipal As ComponentesDeServidor.Constantes.tiposAutorizacionMunicipal
     Private m_iIdTipoFase As Integer
@@ -208,7 +208,7 @@ Public Class UcColegiadosDocumento
                     .SetColumnCellType(0, Gui.Forms.WinDataGrid.CellTypes.TextBox) 'Colegiado
                     .SetColumnCellType(1, Gui.Forms.WinDataGrid.CellTypes.TextBox) 'Colegiado
                     .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.TextBox) 'Funcionalidad
-                    .SetColumnCellType(3, Gui.Forms.WinDataGrid.CellTypes.Percent) 'Porcentaje
+                    .SetColumnCellType(3, Gui.Forms.WinDataGrid.CellTypes.TextBox) 'Porcentaje
                     .SetColumnCellType(4, Gui.Forms.WinDataGrid.CellTypes.CheckBox) 'Firma
                     .SetColumnCellType(5, Gui.Forms.WinDataGrid.CellTypes.TextBox) 'Funcionalidad
 
@@ -279,7 +279,7 @@ Public Class UcColegiadosDocumento
                         ' comma, and be below the first new role id. Lists already converted
                         ' contain commas, so running this again on the same table leaves them
                         ' alone.
-                        If Not CBool(frwRowColegiado("ids_funciones") = "") AndAlso Not CBool(frwRowColegiado("ids_funciones").contains(",")) AndAlso frwRowColegiado("ids_funciones") < ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Colegiado Then
+                        If Not CBool(frwRowColegiado("ids_funciones") = "") AndAlso Not CBool(frwRowColegiado("ids_funciones").contains(",")) AndAlso frwRowColegiado("ids_funciones") < ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Proyectista Then
 
                             ' equivalencia_nuevas_funciones holds a comma-separated list of new
                             ' role ids. That list replaces the old id in ids_funciones.
@@ -313,12 +313,12 @@ Public Class UcColegiadosDocumento
                     ' in both the ids and the codes.
                     Case -1
                         If CBool(frwRowColegiado("ids_funciones") = "") Then
-                            frwRowColegiado("ids_funciones") = CShort(ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Colegiado).ToString
-                            frwRowColegiado("funcion") = dsTiposDocumentosFunciones.Tables("Tipos_Documentos_funciones_Colegiados").Select("id_funcion=" & ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Colegiado)(0)("codigo")
+                            frwRowColegiado("ids_funciones") = CShort(ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Proyectista).ToString
+                            frwRowColegiado("funcion") = dsTiposDocumentosFunciones.Tables("Tipos_Documentos_funciones_Colegiados").Select("id_funcion=" & ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Proyectista)(0)("codigo")
 
-                            frwRowColegiado("ids_funciones") &= "," & CShort(ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.SOC).ToString
+                            frwRowColegiado("ids_funciones") &= "," & CShort(ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.OtrosTecnicos).ToString
 
-                            frwRowColegiado("funcion") &= "," & dsTiposDocumentosFunciones.Tables("Tipos_Documentos_funciones_Colegiados").Select("id_funcion=" & ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.SOC)(0)("codigo")
+                            frwRowColegiado("funcion") &= "," & dsTiposDocumentosFunciones.Tables("Tipos_Documentos_funciones_Colegiados").Select("id_funcion=" & ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.OtrosTecnicos)(0)("codigo")
                             frwRowColegiado("funcion") = Space(4) & frwRowColegiado("funcion")
                         End If
 
@@ -399,13 +399,13 @@ Public Class UcColegiadosDocumento
                         If strFunciones <> "" Then
                             ' funciones_permitidas is placed as-is inside IN (...), so it must be
                             ' a comma-separated list of ids.
-                            ObCacheco.DameTablaEnIdioma(dsFunciones, "Tipos_documentos_Funciones_colegiados", "id_Funcion", ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion>=" & ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Colegiado & " And default_arquitecto=1 and Tipos_documentos_Funciones_colegiados.id_funcion in (" & strFunciones & ")", "Tipos_documentos_Funciones_colegiados.id_funcion")
+                            ObCacheco.DameTablaEnIdioma(dsFunciones, "Tipos_documentos_Funciones_colegiados", "id_Funcion", ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion>=" & ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Proyectista & " And default_arquitecto=1 and Tipos_documentos_Funciones_colegiados.id_funcion in (" & strFunciones & ")", "Tipos_documentos_Funciones_colegiados.id_funcion")
                         Else
-                            ObCacheco.DameTablaEnIdioma(dsFunciones, "Tipos_documentos_Funciones_colegiados", "id_Funcion", ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion>=" & ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Colegiado & " And default_arquitecto=1 ", "Tipos_documentos_Funciones_colegiados.id_funcion")
+                            ObCacheco.DameTablaEnIdioma(dsFunciones, "Tipos_documentos_Funciones_colegiados", "id_Funcion", ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion>=" & ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Proyectista & " And default_arquitecto=1 ", "Tipos_documentos_Funciones_colegiados.id_funcion")
                         End If
 
                     Else
-                        ObCacheco.DameTablaEnIdioma(dsFunciones, "Tipos_documentos_Funciones_colegiados", "id_Funcion", ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion<" & ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Colegiado & "", "Tipos_documentos_Funciones_colegiados.id_funcion")
+                        ObCacheco.DameTablaEnIdioma(dsFunciones, "Tipos_documentos_Funciones_colegiados", "id_Funcion", ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion<" & ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Proyectista & "", "Tipos_documentos_Funciones_colegiados.id_funcion")
 
                     End If
 
@@ -413,7 +413,7 @@ Public Class UcColegiadosDocumento
                     ' The picker title is built from the resource text, the name in column 2 and
                     ' the number in column 1.
                     strID = ResourcesPool.GetString("TextFuncionesArquitectoEncargo") & " " & dataGridColegiadosDocumento(e.RowIndex, 2).Text & "  Col. " & dataGridColegiadosDocumento(e.RowIndex, 1).Text
-                    frmSeleccionFunc = New FormSeleccionElementos(dsFunciones.Tables("Tipos_documentos_Funciones_colegiados"), True, strID, " ")
+                    frmSeleccionFunc = New FormSeleccionElementos(dsFunciones.Tables("Tipos_documentos_Funciones_colegiados"), True, strID, {" "})
                     frmSeleccionFunc.ChangeLanguage(ResourcesPool.Manager)
                     frmSeleccionFunc.ColumnasVisibles = {"Nombre", "Codigo"}
                     frmSeleccionFunc.FormWidth = 680
@@ -440,7 +440,7 @@ Public Class UcColegiadosDocumento
 
                         If strEdicionFunciones = "" Then
                             strEdicionFunciones = Space(4) & "PRO"
-                            strEdicionSubFunciones = ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Colegiado
+                            strEdicionSubFunciones = ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.Proyectista
                         End If
 
                         If strEdicionFunciones <> "" Then

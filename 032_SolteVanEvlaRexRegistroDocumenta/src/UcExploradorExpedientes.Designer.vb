@@ -28,20 +28,20 @@ Inherits Gui.Forms.WinUserControl
         Me.WinTextBoxCodExp = New Gui.Forms.WinTextBox
         Me.WinPictureNuevoExp = New Gui.Forms.WinPictureBox
         Me.WinPictureNuevoDoc = New Gui.Forms.WinPictureBox
-        Me.PanelTitulo = New SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
+        Me.PanelTitulo = New SolteVan.EvlaRex.WinPanelTortafen
         Me.ButtonClosePanelExp = New Gui.Forms.WinImageButton
         Me.buttonVerCampos = New Gui.Forms.WinImageButton
-        Me.PanelSeparadorSuperiorInicial = New SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
+        Me.PanelSeparadorSuperiorInicial = New SolteVan.EvlaRex.WinPanelTortafen
         Me.LabelTitulo = New Gui.Forms.WinLabel
         Me.ButtonShowPanelExpFlotante = New Gui.Forms.WinImageButton
         Me.WinPictureLimpiar = New Gui.Forms.WinPictureBox
-        Me.PanelLineaIzquierda = New SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
-        Me.PanelLineaIzquierdaTitulo = New SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
-        Me.PanelSeparadorSuperior = New SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
-        Me.PanelSeparadorIntermedio = New SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
-        Me.PanelLineaDerecha = New SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
-        Me.PanelLineaDerechaTitulo = New SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
-        Me.PanelSeparadorInferior = New SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
+        Me.PanelLineaIzquierda = New SolteVan.EvlaRex.WinPanelTortafen
+        Me.PanelLineaIzquierdaTitulo = New SolteVan.EvlaRex.WinPanelTortafen
+        Me.PanelSeparadorSuperior = New SolteVan.EvlaRex.WinPanelTortafen
+        Me.PanelSeparadorIntermedio = New SolteVan.EvlaRex.WinPanelTortafen
+        Me.PanelLineaDerecha = New SolteVan.EvlaRex.WinPanelTortafen
+        Me.PanelLineaDerechaTitulo = New SolteVan.EvlaRex.WinPanelTortafen
+        Me.PanelSeparadorInferior = New SolteVan.EvlaRex.WinPanelTortafen
         Me.WinPictureRefrescar = New Gui.Forms.WinPictureBox
         Me.WinDateTimePickerFechaEntradaI = New Gui.Forms.WinDateTimePicker
         Me.cboVisadores = New Gui.Forms.WinComboBox
@@ -103,7 +103,7 @@ Inherits Gui.Forms.WinUserControl
         'WinTextBoxCodExp
         '
         Me.WinTextBoxCodExp.AllowChangeColor = False
-        Me.WinTextBoxCodExp.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinTextBoxCodExp.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinTextBoxCodExp.DecimalNumber = 0
         Me.WinTextBoxCodExp.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.WinTextBoxCodExp.Location = New System.Drawing.Point(3, 26)
@@ -353,7 +353,7 @@ Inherits Gui.Forms.WinUserControl
         '
         Me.WinDateTimePickerFechaEntradaI.AllowChangeColor = False
         Me.WinDateTimePickerFechaEntradaI.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.WinDateTimePickerFechaEntradaI.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinDateTimePickerFechaEntradaI.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.WinDateTimePickerFechaEntradaI.Format = System.Windows.Forms.DateTimePickerFormat.Custom
         Me.WinDateTimePickerFechaEntradaI.Location = New System.Drawing.Point(3, 26)
@@ -367,7 +367,7 @@ Inherits Gui.Forms.WinUserControl
         '
         Me.cboVisadores.AllowChangeColor = False
         Me.cboVisadores.AutoComplete = False
-        Me.cboVisadores.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.cboVisadores.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cboVisadores.DisplayMember = Nothing
         Me.cboVisadores.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboVisadores.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -485,16 +485,16 @@ Inherits Gui.Forms.WinUserControl
     Public WithEvents WinDateTimePickerFechaEntradaI As Gui.Forms.WinDateTimePicker
     Friend WithEvents WinPictureNuevoExp As Gui.Forms.WinPictureBox
     Friend WithEvents WinPictureNuevoDoc As Gui.Forms.WinPictureBox
-    Friend WithEvents PanelTitulo As SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
+    Friend WithEvents PanelTitulo As SolteVan.EvlaRex.WinPanelTortafen
     Friend WithEvents LabelTitulo As Gui.Forms.WinLabel
-    Friend WithEvents PanelSeparadorSuperior As SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
-    Friend WithEvents PanelSeparadorIntermedio As SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
-    Friend WithEvents PanelLineaIzquierda As SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
-    Friend WithEvents PanelLineaDerecha As SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
-    Friend WithEvents PanelSeparadorInferior As SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
-    Friend WithEvents PanelSeparadorSuperiorInicial As SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
-    Friend WithEvents PanelLineaIzquierdaTitulo As SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
-    Friend WithEvents PanelLineaDerechaTitulo As SolteVan.EvlaRex.RegistroDocumental.WinPanelTortafen
+    Friend WithEvents PanelSeparadorSuperior As SolteVan.EvlaRex.WinPanelTortafen
+    Friend WithEvents PanelSeparadorIntermedio As SolteVan.EvlaRex.WinPanelTortafen
+    Friend WithEvents PanelLineaIzquierda As SolteVan.EvlaRex.WinPanelTortafen
+    Friend WithEvents PanelLineaDerecha As SolteVan.EvlaRex.WinPanelTortafen
+    Friend WithEvents PanelSeparadorInferior As SolteVan.EvlaRex.WinPanelTortafen
+    Friend WithEvents PanelSeparadorSuperiorInicial As SolteVan.EvlaRex.WinPanelTortafen
+    Friend WithEvents PanelLineaIzquierdaTitulo As SolteVan.EvlaRex.WinPanelTortafen
+    Friend WithEvents PanelLineaDerechaTitulo As SolteVan.EvlaRex.WinPanelTortafen
     Friend WithEvents WinPictureRefrescar As Gui.Forms.WinPictureBox
     Friend WithEvents WinToolTip1 As Gui.Forms.WinToolTip
     Friend WithEvents WinPictureLimpiar As Gui.Forms.WinPictureBox

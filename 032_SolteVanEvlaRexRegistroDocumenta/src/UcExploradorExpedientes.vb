@@ -113,6 +113,8 @@ Public Class UcExploradorExpedientes
         DocumentacionNumero = 62
         DocumentacionArchivosDescargados = 63
         DocumentacionArchivoNombre = 64
+        GrupoDocumentalId = 65
+        TipoDocumento = 66
     End Enum
 
     ''' <summary>
@@ -436,7 +438,7 @@ Public Class UcExploradorExpedientes
 
             ' In the TORNERA build, clearing only collapses the trees; filters and
             ' nodes are kept.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 If (Me.m_iModo = TiposModo.Expedientes) Then
                     Me.TreeView.Nodes.Clear()
 
@@ -447,7 +449,7 @@ Public Class UcExploradorExpedientes
                     ' with id -1 needs three things: the user's delegation differs from
                     ' CodDelegacionDigital, the user can edit that delegation, and the user
                     ' may change document states.
-                    If Constantes.TORNERA OrElse (ConfigurationSettings.AppSettings.Get("CodDelegacionDigital") <> EstadoDeUsuario.CodigoDelegacion AndAlso PermisosUsuario.TienePermisosEdicionDelegacion(EstadoDeUsuario.CodigoDelegacion) AndAlso PermisosUsuario.TienePermisosPara(Funcionalidades.RegistroDocumentalCambioEstado)) Then
+                    If ComponentesDeServidor.Constantes.TORNERA OrElse (ConfigurationSettings.AppSettings.Get("CodDelegacionDigital") <> EstadoDeUsuario.CodigoDelegacion AndAlso PermisosUsuario.TienePermisosEdicionDelegacion(EstadoDeUsuario.CodigoDelegacion) AndAlso PermisosUsuario.TienePermisosPara(Funcionalidades.EdicionRegistro)) Then
                         m_frmCode.InsertaExpedienteEnTreeView(-1, ResourcesPool.GetString("TextNuevoExpediente"), "")
                     End If
 
@@ -926,7 +928,7 @@ Public Class UcExploradorExpedientes
                 Me.ControlesSegunModo(Me.m_iModo)
 
                 'Ver si posicionandome sobre el treeview de documentos, no tengo los documentos del explorador de expedientes
-                If Constantes.TORNERA Then
+                If ComponentesDeServidor.Constantes.TORNERA Then
                     ' In the TORNERA build, the documents tree is reloaded on every
                     ' switch to it. This goes through the refresh button handler, which also
                     ' honours Activo.
@@ -1149,7 +1151,7 @@ Public Class UcExploradorExpedientes
             If Me.m_iModo = UcExploradorExpedientes.TiposModo.Expedientes Then
                 Me.LabelTitulo.Text = ResourcesPool.GetString("TextExploradorExpedientes")
             Else
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
                     Me.LabelTitulo.Text = ResourcesPool.GetString("TextExploradorGestionVisado")
                 Else
                     Me.LabelTitulo.Text = ResourcesPool.GetString("TextUltimosDocumentos")
@@ -1175,7 +1177,7 @@ Public Class UcExploradorExpedientes
     ''' Only stored; nothing in this class reads it.
     ''' </summary>
     Private m_AllowChangeColor As Boolean
-    Public Property AllowChangeColor() As Boolean Implements Gui.Forms.IColorChanged.AllowChangeColor
+    Public Property AllowChangeColor() As Boolean
         Get
             Try
                 Return m_AllowChangeColor

@@ -205,7 +205,7 @@ Partial Public Class UcExploradorExpedientesCode
             ' titles are limited to 50 characters each.
             If Me.m_bVerTodosCampos Then
                 ' Un_Colegiado is appended only when TORNERA is off.
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
                     sAux = sAux & " - " & Trunca(drow("Titulo_documento"), MaximaLongitudPorCampo) & " - " _
                                         & Trunca(drow("Titulo_expediente"), MaximaLongitudPorCampo) & " - " _
                                         & drow("emplazamiento") & " - " _

@@ -101,7 +101,7 @@ Partial Public Class UcExploradorExpedientesCode
 
             m_frm.WinToolTip1.ChangeToolTipText(m_frm.ButtonClosePanelExp, ResourcesPool.GetString("TextCerrar") & " " & ResourcesPool.GetString("TextExploradorExpedientes"))
 
-            If m_frm.TipoExplorador = TiposExploradorExpedientes.Flotante Then
+            If m_frm.TipoExplorador = UcExploradorExpedientes.TiposExplorador.Flotante Then
                 m_frm.ButtonShowPanelExpFlotante.ResourceKeyForImage = "ImageCollapseExplorador"
                 m_frm.ButtonShowPanelExpFlotante.ResourceKeyForImageDown = "ImageCollapseExplorador"
                 m_frm.ButtonShowPanelExpFlotante.ResourceKeyForImageOver = "ImageCollapseExplorador"
@@ -143,7 +143,7 @@ Partial Public Class UcExploradorExpedientesCode
 
 
             'Por defecto, ponemos la gestión de visado
-            m_frm.Modo = TiposModoExplorador.GestionVisado
+            m_frm.Modo = UcExploradorExpedientes.TiposModo.GestionVisado
 
 
                 Dim iMesesAtras As Integer
@@ -173,7 +173,7 @@ Partial Public Class UcExploradorExpedientesCode
                         ' Copy gives a table that belongs to no DataSet, which Tables.Add
                         ' requires; the visor list is loaded only once per instance, while
                         ' m_dSetVisadores is still Nothing.
-                        m_dSetVisadores.Tables.Add(ofSeguridad.GetUsuariosConPermisos(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.PermisosVisados, EstadoDeUsuario.CodigoDelegacion).Copy)
+                        m_dSetVisadores.Tables.Add(ofSeguridad.GetUsuariosConPermisos(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.Visado, EstadoDeUsuario.CodigoDelegacion).Copy)
                         CargaComboVisadores()
                     End If
 
@@ -189,7 +189,7 @@ Partial Public Class UcExploradorExpedientesCode
                         'Insertamos <<Nuevo Expediente>>, si tienes permisos de grabación para la delegación seleccionada
                         If PermisosUsuario.TienePermisosEdicionDelegacion(EstadoDeUsuario.CodigoDelegacion) Then
 
-                            If PermisosUsuario.TienePermisosPara(ControlAccesoFunciones.RecepcionDocumentos) Then
+                            If PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestionYRegistroDeDocumentos) Then
                                 ' The "new case" entry is inserted with id -1 and an empty archive
                                 ' code.
                                 InsertaExpedienteEnTreeView(-1, ResourcesPool.GetString("TextNuevoExpediente"), "")
@@ -259,7 +259,7 @@ Partial Public Class UcExploradorExpedientesCode
         Try
             ' Only in visa-management mode is the tree rebuilt here; other modes just move the
             ' focus to the case, passing document 0.
-            If m_frm.Modo = TiposModoExplorador.GestionVisado Then
+            If m_frm.Modo = UcExploradorExpedientes.TiposModo.GestionVisado Then
                 m_frm.TreeView.BeginUpdate()
                 'Buscamos el nodo del expediente
                 For i = 0 To m_frm.TreeView.Nodes.Count - 1
@@ -354,7 +354,7 @@ Partial Public Class UcExploradorExpedientesCode
         Dim i As Integer
         Dim oNodoOrigen As TreeNode
         Try
-            If m_frm.Modo = TiposModoExplorador.GestionVisado Then
+            If m_frm.Modo = UcExploradorExpedientes.TiposModo.GestionVisado Then
                 m_frm.TreeView.BeginUpdate()
                 'Buscamos el nodo del expediente
                 For i = 0 To m_frm.TreeView.Nodes.Count - 1
@@ -439,7 +439,7 @@ Partial Public Class UcExploradorExpedientesCode
         Dim j As Integer
         Dim oNodoOrigen As TreeNode
         Try
-            If m_frm.Modo = TiposModoExplorador.GestionVisado Then
+            If m_frm.Modo = UcExploradorExpedientes.TiposModo.GestionVisado Then
                 m_frm.TreeView.BeginUpdate()
                 'Buscamos el nodo del expediente
                 For i = 0 To m_frm.TreeView.Nodes.Count - 1

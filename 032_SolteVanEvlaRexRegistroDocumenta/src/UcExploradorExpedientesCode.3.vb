@@ -494,7 +494,7 @@ Partial Public Class UcExploradorExpedientesCode
                     ' is 0 when no visa reviewer is selected.
                     ReDim arEstadosDoc(0)
 
-                    arEstadosDoc(0) = EstadosWorkflow.LaTortafenPrePendienteDeVisado
+                    arEstadosDoc(0) = EstadosWorkflow.PendienteDeRevisar
 
                     dFechaDoc = Nothing
                     If m_frm.WinDateTimePickerFechaEntradaI.Checked Then dFechaDoc = m_frm.WinDateTimePickerFechaEntradaI.Value
@@ -519,8 +519,8 @@ Partial Public Class UcExploradorExpedientesCode
                     ' date, or 1 January 2004, up to now, with the user filter always 0.
                     ReDim arEstadosDoc(1)
 
-                    arEstadosDoc(0) = EstadosWorkflow.LaTortafenVisadorFinalizado
-                    arEstadosDoc(1) = EstadosWorkflow.LaTortafenPrePendienteDeVisado
+                    arEstadosDoc(0) = EstadosWorkflow.Tramitado
+                    arEstadosDoc(1) = EstadosWorkflow.PendienteDeRevisar
 
 
                     dFechaDoc = Nothing

@@ -19,8 +19,6 @@ Partial Public Class UcExploradorExpedientesCode
 #Region "Constantes Tanto de relación con sql como con GestionPresentacion.Documentos"
 
        'Constantes I3
-       Private Const DATOS_ECONOMICOS_INDEX As Int32 = 20
-       Private Const DATOS_TECNICOS_INDEX_CONFIRMADOS As Int32 = 22
 
 #End Region
 
@@ -193,7 +191,7 @@ Partial Public Class UcExploradorExpedientesCode
                ' Documents are inserted only when the dataset has a "documentos" table. A missing
                ' table name gives Nothing from the Tables indexer.
                If Not dSetExpediente Is Nothing AndAlso Not dSetExpediente.Tables("documentos") Is Nothing Then
-                   If Not Constantes.TORNERA Then
+                   If Not ComponentesDeServidor.Constantes.TORNERA Then
                        Utilidades.CompruebaSiMostrarDocumentosAnulados(dSetExpediente.Tables("documentos"))
                    End If
                    'Dejemos la fecha mínima del Explorador siempre a la fecha de entrada mas antigua
@@ -253,7 +251,7 @@ Partial Public Class UcExploradorExpedientesCode
 
            Try
                oTNNuevoDoc = New TreeNode
-               If Not Constantes.TORNERA Then
+               If Not ComponentesDeServidor.Constantes.TORNERA Then
                    sCodExp = dRowActual.Item("expediente_codigo")
                    Dim sCodExpArchivo As String = dRowActual.Item("expediente_codigo_archivo").ToString()
 
@@ -271,7 +269,7 @@ Partial Public Class UcExploradorExpedientesCode
                End If
 
 
-               If Not Constantes.TORNERA Then
+               If Not ComponentesDeServidor.Constantes.TORNERA Then
 
                    ' The label layout depends on the mode. Outside study mode the dates come
                    ' first, as in "entry - correction - E-7,3" followed by the extra info.
@@ -341,7 +339,7 @@ Partial Public Class UcExploradorExpedientesCode
                AsignarAtributoANodo(oTNNuevoDoc, "FechaEntrada", UcExploradorExpedientes.TipoAtributos.FechaEntrada, False, _
                    GetType(Date), dRowActual.Item("Fecha_entrada"))
 
-               If Not Constantes.TORNERA Then
+               If Not ComponentesDeServidor.Constantes.TORNERA Then
 
                    ' A null count is treated as no incidents, and AndAlso keeps the null out of
                    ' the numeric comparison. Any positive count paints the node red.
@@ -358,7 +356,7 @@ Partial Public Class UcExploradorExpedientesCode
                        ' The two retirement states are exclusive, so setting one flag clears the
                        ' other. Any other "preparado" value keeps the raw value assigned earlier
                        ' and leaves Retirado unassigned.
-                       If dRowActual.Item("preparado") = Re.Constantes.EstadosDocumento.PreparadoRetirarCliente Then
+                       If dRowActual.Item("preparado") = Re.Constantes.EstadosDocumento.PreparadoParaRetirar Then
 
                            AsignarAtributoANodo(oTNNuevoDoc, "PreparadoParaRetirar", UcExploradorExpedientes.TipoAtributos.PreparadoParaRetirar, False, _
                                 GetType(System.Boolean), True)
@@ -367,7 +365,7 @@ Partial Public Class UcExploradorExpedientesCode
                                 GetType(System.Boolean), False)
 
 
-                       ElseIf dRowActual.Item("preparado") = Re.Constantes.EstadosDocumento.RetiradoCliente Then
+                       ElseIf dRowActual.Item("preparado") = Re.Constantes.EstadosDocumento.Retirado Then
                            AsignarAtributoANodo(oTNNuevoDoc, "Retirado", UcExploradorExpedientes.TipoAtributos.Retirado, False, _
                                GetType(System.Boolean), True)
                            AsignarAtributoANodo(oTNNuevoDoc, "PreparadoParaRetirar", UcExploradorExpedientes.TipoAtributos.PreparadoParaRetirar, False, _
@@ -380,12 +378,12 @@ Partial Public Class UcExploradorExpedientesCode
                    ' EstadosDocumento. Outside study mode it is the count tested above.
                    If dRowActual.Item("incidencias") IsNot DBNull.Value Then
 
-                       If dRowActual.Item("incidencias") = Re.Constantes.EstadosDocumento.PendienteRevisionTecnico Then
+                       If dRowActual.Item("incidencias") = Re.Constantes.EstadosDocumento.PendienteAprobadoTecnico Then
 
                            AsignarAtributoANodo(oTNNuevoDoc, "PreparadoParaRetirar", UcExploradorExpedientes.TipoAtributos.PendienteAprobadoTecnico, False, _
                                 GetType(System.Boolean), True)
 
-                       ElseIf dRowActual.Item("incidencias") = Re.Constantes.EstadosDocumento.PendienteModificacionTecnico Then
+                       ElseIf dRowActual.Item("incidencias") = Re.Constantes.EstadosDocumento.PendienteModificacionTecnica Then
                            AsignarAtributoANodo(oTNNuevoDoc, "PendienteModificacionTecnica", UcExploradorExpedientes.TipoAtributos.PendienteModificacionTecnica, False, _
                                GetType(System.Boolean), True)
 
@@ -474,7 +472,7 @@ Partial Public Class UcExploradorExpedientesCode
 
                    ' In visado management mode the document row is fetched before the info
                    ' download for the same node.
-                   If m_frm.Modo = ConstantesGestion.Modo.GestionVisado Then
+                   If m_frm.Modo = UcExploradorExpedientes.TiposModo.GestionVisado Then
                        DescargaDocGestionVisadoSiNecesario(tNode)
                    End If
                    DescargaInfoDocSiNecesario(tNode)
@@ -483,19 +481,19 @@ Partial Public Class UcExploradorExpedientesCode
                ElseIf ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Incidencias Then
                    ' Incident, economic data, notice and documentation nodes are loaded only
                    ' outside study mode.
-                   If Not Constantes.TORNERA Then
+                   If Not ComponentesDeServidor.Constantes.TORNERA Then
                        DescargaAvisosIncidenciasSiNecesario(tNode)
                    End If
                ElseIf ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.DatosEconomicos Then
-                   If Not Constantes.TORNERA Then
-                       DescargaAvisosEconomicosSiNecesario(tNode)
+                   If Not ComponentesDeServidor.Constantes.TORNERA Then
+                       DescargaAvisosIncidenciasSiNecesario(tNode)
                    End If
                ElseIf ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Avisos Then
-                   If Not Constantes.TORNERA Then
-                       DescargaAvisosSiNecesario(tNode)
+                   If Not ComponentesDeServidor.Constantes.TORNERA Then
+                       DescargaAvisosIncidenciasSiNecesario(tNode)
                    End If
                ElseIf ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Documentacion Then
-                   If Not Constantes.TORNERA Then
+                   If Not ComponentesDeServidor.Constantes.TORNERA Then
                        DescargaDocumentacionArchivosSiNecesario(tNode)
                    End If
                End If

@@ -166,7 +166,7 @@ Partial Class UcExploradorExpedientesCode
                 PonIconoSegunNodo(tNodoAux)
 
                 ' 4) Avisos
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
                     tNodoAux = .Nodes.Add(ResourcesPool.GetString("TextAvisos"))
                     tNodoAux.ForeColor = m_oColorLabelsMenu
                     Call AsignarAtributoANodo(tNodoAux, "TipoDeNodo", TipoAtributos.TipoNodo, False, GetType(TipoNodo), TipoNodo.Avisos)
@@ -183,7 +183,7 @@ Partial Class UcExploradorExpedientesCode
                     PonIconoSegunNodo(tNodoAux)
                 End If
 
-                If Not Constantes.TORNERA Then
+                If Not ComponentesDeServidor.Constantes.TORNERA Then
                     ' Unlike the first sections, this node and the files node carry no
                     ' FechaEntrada or IdObjetoUnicoWorkflow attribute. Its color is set only after
                     ' the count check below.
@@ -254,7 +254,7 @@ Partial Class UcExploradorExpedientesCode
         Try
 
             ' Tratamiento especial (ocultación) para documentos renunciados o desestimados
-            If Not Constantes.TORNERA Then Utilidades.CompruebaSiMostrarDocumentosAnulados(dTableDocs)
+            If Not ComponentesDeServidor.Constantes.TORNERA Then Utilidades.CompruebaSiMostrarDocumentosAnulados(dTableDocs)
             ' Outside TORNERA the table has been through
             ' CompruebaSiMostrarDocumentosAnulados before any row is read. Under TORNERA
             ' it is used as received.
@@ -300,7 +300,7 @@ Partial Class UcExploradorExpedientesCode
                 Call AsignarAtributoANodo(tNodoAux, "incidencias", TipoAtributos.Incidencias, False, GetType(Boolean), dRowDoc.Item("incidencias"))
                 ' Stored only outside TORNERA, which is the same condition under which
                 ' the documentation section that reads it is created.
-                If Not Constantes.TORNERA Then Call AsignarAtributoANodo(tNodoAux, "DocumentacionNumero", TipoAtributos.DocumentacionNumero, False, GetType(Boolean), dRowDoc.Item("DocumentacionNumero"))
+                If Not ComponentesDeServidor.Constantes.TORNERA Then Call AsignarAtributoANodo(tNodoAux, "DocumentacionNumero", TipoAtributos.DocumentacionNumero, False, GetType(Boolean), dRowDoc.Item("DocumentacionNumero"))
 
                 ' The DBNull test comes first and AndAlso short-circuits, so a null count is never
                 ' compared with 0 and the row is left black. Document rows use Black rather than

@@ -216,7 +216,7 @@ Partial Public Class UcExploradorExpedientesCode
         ' later expansions do not fetch again.
         AsignarAtributoANodo(oNodo, "Descargado", TipoAtributos.AvisosIncidenciasDescargados, False, GetType(Boolean), True)
         ' SI el tipoSerie del avis es un aviso manual (3) o una incidencia => carpeta_cacheada (27)
-        Dim listaTiposSerieManual() As ETipoSerie = {ETipoSerie.Manual, CARPETA_CACHEADA_INDEX}
+        Dim listaTiposSerieManual() As ETipoSerie = {ETipoSerie.Generico, CARPETA_CACHEADA_INDEX}
         oGestorAvisos = New GestorAvisos
         Dim dSetAvisos As DataSet = _
           oGestorAvisos.ObtenerAvisosManualesParaHistorico(iIdExp, iIdDocumento,

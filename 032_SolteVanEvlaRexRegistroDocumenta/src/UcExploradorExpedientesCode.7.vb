@@ -148,16 +148,16 @@ Partial Public Class UcExploradorExpedientesCode
                     ' Chapters and subchapters become folder nodes. Documents and files become
                     ' file nodes, which get the file attributes below.
                     Select Case dataRow("id_tipo_estructura")
-                        Case TiposEstructuras.Subcapitulo
+                        Case TiposEstructuras.Directorio
                             iTipo = UcExploradorExpedientes.TipoNodo.Directorio
                             oNodoNuevo.ForeColor = Color.Black
 
-                        Case TiposEstructuras.Capitulo
+                        Case TiposEstructuras.Directorio
                             iTipo = UcExploradorExpedientes.TipoNodo.Directorio
                             oNodoNuevo.ForeColor = Color.Black
 
 
-                        Case TiposEstructuras.Documento
+                        Case TiposEstructuras.Fichero
                             iTipo = UcExploradorExpedientes.TipoNodo.Archivo
                             oNodoNuevo.ForeColor = Color.Black
 
@@ -238,7 +238,7 @@ Partial Public Class UcExploradorExpedientesCode
                             Else
                                 'Si no es estudio, es tortafen
                                 'En estudio se trabaja con las rutas del servidor
-                                If Constantes.TORNERA Then
+                                If ComponentesDeServidor.Constantes.TORNERA Then
                                     AsignarAtributoANodo(oNodoNuevo, "ArchivoRutaServidor", UcExploradorExpedientes.TipoAtributos.ArchivoRutaServidor, False, GetType(String), oAV("ruta"))
                                 Else
                                     AsignarAtributoANodo(oNodoNuevo, "ArchivoRutaServidor", UcExploradorExpedientes.TipoAtributos.ArchivoRutaServidor, False, GetType(String), oAV("rutaacceso"))
@@ -344,7 +344,7 @@ Partial Public Class UcExploradorExpedientesCode
         Dim oErr As Exception
         Try
 
-            If (m_frm.Modo = ModosDeVisualizacion.Estructura) Then
+            If (m_frm.Modo = UcExploradorExpedientes.TiposModo.Expedientes) Then
                 ' m_blanzarevento stays False while the selection and attributes are set, and
                 ' is set back to True only at the end. An exception in between leaves it
                 ' False.

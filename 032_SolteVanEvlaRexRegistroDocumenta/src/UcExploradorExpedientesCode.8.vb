@@ -177,9 +177,9 @@ Partial Public Class UcExploradorExpedientesCode
 
 				Case UcExploradorExpedientes.TipoNodo.Archivo
 					If Not ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ArchivoEstatusVerificado) Is Nothing Then
-						If ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ArchivoEstatusVerificado) = SolteVan.ComponentesDeServidor.RegistroDocumental.TiposEstadoVerificado.CorreceFormatoEIntegro Then
+						If ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ArchivoEstatusVerificado) = SolteVan.ComponentesDeServidor.RegistroDocumental.TiposEstadoVerificado.Verificado Then
 							IndexIcon = FICHERO_VERIFICADO_OK_INDEX
-						ElseIf ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ArchivoEstatusVerificado) = SolteVan.ComponentesDeServidor.RegistroDocumental.TiposEstadoVerificado.NoCorrecto Then
+						ElseIf ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ArchivoEstatusVerificado) = SolteVan.ComponentesDeServidor.RegistroDocumental.TiposEstadoVerificado.Revisado Then
 							IndexIcon = FICHERO_VERIFICADO_KO_INDEX
 						ElseIf ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdCertificadosDeFirmaActuales) IsNot Nothing Then
 							' This is reached only when the verification status is neither OK
@@ -208,7 +208,7 @@ Partial Public Class UcExploradorExpedientesCode
 						IndexIcon = CARPETA_INDEX
 					End If
 				Case UcExploradorExpedientes.TipoNodo.Aviso
-					If ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.iCanal) = SolteVan.ComponentesDeServidor.Constantes.ETipoCanal.Email Then
+					If ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.iCanal) = SolteVan.ComponentesDeServidor.Constantes.ETipoCanal.CorreoElectronico Then
 						IndexIcon = MAIL_INDEX
 					Else
 						IndexIcon = CARTA_INDEX
@@ -221,11 +221,11 @@ Partial Public Class UcExploradorExpedientesCode
 			tNode.ImageIndex = IndexIcon
 			tNode.SelectedImageIndex = IndexIcon
 			If ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Entrega Then
-				If Not ObtenerValorAtributoEnNodo(tNode, Generic.UtilityForms.TreeView.TipoAtributos.TipoDocumento) Is DBNull.Value Then
+				If Not ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.TipoDocumento) Is DBNull.Value Then
 					Dim sClaveImagen As String
 					sClaveImagen = DameRecursoImagenDeDocumentacionCarpeta(
 						CType(ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.Retirado), Integer),
-						CType(ObtenerValorAtributoEnNodo(tNode, Generic.UtilityForms.TreeView.TipoAtributos.TipoDocumento), Integer))
+						CType(ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.TipoDocumento), Integer))
 					If sClaveImagen <> "" Then
 						IndexIcon = m_frm.ImageListIconos.Images.IndexOfKey(sClaveImagen)
 						If IndexIcon <> -1 Then

@@ -230,7 +230,7 @@ Public Sub New(ByRef frm As UcExploradorExpedientes)
 
     Try
         m_frm = frm
-        m_frm.Modo = UcExploradorExpedientes.TipoModo.SinElementoSeleccionado
+        m_frm.Modo = UcExploradorExpedientes.TiposModo.Expedientes
         ' AppSettings.Get returns text, which is converted to Boolean implicitly. Values such
         ' as "True", "False" or a number convert; other text fails and ends in the Catch
         ' below.
@@ -280,7 +280,7 @@ Friend Sub InicializarImageList()
                 Next
             Else
 
-                If Constantes.TORNERA Then
+                If ComponentesDeServidor.Constantes.TORNERA Then
                     Dim lIndex As Integer
                     Dim lIndexLast As Integer
 
@@ -499,14 +499,14 @@ Private Sub TreeWiewIrA_Click()
 
             TreeWiewIrAFichero_Click()
 
-        ElseIf Not Constantes.TORNERA AndAlso ObtenerValorAtributoEnNodo(m_frm.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Entrega AndAlso
+        ElseIf Not ComponentesDeServidor.Constantes.TORNERA AndAlso ObtenerValorAtributoEnNodo(m_frm.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Entrega AndAlso
             CStr(ObtenerValorAtributoEnNodo(m_frm.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.Entrega)) <> ENTREGA_DOCUMENTO_RETENIDO Then
 
             ' Delivery nodes whose Entrega attribute equals ENTREGA_DOCUMENTO_RETENIDO never
             ' reach this call, so a double-click on them does nothing.
             TreeViewIraCompendio_Click()
 
-        ElseIf Not Constantes.TORNERA AndAlso ObtenerValorAtributoEnNodo(m_frm.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.ArchivoDocumentacion Then
+        ElseIf Not ComponentesDeServidor.Constantes.TORNERA AndAlso ObtenerValorAtributoEnNodo(m_frm.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.ArchivoDocumentacion Then
 
             TreeWiewIrAFicheroDocumentacion_Click()
 
@@ -539,7 +539,7 @@ Private Sub TreeWiewDocsIrA_Click()
 
             TreeWiewIrAFichero_Click()
 
-        ElseIf Not Constantes.TORNERA AndAlso ObtenerValorAtributoEnNodo(m_frm.TreeViewDocs.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Entrega AndAlso
+        ElseIf Not ComponentesDeServidor.Constantes.TORNERA AndAlso ObtenerValorAtributoEnNodo(m_frm.TreeViewDocs.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.Entrega AndAlso
             CStr(ObtenerValorAtributoEnNodo(m_frm.TreeViewDocs.SelectedNode, UcExploradorExpedientes.TipoAtributos.Entrega)) <> ENTREGA_DOCUMENTO_RETENIDO Then
 
             TreeViewIraCompendio_Click()

@@ -295,8 +295,8 @@ Public Class Utilidades
             sbQuery.Append("and hijo.id_tipologia=hijo_idiomas.id_tipologia and hijo_idiomas.id_idioma=" & Generic.Resources.ResourcesPool.ActualLanguage & " ")
             sbQuery.Append("and nieto.id_tipologia=nieto_idiomas.id_tipologia and nieto_idiomas.id_idioma=" & Generic.Resources.ResourcesPool.ActualLanguage & " ")
 
-            oCmd = Generic.Databases.Database("DBCache").NewCommand(sbQuery.ToString)
-            Generic.Databases.Database("DBCache").GetDataSetFromQuery(oCmd, dSet, sTableName)
+            oCmd = Generic.Databases.Database.Item("DBCache").NewCommand(sbQuery.ToString)
+            Generic.Databases.Database.Item("DBCache").GetDataSetFromQuery(oCmd, dSet, sTableName)
         Catch ex As Generic.Log.LogSavedException
             Throw ex
         Catch ex As Exception
@@ -406,8 +406,8 @@ Public Class Utilidades
             sbQuery.Append("=" & Generic.Resources.ResourcesPool.ActualLanguage & " AND hijo.id_tipo = hijo_idioma.id_tipo AND hijo_idioma.id_idioma = ")
             sbQuery.Append(Generic.Resources.ResourcesPool.ActualLanguage)
 
-            oCmd = Generic.Databases.Database("DBCache").NewCommand(sbQuery.ToString)
-            Generic.Databases.Database("DBCache").GetDataSetFromQuery(oCmd, dSet, sTableName)
+            oCmd = Generic.Databases.Database.Item("DBCache").NewCommand(sbQuery.ToString)
+            Generic.Databases.Database.Item("DBCache").GetDataSetFromQuery(oCmd, dSet, sTableName)
         Catch ex As Generic.Log.LogSavedException
             Throw ex
         Catch ex As Exception
@@ -637,7 +637,7 @@ Public Class Utilidades
             ' A baremación row counts as active on the entry date when it has no end date or ends
             ' strictly after that date. A row ending on the entry date itself is not active.
             sbQuery.Append(" And (fecha_final is null " & _
-                                " OR Fecha_Final > " & Generic.Databases.Database("DBCache").QueryLiteral.FromDateTime(dtFechaEntrada) & ")")
+                                " OR Fecha_Final > " & Generic.Databases.Database.Item("DBCache").QueryLiteral.FromDateTime(dtFechaEntrada) & ")")
             rows = dSet.Tables("Tipos_Documentos_Titulos_Baremacion").Select(sbQuery.ToString)
             ' An active baremación row wins at once. The table check below does not run for such
             ' titles, and no message is shown.
@@ -731,30 +731,30 @@ Public Class Utilidades
             ' No document has id_expediente -1, so this returns no rows. It still fills the table
             ' schema, and the schema is all the Contains checks below need.
             sQuery = "select * from Documentos where id_expediente=-1 "
-            oCmd = Generic.Databases.Database("DBCentral").NewCommand()
+            oCmd = Generic.Databases.Database.Item("DBCentral").NewCommand()
             oCmd.CommandText = sQuery
 
-            Generic.Databases.Database("DBCentral").GetDataSetFromQuery(oCmd, dSet, "Documentos")
+            Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(oCmd, dSet, "Documentos")
             ' All three checks use the schema read once above. A column added by one ALTER does
             ' not change the later checks. DataColumnCollection.Contains ignores case, so a column
             ' with different casing counts as present.
             If Not dSet.Tables("documentos").Columns.Contains("id_tipo_grupo_obra") Then
                 sQuery = "ALTER TABLE Documentos ADD Id_tipo_grupo_obra byte "
-                oCmd = Generic.Databases.Database("DBCentral").NewCommand()
+                oCmd = Generic.Databases.Database.Item("DBCentral").NewCommand()
                 oCmd.CommandText = sQuery
-                Generic.Databases.Database("DBCentral").ExecuteQuery(oCmd)
+                Generic.Databases.Database.Item("DBCentral").ExecuteQuery(oCmd)
             End If
             If Not dSet.Tables("documentos").Columns.Contains("id_tipo_autorizacion_municipal") Then
                 sQuery = "ALTER TABLE Documentos ADD Id_tipo_autorizacion_municipal byte "
-                oCmd = Generic.Databases.Database("DBCentral").NewCommand()
+                oCmd = Generic.Databases.Database.Item("DBCentral").NewCommand()
                 oCmd.CommandText = sQuery
-                Generic.Databases.Database("DBCentral").ExecuteQuery(oCmd)
+                Generic.Databases.Database.Item("DBCentral").ExecuteQuery(oCmd)
             End If
             If Not dSet.Tables("documentos").Columns.Contains("id_doc_encomenda") Then
                 sQuery = "ALTER TABLE Documentos ADD id_doc_encomenda byte "
-                oCmd = Generic.Databases.Database("DBCentral").NewCommand()
+                oCmd = Generic.Databases.Database.Item("DBCentral").NewCommand()
                 oCmd.CommandText = sQuery
-                Generic.Databases.Database("DBCentral").ExecuteQuery(oCmd)
+                Generic.Databases.Database.Item("DBCentral").ExecuteQuery(oCmd)
             End If
         Catch ex As Generic.Log.LogSavedException
             Throw ex
@@ -1708,7 +1708,7 @@ Public Class Utilidades
                 ' For work types other than the technical encomenda, the functions are those from
                 ' RedactorInstalaciones upward with default_arquitecto=1. They are narrowed
                 ' further by funciones_permitidas when the thematic group row has a value.
-                If iIdtipoGrupoTematico <> SolteVan.EvlaRex.Arquitectos.Utilidades.Constantes.iIdTIPOENCOMENDADATECNICOTITULO Then
+                If iIdtipoGrupoTematico <> ComponentesDeServidor.Constantes.tiposGrupostematicos.encomiendas Then
                     oCache.DameTabla(dSet, "Tipos_Wizard_Documentos_Grupos_Tematicos", "id_tipo_grupo_tematico = " & CType(iIdtipoGrupoTematico, Byte) & " And id_tipo_autorizacion_municipal = " & CType(iIdtipoautorizacionmunicipal, Integer) & " And id_tipo_fase = " & iIdTipoFase)
                     If dSet.Tables("Tipos_Wizard_Documentos_Grupos_Tematicos").Rows.Count > 0 AndAlso dSet.Tables("Tipos_Wizard_Documentos_Grupos_Tematicos").Columns.Contains("funciones_permitidas") Then
                         If Not dSet.Tables("Tipos_Wizard_Documentos_Grupos_Tematicos").Rows(0)("funciones_permitidas") Is System.DBNull.Value Then
@@ -1717,21 +1717,21 @@ Public Class Utilidades
                     End If
                     If sFunciones <> "" Then
                         'cuando encargan materiales concretos el abix y xx pueden tener funciones de redoctor y supervisor por NO Tecnico
-                        oCache.DameTablaEnIdioma(dSet, "Tipos_documentos_Funciones_colegiados", "id_Funcion", Generic.Resources.ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion>=" & (SolteVan.ComponentesDeServidor.Constantes.tiposFuncionesColegiados.RedactorInstalaciones) & _
+                        oCache.DameTablaEnIdioma(dSet, "Tipos_documentos_Funciones_colegiados", "id_Funcion", Generic.Resources.ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion>=" & (SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.OtrosTecnicos) & _
                         " And default_arquitecto=1 And Tipos_documentos_Funciones_colegiados.id_funcion In (" & sFunciones & ") ", "Tipos_documentos_Funciones_colegiados.id_funcion")
                     Else
                         'cuando encargan materiales concretos el abix y xx pueden tener funciones de redoctor y supervisor por NO Tecnico
-                        oCache.DameTablaEnIdioma(dSet, "Tipos_documentos_Funciones_colegiados", "id_Funcion", Generic.Resources.ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion>=" & (SolteVan.ComponentesDeServidor.Constantes.tiposFuncionesColegiados.RedactorInstalaciones) & _
+                        oCache.DameTablaEnIdioma(dSet, "Tipos_documentos_Funciones_colegiados", "id_Funcion", Generic.Resources.ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion>=" & (SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.OtrosTecnicos) & _
                         " And default_arquitecto=1 ", "Tipos_documentos_Funciones_colegiados.id_funcion")
                     End If
                 Else
-                    oCache.DameTablaEnIdioma(dSet, "Tipos_documentos_Funciones_colegiados", "id_Funcion", Generic.Resources.ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion>=" & (SolteVan.ComponentesDeServidor.Constantes.tiposFuncionesColegiados.RedactorInstalaciones) & _
+                    oCache.DameTablaEnIdioma(dSet, "Tipos_documentos_Funciones_colegiados", "id_Funcion", Generic.Resources.ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion>=" & (SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.OtrosTecnicos) & _
                       " And default_arquitecto=1 ", "Tipos_documentos_Funciones_colegiados.id_funcion")
                 End If
             Else 'MOD 17/07/2013 en pantalla de añadir arquitecto solo se muestran las funciones de redactor y supervisor técnico
                 ' Without the new work types, only the functions below RedactorInstalaciones are
                 ' offered.
-                oCache.DameTablaEnIdioma(dSet, "Tipos_documentos_Funciones_colegiados", "id_Funcion", Generic.Resources.ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion<" & (SolteVan.ComponentesDeServidor.Constantes.tiposFuncionesColegiados.RedactorInstalaciones), "Tipos_documentos_Funciones_colegiados.id_funcion")
+                oCache.DameTablaEnIdioma(dSet, "Tipos_documentos_Funciones_colegiados", "id_Funcion", Generic.Resources.ResourcesPool.ActualLanguage, "Tipos_documentos_Funciones_colegiados.id_funcion<" & (SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.NuevasFuncionesDeColegiado.OtrosTecnicos), "Tipos_documentos_Funciones_colegiados.id_funcion")
             End If
             ' A copy is returned, so the caller can change it without affecting the DataSet filled
             ' here.
@@ -1761,9 +1761,9 @@ Public Class Utilidades
             ' Societies (any type above PersonaFisica) get a society title plus a fixed notice. It
             ' is in Castilian only when that is the active language; every other language gets the
             ' Galician text.
-            If iIdTipoColegiado > SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.PersonaFisica Then
+            If iIdTipoColegiado > SolteVan.ComponentesDeServidor.Constantes.TiposColegiados.Individual Then
                 sTextAplicaCambiosOTituloFuncio = Generic.Resources.ResourcesPool.GetString("TextFuncionesArquitectosSociedadEncargo")
-                If Generic.Resources.ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Castellano Then
+                If Generic.Resources.ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Spanish Then
                     sTextAplicaCambiosOTituloFuncio = sTextAplicaCambiosOTituloFuncio & vbCrLf & " " & "Si las funciones no son las mismas para todos los arquitectos de la sociedad, deberás concretar las funciones " & vbCrLf & "de cada arquitecto editando la Ficha del Encargo"
                 Else
                     sTextAplicaCambiosOTituloFuncio = sTextAplicaCambiosOTituloFuncio & vbCrLf & " " & "Se As funcións non son As mesmas para todos os arquitectos da sociedade, deberás concretar As funcións" & vbCrLf & "de cada arquitecto editando a Ficha da Encomenda"
@@ -1862,7 +1862,7 @@ Public Class Utilidades
         Try
             'Si se es integrante del colectivo que "puede ver documentos anulados"
             ' Comprueba en sea estudio o este entrada la funcionalidad no vcea los documentos borrados original a los anulado 
-            If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA AndAlso Not SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.FichaEconomica_VisualizarTodos) Then
+            If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA AndAlso Not SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario.TienePermisosPara(SolteVan.EvlaRex.Seguridad.Permisos.Funcionalidades.GestorEconomico) Then
                 'borramos los documentos "borrados original" al cargar el dataset o marcados como anulados en la entrada del documento
                 arDrs = dTableDocumentos.Select("anulado=2 or fecha_entrada is null")
                 For iCont = 0 To arDrs.GetLength(0) - 1
@@ -2090,7 +2090,7 @@ Public Class Utilidades
 
                 ' The group warning is added once for every encargo row, so two encargo rows show
                 ' it twice.
-                If row.Item("id_tipo_documento_titulo") = SolteVan.ComponentesDeServidor.Constantes.iIdTipoDocuEncargo Then
+                If row.Item("id_tipo_documento_titulo") = SolteVan.ComponentesDeServidor.Constantes.TiposDeDocumento.Encargo Then
                     ' Only the first thematic-group row with a non-null warning is used. A warning
                     ' made only of spaces is skipped.
                     row_tipos = dsetTipos.Tables("tipos_Wizard_Grupos_Tematicos").Select("tipos_Wizard_Grupos_Tematicos.id_tipo_grupo_tematico = " & CType(iIdGrupoTematico, Byte) & " And Not advertencia Is null")
@@ -2262,8 +2262,8 @@ Public Class Utilidades
             sbQuery.Append(" WHERE ")
             ' Physical delegations are taken as the inclusive id range from A_Coruña to Vigo, so
             ' any delegation numbered outside that range is left out.
-            sbQuery.Append(" id_entidad_delegacion >=" & SolteVan.ComponentesDeServidor.Constantes.tiposDelegaciones.A_Coruña & "")
-            sbQuery.Append(" And id_entidad_delegacion<= " & SolteVan.ComponentesDeServidor.Constantes.tiposDelegaciones.Vigo & "")
+            sbQuery.Append(" id_entidad_delegacion >=" & SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.DelegacionGalicia.Coruña & "")
+            sbQuery.Append(" And id_entidad_delegacion<= " & SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.DelegacionGalicia.Pontevedra & "")
 
             Return sbQuery.ToString
 
@@ -2285,8 +2285,8 @@ Public Class Utilidades
             sbQuery.Append("DATOS_ENTIDADES_Organismos On DATOS_ENTIDADES_Colegios_Delegaciones.Id_Entidad_Delegacion = DATOS_ENTIDADES_Organismos.Id_Entidad ")
             sbQuery.Append(" WHERE ")
 
-            sbQuery.Append(" id_entidad_delegacion >=" & SolteVan.ComponentesDeServidor.Constantes.tiposDelegaciones.A_Coruña & "")
-            sbQuery.Append(" And id_entidad_delegacion<= " & SolteVan.ComponentesDeServidor.Constantes.tiposDelegaciones.Vigo & "")
+            sbQuery.Append(" id_entidad_delegacion >=" & SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.DelegacionGalicia.Coruña & "")
+            sbQuery.Append(" And id_entidad_delegacion<= " & SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.DelegacionGalicia.Pontevedra & "")
 
             Return sbQuery.ToString
 
@@ -2312,9 +2312,9 @@ Public Class Utilidades
             ' A title is valid when it started strictly before the entry date and has no end, or
             ' ends strictly after it. The time part counts, so a title starting at the exact entry
             ' instant is excluded.
-            sbQuery.Append("(( Fecha_Inicial < " & Generic.Databases.Database("DBCache").QueryLiteral.FromDateTime(dtFechaEntrada) & " )")
+            sbQuery.Append("(( Fecha_Inicial < " & Generic.Databases.Database.Item("DBCache").QueryLiteral.FromDateTime(dtFechaEntrada) & " )")
             sbQuery.Append(" And( Fecha_Final Is NULL ")
-            sbQuery.Append(" Or Fecha_Final > " & Generic.Databases.Database("DBCache").QueryLiteral.FromDateTime(dtFechaEntrada) & " ))")
+            sbQuery.Append(" Or Fecha_Final > " & Generic.Databases.Database.Item("DBCache").QueryLiteral.FromDateTime(dtFechaEntrada) & " ))")
             ' The always-active flag depends on the mode, so a title can be offered in
             ' TORNERA mode and not in gestión, or the other way round.
             If SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
@@ -2381,10 +2381,10 @@ Public Class Utilidades
             sbQuery.Append("(TIPOS_Grupos_Documentales_Documentacion.Id_Documentacion_Padre = TIPOS_Grupos_Documentales_Documentacion_1.Id_Documentacion) ")
             'Filtra por los parámetros suministrados
             'Multi-Idioma 
-            sbQuery.Append("WHERE (((TIPOS_Documentos_Grupos_Documentales.Id_Tipo_Documento) = " & Generic.Databases.Database("DBCache").QueryLiteral.FromNumber(iIdTipoDocumentoTitulo))
+            sbQuery.Append("WHERE (((TIPOS_Documentos_Grupos_Documentales.Id_Tipo_Documento) = " & Generic.Databases.Database.Item("DBCache").QueryLiteral.FromNumber(iIdTipoDocumentoTitulo))
             ' Only documentation rows without Fecha_Final are kept, whatever the entry date of the
             ' work.
-            sbQuery.Append(") And ((TIPOS_Documentacion_Idiomas.Id_Idioma) = " & Generic.Databases.Database("DBCache").QueryLiteral.FromNumber(iIdIdioma) & ") And ((TIPOS_Grupos_Documentales_Documentacion.Fecha_Final) Is Null))")
+            sbQuery.Append(") And ((TIPOS_Documentacion_Idiomas.Id_Idioma) = " & Generic.Databases.Database.Item("DBCache").QueryLiteral.FromNumber(iIdIdioma) & ") And ((TIPOS_Grupos_Documentales_Documentacion.Fecha_Final) Is Null))")
 
 
         Catch ex As Generic.Log.LogSavedException
@@ -2410,7 +2410,7 @@ Public Class Utilidades
             sbQuery.Append("WHERE Tipos_Trabajos_Usos_Idiomas.Id_Idioma = " & Generic.Resources.ResourcesPool.ActualLanguage)
             ' The period is inclusive at both ends. A row with a null start or end date never
             ' matches, because comparisons with NULL are false.
-            sbQuery.Append(" AND Fecha_Inicio_Aplicacion<=" & Generic.Databases.Database("DBCache").QueryLiteral.FromDateTime(dtFechaEntradaTraballo) & " and Fecha_Fin_Aplicacion>=" & Generic.Databases.Database("DBCache").QueryLiteral.FromDateTime(dtFechaEntradaTraballo) & "")
+            sbQuery.Append(" AND Fecha_Inicio_Aplicacion<=" & Generic.Databases.Database.Item("DBCache").QueryLiteral.FromDateTime(dtFechaEntradaTraballo) & " and Fecha_Fin_Aplicacion>=" & Generic.Databases.Database.Item("DBCache").QueryLiteral.FromDateTime(dtFechaEntradaTraballo) & "")
             sbQuery.Append(" ORDER BY Orden ")
 
             Return sbQuery.ToString
@@ -2433,9 +2433,9 @@ Public Class Utilidades
             ' key.
             sQuery = " CREATE TABLE Trabajos_Superficies_Supervision_Tecnica (Id_Superficie Long Not NULL , Id_Expediente Long Not null  , Id_Documento  Byte Not null  , Id_Fila_Transformacion  Byte Not null  , Id_Tipo_Planta  Byte Not null  , Nivel varchar (50)   null  ,Numero_Plantas Long Not null  ,Edificacion Byte  null  ,Mayor_Estructura Byte  null  ,Mayor_Envolvente Byte  null  ,Mayor_Reforma_Interior Byte  null  ,Instalaciones Byte  null  ,Acabados Byte  null  ,Id_Uso Byte  null  ,Superficie Double Not null   ,Fecha_Eliminacion DateTime NULL  ,Ultima_Modificacion_Fecha DateTime   ,Ultima_Modificacion_Usuario varchar(50)   , PRIMARY KEY (Id_Superficie)) "
 
-            oCmd = Generic.Databases.Database("DBCentral").NewCommand()
+            oCmd = Generic.Databases.Database.Item("DBCentral").NewCommand()
             oCmd.CommandText = sQuery
-            Generic.Databases.Database("DBCentral").ExecuteQuery(oCmd)
+            Generic.Databases.Database.Item("DBCentral").ExecuteQuery(oCmd)
         Catch
         Finally
             oCmd = Nothing

@@ -32,7 +32,7 @@ Partial Class WizardColegiadoESS4
         'textBoxPorcentaje
         '
         Me.textBoxPorcentaje.AllowChangeColor = False
-        Me.textBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.View
+        Me.textBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.None
         Me.textBoxPorcentaje.DecimalNumber = 0
         Me.textBoxPorcentaje.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxPorcentaje.Location = New System.Drawing.Point(96, 70)

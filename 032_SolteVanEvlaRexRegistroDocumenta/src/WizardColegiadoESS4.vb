@@ -345,7 +345,7 @@ Public Class WizardColegiadoESS4
     ''' Evento para hacer que se seleccione un panel determinado
     ''' </summary>
     ''' <param name="panel">Objeto Panel que se hara activo en el Wizard</param>
-    Public Event GoToPanel(panel As Generic.UtilityForms.IWizardable) Implements Generic.UtilityForms.IWizardable.GoToPanel
+    Public Event GoToPanel(ByVal iPanel As Integer) Implements Generic.UtilityForms.IWizardable.GoToPanel
 
     ''' <summary>
     ''' Evento para cerrar el wizard
@@ -356,7 +356,7 @@ Public Class WizardColegiadoESS4
     ''' Evento para lanzar acciones
     ''' </summary>
     ''' <param name="actionName">Constante con el nombre de la acción</param>
-    Public Event LaunchMDIAccion(actionName As String) Implements Generic.UtilityForms.IWizardable.LaunchMDIAccion
+    Public Event LaunchMDIAccion() Implements Generic.UtilityForms.IWizardable.LaunchMDIAccion
 
 #End Region
 

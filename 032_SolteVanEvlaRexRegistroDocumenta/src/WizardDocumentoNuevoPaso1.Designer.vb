@@ -185,7 +185,7 @@ Partial Class WizardDocumentoNuevoPaso1
         ' 
         Me.WinComboBoxTiposAutorizacionMunicipal.AllowChangeColor = False
         Me.WinComboBoxTiposAutorizacionMunicipal.AutoComplete = False
-        Me.WinComboBoxTiposAutorizacionMunicipal.CurrentEditionMode = Gui.EditionModes.LoadingAndSaving
+        Me.WinComboBoxTiposAutorizacionMunicipal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboBoxTiposAutorizacionMunicipal.DisplayMember = Nothing
         Me.WinComboBoxTiposAutorizacionMunicipal.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxTiposAutorizacionMunicipal.Font = New System.Drawing.Font("Tahoma", 9.0F, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -223,7 +223,7 @@ Partial Class WizardDocumentoNuevoPaso1
         ' 
         Me.WinComboBoxTiposGruposTematicos.AllowChangeColor = False
         Me.WinComboBoxTiposGruposTematicos.AutoComplete = False
-        Me.WinComboBoxTiposGruposTematicos.CurrentEditionMode = Gui.EditionModes.LoadingAndSaving
+        Me.WinComboBoxTiposGruposTematicos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.WinComboBoxTiposGruposTematicos.DisplayMember = Nothing
         Me.WinComboBoxTiposGruposTematicos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.WinComboBoxTiposGruposTematicos.Font = New System.Drawing.Font("Tahoma", 9.0F, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))

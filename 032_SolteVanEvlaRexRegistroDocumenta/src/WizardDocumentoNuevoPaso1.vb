@@ -35,9 +35,9 @@ Public Class WizardDocumentoNuevoPaso1
     Public Event EnablePrevious() Implements IWizardable.EnablePrevious
     Public Event DisableFinish() Implements IWizardable.DisableFinish
     Public Event EnableFinish() Implements IWizardable.EnableFinish
-    Public Event GoToPanel(ByVal nPanel As Integer, ByVal nColor As System.Drawing.Color, ByVal hChoices As System.Collections.Hashtable) Implements IWizardable.GoToPanel
+    Public Event GoToPanel(ByVal iPanel As Integer) Implements IWizardable.GoToPanel
     Public Event CancelWizard() Implements IWizardable.CancelWizard
-    Public Event LaunchMDIAccion(ByVal hChoices As System.Collections.Hashtable) Implements IWizardable.LaunchMDIAccion
+    Public Event LaunchMDIAccion() Implements IWizardable.LaunchMDIAccion
 
     Private m_dSetTipos As DataSet
     Private m_dSetDatos As DataSet
@@ -103,7 +103,7 @@ Public Class WizardDocumentoNuevoPaso1
         labelGrupoRaiz1.ResourceKeyForText = "TextgruporaizObras"
         LabelGrupoRaiz2.ResourceKeyForText = "TextgruporaizPlaneamiento"
 
-        If Constantes.TORNERA Then
+        If ComponentesDeServidor.Constantes.TORNERA Then
             LabelGrupoRaiz3.ResourceKeyForText = "TextgruporaizOTrosTrabajos"
         Else
             LabelGrupoRaiz3.ResourceKeyForText = "TextgruporaizOTrasTramitaciones"
@@ -132,7 +132,7 @@ Public Class WizardDocumentoNuevoPaso1
 
     End Sub
 
-    Public Function ChangeVisibility(ByVal bVisible As Boolean) As Object
+    Public Function ChangeVisibility(ByVal bVisible As Boolean) As Object Implements IWizardable.ChangeVisibility
 
         Try
             If bVisible Then
@@ -194,7 +194,7 @@ Public Class WizardDocumentoNuevoPaso1
         End Try
     End Function
 
-    Public Function ComprobarDatos() As Boolean
+    Public Function ComprobarDatos() As Boolean Implements IWizardable.ComprobarDatos
         Dim bDatosCorrectos As Boolean = True
         Dim sTramitacion As String
         Dim oExpe As Expediente
@@ -224,13 +224,13 @@ Public Class WizardDocumentoNuevoPaso1
                 bDatosCorrectos = False
             End If
 
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 oExpe = New Expediente
                 For Each drow As DataRow In dtDocumentosNuevos.Rows
                     ' Because And does not short-circuit, ComprobarExisteComunicacionEncomenda
                     ' runs for every selected row, not only rows of title type 223.
                     If (drow("id_tipo_documento_titulo") = 223 And oExpe.ComprobarExisteComunicacionEncomenda(m_iIdExpediente) = 0) Then
-                        If Generic.Resources.ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Castellano Then
+                        If Generic.Resources.ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Spanish Then
                             WinMsgForm.ShowError("Debe existir Encargo de edificación")
                         Else
                             WinMsgForm.ShowError("Debe existir Encomenda de edificación")
@@ -245,7 +245,7 @@ Public Class WizardDocumentoNuevoPaso1
             ' returns False.
             If bDatosCorrectos And m_bModoComunicacionsoloEncomenda And Not m_bModoTrabajosyComunicacionEncomenda Then
                 sTramitacion = WinComboBoxTiposGruposTematicos.Text + " > " + WinComboBoxTiposAutorizacionMunicipal.Text
-                bDatosCorrectos = Utilidades.MensajeConfirmacionAsistenteNuevoTrabajo(CType(Me.m_iIdGrupoTematico, Constantes.tiposGrupostematicos), sTramitacion, dtDocumentosNuevos, Me.m_dSetTipos, False)
+                bDatosCorrectos = Utilidades.MensajeConfirmacionAsistenteNuevoTrabajo(CType(Me.m_iIdGrupoTematico, ComponentesDeServidor.Constantes.tiposGrupostematicos), sTramitacion, dtDocumentosNuevos, Me.m_dSetTipos, False)
             End If
 
 
@@ -381,7 +381,7 @@ Public Class WizardDocumentoNuevoPaso1
             Me.VNavPaneItemConstruccion.Text = ResourcesPool.GetString("Textgruporaizobras")
             Me.VNavPaneItemPlaneamiento.Text = ResourcesPool.GetString("textgruporaizplaneamiento")
             Me.VNavPaneItemPlaneamiento.Refresh()
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 Me.VNavPaneItemOutrosTrabajos.Text = ResourcesPool.GetString("textgruporaizotrostrabajos")
             Else
                 Me.VNavPaneItemOutrosTrabajos.Text = ResourcesPool.GetString("textgruporaizotrastramitaciones")
@@ -503,7 +503,7 @@ Public Class WizardDocumentoNuevoPaso1
 
                 If m_bModoComunicacionsoloEncomenda And grid.Visible Then
 
-                    Me.labelInfoModoEncomendaExclusiva.Visible = bDatosCorrectos And Constantes.TORNERA
+                    Me.labelInfoModoEncomendaExclusiva.Visible = bDatosCorrectos And ComponentesDeServidor.Constantes.TORNERA
                     Me.labelInfoModoEncomendaExclusiva.BringToFront()
 
                 End If
@@ -540,7 +540,7 @@ Public Class WizardDocumentoNuevoPaso1
                 CuerpoPanelesVisibilidad()
                 If m_bModoComunicacionsoloEncomenda And grid.Visible Then
 
-                    Me.labelInfoModoEncomendaExclusiva.Visible = bDatosCorrectos And Constantes.TORNERA
+                    Me.labelInfoModoEncomendaExclusiva.Visible = bDatosCorrectos And ComponentesDeServidor.Constantes.TORNERA
                     Me.labelInfoModoEncomendaExclusiva.BringToFront()
 
                 End If
@@ -645,7 +645,7 @@ Public Class WizardDocumentoNuevoPaso1
             ' bDatosCorrectos is always True here, so the label's visibility follows
             ' TORNERA alone.
             If m_bModoComunicacionsoloEncomenda AndAlso Not WinComboBoxTiposAutorizacionMunicipal.Visible And Not Me.WinComboBoxTiposGruposTematicos.SelectedValue Is Nothing Then
-                Me.labelInfoModoEncomendaExclusiva.Visible = bDatosCorrectos And Constantes.TORNERA
+                Me.labelInfoModoEncomendaExclusiva.Visible = bDatosCorrectos And ComponentesDeServidor.Constantes.TORNERA
             End If
 
         Catch exLogged As LogSavedException
@@ -775,7 +775,7 @@ Public Class WizardDocumentoNuevoPaso1
 
             Me.VNavPaneItemConstruccion.HeaderText = ResourcesPool.GetString("Textgruporaizobras")
             Me.VNavPaneItemPlaneamiento.HeaderText = ResourcesPool.GetString("textgruporaizplaneamiento")
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 Me.VNavPaneItemOutrosTrabajos.HeaderText = ResourcesPool.GetString("textgruporaizotrostrabajos")
             Else
                 Me.VNavPaneItemOutrosTrabajos.HeaderText = ResourcesPool.GetString("textgruporaizotrastramitaciones")
@@ -865,7 +865,7 @@ Public Class WizardDocumentoNuevoPaso1
             End If
 
             ' Outside TORNERA both explanatory labels stay hidden, whatever the mode.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 labelInfoModoEncomendaExclusiva.Visible = False
                 labelTipoGrupo.Visible = False
             End If
@@ -915,7 +915,7 @@ Public Class WizardDocumentoNuevoPaso1
                 CargarGrid()
 
                 If m_bModoComunicacionsoloEncomenda Then
-                    Me.labelInfoModoEncomendaExclusiva.Visible = bDatosCorrectos And Constantes.TORNERA
+                    Me.labelInfoModoEncomendaExclusiva.Visible = bDatosCorrectos And ComponentesDeServidor.Constantes.TORNERA
                     Me.labelInfoModoEncomendaExclusiva.BringToFront()
                 End If
             Else
@@ -967,7 +967,7 @@ Public Class WizardDocumentoNuevoPaso1
     ''' <summary>
     ''' The picture is set and its resource key is returned. Ids 1, 2 and any unknown id share the
     ''' construction image, and 4 and 5 share the urbanism image. Keep this in step with the
-    ''' overload that takes Constantes.tiposGrupostematicos.
+    ''' overload that takes ComponentesDeServidor.Constantes.tiposGrupostematicos.
     ''' </summary>
     Private Function CargarImagenSegunGrupoTematico() As String
         Dim sImagen As String
@@ -1064,7 +1064,7 @@ Public Class WizardDocumentoNuevoPaso1
                 ' Disabling the cell keeps the tick that CargarGrid sets on row 1 from being
                 ' removed.
                 If e.RowIndex = 1 AndAlso e.ColIndex = 14 Then
-                    If e.RowIndex = 1 And Constantes.TORNERA And Not grid.Item(e.RowIndex, 1).Text = "" AndAlso CDbl(grid.Item(e.RowIndex, 1).Text) = 219 Then
+                    If e.RowIndex = 1 And ComponentesDeServidor.Constantes.TORNERA And Not grid.Item(e.RowIndex, 1).Text = "" AndAlso CDbl(grid.Item(e.RowIndex, 1).Text) = 219 Then
                         e.Style.Enabled = False
                     End If
                 End If
@@ -1072,7 +1072,7 @@ Public Class WizardDocumentoNuevoPaso1
 
             If Not m_bModoTrabajosyComunicacionEncomenda And Not m_bModoComunicacionsoloEncomenda Then
                 If e.RowIndex = 1 AndAlso e.ColIndex = 14 Then
-                    If e.RowIndex = 1 And Constantes.TORNERA And Not grid.Item(e.RowIndex, 1).Text = "" AndAlso CDbl(grid.Item(e.RowIndex, 1).Text) = 219 Then
+                    If e.RowIndex = 1 And ComponentesDeServidor.Constantes.TORNERA And Not grid.Item(e.RowIndex, 1).Text = "" AndAlso CDbl(grid.Item(e.RowIndex, 1).Text) = 219 Then
                         e.Style.Enabled = False
                     End If
                 End If
@@ -1151,15 +1151,15 @@ Public Class WizardDocumentoNuevoPaso1
                 ' with neither flag gets "-" and no Tramite value from this block.
                 If dTableAux.Rows(iIndiceDoc)("visado_obrigatorio") = 1 Then
                     dTableAux.Rows(iIndiceDoc)("obligatorio") = "visado"
-                    dTableAux.Rows(iIndiceDoc)("tramite") = Constantes.tiposTramite.Visado
+                    dTableAux.Rows(iIndiceDoc)("tramite") = ComponentesDeServidor.Constantes.tiposTramite.Visado
                 ElseIf dTableAux.Rows(iIndiceDoc)("rexistro_obrigatorio") = 1 Then
-                    If Generic.Resources.ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Castellano Then
+                    If Generic.Resources.ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Spanish Then
                         dTableAux.Rows(iIndiceDoc)("obligatorio") = "registro"
                     Else
                         dTableAux.Rows(iIndiceDoc)("obligatorio") = "rexistro"
 
                     End If
-                    dTableAux.Rows(iIndiceDoc)("tramite") = Constantes.tiposTramite.Registro
+                    dTableAux.Rows(iIndiceDoc)("tramite") = ComponentesDeServidor.Constantes.tiposTramite.Registro
                 Else
                     dTableAux.Rows(iIndiceDoc)("obligatorio") = "-"
                 End If
@@ -1169,13 +1169,13 @@ Public Class WizardDocumentoNuevoPaso1
                 If (dTableAux.Rows(iIndiceDoc)("comvisado") Is DBNull.Value) Then
                     dTableAux.Rows(iIndiceDoc)("comvisado") = "-"
                     If Not (dTableAux.Rows(iIndiceDoc)("comrexistro") Is DBNull.Value) Then
-                        dTableAux.Rows(iIndiceDoc)("tramite") = Constantes.tiposTramite.Registro
+                        dTableAux.Rows(iIndiceDoc)("tramite") = ComponentesDeServidor.Constantes.tiposTramite.Registro
                     End If
                 End If
                 If (dTableAux.Rows(iIndiceDoc)("comrexistro") Is DBNull.Value) Then
                     dTableAux.Rows(iIndiceDoc)("comrexistro") = "-"
                     If Not (dTableAux.Rows(iIndiceDoc)("comvisado") Is DBNull.Value) Then
-                        dTableAux.Rows(iIndiceDoc)("tramite") = Constantes.tiposTramite.Visado
+                        dTableAux.Rows(iIndiceDoc)("tramite") = ComponentesDeServidor.Constantes.tiposTramite.Visado
                     End If
                 End If
                 ' STR in the query pads numbers with leading spaces, so the value is trimmed
@@ -1282,10 +1282,10 @@ Public Class WizardDocumentoNuevoPaso1
                 For i = 0 To 11
                     .binder.InternalColumns(i).StyleInfo.Clickable = True
                     .binder.InternalColumns(i).StyleInfo.ReadOnly = True
-                    .SetColumnCellType(i, Gui.Forms.WinDataGrid.CellTypes.Link)
+                    .SetColumnCellType(i, Gui.Forms.WinDataGrid.CellTypes.[Static])
                 Next
-                .SetColumnCellType(12, Gui.Forms.WinDataGrid.CellTypes.Combo)
-                .SetColumnCellType(13, Gui.Forms.WinDataGrid.CellTypes.Calendar)
+                .SetColumnCellType(12, Gui.Forms.WinDataGrid.CellTypes.ComboBox)
+                .SetColumnCellType(13, Gui.Forms.WinDataGrid.CellTypes.MonthCalendar)
                 .Refresh()
                 'obliga enviar
                 If m_bModoComunicacionsoloEncomenda Or m_bModoTrabajosyComunicacionEncomenda Then
@@ -1357,7 +1357,7 @@ Public Class WizardDocumentoNuevoPaso1
     ''' <summary>
     ''' The function returns 0 when the group has no root row in Tipos_Wizard_Grupos_Raiz_Tematicos.
     ''' </summary>
-    Private Function ComprobarGrupoRaiz() As Constantes.tiposGruposRaiz
+    Private Function ComprobarGrupoRaiz() As ComponentesDeServidor.Constantes.tiposGruposRaiz
         Dim oRows() As DataRow
         Dim iRaiz As Byte
         Try
@@ -1367,7 +1367,7 @@ Public Class WizardDocumentoNuevoPaso1
                 iRaiz = oRows(0)("id_tipo_grupo_raiz")
             End If
 
-            Return CType(iRaiz, Constantes.tiposGruposRaiz)
+            Return CType(iRaiz, ComponentesDeServidor.Constantes.tiposGruposRaiz)
 
         Catch exLogged As LogSavedException
             Throw exLogged
@@ -1398,7 +1398,7 @@ Public Class WizardDocumentoNuevoPaso1
                 ElseIf m_iIdGrupoRaiz = 3 Then
                     LabelGrupoRaiz2.Text = " " + m_dSetTipos.Tables("Tipos_Wizard_Grupos_Raiz").Select("Tipos_Wizard_Grupos_Raiz.id_tipo_grupo_raiz=1")(0).Item("Nombre").ToString().ToUpper
                     LabelGrupoRaiz3.Text = " " + m_dSetTipos.Tables("Tipos_Wizard_Grupos_Raiz").Select("Tipos_Wizard_Grupos_Raiz.id_tipo_grupo_raiz=2")(0).Item("Nombre").ToString().ToUpper
-                    If Not Constantes.TORNERA Then
+                    If Not ComponentesDeServidor.Constantes.TORNERA Then
                         labelGrupoRaiz1.Text = ResourcesPool.GetString("textgruporaizotrastramitaciones")
                     End If
                 End If
@@ -1470,7 +1470,7 @@ Public Class WizardDocumentoNuevoPaso1
 
 
                 If m_bModoComunicacionsoloEncomenda And grid.Visible Then
-                    Me.labelInfoModoEncomendaExclusiva.Visible = bDatosCorrectos And Constantes.TORNERA
+                    Me.labelInfoModoEncomendaExclusiva.Visible = bDatosCorrectos And ComponentesDeServidor.Constantes.TORNERA
                     Me.labelInfoModoEncomendaExclusiva.BringToFront()
                 End If
             End If
@@ -1577,7 +1577,7 @@ Public Class WizardDocumentoNuevoPaso1
             ' Outside TORNERA, only documents marked siempre_activo_gestion are offered,
             ' and title type 219 is left out. Otherwise, documents with a fecha_final are left
             ' out.
-            If Not Constantes.TORNERA Then
+            If Not ComponentesDeServidor.Constantes.TORNERA Then
                 oSB.Append(" And siempre_activo_gestion=1 And TIPOS_Documentos_Titulos.Id_Tipo_Documento_Titulo<> " & 219)
             Else
                 oSB.Append(" And Tipos_documentos_titulos.fecha_final Is Null ") ' Se excluye los documentos con fecha final
@@ -1637,7 +1637,7 @@ Public Class WizardDocumentoNuevoPaso1
         Dim frInfo As FormInformacion
         Dim sMensaje As String
         Try
-            If ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Gallego Then ' 15/04/2013
+            If ResourcesPool.ActualLanguage = Generic.Resources.LanguagesClass.Languages.Galician Then ' 15/04/2013
                 If Not Me.WinComboBoxTiposAutorizacionMunicipal.SelectedValue Is Nothing AndAlso Me.WinComboBoxTiposAutorizacionMunicipal.SelectedValue > 0 Then ' 23/01/2013
                     sMensaje = "Estás nun expediente de " + Me.WinComboBoxTiposGruposTematicos.Text + " para unha " + Me.WinComboBoxTiposAutorizacionMunicipal.Text + ". Para cambiar o tipo de expediente ou o tipo de trámite municipal debes enviar una Comunicación de Encomenda ao Colexio "
                 Else
@@ -1713,7 +1713,7 @@ Public Class WizardDocumentoNuevoPaso1
                 frInfo.ShowCancel = False
                 frInfo.ShowCheck = False
                 frInfo.Height = 500
-                frInfo.IconImage = CargarImagenSegunGrupoTematico(CType(Me.m_iIdGrupoTematico, Constantes.tiposGrupostematicos))
+                frInfo.IconImage = CargarImagenSegunGrupoTematico(CType(Me.m_iIdGrupoTematico, ComponentesDeServidor.Constantes.tiposGrupostematicos))
                 frInfo.ColorLabel = Color.Black
                 frInfo.ShowDialog()
             End If
@@ -1725,22 +1725,22 @@ Public Class WizardDocumentoNuevoPaso1
             Throw New LogSavedException
         End Try
     End Sub
-    Private Function CargarImagenSegunGrupoTematico(ByVal iIdGrupoTematico As Constantes.tiposGrupostematicos) As String
+    Private Function CargarImagenSegunGrupoTematico(ByVal iIdGrupoTematico As ComponentesDeServidor.Constantes.tiposGrupostematicos) As String
         Dim sImagen As String
 
         Try
             Select Case iIdGrupoTematico ' 26/04/2013
-                Case Constantes.tiposGrupostematicos.Construccion
+                Case ComponentesDeServidor.Constantes.tiposGrupostematicos.Construccion
                     sImagen = "imgasistenteconstruccion"
-                Case Constantes.tiposGrupostematicos.Demolicion
+                Case ComponentesDeServidor.Constantes.tiposGrupostematicos.Demoliciones
                     sImagen = "imgAsistenteDemolicion"
-                Case Constantes.tiposGrupostematicos.MovimientoTierra
+                Case ComponentesDeServidor.Constantes.tiposGrupostematicos.Urbanizacion
                     sImagen = "imgasistenteconstruccion"
-                Case Constantes.tiposGrupostematicos.Otrostrabajos
+                Case ComponentesDeServidor.Constantes.tiposGrupostematicos.Otrostrabajos
                     sImagen = "imgAsistenteotrostrabajos"
-                Case Constantes.tiposGrupostematicos.Planeamiento
+                Case ComponentesDeServidor.Constantes.tiposGrupostematicos.Planeamiento
                     sImagen = "imgAsistenteurbanismo"
-                Case Constantes.tiposGrupostematicos.PlanParcial
+                Case ComponentesDeServidor.Constantes.tiposGrupostematicos.Planeamiento
                     sImagen = "imgAsistenteurbanismo"
                 Case Else
                     sImagen = "imgasistenteconstruccion"

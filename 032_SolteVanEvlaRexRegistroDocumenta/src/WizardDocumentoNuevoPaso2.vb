@@ -242,7 +242,7 @@ Partial Public Class WizardDocumentoNuevoPaso2
     Public Event EnablePrevious() Implements Generic.UtilityForms.IWizardable.EnablePrevious
     Public Event DisableFinish() Implements Generic.UtilityForms.IWizardable.DisableFinish
     Public Event EnableFinish() Implements Generic.UtilityForms.IWizardable.EnableFinish
-    Public Event GoToPanel() Implements Generic.UtilityForms.IWizardable.GoToPanel         ' Ir a panel concreto
+    Public Event GoToPanel(ByVal iPanel As Integer) Implements Generic.UtilityForms.IWizardable.GoToPanel         ' Ir a panel concreto
     Public Event CancelWizard() Implements Generic.UtilityForms.IWizardable.CancelWizard   ' Permite cerrar el Wizard
     Public Event LaunchMDIAccion() Implements Generic.UtilityForms.IWizardable.LaunchMDIAccion ' Permite acceder al sistema tras cerrar la ventana
 
@@ -318,7 +318,7 @@ Partial Public Class WizardDocumentoNuevoPaso2
     ''' accepted. It may add Requerido_Administracion to m_dTableDocumentos, and it can empty
     ''' the colegiados table.
     ''' </summary>
-    Public Function ComprobarDatos() As Boolean
+    Public Function ComprobarDatos() As Boolean Implements Generic.UtilityForms.IWizardable.ComprobarDatos
         Dim oRow As DataRow
         Dim ibucle As Integer
         Dim bContinuar As Boolean = True
@@ -349,7 +349,7 @@ Partial Public Class WizardDocumentoNuevoPaso2
                 ' row.
                 If m_dTableDocumentos.Rows(ibucle)(8) = "1" Then
                     If Not m_dTableDocumentos.Rows(ibucle)(PRESUPUESTO_VERIFICADO_OK_INDEX) Is System.DBNull.Value Then
-                        If (m_dTableDocumentos.Rows(ibucle)(PRESUPUESTO_VERIFICADO_OK_INDEX) <> tiposTramite.tt_VisadoObligatorio) Then
+                        If (m_dTableDocumentos.Rows(ibucle)(PRESUPUESTO_VERIFICADO_OK_INDEX) <> tiposTramite.Visado) Then
                             WinMsgForm.ShowError("Para" & m_dTableDocumentos.Rows(ibucle)(4).ToString & " " & ResourcesPool.GetString("TextTramiteObligatorio") & " " & m_dTableDocumentos.Rows(ibucle)(5).ToString)
                             grid.CurrentCell.MoveTo(ibucle + 1, CARPETA_TORTAFEN)
                             bContinuar = False
@@ -360,7 +360,7 @@ Partial Public Class WizardDocumentoNuevoPaso2
 
                 If m_dTableDocumentos.Rows(ibucle)(9) = "1" Then
                     If Not m_dTableDocumentos.Rows(ibucle)(PRESUPUESTO_VERIFICADO_OK_INDEX) Is System.DBNull.Value Then
-                        If (m_dTableDocumentos.Rows(ibucle)(PRESUPUESTO_VERIFICADO_OK_INDEX) <> tiposTramite.tt_RegistroObligatorio) Then
+                        If (m_dTableDocumentos.Rows(ibucle)(PRESUPUESTO_VERIFICADO_OK_INDEX) <> tiposTramite.Registro) Then
                             WinMsgForm.ShowError("Para" & m_dTableDocumentos.Rows(ibucle)(4).ToString & " " & ResourcesPool.GetString("TextTramiteObligatorio") & " " & m_dTableDocumentos.Rows(ibucle)(5).ToString)
                             grid.CurrentCell.MoveTo(ibucle + 1, CARPETA_TORTAFEN)
                             bContinuar = False
@@ -376,7 +376,7 @@ Partial Public Class WizardDocumentoNuevoPaso2
                     (m_dTableDocumentos.Rows(ibucle)(7) Is System.DBNull.Value OrElse _
                     (m_dTableDocumentos.Rows(ibucle)(7) = "-" AndAlso _
                     (Not m_dTableDocumentos.Rows(ibucle)(PRESUPUESTO_VERIFICADO_OK_INDEX) Is System.DBNull.Value) AndAlso _
-                    (m_dTableDocumentos.Rows(ibucle)(PRESUPUESTO_VERIFICADO_OK_INDEX) = tiposTramite.tt_RegistroObligatorio))) Then
+                    (m_dTableDocumentos.Rows(ibucle)(PRESUPUESTO_VERIFICADO_OK_INDEX) = tiposTramite.Registro))) Then
 
                     WinMsgForm.ShowError("Trámite de " & ResourcesPool.GetString("TextRegistro").ToLower & " " & ResourcesPool.GetString("TextNo").ToLower & " habilitado para" & m_dTableDocumentos.Rows(ibucle)(4).ToString)
                     grid.CurrentCell.MoveTo(ibucle + 1, CARPETA_TORTAFEN)
@@ -387,7 +387,7 @@ Partial Public Class WizardDocumentoNuevoPaso2
                     (m_dTableDocumentos.Rows(ibucle)(6) Is System.DBNull.Value OrElse _
                     (m_dTableDocumentos.Rows(ibucle)(6) = "-" AndAlso _
                     (Not m_dTableDocumentos.Rows(ibucle)(PRESUPUESTO_VERIFICADO_OK_INDEX) Is System.DBNull.Value) AndAlso _
-                    (m_dTableDocumentos.Rows(ibucle)(PRESUPUESTO_VERIFICADO_OK_INDEX) = tiposTramite.tt_VisadoObligatorio))) Then
+                    (m_dTableDocumentos.Rows(ibucle)(PRESUPUESTO_VERIFICADO_OK_INDEX) = tiposTramite.Visado))) Then
 
 
                     WinMsgForm.ShowError("Trámite de visado " & ResourcesPool.GetString("TextNo").ToLower & " habilitado para" & m_dTableDocumentos.Rows(ibucle)(4).ToString)
@@ -625,7 +625,7 @@ Partial Public Class WizardDocumentoNuevoPaso2
                     m_iIdDocumentoSeleccionadoModificar = -1    'Inicializamos 
                     m_iIdTituloCambiar = CType(hChoices("DOCUMENTONUEVOIDTITULOACAMBIAR"), Integer)
 
-                    If hChoices("DOCUMENTONUEVOIDTIPOTRAMITEMUNICIPAL") <> tiposAutorizacionMunicipal.sinIdentificar Then
+                    If hChoices("DOCUMENTONUEVOIDTIPOTRAMITEMUNICIPAL") <> tiposAutorizacionMunicipal.indistinta Then
                         WinLabelTramite.Text = hChoices("DOCUMENTONUEVOTIPOGRUPOTEMATICO") & " > " & hChoices("DOCUMENTONUEVOTIPOTRAMITEMUNICIPAL")
                     Else
                         WinLabelTramite.Text = hChoices("DOCUMENTONUEVOTIPOGRUPOTEMATICO")
@@ -1106,6 +1106,57 @@ Partial Public Class WizardDocumentoNuevoPaso2
             For Each ctrlPadre In ctrlsAEliminar
                 Me.Controls.Remove(ctrlPadre)
             Next
+        Catch exc As LogSavedException
+            Throw exc
+        Catch ex As Exception
+            Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            Throw New LogSavedException
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Draws in treeCarpetas the folders of the title type selected in the grid: the documentation of its
+    ''' current documentary groups (Tipos_Documentos_Grupos_Documentales without fecha_final), in Orden,
+    ''' each under its parent documentation, with the name, colour and font each folder asks for; then the
+    ''' note of the colours used. The loading circle covers the tree while it is built.
+    ''' </summary>
+    Private Sub GenerarArbol()
+        Dim oColoresUsados As New ArrayList
+        Dim oNodos As New Dictionary(Of Integer, WinControls.ListView.TreeListNode)
+        Dim tNode As WinControls.ListView.TreeListNode
+        Dim iIdGrupo As Integer
+        Dim iIdDocumentacion As Integer
+        Dim iIdPadre As Integer
+
+        Try
+            MuestraLoading()
+            treeCarpetas.Nodes.Clear()
+
+            For Each dGrupo As DataRow In m_dSetTipos.Tables("Tipos_Documentos_Grupos_Documentales").Select("fecha_final is null and id_tipo_documento=" & m_iIdTipoDocumentoTituloSeleccionado)
+                iIdGrupo = CInt(dGrupo("Id_Grupo_Documental"))
+                For Each dDoc As DataRow In m_dSetTipos.Tables("TIPOS_Grupos_documentales_Documentacion").Select("Id_Grupo_Documental=" & iIdGrupo, "Orden")
+                    iIdDocumentacion = CInt(dDoc("Id_Documentacion"))
+                    tNode = New WinControls.ListView.TreeListNode(DameNombreDocumentacion(iIdDocumentacion, iIdGrupo, CByte(ResourcesPool.ActualLanguage)))
+                    tNode.Tag = iIdDocumentacion
+                    tNode.ForeColor = GetColorDeDocumentacionCarpeta(tNode, iIdDocumentacion, iIdGrupo, oColoresUsados)
+
+                    iIdPadre = 0
+                    If dDoc.Table.Columns.Contains("Id_Documentacion_Padre") AndAlso Not dDoc("Id_Documentacion_Padre") Is DBNull.Value Then
+                        iIdPadre = CInt(dDoc("Id_Documentacion_Padre"))
+                    End If
+                    If iIdPadre <> 0 AndAlso oNodos.ContainsKey(iIdPadre) Then
+                        oNodos(iIdPadre).Nodes.Add(tNode)
+                    Else
+                        treeCarpetas.Nodes.Add(tNode)
+                    End If
+                    oNodos(iIdDocumentacion) = tNode
+                Next
+            Next
+
+            EliminarLabelNota()
+            CrearLabelNota(oColoresUsados, New List(Of KeyValuePair(Of String, String)), False)
+            OcultaLoading()
+
         Catch exc As LogSavedException
             Throw exc
         Catch ex As Exception
@@ -1635,16 +1686,16 @@ Partial Public Class WizardDocumentoNuevoPaso2
                 For iColumn = 0 To 11
                     .Binder.InternalColumns(iColumn).StyleInfo.Clickable = False
                     .Binder.InternalColumns(iColumn).StyleInfo.ReadOnly = True
-                    .SetColumnCellType(iColumn, WinDataGrid.CellTypes.AlwaysNormal)
+                    .SetColumnCellType(iColumn, WinDataGrid.CellTypes.TextBox)
                 Next iColumn
 
-                .SetColumnCellType(PRESUPUESTO_VERIFICADO_OK_INDEX, WinDataGrid.CellTypes.AlwaysCombo)
-                .SetColumnCellType(CARPETA_TORTAFEN, WinDataGrid.CellTypes.ToggleButton)
-                .SetColumnCellType(CARPETA_TORTAFEN, WinDataGrid.CellTypes.Icon)
-                .SetColumnCellType(ICONO_VACIO, WinDataGrid.CellTypes.ToggleButton)
+                .SetColumnCellType(PRESUPUESTO_VERIFICADO_OK_INDEX, WinDataGrid.CellTypes.ComboBox)
+                .SetColumnCellType(CARPETA_TORTAFEN, WinDataGrid.CellTypes.PushButton)
+                .SetColumnCellType(CARPETA_TORTAFEN, WinDataGrid.CellTypes.[Static])
+                .SetColumnCellType(ICONO_VACIO, WinDataGrid.CellTypes.PushButton)
                 'NEW COLUMNS
-                .SetColumnCellType(15, WinDataGrid.CellTypes.ToggleButton)
-                .SetColumnCellType(16, WinDataGrid.CellTypes.ToggleButton)
+                .SetColumnCellType(15, WinDataGrid.CellTypes.PushButton)
+                .SetColumnCellType(16, WinDataGrid.CellTypes.PushButton)
 
                 ' Visible columns are grid column 3 (group), 5 (document), 13 (processing
                 ' type) and the toggles 15 to 17. The others are hidden or zero-width but are
@@ -1941,17 +1992,17 @@ Partial Public Class WizardDocumentoNuevoPaso2
             Dim turi As String
             Select Case iIdGrupoTematico
 
-                Case tiposGrupostematicos.tg_ConstruccionOEdificacion
+                Case tiposGrupostematicos.Construccion
                     turi = "imgasistenteconstruccion"
-                Case tiposGrupostematicos.tg_demolicion
+                Case tiposGrupostematicos.Demoliciones
                     turi = "imgAsistenteDemolicion"
-                Case tiposGrupostematicos.tg_obrasUrbanización
+                Case tiposGrupostematicos.Urbanizacion
                     turi = "imgasistenteconstruccion"
-                Case tiposGrupostematicos.tg_otrotipodetrabajos
+                Case tiposGrupostematicos.OtrosTrabajos
                     turi = "imgAsistenteotrostrabajos"
-                Case tiposGrupostematicos.tg_planeamientoUrbanistico
+                Case tiposGrupostematicos.Planeamiento
                     turi = "imgAsistenteurbanismo"
-                Case tiposGrupostematicos.tg_proyecto
+                Case tiposGrupostematicos.Construccion
                     turi = "imgAsistenteurbanismo"
                 Case Else
                     turi = "imgasistenteconstruccion"
@@ -2000,22 +2051,22 @@ Partial Public Class WizardDocumentoNuevoPaso2
             Dim turi As String
 
             Select Case m_iIdGrupoTematico
-                Case tiposGrupostematicos.tg_ConstruccionOEdificacion
+                Case tiposGrupostematicos.Construccion
                     WinPictureFase.Image = ResourcesPool.GetBitmap("imgasistenteconstruccion")
                     turi = "imgasistenteconstruccion"
-                Case tiposGrupostematicos.tg_demolicion
+                Case tiposGrupostematicos.Demoliciones
                     WinPictureFase.Image = ResourcesPool.GetBitmap("imgAsistenteDemolicion")
                     turi = "imgAsistenteDemolicion"
-                Case tiposGrupostematicos.tg_obrasUrbanización
+                Case tiposGrupostematicos.Urbanizacion
                     WinPictureFase.Image = ResourcesPool.GetBitmap("imgasistenteconstruccion")
                     turi = "imgasistenteconstruccion"
-                Case tiposGrupostematicos.tg_otrotipodetrabajos
+                Case tiposGrupostematicos.OtrosTrabajos
                     WinPictureFase.Image = ResourcesPool.GetBitmap("imgAsistenteotrostrabajos")
                     turi = "imgAsistenteotrostrabajos"
-                Case tiposGrupostematicos.tg_planeamientoUrbanistico
+                Case tiposGrupostematicos.Planeamiento
                     WinPictureFase.Image = ResourcesPool.GetBitmap("imgAsistenteurbanismo")
                     turi = "imgAsistenteurbanismo"
-                Case tiposGrupostematicos.tg_proyecto
+                Case tiposGrupostematicos.Construccion
                     WinPictureFase.Image = ResourcesPool.GetBitmap("imgAsistenteurbanismo")
                     turi = "imgAsistenteurbanismo"
                 Case Else

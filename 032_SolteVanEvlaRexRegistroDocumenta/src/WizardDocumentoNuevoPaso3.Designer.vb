@@ -64,7 +64,7 @@ Partial Class WizardDocumentoNuevoPaso3
         '
         'UcColegiadosDocumentoAsistente
         '
-        Me.UcColegiadosDocumentoAsistente.DisplayMode = Gui.DisplayModes.Read
+        Me.UcColegiadosDocumentoAsistente.DisplayMode = Gui.DisplayModes.View
         Me.UcColegiadosDocumentoAsistente.dTableColegiados = Nothing
         Me.UcColegiadosDocumentoAsistente.IdDocumento = 0
         Me.UcColegiadosDocumentoAsistente.IdExpediente = 0

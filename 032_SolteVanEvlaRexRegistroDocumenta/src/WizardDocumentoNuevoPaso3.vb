@@ -26,7 +26,7 @@ Public Class WizardDocumentoNuevoPaso3
     Public Event EnableFinish() Implements IWizardable.EnableFinish
     Public Event GoToPanel(ByVal iPanel As Integer) Implements IWizardable.GoToPanel
     Public Event CancelWizard() Implements IWizardable.CancelWizard
-    Public Event LaunchMDIAccion(ByVal sAccion As String, ByVal hInitForm As System.Collections.Hashtable) Implements IWizardable.LaunchMDIAccion
+    Public Event LaunchMDIAccion() Implements IWizardable.LaunchMDIAccion
 
 #End Region
 
@@ -216,11 +216,11 @@ Public Class WizardDocumentoNuevoPaso3
             Me.UcColegiadosDocumentoAsistente.IdTipoAutorizacionMunicipal = hChoices("DOCUMENTONUEVOIDTIPOTRAMITEMUNICIPAL")
             Me.UcColegiadosDocumentoAsistente.IdTipoFase = hChoices("DOCUMENTONUEVOIDTIPOFASE")
 
-            Me.UcColegiadosDocumentoAsistente.MostrarColegiados(m_dSetDatos.Tables("Colegiados"), Gui.DisplayModes.Read Or Gui.DisplayModes.Delete)
+            Me.UcColegiadosDocumentoAsistente.MostrarColegiados(m_dSetDatos.Tables("Colegiados"), Gui.DisplayModes.View Or Gui.DisplayModes.Edit)
 
             ' The label shows "group > procedure" only when a municipal procedure type was chosen,
             ' and just the group otherwise.
-            If hChoices("DOCUMENTONUEVOIDTIPOTRAMITEMUNICIPAL") <> tiposAutorizacionMunicipal.Ninguno Then
+            If hChoices("DOCUMENTONUEVOIDTIPOTRAMITEMUNICIPAL") <> tiposAutorizacionMunicipal.indistinta Then
                 WinLabelTramite.Text = hChoices("DOCUMENTONUEVOTIPOGRUPOTEMATICO") & " > " & hChoices("DOCUMENTONUEVOTIPOTRAMITEMUNICIPAL")
             Else
                 WinLabelTramite.Text = hChoices("DOCUMENTONUEVOTIPOGRUPOTEMATICO")

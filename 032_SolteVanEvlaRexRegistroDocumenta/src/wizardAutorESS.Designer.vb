@@ -66,7 +66,7 @@ Partial Class wizardAutorESS
         '
         Me.comboTipoAutor.AllowChangeColor = False
         Me.comboTipoAutor.AutoComplete = False
-        Me.comboTipoAutor.CurrentEditionMode = Gui.EditionModes.Search
+        Me.comboTipoAutor.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboTipoAutor.DisplayMember = Nothing
         Me.comboTipoAutor.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboTipoAutor.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -80,7 +80,7 @@ Partial Class wizardAutorESS
         'textNombreAutor
         '
         Me.textNombreAutor.AllowChangeColor = False
-        Me.textNombreAutor.CurrentEditionMode = Gui.EditionModes.Modify
+        Me.textNombreAutor.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textNombreAutor.DecimalNumber = 0.0R
         Me.textNombreAutor.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textNombreAutor.Location = New System.Drawing.Point(120, 32)

@@ -24,7 +24,7 @@ Partial Public Class wizardAutorESS
     Private dSetTipos As DataSet
 #End Region
 
-    Public Event LaunchMDIAccion(ByVal accion As System.Enum) Implements IWizardable.LaunchMDIAccion
+    Public Event LaunchMDIAccion() Implements IWizardable.LaunchMDIAccion
     Public Event CancelWizard() Implements IWizardable.CancelWizard
 
 
@@ -92,7 +92,7 @@ Partial Public Class wizardAutorESS
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Function
-    Public Function ComprobarDatos() As Boolean
+    Public Function ComprobarDatos() As Boolean Implements IWizardable.ComprobarDatos
         Try
             Return True
         Catch ex As LogSavedException
@@ -139,7 +139,7 @@ Partial Public Class wizardAutorESS
     Public Event EnablePrevious() Implements IWizardable.EnablePrevious
     Public Event DisableFinish() Implements IWizardable.DisableFinish
     Public Event EnableFinish() Implements IWizardable.EnableFinish
-    Public Event GoToPanel(ByVal controlToShow As System.Windows.Forms.Control) Implements IWizardable.GoToPanel
+    Public Event GoToPanel(ByVal iPanel As Integer) Implements IWizardable.GoToPanel
 
 
     ''' <summary>

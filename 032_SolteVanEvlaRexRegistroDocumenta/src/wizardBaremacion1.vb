@@ -45,8 +45,8 @@ Public Class wizardBaremacion1
 
 #Region " Eventos de la Wizard"
 
-    Public Event LaunchMDIAccion(ByVal strNombreAccion As String, ByVal hValores As System.Collections.Hashtable) Implements IWizardable.LaunchMDIAccion
-    Public Event CancelWizard() Implements IWizardable.CancelWizard
+    Public Event LaunchMDIAccion() Implements Generic.UtilityForms.IWizardable.LaunchMDIAccion
+    Public Event CancelWizard() Implements Generic.UtilityForms.IWizardable.CancelWizard
 #End Region
 
     ''' <summary>
@@ -389,7 +389,7 @@ Public Class wizardBaremacion1
     '-----------------------------------------------------------------------------
     ' Ref. interfaz       : Generic.UtilityForms.IWizardable.GoToPanel
     '-----------------------------------------------------------------------------
-    Public Event GoToPanel(ByVal [module] As Generic.UtilityForms.IWizardable) Implements Generic.UtilityForms.IWizardable.GoToPanel
+    Public Event GoToPanel(ByVal iPanel As Integer) Implements Generic.UtilityForms.IWizardable.GoToPanel
 #End Region
 
 #Region " Funciones "
@@ -401,7 +401,7 @@ Public Class wizardBaremacion1
         Try
             ' Realizamos el cambio en el sistema de edicion
             Me.SuspendLayout()
-            textboxDocumentoCodigo.ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            textboxDocumentoCodigo.ChangeDisplayMode(Gui.DisplayModes.Edit)
             Me.ResumeLayout()
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
@@ -414,7 +414,7 @@ Public Class wizardBaremacion1
     Private Sub ModoConsulta()
         Try
             Me.SuspendLayout()
-            ChangeDisplayMode(Gui.DisplayModes.EditionMode)
+            ChangeDisplayMode(Gui.DisplayModes.Edit)
             Me.ResumeLayout()
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)

@@ -3,10 +3,10 @@ Partial Class wizardColegiadoESS2
 
     Friend WithEvents labelDescripcionPaso As Gui.Forms.WinLabel
 
-    Friend WithEvents controlBusqueda As SolteVan.EvlaRex.RegistroDocumental.UCBusquedayResultados
+    Friend WithEvents controlBusqueda As SolteVan.EvlaRex.UCBusquedayResultados
 
     Private Sub InitializeComponent()
-        Me.controlBusqueda = New SolteVan.EvlaRex.RegistroDocumental.UCBusquedayResultados
+        Me.controlBusqueda = New SolteVan.EvlaRex.UCBusquedayResultados
         Me.labelDescripcionPaso = New Gui.Forms.WinLabel
         Me.SuspendLayout()
         '

@@ -27,10 +27,10 @@ Public Class wizardColegiadoESS2
     Public Event EnableFinish() Implements IWizardable.EnableFinish
     Public Event EnableNext() Implements IWizardable.EnableNext
     Public Event EnablePrevious() Implements IWizardable.EnablePrevious
-    Public Event GoToPanel(ByVal nPanel As Integer) Implements IWizardable.GoToPanel
+    Public Event GoToPanel(ByVal iPanel As Integer) Implements IWizardable.GoToPanel
 
     Public Event CancelWizard() Implements IWizardable.CancelWizard
-    Public Event LaunchMDIAccion(ByVal sAccion As String, ByVal nId As Integer) Implements IWizardable.LaunchMDIAccion
+    Public Event LaunchMDIAccion() Implements IWizardable.LaunchMDIAccion
 
 #End Region
 
@@ -60,7 +60,7 @@ Public Class wizardColegiadoESS2
     ''' Declared without a return type, so it returns Object and always gives Nothing. Errors are
     ''' shown to the user and not passed on.
     ''' </summary>
-    Public Function ChangeVisibility(ByVal bVisible As Boolean)
+    Public Function ChangeVisibility(ByVal bVisible As Boolean) Implements IWizardable.ChangeVisibility
         Try
             If bVisible = True Then
 
@@ -78,7 +78,7 @@ Public Class wizardColegiadoESS2
         End Try
     End Function
     ''' <returns>Devuelve el nombre de esta opcion</returns>
-    Public Function GetName() As String
+    Public Function GetName() As String Implements IWizardable.GetName
         Try
             Return ResourcesPool.GetString("TextBusquedaColegiados")
         Catch ex As Generic.Log.LogSavedException
@@ -92,7 +92,7 @@ Public Class wizardColegiadoESS2
     ''' Devuelve el índice de panel al que se saltará
     ''' cuando se pulse el boton siguiente.
     ''' </summary>
-    Public Function GetNextPanel(ByVal hChoices As Hashtable) As Integer
+    Public Function GetNextPanel(ByVal hChoices As Hashtable) As Integer Implements IWizardable.GetNextPanel
 
 
         Try
@@ -110,7 +110,7 @@ Public Class wizardColegiadoESS2
     ''' Devuelve el índice de panel al que se saltará
     ''' cuando se pulse el boton anterior.
     ''' </summary>
-    Public Function GetPreviousPanel() As Integer
+    Public Function GetPreviousPanel() As Integer Implements IWizardable.GetPreviousPanel
 
         Try
 
@@ -131,7 +131,7 @@ Public Class wizardColegiadoESS2
     ''' Chequea si los datos introducidos son correctos
     ''' </summary>
     ''' <returns>True si los datos son correctos</returns>
-    Public Function ComprobarDatos() As Boolean
+    Public Function ComprobarDatos() As Boolean Implements IWizardable.ComprobarDatos
 
         Try
             ' Always True. Leaving this step is controlled only by enabling Next on selection.
@@ -151,7 +151,7 @@ Public Class wizardColegiadoESS2
     ''' </summary>
     ''' <param name="hChoices">Hashtable donde se guardan los datos; puede estar
     '''  ya relleno en pasos anteriores</param>
-    Public Function GetUserChoice(ByVal hChoices As Hashtable)
+    Public Function GetUserChoice(ByVal hChoices As Hashtable) Implements IWizardable.GetUserChoice
         Try
             ' Nothing if no row has been selected since the control was created. Any earlier value
             ' under this key is overwritten.
@@ -168,7 +168,7 @@ Public Class wizardColegiadoESS2
     ''' Recupera del HashTable los datos rellenados por los paneles anteriores
     ''' que interesan a este panel.
     ''' </remarks>
-    Public Function SetUserChoice(ByVal hChoices As Hashtable)
+    Public Function SetUserChoice(ByVal hChoices As Hashtable) Implements IWizardable.SetUserChoice
         Try
             controlBusqueda.EntidadABuscar = TiposEntidadesBuscables.Arquitectos
             ' Architects already chosen in earlier steps. A missing key leaves Nothing, and then

@@ -118,7 +118,7 @@ Partial Class wizardbaremacion2
         'textboxDocumentoCodigo
         '
         Me.textboxDocumentoCodigo.AllowChangeColor = False
-        Me.textboxDocumentoCodigo.CurrentEditionMode = Gui.EditionModes.ViewOnly
+        Me.textboxDocumentoCodigo.CurrentEditionMode = Gui.EditionModes.None
         Me.textboxDocumentoCodigo.DecimalNumber = 0
         Me.textboxDocumentoCodigo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxDocumentoCodigo.Location = New System.Drawing.Point(96, 16)
@@ -150,7 +150,7 @@ Partial Class wizardbaremacion2
         'textboxPmbActual
         '
         Me.textboxPmbActual.AllowChangeColor = False
-        Me.textboxPmbActual.CurrentEditionMode = Gui.EditionModes.ViewOnly
+        Me.textboxPmbActual.CurrentEditionMode = Gui.EditionModes.None
         Me.textboxPmbActual.DecimalNumber = 0
         Me.textboxPmbActual.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxPmbActual.Location = New System.Drawing.Point(544, 232)

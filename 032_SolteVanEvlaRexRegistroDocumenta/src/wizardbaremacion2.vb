@@ -30,7 +30,7 @@ Public Class wizardbaremacion2
 #Region "Declaraciones"
 
 #Region "Propiedades y eventos"
-    Public Event LaunchMDIAccion(ByVal iAccion As IWizardable.Acciones, ByVal NumSerie() As String) Implements IWizardable.LaunchMDIAccion
+    Public Event LaunchMDIAccion() Implements IWizardable.LaunchMDIAccion
     Public Event CancelWizard() Implements IWizardable.CancelWizard
     ''' <summary>
     ''' Shared with the wizard through hChoices. SetUserChoice adds columns to its table.
@@ -48,7 +48,7 @@ Public Class wizardbaremacion2
     Private m_dModulo As Double
     Private m_dCa As Double
     Private m_dCaAnual As Double
-    Private m_iTipoBaremacion As TipoBaremacion
+    Private m_iTipoBaremacion As Utilidades.TipoBaremacion
     Private m_blanzarEvento As Boolean
     ''' <summary>
     ''' Thousands separator and two decimals. Used for the grid's money and coefficient columns and
@@ -232,7 +232,7 @@ Public Class wizardbaremacion2
                 ' Reformed types allow a single document. Every other ticked row with a different
                 ' id_documento is unticked. Rows that share the current row's id_documento stay
                 ' ticked.
-                If m_iTipoBaremacion = TipoBaremacion.ReformadoBasico Or m_iTipoBaremacion = TipoBaremacion.ReformadoEjecucion Then
+                If m_iTipoBaremacion = Utilidades.TipoBaremacion.ReformadoBasico Or m_iTipoBaremacion = Utilidades.TipoBaremacion.ReformadoEjecucion Then
                     For iContadorSeleccionados = 1 To GridPresupuestosAnteriores.Binder.RecordCount
                         If GridPresupuestosAnteriores(iContadorSeleccionados, iColumnasDocumentosPresupuestosAnteriores.seleccion + 1).CellValue = 1 AndAlso Not GridPresupuestosAnteriores(iFila, iColumnasDocumentosPresupuestosAnteriores.id_documento + 1).CellValue = GridPresupuestosAnteriores(iContadorSeleccionados, iColumnasDocumentosPresupuestosAnteriores.id_documento + 1).CellValue Then
                             'SI NO ES EL MISMO DOCUMENTO DESMARCAMOS TODOS LOS DOCUMENTOS EXCEPTO EL ULTIMO MARCADO
@@ -269,17 +269,17 @@ Public Class wizardbaremacion2
     Private Sub RellenarGridPresupuestosAnteriores()
         Try
             With Me.GridPresupuestosAnteriores
-                .ChangeDisplayMode(DisplayModes.EditOnly)
+                .ChangeDisplayMode(DisplayModes.Edit)
                 .EnableAddNew = False
                 .EnableEdit = True
                 .EnableRemove = False
                 .Bind(m_dSetDatosTecnicos.Tables("Baremacion_Documentos_Presupuestos_Anteriores"))
 
-                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.id_expediente, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.id_documento, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.mc_positivo, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.fecha_entrada, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.PMb, WinDataGrid.CellTypes.Text)
+                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.id_expediente, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.id_documento, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.mc_positivo, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.fecha_entrada, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.PMb, WinDataGrid.CellTypes.TextBox)
                 .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.seleccion, WinDataGrid.CellTypes.CheckBox)
 
                 .Binder.InternalColumns(iColumnasDocumentosPresupuestosAnteriores.id_expediente).StyleInfo.Clickable = False
@@ -309,7 +309,7 @@ Public Class wizardbaremacion2
 
                 ' Direction fees show the coefficients computed for the ticked rows. Other types
                 ' show the ca and ca_anual stored with each document.
-                If m_iTipoBaremacion = TipoBaremacion.Direccion Then
+                If m_iTipoBaremacion = Utilidades.TipoBaremacion.Direccion Then
                     .SetColHidden(iColumnasDocumentosPresupuestosAnteriores.CoeficienteCa + 1, iColumnasDocumentosPresupuestosAnteriores.CoeficienteCa + 1, False)
                     .SetColHidden(iColumnasDocumentosPresupuestosAnteriores.CoeficienteCAAnual + 1, iColumnasDocumentosPresupuestosAnteriores.CoeficienteCAAnual + 1, False)
                 Else
@@ -422,12 +422,12 @@ Public Class wizardbaremacion2
         Try
             Me.SuspendLayout()
 
-            textboxDocumentoCodigo.ChangeDisplayMode(DisplayModes.ViewOnly)
-            textboxPmbActual.ChangeDisplayMode(DisplayModes.ViewOnly)
+            textboxDocumentoCodigo.ChangeDisplayMode(DisplayModes.View)
+            textboxPmbActual.ChangeDisplayMode(DisplayModes.View)
 
             ' The updated PMb is shown only for direction fees, the only type whose grid shows the
             ' coefficients it is built from.
-            If m_iTipoBaremacion <> TipoBaremacion.Direccion Then
+            If m_iTipoBaremacion <> Utilidades.TipoBaremacion.Direccion Then
                 Me.LabelPmbActual.Visible = False
                 Me.textboxPmbActual.Visible = False
             End If
@@ -447,7 +447,7 @@ Public Class wizardbaremacion2
         Try
             Me.SuspendLayout()
 
-            ChangeDisplayMode(DisplayModes.ViewOnly)
+            ChangeDisplayMode(DisplayModes.View)
 
             Me.ResumeLayout()
 
@@ -531,7 +531,7 @@ Public Class wizardbaremacion2
     ''' </summary>
     ''' <param name="bVisible"></param>
     ''' <remarks></remarks>
-    Public Function ChangeVisibility(ByVal bVisible As Boolean)
+    Public Function ChangeVisibility(ByVal bVisible As Boolean) Implements IWizardable.ChangeVisibility
         Try
             If bVisible Then
                 Me.Show()
@@ -699,7 +699,7 @@ Public Class wizardbaremacion2
 
     Public Event EnableFinish() Implements IWizardable.EnableFinish
 
-    Public Event GoToPanel(ByVal iPanelToGo As Integer) Implements IWizardable.GoToPanel
+    Public Event GoToPanel(ByVal iPanel As Integer) Implements IWizardable.GoToPanel
 #End Region
 
 #End Region

@@ -97,7 +97,7 @@ Partial Class wizardbaremacion3
         'textboxDocumentoCodigo
         '
         Me.textboxDocumentoCodigo.AllowChangeColor = False
-        Me.textboxDocumentoCodigo.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.textboxDocumentoCodigo.CurrentEditionMode = Gui.EditionModes.None
         Me.textboxDocumentoCodigo.DecimalNumber = 0.0R
         Me.textboxDocumentoCodigo.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxDocumentoCodigo.Location = New System.Drawing.Point(96, 16)

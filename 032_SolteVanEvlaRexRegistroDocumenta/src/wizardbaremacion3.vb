@@ -56,7 +56,7 @@ Public Class wizardbaremacion3
     Const FORMATO_GRID_CELDA_MONETARIA_EDICION = "#,##0.00"
 
 #Region "Eventos"
-    Public Event LaunchMDIAccion As IWizardable.LaunchMDIAccionEventHandler Implements IWizardable.LaunchMDIAccion
+    Public Event LaunchMDIAccion() Implements IWizardable.LaunchMDIAccion
     Public Event CancelWizard As IWizardable.CancelWizardEventHandler Implements IWizardable.CancelWizard
 #End Region
 
@@ -251,7 +251,7 @@ Public Class wizardbaremacion3
     Public Event EnablePrevious() Implements IWizardable.EnablePrevious
     Public Event DisableFinish() Implements IWizardable.DisableFinish
     Public Event EnableFinish() Implements IWizardable.EnableFinish
-    Public Event GoToPanel(ByVal iIndex As Integer) Implements IWizardable.GoToPanel
+    Public Event GoToPanel(ByVal iPanel As Integer) Implements IWizardable.GoToPanel
 
 #End Region
 
@@ -346,7 +346,7 @@ Public Class wizardbaremacion3
         Try
             With Me.GridPresupuestosAnteriores
 
-                .ChangeDisplayMode(DisplayModes.AddSearchModificate)
+                .ChangeDisplayMode(DisplayModes.Edit)
                 ' Each fill creates a new view over the same table. The checkbox edits therefore
                 ' land in the table rows that CompruebaDocumentosSeleccionados and
                 ' DameSumaMcDocumentosSeleccionados read.
@@ -359,12 +359,12 @@ Public Class wizardbaremacion3
                 .EnableRemove = False
                 .Bind(m_dViewDocumentosBasicos)
 
-                .ChangeDisplayMode(DisplayModes.AddSearchModificate)
-                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.id_expediente, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.id_documento, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.mc_positivo, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.mc_negativo, WinDataGrid.CellTypes.Text)
-                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.PMb, WinDataGrid.CellTypes.Text)
+                .ChangeDisplayMode(DisplayModes.Edit)
+                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.id_expediente, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.id_documento, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.mc_positivo, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.mc_negativo, WinDataGrid.CellTypes.TextBox)
+                .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.PMb, WinDataGrid.CellTypes.TextBox)
                 .SetColumnCellType(iColumnasDocumentosPresupuestosAnteriores.seleccion, WinDataGrid.CellTypes.CheckBox)
 
                 ' Only the selection column takes clicks. The id and amount columns are display
@@ -556,7 +556,7 @@ Public Class wizardbaremacion3
     Private Sub ModoEdicion()
         Try
             Me.SuspendLayout()
-            Me.textboxDocumentoCodigo.ChangeDisplayMode(DisplayModes.Read)
+            Me.textboxDocumentoCodigo.ChangeDisplayMode(DisplayModes.View)
             Me.ResumeLayout()
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
@@ -569,7 +569,7 @@ Public Class wizardbaremacion3
     Private Sub ModoConsulta()
         Try
             Me.SuspendLayout()
-            Me.ChangeDisplayMode(DisplayModes.Read)
+            Me.ChangeDisplayMode(DisplayModes.View)
             Me.ResumeLayout()
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)

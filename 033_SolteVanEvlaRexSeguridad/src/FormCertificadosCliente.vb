@@ -51,6 +51,20 @@ Public Class FormCertificadosCliente
                Return m_iEntidadCertificadora
            End Get
        End Property
+       ''' <summary>
+       ''' NIF of the chosen certificate: the SERIALNUMBER part of its subject, or "" when there is
+       ''' no certificate or the subject carries none.
+       ''' </summary>
+       Public ReadOnly Property NifEnCertificado() As String
+           Get
+               If m_oCert Is Nothing Then Return ""
+               For Each sParte As String In m_oCert.Subject.Split(","c)
+                   sParte = sParte.Trim()
+                   If sParte.StartsWith("SERIALNUMBER=", StringComparison.OrdinalIgnoreCase) Then Return sParte.Substring(13)
+               Next
+               Return ""
+           End Get
+       End Property
        Public ReadOnly Property IdEntidad() As Integer
            Get
                Return m_iIdEntidad

@@ -33,6 +33,21 @@ Public Class Permisos
         GestionAvisosColegiados = 16384
         PermisoVerHistorialRevisarAvisosSol = 32768
         ColegioProf = 65536
+        ''' <summary>Access to the EvlaRex screens from TorneRa (e.g. the full colour settings).</summary>
+        EvlaRex = 131072
+        ''' <summary>Rights the work queues (SolteVan.EvlaRex.ColasTrabajo) ask for.</summary>
+        CambiarEstadosDeLaColaDeTrabajo = 262144
+        Coagestion_ColasTrabajo_AcederColasOtrasDelegaciones = 524288
+        CompletarCFOsNoDiligenciados = 1048576
+        EvlaRex_CheckSincronizacion_EzquemasExternos = 2097152
+        GenerarRealizarCompendios = 4194304
+        GestionVisado = 8388608
+        PuedeGestionarVisado = 16777216
+        PuedeModifVisado = 33554432
+        PuedeVisarSinRevAdm = 67108864
+        PuedeVisarYRetener = 134217728
+        VestaColaCobrosImportesVestaPrevia = 268435456
+        VisionGlobal = 536870912
     End Enum
 
 #End Region

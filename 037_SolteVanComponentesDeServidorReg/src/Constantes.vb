@@ -338,6 +338,8 @@ Public Module Constantes
         RecuperadoAlmacen = 38
         Otros = 39
         enRegistrado = 40
+        ''' <summary>Approved with incidents, and registered (TorneRa's start panel lists it).</summary>
+        AprobadoPeroConIncidenciasYRegistro = 41
         Correcta = 41
         Renovada = 42
         Interterritorial = 43
@@ -362,6 +364,23 @@ Public Module Constantes
         Renunciado = 61
         ''' <summary>Sealed on the day the fees are collected (the client's GestionEconomica and ColasTrabajo).</summary>
         Sellado = 62
+        ''' <summary>Named by the client's work queues (SolteVan.EvlaRex.ColasTrabajo).</summary>
+        AlmacenadoFinal = 63
+        ConfirmacionRevisionAdmin = 64
+        ContabilidadComprobada = 65
+        EnProceso = 66
+        PedidoFechaConsultaContable = 67
+        PendienteDatosEconomicosIntroducidos = 68
+        PendienteRegistrar = 69
+        PendienteRevisionAdministrativa = 70
+        PendienteTramitar = 71
+        PresentadoRevisionAdministrativa = 72
+        RegistradoDevuelto = 73
+        RetenidoAdm = 74
+        RetenidoTecnico = 75
+        RetiradoFinal = 76
+        RetiradoObra = 77
+        Sellado_firmar = 78
     End Enum
 
 #End Region
@@ -410,6 +429,32 @@ Public Module Constantes
         EsperandoARecuperarAlmacen = 33
         RecuperadoAlmacen = 34
         Expedientes = 35
+        ''' <summary>Named by the client's work queues (SolteVan.EvlaRex.ColasTrabajo).</summary>
+        Almacen_Colegio_para_archivar = 36
+        Archivo_ArchivarDocOriginal = 37
+        ColaRetirado = 38
+        ESTADO_ALMACENADO = 39
+        ESTADO_BAREMADO = 40
+        ESTADO_EMITIDO = 41
+        ESTADO_EN_REVISION_TECNICO = 42
+        ESTADO_EN_TRAMITE = 43
+        ESTADO_INCORPORADO_A_GESTION = 44
+        ESTADO_NO_TRATADO = 45
+        ESTADO_PAGADO = 46
+        ESTADO_PAHO_A_BAREMO = 47
+        ESTADO_PRE_INCORPORADO_A_GESTION = 48
+        ESTADO_RETIRADO = 49
+        ESTADO_RETIRADO_FINAL = 50
+        ESTADO_REVISION_TECNICA_FINALIZADA = 51
+        Flujo_Pendiente_Visar = 52
+        Flujo_Pendiente_Visar_Retenido = 53
+        PedidoRetenidoSinCerrar = 54
+        PedidoSinCerrar = 55
+        PendienteModifTecnica = 56
+        Reprogramado = 57
+        Sellado = 58
+        SellarCopias = 59
+        Visado = 60
     End Enum
 
 #End Region

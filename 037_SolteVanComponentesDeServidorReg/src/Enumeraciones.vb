@@ -23,6 +23,9 @@ Public Enum TiposEstadosInformaticos As Integer
     Bloqueado = 2
     Corrupto = 3
     NoSubido = 4
+    ' A file already visado or presented: 023's structure screen marks an uploaded file so and then
+    ' neither signs nor replaces it (it tests the value 100).
+    FicheroVisadoOPresentado = 100
 End Enum
 
 ''' <summary>

@@ -7,6 +7,9 @@ Public Module Constantes
     Public Enum ProcesamientoWorkflow
         NoProcesables = 0
         Procesables = 1
+        ''' <summary>Named by the client's work queues (SolteVan.EvlaRex.ColasTrabajo).</summary>
+        EnWorkflow = 2
+        FueraDeWorkflow = 3
     End Enum
 
     Public Const IDENTIDAD_USUARIO_WORKFLOW As String = "WORKFLOW"

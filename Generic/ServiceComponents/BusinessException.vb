@@ -28,6 +28,13 @@ Namespace Generic.ServiceComponents
             End Get
         End Property
 
+        ''' <summary>The text for the log given with the message; Nothing when none was.</summary>
+        Public ReadOnly Property MessageForLog() As String
+            Get
+                Return m_sMessageForLog
+            End Get
+        End Property
+
         ''' <summary>The usual text of the exception, with the text for the log when there is one.</summary>
         Public Overrides Function ToString() As String
             If m_sMessageForLog Is Nothing OrElse m_sMessageForLog = "" Then Return MyBase.ToString()

@@ -336,6 +336,12 @@ Friend Class Functions
         End Function
     End Class
 
+    ''' <summary>SQL Server's UPPER folds every letter (Ñ, accented ones); SQLite's own only a to z.</summary>
+    <SqliteFunction(Name:="UPPER", Arguments:=1, FuncType:=FunctionType.Scalar)>
+    Private Class Upper
+        Inherits UCase
+    End Class
+
     <SqliteFunction(Name:="LCASE", Arguments:=1, FuncType:=FunctionType.Scalar)>
     Private Class LCase
         Inherits SqliteFunction

@@ -87,6 +87,8 @@ Friend Class SqlTokens
                     i += 1
                 End While
                 oTokens.Add(New SqlToken(TokenKind.Number, sSql.Substring(iStart, i - iStart)))
+                ' SQL Server ends a number where a word starts ("= 1and" reads as "= 1 and"); SQLite does not.
+                If i < sSql.Length AndAlso Char.IsLetter(sSql(i)) AndAlso "eExX".IndexOf(sSql(i)) < 0 Then oTokens.Add(New SqlToken(TokenKind.Space, " "))
             ElseIf c = "-"c AndAlso i + 1 < sSql.Length AndAlso sSql(i + 1) = "-"c Then
                 Dim iEnd As Integer = sSql.IndexOf(ControlChars.Lf, i)
                 i = If(iEnd < 0, sSql.Length, iEnd)

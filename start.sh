@@ -1,0 +1,43 @@
+#!/bin/bash
+# Starts TorneRa as an installation has it: builds the program (021), the launcher (002) and the stand-in of the
+# college's web services, lays out the installation folder, starts the stand-in and runs the launcher under Mono
+# (on Xvfb unless a DISPLAY is set). The installation is left in $ARTIFACTS/run:
+#   run/Prueba.exe, run/TorneRa.config (AppFolderName)   the launcher and its configuration (..\Tornera.config for the program)
+#   run/TorneRa/                                         the program, its App.config, resources and version files
+#   run/Datos/mdb/TorneRa.mdb                            the local database ("DDBB Local Path"), made from schema/TorneRa.sql
+#   run/Servidor/                                        the stand-in's server database and the notices it received
+set -euo pipefail
+ROOT="$(cd "$(dirname "$0")" && pwd)"
+ARTIFACTS="${ARTIFACTS:-$ROOT/artifacts}"
+RUN="$ARTIFACTS/run"
+PORT=18021
+
+for p in 021_SolteVanTorneRaAplicacion4/src/SolteVanTorneRaAplicacion4.vbproj 002_Prueba/src/Prueba.vbproj stubs/TorneRaWebStandIn/TorneRaWebStandIn.vbproj; do
+    dotnet build "$ROOT/$p" --artifacts-path "$ARTIFACTS" -nologo -v q
+done
+
+mkdir -p "$RUN/TorneRa" "$RUN/Servidor"
+cp -r "$ARTIFACTS/bin/SolteVanTorneRaAplicacion4/debug/." "$RUN/TorneRa/"
+cp "$ARTIFACTS/bin/Prueba/debug/Prueba.exe" "$RUN/"
+printf '<TorneRa><Config><AppFolderName>TorneRa</AppFolderName></Config></TorneRa>\n' > "$RUN/TorneRa.config"
+STANDIN="$ARTIFACTS/bin/TorneRaWebStandIn/debug/TorneRaWebStandIn.exe"
+if [ ! -f "$RUN/Datos/mdb/TorneRa.mdb" ]; then
+    mono "$STANDIN" crear-base "$RUN/Datos/mdb/TorneRa.mdb" "$ROOT/schema/TorneRa.sql" jet
+fi
+
+mono "$STANDIN" servir "http://localhost:$PORT/" "$ROOT/stubs/TorneRaWebStandIn/www" "$RUN/Servidor/Servidor.mdf" "$ROOT/schema/Servidor.sql" \
+    > "$RUN/Servidor/TorneRaWebStandIn.log" 2>&1 &
+STANDIN_PID=$!
+trap 'kill $STANDIN_PID 2>/dev/null || true' EXIT
+sleep 2
+
+# The launcher starts the program through cmd.exe (stubs/cmd) and returns; the session lasts while the program runs.
+LAUNCH='mono Prueba.exe; sleep 2; while pgrep -f "SolteVan.TorneRa.Aplicacion4.exe" > /dev/null; do sleep 1; done'
+cd "$RUN"
+# The regional settings TorneRa requires (Spanish: decimal comma).
+export PATH="$ROOT/stubs/cmd:$PATH" MONO_IOMAP=all LANG=es_ES.UTF-8 LC_ALL=es_ES.UTF-8
+if [ -n "${DISPLAY:-}" ]; then
+    bash -c "$LAUNCH"
+else
+    xvfb-run -a bash -c "$LAUNCH"
+fi

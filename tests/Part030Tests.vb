@@ -1,0 +1,86 @@
+Imports SolteVan.EvlaRex.GestionEconomica
+
+''' <summary>
+''' 030 SolteVan.EvlaRex.GestionEconomica: the bank files FormGeneracionCSB writes, direct debits
+''' (CSB19) for the receipts FormCobro selects and transfers (CSB) for the payments FormPago selects.
+''' </summary>
+Public Class Part030Tests
+
+    Private Shared ReadOnly CARPETA As String = "/tmp/TorneRa.Tests/Part030CSB"
+
+    ''' <summary>The college's data and an empty table of lines, as FormCobro and FormPago hand them over.</summary>
+    Private Shared Function Datos(ByVal sTabla As String, ByVal ParamArray asColumnas() As String) As DataSet
+        Dim dSet As New DataSet
+        Dim dTable As DataTable = dSet.Tables.Add("EntidadNombreNif")
+        dTable.Columns.Add("Nif") : dTable.Columns.Add("Nombre")
+        dTable.Rows.Add("Q1500000A", "COLEGIO DE ARQUITECTOS")
+        dTable = dSet.Tables.Add(sTabla)
+        For Each sColumna As String In asColumnas
+            dTable.Columns.Add(sColumna, If(sColumna = "Importe", GetType(Double), GetType(String)))
+        Next
+        Directory.CreateDirectory(CARPETA)
+        For Each sFichero As String In Directory.GetFiles(CARPETA)
+            File.Delete(sFichero)
+        Next
+        Return dSet
+    End Function
+
+    ''' <summary>
+    ''' Two receipts give the ordering party's header, one 5680 line per receipt (NIF, member, account,
+    ''' amount in cents, reference) and the totals: 5880 with the sum, 2 debits and 4 records, 5980
+    ''' with 2 debits and 6 records; the file is named year_counter_day-month.
+    ''' </summary>
+    <Test>
+    Public Sub Csb19WritesDebitsAndTotals()
+        Dim dSet As DataSet = Datos("Domiciliaciones", "id_colegiado", "Nombre", "codigo_banco", "codigo_Oficina", "digito_control", "cuenta", "Importe", "Documento_Codigo", "Factura_Num")
+        dSet.Tables("Domiciliaciones").Rows.Add("7", "PAZOS RIAL, ÁNA", "2080", "0001", "12", "1234567890", 12.5, "E14/1", "F1")
+        dSet.Tables("Domiciliaciones").Rows.Add("9", "OTERO, LUIS", "2100", "0002", DBNull.Value, "0987654321", 30.25, "E14/2", "F2")
+
+        Dim sFichero As String = New CSB19().GenerarArchivoCSB(dSet, New Date(2014, 3, 10), "2080", "0500", "33", "1111111111", 7)
+
+        Check.AreEqual(CARPETA & "\14_007_10-03.txt", sFichero, "file name")
+        Dim asLineas() As String = File.ReadAllLines(CARPETA & "/14_007_10-03.txt")
+        Check.AreEqual(6, asLineas.Length, "records")
+        Check.AreEqual("5180Q1500000A100100314" & Space(6) & "COLEGIO DE ARQUITECTOS".PadRight(40) & Space(20) & "20800500", asLineas(0), "presenter")
+        Check.IsTrue(asLineas(1).StartsWith("5380Q0000000A100100314100314"), "ordering party")
+        Check.IsTrue(asLineas(1).EndsWith("20800500331111111111" & Space(8) & "01"), "ordering party's account")
+        Check.AreEqual("5680Q0000000A100" & "7".PadRight(12) & "PAZOS RIAL, ANA".PadRight(40) & "20800001121234567890" & "0000001250" & "1".PadLeft(16) & "Exp:E14/1 Fac:F1", asLineas(2).TrimEnd(), "first debit")
+        Check.IsTrue(asLineas(3).Contains("21000002  0987654321" & "0000003025"), "second debit: no check digit, 30.25 in cents")
+        Check.IsTrue(asLineas(4).StartsWith("5880Q0000000A100" & Space(72) & "0000004275" & Space(6) & "00000000020000000004"), "ordering party's totals")
+        Check.IsTrue(asLineas(5).EndsWith("0000004275" & Space(6) & "00000000020000000006"), "file totals")
+    End Sub
+
+    ''' <summary>Without the table of receipts no file is written and the error has been logged.</summary>
+    <Test>
+    Public Sub Csb19WithoutReceiptsFails()
+        Dim dSet As DataSet = Datos("Otros", "Importe")
+        Check.Throws(Of Generic.Log.LogSavedException)(Sub() Call New CSB19().GenerarArchivoCSB(dSet, New Date(2014, 3, 10), "2080", "0500", "33", "1111111111", 7))
+        Check.AreEqual(0, Directory.GetFiles(CARPETA).Length, "no file")
+        ' The failed generation leaves its temporary file open until the writer is collected.
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
+    End Sub
+
+    ''' <summary>
+    ''' A transfer gives the ordering party's records 001 and 002, the payee's 010 (amount in cents and
+    ''' account) and 011 (name), and the total record with the sum, 1 payee and 5 records, 72 characters each.
+    ''' </summary>
+    <Test>
+    Public Sub CsbWritesTransfersAndTotals()
+        Dim dSet As DataSet = Datos("Transferencias", "Nif_Colegiado", "Nombre", "Codigo_Banco", "Codigo_Oficina", "Digito_Control", "Cuenta", "Importe")
+        dSet.Tables("Transferencias").Rows.Add("10000000A", "PAZOS RIAL, ANA", "2080", "0001", "12", "1234567890", 1234.56)
+
+        Dim sFichero As String = New CSB().GenerarArchivoCSB(dSet, New Date(2014, 3, 10), "2080", "0500", "33", "1111111111")
+
+        Dim asLineas() As String = File.ReadAllLines(sFichero.Replace("\", "/"))
+        Check.AreEqual(5, asLineas.Length, "records")
+        For Each sLinea As String In asLineas
+            Check.AreEqual(72, sLinea.Length, "record length")
+        Next
+        Check.AreEqual("0356Q1500000A" & Space(13) & "001100314100314208005001111111111" & "0   33" & Space(7), asLineas(0), "ordering party")
+        Check.AreEqual("0656Q1500000A 10000000A   010000000123456208000011234567890" & "19  12" & Space(7), asLineas(2), "payee's amount and account")
+        Check.IsTrue(asLineas(3).Contains("011PAZOS RIAL, ANA"), "payee's name")
+        Check.AreEqual("0856Q1500000A " & Space(15) & "000000123456" & "00000001" & "0000000005" & Space(13), asLineas(4), "totals")
+    End Sub
+
+End Class
