@@ -116,6 +116,38 @@ Partial Public Class FirmaDigital
     End Function
 
     ''' <summary>
+    ''' What signing a row of sTabla needs: sDatosDeFirma, the XML of the rows sFiltro picks; the table's
+    ''' current transformation (iIdTransformacion, and in sRutaTransformacion its XSLT "esquema", which
+    ''' turns that XML into the text to sign); and the entity's signing certificate (iIdCertificado, and in
+    ''' sClavePrivada the serial number Generic.Security.Signature signs with). Returns what the
+    ''' certificate overload returns: 1 valid, -1 expired, 0 none (then iIdCertificado stays 0).
+    ''' </summary>
+    Public Function DameInformacionDeFirma(ByVal sTabla As String, ByVal iIdEntidad As Integer, ByRef sDatosDeFirma As String, _
+                                           ByRef iIdTransformacion As Integer, ByRef sRutaTransformacion As String, _
+                                           ByRef iIdCertificado As Integer, ByRef sClavePrivada As String, ByVal sFiltro As String) As Integer
+        Dim dSetDatos As New DataSet(sTabla)
+        Dim dSetTransformacion As New DataSet
+        Dim sValidoDesde As String = ""
+        Try
+            Database.Item("DBCentral").GetDataSetFromQuery(Database.Item("DBCentral").NewCommand("SELECT * FROM " & sTabla & " WHERE " & sFiltro), dSetDatos, sTabla)
+            sDatosDeFirma = dSetDatos.GetXml()
+
+            Database.Item("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectTransformacionDatosFirmados(sTabla), dSetTransformacion, "Transformacion")
+            If dSetTransformacion.Tables("Transformacion").Rows.Count > 0 Then
+                iIdTransformacion = CInt(dSetTransformacion.Tables("Transformacion").Rows(0)("id_transformacion"))
+                sRutaTransformacion = CStr(dSetTransformacion.Tables("Transformacion").Rows(0)("esquema"))
+            End If
+
+            Return DameInformacionDeFirma(iIdEntidad, iIdCertificado, sClavePrivada, sValidoDesde)
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex, sTabla, iIdEntidad, sFiltro)
+            Throw New LogSavedException()
+        End Try
+    End Function
+
+    ''' <summary>
     ''' The state of the entity's certificates: -2 it has none, -1 none is valid today, 0 one is valid but
     ''' expires within iDiasMargen days, otherwise how many are valid today.
     ''' </summary>

@@ -222,6 +222,33 @@ Public Class Encargante : Inherits MarshalByRefObject
         End Try
     End Function
 
+    ''' <summary>
+    ''' For each encargante of the expediente (table "ObrasEncarganteMunicipio": Nif_encargante,
+    ''' Num_Obras), how many other expedientes it has in the expediente's municipality (the one of the
+    ''' expediente's current address). iIdioma is the screen's language; the rows carry no text in it.
+    ''' </summary>
+    Public Function GetNumeroExpedientesEncarganteEnMunicipio(ByVal iIdExpediente As Integer, ByVal iIdioma As Integer) As DataSet
+        Dim dSet As New DataSet
+        Try
+            Leer(dSet, "ObrasEncarganteMunicipio", "SELECT e.NIF AS Nif_encargante, COUNT(DISTINCT otros.Id_Expediente) AS Num_Obras " & _
+                 "FROM (SELECT DISTINCT id_Encargante FROM Documentos_Encargantes WHERE Id_Expediente = {0}) de " & _
+                 "INNER JOIN DATOS_ENTIDADES_Entidades e ON e.Id_Entidad = de.id_Encargante " & _
+                 "LEFT JOIN (SELECT de2.id_Encargante, de2.Id_Expediente FROM Documentos_Encargantes de2 " & _
+                 "INNER JOIN DATOS_Objetos_Domicilios od ON od.id_objeto_con_domicilio = de2.Id_Expediente AND od.Fecha_Final IS NULL " & _
+                 "INNER JOIN DATOS_Domicilios d ON d.id_domicilio = od.id_domicilio " & _
+                 "WHERE de2.Id_Expediente <> {1} AND d.id_municipio IN (SELECT d1.id_municipio FROM DATOS_Objetos_Domicilios od1 " & _
+                 "INNER JOIN DATOS_Domicilios d1 ON d1.id_domicilio = od1.id_domicilio WHERE od1.id_objeto_con_domicilio = {2} AND od1.Fecha_Final IS NULL)) otros " & _
+                 "ON otros.id_Encargante = de.id_Encargante GROUP BY e.NIF", iIdExpediente, iIdExpediente, iIdExpediente)
+            Return dSet
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            Log.Server.LogServer.SaveErrorInLogFile(ex, iIdExpediente, iIdioma)
+            Throw New LogSavedException
+        End Try
+    End Function
+
+
     Public Function ExisteEncargante(ByVal iIdEntidad As Integer) As Boolean
         Return CInt(Escalar("SELECT COUNT(*) FROM Encargantes WHERE id_encargante = {0}", iIdEntidad)) > 0
     End Function

@@ -130,7 +130,7 @@ Partial Public Class MDICode
                 Me.TreeWiewIrADocumento_Click(ucMimucontrol.TreeView.SelectedNode)
             ElseIf ucMimucontrol.ObtenerValorAtributoEnNodo(ucMimucontrol.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.DatosTecnicos Then
                 Me.TreeWiewIrADatosTecnicos_Click(ucMimucontrol.TreeView.SelectedNode)
-            ElseIf ucMimucontrol.ObtenerValorAtributoEnNodo(ucMimucontrol.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.EstructuraDeDocumentacion Then
+            ElseIf ucMimucontrol.ObtenerValorAtributoEnNodo(ucMimucontrol.TreeView.SelectedNode, UcExploradorExpedientes.TipoAtributos.TipoNodo) = UcExploradorExpedientes.TipoNodo.EstructuraDocumental Then
                 ' The project tree matches EstructuraDeDocumentacion here. The documents tree
                 ' matches EstructuraDocumental. Both open the same screen.
                 Me.TreeWiewIrAEstructuradocumental_Click(ucMimucontrol.TreeView.SelectedNode)
@@ -212,7 +212,7 @@ Partial Public Class MDICode
             If Not iIdExpte = 0 Then
                 If Not iIdExpte = -1 Then
                     'Es un expediente existente del colegiado
-                    Dim FrmExpte As New FormExpediente(iIdExpte)
+                    Dim FrmExpte As New SolteVan.TorneRa.RegistroDocumental.FormExpediente(iIdExpte)
                     MostrarFormulario(FrmExpte, True)
 
                 Else
@@ -223,7 +223,7 @@ Partial Public Class MDICode
                         ' IdEntidadUsuario of zero, or an empty last-sync value, never opens the
                         ' new project form.
                         If (EstadoDeUsuario.FechaUltimaSincro <> "") And ((EstadoDeUsuario.IdEntidadUsuario > 0) OrElse (EstadoDeUsuario.IdEntidadUsuario < 0) And EstadoDeUsuario.UsuarioConectadoEsArquitecto = False) Then
-                            Dim FrmExpte As New FormExpediente
+                            Dim FrmExpte As New SolteVan.TorneRa.RegistroDocumental.FormExpediente
                             MostrarFormulario(FrmExpte, True)
                         ElseIf SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
                             PreguntarSiSincronizarAntesAnadirNuevaInformacion()
@@ -289,7 +289,7 @@ Partial Public Class MDICode
             ' The id is passed on without checking for 0 or -1.
             Dim iIdExpDigital As Integer = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdExpedienteDigital)
 
-            Dim FrmEstructuraDocumental As New FormEstructuraDocumental(iIdExpDigital)
+            Dim FrmEstructuraDocumental As New SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental(iIdExpDigital)
             MostrarFormulario(FrmEstructuraDocumental, True)
         Catch ex As LogSavedException
             ' Salimos para la tienda.
@@ -329,8 +329,8 @@ Partial Public Class MDICode
 
             iIdExpediente = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdExpedienteDigital)
             bRequiereVisado = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.RequiereVisado)
-            iIdFormato = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.iFormato)
-            iTipoTrabajo = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.TipoTrabajo)
+            iIdFormato = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.Formato)
+            iTipoTrabajo = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdTipoTrabajo)
             ' IdDocumento stays 0 when the node holds DBNull for it.
             If Not m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdDocumento) Is DBNull.Value Then
                 iIdDocumento = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdDocumento)

@@ -40,14 +40,14 @@ Partial Public Class MDICode
                 ' fallback only title type 0 reaches the official-works screen. A non-numeric
                 ' setting throws and ends in the outer catch.
                 If Not iIdTipoDocumentoTitulo = sAux Then
-                    Dim oForm As New FormDatosTecnicosEdificacion(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
+                    Dim oForm As New SolteVan.TorneRa.RegistroDocumental.FormDatosTecnicosEdificacion(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
                     MostrarFormulario(oForm, True)
                 Else
-                    Dim oForm As New FormObraOficialAportaciones(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
+                    Dim oForm As New SolteVan.TorneRa.RegistroDocumental.FormObraOficialAportaciones(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
                     MostrarFormulario(oForm, True)
                 End If
             Else
-                Dim oForm As New FormDatosTecnicosOtrosTrabajos(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
+                Dim oForm As New SolteVan.TorneRa.RegistroDocumental.FormDatosTecnicosOtrosTrabajos(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
                 MostrarFormulario(oForm, True)
             End If
         Catch exLS As Generic.Log.LogSavedException
@@ -85,14 +85,14 @@ Partial Public Class MDICode
                     ' Same numeric comparison and fallback as in
                     ' LanzaPantallaDatosTecnicosCalculoBases.
                     If Not iIdTipoDocumentoTitulo = sAux Then
-                        Dim oForm As New FormDatosTecnicos(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
+                        Dim oForm As New SolteVan.TorneRa.RegistroDocumental.FormDatosTecnicos(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
                         MostrarFormulario(oForm, True)
                     Else
-                        Dim oForm As New FormObraOficialAportaciones(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
+                        Dim oForm As New SolteVan.TorneRa.RegistroDocumental.FormObraOficialAportaciones(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
                         MostrarFormulario(oForm, True)
                     End If
                 Case TiposMetodosCalculoDificultad.MetodoSociedadGallega
-                    Dim oForm As New FormDatosTecnicosOtrosTrabajos(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
+                    Dim oForm As New SolteVan.TorneRa.RegistroDocumental.FormDatosTecnicosOtrosTrabajos(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
                     MostrarFormulario(oForm, True)
                 Case TiposMetodosCalculoDificultad.SinMetodoPlantilla
                     m_frmMeMDI.Refresh()
@@ -143,7 +143,7 @@ Partial Public Class MDICode
 
             iEnvioCompleto = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoAtributos.EnvioCompleto)
 
-            sCodigoExpedientes = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoAtributos.CodigoExpediente)
+            sCodigoExpedientes = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoAtributos.ExpedienteCodigo)
 
             iIdTipoDocumentoTitulo = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoAtributos.IdTipoDocumento)
 
@@ -195,7 +195,7 @@ Partial Public Class MDICode
             iIdFormato = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoAtributos.NumeroCopias)
             ' Same "code,document" form as the fee-concept screen, but set through CodigoDocumento
             ' rather than the constructor.
-            sCodigoDocumentoXpdte = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoAtributos.CodigoExpediente) & "," & _
+            sCodigoDocumentoXpdte = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoAtributos.ExpedienteCodigo) & "," & _
                                         iIdDocumento.ToString()
             ' iIdDocumentoAlternativo stays 0 when IdTrabajo is DBNull.
             If Not m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoAtributos.IdTrabajo) Is DBNull.Value Then

@@ -25,6 +25,7 @@ End Enum
 
 ''' <summary>Kinds of documentation folder (EstructuraIdDocumentacion of a structure node).</summary>
 Public Enum TiposDocumentosDirectorio
+    Ninguna = 0
     Carpeta = 1
     Memoria = 2
     Plano = 3

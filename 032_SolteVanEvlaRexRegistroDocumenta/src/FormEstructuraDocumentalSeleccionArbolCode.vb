@@ -283,7 +283,7 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
                         ' string goes with each call.
                         oEstructura.RestaurarEstructura(Nothing, _
                                             ObtenerValorAtributoEnNodo(tNode, TipoAtributos.EstructuraIdEstructura), _
-                                            SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Exclusion, _
+                                            SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Excluir, _
                                             sCadenaAudit)
                         ' In Excluidos mode with nothing selected, the loop never runs and the
                         ' function returns its default of False. The dialog then stays open.
@@ -792,7 +792,7 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
                     ' picks the icon from this node type, not from id_tipo_estructura.
                     Select Case drEstructura("id_tipo_estructura")
 
-                        Case ComponentesDeServidor.RegistroDocumental.TiposEstructuras.Carpeta
+                        Case ComponentesDeServidor.RegistroDocumental.TiposEstructuras.DirectorioBasico
                             'En la incialización iba por titulo de expediente
                             'hay que distinguirlos de los que vamos a cargar de los directorios
                             NodoAInsertar = oNodo.Nodes.Add(drEstructura("titulo"))
@@ -811,7 +811,7 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
                             oTipoNodo = TipoNodo.Fichero
                             NodoAInsertar.ForeColor = m_colorNodoFichero
 
-                        Case ComponentesDeServidor.RegistroDocumental.TiposEstructuras.Documento
+                        Case ComponentesDeServidor.RegistroDocumental.TiposEstructuras.FicheroBasico
 
                             '//NODO SE INSERTA Y SE ESTABLECEN LAS PROPIEDADES
                             NodoAInsertar = oNodo.Nodes.Add(drEstructura("titulo"))
@@ -819,7 +819,7 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
                             NodoAInsertar.ForeColor = m_colorNodoFichero
                             NodoAInsertar.BackColor = m_colorFondoNodoBasico
 
-                        Case ComponentesDeServidor.RegistroDocumental.TiposEstructuras.Expediente
+                        Case ComponentesDeServidor.RegistroDocumental.TiposEstructuras.Entrega
 
                             NodoAInsertar = oNodo.Nodes.Add(drEstructura("titulo"))
                             oTipoNodo = TipoNodo.Carpeta
@@ -1036,7 +1036,7 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
                     Select Case CInt(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.EstructuraIdDocumentacion))
 
 
-                        Case SolteVan.ComponentesDeServidor.RegistroDocumental.TiposDocumentacion.MEMORIA
+                        Case TiposDocumentosDirectorio.Memoria
 
                             Select Case iVerificado
 
@@ -1054,7 +1054,7 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
 
                             End Select
 
-                        Case SolteVan.ComponentesDeServidor.RegistroDocumental.TiposDocumentacion.PLANO
+                        Case TiposDocumentosDirectorio.Plano
 
                             Select Case iVerificado
 
@@ -1072,7 +1072,7 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
 
                             End Select
 
-                        Case SolteVan.ComponentesDeServidor.RegistroDocumental.TiposDocumentacion.PRESUPUESTO
+                        Case TiposDocumentosDirectorio.Presupuesto
 
                             Select Case iVerificado
 
@@ -1090,7 +1090,7 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
 
                             End Select
 
-                        Case SolteVan.ComponentesDeServidor.RegistroDocumental.TiposDocumentacion.NULL
+                        Case TiposDocumentosDirectorio.Ninguna
 
                             iIcono = CARPETA_TORTAFEN
 
@@ -1161,11 +1161,11 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
 
                         'Firmado por todos o es importado de anterior: se marca como verificado
                         'Si es no firmado se marca como no verificado; en otro caso queda con el icono de fichero
-                        If ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ArchivoEstatusVerificado) = ComponentesDeServidor.RegistroDocumental.TiposEstadoVerificado.FirmadoPorTodos Or ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ImportadaVersionProcedencia) = 1 Then
+                        If ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ArchivoEstatusVerificado) = ComponentesDeServidor.RegistroDocumental.TiposEstadoVerificado.Verificado Or ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ImportadaVersionProcedencia) = 1 Then
 
                             iIcono = FICHERO_VERIFICADO_OK_INDEX
 
-                        ElseIf ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ArchivoEstatusVerificado) = ComponentesDeServidor.RegistroDocumental.TiposEstadoVerificado.NoFirmado Then
+                        ElseIf ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ArchivoEstatusVerificado) = ComponentesDeServidor.RegistroDocumental.TiposEstadoVerificado.Pendiente Then
 
                             iIcono = FICHERO_VERIFICADO_KO_INDEX
 
@@ -1330,7 +1330,7 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
                 'y en el caso de que la acción sea la Exclusión, el fichero se considera
                 'Excluido
                 If dViewAccionesEstructuraDocumental(indice)("Fecha_Final") Is DBNull.Value Then
-                    If dViewAccionesEstructuraDocumental(indice).Row("id_tipo_accion") = SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Exclusion Then
+                    If dViewAccionesEstructuraDocumental(indice).Row("id_tipo_accion") = SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Excluir Then
                         ComprobarEsFicheroExcluido = True
                     End If
                 End If

@@ -83,6 +83,19 @@ Public Class MultiSelectTreeview
         End If
     End Sub
 
+    ''' <summary>
+    ''' Puts a node in the selection (bSeleccionar True) or takes it out, as a Ctrl+click would.
+    ''' </summary>
+    Public Sub ToggleNode(ByVal oNodo As TreeNode, ByVal bSeleccionar As Boolean)
+        m_lDeSelectedNodes = New List(Of TreeNode)
+        If bSeleccionar Then
+            If Not m_lSelectedNodes.Contains(oNodo) Then m_lSelectedNodes.Add(oNodo)
+        ElseIf m_lSelectedNodes.Remove(oNodo) Then
+            m_lDeSelectedNodes.Add(oNodo)
+        End If
+        PintarSeleccion()
+    End Sub
+
     Protected Overrides Sub OnAfterSelect(ByVal e As TreeViewEventArgs)
         If Not m_bCambiandoSeleccion AndAlso e.Node IsNot Nothing Then
             If (Control.ModifierKeys And Keys.Control) = Keys.Control Then

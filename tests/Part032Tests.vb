@@ -1,0 +1,188 @@
+Imports System.Reflection
+Imports Gui.Forms
+Imports SolteVan.EvlaRex.RegistroDocumental
+
+''' <summary>
+''' 032 SolteVan.EvlaRex.RegistroDocumental: the events of the 2016 technical-data screen and of the
+''' document screen's participant grids that the program joins, raised as the controls raise them, on
+''' the database stand-in; and the document-structure tree's multiple selection.
+''' </summary>
+Public Class Part032Tests
+
+    Shared Sub New()
+        GuiColores.Cargar()
+    End Sub
+
+    ''' <summary>
+    ''' Raises an event as its control does: through the control's On-method when it has one (Load, Closed,
+    ''' Click, the grid's CurrentCellChanged and CellMouseHover), else through the event's delegate.
+    ''' </summary>
+    Private Shared Sub Disparar(ByVal oFuente As Object, ByVal sEvento As String, ByVal e As EventArgs)
+        Dim oTipo As Type = oFuente.GetType()
+        Do While oTipo IsNot Nothing
+            Dim oMetodo As MethodInfo = oTipo.GetMethod("On" & sEvento, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly, Nothing, New Type() {e.GetType()}, Nothing)
+            If oMetodo IsNot Nothing Then
+                oMetodo.Invoke(oFuente, New Object() {e})
+                Return
+            End If
+            Dim oCampo As FieldInfo = oTipo.GetField(sEvento & "Event", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.DeclaredOnly)
+            If oCampo IsNot Nothing Then
+                Dim oDelegado As [Delegate] = TryCast(oCampo.GetValue(oFuente), [Delegate])
+                If oDelegado IsNot Nothing Then oDelegado.DynamicInvoke(oFuente, e)
+                Return
+            End If
+            oTipo = oTipo.BaseType
+        Loop
+        Throw New ArgumentException(sEvento)
+    End Sub
+
+    ''' <summary>A control of the screen by its field name (the designers declare them Friend).</summary>
+    Private Shared Function Campo(Of T)(ByVal oObjeto As Object, ByVal sNombre As String) As T
+        Dim oTipo As Type = oObjeto.GetType()
+        Do While oTipo IsNot Nothing
+            Dim oPropiedad As PropertyInfo = oTipo.GetProperty(sNombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If oPropiedad IsNot Nothing Then Return CType(oPropiedad.GetValue(oObjeto, Nothing), T)
+            Dim oCampo As FieldInfo = oTipo.GetField(sNombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If oCampo IsNot Nothing Then Return CType(oCampo.GetValue(oObjeto), T)
+            oTipo = oTipo.BaseType
+        Loop
+        Throw New ArgumentException(sNombre)
+    End Function
+
+    ''' <summary>Runs the action closing every message box it opens; returns how many there were.</summary>
+    Private Shared Function CerrandoMensajes(ByVal oAccion As Action) As Integer
+        Dim iMensajes As Integer
+        Using oCierre As New Timer With {.Interval = 100}
+            AddHandler oCierre.Tick, Sub()
+                                         For Each frmAbierto As Form In Application.OpenForms
+                                             If TypeOf frmAbierto Is WinMsgForm Then iMensajes += 1 : frmAbierto.Close() : Exit For
+                                         Next
+                                     End Sub
+            oCierre.Start()
+            oAccion()
+            GuiColores.Esperar()
+        End Using
+        Return iMensajes
+    End Function
+
+    ''' <summary>The 2016 screen of document 2 of expediente 1, on empty stand-in databases.</summary>
+    Private Shared Function NuevoCalculo2016() As FormDatosTecnicosNuevoCalculo2016
+        Dim frm As FormDatosTecnicosNuevoCalculo2016 = Nothing
+        StandInDatabase.Create("DBCentral")
+        StandInDatabase.Create("DBCache")
+        CerrandoMensajes(Sub() frm = New FormDatosTecnicosNuevoCalculo2016(1, 2, "2024/0001", 1, SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.Digital, 0, 1, 1, Date.Today))
+        Return frm
+    End Function
+
+    ''' <summary>Binds the grid to the columns with one row and stands on (1, iColumna).</summary>
+    Private Shared Sub Situar(ByVal oGrid As WinDataGrid, ByVal asColumnas() As String, ByVal iColumna As Integer)
+        Dim dTable As New DataTable("T")
+        For Each sColumna As String In asColumnas
+            dTable.Columns.Add(sColumna, GetType(String))
+        Next
+        dTable.Rows.Add(dTable.NewRow())
+        oGrid.Bind(dTable)
+        GuiColores.Esperar()
+        oGrid.CurrentCell.MoveTo(1, iColumna)
+    End Sub
+
+    ''' <summary>Raises CurrentCellKeyPress with the key; returns whether the handler swallowed it.</summary>
+    Private Shared Function Tecla(ByVal oGrid As WinDataGrid, ByVal cTecla As Char) As Boolean
+        Dim e As New KeyPressEventArgs(cTecla)
+        Disparar(oGrid, "CurrentCellKeyPress", e)
+        Return e.Handled
+    End Function
+
+    ''' <summary>
+    ''' GridSuperficies.CurrentCellKeyPress: a surface cell (grid column 19 on) swallows letters and takes
+    ''' digits; an earlier column takes every key.
+    ''' </summary>
+    <Test>
+    Public Sub NuevoCalculo2016SurfaceCellTakesOnlyNumbers()
+        Using frm As FormDatosTecnicosNuevoCalculo2016 = NuevoCalculo2016()
+            Dim oGrid As WinDataGrid = Campo(Of WinDataGrid)(frm, "GridSuperficies")
+            Dim asColumnas(21) As String
+            For i As Integer = 0 To 21
+                asColumnas(i) = "C" & i.ToString()
+            Next
+            Situar(oGrid, asColumnas, 20)
+            Check.IsTrue(Tecla(oGrid, "a"c), "letter in a surface cell swallowed")
+            Check.IsTrue(Not Tecla(oGrid, "5"c), "digit in a surface cell taken")
+            oGrid.CurrentCell.MoveTo(1, 3)
+            Check.IsTrue(Not Tecla(oGrid, "a"c), "letter in an earlier column taken")
+        End Using
+    End Sub
+
+    ''' <summary>Me.Closed: the screen releases its controls and marks itself closed.</summary>
+    <Test>
+    Public Sub NuevoCalculo2016ClosedReleasesItsControls()
+        Using frm As FormDatosTecnicosNuevoCalculo2016 = NuevoCalculo2016()
+            Dim oGrid As WinDataGrid = Campo(Of WinDataGrid)(frm, "GridSuperficies")
+            Disparar(frm, "Closed", EventArgs.Empty)
+            Check.AreEqual("Closed", CStr(frm.Tag), "marked closed")
+            Check.IsTrue(oGrid.IsDisposed, "grid released")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Me.Load, buttonFinalizar.Click, GridSuperficies.CurrentCellChanged and CellMouseHover go to the
+    ''' screen's code object: Load reads the document, and on a database without it the failure ends in a
+    ''' message; no event lets an exception out.
+    ''' </summary>
+    <Test>
+    Public Sub NuevoCalculo2016EventsReachTheCodeObject()
+        Using frm As FormDatosTecnicosNuevoCalculo2016 = NuevoCalculo2016()
+            Dim oGrid As WinDataGrid = Campo(Of WinDataGrid)(frm, "GridSuperficies")
+            Dim oFinalizar As WinButton = Campo(Of WinButton)(frm, "buttonFinalizar")
+            Check.IsTrue(CerrandoMensajes(Sub() Disparar(frm, "Load", EventArgs.Empty)) >= 1, "Load read the missing document and said so")
+            CerrandoMensajes(Sub() Disparar(oFinalizar, "Click", EventArgs.Empty))
+            CerrandoMensajes(Sub() Disparar(oGrid, "CurrentCellChanged", EventArgs.Empty))
+            CerrandoMensajes(Sub() Disparar(oGrid, "CellMouseHover", New Syncfusion.Windows.Forms.Grid.GridCellMouseEventArgs(1, 1, Nothing)))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' WinDataGridProfesionales and dataGridColegiadosDocumento CurrentCellKeyPress: the percentage cell
+    ''' swallows letters and takes digits; another cell takes every key.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentosPercentageCellsTakeOnlyNumbers()
+        Dim frm As FormDocumentos = Nothing
+        StandInDatabase.Create("DBCentral")
+        StandInDatabase.Create("DBCache")
+        CerrandoMensajes(Sub() frm = New FormDocumentos())
+        Using frm
+            For Each oGrid As WinDataGrid In New WinDataGrid() {frm.dataGridColegiadosDocumento, frm.WinDataGridProfesionales}
+                Situar(oGrid, New String() {"nombre", "porcentaje"}, 2)
+                Check.IsTrue(Tecla(oGrid, "x"c), oGrid.Name & ": letter in the percentage swallowed")
+                Check.IsTrue(Not Tecla(oGrid, "7"c), oGrid.Name & ": digit in the percentage taken")
+                oGrid.CurrentCell.MoveTo(1, 1)
+                Check.IsTrue(Not Tecla(oGrid, "x"c), oGrid.Name & ": letter in the name taken")
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The structure tree keeps one picked node on a plain selection, and ToggleNode adds and drops nodes,
+    ''' remembering the dropped one so the screen can give it back its colour.
+    ''' </summary>
+    <Test>
+    Public Sub StructureTreePicksSeveralNodes()
+        Using frm As New Form, oTree As New MultiSelectTreeview
+            frm.Controls.Add(oTree)
+            Dim n1 As TreeNode = oTree.Nodes.Add("1")
+            Dim n2 As TreeNode = oTree.Nodes.Add("2")
+            frm.Show()
+            oTree.SelectedNode = n1
+            oTree.SelectedNode = n2
+            Check.AreEqual(1, oTree.SelectedNodes.Count, "a plain selection keeps one node")
+            Check.IsTrue(oTree.DeSelectedNodes.Contains(n1), "the former one is dropped")
+            oTree.ToggleNode(n1, True)
+            Check.AreEqual(2, oTree.SelectedNodes.Count, "toggled in")
+            oTree.ToggleNode(n2, False)
+            Check.IsTrue(oTree.SelectedNodes.Contains(n1) AndAlso Not oTree.SelectedNodes.Contains(n2), "toggled out")
+            Check.IsTrue(oTree.DeSelectedNodes.Contains(n2), "dropped node remembered")
+        End Using
+    End Sub
+
+End Class
