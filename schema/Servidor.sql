@@ -973,3 +973,14 @@ CREATE TABLE Archivos_Categorias (
     Fecha_Alta datetime NULL,
     Id_Almacen int NULL
 );
+-- The kinds of work of a document's complexity calculation (037 DatosTecnicos: a row means the document has one).
+CREATE TABLE Documentos_tipo_obra (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Edificacion bit NULL,
+    Obra_Nueva bit NULL,
+    Reforma_Completa bit NULL,
+    Reforma_Parcial bit NULL,
+    Demolicion_Parcial bit NULL,
+    Cambio_Uso bit NULL
+);

@@ -69,7 +69,11 @@ Public Class Part032Tests
     Private Shared Function NuevoCalculo2016() As FormDatosTecnicosNuevoCalculo2016
         Dim frm As FormDatosTecnicosNuevoCalculo2016 = Nothing
         StandInDatabase.Create("DBCentral")
-        StandInDatabase.Create("DBCache")
+        ' The complexity calculator the screen builds reads the uses in force from the work types' uses.
+        StandInDatabase.Run(StandInDatabase.Create("DBCache"),
+            "ALTER TABLE Tipos_Trabajos_Usos ADD COLUMN fecha_final datetime;" & vbLf &
+            "ALTER TABLE Tipos_Trabajos_Usos ADD COLUMN fecha_inicio_aplicacion datetime;" & vbLf &
+            "ALTER TABLE Tipos_Trabajos_Usos ADD COLUMN fecha_fin_aplicacion datetime;" & vbLf)
         CerrandoMensajes(Sub() frm = New FormDatosTecnicosNuevoCalculo2016(1, 2, "2024/0001", 1, SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.Digital, 0, 1, 1, Date.Today))
         Return frm
     End Function
