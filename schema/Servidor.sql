@@ -831,6 +831,8 @@ CREATE TABLE Documentos (
     Id_Objeto_Unico_WorkFlow int NULL,
     Id_Tipo_Documento_Titulo int NULL,
     Id_Elemento_Firmado int NULL,
+    Titulo nvarchar(255) NULL,
+    Id_Delegacion_Tramite int NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
     Ultima_Modificacion_Fecha datetime NULL,
     PRIMARY KEY (Id_Expediente, Id_Documento)
@@ -915,7 +917,8 @@ CREATE TABLE TIPOS_Plantillas_XSL_Idiomas (
 -- them, its transitions check the open ones, Fecha_Final NULL) and the types of state, with their parent.
 CREATE TABLE TIPOS_ESTADOS_DOCUMENTO (
     Id_Estado_Documento int NOT NULL PRIMARY KEY,
-    Id_Estado_Documento_Padre int NULL
+    Id_Estado_Documento_Padre int NULL,
+    Descripcion nvarchar(255) NULL
 );
 CREATE TABLE ESTADOS_DOCUMENTOS (
     Id_Estado_Documento int NOT NULL REFERENCES TIPOS_ESTADOS_DOCUMENTO (Id_Estado_Documento),
@@ -984,3 +987,54 @@ CREATE TABLE Documentos_tipo_obra (
     Demolicion_Parcial bit NULL,
     Cambio_Uso bit NULL
 );
+-- The quality system's incidences (SolteVan.ComponentesDeServidor.Entidades.Persona's SGC methods; FormGC, FormGCEdicion).
+CREATE TABLE SGC_Incidencias (
+    Id_Incidencia int NOT NULL PRIMARY KEY,
+    Id_Usuario_Apertura int NULL,
+    Id_Usuario_Actual int NULL,
+    Id_Usuario_Cierre int NULL,
+    Id_Usuario_Revisor int NULL,
+    Fecha_Inicio datetime NULL,
+    Fecha_Fin datetime NULL,
+    Id_Colegiado int NULL,
+    Id_Expediente int NULL,
+    Id_Documento int NULL,
+    Id_Tipo_Deteccion int NULL,
+    Id_Ambito int NULL,
+    Id_Proceso int NULL,
+    Id_Estado int NULL,
+    Id_Estado_Resolucion int NULL,
+    Id_Prioridad int NULL,
+    Id_Objeto_Unico_Avisable int NULL,
+    Descripcion nvarchar(4000) NULL,
+    Causas nvarchar(4000) NULL,
+    Comunicado_Solucion nvarchar(4000) NULL,
+    Observaciones nvarchar(4000) NULL,
+    Eficaz tinyint NULL,
+    Nc_Relacionada nvarchar(100) NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE SGC_Incidencias_Acciones (
+    Id_Incidencia int NOT NULL,
+    Id_Accion int NOT NULL,
+    Accion nvarchar(4000) NULL,
+    Id_Usuario_Responsable int NULL,
+    Fecha_Inicio datetime NULL,
+    Fecha_Fin datetime NULL,
+    Motivo_Baja nvarchar(500) NULL,
+    Duracion int NULL,
+    PRIMARY KEY (Id_Incidencia, Id_Accion)
+);
+CREATE TABLE SGC_Incidencias_Usuarios (
+    Id_Incidencia int NOT NULL,
+    Id_Usuario int NOT NULL,
+    Fecha_Inicio datetime NULL,
+    Fecha_Fin datetime NULL
+);
+CREATE TABLE Tipos_SGC_Estados (Id_Estado int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Estado, Id_Idioma));
+CREATE TABLE Tipos_SGC_Estados_Resolucion (Id_Estado_Resolucion int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Estado_Resolucion, Id_Idioma));
+CREATE TABLE Tipos_SGC_Deteccion (Id_Tipo_Deteccion int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Tipo_Deteccion, Id_Idioma));
+CREATE TABLE Tipos_SGC_Ambitos (Id_Ambito int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Ambito, Id_Idioma));
+CREATE TABLE Tipos_SGC_Prioridades (Id_Prioridad int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Prioridad, Id_Idioma));
+CREATE TABLE Tipos_SGC_Procesos (Id_Proceso int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Proceso, Id_Idioma));

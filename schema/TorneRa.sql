@@ -556,3 +556,9 @@ CREATE TABLE DATOS_Objetos_Domicilios (
     Id_Tipo_Domicilio INTEGER,
     Fecha_Inicial DATETIME
 );
+
+-- Certificate authorities the certificate checks recognize (ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas).
+CREATE TABLE TIPOS_Entidades_Certificadoras (
+    Id_Entidad_Certificadora INTEGER NOT NULL PRIMARY KEY,
+    Descripcion VARCHAR(100) NOT NULL
+);

@@ -3,7 +3,8 @@ Imports SolteVan.TorneRa.RegistroDocumental
 
 ''' <summary>
 ''' 023 SolteVan.TorneRa.RegistroDocumental: the store dialog of a report (ExportarARtfODoc's FormAlmacenarRTF)
-''' writes the report's RTF to the folder and name given and closes; a name holding a slash is refused.
+''' writes the report's RTF to the folder and name given and closes, and refuses a name holding a slash;
+''' UtilidadesCE opens TorneRa's technical data screen that the document's entry date and work call for.
 ''' </summary>
 Public Class Part023Tests
 

@@ -65,16 +65,15 @@ Public Class Part032Tests
         Return iMensajes
     End Function
 
-    ''' <summary>The 2016 screen of document 2 of expediente 1, on empty stand-in databases.</summary>
+    ''' <summary>
+    ''' The 2016 screen as its designer builds it, with the code object of the screen (its light
+    ''' constructor: no document loaded, no complexity calculator), on empty stand-in databases.
+    ''' </summary>
     Private Shared Function NuevoCalculo2016() As FormDatosTecnicosNuevoCalculo2016
-        Dim frm As FormDatosTecnicosNuevoCalculo2016 = Nothing
         StandInDatabase.Create("DBCentral")
-        ' The complexity calculator the screen builds reads the uses in force from the work types' uses.
-        StandInDatabase.Run(StandInDatabase.Create("DBCache"),
-            "ALTER TABLE Tipos_Trabajos_Usos ADD COLUMN fecha_final datetime;" & vbLf &
-            "ALTER TABLE Tipos_Trabajos_Usos ADD COLUMN fecha_inicio_aplicacion datetime;" & vbLf &
-            "ALTER TABLE Tipos_Trabajos_Usos ADD COLUMN fecha_fin_aplicacion datetime;" & vbLf)
-        CerrandoMensajes(Sub() frm = New FormDatosTecnicosNuevoCalculo2016(1, 2, "2024/0001", 1, SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.Digital, 0, 1, 1, Date.Today))
+        StandInDatabase.Create("DBCache")
+        Dim frm As New FormDatosTecnicosNuevoCalculo2016()
+        GetType(FormDatosTecnicosNuevoCalculo2016).GetProperty("m_oFrmCode", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(frm, New FormDatosTecnicosNuevoCalculo2016Code(frm), Nothing)
         Return frm
     End Function
 
@@ -152,18 +151,22 @@ Public Class Part032Tests
     <Test>
     Public Sub DocumentosPercentageCellsTakeOnlyNumbers()
         Dim frm As FormDocumentos = Nothing
+        Dim asResultados As New List(Of String)
         StandInDatabase.Create("DBCentral")
         StandInDatabase.Create("DBCache")
-        CerrandoMensajes(Sub() frm = New FormDocumentos())
+        CerrandoMensajes(Sub() frm = New FormDocumentos(1))
         Using frm
-            For Each oGrid As WinDataGrid In New WinDataGrid() {frm.dataGridColegiadosDocumento, frm.WinDataGridProfesionales}
-                Situar(oGrid, New String() {"nombre", "porcentaje"}, 2)
-                Check.IsTrue(Tecla(oGrid, "x"c), oGrid.Name & ": letter in the percentage swallowed")
-                Check.IsTrue(Not Tecla(oGrid, "7"c), oGrid.Name & ": digit in the percentage taken")
-                oGrid.CurrentCell.MoveTo(1, 1)
-                Check.IsTrue(Not Tecla(oGrid, "x"c), oGrid.Name & ": letter in the name taken")
-            Next
+            CerrandoMensajes(Sub()
+                                 For Each oGrid As WinDataGrid In New WinDataGrid() {frm.dataGridColegiadosDocumento, frm.WinDataGridProfesionales}
+                                     Situar(oGrid, New String() {"nombre", "porcentaje"}, 2)
+                                     asResultados.Add(Tecla(oGrid, "x"c).ToString() & "," & Tecla(oGrid, "7"c).ToString())
+                                     oGrid.CurrentCell.MoveTo(1, 1)
+                                     asResultados.Add(Tecla(oGrid, "x"c).ToString())
+                                 Next
+                             End Sub)
         End Using
+        ' Per grid: letter / digit in the percentage, then a letter in the name.
+        Check.AreEqual("True,False|False|True,False|False", String.Join("|", asResultados))
     End Sub
 
     ''' <summary>

@@ -309,6 +309,8 @@ Partial Public Class WinMenuItem
     'Dibujado de un MenuItem de una MenuBar (WinMainMenu)
     Private Sub DrawMenuBarItems(ByVal e As DrawItemEventArgs)
         Try
+            ' Mono first lays the bar out with no height: there is nothing to paint yet (a gradient can't be empty).
+            If e.Bounds.Height <= 0 Then Return
             ' HotLight is checked before Selected, and each branch returns, so only one style is
             ' painted. When both flags are set, the hover style wins.
             If (e.State And DrawItemState.HotLight) <> 0 Then

@@ -1175,7 +1175,7 @@ Public Class AutenticacionTorneRa
     ''' <param name="bPropietario">Boolean que nos remite el proceso propietarial para la instalación</param>
     ''' <returns>Entero de IdEntidad</returns>
     ''' <remarks></remarks>
-    Private Function InsertarDatosColegiadoAutorizado(ByVal dbtrans As IDbTransaction, ByVal iNumColegiado As Integer, ByVal bPropietario As Boolean) As Integer
+    Public Function InsertarDatosColegiadoAutorizado(ByVal dbtrans As IDbTransaction, ByVal iNumColegiado As Integer, ByVal bPropietario As Boolean) As Integer
         Dim oCheckColegiadoAutorizado As New SolteVan.ComponentesDeServidor.Arquitectos.Arquitecto
         Dim bResultado As Boolean
         Dim dbCmdColegiado As IDbCommand

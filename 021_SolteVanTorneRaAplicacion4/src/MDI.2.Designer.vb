@@ -504,7 +504,11 @@ Partial Class MDI
         Me.Controls.Add(Me.WinPanelExplorador)
         Me.Controls.Add(Me.toolBarMenu)
         Me.Controls.Add(Me.panelOcultarLineas1)
-        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        ' The form's .resx is not among the sources: without it the form keeps the default icon.
+        Try
+            Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Catch ex As System.Resources.MissingManifestResourceException
+        End Try
         Me.IsMdiContainer = True
         Me.Name = "MDI"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen

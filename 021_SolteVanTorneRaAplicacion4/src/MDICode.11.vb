@@ -56,7 +56,7 @@ Partial Public Class MDICode
                     m_frmMeMDI.WinPanelExplorador.Visible = True
                     m_frmMeMDI.WinSplitterExplorador.Enabled = m_frmMeMDI.WinPanelExplorador.Visible
                     m_frmMeMDI.UcExploradorExpedientes1.Visible = True
-                    If m_frmMeMDI.UcExploradorExpedientes1.Modo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.eModo.eEXPEDIENTES Then
+                    If m_frmMeMDI.UcExploradorExpedientes1.Modo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.TiposModo.Expedientes Then
                         ' With no node selected, focus goes to the file code text box so a code
                         ' can be typed. Otherwise it goes to the tree.
                         If m_frmMeMDI.UcExploradorExpedientes1.TreeView.SelectedNode Is Nothing Then
@@ -65,7 +65,7 @@ Partial Public Class MDICode
                         Else
                             m_frmMeMDI.UcExploradorExpedientes1.TreeView.Focus()
                         End If
-                    ElseIf m_frmMeMDI.UcExploradorExpedientes1.Modo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.eModo.eTIPOSDOCUMENTO Then
+                    ElseIf m_frmMeMDI.UcExploradorExpedientes1.Modo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.TiposModo.TiposDocumento Then
                         m_frmMeMDI.UcExploradorExpedientes1.TreeViewDocs.Focus()
                     End If
                 End If
@@ -169,7 +169,7 @@ Partial Public Class MDICode
                 m_frmMeMDI.m_oExplorador.BringToFront()
                 ' The mode is read from the docked control, but focus goes to the floating form's
                 ' own explorer.
-                If m_frmMeMDI.UcExploradorExpedientes1.Modo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.eModo.eEXPEDIENTES Then
+                If m_frmMeMDI.UcExploradorExpedientes1.Modo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.TiposModo.Expedientes Then
                     'Estaba enfocado el text box de código de expediente
                     If bEnfocadoTextBoxCodExp Then
                         m_frmMeMDI.m_oExplorador.UcExploradorExpedientes1.Focus()
@@ -177,7 +177,7 @@ Partial Public Class MDICode
                     Else
                         m_frmMeMDI.m_oExplorador.UcExploradorExpedientes1.TreeView.Focus()
                     End If
-                ElseIf m_frmMeMDI.UcExploradorExpedientes1.Modo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.eModo.eTIPOSDOCUMENTO Then
+                ElseIf m_frmMeMDI.UcExploradorExpedientes1.Modo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.TiposModo.TiposDocumento Then
                     m_frmMeMDI.m_oExplorador.UcExploradorExpedientes1.TreeViewDocs.Focus()
                 End If
             Else
@@ -300,15 +300,15 @@ Partial Public Class MDICode
         Try
             Select Case sFormName
                 Case "FormDatosTecnicosEdificacion", "FormDatosTecnicos", "FormDatosTecnicosOtrosTrabajos", "FormObraOficialAportaciones"
-                    eTipo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoAtributos.Tecnicos
+                    eTipo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoNodo.DatosTecnicos
 
                 Case "FormDatosEconomicos"
-                    eTipo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoAtributos.Economicos
+                    eTipo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoNodo.DatosEconomicos
 
                 Case "FormIncidenciasDocumentoNuevo"
                     eTipo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoAtributos.Incidencias
                 Case "FormEstructuraDocumental"
-                    eTipo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoAtributos.EstructuraDocumental
+                    eTipo = EvlaRex.RegistroDocumental.UcExploradorExpedientes.TipoNodo.EstructuraDocumental
 
             End Select
 

@@ -318,7 +318,7 @@ Partial Public Class MDICode
             SolteVan.EvlaRex.RegistroDocumental.Utilidades.GetDatosAsistenteDocumentoNuevo(iIdExpediente, oDtsDatosAsistente, oDtsDatosAsistenteClausulas)
             ' Assigning the WithEvents field attaches the UserChoice handler to this new wizard
             ' and detaches it from any previous one.
-            m_oFormAsistenteDocNuevo = SolteVan.EvlaRex.RegistroDocumental.Utilidades.GetWizardDocumentoNuevo(iIdExpediente, oDtsDatosAsistente, oDtsDatosAsistenteClausulas)
+            m_oFormAsistenteDocNuevo = SolteVan.EvlaRex.RegistroDocumental.Utilidades.GetWizardDocumentoNuevo2(iIdExpediente, oDtsDatosAsistente, oDtsDatosAsistenteClausulas, "")
             m_oFormAsistenteDocNuevo.Width = 800
 
             m_oFormAsistenteDocNuevo.Text = ResourcesPool.GetString("TextNuevoDocumento")

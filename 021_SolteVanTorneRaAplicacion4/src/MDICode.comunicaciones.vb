@@ -29,6 +29,18 @@ Partial Public Class MDICode
 #Region "Enviar Y Recibir"
 
     ''' <summary>
+    ''' Handles LaunchMDIAccion of FormExpediente: the new document asks for a sync of its professional work first.
+    ''' </summary>
+    Private Sub LanzarAccion(ByVal iIdTrabajoProfesional As Integer, ByVal iIdVersion As Integer)
+        MenuEnviarRecibirEnAsistenteNuevoDocumento(iIdTrabajoProfesional, iIdVersion)
+    End Sub
+
+    ''' <summary>The same, raised by the floating explorer.</summary>
+    Private Sub AccionVistaArboles_LaunchMDIAccion(ByVal iIdTrabajoProfesional As Integer, ByVal iIdVersion As Integer)
+        LanzarAccion(iIdTrabajoProfesional, iIdVersion)
+    End Sub
+
+    ''' <summary>
     ''' Runs a sync from the new-document assistant. Afterwards it checks whether the latest version
     ''' of the professional work reached the client.
     ''' </summary>

@@ -221,7 +221,7 @@ Partial Public Class MDICode
     ''' WithEvents lets Handles clauses in other parts of this class bind to these objects.
     ''' Assigning a new instance moves the handlers to it.
     ''' </summary>
-    Private WithEvents m_oFormAsistenteDocNuevo As FormWizard
+    Private WithEvents m_oFormAsistenteDocNuevo As FormWizardNuevo
     Private WithEvents m_frmMeMDI As MDI
     ''' <summary>
     ''' Flag que informa de si el panel de búsquedas está abierto o cerrado.

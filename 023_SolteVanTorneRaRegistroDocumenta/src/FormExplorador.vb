@@ -26,6 +26,9 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 
         Private WithEvents m_oFormAsistenteDocNuevo As FormWizardNuevo
 
+        ''' <summary>Asks the MDI to sync a professional work (id, latest client version), as FormExpediente does.</summary>
+        Public Event LaunchMDIAccion(ByVal iIdTrabajoProfesional As Integer, ByVal iIdVersion As Integer)
+
         Public Sub New(ByVal ucExploradorexpedientesMdi As UcExploradorExpedientes)
             MyBase.New(ucExploradorexpedientesMdi)
 

@@ -133,7 +133,7 @@ Public Class FormColaArchivoAlmacenarCode
 
            Try
                objCacheCliente = New CacheBDCliente
-               objCacheCliente.DameTablaSelect(m_dSetTipos, "TIPOS_DELEGACIONES_FISICAS", Utilidades.sQueryIdDelegacionesFisicas())
+               objCacheCliente.DameTablaSelect(m_dSetTipos, "TIPOS_DELEGACIONES_FISICAS", EvlaRex.RegistroDocumental.Utilidades.sQueryIdDelegacionesFisicas())
 
            Catch oExc As LogSavedException
                Throw oExc

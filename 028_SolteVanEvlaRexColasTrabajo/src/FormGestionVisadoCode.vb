@@ -646,7 +646,7 @@ Public Class FormGestionVisadoCode
                     ' written to the temp folder as the column 3 value plus ".pdf". Other
                     ' documents open only if already cached.
                     If iIdTituloDoc = ComponentesDeServidor.Constantes.TitulosDocumentos.CertificadoFinObra Or
-                        Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(iIdTituloDoc) Then
+                        ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(iIdTituloDoc) Then
                         'Se pide el pdf
                         sArchLocalCarpeta = Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CarpetaTemporales")
 

@@ -18,7 +18,7 @@ Partial Class FormExplorador
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.  
     'Do not modify it using the code editor.
-    Protected Friend WithEvents UcExploradorExpedientes1 As UcExploradorExpedientes
+    Public WithEvents UcExploradorExpedientes1 As UcExploradorExpedientes
     <System.Diagnostics.DebuggerStepThrough()> _
    Private Sub InitializeComponent()
         Me.UcExploradorExpedientes1 = New UcExploradorExpedientes()

@@ -42,6 +42,7 @@ Public Class UcExploradorExpedientes
         ExpedienteEncargante = 15
         ExpedienteTitulo = 16
         ExpedienteUbicacion = 17
+        Colegiado = 18
     End Enum
 
     ''' <summary>
@@ -115,6 +116,19 @@ Public Class UcExploradorExpedientes
         DocumentacionArchivoNombre = 64
         GrupoDocumentalId = 65
         TipoDocumento = 66
+        IdExpedienteDigital = 67
+        RequiereVisado = 68
+        DocumentoCerradoPorTramitador = 69
+        Descripcion = 70
+        RequiereVisadoresto = 71
+        ExisteCalculo = 72
+        ColgAportaciones = 73
+        IdTipoExpediente = 74
+        NumeroCopias = 75
+        IdTrabajo = 76
+        IdTipoDocumento = 77
+        FechaDeAltaVersion = 78
+        IdDelegacionTramiteVisadoEnCurso = 79
     End Enum
 
     ''' <summary>
@@ -123,6 +137,7 @@ Public Class UcExploradorExpedientes
     Enum TiposModo
         Expedientes = 0
         GestionVisado = 1
+        TiposDocumento = 2
     End Enum
 
     Enum TiposExplorador

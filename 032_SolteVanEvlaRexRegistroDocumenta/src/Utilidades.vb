@@ -618,6 +618,13 @@ Public Class Utilidades
     ''' for the title. 2 means the complexity tables are incomplete and an error was already shown.
     ''' 0 means neither, reached by falling off the end with the default Byte value.
     ''' </summary>
+    ''' <summary>What ComprobarHayMetodoPlantillaParaCalculoPrecio returns.</summary>
+    Public Enum TiposMetodosCalculoDificultad As Byte
+        MetodoDificultades = 0
+        MetodoSociedadGallega = 1
+        SinMetodoPlantilla = 2
+    End Enum
+
     Public Shared Function ComprobarHayMetodoPlantillaParaCalculoPrecio(ByVal iIdTipoTituloDocumento As Integer, ByVal dtFechaEntrada As DateTime) As Byte
         Dim sbQuery As Text.StringBuilder
         Dim oCache As New CacheBDCliente

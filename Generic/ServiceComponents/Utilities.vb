@@ -24,6 +24,8 @@ Namespace Generic.ServiceComponents
 #Region "Colores"
         ''' <summary>The color written as "r,g,b" (or as an HTML color such as "#4D6782").</summary>
         Public Shared Function ColorStringToRGB(ByVal sColor As String) As Color
+            ' A colour not yet set (the user's colours are read after the splash is up) is no colour: the control keeps its own.
+            If String.IsNullOrEmpty(sColor) Then Return Color.Empty
             Dim asPartes() As String = sColor.Split(","c)
             If asPartes.Length = 3 Then
                 Return Color.FromArgb(CInt(asPartes(0).Trim()), CInt(asPartes(1).Trim()), CInt(asPartes(2).Trim()))

@@ -35,6 +35,9 @@ Friend Class Dialect
                     If i > 0 AndAlso oTokens(i - 1).IsWord("N") Then oTokens(i - 1).Value = ""
                 Case TokenKind.Symbol
                     If oToken.Value = "&" AndAlso eDialect = SqlDialect.Jet Then oToken.Value = "||"
+                    ' SQL Server reads "> =" and "< =" as >= and <=
+                    If oToken.Value = "=" AndAlso i > 1 AndAlso oTokens(i - 1).Kind = TokenKind.Space AndAlso
+                        (oTokens(i - 2).IsSymbol("<") OrElse oTokens(i - 2).IsSymbol(">") OrElse oTokens(i - 2).IsSymbol("!")) Then oTokens(i - 1).Value = ""
                     ' OleDb's parameters go by position
                     If oToken.Value = "?" Then
                         oToken.Value = PositionalParameter(iParameter)

@@ -21,7 +21,8 @@ Friend Class Functions
         Return dtDate.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
     End Function
 
-    Private Shared ReadOnly s_asDateFormats() As String = {"yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd HH:mm:ss.FFFFFFF", "yyyy-MM-dd", "yyyy-MM-ddTHH:mm:ss", "yyyy-MM-ddTHH:mm:ss.FFFFFFF", "yyyyMMdd", "yyyyMMdd HH:mm:ss"}
+    ' The college's server reads day/month/year text (its login's language is Spanish), as style 103 writes it.
+    Private Shared ReadOnly s_asDateFormats() As String = {"yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd HH:mm:ss.FFFFFFF", "yyyy-MM-dd", "yyyy-MM-ddTHH:mm:ss", "yyyy-MM-ddTHH:mm:ss.FFFFFFF", "yyyyMMdd", "yyyyMMdd HH:mm:ss", "dd/MM/yyyy", "dd/MM/yyyy HH:mm:ss"}
 
     Private Shared Function IsNull(ByVal oValue As Object) As Boolean
         Return oValue Is Nothing OrElse TypeOf oValue Is DBNull

@@ -1,0 +1,133 @@
+Imports System.Reflection
+Imports Generic.Databases
+Imports Gui.Forms
+Imports SolteVan.EvlaRex.ColasTrabajo
+
+''' <summary>
+''' 028 SolteVan.EvlaRex.ColasTrabajo: a quality-system incidence (FormGCEdicion) saved, refused without its
+''' required data, and closed, on the server's database stand-in.
+''' </summary>
+Public Class Part028Tests
+
+    Shared Sub New()
+        GuiColores.Cargar()
+    End Sub
+
+    Private Shared Function Campo(Of T As Control)(ByVal frm As Form, ByVal sNombre As String) As T
+        Return DirectCast(frm.Controls.Find(sNombre, True)(0), T)
+    End Function
+
+    Private Shared Function NuevaBase() As DBProvider
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        Dim sTipos As New Text.StringBuilder
+        For Each sTabla As String In {"Estados", "Estados_Resolucion", "Deteccion", "Ambitos", "Prioridades", "Procesos"}
+            For i As Integer = 1 To 3
+                sTipos.Append("INSERT INTO Tipos_SGC_" & sTabla & " VALUES (" & i & ", 1, '" & sTabla & " " & i & "');" & vbLf)
+            Next
+        Next
+        StandInDatabase.Run(oDatabase, sTipos.ToString() &
+            "INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion) VALUES (1, 'D1');" & vbLf &
+            "INSERT INTO SEG_Usuarios (Id_Nombre_Usuario, Id_Entidad, Activo, Id_Entidad_Delegacion) VALUES ('ana', 7, 1, 1);" & vbLf)
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "ana"
+        SolteVan.EvlaRex.EstadoDeUsuario.IdEntidadUsuario = "7"
+        Return oDatabase
+    End Function
+
+    Private Shared Function Valor(ByVal oDatabase As DBProvider, ByVal sQuery As String) As Object
+        Using dbCmd As IDbCommand = oDatabase.NewCommand(sQuery)
+            Return oDatabase.GetScalarFromQuery(dbCmd)
+        End Using
+    End Function
+
+    ''' <summary>Runs the action with the form shown; every message box is answered Yes and counted.</summary>
+    Private Shared Function Mensajes(ByVal frm As Form, ByVal oAccion As Action) As Integer
+        Dim iMensajes As Integer
+        Using oRespuesta As New Timer With {.Interval = 100}
+            AddHandler oRespuesta.Tick, Sub()
+                                            For Each frmAbierto As Form In Application.OpenForms
+                                                If TypeOf frmAbierto Is WinMsgForm Then
+                                                    iMensajes += 1
+                                                    frmAbierto.DialogResult = DialogResult.Yes
+                                                    Exit For
+                                                End If
+                                            Next
+                                        End Sub
+            oRespuesta.Start()
+            oAccion()
+            GuiColores.Esperar()
+        End Using
+        Return iMensajes
+    End Function
+
+    ''' <summary>Opens a new incidence, gives it detection type, scope and a description (blank: none) and accepts.</summary>
+    Private Shared Function Alta(ByVal frm As FormGCEdicion, ByVal sDescripcion As String) As Integer
+        frm.Show()
+        GuiColores.Esperar()
+        Campo(Of WinComboBox)(frm, "comboTipoDeteccion").SelectedValue = 2
+        Campo(Of WinComboBox)(frm, "comboAmbito").SelectedValue = 1
+        Campo(Of WinComboBox)(frm, "comboProcesos").SelectedValue = 3
+        Campo(Of WinTextBox)(frm, "textboxDescripcion").Text = sDescripcion
+        Return Mensajes(frm, Sub() Campo(Of WinButton)(frm, "WinButtonAceptar").PerformClick())
+    End Function
+
+    ''' <summary>A new incidence is saved with the defaults, its opening user among the responsible ones, and then closed.</summary>
+    <Test>
+    Public Sub IncidenciaIsSavedAndClosed()
+        Dim oDatabase As DBProvider = NuevaBase()
+        Using frm As New FormGCEdicion()
+            Check.AreEqual(0, Alta(frm, "Plano sin firmar"), "no message")
+            Check.AreEqual(1, frm.IdGC, "the new id")
+            Check.AreEqual("Plano sin firmar", CStr(Valor(oDatabase, "SELECT Descripcion FROM SGC_Incidencias WHERE Id_Incidencia = 1")))
+            Check.AreEqual(1, CInt(Valor(oDatabase, "SELECT Id_Estado FROM SGC_Incidencias WHERE Id_Incidencia = 1")), "default state")
+            Check.AreEqual(7, CInt(Valor(oDatabase, "SELECT Id_Usuario FROM SGC_Incidencias_Usuarios WHERE Id_Incidencia = 1")), "responsible")
+            ' The context menu's Cerrar, answered Yes.
+            Dim oCerrar As MethodInfo = GetType(FormGCEdicion).GetMethod("Cerrar", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Check.AreEqual(1, Mensajes(frm, Sub() oCerrar.Invoke(frm, New Object() {frm, EventArgs.Empty})), "asked")
+            frm.Close()
+        End Using
+        Check.AreEqual(3, CInt(Valor(oDatabase, "SELECT Id_Estado FROM SGC_Incidencias WHERE Id_Incidencia = 1")), "closed")
+        Check.IsTrue(Not IsDBNull(Valor(oDatabase, "SELECT Fecha_Fin FROM SGC_Incidencias WHERE Id_Incidencia = 1")), "end date set")
+    End Sub
+
+    ''' <summary>The states queue lists the documents whose open state is the one picked.</summary>
+    <Test>
+    Public Sub ColaEstadosListsTheDocumentsInTheState()
+        Dim oDatabase As DBProvider = NuevaBase()
+        Dim sHoy As String = Date.Today.ToString("yyyy-MM-dd") & " 10:00:00"
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO TIPOS_ESTADOS_DOCUMENTO (Id_Estado_Documento, Descripcion) VALUES (4, 'Sellado');" & vbLf &
+            "INSERT INTO TIPOS_ESTADOS_DOCUMENTO (Id_Estado_Documento, Descripcion) VALUES (5, 'Retirado');" & vbLf &
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (40, 'E40');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Objeto_Unico_WorkFlow, Titulo) VALUES (40, 1, 71, 'Proyecto');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Objeto_Unico_WorkFlow, Titulo) VALUES (40, 2, 72, 'Anexo');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Objeto_Unico_WorkFlow, Titulo) VALUES (40, 3, 73, 'Final');" & vbLf &
+            "INSERT INTO ESTADOS_DOCUMENTOS (Id_Estado_Documento, Id_Objeto_Unico_WorkFlow, Fecha_Inicial) VALUES (4, 71, '" & sHoy & "');" & vbLf &
+            "INSERT INTO ESTADOS_DOCUMENTOS (Id_Estado_Documento, Id_Objeto_Unico_WorkFlow, Fecha_Inicial, Fecha_Final) VALUES (4, 72, '" & sHoy & "', '" & sHoy & "');" & vbLf &
+            "INSERT INTO ESTADOS_DOCUMENTOS (Id_Estado_Documento, Id_Objeto_Unico_WorkFlow, Fecha_Inicial) VALUES (5, 72, '" & sHoy & "');" & vbLf &
+            "INSERT INTO ESTADOS_DOCUMENTOS (Id_Estado_Documento, Id_Objeto_Unico_WorkFlow, Fecha_Inicial) VALUES (5, 73, '" & sHoy & "');" & vbLf)
+        Using frm As New FormColaTrabajoEstados()
+            Check.AreEqual(0, Mensajes(frm, Sub() frm.Show()), "no message")
+            Dim oRefrescar As MethodInfo = GetType(FormColaTrabajoEstados).GetMethod("Refrescar", BindingFlags.Instance Or BindingFlags.NonPublic, Nothing, Type.EmptyTypes, Nothing)
+            Campo(Of WinComboBox)(frm, "comboEstadosDocumento").SelectedValue = 5
+            oRefrescar.Invoke(frm, Nothing)
+            Check.AreEqual("2", Campo(Of Control)(frm, "TextoBoxRegistros").Text, "documents 2 and 3 retirados")
+            Campo(Of WinComboBox)(frm, "comboEstadosDocumento").SelectedValue = 4
+            oRefrescar.Invoke(frm, Nothing)
+            Check.AreEqual("1", Campo(Of Control)(frm, "TextoBoxRegistros").Text, "document 1 only: 2 left the state")
+            frm.Close()
+        End Using
+    End Sub
+
+    ''' <summary>Without a description the incidence is not saved.</summary>
+    <Test>
+    Public Sub IncidenciaWithoutDescripcionIsNotSaved()
+        Dim oDatabase As DBProvider = NuevaBase()
+        Using frm As New FormGCEdicion()
+            Check.AreEqual(1, Alta(frm, ""), "a message")
+            Check.AreEqual(-1, frm.IdGC, "still new")
+            frm.Close()
+        End Using
+        Check.AreEqual(0, CInt(Valor(oDatabase, "SELECT COUNT(*) FROM SGC_Incidencias")), "nothing saved")
+    End Sub
+
+End Class
