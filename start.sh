@@ -25,6 +25,18 @@ if [ ! -f "$RUN/Datos/mdb/TorneRa.mdb" ]; then
     mono "$STANDIN" crear-base "$RUN/Datos/mdb/TorneRa.mdb" "$ROOT/schema/TorneRa.sql" jet
 fi
 
+# A first run registers the owner by member number, which the college's server must know: one member is seeded
+# on a new server database (member 1234, NIF 00000000T); type 1234 at the owner prompt.
+if [ ! -f "$RUN/Servidor/Servidor.mdf" ]; then
+    mono "$STANDIN" crear-base "$RUN/Servidor/Servidor.mdf" "$ROOT/schema/Servidor.sql" sqlserver
+    cat > "$RUN/Servidor/Semilla.sql" <<'SQL'
+INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');
+INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (1, 'Arquitecta', 'De', 'Prueba', 1);
+INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 1, 1);
+SQL
+    mono "$STANDIN" crear-base "$RUN/Servidor/Servidor.mdf" "$RUN/Servidor/Semilla.sql" sqlserver
+fi
+
 mono "$STANDIN" servir "http://localhost:$PORT/" "$ROOT/stubs/TorneRaWebStandIn/www" "$RUN/Servidor/Servidor.mdf" "$ROOT/schema/Servidor.sql" \
     > "$RUN/Servidor/TorneRaWebStandIn.log" 2>&1 &
 STANDIN_PID=$!

@@ -131,6 +131,20 @@ Public Module Servidor
                 Return "F" & Now.Ticks.ToString() & "=0=0=0=0/"
             Case "SincronizaTablaCertificados"
                 Return CertificadosModificados(CDate(oParametros(0)), CStr(oParametros(1)))
+            Case "CompruebaEsColegiadodeTORTAFEN"
+                ' The NIF of the member (table "Nif", column Nif); no row when the college does not know the number.
+                Dim dSet As New DataSet("Colegiado")
+                Using oConexion As IDbConnection = AbrirBase(m_sBaseServidor, "sqlserver")
+                    Using oCmd As IDbCommand = oConexion.CreateCommand()
+                        oCmd.CommandText = "SELECT e.NIF AS Nif FROM ARQ_Colegiados a INNER JOIN DATOS_ENTIDADES_Entidades e ON e.Id_Entidad = a.Id_Entidad WHERE a.Id_Colegiado = @c0"
+                        Parametro(oCmd, "@c0", CInt(oParametros(0)))
+                        dSet.Tables.Add("Nif").Load(oCmd.ExecuteReader())
+                    End Using
+                End Using
+                Using oEscritor As New StringWriter()
+                    dSet.WriteXml(oEscritor, XmlWriteMode.WriteSchema)
+                    Return oEscritor.ToString()
+                End Using
             Case "NotificaSincronizacion"
                 ' The notice of a client (entity, text, platform, trace, client log) is kept in the server's log.
                 File.AppendAllText(Path.Combine(Path.GetDirectoryName(Path.GetFullPath(m_sBaseServidor)), "Notificaciones.log"), _
