@@ -291,7 +291,22 @@ CREATE TABLE ARQ_Colegiados (
     id_entidad INTEGER,
     id_colegiado INTEGER NOT NULL PRIMARY KEY,
     Id_Colegiado_Actual INTEGER,
-    Id_Tipo_Colegiado INTEGER
+    Id_Tipo_Colegiado INTEGER,
+    Id_Ultima_Residencia INTEGER
+);
+CREATE TABLE ARQ_Estatus_Colegial (
+    Id_Colegiado INTEGER NOT NULL,
+    Fecha_Inicial DATETIME NOT NULL,
+    Fecha_Final DATETIME,
+    Id_Residencia INTEGER,
+    Id_Tipo_Cambio INTEGER,
+    Id_Estatus_Colegial INTEGER NOT NULL
+);
+CREATE TABLE ARQ_Estatus_Laboral (
+    Id_Colegiado INTEGER NOT NULL,
+    Fecha_Inicial DATETIME NOT NULL,
+    Fecha_Final DATETIME,
+    Id_Estatus_Laboral INTEGER NOT NULL
 );
 CREATE TABLE ARQ_Sociedades (
     Id_Colegiado_Sociedad INTEGER
@@ -420,6 +435,7 @@ CREATE TABLE Tipos_Documentos_Funciones_Colegiados (
     Codigo VARCHAR(255),
     DescripicionLarga VARCHAR(255),
     Exclusivo_Arquitecto VARCHAR(255),
+    Fecha_Inicial DATETIME,
     Fecha_Final DATETIME
 );
 CREATE TABLE TIPOS_Documentos_Funciones_Colegiados_Idiomas (
@@ -561,4 +577,19 @@ CREATE TABLE DATOS_Objetos_Domicilios (
 CREATE TABLE TIPOS_Entidades_Certificadoras (
     Id_Entidad_Certificadora INTEGER NOT NULL PRIMARY KEY,
     Descripcion VARCHAR(100) NOT NULL
+);
+
+-- The members' certificates, copied from the server's by the certificate sync.
+CREATE TABLE Certificados (
+    Id_Certificado INTEGER NOT NULL PRIMARY KEY,
+    Id_Entidad INTEGER NOT NULL,
+    NombreContenedor VARCHAR(255),
+    Numero_Serie VARCHAR(100),
+    Id_Autoridad_Certificacion INTEGER,
+    Fecha_Inicio_Validez DATETIME,
+    Fecha_Fin_Validez DATETIME,
+    Id_Tipo_Uso_Certificado INTEGER,
+    Ruta_Certificado VARCHAR(255),
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
 );

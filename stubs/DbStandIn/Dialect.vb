@@ -110,8 +110,15 @@ Friend Class Dialect
         ElseIf oToken.IsWord("DISTINCTROW") Then
             oToken.Value = "DISTINCT"
         ElseIf oToken.IsWord("DELETE") Then
+            ' DELETE table.* FROM table (Jet) is DELETE FROM table
+            Dim iDot As Integer = If(iNext > 0, SqlTokens.NextSolid(oTokens, iNext + 1), -1)
+            Dim iStar As Integer = If(iDot > 0, SqlTokens.NextSolid(oTokens, iDot + 1), -1)
+            If iStar > 0 AndAlso oTokens(iDot).IsSymbol(".") AndAlso oTokens(iStar).IsSymbol("*") Then
+                For j As Integer = iNext To iStar
+                    oTokens(j).Value = ""
+                Next
             ' DELETE table WHERE ... is DELETE FROM table WHERE ...
-            If iNext > 0 AndAlso Not oTokens(iNext).IsWord("FROM") AndAlso (oTokens(iNext).Kind = TokenKind.Word OrElse oTokens(iNext).Kind = TokenKind.Bracketed) Then
+            ElseIf iNext > 0 AndAlso Not oTokens(iNext).IsWord("FROM") AndAlso (oTokens(iNext).Kind = TokenKind.Word OrElse oTokens(iNext).Kind = TokenKind.Bracketed) Then
                 oToken.Value = "DELETE FROM"
             End If
         ElseIf oToken.IsWord("WITH") AndAlso bCall Then

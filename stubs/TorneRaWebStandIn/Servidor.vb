@@ -107,7 +107,8 @@ Public Module Servidor
     Private Function Operar(ByVal oOperacion As XmlElement) As Object
         Select Case oOperacion.LocalName
             Case "SincroFechaHora"
-                Return Now.ToString("yyyy-MM-ddTHH:mm:ss")
+                ' The client takes a reply not starting with "<" as a failed connection.
+                Return "<FechaHora>" & Now.ToString("yyyy-MM-ddTHH:mm:ss") & "</FechaHora>"
             Case "Ejecutar", "EjecutarConAutentificacion"
                 Dim sMetodo As String = Hijo(oOperacion, "Metodo").InnerText
                 Dim oParametros As New List(Of Object)
@@ -130,6 +131,14 @@ Public Module Servidor
                 ' The server's time as ticks, then the difference it sees (days=hours=minutes=seconds/).
                 Return "F" & Now.Ticks.ToString() & "=0=0=0=0/"
             Case "SincronizaTablaCertificados"
+                If oParametros.Count = 3 Then
+                    ' The improved service: entity, user and the client's data set (MaxFechaModifCertificados, Autorizados).
+                    Dim dsCliente As New DataSet()
+                    dsCliente.ReadXml(New StringReader(CStr(oParametros(2))), XmlReadMode.ReadSchema)
+                    Dim oFecha As Object = dsCliente.Tables("MaxFechaModifCertificados").Rows(0)("ULTIMA_MODIFICACION_FECHA")
+                    Dim sColegiados As String = String.Join(",", dsCliente.Tables("Autorizados").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("ID_COLEGIADO"))))
+                    Return CertificadosModificados(If(IsDBNull(oFecha), Date.MinValue, CDate(oFecha)), sColegiados)
+                End If
                 Return CertificadosModificados(CDate(oParametros(0)), CStr(oParametros(1)))
             Case "CompruebaEsColegiadodeTORTAFEN"
                 ' The NIF of the member (table "Nif", column Nif); no row when the college does not know the number.
@@ -157,7 +166,7 @@ Public Module Servidor
 
     ''' <summary>
     ''' The certificates modified after dtDesde of the architects (colegiados, comma-separated) authorised on the
-    ''' client: tables Certificados and CertificadosColegiados (Id_Entidad, Id_Colegiado), as XML with schema.
+    ''' client: tables Certificados and CertificadosColegiados (Id_Entidad, Id_Colegiado, Nif, Nombre, Apellido1, Apellido2), as XML with schema.
     ''' </summary>
     Private Function CertificadosModificados(ByVal dtDesde As Date, ByVal sColegiados As String) As String
         Dim oColegiados As New List(Of Integer)
@@ -168,7 +177,9 @@ Public Module Servidor
         Dim dSet As New DataSet("Certificados")
         Using oConexion As IDbConnection = AbrirBase(m_sBaseServidor, "sqlserver")
             Rellenar(oConexion, dSet, "CertificadosColegiados", _
-                "SELECT a.Id_Entidad, a.Id_Colegiado FROM ARQ_Colegiados a WHERE a.Id_Colegiado IN (" & sEn & ")", dtDesde, oColegiados)
+                "SELECT a.Id_Entidad, a.Id_Colegiado, e.NIF AS Nif, p.Nombre, p.Apellido1, p.Apellido2 FROM ARQ_Colegiados a " & _
+                "INNER JOIN DATOS_ENTIDADES_Entidades e ON e.Id_Entidad = a.Id_Entidad LEFT JOIN DATOS_ENTIDADES_Personas p ON p.Id_Entidad = a.Id_Entidad " & _
+                "WHERE a.Id_Colegiado IN (" & sEn & ")", dtDesde, oColegiados)
             Rellenar(oConexion, dSet, "Certificados", _
                 "SELECT c.* FROM Certificados c INNER JOIN ARQ_Colegiados a ON a.Id_Entidad = c.Id_Entidad " & _
                 "WHERE a.Id_Colegiado IN (" & sEn & ") AND (c.Ultima_Modificacion_Fecha IS NULL OR c.Ultima_Modificacion_Fecha > @desde)", dtDesde, oColegiados)
