@@ -40,10 +40,13 @@ Namespace Generic.Resources
             Return m_oLanguages.ContainsKey(iLanguage)
         End Function
 
+        ''' <summary>The text under sKey in the language; a key that another language lacks gives its Spanish text.</summary>
         Friend Function GetString(ByVal sKey As String, ByVal iLanguage As LanguagesClass.Languages) As String
+            Dim sTexto As String = Nothing
             Dim oManager As ResourceManager = LanguageManager(iLanguage)
-            If oManager Is Nothing Then Return Nothing
-            Return oManager.GetString(sKey)
+            If Not oManager Is Nothing Then sTexto = oManager.GetString(sKey)
+            If sTexto Is Nothing AndAlso iLanguage <> LanguagesClass.Languages.Spanish Then Return GetString(sKey, LanguagesClass.Languages.Spanish)
+            Return sTexto
         End Function
 
         ''' <summary>The object under sKey in the images resources, else in the language's resources.</summary>
@@ -69,6 +72,8 @@ Namespace Generic.Resources
             If sBaseName Is Nothing OrElse sBaseName = "" Then Return Nothing
             If Not m_oManagers.TryGetValue(sBaseName, oManager) Then
                 oManager = New ResourceManager(sBaseName, ResourceAssembly())
+                ' The code reads one key in several spellings (imgIconoFichero, imgiconofichero).
+                oManager.IgnoreCase = True
                 ' A base name whose .resources is not in the assembly gives no resources.
                 If Not HasResources(oManager) Then oManager = Nothing
                 m_oManagers(sBaseName) = oManager
