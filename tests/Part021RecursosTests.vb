@@ -1,0 +1,106 @@
+Imports System.Drawing
+Imports System.Text.RegularExpressions
+Imports Generic.Resources
+
+''' <summary>
+''' 021's shared resources, registered as TorneRa's start registers them (SolteVan.TorneRa.Recursos, key 1):
+''' every key that the code reads with a literal or a constant is there with the type its reader expects,
+''' and Galician gives the Spanish text of a key it lacks.
+''' </summary>
+Public Class Part021RecursosTests
+
+    Shared Sub New()
+        Dim oRecursos As New ResourceItem()
+        oRecursos.ResourceName = "SolteVan.TorneRa.Recursos"
+        oRecursos.AddLanguage(LanguagesClass.Languages.Spanish, "RecursosEspanol")
+        oRecursos.AddLanguage(LanguagesClass.Languages.Galician, "RecursosGallego")
+        oRecursos.AddImagesResource("imagenestraza")
+        ResourcesPool.AddResourceItem(1, oRecursos)
+    End Sub
+
+    ''' <summary>The .vb files of the parts in the build (019 is not) and of Generic.</summary>
+    Private Shared Function Fuentes() As List(Of String)
+        Dim sRaiz As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(sRaiz, "TorneRa.slnx"))
+            sRaiz = Path.GetDirectoryName(sRaiz.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Dim oFicheros As New List(Of String)
+        For Each sCarpeta As String In Directory.GetDirectories(sRaiz)
+            Dim sNombre As String = Path.GetFileName(sCarpeta)
+            If (Regex.IsMatch(sNombre, "^\d{3}_") AndAlso Not sNombre.StartsWith("019")) OrElse sNombre = "Generic" Then
+                For Each sFichero As String In Directory.GetFiles(sCarpeta, "*.vb", SearchOption.AllDirectories)
+                    If Not Regex.IsMatch(sFichero, "[/\\](bin|obj)[/\\]") Then oFicheros.Add(File.ReadAllText(sFichero))
+                Next
+            End If
+        Next
+        Return oFicheros
+    End Function
+
+    <Test>
+    Public Sub CadaClaveQueLeeElCodigoEstaEnLosRecursosEnEspanolConSuTipo()
+        Dim oFuentes As List(Of String) = Fuentes()
+        ' The constants and fields that hold a key: name -> values.
+        Dim oConstantes As New Dictionary(Of String, List(Of String))(StringComparer.OrdinalIgnoreCase)
+        Dim rConstante As New Regex("^\s*(?:(?:Private|Protected|Public|Friend|Shared|ReadOnly|Dim|Const)\s+)+(\w+)(?:\s+As\s+(?:String|Object))?\s*=\s*""([^""]*)""\s*(?:'.*)?$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+        For Each sFuente As String In oFuentes
+            For Each m As Match In rConstante.Matches(sFuente)
+                If Not oConstantes.ContainsKey(m.Groups(1).Value) Then oConstantes(m.Groups(1).Value) = New List(Of String)
+                oConstantes(m.Groups(1).Value).Add(m.Groups(2).Value)
+            Next
+        Next
+        Dim Claves = Function(sArgumento As String) As List(Of String)
+                         Dim sArg As String = sArgumento.Trim().Trim("("c, ")"c).Trim()
+                         If sArg.StartsWith("""") Then Return New List(Of String) From {sArg.Trim(""""c)}
+                         Dim sNombre As String = sArg.Substring(sArg.LastIndexOf("."c) + 1)
+                         If oConstantes.ContainsKey(sNombre) Then Return oConstantes(sNombre)
+                         Return New List(Of String)
+                     End Function
+        Dim rLector As New Regex("ResourcesPool\.(GetString|GetStringServidor|GetBitmap|GetObject|GetIcon)\s*\(\s*(\(\s*""[^""]*""\s*\)|""[^""]*""|\(\s*[\w.]+\s*\)|[\w.]+)\s*\)(\s*,\s*(?:System\.Drawing\.)?Icon\b)?", RegexOptions.IgnoreCase)
+        Dim rPropiedad As New Regex("\.ResourceKey(For(?:Text|Title|Tooltip|Question|RegistersText|GroupText|DateCheckError|PageText|OfText|NextButton|PreviousButtonText|TootipMessage|Picture|Image|ImageOver|ImageDown|BgImage|Tick))?\s*=\s*(""[^""]*""|[\w.]+)\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+        Dim oFaltan As New List(Of String)
+        Dim nClaves As Integer = 0
+        Dim Comprobar = Sub(sClave As String, sTipo As String)
+                            If sClave.Trim() = "" Then Return
+                            nClaves += 1
+                            Select Case sTipo
+                                Case "Text"
+                                    ' A missing key gives itself back; asked in capitals, a key whose text is its own name ("Información") gives its text.
+                                    If ResourcesPool.GetString(sClave.ToUpper()) = sClave.ToUpper() Then oFaltan.Add(sClave & " (texto)")
+                                Case "Icon"
+                                    If Not TypeOf ResourcesPool.GetObject(sClave) Is Icon Then oFaltan.Add(sClave & " (Icon)")
+                                Case Else
+                                    If Not TypeOf ResourcesPool.GetObject(sClave) Is Image Then oFaltan.Add(sClave & " (Image)")
+                            End Select
+                        End Sub
+        ResourcesPool.LoadLanguage(LanguagesClass.Languages.Spanish)
+        For Each sFuente As String In oFuentes
+            For Each m As Match In rLector.Matches(sFuente)
+                Dim sLector As String = m.Groups(1).Value.ToLower()
+                Dim sTipo As String = If(sLector.StartsWith("getstring"), "Text", If(sLector = "geticon" OrElse m.Groups(3).Success, "Icon", "Image"))
+                For Each sClave As String In Claves(m.Groups(2).Value)
+                    Comprobar(sClave, sTipo)
+                Next
+            Next
+            For Each m As Match In rPropiedad.Matches(sFuente)
+                Dim sTipo As String = If(Regex.IsMatch(m.Groups(1).Value, "Picture|Image|Tick", RegexOptions.IgnoreCase), "Image", "Text")
+                For Each sClave As String In Claves(m.Groups(2).Value)
+                    Comprobar(sClave, sTipo)
+                Next
+            Next
+        Next
+        Check.IsTrue(nClaves > 2000, "the code's keys were found (" & nClaves & ")")
+        Check.AreEqual(0, oFaltan.Count, "keys missing from the Spanish resources: " & String.Join(", ", oFaltan.Distinct().Take(40)))
+    End Sub
+
+    <Test>
+    Public Sub GallegoDaSuTextoYElEspanolDeLaClaveQueNoTiene()
+        Try
+            ResourcesPool.LoadLanguage(LanguagesClass.Languages.Galician)
+            Check.AreEqual("Busca de arquitectos", ResourcesPool.GetString("TextBusquedaArq"))
+            Check.AreEqual("Selección de certificados", ResourcesPool.GetString("TextSeleccionDeCertificados"))
+        Finally
+            ResourcesPool.LoadLanguage(LanguagesClass.Languages.Spanish)
+        End Try
+    End Sub
+
+End Class
