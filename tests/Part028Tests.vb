@@ -60,9 +60,10 @@ Public Class Part028Tests
     End Function
 
     ''' <summary>Opens a new incidence, gives it detection type, scope and a description (blank: none) and accepts.</summary>
-    Private Shared Function Alta(ByVal frm As FormGCEdicion, ByVal sDescripcion As String) As Integer
+    Private Shared Function Alta(ByVal frm As FormGCEdicion, ByVal sDescripcion As String, Optional ByVal sCodigo As String = Nothing) As Integer
         frm.Show()
         GuiColores.Esperar()
+        If sCodigo IsNot Nothing Then Campo(Of WinTextBox)(frm, "TextBoxCodigoIncidencia").Text = sCodigo
         Campo(Of WinComboBox)(frm, "comboTipoDeteccion").SelectedValue = 2
         Campo(Of WinComboBox)(frm, "comboAmbito").SelectedValue = 1
         Campo(Of WinComboBox)(frm, "comboProcesos").SelectedValue = 3
@@ -70,23 +71,23 @@ Public Class Part028Tests
         Return Mensajes(frm, Sub() Campo(Of WinButton)(frm, "WinButtonAceptar").PerformClick())
     End Function
 
-    ''' <summary>A new incidence is saved with the defaults, its opening user among the responsible ones, and then closed.</summary>
+    ''' <summary>A new incidence is saved under the code typed in, with the defaults, its opening user among the responsible ones, and then closed.</summary>
     <Test>
     Public Sub IncidenciaIsSavedAndClosed()
         Dim oDatabase As DBProvider = NuevaBase()
         Using frm As New FormGCEdicion()
-            Check.AreEqual(0, Alta(frm, "Plano sin firmar"), "no message")
-            Check.AreEqual(1, frm.IdGC, "the new id")
-            Check.AreEqual("Plano sin firmar", CStr(Valor(oDatabase, "SELECT Descripcion FROM SGC_Incidencias WHERE Id_Incidencia = 1")))
-            Check.AreEqual(1, CInt(Valor(oDatabase, "SELECT Id_Estado FROM SGC_Incidencias WHERE Id_Incidencia = 1")), "default state")
-            Check.AreEqual(7, CInt(Valor(oDatabase, "SELECT Id_Usuario FROM SGC_Incidencias_Usuarios WHERE Id_Incidencia = 1")), "responsible")
+            Check.AreEqual(0, Alta(frm, "Plano sin firmar", "25"), "no message")
+            Check.AreEqual(25, frm.IdGC, "the code typed in")
+            Check.AreEqual("Plano sin firmar", CStr(Valor(oDatabase, "SELECT Descripcion FROM SGC_Incidencias WHERE Id_Incidencia = 25")))
+            Check.AreEqual(1, CInt(Valor(oDatabase, "SELECT Id_Estado FROM SGC_Incidencias WHERE Id_Incidencia = 25")), "default state")
+            Check.AreEqual(7, CInt(Valor(oDatabase, "SELECT Id_Usuario FROM SGC_Incidencias_Usuarios WHERE Id_Incidencia = 25")), "responsible")
             ' The context menu's Cerrar, answered Yes.
             Dim oCerrar As MethodInfo = GetType(FormGCEdicion).GetMethod("Cerrar", BindingFlags.Instance Or BindingFlags.NonPublic)
             Check.AreEqual(1, Mensajes(frm, Sub() oCerrar.Invoke(frm, New Object() {frm, EventArgs.Empty})), "asked")
             frm.Close()
         End Using
-        Check.AreEqual(3, CInt(Valor(oDatabase, "SELECT Id_Estado FROM SGC_Incidencias WHERE Id_Incidencia = 1")), "closed")
-        Check.IsTrue(Not IsDBNull(Valor(oDatabase, "SELECT Fecha_Fin FROM SGC_Incidencias WHERE Id_Incidencia = 1")), "end date set")
+        Check.AreEqual(3, CInt(Valor(oDatabase, "SELECT Id_Estado FROM SGC_Incidencias WHERE Id_Incidencia = 25")), "closed")
+        Check.IsTrue(Not IsDBNull(Valor(oDatabase, "SELECT Fecha_Fin FROM SGC_Incidencias WHERE Id_Incidencia = 25")), "end date set")
     End Sub
 
     ''' <summary>The states queue lists the documents whose open state is the one picked.</summary>

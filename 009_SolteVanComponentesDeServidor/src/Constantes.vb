@@ -886,6 +886,7 @@ Public Module Constantes
         Sustituir = 1
         Excluir = 2
         Restaurar = 3
+        RestaurarFichero = Restaurar
         Agregar = 4
         Eliminar = 5
         Accion_IniciarTrabajoConFichero = 6

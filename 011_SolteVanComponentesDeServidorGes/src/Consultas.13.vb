@@ -221,6 +221,18 @@ Partial Public Module Consultas
     End Function
 
 
+    ''' <summary>The NIF and name (a person's, else an organism's) of an entity, for its billing data.</summary>
+    Public Function dbCmdSelectDatosFacturacionEntidad(ByVal iIdEntidad As Integer) As IDbCommand
+        Dim dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT de.Nif, coalesce(p.Nombre, o.Nombre) AS Nombre, p.Apellido1, p.Apellido2 " &
+            "FROM datos_entidades_entidades de LEFT JOIN datos_entidades_personas p ON p.id_entidad = de.id_entidad " &
+            "LEFT JOIN datos_entidades_organismos o ON o.id_entidad = de.id_entidad WHERE de.id_entidad = @id_entidad")
+        Dim dbParam As IDbDataParameter = dbCmd.CreateParameter()
+        dbParam.ParameterName = "@id_entidad"
+        dbParam.Value = iIdEntidad
+        dbCmd.Parameters.Add(dbParam)
+        Return dbCmd
+    End Function
+
     Public Function dbCmdInsertDatosFacturacionOtrosProfesionales(ByVal iIdExpediente As Integer _
                                   , ByVal iIdDocumento As Integer _
                                   , ByVal iEntidad As Integer _

@@ -12,7 +12,7 @@ Partial Public Class Arquitecto
 
     ''' <summary>
     ''' The certificates to renew: those of the entity (every entity's with -1) whose validity ends within
-    ''' iDias days of dtFecha, with the member's number and name and the days left, in the table Certificados
+    ''' iDias days of dtFecha, with the member's number, name and mail (a current one) and the days left, in the table Certificados
     ''' (the new serial number, end date and file are left for the screen to fill); bSoloVisados keeps only
     ''' members' certificates (those who visar). The waiting renewal certificates go in CertificadosRenovacion.
     ''' </summary>
@@ -21,7 +21,8 @@ Partial Public Class Arquitecto
         Dim dbCmd As IDbCommand
         Dim dRow As DataRow
         Try
-            dbCmd = ComandoCertificados("SELECT c.Id_Colegiado AS id_colegiado, p.Nombre AS Nombre, '' AS Mail, e.NIF AS Iden, 0 AS DiasParaCaducidad, " & _
+            dbCmd = ComandoCertificados("SELECT c.Id_Colegiado AS id_colegiado, p.Nombre AS Nombre, (SELECT MIN(m.Mail) FROM datos_entidades_entidades_mail em INNER JOIN datos_entidades_mail m ON m.Id_Mail = em.Id_Mail " & _
+                "WHERE em.Id_Entidad = ce.Id_Entidad AND em.Fecha_Final IS NULL) AS Mail, e.NIF AS Iden, 0 AS DiasParaCaducidad, " & _
                 "ce.Id_Certificado, ce.Id_Entidad, ce.NombreContenedor, ce.Numero_Serie, ce.Id_Autoridad_Certificacion, ce.Fecha_Inicio_Validez, ce.Fecha_Fin_Validez, " & _
                 "ce.Id_Tipo_Uso_Certificado, ce.Ruta_Certificado, ce.Ultima_Modificacion_Fecha, ce.Ultima_Modificacion_Usuario, " & _
                 "'' AS numeroserienuevo, ce.Fecha_Fin_Validez AS fechafinnueva, '' AS ruta_certificado_nuevo, ce.Ruta_Certificado AS Cer, '' AS Pfx " & _

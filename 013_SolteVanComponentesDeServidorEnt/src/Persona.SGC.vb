@@ -106,7 +106,7 @@ Partial Public Class Persona
         Return dSet
     End Function
 
-    ''' <summary>Registers a new incidence with the actions and users of dSet; returns its id.</summary>
+    ''' <summary>Registers a new incidence with the actions and users of dSet; returns its id, the code given when it is one (a positive number), else the next.</summary>
     Public Function SGCInsertarIncidencia(ByVal sCodigoIncidencia As String, ByVal iIdUsuarioApertura As Integer, ByVal iIdUsuarioActual As Integer, ByVal iIdUsuarioCierre As Integer, _
                                           ByVal iIdUsuarioRevisor As Integer, ByVal iIdColegiado As Integer, ByVal sCodExpediente As String, ByVal iIdDocumento As Integer, _
                                           ByVal iIdTipoDeteccion As Integer, ByVal iIdAmbito As Integer, ByVal iIdProceso As Integer, ByVal iIdEstado As Integer, _
@@ -116,7 +116,11 @@ Partial Public Class Persona
         Dim iIdIncidencia As Integer
         Dim dbCmds As New List(Of IDbCommand)
         Try
-            iIdIncidencia = CInt(Escalar("SELECT COALESCE(MAX(Id_Incidencia), 0) + 1 FROM SGC_Incidencias"))
+            If IsNumeric(sCodigoIncidencia) AndAlso CInt(sCodigoIncidencia) > 0 Then
+                iIdIncidencia = CInt(sCodigoIncidencia)
+            Else
+                iIdIncidencia = CInt(Escalar("SELECT COALESCE(MAX(Id_Incidencia), 0) + 1 FROM SGC_Incidencias"))
+            End If
             dbCmds.Add(Comando("INSERT INTO SGC_Incidencias (Id_Incidencia, Id_Usuario_Apertura, Id_Usuario_Actual, Id_Usuario_Cierre, Id_Usuario_Revisor, Fecha_Inicio, Fecha_Fin, " & _
                                "Id_Colegiado, Id_Expediente, Id_Documento, Id_Tipo_Deteccion, Id_Ambito, Id_Proceso, Id_Estado, Id_Estado_Resolucion, Id_Prioridad, Descripcion, Causas, " & _
                                "Comunicado_Solucion, Observaciones, Eficaz, Nc_Relacionada, Ultima_Modificacion_Usuario, Ultima_Modificacion_Fecha) VALUES ({0}, {1}, {2}, {3}, {4}, {5}, {6}, {7}, " & _

@@ -26,10 +26,10 @@ Partial Public Class BackUp
         Next
     End Sub
 
-    ''' <summary>Gives the folder sRuta, its files and its subfolders the attributes given.</summary>
+    ''' <summary>Gives the folder sRuta, its files and its subfolders the attributes given (the files without the folder flag).</summary>
     Private Sub SetRecursiveDirectoryAttributes(ByVal sRuta As String, ByVal oAtributos As FileAttributes)
         For Each sFichero As String In Directory.GetFiles(sRuta, "*", SearchOption.AllDirectories)
-            File.SetAttributes(sFichero, File.GetAttributes(sFichero) And Not FileAttributes.ReadOnly)
+            File.SetAttributes(sFichero, oAtributos And Not FileAttributes.Directory)
         Next
         For Each sSubcarpeta As String In Directory.GetDirectories(sRuta, "*", SearchOption.AllDirectories)
             File.SetAttributes(sSubcarpeta, oAtributos)

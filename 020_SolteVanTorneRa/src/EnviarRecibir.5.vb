@@ -141,12 +141,12 @@ Partial Public Class EnviarRecibir
 
     ''' <summary>
     ''' Sends two sets to the server: the resynchronized documents with their marks, and the
-    ''' local documents in state Completo_enviado_AGC that have the EnEvidencia evidence state.
+    ''' local documents delivered complete (Entregado) that are not held (Retenido).
     ''' An error reply is only shown; the XML reply is not read.
     ''' </summary>
     Private Sub SincronizaEstadoDocResincronizados_DocRetirados(ByVal dSetResincronizados As DataSet)
 
-        Dim iEstadosDocEnEvidencia() As Integer = {EstadosDocumento.Retirado}
+        Dim iEstadosDocEnEvidencia() As Integer = {EstadosDocumento.Retenido}
         Dim objAutenticacion As Autenticacion = Nothing
         Dim doc As Documento = Nothing
         Dim sSerialEncriptado As String = Nothing
@@ -158,7 +158,7 @@ Partial Public Class EnviarRecibir
 
             doc = New Documento()
 
-            dSetDocs = doc.DameDocumentosCuyoEstado(EstadosDocumento.PreparadoParaRetirar, Nothing, iEstadosDocEnEvidencia, "", "")
+            dSetDocs = doc.DameDocumentosCuyoEstado(EstadosDocumento.Entregado, Nothing, iEstadosDocEnEvidencia, "", "")
 
             Dim sEnvioDatosDocs As String
             sEnvioDatosDocs = XmlUtils.GetXmlDataAndSchemaFromDataset(dSetDocs)

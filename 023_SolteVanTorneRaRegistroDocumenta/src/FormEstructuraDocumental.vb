@@ -261,15 +261,13 @@ Public Class FormEstructuraDocumental
         End Try
     End Function
 
-    ' Another version's restore action: no base handler, menu or code-class step of it exists, so it stays out.
-#If False Then
     Public Overrides Function m_MenuRestaurarFichero_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) As Boolean
 
         Try
             DesactivarGuardar(True)
 
             If MyBase.m_MenuRestaurarFichero_Click(sender, e) Then
-                m_oFormCodeHijo.buttonGuardar_Click(Constantes.TiposAcciones.RestaurarFichero)
+                m_oFormCodeHijo.buttonGuardar_Click(ComponentesDeServidor.Constantes.TiposAcciones.RestaurarFichero)
                 m_oFormCodeHijo.BorrarRutasAbsolutas()
                 m_oFormCodeHijo.BorrarRutasVacias()
             End If
@@ -290,7 +288,6 @@ Public Class FormEstructuraDocumental
             DesactivarGuardar(False)
         End Try
     End Function
-#End If
 
     Public Overrides Sub m_MenuFirmar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try

@@ -135,6 +135,23 @@ Partial Public Class FormEstructuraDocumental
         Return False
     End Function
 
+    Public Overridable Function m_MenuRestaurarFichero_Click(ByVal sender As Object, ByVal e As System.EventArgs) As Boolean
+        Try
+            ' Marks the selected files to be restored; True when there is one, so the caller saves the action.
+            For Each oNodo As TreeNode In treeEstructura.SelectedNodes
+                AsignarAtributoANodo(oNodo, "IDTIPOACCION", TipoAtributos.IdTipoAccion, False, GetType(System.Byte), ComponentesDeServidor.Constantes.TiposAcciones.RestaurarFichero)
+                m_MenuRestaurarFichero_Click = True
+            Next
+        Catch ex As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
+            Me.OperacionesSiError()
+        Catch ex As Exception
+            LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+            Me.OperacionesSiError()
+        End Try
+    End Function
+
     Public Overridable Function m_MenuBorrarFichero_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) As Integer
         Try
 

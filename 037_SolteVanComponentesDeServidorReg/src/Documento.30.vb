@@ -331,7 +331,7 @@ Partial Public Class Documento
                 ''''''''''''''''''''''''
                 ' Crear el PDF indice  '
                 '''''''''''''''''''''''''
-                iIdArchivo = eEstructuraDocumental.CrearPDFIndiceDocumento(dbTrans, iIdExpediente, iIdDocumento, 2, iNumEntrega, sCodCol, 0, iIdSello, dFechaVisado)
+                iIdArchivo = eEstructuraDocumental.CrearPDFIndiceDocumento(dbTrans, iIdExpediente, iIdDocumento, 2, iNumEntrega, sCodCol, 0, iIdSello, dFechaVisado, oAuditValues)
                 ' The new CVE is generated and the previous file is cancelled only when an
                 ' index file was created. The cancellation records the new file id as its
                 ' replacement.

@@ -226,7 +226,7 @@ Partial Public Class Documento
                     sUltimaRuta2 = estrDoc.BackupUltimaEntrega(iIdExpediente, iIdDocumento, sVersion)
 
                     'creamos el índice (pdf)
-                    iVersion = estrDoc.CrearPDFIndiceDocumento(comm, iIdExpediente, iIdDocumento, 2, iUltimaEntrega, sVersion, iIdEntidad, CInt(iIdSello), dtFechaVisado)
+                    iVersion = estrDoc.CrearPDFIndiceDocumento(comm, iIdExpediente, iIdDocumento, 2, iUltimaEntrega, sVersion, iIdEntidad, CInt(iIdSello), dtFechaVisado, oAuditValues)
                     ' A positive version means an index PDF was created. Only then is its CVE
                     ' generated.
                     If iVersion > 0 Then

@@ -4,9 +4,11 @@ Partial Public Class Documento
 
     ''' <summary>
     ''' Removes from the archive the files whose paths (column ruta, relative to the archive base)
-    ''' ObtenerRutasFicherosFisicos returned, and then each folder that holds them once it is left
-    ''' empty. A file already gone is not an error. iTipoDeBorrado and iIdDocumento say, as in
-    ''' ObtenerRutasFicherosFisicos, whether the paths are a document's (1) or a whole expediente's (2).
+    ''' ObtenerRutasFicherosFisicos returned, and then each folder that held them once it is left
+    ''' empty, up to the document's folder (case code\document id) when iTipoDeBorrado is
+    ''' BorradoDeDocumento, or up to the case file's folder (case code) itself when it is
+    ''' BorradoDeExpediente. A file already gone is not an error. With bCrearPerfiles the emptied
+    ''' folder of the document or case file is made again.
     ''' </summary>
     Public Sub BorrarDocumentosYCarpetasFisicos(ByVal dsRutas As DataSet, ByVal sExpediente As String, ByVal iTipoDeBorrado As Integer, _
                                                 ByVal iIdDocumento As Integer, Optional ByVal bCrearPerfiles As Boolean = False)
@@ -26,14 +28,20 @@ Partial Public Class Documento
                 End If
             Next
 
-            ' The deepest folders go first, so a parent emptied by its children goes too; the base stays.
-            oCarpetas.Sort(Function(a, b) b.Length.CompareTo(a.Length))
+            ' The folder of what is deleted: the case file's, or the document's inside it.
+            Dim sCarpetaBorrado As String = Path.GetFullPath(Path.Combine(sRutaBase, sExpediente))
+            If iTipoDeBorrado = Constantes.TiposBorrado.BorradoDeDocumento Then sCarpetaBorrado = Path.Combine(sCarpetaBorrado, iIdDocumento.ToString())
+            Dim sTope As String = Path.GetDirectoryName(sCarpetaBorrado).TrimEnd(Path.DirectorySeparatorChar)
+            ' Each emptied folder goes, and its parents while they are left empty, up to the folder of what is deleted.
             For Each sCarpeta As String In oCarpetas
-                If Directory.Exists(sCarpeta) AndAlso Directory.GetFileSystemEntries(sCarpeta).Length = 0 AndAlso _
-                   Not String.Equals(Path.GetFullPath(sCarpeta).TrimEnd(Path.DirectorySeparatorChar), Path.GetFullPath(sRutaBase).TrimEnd(Path.DirectorySeparatorChar), StringComparison.OrdinalIgnoreCase) Then
-                    Directory.Delete(sCarpeta)
-                End If
+                Dim sActual As String = Path.GetFullPath(sCarpeta).TrimEnd(Path.DirectorySeparatorChar)
+                While sActual.StartsWith(sCarpetaBorrado, StringComparison.OrdinalIgnoreCase) AndAlso sActual.Length > sTope.Length _
+                      AndAlso Directory.Exists(sActual) AndAlso Directory.GetFileSystemEntries(sActual).Length = 0
+                    Directory.Delete(sActual)
+                    sActual = Path.GetDirectoryName(sActual)
+                End While
             Next
+            If bCrearPerfiles Then Directory.CreateDirectory(sCarpetaBorrado)
 
         Catch ex As LogSavedException
             Throw ex
