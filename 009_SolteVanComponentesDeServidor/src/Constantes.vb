@@ -1428,6 +1428,8 @@ Public Module Constantes
         Advertir = 1
         Denegar = 2
         Incompatibilidad = 3
+        ' Named by the earlier new-document wizard (032 WizardDocumentoNuevo.wuc).
+        Mensaje_No_puede_cambiar_opcion_estricta = 4
     End Enum
 
     Public Enum tiposRestriccionesRelaciones
@@ -1450,6 +1452,9 @@ Public Module Constantes
         ResetCompleto = 1
         ResetParcial = 2
         Borrar = 3
+        ' Named by the earlier new-document wizard (032 WizardDocumentoNuevo2).
+        ChBCopia = 4
+        NOAPLICARESTRICCION = 5
     End Enum
 #End Region
 
@@ -1568,6 +1573,15 @@ Public Module Constantes
         ''' </summary>
         Ejecucion
         Arquitecto = 10
+        ' Phases that the earlier new-document wizard (032 WizardDocumentoNuevo1-4) names.
+        FasePataformaTrabajo = 11
+        FasePataformaModificarProyecto = 12
+        FaseAltaEstructura = 13
+        FaseInicioTramite = 14
+        ReformadoProyecto = 15
+        EstructurasProyecto = 16
+        InstalacionesProyecto = 17
+        UrbanizacionProyecto = 18
     End Enum
 
     Public Enum tiposGruposRaiz
@@ -1597,6 +1611,11 @@ Public Module Constantes
         encomiendas = 7
         GT_EDIFICACION = 8
         NODEFINIDO = 9
+        ' Groups that the earlier new-document wizard (032 WizardDocumentoNuevo1-4) names.
+        Valla_Obra = 10
+        Actualización_Proyecto = 11
+        Alta_Estructura = 12
+        Certificado_Visado_Tecnico_Urbanistico_Cam = 13
     End Enum
 #End Region
 
@@ -1610,6 +1629,8 @@ Public Module Constantes
     End Enum
 
     Public Enum TiposRamas
+        ' No branch (032 WizardDocumentoNuevo2).
+        SIN_RAMA = 0
         PRO = 1
         DEM = 2
         GEN = 3
@@ -1750,6 +1771,16 @@ Public Module Constantes
         AsistenteOtrosTramites
         ''' <summary>The help on the user's certificates (FormCertificadosCliente).</summary>
         Usuarios
+        ' The help sections of the earlier new-document wizard (032 WizardDocumentoNuevo1-4): the
+        ' name is what the help address carries.
+        Construccion
+        Fases
+        Modificaciones
+        DocNueva
+        DocTecnicos
+        DocTecnicos2
+        OtrosTramites
+        RegistroDocumental
     End Enum
 #End Region
 

@@ -30,6 +30,16 @@ Public Class WinListBox
         End Set
     End Property
 
+    ''' <summary>
+    ''' Raised when the selected item changes.
+    ''' </summary>
+    Public Event SelectionChanged As EventHandler
+
+    Protected Overrides Sub OnSelectedIndexChanged(ByVal e As EventArgs)
+        MyBase.OnSelectedIndexChanged(e)
+        RaiseEvent SelectionChanged(Me, e)
+    End Sub
+
     Public Sub AddItem(ByVal oItem As Object)
         Items.Add(oItem)
     End Sub

@@ -27,7 +27,7 @@ Public Class WizardDocumentoNuevo1
     Event EnableFinish() Implements IWizardable.EnableFinish
     Event GoToPanel(ByVal iPanelIndex As Integer) Implements IWizardable.GoToPanel
     Event CancelWizard() Implements IWizardable.CancelWizard
-    Event LaunchMDIAccion(ByVal haParams As System.Collections.Hashtable) Implements IWizardable.LaunchMDIAccion
+    Event LaunchMDIAccion() Implements IWizardable.LaunchMDIAccion
 
     Dim m_dSetTipos As DataSet
     Dim m_dSetDatos As DataSet 'juntamos en un dataset los datos del expediente,las direcciones y los agentes
@@ -118,7 +118,7 @@ Public Class WizardDocumentoNuevo1
             Dim iIdEntidadUsuario As Integer = EstadoDeUsuario.IdEntidadUsuario
             oColegiado = New SolteVan.ComponentesDeServidor.Arquitectos.Arquitecto
             Dim iNumColegiado As Integer = oColegiado.GetIdColegiadoActualFromIdEntidad(iIdEntidadUsuario)
-            Dim sSeccion As String = Constantes.SeccionesAyudaContextual.Construccion.ToString
+            Dim sSeccion As String = ComponentesDeServidor.Constantes.SeccionesAyudaContextual.Construccion.ToString
             Dim sUrlAyudaCont As String
             sUrlAyudaCont = Configuration.ConfigurationSettings.AppSettings.Get("UrlBaseAyudaContextual")
             sUrlAyudaCont += Configuration.ConfigurationSettings.AppSettings.Get("UrlAyudaContextual")

@@ -15,14 +15,7 @@ Partial Public Class WizardDocumentoNuevo2
     Implements IResourceKeys
 
 
-    Private Enum iTipoReset
-        todos = 0
-        FilterFiltrados = 1
-    End Enum
-
-
     Private m_iDesplazamiento As Integer = 0
-    Dim m_iTipoReset As New iTipoReset
 
 
 #Region " Código generado por el Diseñador de Windows Forms "

@@ -27,11 +27,6 @@ Partial Public Class WizardDocumentoNuevo2
 
 
   'Constantes para los tamaños del panel de los CheckBox de documentación
-  ''' <summary>
-  ''' The extra 36 px is two rows of 18 px, the same unit CargarControles adds per pair of items.
-  ''' </summary>
-  Private Const ALTURA_AMPLIADA_CHKLIST As Integer = 94 + 36
-  Private Const ALTURA_AMPLIADA_GRP As Integer = 132 + 36
 #End Region
 
 #Region "Controles"
@@ -80,10 +75,10 @@ Partial Public Class WizardDocumentoNuevo2
       chkListDocumentosTecnicos.DataSource = Nothing
 
       ' SEGÚN GRUPO TEMÁTICO VISIBILIDAD DE OPCIONES
-      If m_iIdGrupoTematico = Constantes.gruposTematicos.Valla_Obra _
-      Or m_iIdGrupoTematico = Constantes.gruposTematicos.Actualización_Proyecto _
-      Or m_iIdGrupoTematico = Constantes.gruposTematicos.Alta_Estructura _
-      Or m_iIdGrupoTematico = Constantes.gruposTematicos.Certificado_Visado_Tecnico_Urbanistico_Cam Then
+      If m_iIdGrupoTematico = ComponentesDeServidor.Constantes.tiposGrupostematicos.Valla_Obra _
+      Or m_iIdGrupoTematico = ComponentesDeServidor.Constantes.tiposGrupostematicos.Actualización_Proyecto _
+      Or m_iIdGrupoTematico = ComponentesDeServidor.Constantes.tiposGrupostematicos.Alta_Estructura _
+      Or m_iIdGrupoTematico = ComponentesDeServidor.Constantes.tiposGrupostematicos.Certificado_Visado_Tecnico_Urbanistico_Cam Then
         ' The handler is detached while each radio button is reset, so rbt_CheckedChanged does
         ' not run for these programmatic changes. It is then reattached for user clicks.
         RemoveHandler rbtProyecto.CheckedChanged, AddressOf rbt_CheckedChanged
@@ -108,13 +103,13 @@ Partial Public Class WizardDocumentoNuevo2
 
         ' Si es un grupo temático de trabajo los patrones son falta docu y modificaciones a proyecto
         Select Case m_iIdGrupoTematico
-          Case Constantes.gruposTematicos.Valla_Obra
-            m_iIdFase = Constantes.tiposFases.FasePataformaTrabajo
-          Case Constantes.gruposTematicos.Actualización_Proyecto
-            m_iIdFase = Constantes.tiposFases.FasePataformaModificarProyecto
-          Case Constantes.gruposTematicos.Alta_Estructura
-            m_iIdFase = Constantes.tiposFases.FaseAltaEstructura
-          Case Constantes.gruposTematicos.Certificado_Visado_Tecnico_Urbanistico_Cam
+          Case ComponentesDeServidor.Constantes.tiposGrupostematicos.Valla_Obra
+            m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.FasePataformaTrabajo
+          Case ComponentesDeServidor.Constantes.tiposGrupostematicos.Actualización_Proyecto
+            m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.FasePataformaModificarProyecto
+          Case ComponentesDeServidor.Constantes.tiposGrupostematicos.Alta_Estructura
+            m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.FaseAltaEstructura
+          Case ComponentesDeServidor.Constantes.tiposGrupostematicos.Certificado_Visado_Tecnico_Urbanistico_Cam
             m_iIdFase = 8
         End Select
 
@@ -277,10 +272,10 @@ Partial Public Class WizardDocumentoNuevo2
         dTableDocumentos.Columns(0).ColumnName = "Id_Tipo_Documento_Titulo"
 
         'Si son grupos temáticos de trabajo podemos meter más de 12 documentos en el checkListBox 
-        If m_iIdGrupoTematico = Constantes.gruposTematicos.Valla_Obra _
-        Or m_iIdGrupoTematico = Constantes.gruposTematicos.Actualización_Proyecto _
-        Or m_iIdGrupoTematico = Constantes.gruposTematicos.Alta_Estructura _
-        Or m_iIdGrupoTematico = Constantes.gruposTematicos.Certificado_Visado_Tecnico_Urbanistico_Cam Then
+        If m_iIdGrupoTematico = ComponentesDeServidor.Constantes.tiposGrupostematicos.Valla_Obra _
+        Or m_iIdGrupoTematico = ComponentesDeServidor.Constantes.tiposGrupostematicos.Actualización_Proyecto _
+        Or m_iIdGrupoTematico = ComponentesDeServidor.Constantes.tiposGrupostematicos.Alta_Estructura _
+        Or m_iIdGrupoTematico = ComponentesDeServidor.Constantes.tiposGrupostematicos.Certificado_Visado_Tecnico_Urbanistico_Cam Then
           ' Above 12 items the list grows by 18 px for every two extra items, rounded up. For
           ' example, 15 items gives 3 extra, which becomes 2 rows or 36 px, so the group is 132
           ' + 36 = 168. 16 items also gives 36 px.
@@ -330,14 +325,14 @@ Partial Public Class WizardDocumentoNuevo2
         Dim oListaIdsTiposDocumentosCreablesWeb As New ArrayList
         oListaIdsTiposDocumentosCreablesWeb.Clear()
 
-        If Not m_oIdsTiposDocumentosCreablesPorFase(Constantes.tiposFases.FaseInicioTramite) Is Nothing Then
-          oListaIdsTiposDocumentosCreablesWeb = CType(m_oIdsTiposDocumentosCreablesPorFase(Constantes.tiposFases.FaseInicioTramite), Global.System.Collections.ArrayList)
+        If Not m_oIdsTiposDocumentosCreablesPorFase(ComponentesDeServidor.Constantes.tiposFases.FaseInicioTramite) Is Nothing Then
+          oListaIdsTiposDocumentosCreablesWeb = CType(m_oIdsTiposDocumentosCreablesPorFase(ComponentesDeServidor.Constantes.tiposFases.FaseInicioTramite), Global.System.Collections.ArrayList)
         Else
           oListaIdsTiposDocumentosCreablesWeb = oDocumento.GetTiposDocumentosCreables(m_iIdExpediente, m_iIdGrupoTematico, _
-                                                                                      Constantes.tiposFases.FaseInicioTramite, _
+                                                                                      ComponentesDeServidor.Constantes.tiposFases.FaseInicioTramite, _
                                                                                       CType(ResourcesPool.ActualLanguage, Integer), _
                                           "", New ArrayList, New ArrayList)
-          m_oIdsTiposDocumentosCreablesPorFase(Constantes.tiposFases.FaseInicioTramite) = oListaIdsTiposDocumentosCreablesWeb
+          m_oIdsTiposDocumentosCreablesPorFase(ComponentesDeServidor.Constantes.tiposFases.FaseInicioTramite) = oListaIdsTiposDocumentosCreablesWeb
         End If
         ComprobarIdTituloDocumentoACambiarEnDatarowDocumentos(oListaIdsTiposDocumentosCreablesWeb)
 

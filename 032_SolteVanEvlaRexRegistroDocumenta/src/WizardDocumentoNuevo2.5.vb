@@ -46,7 +46,7 @@ Partial Public Class WizardDocumentoNuevo2
 
             'Comprobar fase de proyecto
             If rbtProyecto.Checked Then
-                m_iIdFase = Constantes.tiposFases.Proyecto
+                m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.Proyecto
                 m_dRowDocumentosVisados = oDocumento.GetDocumentosGrupoTematicoSeleccionado(m_dSetDatos, m_dSetTipos, m_iIdGrupoTematico, m_iIdFase, True, False, True, ResourcesPool.ActualLanguage)
                 ' Modifications are possible only when endorsed documents exist for this thematic
                 ' group and phase.
@@ -97,7 +97,7 @@ Partial Public Class WizardDocumentoNuevo2
             ElseIf rbtDireccionObra.Checked Then
 
                 'Comprobar fase de direccion de obra
-                m_iIdFase = Constantes.tiposFases.DireccionObra
+                m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.Direccion
                 m_dRowDocumentosVisados = oDocumento.GetDocumentosGrupoTematicoSeleccionado(m_dSetDatos, m_dSetTipos, m_iIdGrupoTematico, m_iIdFase, True, False, True, ResourcesPool.ActualLanguage)
                 m_bEsPosibleModificacion = m_dRowDocumentosVisados.Length > 0
 
@@ -129,7 +129,7 @@ Partial Public Class WizardDocumentoNuevo2
             ElseIf rbtDireccionEjecucion.Checked Then
 
                 'Comprobar fase de direccion de ejecucion
-                m_iIdFase = Constantes.tiposFases.DireccionEjecucion
+                m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.Ejecucion
                 m_dRowDocumentosVisados = oDocumento.GetDocumentosGrupoTematicoSeleccionado(m_dSetDatos, m_dSetTipos, m_iIdGrupoTematico, m_iIdFase, True, False, True, ResourcesPool.ActualLanguage)
                 m_bEsPosibleModificacion = m_dRowDocumentosVisados.Length > 0
 
@@ -157,7 +157,7 @@ Partial Public Class WizardDocumentoNuevo2
             ElseIf rbtCordinacionSS.Checked Then
 
                 'Comprobar fase de coordinacion de seguridad y salud
-                m_iIdFase = Constantes.tiposFases.COORDINACIONSS
+                m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.COORDINACIONSS
                 m_dRowDocumentosVisados = oDocumento.GetDocumentosGrupoTematicoSeleccionado(m_dSetDatos, m_dSetTipos, m_iIdGrupoTematico, m_iIdFase, True, False, True, ResourcesPool.ActualLanguage)
                 m_bEsPosibleModificacion = m_dRowDocumentosVisados.Length > 0
 
@@ -303,12 +303,12 @@ Partial Public Class WizardDocumentoNuevo2
                     ' Creatable technical types are cached per phase in the Hashtable. A missing
                     ' key reads as Nothing, and so does a stored Nothing result, so both cases go
                     ' back to GetTiposDocumentosCreables.
-                    If Not m_oIdsTiposDocumentosCreablesPorFase(Constantes.tiposFases.Atécnicos) Is Nothing Then
-                        p_oIdsTiposDocumentosTecnicosCreables = m_oIdsTiposDocumentosCreablesPorFase(Constantes.tiposFases.Atécnicos)
+                    If Not m_oIdsTiposDocumentosCreablesPorFase(ComponentesDeServidor.Constantes.tiposFases.DocumentosTecnicos) Is Nothing Then
+                        p_oIdsTiposDocumentosTecnicosCreables = m_oIdsTiposDocumentosCreablesPorFase(ComponentesDeServidor.Constantes.tiposFases.DocumentosTecnicos)
                     Else
                         Dim p_oDocumento As New Documento
-                        p_oIdsTiposDocumentosTecnicosCreables = p_oDocumento.GetTiposDocumentosCreables(m_iIdExpediente, m_iIdGrupoTematico, Constantes.tiposFases.Atécnicos, ResourcesPool.ActualLanguage, "", Nothing, Nothing)
-                        m_oIdsTiposDocumentosCreablesPorFase(Constantes.tiposFases.Atécnicos) = p_oIdsTiposDocumentosTecnicosCreables
+                        p_oIdsTiposDocumentosTecnicosCreables = p_oDocumento.GetTiposDocumentosCreables(m_iIdExpediente, m_iIdGrupoTematico, ComponentesDeServidor.Constantes.tiposFases.DocumentosTecnicos, ResourcesPool.ActualLanguage, "", Nothing, Nothing)
+                        m_oIdsTiposDocumentosCreablesPorFase(ComponentesDeServidor.Constantes.tiposFases.DocumentosTecnicos) = p_oIdsTiposDocumentosTecnicosCreables
                     End If
 
                     Dim cadenaTiposDocTecnicos As String
@@ -345,7 +345,7 @@ Partial Public Class WizardDocumentoNuevo2
             m_iIdVersionProcedencia = -1
             ' Every toggle of new documentation drops any source version (-1) and sets the reset
             ' restriction to ChBCopia.
-            m_iTipoReset.Variable = Constantes.tiposRestriccionesReset.ChBCopia
+            m_iTipoReset.Variable = ComponentesDeServidor.Constantes.tiposRestriccionesReset.ChBCopia
 
             If grpNuevaDocumentacion.Checked Then
 
@@ -383,12 +383,12 @@ Partial Public Class WizardDocumentoNuevo2
 
                         ' Shares the per-phase cache with chkModificaciones_CheckedChanged, so
                         ' whichever handler runs first fills it for the other.
-                        If Not m_oIdsTiposDocumentosCreablesPorFase(Constantes.tiposFases.Atécnicos) Is Nothing Then
-                            p_oIdsTiposDocumentosTecnicosCreables = m_oIdsTiposDocumentosCreablesPorFase(Constantes.tiposFases.Atécnicos)
+                        If Not m_oIdsTiposDocumentosCreablesPorFase(ComponentesDeServidor.Constantes.tiposFases.DocumentosTecnicos) Is Nothing Then
+                            p_oIdsTiposDocumentosTecnicosCreables = m_oIdsTiposDocumentosCreablesPorFase(ComponentesDeServidor.Constantes.tiposFases.DocumentosTecnicos)
                         Else
                             oDocumento = New Documento
-                            p_oIdsTiposDocumentosTecnicosCreables = oDocumento.GetTiposDocumentosCreables(m_iIdExpediente, m_iIdGrupoTematico, Constantes.tiposFases.Atécnicos, ResourcesPool.ActualLanguage, "", Nothing, Nothing)
-                            m_oIdsTiposDocumentosCreablesPorFase(Constantes.tiposFases.Atécnicos) = p_oIdsTiposDocumentosTecnicosCreables
+                            p_oIdsTiposDocumentosTecnicosCreables = oDocumento.GetTiposDocumentosCreables(m_iIdExpediente, m_iIdGrupoTematico, ComponentesDeServidor.Constantes.tiposFases.DocumentosTecnicos, ResourcesPool.ActualLanguage, "", Nothing, Nothing)
+                            m_oIdsTiposDocumentosCreablesPorFase(ComponentesDeServidor.Constantes.tiposFases.DocumentosTecnicos) = p_oIdsTiposDocumentosTecnicosCreables
                         End If
 
                         Dim cadenaTiposDocTecnicos As String
@@ -446,9 +446,9 @@ Partial Public Class WizardDocumentoNuevo2
                 ' Technical documents go with the project phase when presented alongside new
                 ' documentation. On their own they use the Atécnicos phase.
                 If grpNuevaDocumentacion.Checked Then
-                    m_iIdFase = Constantes.tiposFases.Proyecto
+                    m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.Proyecto
                 Else
-                    m_iIdFase = Constantes.tiposFases.Atécnicos
+                    m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.DocumentosTecnicos
                 End If
 
 
@@ -457,17 +457,17 @@ Partial Public Class WizardDocumentoNuevo2
                 chkListDocumentosTecnicos.Enabled = False
                 ' Unchecking falls back to the project phase of the thematic group. Groups 3 to 6
                 ' have their own project phase, and any other group uses Proyecto.
-                m_iIdFase = Constantes.tiposFases.Proyecto
+                m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.Proyecto
 
                 Select Case m_iIdGrupoTematico
                     Case 3
-                        m_iIdFase = Constantes.tiposFases.ReformadoProyecto
+                        m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.ReformadoProyecto
                     Case 4
-                        m_iIdFase = Constantes.tiposFases.EstructurasProyecto
+                        m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.EstructurasProyecto
                     Case 5
-                        m_iIdFase = Constantes.tiposFases.InstalacionesProyecto
+                        m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.InstalacionesProyecto
                     Case 6
-                        m_iIdFase = Constantes.tiposFases.UrbanizacionProyecto
+                        m_iIdFase = ComponentesDeServidor.Constantes.tiposFases.UrbanizacionProyecto
                 End Select
 
                 ' Same detach and reattach around the programmatic uncheck, so

@@ -265,7 +265,7 @@ Partial Class WizardDocumentoNuevo2
         '
         Me.cmbDocumentos.AllowChangeColor = False
         Me.cmbDocumentos.AutoComplete = False
-        Me.cmbDocumentos.CurrentEditionMode = Gui.EditionModes.Edition
+        Me.cmbDocumentos.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.cmbDocumentos.DisplayMember = Nothing
         Me.cmbDocumentos.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cmbDocumentos.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -132,7 +132,7 @@ Partial Public Class WizardDocumentoNuevo2
         ''' Assigning a new instance detaches them from the old one and attaches them to the new
         ''' one, and assigning Nothing leaves them unhooked.
         ''' </summary>
-        Private WithEvents m_iTipoReset As iTipoReset
+        Private WithEvents m_iTipoReset As New iTipoReset
 
         Private m_oIdsTiposDocumentosCreablesPorFase As Hashtable
 

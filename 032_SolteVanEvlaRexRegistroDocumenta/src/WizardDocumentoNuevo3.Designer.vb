@@ -61,7 +61,7 @@ Partial Class WizardDocumentoNuevo3
         Me.treeCarpetas.NodeImages = Nothing
         Me.treeCarpetas.ParentIdColumn = ""
         Me.treeCarpetas.ResourceKeyForTooltip = Nothing
-        Me.treeCarpetas.RootMode = Gui.Forms.WinTreeView.RootDescription.Principal
+        Me.treeCarpetas.RootMode = Gui.Forms.WinTreeView.RootDescription.NullValueInTable
         Me.treeCarpetas.RootNode = Nothing
         Me.treeCarpetas.RootValue = Nothing
         Me.treeCarpetas.Separator = "\"
@@ -116,7 +116,7 @@ Partial Class WizardDocumentoNuevo3
         Me.txtDescripcionDocumento.AllowChangeColor = False
         Me.txtDescripcionDocumento.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(253, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.txtDescripcionDocumento.BorderStyle = System.Windows.Forms.BorderStyle.None
-        Me.txtDescripcionDocumento.CurrentEditionMode = Gui.EditionModes.ReadWrite
+        Me.txtDescripcionDocumento.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtDescripcionDocumento.DecimalNumber = 0
         Me.txtDescripcionDocumento.Font = New System.Drawing.Font("Tahoma", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.txtDescripcionDocumento.Location = New System.Drawing.Point(392, 37)
@@ -134,7 +134,7 @@ Partial Class WizardDocumentoNuevo3
         Me.txtDescripcionEstructura.AllowChangeColor = False
         Me.txtDescripcionEstructura.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(253, Byte), Integer), CType(CType(253, Byte), Integer))
         Me.txtDescripcionEstructura.BorderStyle = System.Windows.Forms.BorderStyle.None
-        Me.txtDescripcionEstructura.CurrentEditionMode = Gui.EditionModes.ReadWrite
+        Me.txtDescripcionEstructura.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtDescripcionEstructura.DecimalNumber = 0
         Me.txtDescripcionEstructura.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtDescripcionEstructura.Location = New System.Drawing.Point(445, 511)

@@ -24,7 +24,7 @@ Partial Public Class WizardDocumentoNuevo3
     Public Event GoToPanel(ByVal iIdPanel As Integer) Implements IWizardable.GoToPanel
     Public Event CancelWizard() Implements IWizardable.CancelWizard
 
-    Public Event LaunchMDIAccion(ByVal oMDIAction As IMDIAccionizable) Implements IWizardable.LaunchMDIAccion
+    Public Event LaunchMDIAccion() Implements IWizardable.LaunchMDIAccion
 
 #End Region
 
@@ -422,6 +422,50 @@ Partial Public Class WizardDocumentoNuevo3
         Finally
         End Try
     End Function
+
+    ''' <summary>
+    ''' Draws in treeCarpetas the folders of the chosen document type: the documentation of its current
+    ''' documentary groups (Tipos_Documentos_Grupos_Documentales without Fecha_Final), in Orden, each
+    ''' under its parent documentation, with its name and icon.
+    ''' </summary>
+    Private Sub GenerarArbol()
+        Dim oNodos As New Hashtable
+        Dim tNode As TreeNode
+        Dim iIdGrupo, iIdDocumentacion, iIdPadre As Integer
+        Try
+            treeCarpetas.Nodes.Clear()
+            treeCarpetas.ImageList = ImageListIconos
+
+            For Each dGrupo As DataRow In m_dSetTipos.Tables("Tipos_Documentos_Grupos_Documentales").Select("Fecha_Final IS NULL AND Id_Tipo_Documento = " & m_iIdTipoDocumento)
+                iIdGrupo = CInt(dGrupo("Id_Grupo_Documental"))
+                For Each dDoc As DataRow In m_dSetTipos.Tables("TIPOS_Grupos_documentales_Documentacion").Select("Id_Grupo_Documental = " & iIdGrupo, "Orden")
+                    iIdDocumentacion = CInt(dDoc("Id_Documentacion"))
+                    tNode = New TreeNode(DameNombreDocumentacion(iIdDocumentacion, iIdGrupo, CByte(ResourcesPool.ActualLanguage)))
+                    AsignarAtributoANodo(tNode, "TipoNodo", TipoAtributos.TipoNodo, False, GetType(Integer), TipoNodo.Documento)
+                    AsignarAtributoANodo(tNode, "IdDocumentacion", TipoAtributos.EstructuraIdDocumentacion, False, GetType(Integer), iIdDocumentacion)
+                    AsignarAtributoANodo(tNode, "IdGrupoDocumental", TipoAtributos.EstructuraIdGrupoDocumental, False, GetType(Integer), iIdGrupo)
+                    PonIconoSegunNodo(tNode)
+
+                    iIdPadre = 0
+                    If dDoc.Table.Columns.Contains("Id_Documentacion_Padre") AndAlso Not dDoc("Id_Documentacion_Padre") Is DBNull.Value Then
+                        iIdPadre = CInt(dDoc("Id_Documentacion_Padre"))
+                    End If
+                    If iIdPadre <> 0 AndAlso oNodos.ContainsKey(iIdPadre) Then
+                        CType(oNodos(iIdPadre), TreeNode).Nodes.Add(tNode)
+                    Else
+                        treeCarpetas.Nodes.Add(tNode)
+                    End If
+                    oNodos(iIdDocumentacion) = tNode
+                Next
+            Next
+            treeCarpetas.ExpandAll()
+        Catch ogEx As LogSavedException
+            Throw ogEx
+        Catch ex As Exception
+            LogClient.SaveErrorInRemoteLogFile(ex)
+            Throw New LogSavedException
+        End Try
+    End Sub
 
     Private Sub InicializarImageList()
         Try

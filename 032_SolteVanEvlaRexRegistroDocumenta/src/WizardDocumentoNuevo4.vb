@@ -25,7 +25,7 @@ Public Class WizardDocumentoNuevo4
 
     Public Event GoToPanel(ByVal IdPanel As Integer) Implements IWizardable.GoToPanel
     Public Event CancelWizard() Implements IWizardable.CancelWizard
-    Public Event LaunchMDIAccion(ByVal sNameAccion As String, ByVal oUserControl As IWizardable) Implements IWizardable.LaunchMDIAccion
+    Public Event LaunchMDIAccion() Implements IWizardable.LaunchMDIAccion
 
     Private Const ID_TIPO_GRUPO_TEMATICO_EDIFICACION As Integer = 1
     Private Const ID_TIPO_GRUPO_TEMATICO_DEMOLICION As Integer = 2

@@ -70,6 +70,12 @@ Partial Public Class WizardPlantillas1
     'Evento para llevar a un panel determinado
     '
     Public Event GoToPanel(ByVal iPanel As Integer) Implements IWizardable.GoToPanel
+    ' Steps of this wizard neither cancel it nor launch an action, and check nothing before Next.
+    Public Event CancelWizard() Implements Generic.UtilityForms.IWizardable.CancelWizard
+    Public Event LaunchMDIAccion() Implements Generic.UtilityForms.IWizardable.LaunchMDIAccion
+    Public Function ComprobarDatos() As Boolean Implements Generic.UtilityForms.IWizardable.ComprobarDatos
+        Return True
+    End Function
 
     ''' <summary>
     ''' Errors during construction are shown to the user, not thrown, so the control is still
@@ -147,7 +153,7 @@ Partial Public Class WizardPlantillas1
     '
     'Indicamos cuál es el siguiente panel
     '
-    Public Function GetNextPanel() As Integer Implements Generic.UtilityForms.IWizardable.GetNextPanel
+    Public Function GetNextPanel(ByVal hChoices As System.Collections.Hashtable) As Integer Implements Generic.UtilityForms.IWizardable.GetNextPanel
         Try
             ' These panel indices are fixed numbers. If the wizard's panel order changes, they
             ' must change with it.
@@ -328,7 +334,7 @@ Partial Public Class WizardPlantillas1
                 End If
             End If
 
-            listBoxPlObligatorias.ChangeDisplayMode(DisplayModes.Deleted)
+            listBoxPlObligatorias.ChangeDisplayMode(DisplayModes.View)
             listBoxPlOpcionales.CheckedList = True
 
             '

@@ -27,11 +27,17 @@ Public Class wizardArquitectoDeDocumento0
     Public Event DisableFinish() Implements IWizardable.DisableFinish
     Public Event EnableFinish() Implements IWizardable.EnableFinish
     Public Event GoToPanel(ByVal iPanel As Integer) Implements IWizardable.GoToPanel
+    ' Steps of this wizard neither cancel it nor launch an action, and check nothing before Next.
+    Public Event CancelWizard() Implements Generic.UtilityForms.IWizardable.CancelWizard
+    Public Event LaunchMDIAccion() Implements Generic.UtilityForms.IWizardable.LaunchMDIAccion
+    Public Function ComprobarDatos() As Boolean Implements Generic.UtilityForms.IWizardable.ComprobarDatos
+        Return True
+    End Function
     ''' <summary>
-    ''' Declared Shadows, not Implements, so a call made through a WinUserControl reference reaches
-    ''' the base member of that name instead of this one.
+    ''' Declared Shadows, so a call made through a WinUserControl reference reaches the base member
+    ''' of that name instead of this one; the wizard calls it through IWizardable.
     ''' </summary>
-    Public Shadows Function ChangeVisibility(ByVal bVisible As Boolean) As Object
+    Public Shadows Function ChangeVisibility(ByVal bVisible As Boolean) As Object Implements IWizardable.ChangeVisibility
         Try
             If bVisible = True Then
                 RaiseEvent DisableFinish()
@@ -60,7 +66,7 @@ Public Class wizardArquitectoDeDocumento0
 
         End Try
     End Function
-    Public Function GetNextPanel() As Integer Implements IWizardable.GetNextPanel
+    Public Function GetNextPanel(ByVal hChoices As System.Collections.Hashtable) As Integer Implements IWizardable.GetNextPanel
         Try
             ' Next always leads to panel 2; this page has no branching.
             Return 2

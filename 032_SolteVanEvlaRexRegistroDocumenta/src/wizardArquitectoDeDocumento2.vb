@@ -35,7 +35,7 @@ Partial Public Class wizardArquitectoDeDocumento2
         InitializeComponent()
 
         'Agregar cualquier inicialización después de la llamada a InitializeComponent()
-        Me.controlBusqueda.EntidadABuscar = TiposEntidadesBuscables.Colegiados
+        Me.controlBusqueda.EntidadABuscar = TiposEntidadesBuscables.Arquitectos
         SetResourceKeys()
         Me.ChangeLanguage(ResourcesPool.Manager)
     End Sub
@@ -72,7 +72,7 @@ Partial Public Class wizardArquitectoDeDocumento2
         End Try
     End Function
 
-    Public Function GetNextPanel() As Integer Implements IWizardable.GetNextPanel
+    Public Function GetNextPanel(ByVal hChoices As System.Collections.Hashtable) As Integer Implements IWizardable.GetNextPanel
         Try
             Return 4
         Catch ex As Generic.Log.LogSavedException
@@ -112,7 +112,7 @@ Partial Public Class wizardArquitectoDeDocumento2
     Private m_oArrayListFilasSelecionadas As ArrayList
     Public Function SetUserChoice(ByVal hChoices As Hashtable) As Object Implements IWizardable.SetUserChoice
         Try
-            Me.controlBusqueda.EntidadABuscar = TiposEntidadesBuscables.Colegiados
+            Me.controlBusqueda.EntidadABuscar = TiposEntidadesBuscables.Arquitectos
             ' These are the architects already on the document. They are read here so that page
             ' loads can hide them. A missing key leaves the table Nothing, and then no rows are
             ' hidden.
@@ -134,6 +134,12 @@ Partial Public Class wizardArquitectoDeDocumento2
 
     Public Event DisableNext() Implements Generic.UtilityForms.IWizardable.DisableNext
     Public Event GoToPanel(ByVal nPanel As Integer) Implements Generic.UtilityForms.IWizardable.GoToPanel
+    ' Steps of this wizard neither cancel it nor launch an action, and check nothing before Next.
+    Public Event CancelWizard() Implements Generic.UtilityForms.IWizardable.CancelWizard
+    Public Event LaunchMDIAccion() Implements Generic.UtilityForms.IWizardable.LaunchMDIAccion
+    Public Function ComprobarDatos() As Boolean Implements Generic.UtilityForms.IWizardable.ComprobarDatos
+        Return True
+    End Function
     Public Event EnableFinish() Implements Generic.UtilityForms.IWizardable.EnableFinish
     Public Event DisableFinish() Implements Generic.UtilityForms.IWizardable.DisableFinish
     ''' <summary>
@@ -148,7 +154,7 @@ Partial Public Class wizardArquitectoDeDocumento2
                 RaiseEvent DisableFinish()
                 ' The search target is set again here, as it is in the constructor and
                 ' SetUserChoice, so that showing the step always searches Colegiados.
-                Me.controlBusqueda.EntidadABuscar = TiposEntidadesBuscables.Colegiados
+                Me.controlBusqueda.EntidadABuscar = TiposEntidadesBuscables.Arquitectos
             Else
                 RaiseEvent EnablePrevious()
                 RaiseEvent EnableNext()

@@ -60,7 +60,7 @@ Partial Class wizardArquitectoDeDocumento4
         '
         Me.comboFuncion.AutoComplete = False
         Me.comboFuncion.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.comboFuncion.CurrentEditionMode = Gui.EditionModes.Default
+        Me.comboFuncion.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.comboFuncion.DisplayMember = Nothing
         Me.comboFuncion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboFuncion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -74,7 +74,7 @@ Partial Class wizardArquitectoDeDocumento4
         'textBoxPorcentaje
         '
         Me.textBoxPorcentaje.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.textBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.Default
+        Me.textBoxPorcentaje.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.textBoxPorcentaje.DecimalNumber = 0
         Me.textBoxPorcentaje.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxPorcentaje.Location = New System.Drawing.Point(160, 70)
@@ -122,7 +122,7 @@ Partial Class wizardArquitectoDeDocumento4
         '
         Me.comboGestionCobro.AutoComplete = False
         Me.comboGestionCobro.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.comboGestionCobro.CurrentEditionMode = Gui.EditionModes.Default
+        Me.comboGestionCobro.CurrentEditionMode = Gui.EditionModes.Mandatory
         Me.comboGestionCobro.DisplayMember = Nothing
         Me.comboGestionCobro.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboGestionCobro.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -15,6 +15,12 @@ Public Class wizardArquitectoDeDocumento4
     Inherits Gui.Forms.WinUserControl
     Implements IWizardable, IResourceKeys
     Event GoToPanel(ByVal iNext As Integer) Implements IWizardable.GoToPanel
+    ' Steps of this wizard neither cancel it nor launch an action, and check nothing before Next.
+    Public Event CancelWizard() Implements Generic.UtilityForms.IWizardable.CancelWizard
+    Public Event LaunchMDIAccion() Implements Generic.UtilityForms.IWizardable.LaunchMDIAccion
+    Public Function ComprobarDatos() As Boolean Implements Generic.UtilityForms.IWizardable.ComprobarDatos
+        Return True
+    End Function
     Event DisablePrevious() Implements IWizardable.DisablePrevious
     Event DisableNext() Implements IWizardable.DisableNext
     Event DisableFinish() Implements IWizardable.DisableFinish
@@ -83,7 +89,7 @@ Public Class wizardArquitectoDeDocumento4
         End Try
     End Function
 
-    Public Function GetNextPanel() As Integer Implements Generic.UtilityForms.IWizardable.GetNextPanel
+    Public Function GetNextPanel(ByVal hChoices As System.Collections.Hashtable) As Integer Implements Generic.UtilityForms.IWizardable.GetNextPanel
         Try
 
             Return 0
@@ -147,7 +153,7 @@ Public Class wizardArquitectoDeDocumento4
             Dim ds As DataSet
             ds = m_oDocumento.ObtenerFuncionesColegiados(ResourcesPool.ActualLanguage)
             Dim dsTiposGestionCobro As New DataSet
-            Dim oCacheBDCliente = New Generic.DataManager.CacheBDCliente
+            Dim oCacheBDCliente = New CacheBDCliente
 
             oCacheBDCliente.DameTablaEnIdioma(dsTiposGestionCobro, _
                                               "TIPOS_Gestion_Cobro", _

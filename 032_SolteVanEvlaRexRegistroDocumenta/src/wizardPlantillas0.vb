@@ -18,6 +18,12 @@ Public Class wizardPlantillas0
     Public Event DisableFinish() Implements Generic.UtilityForms.IWizardable.DisableFinish
     Public Event EnableFinish() Implements Generic.UtilityForms.IWizardable.EnableFinish
     Public Event GoToPanel(ByVal nPanel As Integer) Implements Generic.UtilityForms.IWizardable.GoToPanel
+    ' Steps of this wizard neither cancel it nor launch an action, and check nothing before Next.
+    Public Event CancelWizard() Implements Generic.UtilityForms.IWizardable.CancelWizard
+    Public Event LaunchMDIAccion() Implements Generic.UtilityForms.IWizardable.LaunchMDIAccion
+    Public Function ComprobarDatos() As Boolean Implements Generic.UtilityForms.IWizardable.ComprobarDatos
+        Return True
+    End Function
 
 
     ''' <summary>
@@ -49,7 +55,7 @@ Public Class wizardPlantillas0
     ''' back to and no choice has been made that could be finished. On hiding, all three buttons are
     ''' disabled so the next page decides what to enable.
     ''' </summary>
-    Public Function ChangeVisibility(ByVal bVisible As Boolean)
+    Public Function ChangeVisibility(ByVal bVisible As Boolean) Implements Generic.UtilityForms.IWizardable.ChangeVisibility
         Try
 
             If bVisible Then
@@ -81,7 +87,7 @@ Public Class wizardPlantillas0
 
     End Function
 
-    Public Function GetNextPanel() As Integer Implements Generic.UtilityForms.IWizardable.GetNextPanel
+    Public Function GetNextPanel(ByVal hChoices As System.Collections.Hashtable) As Integer Implements Generic.UtilityForms.IWizardable.GetNextPanel
         Try
 
             ' Next always leads to panel 1, since this page only shows text and has no branch.

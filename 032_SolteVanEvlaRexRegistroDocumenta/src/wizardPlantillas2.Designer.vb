@@ -54,7 +54,7 @@ Partial Class wizardPlantillas2
         Me.richTextVistaPrevia.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.richTextVistaPrevia.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.richTextVistaPrevia.CurrentEditionMode = Gui.EditionModes.Smart
+        Me.richTextVistaPrevia.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.richTextVistaPrevia.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.richTextVistaPrevia.Location = New System.Drawing.Point(8, 288)
         Me.richTextVistaPrevia.Name = "richTextVistaPrevia"

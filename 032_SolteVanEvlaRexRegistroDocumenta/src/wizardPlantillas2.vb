@@ -42,6 +42,12 @@ Public Class wizardPlantillas2
     Public Event DisableFinish As Generic.UtilityForms.IWizardable.DisableFinishEventHandler Implements Generic.UtilityForms.IWizardable.DisableFinish
     Public Event EnableFinish As Generic.UtilityForms.IWizardable.EnableFinishEventHandler Implements Generic.UtilityForms.IWizardable.EnableFinish
     Public Event GoToPanel As Generic.UtilityForms.IWizardable.GoToPanelEventHandler Implements Generic.UtilityForms.IWizardable.GoToPanel
+    ' Steps of this wizard neither cancel it nor launch an action, and check nothing before Next.
+    Public Event CancelWizard() Implements Generic.UtilityForms.IWizardable.CancelWizard
+    Public Event LaunchMDIAccion() Implements Generic.UtilityForms.IWizardable.LaunchMDIAccion
+    Public Function ComprobarDatos() As Boolean Implements Generic.UtilityForms.IWizardable.ComprobarDatos
+        Return True
+    End Function
 #End Region
 
 #Region "Constantes"
@@ -97,7 +103,7 @@ Public Class wizardPlantillas2
     ''' del wizard.
     ''' </summary>
     ''' <param name="bVisible">True si se debe mostrar, false si se debe ocultar</param>
-    Public Function ChangeVisibility(ByVal bVisible As Boolean)
+    Public Function ChangeVisibility(ByVal bVisible As Boolean) Implements Generic.UtilityForms.IWizardable.ChangeVisibility
 
         Try
             If (bVisible) Then
@@ -146,7 +152,7 @@ Public Class wizardPlantillas2
     ''' wizard
     ''' </summary>
     ''' <returns>Identificador del panel</returns>
-    Public Function GetNextPanel() As Integer Implements Generic.UtilityForms.IWizardable.GetNextPanel
+    Public Function GetNextPanel(ByVal hChoices As System.Collections.Hashtable) As Integer Implements Generic.UtilityForms.IWizardable.GetNextPanel
 
         Try
             GetNextPanel = 3

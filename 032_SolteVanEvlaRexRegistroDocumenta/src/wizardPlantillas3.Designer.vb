@@ -97,7 +97,7 @@ Partial Class wizardPlantillas3
         '
         'textBoxNombreFichero
         '
-        Me.textBoxNombreFichero.CurrentEditionMode = Gui.EditionModes.[New]
+        Me.textBoxNombreFichero.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxNombreFichero.DecimalNumber = 0.0R
         Me.textBoxNombreFichero.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxNombreFichero.Location = New System.Drawing.Point(16, 144)
@@ -111,7 +111,7 @@ Partial Class wizardPlantillas3
         '
         'textBoxCarpeta
         '
-        Me.textBoxCarpeta.CurrentEditionMode = Gui.EditionModes.[New]
+        Me.textBoxCarpeta.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textBoxCarpeta.DecimalNumber = 0.0R
         Me.textBoxCarpeta.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxCarpeta.Location = New System.Drawing.Point(16, 208)

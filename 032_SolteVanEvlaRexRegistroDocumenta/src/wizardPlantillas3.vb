@@ -45,6 +45,12 @@ Public Class wizardPlantillas3
     Public Event EnableNext() Implements IWizardable.EnableNext
     Public Event DisableNext() Implements IWizardable.DisableNext
     Public Event GoToPanel(ByVal iPanel As Integer) Implements IWizardable.GoToPanel
+    ' Steps of this wizard neither cancel it nor launch an action, and check nothing before Next.
+    Public Event CancelWizard() Implements Generic.UtilityForms.IWizardable.CancelWizard
+    Public Event LaunchMDIAccion() Implements Generic.UtilityForms.IWizardable.LaunchMDIAccion
+    Public Function ComprobarDatos() As Boolean Implements Generic.UtilityForms.IWizardable.ComprobarDatos
+        Return True
+    End Function
 
     ''' <summary>
     ''' On show, Previous is enabled and Next is always disabled, so Finish alone leads on from
@@ -77,7 +83,7 @@ Public Class wizardPlantillas3
         End Try
     End Function
 
-    Public Function GetName() As String
+    Public Function GetName() As String Implements IWizardable.GetName
         Try
 
             ' If lookup throws, the error is shown and the function returns Nothing.
@@ -93,7 +99,7 @@ Public Class wizardPlantillas3
         End Try
     End Function
 
-    Public Function GetNextPanel() As Integer
+    Public Function GetNextPanel(ByVal hChoices As System.Collections.Hashtable) As Integer Implements IWizardable.GetNextPanel
         Try
 
             GetNextPanel = 0
@@ -108,7 +114,7 @@ Public Class wizardPlantillas3
         End Try
     End Function
 
-    Public Function GetPreviousPanel() As Integer
+    Public Function GetPreviousPanel() As Integer Implements IWizardable.GetPreviousPanel
         Try
 
             GetPreviousPanel = 2
