@@ -1032,6 +1032,26 @@ CREATE TABLE SGC_Incidencias_Usuarios (
     Fecha_Inicio datetime NULL,
     Fecha_Fin datetime NULL
 );
+-- The tasks of EvlaRex's tasks screen (028 FormTareas; 013 Consultas.dbCmdInsertTareas).
+CREATE TABLE Tareas (
+    Id_Tarea int NOT NULL PRIMARY KEY,
+    Id_Entidad int NULL,
+    Id_Colegiado int NULL,
+    Id_Usuario int NULL,
+    Asunto nvarchar(255) NULL,
+    Descripcion nvarchar(4000) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Id_Estado int NULL,
+    Prioridad int NULL,
+    Id_Tipo int NULL,
+    Id_Ambito int NULL,
+    Expediente_Codigo nvarchar(50) NULL,
+    Id_Documento int NULL,
+    Duracion int NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL
+);
 CREATE TABLE Tipos_SGC_Estados (Id_Estado int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Estado, Id_Idioma));
 CREATE TABLE Tipos_SGC_Estados_Resolucion (Id_Estado_Resolucion int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Estado_Resolucion, Id_Idioma));
 CREATE TABLE Tipos_SGC_Deteccion (Id_Tipo_Deteccion int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Tipo_Deteccion, Id_Idioma));

@@ -118,6 +118,37 @@ Public Class Part028Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The tasks screen lists today's tasks, registers a new one from its fields (context menu's Nueva
+    ''' tarea) as the connected user, and deletes the task of the current row (Eliminar).
+    ''' </summary>
+    <Test>
+    Public Sub TareasAreListedRegisteredAndDeleted()
+        Dim oDatabase As DBProvider = NuevaBase()
+        StandInDatabase.Run(oDatabase, "INSERT INTO Tareas (Id_Tarea, Id_Entidad, Id_Usuario, Asunto, Fecha_Inicial, Id_Estado) VALUES (1, 7, 7, 'Revisar planos', '" &
+                                       Date.Today.ToString("yyyy-MM-dd") & " 09:00:00', 1);" & vbLf)
+        Using frm As New FormTareas()
+            Check.AreEqual(0, Mensajes(frm, Sub() frm.Show()), "no message")
+            Check.AreEqual("1", Campo(Of Control)(frm, "TextoBoxRegistros").Text, "today's task listed")
+            Campo(Of WinTextBox)(frm, "textboxAsunto").Text = "Llamar al colegiado"
+            Campo(Of WinTextBox)(frm, "txtCodExpediente").Text = "E40"
+            Dim oMenu As MethodInfo = GetType(FormTareas).GetMethod("Nuevo", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Check.AreEqual(0, Mensajes(frm, Sub() oMenu.Invoke(frm, New Object() {frm, EventArgs.Empty})), "no message")
+            Check.AreEqual(2, CInt(Valor(oDatabase, "SELECT COUNT(*) FROM Tareas")), "registered")
+            Check.AreEqual("E40", CStr(Valor(oDatabase, "SELECT Expediente_Codigo FROM Tareas WHERE Asunto = 'Llamar al colegiado'")))
+            Check.AreEqual(7, CInt(Valor(oDatabase, "SELECT Id_Usuario FROM Tareas WHERE Id_Tarea = 2")), "created by the connected user")
+            Check.AreEqual("1", Campo(Of Control)(frm, "TextoBoxRegistros").Text, "the list follows the subject")
+            Dim oGrid As WinDataGrid = Campo(Of WinDataGrid)(frm, "GridTareas")
+            GuiColores.Esperar()
+            Check.IsTrue(oGrid.CurrentCell.MoveTo(1, 2), "on the new task")
+            oMenu = GetType(FormTareas).GetMethod("Eliminar", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Check.AreEqual(0, Mensajes(frm, Sub() oMenu.Invoke(frm, New Object() {frm, EventArgs.Empty})), "no message")
+            frm.Close()
+        End Using
+        Check.AreEqual(1, CInt(Valor(oDatabase, "SELECT COUNT(*) FROM Tareas")), "deleted")
+        Check.AreEqual("Revisar planos", CStr(Valor(oDatabase, "SELECT Asunto FROM Tareas")), "the other task stays")
+    End Sub
+
     ''' <summary>Without a description the incidence is not saved.</summary>
     <Test>
     Public Sub IncidenciaWithoutDescripcionIsNotSaved()
