@@ -957,12 +957,100 @@ CREATE TABLE CONFIGURACIONES_IMPRESION (
 CREATE TABLE COLA_AVISOS_PENDIENTES (
     Id_Aviso int NOT NULL PRIMARY KEY,
     Adjuntos nvarchar(1000) NULL,
-    Acuse_Recibo int NULL
+    Acuse_Recibo int NULL,
+    Id_Tipo_Serie int NULL,
+    Id_Tipo_Canal int NULL,
+    Id_Tipo_Formato_Aviso int NULL,
+    Id_Entidad int NULL,
+    Fecha_Generacion datetime NULL,
+    Mensaje ntext NULL,
+    En_Espera bit NULL,
+    Id_Objeto_Unico_Avisable int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
 );
 CREATE TABLE HISTO_AVISOS (
     Id_Aviso int NOT NULL PRIMARY KEY,
     Adjuntos nvarchar(1000) NULL,
-    Acuse_Recibo int NULL
+    Acuse_Recibo int NULL,
+    Id_Tipo_Serie int NULL,
+    Id_Tipo_Canal int NULL,
+    Id_Tipo_Formato_Aviso int NULL,
+    Id_Entidad int NULL,
+    Fecha_Generacion datetime NULL,
+    Mensaje ntext NULL,
+    Fecha_Aviso datetime NULL,
+    Usuario_Registra nvarchar(50) NULL,
+    Id_Objeto_Unico_Avisable int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+-- The addresses (or telephones) each queued aviso is still to be sent to; the delegations' settings (MailAvisos: the sender).
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (35, 'Avisos', 0);
+CREATE TABLE COLA_AVISOS_DESTINOS_PENDIENTES (
+    Id_Aviso int NOT NULL,
+    Destino nvarchar(255) NULL,
+    Adjuntos nvarchar(1000) NULL
+);
+CREATE TABLE Configuracion_Delegacion (
+    Id_Entidad_Delegacion int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Clave nvarchar(100) NOT NULL,
+    Valor nvarchar(255) NULL
+);
+-- The document an aviso is about (its Id_Objeto_Unico_Avisable) and the date it was visado, from which reminders count.
+ALTER TABLE Documentos ADD Id_Objeto_Unico_Avisable int NULL;
+ALTER TABLE Documentos ADD Fecha_Visado datetime NULL;
+-- A document's encargantes (the reminders' recipients), and Navision's economic concepts of the documents
+-- (dynamicsnav..[TORTAFEN$TORTAFEN File Concept], through DBCentralNavision): a reminder is due while the encargo is active.
+ALTER TABLE Documentos_Encargantes ADD Id_Expediente int NULL;
+ALTER TABLE Documentos_Encargantes ADD Id_Documento int NULL;
+CREATE TABLE [TORTAFEN$TORTAFEN File Concept] (
+    [Id Concepto Económico] int NOT NULL PRIMARY KEY,
+    [Delegación tramitación] int NULL,
+    [Delegación ingreso] int NULL,
+    [Id Tipo Concepto] int NULL,
+    [Id Entidad Emisora] int NULL,
+    [Id Entidad Destino] int NULL,
+    [Descripción] nvarchar(250) NULL,
+    Importe decimal(18,2) NULL,
+    [Importe IRPF] decimal(18,2) NULL,
+    [Importe IVA] decimal(18,2) NULL,
+    [Estatus Concepto] nvarchar(1) NULL,
+    [Fecha Concepto] datetime NULL,
+    [Última modificación fecha] datetime NULL,
+    [Última modificación usuario] nvarchar(50) NULL,
+    [Id Expediente] int NULL,
+    [Expediente Codigo] nvarchar(50) NULL,
+    [Id Documento] int NULL,
+    [Identificador Concepto] int NULL,
+    Automatico tinyint NULL,
+    [Importe a Registrar] decimal(18,2) NULL,
+    Numero int NULL,
+    Estado int NULL
+);
+-- The business states of the documents that each workflow process stands for (038's AdminWorflowEngine).
+CREATE TABLE Configuracion_Procesos_Estados_De_Negocio (
+    Id_Proceso int NOT NULL,
+    Id_Estado_Unico int NOT NULL
+);
+-- The members' subscriptions to the college's mailings (WEB..Servicios_Subscripcion_Email), which SincroMailChimp sends to the list.
+CREATE TABLE Servicios_Subscripcion_Email (
+    id_colegiado int NOT NULL,
+    email nvarchar(255) NOT NULL,
+    nombre nvarchar(100) NULL,
+    apellidos nvarchar(200) NULL,
+    delegacion nvarchar(50) NULL,
+    serv_Formacion nvarchar(2) NULL,
+    serv_Asesoramiento_Concursos nvarchar(2) NULL,
+    peritos_forenses nvarchar(2) NULL,
+    serv_Publicaciones nvarchar(2) NULL,
+    serv_Email_profesional nvarchar(2) NULL,
+    serv_Catalogo_Normativa nvarchar(2) NULL,
+    admite_publicidad nvarchar(2) NULL,
+    acepta_envios_Boletin nvarchar(2) NULL,
+    acepta_envios_HaiMulleres nvarchar(2) NULL,
+    acepta_envios_DosierPrensa nvarchar(2) NULL
 );
 -- The files filed under a category of a document (the acuses de recibo of its avisos among them), by classifier.
 CREATE TABLE Archivos_Categorias (

@@ -52,6 +52,14 @@ Public Class SincroMailChimp
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Ends the loop when the host stops: the flag is read between passes, so the running pass
+    ''' (and its sleep) finishes first.
+    ''' </summary>
+    Public Shared Sub FinalizaHilo()
+        m_bProcesar = False
+    End Sub
+
 
     ''' <summary>
     ''' With a null mail the whole table is read. Otherwise quotes are doubled inside the SQL

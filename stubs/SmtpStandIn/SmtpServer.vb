@@ -1,6 +1,7 @@
 ' Stand-in for the mail server (SMTP) that the setting ServidorCorreo names: it listens on this machine
 ' (localhost and the port given), answers the SMTP conversation of System.Net.Mail and keeps each
-' message it takes (sender, recipients, headers and decoded text) in Mensajes.
+' message it takes (sender, recipients, headers and decoded text) in Mensajes, and as an .eml file in Carpeta
+' when one is set; it refuses (550) the recipients listed in Rechazados, as a server that has no such mailbox.
 Imports System.Collections.Generic
 Imports System.IO
 Imports System.Net
@@ -13,6 +14,12 @@ Public Class SmtpServer
 
     Private ReadOnly m_oListener As TcpListener
     Private ReadOnly m_oMensajes As New List(Of MensajeRecibido)
+
+    ''' <summary>The addresses it answers 550 to at RCPT TO.</summary>
+    Public ReadOnly Property Rechazados As New List(Of String)
+
+    ''' <summary>When set, the folder where each message taken is also written (its DATA, as an .eml file).</summary>
+    Public Property Carpeta As String
 
     Public Sub New(ByVal iPuerto As Integer)
         m_oListener = New TcpListener(IPAddress.Loopback, iPuerto)
@@ -65,8 +72,13 @@ Public Class SmtpServer
                     oMensaje.De = Direccion(sLinea.Substring(10))
                     oEscritor.WriteLine("250 OK")
                 ElseIf sOrden.StartsWith("RCPT TO:") Then
-                    oMensaje.Para.Add(Direccion(sLinea.Substring(8)))
-                    oEscritor.WriteLine("250 OK")
+                    Dim sPara As String = Direccion(sLinea.Substring(8))
+                    If Rechazados.Contains(sPara, StringComparer.OrdinalIgnoreCase) Then
+                        oEscritor.WriteLine("550 No such user here")
+                    Else
+                        oMensaje.Para.Add(sPara)
+                        oEscritor.WriteLine("250 OK")
+                    End If
                 ElseIf sOrden = "DATA" Then
                     oEscritor.WriteLine("354 End data with <CR><LF>.<CR><LF>")
                     Dim sDatos As New StringBuilder()
@@ -77,6 +89,11 @@ Public Class SmtpServer
                         sDatos.Append(sDato).Append(vbCrLf)
                     Loop
                     oMensaje.Leer(sDatos.ToString())
+                    If Carpeta IsNot Nothing Then
+                        Directory.CreateDirectory(Carpeta)
+                        File.WriteAllText(Path.Combine(Carpeta, Now.ToString("yyyyMMdd-HHmmss-fff") & "-" & Guid.NewGuid().ToString("N").Substring(0, 6) & ".eml"), _
+                            "X-Envelope-From: " & oMensaje.De & vbCrLf & "X-Envelope-To: " & String.Join(", ", oMensaje.Para) & vbCrLf & sDatos.ToString())
+                    End If
                     SyncLock m_oMensajes
                         m_oMensajes.Add(oMensaje)
                     End SyncLock

@@ -34,6 +34,7 @@ Public Module Servidor
         Dim oListener As New HttpListener()
         oListener.Prefixes.Add(args(1))
         oListener.Start()
+        Hilos.Arrancar(m_sBaseServidor)
         Console.WriteLine("TorneRaWebStandIn escuchando en " & args(1))
         Do
             Dim oContexto As HttpListenerContext = oListener.GetContext()
