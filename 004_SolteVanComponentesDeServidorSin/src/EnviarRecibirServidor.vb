@@ -1,8 +1,401 @@
+Imports System.IO
+Imports Generic.Databases
+Imports Generic.ServiceComponents
+Imports Generic.ServiceComponents.Server
+
 ''' <summary>
-''' The college server's synchronisation class. TorneRa names it (GetType(EnviarRecibirServidor).Name)
-''' in its calls to the college's web service, Ejecutar(Clase, Metodo, Parametros), with the method
-''' to run there: SincronizaInformacionEnServidor, ConsolidarDatos, SincronizaCache, NotificaSincronizacion,
-''' ... Those methods run on the college's server, whose code is not in this repository.
+''' The college server's synchronisation class. TorneRa names it (GetType(EnviarRecibirServidor).Name) in its calls to
+''' the college's web service, Ejecutar(Clase, Metodo, Parametros), with the method to run here on DBCentral: the
+''' checks of the start and of each synchronisation (time, member, certificates), the package of relational data that
+''' the client sends (RemoteFileServer.Write) written on the server with its new ids, and the package that goes back
+''' (RemoteFileServer.Read): the ids given, the server's changes for the client's members and their certificates.
 ''' </summary>
 Public Class EnviarRecibirServidor
+    Inherits MarshalByRefObject
+
+    ''' <summary>How far the client's clock may be from the server's (ComparaFechaYHora), in minutes.</summary>
+    Private Const MINUTOS_DIFERENCIA_FECHA_HORA As Integer = 5
+    ''' <summary>The package that the client sends (EnviarInformacion zips it under this name).</summary>
+    Private Const PAQUETE_CLIENTE As String = "DatosRelacionales.zip"
+    Private Const TABLA_ARCHIVOS_DESCARGAR As String = "SERVIDOR_NOACTUALIZABLE_Archivos_Descargar"
+    Private Const PREFIJO_SERVIDOR As String = "SERVIDOR_"
+
+    ''' <summary>
+    ''' The ids that a client gives its new rows (negative ones) and the server replaces: the client's table of new
+    ''' rows, its key, the server's table, the name of the table of pairs (Id_Antiguo, Id_Nuevo) that goes back and
+    ''' the columns of any table that hold that id.
+    ''' </summary>
+    Private Shared ReadOnly m_aoIdsNuevos(,) As String = { _
+        {"Nuevos_Expedientes", "Id_Expediente", "Expedientes", "Expedientes", "Id_Expediente"}, _
+        {"Nuevos_DATOS_ENTIDADES_Entidades", "Id_Entidad", "DATOS_ENTIDADES_Entidades", "DATOS_ENTIDADES_Entidades", "Id_Entidad,Id_Encargante,Id_Representante,Id_Profesional,Id_Entidad_Destino"}, _
+        {"Nuevos_DATOS_Domicilios", "Id_Domicilio", "DATOS_Domicilios", "DATOS_Domicilios", "Id_Domicilio"}, _
+        {"Nuevos_DATOS_Entidades_Telefonos", "Id_Telefono", "DATOS_ENTIDADES_Telefonos", "DATOS_ENTIDADES_Telefonos", "Id_Telefono"}, _
+        {"Nuevos_DATOS_Entidades_Mail", "Id_Mail", "DATOS_ENTIDADES_Mail", "DATOS_ENTIDADES_Mail", "Id_Mail"}, _
+        {"Nuevas_Expedientes_Superficies", "Id_Superficie", "Expedientes_Superficies", "Expedientes_Superficies", ""}, _
+        {"Nuevos_Documentos_Superficies_Baremar", "Id_Superficie", "Documentos_Superficies_Baremar", "Documentos_Superficies_Baremar", ""}, _
+        {"Nuevos_Conceptos_Economicos", "Id_Concepto", "Conceptos_Economicos", "Conceptos_Economicos", "Id_Concepto"}, _
+        {"Nuevas_Minutas", "Id_Minuta", "Minutas", "Minutas", "Id_Minuta"}, _
+        {"Nuevos_IdsEstructuraDocumental", "Id_Estructura", "Estructura_Documental", "IdsEstructuraDocumental", "Id_Estructura,Id_Estructura_Padre"}, _
+        {"Nuevos_IdsElementosFirmados", "Id_Elemento_Firmado", "Elementos_Firmados", "IdsElementosFirmados", "Id_Elemento_Firmado"}}
+
+#Region " Comprobaciones "
+
+    ''' <summary>
+    ''' The server's time as ticks and how far the client's may be: "F&lt;ticks&gt;=days=hours=minutes=seconds/".
+    ''' </summary>
+    Public Function ComparaFechaYHora(ByVal iIdEntidad As Integer) As String
+        Return "F" & Now.Ticks.ToString() & "=0=0=" & MINUTOS_DIFERENCIA_FECHA_HORA & "=0/"
+    End Function
+
+    ''' <summary>The member's NIF (table "Nif", column Nif); no row when the college does not know the number.</summary>
+    Public Function CompruebaEsColegiadodeTORTAFEN(ByVal iIdColegiado As Integer) As String
+        Dim dSet As New DataSet("Colegiado")
+        Consultar(dSet, "Nif", "SELECT e.NIF AS Nif FROM ARQ_Colegiados a INNER JOIN DATOS_ENTIDADES_Entidades e ON e.Id_Entidad = a.Id_Entidad WHERE a.Id_Colegiado = {0}", iIdColegiado)
+        Return XmlUtils.GetXmlDataAndSchemaFromDataset(dSet)
+    End Function
+
+    ''' <summary>
+    ''' Whether the installation may synchronise: "&lt;OK/&gt;" when the college knows the owner (iIdColegiado) and every
+    ''' authorised member the client names (ArqAutorizados), and each certificate serial number the client holds for a
+    ''' member (CheckNumerosColegiado) is one of that member's certificates on the server; "&lt;FALSE/&gt;" otherwise.
+    ''' </summary>
+    Public Function CheckNumerosColegiado(ByVal iIdColegiado As Integer, ByVal sXmlCliente As String) As String
+        Dim dSetCliente As DataSet = XmlUtils.GetDataSetFromXmlString(sXmlCliente)
+        Dim aoColegiados As New List(Of Integer) From {iIdColegiado}
+        If dSetCliente.Tables("ArqAutorizados") IsNot Nothing Then
+            For Each dRow As DataRow In dSetCliente.Tables("ArqAutorizados").Rows
+                If Not IsDBNull(dRow("id_colegiado")) Then aoColegiados.Add(CInt(dRow("id_colegiado")))
+            Next
+        End If
+        For Each iColegiado As Integer In aoColegiados.Distinct()
+            Dim dSet As New DataSet
+            Consultar(dSet, "Colegiado", "SELECT Id_Colegiado FROM ARQ_Colegiados WHERE Id_Colegiado = {0}", iColegiado)
+            If dSet.Tables("Colegiado").Rows.Count = 0 Then Return MejoraEnviarRecibirServidor.XML_FALSE
+        Next
+        If dSetCliente.Tables("CheckNumerosColegiado") IsNot Nothing Then
+            For Each dRow As DataRow In dSetCliente.Tables("CheckNumerosColegiado").Rows
+                If IsDBNull(dRow("NUMERO_SERIE")) OrElse IsDBNull(dRow("ID_COLEGIADO")) Then Continue For
+                Dim dSet As New DataSet
+                Consultar(dSet, "Certificado", "SELECT c.Id_Certificado FROM Certificados c INNER JOIN ARQ_Colegiados a ON a.Id_Entidad = c.Id_Entidad " & _
+                          "WHERE a.Id_Colegiado = {0} AND c.Numero_Serie = {1}", CInt(dRow("ID_COLEGIADO")), CStr(dRow("NUMERO_SERIE")))
+                If dSet.Tables("Certificado").Rows.Count = 0 Then Return MejoraEnviarRecibirServidor.XML_FALSE
+            Next
+        End If
+        Return MejoraEnviarRecibirServidor.XML_OK
+    End Function
+
+    ''' <summary>A client's notice (of a synchronisation, an update, an error) is kept in the synchronisation log.</summary>
+    Public Function NotificaSincronizacion(ByVal iIdEntidad As Integer, ByVal sLog1 As String, ByVal sLog2 As String, ByVal sLog3 As String, ByVal sLog4 As String) As String
+        LogSincronizacion.InsertarLog(iIdEntidad, "Entidad " & iIdEntidad, "", "NotificaSincronizacion", String.Join(" ", New String() {sLog1, sLog2, sLog3, sLog4}.Where(Function(s) Not String.IsNullOrEmpty(s))))
+        Return MejoraEnviarRecibirServidor.XML_OK
+    End Function
+
+#End Region
+
+#Region " Certificados "
+
+    ''' <summary>
+    ''' The certificates modified after the client's latest (MaxFechaModifCertificados) of the members it authorises
+    ''' (Autorizados), as XML with schema (tables CertificadosColegiados and Certificados).
+    ''' </summary>
+    Public Function SincronizaTablaCertificados(ByVal iIdEntidad As Integer, ByVal sUsuario As String, ByVal sXmlCliente As String) As String
+        Dim dSetCliente As DataSet = XmlUtils.GetDataSetFromXmlString(sXmlCliente)
+        Dim oFecha As Object = DBNull.Value
+        If dSetCliente.Tables("MaxFechaModifCertificados") IsNot Nothing AndAlso dSetCliente.Tables("MaxFechaModifCertificados").Rows.Count > 0 Then oFecha = dSetCliente.Tables("MaxFechaModifCertificados").Rows(0)(0)
+        Return SincronizaTablaCertificados(If(IsDBNull(oFecha), Date.MinValue, CDate(oFecha)), ColegiadosAutorizados(dSetCliente))
+    End Function
+
+    ''' <summary>The certificates modified after dtDesde of the members in sColegiados (ids, comma-separated).</summary>
+    Public Function SincronizaTablaCertificados(ByVal dtDesde As Date, ByVal sColegiados As String) As String
+        Return XmlUtils.GetXmlDataAndSchemaFromDataset(New MejoraEnviarRecibirServidor().SincronizaTablaCertificados(dtDesde, sColegiados))
+    End Function
+
+    ''' <summary>
+    ''' The certificate waiting to replace the entity's (FirmaDigital's renewal certificate) when it is not the one on
+    ''' the token (sNumeroSerie): "&lt;True=path=container=password/&gt;", the path being the file that
+    ''' RemoteFileServer.Read hands out; "&lt;False/&gt;" when there is none to import.
+    ''' </summary>
+    Public Function DameInfoImportacionPfx(ByVal iIdEntidad As Integer, ByVal sNumeroSerie As String) As String
+        Dim dTable As DataTable = New SolteVan.ComponentesDeServidor.Seguridad.FirmaDigital().DameCertificados(iIdEntidad, False).Tables("CertificadosRenovacion")
+        For Each dRow As DataRow In dTable.Rows
+            If IsDBNull(dRow("Ruta_Certificado")) OrElse String.Equals(CStr(If(IsDBNull(dRow("Numero_Serie")), "", dRow("Numero_Serie"))), sNumeroSerie, StringComparison.OrdinalIgnoreCase) Then Continue For
+            Return "<True=" & CStr(dRow("Ruta_Certificado")) & "=" & CStr(If(IsDBNull(dRow("NombreContenedor")), "-", dRow("NombreContenedor"))) & "=" & _
+                CStr(If(IsDBNull(dRow("Password")), "", dRow("Password"))) & "/>"
+        Next
+        Return "<False/>"
+    End Function
+
+    ''' <summary>
+    ''' Renews the entity's certificate: its renewal certificate becomes an issued one (FirmaDigital.Renovar).
+    ''' "&lt;OK/&gt;", or the error's text when the entity has no renewal certificate.
+    ''' </summary>
+    Public Function RenovarCertificado(ByVal iIdEntidad As Integer, ByVal sUsuario As String) As String
+        If New SolteVan.ComponentesDeServidor.Seguridad.FirmaDigital().Renovar(iIdEntidad, Left(sUsuario, 50)) = 1 Then Return MejoraEnviarRecibirServidor.XML_OK
+        Return "Error&No hay ningún certificado pendiente de renovación para la entidad " & iIdEntidad
+    End Function
+
+#End Region
+
+#Region " Sincronización "
+
+    ''' <summary>
+    ''' What the client applies before it prepares its changes: the documents the college asks it to take again
+    ''' (DocumentosResincronizar) and the entities merged into others (EntidadesFusionadas), for its members.
+    ''' </summary>
+    Public Function DameDatosPreSincro(ByVal sXmlCliente As String) As String
+        Dim dSet As New DataSet("DatosPreSincro")
+        Dim dTable As DataTable = dSet.Tables.Add(MejoraEnviarRecibirServidor.DOCUMENTOS_RESINCRONIZAR)
+        dTable.Columns.Add("Id_Expediente", GetType(Integer))
+        dTable.Columns.Add("Id_Documento", GetType(Integer))
+        dTable.Columns.Add("Id_Estado_Resincronizacion", GetType(Integer))
+        dTable = dSet.Tables.Add(MejoraEnviarRecibirServidor.ENTIDADES_FUSIONADAS)
+        dTable.Columns.Add("Id_Entidad_Origen", GetType(Integer))
+        dTable.Columns.Add("Id_Entidad_Destino", GetType(Integer))
+        dTable.Columns.Add("Ultima_Modificacion_Fecha", GetType(Date))
+        Return XmlUtils.GetXmlDataAndSchemaFromDataset(dSet)
+    End Function
+
+    ''' <summary>
+    ''' The client's cache of types (its Tipos_Ultimas_Modificaciones) against the server's: one table, with all its
+    ''' rows, for each table of types that the client lacks or holds older than the server.
+    ''' </summary>
+    Public Function SincronizaCache(ByVal sXmlCliente As String) As String
+        Dim dSetCliente As DataSet = XmlUtils.GetDataSetFromXmlString(sXmlCliente)
+        Dim dSetServidor As New DataSet
+        Dim dSet As New DataSet("Cache")
+        Consultar(dSetServidor, "Tipos_Ultimas_Modificaciones", "SELECT Id_Nombre_Tabla, Ultima_Modificacion FROM Tipos_Ultimas_Modificaciones")
+        For Each dRow As DataRow In dSetServidor.Tables(0).Rows
+            Dim sTabla As String = CStr(dRow("Id_Nombre_Tabla"))
+            Dim bAlDia As Boolean = False
+            If dSetCliente.Tables.Count > 0 Then
+                For Each dRowCliente As DataRow In dSetCliente.Tables(0).Rows
+                    If String.Equals(CStr(dRowCliente("Id_Nombre_Tabla")), sTabla, StringComparison.OrdinalIgnoreCase) AndAlso _
+                        CDate(dRowCliente("Ultima_Modificacion")) >= CDate(dRow("Ultima_Modificacion")) Then bAlDia = True
+                Next
+            End If
+            If Not bAlDia Then Consultar(dSet, sTabla, "SELECT * FROM " & sTabla)
+        Next
+        Return XmlUtils.GetXmlDataAndSchemaFromDataset(dSet)
+    End Function
+
+    ''' <summary>
+    ''' Writes on the server the package that the client sent (RemoteFileServer.Write): its new rows get the server's
+    ''' ids, and the new and changed rows of every table that the server holds are stored. Then leaves in the entity's
+    ''' folder the package the client takes (RemoteFileServer.Read, FicheroDatosRelacionalesSincro): the pairs of ids,
+    ''' the date of this synchronisation for each member (Autorizados), the server's rows changed since the client's
+    ''' previous synchronisation in each table it sent (SERVIDOR_*, with the client's columns) and the certificates.
+    ''' </summary>
+    Public Function SincronizaInformacionEnServidor(ByVal iIdEntidad As Integer, ByVal sUsuario As String) As String
+        Dim sCarpeta As String = RemoteFileServer.CarpetaSincronizacion(iIdEntidad)
+        Dim dSetCliente As DataSet = RemoteFileServer.LeerPaquete(Path.Combine(sCarpeta, PAQUETE_CLIENTE))
+        Dim dtAhora As Date = Now
+        Dim dSetRespuesta As New DataSet(Path.GetFileNameWithoutExtension(FicheroRespuesta()))
+        Dim oIds As New Dictionary(Of String, Dictionary(Of Long, Long))(StringComparer.OrdinalIgnoreCase)
+
+        For i As Integer = 0 To m_aoIdsNuevos.GetLength(0) - 1
+            Dim dTableNuevos As DataTable = dSetCliente.Tables(m_aoIdsNuevos(i, 0))
+            If dTableNuevos Is Nothing Then Continue For
+            Dim dTableIds As DataTable = AsignarIds(dTableNuevos, m_aoIdsNuevos(i, 1), m_aoIdsNuevos(i, 2), m_aoIdsNuevos(i, 3))
+            If dTableIds.Rows.Count = 0 Then Continue For
+            dSetRespuesta.Tables.Add(dTableIds)
+            If dTableIds.TableName = "Expedientes" Then
+                Dim dTableCodigos As DataTable = dTableIds.Copy()
+                dTableCodigos.TableName = "CodsExpedientes"
+                dSetRespuesta.Tables.Add(dTableCodigos)
+            End If
+            Dim oPares As New Dictionary(Of Long, Long)
+            For Each dRow As DataRow In dTableIds.Rows
+                oPares(CLng(dRow("Id_Antiguo"))) = CLng(dRow("Id_Nuevo"))
+            Next
+            For Each sColumna As String In m_aoIdsNuevos(i, 4).Split(","c)
+                If sColumna <> "" Then oIds(sColumna) = oPares
+            Next
+            ' The keys of a table whose ids no other table holds are replaced in that table only.
+            If m_aoIdsNuevos(i, 4) = "" Then oIds(m_aoIdsNuevos(i, 2) & "." & m_aoIdsNuevos(i, 1)) = oPares
+        Next
+
+        ' The new rows go first and the changed ones after them, so that a row sent both ways is stored as changed.
+        Dim dSetDatos As New DataSet
+        For Each sPrefijo As String In New String() {"Nuevos_", "Nuevas_", "Modif_"}
+            For Each dTableCliente As DataTable In dSetCliente.Tables
+                If Not dTableCliente.TableName.StartsWith(sPrefijo, StringComparison.OrdinalIgnoreCase) Then Continue For
+                Dim sTabla As String = dTableCliente.TableName.Substring(sPrefijo.Length)
+                Dim dTableServidor As DataTable = TablaServidor(sTabla)
+                If dTableServidor Is Nothing Then Continue For
+                Dim dTable As DataTable = dSetDatos.Tables(dTableServidor.TableName)
+                If dTable Is Nothing Then dTable = dSetDatos.Tables.Add(dTableServidor.TableName)
+                For Each dCol As DataColumn In dTableCliente.Columns
+                    If dTableServidor.Columns.Contains(dCol.ColumnName) AndAlso Not dTable.Columns.Contains(dCol.ColumnName) Then
+                        dTable.Columns.Add(dTableServidor.Columns(dCol.ColumnName).ColumnName, dTableServidor.Columns(dCol.ColumnName).DataType)
+                    End If
+                Next
+                For Each dRowCliente As DataRow In dTableCliente.Rows
+                    Dim dRow As DataRow = dTable.NewRow()
+                    For Each dCol As DataColumn In dTable.Columns
+                        If dTableCliente.Columns.Contains(dCol.ColumnName) Then dRow(dCol) = IdServidor(oIds, dTable.TableName, dCol.ColumnName, dRowCliente(dCol.ColumnName))
+                    Next
+                    dTable.Rows.Add(dRow)
+                Next
+            Next
+        Next
+        For Each dTable As DataTable In dSetDatos.Tables
+            Dim aoClave() As DataColumn = TablaServidor(dTable.TableName).PrimaryKey.Where(Function(c) dTable.Columns.Contains(c.ColumnName)).Select(Function(c) dTable.Columns(c.ColumnName)).ToArray()
+            Dim oVistas As New HashSet(Of String)
+            For i As Integer = dTable.Rows.Count - 1 To 0 Step -1
+                If Not oVistas.Add(String.Join(ChrW(0), aoClave.Select(Function(c) dTable.Rows(i)(c).ToString()))) Then dTable.Rows.RemoveAt(i)
+            Next
+            dTable.PrimaryKey = aoClave
+        Next
+        Dim sColegiados As String = ColegiadosAutorizados(dSetCliente)
+        Dim oMejora As New MejoraEnviarRecibirServidor
+        oMejora.SincronizaInformacionEnServidor(dSetDatos, Nothing, 0, 0, dtAhora, iIdEntidad, sUsuario, 0, GetType(EnviarRecibirServidor).Name, "SincronizaInformacionEnServidor")
+
+        ' What goes back.
+        Dim dtDesde As Date = Date.MinValue
+        Dim dTableAutorizados As DataTable = dSetRespuesta.Tables.Add("Autorizados")
+        dTableAutorizados.Columns.Add("Id_Colegiado", GetType(Integer))
+        dTableAutorizados.Columns.Add("Fecha_Ultima_Sincronizacion_Servidor", GetType(Date))
+        If dSetCliente.Tables("Autorizados") IsNot Nothing Then
+            For Each dRow As DataRow In dSetCliente.Tables("Autorizados").Rows
+                dTableAutorizados.Rows.Add(dRow("Id_Colegiado"), dtAhora)
+                If Not IsDBNull(dRow("Fecha_Ultima_Sincronizacion_Servidor")) AndAlso (dtDesde = Date.MinValue OrElse CDate(dRow("Fecha_Ultima_Sincronizacion_Servidor")) < dtDesde) Then
+                    dtDesde = CDate(dRow("Fecha_Ultima_Sincronizacion_Servidor"))
+                End If
+            Next
+        End If
+        For Each dTableCliente As DataTable In dSetCliente.Tables
+            If Not dTableCliente.TableName.StartsWith("Modif_", StringComparison.OrdinalIgnoreCase) Then Continue For
+            Dim sTabla As String = dTableCliente.TableName.Substring("Modif_".Length)
+            Dim dTableServidor As DataTable = TablaServidor(sTabla)
+            If dTableServidor Is Nothing OrElse dSetRespuesta.Tables.Contains(PREFIJO_SERVIDOR & sTabla) Then Continue For
+            Dim dTable As DataTable = CambiosDelServidor(dTableServidor, dTableCliente, sColegiados, dtDesde)
+            If dTable IsNot Nothing Then dSetRespuesta.Tables.Add(dTable)
+        Next
+        For Each sTabla As String In New String() {"EXPEDIENTES", "Documentos"}
+            If Not dSetRespuesta.Tables.Contains(PREFIJO_SERVIDOR & sTabla) Then
+                Dim dTable As DataTable = dSetRespuesta.Tables.Add(PREFIJO_SERVIDOR & sTabla)
+                dTable.Columns.Add("Id_Expediente", GetType(Integer))
+                If sTabla = "Documentos" Then dTable.Columns.Add("Id_Documento", GetType(Integer))
+                dTable.PrimaryKey = dTable.Columns.Cast(Of DataColumn)().ToArray()
+            End If
+        Next
+        Dim dTableArchivos As DataTable = dSetRespuesta.Tables.Add(TABLA_ARCHIVOS_DESCARGAR)
+        dTableArchivos.Columns.Add("Ruta", GetType(String))
+        dTableArchivos.Columns.Add("Tamano_Fichero", GetType(Integer))
+        dTableArchivos.Columns.Add("Fecha_Modificacion", GetType(Date))
+        dTableArchivos.Columns.Add("Bajar_Archivo", GetType(Integer))
+        dSetRespuesta.Merge(oMejora.SincronizaTablaCertificados(dtDesde, sColegiados))
+
+        Dim sZip As String = SolteVan.ComponentesDeServidor.Utilidades.zip_Response(XmlUtils.GetXmlDataAndSchemaFromDataset(dSetRespuesta), dSetRespuesta.DataSetName & ".xml", FicheroRespuesta())
+        File.Copy(sZip, Path.Combine(sCarpeta, FicheroRespuesta()), True)
+        File.Delete(sZip)
+        LogSincronizacion.InsertarLog(iIdEntidad, sUsuario, GetType(EnviarRecibirServidor).Name, "SincronizaInformacionEnServidor", PAQUETE_CLIENTE)
+        Return MejoraEnviarRecibirServidor.XML_OK
+    End Function
+
+    ''' <summary>The client took the package: the entity's packages of this synchronisation go.</summary>
+    Public Function ConfirmarSincronizacion(ByVal iIdEntidad As Integer, ByVal sFichero As String, ByVal sXmlDocumentos As String) As String
+        Dim sCarpeta As String = RemoteFileServer.CarpetaSincronizacion(iIdEntidad)
+        For Each sNombre As String In New String() {PAQUETE_CLIENTE, If(sFichero, FicheroRespuesta())}
+            If File.Exists(Path.Combine(sCarpeta, sNombre)) Then File.Delete(Path.Combine(sCarpeta, sNombre))
+        Next
+        LogSincronizacion.InsertarLog(iIdEntidad, "Entidad " & iIdEntidad, GetType(EnviarRecibirServidor).Name, "ConfirmarSincronizacion", If(sFichero, ""))
+        Return MejoraEnviarRecibirServidor.XML_OK
+    End Function
+
+#End Region
+
+#Region " Privados "
+
+    ''' <summary>The name of the package that goes back (the setting FicheroDatosRelacionalesSincro).</summary>
+    Private Shared Function FicheroRespuesta() As String
+        Return Configuration.ConfigurationManager.AppSettings(MejoraEnviarRecibirServidor.KEY_FICH_INFO_RELACIONAL)
+    End Function
+
+    ''' <summary>The members the client authorises (its table Autorizados), comma-separated.</summary>
+    Private Shared Function ColegiadosAutorizados(ByVal dSetCliente As DataSet) As String
+        If dSetCliente.Tables("Autorizados") Is Nothing Then Return ""
+        Return String.Join(",", dSetCliente.Tables("Autorizados").Rows.Cast(Of DataRow)().Where(Function(r) Not IsDBNull(r("Id_Colegiado"))).Select(Function(r) CStr(r("Id_Colegiado"))))
+    End Function
+
+    ''' <summary>The pairs (Id_Antiguo, Id_Nuevo) for the negative ids of the client's new rows: the server's next ones.</summary>
+    Private Function AsignarIds(ByVal dTableNuevos As DataTable, ByVal sColumna As String, ByVal sTabla As String, ByVal sNombre As String) As DataTable
+        Dim dTableIds As New DataTable(sNombre)
+        dTableIds.Columns.Add("Id_Antiguo", GetType(Integer))
+        dTableIds.Columns.Add("Id_Nuevo", GetType(Integer))
+        If Not dTableNuevos.Columns.Contains(sColumna) Then Return dTableIds
+        Dim dSet As New DataSet
+        Consultar(dSet, "Maximo", "SELECT MAX(" & sColumna & ") FROM " & sTabla)
+        Dim lSiguiente As Long = If(IsDBNull(dSet.Tables(0).Rows(0)(0)), 0, CLng(dSet.Tables(0).Rows(0)(0))) + 1
+        For Each dRow As DataRow In dTableNuevos.Rows
+            If IsDBNull(dRow(sColumna)) OrElse CLng(dRow(sColumna)) >= 0 Then Continue For
+            If dTableIds.Select("Id_Antiguo = " & CLng(dRow(sColumna))).Length > 0 Then Continue For
+            dTableIds.Rows.Add(CInt(dRow(sColumna)), CInt(lSiguiente))
+            lSiguiente += 1
+        Next
+        Return dTableIds
+    End Function
+
+    ''' <summary>The server's id for a client's value of that column (its own when it is not a new one).</summary>
+    Private Shared Function IdServidor(ByVal oIds As Dictionary(Of String, Dictionary(Of Long, Long)), ByVal sTabla As String, ByVal sColumna As String, ByVal oValor As Object) As Object
+        If IsDBNull(oValor) OrElse Not (TypeOf oValor Is Integer OrElse TypeOf oValor Is Long OrElse TypeOf oValor Is Short OrElse TypeOf oValor Is Decimal) Then Return oValor
+        Dim oPares As Dictionary(Of Long, Long) = Nothing
+        If Not oIds.TryGetValue(sTabla & "." & sColumna, oPares) AndAlso Not oIds.TryGetValue(sColumna, oPares) Then Return oValor
+        Dim lNuevo As Long
+        If oPares.TryGetValue(CLng(oValor), lNuevo) Then Return lNuevo
+        Return oValor
+    End Function
+
+    Private ReadOnly m_oTablasServidor As New Dictionary(Of String, DataTable)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>The server's table of that name, empty, with its columns and key; Nothing when the server has none.</summary>
+    Private Function TablaServidor(ByVal sTabla As String) As DataTable
+        Dim dTable As DataTable = Nothing
+        If m_oTablasServidor.TryGetValue(sTabla, dTable) Then Return dTable
+        Try
+            Dim dSet As New DataSet
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT * FROM " & sTabla & " WHERE 1 = 0")
+                Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, sTabla, True, 0)
+            End Using
+            dTable = dSet.Tables(0)
+        Catch ex As Exception
+            dTable = Nothing
+        End Try
+        m_oTablasServidor(sTabla) = dTable
+        Return dTable
+    End Function
+
+    ''' <summary>
+    ''' The server's rows of the table, changed after dtDesde (all of them on a first synchronisation), of the
+    ''' expedientes of the members (their Documentos_Colegiados), with the columns that the client's table has; Nothing
+    ''' when the table does not belong to an expediente.
+    ''' </summary>
+    Private Function CambiosDelServidor(ByVal dTableServidor As DataTable, ByVal dTableCliente As DataTable, ByVal sColegiados As String, ByVal dtDesde As Date) As DataTable
+        If Not dTableServidor.Columns.Contains("Id_Expediente") OrElse sColegiados = "" OrElse TablaServidor("Documentos_Colegiados") Is Nothing Then Return Nothing
+        Dim asColumnas As List(Of String) = dTableServidor.Columns.Cast(Of DataColumn)().Where(Function(c) dTableCliente.Columns.Contains(c.ColumnName)).Select(Function(c) c.ColumnName).ToList()
+        Dim sSql As String = "SELECT " & String.Join(", ", asColumnas.Select(Function(c) "t." & c)) & " FROM " & dTableServidor.TableName & " t WHERE t.Id_Expediente IN " & _
+            "(SELECT dc.Id_Expediente FROM Documentos_Colegiados dc WHERE dc.Id_Colegiado IN (" & String.Join(", ", sColegiados.Split(","c).Select(Function(s) CInt(s).ToString())) & "))"
+        If dtDesde <> Date.MinValue AndAlso dTableServidor.Columns.Contains("Ultima_Modificacion_Fecha") Then sSql &= " AND t.Ultima_Modificacion_Fecha > {0}"
+        Dim dSet As New DataSet
+        Consultar(dSet, PREFIJO_SERVIDOR & dTableServidor.TableName, sSql, dtDesde)
+        Dim dTable As DataTable = dSet.Tables(0)
+        dTable.TableName = PREFIJO_SERVIDOR & dTableCliente.TableName.Substring("Modif_".Length)
+        dTable.PrimaryKey = dTableServidor.PrimaryKey.Where(Function(c) dTable.Columns.Contains(c.ColumnName)).Select(Function(c) dTable.Columns(c.ColumnName)).ToArray()
+        dSet.Tables.Remove(dTable)
+        Return dTable
+    End Function
+
+    ''' <summary>Fills the table of the data set with the query, whose values ({0}, {1}...) go as parameters.</summary>
+    Private Shared Sub Consultar(ByVal dSet As DataSet, ByVal sTabla As String, ByVal sQuery As String, ByVal ParamArray aoValores() As Object)
+        Using dbCmd As IDbCommand = Comando(sQuery, aoValores)
+            Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, sTabla)
+        End Using
+    End Sub
+
+    Private Shared Function Comando(ByVal sQuery As String, ByVal ParamArray aoValores() As Object) As IDbCommand
+        Return MejoraEnviarRecibirServidor.Comando(Database.Item("DBCentral"), sQuery, aoValores)
+    End Function
+
+#End Region
+
 End Class

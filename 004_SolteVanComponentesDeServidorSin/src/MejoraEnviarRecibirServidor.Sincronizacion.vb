@@ -20,7 +20,9 @@ Partial Public Class MejoraEnviarRecibirServidor
         Next
         Dim sEn As String = "NULL"
         If aoColegiados.Count > 0 Then sEn = String.Join(", ", Enumerable.Range(0, aoColegiados.Count).Select(Function(i) "{" & i & "}"))
-        Using dbCmd As IDbCommand = Comando(oDatabase, "SELECT a.Id_Entidad, a.Id_Colegiado FROM ARQ_Colegiados a WHERE a.Id_Colegiado IN (" & sEn & ")", aoColegiados.ToArray())
+        Using dbCmd As IDbCommand = Comando(oDatabase, "SELECT a.Id_Entidad, a.Id_Colegiado, e.NIF AS Nif, p.Nombre, p.Apellido1, p.Apellido2 FROM ARQ_Colegiados a " & _
+                                            "INNER JOIN DATOS_ENTIDADES_Entidades e ON e.Id_Entidad = a.Id_Entidad LEFT JOIN DATOS_ENTIDADES_Personas p ON p.Id_Entidad = a.Id_Entidad " & _
+                                            "WHERE a.Id_Colegiado IN (" & sEn & ")", aoColegiados.ToArray())
             oDatabase.GetDataSetFromQuery(dbCmd, dSet, "CertificadosColegiados")
         End Using
         Using dbCmd As IDbCommand = Comando(oDatabase, "SELECT c.* FROM Certificados c INNER JOIN ARQ_Colegiados a ON a.Id_Entidad = c.Id_Entidad " & _
@@ -31,8 +33,8 @@ Partial Public Class MejoraEnviarRecibirServidor
     End Function
 
     ''' <summary>
-    ''' Writes on the server the client's rows (dSetDatos) of every table synchronised (by its primary key: the
-    ''' stored row is replaced), in one transaction, and returns as XML with schema what goes back to the client:
+    ''' Writes on the server the client's rows (dSetDatos) of every table given (by the key of the tables synchronised,
+    ''' else by the data table's own: the stored row is replaced), in one transaction, and returns as XML with schema what goes back to the client:
     ''' the certificates (dSetCertificados).
     ''' </summary>
     Public Function SincronizaInformacionEnServidor(ByVal dSetDatos As DataSet, ByVal dSetCertificados As DataSet, ByVal iActivarTraza As Integer, _
@@ -44,17 +46,18 @@ Partial Public Class MejoraEnviarRecibirServidor
         m_bExcluirFiltrosFechaEnConsultas = (iExcluirFiltrosFecha <> 0)
         m_iVersionClienteTorneRa = CByte(iVersionCliente)
         Try
-            For Each oTabla As TablaSincronizar In m_oTablasArqAutorizadosDocumentosExpediente.Concat(m_oTablasArqAutorizadosArquitectos).Concat(m_oTablasComunesGestion)
-                Dim dTable As DataTable = Nothing
-                For Each dt As DataTable In dSetDatos.Tables
-                    If String.Equals(dt.TableName, oTabla.TableName, StringComparison.OrdinalIgnoreCase) Then dTable = dt
+            For Each dTable As DataTable In dSetDatos.Tables
+                ' The key is the one of the tables synchronised, else the data table's own.
+                Dim asClave() As String = dTable.PrimaryKey.Select(Function(c) c.ColumnName).ToArray()
+                For Each oTabla As TablaSincronizar In m_oTablasArqAutorizadosDocumentosExpediente.Concat(m_oTablasArqAutorizadosArquitectos).Concat(m_oTablasComunesGestion)
+                    If String.Equals(dTable.TableName, oTabla.TableName, StringComparison.OrdinalIgnoreCase) AndAlso oTabla.ColumnPK.All(Function(c) dTable.Columns.Contains(c)) Then asClave = oTabla.ColumnPK
                 Next
-                If dTable Is Nothing OrElse dbCmds.Exists(Function(c) c.CommandText.StartsWith("DELETE FROM " & dTable.TableName & " ")) Then Continue For
+                If asClave.Length = 0 Then Continue For
                 For Each dRow As DataRow In dTable.Rows
                     If dRow.RowState = DataRowState.Deleted Then Continue For
                     Dim aoClave As New List(Of Object)
                     Dim asCondiciones As New List(Of String)
-                    For Each sColumna As String In oTabla.ColumnPK
+                    For Each sColumna As String In asClave
                         asCondiciones.Add(sColumna & " = {" & aoClave.Count & "}")
                         aoClave.Add(dRow(dTable.Columns(sColumna)))
                     Next
@@ -89,7 +92,7 @@ Partial Public Class MejoraEnviarRecibirServidor
     End Function
 
     ''' <summary>A command whose values go as parameters, marked {0}, {1}... in the text.</summary>
-    Private Shared Function Comando(ByVal oDatabase As DBProvider, ByVal sQuery As String, ByVal aoValores() As Object) As IDbCommand
+    Friend Shared Function Comando(ByVal oDatabase As DBProvider, ByVal sQuery As String, ByVal aoValores() As Object) As IDbCommand
         Dim dbCmd As IDbCommand = oDatabase.NewCommand()
         Dim asMarcas(aoValores.Length - 1) As Object
         For i As Integer = 0 To aoValores.Length - 1

@@ -1,23 +1,31 @@
-' Stands in for the college's web services behind 020's proxies (ServicioWebTortafen and MejoraServicioWebTortafen,
-' SOAP 1.1 document/literal over HTTP) and for the web folder that serves TorneRa's version files. It listens on
-' this machine only. The operations that TorneRa's start calls are answered by doing their work on the server's
-' database (a file made from schema/Servidor.sql through the database stand-in):
-'   SincroFechaHora; Ejecutar/EjecutarConAutentificacion of EnviarRecibirServidor/MejoraEnviarRecibirServidor with
-'   ComparaFechaYHora, SincronizaTablaCertificados and NotificaSincronizacion.
-' Any other GET is a file of the web folder. Usage:
-'   TorneRaWebStandIn.exe servir <prefijo http> <carpeta web> <base del servidor> <schema/Servidor.sql>
+' Stands in for the web host of the college's web services behind 020's proxies (ServicioWebTortafen and
+' MejoraServicioWebTortafen, SOAP 1.1 document/literal over HTTP) and for the web folder that serves TorneRa's version
+' files. It listens on this machine only. It is the host and nothing more: Ejecutar / EjecutarConAutentificacion
+' (Clase, Metodo, Parametros) creates the named class of the server components (the SolteVan.ComponentesDeServidor.*
+' and Generic assemblies beside it, whose DBCentral its App.config points at |DataDirectory|\Servidor.mdf, the folder
+' of the server database given) and runs the named method with the parameters; the result (compressed for the
+' authenticated calls) or the fault goes back. The files of WSE's calls travel as the WSE2 stand-in carries them
+' (Microsoft.Web.Services2.RequestSoapContext / ResponseSoapContext). SincroFechaHora answers the server's time.
+' Any other GET is a file of the web folder. The server components' folders (its App.config) are under Servidor\
+' beside the stand-in. Usage:
+'   TorneRaWebStandIn.exe servir <prefijo http> <carpeta web> <carpeta>/Servidor.mdf <schema/Servidor.sql>
 '   TorneRaWebStandIn.exe crear-base <fichero> <script> (jet|sqlserver)
 Imports System.Net
+Imports System.Reflection
 Imports System.Text
 Imports System.Xml
+Imports Generic.ServiceComponents
+Imports Microsoft.Web.Services2
 
 Public Module Servidor
 
     Private Const SOAP_ENV As String = "http://schemas.xmlsoap.org/soap/envelope/"
     Private Const XSI As String = "http://www.w3.org/2001/XMLSchema-instance"
+    Private Const XSD As String = "http://www.w3.org/2001/XMLSchema"
 
     Private m_sCarpetaWeb As String
     Private m_sBaseServidor As String
+    Private m_oEnsamblados As List(Of Assembly)
 
     Public Function Main(ByVal args() As String) As Integer
         If args.Length >= 3 AndAlso args(0) = "crear-base" Then
@@ -31,6 +39,8 @@ Public Module Servidor
         m_sCarpetaWeb = args(2)
         m_sBaseServidor = args(3)
         If Not File.Exists(m_sBaseServidor) Then CrearBase(m_sBaseServidor, args(4), "sqlserver")
+        m_sCarpetaWeb = Path.GetFullPath(m_sCarpetaWeb)
+        AppDomain.CurrentDomain.SetData("DataDirectory", Path.GetDirectoryName(Path.GetFullPath(m_sBaseServidor)))
         Dim oListener As New HttpListener()
         oListener.Prefixes.Add(args(1))
         oListener.Start()
@@ -98,6 +108,9 @@ Public Module Servidor
         End Using
         Dim oNs As New XmlNamespaceManager(oSobre.NameTable)
         oNs.AddNamespace("soap", SOAP_ENV)
+        RequestSoapContext.Current.Attachments.Clear()
+        ResponseSoapContext.Current.Attachments.Clear()
+        Adjuntos.Leer(oSobre, RequestSoapContext.Current.Attachments)
         Dim oOperacion As XmlElement = CType(oSobre.SelectSingleNode("/soap:Envelope/soap:Body/*", oNs), XmlElement)
         Dim oResultado As Object = Operar(oOperacion)
         Responder(oContexto, 200, "text/xml; charset=utf-8", Respuesta(oOperacion.LocalName, oOperacion.NamespaceURI, oResultado))
@@ -109,7 +122,8 @@ Public Module Servidor
             Case "SincroFechaHora"
                 ' The client takes a reply not starting with "<" as a failed connection.
                 Return "<FechaHora>" & Now.ToString("yyyy-MM-ddTHH:mm:ss") & "</FechaHora>"
-            Case "Ejecutar", "EjecutarConAutentificacion"
+            Case "Ejecutar", "EjecutarConAutentificacion", "EjecutarConAutentificación"
+                Dim sClase As String = Hijo(oOperacion, "Clase").InnerText
                 Dim sMetodo As String = Hijo(oOperacion, "Metodo").InnerText
                 Dim oParametros As New List(Of Object)
                 Dim oLista As XmlElement = Hijo(oOperacion, "Parametros")
@@ -118,98 +132,95 @@ Public Module Servidor
                         oParametros.Add(Valor(oValor))
                     Next
                 End If
-                Console.WriteLine(Hijo(oOperacion, "Clase").InnerText & "." & sMetodo)
-                Return Ejecutar(sMetodo, oParametros)
+                Console.WriteLine(sClase & "." & sMetodo)
+                Dim oResultado As Object = Invocar(sClase, sMetodo, oParametros.ToArray())
+                If TypeOf oResultado Is DataSet Then oResultado = XmlUtils.GetXmlDataAndSchemaFromDataset(CType(oResultado, DataSet))
+                ' The authenticated calls answer their text compressed (the client unzips it).
+                If oOperacion.LocalName <> "Ejecutar" Then oResultado = SolteVan.ComponentesDeServidor.Utilidades.zip_Response(CStr(oResultado))
+                Return oResultado
             Case Else
                 Throw New NotSupportedException("Operación no atendida: " & oOperacion.LocalName)
         End Select
     End Function
 
-    Private Function Ejecutar(ByVal sMetodo As String, ByVal oParametros As List(Of Object)) As Object
-        Select Case sMetodo
-            Case "ComparaFechaYHora"
-                ' The server's time as ticks, then the difference it sees (days=hours=minutes=seconds/).
-                Return "F" & Now.Ticks.ToString() & "=0=0=0=0/"
-            Case "SincronizaTablaCertificados"
-                If oParametros.Count = 3 Then
-                    ' The improved service: entity, user and the client's data set (MaxFechaModifCertificados, Autorizados).
-                    Dim dsCliente As New DataSet()
-                    dsCliente.ReadXml(New StringReader(CStr(oParametros(2))), XmlReadMode.ReadSchema)
-                    Dim oFecha As Object = dsCliente.Tables("MaxFechaModifCertificados").Rows(0)("ULTIMA_MODIFICACION_FECHA")
-                    Dim sColegiados As String = String.Join(",", dsCliente.Tables("Autorizados").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("ID_COLEGIADO"))))
-                    Return CertificadosModificados(If(IsDBNull(oFecha), Date.MinValue, CDate(oFecha)), sColegiados)
-                End If
-                Return CertificadosModificados(CDate(oParametros(0)), CStr(oParametros(1)))
-            Case "CompruebaEsColegiadodeTORTAFEN"
-                ' The NIF of the member (table "Nif", column Nif); no row when the college does not know the number.
-                Dim dSet As New DataSet("Colegiado")
-                Using oConexion As IDbConnection = AbrirBase(m_sBaseServidor, "sqlserver")
-                    Using oCmd As IDbCommand = oConexion.CreateCommand()
-                        oCmd.CommandText = "SELECT e.NIF AS Nif FROM ARQ_Colegiados a INNER JOIN DATOS_ENTIDADES_Entidades e ON e.Id_Entidad = a.Id_Entidad WHERE a.Id_Colegiado = @c0"
-                        Parametro(oCmd, "@c0", CInt(oParametros(0)))
-                        dSet.Tables.Add("Nif").Load(oCmd.ExecuteReader())
-                    End Using
-                End Using
-                Using oEscritor As New StringWriter()
-                    dSet.WriteXml(oEscritor, XmlWriteMode.WriteSchema)
-                    Return oEscritor.ToString()
-                End Using
-            Case "NotificaSincronizacion"
-                ' The notice of a client (entity, text, platform, trace, client log) is kept in the server's log.
-                File.AppendAllText(Path.Combine(Path.GetDirectoryName(Path.GetFullPath(m_sBaseServidor)), "Notificaciones.log"), _
-                    Now.ToString("s") & vbTab & String.Join(vbTab, oParametros.Select(Function(o) CStr(o))) & vbLf)
-                Return "<Notificado>1</Notificado>"
-            Case Else
-                Throw New NotSupportedException("Método no atendido: " & sMetodo)
-        End Select
-    End Function
-
     ''' <summary>
-    ''' The certificates modified after dtDesde of the architects (colegiados, comma-separated) authorised on the
-    ''' client: tables Certificados and CertificadosColegiados (Id_Entidad, Id_Colegiado, Nif, Nombre, Apellido1, Apellido2), as XML with schema.
+    ''' Creates the named class of the server components and runs the named method in it with the parameters: the
+    ''' overload whose parameters take the values given (a ParamArray takes the rest).
     ''' </summary>
-    Private Function CertificadosModificados(ByVal dtDesde As Date, ByVal sColegiados As String) As String
-        Dim oColegiados As New List(Of Integer)
-        For Each sId As String In sColegiados.Split(","c)
-            If sId.Trim() <> "" Then oColegiados.Add(CInt(sId))
+    Private Function Invocar(ByVal sClase As String, ByVal sMetodo As String, ByVal aoParametros() As Object) As Object
+        Dim oTipo As Type = TipoDeServidor(sClase)
+        Dim oInstancia As Object = Activator.CreateInstance(oTipo)
+        For Each oMetodo As MethodInfo In oTipo.GetMethods(BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static)
+            If Not String.Equals(oMetodo.Name, sMetodo, StringComparison.OrdinalIgnoreCase) Then Continue For
+            Dim aoValores() As Object = Argumentos(oMetodo.GetParameters(), aoParametros)
+            If aoValores Is Nothing Then Continue For
+            Try
+                Return oMetodo.Invoke(If(oMetodo.IsStatic, Nothing, oInstancia), aoValores)
+            Catch ex As TargetInvocationException
+                Throw ex.InnerException
+            End Try
         Next
-        Dim sEn As String = If(oColegiados.Count = 0, "NULL", String.Join(",", oColegiados.Select(Function(i, n) "@c" & n)))
-        Dim dSet As New DataSet("Certificados")
-        Using oConexion As IDbConnection = AbrirBase(m_sBaseServidor, "sqlserver")
-            Rellenar(oConexion, dSet, "CertificadosColegiados", _
-                "SELECT a.Id_Entidad, a.Id_Colegiado, e.NIF AS Nif, p.Nombre, p.Apellido1, p.Apellido2 FROM ARQ_Colegiados a " & _
-                "INNER JOIN DATOS_ENTIDADES_Entidades e ON e.Id_Entidad = a.Id_Entidad LEFT JOIN DATOS_ENTIDADES_Personas p ON p.Id_Entidad = a.Id_Entidad " & _
-                "WHERE a.Id_Colegiado IN (" & sEn & ")", dtDesde, oColegiados)
-            Rellenar(oConexion, dSet, "Certificados", _
-                "SELECT c.* FROM Certificados c INNER JOIN ARQ_Colegiados a ON a.Id_Entidad = c.Id_Entidad " & _
-                "WHERE a.Id_Colegiado IN (" & sEn & ") AND (c.Ultima_Modificacion_Fecha IS NULL OR c.Ultima_Modificacion_Fecha > @desde)", dtDesde, oColegiados)
-        End Using
-        Using oEscritor As New StringWriter()
-            dSet.WriteXml(oEscritor, XmlWriteMode.WriteSchema)
-            Return oEscritor.ToString()
-        End Using
+        Throw New MissingMethodException(oTipo.FullName, sMetodo)
     End Function
 
-    Private Sub Rellenar(ByVal oConexion As IDbConnection, ByVal dSet As DataSet, ByVal sTabla As String, ByVal sSql As String, ByVal dtDesde As Date, ByVal oColegiados As List(Of Integer))
-        Using oCmd As IDbCommand = oConexion.CreateCommand()
-            oCmd.CommandText = sSql
-            Parametro(oCmd, "@desde", dtDesde)
-            For n As Integer = 0 To oColegiados.Count - 1
-                Parametro(oCmd, "@c" & n, oColegiados(n))
+    ''' <summary>The values converted to the method's parameters, or Nothing when they don't fit.</summary>
+    Private Function Argumentos(ByVal aoDeclarados() As ParameterInfo, ByVal aoParametros() As Object) As Object()
+        Dim bParamArray As Boolean = aoDeclarados.Length > 0 AndAlso aoDeclarados(aoDeclarados.Length - 1).IsDefined(GetType(ParamArrayAttribute), False)
+        Dim iFijos As Integer = If(bParamArray, aoDeclarados.Length - 1, aoDeclarados.Length)
+        If aoParametros.Length < iFijos AndAlso Not aoDeclarados.Skip(aoParametros.Length).Take(iFijos - aoParametros.Length).All(Function(p) p.IsOptional) Then Return Nothing
+        If Not bParamArray AndAlso aoParametros.Length > iFijos Then Return Nothing
+        Dim aoValores(aoDeclarados.Length - 1) As Object
+        Try
+            For i As Integer = 0 To aoDeclarados.Length - 1
+                Dim oTipo As Type = aoDeclarados(i).ParameterType
+                If oTipo.IsByRef Then oTipo = oTipo.GetElementType()
+                If bParamArray AndAlso i = aoDeclarados.Length - 1 Then
+                    Dim oElemento As Type = oTipo.GetElementType()
+                    Dim oResto As Array = Array.CreateInstance(oElemento, Math.Max(0, aoParametros.Length - iFijos))
+                    For j As Integer = 0 To oResto.Length - 1
+                        oResto.SetValue(Convertir(aoParametros(iFijos + j), oElemento), j)
+                    Next
+                    aoValores(i) = oResto
+                ElseIf i >= aoParametros.Length Then
+                    aoValores(i) = aoDeclarados(i).DefaultValue
+                Else
+                    aoValores(i) = Convertir(aoParametros(i), oTipo)
+                End If
             Next
-            Dim oTabla As DataTable = dSet.Tables.Add(sTabla)
-            Using oLector As IDataReader = oCmd.ExecuteReader()
-                oTabla.Load(oLector)
-            End Using
-        End Using
-    End Sub
+        Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException OrElse TypeOf ex Is OverflowException
+            Return Nothing
+        End Try
+        Return aoValores
+    End Function
 
-    Private Sub Parametro(ByVal oCmd As IDbCommand, ByVal sNombre As String, ByVal oValor As Object)
-        Dim oParametro As IDbDataParameter = oCmd.CreateParameter()
-        oParametro.ParameterName = sNombre
-        oParametro.Value = oValor
-        oCmd.Parameters.Add(oParametro)
-    End Sub
+    Private Function Convertir(ByVal oValor As Object, ByVal oTipo As Type) As Object
+        If oValor Is Nothing Then
+            If oTipo.IsValueType Then Return Activator.CreateInstance(oTipo)
+            Return Nothing
+        End If
+        If oTipo.IsInstanceOfType(oValor) Then Return oValor
+        If oTipo Is GetType(DataSet) AndAlso TypeOf oValor Is String Then Return XmlUtils.GetDataSetFromXmlString(CStr(oValor))
+        If oTipo.IsArray OrElse TypeOf oValor Is Array Then Throw New InvalidCastException()
+        If oTipo.IsEnum Then Return [Enum].ToObject(oTipo, CLng(oValor))
+        Return CTypeDynamic(oValor, oTipo)
+    End Function
+
+    ''' <summary>The public class of that name in the server components' assemblies (those beside this program).</summary>
+    Private Function TipoDeServidor(ByVal sClase As String) As Type
+        If m_oEnsamblados Is Nothing Then
+            m_oEnsamblados = New List(Of Assembly)
+            For Each sDll As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
+                Dim sNombre As String = Path.GetFileNameWithoutExtension(sDll)
+                If sNombre.StartsWith("SolteVan.ComponentesDeServidor") OrElse sNombre.StartsWith("Generic") Then m_oEnsamblados.Add(Assembly.LoadFrom(sDll))
+            Next
+        End If
+        For Each oEnsamblado As Assembly In m_oEnsamblados
+            For Each oTipo As Type In oEnsamblado.GetExportedTypes()
+                If oTipo.Name = sClase AndAlso oTipo.IsClass AndAlso Not oTipo.IsAbstract Then Return oTipo
+            Next
+        Next
+        Throw New TypeLoadException("Clase no encontrada en los componentes de servidor: " & sClase)
+    End Function
 
     Private Function Hijo(ByVal oPadre As XmlElement, ByVal sNombre As String) As XmlElement
         For Each oNodo As XmlNode In oPadre.ChildNodes
@@ -227,22 +238,62 @@ Public Module Servidor
             Case "int", "short", "long" : Return CLng(oValor.InnerText)
             Case "boolean" : Return XmlConvert.ToBoolean(oValor.InnerText)
             Case "dateTime" : Return XmlConvert.ToDateTime(oValor.InnerText, XmlDateTimeSerializationMode.Local)
+            Case "base64Binary" : Return Convert.FromBase64String(oValor.InnerText)
+            Case "ArrayOfAnyType" : Return oValor.ChildNodes.OfType(Of XmlElement)().Select(Function(o) Valor(o)).ToArray()
             Case "double", "decimal" : Return XmlConvert.ToDouble(oValor.InnerText)
             Case Else : Return oValor.InnerText
         End Select
     End Function
 
+    ''' <summary>The SOAP response: the result with its XML Schema type, and the server's attachments in the header.</summary>
     Private Function Respuesta(ByVal sOperacion As String, ByVal sNamespace As String, ByVal oResultado As Object) As Byte()
-        Dim sValor As String
-        If oResultado Is Nothing Then
-            sValor = "<" & sOperacion & "Result xsi:nil=""true"" />"
-        Else
-            sValor = "<" & sOperacion & "Result xsi:type=""xsd:string"">" & System.Security.SecurityElement.Escape(CStr(oResultado)) & "</" & sOperacion & "Result>"
-        End If
-        Return Encoding.UTF8.GetBytes("<?xml version=""1.0"" encoding=""utf-8""?>" & _
-            "<soap:Envelope xmlns:soap=""" & SOAP_ENV & """ xmlns:xsi=""" & XSI & """ xmlns:xsd=""http://www.w3.org/2001/XMLSchema"">" & _
-            "<soap:Body><" & sOperacion & "Response xmlns=""" & sNamespace & """>" & sValor & "</" & sOperacion & "Response></soap:Body></soap:Envelope>")
+        Using oMemoria As New MemoryStream()
+            Using oEscritor As XmlWriter = XmlWriter.Create(oMemoria, New XmlWriterSettings With {.Encoding = New UTF8Encoding(False)})
+                oEscritor.WriteStartDocument()
+                oEscritor.WriteStartElement("soap", "Envelope", SOAP_ENV)
+                oEscritor.WriteAttributeString("xmlns", "xsi", Nothing, XSI)
+                oEscritor.WriteAttributeString("xmlns", "xsd", Nothing, XSD)
+                If ResponseSoapContext.Current.Attachments.Count > 0 Then
+                    oEscritor.WriteStartElement("soap", "Header", SOAP_ENV)
+                    Adjuntos.Escribir(oEscritor, ResponseSoapContext.Current.Attachments)
+                    oEscritor.WriteEndElement()
+                End If
+                oEscritor.WriteStartElement("soap", "Body", SOAP_ENV)
+                oEscritor.WriteStartElement(sOperacion & "Response", sNamespace)
+                oEscritor.WriteStartElement(sOperacion & "Result", sNamespace)
+                EscribirValor(oEscritor, oResultado)
+                oEscritor.WriteEndDocument()
+            End Using
+            Return oMemoria.ToArray()
+        End Using
     End Function
+
+    Private Sub EscribirValor(ByVal oEscritor As XmlWriter, ByVal oValor As Object)
+        If oValor Is Nothing Then
+            oEscritor.WriteAttributeString("nil", XSI, "true")
+        ElseIf TypeOf oValor Is Byte() Then
+            oEscritor.WriteAttributeString("type", XSI, "xsd:base64Binary")
+            oEscritor.WriteBase64(CType(oValor, Byte()), 0, CType(oValor, Byte()).Length)
+        ElseIf TypeOf oValor Is Boolean Then
+            oEscritor.WriteAttributeString("type", XSI, "xsd:boolean")
+            oEscritor.WriteString(XmlConvert.ToString(CBool(oValor)))
+        ElseIf TypeOf oValor Is Integer OrElse TypeOf oValor Is Short OrElse TypeOf oValor Is Byte Then
+            oEscritor.WriteAttributeString("type", XSI, "xsd:int")
+            oEscritor.WriteString(CStr(oValor))
+        ElseIf TypeOf oValor Is Long Then
+            oEscritor.WriteAttributeString("type", XSI, "xsd:long")
+            oEscritor.WriteString(CStr(oValor))
+        ElseIf TypeOf oValor Is Double OrElse TypeOf oValor Is Decimal OrElse TypeOf oValor Is Single Then
+            oEscritor.WriteAttributeString("type", XSI, "xsd:double")
+            oEscritor.WriteString(XmlConvert.ToString(CDbl(oValor)))
+        ElseIf TypeOf oValor Is Date Then
+            oEscritor.WriteAttributeString("type", XSI, "xsd:dateTime")
+            oEscritor.WriteString(XmlConvert.ToString(CDate(oValor), XmlDateTimeSerializationMode.Local))
+        Else
+            oEscritor.WriteAttributeString("type", XSI, "xsd:string")
+            oEscritor.WriteString(CStr(oValor))
+        End If
+    End Sub
 
     Private Function Fallo(ByVal sMensaje As String) As Byte()
         Return Encoding.UTF8.GetBytes("<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""" & SOAP_ENV & """><soap:Body><soap:Fault>" & _
