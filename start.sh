@@ -27,12 +27,32 @@ fi
 
 # A first run registers the owner by member number, which the college's server must know: one member is seeded
 # on a new server database (member 1234, NIF 00000000T); type 1234 at the owner prompt.
+# The installation is then signed with the member's certificate: a test one (issued by a test authority whose name
+# holds the college's authority of TIPOS_Entidades_Certificadoras) goes with its private key into Mono's CurrentUser
+# My store, and the server's Certificados row gives its serial number, which the certificate selection looks for.
 if [ ! -f "$RUN/Servidor/Servidor.mdf" ]; then
     mono "$STANDIN" crear-base "$RUN/Servidor/Servidor.mdf" "$ROOT/schema/Servidor.sql" sqlserver
-    cat > "$RUN/Servidor/Semilla.sql" <<'SQL'
+    CERT="$RUN/Servidor/Certificado"
+    mkdir -p "$CERT"
+    SERIE="1$(openssl rand -hex 8 | cut -c1-15 | tr a-f A-F)"
+    openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -keyout "$CERT/ca.key" -out "$CERT/ca.crt" \
+        -subj "/O=COLEXIO ARQUITECTOS GALICIA/CN=COLEXIO ARQUITECTOS GALICIA-CA" 2>/dev/null
+    openssl req -newkey rsa:2048 -nodes -keyout "$CERT/colegiado.key" -out "$CERT/colegiado.csr" \
+        -subj "/serialNumber=00000000T/CN=ARQUITECTA DE PRUEBA - NIF 00000000T" 2>/dev/null
+    openssl x509 -req -in "$CERT/colegiado.csr" -CA "$CERT/ca.crt" -CAkey "$CERT/ca.key" -set_serial "0x$SERIE" -days 730 \
+        -out "$CERT/colegiado.crt" 2>/dev/null
+    openssl x509 -in "$CERT/colegiado.crt" -outform DER -out "$CERT/colegiado.cer"
+    openssl pkcs12 -export -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 -inkey "$CERT/colegiado.key" \
+        -in "$CERT/colegiado.crt" -out "$CERT/colegiado.pfx" -passout pass:prueba
+    certmgr -add -c My "$CERT/colegiado.cer" > /dev/null
+    certmgr -importKey -c -p prueba My "$CERT/colegiado.pfx" > /dev/null
+    DESDE="$(date -u -d "$(openssl x509 -in "$CERT/colegiado.crt" -noout -startdate | cut -d= -f2)" "+%Y-%m-%d %H:%M:%S")"
+    HASTA="$(date -u -d "$(openssl x509 -in "$CERT/colegiado.crt" -noout -enddate | cut -d= -f2)" "+%Y-%m-%d %H:%M:%S")"
+    cat > "$RUN/Servidor/Semilla.sql" <<SQL
 INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');
 INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (1, 'Arquitecta', 'De', 'Prueba', 1);
 INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 1, 1);
+INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Id_Autoridad_Certificacion, Fecha_Inicio_Validez, Fecha_Fin_Validez, Id_Tipo_Uso_Certificado) VALUES (1, 1, '', '$SERIE', 1, '$DESDE', '$HASTA', 1);
 SQL
     mono "$STANDIN" crear-base "$RUN/Servidor/Servidor.mdf" "$RUN/Servidor/Semilla.sql" sqlserver
 fi
@@ -43,8 +63,9 @@ STANDIN_PID=$!
 trap 'kill $STANDIN_PID 2>/dev/null || true' EXIT
 sleep 2
 
-# The launcher starts the program through cmd.exe (stubs/cmd) and returns; the session lasts while the program runs.
-LAUNCH='mono Prueba.exe; sleep 2; while pgrep -f "SolteVan.TorneRa.Aplicacion4.exe" > /dev/null; do sleep 1; done'
+# The launcher starts the program through cmd.exe (stubs/cmd) and returns; the session lasts while the program runs
+# (the pattern is anchored at mono, so it does not find this script's own command line).
+LAUNCH="mono Prueba.exe; sleep 2; while pgrep -f '^mono $RUN/TorneRa/SolteVan.TorneRa.Aplicacion4.exe' > /dev/null; do sleep 1; done"
 cd "$RUN"
 # The regional settings TorneRa requires (Spanish: decimal comma).
 export PATH="$ROOT/stubs/cmd:$PATH" MONO_IOMAP=all LANG=es_ES.UTF-8 LC_ALL=es_ES.UTF-8

@@ -283,7 +283,7 @@ CREATE TABLE Usuarios (
     Id_Nombre_Usuario VARCHAR(50) NOT NULL PRIMARY KEY,
     Contrasena VARCHAR(255),
     Id_Entidad INTEGER,
-    Activo BIT,
+    activado BIT,
     Ultima_Modificacion_Fecha DATETIME,
     Ultima_Modificacion_Usuario VARCHAR(50)
 );
@@ -574,10 +574,23 @@ CREATE TABLE DATOS_Objetos_Domicilios (
 );
 
 -- Certificate authorities the certificate checks recognize (ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas).
+-- Its rows are those CertificadoTORTAFEN.CreaTablaTiposEntidadesCertificadoras writes: each Descripcion is what the
+-- authority's issuer name holds.
 CREATE TABLE TIPOS_Entidades_Certificadoras (
     Id_Entidad_Certificadora INTEGER NOT NULL PRIMARY KEY,
-    Descripcion VARCHAR(100) NOT NULL
+    Descripcion VARCHAR(100) NOT NULL,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME,
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50)
 );
+INSERT INTO TIPOS_Entidades_Certificadoras (Id_Entidad_Certificadora, Descripcion, Fecha_Inicial) VALUES (1, 'COLEXIO ARQUITECTOS GALICIA-CA', '2011-01-01');
+INSERT INTO TIPOS_Entidades_Certificadoras (Id_Entidad_Certificadora, Descripcion, Fecha_Inicial) VALUES (2, 'ac dnie 00', '2011-01-01');
+INSERT INTO TIPOS_Entidades_Certificadoras (Id_Entidad_Certificadora, Descripcion, Fecha_Inicial) VALUES (3, 'Camerfirma', '2011-01-01');
+INSERT INTO TIPOS_Entidades_Certificadoras (Id_Entidad_Certificadora, Descripcion, Fecha_Inicial) VALUES (4, 'FNMT Clase 2 CA', '2011-01-01');
+INSERT INTO TIPOS_Entidades_Certificadoras (Id_Entidad_Certificadora, Descripcion, Fecha_Inicial) VALUES (5, 'Firmaprofesional', '2011-01-01');
+INSERT INTO TIPOS_Entidades_Certificadoras (Id_Entidad_Certificadora, Descripcion, Fecha_Inicial) VALUES (6, 'Entidad de certificacion generica', '2011-01-01');
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Entidades_Certificadoras', '2011-01-01');
 
 -- The members' certificates, copied from the server's by the certificate sync.
 CREATE TABLE Certificados (

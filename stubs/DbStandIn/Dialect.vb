@@ -1,7 +1,7 @@
 ' Stand-in for the SQL dialects of SQL Server (T-SQL) and of the Access/Jet engine: rewrites only what
 ' SQLite lacks of each (TOP, DELETE without FROM, string + and &, N'', #dates#, ISO dates, @@IDENTITY,
 ' CONVERT/DATEDIFF with a type or date part for first argument, functions SQLite parses otherwise,
-' ALTER COLUMN, dbo., joins nested without parentheses, SELECT Alias = expression, text compared
+' ALTER COLUMN, dbo., joins nested without parentheses, SELECT Alias = expression, UPDATE t SET t.c, text compared
 ' regardless of case);
 ' the functions the queries call that SQLite has not are SQLite functions (Functions.vb).
 Imports System.Collections.Generic
@@ -52,6 +52,7 @@ Friend Class Dialect
         CaseInsensitiveText(oTokens)
         If eDialect = SqlDialect.SqlServer Then ColumnAliases(oTokens)
         If eDialect = SqlDialect.SqlServer Then UpdateFromSameTable(oTokens)
+        UpdateQualifiedColumns(oTokens)
         NestedJoins(oTokens)
         MoveTop(oTokens)
         Return SqlTokens.Join(oTokens)
@@ -426,6 +427,31 @@ Friend Class Dialect
                     Return
                 End If
                 iStart = j + 1
+            End If
+        Next
+    End Sub
+
+    ''' <summary>UPDATE t SET t.c = ...: the columns SET names are t's own, unqualified in SQLite.</summary>
+    Private Shared Sub UpdateQualifiedColumns(ByVal oTokens As List(Of SqlToken))
+        Dim iUpdate As Integer = SqlTokens.NextSolid(oTokens, 0)
+        If iUpdate < 0 OrElse Not oTokens(iUpdate).IsWord("UPDATE") Then Return
+        Dim iTarget As Integer = SqlTokens.NextSolid(oTokens, iUpdate + 1)
+        If iTarget < 0 Then Return
+        Dim sTarget As String = oTokens(iTarget).Value.Trim("["c, "]"c)
+        Dim iDepth As Integer = 0
+        Dim bSet As Boolean = False
+        For j As Integer = iTarget + 1 To oTokens.Count - 3
+            If oTokens(j).IsSymbol("(") Then iDepth += 1
+            If oTokens(j).IsSymbol(")") Then iDepth -= 1
+            If iDepth <> 0 Then Continue For
+            If oTokens(j).IsWord("SET") Then bSet = True
+            If oTokens(j).IsWord("WHERE", "FROM") Then Exit For
+            If Not bSet OrElse Not oTokens(j + 1).IsSymbol(".") Then Continue For
+            Dim iPrevious As Integer = SqlTokens.PreviousSolid(oTokens, j - 1)
+            If iPrevious >= 0 AndAlso (oTokens(iPrevious).IsWord("SET") OrElse oTokens(iPrevious).IsSymbol(",")) AndAlso
+                String.Equals(oTokens(j).Value.Trim("["c, "]"c), sTarget, StringComparison.OrdinalIgnoreCase) Then
+                oTokens(j).Value = ""
+                oTokens(j + 1).Value = ""
             End If
         Next
     End Sub
