@@ -1038,3 +1038,16 @@ CREATE TABLE Tipos_SGC_Deteccion (Id_Tipo_Deteccion int NOT NULL, Id_Idioma int 
 CREATE TABLE Tipos_SGC_Ambitos (Id_Ambito int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Ambito, Id_Idioma));
 CREATE TABLE Tipos_SGC_Prioridades (Id_Prioridad int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Prioridad, Id_Idioma));
 CREATE TABLE Tipos_SGC_Procesos (Id_Proceso int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Proceso, Id_Idioma));
+-- Enviar/Recibir: the members of each document (a synchronisation returns the case files of the client's members)
+-- and what a case file the client sends holds.
+CREATE TABLE Documentos_Colegiados (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Colegiado int NOT NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
+);
+ALTER TABLE Expedientes ADD Expediente_Codigo_Estudio nvarchar(50) NULL;
+ALTER TABLE Expedientes ADD Ultima_Modificacion_Usuario nvarchar(50) NULL;
+ALTER TABLE Expedientes ADD Ultima_Modificacion_Fecha datetime NULL;

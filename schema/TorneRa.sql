@@ -593,3 +593,549 @@ CREATE TABLE Certificados (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+-- Enviar/Recibir: the members of each document (what the synchronisation sends and takes goes by them).
+CREATE TABLE Documentos_Colegiados (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Colegiado INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
+);
+ALTER TABLE Documentos ADD Titulo VARCHAR(255);
+-- Enviar/Recibir: the tables of a case file that the synchronisation sends and takes (their keys and last change).
+CREATE TABLE CARPETAS (
+    Id_Documento INTEGER,
+    Id_Expediente INTEGER NOT NULL,
+    Id_Carpeta INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Carpeta)
+);
+CREATE TABLE DOCUMENTOS_ATRIBUTOS (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Atributo INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Atributo)
+);
+CREATE TABLE DOCUMENTOS_Fases_Edificacion (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Fase INTEGER NOT NULL,
+    Grupo VARCHAR(50) NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Fase, Grupo)
+);
+CREATE TABLE DOCUMENTOS_DatosTecnicos (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento)
+);
+CREATE TABLE DOCUMENTOS_Superficies_Baremar (
+    ct DOUBLE,
+    cu DOUBLE,
+    doc_ord INTEGER,
+    id_coeficiente_uso_ct INTEGER,
+    id_coeficiente_uso_cu INTEGER,
+    id_fase INTEGER,
+    id_tipo_planta INTEGER,
+    numero_plantas INTEGER,
+    planta INTEGER,
+    superficie DOUBLE,
+    superficie_asignada_estr DOUBLE,
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Superficie INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Superficie)
+);
+CREATE TABLE Baremacion (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Documento_Incluido INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Documento_Incluido)
+);
+CREATE TABLE Baremacion_OtrosTrabajos (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento)
+);
+CREATE TABLE Baremacion_Parametros (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Parametro INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Parametro)
+);
+CREATE TABLE Honorarios (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento)
+);
+CREATE TABLE Honorarios_Edificacion (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Fase INTEGER NOT NULL,
+    Grupo VARCHAR(50) NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Fase, Grupo)
+);
+CREATE TABLE Honorarios_OtrosTrabajos (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Trabajo INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Trabajo)
+);
+CREATE TABLE Incidencias_DOCUMENTOS (
+    fecha_alta DATETIME,
+    fecha_baja DATETIME,
+    id_incidencia INTEGER,
+    Texto VARCHAR(255),
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Num_Incidencia INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Num_Incidencia)
+);
+CREATE TABLE Estudios_Seguridad_Salud (
+    Id_Documento INTEGER,
+    Id_Expediente INTEGER NOT NULL,
+    Id_Fase_SS INTEGER NOT NULL,
+    ID_Orden INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Fase_SS, ID_Orden)
+);
+CREATE TABLE Conceptos_Economicos (
+    Id_Documento INTEGER,
+    Id_Expediente INTEGER,
+    Descripcion VARCHAR(255),
+    Estatus_Concepto INTEGER,
+    Fecha DATETIME,
+    Id_Concepto_Relacionado INTEGER,
+    id_delegacion INTEGER,
+    Id_Entidad_Destino INTEGER,
+    Id_Entidad_Emisora INTEGER,
+    Id_Tipo_Concepto INTEGER,
+    Importe DOUBLE,
+    Importe_IRPF DOUBLE,
+    Iva DOUBLE,
+    Id_Concepto INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Concepto)
+);
+CREATE TABLE Minutas (
+    Id_Documento INTEGER,
+    Id_Expediente INTEGER,
+    id_Concepto INTEGER,
+    Id_Minuta INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Minuta)
+);
+CREATE TABLE Conceptos_Economicos_Visado (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Concepto INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Concepto)
+);
+CREATE TABLE DOCUMENTOS_Colegiados_Sociedades (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Colegiado INTEGER NOT NULL,
+    Id_Colegiado_Sociedad INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado, Id_Colegiado_Sociedad)
+);
+CREATE TABLE Estructura_Documental (
+    envio_completo INTEGER,
+    fecha_final DATETIME,
+    fecha_inicial DATETIME,
+    id_documentacion INTEGER,
+    id_tipo_estructura INTEGER,
+    importada_version_procedencia INTEGER,
+    titulo VARCHAR(255),
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Estructura INTEGER NOT NULL,
+    Id_Estructura_Padre INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Estructura)
+);
+CREATE TABLE Documentos_DatosTecnicos_ObraOficial (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento)
+);
+CREATE TABLE Estructura_Documental_Observaciones (
+    fecha_alta DATETIME,
+    fecha_revision DATETIME,
+    observacion1 VARCHAR(255),
+    observacion2 VARCHAR(255),
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Estructura INTEGER NOT NULL,
+    Id_Observacion INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Estructura, Id_Observacion)
+);
+CREATE TABLE Estructura_Documental_Observaciones_Motivos (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Estructura INTEGER NOT NULL,
+    Id_Observacion INTEGER NOT NULL,
+    Id_Motivo INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Estructura, Id_Observacion, Id_Motivo)
+);
+CREATE TABLE DOCUMENTOS_TIPO_OBRA (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento)
+);
+CREATE TABLE DOCUMENTOS_TIPOS_MODIFICACIONES (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento)
+);
+CREATE TABLE DOCUMENTOS_REFORMAS_PARCIALES (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Reforma_Parcial INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Reforma_Parcial)
+);
+CREATE TABLE DOCUMENTOS_DOCUMENTACION_PARCIAL_VISADA (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Documentacion_Parcial INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Documentacion_Parcial)
+);
+CREATE TABLE DOCUMENTOS_ELEMENTOS_SINGULARES (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Elemento_Singular INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Elemento_Singular)
+);
+CREATE TABLE DOCUMENTOS_SUPERFICIES_SUPERVISION_TECNICA (
+    Id_Fila_Transformacion INTEGER,
+    Id_Tipo_Planta INTEGER,
+    Id_Uso INTEGER,
+    Nivel INTEGER,
+    Numero_Plantas INTEGER,
+    superficie DOUBLE,
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Superficie INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Superficie)
+);
+CREATE TABLE DOCUMENTOS_REFORMAS_PARCIALES_INSTALACIONES (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Reforma_Parcial INTEGER NOT NULL,
+    Id_Reforma_Parcial_Instalacion INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Reforma_Parcial, Id_Reforma_Parcial_Instalacion)
+);
+CREATE TABLE DOCUMENTOS_Profesionales (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Profesional INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Profesional)
+);
+CREATE TABLE DOCUMENTOS_Profesionales_Funciones (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Profesional INTEGER NOT NULL,
+    Id_funcion INTEGER NOT NULL,
+    Fecha_Inicial DATETIME NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Profesional, Id_funcion, Fecha_Inicial)
+);
+CREATE TABLE DOCUMENTOS_Colegiados_Funciones (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Colegiado INTEGER NOT NULL,
+    Id_Funcion INTEGER NOT NULL,
+    Fecha_Inicial DATETIME NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado, Id_Funcion, Fecha_Inicial)
+);
+CREATE TABLE DOCUMENTOS_Colegiados_Sociedades_funciones (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Colegiado INTEGER NOT NULL,
+    Id_Colegiado_Sociedad INTEGER NOT NULL,
+    Id_Funcion INTEGER NOT NULL,
+    Fecha_Inicial DATETIME NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado, Id_Colegiado_Sociedad, Id_Funcion, Fecha_Inicial)
+);
+CREATE TABLE Libro_Ordenes (
+    Id_Orden INTEGER NOT NULL,
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Orden)
+);
+CREATE TABLE Libro_Incidencias (
+    Id_Incidencia INTEGER NOT NULL,
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Incidencia)
+);
+CREATE TABLE CALC_Expedientes_Datos (
+    Id_Expediente INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente)
+);
+CREATE TABLE Expedientes_Tipologias (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Tipologia INTEGER NOT NULL,
+    Id_tipo_tipologia INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Tipologia, Id_tipo_tipologia)
+);
+CREATE TABLE Expedientes_Superficies (
+    CT DOUBLE,
+    CU DOUBLE,
+    DOC_ORD INTEGER,
+    ID_AGRUPACION INTEGER,
+    ID_COEFICIENTE_USO_CT INTEGER,
+    ID_COEFICIENTE_USO_CU INTEGER,
+    ID_ESTRUCTURA INTEGER,
+    ID_FASE INTEGER,
+    ID_SUPERFICIE INTEGER,
+    ID_TIPO_PLANTA INTEGER,
+    ID_TIPO_SUPERFICIE INTEGER,
+    NUMERO_PLANTAS INTEGER,
+    PLANTA INTEGER,
+    SUPERFICIE DOUBLE,
+    Id_Expediente INTEGER NOT NULL,
+    Id_Superficies INTEGER NOT NULL,
+    Id_Historico INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Superficies, Id_Historico)
+);
+CREATE TABLE Expedientes_Tarifas (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Tarifa INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Tarifa)
+);
+CREATE TABLE Expedientes_Atributos (
+    Id_Expediente INTEGER NOT NULL,
+    Id_atributo INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_atributo)
+);
+CREATE TABLE Estructura_Documental_Archivos (
+    Id_Estructura INTEGER NOT NULL,
+    Id_Archivo INTEGER NOT NULL,
+    Fecha_Final DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME,
+    PRIMARY KEY (Id_Estructura, Id_Archivo)
+);
+CREATE TABLE Archivos (
+    fecha_validacion DATETIME,
+    id_entrada_archivo INTEGER,
+    id_estatus_verificado INTEGER,
+    id_formato INTEGER,
+    id_tipo_archivo INTEGER,
+    usuario_validacion VARCHAR(255),
+    Id_Archivo INTEGER NOT NULL PRIMARY KEY,
+    Ruta VARCHAR(255),
+    Id_Estado_Informatico INTEGER,
+    Id_Elemento_Firmado INTEGER,
+    Envio_Forzado INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+ALTER TABLE Actualizaciones_Expedientes ADD ESPERANDO_IMPORTACION INTEGER;
+ALTER TABLE Actualizaciones_Expedientes ADD fecha_ultima_actualizacion_servidor DATETIME;
+ALTER TABLE DATOS_Domicilios ADD ultima_modificacion_fecha DATETIME;
+ALTER TABLE DATOS_Domicilios ADD ultima_modificacion_usuario VARCHAR(255);
+ALTER TABLE datos_entidades_entidades_mail ADD ultima_modificacion_fecha DATETIME;
+ALTER TABLE datos_entidades_entidades_mail ADD ultima_modificacion_usuario VARCHAR(255);
+ALTER TABLE datos_entidades_entidades_telefonos ADD ultima_modificacion_fecha DATETIME;
+ALTER TABLE datos_entidades_entidades_telefonos ADD ultima_modificacion_usuario VARCHAR(255);
+ALTER TABLE datos_entidades_mail ADD ultima_modificacion_fecha DATETIME;
+ALTER TABLE datos_entidades_mail ADD ultima_modificacion_usuario VARCHAR(255);
+ALTER TABLE datos_entidades_telefonos ADD ultima_modificacion_fecha DATETIME;
+ALTER TABLE datos_entidades_telefonos ADD ultima_modificacion_usuario VARCHAR(255);
+ALTER TABLE DATOS_Objetos_Domicilios ADD ultima_modificacion_fecha DATETIME;
+ALTER TABLE DATOS_Objetos_Domicilios ADD ultima_modificacion_usuario VARCHAR(255);
+ALTER TABLE Documentos ADD envio_administracion INTEGER;
+ALTER TABLE Documentos ADD Id_Carpeta INTEGER;
+ALTER TABLE Documentos ADD Id_Delegacion_Economica INTEGER;
+ALTER TABLE Documentos ADD Id_Delegacion_Tramite INTEGER;
+ALTER TABLE Documentos ADD Id_Elemento_Firmado INTEGER;
+ALTER TABLE Documentos ADD id_objeto_unico_avisable INTEGER;
+ALTER TABLE Documentos ADD id_objeto_unico_workflow INTEGER;
+ALTER TABLE Documentos ADD Id_Tipo_Documento_Titulo INTEGER;
+ALTER TABLE Documentos ADD Id_Tipo_Trabajo INTEGER;
+ALTER TABLE Documentos ADD Id_Tratamiento_Formato INTEGER;
+ALTER TABLE Documentos ADD Id_Visado_Tramite INTEGER;
+ALTER TABLE Documentos ADD Numero_Viviendas_Afectadas INTEGER;
+ALTER TABLE Documentos ADD Titulo_Complementario VARCHAR(255);
+ALTER TABLE Documentos_Encargantes ADD id_documento INTEGER;
+ALTER TABLE Documentos_Encargantes ADD id_expediente INTEGER;
+ALTER TABLE encargantes_representantes ADD id_encargante INTEGER;
+ALTER TABLE Expedientes ADD ANTECEDENTE VARCHAR(255);
+ALTER TABLE Expedientes ADD CondConvenidas VARCHAR(255);
+ALTER TABLE Expedientes ADD FECHA_CIERRE DATETIME;
+ALTER TABLE Expedientes ADD Fecha_Entrada DATETIME;
+ALTER TABLE Expedientes ADD Id_Clase_Encargo INTEGER;
+ALTER TABLE Expedientes ADD Id_Delegacion_Almacen INTEGER;
+ALTER TABLE Expedientes ADD Id_Estatus INTEGER;
+ALTER TABLE Expedientes ADD ID_OBJETO_UNICO_AVISABLE INTEGER;
+ALTER TABLE Expedientes ADD ID_TIPO_ENCARGANTE INTEGER;
+ALTER TABLE Expedientes ADD Id_Trabajo INTEGER;
+ALTER TABLE Expedientes ADD OBSERVACIONES VARCHAR(255);
+ALTER TABLE Expedientes ADD TITULO VARCHAR(255);
+CREATE TABLE Estados_Documentos (
+    fecha_final DATETIME,
+    id_estado_documento INTEGER,
+    id_objeto_unico_workflow INTEGER,
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Instancias_Firmas (
+    Firma VARCHAR(255),
+    Id_Orden INTEGER,
+    Id_Elemento_Firmado INTEGER NOT NULL,
+    Id_Certificado INTEGER NOT NULL,
+    Id_Elemento_Firmado_Forzar_Envio INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Instancias_Nuevas_Firmas (
+    Nif_En_Archivo VARCHAR(20),
+    Nombre_En_Archivo VARCHAR(255),
+    NombreCA_En_Archivo VARCHAR(255),
+    Id_Elemento_Firmado_Forzar_Envio INTEGER,
+    Fecha_firma DATETIME,
+    Id_entidad INTEGER,
+    Id_entidad_certificadora INTEGER,
+    numero_serie INTEGER,
+    Id_Elemento_Firmado INTEGER NOT NULL,
+    Id_Certificado INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Tp_Acciones_Estructura_Documental (
+    Id_Version INTEGER,
+    Id_Accion INTEGER NOT NULL PRIMARY KEY,
+    Id_Estructura INTEGER,
+    Id_Estructura_Anterior INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Tp_Fases (
+    Id_Fase INTEGER NOT NULL PRIMARY KEY,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Tp_Fases_Estructura_Documental (
+    Id_Fase INTEGER NOT NULL,
+    Id_Estructura_Padre INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Tp_Ramas (
+    Id_Rama INTEGER NOT NULL PRIMARY KEY,
+    Id_Trabajo_Profesional INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Tp_Ramas_Documentos (
+    Id_Rama INTEGER NOT NULL,
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Tp_Trabajos_Profesionales (
+    Id_Trabajo_Profesional INTEGER NOT NULL PRIMARY KEY,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Tp_Trabajos_Profesionales_Expedientes (
+    Id_Trabajo_Profesional INTEGER NOT NULL,
+    Id_Expediente INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Tp_Versiones (
+    Id_Rama INTEGER,
+    Id_Trabajo_Profesional INTEGER NOT NULL,
+    Id_Version INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+ALTER TABLE Documentos ADD Id_Visador INTEGER;
+CREATE TABLE ARQ_SociedadesColegiados (
+    Id_Colegiado_Sociedad INTEGER NOT NULL,
+    Id_Colegiado INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+ALTER TABLE Documentos ADD Id_Tipo_Rama INTEGER;
+ALTER TABLE Documentos_Encargantes ADD Ultima_Modificacion_Usuario VARCHAR(50);
+ALTER TABLE Documentos_Encargantes ADD Ultima_Modificacion_Fecha DATETIME;
+ALTER TABLE encargantes_representantes ADD Ultima_Modificacion_Usuario VARCHAR(50);
+ALTER TABLE encargantes_representantes ADD Ultima_Modificacion_Fecha DATETIME;
+ALTER TABLE Datos_Domicilios_Georeferencias ADD Ultima_Modificacion_Usuario VARCHAR(50);
+ALTER TABLE Datos_Domicilios_Georeferencias ADD Ultima_Modificacion_Fecha DATETIME;

@@ -15,6 +15,14 @@ End Class
 Public Module Runner
 
     Public Function Main(ByVal args() As String) As Integer
+        ' A test that runs the program in a process of its own (with the program's configuration) calls one
+        ' shared method there: --proceso Namespace.Class.Method arguments... prints its result.
+        If args.Length >= 2 AndAlso args(0) = "--proceso" Then
+            Dim iPunto As Integer = args(1).LastIndexOf("."c)
+            Dim oMetodo As MethodInfo = GetType(Runner).Assembly.GetType(args(1).Substring(0, iPunto)).GetMethod(args(1).Substring(iPunto + 1))
+            Console.WriteLine("RESULTADO " & CStr(oMetodo.Invoke(Nothing, args.Skip(2).ToArray())))
+            Environment.Exit(0)
+        End If
         Dim nPassed As Integer = 0
         Dim nFailed As Integer = 0
         Dim oTests = From t In GetType(Runner).Assembly.GetTypes()

@@ -194,7 +194,7 @@ Public Class EnviarRecibirServidor
 
         For i As Integer = 0 To m_aoIdsNuevos.GetLength(0) - 1
             Dim dTableNuevos As DataTable = dSetCliente.Tables(m_aoIdsNuevos(i, 0))
-            If dTableNuevos Is Nothing Then Continue For
+            If dTableNuevos Is Nothing OrElse dTableNuevos.Rows.Count = 0 OrElse TablaServidor(m_aoIdsNuevos(i, 2)) Is Nothing Then Continue For
             Dim dTableIds As DataTable = AsignarIds(dTableNuevos, m_aoIdsNuevos(i, 1), m_aoIdsNuevos(i, 2), m_aoIdsNuevos(i, 3))
             If dTableIds.Rows.Count = 0 Then Continue For
             dSetRespuesta.Tables.Add(dTableIds)

@@ -548,7 +548,7 @@ Partial Friend Module MejoraConsultas
 
             sqlSelect.Append("WHERE ( ( ( datos_entidades_entidades.id_entidad ) <0 ) AND ( ( ")                '02189
             sqlSelect.Append("DOCUMENTOS.ENVIOCOMPLETO ) = 1 ) AND ( ( actualizaciones_expedientes.esperando_importacion ") '02189
-            sqlSelect.Append(") = 0 ) ) ; ")                                                                    '02189
+            sqlSelect.Append(") = 0 ) ) ")                                                                    '02189
 
             sqlSelect.Append("UNION ")                                                                          '02189
 

@@ -6,11 +6,12 @@ Namespace Generic.ServiceComponents
 
     ''' <summary>
     ''' Creates, fills and extracts zip files. Every file added is written to the zip on disk at once,
-    ''' so the zip can be read before CloseCurrentZipFile.
+    ''' so the zip can be read before CloseCurrentZipFile; the zip is open only while an operation runs,
+    ''' so others may read, write or delete it meanwhile.
     ''' </summary>
     Public Class ZipManager
 
-        Private m_oZip As ZipFile
+        Private m_sRutaZip As String
         Private m_iCompressionLevel As Integer = -1
 
         ''' <summary>0 stores the files as they are; any other value deflates them (at the library's level).</summary>
@@ -26,26 +27,23 @@ Namespace Generic.ServiceComponents
         ''' <summary>Creates (or replaces) the zip file and makes it the current one.</summary>
         Public Sub CreateZipFile(ByVal sRutaZip As String)
             CloseCurrentZipFile()
-            ' The empty zip is written first and then opened as any other, so that between updates the
-            ' zip is held for reading only and others may read it while it is current.
             Using oNuevo As ZipFile = ZipFile.Create(sRutaZip)
                 oNuevo.BeginUpdate()
                 oNuevo.CommitUpdate()
             End Using
-            m_oZip = New ZipFile(sRutaZip)
+            m_sRutaZip = sRutaZip
         End Sub
 
         ''' <summary>Opens the zip file and makes it the current one.</summary>
         Public Sub OpenZipFile(ByVal sRutaZip As String)
             CloseCurrentZipFile()
-            m_oZip = New ZipFile(sRutaZip)
+            Using oZip As New ZipFile(sRutaZip)
+            End Using
+            m_sRutaZip = sRutaZip
         End Sub
 
         Public Sub CloseCurrentZipFile()
-            If Not m_oZip Is Nothing Then
-                m_oZip.Close()
-                m_oZip = Nothing
-            End If
+            m_sRutaZip = Nothing
         End Sub
 
         ''' <summary>Adds the file under its own name.</summary>
@@ -77,24 +75,30 @@ Namespace Generic.ServiceComponents
         ''' <summary>Names of the files in the current zip (with their paths inside it).</summary>
         Public Function GetFileList() As ArrayList
             Dim aNombres As New ArrayList()
-            For Each oEntrada As ZipEntry In m_oZip
-                If oEntrada.IsFile Then aNombres.Add(oEntrada.Name)
-            Next
+            Using oZip As ZipFile = Actual()
+                For Each oEntrada As ZipEntry In oZip
+                    If oEntrada.IsFile Then aNombres.Add(oEntrada.Name)
+                Next
+            End Using
             Return aNombres
         End Function
 
         ''' <summary>Extracts every file of the current zip into the folder (without their paths when bSinRutas).</summary>
         Public Sub ExtractAllFilesFromCurrentZip(ByVal sCarpeta As String, ByVal bSinRutas As Boolean)
-            For Each oEntrada As ZipEntry In m_oZip
-                If oEntrada.IsFile Then Extrae(oEntrada, sCarpeta, bSinRutas)
-            Next
+            Using oZip As ZipFile = Actual()
+                For Each oEntrada As ZipEntry In oZip
+                    If oEntrada.IsFile Then Extrae(oZip, oEntrada, sCarpeta, bSinRutas)
+                Next
+            End Using
         End Sub
 
         ''' <summary>Extracts the file named sNombre of the current zip into the folder.</summary>
         Public Sub ExtractFileFromCurrentZip(ByVal sNombre As String, ByVal sCarpeta As String)
-            Dim oEntrada As ZipEntry = m_oZip.GetEntry(sNombre)
-            If oEntrada Is Nothing Then Throw New FileNotFoundException(sNombre)
-            Extrae(oEntrada, sCarpeta, False)
+            Using oZip As ZipFile = Actual()
+                Dim oEntrada As ZipEntry = oZip.GetEntry(sNombre)
+                If oEntrada Is Nothing Then Throw New FileNotFoundException(sNombre)
+                Extrae(oZip, oEntrada, sCarpeta, False)
+            End Using
         End Sub
 
         ''' <summary>Extracts every file of the zip into the folder (without their paths when bSinRutas).</summary>
@@ -106,9 +110,11 @@ Namespace Generic.ServiceComponents
             End Using
         End Sub
 
-        Private Sub Extrae(ByVal oEntrada As ZipEntry, ByVal sCarpeta As String, ByVal bSinRutas As Boolean)
-            Extrae(m_oZip, oEntrada, sCarpeta, bSinRutas)
-        End Sub
+        ''' <summary>The current zip, opened for the operation that asks for it.</summary>
+        Private Function Actual() As ZipFile
+            If m_sRutaZip Is Nothing Then Throw New InvalidOperationException("No hay fichero zip abierto.")
+            Return New ZipFile(m_sRutaZip)
+        End Function
 
         Private Shared Sub Extrae(ByVal oZip As ZipFile, ByVal oEntrada As ZipEntry, ByVal sCarpeta As String, ByVal bSinRutas As Boolean)
             Dim sNombre As String = oEntrada.Name.Replace("/"c, Path.DirectorySeparatorChar).Replace("\"c, Path.DirectorySeparatorChar)
@@ -126,10 +132,11 @@ Namespace Generic.ServiceComponents
         End Function
 
         Private Sub Actualiza(ByVal oCambio As Action(Of ZipFile))
-            If m_oZip Is Nothing Then Throw New InvalidOperationException("No hay fichero zip abierto.")
-            m_oZip.BeginUpdate()
-            oCambio(m_oZip)
-            m_oZip.CommitUpdate()
+            Using oZip As ZipFile = Actual()
+                oZip.BeginUpdate()
+                oCambio(oZip)
+                oZip.CommitUpdate()
+            End Using
         End Sub
 
     End Class

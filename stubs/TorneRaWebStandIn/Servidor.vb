@@ -6,7 +6,7 @@
 ' of the server database given) and runs the named method with the parameters; the result (compressed for the
 ' authenticated calls) or the fault goes back. The files of WSE's calls travel as the WSE2 stand-in carries them
 ' (Microsoft.Web.Services2.RequestSoapContext / ResponseSoapContext). SincroFechaHora answers the server's time.
-' Any other GET is a file of the web folder. The server components' folders (its App.config) are under Servidor\
+' Any other GET is a file of the web folder (Default.xml for a folder). The server components' folders (its App.config) are under Servidor\
 ' beside the stand-in. Usage:
 '   TorneRaWebStandIn.exe servir <prefijo http> <carpeta web> <carpeta>/Servidor.mdf <schema/Servidor.sql>
 '   TorneRaWebStandIn.exe crear-base <fichero> <script> (jet|sqlserver)
@@ -95,6 +95,8 @@ Public Module Servidor
         Dim oPeticion As HttpListenerRequest = oContexto.Request
         If oPeticion.HttpMethod = "GET" Then
             Dim sFichero As String = Path.Combine(m_sCarpetaWeb, Path.GetFileName(Uri.UnescapeDataString(oPeticion.Url.AbsolutePath)))
+            ' A folder's address serves its default document: the manifest of the newest version (UrlUpdater).
+            If oPeticion.Url.AbsolutePath.EndsWith("/") Then sFichero = Path.Combine(m_sCarpetaWeb, "Default.xml")
             If File.Exists(sFichero) Then
                 Responder(oContexto, 200, "text/xml; charset=utf-8", File.ReadAllBytes(sFichero))
             Else

@@ -78,6 +78,7 @@ Namespace Generic.ServiceComponents.Server
         ''' <summary>
         ''' A file that a client takes through WSE (the answer's attachment): a package ("ZIP") of the entity's folder of
         ''' synchronisation, named sRutaServidor; a document ("PDF") or any other file at its path under the documents' folder.
+        ''' "&lt;OK/&gt;", or the error's text when there is no such folder or file.
         ''' </summary>
         Public Function Read(ByVal iIdEntidad As Integer, ByVal sUsuario As String, ByVal sTipo As String, ByVal sRutaLocal As String, ByVal sRutaServidor As String) As String
             Dim sOrigen As String
@@ -86,6 +87,10 @@ Namespace Generic.ServiceComponents.Server
             Else
                 sOrigen = RutaServidor(sRutaServidor.Replace("\"c, Path.DirectorySeparatorChar))
             End If
+            ' A missing folder or file is answered as the client's error marks read it (Marca&Mensaje; a file's path is the
+            ' third field of its message).
+            If Not Directory.Exists(Path.GetDirectoryName(sOrigen)) Then Return "DirectoryError&No existe la carpeta " & Path.GetDirectoryName(sOrigen)
+            If Not File.Exists(sOrigen) Then Return "FileError&No existe el fichero;" & sTipo & ";" & sOrigen
             Microsoft.Web.Services2.ResponseSoapContext.Current.Attachments.Add(New Microsoft.Web.Services2.Dime.DimeAttachment(sTipo, Microsoft.Web.Services2.Dime.TypeFormat.MediaType, New MemoryStream(File.ReadAllBytes(sOrigen))))
             Return "<OK/>"
         End Function

@@ -1,0 +1,225 @@
+Imports System.Diagnostics
+Imports System.Reflection
+Imports Generic.Databases
+
+''' <summary>
+''' 021 Enviar/Recibir: TorneRa synchronises its local file with the college through the web service, whose host (the
+''' stand-in, started here on its own server database) runs the server components. TorneRa runs in a process of its own
+''' with its App.config (DBCentral is its local Jet file), as the program does.
+''' </summary>
+Public Class Part021EnviarRecibirTests
+
+    Private Const PUERTO As Integer = 18317
+    Private Const COLEGIADO As Integer = 1234
+
+    <Test>
+    Public Sub EnviarRecibir_SubeLoNuevoYTraeLoCambiadoEnElServidor()
+        Using oEntorno As New Entorno()
+            oEntorno.Servidor("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Ultima_Modificacion_Fecha) VALUES (700, '700', '2030-01-01');" & vbLf & _
+                              "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Ultima_Modificacion_Fecha) VALUES (700, 1, 'Cambiado en el colegio', '2030-01-01');" & vbLf & _
+                              "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (700, 1, 1234);" & vbLf)
+            oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Ultima_Modificacion_Fecha) VALUES (-1, '-1', 'EST-1', '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos (Id_Expediente, Id_Documento, EnvioCompleto, Ultima_Modificacion_Fecha) VALUES (-1, 1, 1, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (-1, 1, 1234);" & vbLf)
+
+            Dim sResultado As String = oEntorno.EnviarRecibir()
+
+            Check.IsTrue(sResultado.StartsWith("True"), "EnviarRecibir: " & sResultado)
+            Dim dSetServidor As DataSet = oEntorno.ConsultaServidor("SELECT Id_Expediente, Expediente_Codigo_Estudio FROM Expedientes WHERE Id_Expediente <> 700")
+            Check.AreEqual(1, dSetServidor.Tables(0).Rows.Count, "the local case file on the server")
+            Check.AreEqual("EST-1", CStr(dSetServidor.Tables(0).Rows(0)("Expediente_Codigo_Estudio")), "its study code")
+            Dim iIdServidor As Integer = CInt(dSetServidor.Tables(0).Rows(0)("Id_Expediente"))
+            Check.IsTrue(iIdServidor > 0, "a server id")
+            Dim dSetLocal As DataSet = oEntorno.ConsultaLocal("SELECT Id_Expediente FROM Expedientes ORDER BY Id_Expediente")
+            Check.AreEqual(String.Join(",", {iIdServidor, 700}.OrderBy(Function(i) i)), String.Join(",", dSetLocal.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))), "local case files: the server's id and the server's own")
+            Check.AreEqual("Cambiado en el colegio", CStr(oEntorno.ConsultaLocal("SELECT Titulo FROM Documentos WHERE Id_Expediente = 700").Tables(0).Rows(0)(0)), "the server's change")
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub CompruebaEsColegiado_NumeroDesconocidoNoDaNif()
+        Using oEntorno As New Entorno()
+            Check.AreEqual("", oEntorno.NifDeColegiado(9999), "unknown member")
+            Check.AreEqual("00000000T", oEntorno.NifDeColegiado(COLEGIADO), "known member")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A server database with the member, the web-service stand-in serving it, TorneRa's local file with its owner and
+    ''' TorneRa's configuration pointed at both (TorneRa runs in a process of its own with it).
+    ''' </summary>
+    Private Class Entorno
+        Implements IDisposable
+
+        Private ReadOnly m_sCarpeta As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "sync-" & Guid.NewGuid().ToString("N"))
+        Private ReadOnly m_sRaiz As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", ".."))
+        Private ReadOnly m_sHost As String
+        Private ReadOnly m_oHost As Process
+
+        Public Sub New()
+            m_sHost = Path.Combine(m_sRaiz, "stubs", "TorneRaWebStandIn", "bin", "Debug", "TorneRaWebStandIn.exe")
+            Directory.CreateDirectory(Path.Combine(m_sCarpeta, "Servidor"))
+            Directory.CreateDirectory(Path.Combine(m_sCarpeta, "www"))
+            Directory.CreateDirectory(Path.Combine(m_sCarpeta, "TorneRa"))
+            Ejecutar("crear-base """ & BaseServidor() & """ """ & Esquema("Servidor.sql") & """ sqlserver")
+            Servidor("INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');" & vbLf & _
+                     "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (1, 'Arquitecta', 'De', 'Prueba', 1);" & vbLf & _
+                     "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 1, 1);" & vbLf)
+            Ejecutar("crear-base """ & BaseLocal() & """ """ & Esquema("TorneRa.sql") & """ jet")
+            Local("INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');" & vbLf & _
+                  "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (1, 1234, 1);" & vbLf & _
+                  "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario, Firma_Instalacion) VALUES (1, 1234, 1, 'firma');" & vbLf)
+            For Each sFichero As String In Directory.GetFiles(Path.Combine(m_sRaiz, "stubs", "TorneRaWebStandIn", "www"))
+                File.WriteAllText(Path.Combine(m_sCarpeta, "www", Path.GetFileName(sFichero)), File.ReadAllText(sFichero).Replace("localhost:18021", "localhost:" & PUERTO))
+            Next
+            m_oHost = Process.Start(New ProcessStartInfo("mono", """" & m_sHost & """ servir http://localhost:" & PUERTO & "/ """ & Path.Combine(m_sCarpeta, "www") & """ """ & BaseServidor() & """ """ & Esquema("Servidor.sql") & """") With {.UseShellExecute = False})
+            Threading.Thread.Sleep(3000)
+
+            ' TorneRa's App.config, pointed at this folder and at the stand-in's port, beside a copy of this program that
+            ' takes its assemblies from here (TorneRa runs in that process, with that configuration).
+            Dim sConfig As String = File.ReadAllText(Path.Combine(m_sRaiz, "021_SolteVanTorneRaAplicacion4", "src", "App.config")).Replace("localhost:18021", "localhost:" & PUERTO)
+            sConfig = sConfig.Replace("|DataDirectory|\..\Datos\mdb\TorneRa.mdb", BaseLocal())
+            sConfig = sConfig.Replace("key=""LogPath"" value=""Log""", "key=""LogPath"" value=""" & Path.Combine(m_sCarpeta, "Log") & """")
+            File.WriteAllText(Path.Combine(m_sCarpeta, "TorneRa.config"), "<TorneRa><Config><AppFolderName>TorneRa</AppFolderName></Config></TorneRa>")
+            File.Copy(GetType(Runner).Assembly.Location, Path.Combine(m_sCarpeta, "TorneRa", "TorneRa.Tests.exe"))
+            File.WriteAllText(Path.Combine(m_sCarpeta, "TorneRa", "TorneRa.Tests.exe.config"), sConfig)
+        End Sub
+
+        Public Function EnviarRecibir() As String
+            Return EnTorneRa("EnviarRecibir", "1", CStr(COLEGIADO))
+        End Function
+
+        Public Function NifDeColegiado(ByVal iColegiado As Integer) As String
+            Return EnTorneRa("NifDeColegiado", CStr(iColegiado))
+        End Function
+
+        ''' <summary>Runs the method of TorneRaEnProceso in TorneRa's process and gives what it returns.</summary>
+        Private Function EnTorneRa(ByVal sMetodo As String, ByVal ParamArray asArgumentos() As String) As String
+            Dim oInicio As New ProcessStartInfo("mono", """" & Path.Combine(m_sCarpeta, "TorneRa", "TorneRa.Tests.exe") & """ --proceso " & GetType(TorneRaEnProceso).FullName & "." & sMetodo & " " & String.Join(" ", asArgumentos)) _
+                With {.UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = Path.Combine(m_sCarpeta, "TorneRa")}
+            oInicio.EnvironmentVariables("MONO_PATH") = AppDomain.CurrentDomain.BaseDirectory
+            Using oProceso As Process = Process.Start(oInicio)
+                Dim sSalida As String = oProceso.StandardOutput.ReadToEnd()
+                oProceso.WaitForExit()
+                Dim iResultado As Integer = sSalida.LastIndexOf("RESULTADO ")
+                If iResultado < 0 Then Return sSalida
+                Return sSalida.Substring(iResultado + "RESULTADO ".Length).TrimEnd()
+            End Using
+        End Function
+
+        Public Sub Servidor(ByVal sSql As String)
+            Dim sScript As String = Path.Combine(m_sCarpeta, "script.sql")
+            File.WriteAllText(sScript, sSql)
+            Ejecutar("crear-base """ & BaseServidor() & """ """ & sScript & """ sqlserver")
+        End Sub
+
+        Public Sub Local(ByVal sSql As String)
+            Dim sScript As String = Path.Combine(m_sCarpeta, "script.sql")
+            File.WriteAllText(sScript, sSql)
+            Ejecutar("crear-base """ & BaseLocal() & """ """ & sScript & """ jet")
+        End Sub
+
+        Public Function ConsultaServidor(ByVal sSql As String) As DataSet
+            Return Consulta(DbStandIn.SqlServerFactory.Instance, "Data Source=localhost;AttachDbFilename=" & BaseServidor() & ";Integrated Security=True", sSql)
+        End Function
+
+        Public Function ConsultaLocal(ByVal sSql As String) As DataSet
+            Return Consulta(DbStandIn.JetFactory.Instance, "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & BaseLocal(), sSql)
+        End Function
+
+        Private Shared Function Consulta(ByVal oFactory As Common.DbProviderFactory, ByVal sConexion As String, ByVal sSql As String) As DataSet
+            Dim dSet As New DataSet
+            Using oConexion As Common.DbConnection = oFactory.CreateConnection()
+                oConexion.ConnectionString = sConexion
+                Dim oAdaptador As Common.DbDataAdapter = oFactory.CreateDataAdapter()
+                oAdaptador.SelectCommand = oConexion.CreateCommand()
+                oAdaptador.SelectCommand.CommandText = sSql
+                oAdaptador.Fill(dSet)
+            End Using
+            Return dSet
+        End Function
+
+        Private Function BaseServidor() As String
+            Return Path.Combine(m_sCarpeta, "Servidor", "Servidor.mdf")
+        End Function
+
+        Private Function BaseLocal() As String
+            Return Path.Combine(m_sCarpeta, "Datos", "mdb", "TorneRa.mdb")
+        End Function
+
+        Private Function Esquema(ByVal sNombre As String) As String
+            Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema", sNombre)
+        End Function
+
+        Private Sub Ejecutar(ByVal sArgumentos As String)
+            Using oProceso As Process = Process.Start(New ProcessStartInfo("mono", """" & m_sHost & """ " & sArgumentos) With {.UseShellExecute = False})
+                oProceso.WaitForExit()
+                If oProceso.ExitCode <> 0 Then Throw New Exception("TorneRaWebStandIn " & sArgumentos)
+            End Using
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If m_oHost IsNot Nothing AndAlso Not m_oHost.HasExited Then m_oHost.Kill()
+            If m_oHost IsNot Nothing Then m_oHost.WaitForExit()
+            If Directory.Exists(Path.Combine(m_sCarpeta, "Log")) Then
+                For Each sLog As String In Directory.GetFiles(Path.Combine(m_sCarpeta, "Log"), "*", SearchOption.AllDirectories)
+                    Console.WriteLine(File.ReadAllText(sLog))
+                Next
+            End If
+        End Sub
+    End Class
+
+End Class
+
+''' <summary>TorneRa in a process of its own (Part021EnviarRecibirTests starts it): its user's state and its main window's code, driven as the program does.</summary>
+Public Class TorneRaEnProceso
+
+    ''' <summary>MDICode.EnviarRecibir for the owner, the message boxes it shows closed as they open (their texts follow the result).</summary>
+    Public Shared Function EnviarRecibir(ByVal sIdEntidad As String, ByVal sUsuario As String) As String
+        CargarRecursos()
+        SolteVan.EvlaRex.EstadoDeUsuario.IdEntidadUsuario = sIdEntidad
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = sUsuario
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectadoEsPropietario = True
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectadoEsArquitecto = True
+        SolteVan.EvlaRex.EstadoDeUsuario.InstalacionFirma = "firma"
+        SolteVan.EvlaRex.EstadoDeUsuario.FechaUltimaSincro = "01/01/2020"
+        Dim oMensajes As New List(Of String)
+        Using oCierre As New Timer With {.Interval = 100}
+            AddHandler oCierre.Tick, Sub()
+                                         For Each frmAbierto As Form In Application.OpenForms
+                                             If TypeOf frmAbierto Is Gui.Forms.WinMsgForm Then oMensajes.Add(String.Join(" ", frmAbierto.Controls.Cast(Of Control)().Select(Function(c) c.Text))) : frmAbierto.Close() : Exit For
+                                         Next
+                                     End Sub
+            oCierre.Start()
+            Dim frmMdi As New SolteVan.TorneRa.Aplicacion4.MDI()
+            Dim oMdiCode As Object = GetType(SolteVan.TorneRa.Aplicacion4.MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmMdi)
+            Try
+                oMdiCode.GetType().GetMethod("InicializarPanelInicio", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oMdiCode, New Object() {0})
+                GetType(SolteVan.TorneRa.Aplicacion4.MDI).GetMethod("CommonInit", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmMdi, Nothing)
+                Return CStr(oMdiCode.GetType().GetMethod("EnviarRecibir", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oMdiCode, Nothing)) & String.Join("", oMensajes.Select(Function(s) " | " & s))
+            Catch ex As TargetInvocationException
+                Return ex.InnerException.ToString().Replace(vbLf, " ") & String.Join("", oMensajes.Select(Function(s) " | " & s))
+            End Try
+        End Using
+    End Function
+
+    ''' <summary>The shared resources and the language, as TorneRa's Sub Main loads them.</summary>
+    Private Shared Sub CargarRecursos()
+        Dim oRecursos As New Generic.Resources.ResourceItem()
+        oRecursos.ResourceName = Configuration.ConfigurationManager.AppSettings("Assembly con los ficheros de recursos compartidos")
+        oRecursos.AddLanguage(Generic.Resources.LanguagesClass.Languages.Spanish, Configuration.ConfigurationManager.AppSettings("Fichero de recursos compartidos español"))
+        oRecursos.AddLanguage(Generic.Resources.LanguagesClass.Languages.Galician, Configuration.ConfigurationManager.AppSettings("Fichero de recursos compartidos gallego"))
+        oRecursos.AddImagesResource("imagenestraza")
+        Generic.Resources.ResourcesPool.AddResourceItem(1, oRecursos)
+        Generic.Resources.ResourcesPool.DefaultErrorKey = Configuration.ConfigurationManager.AppSettings("Clave del mensaje genérico de error")
+        Generic.Resources.ResourcesPool.LoadLanguage(Generic.Resources.LanguagesClass.Languages.Spanish)
+    End Sub
+
+    ''' <summary>The owner's check of the start: the member's NIF that the college gives for the number.</summary>
+    Public Shared Function NifDeColegiado(ByVal sColegiado As String) As String
+        Dim dSet As DataSet = New SolteVan.TorneRa.MejoraEnviarRecibir().CompruebaEsColegiadodeTORTAFEN(CInt(sColegiado))
+        If dSet.Tables("Nif").Rows.Count = 0 Then Return ""
+        Return CStr(dSet.Tables("Nif").Rows(0)("Nif"))
+    End Function
+
+End Class
