@@ -998,6 +998,29 @@ CREATE TABLE Configuracion_Delegacion (
     Clave nvarchar(100) NOT NULL,
     Valor nvarchar(255) NULL
 );
+-- The channels and formats each series of avisos may go by, with the group of its XSL templates, and those an entity chose.
+CREATE TABLE Canales_Permitidos (
+    Id_Tipo_Serie int NOT NULL,
+    Id_Tipo_Canal int NOT NULL,
+    Id_Tipo_Formato_Aviso int NOT NULL,
+    Id_Tipo_Grupo_Plantilla_XSL int NULL
+);
+CREATE TABLE Canales_Seleccionados (
+    Id_Entidad int NOT NULL,
+    Id_Tipo_Serie int NOT NULL,
+    Id_Tipo_Canal int NOT NULL,
+    Id_Tipo_Formato_Aviso int NOT NULL,
+    Id_Idioma int NULL
+);
+-- The users' settings by language (the avisos' data carry those of the user who makes them).
+CREATE TABLE Configuracion_Usuarios (
+    Id_Entidad_Usuario int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Clave nvarchar(100) NOT NULL,
+    Valor nvarchar(255) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL
+);
 -- The document an aviso is about (its Id_Objeto_Unico_Avisable) and the date it was visado, from which reminders count.
 ALTER TABLE Documentos ADD Id_Objeto_Unico_Avisable int NULL;
 ALTER TABLE Documentos ADD Fecha_Visado datetime NULL;

@@ -94,4 +94,75 @@ Public Class Part035Tests
         Check.AreEqual(0, Cuenta(oDatabase, "SELECT COUNT(*) FROM HISTO_AVISOS"), "in the history")
     End Sub
 
+    ''' <summary>
+    ''' One pass of SincroMailChimp: the subscribed members of the table reach the list with their merge fields, an
+    ''' outside address still subscribed on the list is unsubscribed, and the log is mailed.
+    ''' </summary>
+    <Test>
+    Public Sub SincroMailChimp_LlevaLosColegiadosALaLista()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO Servicios_Subscripcion_Email (id_colegiado, email, nombre, apellidos, delegacion, serv_Formacion, serv_Asesoramiento_Concursos, peritos_forenses, serv_Publicaciones, serv_Email_profesional, serv_Catalogo_Normativa, admite_publicidad, acepta_envios_Boletin, acepta_envios_HaiMulleres, acepta_envios_DosierPrensa) " &
+            "VALUES (1234, 'arquitecta@tortafen.test', 'Ana', 'Souto Pena', 'Coruña', 'SI', 'NO', 'NO', 'SI', 'SI', 'NO', 'SI', 'SI', 'NO', 'NO');" & vbLf &
+            "INSERT INTO Servicios_Subscripcion_Email (id_colegiado, email, nombre, apellidos, delegacion, serv_Formacion, serv_Asesoramiento_Concursos, peritos_forenses, serv_Publicaciones, serv_Email_profesional, serv_Catalogo_Normativa, admite_publicidad, acepta_envios_Boletin, acepta_envios_HaiMulleres, acepta_envios_DosierPrensa) " &
+            "VALUES (1300, 'arquitecto@tortafen.test', 'Xan', 'Vidal', 'Vigo', 'NO', 'NO', 'NO', 'NO', 'NO', 'NO', 'NO', 'NO', 'NO', 'NO');" & vbLf)
+        Using oMailChimp As New MailChimpStandIn.ServidorMailChimp("http://localhost:8094/3.0"), oCorreo As New SmtpStandIn.SmtpServer(2525)
+            Dim oAntiguo As New MailChimp.Net.Models.Member With {.EmailAddress = "antiguo@otro.test", .Status = MailChimp.Net.Models.Status.Subscribed}
+            oAntiguo.MergeFields("NUMERO") = 900
+            Call New MailChimp.Net.MailChimpManager("clave-us1").Members.AddOrUpdateAsync("colegiados", oAntiguo).Wait()
+
+            SincroMailChimp.ArrancaHilo()
+            Esperar(Function() oCorreo.Mensajes.Count > 0, "the mail of the log")
+            SincroMailChimp.FinalizaHilo()
+
+            Dim oMiembros As List(Of Dictionary(Of String, Object)) = oMailChimp.Miembros("colegiados")
+            Check.AreEqual(3, oMiembros.Count, "members")
+            Check.AreEqual("unsubscribed", oMiembros(0)("status"), "outside address")
+            Dim oAna As Dictionary(Of String, Object) = oMiembros.First(Function(m) CStr(m("email_address")) = "arquitecta@tortafen.test")
+            Check.AreEqual("subscribed", oAna("status"))
+            Dim oCampos As Dictionary(Of String, Object) = CType(oAna("merge_fields"), Dictionary(Of String, Object))
+            Check.AreEqual("Ana", oCampos("FNAME"))
+            Check.AreEqual(1234, oCampos("NUMERO"))
+            Check.AreEqual("SI", oCampos("SERV_FORMA"))
+            Check.AreEqual("Sincro mailchimp", oCorreo.Mensajes(0).Cabeceras("Subject"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' One pass of the reminders' loop: 30 days (PlazoDiasPagosAvisosDevengo_Primero) after the first aviso (series A) to the
+    ''' encargante of a visado document whose encargo is still active in Navision, a reminder (series B) is queued for them;
+    ''' on Saturdays and Sundays the loop generates nothing.
+    ''' </summary>
+    <Test>
+    Public Sub AvisosRecordatorios_PoneEnColaElRecordatorioVencido()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(Database.Item("DBCentralNavision"), File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema", "Servidor.sql")))
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (1, '2024/001');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Delegacion_Tramite, Id_Objeto_Unico_Avisable, Fecha_Visado) VALUES (1, 1, 2, 501, '2024-01-10T10:00:00');" & vbLf &
+            "INSERT INTO Documentos_Encargantes (Id_Expediente, Id_Documento, Id_Encargante) VALUES (1, 1, 7);" & vbLf &
+            "INSERT INTO TIPOS_Plantillas_XSL_Grupos (Id_Tipo_Grupo_Plantilla_XSL) VALUES (3);" & vbLf &
+            "INSERT INTO TIPOS_Plantillas_XSL (Id_Tipo_Plantilla_XSL, Id_Tipo_Grupo_Plantilla_XSL) VALUES (10, 3);" & vbLf &
+            "INSERT INTO TIPOS_Plantillas_XSL_Idiomas (Id_Tipo_Plantilla_XSL, Id_Idioma, Ruta) VALUES (10, 2, NULL);" & vbLf &
+            "INSERT INTO Canales_Permitidos (Id_Tipo_Serie, Id_Tipo_Canal, Id_Tipo_Formato_Aviso, Id_Tipo_Grupo_Plantilla_XSL) VALUES (50, 10, 2, 3);" & vbLf &
+            "INSERT INTO HISTO_AVISOS (Id_Aviso, Id_Tipo_Serie, Id_Tipo_Canal, Id_Tipo_Formato_Aviso, Id_Entidad, Id_Objeto_Unico_Avisable, Fecha_Aviso) " &
+            "VALUES (1, 49, 10, 2, 7, 501, '" & Date.Today.AddDays(-30).ToString("yyyy-MM-dd") & "T09:00:00');" & vbLf)
+        StandInDatabase.Run(Database.Item("DBCentralNavision"),
+            "INSERT INTO [TORTAFEN$TORTAFEN File Concept] ([Id Concepto Económico], [Id Expediente], [Expediente Codigo], [Id Documento], [Estatus Concepto], [Id Entidad Destino], [Identificador Concepto]) VALUES (1, 1, '2024/001', 1, 'A', 7, 17);" & vbLf)
+        Dim bFinDeSemana As Boolean = Now.DayOfWeek = DayOfWeek.Saturday OrElse Now.DayOfWeek = DayOfWeek.Sunday
+
+        AvisosRecordatorioEngine.ProcesarAvisosRecordatorios = True
+        AvisosRecordatorioEngine.ArrancaHiloAvisosRecordatorios()
+        If bFinDeSemana Then
+            Threading.Thread.Sleep(3000)
+        Else
+            Esperar(Function() Cuenta(oDatabase, "SELECT COUNT(*) FROM COLA_AVISOS_PENDIENTES") > 0, "the reminder in the queue")
+            Threading.Thread.Sleep(1000)
+        End If
+        AvisosRecordatorioEngine.ProcesarAvisosRecordatorios = False
+
+        Check.AreEqual(If(bFinDeSemana, 0, 1), Cuenta(oDatabase, "SELECT COUNT(*) FROM COLA_AVISOS_PENDIENTES WHERE Id_Tipo_Serie = 50 AND Id_Entidad = 7 AND Id_Objeto_Unico_Avisable = 501 AND Id_Tipo_Canal = 10"), "reminders queued")
+        Check.AreEqual(If(bFinDeSemana, 0, 1), Cuenta(oDatabase, "SELECT COUNT(*) FROM COLA_AVISOS_PENDIENTES"), "queued")
+    End Sub
+
 End Class

@@ -5,7 +5,8 @@ Imports SolteVan.ComponentesDeServidor.Workflow
 ''' <summary>
 ''' 038 Workflow: the transitions' conditions (Transiciones) and the states' actions (AccionesEstados),
 ''' which Generic.WorkFlow calls by the names stored in LLAMADAS_DINAMICAS_CODIGO_FUENTE, on the document
-''' states of the database stand-in; and AdminWorkflow, which puts workflow objects back into processing.
+''' states of the database stand-in; and AdminWorkflow, which puts workflow objects back into processing, and one pass of
+''' AdminWorflowEngine's loop, which the server host runs.
 ''' </summary>
 Public Class Part038Tests
 
@@ -81,6 +82,45 @@ Public Class Part038Tests
     Public Sub ActualizaDocsEnWorkFlow_SinProcesoParaUnObjetoFalla()
         StandInDatabase.Create("DBCentral")
         Check.Throws(Of LogSavedException)(Sub() Call New AdminWorkflow().ActualizaDocsEnWorkFlow(New ArrayList From {OBJETO, 39}, New ArrayList From {21}, ProcesamientoWorkflow.Procesables, USUARIO_ADMIN_WORKFLOW))
+    End Sub
+
+    ''' <summary>
+    ''' One pass of AdminWorflowEngine's loop: a document left out of the workflow (Procesar 0) in process 21, Esperando a
+    ''' tramitar, is put back into processing and its state 21 is closed; one in another process is left as it is.
+    ''' </summary>
+    <Test>
+    Public Sub AdminWorflowEngine_DevuelveAlWorkflowLoQueEsperaATramitar()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO WORKFLOW_Procesos (Id_Proceso, Nombre_Proceso) VALUES (21, 'Esperando a tramitar');" & vbLf &
+            "INSERT INTO WORKFLOW_Procesos (Id_Proceso, Nombre_Proceso) VALUES (6, 'Pendiente de aprobación técnica');" & vbLf &
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (1, '2024/001');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Objeto_Unico_WorkFlow, Titulo) VALUES (1, 1, 38, 'Proyecto básico');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Objeto_Unico_WorkFlow, Titulo) VALUES (1, 2, 39, 'Proyecto de ejecución');" & vbLf &
+            "INSERT INTO TIPOS_ESTADOS_DOCUMENTO (Id_Estado_Documento) VALUES (21);" & vbLf &
+            "INSERT INTO TIPOS_ESTADOS_DOCUMENTO (Id_Estado_Documento) VALUES (6);" & vbLf &
+            "INSERT INTO Configuracion_Procesos_Estados_De_Negocio (Id_Proceso, Id_Estado_Unico) VALUES (21, 21);" & vbLf &
+            "INSERT INTO Configuracion_Procesos_Estados_De_Negocio (Id_Proceso, Id_Estado_Unico) VALUES (6, 6);" & vbLf &
+            "INSERT INTO ESTADOS_DOCUMENTOS (Id_Estado_Documento, Id_Objeto_Unico_WorkFlow, Fecha_Inicial) VALUES (21, 38, '2024-05-02T10:00:00');" & vbLf &
+            "INSERT INTO ESTADOS_DOCUMENTOS (Id_Estado_Documento, Id_Objeto_Unico_WorkFlow, Fecha_Inicial) VALUES (6, 39, '2024-05-02T10:00:00');" & vbLf &
+            "INSERT INTO WORKFLOW_Procesos_Objetos (Id_Objeto, Id_Proceso, Fecha_Inicial, Fecha_Final, Procesar) VALUES (38, 21, '2024-05-02T10:00:00', NULL, 0);" & vbLf &
+            "INSERT INTO WORKFLOW_Procesos_Objetos (Id_Objeto, Id_Proceso, Fecha_Inicial, Fecha_Final, Procesar) VALUES (39, 6, '2024-05-02T10:00:00', NULL, 0);" & vbLf)
+
+        AdminWorflowEngine.ArrancaHiloAdminWorflowEngine()
+        Dim dtLimite As Date = Date.Now.AddSeconds(30)
+        Do Until EstadoAbierto(oDatabase, 21) = False OrElse Date.Now > dtLimite
+            Threading.Thread.Sleep(200)
+        Loop
+        AdminWorflowEngine.FinalizaHilo()
+        Threading.Thread.Sleep(1500)
+
+        Check.IsTrue(Not EstadoAbierto(oDatabase, 21), "Esperando a tramitar closed")
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT Procesar FROM WORKFLOW_Procesos_Objetos WHERE Id_Objeto = 38")
+            Check.AreEqual(1, CInt(oDatabase.GetScalarFromQuery(dbCmd)), "document 38 processable")
+        End Using
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT Procesar FROM WORKFLOW_Procesos_Objetos WHERE Id_Objeto = 39")
+            Check.AreEqual(0, CInt(oDatabase.GetScalarFromQuery(dbCmd)), "document 39 untouched")
+        End Using
     End Sub
 
 End Class

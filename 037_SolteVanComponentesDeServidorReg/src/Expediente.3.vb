@@ -413,6 +413,12 @@ Partial Public Class Expediente
                         ' and the dataset comes back empty.
                         ObtenDataSetXMLCopiaAutenticada(dbTrans, iIdEntidad, dSet, iIdObjetoUnicoAvisable, CInt(oValues(0)), CByte(oValues(1)))
                     End If
+                Case ComponentesDeServidor.Constantes.ETipoSerie.SerieA, ComponentesDeServidor.Constantes.ETipoSerie.SerieB, ComponentesDeServidor.Constantes.ETipoSerie.SerieC
+                    ' The reminders of the fees' accrual to the encargantes (AvisosRecordatorioEngine) carry
+                    ' the avisable document, as the document's own accrual notice (series 10) does.
+                    dbCmdSelect = Consultas.dbCmdSelectDocumentoAvisable(iIdObjetoUnicoAvisable)
+                    If Not dbTrans Is Nothing Then dbCmdSelect.Transaction = dbTrans
+                    Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelect, dSet, "Documento")
             End Select
 
 

@@ -261,6 +261,8 @@ Friend Class Dialect
                         oTokens(iEquals).Value = ""
                         Dim iLast As Integer = SqlTokens.PreviousSolid(oTokens, j - 1)
                         oTokens(iLast).Value &= " AS " & sName
+                    ElseIf iName >= 0 AndAlso iName < j Then
+                        QualifiedColumnName(oTokens, iName, j)
                     End If
                     If bEnd Then Exit While
                     iItem = j + 1
@@ -270,6 +272,27 @@ Friend Class Dialect
                 j += 1
             End While
         Next
+    End Sub
+
+    ''' <summary>
+    ''' SQL Server names a column t.Col as Col; SQLite may name it Col:1 where the joins are nested (in parentheses),
+    ''' so the item t.Col (after DISTINCT, ALL or TOP n) gets the alias Col.
+    ''' </summary>
+    Private Shared Sub QualifiedColumnName(ByVal oTokens As List(Of SqlToken), ByVal iFirst As Integer, ByVal iEnd As Integer)
+        Dim aiItem As New List(Of Integer)
+        Dim k As Integer = iFirst
+        While k >= 0 AndAlso k < iEnd
+            aiItem.Add(k)
+            k = SqlTokens.NextSolid(oTokens, k + 1)
+        End While
+        While aiItem.Count > 0 AndAlso oTokens(aiItem(0)).IsWord("DISTINCT", "ALL")
+            aiItem.RemoveAt(0)
+        End While
+        If aiItem.Count > 1 AndAlso oTokens(aiItem(0)).IsWord("TOP") Then aiItem.RemoveRange(0, 2)
+        If aiItem.Count = 3 AndAlso oTokens(aiItem(0)).Kind = TokenKind.Word AndAlso oTokens(aiItem(1)).IsSymbol(".") _
+            AndAlso (oTokens(aiItem(2)).Kind = TokenKind.Word OrElse oTokens(aiItem(2)).Kind = TokenKind.Bracketed) Then
+            oTokens(aiItem(2)).Value &= " AS " & oTokens(aiItem(2)).Value
+        End If
     End Sub
 
 #Region "Nested joins"
