@@ -28,6 +28,9 @@ Public Module Hilos
         m_oCorreo.Carpeta = Path.Combine(sCarpeta, "Correo")
         m_oMailChimp = New MailChimpStandIn.ServidorMailChimp(ConfigurationManager.AppSettings("MailChimpApiUrl"), Path.Combine(sCarpeta, "MailChimp.json"))
 
+        ' The installation's folder where SincroMailChimp leaves the log it mails.
+        Directory.CreateDirectory(Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CompressionPath"))
+
         Generic.WorkFlow.WorkFlowEngine.dbProvider = "DBCentral"
         Generic.WorkFlow.WorkFlowEngine.RunThread()
         AdminWorflowEngine.ArrancaHiloAdminWorflowEngine()
