@@ -60,9 +60,10 @@ Public Class Part028Tests
     End Function
 
     ''' <summary>Opens a new incidence, gives it detection type, scope and a description (blank: none) and accepts.</summary>
-    Private Shared Function Alta(ByVal frm As FormGCEdicion, ByVal sDescripcion As String) As Integer
+    Private Shared Function Alta(ByVal frm As FormGCEdicion, ByVal sDescripcion As String, Optional ByVal sCodigo As String = Nothing) As Integer
         frm.Show()
         GuiColores.Esperar()
+        If sCodigo IsNot Nothing Then Campo(Of WinTextBox)(frm, "TextBoxCodigoIncidencia").Text = sCodigo
         Campo(Of WinComboBox)(frm, "comboTipoDeteccion").SelectedValue = 2
         Campo(Of WinComboBox)(frm, "comboAmbito").SelectedValue = 1
         Campo(Of WinComboBox)(frm, "comboProcesos").SelectedValue = 3
@@ -70,23 +71,23 @@ Public Class Part028Tests
         Return Mensajes(frm, Sub() Campo(Of WinButton)(frm, "WinButtonAceptar").PerformClick())
     End Function
 
-    ''' <summary>A new incidence is saved with the defaults, its opening user among the responsible ones, and then closed.</summary>
+    ''' <summary>A new incidence is saved under the code typed in, with the defaults, its opening user among the responsible ones, and then closed.</summary>
     <Test>
     Public Sub IncidenciaIsSavedAndClosed()
         Dim oDatabase As DBProvider = NuevaBase()
         Using frm As New FormGCEdicion()
-            Check.AreEqual(0, Alta(frm, "Plano sin firmar"), "no message")
-            Check.AreEqual(1, frm.IdGC, "the new id")
-            Check.AreEqual("Plano sin firmar", CStr(Valor(oDatabase, "SELECT Descripcion FROM SGC_Incidencias WHERE Id_Incidencia = 1")))
-            Check.AreEqual(1, CInt(Valor(oDatabase, "SELECT Id_Estado FROM SGC_Incidencias WHERE Id_Incidencia = 1")), "default state")
-            Check.AreEqual(7, CInt(Valor(oDatabase, "SELECT Id_Usuario FROM SGC_Incidencias_Usuarios WHERE Id_Incidencia = 1")), "responsible")
+            Check.AreEqual(0, Alta(frm, "Plano sin firmar", "25"), "no message")
+            Check.AreEqual(25, frm.IdGC, "the code typed in")
+            Check.AreEqual("Plano sin firmar", CStr(Valor(oDatabase, "SELECT Descripcion FROM SGC_Incidencias WHERE Id_Incidencia = 25")))
+            Check.AreEqual(1, CInt(Valor(oDatabase, "SELECT Id_Estado FROM SGC_Incidencias WHERE Id_Incidencia = 25")), "default state")
+            Check.AreEqual(7, CInt(Valor(oDatabase, "SELECT Id_Usuario FROM SGC_Incidencias_Usuarios WHERE Id_Incidencia = 25")), "responsible")
             ' The context menu's Cerrar, answered Yes.
             Dim oCerrar As MethodInfo = GetType(FormGCEdicion).GetMethod("Cerrar", BindingFlags.Instance Or BindingFlags.NonPublic)
             Check.AreEqual(1, Mensajes(frm, Sub() oCerrar.Invoke(frm, New Object() {frm, EventArgs.Empty})), "asked")
             frm.Close()
         End Using
-        Check.AreEqual(3, CInt(Valor(oDatabase, "SELECT Id_Estado FROM SGC_Incidencias WHERE Id_Incidencia = 1")), "closed")
-        Check.IsTrue(Not IsDBNull(Valor(oDatabase, "SELECT Fecha_Fin FROM SGC_Incidencias WHERE Id_Incidencia = 1")), "end date set")
+        Check.AreEqual(3, CInt(Valor(oDatabase, "SELECT Id_Estado FROM SGC_Incidencias WHERE Id_Incidencia = 25")), "closed")
+        Check.IsTrue(Not IsDBNull(Valor(oDatabase, "SELECT Fecha_Fin FROM SGC_Incidencias WHERE Id_Incidencia = 25")), "end date set")
     End Sub
 
     ''' <summary>The states queue lists the documents whose open state is the one picked.</summary>
@@ -116,6 +117,37 @@ Public Class Part028Tests
             Check.AreEqual("1", Campo(Of Control)(frm, "TextoBoxRegistros").Text, "document 1 only: 2 left the state")
             frm.Close()
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' The tasks screen lists today's tasks, registers a new one from its fields (context menu's Nueva
+    ''' tarea) as the connected user, and deletes the task of the current row (Eliminar).
+    ''' </summary>
+    <Test>
+    Public Sub TareasAreListedRegisteredAndDeleted()
+        Dim oDatabase As DBProvider = NuevaBase()
+        StandInDatabase.Run(oDatabase, "INSERT INTO Tareas (Id_Tarea, Id_Entidad, Id_Usuario, Asunto, Fecha_Inicial, Id_Estado) VALUES (1, 7, 7, 'Revisar planos', '" &
+                                       Date.Today.ToString("yyyy-MM-dd") & " 09:00:00', 1);" & vbLf)
+        Using frm As New FormTareas()
+            Check.AreEqual(0, Mensajes(frm, Sub() frm.Show()), "no message")
+            Check.AreEqual("1", Campo(Of Control)(frm, "TextoBoxRegistros").Text, "today's task listed")
+            Campo(Of WinTextBox)(frm, "textboxAsunto").Text = "Llamar al colegiado"
+            Campo(Of WinTextBox)(frm, "txtCodExpediente").Text = "E40"
+            Dim oMenu As MethodInfo = GetType(FormTareas).GetMethod("Nuevo", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Check.AreEqual(0, Mensajes(frm, Sub() oMenu.Invoke(frm, New Object() {frm, EventArgs.Empty})), "no message")
+            Check.AreEqual(2, CInt(Valor(oDatabase, "SELECT COUNT(*) FROM Tareas")), "registered")
+            Check.AreEqual("E40", CStr(Valor(oDatabase, "SELECT Expediente_Codigo FROM Tareas WHERE Asunto = 'Llamar al colegiado'")))
+            Check.AreEqual(7, CInt(Valor(oDatabase, "SELECT Id_Usuario FROM Tareas WHERE Id_Tarea = 2")), "created by the connected user")
+            Check.AreEqual("1", Campo(Of Control)(frm, "TextoBoxRegistros").Text, "the list follows the subject")
+            Dim oGrid As WinDataGrid = Campo(Of WinDataGrid)(frm, "GridTareas")
+            GuiColores.Esperar()
+            Check.IsTrue(oGrid.CurrentCell.MoveTo(1, 2), "on the new task")
+            oMenu = GetType(FormTareas).GetMethod("Eliminar", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Check.AreEqual(0, Mensajes(frm, Sub() oMenu.Invoke(frm, New Object() {frm, EventArgs.Empty})), "no message")
+            frm.Close()
+        End Using
+        Check.AreEqual(1, CInt(Valor(oDatabase, "SELECT COUNT(*) FROM Tareas")), "deleted")
+        Check.AreEqual("Revisar planos", CStr(Valor(oDatabase, "SELECT Asunto FROM Tareas")), "the other task stays")
     End Sub
 
     ''' <summary>Without a description the incidence is not saved.</summary>
