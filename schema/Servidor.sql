@@ -533,6 +533,92 @@ CREATE TABLE DATOS_ENTIDADES_Colegios_Delegaciones (
     Id_Entidad_Delegacion int NOT NULL PRIMARY KEY,
     Codigo_Delegacion nvarchar(5) NULL
 );
+-- The secretariat's register (037 SecreRegistro, 032 FormRegistro and its ABM screens): entries by office, group and year,
+-- with their revisions, and the type tables of groups, documents, senders/recipients and departments with their names.
+CREATE TABLE TIPOS_SECRE_Registro_Grupos (
+    Id_Registro_Grupo int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL,
+    Entrada_Salida nvarchar(1) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_SECRE_Registro_Grupos_Idiomas (
+    Id_Registro_Grupo int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    PRIMARY KEY (Id_Registro_Grupo, Id_Idioma)
+);
+CREATE TABLE TIPOS_SECRE_Documentos (
+    Id_Tipo_Documento int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_SECRE_Documentos_Idiomas (
+    Id_Tipo_Documento int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    PRIMARY KEY (Id_Tipo_Documento, Id_Idioma)
+);
+CREATE TABLE TIPOS_SECRE_Remitentes_Destinos (
+    Id int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_SECRE_Remitentes_Destinos_Idiomas (
+    Id int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    PRIMARY KEY (Id, Id_Idioma)
+);
+CREATE TABLE TIPOS_SECRE_Empleados_Departamentos (
+    Id_Departamento int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_SECRE_Empleados_Departamentos_Idiomas (
+    Id_Departamento int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    PRIMARY KEY (Id_Departamento, Id_Idioma)
+);
+CREATE TABLE SECRE_Registro (
+    Id_Registro int NOT NULL PRIMARY KEY,
+    Codigo_Registro nvarchar(20) NOT NULL,
+    Id_Registro_Grupo int NULL,
+    Id_Departamento int NULL,
+    Id_Tipo_Documento int NULL,
+    Id_Delegacion int NULL,
+    Fecha datetime NULL,
+    Revision int NULL,
+    Procedencia_Destino nvarchar(255) NULL,
+    Remitente_Destinatario nvarchar(255) NULL,
+    Extracto nvarchar(4000) NULL,
+    Contesta nvarchar(255) NULL,
+    EsUltimaRevision bit NULL,
+    Remitente_Destinatario_Interno nvarchar(50) NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (72, 'SecreRegistro', 0);
 CREATE TABLE Anticipos (
     Id_Anticipo int NOT NULL PRIMARY KEY,
     Id_Resumen int NOT NULL REFERENCES Resumenes_Economicos (Id_Resumen),

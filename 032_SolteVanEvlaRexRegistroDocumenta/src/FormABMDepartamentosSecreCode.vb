@@ -385,15 +385,15 @@ Public Class FormABMDepartamentosSecreCode
                     'ocultamos la clave    
                     .SetColHidden(ColumnasTablaPresentacion.Id_Departamento + 1, ColumnasTablaPresentacion.Id_Departamento + 1, True)
 
-                    .SetColumnCellType(ColumnasTablaPresentacion.Descripcion, WinDataGrid.CellTypes.EditBox)
+                    .SetColumnCellType(ColumnasTablaPresentacion.Descripcion, WinDataGrid.CellTypes.TextBox)
                     .Binder.InternalColumns(ColumnasTablaPresentacion.Descripcion).StyleInfo.Clickable = True
 
 
-                    .SetColumnCellType(ColumnasTablaPresentacion.NombreGallego, WinDataGrid.CellTypes.EditBox)
-                    .SetColumnCellType(ColumnasTablaPresentacion.NombreCastellano, WinDataGrid.CellTypes.EditBox)
+                    .SetColumnCellType(ColumnasTablaPresentacion.NombreGallego, WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(ColumnasTablaPresentacion.NombreCastellano, WinDataGrid.CellTypes.TextBox)
 
-                    .SetColumnCellType(ColumnasTablaPresentacion.Fecha_Inicial, WinDataGrid.CellTypes.DateTimePicker)
-                    .SetColumnCellType(ColumnasTablaPresentacion.Fecha_Final, WinDataGrid.CellTypes.DateTimePicker)
+                    .SetColumnCellType(ColumnasTablaPresentacion.Fecha_Inicial, WinDataGrid.CellTypes.MonthCalendar)
+                    .SetColumnCellType(ColumnasTablaPresentacion.Fecha_Final, WinDataGrid.CellTypes.MonthCalendar)
 
                     'ponemos el updating de nuevo
                     .EndUpdate(True)

@@ -179,4 +179,28 @@ Partial Public Class FormABMDocumentosSecre
         End Try
     End Sub
 
+    ''' <summary>Soft-deletes the selected rows (BorrarFila); the grid's filter then moves them to the withdrawn view.</summary>
+    Private Sub btDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Try
+            m_ofrmFormCode.DeleteRestoreRow(AddressOf m_ofrmFormCode.BorrarFila)
+        Catch objLogSaveEx As Generic.Log.LogSavedException
+            Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, objLogSaveEx.Message)
+        Catch objEx As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(objEx)
+            Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    ''' <summary>Restores the selected withdrawn rows (RestaurarFila).</summary>
+    Private Sub btRestore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Try
+            m_ofrmFormCode.DeleteRestoreRow(AddressOf m_ofrmFormCode.RestaurarFila)
+        Catch objLogSaveEx As Generic.Log.LogSavedException
+            Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, objLogSaveEx.Message)
+        Catch objEx As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(objEx)
+            Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
 End Class

@@ -293,7 +293,7 @@ Public Class FormABMDocumentosSecreCode
         With Me
             Try
                 oTip = New SecreRegistro
-                oTip.SalvarTiposRemitentesDestinos(m_dSetDatos.Tables(TABLA_PRESENTACION), EstadoDeUsuario.UsuarioConectado)
+                oTip.SalvarTiposDocumentos(m_dSetDatos.Tables(TABLA_PRESENTACION), EstadoDeUsuario.UsuarioConectado)
                 ' The saved state is accepted, so a later undo stops at the saved data and does
                 ' not revert to the loaded data.
                 m_dSetDatos.AcceptChanges()
@@ -350,20 +350,20 @@ Public Class FormABMDocumentosSecreCode
                                         New DataView(Me.m_dSetDatos.Tables(TABLA_PRESENTACION))
 
                 'Ojo: No soporta estructuras distintas de celda / o no ha habido manera. Dejar por defecto
-                Me.m_frm.GridDocumentos.SetColumnCellType(0, WinDataGrid.CellTypes.CellCheckBox)
+                Me.m_frm.GridDocumentos.SetColumnCellType(0, WinDataGrid.CellTypes.CheckBox)
                 ' Column 0 shows a check box that the user cannot click.
                 Me.m_frm.GridDocumentos.Binder.InternalColumns(0).StyleInfo.Clickable = False
                 'Ocultar el identificador único
                 .SetColHidden(1, 1, True)
 
-                Me.m_frm.GridDocumentos.SetColumnCellType(1, WinDataGrid.CellTypes.CellStaticImage)
+                Me.m_frm.GridDocumentos.SetColumnCellType(1, WinDataGrid.CellTypes.[Static])
                 Me.m_frm.GridDocumentos.Binder.InternalColumns(1).StyleInfo.Clickable = True
 
-                Me.m_frm.GridDocumentos.SetColumnCellType(2, WinDataGrid.CellTypes.CellStaticImage)
-                Me.m_frm.GridDocumentos.SetColumnCellType(3, WinDataGrid.CellTypes.CellStaticImage)
+                Me.m_frm.GridDocumentos.SetColumnCellType(2, WinDataGrid.CellTypes.[Static])
+                Me.m_frm.GridDocumentos.SetColumnCellType(3, WinDataGrid.CellTypes.[Static])
 
-                Me.m_frm.GridDocumentos.SetColumnCellType(4, WinDataGrid.CellTypes.CellDateTime)
-                Me.m_frm.GridDocumentos.SetColumnCellType(5, WinDataGrid.CellTypes.CellDateTime)
+                Me.m_frm.GridDocumentos.SetColumnCellType(4, WinDataGrid.CellTypes.MonthCalendar)
+                Me.m_frm.GridDocumentos.SetColumnCellType(5, WinDataGrid.CellTypes.MonthCalendar)
                 Me.m_frm.GridDocumentos.EndUpdate(True)
 
                 ' Accepting here marks the loaded rows as unchanged, so undo and save only see the

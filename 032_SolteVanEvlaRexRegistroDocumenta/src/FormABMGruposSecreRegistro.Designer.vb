@@ -21,7 +21,7 @@ Partial Class FormABMGruposSecreRegistro
     Friend WithEvents radioShowCurrent As Gui.Forms.WinRadioButton
     Friend WithEvents radioShowDeleted As Gui.Forms.WinRadioButton
     Friend WithEvents btExpand As Gui.Forms.WinImageButton
-    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.PanelRedondo
     Friend WithEvents btCancel As Gui.Forms.WinButton
     Friend WithEvents btRestore As Gui.Forms.WinButton
     Friend WithEvents btDelete As Gui.Forms.WinButton
@@ -35,7 +35,7 @@ Partial Class FormABMGruposSecreRegistro
         Me.radioShowCurrent = New Gui.Forms.WinRadioButton
         Me.radioShowDeleted = New Gui.Forms.WinRadioButton
         Me.btExpand = New Gui.Forms.WinImageButton
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo
         Me.btCancel = New Gui.Forms.WinButton
         Me.btAceptar = New Gui.Forms.WinButton
         Me.btRestore = New Gui.Forms.WinButton

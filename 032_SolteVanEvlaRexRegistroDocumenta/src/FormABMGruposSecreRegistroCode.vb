@@ -345,7 +345,7 @@ Public Class FormABMGruposSecreRegistroCode
 
                 'Preparamos la malla
                 'Columna 1 : Identificador secuencial de la fila no editable
-                .SetColumnCellType(0, WinDataGrid.CellTypes.Numerical)
+                .SetColumnCellType(0, WinDataGrid.CellTypes.TextBox)
                 .Binder.InternalColumns(0).StyleInfo.Clickable = False
 
                 'Columna 2 : Identificador interno del grupo no visible(ID)
@@ -371,8 +371,8 @@ Public Class FormABMGruposSecreRegistroCode
                 'Columna 6 : Nombre Gallego
                 .SetColumnCellType(4, WinDataGrid.CellTypes.CheckBox)
 
-                .SetColumnCellType(5, WinDataGrid.CellTypes.Date)
-                .SetColumnCellType(6, WinDataGrid.CellTypes.Date)
+                .SetColumnCellType(5, WinDataGrid.CellTypes.MonthCalendar)
+                .SetColumnCellType(6, WinDataGrid.CellTypes.MonthCalendar)
                 .EndUpdate(True)
                 ' Rows added while building the presentation table are in the Added state;
                 ' accepting here makes them Unchanged, so only the user's edits are pending when

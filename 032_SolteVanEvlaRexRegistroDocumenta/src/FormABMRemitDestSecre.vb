@@ -25,7 +25,7 @@ Partial Public Class FormABMRemitDestSecre
 
             'Add any initialization after the InitializeComponent() call
             Me.m_ofrmFormCode = New FormABMRemitDestSecreCode(Me)
-            SetResourceKeys()
+            IResourceKeys_SetResourceKeys()
 
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
@@ -180,4 +180,29 @@ Partial Public Class FormABMRemitDestSecre
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub
+
+    ''' <summary>Soft-deletes the selected rows (BorrarFila); the grid's filter then moves them to the withdrawn view.</summary>
+    Private Sub btDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Try
+            m_ofrmFormCode.DeleteRestoreRow(AddressOf m_ofrmFormCode.BorrarFila)
+        Catch objLogSaveEx As Generic.Log.LogSavedException
+            Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, objLogSaveEx.Message)
+        Catch objEx As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(objEx)
+            Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    ''' <summary>Restores the selected withdrawn rows (RestaurarFila).</summary>
+    Private Sub btRestore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Try
+            m_ofrmFormCode.DeleteRestoreRow(AddressOf m_ofrmFormCode.RestaurarFila)
+        Catch objLogSaveEx As Generic.Log.LogSavedException
+            Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, objLogSaveEx.Message)
+        Catch objEx As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(objEx)
+            Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
 End Class

@@ -268,10 +268,10 @@ Public Class FormABMRemitDestSecreCode
 #Region "Codigo de salvar datos"
 
     Private Sub SalvarDatosRemitDest()
-        Dim objSecreRegistro As ComponentesDeServidor.SecreRegistro = Nothing
+        Dim objSecreRegistro As ComponentesDeServidor.RegistroDocumental.SecreRegistro = Nothing
 
         Try
-            objSecreRegistro = New ComponentesDeServidor.SecreRegistro
+            objSecreRegistro = New ComponentesDeServidor.RegistroDocumental.SecreRegistro
             ' The whole presentation table is sent with its row states; changes are accepted only
             ' after the call returns, so on failure they stay pending and can still be saved again
             ' or undone.
@@ -324,20 +324,20 @@ Public Class FormABMRemitDestSecreCode
                 .SetColWidth(5, 6, 100)
                 .DataSource = New DataView(m_dSetDatos.Tables.Item(TABLA_PRESENTACION))
 
-                .SetColumnCellType(CamposRemitDest.Id, CellTypes.ReadOnly)
+                .SetColumnCellType(CamposRemitDest.Id, CellTypes.[Static])
                 .Binder.InternalColumns(CamposRemitDest.Id).StyleInfo.Clickable = False
 
                 ' Hides grid column 1, which shows the Id column.
                 .SetColHidden(CamposRemitDest.Id + 1, CamposRemitDest.Id + 1, True)
 
-                .SetColumnCellType(1, CellTypes.SinglelineEdit)
+                .SetColumnCellType(1, CellTypes.TextBox)
                 .Binder.InternalColumns(1).StyleInfo.Clickable = True
 
-                .SetColumnCellType(2, CellTypes.SinglelineEdit)
-                .SetColumnCellType(3, CellTypes.SinglelineEdit)
+                .SetColumnCellType(2, CellTypes.TextBox)
+                .SetColumnCellType(3, CellTypes.TextBox)
 
-                .SetColumnCellType(4, CellTypes.DateTimeEdit)
-                .SetColumnCellType(5, CellTypes.DateTimeEdit)
+                .SetColumnCellType(4, CellTypes.MonthCalendar)
+                .SetColumnCellType(5, CellTypes.MonthCalendar)
 
                 .EndUpdate(True)
             End With
@@ -490,7 +490,7 @@ Public Class FormABMRemitDestSecreCode
     Friend Sub CargarTablas()
         Try
             m_dSetDatos = New DataSet()
-            Dim frameSecreRegistro As ComponentesDeServidor.SecreRegistro = New ComponentesDeServidor.SecreRegistro
+            Dim frameSecreRegistro As ComponentesDeServidor.RegistroDocumental.SecreRegistro = New ComponentesDeServidor.RegistroDocumental.SecreRegistro
             m_dSetDatos.Tables.Add(frameSecreRegistro.DameTablaRemitentesDestinos)
             ' The presentation table finds the language tables by the names Recursos_Gallego and
             ' Recursos_Castellano, so the tables returned here must carry those names.

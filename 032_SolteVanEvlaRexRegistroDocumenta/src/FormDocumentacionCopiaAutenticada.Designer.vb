@@ -152,7 +152,7 @@ Partial Class FormDocumentacionCopiaAutenticada
         '
         Me.dtPickerFechaFinal.AllowChangeColor = False
         Me.dtPickerFechaFinal.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtPickerFechaFinal.CurrentEditionMode = Gui.EditionModes.View
+        Me.dtPickerFechaFinal.CurrentEditionMode = Gui.EditionModes.None
         Me.dtPickerFechaFinal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerFechaFinal.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFechaFinal.Location = New System.Drawing.Point(690, 380)
@@ -182,7 +182,7 @@ Partial Class FormDocumentacionCopiaAutenticada
         '
         Me.dtPickerFechaInicial.AllowChangeColor = False
         Me.dtPickerFechaInicial.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtPickerFechaInicial.CurrentEditionMode = Gui.EditionModes.View
+        Me.dtPickerFechaInicial.CurrentEditionMode = Gui.EditionModes.None
         Me.dtPickerFechaInicial.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerFechaInicial.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFechaInicial.Location = New System.Drawing.Point(525, 380)
@@ -211,7 +211,7 @@ Partial Class FormDocumentacionCopiaAutenticada
         'textBoxExpediente
         '
         Me.textBoxExpediente.AllowChangeColor = False
-        Me.textBoxExpediente.CurrentEditionMode = Gui.EditionModes.View
+        Me.textBoxExpediente.CurrentEditionMode = Gui.EditionModes.None
         Me.textBoxExpediente.DecimalNumber = CType(0, Double)
         Me.textBoxExpediente.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textBoxExpediente.Location = New System.Drawing.Point(283, 380)
@@ -260,7 +260,7 @@ Partial Class FormDocumentacionCopiaAutenticada
         'textboxCol
         '
         Me.textboxCol.AllowChangeColor = False
-        Me.textboxCol.CurrentEditionMode = Gui.EditionModes.View
+        Me.textboxCol.CurrentEditionMode = Gui.EditionModes.None
         Me.textboxCol.DecimalNumber = CType(0, Double)
         Me.textboxCol.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textboxCol.Location = New System.Drawing.Point(406, 380)
@@ -299,7 +299,7 @@ Partial Class FormDocumentacionCopiaAutenticada
         '
         Me.cboUsuarios.AllowChangeColor = False
         Me.cboUsuarios.AutoComplete = False
-        Me.cboUsuarios.CurrentEditionMode = Gui.EditionModes.View
+        Me.cboUsuarios.CurrentEditionMode = Gui.EditionModes.None
         Me.cboUsuarios.DisplayMember = Nothing
         Me.cboUsuarios.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboUsuarios.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -315,7 +315,7 @@ Partial Class FormDocumentacionCopiaAutenticada
         '
         Me.cboUsuariosProcesados.AllowChangeColor = False
         Me.cboUsuariosProcesados.AutoComplete = False
-        Me.cboUsuariosProcesados.CurrentEditionMode = Gui.EditionModes.View
+        Me.cboUsuariosProcesados.CurrentEditionMode = Gui.EditionModes.None
         Me.cboUsuariosProcesados.DisplayMember = Nothing
         Me.cboUsuariosProcesados.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboUsuariosProcesados.Font = New System.Drawing.Font("Tahoma", 10.0!)

@@ -403,7 +403,7 @@ Public Class FormDocumentacionCopiaAutenticada
     Private Sub Cancelar(ByVal sender As Object, ByVal e As System.EventArgs) Handles buttonCancelar.Click
         Try
             Me.GridPendientes.EnableEdit = False
-            Me.GridPendientes.ChangeDisplayMode(Gui.DisplayModes.SelectionMode)
+            Me.GridPendientes.ChangeDisplayMode(Gui.DisplayModes.EditSelection)
             Me.m_oWCMVerificar.Enabled = False
             ' The panel holds only buttonCancelar, so this disables the Cancel button itself.
             Me.panelBotones.Enabled = False

@@ -119,7 +119,7 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 			' comprueba que el usuario es gestor
 			If Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.CopiaAutenticada) Then
 				m_frm.cboUsuarios.Enabled = True
-				Me.m_frm.cboUsuarios.ChangeDisplayMode(DisplayModes.Normal)
+				Me.m_frm.cboUsuarios.ChangeDisplayMode(DisplayModes.Edit)
 			Else
 				m_frm.cboUsuarios.Enabled = False
 			End If
@@ -129,7 +129,7 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 			Me.m_frm.cboUsuariosProcesados.ValueMember = dTableUsuarios.Columns.Item("id_entidad").ColumnName
 			Me.m_frm.cboUsuariosProcesados.SelectedValue = EstadoDeUsuario.IdEntidadUsuario
 			m_frm.cboUsuariosProcesados.Enabled = True
-			Me.m_frm.cboUsuariosProcesados.ChangeDisplayMode(DisplayModes.Normal)
+			Me.m_frm.cboUsuariosProcesados.ChangeDisplayMode(DisplayModes.Edit)
 
 		Catch erflex As LogSavedException
 			Throw erflex
@@ -349,7 +349,7 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 			Me.m_frm.m_oWCMProcesar.Enabled = False
 			Me.m_frm.m_oWCMEliminar.Enabled = False
 			Me.m_frm.panelBotones.Enabled = True
-			Me.m_frm.GridPendientes.ChangeDisplayMode(DisplayModes.Normal)
+			Me.m_frm.GridPendientes.ChangeDisplayMode(DisplayModes.Edit)
 		Catch erflex As LogSavedException
 			Throw erflex
 		Catch ex As Exception
@@ -538,20 +538,20 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 				Next
 				' marca una altura de 28 para todas las  filas
 				Me.m_frm.GridPendientes.SetRowHeight(1, .Binder.RecordCount, 28)
-				Me.m_frm.GridPendientes.ChangeDisplayMode(DisplayModes.Grid)
+				Me.m_frm.GridPendientes.ChangeDisplayMode(DisplayModes.Edit)
 				' borde del grid
 				.BorderStyle = BorderStyle.FixedSingle
 				.Refresh()
 				'Cambia el tamaño de la cabecera del grid
 				.SetRowHeight(0, 0, 35)
 				' tipos de celda de determinadas columnas
-				Me.m_frm.GridPendientes.SetColumnCellType(CInt(columnas.Cod_Col), Forms.WinDataGrid.CellTypes.TextBoxEditable)
-				Me.m_frm.GridPendientes.SetColumnCellType(CInt(columnas.Expediente_Codigo), Forms.WinDataGrid.CellTypes.TextBoxEditable)
-				Me.m_frm.GridPendientes.SetColumnCellType(CInt(columnas.Id_Tipo), Forms.WinDataGrid.CellTypes.TextBoxEditable)
+				Me.m_frm.GridPendientes.SetColumnCellType(CInt(columnas.Cod_Col), Forms.WinDataGrid.CellTypes.TextBox)
+				Me.m_frm.GridPendientes.SetColumnCellType(CInt(columnas.Expediente_Codigo), Forms.WinDataGrid.CellTypes.TextBox)
+				Me.m_frm.GridPendientes.SetColumnCellType(CInt(columnas.Id_Tipo), Forms.WinDataGrid.CellTypes.TextBox)
 				'Tramitación
-				Me.m_frm.GridPendientes.SetColumnCellType(CInt(columnas.Id_Tipo_Tramitacion), Forms.WinDataGrid.CellTypes.CopiaAutenticadaTipoTramitacion)
+				Me.m_frm.GridPendientes.SetColumnCellType(CInt(columnas.Id_Tipo_Tramitacion), Forms.WinDataGrid.CellTypes.ComboBox)
 				Me.m_frm.GridPendientes.SetColumnCellType(CInt(columnas.Id_Estatus), Forms.WinDataGrid.CellTypes.TextBox)
-				Me.m_frm.GridPendientes.SetColumnCellType(CInt(columnas.Motivo_Modificaciones), Forms.WinDataGrid.CellTypes.TextBoxEditable)
+				Me.m_frm.GridPendientes.SetColumnCellType(CInt(columnas.Motivo_Modificaciones), Forms.WinDataGrid.CellTypes.TextBox)
 				' anchura de las columnas en píxels
 				.SetColWidth(1, 21, New Integer() {40, 0, 0, 0, 60, 0, 60, 60, 70, 90, 90, 90, 90, 310, 0, 0, 0, 0, 0, 20, 20})
 				'fijar formato de las columnas de fecha
@@ -599,7 +599,7 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 				.EnableAddNew = False
 				.EnableRemove = False
 				.Bind(Me.m_dsetDatosProcesados.Tables(0))
-				Me.m_frm.GridProcesados.ChangeDisplayMode(DisplayModes.Grid)
+				Me.m_frm.GridProcesados.ChangeDisplayMode(DisplayModes.Edit)
 				' borde del grid
 				.BorderStyle = BorderStyle.FixedSingle
 				.Refresh()
@@ -612,7 +612,7 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 				Next
 				.SetRowHeight(1, .Binder.RecordCount - 1, 25)
 				' tramitación
-				Me.m_frm.GridProcesados.SetColumnCellType(CInt(columnas.Id_Tipo_Tramitacion), Forms.WinDataGrid.CellTypes.CopiaAutenticadaTipoTramitacion)
+				Me.m_frm.GridProcesados.SetColumnCellType(CInt(columnas.Id_Tipo_Tramitacion), Forms.WinDataGrid.CellTypes.ComboBox)
 				' anchura de las columnas en píxels
 				.SetColWidth(1, 21, New Integer() {40, 0, 0, 0, 60, 40, 60, 60, 70, 90, 90, 90, 90, 310, 0, 0, 0, 0, 0, 20, 20})
 				'fijar formato de las columnas de fecha
@@ -633,7 +633,7 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 				.SetColHidden(15, 18, True)
 				.SetColHidden(19, 19, True)
 				' forzar el modo grid 
-				Me.m_frm.GridProcesados.ChangeDisplayMode(DisplayModes.Grid)
+				Me.m_frm.GridProcesados.ChangeDisplayMode(DisplayModes.Edit)
 				Me.m_frm.GridProcesados.ChangeLanguage(ResourcesPool.Manager)
 				.Binder.InternalColumns(CInt(columnas.Fecha_Procesado)).HeaderText = "Procesado"
 				.Binder.InternalColumns(CInt(columnas.Id_Copia)).HeaderText = "Id"

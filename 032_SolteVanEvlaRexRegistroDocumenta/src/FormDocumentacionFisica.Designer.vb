@@ -140,7 +140,7 @@ Partial Class FormDocumentacionFisica
         'txtObservaciones
         '
         Me.txtObservaciones.AllowChangeColor = False
-        Me.txtObservaciones.CurrentEditionMode = Gui.EditionModes.JustWritable
+        Me.txtObservaciones.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.txtObservaciones.DecimalNumber = 0
         Me.txtObservaciones.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.txtObservaciones.Location = New System.Drawing.Point(376, 58)
@@ -173,7 +173,7 @@ Partial Class FormDocumentacionFisica
         '
         Me.cmbDelegacion.AllowChangeColor = False
         Me.cmbDelegacion.AutoComplete = False
-        Me.cmbDelegacion.CurrentEditionMode = Gui.EditionModes.Disabled
+        Me.cmbDelegacion.CurrentEditionMode = Gui.EditionModes.None
         Me.cmbDelegacion.DisplayMember = Nothing
         Me.cmbDelegacion.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cmbDelegacion.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -221,7 +221,7 @@ Partial Class FormDocumentacionFisica
         '
         Me.dtpFechaEntrada.AllowChangeColor = False
         Me.dtpFechaEntrada.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.dtpFechaEntrada.CurrentEditionMode = Gui.EditionModes.Disabled
+        Me.dtpFechaEntrada.CurrentEditionMode = Gui.EditionModes.None
         Me.dtpFechaEntrada.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtpFechaEntrada.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtpFechaEntrada.Location = New System.Drawing.Point(376, 23)

@@ -46,7 +46,7 @@ Partial Class FormEstructuraDocumentalFasesTemporales
         '
         Me.comboFases.AllowChangeColor = False
         Me.comboFases.AutoComplete = False
-        Me.comboFases.CurrentEditionMode = Gui.EditionModes.Add
+        Me.comboFases.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboFases.DisplayMember = Nothing
         Me.comboFases.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboFases.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -79,7 +79,7 @@ Partial Class FormEstructuraDocumentalFasesTemporales
         'TextBoxDescripcion
         '
         Me.TextBoxDescripcion.AllowChangeColor = False
-        Me.TextBoxDescripcion.CurrentEditionMode = Gui.EditionModes.Add
+        Me.TextBoxDescripcion.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxDescripcion.DecimalNumber = 0
         Me.TextBoxDescripcion.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxDescripcion.Location = New System.Drawing.Point(167, 120)
@@ -132,7 +132,7 @@ Partial Class FormEstructuraDocumentalFasesTemporales
         'TextBoxOrdinal
         '
         Me.TextBoxOrdinal.AllowChangeColor = False
-        Me.TextBoxOrdinal.CurrentEditionMode = Gui.EditionModes.Add
+        Me.TextBoxOrdinal.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.TextBoxOrdinal.DecimalNumber = 0
         Me.TextBoxOrdinal.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.TextBoxOrdinal.Location = New System.Drawing.Point(167, 150)

@@ -79,7 +79,7 @@ Public Class FormEstructuraDocumentalFasesTemporalesCode
             Refrescar()
 
             ' Ponemos el campo Descripcion en el comboFases
-            m_oForm.TextBoxDescripcion.ChangeDisplayMode(Gui.DisplayModes.AllwaysEnabled)
+            m_oForm.TextBoxDescripcion.ChangeDisplayMode(Gui.DisplayModes.Edit)
             ' Se fija el nombre de Fase para el nombre de las fases temporales
             m_oForm.TextBoxDescripcion.Text = NOMBRE_FASES_TEMPORALES
 
@@ -139,7 +139,7 @@ Public Class FormEstructuraDocumentalFasesTemporalesCode
             Next
 
             ' Ponemos el campo ordinal en modo de entrada de datos
-            m_oForm.TextBoxOrdinal.ChangeDisplayMode(DisplayModes.EnabledForConsult)
+            m_oForm.TextBoxOrdinal.ChangeDisplayMode(DisplayModes.Edit)
             m_oForm.TextBoxOrdinal.Focus()
 
             ' Desactivamos temporalmente el boton de borrar y el de nueva fase

@@ -153,7 +153,7 @@ Partial Class FormRegistro
         '
         Me.comboGrupoReg.AutoComplete = False
         Me.comboGrupoReg.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.comboGrupoReg.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.comboGrupoReg.CurrentEditionMode = Gui.EditionModes.None
         Me.comboGrupoReg.DisplayMember = Nothing
         Me.comboGrupoReg.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboGrupoReg.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -167,7 +167,7 @@ Partial Class FormRegistro
         'textNumeroReg
         '
         Me.textNumeroReg.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.textNumeroReg.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.textNumeroReg.CurrentEditionMode = Gui.EditionModes.None
         Me.textNumeroReg.DecimalNumber = 0
         Me.textNumeroReg.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textNumeroReg.Location = New System.Drawing.Point(608, 32)
@@ -229,7 +229,7 @@ Partial Class FormRegistro
         'dtPickerFechaEntrada
         '
         Me.dtPickerFechaEntrada.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.dtPickerFechaEntrada.CurrentEditionMode = Gui.EditionModes.Standard
+        Me.dtPickerFechaEntrada.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.dtPickerFechaEntrada.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtPickerFechaEntrada.Format = System.Windows.Forms.DateTimePickerFormat.[Short]
         Me.dtPickerFechaEntrada.Location = New System.Drawing.Point(80, 56)
@@ -240,7 +240,7 @@ Partial Class FormRegistro
         'nupdownRevision
         '
         Me.nupdownRevision.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.nupdownRevision.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.nupdownRevision.CurrentEditionMode = Gui.EditionModes.None
         Me.nupdownRevision.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.nupdownRevision.Location = New System.Drawing.Point(80, 88)
         Me.nupdownRevision.Maximum = New Decimal(New Integer() {1000, 0, 0, 0})
@@ -253,7 +253,7 @@ Partial Class FormRegistro
         '
         Me.comboDeptReg.AutoComplete = False
         Me.comboDeptReg.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.comboDeptReg.CurrentEditionMode = Gui.EditionModes.Standard
+        Me.comboDeptReg.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboDeptReg.DisplayMember = Nothing
         Me.comboDeptReg.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboDeptReg.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -284,7 +284,7 @@ Partial Class FormRegistro
         '
         Me.comboCalseDocReg.AutoComplete = False
         Me.comboCalseDocReg.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.comboCalseDocReg.CurrentEditionMode = Gui.EditionModes.Standard
+        Me.comboCalseDocReg.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboCalseDocReg.DisplayMember = Nothing
         Me.comboCalseDocReg.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboCalseDocReg.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -314,7 +314,7 @@ Partial Class FormRegistro
         'textNumero
         '
         Me.textNumero.BackColor = System.Drawing.Color.FromArgb(CType(CType(252, Byte), Integer), CType(CType(221, Byte), Integer), CType(CType(180, Byte), Integer))
-        Me.textNumero.CurrentEditionMode = Gui.EditionModes.ReadOnly
+        Me.textNumero.CurrentEditionMode = Gui.EditionModes.None
         Me.textNumero.DecimalNumber = 0
         Me.textNumero.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textNumero.Location = New System.Drawing.Point(80, 24)
@@ -401,7 +401,7 @@ Partial Class FormRegistro
         'textProcDest
         '
         Me.textProcDest.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textProcDest.CurrentEditionMode = Gui.EditionModes.Standard
+        Me.textProcDest.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textProcDest.DecimalNumber = 0
         Me.textProcDest.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textProcDest.Location = New System.Drawing.Point(136, 24)
@@ -417,7 +417,7 @@ Partial Class FormRegistro
         '
         Me.comboEmpleado.AutoComplete = False
         Me.comboEmpleado.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.comboEmpleado.CurrentEditionMode = Gui.EditionModes.Standard
+        Me.comboEmpleado.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboEmpleado.DisplayMember = Nothing
         Me.comboEmpleado.DropDownStyle = System.Windows.Forms.ComboBoxStyle.Simple
         Me.comboEmpleado.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -432,7 +432,7 @@ Partial Class FormRegistro
         '
         Me.comboDestinatario.AutoComplete = False
         Me.comboDestinatario.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.comboDestinatario.CurrentEditionMode = Gui.EditionModes.Standard
+        Me.comboDestinatario.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboDestinatario.DisplayMember = Nothing
         Me.comboDestinatario.DropDownStyle = System.Windows.Forms.ComboBoxStyle.Simple
         Me.comboDestinatario.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -447,7 +447,7 @@ Partial Class FormRegistro
         '
         Me.comboDestInt.AutoComplete = False
         Me.comboDestInt.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.comboDestInt.CurrentEditionMode = Gui.EditionModes.Standard
+        Me.comboDestInt.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.comboDestInt.DisplayMember = Nothing
         Me.comboDestInt.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboDestInt.Font = New System.Drawing.Font("Tahoma", 10.0!)
@@ -477,7 +477,7 @@ Partial Class FormRegistro
         'textExtracto
         '
         Me.textExtracto.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
-        Me.textExtracto.CurrentEditionMode = Gui.EditionModes.Standard
+        Me.textExtracto.CurrentEditionMode = Gui.EditionModes.NotMandatory
         Me.textExtracto.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.textExtracto.Location = New System.Drawing.Point(136, 184)
         Me.textExtracto.Name = "textExtracto"

@@ -104,16 +104,16 @@ Public Class FormRegistroCode
                 CargarDataSetRegistroEnControles()
 
                 m_frmMeFormRegistro.SuspendLayout()
-                m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.ViewMode)
+                m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.View)
                 m_frmMeFormRegistro.WinRoundPanel1.Enabled = False
             Else
-                m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.EditMode)
+                m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 m_frmMeFormRegistro.WinRoundPanel1.Enabled = True
 
                 ' The number fields stay read-only in edit mode because the id comes from the
                 ' server on save.
-                m_frmMeFormRegistro.textNumero.ChangeDisplayMode(Gui.DisplayModes.ViewMode)
-                m_frmMeFormRegistro.textNumeroReg.ChangeDisplayMode(Gui.DisplayModes.ViewMode)
+                m_frmMeFormRegistro.textNumero.ChangeDisplayMode(Gui.DisplayModes.View)
+                m_frmMeFormRegistro.textNumeroReg.ChangeDisplayMode(Gui.DisplayModes.View)
             End If
 
         Catch oExc As LogSavedException
@@ -137,13 +137,13 @@ Public Class FormRegistroCode
             ' Only a stored entry can be edited. A new entry is already in edit mode.
             If m_frmMeFormRegistro.IdNumeroRegistro <> -1 Then
                 m_frmMeFormRegistro.SuspendLayout()
-                m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.EditMode)
+                m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 ' textExtracto has its display mode set on its own each time the form's mode
                 ' changes here.
-                m_frmMeFormRegistro.textExtracto.ChangeDisplayMode(Gui.DisplayModes.EditMode)
+                m_frmMeFormRegistro.textExtracto.ChangeDisplayMode(Gui.DisplayModes.Edit)
 
-                m_frmMeFormRegistro.textNumero.ChangeDisplayMode(Gui.DisplayModes.ViewMode)
-                m_frmMeFormRegistro.textNumeroReg.ChangeDisplayMode(Gui.DisplayModes.ViewMode)
+                m_frmMeFormRegistro.textNumero.ChangeDisplayMode(Gui.DisplayModes.View)
+                m_frmMeFormRegistro.textNumeroReg.ChangeDisplayMode(Gui.DisplayModes.View)
 
                 m_frmMeFormRegistro.ResumeLayout()
                 m_frmMeFormRegistro.WinRoundPanel1.Enabled = True
@@ -279,8 +279,8 @@ Public Class FormRegistroCode
             ' LimpiarVariables then drops the loaded DataSet.
             LimpiarControles()
             LimpiarVariables()
-            m_frmMeFormRegistro.textNumero.ChangeDisplayMode(Gui.DisplayModes.ViewMode)
-            m_frmMeFormRegistro.textNumeroReg.ChangeDisplayMode(Gui.DisplayModes.ViewMode)
+            m_frmMeFormRegistro.textNumero.ChangeDisplayMode(Gui.DisplayModes.View)
+            m_frmMeFormRegistro.textNumeroReg.ChangeDisplayMode(Gui.DisplayModes.View)
         Catch oExc As LogSavedException
             Throw oExc
         Catch ex As Exception
@@ -301,8 +301,8 @@ Public Class FormRegistroCode
                     GuardarCambios()
 
                     m_frmMeFormRegistro.SuspendLayout()
-                    m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.ViewMode)
-                    m_frmMeFormRegistro.textExtracto.ChangeDisplayMode(Gui.DisplayModes.ViewMode)
+                    m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormRegistro.textExtracto.ChangeDisplayMode(Gui.DisplayModes.View)
                     m_frmMeFormRegistro.ResumeLayout()
                     m_frmMeFormRegistro.WinRoundPanel1.Enabled = False
                 End If
@@ -315,8 +315,8 @@ Public Class FormRegistroCode
                     GuardarNuevoRegistro()
 
                     m_frmMeFormRegistro.SuspendLayout()
-                    m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.ViewMode)
-                    m_frmMeFormRegistro.textExtracto.ChangeDisplayMode(Gui.DisplayModes.ViewMode)
+                    m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.View)
+                    m_frmMeFormRegistro.textExtracto.ChangeDisplayMode(Gui.DisplayModes.View)
                     m_frmMeFormRegistro.ResumeLayout()
                     m_frmMeFormRegistro.WinRoundPanel1.Enabled = False
                 End If
@@ -385,8 +385,8 @@ Public Class FormRegistroCode
                 CargarDataSetRegistroEnControles()
 
                 m_frmMeFormRegistro.SuspendLayout()
-                m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.ViewMode)
-                m_frmMeFormRegistro.textExtracto.ChangeDisplayMode(Gui.DisplayModes.ViewMode)
+                m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.View)
+                m_frmMeFormRegistro.textExtracto.ChangeDisplayMode(Gui.DisplayModes.View)
                 m_frmMeFormRegistro.ResumeLayout()
                 m_frmMeFormRegistro.WinRoundPanel1.Enabled = False
             Else
@@ -823,7 +823,7 @@ Public Class FormRegistroCode
             m_frmMeFormRegistro.comboDestInt.SelectedValue = 0
 
             m_frmMeFormRegistro.SuspendLayout()
-            m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.EditMode)
+            m_frmMeFormRegistro.ChangeDisplayMode(Gui.DisplayModes.Edit)
             m_frmMeFormRegistro.ResumeLayout()
             m_frmMeFormRegistro.WinRoundPanel1.Enabled = True
         Catch oExc As LogSavedException

@@ -667,7 +667,7 @@ Public Module ConsultasRegistro
     ''' The group id comes from the caller. Names per language are inserted separately through
     ''' dbCmdInsertGrupoIdioma.
     ''' </summary>
-    Public Function dbCmdInsertGrupo(ByVal iIdGrupo As Integer, ByVal sDescripcion As String, ByVal sentradasalida As String, ByVal FechaInicial As DateTime, ByVal FechaFinal As DateTime, ByVal susuario As String) As IDbCommand
+    Public Function dbCmdInsertGrupo(ByVal iIdGrupo As Integer, ByVal sDescripcion As String, ByVal sentradasalida As String, ByVal FechaInicial As Object, ByVal FechaFinal As Object, ByVal susuario As String) As IDbCommand
 
         Dim sql As StringBuilder
         Dim dbCmd As IDbCommand = Nothing
@@ -798,7 +798,7 @@ Public Module ConsultasRegistro
     ''' Overwrites every field of the group, both dates included. Callers must pass the current
     ''' fecha_inicial and fecha_final even when only the description changes.
     ''' </summary>
-    Public Function dbCmdUpdateGrupo(ByVal iIdGrupo As Integer, ByVal sDescripcion As String, ByVal sEntradaSalida As String, ByVal FechaInicial As DateTime, ByVal FechaFinal As DateTime, ByVal sUsuario As String) As IDbCommand
+    Public Function dbCmdUpdateGrupo(ByVal iIdGrupo As Integer, ByVal sDescripcion As String, ByVal sEntradaSalida As String, ByVal FechaInicial As Object, ByVal FechaFinal As Object, ByVal sUsuario As String) As IDbCommand
 
         Dim sql As StringBuilder
         Dim dbCmd As IDbCommand = Nothing
@@ -980,7 +980,7 @@ Public Module ConsultasRegistro
     ''' Same rules as dbCmdInsertGrupo: the id comes from the caller, and fecha_final always
     ''' receives the value of FechaFinal.
     ''' </summary>
-    Public Function dbCmdInsertRemitentesDestinatarios(ByVal iId As Integer, ByVal sDescripcion As String, ByVal FechaInicial As DateTime, ByVal FechaFinal As DateTime, ByVal susuario As String) As IDbCommand
+    Public Function dbCmdInsertRemitentesDestinatarios(ByVal iId As Integer, ByVal sDescripcion As String, ByVal FechaInicial As Object, ByVal FechaFinal As Object, ByVal susuario As String) As IDbCommand
 
         Dim sql As StringBuilder
         Dim dbCmd As IDbCommand = Nothing
@@ -1105,7 +1105,7 @@ Public Module ConsultasRegistro
     ''' <summary>
     ''' All fields are rewritten, so dates that do not change must be passed back as they are.
     ''' </summary>
-    Public Function dbCmdUpdateRemitentesDestinatarios(ByVal iId As Integer, ByVal sDescripcion As String, ByVal FechaInicial As DateTime, ByVal FechaFinal As DateTime, ByVal sUsuario As String) As IDbCommand
+    Public Function dbCmdUpdateRemitentesDestinatarios(ByVal iId As Integer, ByVal sDescripcion As String, ByVal FechaInicial As Object, ByVal FechaFinal As Object, ByVal sUsuario As String) As IDbCommand
 
         Dim sql As StringBuilder
         Dim dbCmd As IDbCommand = Nothing
@@ -1282,7 +1282,7 @@ Public Module ConsultasRegistro
     ''' <summary>
     ''' The id comes from the caller, and fecha_final always receives the value of FechaFinal.
     ''' </summary>
-    Public Function dbCmdInsertSecreDocumento(ByVal iId As Integer, ByVal sDescripcion As String, ByVal FechaInicial As DateTime, ByVal FechaFinal As DateTime, ByVal susuario As String) As IDbCommand
+    Public Function dbCmdInsertSecreDocumento(ByVal iId As Integer, ByVal sDescripcion As String, ByVal FechaInicial As Object, ByVal FechaFinal As Object, ByVal susuario As String) As IDbCommand
 
         Dim sql As StringBuilder
         Dim dbCmd As IDbCommand = Nothing
@@ -1407,7 +1407,7 @@ Public Module ConsultasRegistro
     ''' <summary>
     ''' All fields are rewritten, so dates that do not change must be passed back as they are.
     ''' </summary>
-    Public Function dbCmdUpdateSecreDocumento(ByVal iId As Integer, ByVal sDescripcion As String, ByVal FechaInicial As DateTime, ByVal FechaFinal As DateTime, ByVal sUsuario As String) As IDbCommand
+    Public Function dbCmdUpdateSecreDocumento(ByVal iId As Integer, ByVal sDescripcion As String, ByVal FechaInicial As Object, ByVal FechaFinal As Object, ByVal sUsuario As String) As IDbCommand
 
         Dim sql As StringBuilder
         Dim dbCmd As IDbCommand = Nothing
@@ -1585,7 +1585,7 @@ Public Module ConsultasRegistro
     ''' <summary>
     ''' The id comes from the caller, and fecha_final always receives the value of FechaFinal.
     ''' </summary>
-    Public Function dbCmdInsertSecreDepartamento(ByVal iId As Integer, ByVal sDescripcion As String, ByVal FechaInicial As DateTime, ByVal FechaFinal As DateTime, ByVal susuario As String) As IDbCommand
+    Public Function dbCmdInsertSecreDepartamento(ByVal iId As Integer, ByVal sDescripcion As String, ByVal FechaInicial As Object, ByVal FechaFinal As Object, ByVal susuario As String) As IDbCommand
 
         Dim sql As StringBuilder
         Dim dbCmd As IDbCommand = Nothing
@@ -1710,7 +1710,7 @@ Public Module ConsultasRegistro
     ''' <summary>
     ''' All fields are rewritten, so dates that do not change must be passed back as they are.
     ''' </summary>
-    Public Function dbCmdUpdateSecreDepartamento(ByVal iId As Integer, ByVal sDescripcion As String, ByVal FechaInicial As DateTime, ByVal FechaFinal As DateTime, ByVal sUsuario As String) As IDbCommand
+    Public Function dbCmdUpdateSecreDepartamento(ByVal iId As Integer, ByVal sDescripcion As String, ByVal FechaInicial As Object, ByVal FechaFinal As Object, ByVal sUsuario As String) As IDbCommand
 
         Dim sql As StringBuilder
         Dim dbCmd As IDbCommand = Nothing

@@ -38,6 +38,17 @@ Public Class SecreRegistro
     Private Const TABLA_GRUPOS As String = "TIPOS_SECRE_Registro_Grupos"
     Private Const TABLA_GRUPOS_IDIOMAS As String = "Tipos_SECRE_Registro_Grupos_Idiomas"
     Private Const TABLA_GRUPOS_ENTRADASALIDA As String = "TIPOS_SECRE_Registro_Grupos_ES"
+    Private Const TABLA_DOCUMENTOS As String = "TIPOS_SECRE_Documentos"
+    Private Const TABLA_REMITENTES_DESTINOS As String = "TIPOS_SECRE_Remitentes_Destinos"
+    Private Const TABLA_DEPARTAMENTOS As String = "TIPOS_SECRE_Empleados_Departamentos"
+
+    ''' <summary>Columns of the type screens' tables (the first column is the id).</summary>
+    Private Const CAMPO_DESCRIPCION_TIPO As String = "Descripcion"
+    Private Const CAMPO_ENTRADA_SALIDA As String = "Entrada_Salida"
+    Private Const CAMPO_NOMBRE_CASTELLANO As String = "Nombre_Castellano"
+    Private Const CAMPO_NOMBRE_GALLEGO As String = "Nombre_Gallego"
+    Private Const CAMPO_FECHA_INICIAL As String = "Fecha_Inicial"
+    Private Const CAMPO_FECHA_FINAL As String = "Fecha_Final"
 
     Private Const CAMPO_DELEGACION As String = "Id_Delegacion"
     Private Const CAMPO_FECHA As String = "Fecha"
@@ -611,5 +622,254 @@ Public Class SecreRegistro
             Throw New Generic.Log.LogSavedException
         End Try
     End Function
+
+#Region "Tablas de tipos del registro (pantallas de administración)"
+
+    ''' <summary>
+    ''' Register groups, withdrawn ones included, keyed on Id_Registro_Grupo (the screen finds rows by key).
+    ''' </summary>
+    Public Function DameTablaGrupos() As DataTable
+        Return DameTablaAdministracion(ConsultasRegistro.dbCmdSelectAdministracion_Tipos_SECRE_Registro_Grupos(), TABLA_GRUPOS)
+    End Function
+
+    ''' <summary>
+    ''' The groups' names in language iIdioma, in a table named Recursos_Castellano (1) or Recursos_Gallego (2).
+    ''' </summary>
+    Public Function DameTablaGruposIdiomas(ByVal iIdioma As Integer) As DataTable
+        Return DameTablaIdiomas(ConsultasRegistro.dbCmdSelectTipos_Secre_Registro_Grupos_Idiomas(iIdioma), iIdioma)
+    End Function
+
+    Public Function DameTablaRemitentesDestinos() As DataTable
+        Return DameTablaAdministracion(ConsultasRegistro.dbCmdSelectAdministracion_tipos_secre_remitentes_destinos(), TABLA_REMITENTES_DESTINOS)
+    End Function
+
+    Public Function DameTablaRemitentesDestinosIdiomas(ByVal iIdioma As Integer) As DataTable
+        Return DameTablaIdiomas(ConsultasRegistro.dbCmdSelecttipos_secre_remitentes_destinos_Idiomas(iIdioma), iIdioma)
+    End Function
+
+    Public Function DameTablaDocumentos() As DataTable
+        Return DameTablaAdministracion(ConsultasRegistro.dbCmdSelectAdministracion_tipos_secre_documentos(), TABLA_DOCUMENTOS)
+    End Function
+
+    Public Function DameTablaDocumentosIdiomas(ByVal iIdioma As Integer) As DataTable
+        Return DameTablaIdiomas(ConsultasRegistro.dbCmdSelecttipos_secre_documentos_Idiomas(iIdioma), iIdioma)
+    End Function
+
+    Public Function DameTabladepartamentos() As DataTable
+        Return DameTablaAdministracion(ConsultasRegistro.dbCmdSelectAdministracion_tipos_secre_empleados_departamentos(), TABLA_DEPARTAMENTOS)
+    End Function
+
+    Public Function DameTabladepartamentosIdiomas(ByVal iIdioma As Integer) As DataTable
+        Return DameTablaIdiomas(ConsultasRegistro.dbCmdSelecttipos_secre_empleados_departamentos_Idiomas(iIdioma), iIdioma)
+    End Function
+
+    ''' <summary>
+    ''' Saves the groups' screen table (Id, Descripcion, Entrada_Salida, the two names, Fecha_Inicial, Fecha_Final):
+    ''' added rows are inserted with their names, changed rows updated, deleted rows removed with their names.
+    ''' </summary>
+    Public Sub SalvarTiposGrupos(ByVal dTable As DataTable, ByVal sUsuario As String)
+        Dim dRow As DataRow
+        Try
+            For Each dRow In dTable.Rows
+                Select Case dRow.RowState
+                    Case DataRowState.Added
+                        Ejecutar(ConsultasRegistro.dbCmdInsertGrupo(dRow(0), dRow(CAMPO_DESCRIPCION_TIPO), dRow(CAMPO_ENTRADA_SALIDA), dRow(CAMPO_FECHA_INICIAL), dRow(CAMPO_FECHA_FINAL), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdInsertGrupoIdioma(dRow(0), Languages.Spanish, Nombre(dRow, CAMPO_NOMBRE_CASTELLANO), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdInsertGrupoIdioma(dRow(0), Languages.Gallician, Nombre(dRow, CAMPO_NOMBRE_GALLEGO), sUsuario))
+                    Case DataRowState.Modified
+                        Ejecutar(ConsultasRegistro.dbCmdUpdateGrupo(dRow(0), dRow(CAMPO_DESCRIPCION_TIPO), dRow(CAMPO_ENTRADA_SALIDA), dRow(CAMPO_FECHA_INICIAL), dRow(CAMPO_FECHA_FINAL), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdUpdateGrupoIdioma(dRow(0), Languages.Spanish, Nombre(dRow, CAMPO_NOMBRE_CASTELLANO), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdUpdateGrupoIdioma(dRow(0), Languages.Gallician, Nombre(dRow, CAMPO_NOMBRE_GALLEGO), sUsuario))
+                    Case DataRowState.Deleted
+                        Ejecutar(ConsultasRegistro.dbCmdDeleteGrupoIdioma(dRow(0, DataRowVersion.Original), Languages.Spanish))
+                        Ejecutar(ConsultasRegistro.dbCmdDeleteGrupoIdioma(dRow(0, DataRowVersion.Original), Languages.Gallician))
+                        Ejecutar(ConsultasRegistro.dbCmdDeleteGrupo(dRow(0, DataRowVersion.Original)))
+                End Select
+            Next
+        Catch ex As Log.LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex)
+            Throw New Generic.Log.LogSavedException
+        End Try
+    End Sub
+
+    ''' <summary>Saves the senders and recipients' screen table as SalvarTiposGrupos does the groups'.</summary>
+    Public Sub SalvarTiposRemitentesDestinos(ByVal dTable As DataTable, ByVal sUsuario As String)
+        Dim dRow As DataRow
+        Try
+            For Each dRow In dTable.Rows
+                Select Case dRow.RowState
+                    Case DataRowState.Added
+                        Ejecutar(ConsultasRegistro.dbCmdInsertRemitentesDestinatarios(dRow(0), dRow(CAMPO_DESCRIPCION_TIPO), dRow(CAMPO_FECHA_INICIAL), dRow(CAMPO_FECHA_FINAL), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdInsertRemitentesDestinatariosIdioma(dRow(0), Languages.Spanish, Nombre(dRow, CAMPO_NOMBRE_CASTELLANO), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdInsertRemitentesDestinatariosIdioma(dRow(0), Languages.Gallician, Nombre(dRow, CAMPO_NOMBRE_GALLEGO), sUsuario))
+                    Case DataRowState.Modified
+                        Ejecutar(ConsultasRegistro.dbCmdUpdateRemitentesDestinatarios(dRow(0), dRow(CAMPO_DESCRIPCION_TIPO), dRow(CAMPO_FECHA_INICIAL), dRow(CAMPO_FECHA_FINAL), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdUpdateRemitentesDestinatariosIdioma(dRow(0), Languages.Spanish, Nombre(dRow, CAMPO_NOMBRE_CASTELLANO), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdUpdateRemitentesDestinatariosIdioma(dRow(0), Languages.Gallician, Nombre(dRow, CAMPO_NOMBRE_GALLEGO), sUsuario))
+                    Case DataRowState.Deleted
+                        Ejecutar(ConsultasRegistro.dbCmdDeleteRemitentesDestinatariosIdioma(dRow(0, DataRowVersion.Original), Languages.Spanish))
+                        Ejecutar(ConsultasRegistro.dbCmdDeleteRemitentesDestinatariosIdioma(dRow(0, DataRowVersion.Original), Languages.Gallician))
+                        Ejecutar(ConsultasRegistro.dbCmdDeleteRemitentesDestinatarios(dRow(0, DataRowVersion.Original)))
+                End Select
+            Next
+        Catch ex As Log.LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex)
+            Throw New Generic.Log.LogSavedException
+        End Try
+    End Sub
+
+    ''' <summary>Saves the document types' screen table as SalvarTiposGrupos does the groups'.</summary>
+    Public Sub SalvarTiposDocumentos(ByVal dTable As DataTable, ByVal sUsuario As String)
+        Dim dRow As DataRow
+        Try
+            For Each dRow In dTable.Rows
+                Select Case dRow.RowState
+                    Case DataRowState.Added
+                        Ejecutar(ConsultasRegistro.dbCmdInsertSecreDocumento(dRow(0), dRow(CAMPO_DESCRIPCION_TIPO), dRow(CAMPO_FECHA_INICIAL), dRow(CAMPO_FECHA_FINAL), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdInsertSecreDocumentoIdioma(dRow(0), Languages.Spanish, Nombre(dRow, CAMPO_NOMBRE_CASTELLANO), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdInsertSecreDocumentoIdioma(dRow(0), Languages.Gallician, Nombre(dRow, CAMPO_NOMBRE_GALLEGO), sUsuario))
+                    Case DataRowState.Modified
+                        Ejecutar(ConsultasRegistro.dbCmdUpdateSecreDocumento(dRow(0), dRow(CAMPO_DESCRIPCION_TIPO), dRow(CAMPO_FECHA_INICIAL), dRow(CAMPO_FECHA_FINAL), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdUpdateSecreDocumentoIdioma(dRow(0), Languages.Spanish, Nombre(dRow, CAMPO_NOMBRE_CASTELLANO), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdUpdateSecreDocumentoIdioma(dRow(0), Languages.Gallician, Nombre(dRow, CAMPO_NOMBRE_GALLEGO), sUsuario))
+                    Case DataRowState.Deleted
+                        Ejecutar(ConsultasRegistro.dbCmdDeleteSecreDocumentoIdioma(dRow(0, DataRowVersion.Original), Languages.Spanish))
+                        Ejecutar(ConsultasRegistro.dbCmdDeleteSecreDocumentoIdioma(dRow(0, DataRowVersion.Original), Languages.Gallician))
+                        Ejecutar(ConsultasRegistro.dbCmdDeleteSecreDocumento(dRow(0, DataRowVersion.Original)))
+                End Select
+            Next
+        Catch ex As Log.LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex)
+            Throw New Generic.Log.LogSavedException
+        End Try
+    End Sub
+
+    ''' <summary>Saves the departments' screen table as SalvarTiposGrupos does the groups'.</summary>
+    Public Sub SalvarTiposdepartamentos(ByVal dTable As DataTable, ByVal sUsuario As String)
+        Dim dRow As DataRow
+        Try
+            For Each dRow In dTable.Rows
+                Select Case dRow.RowState
+                    Case DataRowState.Added
+                        Ejecutar(ConsultasRegistro.dbCmdInsertSecreDepartamento(dRow(0), dRow(CAMPO_DESCRIPCION_TIPO), dRow(CAMPO_FECHA_INICIAL), dRow(CAMPO_FECHA_FINAL), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdInsertSecreDepartamentoIdioma(dRow(0), Languages.Spanish, Nombre(dRow, CAMPO_NOMBRE_CASTELLANO), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdInsertSecreDepartamentoIdioma(dRow(0), Languages.Gallician, Nombre(dRow, CAMPO_NOMBRE_GALLEGO), sUsuario))
+                    Case DataRowState.Modified
+                        Ejecutar(ConsultasRegistro.dbCmdUpdateSecreDepartamento(dRow(0), dRow(CAMPO_DESCRIPCION_TIPO), dRow(CAMPO_FECHA_INICIAL), dRow(CAMPO_FECHA_FINAL), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdUpdateSecreDepartamentoIdioma(dRow(0), Languages.Spanish, Nombre(dRow, CAMPO_NOMBRE_CASTELLANO), sUsuario))
+                        Ejecutar(ConsultasRegistro.dbCmdUpdateSecreDepartamentoIdioma(dRow(0), Languages.Gallician, Nombre(dRow, CAMPO_NOMBRE_GALLEGO), sUsuario))
+                    Case DataRowState.Deleted
+                        Ejecutar(ConsultasRegistro.dbCmdDeleteSecreDepartamentoIdioma(dRow(0, DataRowVersion.Original), Languages.Spanish))
+                        Ejecutar(ConsultasRegistro.dbCmdDeleteSecreDepartamentoIdioma(dRow(0, DataRowVersion.Original), Languages.Gallician))
+                        Ejecutar(ConsultasRegistro.dbCmdDeleteSecreDepartamento(dRow(0, DataRowVersion.Original)))
+                End Select
+            Next
+        Catch ex As Log.LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex)
+            Throw New Generic.Log.LogSavedException
+        End Try
+    End Sub
+
+    ''' <summary>A type table for its screen, named sNombreTabla and keyed on its first column.</summary>
+    Private Function DameTablaAdministracion(ByVal dbCmd As IDbCommand, ByVal sNombreTabla As String) As DataTable
+        Dim ds As New DataSet
+        Try
+            Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, ds, sNombreTabla)
+            ds.Tables(sNombreTabla).PrimaryKey = New DataColumn() {ds.Tables(sNombreTabla).Columns(0)}
+            Return ds.Tables(sNombreTabla).Copy
+        Catch ex As Log.LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex)
+            Throw New Generic.Log.LogSavedException
+        Finally
+            dbCmd.Dispose()
+            ds.Dispose()
+        End Try
+    End Function
+
+    ''' <summary>A type table's names in one language: Recursos_Castellano for Spanish, Recursos_Gallego for Galician.</summary>
+    Private Function DameTablaIdiomas(ByVal dbCmd As IDbCommand, ByVal iIdioma As Integer) As DataTable
+        Return DameTablaAdministracion(dbCmd, If(iIdioma = Languages.Spanish, TABLA_CASTELLANO, TABLA_GALLEGO))
+    End Function
+
+    Private Sub Ejecutar(ByVal dbCmd As IDbCommand)
+        Try
+            Database.Item("DBCentral").ExecuteQuery(dbCmd)
+        Finally
+            dbCmd.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>The name typed in a language column (an empty cell is an empty name).</summary>
+    Private Function Nombre(ByVal dRow As DataRow, ByVal sColumna As String) As String
+        If IsDBNull(dRow(sColumna)) Then Return ""
+        Return CStr(dRow(sColumna))
+    End Function
+
+#End Region
+
+#Region "Entradas del registro por código"
+
+    ''' <summary>
+    ''' One revision of an entry, found by its office, register code and revision number (the register screen's call).
+    ''' </summary>
+    Public Function DameDatosEntradaRegistro(ByVal iIdDelegacion As Integer, ByVal sNumeroRegistro As String, ByVal iNumeroRevision As Integer) As DataSet
+        Dim dbCmd As IDbCommand
+        Dim ds As New DataSet
+        Try
+            dbCmd = ConsultasRegistro.dbCmdSelectSECRERegistro(iIdDelegacion, sNumeroRegistro, iNumeroRevision.ToString())
+            Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, ds, TABLA_REGISTRO)
+            Return ds
+        Catch ex As Log.LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex)
+            Throw New Generic.Log.LogSavedException
+        Finally
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Rewrites the stored row iIdRegistro with the screen's values (the register screen's edit); NumeroRevision is
+    ''' the revision the screen opened, Revision the one it now holds.
+    ''' </summary>
+    Public Function ActualizarEntradaDeRegistro(ByVal iIdRegistro As Integer, _
+                                                ByVal NumeroRevision As Integer, _
+                                                ByVal Id_Registro_Grupo As Generic.ServiceComponents.Number, _
+                                                ByVal Id_Departamento As Generic.ServiceComponents.Number, _
+                                                ByVal Id_Documento As Generic.ServiceComponents.Number, _
+                                                ByVal Fecha As Date, _
+                                                ByVal Revision As Integer, _
+                                                ByVal Procedencia_Destino As String, _
+                                                ByVal remitente_Destinatario As String, _
+                                                ByVal Extracto As String, _
+                                                ByVal Contesta As String, _
+                                                ByVal EsUltimaRevision As Boolean, _
+                                                ByVal Remitente_Destinatario_Interno As Generic.ServiceComponents.Number, _
+                                                ByVal sUsuario As String) As Integer
+        Try
+            Ejecutar(ConsultasRegistro.dbCmdUpdateSECRE_Registro(iIdRegistro, Id_Registro_Grupo, Id_Departamento, Id_Documento, Fecha, _
+                                                                 Revision.ToString(), Procedencia_Destino, remitente_Destinatario, Extracto, Contesta, _
+                                                                 EsUltimaRevision, Convert.ToString(Remitente_Destinatario_Interno.Value), sUsuario))
+            Return iIdRegistro
+        Catch ex As Log.LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex)
+            Throw New Generic.Log.LogSavedException
+        End Try
+    End Function
+
+#End Region
 
 End Class

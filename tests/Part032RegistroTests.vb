@@ -1,0 +1,186 @@
+Imports System.Reflection
+Imports Generic.Databases
+Imports Gui.Forms
+Imports SolteVan.EvlaRex.RegistroDocumental
+
+''' <summary>
+''' 032's secretariat register and the screens around the document structure (issue 21): each opens through
+''' its own code on the database stand-in, shows the stored data and saves through the server's members.
+''' </summary>
+Public Class Part032RegistroTests
+
+    Shared Sub New()
+        GuiColores.Cargar()
+    End Sub
+
+    ''' <summary>Raises an event as its control does (its On-method), or through the event's delegate.</summary>
+    Private Shared Sub Disparar(ByVal oFuente As Object, ByVal sEvento As String, ByVal e As EventArgs)
+        Dim oTipo As Type = oFuente.GetType()
+        Do While oTipo IsNot Nothing
+            Dim oMetodo As MethodInfo = oTipo.GetMethod("On" & sEvento, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly, Nothing, New Type() {e.GetType()}, Nothing)
+            If oMetodo IsNot Nothing Then
+                oMetodo.Invoke(oFuente, New Object() {e})
+                Return
+            End If
+            Dim oCampo As FieldInfo = oTipo.GetField(sEvento & "Event", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.DeclaredOnly)
+            If oCampo IsNot Nothing Then
+                Dim oDelegado As [Delegate] = TryCast(oCampo.GetValue(oFuente), [Delegate])
+                If oDelegado IsNot Nothing Then oDelegado.DynamicInvoke(oFuente, e)
+                Return
+            End If
+            oTipo = oTipo.BaseType
+        Loop
+        Throw New ArgumentException(sEvento)
+    End Sub
+
+    ''' <summary>A control or field of the screen by its name (the designers declare them Friend).</summary>
+    Private Shared Function Campo(Of T)(ByVal oObjeto As Object, ByVal sNombre As String) As T
+        Dim oTipo As Type = oObjeto.GetType()
+        Do While oTipo IsNot Nothing
+            Dim oCampo As FieldInfo = oTipo.GetField("_" & sNombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.DeclaredOnly)
+            If oCampo Is Nothing Then oCampo = oTipo.GetField(sNombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If oCampo IsNot Nothing Then Return CType(oCampo.GetValue(oObjeto), T)
+            oTipo = oTipo.BaseType
+        Loop
+        Throw New ArgumentException(sNombre)
+    End Function
+
+    ''' <summary>Runs the action closing every message box it opens; returns their texts.</summary>
+    Private Shared Function CerrandoMensajes(ByVal oAccion As Action) As List(Of String)
+        Dim asMensajes As New List(Of String)
+        Using oCierre As New Timer With {.Interval = 100}
+            AddHandler oCierre.Tick, Sub()
+                                         For Each frmAbierto As Form In Application.OpenForms
+                                             If TypeOf frmAbierto Is WinMsgForm Then
+                                                 Dim sTexto As String = ""
+                                                 For Each oControl As Control In Todos(frmAbierto)
+                                                     If TypeOf oControl Is Label OrElse TypeOf oControl Is TextBoxBase Then sTexto &= oControl.Text & " "
+                                                 Next
+                                                 asMensajes.Add(sTexto)
+                                                 frmAbierto.Close()
+                                                 Exit For
+                                             End If
+                                         Next
+                                     End Sub
+            oCierre.Start()
+            oAccion()
+            GuiColores.Esperar()
+        End Using
+        Return asMensajes
+    End Function
+
+    Private Shared Iterator Function Todos(ByVal oPadre As Control) As IEnumerable(Of Control)
+        For Each oControl As Control In oPadre.Controls
+            Yield oControl
+            For Each oHijo As Control In Todos(oControl)
+                Yield oHijo
+            Next
+        Next
+    End Function
+
+    Private Shared Function Escalar(ByVal oDatabase As DBProvider, ByVal sSql As String) As Object
+        Using dbCmd As IDbCommand = oDatabase.NewCommand(sSql)
+            Return oDatabase.GetScalarFromQuery(dbCmd)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' A server database holding the register's types (one of each, named in both languages), an employee, the
+    ''' office 3 ('LU') and the year's entry LU{yy}000041 of group 1.
+    ''' </summary>
+    Private Shared Function BaseRegistro() As DBProvider
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        Dim sAno As String = Date.Today.ToString("yy")
+        StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
+            "INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion) VALUES (3, 'LU');",
+            "INSERT INTO TIPOS_SECRE_Registro_Grupos (Id_Registro_Grupo, Descripcion, Entrada_Salida, Fecha_Inicial) VALUES (1, 'Entradas', 'E', '2020-01-01');",
+            "INSERT INTO TIPOS_SECRE_Registro_Grupos_Idiomas (Id_Registro_Grupo, Id_Idioma, Nombre) VALUES (1, 1, 'Entradas generales');",
+            "INSERT INTO TIPOS_SECRE_Registro_Grupos_Idiomas (Id_Registro_Grupo, Id_Idioma, Nombre) VALUES (1, 2, 'Entradas xerais');",
+            "INSERT INTO TIPOS_SECRE_Documentos (Id_Tipo_Documento, Descripcion, Fecha_Inicial) VALUES (1, 'Carta', '2020-01-01');",
+            "INSERT INTO TIPOS_SECRE_Documentos_Idiomas (Id_Tipo_Documento, Id_Idioma, Nombre) VALUES (1, 1, 'Carta');",
+            "INSERT INTO TIPOS_SECRE_Documentos_Idiomas (Id_Tipo_Documento, Id_Idioma, Nombre) VALUES (1, 2, 'Carta galega');",
+            "INSERT INTO TIPOS_SECRE_Remitentes_Destinos (Id, Descripcion, Fecha_Inicial) VALUES (1, 'Concello', '2020-01-01');",
+            "INSERT INTO TIPOS_SECRE_Remitentes_Destinos_Idiomas (Id, Id_Idioma, Nombre) VALUES (1, 1, 'Ayuntamiento');",
+            "INSERT INTO TIPOS_SECRE_Remitentes_Destinos_Idiomas (Id, Id_Idioma, Nombre) VALUES (1, 2, 'Concello');",
+            "INSERT INTO TIPOS_SECRE_Empleados_Departamentos (Id_Departamento, Descripcion, Fecha_Inicial) VALUES (1, 'Secretaria', '2020-01-01');",
+            "INSERT INTO TIPOS_SECRE_Empleados_Departamentos_Idiomas (Id_Departamento, Id_Idioma, Nombre) VALUES (1, 1, 'Secretaría');",
+            "INSERT INTO TIPOS_SECRE_Empleados_Departamentos_Idiomas (Id_Departamento, Id_Idioma, Nombre) VALUES (1, 2, 'Secretaría xeral');",
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad) VALUES (7, 1);",
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsEmpleado) VALUES (7, 'Ana', 'Pena', 'Rios', 1);",
+            "INSERT INTO SECRE_Registro (Id_Registro, Codigo_Registro, Id_Registro_Grupo, Id_Delegacion, Fecha, Revision, EsUltimaRevision) VALUES (500, 'LU" & sAno & "000041', 1, 3, '" & Date.Today.ToString("yyyy-MM-dd") & "', 0, 1);"}))
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "ana"
+        SolteVan.EvlaRex.EstadoDeUsuario.CodigoDelegacion = 3
+        Return oDatabase
+    End Function
+
+    ''' <summary>
+    ''' FormRegistro, a new entry: Load fills the combos from the type tables and the employees; Aceptar stores
+    ''' the entry under the office's next code of the year.
+    ''' </summary>
+    <Test>
+    Public Sub RegistroStoresANewEntryUnderTheNextCode()
+        Dim oDatabase As DBProvider = BaseRegistro()
+        Using frm As New FormRegistro()
+            Check.AreEqual(0, CerrandoMensajes(Sub() frm.Show()).Count, "loaded without errors")
+            Dim cboGrupo As WinComboBox = Campo(Of WinComboBox)(frm, "comboGrupoReg")
+            Dim cboEmpleado As WinComboBox = Campo(Of WinComboBox)(frm, "comboEmpleado")
+            cboGrupo.SelectedValue = 1
+            cboEmpleado.SelectedIndex = 0
+            Check.AreEqual("Entradas generales", cboGrupo.Text, "group in the user's language")
+            Check.AreEqual("Ana Pena Rios", cboEmpleado.Text, "employee")
+            Campo(Of Control)(frm, "textExtracto").Text = "Solicitud de copia"
+            Campo(Of Control)(frm, "textProcDest").Text = "Lugo"
+            Dim asMensajes As List(Of String) = CerrandoMensajes(Sub() Disparar(Campo(Of WinButton)(frm, "WinButtonAceptar"), "Click", EventArgs.Empty))
+            Check.AreEqual(1, asMensajes.Count, "one message: saved")
+        End Using
+        Check.AreEqual("LU" & Date.Today.ToString("yy") & "000042", CStr(Escalar(oDatabase, "SELECT Codigo_Registro FROM SECRE_Registro WHERE Extracto = 'Solicitud de copia' AND Procedencia_Destino = 'Lugo' AND Id_Registro_Grupo = 1")))
+    End Sub
+
+    ''' <summary>
+    ''' An ABM screen of the register's types: Load shows the stored type with its two names; a name changed in
+    ''' the grid's table is saved by Aceptar. Returns the name stored afterwards in sTablaIdiomas.
+    ''' </summary>
+    Private Shared Function EditarTipo(ByVal frm As Gui.Forms.WinForm, ByVal sGrid As String, ByVal sTablaIdiomas As String, ByVal sColumnaId As String) As String
+        Dim oDatabase As DBProvider = Database.Item("DBCentral")
+        Check.AreEqual(0, CerrandoMensajes(Sub() Disparar(frm, "Load", EventArgs.Empty)).Count, frm.Name & " loaded without errors")
+        Dim oVista As DataView = CType(Campo(Of WinDataGrid)(frm, sGrid).DataSource, DataView)
+        Check.AreEqual(1, oVista.Count, "the type in force")
+        Check.IsTrue(CStr(oVista(0)("Nombre_Gallego")) <> "" AndAlso CStr(oVista(0)("Nombre_Castellano")) <> "", "its two names")
+        oVista(0)("Nombre_Castellano") = "Renombrado"
+        CerrandoMensajes(Sub() Disparar(Campo(Of WinButton)(frm, "btAceptar"), "Click", EventArgs.Empty))
+        Return CStr(Escalar(oDatabase, "SELECT Nombre FROM " & sTablaIdiomas & " WHERE " & sColumnaId & " = 1 AND Id_Idioma = 1"))
+    End Function
+
+    <Test>
+    Public Sub ABMGruposSavesARenamedGroup()
+        BaseRegistro()
+        Using frm As New FormABMGruposSecreRegistro()
+            Check.AreEqual("Renombrado", EditarTipo(frm, "GridGrupos", "TIPOS_SECRE_Registro_Grupos_Idiomas", "Id_Registro_Grupo"))
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub ABMDocumentosSavesARenamedDocumentType()
+        BaseRegistro()
+        Using frm As New FormABMDocumentosSecre()
+            Check.AreEqual("Renombrado", EditarTipo(frm, "GridDocumentos", "TIPOS_SECRE_Documentos_Idiomas", "Id_Tipo_Documento"))
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub ABMRemitDestSavesARenamedSender()
+        BaseRegistro()
+        Using frm As New FormABMRemitDestSecre()
+            Check.AreEqual("Renombrado", EditarTipo(frm, "GridRemitDest", "TIPOS_SECRE_Remitentes_Destinos_Idiomas", "Id"))
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub ABMDepartamentosSavesARenamedDepartment()
+        BaseRegistro()
+        Using frm As New FormABMDepartamentosSecre()
+            Check.AreEqual("Renombrado", EditarTipo(frm, "GridDepartamento", "TIPOS_SECRE_Empleados_Departamentos_Idiomas", "Id_Departamento"))
+        End Using
+    End Sub
+
+End Class
