@@ -923,6 +923,42 @@ CREATE TABLE Documentos (
     Ultima_Modificacion_Fecha datetime NULL,
     PRIMARY KEY (Id_Expediente, Id_Documento)
 );
+-- A document's structure (folders, files, deliveries) and its temporary phases (037 EstructuraDocumental).
+CREATE TABLE Estructura_Documental (
+    Id_Estructura int NOT NULL PRIMARY KEY,
+    Id_Expediente int NULL,
+    Id_Documento int NULL,
+    Id_Estructura_Padre int NULL,
+    Id_Documentacion int NULL,
+    Id_Grupo_Documental int NULL,
+    Id_Tipo_Estructura int NULL,
+    Titulo nvarchar(255) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Envio_Completo int NULL,
+    Id_Estructura_Original int NULL,
+    Id_Fase int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Tp_Fases (
+    Id_Fase int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL,
+    Id_Ordinal nvarchar(10) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Tp_Fases_Estructura_Documental (
+    Id_Estructura_Padre int NOT NULL,
+    Id_Fase int NOT NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (73, 'Trabajos_Profesionales_Fases_Estructura_Documental', 0);
 CREATE TABLE Documentos_Profesionales (
     Id_Expediente int NOT NULL,
     Id_Documento int NOT NULL,

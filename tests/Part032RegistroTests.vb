@@ -183,4 +183,44 @@ Public Class Part032RegistroTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A server database with expediente 1's document 1: its folders 10 (Memoria) and 11 (Planos), a file under 10,
+    ''' and the open phase 50 ('Fase 1') holding folder 10.
+    ''' </summary>
+    Private Shared Function BaseEstructura() As DBProvider
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (1, '2026/0001');",
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo) VALUES (1, 1, 'Proyecto básico');",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Fecha_Inicial) VALUES (10, 1, 1, 0, 2, 'Memoria', '2026-01-01');",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Fecha_Inicial) VALUES (11, 1, 1, 0, 2, 'Planos', '2026-01-01');",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Fecha_Inicial) VALUES (12, 1, 1, 10, 4, 'memoria.pdf', '2026-01-01');",
+            "INSERT INTO Tp_Fases (Id_Fase, Descripcion, Id_Ordinal, Fecha_Inicial) VALUES (50, 'Fase', '1', '2026-01-01');",
+            "INSERT INTO Tp_Fases_Estructura_Documental (Id_Estructura_Padre, Id_Fase, Fecha_Inicial) VALUES (10, 50, '2026-01-01');"}))
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "ana"
+        Return oDatabase
+    End Function
+
+    ''' <summary>
+    ''' FormEstructuraDocumentalFasesTemporales: Load lists the document's folders and its open phase;
+    ''' Nueva fase and Guardar store the new phase 2 holding the folder ticked.
+    ''' </summary>
+    <Test>
+    Public Sub FasesTemporalesStoresANewPhaseWithItsFolder()
+        Dim oDatabase As DBProvider = BaseEstructura()
+        Using frm As New FormEstructuraDocumentalFasesTemporales(1, 1)
+            Check.AreEqual(0, CerrandoMensajes(Sub() frm.Show()).Count, "loaded without errors")
+            Dim lstCarpetas As CheckedListBox = Campo(Of CheckedListBox)(frm, "checkedListCarpetas")
+            Dim cboFases As WinComboBox = Campo(Of WinComboBox)(frm, "comboFases")
+            Check.AreEqual("Memoria|Planos", String.Join("|", lstCarpetas.Items.Cast(Of Object).Select(Function(o) lstCarpetas.GetItemText(o))), "the document's folders")
+            Check.IsTrue(cboFases.Items.Cast(Of Object).Any(Function(o) cboFases.GetItemText(o) = "Fase 1"), "its open phase")
+            Disparar(Campo(Of WinButton)(frm, "buttonNuevaFase"), "Click", EventArgs.Empty)
+            Campo(Of Control)(frm, "TextBoxOrdinal").Text = "2"
+            lstCarpetas.SetItemChecked(1, True)
+            Check.AreEqual(0, CerrandoMensajes(Sub() Disparar(Campo(Of WinButton)(frm, "buttonGuardar"), "Click", EventArgs.Empty)).Count, "saved without messages")
+            Check.IsTrue(cboFases.Items.Cast(Of Object).Any(Function(o) cboFases.GetItemText(o) = "Fase 2"), "the new phase listed")
+        End Using
+        Check.AreEqual("Fase 2 11", CStr(Escalar(oDatabase, "SELECT f.Descripcion + ' ' + f.Id_Ordinal + ' ' + CONVERT(varchar(10), fed.Id_Estructura_Padre) FROM Tp_Fases f INNER JOIN Tp_Fases_Estructura_Documental fed ON f.Id_Fase = fed.Id_Fase WHERE f.Id_Fase <> 50")))
+    End Sub
+
 End Class

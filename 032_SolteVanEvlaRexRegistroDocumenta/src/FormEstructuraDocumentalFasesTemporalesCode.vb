@@ -181,14 +181,14 @@ Public Class FormEstructuraDocumentalFasesTemporalesCode
                     ' folder link needs the id it returns.
                     Case -1
                         ' Guardamos tanto los datos del comboBox como los de la fase
-                        m_iIdFase = oEstructuraDocumental.InsertarCarpetaFaseTemporal(Nothing, m_oForm.TextBoxDescripcion.Text, m_oForm.TextBoxOrdinal.Text, EstadoDeUsuario.UsuarioConectado)
+                        m_iIdFase = oEstructuraDocumental.InsertarCarpetaFaseTemporal(Nothing, m_oForm.TextBoxDescripcion.Text, m_oForm.TextBoxOrdinal.Text, New Object() {EstadoDeUsuario.UsuarioConectado})
                         ' Insertamos las carpetas que se han seleccionado
                         Dim iIndiceCarpeta As Integer
                         For iIndiceCarpeta = 0 To m_oForm.checkedListCarpetas.Items.Count - 1
 
                             If m_oForm.checkedListCarpetas.CheckedItems.Contains(m_oForm.checkedListCarpetas.Items.Item(iIndiceCarpeta)) Then
 
-                                oEstructuraDocumental.InsertarCarpetaFaseTemporalEstructuraDocumental(Nothing, m_iIdFase, CInt(m_oForm.checkedListCarpetas.Items.Item(iIndiceCarpeta).Item("id_estructura")), EstadoDeUsuario.UsuarioConectado)
+                                oEstructuraDocumental.InsertarCarpetaFaseTemporalEstructuraDocumental(Nothing, m_iIdFase, CInt(m_oForm.checkedListCarpetas.Items.Item(iIndiceCarpeta).Item("id_estructura")), New Object() {EstadoDeUsuario.UsuarioConectado})
 
                             End If
 
@@ -214,7 +214,7 @@ Public Class FormEstructuraDocumentalFasesTemporalesCode
                     ' the ones the user changed.
                     Case Else
                         ' Modificamos los datos del comboBox
-                        oEstructuraDocumental.ActualizarCarpetaFaseTemporal(Nothing, m_iIdFase, m_oForm.TextBoxDescripcion.Text, m_oForm.TextBoxOrdinal.Text, Nothing, EstadoDeUsuario.UsuarioConectado)
+                        oEstructuraDocumental.ActualizarCarpetaFaseTemporal(Nothing, m_iIdFase, m_oForm.TextBoxDescripcion.Text, m_oForm.TextBoxOrdinal.Text, Nothing, New Object() {EstadoDeUsuario.UsuarioConectado})
                         ' Insertamos las carpetas que se han seleccionado
                         Dim iIndiceCarpeta As Integer
                         For iIndiceCarpeta = 0 To m_oForm.checkedListCarpetas.Items.Count - 1
@@ -224,13 +224,13 @@ Public Class FormEstructuraDocumentalFasesTemporalesCode
                             ' when that update reports 0 rows.
                             If Not m_oForm.checkedListCarpetas.CheckedItems.Contains(m_oForm.checkedListCarpetas.Items.Item(iIndiceCarpeta)) Then
                                 ' Si antes estaba seleccionada y ahora no, hay que borrar la correspondencia
-                                oEstructuraDocumental.ActualizarCarpetaFaseTemporalEstructuraDocumental(Nothing, m_iIdFase, CInt(m_oForm.checkedListCarpetas.Items.Item(iIndiceCarpeta).Item("id_estructura")), Now, EstadoDeUsuario.UsuarioConectado)
+                                oEstructuraDocumental.ActualizarCarpetaFaseTemporalEstructuraDocumental(Nothing, m_iIdFase, CInt(m_oForm.checkedListCarpetas.Items.Item(iIndiceCarpeta).Item("id_estructura")), Now, New Object() {EstadoDeUsuario.UsuarioConectado})
                             Else
                                 'Por defecto inserto como si estuviera histórica, pero, el Update solo intenta actualizar las que estan en BD.
                                 'si el update no ha hecho nada, es que la carpeta estaba siendo usada para esta fase, por lo que tengo q insertarla.
-                                If oEstructuraDocumental.ActualizarCarpetaFaseTemporalEstructuraDocumental(Nothing, m_iIdFase, CInt(m_oForm.checkedListCarpetas.Items.Item(iIndiceCarpeta).Item("id_estructura")), Nothing, EstadoDeUsuario.UsuarioConectado) = 0 Then
+                                If oEstructuraDocumental.ActualizarCarpetaFaseTemporalEstructuraDocumental(Nothing, m_iIdFase, CInt(m_oForm.checkedListCarpetas.Items.Item(iIndiceCarpeta).Item("id_estructura")), Nothing, New Object() {EstadoDeUsuario.UsuarioConectado}) = 0 Then
                                     ' Si no estaba seleccionada y ahora sí, hay que insertarla
-                                    oEstructuraDocumental.InsertarCarpetaFaseTemporalEstructuraDocumental(Nothing, m_iIdFase, CInt(m_oForm.checkedListCarpetas.Items.Item(iIndiceCarpeta).Item("id_estructura")), EstadoDeUsuario.UsuarioConectado)
+                                    oEstructuraDocumental.InsertarCarpetaFaseTemporalEstructuraDocumental(Nothing, m_iIdFase, CInt(m_oForm.checkedListCarpetas.Items.Item(iIndiceCarpeta).Item("id_estructura")), New Object() {EstadoDeUsuario.UsuarioConectado})
                                 End If
                             End If
 
@@ -282,7 +282,7 @@ Public Class FormEstructuraDocumentalFasesTemporalesCode
                                                                     m_oForm.TextBoxDescripcion.Text.Trim, _
                                                                     m_oForm.TextBoxOrdinal.Text.Trim, _
                                                                     Now, _
-                                                                    EstadoDeUsuario.UsuarioConectado) > 0 Then
+                                                                    New Object() {EstadoDeUsuario.UsuarioConectado}) > 0 Then
 
                 ' Se vuelve a refrescar
                 Refrescar()

@@ -559,6 +559,36 @@ Partial Public Class EstructuraDocumental
         End Try
     End Function
 
+    ''' <summary>
+    ''' What the temporary phases screen shows for one document: its open phases (TpFases: id_fase, Nombre, id_ordinal),
+    ''' its folders (EstructurasDirectorio) and the folders each open phase holds (TpFasesDeIdsEstructurasPadre).
+    ''' </summary>
+    Public Function DameInfoParaGestionFasesTemporales(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer) As DataSet
+        Dim dbCmd As IDbCommand
+        Dim dsInfo As New DataSet
+
+        Try
+
+            dbCmd = ConsultasEstructuras.dbCmdSelectTpFases(iIdExpediente, iIdDocumento, True)
+            Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsInfo, "TpFases")
+
+            dbCmd = ConsultasEstructuras.dbCmdSelectEstructurasDeDocumentoSegunFiltro(iIdExpediente, iIdDocumento, _
+                        "(id_tipo_estructura = " & CInt(TiposEstructuras.DirectorioBasico) & " OR id_tipo_estructura = " & CInt(TiposEstructuras.Directorio) & ") AND fecha_final IS NULL")
+            Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsInfo, "EstructurasDirectorio")
+
+            dbCmd = ConsultasEstructuras.dbCmdSelectTpFasesDeEstructuras(iIdExpediente, iIdDocumento, True)
+            Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsInfo, "TpFasesDeIdsEstructurasPadre")
+
+            Return dsInfo
+
+        Catch exServerNET As Log.LogSavedException
+            Throw exServerNET
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex)
+            Throw New Log.LogSavedException
+        End Try
+    End Function
+
 #End Region
 
 End Class
