@@ -554,6 +554,24 @@ CREATE TABLE [TORTAFEN$Customer] (
     [Solicita domiciliacion] int NOT NULL DEFAULT 0,
     [Banco domiciliacion] nvarchar(20) NULL
 );
+-- Navision's economic concepts and their files (the history of registered documents, 011 Navision.DameHistorico).
+CREATE TABLE [TORTAFEN$TORTAFEN Economic Concept] (
+    [Nº documento TORTAFEN] nvarchar(20) NOT NULL,
+    [Nº Documento Navision] nvarchar(20) NULL,
+    [Nº Cliente] nvarchar(20) NULL,
+    [Tipo documento] int NULL,
+    [Fecha registro] datetime NULL,
+    Importe decimal(15,2) NULL,
+    [Expediente Código] nvarchar(20) NULL,
+    [Id Documento] int NULL
+);
+CREATE TABLE [TORTAFEN$TORTAFEN File Concept] (
+    [Id Concepto Económico] nvarchar(20) NOT NULL PRIMARY KEY,
+    [Nº Cliente] nvarchar(20) NULL,
+    [ID Colegiado] nvarchar(20) NULL,
+    [Delegación Tramitación] nvarchar(10) NULL,
+    [PDF File Path] nvarchar(250) NULL
+);
 
 -- Entities' addresses (with their georeferences), phones and mails, the firms and bodies they belong to or
 -- work with, their owners, professionals and clients (encargantes), and the type tables with their names per

@@ -1,3 +1,5 @@
+Imports Generic.Databases
+Imports Gui.Forms
 Imports SolteVan.EvlaRex.GestionEconomica
 
 ''' <summary>
@@ -81,6 +83,37 @@ Public Class Part030Tests
         Check.AreEqual("0656Q1500000A 10000000A   010000000123456208000011234567890" & "19  12" & Space(7), asLineas(2), "payee's amount and account")
         Check.IsTrue(asLineas(3).Contains("011PAZOS RIAL, ANA"), "payee's name")
         Check.AreEqual("0856Q1500000A " & Space(15) & "000000123456" & "00000001" & "0000000005" & Space(13), asLineas(4), "totals")
+    End Sub
+
+    ''' <summary>
+    ''' The history viewer opens listing the documents registered in Navision for the user's delegation,
+    ''' and narrows them to a member (Enter in its box) and to a document type.
+    ''' </summary>
+    <Test>
+    Public Sub HistoricoListsTheDelegationsDocumentsByMemberAndType()
+        GuiColores.Cargar()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentralNavision")
+        Dim sDocumentos As New Text.StringBuilder
+        For Each asDoc As String() In {New String() {"L1", "7", "01", "1"}, New String() {"F1", "7", "01", "2"}, New String() {"F2", "8", "01", "2"}, New String() {"F3", "7", "05", "2"}}
+            sDocumentos.Append("INSERT INTO [TORTAFEN$TORTAFEN File Concept] ([Id Concepto Económico], [Nº Cliente], [ID Colegiado], [Delegación Tramitación], [PDF File Path]) VALUES ('C" & asDoc(0) & "', 'CL" & asDoc(1) & "', '" & asDoc(1) & "', '" & asDoc(2) & "', '\\nas\" & asDoc(0) & ".pdf');" & vbLf)
+            sDocumentos.Append("INSERT INTO [TORTAFEN$TORTAFEN Economic Concept] ([Nº documento TORTAFEN], [Nº Documento Navision], [Nº Cliente], [Tipo documento], [Fecha registro], Importe) VALUES ('C" & asDoc(0) & "', '" & asDoc(0) & "', 'CL" & asDoc(1) & "', " & asDoc(3) & ", '2024-05-10 00:00:00', 10.5);" & vbLf)
+        Next
+        StandInDatabase.Run(oDatabase, sDocumentos.ToString())
+        SolteVan.EvlaRex.EstadoDeUsuario.CodigoDelegacion = 1
+        Using frm As New FormVisorNavHistorico()
+            frm.Show()
+            GuiColores.Esperar()
+            Dim oRegistros As Control = frm.Controls.Find("textboxregistros", True)(0)
+            Check.AreEqual("3", oRegistros.Text, "the delegation's documents")
+            Dim oColegiado As Control = frm.Controls.Find("textboxColegiado", True)(0)
+            oColegiado.Text = "7"
+            GetType(FormVisorNavHistorico).GetMethod("textboxColegiado_KeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(frm, New Object() {oColegiado, New KeyEventArgs(Keys.Enter)})
+            Check.AreEqual("2", oRegistros.Text, "member 7's")
+            DirectCast(frm.Controls.Find("combotipo", True)(0), WinComboBox).SelectedValue = 2
+            Check.AreEqual("1", oRegistros.Text, "member 7's invoices")
+            Check.AreEqual("F1", DirectCast(frm.Controls.Find("gridHistorico", True)(0), WinDataGrid)(1, 1).Text, "the invoice")
+            frm.Close()
+        End Using
     End Sub
 
 End Class

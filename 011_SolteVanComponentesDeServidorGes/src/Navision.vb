@@ -296,6 +296,28 @@ Public Class Navision
         Return CStr(dTable.Rows(0)("Cliente"))
     End Function
 
+    ''' <summary>
+    ''' The registered documents of Navision (table Historico: document number, member, customer, date,
+    ''' amount and PDF path) for the search of the history viewer (030 FormVisorNavHistorico): Navision's
+    ''' document number, member, registration dates, expediente code and document, document type
+    ''' ("" , -1 or Nothing for any) and delegation (-1 for any).
+    ''' </summary>
+    Public Function DameHistorico(ByVal sDocumentoNavision As String, ByVal sColegiado As String, ByVal sdtFechaInicial As String, ByVal sdtFechaFinal As String,
+                                  ByVal sExpediente As String, ByVal sDocumento As String, ByVal iTipoDocumento As Integer, ByVal sIdDelegacion As String) As DataSet
+        Try
+            Dim iIdColegiado As Integer = If(sColegiado.Trim() = "", -1, CInt(sColegiado))
+            Dim sDelegacion As String = If(sIdDelegacion = "-1", "", "0" & sIdDelegacion)
+            Dim sFiltro As String = "f.[Nº Cliente]<>''"
+            If iTipoDocumento <> -1 Then sFiltro &= " And e.[Tipo documento]=" & iTipoDocumento
+            Return LlenaDataSetDe(Consultas.dbCmdSelectHistoricoDocumentosNavision(sDelegacion, sDocumentoNavision.Trim(), iIdColegiado, sdtFechaInicial, sdtFechaFinal, sExpediente.Trim(), sDocumento.Trim(), sFiltro), "Historico")
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex)
+            Throw New LogSavedException
+        End Try
+    End Function
+
 #End Region
 
 #Region "Requisitos económicos satisfechos"
