@@ -593,3 +593,82 @@ CREATE TABLE Certificados (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+
+-- The search panel (SolteVan.EvlaRex.PanelBusquedaSencilla, FiltrosPredefinidosServidor): the criteria each searchable
+-- entity (Constantes.TiposEntidadesBuscables) offers, in the order of their buttons (the panel handles some criteria by
+-- position), the column or ';'-list of columns each one filters on, the default for text that starts with a letter (A)
+-- or a digit (N), and the columns shown first in the results (a ';'-ended list).
+CREATE TABLE tipos_criterios_entidades_buscables (
+    id_criterio_busqueda INTEGER NOT NULL PRIMARY KEY,
+    nombre_campo_real VARCHAR(255) NOT NULL,
+    tabla_maestra_de_tipos VARCHAR(100),
+    nombre_id_en_tabla_de_tipos VARCHAR(100),
+    esnumerico BIT
+);
+CREATE TABLE tipos_entidades_criterios (
+    id_entidad INTEGER NOT NULL,
+    id_criterio_busqueda INTEGER NOT NULL,
+    criterio_por_defecto VARCHAR(2),
+    valido_en_busqueda_sencilla BIT,
+    CONSTRAINT PK_tipos_entidades_criterios PRIMARY KEY (id_entidad, id_criterio_busqueda)
+);
+CREATE TABLE tipos_entidades_buscables_por_filtros_predefinidos (
+    id_entidad INTEGER NOT NULL PRIMARY KEY,
+    lista_campos_basicos_a_mostrar VARCHAR(255)
+);
+-- Arquitectos (0): member number, NIF, name.
+INSERT INTO tipos_criterios_entidades_buscables VALUES (1, 'ARQ_Colegiados.Id_Colegiado_Actual', NULL, NULL, 1);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (2, 'DATOS_ENTIDADES_Entidades.NIF', NULL, NULL, 0);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (3, 'DATOS_ENTIDADES_Personas.Nombre;DATOS_ENTIDADES_Personas.Apellido1;DATOS_ENTIDADES_Personas.Apellido2', NULL, NULL, 0);
+INSERT INTO tipos_entidades_criterios VALUES (0, 1, 'N', 1);
+INSERT INTO tipos_entidades_criterios VALUES (0, 2, NULL, 1);
+INSERT INTO tipos_entidades_criterios VALUES (0, 3, 'A', 1);
+INSERT INTO tipos_entidades_buscables_por_filtros_predefinidos VALUES (0, 'Id_Colegiado_Actual;nombre;Apellidos;NIF;Delegacion;');
+-- Expedientes (1): member number, title, NIF of the client, municipality, case-file code, archive code.
+INSERT INTO tipos_criterios_entidades_buscables VALUES (11, 'arq_colegiados.id_colegiado_actual', NULL, NULL, 1);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (12, 'expedientes.titulo', NULL, NULL, 0);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (13, 'DEE.NIF', NULL, NULL, 0);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (14, 'tipos_areas_geograficas_idiomas.nombre', NULL, NULL, 0);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (15, 'expedientes.expediente_codigo', NULL, NULL, 0);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (16, 'Expedientes.Expediente_Codigo_Archivo', NULL, NULL, 0);
+INSERT INTO tipos_entidades_criterios VALUES (1, 11, NULL, 1);
+INSERT INTO tipos_entidades_criterios VALUES (1, 12, 'A', 1);
+INSERT INTO tipos_entidades_criterios VALUES (1, 13, NULL, 1);
+INSERT INTO tipos_entidades_criterios VALUES (1, 14, NULL, 1);
+INSERT INTO tipos_entidades_criterios VALUES (1, 15, 'N', 1);
+INSERT INTO tipos_entidades_criterios VALUES (1, 16, NULL, 1);
+INSERT INTO tipos_entidades_buscables_por_filtros_predefinidos VALUES (1, 'Expediente_Codigo;Expediente_Codigo_Estudio;titulo;fecha_entrada;municipio;emplazamiento;');
+-- Documentos (2): member number, title, NIF of the client, case-file code.
+INSERT INTO tipos_criterios_entidades_buscables VALUES (21, 'Documentos_Colegiados.Id_Colegiado_Actual', NULL, NULL, 1);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (22, 'Documentos.Titulo', NULL, NULL, 0);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (23, 'documentos_encargantes.NIF', NULL, NULL, 0);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (24, 'Expedientes.Expediente_Codigo', NULL, NULL, 0);
+INSERT INTO tipos_entidades_criterios VALUES (2, 21, NULL, 1);
+INSERT INTO tipos_entidades_criterios VALUES (2, 22, 'A', 1);
+INSERT INTO tipos_entidades_criterios VALUES (2, 23, NULL, 1);
+INSERT INTO tipos_entidades_criterios VALUES (2, 24, 'N', 1);
+INSERT INTO tipos_entidades_buscables_por_filtros_predefinidos VALUES (2, 'Expediente_Codigo;Titulo_Expediente;Titulo;Fecha_Entrada;Fecha_Visado;');
+-- Encargantes (5): NIF, name (of the person or the organism).
+INSERT INTO tipos_criterios_entidades_buscables VALUES (51, 'datos_entidades_entidades.nif', NULL, NULL, 0);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (52, 'nombre', NULL, NULL, 0);
+INSERT INTO tipos_entidades_criterios VALUES (5, 51, 'N', 1);
+INSERT INTO tipos_entidades_criterios VALUES (5, 52, 'A', 1);
+INSERT INTO tipos_entidades_buscables_por_filtros_predefinidos VALUES (5, 'nombre;nif;');
+-- Personas (10): NIF, name.
+INSERT INTO tipos_criterios_entidades_buscables VALUES (101, 'DATOS_ENTIDADES_Entidades.NIF', NULL, NULL, 0);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (102, 'DATOS_ENTIDADES_Personas.Nombre;DATOS_ENTIDADES_Personas.Apellido1;DATOS_ENTIDADES_Personas.Apellido2', NULL, NULL, 0);
+INSERT INTO tipos_entidades_criterios VALUES (10, 101, 'N', 1);
+INSERT INTO tipos_entidades_criterios VALUES (10, 102, 'A', 1);
+INSERT INTO tipos_entidades_buscables_por_filtros_predefinidos VALUES (10, 'Nombre;NIF;domicilio;Municipio;Telefono;');
+-- Organismos (11): NIF, name.
+INSERT INTO tipos_criterios_entidades_buscables VALUES (111, 'DATOS_ENTIDADES_Entidades.NIF', NULL, NULL, 0);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (112, 'DATOS_ENTIDADES_Organismos.Nombre', NULL, NULL, 0);
+INSERT INTO tipos_entidades_criterios VALUES (11, 111, 'N', 1);
+INSERT INTO tipos_entidades_criterios VALUES (11, 112, 'A', 1);
+INSERT INTO tipos_entidades_buscables_por_filtros_predefinidos VALUES (11, 'Nombre;NIF;TipoOrganismo;');
+-- Profesionales (15), the other technicians: NIF, name.
+INSERT INTO tipos_criterios_entidades_buscables VALUES (151, 'datos_entidades_entidades.NIF', NULL, NULL, 0);
+INSERT INTO tipos_criterios_entidades_buscables VALUES (152, 'nombre', NULL, NULL, 0);
+INSERT INTO tipos_entidades_criterios VALUES (15, 151, 'N', 1);
+INSERT INTO tipos_entidades_criterios VALUES (15, 152, 'A', 1);
+INSERT INTO tipos_entidades_buscables_por_filtros_predefinidos VALUES (15, 'nombre;NIF;Tipo;Encargante;Arquitecto;Profesional;');

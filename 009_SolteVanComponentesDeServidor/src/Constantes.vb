@@ -800,8 +800,8 @@ Public Module Constantes
         Sociedades
         PersonasYOrganismos
         Profesionales
-        ''' <summary>Other technicians and other agents (by NIF), and the users, that the search panels also offer.</summary>
-        OtrosTecnicos
+        ''' <summary>The other technicians are the professionals; other agents (by NIF) and the users the search panels also offer.</summary>
+        OtrosTecnicos = Profesionales
         OtrosAgentes
         Usuarios
         ''' <summary>TorneRa's search of the architects in conflict (they open as encargantes).</summary>

@@ -91,7 +91,9 @@ Public Class StandInCommand
         If m_oConnection Is Nothing OrElse m_oConnection.State <> ConnectionState.Open Then
             Throw New InvalidOperationException("ExecuteReader requires an open and available Connection.")
         End If
-        Dim oCommand As New SqliteCommand(Dialect.ToSqlite(m_sCommandText, m_eDialect), m_oConnection.File.Connection)
+        Dim sSql As String = m_sCommandText
+        If m_eDialect = SqlDialect.Jet Then sSql = JetDerivedTables.Expand(sSql, m_oConnection.File.Connection)
+        Dim oCommand As New SqliteCommand(Dialect.ToSqlite(sSql, m_eDialect), m_oConnection.File.Connection)
         oCommand.CommandTimeout = m_iTimeout
         For i As Integer = 0 To m_oParameters.Parameters.Count - 1
             Dim oParameter As SqliteParameter = m_oParameters.Parameters(i)
