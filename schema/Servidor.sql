@@ -651,13 +651,6 @@ CREATE TABLE [TORTAFEN$TORTAFEN Economic Concept] (
     [Expediente Código] nvarchar(20) NULL,
     [Id Documento] int NULL
 );
-CREATE TABLE [TORTAFEN$TORTAFEN File Concept] (
-    [Id Concepto Económico] nvarchar(20) NOT NULL PRIMARY KEY,
-    [Nº Cliente] nvarchar(20) NULL,
-    [ID Colegiado] nvarchar(20) NULL,
-    [Delegación Tramitación] nvarchar(10) NULL,
-    [PDF File Path] nvarchar(250) NULL
-);
 
 -- Entities' addresses (with their georeferences), phones and mails, the firms and bodies they belong to or
 -- work with, their owners, professionals and clients (encargantes), and the type tables with their names per
@@ -1190,7 +1183,10 @@ CREATE TABLE [TORTAFEN$TORTAFEN File Concept] (
     Automatico tinyint NULL,
     [Importe a Registrar] decimal(18,2) NULL,
     Numero int NULL,
-    Estado int NULL
+    Estado int NULL,
+    [Nº Cliente] nvarchar(20) NULL,
+    [ID Colegiado] nvarchar(20) NULL,
+    [PDF File Path] nvarchar(250) NULL
 );
 -- The business states of the documents that each workflow process stands for (038's AdminWorflowEngine).
 CREATE TABLE Configuracion_Procesos_Estados_De_Negocio (
