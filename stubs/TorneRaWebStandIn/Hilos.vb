@@ -3,7 +3,7 @@
 ' ColaAvisos (the queue of notices, mailed through ServidorCorreo) and AvisosRecordatorioEngine (the reminders that
 ' fall due), 035's SincroMailChimp (the members to the MailChimp list). Each is ended through its own stop when the
 ' host stops (SIGTERM or SIGINT). Their settings are in the host's configuration (TorneRaWebStandIn.exe.config); its
-' DBCentral is |DataDirectory|\Servidor.mdf, the folder of the server database the host is given. The mail server and
+' DBCentral is |DataDirectory|\Servidor.mdf, in the folder of the server database the host is given. The mail server and
 ' MailChimp can't be had: the host starts their stand-ins (stubs/SmtpStandIn, stubs/MailChimpStandIn) at the
 ' addresses of ServidorCorreo and MailChimpApiUrl; the mails they take are written to Correo\ and the lists to
 ' MailChimp.json, beside the server database.
@@ -21,7 +21,6 @@ Public Module Hilos
     ''' <summary>Starts the stand-ins of the mail server and MailChimp, then the jobs, on the server database given.</summary>
     Public Sub Arrancar(ByVal sBaseServidor As String)
         Dim sCarpeta As String = Path.GetDirectoryName(Path.GetFullPath(sBaseServidor))
-        AppDomain.CurrentDomain.SetData("DataDirectory", sCarpeta)
 
         Dim sServidorCorreo As String = ConfigurationManager.AppSettings("ServidorCorreo")
         m_oCorreo = New SmtpStandIn.SmtpServer(CInt(sServidorCorreo.Substring(sServidorCorreo.IndexOf(":"c) + 1)))
