@@ -68,7 +68,7 @@ sleep 2
 LAUNCH="mono Prueba.exe; sleep 2; while pgrep -f '^mono $RUN/TorneRa/SolteVan.TorneRa.Aplicacion4.exe' > /dev/null; do sleep 1; done"
 cd "$RUN"
 # The regional settings TorneRa requires (Spanish: decimal comma).
-export PATH="$ROOT/stubs/cmd:$PATH" MONO_IOMAP=all LANG=es_ES.UTF-8 LC_ALL=es_ES.UTF-8
+export PATH="$ROOT/stubs/cmd:$ROOT/stubs/opener:$PATH" MONO_IOMAP=all LANG=es_ES.UTF-8 LC_ALL=es_ES.UTF-8
 if [ -n "${DISPLAY:-}" ]; then
     bash -c "$LAUNCH"
 else

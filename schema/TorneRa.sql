@@ -1231,3 +1231,23 @@ INSERT INTO tipos_criterios_entidades_buscables VALUES (152, 'nombre', NULL, NUL
 INSERT INTO tipos_entidades_criterios VALUES (15, 151, 'N', 1);
 INSERT INTO tipos_entidades_criterios VALUES (15, 152, 'A', 1);
 INSERT INTO tipos_entidades_buscables_por_filtros_predefinidos VALUES (15, 'nombre;NIF;Tipo;Encargante;Arquitecto;Profesional;');
+-- The languages the user can pick as predefined (Valores de usuario), by the ids of Generic's LanguagesClass.
+CREATE TABLE Tipos_idiomas (
+    id_idioma INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(50)
+);
+INSERT INTO Tipos_idiomas VALUES (1, 'Castellano');
+INSERT INTO Tipos_idiomas VALUES (2, 'Galego');
+-- The payment channels, by language (Valores de usuario: the predefined one).
+CREATE TABLE Tipos_canales_operaciones (
+    id_canal INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_canales_operaciones_Idiomas (
+    id_canal INTEGER NOT NULL,
+    id_Idioma INTEGER NOT NULL,
+    nombre VARCHAR(100),
+    Descripcion VARCHAR(255),
+    PRIMARY KEY (id_canal, id_Idioma)
+);

@@ -23,13 +23,13 @@ Partial Public Class FirmaDigital
     ''' </summary>
     Public Function DameCertificados(ByVal iIdEntidad As Integer, ByVal bVigentes As Boolean) As DataSet
         Dim dSet As New DataSet
-        Dim sFiltro As String = " WHERE (@IdEntidad = -1 OR Id_Entidad = @IdEntidad)"
+        Dim sFiltro As String = " WHERE (@IdEntidad = -1 OR Id_Entidad = @IdEntidadFiltro)"
         Try
             Database.Item("DBCentral").GetDataSetFromQuery(ComandoCertificados("SELECT " & String.Join(", ", COLUMNAS_CERTIFICADOS) & _
                 ", 0 AS ExisteCer, Ruta_Certificado AS Cer FROM " & TABLA_CERTIFICADOS & sFiltro & _
-                If(bVigentes, " AND Fecha_Fin_Validez >= @Ahora", "") & " ORDER BY Id_Certificado", "@IdEntidad", iIdEntidad, "@Ahora", Now), dSet, "Certificados")
+                If(bVigentes, " AND Fecha_Fin_Validez >= @Ahora", "") & " ORDER BY Id_Certificado", "@IdEntidad", iIdEntidad, "@IdEntidadFiltro", iIdEntidad, "@Ahora", Now), dSet, "Certificados")
             Database.Item("DBCentral").GetDataSetFromQuery(ComandoCertificados("SELECT " & String.Join(", ", COLUMNAS_RENOVACION) & _
-                ", 0 AS Existepfx, Ruta_Certificado AS pfx FROM " & TABLA_CERTIFICADOS_RENOVACION & sFiltro, "@IdEntidad", iIdEntidad), dSet, "CertificadosRenovacion")
+                ", 0 AS Existepfx, Ruta_Certificado AS pfx FROM " & TABLA_CERTIFICADOS_RENOVACION & sFiltro, "@IdEntidad", iIdEntidad, "@IdEntidadFiltro", iIdEntidad), dSet, "CertificadosRenovacion")
             Database.Item("DBCentral").GetDataSetFromQuery(ComandoCertificados("SELECT COALESCE(MAX(Id_Certificado), 0) AS Id_Certificado FROM " & TABLA_CERTIFICADOS), dSet, "Id_Certificado")
             Return dSet
         Catch ex As LogSavedException

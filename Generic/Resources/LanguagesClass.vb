@@ -7,7 +7,8 @@ Namespace Generic.Resources
             Spanish = 1
             Galician = 2
             English = 3
-            Catalan = 4
+            ''' <summary>The main window's language switch (021) names the program's second language so: Galician.</summary>
+            Catalan = Galician
         End Enum
 
     End Class

@@ -64,11 +64,18 @@ Namespace Generic.ServiceComponents
 #End Region
 
 #Region "Ficheros"
-        ''' <summary>Opens the file (or runs the program) with what the system has for it.</summary>
+        ''' <summary>
+        ''' Opens the file or address (or runs the program) with what the system has for it; where the
+        ''' system's shell has nothing for it (Mono's, for an address), the machine's opener (xdg-open) takes it.
+        ''' </summary>
         Public Shared Sub StartFile(ByVal sRuta As String)
             Dim oInfo As New ProcessStartInfo(sRuta)
             oInfo.UseShellExecute = True
-            Process.Start(oInfo)
+            Try
+                Process.Start(oInfo)
+            Catch ex As System.ComponentModel.Win32Exception When Environment.OSVersion.Platform = PlatformID.Unix
+                Process.Start(New ProcessStartInfo("xdg-open", """" & sRuta & """") With {.UseShellExecute = False})
+            End Try
         End Sub
 
         ''' <summary>Writes the text to the file, replacing it.</summary>

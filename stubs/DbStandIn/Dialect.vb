@@ -44,7 +44,13 @@ Friend Class Dialect
                         iParameter += 1
                     End If
                 Case TokenKind.Word
-                    RewriteWord(oTokens, i, eDialect)
+                    ' Jet takes a name it does not know, such as @name, for a parameter too, by position
+                    If eDialect = SqlDialect.Jet AndAlso oToken.Value.StartsWith("@") AndAlso Not oToken.Value.StartsWith("@@") Then
+                        oToken.Value = PositionalParameter(iParameter)
+                        iParameter += 1
+                    Else
+                        RewriteWord(oTokens, i, eDialect)
+                    End If
             End Select
         Next
         oTokens.RemoveAll(Function(oToken) oToken.Value.Length = 0)

@@ -1,7 +1,8 @@
 ' Stand-in for the Access/Jet engine's naming of the columns of a derived table (SELECT * FROM a, b ...) AS x:
 ' Jet names a column that several of its tables hold "table.column" and lets the outer query reach any of the
 ' inner tables' columns through the inner table's name; SQLite sees neither. The star becomes the column list,
-' with those names, and the outer references go through the derived table's alias.
+' with those names, and the outer references go through the derived table's alias. A SELECT * of two joined tables
+' names the columns both hold so too.
 Imports System.Collections.Generic
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
@@ -12,8 +13,25 @@ Friend Class JetDerivedTables
     Private Shared ReadOnly s_oSource As New Regex("^(\w+)(?:\s+(?:as\s+)?(\w+))?$", RegexOptions.IgnoreCase)
     Private Shared ReadOnly s_oAlias As New Regex("^\s*(?:as\s+)?(\w+)", RegexOptions.IgnoreCase)
 
+    Private Shared ReadOnly s_oJoinStar As New Regex("^\s*select\s+\*\s+from\s+(\w+)\s+inner\s+join\s+(\w+)\s+on\b", RegexOptions.IgnoreCase)
+
     ''' <summary>The statement with each such derived table spelled out for SQLite.</summary>
     Public Shared Function Expand(ByVal sSql As String, ByVal oConnection As SqliteConnection) As String
+        ' SELECT * FROM a INNER JOIN b ON ...: the same naming of a column that both tables hold ("a.column").
+        Dim oJoin As Match = s_oJoinStar.Match(sSql)
+        If oJoin.Success Then
+            Dim oTablas() As String = {oJoin.Groups(1).Value, oJoin.Groups(2).Value}
+            Dim oDe() As List(Of String) = {TableColumns(oTablas(0), oConnection), TableColumns(oTablas(1), oConnection)}
+            Dim oList As New List(Of String)
+            For t As Integer = 0 To 1
+                For Each sColumn As String In oDe(t)
+                    Dim sNombre As String = sColumn
+                    Dim bDoble As Boolean = oDe(1 - t).Exists(Function(c) String.Equals(c, sNombre, StringComparison.OrdinalIgnoreCase))
+                    oList.Add(oTablas(t) & "." & sColumn & If(bDoble, " AS """ & oTablas(t) & "." & sColumn & """", ""))
+                Next
+            Next
+            If oDe(0).Count > 0 AndAlso oDe(1).Count > 0 Then sSql = sSql.Substring(0, sSql.IndexOf("*")) & String.Join(", ", oList) & sSql.Substring(sSql.IndexOf("*") + 1)
+        End If
         Dim oMatch As Match = s_oStar.Match(sSql)
         While oMatch.Success
             Dim iEnd As Integer = ClosingParenthesis(sSql, oMatch.Index)

@@ -1,0 +1,263 @@
+Imports System.Reflection
+Imports System.Xml
+Imports Generic.Databases
+Imports Generic.Resources
+Imports Gui.Forms
+Imports SolteVan.EvlaRex
+Imports SolteVan.TorneRa.Aplicacion4
+
+''' <summary>
+''' 021's main window (MDI and MDICode): the jobs of its Herramientas, Administración, Actualizaciones and Ayuda
+''' menus, each started from its menu item, in an application domain configured by 021's own App.config
+''' (DBCentral is the local Access file, made from schema/TorneRa.sql).
+''' </summary>
+Public Class Part021MenusTests
+
+    ''' <summary>Runs the test with 021's App.config, its local database in a fresh folder.</summary>
+    Private Shared Sub EnElPrograma(ByVal oPrueba As CrossAppDomainDelegate)
+        Dim sRaiz As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(sRaiz, "TorneRa.slnx"))
+            sRaiz = Path.GetDirectoryName(sRaiz.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Dim sCarpeta As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "tornera-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(sCarpeta, "TorneRa"))
+        Directory.CreateDirectory(Path.Combine(sCarpeta, "Datos", "mdb"))
+        Dim oConfig As New XmlDocument()
+        oConfig.Load(Path.Combine(sRaiz, "021_SolteVanTorneRaAplicacion4", "src", "App.config"))
+        Dim sConfig As String = Path.Combine(sCarpeta, "TorneRa.config")
+        oConfig.Save(sConfig)
+        Dim oDominio As AppDomain = AppDomain.CreateDomain("TorneRa", Nothing, New AppDomainSetup() With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = sConfig})
+        Try
+            oDominio.SetData("DataDirectory", Path.Combine(sCarpeta, "TorneRa"))
+            oDominio.SetData("Esquema", Path.Combine(sRaiz, "schema", "TorneRa.sql"))
+            oDominio.DoCallBack(oPrueba)
+        Finally
+            AppDomain.Unload(oDominio)
+        End Try
+    End Sub
+
+    ''' <summary>What the start leaves before the main window: the local database, the shared resources in Spanish, the colours, the signed-in owner.</summary>
+    Private Shared Function Ventana() As MDI
+        StandInDatabase.Run(Database.Item("DBCentral"), File.ReadAllText(CStr(AppDomain.CurrentDomain.GetData("Esquema"))))
+        GuiColores.Cargar()
+        Dim oRecursos As New ResourceItem()
+        oRecursos.ResourceName = "SolteVan.TorneRa.Recursos"
+        oRecursos.AddLanguage(LanguagesClass.Languages.Spanish, "RecursosEspanol")
+        oRecursos.AddLanguage(LanguagesClass.Languages.Galician, "RecursosGallego")
+        oRecursos.AddImagesResource("imagenestraza")
+        ResourcesPool.AddResourceItem(1, oRecursos)
+        ResourcesPool.DefaultErrorKey = "TextDefaultError"
+        ResourcesPool.LoadLanguage(LanguagesClass.Languages.Spanish)
+        EstadoDeUsuario.UsuarioConectado = "prueba"
+        EstadoDeUsuario.IdEntidadUsuario = "12"
+        EstadoDeUsuario.UsuarioConectadoEsPropietario = True
+        EstadoDeUsuario.FechaUltimaSincro = "01/03/2024"
+        Dim frm As New MDI()
+        Using oTimer As Timer = Respondedor(frm, New List(Of String), AddressOf Cerrar)
+            frm.Show()
+            GuiColores.Esperar()
+        End Using
+        Return frm
+    End Function
+
+    Private Shared Function Elemento(ByVal frm As MDI, ByVal sNombre As String) As WinMenuItem
+        Return CType(GetType(MDI).GetProperty(sNombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frm), WinMenuItem)
+    End Function
+
+    ''' <summary>A timer that hands the box on top (the last modal form opened) to oRespuesta and notes what each box showed.</summary>
+    Private Shared Function Respondedor(ByVal frm As MDI, ByVal oVistas As List(Of String), ByVal oRespuesta As Action(Of Form)) As Timer
+        Dim oTimer As New Timer With {.Interval = 150}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim frmArriba As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f IsNot frm AndAlso f.Modal)
+                                    If frmArriba Is Nothing Then Return
+                                    Dim sVista As String = frmArriba.GetType().Name & ": " & Textos(frmArriba)
+                                    If oVistas.Count = 0 OrElse oVistas(oVistas.Count - 1) <> sVista Then oVistas.Add(sVista)
+                                    oRespuesta(frmArriba)
+                                End Sub
+        oTimer.Start()
+        Return oTimer
+    End Function
+
+    ''' <summary>Clicks the menu item while oRespuesta answers the boxes that open; returns what they showed.</summary>
+    Private Shared Function Pulsar(ByVal frm As MDI, ByVal sElemento As String, ByVal oRespuesta As Action(Of Form)) As List(Of String)
+        Dim oVistas As New List(Of String)
+        Using oTimer As Timer = Respondedor(frm, oVistas, oRespuesta)
+            Elemento(frm, sElemento).PerformClick()
+            GuiColores.Esperar()
+        End Using
+        Return oVistas
+    End Function
+
+    ''' <summary>Clicks the button once the timer's tick is over, so that a box it opens gets answered too.</summary>
+    Private Shared Sub Pulsado(ByVal oBoton As Button)
+        oBoton.BeginInvoke(New MethodInvoker(AddressOf oBoton.PerformClick))
+    End Sub
+
+    Private Shared Sub Cerrar(ByVal f As Form)
+        f.Close()
+    End Sub
+
+    Private Shared Function Textos(ByVal oControl As Control) As String
+        Dim oTextos As New List(Of String)
+        For Each oHijo As Control In oControl.Controls
+            If oHijo.Text <> "" Then oTextos.Add(oHijo.Text)
+            Dim sHijos As String = Textos(oHijo)
+            If sHijos <> "" Then oTextos.Add(sHijos)
+        Next
+        Return String.Join(" | ", oTextos)
+    End Function
+
+    Private Shared Function Control(Of T As Control)(ByVal frm As Control, ByVal sNombre As String) As T
+        Return DirectCast(frm.Controls.Find(sNombre, True)(0), T)
+    End Function
+
+    ''' <summary>Herramientas > Cambiar idioma: Spanish goes to Galician, and the window's texts with it.</summary>
+    <Test>
+    Public Sub CambiarIdiomaPasaAGallego()
+        EnElPrograma(AddressOf CambiarIdiomaPasaAGallegoEn)
+    End Sub
+
+    Public Shared Sub CambiarIdiomaPasaAGallegoEn()
+        Dim frm As MDI = Ventana()
+        Dim sEspanol As String = Elemento(frm, "MenuHerramientasBackup").Text
+        Check.AreEqual(0, Pulsar(frm, "MenuHerramientasCambiarIdioma", AddressOf Cerrar).Count, "no message")
+        Check.AreEqual(LanguagesClass.Languages.Galician, ResourcesPool.ActualLanguage, "language")
+        Check.AreEqual(ResourcesPool.GetString("TextMenuHerramientasBackup"), Elemento(frm, "MenuHerramientasBackup").Text, "item in Galician")
+        frm.Close()
+    End Sub
+
+    ''' <summary>A respondent that signs in with the user and password given, then closes the message boxes.</summary>
+    Private Shared Function Identificarse(ByVal sUsuario As String, ByVal sContrasena As String) As Action(Of Form)
+        Return Sub(f As Form)
+                   If TypeOf f Is SolteVan.EvlaRex.Seguridad.FormAutenticacion Then
+                       Control(Of TextBox)(f, "TextUsuario").Text = sUsuario
+                       Control(Of TextBox)(f, "TextContrasena").Text = sContrasena
+                       Pulsado(Control(Of Button)(f, "WinButtonAceptar"))
+                   Else
+                       f.Close()
+                   End If
+               End Sub
+    End Function
+
+    ''' <summary>Herramientas > Login: a wrong password is refused and the user stays; the right one signs the user in.</summary>
+    <Test>
+    Public Sub LoginRechazaContrasenaErroneaYAceptaLaBuena()
+        EnElPrograma(AddressOf LoginEn)
+    End Sub
+
+    Public Shared Sub LoginEn()
+        Dim frm As MDI = Ventana()
+        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Usuarios (Id_Nombre_Usuario, Contrasena, Id_Entidad, activado) VALUES ('ana', '" &
+                            Generic.ServiceComponents.Utilities.GeneraHash("clave") & "', 12, 1);")
+        Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasLogin", Identificarse("ana", "mala"))
+        Check.IsTrue(oVistas.Exists(Function(s) s.StartsWith("WinMsgForm: " & ResourcesPool.GetString("TextMDIUsuarioPasswordError"))), "refused: " & String.Join(" / ", oVistas))
+        Check.AreEqual("prueba", EstadoDeUsuario.UsuarioConectado, "user kept")
+        Pulsar(frm, "MenuHerramientasLogin", Identificarse("ana", "clave"))
+        Check.AreEqual("ana", EstadoDeUsuario.UsuarioConectado, "signed in")
+        frm.Close()
+    End Sub
+
+    ''' <summary>The screen of that type open in the main window (a tab or a box).</summary>
+    Private Shared Function Pantalla(Of T As Form)() As T
+        Return Application.OpenForms.OfType(Of T)().LastOrDefault()
+    End Function
+
+    Private Shared Function Valor(ByVal sQuery As String) As Object
+        Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand(sQuery)
+            Return Database.Item("DBCentral").GetScalarFromQuery(dbCmd)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Administración > Autenticación: on FormGestionUsuariosTorneRa a user is deactivated (answered yes), and the
+    ''' last active one is refused.
+    ''' </summary>
+    <Test>
+    Public Sub AutenticacionDesactivaUsuarioYNoElUltimo()
+        EnElPrograma(AddressOf AutenticacionEn)
+    End Sub
+
+    Public Shared Sub AutenticacionEn()
+        Dim frm As MDI = Ventana()
+        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Usuarios (Id_Nombre_Usuario, Contrasena, Id_Entidad, activado) VALUES ('ana', 'x', 12, 1);" & vbLf &
+                            "INSERT INTO Usuarios (Id_Nombre_Usuario, Contrasena, Id_Entidad, activado) VALUES ('luis', 'x', 13, 1);")
+        Pulsar(frm, "MenuAdministracionAutenticacion", AddressOf Cerrar)
+        Dim frmUsuarios As SolteVan.TorneRa.Seguridad.FormGestionUsuariosTorneRa = Pantalla(Of SolteVan.TorneRa.Seguridad.FormGestionUsuariosTorneRa)()
+        Check.IsTrue(frmUsuarios IsNot Nothing, "screen open")
+        Dim oLista As ListView = Control(Of ListView)(frmUsuarios, "WinListViewUsuarios")
+        Dim oDesactivar As MethodInfo = GetType(SolteVan.EvlaRex.Seguridad.FormGestionUsuarios).GetMethod("MenuAltaBaja", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim Desactivar = Function(sUsuario As String) As List(Of String)
+                             Dim oCajas As New List(Of String)
+                             oLista.SelectedItems.Clear()
+                             oLista.Items.Cast(Of ListViewItem).First(Function(o) o.Text = sUsuario).Selected = True
+                             Using oTimer As Timer = Respondedor(frm, oCajas, Sub(f) f.DialogResult = DialogResult.Yes)
+                                 oDesactivar.Invoke(frmUsuarios, New Object() {frmUsuarios, EventArgs.Empty})
+                                 GuiColores.Esperar()
+                             End Using
+                             Return oCajas
+                         End Function
+        Desactivar("luis")
+        Check.AreEqual(0, CInt(Valor("SELECT IIF(activado, 1, 0) FROM Usuarios WHERE Id_Nombre_Usuario = 'luis'")), "luis deactivated")
+        Dim oVistas As List(Of String) = Desactivar("ana")
+        Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextSoloQuedaUnUsuario"))), "the last one refused: " & String.Join(" / ", oVistas))
+        Check.AreEqual(1, CInt(Valor("SELECT IIF(activado, 1, 0) FROM Usuarios WHERE Id_Nombre_Usuario = 'ana'")), "ana stays active")
+        frm.Close()
+    End Sub
+
+    ''' <summary>Administración > Valores de usuario: what the user sets is saved as the user's values.</summary>
+    <Test>
+    Public Sub ValoresDeUsuarioSeGuardan()
+        EnElPrograma(AddressOf ValoresEn)
+    End Sub
+
+    Public Shared Sub ValoresEn()
+        Dim frm As MDI = Ventana()
+        ' What a synchronisation brings: a payment channel and a delegation's store.
+        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Tipos_canales_operaciones VALUES (1, #01/01/2000#, NULL);" & vbLf &
+                            "INSERT INTO Tipos_canales_operaciones_Idiomas VALUES (1, 1, 'Domiciliación', 'Domiciliación');" & vbLf &
+                            "INSERT INTO datos_entidades_colegios_delegaciones (id_entidad_delegacion, codigo_delegacion) VALUES (1, 'CO');")
+        Dim bAceptado As Boolean
+        Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasValoresUsuario",
+            Sub(f)
+                If TypeOf f Is FormValoresTrabajoUsuario AndAlso Not bAceptado Then
+                    bAceptado = True
+                    Control(Of TextBox)(f, "TextBoxResena").Text = "Reforma de vivienda"
+                    Control(Of CheckBox)(f, "checkBoxPedirDatosTecnicos").Checked = True
+                    Control(Of ComboBox)(f, "ComboBoxAlmacenes").SelectedIndex = Control(Of ComboBox)(f, "ComboBoxAlmacenes").FindStringExact("CO")
+                    Control(Of ComboBox)(f, "ComboBoxIdioma").SelectedIndex = Control(Of ComboBox)(f, "ComboBoxIdioma").FindStringExact("Galego")
+                    Pulsado(Control(Of Button)(f, "buttonAceptar"))
+                ElseIf Not TypeOf f Is FormValoresTrabajoUsuario Then
+                    f.Close()
+                End If
+            End Sub)
+        Check.AreEqual(1, oVistas.Count, "only the screen: " & String.Join(" / ", oVistas))
+        Check.AreEqual("Reforma de vivienda", SolteVan.ComponentesDeServidor.Utilidades.DameValorDeAtributo("DatosEconomicosResena"), "review text")
+        Check.AreEqual("1", SolteVan.ComponentesDeServidor.Utilidades.DameValorDeAtributo("IntroduccionDatosTecnicosNuevoDocumento"), "ask technical data")
+        Check.AreEqual("2", SolteVan.ComponentesDeServidor.Utilidades.DameValorDeAtributo("IdiomaPredefinido"), "Galician by default")
+        Check.AreEqual("1", SolteVan.ComponentesDeServidor.Utilidades.DameValorDeAtributo("Almacen"), "store")
+        frm.Close()
+    End Sub
+
+    ''' <summary>Ayuda > FAQ and Ayuda en línea: the machine's opener gets the addresses of App.config.</summary>
+    <Test>
+    Public Sub AyudaAbreLasDireccionesConElAbridor()
+        EnElPrograma(AddressOf AyudaEn)
+    End Sub
+
+    Public Shared Sub AyudaEn()
+        Dim frm As MDI = Ventana()
+        ' An opener that notes what it is given, first on the PATH.
+        Dim sCarpeta As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "abridor-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sCarpeta)
+        File.WriteAllText(Path.Combine(sCarpeta, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> """ & Path.Combine(sCarpeta, "abiertas") & """" & vbLf)
+        Process.Start("chmod", "+x " & Path.Combine(sCarpeta, "xdg-open")).WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", sCarpeta & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Check.AreEqual(0, Pulsar(frm, "MenuAyudaFAQ", AddressOf Cerrar).Count, "no message")
+        Pulsar(frm, "MenuAyudaOnline", AddressOf Cerrar)
+        Threading.Thread.Sleep(500)
+        Check.AreEqual(Configuration.ConfigurationManager.AppSettings("UrlFAQ") & vbLf & Configuration.ConfigurationManager.AppSettings("UrlAyudaOnLine") & vbLf,
+                       File.ReadAllText(Path.Combine(sCarpeta, "abiertas")), "addresses opened")
+        frm.Close()
+    End Sub
+
+End Class
