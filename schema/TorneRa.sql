@@ -1251,3 +1251,17 @@ CREATE TABLE Tipos_canales_operaciones_Idiomas (
     Descripcion VARCHAR(255),
     PRIMARY KEY (id_canal, id_Idioma)
 );
+-- Certificados (Administración, for userwebcall): the renewal certificate waiting for each entity.
+CREATE TABLE Certificados_Renovacion (
+    Id_Entidad INTEGER NOT NULL,
+    NombreContenedor VARCHAR(255),
+    Numero_Serie VARCHAR(100),
+    Id_Autoridad_Certificacion INTEGER,
+    Fecha_Inicio_Validez DATETIME,
+    Fecha_Fin_Validez DATETIME,
+    Id_Tipo_Uso_Certificado INTEGER,
+    Ruta_Certificado VARCHAR(255),
+    Password VARCHAR(100),
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50)
+);

@@ -37,7 +37,7 @@ Public Class Part021MenusTests
     End Sub
 
     ''' <summary>What the start leaves before the main window: the local database, the shared resources in Spanish, the colours, the signed-in owner.</summary>
-    Private Shared Function Ventana() As MDI
+    Private Shared Function Ventana(Optional ByVal sUsuario As String = "prueba") As MDI
         StandInDatabase.Run(Database.Item("DBCentral"), File.ReadAllText(CStr(AppDomain.CurrentDomain.GetData("Esquema"))))
         GuiColores.Cargar()
         Dim oRecursos As New ResourceItem()
@@ -48,7 +48,7 @@ Public Class Part021MenusTests
         ResourcesPool.AddResourceItem(1, oRecursos)
         ResourcesPool.DefaultErrorKey = "TextDefaultError"
         ResourcesPool.LoadLanguage(LanguagesClass.Languages.Spanish)
-        EstadoDeUsuario.UsuarioConectado = "prueba"
+        EstadoDeUsuario.UsuarioConectado = sUsuario
         EstadoDeUsuario.IdEntidadUsuario = "12"
         EstadoDeUsuario.UsuarioConectadoEsPropietario = True
         EstadoDeUsuario.FechaUltimaSincro = "01/03/2024"
@@ -257,6 +257,63 @@ Public Class Part021MenusTests
         Threading.Thread.Sleep(500)
         Check.AreEqual(Configuration.ConfigurationManager.AppSettings("UrlFAQ") & vbLf & Configuration.ConfigurationManager.AppSettings("UrlAyudaOnLine") & vbLf,
                        File.ReadAllText(Path.Combine(sCarpeta, "abiertas")), "addresses opened")
+        frm.Close()
+    End Sub
+
+    ''' <summary>Administración > Arquitectos autorizados: the owner gets FormArqAutorizados; another user is told he is not the owner.</summary>
+    <Test>
+    Public Sub ArquitectosAutorizadosSoloParaElPropietario()
+        EnElPrograma(AddressOf ArquitectosAutorizadosEn)
+    End Sub
+
+    Public Shared Sub ArquitectosAutorizadosEn()
+        Dim frm As MDI = Ventana()
+        EstadoDeUsuario.UsuarioConectadoEsPropietario = False
+        Dim oVistas As List(Of String) = Pulsar(frm, "MenuAdministracionArqAutorizados", AddressOf Cerrar)
+        Check.IsTrue(oVistas.Count = 1 AndAlso oVistas(0).StartsWith("WinMsgForm: " & ResourcesPool.GetString("TextErrorNoPropietario")), "not the owner: " & String.Join(" / ", oVistas))
+        Check.IsTrue(Pantalla(Of SolteVan.TorneRa.Arquitectos.FormArqAutorizados)() Is Nothing, "no screen")
+        EstadoDeUsuario.UsuarioConectadoEsPropietario = True
+        Check.AreEqual(0, Pulsar(frm, "MenuAdministracionArqAutorizados", AddressOf Cerrar).Count, "no message")
+        Check.IsTrue(Pantalla(Of SolteVan.TorneRa.Arquitectos.FormArqAutorizados)() IsNot Nothing, "screen open")
+        frm.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Administración for 'userwebcall': Certificados opens FormGestionCertificados with the members' certificates,
+    ''' and Colores de usuario saves the colours chosen and applies them.
+    ''' </summary>
+    <Test>
+    Public Sub UserwebcallCertificadosYColores()
+        EnElPrograma(AddressOf UserwebcallEn)
+    End Sub
+
+    Public Shared Sub UserwebcallEn()
+        Dim frm As MDI = Ventana("userwebcall")
+        Dim oAdministracion As WinMenuItem = Elemento(frm, "MenuAdministracion")
+        Check.IsTrue(oAdministracion.MenuItems.Contains(Elemento(frm, "MenuAdministracionCertificados")) AndAlso oAdministracion.MenuItems.Contains(Elemento(frm, "MenuHerramientasColoresUsuario")), "items of userwebcall")
+        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Certificados (Id_Certificado, Id_Entidad, Numero_Serie, Fecha_Inicio_Validez, Fecha_Fin_Validez) VALUES (4, 12, 'AA01', #01/01/2024#, #01/01/2030#);")
+        Check.AreEqual(0, Pulsar(frm, "MenuAdministracionCertificados", AddressOf Cerrar).Count, "no message")
+        Dim frmCertificados As SolteVan.EvlaRex.Arquitectos.FormGestionCertificados = Pantalla(Of SolteVan.EvlaRex.Arquitectos.FormGestionCertificados)()
+        Check.IsTrue(frmCertificados IsNot Nothing, "certificates screen")
+        Dim oCertificados As Object = Control(Of Control)(frmCertificados, "WinDataGridCertificados")
+        Check.AreEqual(1, CType(CallByName(oCertificados, "DataSource", CallType.Get), DataTable).Rows.Count, "the certificate")
+
+        Dim bAceptado As Boolean
+        Pulsar(frm, "MenuHerramientasColoresUsuario",
+            Sub(f)
+                If TypeOf f Is FormColoresUsuario AndAlso Not bAceptado Then
+                    bAceptado = True
+                    Control(Of Control)(f, "labelColorForm").BackColor = Drawing.Color.FromArgb(10, 20, 30)
+                    Pulsado(Control(Of Button)(f, "buttonAceptar"))
+                ElseIf TypeOf f Is FormColoresUsuario Then
+                    ' Aceptar saves and applies; the screen stays until it is closed.
+                    Pulsado(Control(Of Button)(f, "buttonCancelar"))
+                Else
+                    f.Close()
+                End If
+            End Sub)
+        Check.AreEqual("10,20,30", SolteVan.ComponentesDeServidor.Utilidades.DameValorDeAtributo("COLORFORM").Replace(" ", ""), "saved")
+        Check.AreEqual("10,20,30", Gui.Forms.ColoresDeUsuario.ColorForm.Replace(" ", ""), "applied")
         frm.Close()
     End Sub
 
