@@ -1051,3 +1051,5 @@ CREATE TABLE Documentos_Colegiados (
 ALTER TABLE Expedientes ADD Expediente_Codigo_Estudio nvarchar(50) NULL;
 ALTER TABLE Expedientes ADD Ultima_Modificacion_Usuario nvarchar(50) NULL;
 ALTER TABLE Expedientes ADD Ultima_Modificacion_Fecha datetime NULL;
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (15, 'ObjetoWorkflow', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (25, 'ObjetoAvisable', 0);

@@ -1139,3 +1139,70 @@ ALTER TABLE encargantes_representantes ADD Ultima_Modificacion_Usuario VARCHAR(5
 ALTER TABLE encargantes_representantes ADD Ultima_Modificacion_Fecha DATETIME;
 ALTER TABLE Datos_Domicilios_Georeferencias ADD Ultima_Modificacion_Usuario VARCHAR(50);
 ALTER TABLE Datos_Domicilios_Georeferencias ADD Ultima_Modificacion_Fecha DATETIME;
+ALTER TABLE Actualizaciones_Documentos ADD Esperando_Importacion INTEGER;
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (15, 'ObjetoWorkflow', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (25, 'ObjetoAvisable', 0);
+CREATE TABLE Elementos_Firmados (
+    Id_Elemento_Firmado INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Documentos_Relacionados (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Expedientes_Relacionados (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Estudios_Seguridad_Salud_Colegiados (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Estudios_Seguridad_Salud_Autores (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE HISTO_Encargantes_Expediente (
+    Id_Encargante INTEGER,
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE HISTO_Colegiados_Expediente (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Cola_Avisos_Pendientes (
+    Id_entidad INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE ARQ_ObrasHabilitados (
+    Id_Entidad_Encargante INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Archivos_Historico_Envios (
+    Id_Archivo INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Archivos_Historico_Aperturas (
+    Id_Archivo INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+ALTER TABLE Minutas ADD Id_Entidad INTEGER;
+ALTER TABLE Expedientes ADD Expediente_Codigo_Archivo VARCHAR(50);
+CREATE TABLE TIPOS_Estados_Documento (
+    Id_Estado_Documento INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Descripcion VARCHAR(255),
+    PRIMARY KEY (Id_Estado_Documento, Id_Idioma)
+);

@@ -18,10 +18,13 @@ Public Class Part021EnviarRecibirTests
             oEntorno.Servidor("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Ultima_Modificacion_Fecha) VALUES (700, '700', '2030-01-01');" & vbLf & _
                               "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Ultima_Modificacion_Fecha) VALUES (700, 1, 'Cambiado en el colegio', '2030-01-01');" & vbLf & _
                               "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (700, 1, 1234);" & vbLf)
-            oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Ultima_Modificacion_Fecha) VALUES (-1, '-1', 'EST-1', '2030-01-01');" & vbLf & _
-                           "INSERT INTO Documentos (Id_Expediente, Id_Documento, EnvioCompleto, Ultima_Modificacion_Fecha) VALUES (-1, 1, 1, '2030-01-01');" & vbLf & _
-                           "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (-1, 1, 1234);" & vbLf)
+            oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Id_Objeto_Unico_Avisable, Ultima_Modificacion_Fecha) VALUES (-1, '-1', 'EST-1', -5, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos (Id_Expediente, Id_Documento, EnvioCompleto, Id_Objeto_Unico_Avisable, Id_Objeto_Unico_WorkFlow, Ultima_Modificacion_Fecha) VALUES (-1, 1, 1, -6, -7, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (-1, 1, 1234);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Expedientes (Id_Expediente, Esperando_Importacion) VALUES (-1, 0);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Documentos (Id_Expediente, Id_Documento, Esperando_Importacion) VALUES (-1, 1, 0);" & vbLf)
 
+            oEntorno.CarpetaLocal("-1")
             Dim sResultado As String = oEntorno.EnviarRecibir()
 
             Check.IsTrue(sResultado.StartsWith("True"), "EnviarRecibir: " & sResultado)
@@ -106,6 +109,11 @@ Public Class Part021EnviarRecibirTests
                 Return sSalida.Substring(iResultado + "RESULTADO ".Length).TrimEnd()
             End Using
         End Function
+
+        ''' <summary>The folder of a local case file (its code), as TorneRa makes it.</summary>
+        Public Sub CarpetaLocal(ByVal sCodigo As String)
+            Directory.CreateDirectory(Path.Combine(m_sCarpeta, "Datos", "Documentos", sCodigo))
+        End Sub
 
         Public Sub Servidor(ByVal sSql As String)
             Dim sScript As String = Path.Combine(m_sCarpeta, "script.sql")

@@ -36,7 +36,19 @@ Public Class EnviarRecibirServidor
         {"Nuevos_Conceptos_Economicos", "Id_Concepto", "Conceptos_Economicos", "Conceptos_Economicos", "Id_Concepto"}, _
         {"Nuevas_Minutas", "Id_Minuta", "Minutas", "Minutas", "Id_Minuta"}, _
         {"Nuevos_IdsEstructuraDocumental", "Id_Estructura", "Estructura_Documental", "IdsEstructuraDocumental", "Id_Estructura,Id_Estructura_Padre"}, _
-        {"Nuevos_IdsElementosFirmados", "Id_Elemento_Firmado", "Elementos_Firmados", "IdsElementosFirmados", "Id_Elemento_Firmado"}}
+        {"Nuevos_IdsElementosFirmados", "Id_Elemento_Firmado", "Elementos_Firmados", "IdsElementosFirmados", "Id_Elemento_Firmado"}, _
+        {"Nuevos_IdsEstructuraDocumentalObservaciones", "Id_Observacion", "Estructura_Documental_Observaciones", "IdsEstructuraDocumentalObservaciones", "Id_Observacion"}, _
+        {"Nuevos_Documentos_Superficies_Supervision_Tecnica", "Id_Superficie", "Documentos_Superficies_Supervision_Tecnica", "Documentos_Superficies_Supervision_Tecnica", ""}, _
+        {"Nuevos_IdsTpAccionesEstructuraDocumental", "Id_Accion", "Tp_Acciones_Estructura_Documental", "IdsTpAccionesEstructuraDocumental", "Id_Accion"}, _
+        {"Nuevos_IdsTpFases", "Id_Fase", "Tp_Fases", "IdsTpFases", "Id_Fase"}, _
+        {"Nuevos_IdsAvisos", "Id_Objeto_Unico_Avisable", "", "IdsAvisos", "Id_Objeto_Unico_Avisable"}, _
+        {"Nuevos_IdsWorkflow", "Id_Objeto_Unico_Workflow", "", "IdsWorkflow", "Id_Objeto_Unico_Workflow"}}
+    ''' <summary>The ids that no table holds (objects of notices and of workflow) come from the server's sequences.</summary>
+    Private Shared ReadOnly m_oSecuencias As New Dictionary(Of String, Integer) From { _
+        {"IdsAvisos", SolteVan.ComponentesDeServidor.Constantes.Secuencias.ObjetoAvisable}, _
+        {"IdsWorkflow", SolteVan.ComponentesDeServidor.Constantes.Secuencias.ObjetoWorkflow}}
+    ''' <summary>The tables of pairs that the client always reads (those of the objects of workflow and notices are the server's own).</summary>
+    Private Shared ReadOnly m_asTablasIds() As String = {"CodsExpedientes"}
 
 #Region " Comprobaciones "
 
@@ -194,7 +206,7 @@ Public Class EnviarRecibirServidor
 
         For i As Integer = 0 To m_aoIdsNuevos.GetLength(0) - 1
             Dim dTableNuevos As DataTable = dSetCliente.Tables(m_aoIdsNuevos(i, 0))
-            If dTableNuevos Is Nothing OrElse dTableNuevos.Rows.Count = 0 OrElse TablaServidor(m_aoIdsNuevos(i, 2)) Is Nothing Then Continue For
+            If dTableNuevos Is Nothing OrElse dTableNuevos.Rows.Count = 0 OrElse (m_aoIdsNuevos(i, 2) <> "" AndAlso TablaServidor(m_aoIdsNuevos(i, 2)) Is Nothing) Then Continue For
             Dim dTableIds As DataTable = AsignarIds(dTableNuevos, m_aoIdsNuevos(i, 1), m_aoIdsNuevos(i, 2), m_aoIdsNuevos(i, 3))
             If dTableIds.Rows.Count = 0 Then Continue For
             dSetRespuesta.Tables.Add(dTableIds)
@@ -212,6 +224,13 @@ Public Class EnviarRecibirServidor
             Next
             ' The keys of a table whose ids no other table holds are replaced in that table only.
             If m_aoIdsNuevos(i, 4) = "" Then oIds(m_aoIdsNuevos(i, 2) & "." & m_aoIdsNuevos(i, 1)) = oPares
+        Next
+
+        For Each sTabla As String In m_asTablasIds.Concat(Enumerable.Range(0, m_aoIdsNuevos.GetLength(0)).Select(Function(i) m_aoIdsNuevos(i, 3)))
+            If dSetRespuesta.Tables.Contains(sTabla) Then Continue For
+            Dim dTableIds As DataTable = dSetRespuesta.Tables.Add(sTabla)
+            dTableIds.Columns.Add("Id_Antiguo", GetType(Integer))
+            dTableIds.Columns.Add("Id_Nuevo", GetType(Integer))
         Next
 
         ' The new rows go first and the changed ones after them, so that a row sent both ways is stored as changed.
@@ -318,18 +337,25 @@ Public Class EnviarRecibirServidor
         Return String.Join(",", dSetCliente.Tables("Autorizados").Rows.Cast(Of DataRow)().Where(Function(r) Not IsDBNull(r("Id_Colegiado"))).Select(Function(r) CStr(r("Id_Colegiado"))))
     End Function
 
-    ''' <summary>The pairs (Id_Antiguo, Id_Nuevo) for the negative ids of the client's new rows: the server's next ones.</summary>
+    ''' <summary>
+    ''' The pairs (Id_Antiguo, Id_Nuevo) for the negative ids of the client's new rows: the server's next ones (after
+    ''' the highest of its table, or from its sequence when no table holds them).
+    ''' </summary>
     Private Function AsignarIds(ByVal dTableNuevos As DataTable, ByVal sColumna As String, ByVal sTabla As String, ByVal sNombre As String) As DataTable
         Dim dTableIds As New DataTable(sNombre)
         dTableIds.Columns.Add("Id_Antiguo", GetType(Integer))
         dTableIds.Columns.Add("Id_Nuevo", GetType(Integer))
         If Not dTableNuevos.Columns.Contains(sColumna) Then Return dTableIds
-        Dim dSet As New DataSet
-        Consultar(dSet, "Maximo", "SELECT MAX(" & sColumna & ") FROM " & sTabla)
-        Dim lSiguiente As Long = If(IsDBNull(dSet.Tables(0).Rows(0)(0)), 0, CLng(dSet.Tables(0).Rows(0)(0))) + 1
+        Dim lSiguiente As Long
+        If sTabla <> "" Then
+            Dim dSet As New DataSet
+            Consultar(dSet, "Maximo", "SELECT MAX(" & sColumna & ") FROM " & sTabla)
+            lSiguiente = If(IsDBNull(dSet.Tables(0).Rows(0)(0)), 0, CLng(dSet.Tables(0).Rows(0)(0))) + 1
+        End If
         For Each dRow As DataRow In dTableNuevos.Rows
             If IsDBNull(dRow(sColumna)) OrElse CLng(dRow(sColumna)) >= 0 Then Continue For
             If dTableIds.Select("Id_Antiguo = " & CLng(dRow(sColumna))).Length > 0 Then Continue For
+            If sTabla = "" Then lSiguiente = Database.Item("DBCentral").Sequences.GetNextSequence(m_oSecuencias(sNombre))
             dTableIds.Rows.Add(CInt(dRow(sColumna)), CInt(lSiguiente))
             lSiguiente += 1
         Next

@@ -11,12 +11,15 @@ Namespace Generic.ServiceComponents
 
 #Region "Rutas"
         ''' <summary>
-        ''' The folder of the setting sClave: as it is when it is rooted (a drive, a share or "/"), else
-        ''' taken from the application's folder.
+        ''' The folder of the setting sClave: as it is when it is rooted (a drive, a share or "/"), under the
+        ''' application's data folder when it starts with |DataDirectory|, else taken from the application's folder.
         ''' </summary>
         Public Shared Function GetAbsoluteDirectoryFromRelativePathInConfig(ByVal sClave As String) As String
             Dim sRuta As String = ConfigurationManager.AppSettings(sClave)
             If sRuta Is Nothing Then Return Nothing
+            ' A path under |DataDirectory| (as connection strings write it) is under the folder the application gives as its data's.
+            Dim oDatos As Object = AppDomain.CurrentDomain.GetData("DataDirectory")
+            If oDatos IsNot Nothing AndAlso sRuta.StartsWith("|DataDirectory|", StringComparison.OrdinalIgnoreCase) Then Return Path.Combine(CStr(oDatos), sRuta.Substring("|DataDirectory|".Length).TrimStart("\"c, "/"c))
             If bDetectIfPathBelongsToLogicalDrive(sRuta) Then Return sRuta
             Return Path.Combine(New CallingAssembly().Directory, sRuta)
         End Function

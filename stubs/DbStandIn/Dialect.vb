@@ -52,6 +52,7 @@ Friend Class Dialect
         CaseInsensitiveText(oTokens)
         If eDialect = SqlDialect.SqlServer Then ColumnAliases(oTokens)
         If eDialect = SqlDialect.SqlServer Then UpdateFromSameTable(oTokens)
+        UpdateSetQualified(oTokens)
         NestedJoins(oTokens)
         MoveTop(oTokens)
         Return SqlTokens.Join(oTokens)
@@ -470,6 +471,28 @@ Friend Class Dialect
             Next
             oTokens.Insert(iEnd, New SqlToken(TokenKind.Word, " LIMIT " & sCount.Trim() & " "))
         End While
+    End Sub
+
+    ''' <summary>UPDATE t SET t.c = ...: Jet and T-SQL take the updated table's name before a column of its SET; SQLite takes the column alone.</summary>
+    Private Shared Sub UpdateSetQualified(ByVal oTokens As List(Of SqlToken))
+        Dim iUpdate As Integer = SqlTokens.NextSolid(oTokens, 0)
+        If iUpdate < 0 OrElse Not oTokens(iUpdate).IsWord("UPDATE") Then Return
+        Dim iTarget As Integer = SqlTokens.NextSolid(oTokens, iUpdate + 1)
+        If iTarget < 0 Then Return
+        Dim sTarget As String = oTokens(iTarget).Value.Trim("["c, "]"c)
+        Dim bSet As Boolean = False
+        Dim iDepth As Integer = 0
+        For j As Integer = iTarget + 1 To oTokens.Count - 2
+            If oTokens(j).IsSymbol("(") Then iDepth += 1
+            If oTokens(j).IsSymbol(")") Then iDepth -= 1
+            If iDepth = 0 AndAlso oTokens(j).IsWord("SET") Then bSet = True
+            If iDepth = 0 AndAlso (oTokens(j).IsWord("WHERE") OrElse oTokens(j).IsWord("FROM")) Then Exit For
+            If bSet AndAlso iDepth = 0 AndAlso oTokens(j).Kind = TokenKind.Word AndAlso oTokens(j + 1).IsSymbol(".") _
+                AndAlso String.Equals(oTokens(j).Value, sTarget, StringComparison.OrdinalIgnoreCase) Then
+                oTokens(j).Value = ""
+                oTokens(j + 1).Value = ""
+            End If
+        Next
     End Sub
 
 End Class

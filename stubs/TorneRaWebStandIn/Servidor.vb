@@ -6,8 +6,8 @@
 ' of the server database given) and runs the named method with the parameters; the result (compressed for the
 ' authenticated calls) or the fault goes back. The files of WSE's calls travel as the WSE2 stand-in carries them
 ' (Microsoft.Web.Services2.RequestSoapContext / ResponseSoapContext). SincroFechaHora answers the server's time.
-' Any other GET is a file of the web folder (Default.xml for a folder). The server components' folders (its App.config) are under Servidor\
-' beside the stand-in. Usage:
+' Any other GET is a file of the web folder (Default.xml for a folder). The server components' folders (its App.config) are
+' beside the server database. Usage:
 '   TorneRaWebStandIn.exe servir <prefijo http> <carpeta web> <carpeta>/Servidor.mdf <schema/Servidor.sql>
 '   TorneRaWebStandIn.exe crear-base <fichero> <script> (jet|sqlserver)
 Imports System.Net
