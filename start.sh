@@ -37,7 +37,7 @@ SQL
     mono "$STANDIN" crear-base "$RUN/Servidor/Servidor.mdf" "$RUN/Servidor/Semilla.sql" sqlserver
 fi
 
-mono "$STANDIN" servir "http://localhost:$PORT/" "$ROOT/stubs/TorneRaWebStandIn/www" "$RUN/Servidor/Servidor.mdf" "$ROOT/schema/Servidor.sql" \
+MONO_IOMAP=all mono "$STANDIN" servir "http://localhost:$PORT/" "$ROOT/stubs/TorneRaWebStandIn/www" "$RUN/Servidor/Servidor.mdf" "$ROOT/schema/Servidor.sql" \
     > "$RUN/Servidor/TorneRaWebStandIn.log" 2>&1 &
 STANDIN_PID=$!
 trap 'kill $STANDIN_PID 2>/dev/null || true' EXIT

@@ -1053,3 +1053,17 @@ ALTER TABLE Expedientes ADD Ultima_Modificacion_Usuario nvarchar(50) NULL;
 ALTER TABLE Expedientes ADD Ultima_Modificacion_Fecha datetime NULL;
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (15, 'ObjetoWorkflow', 0);
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (25, 'ObjetoAvisable', 0);
+-- The last document number given to TorneRa for each case file (Documento.GetNextSecuenciaDocumentoEnExpediente)
+-- and the versions of the professional works whose synchronisation the college checks.
+CREATE TABLE Expedientes_Documentos_Dados (
+    Id_Expediente int NOT NULL PRIMARY KEY,
+    Ultimo_Documento int NOT NULL
+);
+CREATE TABLE Tp_Versiones (
+    Id_Trabajo_Profesional int NOT NULL,
+    Id_Version int NOT NULL,
+    Id_Rama int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Trabajo_Profesional, Id_Version)
+);
