@@ -919,6 +919,7 @@ CREATE TABLE Documentos (
     Id_Elemento_Firmado int NULL,
     Titulo nvarchar(255) NULL,
     Id_Delegacion_Tramite int NULL,
+    Fecha_Visado datetime NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
     Ultima_Modificacion_Fecha datetime NULL,
     PRIMARY KEY (Id_Expediente, Id_Documento)
@@ -959,6 +960,68 @@ CREATE TABLE Tp_Fases_Estructura_Documental (
     Ultima_Modificacion_Fecha datetime NULL
 );
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (73, 'Trabajos_Profesionales_Fases_Estructura_Documental', 0);
+-- The kinds of documentation a document's groups hold (037 Documento, 032 FormDocumentacionFisica), and the
+-- documentation handed in on paper with its scanned files.
+CREATE TABLE TIPOS_Documentacion (
+    Id_Documentacion int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(255) NULL
+);
+CREATE TABLE TIPOS_Documentacion_Idiomas (
+    Id_Documentacion int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(255) NULL,
+    PRIMARY KEY (Id_Documentacion, Id_Idioma)
+);
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
+    Id_Grupo_Documental int NOT NULL,
+    Id_Documentacion int NOT NULL,
+    Id_Documentacion_Padre int NULL,
+    Orden nvarchar(10) NULL,
+    Permite_Anexar_Archivos bit NULL,
+    Id_Tipo_Sello int NULL,
+    Mostrar_En_Certificado bit NULL,
+    Opcional bit NULL,
+    Firma_Parametrizada bit NULL,
+    Firma_Homogenea bit NULL,
+    Permitir_Archivos_No_Firmados bit NULL,
+    Requiere_Firma_Tortafen bit NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    PRIMARY KEY (Id_Grupo_Documental, Id_Documentacion)
+);
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion_Idiomas (
+    Id_Grupo_Documental int NOT NULL,
+    Id_Documentacion int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Epigrafe nvarchar(255) NULL,
+    Titulo_Certificado nvarchar(255) NULL,
+    PRIMARY KEY (Id_Grupo_Documental, Id_Documentacion, Id_Idioma)
+);
+CREATE TABLE Documentos_Documentacion_Fisica (
+    Id_Documentacion_Fisica int NOT NULL PRIMARY KEY,
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Grupo_Documental int NULL,
+    Id_Documentacion int NULL,
+    Id_Delegacion int NULL,
+    Fecha_Entrada datetime NULL,
+    Observaciones nvarchar(1000) NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Archivos_Documentacion_Fisica (
+    Id_Archivo int NOT NULL PRIMARY KEY,
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Documentacion int NULL,
+    Ruta nvarchar(500) NULL,
+    Fecha_Entrada datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (90, 'Documentos_Documentacion_Fisica', 0);
 CREATE TABLE Documentos_Profesionales (
     Id_Expediente int NOT NULL,
     Id_Documento int NOT NULL,

@@ -270,6 +270,24 @@ CREATE TABLE Documentos (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+-- 032 FormDocumentacionFisica: the kinds of documentation each document type's groups hold, kept on the client.
+CREATE TABLE TIPOS_Documentos_Grupos_Documentales (
+    Id_Tipo_Documento INTEGER NOT NULL,
+    Id_Grupo_Documental INTEGER NOT NULL
+);
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
+    Id_Grupo_Documental INTEGER NOT NULL,
+    Id_Documentacion INTEGER NOT NULL,
+    Id_Documentacion_Padre INTEGER,
+    Orden VARCHAR(10),
+    Permite_Anexar_Archivos BIT,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Documentacion_Idiomas (
+    Id_Documentacion INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
+);
 CREATE TABLE Actualizaciones_Expedientes (
     Id_Expediente INTEGER NOT NULL,
     Fecha_Ultima_Actualizacion DATETIME

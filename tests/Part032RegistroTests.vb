@@ -11,6 +11,10 @@ Public Class Part032RegistroTests
 
     Shared Sub New()
         GuiColores.Cargar()
+        ' The program's images (its resource assembly's imagenestraza), which the physical documentation's file list shows.
+        Dim oImagenes As New Generic.Resources.ResourceItem With {.ResourceName = "SolteVan.TorneRa.Recursos"}
+        oImagenes.AddImagesResource("imagenestraza")
+        Generic.Resources.ResourcesPool.AddResourceItem(32, oImagenes)
     End Sub
 
     ''' <summary>Raises an event as its control does (its On-method), or through the event's delegate.</summary>
@@ -221,6 +225,60 @@ Public Class Part032RegistroTests
             Check.IsTrue(cboFases.Items.Cast(Of Object).Any(Function(o) cboFases.GetItemText(o) = "Fase 2"), "the new phase listed")
         End Using
         Check.AreEqual("Fase 2 11", CStr(Escalar(oDatabase, "SELECT f.Descripcion + ' ' + f.Id_Ordinal + ' ' + CONVERT(varchar(10), fed.Id_Estructura_Padre) FROM Tp_Fases f INNER JOIN Tp_Fases_Estructura_Documental fed ON f.Id_Fase = fed.Id_Fase WHERE f.Id_Fase <> 50")))
+    End Sub
+
+    ''' <summary>
+    ''' FormDocumentacionFisica on a document: Load lists its paper documentation (kind, office); Editar, another kind
+    ''' ticked and Aceptar store the entry under the new kind with its scanned file.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentacionFisicaMovesAnEntryToAnotherKind()
+        Dim oCache As DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oCache, String.Join(vbLf, New String() {
+            "INSERT INTO datos_entidades_colegios_delegaciones (codigo_delegacion, id_entidad_delegacion) VALUES ('LU', 27);",
+            "INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre) VALUES (27, 'DELEGACION DE LUGO');",
+            "INSERT INTO TIPOS_Documentos_Grupos_Documentales (Id_Tipo_Documento, Id_Grupo_Documental) VALUES (5, 7);",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Orden, Permite_Anexar_Archivos) VALUES (7, 100, '1', 1);",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Orden, Permite_Anexar_Archivos) VALUES (7, 101, '2', 1);",
+            "INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (100, 1, 'Planos en papel');",
+            "INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (101, 1, 'Memoria en papel');"}))
+        ' Both databases in one folder (|DataDirectory|): the cache's file goes beside the server's made next.
+        Dim sCache As String = Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb")
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        File.Copy(sCache, Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb"))
+        StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad) VALUES (27, 2);",
+            "INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre) VALUES (27, 'DELEGACION DE LUGO');",
+            "INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion) VALUES (27, 'LU');",
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (1, '2026/0001');",
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Tipo_Documento_Titulo, Titulo) VALUES (1, 1, 5, 'Proyecto básico');",
+            "INSERT INTO TIPOS_Documentacion (Id_Documentacion) VALUES (100);",
+            "INSERT INTO TIPOS_Documentacion (Id_Documentacion) VALUES (101);",
+            "INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (100, 1, 'Planos en papel');",
+            "INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (101, 1, 'Memoria en papel');",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Orden, Permite_Anexar_Archivos) VALUES (7, 100, '1', 1);",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Orden, Permite_Anexar_Archivos) VALUES (7, 101, '2', 1);",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion_Idiomas (Id_Grupo_Documental, Id_Documentacion, Id_Idioma, Epigrafe) VALUES (7, 100, 1, 'Planos');",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion_Idiomas (Id_Grupo_Documental, Id_Documentacion, Id_Idioma, Epigrafe) VALUES (7, 101, 1, 'Memoria');",
+            "INSERT INTO Documentos_Documentacion_Fisica (Id_Documentacion_Fisica, Id_Expediente, Id_Documento, Id_Grupo_Documental, Id_Documentacion, Id_Delegacion, Fecha_Entrada, Observaciones) VALUES (1, 1, 1, 7, 100, 27, '2026-03-01', 'En mano');",
+            "INSERT INTO Archivos_Documentacion_Fisica (Id_Archivo, Id_Expediente, Id_Documento, Id_Documentacion, Ruta, Fecha_Entrada) VALUES (1, 1, 1, 100, '2026/0001/1/Fisica/100/planos.pdf', '2026-03-01');"}))
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "ana"
+        Using frm As New FormDocumentacionFisica(1, 1, 5, "2026/0001")
+            Check.AreEqual(0, CerrandoMensajes(Sub() frm.Show()).Count, "loaded without errors")
+            Dim oGrid As DataGridView = Campo(Of DataGridView)(frm, "GridDocumentacion")
+            Check.AreEqual("Planos en papel LUGO", CStr(oGrid.Rows(0).Cells("Documentacion").Value) & " " & CStr(oGrid.Rows(0).Cells("Delegacion").Value), "the entry")
+            oGrid.Rows(0).Selected = True
+            Check.AreEqual(0, CerrandoMensajes(Sub() Disparar(Campo(Of WinButton)(frm, "btnEditar"), "Click", EventArgs.Empty)).Count, "edited without errors")
+            Dim lstTipos As CheckedListBox = Campo(Of CheckedListBox)(frm, "chkListTiposDocumentacion")
+            Check.AreEqual("Planos en papel", lstTipos.GetItemText(lstTipos.CheckedItems(0)), "its kind ticked")
+            Check.AreEqual(0, CerrandoMensajes(Sub()
+                                                   lstTipos.SetItemChecked(0, False)
+                                                   lstTipos.SetItemChecked(1, True)
+                                               End Sub).Count, "the other kind ticked")
+            Campo(Of Control)(frm, "txtObservaciones").Text = "Cambiado"
+            Check.AreEqual(0, CerrandoMensajes(Sub() Disparar(Campo(Of WinButton)(frm, "btnAceptar"), "Click", EventArgs.Empty)).Count, "saved without errors")
+        End Using
+        Check.AreEqual("101 Cambiado 101", CStr(Escalar(oDatabase, "SELECT CONVERT(varchar(10), d.Id_Documentacion) + ' ' + d.Observaciones + ' ' + CONVERT(varchar(10), a.Id_Documentacion) FROM Documentos_Documentacion_Fisica d, Archivos_Documentacion_Fisica a WHERE d.Id_Documentacion_Fisica = 1 AND a.Id_Archivo = 1")))
     End Sub
 
 End Class

@@ -463,6 +463,45 @@ Public Class CertificadoTORTAFENServidor
         End Try
     End Function
 
+    ''' <summary>
+    ''' Checks one signature of a file for the signatures screen: the file's signatures must verify and cover it
+    ''' (else NoCumpleIntegridad); then the signer's certificate (oCertificado, of the authority iIdCA) must not be
+    ''' revoked at the signing date (Revocado gives CertificadoRevocado; no answer, ImposibleComprobarRevocacion).
+    ''' Its expiry does not count: the file was signed while it was in force.
+    ''' </summary>
+    Public Sub ComprobarValidezFirmasArchivo(ByVal sRutaArchivo As String, ByVal oCertificado As Byte(), ByVal iIdCA As Integer, ByVal dtFechaFirma As Date, _
+                                             ByRef eResultado As ComponentesDeServidor.Constantes.TiposErroresValidacionFirmas)
+        Dim eRespuesta As ComponentesDeServidor.Constantes.TipoRespuestaOCSP
+        Dim oRespuestaOCSP As Byte() = Nothing
+        Try
+            If Not VerificarIntegridadFirmas(sRutaArchivo) Then
+                eResultado = ComponentesDeServidor.Constantes.TiposErroresValidacionFirmas.NoCumpleIntegridad
+                Return
+            End If
+
+            Dim oCert As New Security.Cryptography.X509Certificates.X509Certificate2(oCertificado)
+            If iIdCA = ComponentesDeServidor.Constantes.TiposEntidadesCertificadorasReconocidas.TORTAFEN Then
+                eRespuesta = ComprobacionOCSP_TORTAFEN(oCert)
+            Else
+                eRespuesta = ComprobarOCSP(oCert.GetSerialNumberString(), getCACertificado(oCert, iIdCA), oCert.NotAfter, dtFechaFirma, oRespuestaOCSP, False, False, getDNICertificado(oCert))
+            End If
+
+            Select Case eRespuesta
+                Case ComponentesDeServidor.Constantes.TipoRespuestaOCSP.Valido, ComponentesDeServidor.Constantes.TipoRespuestaOCSP.good
+                    eResultado = ComponentesDeServidor.Constantes.TiposErroresValidacionFirmas.Valido
+                Case ComponentesDeServidor.Constantes.TipoRespuestaOCSP.Revocado
+                    eResultado = ComponentesDeServidor.Constantes.TiposErroresValidacionFirmas.CertificadoRevocado
+                Case Else
+                    eResultado = ComponentesDeServidor.Constantes.TiposErroresValidacionFirmas.ImposibleComprobarRevocacion
+            End Select
+        Catch ex As LogSavedException
+            Throw ex
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex)
+            Throw New LogSavedException()
+        End Try
+    End Sub
+
     Public Function VerificarIntegridadFirmasSegunNIF(ByVal sRutaArchivo As String) As Boolean
         Try
 

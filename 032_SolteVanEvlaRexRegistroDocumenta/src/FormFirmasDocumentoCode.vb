@@ -145,7 +145,7 @@ Public Class FormFirmasDocumentoCode
 
             ' The sort column name depends on the mode and must match how CarpetasDocumento names
             ' it in that mode.
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 sFieldSort = "Estructura_Documental.Orden"
             Else
                 sFieldSort = "Orden"
@@ -255,7 +255,7 @@ Public Class FormFirmasDocumentoCode
 
             Dim sFieldSort As String
 
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 sFieldSort = "Estructura_Documental.Orden"
             Else
                 sFieldSort = "Orden"
@@ -513,7 +513,7 @@ Public Class FormFirmasDocumentoCode
 
             Dim row As DataGridViewRow
 
-            Dim rta As Constantes.TiposErroresValidacionFirmas
+            Dim rta As ComponentesDeServidor.Constantes.TiposErroresValidacionFirmas
             Dim bmp As Bitmap
             Dim strErr As String
 
@@ -541,19 +541,19 @@ Public Class FormFirmasDocumentoCode
                     ' Revoked certificates and integrity failures share the incorrect icon. An
                     ' unchecked revocation gets the warning icon, with its own tooltip.
                     Select Case rta
-                        Case Constantes.TiposErroresValidacionFirmas.Correcto
+                        Case ComponentesDeServidor.Constantes.TiposErroresValidacionFirmas.Valido
                             strErr = ResourcesPool.GetString("TextCorrecto")
                             bmp = ResourcesPool.GetBitmap("imgCorrecto")
 
-                        Case Constantes.TiposErroresValidacionFirmas.CertificadoRevocado
+                        Case ComponentesDeServidor.Constantes.TiposErroresValidacionFirmas.CertificadoRevocado
                             strErr = ResourcesPool.GetString("TextCertificadoRevocado")
                             bmp = ResourcesPool.GetBitmap("imgIncorrecto")
 
-                        Case Constantes.TiposErroresValidacionFirmas.NoComprobadaRevocacion
+                        Case ComponentesDeServidor.Constantes.TiposErroresValidacionFirmas.ImposibleComprobarRevocacion
                             strErr = ResourcesPool.GetString("TextNoComprobadaRevocacion")
                             bmp = ResourcesPool.GetBitmap("Warning-icon")
 
-                        Case Constantes.TiposErroresValidacionFirmas.CertificadoNoCumpleIntegridad
+                        Case ComponentesDeServidor.Constantes.TiposErroresValidacionFirmas.NoCumpleIntegridad
                             strErr = ResourcesPool.GetString("TextNoCumpleIntegridad")
                             bmp = ResourcesPool.GetBitmap("imgIncorrecto")
 
@@ -604,7 +604,7 @@ Public Class FormFirmasDocumentoCode
 
             ' In this mode signatures are not validated: the button is hidden and CellFormatting
             ' shows an empty icon in the validity column.
-            If Constantes.TORNERA Then
+            If ComponentesDeServidor.Constantes.TORNERA Then
                 m_frmFormFirmasDocumento.btnValidar.Visible = False
             Else
                 ValidarFirmas()
@@ -646,7 +646,7 @@ Public Class FormFirmasDocumentoCode
         Try
 
             ' In TORNERA mode the validity column always shows the empty icon.
-            If e.ColumnIndex = ColumnasGridArchivos.ImgValido And Constantes.TORNERA Then
+            If e.ColumnIndex = ColumnasGridArchivos.ImgValido And ComponentesDeServidor.Constantes.TORNERA Then
                 e.Value = ResourcesPool.GetBitmap("imgIconoVacio")
             ElseIf e.ColumnIndex = ColumnasGridArchivos.ImgCarpeta Then
                 ' RecursoImagen holds the resource name of the folder icon.
@@ -711,7 +711,7 @@ Public Class FormFirmasDocumentoCode
 
         Try
 
-            If e.ColumnIndex = ColumnasGridCarpetasHomogeneas.ImgValido And Constantes.TORNERA Then
+            If e.ColumnIndex = ColumnasGridCarpetasHomogeneas.ImgValido And ComponentesDeServidor.Constantes.TORNERA Then
                 e.Value = ResourcesPool.GetBitmap("imgIconoVacio")
             ElseIf e.ColumnIndex = ColumnasGridCarpetasHomogeneas.ImgCarpeta Then
                 e.Value = ResourcesPool.GetBitmap(CType(m_frmFormFirmasDocumento.gridFirmasColegiados.Rows(e.RowIndex).Cells("RecursoImagen").Value, String))

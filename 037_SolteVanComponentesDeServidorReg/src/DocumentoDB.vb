@@ -330,6 +330,35 @@ Partial Public Class Documento
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Rewrites a physical documentation entry (its documentation type, office, entry date and remarks). When the
+    ''' type changes, the entry's open files of the former type (iIdDocumentacionAnterior) pass to the new one.
+    ''' </summary>
+    Public Sub UpdateDocumentacionTramitadaFisica(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdDocumentacionFisica As Integer, ByVal iIdDocumentacion As Integer, ByVal iIdDocumentacionAnterior As Integer, ByVal iIdDelegacion As Integer, ByVal dtFechaEntrada As DateTime, ByVal sObservaciones As String, ByVal sUsuario As String)
+        Dim ds As New DataSet()
+        Try
+            Dim dbCmd As IDbCommand
+
+            dbCmd = Consultas.dbCmdUpdateDatosDocumentacionFisica(iIdDocumentacionFisica, iIdDocumentacion, iIdDelegacion, dtFechaEntrada, sObservaciones, New Object() {sUsuario})
+            Database("DBCentral").ExecuteQuery(dbCmd)
+
+            If iIdDocumentacion <> iIdDocumentacionAnterior Then
+                dbCmd = Consultas.dbCmdSelectArchivosDocumentacionFisica(iIdExpediente, iIdDocumento, iIdDocumentacionAnterior)
+                Database("DBCentral").GetDataSetFromQuery(dbCmd, ds, "Archivos")
+                For Each dRow As DataRow In ds.Tables("Archivos").Rows
+                    dbCmd = Consultas.dbCmdUpdateArchivoDocumentacionFisica(CInt(dRow("Id_Archivo")), iIdDocumentacion, CDate(dRow("Fecha_Entrada")), CStr(dRow("Ruta")), New Object() {sUsuario})
+                    Database("DBCentral").ExecuteQuery(dbCmd)
+                Next
+            End If
+
+        Catch exLog As LogSavedException
+            Throw exLog
+        Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex)
+            Throw New LogSavedException
+        End Try
+    End Sub
+
     Public Function GetArchivosDocumentacionTramitadaFisica(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal iIdDocumentacion As Integer) As DataSet
         Dim dbCmd As IDbCommand
         Dim ds As New DataSet()

@@ -51,6 +51,7 @@ Friend Class Dialect
         StringConcatenation(oTokens)
         CaseInsensitiveText(oTokens)
         If eDialect = SqlDialect.SqlServer Then ColumnAliases(oTokens)
+        QualifiedColumnNames(oTokens)
         If eDialect = SqlDialect.SqlServer Then UpdateFromSameTable(oTokens)
         NestedJoins(oTokens)
         MoveTop(oTokens)
@@ -261,6 +262,39 @@ Friend Class Dialect
                         oTokens(iEquals).Value = ""
                         Dim iLast As Integer = SqlTokens.PreviousSolid(oTokens, j - 1)
                         oTokens(iLast).Value &= " AS " & sName
+                    End If
+                    If bEnd Then Exit While
+                    iItem = j + 1
+                ElseIf oTokens(j).IsSymbol("(") Then
+                    j = SqlTokens.Closing(oTokens, j)
+                End If
+                j += 1
+            End While
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' SELECT t.column, ... is SELECT t.column AS column, ...: the servers name such an item after its column, and
+    ''' so does SQLite, but not inside joins it has to nest (there it adds ":1" to names that two tables share).
+    ''' </summary>
+    Private Shared Sub QualifiedColumnNames(ByVal oTokens As List(Of SqlToken))
+        For i As Integer = 0 To oTokens.Count - 1
+            If Not oTokens(i).IsWord("SELECT") Then Continue For
+            Dim iItem As Integer = i + 1
+            Dim j As Integer = i + 1
+            While j <= oTokens.Count
+                Dim bEnd As Boolean = j = oTokens.Count OrElse oTokens(j).IsSymbol(")") OrElse oTokens(j).IsWord("FROM", "INTO", "UNION")
+                If bEnd OrElse oTokens(j).IsSymbol(",") Then
+                    Dim aiSolid As New List(Of Integer)
+                    Dim k As Integer = SqlTokens.NextSolid(oTokens, iItem)
+                    While k >= 0 AndAlso k < j
+                        If aiSolid.Count > 0 OrElse Not oTokens(k).IsWord("DISTINCT", "ALL") Then aiSolid.Add(k)
+                        k = SqlTokens.NextSolid(oTokens, k + 1)
+                    End While
+                    If aiSolid.Count = 3 AndAlso oTokens(aiSolid(1)).IsSymbol(".") _
+                        AndAlso (oTokens(aiSolid(0)).Kind = TokenKind.Word OrElse oTokens(aiSolid(0)).Kind = TokenKind.Bracketed) _
+                        AndAlso (oTokens(aiSolid(2)).Kind = TokenKind.Word OrElse oTokens(aiSolid(2)).Kind = TokenKind.Bracketed) Then
+                        oTokens(aiSolid(2)).Value &= " AS " & oTokens(aiSolid(2)).Value
                     End If
                     If bEnd Then Exit While
                     iItem = j + 1
