@@ -938,6 +938,9 @@ CREATE TABLE Estructura_Documental (
     Fecha_Final datetime NULL,
     Envio_Completo int NULL,
     Id_Estructura_Original int NULL,
+    Id_Estructura_Original_en_entrega_actual int NULL,
+    Importada_Version_Procedencia int NULL,
+    Orden int NULL,
     Id_Fase int NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
     Ultima_Modificacion_Fecha datetime NULL
@@ -960,11 +963,25 @@ CREATE TABLE Tp_Fases_Estructura_Documental (
     Ultima_Modificacion_Fecha datetime NULL
 );
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (73, 'Trabajos_Profesionales_Fases_Estructura_Documental', 0);
+-- The files of a document's structures, and the certification authorities their signatures name (032 FormFirmasDocumento).
+CREATE TABLE Estructura_Documental_Archivos (
+    Id_Estructura int NOT NULL,
+    Id_Archivo int NOT NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_Entidades_Certificadoras (
+    Id_Entidad_Certificadora int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NOT NULL
+);
 -- The kinds of documentation a document's groups hold (037 Documento, 032 FormDocumentacionFisica), and the
 -- documentation handed in on paper with its scanned files.
 CREATE TABLE TIPOS_Documentacion (
     Id_Documentacion int NOT NULL PRIMARY KEY,
-    Descripcion nvarchar(255) NULL
+    Descripcion nvarchar(255) NULL,
+    Recurso_Imagen nvarchar(100) NULL
 );
 CREATE TABLE TIPOS_Documentacion_Idiomas (
     Id_Documentacion int NOT NULL,
@@ -977,6 +994,7 @@ CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
     Id_Documentacion int NOT NULL,
     Id_Documentacion_Padre int NULL,
     Orden nvarchar(10) NULL,
+    Nivel_Documentacion int NULL,
     Permite_Anexar_Archivos bit NULL,
     Id_Tipo_Sello int NULL,
     Mostrar_En_Certificado bit NULL,

@@ -281,4 +281,35 @@ Public Class Part032RegistroTests
         Check.AreEqual("101 Cambiado 101", CStr(Escalar(oDatabase, "SELECT CONVERT(varchar(10), d.Id_Documentacion) + ' ' + d.Observaciones + ' ' + CONVERT(varchar(10), a.Id_Documentacion) FROM Documentos_Documentacion_Fisica d, Archivos_Documentacion_Fisica a WHERE d.Id_Documentacion_Fisica = 1 AND a.Id_Archivo = 1")))
     End Sub
 
+    ''' <summary>
+    ''' FormFirmasDocumento: Load lists, for a folder of one-signature-for-all (homogeneous) documentation of the
+    ''' last delivery, the member who signed its file, with the certificate's authority and NIF.
+    ''' </summary>
+    <Test>
+    Public Sub FirmasDocumentoListsTheSignersOfAHomogeneousFolder()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (1, '2026/0001');",
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo) VALUES (1, 1, 'Proyecto básico');",
+            "INSERT INTO TIPOS_Documentacion (Id_Documentacion, Recurso_Imagen) VALUES (100, 'imgIconoFichero');",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Orden, Nivel_Documentacion, Firma_Homogenea) VALUES (7, 100, '1', 1, 1);",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Fecha_Inicial) VALUES (20, 1, 1, 0, 5, 'ENTREGA 1', '2026-01-01');",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Documentacion, Id_Grupo_Documental, Id_Tipo_Estructura, Titulo, Orden, Fecha_Inicial) VALUES (21, 1, 1, 20, 100, 7, 2, 'Planos', 1, '2026-01-01');",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Orden, Fecha_Inicial) VALUES (22, 1, 1, 21, 4, 'planos.pdf', 1, '2026-01-01');",
+            "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Fecha_Inicial) VALUES (22, 30, '2026-01-01');",
+            "INSERT INTO Archivos (Id_Archivo, Ruta, Id_Elemento_Firmado) VALUES (30, '2026/0001/1/planos.pdf', 40);",
+            "INSERT INTO TIPOS_Entidades_Certificadoras (Id_Entidad_Certificadora, Descripcion) VALUES (4, 'FNMT');",
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (7, 1, '12345678Z');",
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2) VALUES (7, 'Ana ', 'Pena ', 'Rios');",
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Colegiado_Actual, Id_Tipo_Colegiado) VALUES (1, 7, 123, 1);",
+            "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Id_Entidad_Certificadora, Numero_Serie) VALUES (40, 7, 4, 'ABC');"}))
+        Using frm As New FormFirmasDocumento(1, 1)
+            ' Mono's DataGridView makes no column for a Byte[] one, as Windows Forms does for the certificate: one stands in for it.
+            Campo(Of DataGridView)(frm, "GridFirmasGenerico").Columns.Add(New DataGridViewImageColumn With {.Name = "Certificado", .DataPropertyName = "Certificado"})
+            Check.AreEqual(0, CerrandoMensajes(Sub() frm.Show()).Count, "loaded without errors")
+            Dim oFila As DataGridViewRow = Campo(Of DataGridView)(frm, "gridFirmasColegiados").Rows(0)
+            Check.AreEqual("Planos|123 - Ana Pena Rios|FNMT|12345678Z", String.Join("|", New String() {CStr(oFila.Cells("Carpeta").Value), CStr(oFila.Cells("Col.-Nombre").Value), CStr(oFila.Cells("CA").Value), CStr(oFila.Cells("DNI").Value)}))
+        End Using
+    End Sub
+
 End Class
