@@ -228,21 +228,21 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 									' then the DameFechaHoraMinuto text, then ".pdf".
 									sNombre = dRow.Item("Tipo") & "_" & dRow.Item("expediente_codigo") & " " & SolteVan.ComponentesDeServidor.Utilidades.DameFechaHoraMinuto & ".pdf"
 									'cambiar nombre del fichero en preprocesado
-									oGestorDocumento.CambiarNombreArchivoEnPreProcesamiento(Nothing, CInt(dRow("id_copia")), CStr(dRow("nombre")), sNombre, "sa")
+									oGestorDocumento.CambiarNombreArchivoEnPreProcesamiento(Nothing, CInt(dRow("id_copia")), CStr(dRow("nombre")), sNombre, New Object() {"sa"})
 									oGestorAvisos.GenerarEnvioCopiaAutenticada(CInt(dRow("cod_col")), CInt(dRow("id_expediente")), CInt(dRow("id_copia")), sNombre, 0)
 									' marcar como procesada
-									oGestorDocumento.MarcarComoProcesada(Nothing, CInt(dRow("id_copia")), New Generic.ServiceComponents.Number(Nothing), "sa")
+									oGestorDocumento.MarcarComoProcesada(Nothing, CInt(dRow("id_copia")), New Generic.ServiceComponents.Number(Nothing), New Object() {"sa"})
 								Catch ex As Exception
 									' marca como procesada con error
-									oGestorDocumento.MarcarComoProcesada(Nothing, CInt(dRow("id_copia")), New Generic.ServiceComponents.Number(Nothing), "Error procesando", SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaEstatus.[Error], "sa")
+									oGestorDocumento.MarcarComoProcesada(Nothing, CInt(dRow("id_copia")), New Generic.ServiceComponents.Number(Nothing), "Error procesando", SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaEstatus.[Error], New Object() {"sa"})
 								End Try
 							Next
 						End If
 
 					End If
 					' Procesar copia cuya siguiente tramitación es introducir
-					If m_dSetDatosPendientes.Tables(0).Select("(tipo ='LO' or tipo='LI') and id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Introducir)).Length > 0 Then
-						dTable = m_dSetDatosPendientes.Tables(0).Select("id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Introducir)).CopyToDataTable
+					If m_dSetDatosPendientes.Tables(0).Select("(tipo ='LO' or tipo='LI') and id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.En)).Length > 0 Then
+						dTable = m_dSetDatosPendientes.Tables(0).Select("id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.En)).CopyToDataTable
 						If dTable.Rows.Count > 0 Then
 							oGestorDocumento = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
 							iIdCopia = oGestorDocumento.ProcesarDocumentoCopiaAutenticada(dTable)
@@ -258,8 +258,8 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 					End If
 
 					' Procesar copia cuya siguiente tramitación es tramitación total
-					If m_dSetDatosPendientes.Tables(0).Select(" (tipo ='LO' or tipo='LI') and id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Tramitacion)).Length > 0 Then
-						dTable = m_dSetDatosPendientes.Tables(0).Select("id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Tramitacion)).CopyToDataTable
+					If m_dSetDatosPendientes.Tables(0).Select(" (tipo ='LO' or tipo='LI') and id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Ta)).Length > 0 Then
+						dTable = m_dSetDatosPendientes.Tables(0).Select("id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Ta)).CopyToDataTable
 						If dTable.Rows.Count > 0 Then
 							oGestorDocumento = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
 							iIdCopia = oGestorDocumento.ProcesarDocumentoCopiaAutenticada(dTable)
@@ -272,8 +272,8 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 					End If
 
 					' Procesar copias de tipo RA y CP
-					If m_dSetDatosPendientes.Tables(0).Select(" (tipo ='RA' or tipo='CP') and id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Tramitacion)).Length > 0 Then
-						dTable = m_dSetDatosPendientes.Tables(0).Select("id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Tramitacion)).CopyToDataTable
+					If m_dSetDatosPendientes.Tables(0).Select(" (tipo ='RA' or tipo='CP') and id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Ta)).Length > 0 Then
+						dTable = m_dSetDatosPendientes.Tables(0).Select("id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Ta)).CopyToDataTable
 						If dTable.Rows.Count > 0 Then
 							oGestorDocumento = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
 							iIdCopia = oGestorDocumento.ProcesarDocumentoCopiaAutenticada(dTable)
@@ -372,7 +372,7 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 					if WinMsgForm.ShowQuestion("¿Eliminar Datos copia autenticada " + iIdCopia.ToString + "?", MessageBoxButtons.YesNo) = DialogResult.Yes then
 						' Records the deletion time and the connected user. The pending grid
 						' is reloaded only on a positive return.
-						ret = oGestorDocumento.MarcarComoEliminada(Nothing, iIdCopia, Now, EstadoDeUsuario.UsuarioConectado)
+						ret = oGestorDocumento.MarcarComoEliminada(Nothing, iIdCopia, Now, New Object() {EstadoDeUsuario.UsuarioConectado})
 						if ret > 0 then
 							RefrescarPendientes()
 						End If
@@ -423,7 +423,7 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 				End If
 				' las copias de tipo RA o CP siempre tienen tramitación completa
 				If sTipo = "RA" Or sTipo = "CP" Then
-					.Item(.CurrentCell.RowIndex, CInt(columnas.Id_Tipo_Tramitacion) + 1).CellValue = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Tramitacion
+					.Item(.CurrentCell.RowIndex, CInt(columnas.Id_Tipo_Tramitacion) + 1).CellValue = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Ta
 					sTramitacion = .Item(.CurrentCell.RowIndex, CInt(columnas.Id_Tipo_Tramitacion) + 1).Text
 				End If
 				oGestorDocumento.ComprobarValores(sTipo, sTramitacion)
@@ -434,7 +434,7 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 				If bProcesable Then
 					' A date string in sRet means success and becomes the processing time. Any
 					' other text is the rejection reason, written to Motivo_Modificaciones.
-					sRet = oGestorDocumento.ValidarDocumentacionCopiaAutenticada(Nothing, iIdCopia, sTipo, sTramitacion, sExpediente, sCol, Now, EstadoDeUsuario.UsuarioConectado)
+					sRet = oGestorDocumento.ValidarDocumentacionCopiaAutenticada(Nothing, iIdCopia, sTipo, sTramitacion, sExpediente, sCol, Now, New Object() {EstadoDeUsuario.UsuarioConectado})
 					' se analiza la devolución
 					If IsDate(sRet) Then
 						' se marca como verificado, se marca la hora de cambios y se pasa como estatus a procesable
@@ -449,7 +449,7 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 						' se marca como no verificado, se anota en el resultado del proceso el motivo de la No verificación
 						.Item(.CurrentCell.RowIndex, CInt(columnas.Verificado) + 1).Text = "0"
 						.Item(.CurrentCell.RowIndex, CInt(columnas.Fecha_Procesado) + 1).Text = ""
-						.Item(.CurrentCell.RowIndex, CInt(columnas.Id_Estatus) + 1).Text = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaEstatus.Verificar.ToString()
+						.Item(.CurrentCell.RowIndex, CInt(columnas.Id_Estatus) + 1).Text = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaEstatus.NoVerificado.ToString()
 						.Item(.CurrentCell.RowIndex, CInt(columnas.Motivo_Modificaciones) + 1).Text = sRet
 						Configura_Columnas_Grid()
 						WinMsgForm.ShowError(" Datos non verificados:" + sRet)

@@ -48,6 +48,9 @@ Public Class Permisos
         PuedeVisarYRetener = 134217728
         VestaColaCobrosImportesVestaPrevia = 268435456
         VisionGlobal = 536870912
+        ''' <summary>Rights the authenticated copies' screen (032 FormDocumentacionCopiaAutenticada) asks for.</summary>
+        CopiaAutenticada = 1073741824
+        ComprobarCopiaAutenticada = 2147483648L
     End Enum
 
 #End Region

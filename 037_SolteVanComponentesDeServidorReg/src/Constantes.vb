@@ -491,6 +491,8 @@ Public Module Constantes
         AProcesar = 2
         Procesada = 3
         NoVerificado = 4
+        ''' <summary>A copy whose processing failed (032 FormDocumentacionCopiaAutenticada marks it so).</summary>
+        [Error] = 5
     End Enum
 
     ''' <summary>
@@ -516,6 +518,8 @@ Public Module Constantes
         En = 1 'ENTREGA
         Ta = 2 'TRAMITACION
         Tt = 3 'REANALISIS TOMA DE TEXTOS
+        ''' <summary>Sending to the tax agency (AEAT), the next step 032 FormDocumentacionCopiaAutenticada gives some copies.</summary>
+        EnvioAEAT = 4
     End Enum
 
 #End Region

@@ -905,6 +905,13 @@ Namespace Syncfusion.Windows.Forms.Grid
             m_oModel.ColWidths.SetRange(from, [to], width)
         End Sub
 
+        ''' <summary>Each column from..to its own width, in order.</summary>
+        Public Sub SetColWidth(ByVal from As Integer, ByVal [to] As Integer, ByVal widths() As Integer)
+            For iCol As Integer = from To [to]
+                m_oModel.ColWidths.SetRange(iCol, iCol, widths(iCol - from))
+            Next
+        End Sub
+
         Public Sub SetRowHeight(ByVal from As Integer, ByVal [to] As Integer, ByVal height As Integer)
             m_oModel.RowHeights.SetRange(from, [to], height)
         End Sub
