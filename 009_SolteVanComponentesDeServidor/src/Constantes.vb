@@ -1619,6 +1619,8 @@ Public Module Constantes
         Proyecto = 7
         Dirección = 8
         Ejecución = 9
+        ''' <summary>The request's branch, whose folders 032 FormEstructuraDocumentalCompararVersiones does not match against the document's.</summary>
+        Solicitud = 10
     End Enum
 #End Region
 

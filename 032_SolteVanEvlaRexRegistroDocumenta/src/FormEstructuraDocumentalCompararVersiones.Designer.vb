@@ -30,7 +30,7 @@ Partial Class FormEstructuraDocumentalCompararVersiones
         Dim XmlDocument1 As System.Xml.XmlDocument = New System.Xml.XmlDocument
         Dim XmlSchemaSet1 As System.Xml.Schema.XmlSchemaSet = New System.Xml.Schema.XmlSchemaSet
         Dim XmlSchemaCompilationSettings1 As System.Xml.Schema.XmlSchemaCompilationSettings = New System.Xml.Schema.XmlSchemaCompilationSettings
-        Me.WinRoundPanel1 = New SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+        Me.WinRoundPanel1 = New SolteVan.EvlaRex.PanelRedondo
         Me.WinButtonAceptar = New Gui.Forms.WinButton
         Me.winButtonCancelar = New Gui.Forms.WinButton
         Me.ImageListIconos = New System.Windows.Forms.ImageList(Me.components)
@@ -102,7 +102,7 @@ Partial Class FormEstructuraDocumentalCompararVersiones
         Me.treeEstructuraUltimaVersion.NodeImages = Me.ImageListIconos
         Me.treeEstructuraUltimaVersion.ParentIdColumn = ""
         Me.treeEstructuraUltimaVersion.ResourceKeyForTooltip = Nothing
-        Me.treeEstructuraUltimaVersion.RootMode = Gui.Forms.WinTreeView.RootDescription.AllLevel
+        Me.treeEstructuraUltimaVersion.RootMode = Gui.Forms.WinTreeView.RootDescription.NullValueInTable
         Me.treeEstructuraUltimaVersion.RootNode = Nothing
         Me.treeEstructuraUltimaVersion.RootValue = Nothing
         Me.treeEstructuraUltimaVersion.SelectedImageIndex = 0
@@ -156,7 +156,7 @@ Partial Class FormEstructuraDocumentalCompararVersiones
         Me.TreeEstructura.NodeImages = Me.ImageListIconos
         Me.TreeEstructura.ParentIdColumn = ""
         Me.TreeEstructura.ResourceKeyForTooltip = Nothing
-        Me.TreeEstructura.RootMode = Gui.Forms.WinTreeView.RootDescription.AllLevel
+        Me.TreeEstructura.RootMode = Gui.Forms.WinTreeView.RootDescription.NullValueInTable
         Me.TreeEstructura.RootNode = Nothing
         Me.TreeEstructura.RootValue = Nothing
         Me.TreeEstructura.SelectedImageIndex = 0
@@ -237,7 +237,7 @@ Partial Class FormEstructuraDocumentalCompararVersiones
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.RegistroDocumental.PanelRedondo
+    Friend WithEvents WinRoundPanel1 As SolteVan.EvlaRex.PanelRedondo
     Friend WithEvents WinButtonAceptar As Gui.Forms.WinButton
     Friend WithEvents winButtonCancelar As Gui.Forms.WinButton
     Friend WithEvents ImageListIconos As System.Windows.Forms.ImageList

@@ -158,7 +158,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
     Private m_dSetEstructura As DataSet
     Private m_dSetTipos As DataSet
 
-    Private m_iTipoRama As Constantes.TiposRamas
+    Private m_iTipoRama As ComponentesDeServidor.Constantes.TiposRamas
 
     Private m_bActivarTraza As Boolean = True
 
@@ -621,7 +621,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                 ' m_iTipoRama <= 0 no root exists and the tree stays empty.
                 InsertarEstructuraEnNodo(m_dSetEstructura, m_oFrm.treeEstructuraUltimaVersion.Nodes(0), False)
 
-                If m_iTipoRama <> Constantes.TiposRamas.Solicitud Then
+                If m_iTipoRama <> ComponentesDeServidor.Constantes.TiposRamas.Solicitud Then
                     ' TreeEstructura must already be filled, because each Directorio here is
                     ' kept only if a folder with the same id_documentacion exists there.
                     bComprobarSiNoExisteCarpetasConIdDocumentacionDeUltimaVersionEnDocumentoYEliminar(m_oFrm.treeEstructuraUltimaVersion.Nodes(0))
@@ -707,7 +707,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                 ' the current language. Without one, indexing the empty result throws.
                 sNombre = m_dSetTipos.Tables("TIPOS_TP_RAMAS_IDIOMAS").Select("ID_TIPO_RAMA=" & CType(m_iTipoRama, Integer))(0).Item("Nombre")
 
-                If m_iTipoRama <> Constantes.TiposRamas.Solicitud Then
+                If m_iTipoRama <> ComponentesDeServidor.Constantes.TiposRamas.Solicitud Then
                     ' This root has no Tag, so InsertarEstructuraEnNodo sees no IdEstructura
                     ' on it and takes the top-level rows by "id_documentacion is not null".
                     m_oFrm.treeEstructuraUltimaVersion.Nodes.Add(sNombre)
@@ -1064,7 +1064,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
 
                     oTipoEstructura = drvEstructura.Item("id_tipo_estructura")
 
-                    If oTipoEstructura = TiposEstructuras.CARPETA Then
+                    If oTipoEstructura = TiposEstructuras.Directorio Then
                         'CARPETAS
                         oNodoTmp = oNodo.Nodes.Add(drvEstructura.Item("titulo"))
 
@@ -1076,7 +1076,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                         End If
 
 
-                    ElseIf oTipoEstructura = TiposEstructuras.DOCUMENTACION Then
+                    ElseIf oTipoEstructura = TiposEstructuras.DirectorioBasico Then
                         'DOCUMENTACIÓN
                         oNodoTmp = oNodo.Nodes.Add(drvEstructura.Item("titulo"))
 
@@ -1105,7 +1105,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                             '  como si estuviera en Estructura original
 
                             'Obtenemos las acciones de reemplazo de la estructura
-                            dtAcciones = oDatosEstructura.DameAccionesDeEstructura(CInt(drvEstructura.Item("id_estructura")), TiposAcciones.ACCION_ESTRUCTURA_REEMPAZO).Tables(0)
+                            dtAcciones = oDatosEstructura.DameAccionesDeEstructura(CInt(drvEstructura.Item("id_estructura")), TiposAcciones.Sustituir).Tables(0)
 
                             ' Only replacement actions are fetched from the server for this
                             ' structure.
@@ -1132,7 +1132,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                         eTiposNodo = TipoNodo.Fichero
                         oNodoTmp.ForeColor = m_colorNodoFichero
 
-                    ElseIf oTipoEstructura = TiposEstructuras.ARCHIVO_EXPEDIENTE Then
+                    ElseIf oTipoEstructura = TiposEstructuras.Archivo Then
                         'Si es un ficheroExpediente
                         oNodoTmp = oNodo.Nodes.Add(drvEstructura.Item("titulo"))
 
@@ -1386,7 +1386,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                 If drvArchivo("id_estatus_verificado") Is System.DBNull.Value Then
                     ' A missing verification state is treated as PDTEVERIFICAR, so the icon
                     ' shows the plain file.
-                    eEstadoVerificado = TiposEstadoVerificado.PDTEVERIFICAR
+                    eEstadoVerificado = TiposEstadoVerificado.Pendiente
                 Else
                     eEstadoVerificado = CType(drvArchivo("id_estatus_verificado"), Integer)
                 End If
@@ -1463,9 +1463,9 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
 
                     If ObtenerValorAtributoEnNodo(oNodotmp, TipoAtributos.EnvioCompleto) = 0 Then
                         If Not drowActual("Fecha_Final") Is System.DBNull.Value Then
-                            If dVAcciones(i).Row("id_tipo_accion") = TiposAcciones.ACCION_ESTRUCTURA_EXCLUSION Then
+                            If dVAcciones(i).Row("id_tipo_accion") = TiposAcciones.Excluir Then
                                 oNodotmp.ForeColor = Me.m_colorNodoEstructuraExcluida
-                            ElseIf dVAcciones(i).Row("id_tipo_accion") = TiposAcciones.ACCION_ESTRUCTURA_REEMPAZO Then
+                            ElseIf dVAcciones(i).Row("id_tipo_accion") = TiposAcciones.Sustituir Then
                                 oNodotmp.ForeColor = Me.m_colorNodoEstructuraQueReemplazoImportadaEnAnteriorEntregaYEstaExcluidaTrasRestaurarImportadaEnActualEntrega
                             End If
                         End If
@@ -1484,7 +1484,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                 For i = 0 To dVAcciones.Count - 1
                     If ObtenerValorAtributoEnNodo(oNodotmp, TipoAtributos.EnvioCompleto) = 0 Then
                         If Not drowActual("Fecha_Final") Is System.DBNull.Value Then
-                            If dVAcciones(i).Row("id_tipo_accion") = TiposAcciones.ACCION_ESTRUCTURA_REEMPAZO Then
+                            If dVAcciones(i).Row("id_tipo_accion") = TiposAcciones.Sustituir Then
                                 oNodotmp.ForeColor = Me.m_colorNodoEstructuraReemplazada
                             End If
                         End If
@@ -1527,7 +1527,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
         Dim dtAux As DataTable
         Dim iTipoDocu As Integer
         Dim iIcono As Integer
-        Dim eFileFirmado As Constantes.TiposFirma
+        Dim eFileFirmado As ComponentesDeServidor.Constantes.TiposFirma
         Dim eTipoNodo As TipoNodo
         Dim iVerificado As Integer
         Dim nValor As Object
@@ -1561,7 +1561,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
 
                     iTipoDocu = ObtenerValorAtributoEnNodo(tNode, TipoAtributos.EstructuraIdDocumentacion)
                     Select Case iTipoDocu
-                        Case TipoDocumentacion.Memoria
+                        Case TiposDocumentosDirectorio.Memoria
                             Select Case iVerificado
                                 Case -1
                                     iIcono = MEMORIA_INDEX
@@ -1570,7 +1570,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                                 Case 1
                                     iIcono = MEMORIA_VERIFICADO_OK_INDEX
                             End Select
-                        Case TipoDocumentacion.Plano
+                        Case TiposDocumentosDirectorio.Plano
                             Select Case iVerificado
                                 Case -1
                                     iIcono = PLANO_INDEX
@@ -1580,7 +1580,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                                     iIcono = PLANO_VERIFICADO_OK_INDEX
                             End Select
 
-                        Case TipoDocumentacion.Presupuesto
+                        Case TiposDocumentosDirectorio.Presupuesto
                             Select Case iVerificado
                                 Case -1
                                     iIcono = PRESUPUESTO_INDEX
@@ -1589,7 +1589,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                                 Case 1
                                     iIcono = PRESUPUESTO_VERIFICADO_OK_INDEX
                             End Select
-                        Case TipoDocumentacion.Carpeta
+                        Case TiposDocumentosDirectorio.Carpeta
                             iIcono = CARPETA_TORTAFEN
                         Case Else
                             iIcono = OTRO_DOCUMENTO_INDEX
@@ -1601,7 +1601,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                     If Not ObtenerValorAtributoEnNodo(tNode, TipoAtributos.Visado) Is Nothing AndAlso ObtenerValorAtributoEnNodo(tNode, TipoAtributos.Visado) Then
                         iIcono = DOCUMENTO_VISADO_INDEX
                         If ObtenerValorAtributoEnNodo(tNode, TipoAtributos.Retirado) Then
-                            If Not Constantes.TORNERA Then
+                            If Not ComponentesDeServidor.Constantes.TORNERA Then
                                 iIcono = 25
                             Else
                                 iIcono = DOCUMENTO_RETIRADO_INDEX
@@ -1643,11 +1643,11 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                     'Representando un fichero
                     If Not ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ArchivoEstatusVerificado) Is Nothing Or ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ImportadaVersionProcedencia) = 1 Then
 
-                        If ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ArchivoEstatusVerificado) = TiposEstadoVerificado.VERIFICADO_OK Or _
+                        If ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ArchivoEstatusVerificado) = TiposEstadoVerificado.Verificado Or _
                            ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ImportadaVersionProcedencia) = 1 Then
                             iIcono = FICHERO_VERIFICADO_OK_INDEX
 
-                        ElseIf ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ArchivoEstatusVerificado) = TiposEstadoVerificado.VERIFICADO_KO Then
+                        ElseIf ObtenerValorAtributoEnNodo(tNode, TipoAtributos.ArchivoEstatusVerificado) = TiposEstadoVerificado.Revisado Then
                             iIcono = FICHERO_VERIFICADO_KO_INDEX
 
                         Else
@@ -1709,7 +1709,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
         Try
             For i = 0 To dViewAccionesEstructuraDocumental.Count - 1
                 If dViewAccionesEstructuraDocumental(i).Item("Fecha_Final") Is System.DBNull.Value Then
-                    If dViewAccionesEstructuraDocumental(i).Row("id_tipo_accion") = TiposAcciones.ACCION_ESTRUCTURA_EXCLUSION Then
+                    If dViewAccionesEstructuraDocumental(i).Row("id_tipo_accion") = TiposAcciones.Excluir Then
                         bExcluido = True
                     End If
                 End If
@@ -1886,11 +1886,11 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
             drNewRowTemp("titulo") = sTitulo
             drNewRowTemp("titulo_anterior") = sTituloAnterior
             Select Case drNewRowTemp("Id_tipo_accion")
-                Case TiposAcciones.ACCION_ESTRUCTURA_REEMPAZO
+                Case TiposAcciones.Sustituir
                     ' Replacement rows get the localized "TextSustituyeA" label. Exclusion
                     ' rows get a fixed label and an empty Titulo.
                     drNewRowTemp("Accion") = " " & Resources.ResourcesPool.GetString("TextSustituyeA")
-                Case TiposAcciones.ACCION_ESTRUCTURA_EXCLUSION
+                Case TiposAcciones.Excluir
                     drNewRowTemp("Accion") = " Excluír"
                     drNewRowTemp("Titulo") = ""
             End Select

@@ -38,4 +38,6 @@ Public Enum TiposEstructuras As Integer
     Fichero = 4
     Entrega = 5
     Archivo = 6
+    ''' <summary>A link to another expediente (032 FormEstructuraDocumentalCompararVersiones shows it as a folder).</summary>
+    EXPEDIENTE_ENLACE = 7
 End Enum
