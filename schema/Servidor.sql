@@ -1040,6 +1040,42 @@ CREATE TABLE Archivos_Documentacion_Fisica (
     Ultima_Modificacion_Fecha datetime NULL
 );
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (90, 'Documentos_Documentacion_Fisica', 0);
+-- Authenticated copies scanned at the offices (037 Documento, 032 FormDocumentacionCopiaAutenticada): each copy as read and as
+-- verified, its state and the time it is to be processed.
+CREATE TABLE Tipos_Copia_Autenticada (
+    Id_Tipo int NOT NULL PRIMARY KEY,
+    Nombre nvarchar(50) NULL
+);
+CREATE TABLE Tipos_Copia_Autenticada_Estados (
+    Id_Estado_Copia int NOT NULL PRIMARY KEY,
+    Nombre nvarchar(50) NULL
+);
+CREATE TABLE Documentacion_Copia_Autenticada (
+    Id_Copia int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Id_Tipo int NULL,
+    Id_Tipo_Registrado int NULL,
+    Id_Tipo_Tramitacion int NULL,
+    Id_Tipo_Tramitacion_Registrado int NULL,
+    Expediente_Codigo nvarchar(50) NULL,
+    Expediente_Codigo_Registrado nvarchar(50) NULL,
+    Cod_Col nvarchar(20) NULL,
+    Cod_Col_Registrado nvarchar(20) NULL,
+    Nombre nvarchar(255) NULL,
+    Nombre_Registrado nvarchar(255) NULL,
+    Usuario_Centro nvarchar(50) NULL,
+    Hash nvarchar(100) NULL,
+    Verificado bit NULL,
+    Fecha_Registro datetime NULL,
+    Fecha_Procesado datetime NULL,
+    Id_Expediente int NULL,
+    Id_Documento int NULL,
+    Numero_Serie_Maquina nvarchar(100) NULL,
+    Id_Estado_Copia int NULL,
+    Motivo_Modificaciones nvarchar(1000) NULL,
+    Fecha_Fin datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
 CREATE TABLE Documentos_Profesionales (
     Id_Expediente int NOT NULL,
     Id_Documento int NOT NULL,

@@ -288,6 +288,19 @@ CREATE TABLE TIPOS_Documentacion_Idiomas (
     Id_Idioma INTEGER NOT NULL,
     Nombre VARCHAR(255)
 );
+-- 032 FormDocumentacionCopiaAutenticada: the kinds, processing steps and states of authenticated copies, kept on the client.
+CREATE TABLE Tipos_Copia_Autenticada (
+    Id_Tipo INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(50)
+);
+CREATE TABLE Tipos_Copia_Autenticada_Tramitaciones (
+    Id_Tipo_Tramitacion INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(50)
+);
+CREATE TABLE Tipos_Copia_Autenticada_Estados (
+    Id_Estado_Copia INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(50)
+);
 CREATE TABLE Actualizaciones_Expedientes (
     Id_Expediente INTEGER NOT NULL,
     Fecha_Ultima_Actualizacion DATETIME

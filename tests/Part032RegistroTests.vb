@@ -312,4 +312,45 @@ Public Class Part032RegistroTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' FormDocumentacionCopiaAutenticada: Load reads the offices' folder (empty here) and lists the pending copy; Verificar
+    ''' on it checks its expediente and stores it verified, to be processed, with the time it is to be processed.
+    ''' </summary>
+    <Test>
+    Public Sub CopiaAutenticadaVerifiesAPendingCopy()
+        Dim sCarpeta As String = System.Configuration.ConfigurationManager.AppSettings("CopiaAutenticadaPath")
+        If Directory.Exists(sCarpeta) Then Directory.Delete(sCarpeta, True)
+        Directory.CreateDirectory(sCarpeta)
+        Dim oCache As DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oCache, String.Join(vbLf, New String() {
+            "INSERT INTO Tipos_Copia_Autenticada (Id_Tipo, Nombre) VALUES (1, 'LO');",
+            "INSERT INTO Tipos_Copia_Autenticada_Tramitaciones (Id_Tipo_Tramitacion, Nombre) VALUES (2, 'Tramitación');",
+            "INSERT INTO Tipos_Copia_Autenticada_Estados (Id_Estado_Copia, Nombre) VALUES (1, 'Pendiente');"}))
+        Dim sCache As String = Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb")
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        File.Copy(sCache, Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb"))
+        StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (1, '2026/0001');",
+            "INSERT INTO Tipos_Copia_Autenticada (Id_Tipo, Nombre) VALUES (1, 'LO');",
+            "INSERT INTO Tipos_Copia_Autenticada_Estados (Id_Estado_Copia, Nombre) VALUES (1, 'Pendiente');",
+            "INSERT INTO Tipos_Copia_Autenticada_Estados (Id_Estado_Copia, Nombre) VALUES (2, 'A procesar');",
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad) VALUES (10, 1);",
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Colegiado_Actual, Id_Tipo_Colegiado) VALUES (123, 10, 123, 1);",
+            "INSERT INTO TIPOS_SEG_Funcionalidades (Id_Funcionalidad, Descripcion, ClavePotenciaDeDos) VALUES (1, 'Arquitectos', 2);",
+            "INSERT INTO SEG_Usuarios (Id_Nombre_Usuario, Contrasena, Activo, Id_Entidad) VALUES ('ana', '', 1, 10);",
+            "INSERT INTO SEG_Permisos (Id_Nombre_Usuario, Id_Funcionalidad) VALUES ('ana', 1);",
+            "INSERT INTO Documentacion_Copia_Autenticada (Id_Copia, Id_Tipo, Id_Tipo_Tramitacion, Expediente_Codigo, Cod_Col, Nombre, Usuario_Centro, Hash, Verificado, Fecha_Registro, Id_Estado_Copia) VALUES (5, 1, 2, '2026/0001', '123', 'copia.pdf', 'lugo', 'H1', 0, '2026-03-01', 1);"}))
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "ana"
+        SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario = New SolteVan.EvlaRex.Seguridad.Permisos("ana")
+        Using frm As New FormDocumentacionCopiaAutenticada()
+            Check.AreEqual(0, CerrandoMensajes(Sub() frm.Show()).Count, "loaded without errors")
+            Dim oGrid As WinDataGrid = Campo(Of WinDataGrid)(frm, "GridPendientes")
+            Check.AreEqual("5 2026/0001 123 LO", oGrid(1, 1).Text & " " & oGrid(1, 5).Text & " " & oGrid(1, 7).Text & " " & oGrid(1, 8).Text, "the pending copy")
+            oGrid.CurrentCell.MoveTo(1, 2)
+            Dim oVerificar As MethodInfo = GetType(FormDocumentacionCopiaAutenticada).GetMethod("Menuverificar", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Check.AreEqual(1, CerrandoMensajes(Sub() oVerificar.Invoke(frm, New Object() {Nothing, EventArgs.Empty})).Count, "one message: the time it is to be processed")
+        End Using
+        Check.AreEqual("1 2 1", CStr(Escalar(oDatabase, "SELECT CONVERT(varchar(5), Verificado) + ' ' + CONVERT(varchar(5), Id_Estado_Copia) + ' ' + CONVERT(varchar(5), Id_Expediente) FROM Documentacion_Copia_Autenticada WHERE Id_Copia = 5 AND Fecha_Procesado IS NOT NULL")))
+    End Sub
+
 End Class
