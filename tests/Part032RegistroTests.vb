@@ -11,6 +11,10 @@ Public Class Part032RegistroTests
 
     Shared Sub New()
         GuiColores.Cargar()
+        ' The program's images (its resource assembly's imagenestraza), which the physical documentation's file list shows.
+        Dim oImagenes As New Generic.Resources.ResourceItem With {.ResourceName = "SolteVan.TorneRa.Recursos"}
+        oImagenes.AddImagesResource("imagenestraza")
+        Generic.Resources.ResourcesPool.AddResourceItem(32, oImagenes)
     End Sub
 
     ''' <summary>Raises an event as its control does (its On-method), or through the event's delegate.</summary>
@@ -221,6 +225,132 @@ Public Class Part032RegistroTests
             Check.IsTrue(cboFases.Items.Cast(Of Object).Any(Function(o) cboFases.GetItemText(o) = "Fase 2"), "the new phase listed")
         End Using
         Check.AreEqual("Fase 2 11", CStr(Escalar(oDatabase, "SELECT f.Descripcion + ' ' + f.Id_Ordinal + ' ' + CONVERT(varchar(10), fed.Id_Estructura_Padre) FROM Tp_Fases f INNER JOIN Tp_Fases_Estructura_Documental fed ON f.Id_Fase = fed.Id_Fase WHERE f.Id_Fase <> 50")))
+    End Sub
+
+    ''' <summary>
+    ''' FormDocumentacionFisica on a document: Load lists its paper documentation (kind, office); Editar, another kind
+    ''' ticked and Aceptar store the entry under the new kind with its scanned file.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentacionFisicaMovesAnEntryToAnotherKind()
+        Dim oCache As DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oCache, String.Join(vbLf, New String() {
+            "INSERT INTO datos_entidades_colegios_delegaciones (codigo_delegacion, id_entidad_delegacion) VALUES ('LU', 27);",
+            "INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre) VALUES (27, 'DELEGACION DE LUGO');",
+            "INSERT INTO TIPOS_Documentos_Grupos_Documentales (Id_Tipo_Documento, Id_Grupo_Documental) VALUES (5, 7);",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Orden, Permite_Anexar_Archivos) VALUES (7, 100, '1', 1);",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Orden, Permite_Anexar_Archivos) VALUES (7, 101, '2', 1);",
+            "INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (100, 1, 'Planos en papel');",
+            "INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (101, 1, 'Memoria en papel');"}))
+        ' Both databases in one folder (|DataDirectory|): the cache's file goes beside the server's made next.
+        Dim sCache As String = Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb")
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        File.Copy(sCache, Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb"))
+        StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad) VALUES (27, 2);",
+            "INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre) VALUES (27, 'DELEGACION DE LUGO');",
+            "INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion) VALUES (27, 'LU');",
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (1, '2026/0001');",
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Tipo_Documento_Titulo, Titulo) VALUES (1, 1, 5, 'Proyecto básico');",
+            "INSERT INTO TIPOS_Documentacion (Id_Documentacion) VALUES (100);",
+            "INSERT INTO TIPOS_Documentacion (Id_Documentacion) VALUES (101);",
+            "INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (100, 1, 'Planos en papel');",
+            "INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (101, 1, 'Memoria en papel');",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Orden, Permite_Anexar_Archivos) VALUES (7, 100, '1', 1);",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Orden, Permite_Anexar_Archivos) VALUES (7, 101, '2', 1);",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion_Idiomas (Id_Grupo_Documental, Id_Documentacion, Id_Idioma, Epigrafe) VALUES (7, 100, 1, 'Planos');",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion_Idiomas (Id_Grupo_Documental, Id_Documentacion, Id_Idioma, Epigrafe) VALUES (7, 101, 1, 'Memoria');",
+            "INSERT INTO Documentos_Documentacion_Fisica (Id_Documentacion_Fisica, Id_Expediente, Id_Documento, Id_Grupo_Documental, Id_Documentacion, Id_Delegacion, Fecha_Entrada, Observaciones) VALUES (1, 1, 1, 7, 100, 27, '2026-03-01', 'En mano');",
+            "INSERT INTO Archivos_Documentacion_Fisica (Id_Archivo, Id_Expediente, Id_Documento, Id_Documentacion, Ruta, Fecha_Entrada) VALUES (1, 1, 1, 100, '2026/0001/1/Fisica/100/planos.pdf', '2026-03-01');"}))
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "ana"
+        Using frm As New FormDocumentacionFisica(1, 1, 5, "2026/0001")
+            Check.AreEqual(0, CerrandoMensajes(Sub() frm.Show()).Count, "loaded without errors")
+            Dim oGrid As DataGridView = Campo(Of DataGridView)(frm, "GridDocumentacion")
+            Check.AreEqual("Planos en papel LUGO", CStr(oGrid.Rows(0).Cells("Documentacion").Value) & " " & CStr(oGrid.Rows(0).Cells("Delegacion").Value), "the entry")
+            oGrid.Rows(0).Selected = True
+            Check.AreEqual(0, CerrandoMensajes(Sub() Disparar(Campo(Of WinButton)(frm, "btnEditar"), "Click", EventArgs.Empty)).Count, "edited without errors")
+            Dim lstTipos As CheckedListBox = Campo(Of CheckedListBox)(frm, "chkListTiposDocumentacion")
+            Check.AreEqual("Planos en papel", lstTipos.GetItemText(lstTipos.CheckedItems(0)), "its kind ticked")
+            Check.AreEqual(0, CerrandoMensajes(Sub()
+                                                   lstTipos.SetItemChecked(0, False)
+                                                   lstTipos.SetItemChecked(1, True)
+                                               End Sub).Count, "the other kind ticked")
+            Campo(Of Control)(frm, "txtObservaciones").Text = "Cambiado"
+            Check.AreEqual(0, CerrandoMensajes(Sub() Disparar(Campo(Of WinButton)(frm, "btnAceptar"), "Click", EventArgs.Empty)).Count, "saved without errors")
+        End Using
+        Check.AreEqual("101 Cambiado 101", CStr(Escalar(oDatabase, "SELECT CONVERT(varchar(10), d.Id_Documentacion) + ' ' + d.Observaciones + ' ' + CONVERT(varchar(10), a.Id_Documentacion) FROM Documentos_Documentacion_Fisica d, Archivos_Documentacion_Fisica a WHERE d.Id_Documentacion_Fisica = 1 AND a.Id_Archivo = 1")))
+    End Sub
+
+    ''' <summary>
+    ''' FormFirmasDocumento: Load lists, for a folder of one-signature-for-all (homogeneous) documentation of the
+    ''' last delivery, the member who signed its file, with the certificate's authority and NIF.
+    ''' </summary>
+    <Test>
+    Public Sub FirmasDocumentoListsTheSignersOfAHomogeneousFolder()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (1, '2026/0001');",
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo) VALUES (1, 1, 'Proyecto básico');",
+            "INSERT INTO TIPOS_Documentacion (Id_Documentacion, Recurso_Imagen) VALUES (100, 'imgIconoFichero');",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Orden, Nivel_Documentacion, Firma_Homogenea) VALUES (7, 100, '1', 1, 1);",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Fecha_Inicial) VALUES (20, 1, 1, 0, 5, 'ENTREGA 1', '2026-01-01');",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Documentacion, Id_Grupo_Documental, Id_Tipo_Estructura, Titulo, Orden, Fecha_Inicial) VALUES (21, 1, 1, 20, 100, 7, 2, 'Planos', 1, '2026-01-01');",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Orden, Fecha_Inicial) VALUES (22, 1, 1, 21, 4, 'planos.pdf', 1, '2026-01-01');",
+            "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Fecha_Inicial) VALUES (22, 30, '2026-01-01');",
+            "INSERT INTO Archivos (Id_Archivo, Ruta, Id_Elemento_Firmado) VALUES (30, '2026/0001/1/planos.pdf', 40);",
+            "INSERT INTO TIPOS_Entidades_Certificadoras (Id_Entidad_Certificadora, Descripcion) VALUES (4, 'FNMT');",
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (7, 1, '12345678Z');",
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2) VALUES (7, 'Ana ', 'Pena ', 'Rios');",
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Colegiado_Actual, Id_Tipo_Colegiado) VALUES (1, 7, 123, 1);",
+            "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Id_Entidad_Certificadora, Numero_Serie) VALUES (40, 7, 4, 'ABC');"}))
+        Using frm As New FormFirmasDocumento(1, 1)
+            ' Mono's DataGridView makes no column for a Byte[] one, as Windows Forms does for the certificate: one stands in for it.
+            Campo(Of DataGridView)(frm, "GridFirmasGenerico").Columns.Add(New DataGridViewImageColumn With {.Name = "Certificado", .DataPropertyName = "Certificado"})
+            Check.AreEqual(0, CerrandoMensajes(Sub() frm.Show()).Count, "loaded without errors")
+            Dim oFila As DataGridViewRow = Campo(Of DataGridView)(frm, "gridFirmasColegiados").Rows(0)
+            Check.AreEqual("Planos|123 - Ana Pena Rios|FNMT|12345678Z", String.Join("|", New String() {CStr(oFila.Cells("Carpeta").Value), CStr(oFila.Cells("Col.-Nombre").Value), CStr(oFila.Cells("CA").Value), CStr(oFila.Cells("DNI").Value)}))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' FormDocumentacionCopiaAutenticada: Load reads the offices' folder (empty here) and lists the pending copy; Verificar
+    ''' on it checks its expediente and stores it verified, to be processed, with the time it is to be processed.
+    ''' </summary>
+    <Test>
+    Public Sub CopiaAutenticadaVerifiesAPendingCopy()
+        Dim sCarpeta As String = System.Configuration.ConfigurationManager.AppSettings("CopiaAutenticadaPath")
+        If Directory.Exists(sCarpeta) Then Directory.Delete(sCarpeta, True)
+        Directory.CreateDirectory(sCarpeta)
+        Dim oCache As DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oCache, String.Join(vbLf, New String() {
+            "INSERT INTO Tipos_Copia_Autenticada (Id_Tipo, Nombre) VALUES (1, 'LO');",
+            "INSERT INTO Tipos_Copia_Autenticada_Tramitaciones (Id_Tipo_Tramitacion, Nombre) VALUES (2, 'Tramitación');",
+            "INSERT INTO Tipos_Copia_Autenticada_Estados (Id_Estado_Copia, Nombre) VALUES (1, 'Pendiente');"}))
+        Dim sCache As String = Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb")
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        File.Copy(sCache, Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb"))
+        StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (1, '2026/0001');",
+            "INSERT INTO Tipos_Copia_Autenticada (Id_Tipo, Nombre) VALUES (1, 'LO');",
+            "INSERT INTO Tipos_Copia_Autenticada_Estados (Id_Estado_Copia, Nombre) VALUES (1, 'Pendiente');",
+            "INSERT INTO Tipos_Copia_Autenticada_Estados (Id_Estado_Copia, Nombre) VALUES (2, 'A procesar');",
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad) VALUES (10, 1);",
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Colegiado_Actual, Id_Tipo_Colegiado) VALUES (123, 10, 123, 1);",
+            "INSERT INTO TIPOS_SEG_Funcionalidades (Id_Funcionalidad, Descripcion, ClavePotenciaDeDos) VALUES (1, 'Arquitectos', 2);",
+            "INSERT INTO SEG_Usuarios (Id_Nombre_Usuario, Contrasena, Activo, Id_Entidad) VALUES ('ana', '', 1, 10);",
+            "INSERT INTO SEG_Permisos (Id_Nombre_Usuario, Id_Funcionalidad) VALUES ('ana', 1);",
+            "INSERT INTO Documentacion_Copia_Autenticada (Id_Copia, Id_Tipo, Id_Tipo_Tramitacion, Expediente_Codigo, Cod_Col, Nombre, Usuario_Centro, Hash, Verificado, Fecha_Registro, Id_Estado_Copia) VALUES (5, 1, 2, '2026/0001', '123', 'copia.pdf', 'lugo', 'H1', 0, '2026-03-01', 1);"}))
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "ana"
+        SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario = New SolteVan.EvlaRex.Seguridad.Permisos("ana")
+        Using frm As New FormDocumentacionCopiaAutenticada()
+            Check.AreEqual(0, CerrandoMensajes(Sub() frm.Show()).Count, "loaded without errors")
+            Dim oGrid As WinDataGrid = Campo(Of WinDataGrid)(frm, "GridPendientes")
+            Check.AreEqual("5 2026/0001 123 LO", oGrid(1, 1).Text & " " & oGrid(1, 5).Text & " " & oGrid(1, 7).Text & " " & oGrid(1, 8).Text, "the pending copy")
+            oGrid.CurrentCell.MoveTo(1, 2)
+            Dim oVerificar As MethodInfo = GetType(FormDocumentacionCopiaAutenticada).GetMethod("Menuverificar", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Check.AreEqual(1, CerrandoMensajes(Sub() oVerificar.Invoke(frm, New Object() {Nothing, EventArgs.Empty})).Count, "one message: the time it is to be processed")
+        End Using
+        Check.AreEqual("1 2 1", CStr(Escalar(oDatabase, "SELECT CONVERT(varchar(5), Verificado) + ' ' + CONVERT(varchar(5), Id_Estado_Copia) + ' ' + CONVERT(varchar(5), Id_Expediente) FROM Documentacion_Copia_Autenticada WHERE Id_Copia = 5 AND Fecha_Procesado IS NOT NULL")))
     End Sub
 
 End Class

@@ -51,6 +51,7 @@ Friend Class Dialect
         StringConcatenation(oTokens)
         CaseInsensitiveText(oTokens)
         If eDialect = SqlDialect.SqlServer Then ColumnAliases(oTokens)
+        QualifiedColumnNames(oTokens)
         If eDialect = SqlDialect.SqlServer Then UpdateFromSameTable(oTokens)
         UpdateQualifiedColumns(oTokens)
         NestedJoins(oTokens)
@@ -262,8 +263,6 @@ Friend Class Dialect
                         oTokens(iEquals).Value = ""
                         Dim iLast As Integer = SqlTokens.PreviousSolid(oTokens, j - 1)
                         oTokens(iLast).Value &= " AS " & sName
-                    ElseIf iName >= 0 AndAlso iName < j Then
-                        QualifiedColumnName(oTokens, iName, j)
                     End If
                     If bEnd Then Exit While
                     iItem = j + 1
@@ -276,24 +275,37 @@ Friend Class Dialect
     End Sub
 
     ''' <summary>
-    ''' SQL Server names a column t.Col as Col; SQLite may name it Col:1 where the joins are nested (in parentheses),
-    ''' so the item t.Col (after DISTINCT, ALL or TOP n) gets the alias Col.
+    ''' SELECT t.column, ... is SELECT t.column AS column, ...: the servers name such an item after its column, and
+    ''' so does SQLite, but not inside joins it has to nest (there it adds ":1" to names that two tables share).
     ''' </summary>
-    Private Shared Sub QualifiedColumnName(ByVal oTokens As List(Of SqlToken), ByVal iFirst As Integer, ByVal iEnd As Integer)
-        Dim aiItem As New List(Of Integer)
-        Dim k As Integer = iFirst
-        While k >= 0 AndAlso k < iEnd
-            aiItem.Add(k)
-            k = SqlTokens.NextSolid(oTokens, k + 1)
-        End While
-        While aiItem.Count > 0 AndAlso oTokens(aiItem(0)).IsWord("DISTINCT", "ALL")
-            aiItem.RemoveAt(0)
-        End While
-        If aiItem.Count > 1 AndAlso oTokens(aiItem(0)).IsWord("TOP") Then aiItem.RemoveRange(0, 2)
-        If aiItem.Count = 3 AndAlso oTokens(aiItem(0)).Kind = TokenKind.Word AndAlso oTokens(aiItem(1)).IsSymbol(".") _
-            AndAlso (oTokens(aiItem(2)).Kind = TokenKind.Word OrElse oTokens(aiItem(2)).Kind = TokenKind.Bracketed) Then
-            oTokens(aiItem(2)).Value &= " AS " & oTokens(aiItem(2)).Value
-        End If
+    Private Shared Sub QualifiedColumnNames(ByVal oTokens As List(Of SqlToken))
+        For i As Integer = 0 To oTokens.Count - 1
+            If Not oTokens(i).IsWord("SELECT") Then Continue For
+            Dim iItem As Integer = i + 1
+            Dim j As Integer = i + 1
+            While j <= oTokens.Count
+                Dim bEnd As Boolean = j = oTokens.Count OrElse oTokens(j).IsSymbol(")") OrElse oTokens(j).IsWord("FROM", "INTO", "UNION")
+                If bEnd OrElse oTokens(j).IsSymbol(",") Then
+                    Dim aiSolid As New List(Of Integer)
+                    Dim k As Integer = SqlTokens.NextSolid(oTokens, iItem)
+                    While k >= 0 AndAlso k < j
+                        If aiSolid.Count > 0 OrElse Not oTokens(k).IsWord("DISTINCT", "ALL") Then aiSolid.Add(k)
+                        k = SqlTokens.NextSolid(oTokens, k + 1)
+                    End While
+                    If aiSolid.Count > 1 AndAlso oTokens(aiSolid(0)).IsWord("TOP") Then aiSolid.RemoveRange(0, 2)
+                    If aiSolid.Count = 3 AndAlso oTokens(aiSolid(1)).IsSymbol(".") _
+                        AndAlso (oTokens(aiSolid(0)).Kind = TokenKind.Word OrElse oTokens(aiSolid(0)).Kind = TokenKind.Bracketed) _
+                        AndAlso (oTokens(aiSolid(2)).Kind = TokenKind.Word OrElse oTokens(aiSolid(2)).Kind = TokenKind.Bracketed) Then
+                        oTokens(aiSolid(2)).Value &= " AS " & oTokens(aiSolid(2)).Value
+                    End If
+                    If bEnd Then Exit While
+                    iItem = j + 1
+                ElseIf oTokens(j).IsSymbol("(") Then
+                    j = SqlTokens.Closing(oTokens, j)
+                End If
+                j += 1
+            End While
+        Next
     End Sub
 
 #Region "Nested joins"
