@@ -463,6 +463,24 @@ CREATE TABLE TIPOS_Domicilios_Idiomas (
     Id_Tipo_Domicilio INTEGER,
     id_idioma INTEGER
 );
+-- The types of professional (a professional's subtype: 032/023 FormAltaProfesional), with the flags of
+-- the red prive and bitacora previa documents' types, and their grouping for the studio (AgrupadoresTipos).
+CREATE TABLE TIPOS_Profesionales (
+    Id_Tipo_Profesional INTEGER NOT NULL PRIMARY KEY,
+    Red_Prive BIT,
+    Bitacora_Previa BIT,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Profesionales_Idiomas (
+    Nombre VARCHAR(255),
+    Id_Tipo_Profesional INTEGER,
+    id_idioma INTEGER
+);
+CREATE TABLE TIPOS_Profesionales_Agrupados (
+    Id_Tipo_Profesional INTEGER,
+    Id_Agrupador_De_tipos INTEGER
+);
 CREATE TABLE TIPOS_Organismos (
     descripcion VARCHAR(255),
     Id_Tipo_Organismo INTEGER NOT NULL PRIMARY KEY

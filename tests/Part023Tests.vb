@@ -77,4 +77,62 @@ Public Class Part023Tests
         End Using
     End Sub
 
+    Private Class Profesional
+        Implements SolteVan.EvlaRex.Entidades.IProfesional
+        Public ReadOnly Property IdProfesional() As Integer Implements SolteVan.EvlaRex.Entidades.IProfesional.IdProfesional
+            Get
+                Return 77
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' TorneRa's registration of a professional on a document offers the studio's types of professional
+    ''' (a red prive document, its own), and registers the professional on the document.
+    ''' </summary>
+    <Test>
+    Public Sub AltaProfesionalRegistersTheProfessionalOnTheDocument()
+        ' Both databases in one folder: the cache's, and the server's beside it.
+        Dim oCache As Generic.Databases.DBProvider = StandInDatabase.Create("DBCache")
+        Dim oCentral As Generic.Databases.DBProvider = Generic.Databases.Database.Item("DBCentral")
+        StandInDatabase.Run(oCentral, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema", "Servidor.sql")) &
+                                      "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (40, 'E40');" & vbLf)
+        Dim sTipos As New Text.StringBuilder
+        For Each asTipo As String() In {New String() {"1", "Proyectista", "0"}, New String() {"2", "Director", "1"}, New String() {"3", "Otro", "1"}}
+            sTipos.Append("INSERT INTO TIPOS_Profesionales (Id_Tipo_Profesional, Red_Prive, Bitacora_Previa, Fecha_Inicial) VALUES (" & asTipo(0) & ", " & asTipo(2) & ", 0, '2000-01-01 00:00:00');" & vbLf)
+            sTipos.Append("INSERT INTO TIPOS_Profesionales_Idiomas (Nombre, Id_Tipo_Profesional, id_idioma) VALUES ('" & asTipo(1) & "', " & asTipo(0) & ", " & Generic.Resources.ResourcesPool.ActualLanguage & ");" & vbLf)
+        Next
+        sTipos.Append("INSERT INTO TIPOS_Profesionales_Agrupados (Id_Tipo_Profesional, Id_Agrupador_De_tipos) VALUES (1, 10);" & vbLf)
+        sTipos.Append("INSERT INTO TIPOS_Profesionales_Agrupados (Id_Tipo_Profesional, Id_Agrupador_De_tipos) VALUES (2, 10);" & vbLf)
+        StandInDatabase.Run(oCache, sTipos.ToString())
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "ana"
+
+        Using frm As New FormAltaProfesional(New SolteVan.ComponentesDeServidor.RegistroDocumental.Expediente(), New Profesional(), New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento())
+            frm.IdExpediente = 40
+            frm.IdDocumento = 1
+            frm.IsRedPrive = True
+            frm.Show()
+            Application.DoEvents()
+            ' The combo's first item is its empty choice.
+            Check.AreEqual(3, Control(Of WinComboBox)(frm, "ComboSubTipo").Items.Count, "the red prive types")
+            Check.AreEqual("Director", Control(Of WinComboBox)(frm, "ComboSubTipo").Items(1).ToString(), "the red prive's first type")
+        End Using
+        Using frm As New FormAltaProfesional(New SolteVan.ComponentesDeServidor.RegistroDocumental.Expediente(), New Profesional(), New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento())
+            frm.IdExpediente = 40
+            frm.IdDocumento = 1
+            frm.Show()
+            Application.DoEvents()
+            Check.AreEqual("E40,1", Control(Of TextBox)(frm, "textboxExpediente").Text, "the document")
+            Dim oCombo As WinComboBox = Control(Of WinComboBox)(frm, "ComboSubTipo")
+            Check.AreEqual(3, oCombo.Items.Count, "the studio's types")
+            Check.AreEqual("Proyectista", oCombo.Items(1).ToString(), "the studio's first type")
+            oCombo.SelectedValue = 2
+            Control(Of Button)(frm, "buttonAceptar").PerformClick()
+            Check.IsTrue(frm.IsDisposed, "closed")
+        End Using
+        Using dbCmd As IDbCommand = oCentral.NewCommand("SELECT Id_Profesional FROM Documentos_Profesionales WHERE Id_Expediente = 40 AND Id_Documento = 1")
+            Check.AreEqual(77, CInt(oCentral.GetScalarFromQuery(dbCmd)), "registered on the document")
+        End Using
+    End Sub
+
 End Class

@@ -9,7 +9,7 @@ Imports Generic.Log
 Namespace SolteVan.TorneRa.RegistroDocumental
 
 Partial Public Class FormAltaProfesional
-    Inherits RegistroDocumental.FormAltaProfesional
+    Inherits EvlaRex.RegistroDocumental.FormAltaProfesional
 
 #Region "Constructores"
 
