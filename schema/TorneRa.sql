@@ -465,7 +465,15 @@ CREATE TABLE TIPOS_Domicilios_Idiomas (
 );
 CREATE TABLE TIPOS_Organismos (
     descripcion VARCHAR(255),
-    Id_Tipo_Organismo INTEGER NOT NULL PRIMARY KEY
+    Id_Tipo_Organismo INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Organismos_Idiomas (
+    Id_Tipo_Organismo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255),
+    CONSTRAINT PK_TIPOS_Organismos_Idiomas PRIMARY KEY (Id_Tipo_Organismo, Id_Idioma)
 );
 CREATE TABLE TIPOS_Telefonos (
     id_tipo_telefono INTEGER NOT NULL PRIMARY KEY

@@ -22,6 +22,11 @@ Public Class Part021ArchivoTests
         Dim oConfig As New Xml.XmlDocument()
         oConfig.Load(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
         Dim oAjustes As Xml.XmlNode = oConfig.SelectSingleNode("/configuration/appSettings")
+        ' TorneRa's client cache is the same local file.
+        Dim oLocal As Xml.XmlElement = CType(oConfig.SelectSingleNode("/configuration/connectionStrings/add[@name='DBCentralLocal']"), Xml.XmlElement)
+        Dim oCache As Xml.XmlElement = CType(oConfig.SelectSingleNode("/configuration/connectionStrings/add[@name='DBCache']"), Xml.XmlElement)
+        oCache.SetAttribute("providerName", oLocal.GetAttribute("providerName"))
+        oCache.SetAttribute("connectionString", oLocal.GetAttribute("connectionString"))
         For Each oAjuste As Xml.XmlElement In oTorneRa.SelectNodes("/configuration/appSettings/add")
             If oAjustes.SelectSingleNode("add[@key='" & oAjuste.GetAttribute("key") & "']") Is Nothing Then oAjustes.AppendChild(oConfig.ImportNode(oAjuste, True))
         Next
@@ -62,7 +67,7 @@ Public Class Part021ArchivoTests
         Dim oMensajes As New Timer With {.Interval = 100}
         AddHandler oMensajes.Tick, Sub()
                                        For Each frmAbierto As Form In Application.OpenForms
-                                           If TypeOf frmAbierto Is WinMsgForm AndAlso frmAbierto.Visible Then s_iMensajes += 1 : frmAbierto.DialogResult = DialogResult.Yes : Exit For
+                                           If TypeOf frmAbierto Is WinMsgForm AndAlso frmAbierto.Visible Then Console.WriteLine("MSG: " & String.Join(" | ", frmAbierto.Controls.Cast(Of Control).SelectMany(Function(c) c.Controls.Cast(Of Control)().Concat({c})).Select(Function(c) c.Text))) : s_iMensajes += 1 : frmAbierto.DialogResult = DialogResult.Yes : Exit For
                                        Next
                                    End Sub
         oMensajes.Start()
@@ -163,6 +168,37 @@ Public Class Part021ArchivoTests
             Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT COUNT(*) FROM DATOS_ENTIDADES_Personas")
                 Check.AreEqual(0, CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "no person")
             End Using
+        End Using
+    End Sub
+
+    ''' <summary>An organism given through Nuevo > Organismo, of a type the synchronisation brought, is found by Buscar > Organismo by its name and opened.</summary>
+    <Test>
+    Public Sub NuevoOrganismoSeEncuentraYSeAbre()
+        EnTorneRa(AddressOf NuevoOrganismo)
+    End Sub
+
+    Public Shared Sub NuevoOrganismo()
+        Using frm As MDI = Ventana()
+            StandInDatabase.Run(Database.Item("DBCentral"),
+                "INSERT INTO TIPOS_Organismos (descripcion, Id_Tipo_Organismo, Fecha_Inicial) VALUES ('Concello', 4, '2000-01-01');" & vbLf &
+                "INSERT INTO TIPOS_Organismos_Idiomas (Id_Tipo_Organismo, Id_Idioma, Nombre) VALUES (4, 1, 'Ayuntamiento');" & vbLf)
+            Menu(frm, "MenuArchivoNuevoOrganismo")
+            Dim frmOrganismo As SolteVan.TorneRa.Entidades.FormFichaOrganismo = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaOrganismo).Single()
+            Campo(Of TextBox)(frmOrganismo, "WinTextBoxNIF").Text = "P3600000A"
+            Campo(Of TextBox)(frmOrganismo, "WinTextBoxNombre").Text = "Concello de Vigo"
+            Campo(Of WinComboBox)(frmOrganismo, "WinComboBoxTipos").SelectedValue = 4
+            Campo(Of Button)(frmOrganismo, "WinButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+            Check.AreEqual(0, s_iMensajes, "no message")
+            Check.IsTrue(frmOrganismo.IdEntidad > 0, "saved")
+            CerrarPestanias(frm)
+
+            Menu(frm, "MenuArchivoBuscarOrganismo")
+            Buscar(frm, "Vigo")
+
+            Dim oFichas = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaOrganismo).ToList()
+            Check.AreEqual(1, oFichas.Count, "organism opened")
+            Check.AreEqual(frmOrganismo.IdEntidad, oFichas(0).IdEntidad, "the organism found")
         End Using
     End Sub
 
