@@ -447,23 +447,16 @@ Partial Public Module Consultas
 
                 ' Only IncorpadoAGestion (no Fecha_Visado) and PendienteAprobadoTecnico
                 ' (Fecha_Visado set) become conditions, joined with OR. Asking for both
-                ' therefore puts no limit on Fecha_Visado. An empty array adds nothing.
+                ' therefore puts no limit on Fecha_Visado; the other states add nothing.
+                Dim sCondiciones As New System.Collections.Generic.List(Of String)
                 For iCounter = 0 To iEstadosWorkflowIn.Length - 1
-                    If iCounter = 0 Then
-                        StbSQL.Append(" AND (")
-                    Else
-                        StbSQL.Append(" OR  ")
-                    End If
                     If iEstadosWorkflowIn(iCounter) = EstadosWorkflow.IncorpadoAGestion Then
-                        StbSQL.Append(" ((Documentos.Fecha_Visado) is null) ")
+                        sCondiciones.Add(" ((Documentos.Fecha_Visado) is null) ")
                     ElseIf iEstadosWorkflowIn(iCounter) = EstadosWorkflow.PendienteAprobadoTecnico Then
-                        StbSQL.Append(" ((Documentos.Fecha_Visado) is not null) ")
-                    End If
-
-                    If iCounter = iEstadosWorkflowIn.Length - 1 Then
-                        StbSQL.Append(" )")
+                        sCondiciones.Add(" ((Documentos.Fecha_Visado) is not null) ")
                     End If
                 Next
+                If sCondiciones.Count > 0 Then StbSQL.Append(" AND (" & String.Join(" OR  ", sCondiciones) & " )")
             End If
 
             StbSQL.Append("AND ((DATOS_OBJETOS_DOMICILIOS.FECHA_FINAL) IS NULL ")

@@ -1,6 +1,6 @@
 ' Stand-in for the SQL dialects of SQL Server (T-SQL) and of the Access/Jet engine: rewrites only what
 ' SQLite lacks of each (TOP, DELETE without FROM, string + and &, N'', #dates#, ISO dates, @@IDENTITY,
-' CONVERT/DATEDIFF with a type or date part for first argument, functions SQLite parses otherwise,
+' CONVERT/DATEDIFF with a type or date part for first argument, functions SQLite parses otherwise, Jet's ';' ending a subquery,
 ' ALTER COLUMN, dbo., joins nested without parentheses, SELECT Alias = expression, text compared
 ' regardless of case);
 ' the functions the queries call that SQLite has not are SQLite functions (Functions.vb).
@@ -35,6 +35,8 @@ Friend Class Dialect
                     If i > 0 AndAlso oTokens(i - 1).IsWord("N") Then oTokens(i - 1).Value = ""
                 Case TokenKind.Symbol
                     If oToken.Value = "&" AndAlso eDialect = SqlDialect.Jet Then oToken.Value = "||"
+                    ' Jet lets a subquery end with ';'
+                    If oToken.Value = ";" AndAlso eDialect = SqlDialect.Jet AndAlso SqlTokens.NextSolid(oTokens, i + 1) >= 0 AndAlso oTokens(SqlTokens.NextSolid(oTokens, i + 1)).IsSymbol(")") Then oToken.Value = ""
                     ' SQL Server reads "> =" and "< =" as >= and <=
                     If oToken.Value = "=" AndAlso i > 1 AndAlso oTokens(i - 1).Kind = TokenKind.Space AndAlso
                         (oTokens(i - 2).IsSymbol("<") OrElse oTokens(i - 2).IsSymbol(">") OrElse oTokens(i - 2).IsSymbol("!")) Then oTokens(i - 1).Value = ""
