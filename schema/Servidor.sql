@@ -533,6 +533,92 @@ CREATE TABLE DATOS_ENTIDADES_Colegios_Delegaciones (
     Id_Entidad_Delegacion int NOT NULL PRIMARY KEY,
     Codigo_Delegacion nvarchar(5) NULL
 );
+-- The secretariat's register (037 SecreRegistro, 032 FormRegistro and its ABM screens): entries by office, group and year,
+-- with their revisions, and the type tables of groups, documents, senders/recipients and departments with their names.
+CREATE TABLE TIPOS_SECRE_Registro_Grupos (
+    Id_Registro_Grupo int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL,
+    Entrada_Salida nvarchar(1) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_SECRE_Registro_Grupos_Idiomas (
+    Id_Registro_Grupo int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    PRIMARY KEY (Id_Registro_Grupo, Id_Idioma)
+);
+CREATE TABLE TIPOS_SECRE_Documentos (
+    Id_Tipo_Documento int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_SECRE_Documentos_Idiomas (
+    Id_Tipo_Documento int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    PRIMARY KEY (Id_Tipo_Documento, Id_Idioma)
+);
+CREATE TABLE TIPOS_SECRE_Remitentes_Destinos (
+    Id int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_SECRE_Remitentes_Destinos_Idiomas (
+    Id int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    PRIMARY KEY (Id, Id_Idioma)
+);
+CREATE TABLE TIPOS_SECRE_Empleados_Departamentos (
+    Id_Departamento int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_SECRE_Empleados_Departamentos_Idiomas (
+    Id_Departamento int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    PRIMARY KEY (Id_Departamento, Id_Idioma)
+);
+CREATE TABLE SECRE_Registro (
+    Id_Registro int NOT NULL PRIMARY KEY,
+    Codigo_Registro nvarchar(20) NOT NULL,
+    Id_Registro_Grupo int NULL,
+    Id_Departamento int NULL,
+    Id_Tipo_Documento int NULL,
+    Id_Delegacion int NULL,
+    Fecha datetime NULL,
+    Revision int NULL,
+    Procedencia_Destino nvarchar(255) NULL,
+    Remitente_Destinatario nvarchar(255) NULL,
+    Extracto nvarchar(4000) NULL,
+    Contesta nvarchar(255) NULL,
+    EsUltimaRevision bit NULL,
+    Remitente_Destinatario_Interno nvarchar(50) NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (72, 'SecreRegistro', 0);
 CREATE TABLE Anticipos (
     Id_Anticipo int NOT NULL PRIMARY KEY,
     Id_Resumen int NOT NULL REFERENCES Resumenes_Economicos (Id_Resumen),
@@ -553,6 +639,17 @@ CREATE TABLE [TORTAFEN$Customer] (
     [Visado bloqueado] int NOT NULL DEFAULT 0,
     [Solicita domiciliacion] int NOT NULL DEFAULT 0,
     [Banco domiciliacion] nvarchar(20) NULL
+);
+-- Navision's economic concepts and their files (the history of registered documents, 011 Navision.DameHistorico).
+CREATE TABLE [TORTAFEN$TORTAFEN Economic Concept] (
+    [Nº documento TORTAFEN] nvarchar(20) NOT NULL,
+    [Nº Documento Navision] nvarchar(20) NULL,
+    [Nº Cliente] nvarchar(20) NULL,
+    [Tipo documento] int NULL,
+    [Fecha registro] datetime NULL,
+    Importe decimal(15,2) NULL,
+    [Expediente Código] nvarchar(20) NULL,
+    [Id Documento] int NULL
 );
 
 -- Entities' addresses (with their georeferences), phones and mails, the firms and bodies they belong to or
@@ -837,6 +934,42 @@ CREATE TABLE Documentos (
     Ultima_Modificacion_Fecha datetime NULL,
     PRIMARY KEY (Id_Expediente, Id_Documento)
 );
+-- A document's structure (folders, files, deliveries) and its temporary phases (037 EstructuraDocumental).
+CREATE TABLE Estructura_Documental (
+    Id_Estructura int NOT NULL PRIMARY KEY,
+    Id_Expediente int NULL,
+    Id_Documento int NULL,
+    Id_Estructura_Padre int NULL,
+    Id_Documentacion int NULL,
+    Id_Grupo_Documental int NULL,
+    Id_Tipo_Estructura int NULL,
+    Titulo nvarchar(255) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Envio_Completo int NULL,
+    Id_Estructura_Original int NULL,
+    Id_Fase int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Tp_Fases (
+    Id_Fase int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL,
+    Id_Ordinal nvarchar(10) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Tp_Fases_Estructura_Documental (
+    Id_Estructura_Padre int NOT NULL,
+    Id_Fase int NOT NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (73, 'Trabajos_Profesionales_Fases_Estructura_Documental', 0);
 CREATE TABLE Documentos_Profesionales (
     Id_Expediente int NOT NULL,
     Id_Documento int NOT NULL,
@@ -957,12 +1090,126 @@ CREATE TABLE CONFIGURACIONES_IMPRESION (
 CREATE TABLE COLA_AVISOS_PENDIENTES (
     Id_Aviso int NOT NULL PRIMARY KEY,
     Adjuntos nvarchar(1000) NULL,
-    Acuse_Recibo int NULL
+    Acuse_Recibo int NULL,
+    Id_Tipo_Serie int NULL,
+    Id_Tipo_Canal int NULL,
+    Id_Tipo_Formato_Aviso int NULL,
+    Id_Entidad int NULL,
+    Fecha_Generacion datetime NULL,
+    Mensaje ntext NULL,
+    En_Espera bit NULL,
+    Id_Objeto_Unico_Avisable int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
 );
 CREATE TABLE HISTO_AVISOS (
     Id_Aviso int NOT NULL PRIMARY KEY,
     Adjuntos nvarchar(1000) NULL,
-    Acuse_Recibo int NULL
+    Acuse_Recibo int NULL,
+    Id_Tipo_Serie int NULL,
+    Id_Tipo_Canal int NULL,
+    Id_Tipo_Formato_Aviso int NULL,
+    Id_Entidad int NULL,
+    Fecha_Generacion datetime NULL,
+    Mensaje ntext NULL,
+    Fecha_Aviso datetime NULL,
+    Usuario_Registra nvarchar(50) NULL,
+    Id_Objeto_Unico_Avisable int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+-- The addresses (or telephones) each queued aviso is still to be sent to; the delegations' settings (MailAvisos: the sender).
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (35, 'Avisos', 0);
+CREATE TABLE COLA_AVISOS_DESTINOS_PENDIENTES (
+    Id_Aviso int NOT NULL,
+    Destino nvarchar(255) NULL,
+    Adjuntos nvarchar(1000) NULL
+);
+CREATE TABLE Configuracion_Delegacion (
+    Id_Entidad_Delegacion int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Clave nvarchar(100) NOT NULL,
+    Valor nvarchar(255) NULL
+);
+-- The channels and formats each series of avisos may go by, with the group of its XSL templates, and those an entity chose.
+CREATE TABLE Canales_Permitidos (
+    Id_Tipo_Serie int NOT NULL,
+    Id_Tipo_Canal int NOT NULL,
+    Id_Tipo_Formato_Aviso int NOT NULL,
+    Id_Tipo_Grupo_Plantilla_XSL int NULL
+);
+CREATE TABLE Canales_Seleccionados (
+    Id_Entidad int NOT NULL,
+    Id_Tipo_Serie int NOT NULL,
+    Id_Tipo_Canal int NOT NULL,
+    Id_Tipo_Formato_Aviso int NOT NULL,
+    Id_Idioma int NULL
+);
+-- The users' settings by language (the avisos' data carry those of the user who makes them).
+CREATE TABLE Configuracion_Usuarios (
+    Id_Entidad_Usuario int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Clave nvarchar(100) NOT NULL,
+    Valor nvarchar(255) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL
+);
+-- The document an aviso is about (its Id_Objeto_Unico_Avisable) and the date it was visado, from which reminders count.
+ALTER TABLE Documentos ADD Id_Objeto_Unico_Avisable int NULL;
+ALTER TABLE Documentos ADD Fecha_Visado datetime NULL;
+-- A document's encargantes (the reminders' recipients), and Navision's economic concepts of the documents
+-- (dynamicsnav..[TORTAFEN$TORTAFEN File Concept], through DBCentralNavision): a reminder is due while the encargo is active.
+ALTER TABLE Documentos_Encargantes ADD Id_Expediente int NULL;
+ALTER TABLE Documentos_Encargantes ADD Id_Documento int NULL;
+CREATE TABLE [TORTAFEN$TORTAFEN File Concept] (
+    [Id Concepto Económico] int NOT NULL PRIMARY KEY,
+    [Delegación tramitación] int NULL,
+    [Delegación ingreso] int NULL,
+    [Id Tipo Concepto] int NULL,
+    [Id Entidad Emisora] int NULL,
+    [Id Entidad Destino] int NULL,
+    [Descripción] nvarchar(250) NULL,
+    Importe decimal(18,2) NULL,
+    [Importe IRPF] decimal(18,2) NULL,
+    [Importe IVA] decimal(18,2) NULL,
+    [Estatus Concepto] nvarchar(1) NULL,
+    [Fecha Concepto] datetime NULL,
+    [Última modificación fecha] datetime NULL,
+    [Última modificación usuario] nvarchar(50) NULL,
+    [Id Expediente] int NULL,
+    [Expediente Codigo] nvarchar(50) NULL,
+    [Id Documento] int NULL,
+    [Identificador Concepto] int NULL,
+    Automatico tinyint NULL,
+    [Importe a Registrar] decimal(18,2) NULL,
+    Numero int NULL,
+    Estado int NULL,
+    [Nº Cliente] nvarchar(20) NULL,
+    [ID Colegiado] nvarchar(20) NULL,
+    [PDF File Path] nvarchar(250) NULL
+);
+-- The business states of the documents that each workflow process stands for (038's AdminWorflowEngine).
+CREATE TABLE Configuracion_Procesos_Estados_De_Negocio (
+    Id_Proceso int NOT NULL,
+    Id_Estado_Unico int NOT NULL
+);
+-- The members' subscriptions to the college's mailings (WEB..Servicios_Subscripcion_Email), which SincroMailChimp sends to the list.
+CREATE TABLE Servicios_Subscripcion_Email (
+    id_colegiado int NOT NULL,
+    email nvarchar(255) NOT NULL,
+    nombre nvarchar(100) NULL,
+    apellidos nvarchar(200) NULL,
+    delegacion nvarchar(50) NULL,
+    serv_Formacion nvarchar(2) NULL,
+    serv_Asesoramiento_Concursos nvarchar(2) NULL,
+    peritos_forenses nvarchar(2) NULL,
+    serv_Publicaciones nvarchar(2) NULL,
+    serv_Email_profesional nvarchar(2) NULL,
+    serv_Catalogo_Normativa nvarchar(2) NULL,
+    admite_publicidad nvarchar(2) NULL,
+    acepta_envios_Boletin nvarchar(2) NULL,
+    acepta_envios_HaiMulleres nvarchar(2) NULL,
+    acepta_envios_DosierPrensa nvarchar(2) NULL
 );
 -- The files filed under a category of a document (the acuses de recibo of its avisos among them), by classifier.
 CREATE TABLE Archivos_Categorias (
@@ -1032,9 +1279,42 @@ CREATE TABLE SGC_Incidencias_Usuarios (
     Fecha_Inicio datetime NULL,
     Fecha_Fin datetime NULL
 );
+-- The tasks of EvlaRex's tasks screen (028 FormTareas; 013 Consultas.dbCmdInsertTareas).
+CREATE TABLE Tareas (
+    Id_Tarea int NOT NULL PRIMARY KEY,
+    Id_Entidad int NULL,
+    Id_Colegiado int NULL,
+    Id_Usuario int NULL,
+    Asunto nvarchar(255) NULL,
+    Descripcion nvarchar(4000) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Id_Estado int NULL,
+    Prioridad int NULL,
+    Id_Tipo int NULL,
+    Id_Ambito int NULL,
+    Expediente_Codigo nvarchar(50) NULL,
+    Id_Documento int NULL,
+    Duracion int NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL
+);
 CREATE TABLE Tipos_SGC_Estados (Id_Estado int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Estado, Id_Idioma));
 CREATE TABLE Tipos_SGC_Estados_Resolucion (Id_Estado_Resolucion int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Estado_Resolucion, Id_Idioma));
 CREATE TABLE Tipos_SGC_Deteccion (Id_Tipo_Deteccion int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Tipo_Deteccion, Id_Idioma));
 CREATE TABLE Tipos_SGC_Ambitos (Id_Ambito int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Ambito, Id_Idioma));
 CREATE TABLE Tipos_SGC_Prioridades (Id_Prioridad int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Prioridad, Id_Idioma));
 CREATE TABLE Tipos_SGC_Procesos (Id_Proceso int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Proceso, Id_Idioma));
+-- Enviar/Recibir: the members of each document (a synchronisation returns the case files of the client's members)
+-- and what a case file the client sends holds.
+CREATE TABLE Documentos_Colegiados (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Colegiado int NOT NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
+);
+ALTER TABLE Expedientes ADD Expediente_Codigo_Estudio nvarchar(50) NULL;
+ALTER TABLE Expedientes ADD Ultima_Modificacion_Usuario nvarchar(50) NULL;
+ALTER TABLE Expedientes ADD Ultima_Modificacion_Fecha datetime NULL;
