@@ -33,6 +33,7 @@ Public Class Part021EnviarRecibirTests
             Check.AreEqual("EST-1", CStr(dSetServidor.Tables(0).Rows(0)("Expediente_Codigo_Estudio")), "its study code")
             Dim iIdServidor As Integer = CInt(dSetServidor.Tables(0).Rows(0)("Id_Expediente"))
             Check.IsTrue(iIdServidor > 0, "a server id")
+            Check.AreEqual(1, oEntorno.ConsultaServidor("SELECT Id_Documento FROM Documentos_Colegiados WHERE Id_Colegiado = 1234 AND Id_Expediente = " & iIdServidor).Tables(0).Rows.Count, "its document's member on the server")
             Dim dSetLocal As DataSet = oEntorno.ConsultaLocal("SELECT Id_Expediente FROM Expedientes ORDER BY Id_Expediente")
             Check.AreEqual(String.Join(",", {iIdServidor, 700}.OrderBy(Function(i) i)), String.Join(",", dSetLocal.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))), "local case files: the server's id and the server's own")
             Check.AreEqual("Cambiado en el colegio", CStr(oEntorno.ConsultaLocal("SELECT Titulo FROM Documentos WHERE Id_Expediente = 700").Tables(0).Rows(0)(0)), "the server's change")
