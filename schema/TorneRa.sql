@@ -1231,3 +1231,35 @@ INSERT INTO tipos_criterios_entidades_buscables VALUES (152, 'nombre', NULL, NUL
 INSERT INTO tipos_entidades_criterios VALUES (15, 151, 'N', 1);
 INSERT INTO tipos_entidades_criterios VALUES (15, 152, 'A', 1);
 INSERT INTO tipos_entidades_buscables_por_filtros_predefinidos VALUES (15, 'nombre;NIF;Tipo;Encargante;Arquitecto;Profesional;');
+
+-- The start panel's recent documents leave out the cancelled ones (037 EstructuraDocumental.DameDocumentosRecientesParaInicioTorneRa).
+ALTER TABLE Documentos ADD Anulado BIT;
+-- The documentation each document group holds (read by the main window's cache at its start; 021 Actualizaciones adds
+-- Permite_Anexar_Archivos and Permite_Anexar_Fases_Temporales when they are missing).
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
+    Id_Grupo_Documental INTEGER NOT NULL,
+    Id_Documentacion INTEGER NOT NULL,
+    Id_Documentacion_Padre INTEGER,
+    Nivel_Documentacion INTEGER,
+    Opcional BIT,
+    Visible BIT,
+    Orden INTEGER,
+    Archivo_Requerido BIT,
+    Carpeta_Contraida BIT,
+    Firma_Homogenea BIT,
+    Firma_Parametrizada BIT,
+    Id_Tipo_Sello INTEGER,
+    Mostrar_En_Certificado BIT,
+    Numero_Maximo_Archivos_Permitidos INTEGER,
+    Proporcion_Tamanho_Maximo_Archivos DOUBLE,
+    Permitir_Archivos_No_Firmados BIT,
+    Permitir_Archivos_Protegidos BIT,
+    Requiere_Firma_Tortafen BIT,
+    Permite_Anexar_Archivos BYTE,
+    Permite_Anexar_Fases_Temporales BYTE,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME,
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    CONSTRAINT PK_TIPOS_Grupos_Documentales_Documentacion PRIMARY KEY (Id_Grupo_Documental, Id_Documentacion)
+);

@@ -1,7 +1,7 @@
 ' Stand-in for the SQL dialects of SQL Server (T-SQL) and of the Access/Jet engine: rewrites only what
 ' SQLite lacks of each (TOP, DELETE without FROM, string + and &, N'', #dates#, ISO dates, @@IDENTITY,
 ' CONVERT/DATEDIFF with a type or date part for first argument, functions SQLite parses otherwise,
-' ALTER COLUMN, dbo., joins nested without parentheses, SELECT Alias = expression, UPDATE t SET t.c, text compared
+' ALTER COLUMN, dbo., joins nested without parentheses, SELECT Alias = expression, UPDATE t SET t.c, ';' closing a Jet subquery, text compared
 ' regardless of case);
 ' the functions the queries call that SQLite has not are SQLite functions (Functions.vb).
 Imports System.Collections.Generic
@@ -35,6 +35,11 @@ Friend Class Dialect
                     If i > 0 AndAlso oTokens(i - 1).IsWord("N") Then oTokens(i - 1).Value = ""
                 Case TokenKind.Symbol
                     If oToken.Value = "&" AndAlso eDialect = SqlDialect.Jet Then oToken.Value = "||"
+                    ' Jet lets a subquery end with ';' before its closing parenthesis
+                    If oToken.Value = ";" AndAlso eDialect = SqlDialect.Jet Then
+                        Dim iNext As Integer = SqlTokens.NextSolid(oTokens, i + 1)
+                        If iNext > 0 AndAlso oTokens(iNext).IsSymbol(")") Then oToken.Value = ""
+                    End If
                     ' SQL Server reads "> =" and "< =" as >= and <=
                     If oToken.Value = "=" AndAlso i > 1 AndAlso oTokens(i - 1).Kind = TokenKind.Space AndAlso
                         (oTokens(i - 2).IsSymbol("<") OrElse oTokens(i - 2).IsSymbol(">") OrElse oTokens(i - 2).IsSymbol("!")) Then oTokens(i - 1).Value = ""
