@@ -708,7 +708,10 @@ CREATE TABLE datos_entidades_telefonos (
     telefono nvarchar(255) NULL
 );
 CREATE TABLE Documentos_Encargantes (
-    Id_Encargante int NULL
+    Id_Encargante int NULL,
+    Id_Expediente int NULL,
+    Id_Documento int NULL,
+    Porcentaje float NULL
 );
 CREATE TABLE Encargantes (
     ultima_modificacion_usuario nvarchar(255) NULL,
@@ -767,6 +770,8 @@ CREATE TABLE Tipos_Documentos_Funciones_Colegiados (
     Codigo nvarchar(255) NULL,
     DescripicionLarga nvarchar(255) NULL,
     Exclusivo_Arquitecto nvarchar(255) NULL,
+    Equivalencia_Nuevas_Funciones nvarchar(255) NULL,
+    Equivalencia_Nuevas_Funciones_Codigo nvarchar(255) NULL,
     Fecha_Final datetime NULL
 );
 CREATE TABLE TIPOS_Documentos_Funciones_Colegiados_Idiomas (
@@ -909,7 +914,12 @@ CREATE TABLE DATOS_Objetos_Domicilios (
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (37, 'Elementos_Firmados', 0);
 CREATE TABLE Expedientes (
     Id_Expediente int NOT NULL PRIMARY KEY,
-    Expediente_Codigo nvarchar(50) NULL
+    Expediente_Codigo nvarchar(50) NULL,
+    Expediente_Codigo_Estudio nvarchar(50) NULL,
+    Expediente_Codigo_Archivo nvarchar(50) NULL,
+    Id_Tipo_Encargante int NULL,
+    Titulo nvarchar(255) NULL,
+    Fecha_Entrada datetime NULL
 );
 CREATE TABLE Documentos (
     Id_Expediente int NOT NULL,
@@ -920,6 +930,20 @@ CREATE TABLE Documentos (
     Titulo nvarchar(255) NULL,
     Id_Delegacion_Tramite int NULL,
     Fecha_Visado datetime NULL,
+    Fecha_Entrada datetime NULL,
+    Id_Tratamiento_Formato int NULL,
+    Id_Tipo_Trabajo int NULL,
+    EnvioCompleto int NULL,
+    Id_Carpeta int NULL,
+    Nuevo_Documento bit NULL,
+    Id_Tipo_Rama int NULL,
+    Id_Tipo_Autorizacion_Municipal int NULL,
+    Id_Tipo_Grupo_Obra int NULL,
+    Id_Doc_Encomenda int NULL,
+    Id_Visado_Tramite int NULL,
+    Anulado datetime NULL,
+    Modalidad_Presentacion int NULL,
+    Presentado int NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
     Ultima_Modificacion_Fecha datetime NULL,
     PRIMARY KEY (Id_Expediente, Id_Documento)
@@ -941,6 +965,7 @@ CREATE TABLE Estructura_Documental (
     Id_Estructura_Original_en_entrega_actual int NULL,
     Importada_Version_Procedencia int NULL,
     Orden int NULL,
+    Sello_Background int NULL,
     Id_Fase int NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
     Ultima_Modificacion_Fecha datetime NULL
@@ -963,6 +988,180 @@ CREATE TABLE Tp_Fases_Estructura_Documental (
     Ultima_Modificacion_Fecha datetime NULL
 );
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (73, 'Trabajos_Profesionales_Fases_Estructura_Documental', 0);
+-- What an expediente's structure screens read beside its documents: its typologies, its folders, the modifications a
+-- document declares and its open incidences.
+CREATE TABLE Expedientes_Tipologias (
+    Id_Expediente int NOT NULL,
+    Id_Tipologia int NOT NULL
+);
+CREATE TABLE Carpetas (
+    Id_Carpeta int NOT NULL,
+    Id_Expediente int NOT NULL,
+    Descripcion nvarchar(255) NULL
+);
+CREATE TABLE Documentos_Tipos_Modificaciones (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Modificaciones bit NULL,
+    Afectan_Edificacion bit NULL,
+    No_Afectan_Edificacion bit NULL,
+    Documentacion_Adicional bit NULL,
+    Sustancial bit NULL,
+    En_Revision bit NULL
+);
+CREATE TABLE Incidencias_Documentos (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Num_Incidencia int NOT NULL,
+    Fecha_Baja datetime NULL
+);
+-- The members who sign a document, on their own or for their firm (the signing certificates a document's structure shows).
+CREATE TABLE Documentos_Colegiados (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Colegiado int NOT NULL,
+    Porcentaje float NULL,
+    Id_Irpf int NULL,
+    Id_Gestion_Cobro int NULL,
+    Firma tinyint NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+-- Professional works and their branches and versions (037 Expediente, EstructuraDocumental: the last version of a
+-- document's branch that the structure screens compare with).
+CREATE TABLE TP_Trabajos_Profesionales (
+    Id_Trabajo_Profesional int NOT NULL PRIMARY KEY,
+    Codigo_Trabajo_Profesional nvarchar(50) NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TP_Trabajos_Profesionales_Expedientes (
+    Id_Trabajo_Profesional int NOT NULL,
+    Id_Expediente int NOT NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TP_Ramas (
+    Id_Rama int NOT NULL PRIMARY KEY,
+    Id_Trabajo_Profesional int NULL,
+    Id_Tipo_Rama int NULL,
+    Numero_Rama int NULL,
+    Descripcion_Corta nvarchar(50) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TP_Ramas_Documentos (
+    Id_Rama int NOT NULL,
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TP_Versiones (
+    Id_Version int NOT NULL PRIMARY KEY,
+    Id_Rama int NULL,
+    Version nvarchar(50) NULL,
+    Numero_Version int NULL,
+    Alias nvarchar(100) NULL,
+    Codigo_Envio nvarchar(50) NULL,
+    Id_Version_Procedencia int NULL,
+    Id_Expediente_Genera_Version int NULL,
+    Id_Documento_Genera_Version int NULL,
+    Sin_Efecto bit NULL,
+    Fecha_Consolidacion datetime NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TP_Versiones_Estructura_Documental (
+    Id_Version int NOT NULL,
+    Id_Estructura int NOT NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TP_Acciones_Estructura_Documental (
+    Id_Accion int NOT NULL,
+    Id_Estructura int NULL,
+    Id_Estructura_Anterior int NULL,
+    Id_Tipo_Accion int NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_TP_Ramas (
+    Id_Tipo_Rama int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL
+);
+CREATE TABLE TIPOS_TP_Ramas_Idiomas (
+    Id_Tipo_Rama int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL
+);
+CREATE TABLE TIPOS_TP_Agrupaciones (
+    Id_Tipo_Agrupacion int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL,
+    Nivel_Concurrencia int NULL,
+    Fecha_Final datetime NULL
+);
+CREATE TABLE TIPOS_TP_Agrupaciones_Idiomas (
+    Id_Tipo_Agrupacion int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL
+);
+CREATE TABLE TIPOS_TP_Secciones (
+    Id_Tipo_Seccion int NOT NULL PRIMARY KEY,
+    Nivel_Concurrencia int NULL,
+    Fecha_Final datetime NULL
+);
+CREATE TABLE TIPOS_TP_Secciones_Idiomas (
+    Id_Tipo_Seccion int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL
+);
+CREATE TABLE TIPOS_TP_Secciones_Documentos (
+    Id_Tipo_Seccion int NOT NULL,
+    Id_Tipo_Documento_Titulo int NOT NULL,
+    Fecha_Final datetime NULL
+);
+CREATE TABLE TIPOS_TP_Agrupaciones_Secciones (
+    Id_Tipo_Agrupacion int NOT NULL,
+    Id_Tipo_Seccion int NOT NULL,
+    Fecha_Final datetime NULL
+);
+CREATE TABLE TIPOS_TP_Ramas_Agrupaciones (
+    Id_Tipo_Rama int NOT NULL,
+    Id_Tipo_Agrupacion int NOT NULL
+);
+CREATE TABLE TIPOS_Profesionales (
+    Id_Tipo_Profesional int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL
+);
+CREATE TABLE Documentos_Colegiados_Funciones (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Colegiado int NOT NULL,
+    Id_Funcion int NOT NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Documentos_Colegiados_Sociedades (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Colegiado_Sociedad int NOT NULL,
+    Id_Colegiado int NOT NULL,
+    Firma tinyint NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
 -- The files of a document's structures, and the certification authorities their signatures name (032 FormFirmasDocumento).
 CREATE TABLE Estructura_Documental_Archivos (
     Id_Estructura int NOT NULL,
@@ -1099,7 +1298,14 @@ CREATE TABLE Documentos_Profesionales_Funciones (
 CREATE TABLE Archivos (
     Id_Archivo int NOT NULL PRIMARY KEY,
     Ruta nvarchar(255) NULL,
-    Id_Elemento_Firmado int NULL
+    Id_Elemento_Firmado int NULL,
+    Id_Estado_Informatico int NULL,
+    Id_Tipo_Archivo int NULL,
+    Id_Estatus_Verificado int NULL,
+    Id_Entrada_Archivo int NULL,
+    Id_Formato int NULL,
+    Usuario_Validacion nvarchar(50) NULL,
+    Fecha_Validacion datetime NULL
 );
 CREATE TABLE Elementos_Firmados (
     Id_Elemento_Firmado int NOT NULL PRIMARY KEY,

@@ -301,6 +301,12 @@ CREATE TABLE Tipos_Copia_Autenticada_Estados (
     Id_Estado_Copia INTEGER NOT NULL PRIMARY KEY,
     Nombre VARCHAR(50)
 );
+-- 032 FormEstructuraDocumentalCompararVersiones: the names of the documents' branches, kept on the client.
+CREATE TABLE TIPOS_TP_RAMAS_IDIOMAS (
+    Id_Tipo_Rama INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100)
+);
 CREATE TABLE Actualizaciones_Expedientes (
     Id_Expediente INTEGER NOT NULL,
     Fecha_Ultima_Actualizacion DATETIME

@@ -82,6 +82,17 @@ Public Class Part032RegistroTests
         Next
     End Function
 
+    ''' <summary>
+    ''' The setting ActivarTraza for this process: Mono's configuration keeps the settings it has read, so the edited
+    ''' configuration (not saved) takes the place of the one it holds.
+    ''' </summary>
+    Private Shared Sub Traza(ByVal sValor As String)
+        Dim oConfiguracion As System.Configuration.Configuration = System.Configuration.ConfigurationManager.OpenExeConfiguration(System.Configuration.ConfigurationUserLevel.None)
+        oConfiguracion.AppSettings.Settings("ActivarTraza").Value = sValor
+        Dim oSistema As Object = GetType(System.Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        oSistema.GetType().GetField("cfg", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(oSistema, oConfiguracion)
+    End Sub
+
     Private Shared Function Escalar(ByVal oDatabase As DBProvider, ByVal sSql As String) As Object
         Using dbCmd As IDbCommand = oDatabase.NewCommand(sSql)
             Return oDatabase.GetScalarFromQuery(dbCmd)
@@ -196,8 +207,8 @@ Public Class Part032RegistroTests
         StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
             "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (1, '2026/0001');",
             "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo) VALUES (1, 1, 'Proyecto básico');",
-            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Fecha_Inicial) VALUES (10, 1, 1, 0, 2, 'Memoria', '2026-01-01');",
-            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Fecha_Inicial) VALUES (11, 1, 1, 0, 2, 'Planos', '2026-01-01');",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Fecha_Inicial) VALUES (10, 1, 1, NULL, 2, 'Memoria', '2026-01-01');",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Fecha_Inicial) VALUES (11, 1, 1, NULL, 2, 'Planos', '2026-01-01');",
             "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Fecha_Inicial) VALUES (12, 1, 1, 10, 4, 'memoria.pdf', '2026-01-01');",
             "INSERT INTO Tp_Fases (Id_Fase, Descripcion, Id_Ordinal, Fecha_Inicial) VALUES (50, 'Fase', '1', '2026-01-01');",
             "INSERT INTO Tp_Fases_Estructura_Documental (Id_Estructura_Padre, Id_Fase, Fecha_Inicial) VALUES (10, 50, '2026-01-01');"}))
@@ -351,6 +362,58 @@ Public Class Part032RegistroTests
             Check.AreEqual(1, CerrandoMensajes(Sub() oVerificar.Invoke(frm, New Object() {Nothing, EventArgs.Empty})).Count, "one message: the time it is to be processed")
         End Using
         Check.AreEqual("1 2 1", CStr(Escalar(oDatabase, "SELECT CONVERT(varchar(5), Verificado) + ' ' + CONVERT(varchar(5), Id_Estado_Copia) + ' ' + CONVERT(varchar(5), Id_Expediente) FROM Documentacion_Copia_Autenticada WHERE Id_Copia = 5 AND Fecha_Procesado IS NOT NULL")))
+    End Sub
+
+    ''' <summary>
+    ''' FormEstructuraDocumentalCompararVersiones: Load shows the document's structure (its delivery's folder and file) beside the
+    ''' last version of its branch.
+    ''' </summary>
+    <Test>
+    Public Sub CompararVersionesShowsTheDocumentsStructure()
+        Dim oCache As DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oCache, String.Join(vbLf, New String() {
+            "INSERT INTO TIPOS_TP_RAMAS_IDIOMAS (Id_Tipo_Rama, Id_Idioma, Nombre) VALUES (4, 1, 'Arquitectura');"}))
+        Dim sCache As String = Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb")
+        Dim oDatabase As DBProvider = BaseEstructura()
+        File.Copy(sCache, Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb"))
+        StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
+            "UPDATE Documentos SET Id_Tipo_Rama = 4, Id_Tipo_Documento_Titulo = 5, Id_Visado_Tramite = 1, EnvioCompleto = 0 WHERE Id_Expediente = 1 AND Id_Documento = 1;",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Orden, Envio_Completo, Importada_Version_Procedencia, Id_Estructura_Original, Fecha_Inicial) VALUES (30, 1, 1, NULL, 5, 'ENTREGA', 1, 0, 0, 30, '2026-02-01');",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Documentacion, Id_Grupo_Documental, Id_Tipo_Estructura, Titulo, Orden, Envio_Completo, Importada_Version_Procedencia, Id_Estructura_Original, Fecha_Inicial) VALUES (31, 1, 1, 30, 100, 7, 2, 'Anexos', 1, 0, 0, 31, '2026-02-01');",
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Estructura_Padre, Id_Documentacion, Id_Grupo_Documental, Id_Tipo_Estructura, Titulo, Orden, Envio_Completo, Importada_Version_Procedencia, Id_Estructura_Original, Fecha_Inicial) VALUES (32, 1, 1, 31, 100, 7, 4, 'anexo.pdf', 1, 0, 0, 32, '2026-02-01');",
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (10, 1, '12345678Z');",
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2) VALUES (10, 'Ana', 'Pena', 'Rios');",
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Colegiado_Actual, Id_Tipo_Colegiado) VALUES (123, 10, 123, 1);",
+            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado, Porcentaje, Firma) VALUES (1, 1, 123, 100, 1);",
+            "INSERT INTO Tipos_Documentos_Funciones_Colegiados (id_Funcion, Descripcion, Codigo) VALUES (1, 'Redactor', 'RED');",
+            "INSERT INTO Documentos_Colegiados_Funciones (Id_Expediente, Id_Documento, Id_Colegiado, Id_Funcion, Fecha_Inicial) VALUES (1, 1, 123, 1, '2026-01-01');",
+            "INSERT INTO TP_Trabajos_Profesionales (Id_Trabajo_Profesional, Codigo_Trabajo_Profesional) VALUES (1, 'TP1');",
+            "INSERT INTO TP_Trabajos_Profesionales_Expedientes (Id_Trabajo_Profesional, Id_Expediente, Fecha_Inicial) VALUES (1, 1, '2026-01-01');",
+            "INSERT INTO TP_Ramas (Id_Rama, Id_Trabajo_Profesional, Id_Tipo_Rama, Numero_Rama, Fecha_Inicial) VALUES (1, 1, 4, 1, '2026-01-01');",
+            "INSERT INTO TP_Ramas_Documentos (Id_Rama, Id_Expediente, Id_Documento, Fecha_Inicial) VALUES (1, 1, 1, '2026-01-01');",
+            "INSERT INTO TP_Versiones (Id_Version, Id_Rama, Version, Numero_Version, Sin_Efecto, Fecha_Inicial) VALUES (1, 1, '1', 1, 0, '2026-01-01');",
+            "INSERT INTO TP_Versiones_Estructura_Documental (Id_Version, Id_Estructura) VALUES (1, 31);",
+            "INSERT INTO TP_Versiones_Estructura_Documental (Id_Version, Id_Estructura) VALUES (1, 32);"}))
+        ' The screen reads the structure's traced columns (phases, original structures): the college's server traces them.
+        Traza("1")
+        Using frm As New FormEstructuraDocumentalCompararVersiones(1, 1)
+            Try
+                Check.AreEqual(0, CerrandoMensajes(Sub() frm.Show()).Count, "loaded without errors")
+            Finally
+                Traza("0")
+            End Try
+            Dim oArbol As TreeView = Campo(Of TreeView)(frm, "TreeEstructura")
+            Dim asNodos As New List(Of String)
+            Dim oRecorrer As Action(Of TreeNodeCollection) = Nothing
+            oRecorrer = Sub(oNodos)
+                            For Each oNodo As TreeNode In oNodos
+                                asNodos.Add(oNodo.Text)
+                                oRecorrer(oNodo.Nodes)
+                            Next
+                        End Sub
+            oRecorrer(oArbol.Nodes)
+            Check.IsTrue(asNodos.Contains("Anexos") AndAlso asNodos.Contains("anexo.pdf"), String.Join("|", asNodos))
+        End Using
     End Sub
 
 End Class
