@@ -1,5 +1,5 @@
 ' Stand-in for the SQL dialects of SQL Server (T-SQL) and of the Access/Jet engine: rewrites only what
-' SQLite lacks of each (TOP, DELETE without FROM, string + and &, N'', #dates#, ISO dates, @@IDENTITY,
+' SQLite lacks of each (TOP, DELETE without FROM, string + and &, N'', #dates#, ISO dates, @@IDENTITY, IDENTITY columns,
 ' CONVERT/DATEDIFF with a type or date part for first argument, functions SQLite parses otherwise,
 ' ALTER COLUMN, dbo., joins nested without parentheses, SELECT Alias = expression, text compared
 ' regardless of case);
@@ -88,6 +88,13 @@ Friend Class Dialect
             oToken.Value = "last_insert_rowid()"
         ElseIf oToken.IsWord("SCOPE_IDENTITY") AndAlso bCall Then
             oToken.Value = "last_insert_rowid"
+        ElseIf oToken.IsWord("IDENTITY") AndAlso bCall AndAlso i >= 2 AndAlso oTokens(SqlTokens.PreviousSolid(oTokens, i - 1)).IsWord("int", "integer") Then
+            ' a column int IDENTITY(seed, step) is SQLite's INTEGER (PRIMARY KEY), which numbers the rows itself
+            oTokens(SqlTokens.PreviousSolid(oTokens, i - 1)).Value = "INTEGER"
+            oToken.Value = ""
+            For j As Integer = iNext To SqlTokens.Closing(oTokens, iNext)
+                oTokens(j).Value = ""
+            Next
         ElseIf oToken.IsWord("ISNULL") AndAlso bCall Then
             ' T-SQL's ISNULL(value, otherwise); Jet's IsNull(value) is a test
             oToken.Value = If(eDialect = SqlDialect.SqlServer, "IFNULL", "JETISNULL")
