@@ -1,0 +1,146 @@
+Imports System.Reflection
+Imports Generic.UtilityForms
+Imports Gui.Forms
+Imports SolteVan.EvlaRex.RegistroDocumental
+
+''' <summary>
+''' 032's steps of the earlier wizards (the new-document steps WizardDocumentoNuevo1-4, the templates'
+''' and the document-architect's), each opened as the wizard host opens a step (FormWizard: its initial
+''' values, ChangeVisibility and SetUserChoice), showing the data handed to it, and handing on its choices
+''' (GetUserChoice) as the host does on leaving it.
+''' </summary>
+Public Class Part032WizardTests
+
+    Shared Sub New()
+        GuiColores.Cargar()
+    End Sub
+
+    Private Shared Function Control(Of T As Control)(ByVal oPaso As Control, ByVal sNombre As String) As T
+        Return DirectCast(oPaso.Controls.Find(sNombre, True)(0), T)
+    End Function
+
+    ''' <summary>The wizard with the step and the initial values, shown.</summary>
+    Private Shared Function Asistente(ByVal oPaso As IWizardable, ByVal ParamArray aoValores() As Object) As FormWizard
+        Dim frm As New FormWizard
+        For i As Integer = 0 To aoValores.Length - 1 Step 2
+            frm.AddInitialValue(aoValores(i), aoValores(i + 1))
+        Next
+        frm.AddWizardable(1, oPaso)
+        frm.Show()
+        Application.DoEvents()
+        Return frm
+    End Function
+
+    ''' <summary>The wizard's choices once the step has handed on its own, as on leaving it.</summary>
+    Private Shared Function Elecciones(ByVal frm As FormWizard, ByVal oPaso As IWizardable) As Hashtable
+        Dim hChoices As Hashtable = CType(GetType(FormWizard).GetField("hChoices", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm), Hashtable)
+        oPaso.GetUserChoice(hChoices)
+        Return hChoices
+    End Function
+
+    Private Shared Function Tabla(ByVal dSet As DataSet, ByVal sNombre As String, ByVal ParamArray asColumnas() As String) As DataTable
+        Dim dTable As DataTable = dSet.Tables.Add(sNombre)
+        For Each sColumna As String In asColumnas
+            dTable.Columns.Add(sColumna)
+        Next
+        Return dTable
+    End Function
+
+    ''' <summary>The expediente's data as the program hands them to the new-document wizard (no document yet).</summary>
+    Private Shared Function DatosExpediente() As DataSet
+        Dim dSet As New DataSet
+        Tabla(dSet, "Expediente", "Id_Expediente", "Expediente_Codigo", "Titulo").Rows.Add("40", "E40", "Vivienda unifamiliar")
+        Tabla(dSet, "Direcciones", "Emplazamiento").Rows.Add("Rúa Nova 1, Lugo")
+        Return dSet
+    End Function
+
+    ''' <summary>Step 1 shows the expediente and its place, and hands on the group chosen as the first document's.</summary>
+    <Test>
+    Public Sub DocumentoNuevo1ShowsTheExpedienteAndHandsOnTheGroup()
+        Dim oPaso As New WizardDocumentoNuevo1
+        Using frm As FormWizard = Asistente(oPaso, "DOCUMENTONUEVOEXPEDIENTE", 40, "DOCUMENTONUEVODATOS", DatosExpediente(), "DOCUMENTONUEVOTIPOS", New DataSet)
+            Check.AreEqual("E40 - Vivienda unifamiliar", Control(Of Control)(oPaso, "labelObraValor").Text, "the expediente")
+            Check.AreEqual("Rúa Nova 1, Lugo", Control(Of Control)(oPaso, "labelSituacionValor").Text, "its place")
+            Control(Of RadioButton)(oPaso, "rbtDemolicion").Checked = True
+            Dim hChoices As Hashtable = Elecciones(frm, oPaso)
+            Check.AreEqual(2, CInt(hChoices("DOCUMENTONUEVOTIPOGRUPOTEMATICO")), "demolition")
+            Check.AreEqual(1, CInt(hChoices("DOCUMENTONUEVOPRIMERDOCUMENTO")), "the first document")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Step 3 draws the folders of the chosen type, each under its parent and with its own name where
+    ''' the group gives one, shows the type's definition, and hands on the type, its branch and that the
+    ''' first document clones nobody.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentoNuevo3DrawsTheTypesFoldersAndHandsOnTheType()
+        Dim dTipos As New DataSet
+        Tabla(dTipos, "Tipos_Documentos_Titulos", "Tipos_Documentos_Titulos.Id_Tipo_Documento_Titulo", "definicion", "Referencia_Legal", "Articulo", "Requiere_superficies").Rows.Add("25", "Proyecto básico", "", "", "0")
+        Tabla(dTipos, "Tipos_Documentos_Grupos_Documentales", "Id_Tipo_Documento", "Id_Grupo_Documental", "Fecha_Final").Rows.Add("25", "7", DBNull.Value)
+        Dim dCarpetas As DataTable = Tabla(dTipos, "TIPOS_Grupos_documentales_Documentacion", "Id_Grupo_Documental", "Id_Documentacion", "Orden", "Recurso_Imagen", "Id_Documentacion_Padre")
+        dCarpetas.Rows.Add("7", "1", "1", DBNull.Value, DBNull.Value)
+        dCarpetas.Rows.Add("7", "2", "2", DBNull.Value, "1")
+        Tabla(dTipos, "Tipos_Grupos_Documentales_Documentacion_Idiomas", "Tipos_Grupos_Documentales_Documentacion.Id_documentacion", "Tipos_Grupos_Documentales_Documentacion.id_grupo_documental",
+              "Nombre_Documentacion_SobreEscrito", "Descripcion_Contenido_Carpeta").Rows.Add("2", "7", "Planos de obra", "Los planos")
+        Dim dDocumentacion As DataTable = Tabla(dTipos, "Tipos_Documentacion", "Tipos_Documentacion.Id_Documentacion", "Nombre")
+        dDocumentacion.Rows.Add("1", "Memoria")
+        dDocumentacion.Rows.Add("2", "Planos")
+        Tabla(dTipos, "Tipos_Wizard_Documentos_Grupos_Tematicos", "Id_Tipo_Grupo_Tematico", "Id_Tipo_Documento_Titulo", "Id_Tipo_Rama").Rows.Add("1", "25", "1")
+
+        ' TorneRa's shared images (the step's folder and document icons), registered as the program does.
+        Dim oRecursos As New Generic.Resources.ResourceItem With {.ResourceName = "SolteVan.TorneRa.Recursos"}
+        oRecursos.AddImagesResource("imagenestraza")
+        Generic.Resources.ResourcesPool.AddResourceItem(1, oRecursos)
+
+        Dim oPaso As New WizardDocumentoNuevo3
+        Using frm As FormWizard = Asistente(oPaso, "DOCUMENTONUEVODATOS", DatosExpediente(), "DOCUMENTONUEVOTIPOS", dTipos, "DOCUMENTONUEVOTIPOGRUPOTEMATICO", 1,
+                                            "DOCUMENTONUEVOTIPODOCUMENTOSELECCIONADO", 25, "DOCUMENTONUEVOPRIMERDOCUMENTO", 1, "DOCUMENTONUEVOIDTITULOACAMBIAR", 0)
+            Dim oArbol As TreeView = Control(Of TreeView)(oPaso, "treeCarpetas")
+            Check.AreEqual(1, oArbol.Nodes.Count, "one root folder")
+            Check.AreEqual("Memoria", oArbol.Nodes(0).Text, "the documentation's name")
+            Check.AreEqual("Planos de obra", oArbol.Nodes(0).Nodes(0).Text, "under its parent, with the group's name")
+            Check.IsTrue(Control(Of Control)(oPaso, "txtDescripcionDocumento").Text.Contains("Proyecto básico"), "the definition")
+            Dim hChoices As Hashtable = Elecciones(frm, oPaso)
+            Check.AreEqual(25, CInt(hChoices("DOCUMENTONUEVOTIPODOCUMENTOSELECCIONADO")), "the type")
+            Check.AreEqual(1, CInt(hChoices("DOCUMENTONUEVOTIPORAMA")), "its branch")
+            Check.AreEqual(0, CInt(hChoices("DOCUMENTONUEVOCOPIARCOLEGIADOS")), "the first document clones nobody")
+        End Using
+    End Sub
+
+    ''' <summary>Step 4 offers to go on with the professional work's last version, and hands that version on.</summary>
+    <Test>
+    Public Sub DocumentoNuevo4HandsOnTheLastVersion()
+        Dim dDatos As DataSet = DatosExpediente()
+        Tabla(dDatos, "Trabajo_Profesional_Expediente", "Codigo_Trabajo_Profesional").Rows.Add("TP-7")
+        Tabla(dDatos, "Ramas_Tipos_Documentos", "Id_Tipo_Documento_Titulo", "Id_Tipo_Rama").Rows.Add("25", "1")
+        Dim dVersiones As DataTable = Tabla(dDatos, "Versiones_Trabajo_Profesional", "Id_Version", "Id_Tipo_Rama", "Sin_Efecto", "Fecha_Consolidacion", "Id_Expediente_Genera_Version", "Id_Documento_Genera_Version")
+        dVersiones.Rows.Add("12", "1", "0", "01/02/2024", "40", "1")
+        dVersiones.Rows.Add("11", "1", "1", "01/01/2024", "40", "1")
+        Tabla(dDatos, "Documentos_Expediente", "Id_Expediente", "Id_Documento", "Titulo").Rows.Add("40", "1", "Proyecto básico")
+
+        Dim oPaso As New WizardDocumentoNuevo4
+        Using frm As FormWizard = Asistente(oPaso, "DOCUMENTONUEVODATOS", dDatos, "DOCUMENTONUEVOTIPOS", New DataSet, "DOCUMENTONUEVOTIPODOCUMENTOSELECCIONADO", 25, "DOCUMENTONUEVOTIPOGRUPOTEMATICO", 1)
+            Check.IsTrue(Control(Of RadioButton)(oPaso, "rbtUltimaVersion").Checked, "the last version offered")
+            Check.IsTrue(Control(Of RadioButton)(oPaso, "rbtOtrasVersiones").Enabled, "the others can be chosen")
+            Check.AreEqual("12", CStr(Elecciones(frm, oPaso)("DOCUMENTONUEVOVERSION")), "the last version handed on")
+        End Using
+    End Sub
+
+    ''' <summary>The templates' last step shows the format, file name and folder chosen, and hands on those changed.</summary>
+    <Test>
+    Public Sub Plantillas3HandsOnFormatNameAndFolder()
+        Dim oPaso As New wizardPlantillas3
+        Using frm As FormWizard = Asistente(oPaso, "FORMATO_PDF", True, "NOMBRE_FICHERO", "memoria", "RUTA_CARPETA", "/tmp/informes")
+            Check.IsTrue(Control(Of RadioButton)(oPaso, "radioPDF").Checked, "PDF")
+            Check.AreEqual("memoria", Control(Of Control)(oPaso, "textBoxNombreFichero").Text, "the name")
+            Control(Of RadioButton)(oPaso, "radioRTF").Checked = True
+            Control(Of Control)(oPaso, "textBoxNombreFichero").Text = "anexo"
+            Dim hChoices As Hashtable = Elecciones(frm, oPaso)
+            Check.IsTrue(Not CBool(hChoices("FORMATO_PDF")), "RTF")
+            Check.AreEqual("anexo", CStr(hChoices("NOMBRE_FICHERO")), "the new name")
+            Check.AreEqual("/tmp/informes", CStr(hChoices("RUTA_CARPETA")), "the folder")
+        End Using
+    End Sub
+
+End Class
