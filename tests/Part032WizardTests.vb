@@ -143,4 +143,50 @@ Public Class Part032WizardTests
         End Using
     End Sub
 
+    ''' <summary>Raises an event of the control through its delegate, as the control raises it.</summary>
+    Private Shared Sub Disparar(ByVal oFuente As Object, ByVal sEvento As String, ByVal ParamArray aoArgumentos() As Object)
+        Dim oDelegado As [Delegate] = CType(oFuente.GetType().GetField(sEvento & "Event", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(oFuente), [Delegate])
+        If oDelegado IsNot Nothing Then oDelegado.DynamicInvoke(aoArgumentos)
+    End Sub
+
+    ''' <summary>
+    ''' The document-architect wizard goes from its first step to the search (step 2), which hides the
+    ''' members already on the document from each page of results and hands on the member chosen.
+    ''' </summary>
+    <Test>
+    Public Sub ArquitectoDeDocumento2HidesThoseOnTheDocumentAndHandsOnTheChosen()
+        ' The search's criteria are the server's (TIPOS_Entidades_Criterios).
+        StandInDatabase.Create("DBCentral")
+        Dim dYaEnDocumento As New DataTable
+        dYaEnDocumento.Columns.Add("Id_Colegiado_Actual", GetType(Integer))
+        dYaEnDocumento.Rows.Add(5)
+        Dim oPaso0 As New wizardArquitectoDeDocumento0
+        Dim oPaso2 As New wizardArquitectoDeDocumento2
+        Using frm As New FormWizard
+            frm.AddInitialValue("DATOS_ARQUITECTOS", dYaEnDocumento)
+            frm.AddWizardable(0, oPaso0)
+            frm.AddWizardable(2, oPaso2)
+            frm.Show()
+            Application.DoEvents()
+            DirectCast(frm.Controls.Find("btNext", True)(0), Button).PerformClick()
+            Application.DoEvents()
+            Check.IsTrue(oPaso2.Visible AndAlso Not oPaso0.Visible, "on to the search")
+
+            Dim oBusqueda As SolteVan.EvlaRex.UCBusquedayResultados = Control(Of SolteVan.EvlaRex.UCBusquedayResultados)(oPaso2, "controlBusqueda")
+            Dim dPagina As New DataTable
+            dPagina.Columns.Add("Id_Colegiado_Actual", GetType(Integer))
+            dPagina.Columns.Add("Nombre")
+            dPagina.Rows.Add(5, "Ana Pazos")
+            dPagina.Rows.Add(6, "Luis Otero")
+            oBusqueda.gridResultados.Grid.Bind(dPagina)
+            Disparar(oBusqueda, "CambioDePagina", dPagina)
+            Check.IsTrue(oBusqueda.gridResultados.Grid.Model.HideRows.Item(1), "member 5 is on the document already")
+            Check.IsTrue(Not oBusqueda.gridResultados.Grid.Model.HideRows.Item(2), "member 6 offered")
+
+            Disparar(oBusqueda, "SelectedRow", New ArrayList(New Object() {dPagina.Rows(1)}))
+            Dim aElegidos As ArrayList = CType(Elecciones(frm, oPaso2)("ARQUITECTO_SELECCIONADO"), ArrayList)
+            Check.AreEqual(6, CInt(CType(aElegidos(0), DataRow)("Id_Colegiado_Actual")), "the member chosen")
+        End Using
+    End Sub
+
 End Class
