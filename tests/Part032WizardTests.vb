@@ -69,6 +69,26 @@ Public Class Part032WizardTests
     End Sub
 
     ''' <summary>
+    ''' Step 2 (and its .wuc part), coming from step 1 with a building group and no document to modify,
+    ''' asks first for the phase, hiding the new and modified documentation, and hands on that it was
+    ''' left with no phase and no reset restriction.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentoNuevo2AsksForThePhaseFirst()
+        Dim oPaso As New WizardDocumentoNuevo2
+        Using frm As FormWizard = Asistente(oPaso, "DOCUMENTONUEVOPANELPREVIO", 1, "DOCUMENTONUEVODATOS", DatosExpediente(), "DOCUMENTONUEVOTIPOS", New DataSet, "DOCUMENTONUEVOEXPEDIENTE", 40,
+                                            "DOCUMENTONUEVOTIPOGRUPOTEMATICO", 1, "DOCUMENTONUEVOPRIMERDOCUMENTO", 1, "DOCUMENTONUEVONUEVADOC", 1, "DOCUMENTONUEVOTIENETRAZABILIDAD", 0, "DOCUMENTONUEVOIDTITULOACAMBIAR", 0)
+            Check.IsTrue(Control(Of Control)(oPaso, "grpDocumentacion").Visible, "the phases offered")
+            Check.IsTrue(Not Control(Of Control)(oPaso, "grpNuevaDocumentacion").Visible AndAlso Not Control(Of Control)(oPaso, "grpModificaciones").Visible, "no documentation before the phase")
+            Check.IsTrue(Not Control(Of RadioButton)(oPaso, "rbtProyecto").Checked, "no phase chosen")
+            Dim hChoices As Hashtable = Elecciones(frm, oPaso)
+            Check.AreEqual(2, CInt(hChoices("DOCUMENTONUEVOPANELPREVIO")), "left from step 2")
+            Check.AreEqual(0, CInt(hChoices("DOCUMENTONUEVOTIPOFASE")), "no phase")
+            Check.AreEqual(CInt(SolteVan.ComponentesDeServidor.Constantes.tiposRestriccionesReset.NOAPLICARESTRICCION), CInt(hChoices("DOCUMENTONUEVOTIPORESET")), "no reset restriction")
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Step 3 draws the folders of the chosen type, each under its parent and with its own name where
     ''' the group gives one, shows the type's definition, and hands on the type, its branch and that the
     ''' first document clones nobody.
