@@ -800,8 +800,8 @@ Public Module Constantes
         Sociedades
         PersonasYOrganismos
         Profesionales
-        ''' <summary>Other technicians and other agents (by NIF), and the users, that the search panels also offer.</summary>
-        OtrosTecnicos
+        ''' <summary>The other technicians are the professionals; other agents (by NIF) and the users the search panels also offer.</summary>
+        OtrosTecnicos = Profesionales
         OtrosAgentes
         Usuarios
         ''' <summary>TorneRa's search of the architects in conflict (they open as encargantes).</summary>
@@ -886,6 +886,7 @@ Public Module Constantes
         Sustituir = 1
         Excluir = 2
         Restaurar = 3
+        RestaurarFichero = Restaurar
         Agregar = 4
         Eliminar = 5
         Accion_IniciarTrabajoConFichero = 6
@@ -1640,6 +1641,8 @@ Public Module Constantes
         Proyecto = 7
         Dirección = 8
         Ejecución = 9
+        ''' <summary>The request's branch, whose folders 032 FormEstructuraDocumentalCompararVersiones does not match against the document's.</summary>
+        Solicitud = 10
     End Enum
 #End Region
 
