@@ -1392,4 +1392,23 @@ CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
     Ultima_Modificacion_Fecha DATETIME,
     Ultima_Modificacion_Usuario VARCHAR(50),
     CONSTRAINT PK_TIPOS_Grupos_Documentales_Documentacion PRIMARY KEY (Id_Grupo_Documental, Id_Documentacion)
+-- The languages the user can pick as predefined (Valores de usuario), by the ids of Generic's LanguagesClass.
+CREATE TABLE Tipos_idiomas (
+    id_idioma INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(50)
+);
+INSERT INTO Tipos_idiomas VALUES (1, 'Castellano');
+INSERT INTO Tipos_idiomas VALUES (2, 'Galego');
+-- The payment channels, by language (Valores de usuario: the predefined one).
+CREATE TABLE Tipos_canales_operaciones (
+    id_canal INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_canales_operaciones_Idiomas (
+    id_canal INTEGER NOT NULL,
+    id_Idioma INTEGER NOT NULL,
+    nombre VARCHAR(100),
+    Descripcion VARCHAR(255),
+    PRIMARY KEY (id_canal, id_Idioma)
 );
