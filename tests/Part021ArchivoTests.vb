@@ -202,4 +202,35 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Archivo > Cola de visado opens the visa queue, which lists the case file's document sent to the college today
+    ''' (a workflow object of its own, an address in a municipality) and leaves out the one never sent.
+    ''' </summary>
+    <Test>
+    Public Sub ColaDeVisadoListaLosEnviados()
+        EnTorneRa(AddressOf ColaDeVisado)
+    End Sub
+
+    Public Shared Sub ColaDeVisado()
+        Using frm As MDI = Ventana()
+            Dim sHoy As String = Date.Today.ToString("yyyy-MM-dd") & " 09:00:00"
+            StandInDatabase.Run(Database.Item("DBCentral"),
+                "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, TITULO, Fecha_Entrada) VALUES (5, '2400005', 'EST-5', 'Vivienda unifamiliar', '" & sHoy & "');" & vbLf &
+                "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite) VALUES (5, 1, 'Proyecto basico', '" & sHoy & "', 50, 0);" & vbLf &
+                "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite) VALUES (5, 2, 'Sin enviar', '" & sHoy & "', 0, 0);" & vbLf &
+                "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Ultima_Modificacion_Fecha) VALUES (5, 1, 1, '" & sHoy & "');" & vbLf &
+                "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Ultima_Modificacion_Fecha) VALUES (5, 2, 1, '" & sHoy & "');" & vbLf &
+                "INSERT INTO DATOS_Domicilios (id_domicilio, id_municipio, calle) VALUES (1, 36057, 'Rua do Principe');" & vbLf &
+                "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf)
+
+            Menu(frm, "MenuArchivoColaVisado")
+
+            Dim frmCola As Form = Pestanias(frm).Single()
+            Check.AreEqual("SolteVan.TorneRa.ColasTrabajo.FormGestionVisado", frmCola.GetType().FullName, "the visa queue")
+            Check.AreEqual(0, s_iMensajes, "no message")
+            Check.AreEqual("1", Campo(Of TextBox)(frmCola, "TextoBoxRegistros").Text, "documents waiting")
+        End Using
+    End Sub
+
 End Class
