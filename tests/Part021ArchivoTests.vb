@@ -233,4 +233,42 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
+    <Test>
+    Public Sub ScratchBusquedas()
+        EnTorneRa(AddressOf Busquedas)
+    End Sub
+
+    Public Shared Sub Busquedas()
+        Using frm As MDI = Ventana()
+            Dim sHoy As String = Date.Today.ToString("yyyy-MM-dd") & " 09:00:00"
+            Dim oEntidad As New SolteVan.ComponentesDeServidor.Entidad()
+            Dim iArq As Integer = oEntidad.InsertPersona("32000222J", "Berta", "Lois", "Mato", New Date(1970, 5, 1), "M", False, True, False, "", "prueba")
+            Dim iEnc As Integer = oEntidad.InsertPersona("32000333K", "Carlos", "Rial", "Vidal", New Date(1970, 5, 1), "H", False, False, True, "", "prueba")
+            StandInDatabase.Run(Database.Item("DBCentral"),
+                "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Colegiado_Actual, Id_Tipo_Colegiado, Id_Ultima_Residencia) VALUES (" & iArq & ", 1234, 1234, 1, 3);" & vbLf &
+                "INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre, Id_Tipo_Organismo) VALUES (3, 'Delegacion de Vigo', 1);" & vbLf &
+                "INSERT INTO Encargantes (id_encargante, id_tipo) VALUES (" & iEnc & ", 1);" & vbLf &
+                "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, TITULO, Fecha_Entrada) VALUES (5, '2400005', 'EST-5', 'Vivienda unifamiliar', '" & sHoy & "');" & vbLf &
+                "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite) VALUES (5, 1, 'Proyecto basico', '" & sHoy & "', 50, 0);" & vbLf &
+                "INSERT INTO Documentos_Encargantes (id_encargante, id_expediente, id_documento) VALUES (" & iEnc & ", 5, 1);" & vbLf &
+                "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (5, 1, 1234);" & vbLf &
+                "INSERT INTO DATOS_Domicilios (id_domicilio, id_municipio, calle) VALUES (1, 36057, 'Rua do Principe');" & vbLf &
+                "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas (Id_Area) VALUES (36057);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf)
+            For Each oCaso In {Tuple.Create("MenuArchivoBuscarArquitecto", "1234"), Tuple.Create("MenuArchivoBuscarArquitecto", "Berta"), Tuple.Create("MenuArchivoBuscarEncargante", "Rial"), Tuple.Create("MenuArchivoBuscarExpediente", "2400005"), Tuple.Create("MenuArchivoBuscarExpediente", "Vivienda"), Tuple.Create("MenuArchivoBuscarDocumento", "Proyecto"), Tuple.Create("MenuArchivoBuscarDocumento", "2400005")}
+                s_iMensajes = 0
+                Menu(frm, oCaso.Item1)
+                Buscar(frm, oCaso.Item2)
+                Console.WriteLine("DBG " & oCaso.Item1 & " " & oCaso.Item2 & " -> " & String.Join(",", Pestanias(frm).Select(Function(f) f.GetType().Name)) & " msgs " & s_iMensajes)
+                If Pestanias(frm).Count > 0 Then CerrarPestanias(frm)
+            Next
+            Dim oBoton As Object = CType(Miembro(frm, "toolBarMenu"), Object).ToolbarButtons(6)
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oBoton, New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Buscar(frm, "Rial")
+            Console.WriteLine("DBG otros -> " & String.Join(",", Pestanias(frm).Select(Function(f) f.GetType().Name)) & " msgs " & s_iMensajes)
+        End Using
+    End Sub
+
 End Class
