@@ -930,6 +930,7 @@ CREATE TABLE Documentos (
     Id_Elemento_Firmado int NULL,
     Titulo nvarchar(255) NULL,
     Id_Delegacion_Tramite int NULL,
+    Fecha_Visado datetime NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
     Ultima_Modificacion_Fecha datetime NULL,
     PRIMARY KEY (Id_Expediente, Id_Documento)
@@ -948,6 +949,9 @@ CREATE TABLE Estructura_Documental (
     Fecha_Final datetime NULL,
     Envio_Completo int NULL,
     Id_Estructura_Original int NULL,
+    Id_Estructura_Original_en_entrega_actual int NULL,
+    Importada_Version_Procedencia int NULL,
+    Orden int NULL,
     Id_Fase int NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
     Ultima_Modificacion_Fecha datetime NULL
@@ -970,6 +974,119 @@ CREATE TABLE Tp_Fases_Estructura_Documental (
     Ultima_Modificacion_Fecha datetime NULL
 );
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (73, 'Trabajos_Profesionales_Fases_Estructura_Documental', 0);
+-- The files of a document's structures, and the certification authorities their signatures name (032 FormFirmasDocumento).
+CREATE TABLE Estructura_Documental_Archivos (
+    Id_Estructura int NOT NULL,
+    Id_Archivo int NOT NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_Entidades_Certificadoras (
+    Id_Entidad_Certificadora int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NOT NULL
+);
+-- The kinds of documentation a document's groups hold (037 Documento, 032 FormDocumentacionFisica), and the
+-- documentation handed in on paper with its scanned files.
+CREATE TABLE TIPOS_Documentacion (
+    Id_Documentacion int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(255) NULL,
+    Recurso_Imagen nvarchar(100) NULL
+);
+CREATE TABLE TIPOS_Documentacion_Idiomas (
+    Id_Documentacion int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(255) NULL,
+    PRIMARY KEY (Id_Documentacion, Id_Idioma)
+);
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
+    Id_Grupo_Documental int NOT NULL,
+    Id_Documentacion int NOT NULL,
+    Id_Documentacion_Padre int NULL,
+    Orden nvarchar(10) NULL,
+    Nivel_Documentacion int NULL,
+    Permite_Anexar_Archivos bit NULL,
+    Id_Tipo_Sello int NULL,
+    Mostrar_En_Certificado bit NULL,
+    Opcional bit NULL,
+    Firma_Parametrizada bit NULL,
+    Firma_Homogenea bit NULL,
+    Permitir_Archivos_No_Firmados bit NULL,
+    Requiere_Firma_Tortafen bit NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    PRIMARY KEY (Id_Grupo_Documental, Id_Documentacion)
+);
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion_Idiomas (
+    Id_Grupo_Documental int NOT NULL,
+    Id_Documentacion int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Epigrafe nvarchar(255) NULL,
+    Titulo_Certificado nvarchar(255) NULL,
+    PRIMARY KEY (Id_Grupo_Documental, Id_Documentacion, Id_Idioma)
+);
+CREATE TABLE Documentos_Documentacion_Fisica (
+    Id_Documentacion_Fisica int NOT NULL PRIMARY KEY,
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Grupo_Documental int NULL,
+    Id_Documentacion int NULL,
+    Id_Delegacion int NULL,
+    Fecha_Entrada datetime NULL,
+    Observaciones nvarchar(1000) NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Archivos_Documentacion_Fisica (
+    Id_Archivo int NOT NULL PRIMARY KEY,
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Documentacion int NULL,
+    Ruta nvarchar(500) NULL,
+    Fecha_Entrada datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (90, 'Documentos_Documentacion_Fisica', 0);
+-- Authenticated copies scanned at the offices (037 Documento, 032 FormDocumentacionCopiaAutenticada): each copy as read and as
+-- verified, its state and the time it is to be processed.
+CREATE TABLE Tipos_Copia_Autenticada (
+    Id_Tipo int NOT NULL PRIMARY KEY,
+    Nombre nvarchar(50) NULL
+);
+CREATE TABLE Tipos_Copia_Autenticada_Estados (
+    Id_Estado_Copia int NOT NULL PRIMARY KEY,
+    Nombre nvarchar(50) NULL
+);
+CREATE TABLE Documentacion_Copia_Autenticada (
+    Id_Copia int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Id_Tipo int NULL,
+    Id_Tipo_Registrado int NULL,
+    Id_Tipo_Tramitacion int NULL,
+    Id_Tipo_Tramitacion_Registrado int NULL,
+    Expediente_Codigo nvarchar(50) NULL,
+    Expediente_Codigo_Registrado nvarchar(50) NULL,
+    Cod_Col nvarchar(20) NULL,
+    Cod_Col_Registrado nvarchar(20) NULL,
+    Nombre nvarchar(255) NULL,
+    Nombre_Registrado nvarchar(255) NULL,
+    Usuario_Centro nvarchar(50) NULL,
+    Hash nvarchar(100) NULL,
+    Verificado bit NULL,
+    Fecha_Registro datetime NULL,
+    Fecha_Procesado datetime NULL,
+    Id_Expediente int NULL,
+    Id_Documento int NULL,
+    Numero_Serie_Maquina nvarchar(100) NULL,
+    Id_Estado_Copia int NULL,
+    Motivo_Modificaciones nvarchar(1000) NULL,
+    Fecha_Fin datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
 CREATE TABLE Documentos_Profesionales (
     Id_Expediente int NOT NULL,
     Id_Documento int NOT NULL,
@@ -1318,3 +1435,19 @@ CREATE TABLE Documentos_Colegiados (
 ALTER TABLE Expedientes ADD Expediente_Codigo_Estudio nvarchar(50) NULL;
 ALTER TABLE Expedientes ADD Ultima_Modificacion_Usuario nvarchar(50) NULL;
 ALTER TABLE Expedientes ADD Ultima_Modificacion_Fecha datetime NULL;
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (15, 'ObjetoWorkflow', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (25, 'ObjetoAvisable', 0);
+-- The last document number given to TorneRa for each case file (Documento.GetNextSecuenciaDocumentoEnExpediente)
+-- and the versions of the professional works whose synchronisation the college checks.
+CREATE TABLE Expedientes_Documentos_Dados (
+    Id_Expediente int NOT NULL PRIMARY KEY,
+    Ultimo_Documento int NOT NULL
+);
+CREATE TABLE Tp_Versiones (
+    Id_Trabajo_Profesional int NOT NULL,
+    Id_Version int NOT NULL,
+    Id_Rama int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Trabajo_Profesional, Id_Version)
+);

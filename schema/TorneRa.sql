@@ -270,6 +270,37 @@ CREATE TABLE Documentos (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+-- 032 FormDocumentacionFisica: the kinds of documentation each document type's groups hold, kept on the client.
+CREATE TABLE TIPOS_Documentos_Grupos_Documentales (
+    Id_Tipo_Documento INTEGER NOT NULL,
+    Id_Grupo_Documental INTEGER NOT NULL
+);
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
+    Id_Grupo_Documental INTEGER NOT NULL,
+    Id_Documentacion INTEGER NOT NULL,
+    Id_Documentacion_Padre INTEGER,
+    Orden VARCHAR(10),
+    Permite_Anexar_Archivos BIT,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Documentacion_Idiomas (
+    Id_Documentacion INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
+);
+-- 032 FormDocumentacionCopiaAutenticada: the kinds, processing steps and states of authenticated copies, kept on the client.
+CREATE TABLE Tipos_Copia_Autenticada (
+    Id_Tipo INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(50)
+);
+CREATE TABLE Tipos_Copia_Autenticada_Tramitaciones (
+    Id_Tipo_Tramitacion INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(50)
+);
+CREATE TABLE Tipos_Copia_Autenticada_Estados (
+    Id_Estado_Copia INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(50)
+);
 CREATE TABLE Actualizaciones_Expedientes (
     Id_Expediente INTEGER NOT NULL,
     Fecha_Ultima_Actualizacion DATETIME
@@ -462,6 +493,24 @@ CREATE TABLE TIPOS_Domicilios_Idiomas (
     Nombre VARCHAR(255),
     Id_Tipo_Domicilio INTEGER,
     id_idioma INTEGER
+);
+-- The types of professional (a professional's subtype: 032/023 FormAltaProfesional), with the flags of
+-- the red prive and bitacora previa documents' types, and their grouping for the studio (AgrupadoresTipos).
+CREATE TABLE TIPOS_Profesionales (
+    Id_Tipo_Profesional INTEGER NOT NULL PRIMARY KEY,
+    Red_Prive BIT,
+    Bitacora_Previa BIT,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Profesionales_Idiomas (
+    Nombre VARCHAR(255),
+    Id_Tipo_Profesional INTEGER,
+    id_idioma INTEGER
+);
+CREATE TABLE TIPOS_Profesionales_Agrupados (
+    Id_Tipo_Profesional INTEGER,
+    Id_Agrupador_De_tipos INTEGER
 );
 CREATE TABLE TIPOS_Organismos (
     descripcion VARCHAR(255),
@@ -1160,6 +1209,73 @@ ALTER TABLE encargantes_representantes ADD Ultima_Modificacion_Usuario VARCHAR(5
 ALTER TABLE encargantes_representantes ADD Ultima_Modificacion_Fecha DATETIME;
 ALTER TABLE Datos_Domicilios_Georeferencias ADD Ultima_Modificacion_Usuario VARCHAR(50);
 ALTER TABLE Datos_Domicilios_Georeferencias ADD Ultima_Modificacion_Fecha DATETIME;
+ALTER TABLE Actualizaciones_Documentos ADD Esperando_Importacion INTEGER;
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (15, 'ObjetoWorkflow', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (25, 'ObjetoAvisable', 0);
+CREATE TABLE Elementos_Firmados (
+    Id_Elemento_Firmado INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Documentos_Relacionados (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Expedientes_Relacionados (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Estudios_Seguridad_Salud_Colegiados (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Estudios_Seguridad_Salud_Autores (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE HISTO_Encargantes_Expediente (
+    Id_Encargante INTEGER,
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE HISTO_Colegiados_Expediente (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Cola_Avisos_Pendientes (
+    Id_entidad INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE ARQ_ObrasHabilitados (
+    Id_Entidad_Encargante INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Archivos_Historico_Envios (
+    Id_Archivo INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Archivos_Historico_Aperturas (
+    Id_Archivo INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+ALTER TABLE Minutas ADD Id_Entidad INTEGER;
+ALTER TABLE Expedientes ADD Expediente_Codigo_Archivo VARCHAR(50);
+CREATE TABLE TIPOS_Estados_Documento (
+    Id_Estado_Documento INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Descripcion VARCHAR(255),
+    PRIMARY KEY (Id_Estado_Documento, Id_Idioma)
+);
 
 -- The search panel (SolteVan.EvlaRex.PanelBusquedaSencilla, FiltrosPredefinidosServidor): the criteria each searchable
 -- entity (Constantes.TiposEntidadesBuscables) offers, in the order of their buttons (the panel handles some criteria by
