@@ -342,6 +342,141 @@ CREATE TABLE ARQ_Estatus_Laboral (
 CREATE TABLE ARQ_Sociedades (
     Id_Colegiado_Sociedad INTEGER
 );
+-- The search of architects (FiltrosPredefinidosServidor): their first registration, their states' names per language
+-- and their web pages.
+ALTER TABLE ARQ_Colegiados ADD Fecha_Primera_Alta DATETIME;
+CREATE TABLE TIPOS_ARQ_Estatus_Laboral_Idiomas (
+    Id_Estatus_Laboral INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_ARQ_Estatus_Laboral_Idiomas PRIMARY KEY (Id_Estatus_Laboral, Id_Idioma)
+);
+CREATE TABLE TIPOS_ARQ_Estatus_Colegial_Idiomas (
+    Id_Estatus_Colegial INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_ARQ_Estatus_Colegial_Idiomas PRIMARY KEY (Id_Estatus_Colegial, Id_Idioma)
+);
+CREATE TABLE ARQ_Internet (
+    Id_Colegiado INTEGER NOT NULL PRIMARY KEY
+);
+-- What the architect's card and the case file's form read of the architects' and the case files' states (a type table with
+-- the caches keep a type while Fecha_Final is empty).
+CREATE TABLE Tipos_Arq_Estatus_Laboral (
+    Id_Estatus_Laboral INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_Arq_Estatus_Colegial (
+    Id_Estatus_Colegial INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Expedientes_Clases_Encargo (
+    Id_Clase_Encargo INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Expedientes_Clases_Encargo_Idiomas (
+    Id_Clase_Encargo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Expedientes_Clases_Encargo_Idiomas PRIMARY KEY (Id_Clase_Encargo, Id_Idioma)
+);
+CREATE TABLE Tipos_Arq_Colegiados_Idiomas (
+    Id_Tipo_Colegiado INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_Tipos_Arq_Colegiados_Idiomas PRIMARY KEY (Id_Tipo_Colegiado, Id_Idioma)
+);
+CREATE TABLE TIPOS_Expedientes_Trabajos (
+    Id_Trabajo INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Expedientes_Trabajos_Idiomas (
+    Id_Trabajo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Expedientes_Trabajos_Idiomas PRIMARY KEY (Id_Trabajo, Id_Idioma)
+);
+CREATE TABLE Tipos_Gestion_Cobro (
+    Id_Gestion_Cobro INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_Gestion_Cobro_Idiomas (
+    Id_Gestion_Cobro INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_Tipos_Gestion_Cobro_Idiomas PRIMARY KEY (Id_Gestion_Cobro, Id_Idioma)
+);
+CREATE TABLE TIPOS_Expedientes_Tarifas (
+    Id_Tarifa INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Expedientes_Tarifas_Idiomas (
+    Id_Tarifa INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Expedientes_Tarifas_Idiomas PRIMARY KEY (Id_Tarifa, Id_Idioma)
+);
+CREATE TABLE TIPOS_Expedientes_Atributos (
+    Id_Atributo INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Expedientes_Atributos_Idiomas (
+    Id_Atributo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Expedientes_Atributos_Idiomas PRIMARY KEY (Id_Atributo, Id_Idioma)
+);
+CREATE TABLE TIPOS_ARQ_Bajas_Estatus_Colegial (
+    Id_Tipo_Cambio INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_ARQ_Bajas_Estatus_Colegial_Idiomas (
+    Id_Tipo_Cambio INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_ARQ_Bajas_Estatus_Colegial_Idiomas PRIMARY KEY (Id_Tipo_Cambio, Id_Idioma)
+);
+CREATE TABLE TIPOS_ARQ_Estatus_Pagos (
+    Id_Estatus_Pagos INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_ARQ_Estatus_Pagos_Idiomas (
+    Id_Estatus_Pagos INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_ARQ_Estatus_Pagos_Idiomas PRIMARY KEY (Id_Estatus_Pagos, Id_Idioma)
+);
+CREATE TABLE tipos_encargantes (
+    id_tipo INTEGER NOT NULL PRIMARY KEY,
+    nivel1 INTEGER,
+    nivel2 INTEGER
+);
+CREATE TABLE tipos_encargantes_idiomas (
+    id_tipo INTEGER NOT NULL,
+    id_idioma INTEGER NOT NULL,
+    nombre VARCHAR(100),
+    CONSTRAINT PK_tipos_encargantes_idiomas PRIMARY KEY (id_tipo, id_idioma)
+);
+CREATE TABLE TIPOS_Expedientes_Estatus (
+    Id_Estatus INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Expedientes_Estatus_Idiomas (
+    Id_Estatus INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Expedientes_Estatus_Idiomas PRIMARY KEY (Id_Estatus, Id_Idioma)
+);
 CREATE TABLE Configuracion_Servidor (
     Valor VARCHAR(255),
     id_clave INTEGER NOT NULL PRIMARY KEY
@@ -452,6 +587,8 @@ CREATE TABLE TIPOS_Areas_Geograficas_Idiomas (
 CREATE TABLE tipos_arq_colegiados (
     Id_Tipo_Colegiado INTEGER NOT NULL PRIMARY KEY
 );
+ALTER TABLE tipos_arq_colegiados ADD Fecha_Inicial DATETIME;
+ALTER TABLE tipos_arq_colegiados ADD Fecha_Final DATETIME;
 CREATE TABLE Tipos_Autorizacion_Municipal (
     Id_Tipo_Autorizacion_Municipal INTEGER NOT NULL PRIMARY KEY
 );
@@ -503,6 +640,8 @@ CREATE TABLE TIPOS_Profesionales (
     Fecha_Inicial DATETIME,
     Fecha_Final DATETIME
 );
+-- The search of other technicians names each one's professional type.
+ALTER TABLE TIPOS_Profesionales ADD Descripcion VARCHAR(255);
 CREATE TABLE TIPOS_Profesionales_Idiomas (
     Nombre VARCHAR(255),
     Id_Tipo_Profesional INTEGER,
@@ -672,6 +811,8 @@ CREATE TABLE Documentos_Colegiados (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
 );
+-- The case file's form reads the commission document each architect came with.
+ALTER TABLE Documentos_Colegiados ADD id_doc_encomenda INTEGER;
 ALTER TABLE Documentos ADD Titulo VARCHAR(255);
 -- Enviar/Recibir: the tables of a case file that the synchronisation sends and takes (their keys and last change).
 CREATE TABLE CARPETAS (

@@ -233,41 +233,85 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
-    <Test>
-    Public Sub ScratchBusquedas()
-        EnTorneRa(AddressOf Busquedas)
+    ''' <summary>An architect, a client (encargante) and his case file sent to the college, as the synchronisation leaves them.</summary>
+    Private Shared Sub ArquitectoEncarganteYExpediente()
+        Dim sHoy As String = Date.Today.ToString("yyyy-MM-dd") & " 09:00:00"
+        Dim oEntidad As New SolteVan.ComponentesDeServidor.Entidad()
+        Dim iArquitecta As Integer = oEntidad.InsertPersona("32000222J", "Berta", "Lois", "Mato", New Date(1970, 5, 1), "M", False, True, False, "", "prueba")
+        Dim iEncargante As Integer = oEntidad.InsertPersona("32000333K", "Carlos", "Rial", "Vidal", New Date(1970, 5, 1), "H", False, False, True, "", "prueba")
+        StandInDatabase.Run(Database.Item("DBCentral"),
+            "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Colegiado_Actual, Id_Tipo_Colegiado, Id_Ultima_Residencia) VALUES (" & iArquitecta & ", 1234, 1234, 1, 3);" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre, Id_Tipo_Organismo) VALUES (3, 'Delegacion de Vigo', 1);" & vbLf &
+            "INSERT INTO Encargantes (id_encargante, id_tipo) VALUES (" & iEncargante & ", 1);" & vbLf &
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, TITULO, Fecha_Entrada) VALUES (5, '2400005', 'EST-5', 'Vivienda unifamiliar', '" & sHoy & "');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite) VALUES (5, 1, 'Proyecto basico', '" & sHoy & "', 50, 0);" & vbLf &
+            "INSERT INTO Documentos_Encargantes (id_encargante, id_expediente, id_documento) VALUES (" & iEncargante & ", 5, 1);" & vbLf &
+            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (5, 1, 1234);" & vbLf &
+            "INSERT INTO DATOS_Domicilios (id_domicilio, id_municipio, calle) VALUES (1, 36057, 'Rua do Principe');" & vbLf &
+            "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf &
+            "INSERT INTO TIPOS_Areas_Geograficas (Id_Area) VALUES (36057);" & vbLf &
+            "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf)
     End Sub
 
-    Public Shared Sub Busquedas()
+    ''' <summary>Clicks the toolbar's button.</summary>
+    Private Shared Sub Boton(ByVal frm As MDI, ByVal iBoton As Integer)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(CType(Miembro(frm, "toolBarMenu"), WinToolbar).ToolbarButtons(iBoton), New Object() {EventArgs.Empty})
+        GuiColores.Esperar()
+    End Sub
+
+    ''' <summary>Buscar > Arquitecto finds the architect by her member number (a digit picks that criterion) and opens her card.</summary>
+    <Test>
+    Public Sub BuscarArquitectoPorNumeroAbreSuFicha()
+        EnTorneRa(AddressOf BuscarArquitecto)
+    End Sub
+
+    Public Shared Sub BuscarArquitecto()
         Using frm As MDI = Ventana()
-            Dim sHoy As String = Date.Today.ToString("yyyy-MM-dd") & " 09:00:00"
-            Dim oEntidad As New SolteVan.ComponentesDeServidor.Entidad()
-            Dim iArq As Integer = oEntidad.InsertPersona("32000222J", "Berta", "Lois", "Mato", New Date(1970, 5, 1), "M", False, True, False, "", "prueba")
-            Dim iEnc As Integer = oEntidad.InsertPersona("32000333K", "Carlos", "Rial", "Vidal", New Date(1970, 5, 1), "H", False, False, True, "", "prueba")
-            StandInDatabase.Run(Database.Item("DBCentral"),
-                "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Colegiado_Actual, Id_Tipo_Colegiado, Id_Ultima_Residencia) VALUES (" & iArq & ", 1234, 1234, 1, 3);" & vbLf &
-                "INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre, Id_Tipo_Organismo) VALUES (3, 'Delegacion de Vigo', 1);" & vbLf &
-                "INSERT INTO Encargantes (id_encargante, id_tipo) VALUES (" & iEnc & ", 1);" & vbLf &
-                "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, TITULO, Fecha_Entrada) VALUES (5, '2400005', 'EST-5', 'Vivienda unifamiliar', '" & sHoy & "');" & vbLf &
-                "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite) VALUES (5, 1, 'Proyecto basico', '" & sHoy & "', 50, 0);" & vbLf &
-                "INSERT INTO Documentos_Encargantes (id_encargante, id_expediente, id_documento) VALUES (" & iEnc & ", 5, 1);" & vbLf &
-                "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (5, 1, 1234);" & vbLf &
-                "INSERT INTO DATOS_Domicilios (id_domicilio, id_municipio, calle) VALUES (1, 36057, 'Rua do Principe');" & vbLf &
-                "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf &
-                "INSERT INTO TIPOS_Areas_Geograficas (Id_Area) VALUES (36057);" & vbLf &
-                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf)
-            For Each oCaso In {Tuple.Create("MenuArchivoBuscarArquitecto", "1234"), Tuple.Create("MenuArchivoBuscarArquitecto", "Berta"), Tuple.Create("MenuArchivoBuscarEncargante", "Rial"), Tuple.Create("MenuArchivoBuscarExpediente", "2400005"), Tuple.Create("MenuArchivoBuscarExpediente", "Vivienda"), Tuple.Create("MenuArchivoBuscarDocumento", "Proyecto"), Tuple.Create("MenuArchivoBuscarDocumento", "2400005")}
-                s_iMensajes = 0
-                Menu(frm, oCaso.Item1)
-                Buscar(frm, oCaso.Item2)
-                Console.WriteLine("DBG " & oCaso.Item1 & " " & oCaso.Item2 & " -> " & String.Join(",", Pestanias(frm).Select(Function(f) f.GetType().Name)) & " msgs " & s_iMensajes)
-                If Pestanias(frm).Count > 0 Then CerrarPestanias(frm)
+            ArquitectoEncarganteYExpediente()
+            Menu(frm, "MenuArchivoBuscarArquitecto")
+            Buscar(frm, "1234")
+            Dim frmFicha As Form = Pestanias(frm).Single()
+            Check.AreEqual("SolteVan.TorneRa.Arquitectos.FormFichaArquitecto", frmFicha.GetType().FullName, "the architect's card")
+            Check.AreEqual(1234, CInt(frmFicha.GetType().GetProperty("IdColegiado", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmFicha)), "her number")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The toolbar's Encargante and Otros tecnicos buttons open the search panel; the client is found by his surname
+    ''' through both and his card opens.
+    ''' </summary>
+    <Test>
+    Public Sub BarraBuscaEncarganteYOtrosTecnicos()
+        EnTorneRa(AddressOf BarraEncargante)
+    End Sub
+
+    Public Shared Sub BarraEncargante()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            For Each iBoton As Integer In {5, 6}
+                Boton(frm, iBoton)
+                Buscar(frm, "Rial")
+                Dim frmFicha As SolteVan.TorneRa.Entidades.FormFichaPersona = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaPersona).Single()
+                Check.AreEqual("32000333K", frmFicha.UcDatosPersona.WinTextBoxNIF.Text, "the client, button " & iBoton)
+                Check.AreEqual(0, s_iMensajes, "no message, button " & iBoton)
+                CerrarPestanias(frm)
             Next
-            Dim oBoton As Object = CType(Miembro(frm, "toolBarMenu"), Object).ToolbarButtons(6)
-            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oBoton, New Object() {EventArgs.Empty})
-            GuiColores.Esperar()
-            Buscar(frm, "Rial")
-            Console.WriteLine("DBG otros -> " & String.Join(",", Pestanias(frm).Select(Function(f) f.GetType().Name)) & " msgs " & s_iMensajes)
+        End Using
+    End Sub
+
+    ''' <summary>Buscar > Expediente finds the case file by its code and opens it in its form.</summary>
+    <Test>
+    Public Sub BuscarExpedientePorCodigoLoAbre()
+        EnTorneRa(AddressOf BuscarExpediente)
+    End Sub
+
+    Public Shared Sub BuscarExpediente()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            Menu(frm, "MenuArchivoBuscarExpediente")
+            Buscar(frm, "2400005")
+            Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single()
+            Check.AreEqual(5, frmExpediente.IdExpediente, "the case file")
         End Using
     End Sub
 

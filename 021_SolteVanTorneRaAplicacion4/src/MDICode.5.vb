@@ -299,7 +299,7 @@ Partial Public Class MDICode
                 woBoton.ResourceKeyForImageOver = "botonBusquedaExpedienteOver"
                 woBoton.Height = 32
                 woBoton.Width = iAnchoIcono
-                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.PushButton
+                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ToggleButton
                 .toolBarMenu.ToolbarButtons.Add(woBoton)
                 .WinToolTip1.AddControl(woBoton, "TextBusquedaExp")
 
@@ -309,7 +309,7 @@ Partial Public Class MDICode
                 woBoton.ResourceKeyForImageOver = "botonBusquedaDocumentoOver"
                 woBoton.Height = 32
                 woBoton.Width = iAnchoIcono
-                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.PushButton
+                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ToggleButton
                 .toolBarMenu.ToolbarButtons.Add(woBoton)
                 .WinToolTip1.AddControl(woBoton, "TextBusquedaDoc")
 
@@ -319,7 +319,7 @@ Partial Public Class MDICode
                 woBoton.ResourceKeyForImageOver = "botonBusquedaArquitectoOver"
                 woBoton.Height = 32
                 woBoton.Width = iAnchoIcono
-                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.PushButton
+                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ToggleButton
                 .toolBarMenu.ToolbarButtons.Add(woBoton)
                 .WinToolTip1.AddControl(woBoton, "TextBusquedaArq")
 
@@ -329,7 +329,7 @@ Partial Public Class MDICode
                 woBoton.ResourceKeyForImageOver = "botonBusquedaEncarganteOver"
                 woBoton.Height = 32
                 woBoton.Width = iAnchoIcono
-                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.PushButton
+                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ToggleButton
                 .toolBarMenu.ToolbarButtons.Add(woBoton)
                 .WinToolTip1.AddControl(woBoton, "TextBusquedaEncargantes")
 
@@ -339,7 +339,7 @@ Partial Public Class MDICode
                 woBoton.ResourceKeyForImageOver = "botonBusquedaPersonaOver"
                 woBoton.Height = 32
                 woBoton.Width = iAnchoIcono
-                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.PushButton
+                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ToggleButton
                 .toolBarMenu.ToolbarButtons.Add(woBoton)
                 .WinToolTip1.AddControl(woBoton, "TextBusquedaOtrosTecnicos")
             End With
