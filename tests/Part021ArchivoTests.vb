@@ -67,7 +67,7 @@ Public Class Part021ArchivoTests
         Dim oMensajes As New Timer With {.Interval = 100}
         AddHandler oMensajes.Tick, Sub()
                                        For Each frmAbierto As Form In Application.OpenForms
-                                           If TypeOf frmAbierto Is WinMsgForm AndAlso frmAbierto.Visible Then Console.WriteLine("MSG: " & String.Join(" | ", frmAbierto.Controls.Cast(Of Control).SelectMany(Function(c) c.Controls.Cast(Of Control)().Concat({c})).Select(Function(c) c.Text))) : s_iMensajes += 1 : frmAbierto.DialogResult = DialogResult.Yes : Exit For
+                                           If TypeOf frmAbierto Is WinMsgForm AndAlso frmAbierto.Visible Then s_iMensajes += 1 : frmAbierto.DialogResult = DialogResult.Yes : Exit For
                                        Next
                                    End Sub
         oMensajes.Start()
@@ -313,6 +313,49 @@ Public Class Part021ArchivoTests
             Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single()
             Check.AreEqual(5, frmExpediente.IdExpediente, "the case file")
         End Using
+    End Sub
+
+    ''' <summary>The start panel's links, by their text.</summary>
+    Private Shared Function Enlace(ByVal frm As MDI, ByVal sTexto As String) As Control
+        Dim oPila As New Stack(Of Control)
+        oPila.Push(frm)
+        While oPila.Count > 0
+            Dim oControl As Control = oPila.Pop()
+            If TypeOf oControl Is WinLinkLabel AndAlso TypeOf oControl.Parent Is PanelInicio AndAlso oControl.Text.StartsWith(sTexto) Then Return oControl
+            For Each oHijo As Control In oControl.Controls
+                oPila.Push(oHijo)
+            Next
+        End While
+        Throw New Exception("no link " & sTexto)
+    End Function
+
+    ''' <summary>
+    ''' The start panel's link Nuevo expediente opens a new case file's form; Ventana lists the open tabs and its
+    ''' item brings the tab back; Archivo > Salir closes the main window.
+    ''' </summary>
+    <Test>
+    Public Sub InicioVentanaYSalir()
+        EnTorneRa(AddressOf InicioVentana)
+    End Sub
+
+    Public Shared Sub InicioVentana()
+        Dim frm As MDI = Ventana()
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Enlace(frm, "Nuevo expediente"), New Object() {EventArgs.Empty})
+        GuiColores.Esperar()
+        Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single()
+        Check.AreEqual(-1, frmExpediente.IdExpediente, "a new case file")
+
+        Menu(frm, "MenuArchivoNuevoPersona")
+        Dim oVentana As MenuItem = DirectCast(Miembro(frm, "MenuVentana"), MenuItem)
+        Check.AreEqual(2, oVentana.MenuItems.Count, "a window item for each tab")
+        Check.IsTrue(oVentana.MenuItems(1).Checked, "the new person's tab is the current one")
+        oVentana.MenuItems(0).PerformClick()
+        GuiColores.Esperar()
+        Dim oPestanias As TabControl = DirectCast(Miembro(frm, "tabctlpestanias"), TabControl)
+        Check.AreEqual(0, oPestanias.SelectedIndex, "the case file's tab selected")
+
+        Menu(frm, "MenuArchivoSalir")
+        Check.IsTrue(frm.IsDisposed, "main window closed")
     End Sub
 
 End Class
