@@ -1036,7 +1036,8 @@ CREATE TABLE Documentos_Colegiados (
     Id_Gestion_Cobro int NULL,
     Firma tinyint NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
 );
 -- Professional works and their branches and versions (037 Expediente, EstructuraDocumental: the last version of a
 -- document's branch that the structure screens compare with).
@@ -1076,6 +1077,7 @@ CREATE TABLE TP_Ramas_Documentos (
 );
 CREATE TABLE TP_Versiones (
     Id_Version int NOT NULL PRIMARY KEY,
+    Id_Trabajo_Profesional int NULL,
     Id_Rama int NULL,
     Version nvarchar(50) NULL,
     Numero_Version int NULL,
@@ -1481,8 +1483,6 @@ CREATE TABLE Configuracion_Usuarios (
 ALTER TABLE Documentos ADD Id_Objeto_Unico_Avisable int NULL;
 -- A document's encargantes (the reminders' recipients), and Navision's economic concepts of the documents
 -- (dynamicsnav..[TORTAFEN$TORTAFEN File Concept], through DBCentralNavision): a reminder is due while the encargo is active.
-ALTER TABLE Documentos_Encargantes ADD Id_Expediente int NULL;
-ALTER TABLE Documentos_Encargantes ADD Id_Documento int NULL;
 CREATE TABLE [TORTAFEN$TORTAFEN File Concept] (
     [Id Concepto Económico] int NOT NULL PRIMARY KEY,
     [Delegación tramitación] int NULL,
@@ -1629,15 +1629,6 @@ CREATE TABLE Tipos_SGC_Prioridades (Id_Prioridad int NOT NULL, Id_Idioma int NOT
 CREATE TABLE Tipos_SGC_Procesos (Id_Proceso int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Proceso, Id_Idioma));
 -- Enviar/Recibir: the members of each document (a synchronisation returns the case files of the client's members)
 -- and what a case file the client sends holds.
-CREATE TABLE Documentos_Colegiados (
-    Id_Expediente int NOT NULL,
-    Id_Documento int NOT NULL,
-    Id_Colegiado int NOT NULL,
-    Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL,
-    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
-);
-ALTER TABLE Expedientes ADD Expediente_Codigo_Estudio nvarchar(50) NULL;
 ALTER TABLE Expedientes ADD Ultima_Modificacion_Usuario nvarchar(50) NULL;
 ALTER TABLE Expedientes ADD Ultima_Modificacion_Fecha datetime NULL;
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (15, 'ObjetoWorkflow', 0);
@@ -1647,12 +1638,4 @@ INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALU
 CREATE TABLE Expedientes_Documentos_Dados (
     Id_Expediente int NOT NULL PRIMARY KEY,
     Ultimo_Documento int NOT NULL
-);
-CREATE TABLE Tp_Versiones (
-    Id_Trabajo_Profesional int NOT NULL,
-    Id_Version int NOT NULL,
-    Id_Rama int NULL,
-    Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL,
-    PRIMARY KEY (Id_Trabajo_Profesional, Id_Version)
 );

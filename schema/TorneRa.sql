@@ -275,14 +275,6 @@ CREATE TABLE TIPOS_Documentos_Grupos_Documentales (
     Id_Tipo_Documento INTEGER NOT NULL,
     Id_Grupo_Documental INTEGER NOT NULL
 );
-CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
-    Id_Grupo_Documental INTEGER NOT NULL,
-    Id_Documentacion INTEGER NOT NULL,
-    Id_Documentacion_Padre INTEGER,
-    Orden VARCHAR(10),
-    Permite_Anexar_Archivos BIT,
-    Fecha_Final DATETIME
-);
 CREATE TABLE TIPOS_Documentacion_Idiomas (
     Id_Documentacion INTEGER NOT NULL,
     Id_Idioma INTEGER NOT NULL,
@@ -1533,6 +1525,7 @@ CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
     Ultima_Modificacion_Fecha DATETIME,
     Ultima_Modificacion_Usuario VARCHAR(50),
     CONSTRAINT PK_TIPOS_Grupos_Documentales_Documentacion PRIMARY KEY (Id_Grupo_Documental, Id_Documentacion)
+);
 -- The languages the user can pick as predefined (Valores de usuario), by the ids of Generic's LanguagesClass.
 CREATE TABLE Tipos_idiomas (
     id_idioma INTEGER NOT NULL PRIMARY KEY,
