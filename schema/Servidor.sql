@@ -719,7 +719,10 @@ CREATE TABLE datos_entidades_telefonos (
     telefono nvarchar(255) NULL
 );
 CREATE TABLE Documentos_Encargantes (
-    Id_Encargante int NULL
+    Id_Encargante int NULL,
+    Id_Expediente int NULL,
+    Id_Documento int NULL,
+    Porcentaje float NULL
 );
 CREATE TABLE Encargantes (
     ultima_modificacion_usuario nvarchar(255) NULL,
@@ -778,6 +781,8 @@ CREATE TABLE Tipos_Documentos_Funciones_Colegiados (
     Codigo nvarchar(255) NULL,
     DescripicionLarga nvarchar(255) NULL,
     Exclusivo_Arquitecto nvarchar(255) NULL,
+    Equivalencia_Nuevas_Funciones nvarchar(255) NULL,
+    Equivalencia_Nuevas_Funciones_Codigo nvarchar(255) NULL,
     Fecha_Final datetime NULL
 );
 CREATE TABLE TIPOS_Documentos_Funciones_Colegiados_Idiomas (
@@ -920,7 +925,12 @@ CREATE TABLE DATOS_Objetos_Domicilios (
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (37, 'Elementos_Firmados', 0);
 CREATE TABLE Expedientes (
     Id_Expediente int NOT NULL PRIMARY KEY,
-    Expediente_Codigo nvarchar(50) NULL
+    Expediente_Codigo nvarchar(50) NULL,
+    Expediente_Codigo_Estudio nvarchar(50) NULL,
+    Expediente_Codigo_Archivo nvarchar(50) NULL,
+    Id_Tipo_Encargante int NULL,
+    Titulo nvarchar(255) NULL,
+    Fecha_Entrada datetime NULL
 );
 CREATE TABLE Documentos (
     Id_Expediente int NOT NULL,
@@ -930,6 +940,21 @@ CREATE TABLE Documentos (
     Id_Elemento_Firmado int NULL,
     Titulo nvarchar(255) NULL,
     Id_Delegacion_Tramite int NULL,
+    Fecha_Visado datetime NULL,
+    Fecha_Entrada datetime NULL,
+    Id_Tratamiento_Formato int NULL,
+    Id_Tipo_Trabajo int NULL,
+    EnvioCompleto int NULL,
+    Id_Carpeta int NULL,
+    Nuevo_Documento bit NULL,
+    Id_Tipo_Rama int NULL,
+    Id_Tipo_Autorizacion_Municipal int NULL,
+    Id_Tipo_Grupo_Obra int NULL,
+    Id_Doc_Encomenda int NULL,
+    Id_Visado_Tramite int NULL,
+    Anulado datetime NULL,
+    Modalidad_Presentacion int NULL,
+    Presentado int NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
     Ultima_Modificacion_Fecha datetime NULL,
     PRIMARY KEY (Id_Expediente, Id_Documento)
@@ -948,6 +973,10 @@ CREATE TABLE Estructura_Documental (
     Fecha_Final datetime NULL,
     Envio_Completo int NULL,
     Id_Estructura_Original int NULL,
+    Id_Estructura_Original_en_entrega_actual int NULL,
+    Importada_Version_Procedencia int NULL,
+    Orden int NULL,
+    Sello_Background int NULL,
     Id_Fase int NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
     Ultima_Modificacion_Fecha datetime NULL
@@ -970,6 +999,295 @@ CREATE TABLE Tp_Fases_Estructura_Documental (
     Ultima_Modificacion_Fecha datetime NULL
 );
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (73, 'Trabajos_Profesionales_Fases_Estructura_Documental', 0);
+-- What an expediente's structure screens read beside its documents: its typologies, its folders, the modifications a
+-- document declares and its open incidences.
+CREATE TABLE Expedientes_Tipologias (
+    Id_Expediente int NOT NULL,
+    Id_Tipologia int NOT NULL
+);
+CREATE TABLE Carpetas (
+    Id_Carpeta int NOT NULL,
+    Id_Expediente int NOT NULL,
+    Descripcion nvarchar(255) NULL
+);
+CREATE TABLE Documentos_Tipos_Modificaciones (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Modificaciones bit NULL,
+    Afectan_Edificacion bit NULL,
+    No_Afectan_Edificacion bit NULL,
+    Documentacion_Adicional bit NULL,
+    Sustancial bit NULL,
+    En_Revision bit NULL
+);
+CREATE TABLE Incidencias_Documentos (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Num_Incidencia int NOT NULL,
+    Fecha_Baja datetime NULL
+);
+-- The members who sign a document, on their own or for their firm (the signing certificates a document's structure shows).
+CREATE TABLE Documentos_Colegiados (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Colegiado int NOT NULL,
+    Porcentaje float NULL,
+    Id_Irpf int NULL,
+    Id_Gestion_Cobro int NULL,
+    Firma tinyint NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
+);
+-- Professional works and their branches and versions (037 Expediente, EstructuraDocumental: the last version of a
+-- document's branch that the structure screens compare with).
+CREATE TABLE TP_Trabajos_Profesionales (
+    Id_Trabajo_Profesional int NOT NULL PRIMARY KEY,
+    Codigo_Trabajo_Profesional nvarchar(50) NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TP_Trabajos_Profesionales_Expedientes (
+    Id_Trabajo_Profesional int NOT NULL,
+    Id_Expediente int NOT NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TP_Ramas (
+    Id_Rama int NOT NULL PRIMARY KEY,
+    Id_Trabajo_Profesional int NULL,
+    Id_Tipo_Rama int NULL,
+    Numero_Rama int NULL,
+    Descripcion_Corta nvarchar(50) NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TP_Ramas_Documentos (
+    Id_Rama int NOT NULL,
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TP_Versiones (
+    Id_Version int NOT NULL PRIMARY KEY,
+    Id_Trabajo_Profesional int NULL,
+    Id_Rama int NULL,
+    Version nvarchar(50) NULL,
+    Numero_Version int NULL,
+    Alias nvarchar(100) NULL,
+    Codigo_Envio nvarchar(50) NULL,
+    Id_Version_Procedencia int NULL,
+    Id_Expediente_Genera_Version int NULL,
+    Id_Documento_Genera_Version int NULL,
+    Sin_Efecto bit NULL,
+    Fecha_Consolidacion datetime NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TP_Versiones_Estructura_Documental (
+    Id_Version int NOT NULL,
+    Id_Estructura int NOT NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TP_Acciones_Estructura_Documental (
+    Id_Accion int NOT NULL,
+    Id_Estructura int NULL,
+    Id_Estructura_Anterior int NULL,
+    Id_Tipo_Accion int NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_TP_Ramas (
+    Id_Tipo_Rama int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL
+);
+CREATE TABLE TIPOS_TP_Ramas_Idiomas (
+    Id_Tipo_Rama int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL
+);
+CREATE TABLE TIPOS_TP_Agrupaciones (
+    Id_Tipo_Agrupacion int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL,
+    Nivel_Concurrencia int NULL,
+    Fecha_Final datetime NULL
+);
+CREATE TABLE TIPOS_TP_Agrupaciones_Idiomas (
+    Id_Tipo_Agrupacion int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL
+);
+CREATE TABLE TIPOS_TP_Secciones (
+    Id_Tipo_Seccion int NOT NULL PRIMARY KEY,
+    Nivel_Concurrencia int NULL,
+    Fecha_Final datetime NULL
+);
+CREATE TABLE TIPOS_TP_Secciones_Idiomas (
+    Id_Tipo_Seccion int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL
+);
+CREATE TABLE TIPOS_TP_Secciones_Documentos (
+    Id_Tipo_Seccion int NOT NULL,
+    Id_Tipo_Documento_Titulo int NOT NULL,
+    Fecha_Final datetime NULL
+);
+CREATE TABLE TIPOS_TP_Agrupaciones_Secciones (
+    Id_Tipo_Agrupacion int NOT NULL,
+    Id_Tipo_Seccion int NOT NULL,
+    Fecha_Final datetime NULL
+);
+CREATE TABLE TIPOS_TP_Ramas_Agrupaciones (
+    Id_Tipo_Rama int NOT NULL,
+    Id_Tipo_Agrupacion int NOT NULL
+);
+CREATE TABLE TIPOS_Profesionales (
+    Id_Tipo_Profesional int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NULL
+);
+CREATE TABLE Documentos_Colegiados_Funciones (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Colegiado int NOT NULL,
+    Id_Funcion int NOT NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Documentos_Colegiados_Sociedades (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Colegiado_Sociedad int NOT NULL,
+    Id_Colegiado int NOT NULL,
+    Firma tinyint NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+-- The files of a document's structures, and the certification authorities their signatures name (032 FormFirmasDocumento).
+CREATE TABLE Estructura_Documental_Archivos (
+    Id_Estructura int NOT NULL,
+    Id_Archivo int NOT NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_Entidades_Certificadoras (
+    Id_Entidad_Certificadora int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(100) NOT NULL
+);
+-- The kinds of documentation a document's groups hold (037 Documento, 032 FormDocumentacionFisica), and the
+-- documentation handed in on paper with its scanned files.
+CREATE TABLE TIPOS_Documentacion (
+    Id_Documentacion int NOT NULL PRIMARY KEY,
+    Descripcion nvarchar(255) NULL,
+    Recurso_Imagen nvarchar(100) NULL
+);
+CREATE TABLE TIPOS_Documentacion_Idiomas (
+    Id_Documentacion int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(255) NULL,
+    PRIMARY KEY (Id_Documentacion, Id_Idioma)
+);
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
+    Id_Grupo_Documental int NOT NULL,
+    Id_Documentacion int NOT NULL,
+    Id_Documentacion_Padre int NULL,
+    Orden nvarchar(10) NULL,
+    Nivel_Documentacion int NULL,
+    Permite_Anexar_Archivos bit NULL,
+    Id_Tipo_Sello int NULL,
+    Mostrar_En_Certificado bit NULL,
+    Opcional bit NULL,
+    Firma_Parametrizada bit NULL,
+    Firma_Homogenea bit NULL,
+    Permitir_Archivos_No_Firmados bit NULL,
+    Requiere_Firma_Tortafen bit NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    PRIMARY KEY (Id_Grupo_Documental, Id_Documentacion)
+);
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion_Idiomas (
+    Id_Grupo_Documental int NOT NULL,
+    Id_Documentacion int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Epigrafe nvarchar(255) NULL,
+    Titulo_Certificado nvarchar(255) NULL,
+    PRIMARY KEY (Id_Grupo_Documental, Id_Documentacion, Id_Idioma)
+);
+CREATE TABLE Documentos_Documentacion_Fisica (
+    Id_Documentacion_Fisica int NOT NULL PRIMARY KEY,
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Grupo_Documental int NULL,
+    Id_Documentacion int NULL,
+    Id_Delegacion int NULL,
+    Fecha_Entrada datetime NULL,
+    Observaciones nvarchar(1000) NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Archivos_Documentacion_Fisica (
+    Id_Archivo int NOT NULL PRIMARY KEY,
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Documentacion int NULL,
+    Ruta nvarchar(500) NULL,
+    Fecha_Entrada datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (90, 'Documentos_Documentacion_Fisica', 0);
+-- Authenticated copies scanned at the offices (037 Documento, 032 FormDocumentacionCopiaAutenticada): each copy as read and as
+-- verified, its state and the time it is to be processed.
+CREATE TABLE Tipos_Copia_Autenticada (
+    Id_Tipo int NOT NULL PRIMARY KEY,
+    Nombre nvarchar(50) NULL
+);
+CREATE TABLE Tipos_Copia_Autenticada_Estados (
+    Id_Estado_Copia int NOT NULL PRIMARY KEY,
+    Nombre nvarchar(50) NULL
+);
+CREATE TABLE Documentacion_Copia_Autenticada (
+    Id_Copia int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    Id_Tipo int NULL,
+    Id_Tipo_Registrado int NULL,
+    Id_Tipo_Tramitacion int NULL,
+    Id_Tipo_Tramitacion_Registrado int NULL,
+    Expediente_Codigo nvarchar(50) NULL,
+    Expediente_Codigo_Registrado nvarchar(50) NULL,
+    Cod_Col nvarchar(20) NULL,
+    Cod_Col_Registrado nvarchar(20) NULL,
+    Nombre nvarchar(255) NULL,
+    Nombre_Registrado nvarchar(255) NULL,
+    Usuario_Centro nvarchar(50) NULL,
+    Hash nvarchar(100) NULL,
+    Verificado bit NULL,
+    Fecha_Registro datetime NULL,
+    Fecha_Procesado datetime NULL,
+    Id_Expediente int NULL,
+    Id_Documento int NULL,
+    Numero_Serie_Maquina nvarchar(100) NULL,
+    Id_Estado_Copia int NULL,
+    Motivo_Modificaciones nvarchar(1000) NULL,
+    Fecha_Fin datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
 CREATE TABLE Documentos_Profesionales (
     Id_Expediente int NOT NULL,
     Id_Documento int NOT NULL,
@@ -993,7 +1311,14 @@ CREATE TABLE Documentos_Profesionales_Funciones (
 CREATE TABLE Archivos (
     Id_Archivo int NOT NULL PRIMARY KEY,
     Ruta nvarchar(255) NULL,
-    Id_Elemento_Firmado int NULL
+    Id_Elemento_Firmado int NULL,
+    Id_Estado_Informatico int NULL,
+    Id_Tipo_Archivo int NULL,
+    Id_Estatus_Verificado int NULL,
+    Id_Entrada_Archivo int NULL,
+    Id_Formato int NULL,
+    Usuario_Validacion nvarchar(50) NULL,
+    Fecha_Validacion datetime NULL
 );
 CREATE TABLE Elementos_Firmados (
     Id_Elemento_Firmado int NOT NULL PRIMARY KEY,
@@ -1156,11 +1481,8 @@ CREATE TABLE Configuracion_Usuarios (
 );
 -- The document an aviso is about (its Id_Objeto_Unico_Avisable) and the date it was visado, from which reminders count.
 ALTER TABLE Documentos ADD Id_Objeto_Unico_Avisable int NULL;
-ALTER TABLE Documentos ADD Fecha_Visado datetime NULL;
 -- A document's encargantes (the reminders' recipients), and Navision's economic concepts of the documents
 -- (dynamicsnav..[TORTAFEN$TORTAFEN File Concept], through DBCentralNavision): a reminder is due while the encargo is active.
-ALTER TABLE Documentos_Encargantes ADD Id_Expediente int NULL;
-ALTER TABLE Documentos_Encargantes ADD Id_Documento int NULL;
 CREATE TABLE [TORTAFEN$TORTAFEN File Concept] (
     [Id Concepto Económico] int NOT NULL PRIMARY KEY,
     [Delegación tramitación] int NULL,
@@ -1307,14 +1629,13 @@ CREATE TABLE Tipos_SGC_Prioridades (Id_Prioridad int NOT NULL, Id_Idioma int NOT
 CREATE TABLE Tipos_SGC_Procesos (Id_Proceso int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Proceso, Id_Idioma));
 -- Enviar/Recibir: the members of each document (a synchronisation returns the case files of the client's members)
 -- and what a case file the client sends holds.
-CREATE TABLE Documentos_Colegiados (
-    Id_Expediente int NOT NULL,
-    Id_Documento int NOT NULL,
-    Id_Colegiado int NOT NULL,
-    Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL,
-    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
-);
-ALTER TABLE Expedientes ADD Expediente_Codigo_Estudio nvarchar(50) NULL;
 ALTER TABLE Expedientes ADD Ultima_Modificacion_Usuario nvarchar(50) NULL;
 ALTER TABLE Expedientes ADD Ultima_Modificacion_Fecha datetime NULL;
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (15, 'ObjetoWorkflow', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (25, 'ObjetoAvisable', 0);
+-- The last document number given to TorneRa for each case file (Documento.GetNextSecuenciaDocumentoEnExpediente)
+-- and the versions of the professional works whose synchronisation the college checks.
+CREATE TABLE Expedientes_Documentos_Dados (
+    Id_Expediente int NOT NULL PRIMARY KEY,
+    Ultimo_Documento int NOT NULL
+);

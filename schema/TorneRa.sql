@@ -270,6 +270,35 @@ CREATE TABLE Documentos (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+-- 032 FormDocumentacionFisica: the kinds of documentation each document type's groups hold, kept on the client.
+CREATE TABLE TIPOS_Documentos_Grupos_Documentales (
+    Id_Tipo_Documento INTEGER NOT NULL,
+    Id_Grupo_Documental INTEGER NOT NULL
+);
+CREATE TABLE TIPOS_Documentacion_Idiomas (
+    Id_Documentacion INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
+);
+-- 032 FormDocumentacionCopiaAutenticada: the kinds, processing steps and states of authenticated copies, kept on the client.
+CREATE TABLE Tipos_Copia_Autenticada (
+    Id_Tipo INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(50)
+);
+CREATE TABLE Tipos_Copia_Autenticada_Tramitaciones (
+    Id_Tipo_Tramitacion INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(50)
+);
+CREATE TABLE Tipos_Copia_Autenticada_Estados (
+    Id_Estado_Copia INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(50)
+);
+-- 032 FormEstructuraDocumentalCompararVersiones: the names of the documents' branches, kept on the client.
+CREATE TABLE TIPOS_TP_RAMAS_IDIOMAS (
+    Id_Tipo_Rama INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100)
+);
 CREATE TABLE Actualizaciones_Expedientes (
     Id_Expediente INTEGER NOT NULL,
     Fecha_Ultima_Actualizacion DATETIME
@@ -310,6 +339,141 @@ CREATE TABLE ARQ_Estatus_Laboral (
 );
 CREATE TABLE ARQ_Sociedades (
     Id_Colegiado_Sociedad INTEGER
+);
+-- The search of architects (FiltrosPredefinidosServidor): their first registration, their states' names per language
+-- and their web pages.
+ALTER TABLE ARQ_Colegiados ADD Fecha_Primera_Alta DATETIME;
+CREATE TABLE TIPOS_ARQ_Estatus_Laboral_Idiomas (
+    Id_Estatus_Laboral INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_ARQ_Estatus_Laboral_Idiomas PRIMARY KEY (Id_Estatus_Laboral, Id_Idioma)
+);
+CREATE TABLE TIPOS_ARQ_Estatus_Colegial_Idiomas (
+    Id_Estatus_Colegial INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_ARQ_Estatus_Colegial_Idiomas PRIMARY KEY (Id_Estatus_Colegial, Id_Idioma)
+);
+CREATE TABLE ARQ_Internet (
+    Id_Colegiado INTEGER NOT NULL PRIMARY KEY
+);
+-- What the architect's card and the case file's form read of the architects' and the case files' states (a type table with
+-- the caches keep a type while Fecha_Final is empty).
+CREATE TABLE Tipos_Arq_Estatus_Laboral (
+    Id_Estatus_Laboral INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_Arq_Estatus_Colegial (
+    Id_Estatus_Colegial INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Expedientes_Clases_Encargo (
+    Id_Clase_Encargo INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Expedientes_Clases_Encargo_Idiomas (
+    Id_Clase_Encargo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Expedientes_Clases_Encargo_Idiomas PRIMARY KEY (Id_Clase_Encargo, Id_Idioma)
+);
+CREATE TABLE Tipos_Arq_Colegiados_Idiomas (
+    Id_Tipo_Colegiado INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_Tipos_Arq_Colegiados_Idiomas PRIMARY KEY (Id_Tipo_Colegiado, Id_Idioma)
+);
+CREATE TABLE TIPOS_Expedientes_Trabajos (
+    Id_Trabajo INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Expedientes_Trabajos_Idiomas (
+    Id_Trabajo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Expedientes_Trabajos_Idiomas PRIMARY KEY (Id_Trabajo, Id_Idioma)
+);
+CREATE TABLE Tipos_Gestion_Cobro (
+    Id_Gestion_Cobro INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_Gestion_Cobro_Idiomas (
+    Id_Gestion_Cobro INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_Tipos_Gestion_Cobro_Idiomas PRIMARY KEY (Id_Gestion_Cobro, Id_Idioma)
+);
+CREATE TABLE TIPOS_Expedientes_Tarifas (
+    Id_Tarifa INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Expedientes_Tarifas_Idiomas (
+    Id_Tarifa INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Expedientes_Tarifas_Idiomas PRIMARY KEY (Id_Tarifa, Id_Idioma)
+);
+CREATE TABLE TIPOS_Expedientes_Atributos (
+    Id_Atributo INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Expedientes_Atributos_Idiomas (
+    Id_Atributo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Expedientes_Atributos_Idiomas PRIMARY KEY (Id_Atributo, Id_Idioma)
+);
+CREATE TABLE TIPOS_ARQ_Bajas_Estatus_Colegial (
+    Id_Tipo_Cambio INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_ARQ_Bajas_Estatus_Colegial_Idiomas (
+    Id_Tipo_Cambio INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_ARQ_Bajas_Estatus_Colegial_Idiomas PRIMARY KEY (Id_Tipo_Cambio, Id_Idioma)
+);
+CREATE TABLE TIPOS_ARQ_Estatus_Pagos (
+    Id_Estatus_Pagos INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_ARQ_Estatus_Pagos_Idiomas (
+    Id_Estatus_Pagos INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_ARQ_Estatus_Pagos_Idiomas PRIMARY KEY (Id_Estatus_Pagos, Id_Idioma)
+);
+CREATE TABLE tipos_encargantes (
+    id_tipo INTEGER NOT NULL PRIMARY KEY,
+    nivel1 INTEGER,
+    nivel2 INTEGER
+);
+CREATE TABLE tipos_encargantes_idiomas (
+    id_tipo INTEGER NOT NULL,
+    id_idioma INTEGER NOT NULL,
+    nombre VARCHAR(100),
+    CONSTRAINT PK_tipos_encargantes_idiomas PRIMARY KEY (id_tipo, id_idioma)
+);
+CREATE TABLE TIPOS_Expedientes_Estatus (
+    Id_Estatus INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Expedientes_Estatus_Idiomas (
+    Id_Estatus INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Expedientes_Estatus_Idiomas PRIMARY KEY (Id_Estatus, Id_Idioma)
 );
 CREATE TABLE Configuracion_Servidor (
     Valor VARCHAR(255),
@@ -421,6 +585,8 @@ CREATE TABLE TIPOS_Areas_Geograficas_Idiomas (
 CREATE TABLE tipos_arq_colegiados (
     Id_Tipo_Colegiado INTEGER NOT NULL PRIMARY KEY
 );
+ALTER TABLE tipos_arq_colegiados ADD Fecha_Inicial DATETIME;
+ALTER TABLE tipos_arq_colegiados ADD Fecha_Final DATETIME;
 CREATE TABLE Tipos_Autorizacion_Municipal (
     Id_Tipo_Autorizacion_Municipal INTEGER NOT NULL PRIMARY KEY
 );
@@ -463,9 +629,37 @@ CREATE TABLE TIPOS_Domicilios_Idiomas (
     Id_Tipo_Domicilio INTEGER,
     id_idioma INTEGER
 );
+-- The types of professional (a professional's subtype: 032/023 FormAltaProfesional), with the flags of
+-- the red prive and bitacora previa documents' types, and their grouping for the studio (AgrupadoresTipos).
+CREATE TABLE TIPOS_Profesionales (
+    Id_Tipo_Profesional INTEGER NOT NULL PRIMARY KEY,
+    Red_Prive BIT,
+    Bitacora_Previa BIT,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+-- The search of other technicians names each one's professional type.
+ALTER TABLE TIPOS_Profesionales ADD Descripcion VARCHAR(255);
+CREATE TABLE TIPOS_Profesionales_Idiomas (
+    Nombre VARCHAR(255),
+    Id_Tipo_Profesional INTEGER,
+    id_idioma INTEGER
+);
+CREATE TABLE TIPOS_Profesionales_Agrupados (
+    Id_Tipo_Profesional INTEGER,
+    Id_Agrupador_De_tipos INTEGER
+);
 CREATE TABLE TIPOS_Organismos (
     descripcion VARCHAR(255),
-    Id_Tipo_Organismo INTEGER NOT NULL PRIMARY KEY
+    Id_Tipo_Organismo INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Organismos_Idiomas (
+    Id_Tipo_Organismo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255),
+    CONSTRAINT PK_TIPOS_Organismos_Idiomas PRIMARY KEY (Id_Tipo_Organismo, Id_Idioma)
 );
 CREATE TABLE TIPOS_Telefonos (
     id_tipo_telefono INTEGER NOT NULL PRIMARY KEY
@@ -615,6 +809,8 @@ CREATE TABLE Documentos_Colegiados (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
 );
+-- The case file's form reads the commission document each architect came with.
+ALTER TABLE Documentos_Colegiados ADD id_doc_encomenda INTEGER;
 ALTER TABLE Documentos ADD Titulo VARCHAR(255);
 -- Enviar/Recibir: the tables of a case file that the synchronisation sends and takes (their keys and last change).
 CREATE TABLE CARPETAS (
@@ -1152,6 +1348,73 @@ ALTER TABLE encargantes_representantes ADD Ultima_Modificacion_Usuario VARCHAR(5
 ALTER TABLE encargantes_representantes ADD Ultima_Modificacion_Fecha DATETIME;
 ALTER TABLE Datos_Domicilios_Georeferencias ADD Ultima_Modificacion_Usuario VARCHAR(50);
 ALTER TABLE Datos_Domicilios_Georeferencias ADD Ultima_Modificacion_Fecha DATETIME;
+ALTER TABLE Actualizaciones_Documentos ADD Esperando_Importacion INTEGER;
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (15, 'ObjetoWorkflow', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (25, 'ObjetoAvisable', 0);
+CREATE TABLE Elementos_Firmados (
+    Id_Elemento_Firmado INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Documentos_Relacionados (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Expedientes_Relacionados (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Estudios_Seguridad_Salud_Colegiados (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Estudios_Seguridad_Salud_Autores (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE HISTO_Encargantes_Expediente (
+    Id_Encargante INTEGER,
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE HISTO_Colegiados_Expediente (
+    Id_Expediente INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Cola_Avisos_Pendientes (
+    Id_entidad INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE ARQ_ObrasHabilitados (
+    Id_Entidad_Encargante INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Archivos_Historico_Envios (
+    Id_Archivo INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Archivos_Historico_Aperturas (
+    Id_Archivo INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+ALTER TABLE Minutas ADD Id_Entidad INTEGER;
+ALTER TABLE Expedientes ADD Expediente_Codigo_Archivo VARCHAR(50);
+CREATE TABLE TIPOS_Estados_Documento (
+    Id_Estado_Documento INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Descripcion VARCHAR(255),
+    PRIMARY KEY (Id_Estado_Documento, Id_Idioma)
+);
 
 -- The search panel (SolteVan.EvlaRex.PanelBusquedaSencilla, FiltrosPredefinidosServidor): the criteria each searchable
 -- entity (Constantes.TiposEntidadesBuscables) offers, in the order of their buttons (the panel handles some criteria by
@@ -1231,6 +1494,38 @@ INSERT INTO tipos_criterios_entidades_buscables VALUES (152, 'nombre', NULL, NUL
 INSERT INTO tipos_entidades_criterios VALUES (15, 151, 'N', 1);
 INSERT INTO tipos_entidades_criterios VALUES (15, 152, 'A', 1);
 INSERT INTO tipos_entidades_buscables_por_filtros_predefinidos VALUES (15, 'nombre;NIF;Tipo;Encargante;Arquitecto;Profesional;');
+
+-- The start panel's recent documents leave out the cancelled ones (037 EstructuraDocumental.DameDocumentosRecientesParaInicioTorneRa).
+ALTER TABLE Documentos ADD Anulado BIT;
+-- The documentation each document group holds (read by the main window's cache at its start; 021 Actualizaciones adds
+-- Permite_Anexar_Archivos and Permite_Anexar_Fases_Temporales when they are missing).
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
+    Id_Grupo_Documental INTEGER NOT NULL,
+    Id_Documentacion INTEGER NOT NULL,
+    Id_Documentacion_Padre INTEGER,
+    Nivel_Documentacion INTEGER,
+    Opcional BIT,
+    Visible BIT,
+    Orden INTEGER,
+    Archivo_Requerido BIT,
+    Carpeta_Contraida BIT,
+    Firma_Homogenea BIT,
+    Firma_Parametrizada BIT,
+    Id_Tipo_Sello INTEGER,
+    Mostrar_En_Certificado BIT,
+    Numero_Maximo_Archivos_Permitidos INTEGER,
+    Proporcion_Tamanho_Maximo_Archivos DOUBLE,
+    Permitir_Archivos_No_Firmados BIT,
+    Permitir_Archivos_Protegidos BIT,
+    Requiere_Firma_Tortafen BIT,
+    Permite_Anexar_Archivos BYTE,
+    Permite_Anexar_Fases_Temporales BYTE,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME,
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    CONSTRAINT PK_TIPOS_Grupos_Documentales_Documentacion PRIMARY KEY (Id_Grupo_Documental, Id_Documentacion)
+);
 -- The languages the user can pick as predefined (Valores de usuario), by the ids of Generic's LanguagesClass.
 CREATE TABLE Tipos_idiomas (
     id_idioma INTEGER NOT NULL PRIMARY KEY,

@@ -18,10 +18,13 @@ Public Class Part021EnviarRecibirTests
             oEntorno.Servidor("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Ultima_Modificacion_Fecha) VALUES (700, '700', '2030-01-01');" & vbLf & _
                               "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Ultima_Modificacion_Fecha) VALUES (700, 1, 'Cambiado en el colegio', '2030-01-01');" & vbLf & _
                               "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (700, 1, 1234);" & vbLf)
-            oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Ultima_Modificacion_Fecha) VALUES (-1, '-1', 'EST-1', '2030-01-01');" & vbLf & _
-                           "INSERT INTO Documentos (Id_Expediente, Id_Documento, EnvioCompleto, Ultima_Modificacion_Fecha) VALUES (-1, 1, 1, '2030-01-01');" & vbLf & _
-                           "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (-1, 1, 1234);" & vbLf)
+            oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Id_Objeto_Unico_Avisable, Ultima_Modificacion_Fecha) VALUES (-1, '-1', 'EST-1', -5, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos (Id_Expediente, Id_Documento, EnvioCompleto, Id_Objeto_Unico_Avisable, Id_Objeto_Unico_WorkFlow, Ultima_Modificacion_Fecha) VALUES (-1, 1, 1, -6, -7, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (-1, 1, 1234);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Expedientes (Id_Expediente, Esperando_Importacion) VALUES (-1, 0);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Documentos (Id_Expediente, Id_Documento, Esperando_Importacion) VALUES (-1, 1, 0);" & vbLf)
 
+            oEntorno.CarpetaLocal("-1")
             Dim sResultado As String = oEntorno.EnviarRecibir()
 
             Check.IsTrue(sResultado.StartsWith("True"), "EnviarRecibir: " & sResultado)
@@ -30,6 +33,7 @@ Public Class Part021EnviarRecibirTests
             Check.AreEqual("EST-1", CStr(dSetServidor.Tables(0).Rows(0)("Expediente_Codigo_Estudio")), "its study code")
             Dim iIdServidor As Integer = CInt(dSetServidor.Tables(0).Rows(0)("Id_Expediente"))
             Check.IsTrue(iIdServidor > 0, "a server id")
+            Check.AreEqual(1, oEntorno.ConsultaServidor("SELECT Id_Documento FROM Documentos_Colegiados WHERE Id_Colegiado = 1234 AND Id_Expediente = " & iIdServidor).Tables(0).Rows.Count, "its document's member on the server")
             Dim dSetLocal As DataSet = oEntorno.ConsultaLocal("SELECT Id_Expediente FROM Expedientes ORDER BY Id_Expediente")
             Check.AreEqual(String.Join(",", {iIdServidor, 700}.OrderBy(Function(i) i)), String.Join(",", dSetLocal.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))), "local case files: the server's id and the server's own")
             Check.AreEqual("Cambiado en el colegio", CStr(oEntorno.ConsultaLocal("SELECT Titulo FROM Documentos WHERE Id_Expediente = 700").Tables(0).Rows(0)(0)), "the server's change")
@@ -106,6 +110,11 @@ Public Class Part021EnviarRecibirTests
                 Return sSalida.Substring(iResultado + "RESULTADO ".Length).TrimEnd()
             End Using
         End Function
+
+        ''' <summary>The folder of a local case file (its code), as TorneRa makes it.</summary>
+        Public Sub CarpetaLocal(ByVal sCodigo As String)
+            Directory.CreateDirectory(Path.Combine(m_sCarpeta, "Datos", "Documentos", sCodigo))
+        End Sub
 
         Public Sub Servidor(ByVal sSql As String)
             Dim sScript As String = Path.Combine(m_sCarpeta, "script.sql")

@@ -1,0 +1,361 @@
+Imports System.Reflection
+Imports Generic.Databases
+Imports Gui.Forms
+Imports SolteVan.ComponentesDeServidor
+Imports SolteVan.TorneRa.Aplicacion4
+
+''' <summary>
+''' 021 TorneRa's main window, its menu Archivo: the new records (Nuevo Persona, Organismo), the search panel
+''' (Buscar and the toolbar's search buttons) that finds them by what is typed and opens the one found, the visa
+''' queue, the case-file explorer and Salir; through MDI and MDICode as the program joins them, on TorneRa's local
+''' Access file (the stand-in) as its own configuration names it.
+''' </summary>
+Public Class Part021ArchivoTests
+
+    ''' <summary>
+    ''' Runs the test in an application domain configured as TorneRa is: DBCentral is the local Access
+    ''' file (Part009Tests.EnTorneRa) and the main window's settings are those of TorneRa's App.config.
+    ''' </summary>
+    Private Shared Sub EnTorneRa(ByVal oPrueba As CrossAppDomainDelegate)
+        Dim oTorneRa As New Xml.XmlDocument()
+        oTorneRa.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SolteVan.TorneRa.Aplicacion4.exe.config"))
+        Dim oConfig As New Xml.XmlDocument()
+        oConfig.Load(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
+        Dim oAjustes As Xml.XmlNode = oConfig.SelectSingleNode("/configuration/appSettings")
+        ' TorneRa's client cache is the same local file.
+        Dim oLocal As Xml.XmlElement = CType(oConfig.SelectSingleNode("/configuration/connectionStrings/add[@name='DBCentralLocal']"), Xml.XmlElement)
+        Dim oCache As Xml.XmlElement = CType(oConfig.SelectSingleNode("/configuration/connectionStrings/add[@name='DBCache']"), Xml.XmlElement)
+        oCache.SetAttribute("providerName", oLocal.GetAttribute("providerName"))
+        oCache.SetAttribute("connectionString", oLocal.GetAttribute("connectionString"))
+        For Each oAjuste As Xml.XmlElement In oTorneRa.SelectNodes("/configuration/appSettings/add")
+            If oAjustes.SelectSingleNode("add[@key='" & oAjuste.GetAttribute("key") & "']") Is Nothing Then oAjustes.AppendChild(oConfig.ImportNode(oAjuste, True))
+        Next
+        Dim sConfig As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "Part021-" & Guid.NewGuid().ToString("N") & ".config")
+        Directory.CreateDirectory(Path.GetDirectoryName(sConfig))
+        oConfig.Save(sConfig)
+        Dim oDominio As AppDomain = AppDomain.CreateDomain("TorneRa-Ventana", Nothing, New AppDomainSetup() With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = sConfig})
+        Try
+            oDominio.SetData("Prueba", oPrueba)
+            oDominio.DoCallBack(AddressOf EnTorneRaConConfiguracion)
+        Finally
+            AppDomain.Unload(oDominio)
+        End Try
+    End Sub
+
+    Private Shared Sub EnTorneRaConConfiguracion()
+        Part009Tests.EnTorneRa(CType(AppDomain.CurrentDomain.GetData("Prueba"), CrossAppDomainDelegate))
+    End Sub
+
+    ''' <summary>
+    ''' TorneRa's main window for an owner who has synchronised, with its resources loaded as the start does;
+    ''' every message box is counted and answered Yes.
+    ''' </summary>
+    Private Shared Function Ventana() As MDI
+        GuiColores.Cargar()
+        Dim oRecursos As New Generic.Resources.ResourceItem()
+        oRecursos.ResourceName = "SolteVan.TorneRa.Recursos"
+        oRecursos.AddLanguage(Generic.Resources.LanguagesClass.Languages.Spanish, "RecursosEspanol")
+        oRecursos.AddImagesResource("imagenestraza")
+        Generic.Resources.ResourcesPool.AddResourceItem(1, oRecursos)
+        Generic.Resources.ResourcesPool.DefaultErrorKey = "TextDefaultError"
+        Generic.Resources.ResourcesPool.LoadLanguage(Generic.Resources.LanguagesClass.Languages.Spanish)
+        StandInDatabase.Create("DBCentral")
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "prueba"
+        SolteVan.EvlaRex.EstadoDeUsuario.IdEntidadUsuario = "12"
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectadoEsPropietario = True
+        SolteVan.EvlaRex.EstadoDeUsuario.FechaUltimaSincro = "01/03/2024"
+        Dim oMensajes As New Timer With {.Interval = 100}
+        AddHandler oMensajes.Tick, Sub()
+                                       For Each frmAbierto As Form In Application.OpenForms
+                                           If TypeOf frmAbierto Is WinMsgForm AndAlso frmAbierto.Visible Then s_iMensajes += 1 : frmAbierto.DialogResult = DialogResult.Yes : Exit For
+                                       Next
+                                   End Sub
+        oMensajes.Start()
+        Dim frm As New MDI()
+        frm.Show()
+        GuiColores.Esperar()
+        s_iMensajes = 0
+        Return frm
+    End Function
+
+    Private Shared s_iMensajes As Integer
+
+    Private Shared Function Miembro(ByVal frm As MDI, ByVal sNombre As String) As Object
+        Return GetType(MDI).GetProperty(sNombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frm)
+    End Function
+
+    Private Shared Function Campo(Of T As Control)(ByVal oDentro As Control, ByVal sNombre As String) As T
+        Return DirectCast(oDentro.Controls.Find(sNombre, True)(0), T)
+    End Function
+
+    ''' <summary>Clicks the main menu's item.</summary>
+    Private Shared Sub Menu(ByVal frm As MDI, ByVal sItem As String)
+        DirectCast(Miembro(frm, sItem), MenuItem).PerformClick()
+        GuiColores.Esperar()
+    End Sub
+
+    ''' <summary>Closes every tab with the main window's button.</summary>
+    Private Shared Sub CerrarPestanias(ByVal frm As MDI)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Miembro(frm, "buttonCerrarTodo"), New Object() {EventArgs.Empty})
+        GuiColores.Esperar()
+        Check.AreEqual(0, Pestanias(frm).Count, "tabs closed")
+        s_iMensajes = 0
+    End Sub
+
+    ''' <summary>The forms the main window's tabs hold, in order.</summary>
+    Private Shared Function Pestanias(ByVal frm As MDI) As List(Of Form)
+        Dim oFormularios As New List(Of Form)
+        For Each oTab As WinTabPage In DirectCast(Miembro(frm, "tabctlpestanias"), TabControl).TabPages
+            oFormularios.Add(oTab.FormToShow)
+        Next
+        Return oFormularios
+    End Function
+
+    ''' <summary>Types the text in the open search panel, as a user does (its first letter picks the criterion), and searches.</summary>
+    Private Shared Sub Buscar(ByVal frm As MDI, ByVal sTexto As String)
+        Dim oTexto As Control = Campo(Of Control)(frm, "textBoxBusqueda")
+        oTexto.Text = sTexto.Substring(0, 1)
+        oTexto.Text = sTexto
+        Campo(Of Button)(frm, "buttonBuscar").PerformClick()
+        GuiColores.Esperar()
+    End Sub
+
+    ''' <summary>A person given through Nuevo > Persona is saved, found by Buscar > Persona by her surname and opened.</summary>
+    <Test>
+    Public Sub NuevaPersonaSeEncuentraYSeAbre()
+        EnTorneRa(AddressOf NuevaPersona)
+    End Sub
+
+    Public Shared Sub NuevaPersona()
+        Using frm As MDI = Ventana()
+            Menu(frm, "MenuArchivoNuevoPersona")
+            Dim frmPersona As SolteVan.TorneRa.Entidades.FormFichaPersona = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaPersona).Single()
+            frmPersona.UcDatosPersona.WinTextBoxNIF.Text = "32000111K"
+            frmPersona.UcDatosPersona.WinTextBoxNombre.Text = "Ana"
+            frmPersona.UcDatosPersona.WinTextBoxPApellido.Text = "Pereira"
+            Campo(Of Button)(frmPersona, "WinButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+            Check.AreEqual(0, s_iMensajes, "no message")
+            Check.IsTrue(frmPersona.IdEntidad > 0, "saved")
+            CerrarPestanias(frm)
+
+            Menu(frm, "MenuArchivoBuscarPersona")
+            Buscar(frm, "Pere")
+
+            Dim oFichas = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaPersona).ToList()
+            Check.AreEqual(1, oFichas.Count, "person opened")
+            Check.AreEqual(frmPersona.IdEntidad, oFichas(0).IdEntidad, "the person found")
+            Check.AreEqual("32000111K", oFichas(0).UcDatosPersona.WinTextBoxNIF.Text, "her NIF")
+        End Using
+    End Sub
+
+    ''' <summary>A new person without NIF is refused with a message and nothing is saved.</summary>
+    <Test>
+    Public Sub PersonaSinNifNoSeGuarda()
+        EnTorneRa(AddressOf PersonaSinNif)
+    End Sub
+
+    Public Shared Sub PersonaSinNif()
+        Using frm As MDI = Ventana()
+            Menu(frm, "MenuArchivoNuevoPersona")
+            Dim frmPersona As SolteVan.TorneRa.Entidades.FormFichaPersona = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaPersona).Single()
+            frmPersona.UcDatosPersona.WinTextBoxNombre.Text = "Ana"
+            frmPersona.UcDatosPersona.WinTextBoxPApellido.Text = "Pereira"
+            Campo(Of Button)(frmPersona, "WinButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+            Check.AreEqual(1, s_iMensajes, "refused")
+            Check.AreEqual(-1, frmPersona.IdEntidad, "not saved")
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT COUNT(*) FROM DATOS_ENTIDADES_Personas")
+                Check.AreEqual(0, CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "no person")
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>An organism given through Nuevo > Organismo, of a type the synchronisation brought, is found by Buscar > Organismo by its name and opened.</summary>
+    <Test>
+    Public Sub NuevoOrganismoSeEncuentraYSeAbre()
+        EnTorneRa(AddressOf NuevoOrganismo)
+    End Sub
+
+    Public Shared Sub NuevoOrganismo()
+        Using frm As MDI = Ventana()
+            StandInDatabase.Run(Database.Item("DBCentral"),
+                "INSERT INTO TIPOS_Organismos (descripcion, Id_Tipo_Organismo, Fecha_Inicial) VALUES ('Concello', 4, '2000-01-01');" & vbLf &
+                "INSERT INTO TIPOS_Organismos_Idiomas (Id_Tipo_Organismo, Id_Idioma, Nombre) VALUES (4, 1, 'Ayuntamiento');" & vbLf)
+            Menu(frm, "MenuArchivoNuevoOrganismo")
+            Dim frmOrganismo As SolteVan.TorneRa.Entidades.FormFichaOrganismo = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaOrganismo).Single()
+            Campo(Of TextBox)(frmOrganismo, "WinTextBoxNIF").Text = "P3600000A"
+            Campo(Of TextBox)(frmOrganismo, "WinTextBoxNombre").Text = "Concello de Vigo"
+            Campo(Of WinComboBox)(frmOrganismo, "WinComboBoxTipos").SelectedValue = 4
+            Campo(Of Button)(frmOrganismo, "WinButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+            Check.AreEqual(0, s_iMensajes, "no message")
+            Check.IsTrue(frmOrganismo.IdEntidad > 0, "saved")
+            CerrarPestanias(frm)
+
+            Menu(frm, "MenuArchivoBuscarOrganismo")
+            Buscar(frm, "Vigo")
+
+            Dim oFichas = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaOrganismo).ToList()
+            Check.AreEqual(1, oFichas.Count, "organism opened")
+            Check.AreEqual(frmOrganismo.IdEntidad, oFichas(0).IdEntidad, "the organism found")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Archivo > Cola de visado opens the visa queue, which lists the case file's document sent to the college today
+    ''' (a workflow object of its own, an address in a municipality) and leaves out the one never sent.
+    ''' </summary>
+    <Test>
+    Public Sub ColaDeVisadoListaLosEnviados()
+        EnTorneRa(AddressOf ColaDeVisado)
+    End Sub
+
+    Public Shared Sub ColaDeVisado()
+        Using frm As MDI = Ventana()
+            Dim sHoy As String = Date.Today.ToString("yyyy-MM-dd") & " 09:00:00"
+            StandInDatabase.Run(Database.Item("DBCentral"),
+                "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, TITULO, Fecha_Entrada) VALUES (5, '2400005', 'EST-5', 'Vivienda unifamiliar', '" & sHoy & "');" & vbLf &
+                "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite) VALUES (5, 1, 'Proyecto basico', '" & sHoy & "', 50, 0);" & vbLf &
+                "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite) VALUES (5, 2, 'Sin enviar', '" & sHoy & "', 0, 0);" & vbLf &
+                "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Ultima_Modificacion_Fecha) VALUES (5, 1, 1, '" & sHoy & "');" & vbLf &
+                "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Ultima_Modificacion_Fecha) VALUES (5, 2, 1, '" & sHoy & "');" & vbLf &
+                "INSERT INTO DATOS_Domicilios (id_domicilio, id_municipio, calle) VALUES (1, 36057, 'Rua do Principe');" & vbLf &
+                "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf)
+
+            Menu(frm, "MenuArchivoColaVisado")
+
+            Dim frmCola As Form = Pestanias(frm).Single()
+            Check.AreEqual("SolteVan.TorneRa.ColasTrabajo.FormGestionVisado", frmCola.GetType().FullName, "the visa queue")
+            Check.AreEqual(0, s_iMensajes, "no message")
+            Check.AreEqual("1", Campo(Of TextBox)(frmCola, "TextoBoxRegistros").Text, "documents waiting")
+        End Using
+    End Sub
+
+    ''' <summary>An architect, a client (encargante) and his case file sent to the college, as the synchronisation leaves them.</summary>
+    Private Shared Sub ArquitectoEncarganteYExpediente()
+        Dim sHoy As String = Date.Today.ToString("yyyy-MM-dd") & " 09:00:00"
+        Dim oEntidad As New SolteVan.ComponentesDeServidor.Entidad()
+        Dim iArquitecta As Integer = oEntidad.InsertPersona("32000222J", "Berta", "Lois", "Mato", New Date(1970, 5, 1), "M", False, True, False, "", "prueba")
+        Dim iEncargante As Integer = oEntidad.InsertPersona("32000333K", "Carlos", "Rial", "Vidal", New Date(1970, 5, 1), "H", False, False, True, "", "prueba")
+        StandInDatabase.Run(Database.Item("DBCentral"),
+            "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Colegiado_Actual, Id_Tipo_Colegiado, Id_Ultima_Residencia) VALUES (" & iArquitecta & ", 1234, 1234, 1, 3);" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre, Id_Tipo_Organismo) VALUES (3, 'Delegacion de Vigo', 1);" & vbLf &
+            "INSERT INTO Encargantes (id_encargante, id_tipo) VALUES (" & iEncargante & ", 1);" & vbLf &
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, TITULO, Fecha_Entrada) VALUES (5, '2400005', 'EST-5', 'Vivienda unifamiliar', '" & sHoy & "');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite) VALUES (5, 1, 'Proyecto basico', '" & sHoy & "', 50, 0);" & vbLf &
+            "INSERT INTO Documentos_Encargantes (id_encargante, id_expediente, id_documento) VALUES (" & iEncargante & ", 5, 1);" & vbLf &
+            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (5, 1, 1234);" & vbLf &
+            "INSERT INTO DATOS_Domicilios (id_domicilio, id_municipio, calle) VALUES (1, 36057, 'Rua do Principe');" & vbLf &
+            "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf &
+            "INSERT INTO TIPOS_Areas_Geograficas (Id_Area) VALUES (36057);" & vbLf &
+            "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf)
+    End Sub
+
+    ''' <summary>Clicks the toolbar's button.</summary>
+    Private Shared Sub Boton(ByVal frm As MDI, ByVal iBoton As Integer)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(CType(Miembro(frm, "toolBarMenu"), WinToolbar).ToolbarButtons(iBoton), New Object() {EventArgs.Empty})
+        GuiColores.Esperar()
+    End Sub
+
+    ''' <summary>Buscar > Arquitecto finds the architect by her member number (a digit picks that criterion) and opens her card.</summary>
+    <Test>
+    Public Sub BuscarArquitectoPorNumeroAbreSuFicha()
+        EnTorneRa(AddressOf BuscarArquitecto)
+    End Sub
+
+    Public Shared Sub BuscarArquitecto()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            Menu(frm, "MenuArchivoBuscarArquitecto")
+            Buscar(frm, "1234")
+            Dim frmFicha As Form = Pestanias(frm).Single()
+            Check.AreEqual("SolteVan.TorneRa.Arquitectos.FormFichaArquitecto", frmFicha.GetType().FullName, "the architect's card")
+            Check.AreEqual(1234, CInt(frmFicha.GetType().GetProperty("IdColegiado", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmFicha)), "her number")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The toolbar's Encargante and Otros tecnicos buttons open the search panel; the client is found by his surname
+    ''' through both and his card opens.
+    ''' </summary>
+    <Test>
+    Public Sub BarraBuscaEncarganteYOtrosTecnicos()
+        EnTorneRa(AddressOf BarraEncargante)
+    End Sub
+
+    Public Shared Sub BarraEncargante()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            For Each iBoton As Integer In {5, 6}
+                Boton(frm, iBoton)
+                Buscar(frm, "Rial")
+                Dim frmFicha As SolteVan.TorneRa.Entidades.FormFichaPersona = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaPersona).Single()
+                Check.AreEqual("32000333K", frmFicha.UcDatosPersona.WinTextBoxNIF.Text, "the client, button " & iBoton)
+                Check.AreEqual(0, s_iMensajes, "no message, button " & iBoton)
+                CerrarPestanias(frm)
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>Buscar > Expediente finds the case file by its code and opens it in its form.</summary>
+    <Test>
+    Public Sub BuscarExpedientePorCodigoLoAbre()
+        EnTorneRa(AddressOf BuscarExpediente)
+    End Sub
+
+    Public Shared Sub BuscarExpediente()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            Menu(frm, "MenuArchivoBuscarExpediente")
+            Buscar(frm, "2400005")
+            Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single()
+            Check.AreEqual(5, frmExpediente.IdExpediente, "the case file")
+        End Using
+    End Sub
+
+    ''' <summary>The start panel's links, by their text.</summary>
+    Private Shared Function Enlace(ByVal frm As MDI, ByVal sTexto As String) As Control
+        Dim oPila As New Stack(Of Control)
+        oPila.Push(frm)
+        While oPila.Count > 0
+            Dim oControl As Control = oPila.Pop()
+            If TypeOf oControl Is WinLinkLabel AndAlso TypeOf oControl.Parent Is PanelInicio AndAlso oControl.Text.StartsWith(sTexto) Then Return oControl
+            For Each oHijo As Control In oControl.Controls
+                oPila.Push(oHijo)
+            Next
+        End While
+        Throw New Exception("no link " & sTexto)
+    End Function
+
+    ''' <summary>
+    ''' The start panel's link Nuevo expediente opens a new case file's form; Ventana lists the open tabs and its
+    ''' item brings the tab back; Archivo > Salir closes the main window.
+    ''' </summary>
+    <Test>
+    Public Sub InicioVentanaYSalir()
+        EnTorneRa(AddressOf InicioVentana)
+    End Sub
+
+    Public Shared Sub InicioVentana()
+        Dim frm As MDI = Ventana()
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Enlace(frm, "Nuevo expediente"), New Object() {EventArgs.Empty})
+        GuiColores.Esperar()
+        Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single()
+        Check.AreEqual(-1, frmExpediente.IdExpediente, "a new case file")
+
+        Menu(frm, "MenuArchivoNuevoPersona")
+        Dim oVentana As MenuItem = DirectCast(Miembro(frm, "MenuVentana"), MenuItem)
+        Check.AreEqual(2, oVentana.MenuItems.Count, "a window item for each tab")
+        Check.IsTrue(oVentana.MenuItems(1).Checked, "the new person's tab is the current one")
+        oVentana.MenuItems(0).PerformClick()
+        GuiColores.Esperar()
+        Dim oPestanias As TabControl = DirectCast(Miembro(frm, "tabctlpestanias"), TabControl)
+        Check.AreEqual(0, oPestanias.SelectedIndex, "the case file's tab selected")
+
+        Menu(frm, "MenuArchivoSalir")
+        Check.IsTrue(frm.IsDisposed, "main window closed")
+    End Sub
+
+End Class
