@@ -317,4 +317,56 @@ Public Class Part021MenusTests
         frm.Close()
     End Sub
 
+    ''' <summary>Herramientas > Rotar PDFs: the file chosen in the dialog is rotated by the angle chosen and saved.</summary>
+    <Test>
+    Public Sub RotarPdfsGiraElFicheroElegido()
+        EnElPrograma(AddressOf RotarPdfsEn)
+    End Sub
+
+    Public Shared Sub RotarPdfsEn()
+        Dim frm As MDI = Ventana()
+        Dim sPdf As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "rotar-" & Guid.NewGuid().ToString("N") & ".pdf")
+        Using fs As New FileStream(sPdf, FileMode.Create)
+            Dim oDoc As New iTextSharp.text.Document(iTextSharp.text.PageSize.A4)
+            iTextSharp.text.pdf.PdfWriter.GetInstance(oDoc, fs)
+            oDoc.Open()
+            oDoc.Add(New iTextSharp.text.Paragraph("Plano"))
+            oDoc.Close()
+        End Using
+        Dim iPaso As Integer
+        Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasRotarPdfs",
+            Sub(f)
+                If TypeOf f Is Generic.UtilityForms.FormRotarPdfs Then
+                    iPaso += 1
+                    If iPaso = 1 Then
+                        Control(Of ComboBox)(f, "comboAngulo").SelectedIndex = Control(Of ComboBox)(f, "comboAngulo").FindStringExact("90")
+                        Pulsado(Control(Of Button)(f, "buttonAceptar"))
+                    Else
+                        f.Close()
+                    End If
+                ElseIf f.GetType().Name = "DialogForm" Then
+                    ' Mono's file dialog: the name typed in, then Open.
+                    Dim oNombre As ComboBox = Todos(f).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+                    oNombre.Text = sPdf
+                    Pulsado(Todos(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Open"))
+                Else
+                    f.Close()
+                End If
+            End Sub)
+        Check.IsTrue(oVistas.Exists(Function(s) s.StartsWith("WinMsgForm: 1 ")), "one file rotated: " & String.Join(" / ", oVistas))
+        Dim oLector As New iTextSharp.text.pdf.PdfReader(sPdf)
+        Check.AreEqual(90, oLector.GetPageRotation(1), "page rotated")
+        oLector.Close()
+        frm.Close()
+    End Sub
+
+    Private Shared Function Todos(ByVal oControl As Control) As List(Of Control)
+        Dim oTodos As New List(Of Control)
+        For Each oHijo As Control In oControl.Controls
+            oTodos.Add(oHijo)
+            oTodos.AddRange(Todos(oHijo))
+        Next
+        Return oTodos
+    End Function
+
 End Class

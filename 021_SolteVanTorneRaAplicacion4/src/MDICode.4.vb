@@ -424,7 +424,7 @@ Partial Public Class MDICode
 
     Friend Sub MenuHerramientasCambiarIdioma_Click(sender As System.Object, e As System.EventArgs)
         Try
-            ' Only Spanish and Catalan toggle. Any other language is left as it is, but the form
+            ' Only Spanish and Catalan (the program's second language, Galician) toggle. Any other language is left as it is, but the form
             ' is still re-localised below.
             Select Case ResourcesPool.ActualLanguage
                 Case LanguagesClass.Languages.Spanish
