@@ -14,7 +14,7 @@ Imports SolteVan.TorneRa.Aplicacion4
 Public Class Part021MenusTests
 
     ''' <summary>Runs the test with 021's App.config, its local database in a fresh folder.</summary>
-    Private Shared Sub EnElPrograma(ByVal oPrueba As CrossAppDomainDelegate)
+    Private Shared Sub EnElPrograma(ByVal oPrueba As CrossAppDomainDelegate, Optional ByVal sCarpetaPrograma As String = Nothing)
         Dim sRaiz As String = AppDomain.CurrentDomain.BaseDirectory
         Do Until File.Exists(Path.Combine(sRaiz, "TorneRa.slnx"))
             sRaiz = Path.GetDirectoryName(sRaiz.TrimEnd(Path.DirectorySeparatorChar))
@@ -28,7 +28,7 @@ Public Class Part021MenusTests
         oConfig.Save(sConfig)
         Dim oDominio As AppDomain = AppDomain.CreateDomain("TorneRa", Nothing, New AppDomainSetup() With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = sConfig})
         Try
-            oDominio.SetData("DataDirectory", Path.Combine(sCarpeta, "TorneRa"))
+            oDominio.SetData("DataDirectory", If(sCarpetaPrograma, Path.Combine(sCarpeta, "TorneRa")))
             oDominio.SetData("Esquema", Path.Combine(sRaiz, "schema", "TorneRa.sql"))
             oDominio.DoCallBack(oPrueba)
         Finally
@@ -368,5 +368,55 @@ Public Class Part021MenusTests
         Next
         Return oTodos
     End Function
+
+    ''' <summary>
+    ''' Herramientas > Copia de seguridad and Restaurar: the local database goes to the folder chosen, and comes back
+    ''' from the copy's folder (as a copy, answered No to moving it). The program's folder is the tests' own, as the
+    ''' backup reads the database's folder beside the program (..\Datos\mdb).
+    ''' </summary>
+    <Test>
+    Public Sub CopiaDeSeguridadYRestauracion()
+        Dim sDatos As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "Datos"))
+        If Directory.Exists(sDatos) Then Directory.Delete(sDatos, True)
+        Directory.CreateDirectory(Path.Combine(sDatos, "mdb"))
+        Directory.CreateDirectory(Path.Combine(sDatos, "Documentos", "E-1"))
+        File.WriteAllText(Path.Combine(sDatos, "Documentos", "E-1", "plano.pdf"), "%PDF-1.4")
+        Try
+            EnElPrograma(AddressOf CopiaDeSeguridadEn, AppDomain.CurrentDomain.BaseDirectory)
+        Finally
+            Directory.Delete(sDatos, True)
+        End Try
+    End Sub
+
+    ''' <summary>A respondent that picks the folder in the folder dialog and closes every other box: Yes to the one saying sSi, else No.</summary>
+    Private Shared Function Carpeta(ByVal sCarpeta As String, Optional ByVal sSi As String = Nothing) As Action(Of Form)
+        Return Sub(f As Form)
+                   If f.GetType().Name = "DialogForm" Then
+                       Dim oDialogo As Object = f.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
+                       CType(oDialogo, FolderBrowserDialog).SelectedPath = sCarpeta
+                       Pulsado(CType(GetType(FolderBrowserDialog).GetField("okButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oDialogo), Button))
+                   Else
+                       f.DialogResult = If(sSi IsNot Nothing AndAlso Textos(f).Contains(sSi), DialogResult.Yes, DialogResult.No)
+                       f.Close()
+                   End If
+               End Sub
+    End Function
+
+    Public Shared Sub CopiaDeSeguridadEn()
+        Dim frm As MDI = Ventana()
+        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Usuarios (Id_Nombre_Usuario, Contrasena, Id_Entidad, activado) VALUES ('ana', 'x', 12, 1);")
+        Dim sCopias As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "copias-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sCopias)
+        Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasBackup", Carpeta(sCopias))
+        Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextCopiaDeSeguridadFinalizada"))), "backup done: " & String.Join(" / ", oVistas))
+        Dim asCopias() As String = Directory.GetDirectories(sCopias)
+        Check.AreEqual(1, asCopias.Length, "the copy's folder")
+        Check.IsTrue(File.Exists(Path.Combine(asCopias(0), "mdb", "TorneRa.mdb")), "the database in the copy")
+        Check.IsTrue(File.Exists(Path.Combine(asCopias(0), "Documentos", "E-1", "plano.pdf")), "the documents in the copy")
+        oVistas = Pulsar(frm, "MenuHerramientasRestore", Carpeta(asCopias(0), ResourcesPool.GetString("TextPreguntaRestoreCopiaSeguridad")))
+        Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextRestauracionCopiaDeSeguridadFinalizada"))), "restored: " & String.Join(" / ", oVistas))
+        Check.AreEqual("ana", CStr(Valor("SELECT Id_Nombre_Usuario FROM Usuarios")), "the database back")
+        frm.Close()
+    End Sub
 
 End Class
