@@ -14,7 +14,7 @@ Imports SolteVan.TorneRa.Aplicacion4
 Public Class Part021MenusTests
 
     ''' <summary>Runs the test with 021's App.config, its local database in a fresh folder.</summary>
-    Private Shared Sub EnElPrograma(ByVal oPrueba As CrossAppDomainDelegate, Optional ByVal sCarpetaPrograma As String = Nothing)
+    Private Shared Sub EnElPrograma(ByVal oPrueba As CrossAppDomainDelegate, Optional ByVal sCarpetaPrograma As String = Nothing, Optional ByVal sUrlUpdater As String = Nothing)
         Dim sRaiz As String = AppDomain.CurrentDomain.BaseDirectory
         Do Until File.Exists(Path.Combine(sRaiz, "TorneRa.slnx"))
             sRaiz = Path.GetDirectoryName(sRaiz.TrimEnd(Path.DirectorySeparatorChar))
@@ -24,6 +24,7 @@ Public Class Part021MenusTests
         Directory.CreateDirectory(Path.Combine(sCarpeta, "Datos", "mdb"))
         Dim oConfig As New XmlDocument()
         oConfig.Load(Path.Combine(sRaiz, "021_SolteVanTorneRaAplicacion4", "src", "App.config"))
+        If sUrlUpdater IsNot Nothing Then CType(oConfig.SelectSingleNode("//appSettings/add[@key='UrlUpdater']"), XmlElement).SetAttribute("value", sUrlUpdater)
         Dim sConfig As String = Path.Combine(sCarpeta, "TorneRa.config")
         oConfig.Save(sConfig)
         Dim oDominio As AppDomain = AppDomain.CreateDomain("TorneRa", Nothing, New AppDomainSetup() With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = sConfig})
@@ -416,6 +417,21 @@ Public Class Part021MenusTests
         oVistas = Pulsar(frm, "MenuHerramientasRestore", Carpeta(asCopias(0), ResourcesPool.GetString("TextPreguntaRestoreCopiaSeguridad")))
         Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextRestauracionCopiaDeSeguridadFinalizada"))), "restored: " & String.Join(" / ", oVistas))
         Check.AreEqual("ana", CStr(Valor("SELECT Id_Nombre_Usuario FROM Usuarios")), "the database back")
+        frm.Close()
+    End Sub
+
+    ''' <summary>Actualizaciones > Comprueba nueva versión: the college's manifest offers another version, so the update is offered (answered No).</summary>
+    <Test>
+    Public Sub CompruebaNuevaVersionLaOfrece()
+        Dim sManifiesto As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "manifiesto-" & Guid.NewGuid().ToString("N") & ".xml")
+        File.WriteAllText(sManifiesto, "<Actualizacion><Version>TorneRa.2</Version><Fichero>SolteVan.TorneRa.Aplicacion4.exe</Fichero></Actualizacion>")
+        EnElPrograma(AddressOf CompruebaNuevaVersionEn, Nothing, New Uri(sManifiesto).AbsoluteUri)
+    End Sub
+
+    Public Shared Sub CompruebaNuevaVersionEn()
+        Dim frm As MDI = Ventana()
+        Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasCompruebaNuevaVersion", Sub(f) f.DialogResult = DialogResult.No)
+        Check.IsTrue(oVistas.Count = 1 AndAlso oVistas(0).Contains(ResourcesPool.GetString("TextPreguntaActualizarVersion")), "update offered: " & String.Join(" / ", oVistas))
         frm.Close()
     End Sub
 
