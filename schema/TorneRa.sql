@@ -275,14 +275,6 @@ CREATE TABLE TIPOS_Documentos_Grupos_Documentales (
     Id_Tipo_Documento INTEGER NOT NULL,
     Id_Grupo_Documental INTEGER NOT NULL
 );
-CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
-    Id_Grupo_Documental INTEGER NOT NULL,
-    Id_Documentacion INTEGER NOT NULL,
-    Id_Documentacion_Padre INTEGER,
-    Orden VARCHAR(10),
-    Permite_Anexar_Archivos BIT,
-    Fecha_Final DATETIME
-);
 CREATE TABLE TIPOS_Documentacion_Idiomas (
     Id_Documentacion INTEGER NOT NULL,
     Id_Idioma INTEGER NOT NULL,
@@ -300,6 +292,12 @@ CREATE TABLE Tipos_Copia_Autenticada_Tramitaciones (
 CREATE TABLE Tipos_Copia_Autenticada_Estados (
     Id_Estado_Copia INTEGER NOT NULL PRIMARY KEY,
     Nombre VARCHAR(50)
+);
+-- 032 FormEstructuraDocumentalCompararVersiones: the names of the documents' branches, kept on the client.
+CREATE TABLE TIPOS_TP_RAMAS_IDIOMAS (
+    Id_Tipo_Rama INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100)
 );
 CREATE TABLE Actualizaciones_Expedientes (
     Id_Expediente INTEGER NOT NULL,
@@ -1496,3 +1494,55 @@ INSERT INTO tipos_criterios_entidades_buscables VALUES (152, 'nombre', NULL, NUL
 INSERT INTO tipos_entidades_criterios VALUES (15, 151, 'N', 1);
 INSERT INTO tipos_entidades_criterios VALUES (15, 152, 'A', 1);
 INSERT INTO tipos_entidades_buscables_por_filtros_predefinidos VALUES (15, 'nombre;NIF;Tipo;Encargante;Arquitecto;Profesional;');
+
+-- The start panel's recent documents leave out the cancelled ones (037 EstructuraDocumental.DameDocumentosRecientesParaInicioTorneRa).
+ALTER TABLE Documentos ADD Anulado BIT;
+-- The documentation each document group holds (read by the main window's cache at its start; 021 Actualizaciones adds
+-- Permite_Anexar_Archivos and Permite_Anexar_Fases_Temporales when they are missing).
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
+    Id_Grupo_Documental INTEGER NOT NULL,
+    Id_Documentacion INTEGER NOT NULL,
+    Id_Documentacion_Padre INTEGER,
+    Nivel_Documentacion INTEGER,
+    Opcional BIT,
+    Visible BIT,
+    Orden INTEGER,
+    Archivo_Requerido BIT,
+    Carpeta_Contraida BIT,
+    Firma_Homogenea BIT,
+    Firma_Parametrizada BIT,
+    Id_Tipo_Sello INTEGER,
+    Mostrar_En_Certificado BIT,
+    Numero_Maximo_Archivos_Permitidos INTEGER,
+    Proporcion_Tamanho_Maximo_Archivos DOUBLE,
+    Permitir_Archivos_No_Firmados BIT,
+    Permitir_Archivos_Protegidos BIT,
+    Requiere_Firma_Tortafen BIT,
+    Permite_Anexar_Archivos BYTE,
+    Permite_Anexar_Fases_Temporales BYTE,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME,
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    CONSTRAINT PK_TIPOS_Grupos_Documentales_Documentacion PRIMARY KEY (Id_Grupo_Documental, Id_Documentacion)
+);
+-- The languages the user can pick as predefined (Valores de usuario), by the ids of Generic's LanguagesClass.
+CREATE TABLE Tipos_idiomas (
+    id_idioma INTEGER NOT NULL PRIMARY KEY,
+    Nombre VARCHAR(50)
+);
+INSERT INTO Tipos_idiomas VALUES (1, 'Castellano');
+INSERT INTO Tipos_idiomas VALUES (2, 'Galego');
+-- The payment channels, by language (Valores de usuario: the predefined one).
+CREATE TABLE Tipos_canales_operaciones (
+    id_canal INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_canales_operaciones_Idiomas (
+    id_canal INTEGER NOT NULL,
+    id_Idioma INTEGER NOT NULL,
+    nombre VARCHAR(100),
+    Descripcion VARCHAR(255),
+    PRIMARY KEY (id_canal, id_Idioma)
+);
