@@ -616,6 +616,8 @@ CREATE TABLE TIPOS_Documentos_Titulos (
     Solo_Modificados BIT,
     fecha_final DATETIME
 );
+-- The document's form reads the titles in force (from Fecha_Inicial).
+ALTER TABLE TIPOS_Documentos_Titulos ADD Fecha_Inicial DATETIME;
 CREATE TABLE TIPOS_Documentos_Titulos_Idiomas (
     Nombre VARCHAR(255),
     Id_Tipo_Documento_Titulo INTEGER,

@@ -244,7 +244,7 @@ Public Class Part021ArchivoTests
             "INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre, Id_Tipo_Organismo) VALUES (3, 'Delegacion de Vigo', 1);" & vbLf &
             "INSERT INTO Encargantes (id_encargante, id_tipo) VALUES (" & iEncargante & ", 1);" & vbLf &
             "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, TITULO, Fecha_Entrada) VALUES (5, '2400005', 'EST-5', 'Vivienda unifamiliar', '" & sHoy & "');" & vbLf &
-            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite) VALUES (5, 1, 'Proyecto basico', '" & sHoy & "', 50, 0);" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite, Id_Tipo_Documento_Titulo) VALUES (5, 1, 'Proyecto basico', '" & sHoy & "', 50, 0, 1);" & vbLf &
             "INSERT INTO Documentos_Encargantes (id_encargante, id_expediente, id_documento) VALUES (" & iEncargante & ", 5, 1);" & vbLf &
             "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (5, 1, 1234);" & vbLf &
             "INSERT INTO DATOS_Domicilios (id_domicilio, id_municipio, calle) VALUES (1, 36057, 'Rua do Principe');" & vbLf &
@@ -356,6 +356,22 @@ Public Class Part021ArchivoTests
 
         Menu(frm, "MenuArchivoSalir")
         Check.IsTrue(frm.IsDisposed, "main window closed")
+    End Sub
+
+    ''' <summary>Buscar > Documento finds the case file's document by its title and opens it in its form.</summary>
+    <Test>
+    Public Sub BuscarDocumentoPorTituloLoAbre()
+        EnTorneRa(AddressOf BuscarDocumento)
+    End Sub
+
+    Public Shared Sub BuscarDocumento()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            Menu(frm, "MenuArchivoBuscarDocumento")
+            Buscar(frm, "Proyecto")
+            Dim frmDocumento As Form = Pestanias(frm).Single()
+            Check.AreEqual("SolteVan.TorneRa.RegistroDocumental.FormDocumento", frmDocumento.GetType().FullName, "the document's form")
+        End Using
     End Sub
 
 End Class
