@@ -1273,7 +1273,6 @@ CREATE TABLE Configuracion_Usuarios (
 );
 -- The document an aviso is about (its Id_Objeto_Unico_Avisable) and the date it was visado, from which reminders count.
 ALTER TABLE Documentos ADD Id_Objeto_Unico_Avisable int NULL;
-ALTER TABLE Documentos ADD Fecha_Visado datetime NULL;
 -- A document's encargantes (the reminders' recipients), and Navision's economic concepts of the documents
 -- (dynamicsnav..[TORTAFEN$TORTAFEN File Concept], through DBCentralNavision): a reminder is due while the encargo is active.
 ALTER TABLE Documentos_Encargantes ADD Id_Expediente int NULL;

@@ -83,7 +83,7 @@ Public Class FormAltaProfesional
     Protected Overridable Sub ObtenerSubTipos(ByVal bRegistro As Boolean)
         Dim dTable As DataTable = TiposProfesionales("")
         ComboSubTipo.DisplayMember = "Nombre"
-        ComboSubTipo.ValueMember = "Id_Tipo_Profesional"
+        ComboSubTipo.ValueMember = "TIPOS_Profesionales.Id_Tipo_Profesional"
         ComboSubTipo.DataSource = dTable
     End Sub
 
