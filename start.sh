@@ -46,8 +46,8 @@ if [ ! -f "$RUN/Servidor/Servidor.mdf" ]; then
         -in "$CERT/colegiado.crt" -out "$CERT/colegiado.pfx" -passout pass:prueba
     certmgr -add -c My "$CERT/colegiado.cer" > /dev/null
     certmgr -importKey -c -p prueba My "$CERT/colegiado.pfx" > /dev/null
-    DESDE="$(date -u -d "$(openssl x509 -in "$CERT/colegiado.crt" -noout -startdate | cut -d= -f2)" "+%Y-%m-%d %H:%M:%S")"
-    HASTA="$(date -u -d "$(openssl x509 -in "$CERT/colegiado.crt" -noout -enddate | cut -d= -f2)" "+%Y-%m-%d %H:%M:%S")"
+    DESDE="$(date -d "$(openssl x509 -in "$CERT/colegiado.crt" -noout -startdate | cut -d= -f2)" "+%Y-%m-%d %H:%M:%S")"
+    HASTA="$(date -d "$(openssl x509 -in "$CERT/colegiado.crt" -noout -enddate | cut -d= -f2)" "+%Y-%m-%d %H:%M:%S")"
     cat > "$RUN/Servidor/Semilla.sql" <<SQL
 INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');
 INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (1, 'Arquitecta', 'De', 'Prueba', 1);
