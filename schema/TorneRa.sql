@@ -1497,6 +1497,8 @@ INSERT INTO tipos_entidades_buscables_por_filtros_predefinidos VALUES (15, 'nomb
 
 -- The start panel's recent documents leave out the cancelled ones (037 EstructuraDocumental.DameDocumentosRecientesParaInicioTorneRa).
 ALTER TABLE Documentos ADD Anulado BIT;
+-- and its lists of documents by state, with the date each state began (Documento.DameDocumentosCuyoEstado).
+ALTER TABLE Estados_Documentos ADD Fecha_Inicial DATETIME;
 -- The documentation each document group holds (read by the main window's cache at its start; 021 Actualizaciones adds
 -- Permite_Anexar_Archivos and Permite_Anexar_Fases_Temporales when they are missing).
 CREATE TABLE TIPOS_Grupos_Documentales_Documentacion (
