@@ -84,13 +84,22 @@ Public Class Part032RegistroTests
 
     ''' <summary>
     ''' The setting ActivarTraza for this process: Mono's configuration keeps the settings it has read, so the edited
-    ''' configuration (not saved) takes the place of the one it holds.
+    ''' configuration (not saved) takes the place of the one it holds; once System.Web has put its own in its place,
+    ''' the settings that one keeps are written.
     ''' </summary>
     Private Shared Sub Traza(ByVal sValor As String)
-        Dim oConfiguracion As System.Configuration.Configuration = System.Configuration.ConfigurationManager.OpenExeConfiguration(System.Configuration.ConfigurationUserLevel.None)
-        oConfiguracion.AppSettings.Settings("ActivarTraza").Value = sValor
         Dim oSistema As Object = GetType(System.Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        oSistema.GetType().GetField("cfg", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(oSistema, oConfiguracion)
+        Dim oCampo As FieldInfo = oSistema.GetType().GetField("cfg", BindingFlags.NonPublic Or BindingFlags.Instance)
+        If oCampo IsNot Nothing Then
+            Dim oConfiguracion As System.Configuration.Configuration = System.Configuration.ConfigurationManager.OpenExeConfiguration(System.Configuration.ConfigurationUserLevel.None)
+            oConfiguracion.AppSettings.Settings("ActivarTraza").Value = sValor
+            oCampo.SetValue(oSistema, oConfiguracion)
+        Else
+            Dim oAjustes As Specialized.NameValueCollection = System.Configuration.ConfigurationSettings.AppSettings
+            GetType(Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(oAjustes, False, Nothing)
+            oAjustes("ActivarTraza") = sValor
+        End If
+        Check.AreEqual(sValor, System.Configuration.ConfigurationSettings.AppSettings.Get("ActivarTraza"), "ActivarTraza")
     End Sub
 
     Private Shared Function Escalar(ByVal oDatabase As DBProvider, ByVal sSql As String) As Object

@@ -1,7 +1,7 @@
 ' Stand-in for the SQL dialects of SQL Server (T-SQL) and of the Access/Jet engine: rewrites only what
 ' SQLite lacks of each (TOP, DELETE without FROM, string + and &, N'', #dates#, ISO dates, @@IDENTITY, IDENTITY columns,
-' CONVERT/DATEDIFF with a type or date part for first argument, functions SQLite parses otherwise,
-' ALTER COLUMN, dbo., joins nested without parentheses, SELECT Alias = expression, text compared
+' CONVERT/DATEDIFF with a type or date part for first argument, functions SQLite parses otherwise, Jet's ';' ending a subquery,
+' ALTER COLUMN, dbo., joins nested without parentheses, SELECT Alias = expression, UPDATE t SET t.c, text compared
 ' regardless of case);
 ' the functions the queries call that SQLite has not are SQLite functions (Functions.vb).
 Imports System.Collections.Generic
@@ -35,6 +35,8 @@ Friend Class Dialect
                     If i > 0 AndAlso oTokens(i - 1).IsWord("N") Then oTokens(i - 1).Value = ""
                 Case TokenKind.Symbol
                     If oToken.Value = "&" AndAlso eDialect = SqlDialect.Jet Then oToken.Value = "||"
+                    ' Jet lets a subquery end with ';'
+                    If oToken.Value = ";" AndAlso eDialect = SqlDialect.Jet AndAlso SqlTokens.NextSolid(oTokens, i + 1) >= 0 AndAlso oTokens(SqlTokens.NextSolid(oTokens, i + 1)).IsSymbol(")") Then oToken.Value = ""
                     ' SQL Server reads "> =" and "< =" as >= and <=
                     If oToken.Value = "=" AndAlso i > 1 AndAlso oTokens(i - 1).Kind = TokenKind.Space AndAlso
                         (oTokens(i - 2).IsSymbol("<") OrElse oTokens(i - 2).IsSymbol(">") OrElse oTokens(i - 2).IsSymbol("!")) Then oTokens(i - 1).Value = ""
@@ -53,6 +55,7 @@ Friend Class Dialect
         If eDialect = SqlDialect.SqlServer Then ColumnAliases(oTokens)
         QualifiedColumnNames(oTokens)
         If eDialect = SqlDialect.SqlServer Then UpdateFromSameTable(oTokens)
+        UpdateQualifiedColumns(oTokens)
         NestedJoins(oTokens)
         MoveTop(oTokens)
         Return SqlTokens.Join(oTokens)
@@ -298,6 +301,7 @@ Friend Class Dialect
                         If aiSolid.Count > 0 OrElse Not oTokens(k).IsWord("DISTINCT", "ALL") Then aiSolid.Add(k)
                         k = SqlTokens.NextSolid(oTokens, k + 1)
                     End While
+                    If aiSolid.Count > 1 AndAlso oTokens(aiSolid(0)).IsWord("TOP") Then aiSolid.RemoveRange(0, 2)
                     If aiSolid.Count = 3 AndAlso oTokens(aiSolid(1)).IsSymbol(".") _
                         AndAlso (oTokens(aiSolid(0)).Kind = TokenKind.Word OrElse oTokens(aiSolid(0)).Kind = TokenKind.Bracketed) _
                         AndAlso (oTokens(aiSolid(2)).Kind = TokenKind.Word OrElse oTokens(aiSolid(2)).Kind = TokenKind.Bracketed) Then
@@ -467,6 +471,31 @@ Friend Class Dialect
                     Return
                 End If
                 iStart = j + 1
+            End If
+        Next
+    End Sub
+
+    ''' <summary>UPDATE t SET t.c = ...: the columns SET names are t's own, unqualified in SQLite.</summary>
+    Private Shared Sub UpdateQualifiedColumns(ByVal oTokens As List(Of SqlToken))
+        Dim iUpdate As Integer = SqlTokens.NextSolid(oTokens, 0)
+        If iUpdate < 0 OrElse Not oTokens(iUpdate).IsWord("UPDATE") Then Return
+        Dim iTarget As Integer = SqlTokens.NextSolid(oTokens, iUpdate + 1)
+        If iTarget < 0 Then Return
+        Dim sTarget As String = oTokens(iTarget).Value.Trim("["c, "]"c)
+        Dim iDepth As Integer = 0
+        Dim bSet As Boolean = False
+        For j As Integer = iTarget + 1 To oTokens.Count - 3
+            If oTokens(j).IsSymbol("(") Then iDepth += 1
+            If oTokens(j).IsSymbol(")") Then iDepth -= 1
+            If iDepth <> 0 Then Continue For
+            If oTokens(j).IsWord("SET") Then bSet = True
+            If oTokens(j).IsWord("WHERE", "FROM") Then Exit For
+            If Not bSet OrElse Not oTokens(j + 1).IsSymbol(".") Then Continue For
+            Dim iPrevious As Integer = SqlTokens.PreviousSolid(oTokens, j - 1)
+            If iPrevious >= 0 AndAlso (oTokens(iPrevious).IsWord("SET") OrElse oTokens(iPrevious).IsSymbol(",")) AndAlso
+                String.Equals(oTokens(j).Value.Trim("["c, "]"c), sTarget, StringComparison.OrdinalIgnoreCase) Then
+                oTokens(j).Value = ""
+                oTokens(j + 1).Value = ""
             End If
         Next
     End Sub
