@@ -720,8 +720,6 @@ CREATE TABLE datos_entidades_telefonos (
 );
 CREATE TABLE Documentos_Encargantes (
     Id_Encargante int NULL,
-    Id_Expediente int NULL,
-    Id_Documento int NULL,
     Porcentaje float NULL
 );
 CREATE TABLE Encargantes (
@@ -926,7 +924,6 @@ INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALU
 CREATE TABLE Expedientes (
     Id_Expediente int NOT NULL PRIMARY KEY,
     Expediente_Codigo nvarchar(50) NULL,
-    Expediente_Codigo_Estudio nvarchar(50) NULL,
     Expediente_Codigo_Archivo nvarchar(50) NULL,
     Id_Tipo_Encargante int NULL,
     Titulo nvarchar(255) NULL,
@@ -940,7 +937,6 @@ CREATE TABLE Documentos (
     Id_Elemento_Firmado int NULL,
     Titulo nvarchar(255) NULL,
     Id_Delegacion_Tramite int NULL,
-    Fecha_Visado datetime NULL,
     Fecha_Entrada datetime NULL,
     Id_Tratamiento_Formato int NULL,
     Id_Tipo_Trabajo int NULL,
@@ -1027,17 +1023,6 @@ CREATE TABLE Incidencias_Documentos (
     Fecha_Baja datetime NULL
 );
 -- The members who sign a document, on their own or for their firm (the signing certificates a document's structure shows).
-CREATE TABLE Documentos_Colegiados (
-    Id_Expediente int NOT NULL,
-    Id_Documento int NOT NULL,
-    Id_Colegiado int NOT NULL,
-    Porcentaje float NULL,
-    Id_Irpf int NULL,
-    Id_Gestion_Cobro int NULL,
-    Firma tinyint NULL,
-    Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL
-);
 -- Professional works and their branches and versions (037 Expediente, EstructuraDocumental: the last version of a
 -- document's branch that the structure screens compare with).
 CREATE TABLE TP_Trabajos_Profesionales (
@@ -1069,23 +1054,6 @@ CREATE TABLE TP_Ramas_Documentos (
     Id_Rama int NOT NULL,
     Id_Expediente int NOT NULL,
     Id_Documento int NOT NULL,
-    Fecha_Inicial datetime NULL,
-    Fecha_Final datetime NULL,
-    Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL
-);
-CREATE TABLE TP_Versiones (
-    Id_Version int NOT NULL PRIMARY KEY,
-    Id_Rama int NULL,
-    Version nvarchar(50) NULL,
-    Numero_Version int NULL,
-    Alias nvarchar(100) NULL,
-    Codigo_Envio nvarchar(50) NULL,
-    Id_Version_Procedencia int NULL,
-    Id_Expediente_Genera_Version int NULL,
-    Id_Documento_Genera_Version int NULL,
-    Sin_Efecto bit NULL,
-    Fecha_Consolidacion datetime NULL,
     Fecha_Inicial datetime NULL,
     Fecha_Final datetime NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
@@ -1638,6 +1606,11 @@ CREATE TABLE Documentos_Colegiados (
     Ultima_Modificacion_Fecha datetime NULL,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
 );
+-- What a member's part in a document is (032 FormEstructuraDocumentalCompararVersiones: the document's signers).
+ALTER TABLE Documentos_Colegiados ADD Porcentaje float NULL;
+ALTER TABLE Documentos_Colegiados ADD Id_Irpf int NULL;
+ALTER TABLE Documentos_Colegiados ADD Id_Gestion_Cobro int NULL;
+ALTER TABLE Documentos_Colegiados ADD Firma tinyint NULL;
 ALTER TABLE Expedientes ADD Expediente_Codigo_Estudio nvarchar(50) NULL;
 ALTER TABLE Expedientes ADD Ultima_Modificacion_Usuario nvarchar(50) NULL;
 ALTER TABLE Expedientes ADD Ultima_Modificacion_Fecha datetime NULL;
@@ -1657,3 +1630,15 @@ CREATE TABLE Tp_Versiones (
     Ultima_Modificacion_Fecha datetime NULL,
     PRIMARY KEY (Id_Trabajo_Profesional, Id_Version)
 );
+-- A version's name, number and origin (037 EstructuraDocumental: the last version of a branch the structure screens compare with).
+ALTER TABLE Tp_Versiones ADD Version nvarchar(50) NULL;
+ALTER TABLE Tp_Versiones ADD Numero_Version int NULL;
+ALTER TABLE Tp_Versiones ADD Alias nvarchar(100) NULL;
+ALTER TABLE Tp_Versiones ADD Codigo_Envio nvarchar(50) NULL;
+ALTER TABLE Tp_Versiones ADD Id_Version_Procedencia int NULL;
+ALTER TABLE Tp_Versiones ADD Id_Expediente_Genera_Version int NULL;
+ALTER TABLE Tp_Versiones ADD Id_Documento_Genera_Version int NULL;
+ALTER TABLE Tp_Versiones ADD Sin_Efecto bit NULL;
+ALTER TABLE Tp_Versiones ADD Fecha_Consolidacion datetime NULL;
+ALTER TABLE Tp_Versiones ADD Fecha_Inicial datetime NULL;
+ALTER TABLE Tp_Versiones ADD Fecha_Final datetime NULL;

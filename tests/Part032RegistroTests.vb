@@ -400,7 +400,7 @@ Public Class Part032RegistroTests
             "INSERT INTO TP_Trabajos_Profesionales_Expedientes (Id_Trabajo_Profesional, Id_Expediente, Fecha_Inicial) VALUES (1, 1, '2026-01-01');",
             "INSERT INTO TP_Ramas (Id_Rama, Id_Trabajo_Profesional, Id_Tipo_Rama, Numero_Rama, Fecha_Inicial) VALUES (1, 1, 4, 1, '2026-01-01');",
             "INSERT INTO TP_Ramas_Documentos (Id_Rama, Id_Expediente, Id_Documento, Fecha_Inicial) VALUES (1, 1, 1, '2026-01-01');",
-            "INSERT INTO TP_Versiones (Id_Version, Id_Rama, Version, Numero_Version, Sin_Efecto, Fecha_Inicial) VALUES (1, 1, '1', 1, 0, '2026-01-01');",
+            "INSERT INTO TP_Versiones (Id_Trabajo_Profesional, Id_Version, Id_Rama, Version, Numero_Version, Sin_Efecto, Fecha_Inicial) VALUES (1, 1, 1, '1', 1, 0, '2026-01-01');",
             "INSERT INTO TP_Versiones_Estructura_Documental (Id_Version, Id_Estructura) VALUES (1, 31);",
             "INSERT INTO TP_Versiones_Estructura_Documental (Id_Version, Id_Estructura) VALUES (1, 32);"}))
         ' The screen reads the structure's traced columns (phases, original structures): the college's server traces them.
