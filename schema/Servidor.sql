@@ -720,6 +720,8 @@ CREATE TABLE datos_entidades_telefonos (
 );
 CREATE TABLE Documentos_Encargantes (
     Id_Encargante int NULL,
+    Id_Expediente int NULL,
+    Id_Documento int NULL,
     Porcentaje float NULL
 );
 CREATE TABLE Encargantes (
@@ -924,6 +926,7 @@ INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALU
 CREATE TABLE Expedientes (
     Id_Expediente int NOT NULL PRIMARY KEY,
     Expediente_Codigo nvarchar(50) NULL,
+    Expediente_Codigo_Estudio nvarchar(50) NULL,
     Expediente_Codigo_Archivo nvarchar(50) NULL,
     Id_Tipo_Encargante int NULL,
     Titulo nvarchar(255) NULL,
@@ -937,6 +940,7 @@ CREATE TABLE Documentos (
     Id_Elemento_Firmado int NULL,
     Titulo nvarchar(255) NULL,
     Id_Delegacion_Tramite int NULL,
+    Fecha_Visado datetime NULL,
     Fecha_Entrada datetime NULL,
     Id_Tratamiento_Formato int NULL,
     Id_Tipo_Trabajo int NULL,
@@ -1023,6 +1027,18 @@ CREATE TABLE Incidencias_Documentos (
     Fecha_Baja datetime NULL
 );
 -- The members who sign a document, on their own or for their firm (the signing certificates a document's structure shows).
+CREATE TABLE Documentos_Colegiados (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Colegiado int NOT NULL,
+    Porcentaje float NULL,
+    Id_Irpf int NULL,
+    Id_Gestion_Cobro int NULL,
+    Firma tinyint NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
+);
 -- Professional works and their branches and versions (037 Expediente, EstructuraDocumental: the last version of a
 -- document's branch that the structure screens compare with).
 CREATE TABLE TP_Trabajos_Profesionales (
@@ -1054,6 +1070,24 @@ CREATE TABLE TP_Ramas_Documentos (
     Id_Rama int NOT NULL,
     Id_Expediente int NOT NULL,
     Id_Documento int NOT NULL,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TP_Versiones (
+    Id_Version int NOT NULL PRIMARY KEY,
+    Id_Trabajo_Profesional int NULL,
+    Id_Rama int NULL,
+    Version nvarchar(50) NULL,
+    Numero_Version int NULL,
+    Alias nvarchar(100) NULL,
+    Codigo_Envio nvarchar(50) NULL,
+    Id_Version_Procedencia int NULL,
+    Id_Expediente_Genera_Version int NULL,
+    Id_Documento_Genera_Version int NULL,
+    Sin_Efecto bit NULL,
+    Fecha_Consolidacion datetime NULL,
     Fecha_Inicial datetime NULL,
     Fecha_Final datetime NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
@@ -1447,11 +1481,8 @@ CREATE TABLE Configuracion_Usuarios (
 );
 -- The document an aviso is about (its Id_Objeto_Unico_Avisable) and the date it was visado, from which reminders count.
 ALTER TABLE Documentos ADD Id_Objeto_Unico_Avisable int NULL;
-ALTER TABLE Documentos ADD Fecha_Visado datetime NULL;
 -- A document's encargantes (the reminders' recipients), and Navision's economic concepts of the documents
 -- (dynamicsnav..[TORTAFEN$TORTAFEN File Concept], through DBCentralNavision): a reminder is due while the encargo is active.
-ALTER TABLE Documentos_Encargantes ADD Id_Expediente int NULL;
-ALTER TABLE Documentos_Encargantes ADD Id_Documento int NULL;
 CREATE TABLE [TORTAFEN$TORTAFEN File Concept] (
     [Id Concepto Económico] int NOT NULL PRIMARY KEY,
     [Delegación tramitación] int NULL,
@@ -1598,20 +1629,6 @@ CREATE TABLE Tipos_SGC_Prioridades (Id_Prioridad int NOT NULL, Id_Idioma int NOT
 CREATE TABLE Tipos_SGC_Procesos (Id_Proceso int NOT NULL, Id_Idioma int NOT NULL, Descripcion nvarchar(100) NULL, PRIMARY KEY (Id_Proceso, Id_Idioma));
 -- Enviar/Recibir: the members of each document (a synchronisation returns the case files of the client's members)
 -- and what a case file the client sends holds.
-CREATE TABLE Documentos_Colegiados (
-    Id_Expediente int NOT NULL,
-    Id_Documento int NOT NULL,
-    Id_Colegiado int NOT NULL,
-    Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL,
-    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
-);
--- What a member's part in a document is (032 FormEstructuraDocumentalCompararVersiones: the document's signers).
-ALTER TABLE Documentos_Colegiados ADD Porcentaje float NULL;
-ALTER TABLE Documentos_Colegiados ADD Id_Irpf int NULL;
-ALTER TABLE Documentos_Colegiados ADD Id_Gestion_Cobro int NULL;
-ALTER TABLE Documentos_Colegiados ADD Firma tinyint NULL;
-ALTER TABLE Expedientes ADD Expediente_Codigo_Estudio nvarchar(50) NULL;
 ALTER TABLE Expedientes ADD Ultima_Modificacion_Usuario nvarchar(50) NULL;
 ALTER TABLE Expedientes ADD Ultima_Modificacion_Fecha datetime NULL;
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (15, 'ObjetoWorkflow', 0);
@@ -1622,23 +1639,3 @@ CREATE TABLE Expedientes_Documentos_Dados (
     Id_Expediente int NOT NULL PRIMARY KEY,
     Ultimo_Documento int NOT NULL
 );
-CREATE TABLE Tp_Versiones (
-    Id_Trabajo_Profesional int NOT NULL,
-    Id_Version int NOT NULL,
-    Id_Rama int NULL,
-    Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL,
-    PRIMARY KEY (Id_Trabajo_Profesional, Id_Version)
-);
--- A version's name, number and origin (037 EstructuraDocumental: the last version of a branch the structure screens compare with).
-ALTER TABLE Tp_Versiones ADD Version nvarchar(50) NULL;
-ALTER TABLE Tp_Versiones ADD Numero_Version int NULL;
-ALTER TABLE Tp_Versiones ADD Alias nvarchar(100) NULL;
-ALTER TABLE Tp_Versiones ADD Codigo_Envio nvarchar(50) NULL;
-ALTER TABLE Tp_Versiones ADD Id_Version_Procedencia int NULL;
-ALTER TABLE Tp_Versiones ADD Id_Expediente_Genera_Version int NULL;
-ALTER TABLE Tp_Versiones ADD Id_Documento_Genera_Version int NULL;
-ALTER TABLE Tp_Versiones ADD Sin_Efecto bit NULL;
-ALTER TABLE Tp_Versiones ADD Fecha_Consolidacion datetime NULL;
-ALTER TABLE Tp_Versiones ADD Fecha_Inicial datetime NULL;
-ALTER TABLE Tp_Versiones ADD Fecha_Final datetime NULL;

@@ -67,7 +67,7 @@ Public Class Part021ArchivoTests
         Dim oMensajes As New Timer With {.Interval = 100}
         AddHandler oMensajes.Tick, Sub()
                                        For Each frmAbierto As Form In Application.OpenForms
-                                           If TypeOf frmAbierto Is WinMsgForm AndAlso frmAbierto.Visible Then Console.WriteLine("MSG: " & String.Join(" | ", frmAbierto.Controls.Cast(Of Control).SelectMany(Function(c) c.Controls.Cast(Of Control)().Concat({c})).Select(Function(c) c.Text))) : s_iMensajes += 1 : frmAbierto.DialogResult = DialogResult.Yes : Exit For
+                                           If TypeOf frmAbierto Is WinMsgForm AndAlso frmAbierto.Visible Then s_iMensajes += 1 : frmAbierto.DialogResult = DialogResult.Yes : Exit For
                                        Next
                                    End Sub
         oMensajes.Start()
@@ -200,6 +200,162 @@ Public Class Part021ArchivoTests
             Check.AreEqual(1, oFichas.Count, "organism opened")
             Check.AreEqual(frmOrganismo.IdEntidad, oFichas(0).IdEntidad, "the organism found")
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Archivo > Cola de visado opens the visa queue, which lists the case file's document sent to the college today
+    ''' (a workflow object of its own, an address in a municipality) and leaves out the one never sent.
+    ''' </summary>
+    <Test>
+    Public Sub ColaDeVisadoListaLosEnviados()
+        EnTorneRa(AddressOf ColaDeVisado)
+    End Sub
+
+    Public Shared Sub ColaDeVisado()
+        Using frm As MDI = Ventana()
+            Dim sHoy As String = Date.Today.ToString("yyyy-MM-dd") & " 09:00:00"
+            StandInDatabase.Run(Database.Item("DBCentral"),
+                "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, TITULO, Fecha_Entrada) VALUES (5, '2400005', 'EST-5', 'Vivienda unifamiliar', '" & sHoy & "');" & vbLf &
+                "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite) VALUES (5, 1, 'Proyecto basico', '" & sHoy & "', 50, 0);" & vbLf &
+                "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite) VALUES (5, 2, 'Sin enviar', '" & sHoy & "', 0, 0);" & vbLf &
+                "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Ultima_Modificacion_Fecha) VALUES (5, 1, 1, '" & sHoy & "');" & vbLf &
+                "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Ultima_Modificacion_Fecha) VALUES (5, 2, 1, '" & sHoy & "');" & vbLf &
+                "INSERT INTO DATOS_Domicilios (id_domicilio, id_municipio, calle) VALUES (1, 36057, 'Rua do Principe');" & vbLf &
+                "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf)
+
+            Menu(frm, "MenuArchivoColaVisado")
+
+            Dim frmCola As Form = Pestanias(frm).Single()
+            Check.AreEqual("SolteVan.TorneRa.ColasTrabajo.FormGestionVisado", frmCola.GetType().FullName, "the visa queue")
+            Check.AreEqual(0, s_iMensajes, "no message")
+            Check.AreEqual("1", Campo(Of TextBox)(frmCola, "TextoBoxRegistros").Text, "documents waiting")
+        End Using
+    End Sub
+
+    ''' <summary>An architect, a client (encargante) and his case file sent to the college, as the synchronisation leaves them.</summary>
+    Private Shared Sub ArquitectoEncarganteYExpediente()
+        Dim sHoy As String = Date.Today.ToString("yyyy-MM-dd") & " 09:00:00"
+        Dim oEntidad As New SolteVan.ComponentesDeServidor.Entidad()
+        Dim iArquitecta As Integer = oEntidad.InsertPersona("32000222J", "Berta", "Lois", "Mato", New Date(1970, 5, 1), "M", False, True, False, "", "prueba")
+        Dim iEncargante As Integer = oEntidad.InsertPersona("32000333K", "Carlos", "Rial", "Vidal", New Date(1970, 5, 1), "H", False, False, True, "", "prueba")
+        StandInDatabase.Run(Database.Item("DBCentral"),
+            "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Colegiado_Actual, Id_Tipo_Colegiado, Id_Ultima_Residencia) VALUES (" & iArquitecta & ", 1234, 1234, 1, 3);" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre, Id_Tipo_Organismo) VALUES (3, 'Delegacion de Vigo', 1);" & vbLf &
+            "INSERT INTO Encargantes (id_encargante, id_tipo) VALUES (" & iEncargante & ", 1);" & vbLf &
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, TITULO, Fecha_Entrada) VALUES (5, '2400005', 'EST-5', 'Vivienda unifamiliar', '" & sHoy & "');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite) VALUES (5, 1, 'Proyecto basico', '" & sHoy & "', 50, 0);" & vbLf &
+            "INSERT INTO Documentos_Encargantes (id_encargante, id_expediente, id_documento) VALUES (" & iEncargante & ", 5, 1);" & vbLf &
+            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (5, 1, 1234);" & vbLf &
+            "INSERT INTO DATOS_Domicilios (id_domicilio, id_municipio, calle) VALUES (1, 36057, 'Rua do Principe');" & vbLf &
+            "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf &
+            "INSERT INTO TIPOS_Areas_Geograficas (Id_Area) VALUES (36057);" & vbLf &
+            "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf)
+    End Sub
+
+    ''' <summary>Clicks the toolbar's button.</summary>
+    Private Shared Sub Boton(ByVal frm As MDI, ByVal iBoton As Integer)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(CType(Miembro(frm, "toolBarMenu"), WinToolbar).ToolbarButtons(iBoton), New Object() {EventArgs.Empty})
+        GuiColores.Esperar()
+    End Sub
+
+    ''' <summary>Buscar > Arquitecto finds the architect by her member number (a digit picks that criterion) and opens her card.</summary>
+    <Test>
+    Public Sub BuscarArquitectoPorNumeroAbreSuFicha()
+        EnTorneRa(AddressOf BuscarArquitecto)
+    End Sub
+
+    Public Shared Sub BuscarArquitecto()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            Menu(frm, "MenuArchivoBuscarArquitecto")
+            Buscar(frm, "1234")
+            Dim frmFicha As Form = Pestanias(frm).Single()
+            Check.AreEqual("SolteVan.TorneRa.Arquitectos.FormFichaArquitecto", frmFicha.GetType().FullName, "the architect's card")
+            Check.AreEqual(1234, CInt(frmFicha.GetType().GetProperty("IdColegiado", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmFicha)), "her number")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The toolbar's Encargante and Otros tecnicos buttons open the search panel; the client is found by his surname
+    ''' through both and his card opens.
+    ''' </summary>
+    <Test>
+    Public Sub BarraBuscaEncarganteYOtrosTecnicos()
+        EnTorneRa(AddressOf BarraEncargante)
+    End Sub
+
+    Public Shared Sub BarraEncargante()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            For Each iBoton As Integer In {5, 6}
+                Boton(frm, iBoton)
+                Buscar(frm, "Rial")
+                Dim frmFicha As SolteVan.TorneRa.Entidades.FormFichaPersona = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaPersona).Single()
+                Check.AreEqual("32000333K", frmFicha.UcDatosPersona.WinTextBoxNIF.Text, "the client, button " & iBoton)
+                Check.AreEqual(0, s_iMensajes, "no message, button " & iBoton)
+                CerrarPestanias(frm)
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>Buscar > Expediente finds the case file by its code and opens it in its form.</summary>
+    <Test>
+    Public Sub BuscarExpedientePorCodigoLoAbre()
+        EnTorneRa(AddressOf BuscarExpediente)
+    End Sub
+
+    Public Shared Sub BuscarExpediente()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            Menu(frm, "MenuArchivoBuscarExpediente")
+            Buscar(frm, "2400005")
+            Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single()
+            Check.AreEqual(5, frmExpediente.IdExpediente, "the case file")
+        End Using
+    End Sub
+
+    ''' <summary>The start panel's links, by their text.</summary>
+    Private Shared Function Enlace(ByVal frm As MDI, ByVal sTexto As String) As Control
+        Dim oPila As New Stack(Of Control)
+        oPila.Push(frm)
+        While oPila.Count > 0
+            Dim oControl As Control = oPila.Pop()
+            If TypeOf oControl Is WinLinkLabel AndAlso TypeOf oControl.Parent Is PanelInicio AndAlso oControl.Text.StartsWith(sTexto) Then Return oControl
+            For Each oHijo As Control In oControl.Controls
+                oPila.Push(oHijo)
+            Next
+        End While
+        Throw New Exception("no link " & sTexto)
+    End Function
+
+    ''' <summary>
+    ''' The start panel's link Nuevo expediente opens a new case file's form; Ventana lists the open tabs and its
+    ''' item brings the tab back; Archivo > Salir closes the main window.
+    ''' </summary>
+    <Test>
+    Public Sub InicioVentanaYSalir()
+        EnTorneRa(AddressOf InicioVentana)
+    End Sub
+
+    Public Shared Sub InicioVentana()
+        Dim frm As MDI = Ventana()
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Enlace(frm, "Nuevo expediente"), New Object() {EventArgs.Empty})
+        GuiColores.Esperar()
+        Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single()
+        Check.AreEqual(-1, frmExpediente.IdExpediente, "a new case file")
+
+        Menu(frm, "MenuArchivoNuevoPersona")
+        Dim oVentana As MenuItem = DirectCast(Miembro(frm, "MenuVentana"), MenuItem)
+        Check.AreEqual(2, oVentana.MenuItems.Count, "a window item for each tab")
+        Check.IsTrue(oVentana.MenuItems(1).Checked, "the new person's tab is the current one")
+        oVentana.MenuItems(0).PerformClick()
+        GuiColores.Esperar()
+        Dim oPestanias As TabControl = DirectCast(Miembro(frm, "tabctlpestanias"), TabControl)
+        Check.AreEqual(0, oPestanias.SelectedIndex, "the case file's tab selected")
+
+        Menu(frm, "MenuArchivoSalir")
+        Check.IsTrue(frm.IsDisposed, "main window closed")
     End Sub
 
 End Class
