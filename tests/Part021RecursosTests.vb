@@ -48,14 +48,23 @@ Public Class Part021RecursosTests
                 oConstantes(m.Groups(1).Value).Add(m.Groups(2).Value)
             Next
         Next
+        ' The arrays of keys that a reader takes by index (CStr(array(i))).
+        Dim oArrays As New Dictionary(Of String, List(Of String))(StringComparer.OrdinalIgnoreCase)
+        For Each sFuente As String In oFuentes
+            For Each m As Match In Regex.Matches(sFuente, "(\w+)\s+As\s+String\(\)\s*=\s*New\s+String\(\)\s*\{([^}]*)\}", RegexOptions.IgnoreCase)
+                oArrays(m.Groups(1).Value) = Regex.Matches(m.Groups(2).Value, """([^""]*)""").Cast(Of Match)().Select(Function(c) c.Groups(1).Value).ToList()
+            Next
+        Next
         Dim Claves = Function(sArgumento As String) As List(Of String)
+                         Dim mArray As Match = Regex.Match(sArgumento, "^\s*\(?\s*CStr\(\s*(\w+)\s*\(", RegexOptions.IgnoreCase)
+                         If mArray.Success Then Return If(oArrays.ContainsKey(mArray.Groups(1).Value), oArrays(mArray.Groups(1).Value), New List(Of String))
                          Dim sArg As String = sArgumento.Trim().Trim("("c, ")"c).Trim()
                          If sArg.StartsWith("""") Then Return New List(Of String) From {sArg.Trim(""""c)}
                          Dim sNombre As String = sArg.Substring(sArg.LastIndexOf("."c) + 1)
                          If oConstantes.ContainsKey(sNombre) Then Return oConstantes(sNombre)
                          Return New List(Of String)
                      End Function
-        Dim rLector As New Regex("ResourcesPool\.(GetString|GetStringServidor|GetBitmap|GetObject|GetIcon)\s*\(\s*(\(\s*""[^""]*""\s*\)|""[^""]*""|\(\s*[\w.]+\s*\)|[\w.]+)\s*\)(\s*,\s*(?:System\.Drawing\.)?Icon\b)?", RegexOptions.IgnoreCase)
+        Dim rLector As New Regex("ResourcesPool\.(GetString|GetStringServidor|GetBitmap|GetObject|GetIcon)\s*\(\s*(\(\s*""[^""]*""\s*\)|""[^""]*""|\(\s*[\w.]+\s*\)|CStr\(\s*\w+\s*\(\s*\w+\s*\)\s*\)|[\w.]+)\s*\)(\s*,\s*(?:System\.Drawing\.)?Icon\b)?", RegexOptions.IgnoreCase)
         Dim rPropiedad As New Regex("\.ResourceKey(For(?:Text|Title|Tooltip|Question|RegistersText|GroupText|DateCheckError|PageText|OfText|NextButton|PreviousButtonText|TootipMessage|Picture|Image|ImageOver|ImageDown|BgImage|Tick))?\s*=\s*(""[^""]*""|[\w.]+)\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
         Dim oFaltan As New List(Of String)
         Dim nClaves As Integer = 0
