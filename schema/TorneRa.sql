@@ -1135,6 +1135,13 @@ CREATE TABLE Libro_Ordenes (
 CREATE TABLE Libro_Incidencias (
     Id_Incidencia INTEGER NOT NULL,
     Id_Expediente INTEGER,
+    Autoridad_Laboral_Receptora VARCHAR(250),
+    Direccion_Facultativa VARCHAR(250),
+    Constructor VARCHAR(250),
+    Propietario VARCHAR(250),
+    Colegio VARCHAR(250),
+    Delegacion VARCHAR(250),
+    Oficina_Supervision VARCHAR(250),
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Incidencia)

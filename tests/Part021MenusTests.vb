@@ -435,4 +435,29 @@ Public Class Part021MenusTests
         frm.Close()
     End Sub
 
+    ''' <summary>Actualizaciones > Comprobar actualizaciones de versión: the steps of the shipped versions run again on the local database, which ends at the newest.</summary>
+    <Test>
+    Public Sub ComprobarActualizacionesVersionLlegaALaUltima()
+        Dim sCarpeta As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "version-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sCarpeta)
+        For Each sFichero As String In {"Versiones.xml", "VersionActual.xml", "SolteVan.TorneRa.Aplicacion4.exe"}
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sFichero), Path.Combine(sCarpeta, sFichero))
+        Next
+        Dim sActual As String = Directory.GetCurrentDirectory()
+        Directory.SetCurrentDirectory(sCarpeta)
+        Try
+            EnElPrograma(AddressOf ComprobarActualizacionesVersionEn)
+        Finally
+            Directory.SetCurrentDirectory(sActual)
+        End Try
+        Check.IsTrue(File.ReadAllText(Path.Combine(sCarpeta, "VersionActual.xml")).Contains("<Numero>20</Numero>"), "the version written")
+    End Sub
+
+    Public Shared Sub ComprobarActualizacionesVersionEn()
+        Dim frm As MDI = Ventana()
+        Dim oVistas As List(Of String) = Pulsar(frm, "MenuAdministracionComprobarActualizacionesVersion", AddressOf Cerrar)
+        Check.IsTrue(oVistas.Count = 1 AndAlso oVistas(0).Contains(ResourcesPool.GetString("TextVerificacionFinalizado")), "checked: " & String.Join(" / ", oVistas))
+        frm.Close()
+    End Sub
+
 End Class
