@@ -311,6 +311,8 @@ Partial Public Class WinMenuItem
         Try
             ' Mono first lays the bar out with no height: there is nothing to paint yet (a gradient can't be empty).
             If e.Bounds.Height <= 0 Then Return
+            ' The bar's items are measured with their mnemonic shown as an underline, and drawn so.
+            Dim oFormatoBarra As New StringFormat With {.HotkeyPrefix = System.Drawing.Text.HotkeyPrefix.Show}
             ' HotLight is checked before Selected, and each branch returns, so only one style is
             ' painted. When both flags are set, the hover style wins.
             If (e.State And DrawItemState.HotLight) <> 0 Then
@@ -320,7 +322,7 @@ Partial Public Class WinMenuItem
                 e.Graphics.FillRectangle(New System.Drawing.Drawing2D.LinearGradientBrush(e.Bounds, m_colorSelectedGradientLeft, m_colorSelectedGradientRight, 0), e.Bounds.X + 1, e.Bounds.Y + 1, e.Bounds.Width - 1, e.Bounds.Height - 2)
                 e.Graphics.DrawRectangle(oPenBorder, e.Bounds.X, e.Bounds.Y + 1, e.Bounds.Width, e.Bounds.Height - 2)
                 ' Bar items draw Text rather than GetRealText, so no shortcut is shown in the bar.
-                e.Graphics.DrawString(Me.Text, m_Font, Brushes.Black, e.Bounds.Left + 6, e.Bounds.Top + 3)
+                e.Graphics.DrawString(Me.Text, m_Font, Brushes.Black, e.Bounds.Left + 6, e.Bounds.Top + 3, oFormatoBarra)
                 oPenBorder.Dispose()
                 Return
             End If
@@ -333,7 +335,7 @@ Partial Public Class WinMenuItem
                 e.Graphics.DrawLine(oPenMenuBorder, e.Bounds.Left, e.Bounds.Top + 1, e.Bounds.Left, e.Bounds.Bottom) 'Izq
                 e.Graphics.DrawLine(oPenMenuBorder, e.Bounds.Left + e.Bounds.Width, e.Bounds.Top + 1, e.Bounds.Left + e.Bounds.Width, e.Bounds.Bottom) 'Der
                 e.Graphics.DrawLine(oPenMenuBorder, e.Bounds.Left, e.Bounds.Top + 1, e.Bounds.Left + e.Bounds.Width, e.Bounds.Top + 1) 'Top
-                e.Graphics.DrawString(Me.Text, m_Font, Brushes.Black, e.Bounds.Left + 6, e.Bounds.Top + 3)
+                e.Graphics.DrawString(Me.Text, m_Font, Brushes.Black, e.Bounds.Left + 6, e.Bounds.Top + 3, oFormatoBarra)
 
                 ' The bottom edge is drawn in the menu background colour instead of the border
                 ' colour, so the selected item is left open at the bottom.
@@ -350,7 +352,7 @@ Partial Public Class WinMenuItem
                         Utilities.ColorStringToRGB("252, 253, 253"), Utilities.ColorStringToRGB(ColoresDeUsuario.ColorMenuItem), LinearGradientMode.Vertical)
 
             e.Graphics.FillRectangle(oBackBrush, e.Bounds.X, e.Bounds.Y, e.Bounds.Width + 1, e.Bounds.Height)
-            e.Graphics.DrawString(Me.Text, m_Font, New SolidBrush(Utilities.ColorStringToRGB("63,84,105")), e.Bounds.Left + 6, e.Bounds.Top + 3)
+            e.Graphics.DrawString(Me.Text, m_Font, New SolidBrush(Utilities.ColorStringToRGB("63,84,105")), e.Bounds.Left + 6, e.Bounds.Top + 3, oFormatoBarra)
 
             oBackBrush.Dispose()
         Catch ex As LogSavedException
