@@ -672,7 +672,9 @@ CREATE TABLE tipos_telefonos_idiomas (
     id_idioma INTEGER
 );
 CREATE TABLE Tipos_Trabajos_Usos (
-    Id_Tipo_Trabajo_Uso INTEGER NOT NULL PRIMARY KEY
+    Id_Tipo_Trabajo_Uso INTEGER NOT NULL PRIMARY KEY,
+    fecha_inicio_Aplicacion DATETIME,
+    fecha_fin_aplicacion DATETIME
 );
 CREATE TABLE Tipos_Trabajos_Usos_Idiomas (
     ID INTEGER,
@@ -681,8 +683,6 @@ CREATE TABLE Tipos_Trabajos_Usos_Idiomas (
     fu VARCHAR(255),
     orden INTEGER,
     Visible VARCHAR(255),
-    fecha_inicio_Aplicacion DATETIME,
-    fecha_fin_aplicacion DATETIME,
     Id_Idioma INTEGER
 );
 CREATE TABLE tipos_webce_acciones (
@@ -811,8 +811,8 @@ CREATE TABLE Documentos_Colegiados (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
 );
--- The case file's form reads the commission document each architect came with.
-ALTER TABLE Documentos_Colegiados ADD id_doc_encomenda INTEGER;
+-- The case file's form reads the commission document each document came with (as the server's Documentos holds it).
+ALTER TABLE Documentos ADD id_doc_encomenda INTEGER;
 ALTER TABLE Documentos ADD Titulo VARCHAR(255);
 -- Enviar/Recibir: the tables of a case file that the synchronisation sends and takes (their keys and last change).
 CREATE TABLE CARPETAS (
@@ -1564,3 +1564,148 @@ CREATE TABLE Certificados_Renovacion (
     Ultima_Modificacion_Fecha DATETIME,
     Ultima_Modificacion_Usuario VARCHAR(50)
 );
+-- The type tables that the check before a new case file (032 Utilidades.ComprobarNuevasTablasTipos) reads, with the
+-- plainest rows it asks for: group 205, a title with Solo_Modificados, singular element 14, a use in force.
+CREATE TABLE Tipos_Usos_Supervision_Tecnica (
+    Id_Uso INTEGER NOT NULL PRIMARY KEY,
+    Esfuerzo_Minimo DOUBLE,
+    MsMinimo DOUBLE,
+    MsMaximo DOUBLE,
+    Factor_Escala DOUBLE,
+    Uso_Edificacion BIT,
+    Seguridad BIT,
+    Orden INTEGER,
+    Visible BIT,
+    Id_Version INTEGER,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_Usos_Supervision_Tecnica_Idiomas (
+    Id_Uso INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255),
+    Nombre_Corto VARCHAR(50)
+);
+CREATE TABLE Tipos_Coeficientes_Calculo_Complejidad (
+    Id_Coeficiente INTEGER NOT NULL PRIMARY KEY,
+    Coeficiente DOUBLE
+);
+CREATE TABLE Tipos_Elementos_Singulares (
+    Id_Elemento_Singular INTEGER NOT NULL PRIMARY KEY,
+    Ordinal INTEGER,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_Elementos_Singulares_Idiomas (
+    Id_Elemento_Singular INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
+);
+CREATE TABLE Tipos_Documentacion_Parcial (
+    Id_Documentacion_Parcial INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_Documentacion_Parcial_Idiomas (
+    Id_Documentacion_Parcial INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
+);
+CREATE TABLE Tipos_Reformas_Parciales (
+    Id_Reforma_Parcial INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_Reformas_Parciales_Idiomas (
+    Id_Reforma_Parcial INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
+);
+CREATE TABLE Tipos_Reformas_Parciales_Instalaciones (
+    Id_Reforma_Parcial_Instalacion INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_Reformas_Parciales_Instalaciones_Idiomas (
+    Id_Reforma_Parcial_Instalacion INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
+);
+CREATE TABLE Tipos_Documentos_Titulos_Baremacion (
+    Id_Tipo_Documento_Titulo INTEGER NOT NULL PRIMARY KEY,
+    Calcula_Precio BIT
+);
+CREATE TABLE Tipos_Estructura_Documental_Observaciones_Motivos (
+    Id_Motivo INTEGER NOT NULL PRIMARY KEY,
+    Tipo INTEGER,
+    Descripcion VARCHAR(255)
+);
+CREATE TABLE TIPOS_Documentacion (
+    Id_Documentacion INTEGER NOT NULL PRIMARY KEY,
+    Alias_Contenido_Nombre_Archivo VARCHAR(255),
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+ALTER TABLE TIPOS_Documentos_Titulos ADD Multiplicador_Complejidad DOUBLE;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Tramitacion_Exclusiva_Fisica BIT;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Dificultad_Fija DOUBLE;
+ALTER TABLE Tipos_Wizard_Documentos_Grupos_Tematicos ADD Correcciones_Basicas_Es_Nuevo BIT;
+ALTER TABLE Tipos_Documentos_Funciones_Colegiados ADD Equivalencia_Nuevas_Funciones INTEGER;
+ALTER TABLE Tipos_Documentos_Funciones_Colegiados ADD Equivalencia_Nuevas_Funciones_Codigo VARCHAR(50);
+INSERT INTO Tipos_Usos_Supervision_Tecnica (Id_Uso, Orden, Visible, Id_Version, Fecha_Inicial) VALUES (1, 1, 1, 1, '2000-01-01');
+INSERT INTO Tipos_Usos_Supervision_Tecnica_Idiomas (Id_Uso, Id_Idioma, Nombre, Nombre_Corto) VALUES (1, 1, 'Vivienda', 'VIV');
+INSERT INTO Tipos_Elementos_Singulares (Id_Elemento_Singular, Ordinal, Fecha_Inicial) VALUES (14, 1, '2000-01-01');
+INSERT INTO Tipos_Elementos_Singulares_Idiomas (Id_Elemento_Singular, Id_Idioma, Nombre) VALUES (14, 1, 'Ninguno');
+INSERT INTO Tipos_Trabajos_Usos (Id_Tipo_Trabajo_Uso, fecha_inicio_Aplicacion, fecha_fin_aplicacion) VALUES (1, '2000-01-01', '2099-12-31');
+INSERT INTO Tipos_Trabajos_Usos_Idiomas (ID, Id_Tipo_Trabajo_Uso, nombre, orden, Visible, Id_Idioma) VALUES (1, 1, 'Residencial', 1, '1', 1);
+INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Nivel_Documentacion, Visible, Orden, Fecha_Inicial) VALUES (205, 1, 1, 1, 1, '2000-01-01');
+INSERT INTO TIPOS_Documentacion (Id_Documentacion, Fecha_Inicial) VALUES (1, '2000-01-01');
+INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (1, 1, 'Memoria');
+INSERT INTO TIPOS_Documentos_Titulos (Id_Tipo_Documento_Titulo, Solo_Modificados, Dificultad_Fija, Fecha_Inicial) VALUES (1, 1, 1, '2000-01-01');
+INSERT INTO TIPOS_Documentos_Titulos_Idiomas (Id_Tipo_Documento_Titulo, id_idioma, Nombre) VALUES (1, 1, 'Proyecto básico');
+-- The new case file's form (032 FormExpediente): the building phases of its bar and the kinds of client of its tree.
+CREATE TABLE Tipos_Fases_Edificacion (
+    Id_Fase INTEGER NOT NULL PRIMARY KEY,
+    Es_Fase BIT,
+    Orden INTEGER,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_Fases_Edificacion_Idiomas (
+    Id_Fase INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255),
+    Nombre_Corto VARCHAR(50)
+);
+INSERT INTO tipos_encargantes (id_tipo, nivel1, nivel2) VALUES (1, 1, NULL);
+INSERT INTO tipos_encargantes (id_tipo, nivel1, nivel2) VALUES (2, 1, 1);
+INSERT INTO tipos_encargantes_idiomas (id_tipo, id_idioma, nombre) VALUES (1, 1, 'Privado');
+INSERT INTO tipos_encargantes_idiomas (id_tipo, id_idioma, nombre) VALUES (2, 1, 'Particular');
+-- and the typologies of its tree (three levels: nivel1, nivel2, nivel3).
+CREATE TABLE tipos_expedientes_tipologias (
+    id_tipologia INTEGER NOT NULL PRIMARY KEY,
+    nivel1 INTEGER,
+    nivel2 INTEGER,
+    nivel3 INTEGER
+);
+CREATE TABLE tipos_expedientes_tipologias_idiomas (
+    id_tipologia INTEGER NOT NULL,
+    id_idioma INTEGER NOT NULL,
+    nombre VARCHAR(255)
+);
+INSERT INTO tipos_expedientes_tipologias (id_tipologia, nivel1, nivel2, nivel3) VALUES (1, 1, NULL, NULL);
+INSERT INTO tipos_expedientes_tipologias (id_tipologia, nivel1, nivel2, nivel3) VALUES (2, 1, 1, NULL);
+INSERT INTO tipos_expedientes_tipologias (id_tipologia, nivel1, nivel2, nivel3) VALUES (3, 1, 1, 1);
+INSERT INTO tipos_expedientes_tipologias_idiomas (id_tipologia, id_idioma, nombre) VALUES (1, 1, 'Residencial');
+INSERT INTO tipos_expedientes_tipologias_idiomas (id_tipologia, id_idioma, nombre) VALUES (2, 1, 'Vivienda');
+INSERT INTO tipos_expedientes_tipologias_idiomas (id_tipologia, id_idioma, nombre) VALUES (3, 1, 'Unifamiliar');
+-- The kinds of address of each kind of record (the case file's addresses: FormDirecciones).
+ALTER TABLE TIPOS_Domicilios ADD Fecha_Inicial DATETIME;
+ALTER TABLE TIPOS_Domicilios ADD Fecha_Final DATETIME;
+CREATE TABLE TIPOS_Domicilios_Agrupados (
+    Id_Tipo_Domicilio INTEGER NOT NULL,
+    Id_Agrupador_De_Tipos INTEGER NOT NULL
+);
+INSERT INTO TIPOS_Domicilios (Id_Tipo_Domicilio, Fecha_Inicial) VALUES (1, '2000-01-01');
+INSERT INTO TIPOS_Domicilios_Idiomas (Nombre, Id_Tipo_Domicilio, id_idioma) VALUES ('Emplazamiento', 1, 1);
+INSERT INTO TIPOS_Domicilios_Agrupados (Id_Tipo_Domicilio, Id_Agrupador_De_Tipos) VALUES (1, 1);

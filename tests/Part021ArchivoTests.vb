@@ -374,4 +374,45 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
+    ''' <summary>Nuevo > Expediente passes the check of the college's type tables, opens a new case file's form and stores it.</summary>
+    <Test>
+    Public Sub NuevoExpedienteAbreSuFicha()
+        EnTorneRa(AddressOf NuevoExpediente)
+    End Sub
+
+    Public Shared Sub NuevoExpediente()
+        Using frm As MDI = Ventana()
+            Menu(frm, "MenuArchivoNuevoExpediente")
+            Check.AreEqual(0, s_iMensajes, "no message")
+            Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single()
+            Check.AreEqual(-1, frmExpediente.IdExpediente, "a new case file")
+            frmExpediente.WinTextBoxTitulo.Text = "Vivienda en Lugo"
+            Campo(Of Control)(frmExpediente, "WinTextBoxCodigo").Text = "E2600001"
+            ' The client's kind and the typology, as picked in their trees: the first leaf of each.
+            For Each sArbol As String In New String() {"WinComboTreeTipoEncargante", "WinComboTreeTipologia"}
+                Dim oArbol As WinComboTree = Campo(Of WinComboTree)(frmExpediente, sArbol)
+                Dim oNodo As TreeNode = oArbol.m_tree.Nodes(0)
+                While oNodo.Nodes.Count > 0
+                    oNodo = oNodo.Nodes(0)
+                End While
+                oArbol.m_tree.SelectedNode = oNodo
+                oArbol.SelectedNode = oNodo
+            Next
+            ' Saved, the new case file asks for its addresses in a modal box: closed as the user's Cancelar.
+            Dim oDirecciones As New Timer With {.Interval = 200}
+            AddHandler oDirecciones.Tick, Sub()
+                                              For Each frmAbierto As Form In Application.OpenForms
+                                                  If frmAbierto.Modal AndAlso Not TypeOf frmAbierto Is WinMsgForm Then frmAbierto.DialogResult = DialogResult.Cancel : Exit For
+                                              Next
+                                          End Sub
+            oDirecciones.Start()
+            Campo(Of Button)(frmExpediente, "WinButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+            oDirecciones.Stop()
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT Titulo FROM Expedientes WHERE Id_Expediente = " & frmExpediente.IdExpediente)
+                Check.AreEqual("Vivienda en Lugo", CStr(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the case file stored")
+            End Using
+        End Using
+    End Sub
+
 End Class
