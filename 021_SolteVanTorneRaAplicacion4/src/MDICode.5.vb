@@ -273,7 +273,7 @@ Partial Public Class MDICode
                 Dim woBoton As WinToolbarButton
 
                 woBoton = New WinToolbarButton
-                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.PushButton
+                woBoton.ButtonStyle = WinToolbarButton.WinToolBarButtonStyle.ToggleButton
                 woBoton.ResourceKeyForImage = "imgSincro"
                 woBoton.ResourceKeyForImageOver = "imgSincroOver"
                 ' The pressed image is the same as the normal image, so this button shows no
