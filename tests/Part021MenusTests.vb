@@ -460,4 +460,25 @@ Public Class Part021MenusTests
         frm.Close()
     End Sub
 
+    ''' <summary>Ayuda > Acerca de: the about screen shows the shipped version's name.</summary>
+    <Test>
+    Public Sub AcercaDeMuestraLaVersion()
+        Dim sActual As String = Directory.GetCurrentDirectory()
+        Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory)
+        Try
+            EnElPrograma(AddressOf AcercaDeEn)
+        Finally
+            Directory.SetCurrentDirectory(sActual)
+        End Try
+    End Sub
+
+    Public Shared Sub AcercaDeEn()
+        Dim frm As MDI = Ventana()
+        Elemento(frm, "MenuAyudaAcercaDe").PerformClick()
+        Dim frmAcerca As Generic.UtilityForms.FormSplash = Application.OpenForms.OfType(Of Generic.UtilityForms.FormSplash)().Single()
+        Check.IsTrue(frmAcerca.StatusText.Contains("TorneRa 4.20"), "version shown: " & frmAcerca.StatusText)
+        frmAcerca.Close()
+        frm.Close()
+    End Sub
+
 End Class
