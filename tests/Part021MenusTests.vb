@@ -334,6 +334,8 @@ Public Class Part021MenusTests
             oDoc.Add(New iTextSharp.text.Paragraph("Plano"))
             oDoc.Close()
         End Using
+        ' Mono's file dialog opens on the desktop folder and stops on a box where the machine has none.
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop, Environment.SpecialFolderOption.DoNotVerify))
         Dim iPaso As Integer
         Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasRotarPdfs",
             Sub(f)
