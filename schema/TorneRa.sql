@@ -299,14 +299,16 @@ CREATE TABLE TIPOS_TP_RAMAS_IDIOMAS (
     Id_Idioma INTEGER NOT NULL,
     Nombre VARCHAR(100)
 );
+-- One row a case file and a document: a synchronisation's insert of one that is there fails as a broken unique key, which 037 lets pass.
 CREATE TABLE Actualizaciones_Expedientes (
-    Id_Expediente INTEGER NOT NULL,
+    Id_Expediente INTEGER NOT NULL PRIMARY KEY,
     Fecha_Ultima_Actualizacion DATETIME
 );
 CREATE TABLE Actualizaciones_Documentos (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
-    Fecha_Ultima_Actualizacion DATETIME
+    Fecha_Ultima_Actualizacion DATETIME,
+    PRIMARY KEY (Id_Expediente, Id_Documento)
 );
 CREATE TABLE Usuarios (
     Id_Nombre_Usuario VARCHAR(50) NOT NULL PRIMARY KEY,

@@ -41,6 +41,38 @@ Public Class Part021EnviarRecibirTests
     End Sub
 
     <Test>
+    Public Sub EnviarRecibir_SubeElExpedienteConSuDocumentoYSuArchivo()
+        Using oEntorno As New Entorno()
+            oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Id_Objeto_Unico_Avisable, Ultima_Modificacion_Fecha) VALUES (-1, '-1', 'EST-2', -5, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, EnvioCompleto, Id_Objeto_Unico_Avisable, Id_Objeto_Unico_WorkFlow, Ultima_Modificacion_Fecha) VALUES (-1, 1, 'Proyecto básico', 1, -6, -7, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (-1, 1, 1234);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Expedientes (Id_Expediente, Esperando_Importacion) VALUES (-1, 0);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Documentos (Id_Expediente, Id_Documento, Esperando_Importacion) VALUES (-1, 1, 0);" & vbLf & _
+                           "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, titulo, Ultima_Modificacion_Fecha) VALUES (-1, 1, -10, 'Memoria', '2030-01-01');" & vbLf & _
+                           "INSERT INTO Archivos (Id_Archivo, Ruta, Ultima_Modificacion_Fecha) VALUES (-20, '-1\1\Documentacion\-10\Memoria.pdf', '2030-01-01');" & vbLf & _
+                           "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Ultima_Modificacion_Fecha) VALUES (-10, -20, '2030-01-01');" & vbLf)
+            oEntorno.ArchivoLocal("-1\1\Documentacion\-10\Memoria.pdf", "%PDF-1.4 memoria")
+
+            Dim sResultado As String = oEntorno.EnviarRecibir()
+
+            Check.IsTrue(sResultado.StartsWith("True"), "EnviarRecibir: " & sResultado)
+            Dim dSetServidor As DataSet = oEntorno.ConsultaServidor("SELECT d.Id_Expediente, d.Titulo, a.Ruta FROM ((Documentos d INNER JOIN Expedientes e ON e.Id_Expediente = d.Id_Expediente) " & _
+                "INNER JOIN Estructura_Documental ed ON ed.Id_Expediente = d.Id_Expediente AND ed.Id_Documento = d.Id_Documento) INNER JOIN Estructura_Documental_Archivos ea ON ea.Id_Estructura = ed.Id_Estructura " & _
+                "INNER JOIN Archivos a ON a.Id_Archivo = ea.Id_Archivo WHERE e.Expediente_Codigo_Estudio = 'EST-2' AND a.Id_Archivo > 0")
+            Check.AreEqual(1, dSetServidor.Tables(0).Rows.Count, "the case file, its document and its file on the server")
+            Check.AreEqual("Proyecto básico", CStr(dSetServidor.Tables(0).Rows(0)("Titulo")), "the document's title")
+            Dim sRuta As String = CStr(dSetServidor.Tables(0).Rows(0)("Ruta"))
+            Check.AreEqual(CStr(dSetServidor.Tables(0).Rows(0)("Id_Expediente")) & "\1\Documentacion\-10\Memoria.pdf", sRuta, "the file's path under the case file's server code")
+            Check.AreEqual("%PDF-1.4 memoria", oEntorno.ArchivoServidor(sRuta), "the document's file on the server")
+
+            ' A second Enviar/Recibir has nothing new: it ends well and sends nothing again.
+            sResultado = oEntorno.EnviarRecibir()
+            Check.IsTrue(sResultado.StartsWith("True") AndAlso sResultado.Contains("Sincronización realizada correctamente"), "second EnviarRecibir: " & sResultado)
+            Check.AreEqual(1, oEntorno.ConsultaServidor("SELECT Id_Archivo FROM Archivos").Tables(0).Rows.Count, "no file sent twice")
+        End Using
+    End Sub
+
+    <Test>
     Public Sub CompruebaEsColegiado_NumeroDesconocidoNoDaNif()
         Using oEntorno As New Entorno()
             Check.AreEqual("", oEntorno.NifDeColegiado(9999), "unknown member")
@@ -115,6 +147,19 @@ Public Class Part021EnviarRecibirTests
         Public Sub CarpetaLocal(ByVal sCodigo As String)
             Directory.CreateDirectory(Path.Combine(m_sCarpeta, "Datos", "Documentos", sCodigo))
         End Sub
+
+        ''' <summary>A document's file in TorneRa's documents' folder (its path relative to it, as Archivos.Ruta holds it).</summary>
+        Public Sub ArchivoLocal(ByVal sRuta As String, ByVal sContenido As String)
+            Dim sFichero As String = Path.Combine(m_sCarpeta, "Datos", "Documentos", sRuta.Replace("\"c, Path.DirectorySeparatorChar))
+            Directory.CreateDirectory(Path.GetDirectoryName(sFichero))
+            File.WriteAllText(sFichero, sContenido)
+        End Sub
+
+        ''' <summary>The content of a file in the server's documents' folder, or "" when there is none.</summary>
+        Public Function ArchivoServidor(ByVal sRuta As String) As String
+            Dim sFichero As String = Path.Combine(m_sCarpeta, "Servidor", "Documentos", sRuta.Replace("\"c, Path.DirectorySeparatorChar))
+            Return If(File.Exists(sFichero), File.ReadAllText(sFichero), "")
+        End Function
 
         Public Sub Servidor(ByVal sSql As String)
             Dim sScript As String = Path.Combine(m_sCarpeta, "script.sql")

@@ -42,7 +42,8 @@ Public Class EnviarRecibirServidor
         {"Nuevos_IdsTpAccionesEstructuraDocumental", "Id_Accion", "Tp_Acciones_Estructura_Documental", "IdsTpAccionesEstructuraDocumental", "Id_Accion"}, _
         {"Nuevos_IdsTpFases", "Id_Fase", "Tp_Fases", "IdsTpFases", "Id_Fase"}, _
         {"Nuevos_IdsAvisos", "Id_Objeto_Unico_Avisable", "", "IdsAvisos", "Id_Objeto_Unico_Avisable"}, _
-        {"Nuevos_IdsWorkflow", "Id_Objeto_Unico_Workflow", "", "IdsWorkflow", "Id_Objeto_Unico_Workflow"}}
+        {"Nuevos_IdsWorkflow", "Id_Objeto_Unico_Workflow", "", "IdsWorkflow", "Id_Objeto_Unico_Workflow"}, _
+        {"FicherosEnviar", "Id_Archivo", "Archivos", "IdsArchivos", "Id_Archivo"}}
     ''' <summary>The ids that no table holds (objects of notices and of workflow) come from the server's sequences.</summary>
     Private Shared ReadOnly m_oSecuencias As New Dictionary(Of String, Integer) From { _
         {"IdsAvisos", SolteVan.ComponentesDeServidor.Constantes.Secuencias.ObjetoAvisable}, _
@@ -265,6 +266,8 @@ Public Class EnviarRecibirServidor
             Next
             dTable.PrimaryKey = aoClave
         Next
+        CodigosExpedientesNuevos(dSetDatos, oIds)
+        AnadirArchivos(dSetCliente, dSetDatos, oIds)
         Dim sColegiados As String = ColegiadosAutorizados(dSetCliente)
         Dim oMejora As New MejoraEnviarRecibirServidor
         oMejora.SincronizaInformacionEnServidor(dSetDatos, Nothing, 0, 0, dtAhora, iIdEntidad, sUsuario, 0, GetType(EnviarRecibirServidor).Name, "SincronizaInformacionEnServidor")
@@ -361,6 +364,57 @@ Public Class EnviarRecibirServidor
         Next
         Return dTableIds
     End Function
+
+    ''' <summary>A new case file's code is its server id, as the client gives its own (CodsExpedientes).</summary>
+    Private Shared Sub CodigosExpedientesNuevos(ByVal dSetDatos As DataSet, ByVal oIds As Dictionary(Of String, Dictionary(Of Long, Long)))
+        Dim dTable As DataTable = dSetDatos.Tables("Expedientes")
+        If dTable Is Nothing OrElse Not dTable.Columns.Contains("Expediente_Codigo") OrElse Not oIds.ContainsKey("Id_Expediente") Then Return
+        For Each dRow As DataRow In dTable.Rows
+            If oIds("Id_Expediente").ContainsValue(CLng(dRow("Id_Expediente"))) Then dRow("Expediente_Codigo") = CStr(dRow("Id_Expediente"))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The files of the documents sent (FicherosEnviar) with their server ids, at their path under the case file's server
+    ''' code (as the client renames them), and their links to the structure. The file that the file service took at the
+    ''' client's path moves there, in the documents' folder where RemoteFileServer reads it.
+    ''' </summary>
+    Private Sub AnadirArchivos(ByVal dSetCliente As DataSet, ByVal dSetDatos As DataSet, ByVal oIds As Dictionary(Of String, Dictionary(Of Long, Long)))
+        Dim dTableFicheros As DataTable = dSetCliente.Tables("FicherosEnviar")
+        If dTableFicheros Is Nothing OrElse TablaServidor("Archivos") Is Nothing OrElse TablaServidor("Estructura_Documental_Archivos") Is Nothing Then Return
+        Dim dTableArchivos As DataTable = If(dSetDatos.Tables("Archivos"), dSetDatos.Tables.Add("Archivos"))
+        For Each dCol As DataColumn In TablaServidor("Archivos").Columns
+            If dTableFicheros.Columns.Contains(dCol.ColumnName) AndAlso Not dTableArchivos.Columns.Contains(dCol.ColumnName) Then dTableArchivos.Columns.Add(dCol.ColumnName, dCol.DataType)
+        Next
+        dTableArchivos.PrimaryKey = {dTableArchivos.Columns("Id_Archivo")}
+        Dim dTableEnlaces As DataTable = If(dSetDatos.Tables("Estructura_Documental_Archivos"), dSetDatos.Tables.Add("Estructura_Documental_Archivos"))
+        For Each sColumna As String In New String() {"Id_Estructura", "Id_Archivo"}
+            If Not dTableEnlaces.Columns.Contains(sColumna) Then dTableEnlaces.Columns.Add(sColumna, GetType(Integer))
+        Next
+        dTableEnlaces.PrimaryKey = {dTableEnlaces.Columns("Id_Estructura"), dTableEnlaces.Columns("Id_Archivo")}
+        Dim sBase As String = IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("RemoteDocStructPathServer")
+        For Each dRowCliente As DataRow In dTableFicheros.Rows
+            If IsDBNull(dRowCliente("ruta")) Then Continue For
+            Dim sRuta As String = CStr(dRowCliente("ruta"))
+            Dim oIdExpediente As Object = IdServidor(oIds, "Expedientes", "Id_Expediente", dRowCliente("id_expediente"))
+            If Not oIdExpediente.Equals(dRowCliente("id_expediente")) AndAlso sRuta.Contains("\") Then sRuta = CStr(oIdExpediente) & sRuta.Substring(sRuta.IndexOf("\"c))
+            Dim dRow As DataRow = dTableArchivos.NewRow()
+            For Each dCol As DataColumn In dTableArchivos.Columns
+                dRow(dCol) = IdServidor(oIds, "Archivos", dCol.ColumnName, dRowCliente(dCol.ColumnName))
+            Next
+            dRow("Ruta") = sRuta
+            If dTableArchivos.Rows.Find(dRow("Id_Archivo")) Is Nothing Then dTableArchivos.Rows.Add(dRow)
+            Dim aoEnlace() As Object = {IdServidor(oIds, "Estructura_Documental", "Id_Estructura", dRowCliente("id_estructura")), dRow("Id_Archivo")}
+            If dTableEnlaces.Rows.Find(aoEnlace) Is Nothing Then dTableEnlaces.Rows.Add(aoEnlace)
+            Dim sOrigen As String = Path.Combine(sBase, CStr(dRowCliente("ruta")).Replace("\"c, Path.DirectorySeparatorChar))
+            Dim sDestino As String = Path.Combine(sBase, sRuta.Replace("\"c, Path.DirectorySeparatorChar))
+            If sOrigen <> sDestino AndAlso File.Exists(sOrigen) Then
+                Directory.CreateDirectory(Path.GetDirectoryName(sDestino))
+                If File.Exists(sDestino) Then File.Delete(sDestino)
+                File.Move(sOrigen, sDestino)
+            End If
+        Next
+    End Sub
 
     ''' <summary>The server's id for a client's value of that column (its own when it is not a new one).</summary>
     Private Shared Function IdServidor(ByVal oIds As Dictionary(Of String, Dictionary(Of Long, Long)), ByVal sTabla As String, ByVal sColumna As String, ByVal oValor As Object) As Object

@@ -9,10 +9,10 @@ Namespace Generic.Databases
     ''' </summary>
     Public Class DBProvider
 
-        ''' <summary>The database errors callers tell apart.</summary>
+        ''' <summary>The database errors callers tell apart (037's Documento names a broken unique key by its value, 0).</summary>
         Public Enum ErrorTypes
-            ForeignKeyViolation
             UniqueKeyViolated
+            ForeignKeyViolation
         End Enum
 
         Private ReadOnly m_sName As String

@@ -6,6 +6,7 @@
 ' of the server database given) and runs the named method with the parameters; the result (compressed for the
 ' authenticated calls) or the fault goes back. The files of WSE's calls travel as the WSE2 stand-in carries them
 ' (Microsoft.Web.Services2.RequestSoapContext / ResponseSoapContext). SincroFechaHora answers the server's time.
+' The college's WCF file service (SOAPAction http://tempuri.org/IService/...) is ServicioFicheros.
 ' Any other GET is a file of the web folder (Default.xml for a folder). The server components' folders (its App.config) are
 ' beside the server database. Usage:
 '   TorneRaWebStandIn.exe servir <prefijo http> <carpeta web> <carpeta>/Servidor.mdf <schema/Servidor.sql>
@@ -109,6 +110,10 @@ Public Module Servidor
         Using oLector As New StreamReader(oPeticion.InputStream, Encoding.UTF8)
             oSobre.LoadXml(oLector.ReadToEnd())
         End Using
+        If ServicioFicheros.EsOperacion(oPeticion.Headers("SOAPAction")) Then
+            Responder(oContexto, 200, "text/xml; charset=utf-8", ServicioFicheros.Operar(oPeticion.Headers("SOAPAction"), oSobre))
+            Return
+        End If
         Dim oNs As New XmlNamespaceManager(oSobre.NameTable)
         oNs.AddNamespace("soap", SOAP_ENV)
         RequestSoapContext.Current.Attachments.Clear()
