@@ -932,6 +932,23 @@ CREATE TABLE Expedientes (
     Titulo nvarchar(255) NULL,
     Fecha_Entrada datetime NULL
 );
+-- Enviar/Recibir's presynchronisation (004 DameDatosPreSincro): the documents the college marks for its clients to take again
+-- (037 Documento, Id_Estado_Resincronizacion 0 pending until a client confirms) and the entities merged (013 Encargante).
+CREATE TABLE Documentos_Resincronizar (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Estado_Resincronizacion int NULL,
+    Fecha_Marcado datetime NULL,
+    Id_Colegiado int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE Entidades_Fusionadas (
+    Id_Entidad_Origen int NOT NULL,
+    Id_Entidad_Destino int NOT NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
 CREATE TABLE Documentos (
     Id_Expediente int NOT NULL,
     Id_Documento int NOT NULL,

@@ -152,19 +152,21 @@ Public Class EnviarRecibirServidor
 #Region " Sincronización "
 
     ''' <summary>
-    ''' What the client applies before it prepares its changes: the documents the college asks it to take again
-    ''' (DocumentosResincronizar) and the entities merged into others (EntidadesFusionadas), for its members.
+    ''' What the client applies before it prepares its changes: the documents of its members' case files that the college
+    ''' marked for it to take again (DocumentosResincronizar, pending ones: the client drops its copy and the sync brings the
+    ''' college's) and the entities merged into others since its last synchronisation (EntidadesFusionadas, oldest first; a
+    ''' first synchronisation holds no entity to merge).
     ''' </summary>
     Public Function DameDatosPreSincro(ByVal sXmlCliente As String) As String
+        Dim dSetCliente As DataSet = XmlUtils.GetDataSetFromXmlString(sXmlCliente)
+        Dim sColegiados As String = ColegiadosAutorizados(dSetCliente)
+        Dim dtDesde As Date = UltimaSincronizacion(dSetCliente)
         Dim dSet As New DataSet("DatosPreSincro")
-        Dim dTable As DataTable = dSet.Tables.Add(MejoraEnviarRecibirServidor.DOCUMENTOS_RESINCRONIZAR)
-        dTable.Columns.Add("Id_Expediente", GetType(Integer))
-        dTable.Columns.Add("Id_Documento", GetType(Integer))
-        dTable.Columns.Add("Id_Estado_Resincronizacion", GetType(Integer))
-        dTable = dSet.Tables.Add(MejoraEnviarRecibirServidor.ENTIDADES_FUSIONADAS)
-        dTable.Columns.Add("Id_Entidad_Origen", GetType(Integer))
-        dTable.Columns.Add("Id_Entidad_Destino", GetType(Integer))
-        dTable.Columns.Add("Ultima_Modificacion_Fecha", GetType(Date))
+        Consultar(dSet, MejoraEnviarRecibirServidor.DOCUMENTOS_RESINCRONIZAR, "SELECT r.Id_Expediente, r.Id_Documento, r.Id_Estado_Resincronizacion FROM Documentos_Resincronizar r " & _
+                  "WHERE r.Id_Estado_Resincronizacion = {0} AND r.Id_Expediente IN (SELECT dc.Id_Expediente FROM Documentos_Colegiados dc WHERE dc.Id_Colegiado IN (" & ListaIds(sColegiados) & "))", _
+                  CInt(SolteVan.ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.Pendiente))
+        Consultar(dSet, MejoraEnviarRecibirServidor.ENTIDADES_FUSIONADAS, "SELECT Id_Entidad_Origen, Id_Entidad_Destino, Ultima_Modificacion_Fecha FROM Entidades_Fusionadas " & _
+                  "WHERE Ultima_Modificacion_Fecha > {0} ORDER BY Ultima_Modificacion_Fecha", If(dtDesde = Date.MinValue, Now, dtDesde))
         Return XmlUtils.GetXmlDataAndSchemaFromDataset(dSet)
     End Function
 
@@ -273,16 +275,13 @@ Public Class EnviarRecibirServidor
         oMejora.SincronizaInformacionEnServidor(dSetDatos, Nothing, 0, 0, dtAhora, iIdEntidad, sUsuario, 0, GetType(EnviarRecibirServidor).Name, "SincronizaInformacionEnServidor")
 
         ' What goes back.
-        Dim dtDesde As Date = Date.MinValue
+        Dim dtDesde As Date = UltimaSincronizacion(dSetCliente)
         Dim dTableAutorizados As DataTable = dSetRespuesta.Tables.Add("Autorizados")
         dTableAutorizados.Columns.Add("Id_Colegiado", GetType(Integer))
         dTableAutorizados.Columns.Add("Fecha_Ultima_Sincronizacion_Servidor", GetType(Date))
         If dSetCliente.Tables("Autorizados") IsNot Nothing Then
             For Each dRow As DataRow In dSetCliente.Tables("Autorizados").Rows
                 dTableAutorizados.Rows.Add(dRow("Id_Colegiado"), dtAhora)
-                If Not IsDBNull(dRow("Fecha_Ultima_Sincronizacion_Servidor")) AndAlso (dtDesde = Date.MinValue OrElse CDate(dRow("Fecha_Ultima_Sincronizacion_Servidor")) < dtDesde) Then
-                    dtDesde = CDate(dRow("Fecha_Ultima_Sincronizacion_Servidor"))
-                End If
             Next
         End If
         For Each dTableCliente As DataTable In dSetCliente.Tables
@@ -321,6 +320,16 @@ Public Class EnviarRecibirServidor
         For Each sNombre As String In New String() {PAQUETE_CLIENTE, If(sFichero, FicheroRespuesta())}
             If File.Exists(Path.Combine(sCarpeta, sNombre)) Then File.Delete(Path.Combine(sCarpeta, sNombre))
         Next
+        ' The client's states of the documents it was to take again (CompruebaEstadosDocumentosTrasSincronizacion).
+        Dim dSetDocumentos As DataSet = If(String.IsNullOrEmpty(sXmlDocumentos), Nothing, XmlUtils.GetDataSetFromXmlString(sXmlDocumentos))
+        If dSetDocumentos IsNot Nothing AndAlso dSetDocumentos.Tables(MejoraEnviarRecibirServidor.DOCUMENTOS_RESINCRONIZAR) IsNot Nothing Then
+            For Each dRow As DataRow In dSetDocumentos.Tables(MejoraEnviarRecibirServidor.DOCUMENTOS_RESINCRONIZAR).Rows
+                Using dbCmd As IDbCommand = Comando("UPDATE Documentos_Resincronizar SET Id_Estado_Resincronizacion = {0}, Ultima_Modificacion_Fecha = {1} WHERE Id_Expediente = {2} AND Id_Documento = {3} AND Id_Estado_Resincronizacion = {4}", _
+                                                    CInt(dRow("Id_Estado_Resincronizacion")), Now, CInt(dRow("Id_Expediente")), CInt(dRow("Id_Documento")), CInt(SolteVan.ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.Pendiente))
+                    Database.Item("DBCentral").ExecuteQuery(dbCmd)
+                End Using
+            Next
+        End If
         LogSincronizacion.InsertarLog(iIdEntidad, "Entidad " & iIdEntidad, GetType(EnviarRecibirServidor).Name, "ConfirmarSincronizacion", If(sFichero, ""))
         Return MejoraEnviarRecibirServidor.XML_OK
     End Function
@@ -338,6 +347,24 @@ Public Class EnviarRecibirServidor
     Private Shared Function ColegiadosAutorizados(ByVal dSetCliente As DataSet) As String
         If dSetCliente.Tables("Autorizados") Is Nothing Then Return ""
         Return String.Join(",", dSetCliente.Tables("Autorizados").Rows.Cast(Of DataRow)().Where(Function(r) Not IsDBNull(r("Id_Colegiado"))).Select(Function(r) CStr(r("Id_Colegiado"))))
+    End Function
+
+    ''' <summary>The oldest of the members' last synchronisations (their Autorizados); Date.MinValue on a first one.</summary>
+    Private Shared Function UltimaSincronizacion(ByVal dSetCliente As DataSet) As Date
+        Dim dtDesde As Date = Date.MinValue
+        If dSetCliente.Tables("Autorizados") Is Nothing OrElse Not dSetCliente.Tables("Autorizados").Columns.Contains("Fecha_Ultima_Sincronizacion_Servidor") Then Return dtDesde
+        For Each dRow As DataRow In dSetCliente.Tables("Autorizados").Rows
+            If Not IsDBNull(dRow("Fecha_Ultima_Sincronizacion_Servidor")) AndAlso (dtDesde = Date.MinValue OrElse CDate(dRow("Fecha_Ultima_Sincronizacion_Servidor")) < dtDesde) Then
+                dtDesde = CDate(dRow("Fecha_Ultima_Sincronizacion_Servidor"))
+            End If
+        Next
+        Return dtDesde
+    End Function
+
+    ''' <summary>The ids of a comma-separated list, checked as numbers, for an IN (...) ("NULL" when there is none).</summary>
+    Private Shared Function ListaIds(ByVal sIds As String) As String
+        If sIds = "" Then Return "NULL"
+        Return String.Join(", ", sIds.Split(","c).Select(Function(s) CInt(s).ToString()))
     End Function
 
     ''' <summary>
@@ -454,10 +481,13 @@ Public Class EnviarRecibirServidor
         If Not dTableServidor.Columns.Contains("Id_Expediente") OrElse sColegiados = "" OrElse TablaServidor("Documentos_Colegiados") Is Nothing Then Return Nothing
         Dim asColumnas As List(Of String) = dTableServidor.Columns.Cast(Of DataColumn)().Where(Function(c) dTableCliente.Columns.Contains(c.ColumnName)).Select(Function(c) c.ColumnName).ToList()
         Dim sSql As String = "SELECT " & String.Join(", ", asColumnas.Select(Function(c) "t." & c)) & " FROM " & dTableServidor.TableName & " t WHERE t.Id_Expediente IN " & _
-            "(SELECT dc.Id_Expediente FROM Documentos_Colegiados dc WHERE dc.Id_Colegiado IN (" & String.Join(", ", sColegiados.Split(","c).Select(Function(s) CInt(s).ToString())) & "))"
-        If dtDesde <> Date.MinValue AndAlso dTableServidor.Columns.Contains("Ultima_Modificacion_Fecha") Then sSql &= " AND t.Ultima_Modificacion_Fecha > {0}"
+            "(SELECT dc.Id_Expediente FROM Documentos_Colegiados dc WHERE dc.Id_Colegiado IN (" & ListaIds(sColegiados) & "))"
+        ' The case files of documents pending a resynchronisation go whole (the client dropped its copy, DameDatosPreSincro).
+        If dtDesde <> Date.MinValue AndAlso dTableServidor.Columns.Contains("Ultima_Modificacion_Fecha") Then
+            sSql &= " AND (t.Ultima_Modificacion_Fecha > {0} OR t.Id_Expediente IN (SELECT r.Id_Expediente FROM Documentos_Resincronizar r WHERE r.Id_Estado_Resincronizacion = {1}))"
+        End If
         Dim dSet As New DataSet
-        Consultar(dSet, PREFIJO_SERVIDOR & dTableServidor.TableName, sSql, dtDesde)
+        Consultar(dSet, PREFIJO_SERVIDOR & dTableServidor.TableName, sSql, dtDesde, CInt(SolteVan.ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.Pendiente))
         Dim dTable As DataTable = dSet.Tables(0)
         dTable.TableName = PREFIJO_SERVIDOR & dTableCliente.TableName.Substring("Modif_".Length)
         dTable.PrimaryKey = dTableServidor.PrimaryKey.Where(Function(c) dTable.Columns.Contains(c.ColumnName)).Select(Function(c) dTable.Columns(c.ColumnName)).ToArray()

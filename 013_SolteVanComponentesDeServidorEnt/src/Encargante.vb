@@ -172,9 +172,14 @@ Public Class Encargante : Inherits MarshalByRefObject
 
     ''' <summary>
     ''' Merges the entities of dTable (column Id_Entidad) into iIdEntidad: their documents and encargante
-    ''' rows pass to it and they are deleted. Returns "0" once done.
+    ''' rows pass to it and they are deleted; the college keeps each merge for its clients (Entidades_Fusionadas,
+    ''' which Enviar/Recibir's DameDatosPreSincro hands out). Returns "0" once done.
     ''' </summary>
     Public Function FusionarEntidades(ByVal iIdEntidad As Integer, ByVal dTable As DataTable, ByVal sUsuario As String) As String
+        Return FusionarEntidades(iIdEntidad, dTable, sUsuario, True)
+    End Function
+
+    Private Function FusionarEntidades(ByVal iIdEntidad As Integer, ByVal dTable As DataTable, ByVal sUsuario As String, ByVal bAnotarFusion As Boolean) As String
         Dim oEntidad As New SolteVan.ComponentesDeServidor.Entidad
         Try
             For Each dRow As DataRow In dTable.Rows
@@ -182,6 +187,9 @@ Public Class Encargante : Inherits MarshalByRefObject
                 If iIdOtra = iIdEntidad Then Continue For
                 Ejecutar(Comando("UPDATE Documentos_Encargantes SET Id_Encargante = {0} WHERE Id_Encargante = {1}", iIdEntidad, iIdOtra), _
                          Comando("DELETE FROM Encargantes WHERE id_encargante = {0}", iIdOtra))
+                If bAnotarFusion Then
+                    Ejecutar(Comando("INSERT INTO Entidades_Fusionadas (Id_Entidad_Origen, Id_Entidad_Destino, Ultima_Modificacion_Usuario, Ultima_Modificacion_Fecha) VALUES ({0}, {1}, {2}, {3})", iIdOtra, iIdEntidad, Left(sUsuario, 50), Now))
+                End If
                 oEntidad.BorrarEntidad(iIdOtra, Nothing)
             Next
             oEntidad.ActualizaAuditoriaEntidad(iIdEntidad, sUsuario)
@@ -204,7 +212,7 @@ Public Class Encargante : Inherits MarshalByRefObject
         For Each dRow As DataRow In dTable.Rows
             dtOrigen.Rows.Clear()
             dtOrigen.Rows.Add(CInt(dRow("id_entidad_origen")))
-            FusionarEntidades(CInt(dRow("id_entidad_destino")), dtOrigen, sUsuario)
+            FusionarEntidades(CInt(dRow("id_entidad_destino")), dtOrigen, sUsuario, False)
         Next
     End Sub
 
