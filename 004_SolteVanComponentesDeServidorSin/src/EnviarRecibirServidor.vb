@@ -205,74 +205,10 @@ Public Class EnviarRecibirServidor
         Dim dSetCliente As DataSet = RemoteFileServer.LeerPaquete(Path.Combine(sCarpeta, PAQUETE_CLIENTE))
         Dim dtAhora As Date = Now
         Dim dSetRespuesta As New DataSet(Path.GetFileNameWithoutExtension(FicheroRespuesta()))
-        Dim oIds As New Dictionary(Of String, Dictionary(Of Long, Long))(StringComparer.OrdinalIgnoreCase)
-
-        For i As Integer = 0 To m_aoIdsNuevos.GetLength(0) - 1
-            Dim dTableNuevos As DataTable = dSetCliente.Tables(m_aoIdsNuevos(i, 0))
-            If dTableNuevos Is Nothing OrElse dTableNuevos.Rows.Count = 0 OrElse (m_aoIdsNuevos(i, 2) <> "" AndAlso TablaServidor(m_aoIdsNuevos(i, 2)) Is Nothing) Then Continue For
-            Dim dTableIds As DataTable = AsignarIds(dTableNuevos, m_aoIdsNuevos(i, 1), m_aoIdsNuevos(i, 2), m_aoIdsNuevos(i, 3))
-            If dTableIds.Rows.Count = 0 Then Continue For
-            dSetRespuesta.Tables.Add(dTableIds)
-            If dTableIds.TableName = "Expedientes" Then
-                Dim dTableCodigos As DataTable = dTableIds.Copy()
-                dTableCodigos.TableName = "CodsExpedientes"
-                dSetRespuesta.Tables.Add(dTableCodigos)
-            End If
-            Dim oPares As New Dictionary(Of Long, Long)
-            For Each dRow As DataRow In dTableIds.Rows
-                oPares(CLng(dRow("Id_Antiguo"))) = CLng(dRow("Id_Nuevo"))
-            Next
-            For Each sColumna As String In m_aoIdsNuevos(i, 4).Split(","c)
-                If sColumna <> "" Then oIds(sColumna) = oPares
-            Next
-            ' The keys of a table whose ids no other table holds are replaced in that table only.
-            If m_aoIdsNuevos(i, 4) = "" Then oIds(m_aoIdsNuevos(i, 2) & "." & m_aoIdsNuevos(i, 1)) = oPares
-        Next
-
-        For Each sTabla As String In m_asTablasIds.Concat(Enumerable.Range(0, m_aoIdsNuevos.GetLength(0)).Select(Function(i) m_aoIdsNuevos(i, 3)))
-            If dSetRespuesta.Tables.Contains(sTabla) Then Continue For
-            Dim dTableIds As DataTable = dSetRespuesta.Tables.Add(sTabla)
-            dTableIds.Columns.Add("Id_Antiguo", GetType(Integer))
-            dTableIds.Columns.Add("Id_Nuevo", GetType(Integer))
-        Next
-
-        ' The new rows go first and the changed ones after them, so that a row sent both ways is stored as changed.
-        Dim dSetDatos As New DataSet
-        For Each sPrefijo As String In New String() {"Nuevos_", "Nuevas_", "Modif_"}
-            For Each dTableCliente As DataTable In dSetCliente.Tables
-                If Not dTableCliente.TableName.StartsWith(sPrefijo, StringComparison.OrdinalIgnoreCase) Then Continue For
-                Dim sTabla As String = dTableCliente.TableName.Substring(sPrefijo.Length)
-                Dim dTableServidor As DataTable = TablaServidor(sTabla)
-                If dTableServidor Is Nothing Then Continue For
-                Dim dTable As DataTable = dSetDatos.Tables(dTableServidor.TableName)
-                If dTable Is Nothing Then dTable = dSetDatos.Tables.Add(dTableServidor.TableName)
-                For Each dCol As DataColumn In dTableCliente.Columns
-                    If dTableServidor.Columns.Contains(dCol.ColumnName) AndAlso Not dTable.Columns.Contains(dCol.ColumnName) Then
-                        dTable.Columns.Add(dTableServidor.Columns(dCol.ColumnName).ColumnName, dTableServidor.Columns(dCol.ColumnName).DataType)
-                    End If
-                Next
-                For Each dRowCliente As DataRow In dTableCliente.Rows
-                    Dim dRow As DataRow = dTable.NewRow()
-                    For Each dCol As DataColumn In dTable.Columns
-                        If dTableCliente.Columns.Contains(dCol.ColumnName) Then dRow(dCol) = IdServidor(oIds, dTable.TableName, dCol.ColumnName, dRowCliente(dCol.ColumnName))
-                    Next
-                    dTable.Rows.Add(dRow)
-                Next
-            Next
-        Next
-        For Each dTable As DataTable In dSetDatos.Tables
-            Dim aoClave() As DataColumn = TablaServidor(dTable.TableName).PrimaryKey.Where(Function(c) dTable.Columns.Contains(c.ColumnName)).Select(Function(c) dTable.Columns(c.ColumnName)).ToArray()
-            Dim oVistas As New HashSet(Of String)
-            For i As Integer = dTable.Rows.Count - 1 To 0 Step -1
-                If Not oVistas.Add(String.Join(ChrW(0), aoClave.Select(Function(c) dTable.Rows(i)(c).ToString()))) Then dTable.Rows.RemoveAt(i)
-            Next
-            dTable.PrimaryKey = aoClave
-        Next
-        CodigosExpedientesNuevos(dSetDatos, oIds)
-        AnadirArchivos(dSetCliente, dSetDatos, oIds)
+        Dim oIds As Dictionary(Of String, Dictionary(Of Long, Long)) = AsignarIdsNuevos(dSetCliente, dSetRespuesta)
+        GuardarDatos(dSetCliente, oIds, dtAhora, iIdEntidad, sUsuario, "SincronizaInformacionEnServidor")
         Dim sColegiados As String = ColegiadosAutorizados(dSetCliente)
         Dim oMejora As New MejoraEnviarRecibirServidor
-        oMejora.SincronizaInformacionEnServidor(dSetDatos, Nothing, 0, 0, dtAhora, iIdEntidad, sUsuario, 0, GetType(EnviarRecibirServidor).Name, "SincronizaInformacionEnServidor")
 
         ' What goes back.
         Dim dtDesde As Date = UltimaSincronizacion(dSetCliente)
@@ -321,16 +257,80 @@ Public Class EnviarRecibirServidor
             If File.Exists(Path.Combine(sCarpeta, sNombre)) Then File.Delete(Path.Combine(sCarpeta, sNombre))
         Next
         ' The client's states of the documents it was to take again (CompruebaEstadosDocumentosTrasSincronizacion).
-        Dim dSetDocumentos As DataSet = If(String.IsNullOrEmpty(sXmlDocumentos), Nothing, XmlUtils.GetDataSetFromXmlString(sXmlDocumentos))
-        If dSetDocumentos IsNot Nothing AndAlso dSetDocumentos.Tables(MejoraEnviarRecibirServidor.DOCUMENTOS_RESINCRONIZAR) IsNot Nothing Then
-            For Each dRow As DataRow In dSetDocumentos.Tables(MejoraEnviarRecibirServidor.DOCUMENTOS_RESINCRONIZAR).Rows
-                Using dbCmd As IDbCommand = Comando("UPDATE Documentos_Resincronizar SET Id_Estado_Resincronizacion = {0}, Ultima_Modificacion_Fecha = {1} WHERE Id_Expediente = {2} AND Id_Documento = {3} AND Id_Estado_Resincronizacion = {4}", _
-                                                    CInt(dRow("Id_Estado_Resincronizacion")), Now, CInt(dRow("Id_Expediente")), CInt(dRow("Id_Documento")), CInt(SolteVan.ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.Pendiente))
-                    Database.Item("DBCentral").ExecuteQuery(dbCmd)
-                End Using
-            Next
-        End If
+        ActualizarEstadosResincronizacion(sXmlDocumentos)
         LogSincronizacion.InsertarLog(iIdEntidad, "Entidad " & iIdEntidad, GetType(EnviarRecibirServidor).Name, "ConfirmarSincronizacion", If(sFichero, ""))
+        Return MejoraEnviarRecibirServidor.XML_OK
+    End Function
+
+#End Region
+
+#Region " Sincronización anterior "
+
+    ' The previous synchronisation (020's EnviarRecibir, which SincroVersion.xml selects for the entities it names): the
+    ' same work as the one above, asked step by step.
+
+    ''' <summary>The server's changes for the members the client names (Autorizados) since their last synchronisation, by table (Expedientes, Documentos...).</summary>
+    Public Function ComprobarSincronizacion(ByVal sXmlCliente As String) As String
+        Dim dSetCliente As DataSet = XmlUtils.GetDataSetFromXmlString(sXmlCliente)
+        Dim dSet As New DataSet("Sincronizacion")
+        For Each sTabla As String In New String() {"Expedientes", "Documentos", "Documentos_Colegiados", "Estructura_Documental"}
+            Dim dTableServidor As DataTable = TablaServidor(sTabla)
+            If dTableServidor Is Nothing Then Continue For
+            Dim dTableCliente As DataTable = dTableServidor.Clone()
+            dTableCliente.TableName = "Modif_" & sTabla
+            Dim dTable As DataTable = CambiosDelServidor(dTableServidor, dTableCliente, ColegiadosAutorizados(dSetCliente), UltimaSincronizacion(dSetCliente))
+            If dTable Is Nothing Then Continue For
+            dTable.TableName = sTabla
+            dSet.Tables.Add(dTable)
+        Next
+        Return XmlUtils.GetXmlDataAndSchemaFromDataset(dSet)
+    End Function
+
+    ''' <summary>The client's new case files and entities (its tables of new rows) stored with the server's ids; the pairs go back (CodsExpedientes, Expedientes...).</summary>
+    Public Function CrearExpedientesYEntidadesNuevosSincro(ByVal sXmlCliente As String, ByVal iIdEntidad As Integer) As String
+        Dim dSetCliente As DataSet = XmlUtils.GetDataSetFromXmlString(sXmlCliente)
+        Dim dSetRespuesta As New DataSet("Ids")
+        GuardarDatos(dSetCliente, AsignarIdsNuevos(dSetCliente, dSetRespuesta), Now, iIdEntidad, "Entidad " & iIdEntidad, "CrearExpedientesYEntidadesNuevosSincro")
+        Return XmlUtils.GetXmlDataAndSchemaFromDataset(dSetRespuesta)
+    End Function
+
+    ''' <summary>The client's rows (with the server's ids already) stored on the server.</summary>
+    Public Function ActualizarDatosGestion(ByVal sXmlCliente As String, ByVal iIdEntidad As Integer) As String
+        GuardarDatos(XmlUtils.GetDataSetFromXmlString(sXmlCliente), New Dictionary(Of String, Dictionary(Of Long, Long)), Now, iIdEntidad, "Entidad " & iIdEntidad, "ActualizarDatosGestion")
+        Return MejoraEnviarRecibirServidor.XML_OK
+    End Function
+
+    ''' <summary>The files the client lists (its first table) with SUBIR True for those the server does not hold yet.</summary>
+    Public Function DameRutasHashes(ByVal sXmlFicheros As String, ByVal iIdEntidad As Integer) As String
+        Dim dSet As DataSet = XmlUtils.GetDataSetFromXmlString(sXmlFicheros)
+        For Each dRow As DataRow In dSet.Tables(0).Rows
+            If Not IsDBNull(dRow("ruta_local")) Then dRow("SUBIR") = Not File.Exists(RutaDocumentos(CStr(dRow("ruta_local"))))
+        Next
+        Return XmlUtils.GetXmlDataAndSchemaFromDataset(dSet)
+    End Function
+
+    ''' <summary>The documents of the client's members pending a resynchronisation (DameDatosPreSincro's first table).</summary>
+    Public Function DameDocumentosResincronizar(ByVal sXmlCliente As String) As String
+        Return DameDatosPreSincro(sXmlCliente)
+    End Function
+
+    ''' <summary>The entities merged since the client's last synchronisation, alone in the answer.</summary>
+    Public Function DameEntidadesFusionar(ByVal sXmlCliente As String) As String
+        Dim dSet As DataSet = XmlUtils.GetDataSetFromXmlString(DameDatosPreSincro(sXmlCliente))
+        dSet.Tables.Remove(MejoraEnviarRecibirServidor.DOCUMENTOS_RESINCRONIZAR)
+        Return XmlUtils.GetXmlDataAndSchemaFromDataset(dSet)
+    End Function
+
+    ''' <summary>The client's states of the documents it was to take again.</summary>
+    Public Function ActualizaEstadosDocumentosResincronizados(ByVal sXmlResincronizados As String, ByVal sXmlDocumentos As String, ByVal iIdEntidad As Integer) As String
+        ActualizarEstadosResincronizacion(sXmlResincronizados)
+        Return MejoraEnviarRecibirServidor.XML_OK
+    End Function
+
+    ''' <summary>The client consolidated its synchronisation: the states of the documents it took again are stored.</summary>
+    Public Function ConsolidarDatos(ByVal iIdEntidad As Integer, ByVal sXmlResincronizacion As String) As String
+        ActualizarEstadosResincronizacion(sXmlResincronizacion)
+        LogSincronizacion.InsertarLog(iIdEntidad, "Entidad " & iIdEntidad, GetType(EnviarRecibirServidor).Name, "ConsolidarDatos", "")
         Return MejoraEnviarRecibirServidor.XML_OK
     End Function
 
@@ -347,6 +347,23 @@ Public Class EnviarRecibirServidor
     Private Shared Function ColegiadosAutorizados(ByVal dSetCliente As DataSet) As String
         If dSetCliente.Tables("Autorizados") Is Nothing Then Return ""
         Return String.Join(",", dSetCliente.Tables("Autorizados").Rows.Cast(Of DataRow)().Where(Function(r) Not IsDBNull(r("Id_Colegiado"))).Select(Function(r) CStr(r("Id_Colegiado"))))
+    End Function
+
+    ''' <summary>The states a client gives the documents it was to take again (its table DocumentosResincronizar), over the pending ones.</summary>
+    Private Shared Sub ActualizarEstadosResincronizacion(ByVal sXmlDocumentos As String)
+        Dim dSetDocumentos As DataSet = If(String.IsNullOrEmpty(sXmlDocumentos), Nothing, XmlUtils.GetDataSetFromXmlString(sXmlDocumentos))
+        If dSetDocumentos Is Nothing OrElse dSetDocumentos.Tables(MejoraEnviarRecibirServidor.DOCUMENTOS_RESINCRONIZAR) Is Nothing Then Return
+        For Each dRow As DataRow In dSetDocumentos.Tables(MejoraEnviarRecibirServidor.DOCUMENTOS_RESINCRONIZAR).Rows
+            Using dbCmd As IDbCommand = Comando("UPDATE Documentos_Resincronizar SET Id_Estado_Resincronizacion = {0}, Ultima_Modificacion_Fecha = {1} WHERE Id_Expediente = {2} AND Id_Documento = {3} AND Id_Estado_Resincronizacion = {4}", _
+                                                CInt(dRow("Id_Estado_Resincronizacion")), Now, CInt(dRow("Id_Expediente")), CInt(dRow("Id_Documento")), CInt(SolteVan.ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.Pendiente))
+                Database.Item("DBCentral").ExecuteQuery(dbCmd)
+            End Using
+        Next
+    End Sub
+
+    ''' <summary>A path relative to the documents' folder of the server (RemoteDocStructPathServer), where RemoteFileServer reads the files.</summary>
+    Private Shared Function RutaDocumentos(ByVal sRuta As String) As String
+        Return Path.Combine(IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("RemoteDocStructPathServer"), sRuta.Replace("\"c, Path.DirectorySeparatorChar))
     End Function
 
     ''' <summary>The oldest of the members' last synchronisations (their Autorizados); Date.MinValue on a first one.</summary>
@@ -392,6 +409,86 @@ Public Class EnviarRecibirServidor
         Return dTableIds
     End Function
 
+    ''' <summary>
+    ''' The server's ids for the client's new rows (negative ids) of its package: the tables of pairs go in the answer
+    ''' (those the client always reads, empty when there are none), and the pairs by the columns that hold each id.
+    ''' </summary>
+    Private Function AsignarIdsNuevos(ByVal dSetCliente As DataSet, ByVal dSetRespuesta As DataSet) As Dictionary(Of String, Dictionary(Of Long, Long))
+        Dim oIds As New Dictionary(Of String, Dictionary(Of Long, Long))(StringComparer.OrdinalIgnoreCase)
+
+        For i As Integer = 0 To m_aoIdsNuevos.GetLength(0) - 1
+            Dim dTableNuevos As DataTable = dSetCliente.Tables(m_aoIdsNuevos(i, 0))
+            If dTableNuevos Is Nothing OrElse dTableNuevos.Rows.Count = 0 OrElse (m_aoIdsNuevos(i, 2) <> "" AndAlso TablaServidor(m_aoIdsNuevos(i, 2)) Is Nothing) Then Continue For
+            Dim dTableIds As DataTable = AsignarIds(dTableNuevos, m_aoIdsNuevos(i, 1), m_aoIdsNuevos(i, 2), m_aoIdsNuevos(i, 3))
+            If dTableIds.Rows.Count = 0 Then Continue For
+            dSetRespuesta.Tables.Add(dTableIds)
+            If dTableIds.TableName = "Expedientes" Then
+                Dim dTableCodigos As DataTable = dTableIds.Copy()
+                dTableCodigos.TableName = "CodsExpedientes"
+                dSetRespuesta.Tables.Add(dTableCodigos)
+            End If
+            Dim oPares As New Dictionary(Of Long, Long)
+            For Each dRow As DataRow In dTableIds.Rows
+                oPares(CLng(dRow("Id_Antiguo"))) = CLng(dRow("Id_Nuevo"))
+            Next
+            For Each sColumna As String In m_aoIdsNuevos(i, 4).Split(","c)
+                If sColumna <> "" Then oIds(sColumna) = oPares
+            Next
+            ' The keys of a table whose ids no other table holds are replaced in that table only.
+            If m_aoIdsNuevos(i, 4) = "" Then oIds(m_aoIdsNuevos(i, 2) & "." & m_aoIdsNuevos(i, 1)) = oPares
+        Next
+
+        For Each sTabla As String In m_asTablasIds.Concat(Enumerable.Range(0, m_aoIdsNuevos.GetLength(0)).Select(Function(i) m_aoIdsNuevos(i, 3)))
+            If dSetRespuesta.Tables.Contains(sTabla) Then Continue For
+            Dim dTableIds As DataTable = dSetRespuesta.Tables.Add(sTabla)
+            dTableIds.Columns.Add("Id_Antiguo", GetType(Integer))
+            dTableIds.Columns.Add("Id_Nuevo", GetType(Integer))
+        Next
+        Return oIds
+    End Function
+
+    ''' <summary>
+    ''' Stores on the server the new and changed rows of every table of the client's package that the server holds
+    ''' (Nuevos_, Nuevas_, Modif_), with the server's ids, and the files of the documents sent.
+    ''' </summary>
+    Private Sub GuardarDatos(ByVal dSetCliente As DataSet, ByVal oIds As Dictionary(Of String, Dictionary(Of Long, Long)), ByVal dtAhora As Date, ByVal iIdEntidad As Integer, ByVal sUsuario As String, ByVal sMetodo As String)
+        ' The new rows go first and the changed ones after them, so that a row sent both ways is stored as changed.
+        Dim dSetDatos As New DataSet
+        For Each sPrefijo As String In New String() {"Nuevos_", "Nuevas_", "Modif_"}
+            For Each dTableCliente As DataTable In dSetCliente.Tables
+                If Not dTableCliente.TableName.StartsWith(sPrefijo, StringComparison.OrdinalIgnoreCase) Then Continue For
+                Dim sTabla As String = dTableCliente.TableName.Substring(sPrefijo.Length)
+                Dim dTableServidor As DataTable = TablaServidor(sTabla)
+                If dTableServidor Is Nothing Then Continue For
+                Dim dTable As DataTable = dSetDatos.Tables(dTableServidor.TableName)
+                If dTable Is Nothing Then dTable = dSetDatos.Tables.Add(dTableServidor.TableName)
+                For Each dCol As DataColumn In dTableCliente.Columns
+                    If dTableServidor.Columns.Contains(dCol.ColumnName) AndAlso Not dTable.Columns.Contains(dCol.ColumnName) Then
+                        dTable.Columns.Add(dTableServidor.Columns(dCol.ColumnName).ColumnName, dTableServidor.Columns(dCol.ColumnName).DataType)
+                    End If
+                Next
+                For Each dRowCliente As DataRow In dTableCliente.Rows
+                    Dim dRow As DataRow = dTable.NewRow()
+                    For Each dCol As DataColumn In dTable.Columns
+                        If dTableCliente.Columns.Contains(dCol.ColumnName) Then dRow(dCol) = IdServidor(oIds, dTable.TableName, dCol.ColumnName, dRowCliente(dCol.ColumnName))
+                    Next
+                    dTable.Rows.Add(dRow)
+                Next
+            Next
+        Next
+        For Each dTable As DataTable In dSetDatos.Tables
+            Dim aoClave() As DataColumn = TablaServidor(dTable.TableName).PrimaryKey.Where(Function(c) dTable.Columns.Contains(c.ColumnName)).Select(Function(c) dTable.Columns(c.ColumnName)).ToArray()
+            Dim oVistas As New HashSet(Of String)
+            For i As Integer = dTable.Rows.Count - 1 To 0 Step -1
+                If Not oVistas.Add(String.Join(ChrW(0), aoClave.Select(Function(c) dTable.Rows(i)(c).ToString()))) Then dTable.Rows.RemoveAt(i)
+            Next
+            dTable.PrimaryKey = aoClave
+        Next
+        CodigosExpedientesNuevos(dSetDatos, oIds)
+        AnadirArchivos(dSetCliente, dSetDatos, oIds)
+        Call New MejoraEnviarRecibirServidor().SincronizaInformacionEnServidor(dSetDatos, Nothing, 0, 0, dtAhora, iIdEntidad, sUsuario, 0, GetType(EnviarRecibirServidor).Name, sMetodo)
+    End Sub
+
     ''' <summary>A new case file's code is its server id, as the client gives its own (CodsExpedientes).</summary>
     Private Shared Sub CodigosExpedientesNuevos(ByVal dSetDatos As DataSet, ByVal oIds As Dictionary(Of String, Dictionary(Of Long, Long)))
         Dim dTable As DataTable = dSetDatos.Tables("Expedientes")
@@ -419,7 +516,6 @@ Public Class EnviarRecibirServidor
             If Not dTableEnlaces.Columns.Contains(sColumna) Then dTableEnlaces.Columns.Add(sColumna, GetType(Integer))
         Next
         dTableEnlaces.PrimaryKey = {dTableEnlaces.Columns("Id_Estructura"), dTableEnlaces.Columns("Id_Archivo")}
-        Dim sBase As String = IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("RemoteDocStructPathServer")
         For Each dRowCliente As DataRow In dTableFicheros.Rows
             If IsDBNull(dRowCliente("ruta")) Then Continue For
             Dim sRuta As String = CStr(dRowCliente("ruta"))
@@ -433,8 +529,8 @@ Public Class EnviarRecibirServidor
             If dTableArchivos.Rows.Find(dRow("Id_Archivo")) Is Nothing Then dTableArchivos.Rows.Add(dRow)
             Dim aoEnlace() As Object = {IdServidor(oIds, "Estructura_Documental", "Id_Estructura", dRowCliente("id_estructura")), dRow("Id_Archivo")}
             If dTableEnlaces.Rows.Find(aoEnlace) Is Nothing Then dTableEnlaces.Rows.Add(aoEnlace)
-            Dim sOrigen As String = Path.Combine(sBase, CStr(dRowCliente("ruta")).Replace("\"c, Path.DirectorySeparatorChar))
-            Dim sDestino As String = Path.Combine(sBase, sRuta.Replace("\"c, Path.DirectorySeparatorChar))
+            Dim sOrigen As String = RutaDocumentos(CStr(dRowCliente("ruta")))
+            Dim sDestino As String = RutaDocumentos(sRuta)
             If sOrigen <> sDestino AndAlso File.Exists(sOrigen) Then
                 Directory.CreateDirectory(Path.GetDirectoryName(sDestino))
                 If File.Exists(sDestino) Then File.Delete(sDestino)
