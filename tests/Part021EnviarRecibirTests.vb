@@ -228,9 +228,10 @@ End Class
 ''' <summary>TorneRa in a process of its own (Part021EnviarRecibirTests starts it): its user's state and its main window's code, driven as the program does.</summary>
 Public Class TorneRaEnProceso
 
-    ''' <summary>MDICode.EnviarRecibir for the owner, the message boxes it shows closed as they open (their texts follow the result).</summary>
+    ''' <summary>MDICode.EnviarRecibir for the owner (the program runs as TorneRa, as Sub Main sets), the message boxes it shows closed as they open (their texts follow the result).</summary>
     Public Shared Function EnviarRecibir(ByVal sIdEntidad As String, ByVal sUsuario As String) As String
         CargarRecursos()
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
         SolteVan.EvlaRex.EstadoDeUsuario.IdEntidadUsuario = sIdEntidad
         SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = sUsuario
         SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectadoEsPropietario = True
