@@ -26,7 +26,8 @@ if [ ! -f "$RUN/Datos/mdb/TorneRa.mdb" ]; then
 fi
 
 # A first run registers the owner by member number, which the college's server must know: one member is seeded
-# on a new server database (member 1234, NIF 00000000T); type 1234 at the owner prompt.
+# on a new server database (member 1234, NIF 00000000T); type 1234 at the owner prompt. A second member (5678, NIF
+# 11111111H) is there for Administración > Alta de autorizado.
 # The installation is then signed with the member's certificate: a test one (issued by a test authority whose name
 # holds the college's authority of TIPOS_Entidades_Certificadoras) goes with its private key into Mono's CurrentUser
 # My store, and the server's Certificados row gives its serial number, which the certificate selection looks for.
@@ -52,6 +53,9 @@ if [ ! -f "$RUN/Servidor/Servidor.mdf" ]; then
 INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');
 INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (1, 'Arquitecta', 'De', 'Prueba', 1);
 INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 1, 1);
+INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (2, 1, '11111111H');
+INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (2, 'Arquitecto', 'Autorizado', 'Segundo', 1);
+INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (5678, 2, 1);
 INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Id_Autoridad_Certificacion, Fecha_Inicio_Validez, Fecha_Fin_Validez, Id_Tipo_Uso_Certificado) VALUES (1, 1, '', '$SERIE', 1, '$DESDE', '$HASTA', 1);
 SQL
     mono "$STANDIN" crear-base "$RUN/Servidor/Servidor.mdf" "$RUN/Servidor/Semilla.sql" sqlserver

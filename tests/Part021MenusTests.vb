@@ -14,7 +14,7 @@ Imports SolteVan.TorneRa.Aplicacion4
 Public Class Part021MenusTests
 
     ''' <summary>Runs the test with 021's App.config, its local database in a fresh folder.</summary>
-    Private Shared Sub EnElPrograma(ByVal oPrueba As CrossAppDomainDelegate, Optional ByVal sCarpetaPrograma As String = Nothing, Optional ByVal sUrlUpdater As String = Nothing)
+    Private Shared Sub EnElPrograma(ByVal oPrueba As CrossAppDomainDelegate, Optional ByVal sCarpetaPrograma As String = Nothing, Optional ByVal sUrlUpdater As String = Nothing, Optional ByVal iPuerto As Integer = 0)
         Dim sRaiz As String = AppDomain.CurrentDomain.BaseDirectory
         Do Until File.Exists(Path.Combine(sRaiz, "TorneRa.slnx"))
             sRaiz = Path.GetDirectoryName(sRaiz.TrimEnd(Path.DirectorySeparatorChar))
@@ -24,6 +24,7 @@ Public Class Part021MenusTests
         Directory.CreateDirectory(Path.Combine(sCarpeta, "Datos", "mdb"))
         Dim oConfig As New XmlDocument()
         oConfig.Load(Path.Combine(sRaiz, "021_SolteVanTorneRaAplicacion4", "src", "App.config"))
+        If iPuerto <> 0 Then oConfig.LoadXml(oConfig.OuterXml.Replace("localhost:18021", "localhost:" & iPuerto))
         If sUrlUpdater IsNot Nothing Then CType(oConfig.SelectSingleNode("//appSettings/add[@key='UrlUpdater']"), XmlElement).SetAttribute("value", sUrlUpdater)
         Dim sConfig As String = Path.Combine(sCarpeta, "TorneRa.config")
         oConfig.Save(sConfig)
@@ -459,6 +460,49 @@ Public Class Part021MenusTests
         Dim frm As MDI = Ventana()
         Dim oVistas As List(Of String) = Pulsar(frm, "MenuAdministracionComprobarActualizacionesVersion", AddressOf Cerrar)
         Check.IsTrue(oVistas.Count = 1 AndAlso oVistas(0).Contains(ResourcesPool.GetString("TextVerificacionFinalizado")), "checked: " & String.Join(" / ", oVistas))
+        frm.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Administración > Alta de autorizado: a second member, typed by number, is checked against the web-service stand-in and
+    ''' authorised on the local file (not as the owner); a number the college does not know is refused.
+    ''' </summary>
+    <Test>
+    Public Sub AltaDeAutorizadoRegistraAlSegundoColegiado()
+        Using oEntorno As New Part021EnviarRecibirTests.Entorno()
+            oEntorno.Servidor("INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (2, 1, '11111111H');" & vbLf &
+                              "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (2, 'Arquitecto', 'Autorizado', 'Segundo', 1);" & vbLf &
+                              "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (5678, 2, 1);" & vbLf)
+            EnElPrograma(AddressOf AltaDeAutorizadoEn, Nothing, Nothing, Part021EnviarRecibirTests.PUERTO)
+        End Using
+    End Sub
+
+    Public Shared Sub AltaDeAutorizadoEn()
+        Dim frm As MDI = Ventana()
+        ' Mono reads application settings from the configuration of the domain's entry program, which this domain lacks:
+        ' 020's proxies get their addresses from TorneRa's App.config here (the improved service's as the start sets it).
+        Dim oAjustes As Object = GetType(SolteVan.TorneRa.AccesoWebService).Assembly.GetType("SolteVan.TorneRa.My.MySettings").GetProperty("Default").GetValue(Nothing)
+        For Each oAjuste As Configuration.SettingElement In CType(Configuration.ConfigurationManager.GetSection("applicationSettings/SolteVan.TorneRa.My.MySettings"), Configuration.ClientSettingsSection).Settings
+            oAjustes.GetType().GetProperty("Item", {GetType(String)}).SetValue(oAjustes, oAjuste.Value.ValueXml.InnerText, {oAjuste.Name})
+        Next
+        SolteVan.TorneRa.Util_EnviarRecibir.UrlMejoraServicioWebTortafen = Configuration.ConfigurationManager.AppSettings("SolteVan.TorneRa.SolteVan.Web.Des.MejoraServicioWebTortafen")
+        Dim Alta = Function(sNumero As String) As List(Of String)
+                       Return Pulsar(frm, "MenuHerramientasAltaAutorizado",
+                           Sub(f)
+                               If TypeOf f Is FormInputBox Then
+                                   Control(Of TextBox)(f, "TextBoxRespuesta").Text = sNumero
+                                   Pulsado(Control(Of Button)(f, "WinButtonAceptar"))
+                               Else
+                                   f.Close()
+                               End If
+                           End Sub)
+                   End Function
+        Dim oVistas As List(Of String) = Alta("9999")
+        Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextMessageAltaAutorizadoNumColegiadoNoExisteEnSistema"))), "unknown number refused: " & String.Join(" / ", oVistas))
+        Check.AreEqual(0, CInt(Valor("SELECT COUNT(*) FROM arq_autorizados")), "nobody authorised")
+        oVistas = Alta("5678")
+        Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextMessageAltaAutorizadoNumColegiadoValidoEnSistema"))), "number checked: " & String.Join(" / ", oVistas))
+        Check.AreEqual(0, CInt(Valor("SELECT IIF(esPropietario, 1, 0) FROM arq_autorizados WHERE id_colegiado = 5678")), "authorised, not as the owner")
         frm.Close()
     End Sub
 
