@@ -506,6 +506,44 @@ Public Class Part021MenusTests
         frm.Close()
     End Sub
 
+    ''' <summary>
+    ''' Actualizaciones > Obtener últimos archivos de la versión: answered Aceptar, the program starts its updater from its folder and
+    ''' closes; the updater gets the files of the list that the web-service stand-in serves and notes the list's version.
+    ''' </summary>
+    <Test>
+    Public Sub ObtenerUltimosArchivosTraeLosDeLaVersion()
+        Dim sCarpeta As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "ultimos-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sCarpeta)
+        For Each sFichero As String In {"Versiones.xml", "ObtenerFicherosUltimaVersion.exe", "ObtenerFicherosUltimaVersion.exe.config"}
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sFichero), Path.Combine(sCarpeta, sFichero))
+        Next
+        Dim sConfig As String = Path.Combine(sCarpeta, "ObtenerFicherosUltimaVersion.exe.config")
+        File.WriteAllText(sConfig, File.ReadAllText(sConfig).Replace("localhost:18021", "localhost:" & Part021EnviarRecibirTests.PUERTO))
+        Dim sActual As String = Directory.GetCurrentDirectory()
+        Using oEntorno As New Part021EnviarRecibirTests.Entorno()
+            Directory.SetCurrentDirectory(sCarpeta)
+            Try
+                EnElPrograma(AddressOf ObtenerUltimosArchivosEn)
+            Finally
+                Directory.SetCurrentDirectory(sActual)
+            End Try
+            Dim sVersiones As String = Path.Combine(sCarpeta, "Versiones.xml")
+            For i As Integer = 1 To 100
+                If File.ReadAllText(sVersiones).Contains("<Nombre>TorneRa 4.20b</Nombre>") Then Exit For
+                Threading.Thread.Sleep(200)
+            Next
+            Check.IsTrue(File.ReadAllText(sVersiones).Contains("<Nombre>TorneRa 4.20b</Nombre>"), "the version of the files noted")
+            Check.IsTrue(File.ReadAllText(Path.Combine(sCarpeta, "SincroVersion.xml")).Contains("<Sincro>1</Sincro>"), "the version's files got")
+        End Using
+    End Sub
+
+    Public Shared Sub ObtenerUltimosArchivosEn()
+        Dim frm As MDI = Ventana()
+        Dim oVistas As List(Of String) = Pulsar(frm, "MenuAdministracionObtenerUltimosArchivosVersion", Sub(f) f.DialogResult = DialogResult.OK)
+        Check.IsTrue(oVistas.Count = 1 AndAlso oVistas(0).Contains(ResourcesPool.GetString("TextMessageObtencionFicherosUltimaVersion")), "asked: " & String.Join(" / ", oVistas))
+        Check.IsTrue(frm.IsDisposed, "the program closed")
+    End Sub
+
     ''' <summary>Ayuda > Acerca de: the about screen shows the shipped version's name.</summary>
     <Test>
     Public Sub AcercaDeMuestraLaVersion()
