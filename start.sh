@@ -67,9 +67,10 @@ STANDIN_PID=$!
 trap 'kill $STANDIN_PID 2>/dev/null || true' EXIT
 sleep 2
 
-# The launcher starts the program through cmd.exe (stubs/cmd) and returns; the session lasts while the program runs
-# (the pattern is anchored at mono, so it does not find this script's own command line).
-LAUNCH="mono Prueba.exe; sleep 2; while pgrep -f '^mono $RUN/TorneRa/SolteVan.TorneRa.Aplicacion4.exe' > /dev/null; do sleep 1; done"
+# The launcher starts the program through cmd.exe (stubs/cmd) and returns; the session lasts while the program runs, or its
+# updater (ObtenerFicherosUltimaVersion.exe, started from its folder, which starts it again) (the pattern is anchored at
+# mono, so it does not find this script's own command line).
+LAUNCH="mono Prueba.exe; sleep 2; while pgrep -f '^(/usr/bin/)?mono(-sgen)? ($RUN/TorneRa/SolteVan.TorneRa.Aplicacion4|ObtenerFicherosUltimaVersion).exe' > /dev/null; do sleep 1; done"
 cd "$RUN"
 # The regional settings TorneRa requires (Spanish: decimal comma).
 export PATH="$ROOT/stubs/cmd:$ROOT/stubs/opener:$PATH" MONO_IOMAP=all LANG=es_ES.UTF-8 LC_ALL=es_ES.UTF-8
