@@ -52,13 +52,7 @@ Public Class Part021ArchivoTests
     ''' </summary>
     Private Shared Function Ventana() As MDI
         GuiColores.Cargar()
-        Dim oRecursos As New Generic.Resources.ResourceItem()
-        oRecursos.ResourceName = "SolteVan.TorneRa.Recursos"
-        oRecursos.AddLanguage(Generic.Resources.LanguagesClass.Languages.Spanish, "RecursosEspanol")
-        oRecursos.AddImagesResource("imagenestraza")
-        Generic.Resources.ResourcesPool.AddResourceItem(1, oRecursos)
-        Generic.Resources.ResourcesPool.DefaultErrorKey = "TextDefaultError"
-        Generic.Resources.ResourcesPool.LoadLanguage(Generic.Resources.LanguagesClass.Languages.Spanish)
+        Part021InicioTests.CargarRecursos()
         StandInDatabase.Create("DBCentral")
         SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "prueba"
         SolteVan.EvlaRex.EstadoDeUsuario.IdEntidadUsuario = "12"

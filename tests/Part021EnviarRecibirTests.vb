@@ -185,7 +185,7 @@ Public Class TorneRaEnProceso
 
     ''' <summary>MDICode.EnviarRecibir for the owner, the message boxes it shows closed as they open (their texts follow the result).</summary>
     Public Shared Function EnviarRecibir(ByVal sIdEntidad As String, ByVal sUsuario As String) As String
-        CargarRecursos()
+        Part021InicioTests.CargarRecursos()
         SolteVan.EvlaRex.EstadoDeUsuario.IdEntidadUsuario = sIdEntidad
         SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = sUsuario
         SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectadoEsPropietario = True
@@ -211,18 +211,6 @@ Public Class TorneRaEnProceso
             End Try
         End Using
     End Function
-
-    ''' <summary>The shared resources and the language, as TorneRa's Sub Main loads them.</summary>
-    Private Shared Sub CargarRecursos()
-        Dim oRecursos As New Generic.Resources.ResourceItem()
-        oRecursos.ResourceName = Configuration.ConfigurationManager.AppSettings("Assembly con los ficheros de recursos compartidos")
-        oRecursos.AddLanguage(Generic.Resources.LanguagesClass.Languages.Spanish, Configuration.ConfigurationManager.AppSettings("Fichero de recursos compartidos español"))
-        oRecursos.AddLanguage(Generic.Resources.LanguagesClass.Languages.Galician, Configuration.ConfigurationManager.AppSettings("Fichero de recursos compartidos gallego"))
-        oRecursos.AddImagesResource("imagenestraza")
-        Generic.Resources.ResourcesPool.AddResourceItem(1, oRecursos)
-        Generic.Resources.ResourcesPool.DefaultErrorKey = Configuration.ConfigurationManager.AppSettings("Clave del mensaje genérico de error")
-        Generic.Resources.ResourcesPool.LoadLanguage(Generic.Resources.LanguagesClass.Languages.Spanish)
-    End Sub
 
     ''' <summary>The owner's check of the start: the member's NIF that the college gives for the number.</summary>
     Public Shared Function NifDeColegiado(ByVal sColegiado As String) As String

@@ -101,7 +101,7 @@ Public Class Part021InicioTests
     End Function
 
     ''' <summary>The resources as TorneRa's Sub Main registers them (shared resources under key 1, the configured language).</summary>
-    Private Shared Sub CargarRecursos()
+    Friend Shared Sub CargarRecursos()
         Dim oRecursos As New ResourceItem()
         oRecursos.ResourceName = Configuration.ConfigurationManager.AppSettings("Assembly con los ficheros de recursos compartidos")
         oRecursos.AddLanguage(LanguagesClass.Languages.Spanish, Configuration.ConfigurationManager.AppSettings("Fichero de recursos compartidos español"))

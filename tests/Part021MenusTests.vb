@@ -41,14 +41,7 @@ Public Class Part021MenusTests
     Private Shared Function Ventana(Optional ByVal sUsuario As String = "prueba") As MDI
         StandInDatabase.Run(Database.Item("DBCentral"), File.ReadAllText(CStr(AppDomain.CurrentDomain.GetData("Esquema"))))
         GuiColores.Cargar()
-        Dim oRecursos As New ResourceItem()
-        oRecursos.ResourceName = "SolteVan.TorneRa.Recursos"
-        oRecursos.AddLanguage(LanguagesClass.Languages.Spanish, "RecursosEspanol")
-        oRecursos.AddLanguage(LanguagesClass.Languages.Galician, "RecursosGallego")
-        oRecursos.AddImagesResource("imagenestraza")
-        ResourcesPool.AddResourceItem(1, oRecursos)
-        ResourcesPool.DefaultErrorKey = "TextDefaultError"
-        ResourcesPool.LoadLanguage(LanguagesClass.Languages.Spanish)
+        Part021InicioTests.CargarRecursos()
         EstadoDeUsuario.UsuarioConectado = sUsuario
         EstadoDeUsuario.IdEntidadUsuario = "12"
         EstadoDeUsuario.UsuarioConectadoEsPropietario = True
