@@ -35,16 +35,24 @@ if [ ! -f "$RUN/Servidor/Servidor.mdf" ]; then
     mono "$STANDIN" crear-base "$RUN/Servidor/Servidor.mdf" "$ROOT/schema/Servidor.sql" sqlserver
     CERT="$RUN/Servidor/Certificado"
     mkdir -p "$CERT"
-    SERIE="1$(openssl rand -hex 8 | cut -c1-15 | tr a-f A-F)"
     openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -keyout "$CERT/ca.key" -out "$CERT/ca.crt" \
         -subj "/O=COLEXIO ARQUITECTOS GALICIA/CN=COLEXIO ARQUITECTOS GALICIA-CA" 2>/dev/null
-    openssl req -newkey rsa:2048 -nodes -keyout "$CERT/colegiado.key" -out "$CERT/colegiado.csr" \
-        -subj "/serialNumber=00000000T/CN=ARQUITECTA DE PRUEBA - NIF 00000000T" 2>/dev/null
-    openssl x509 -req -in "$CERT/colegiado.csr" -CA "$CERT/ca.crt" -CAkey "$CERT/ca.key" -set_serial "0x$SERIE" -days 730 \
-        -out "$CERT/colegiado.crt" 2>/dev/null
-    openssl x509 -in "$CERT/colegiado.crt" -outform DER -out "$CERT/colegiado.cer"
-    openssl pkcs12 -export -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 -inkey "$CERT/colegiado.key" \
-        -in "$CERT/colegiado.crt" -out "$CERT/colegiado.pfx" -passout pass:prueba
+    # For a few keys Mono's store does not find the private key that certmgr imported: such a key is made again,
+    # tried first in a store of its own.
+    for INTENTO in 1 2 3 4 5 6; do
+        SERIE="1$(openssl rand -hex 8 | cut -c1-15 | tr a-f A-F)"
+        openssl req -newkey rsa:2048 -nodes -keyout "$CERT/colegiado.key" -out "$CERT/colegiado.csr" \
+            -subj "/serialNumber=00000000T/CN=ARQUITECTA DE PRUEBA - NIF 00000000T" 2>/dev/null
+        openssl x509 -req -in "$CERT/colegiado.csr" -CA "$CERT/ca.crt" -CAkey "$CERT/ca.key" -set_serial "0x$SERIE" -days 730 \
+            -out "$CERT/colegiado.crt" 2>/dev/null
+        openssl x509 -in "$CERT/colegiado.crt" -outform DER -out "$CERT/colegiado.cer"
+        openssl pkcs12 -export -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 -inkey "$CERT/colegiado.key" \
+            -in "$CERT/colegiado.crt" -out "$CERT/colegiado.pfx" -passout pass:prueba
+        rm -rf "$CERT/prueba"
+        HOME="$CERT/prueba" certmgr -add -c My "$CERT/colegiado.cer" > /dev/null
+        HOME="$CERT/prueba" certmgr -importKey -c -p prueba My "$CERT/colegiado.pfx" > /dev/null
+        HOME="$CERT/prueba" csharp -e 'var s = new System.Security.Cryptography.X509Certificates.X509Store("My", System.Security.Cryptography.X509Certificates.StoreLocation.CurrentUser); s.Open(0); foreach (var c in s.Certificates) print(c.HasPrivateKey);' | grep -q True && break
+    done
     certmgr -add -c My "$CERT/colegiado.cer" > /dev/null
     certmgr -importKey -c -p prueba My "$CERT/colegiado.pfx" > /dev/null
     DESDE="$(date -d "$(openssl x509 -in "$CERT/colegiado.crt" -noout -startdate | cut -d= -f2)" "+%Y-%m-%d %H:%M:%S")"
