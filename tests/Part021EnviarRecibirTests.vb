@@ -9,7 +9,7 @@ Imports Generic.Databases
 ''' </summary>
 Public Class Part021EnviarRecibirTests
 
-    Private Const PUERTO As Integer = 18317
+    Friend Const PUERTO As Integer = 18317
     Private Const COLEGIADO As Integer = 1234
 
     <Test>
@@ -84,7 +84,7 @@ Public Class Part021EnviarRecibirTests
     ''' A server database with the member, the web-service stand-in serving it, TorneRa's local file with its owner and
     ''' TorneRa's configuration pointed at both (TorneRa runs in a process of its own with it).
     ''' </summary>
-    Private Class Entorno
+    Friend Class Entorno
         Implements IDisposable
 
         Private ReadOnly m_sCarpeta As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "sync-" & Guid.NewGuid().ToString("N"))
@@ -230,7 +230,7 @@ Public Class TorneRaEnProceso
 
     ''' <summary>MDICode.EnviarRecibir for the owner (the program runs as TorneRa, as Sub Main sets), the message boxes it shows closed as they open (their texts follow the result).</summary>
     Public Shared Function EnviarRecibir(ByVal sIdEntidad As String, ByVal sUsuario As String) As String
-        CargarRecursos()
+        Part021InicioTests.CargarRecursos()
         SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
         SolteVan.EvlaRex.EstadoDeUsuario.IdEntidadUsuario = sIdEntidad
         SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = sUsuario
@@ -257,18 +257,6 @@ Public Class TorneRaEnProceso
             End Try
         End Using
     End Function
-
-    ''' <summary>The shared resources and the language, as TorneRa's Sub Main loads them.</summary>
-    Private Shared Sub CargarRecursos()
-        Dim oRecursos As New Generic.Resources.ResourceItem()
-        oRecursos.ResourceName = Configuration.ConfigurationManager.AppSettings("Assembly con los ficheros de recursos compartidos")
-        oRecursos.AddLanguage(Generic.Resources.LanguagesClass.Languages.Spanish, Configuration.ConfigurationManager.AppSettings("Fichero de recursos compartidos español"))
-        oRecursos.AddLanguage(Generic.Resources.LanguagesClass.Languages.Galician, Configuration.ConfigurationManager.AppSettings("Fichero de recursos compartidos gallego"))
-        oRecursos.AddImagesResource("imagenestraza")
-        Generic.Resources.ResourcesPool.AddResourceItem(1, oRecursos)
-        Generic.Resources.ResourcesPool.DefaultErrorKey = Configuration.ConfigurationManager.AppSettings("Clave del mensaje genérico de error")
-        Generic.Resources.ResourcesPool.LoadLanguage(Generic.Resources.LanguagesClass.Languages.Spanish)
-    End Sub
 
     ''' <summary>The owner's check of the start: the member's NIF that the college gives for the number.</summary>
     Public Shared Function NifDeColegiado(ByVal sColegiado As String) As String
