@@ -144,13 +144,13 @@ Public Class Part001Tests
     ''' <summary>
     ''' A self-signed RSA certificate with its private key, made with BouncyCastle and read back from a PFX.
     ''' </summary>
-    Friend Shared Function CrearCertificado() As X509Certificate2
+    Friend Shared Function CrearCertificado(Optional ByVal sNombre As String = "CN=Prueba CE2, SERIALNUMBER=12345678Z", Optional ByVal lSerie As Long = 1001) As X509Certificate2
         Dim oGenClaves As New Org.BouncyCastle.Crypto.Generators.RsaKeyPairGenerator()
         oGenClaves.Init(New Org.BouncyCastle.Crypto.KeyGenerationParameters(New Org.BouncyCastle.Security.SecureRandom(), 2048))
         Dim oClaves As Org.BouncyCastle.Crypto.AsymmetricCipherKeyPair = oGenClaves.GenerateKeyPair()
-        Dim oNombre As New Org.BouncyCastle.Asn1.X509.X509Name("CN=Prueba CE2, SERIALNUMBER=12345678Z")
+        Dim oNombre As New Org.BouncyCastle.Asn1.X509.X509Name(sNombre)
         Dim oGenCert As New Org.BouncyCastle.X509.X509V3CertificateGenerator()
-        oGenCert.SetSerialNumber(Org.BouncyCastle.Math.BigInteger.ValueOf(1001))
+        oGenCert.SetSerialNumber(Org.BouncyCastle.Math.BigInteger.ValueOf(lSerie))
         oGenCert.SetIssuerDN(oNombre)
         oGenCert.SetSubjectDN(oNombre)
         oGenCert.SetNotBefore(DateTime.UtcNow.AddDays(-1))

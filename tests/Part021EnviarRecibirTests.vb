@@ -9,7 +9,7 @@ Imports Generic.Databases
 ''' </summary>
 Public Class Part021EnviarRecibirTests
 
-    Private Const PUERTO As Integer = 18317
+    Friend Const PUERTO As Integer = 18317
     Private Const COLEGIADO As Integer = 1234
 
     <Test>
@@ -52,7 +52,7 @@ Public Class Part021EnviarRecibirTests
     ''' A server database with the member, the web-service stand-in serving it, TorneRa's local file with its owner and
     ''' TorneRa's configuration pointed at both (TorneRa runs in a process of its own with it).
     ''' </summary>
-    Private Class Entorno
+    Friend Class Entorno
         Implements IDisposable
 
         Private ReadOnly m_sCarpeta As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "sync-" & Guid.NewGuid().ToString("N"))

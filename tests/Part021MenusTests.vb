@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports System.Security.Cryptography.X509Certificates
 Imports System.Xml
 Imports Generic.Databases
 Imports Generic.Resources
@@ -14,7 +15,7 @@ Imports SolteVan.TorneRa.Aplicacion4
 Public Class Part021MenusTests
 
     ''' <summary>Runs the test with 021's App.config, its local database in a fresh folder.</summary>
-    Private Shared Sub EnElPrograma(ByVal oPrueba As CrossAppDomainDelegate, Optional ByVal sCarpetaPrograma As String = Nothing, Optional ByVal sUrlUpdater As String = Nothing)
+    Private Shared Sub EnElPrograma(ByVal oPrueba As CrossAppDomainDelegate, Optional ByVal sCarpetaPrograma As String = Nothing, Optional ByVal sUrlUpdater As String = Nothing, Optional ByVal iPuerto As Integer = 0)
         Dim sRaiz As String = AppDomain.CurrentDomain.BaseDirectory
         Do Until File.Exists(Path.Combine(sRaiz, "TorneRa.slnx"))
             sRaiz = Path.GetDirectoryName(sRaiz.TrimEnd(Path.DirectorySeparatorChar))
@@ -24,6 +25,7 @@ Public Class Part021MenusTests
         Directory.CreateDirectory(Path.Combine(sCarpeta, "Datos", "mdb"))
         Dim oConfig As New XmlDocument()
         oConfig.Load(Path.Combine(sRaiz, "021_SolteVanTorneRaAplicacion4", "src", "App.config"))
+        If iPuerto <> 0 Then oConfig.LoadXml(oConfig.OuterXml.Replace("localhost:18021", "localhost:" & iPuerto))
         If sUrlUpdater IsNot Nothing Then CType(oConfig.SelectSingleNode("//appSettings/add[@key='UrlUpdater']"), XmlElement).SetAttribute("value", sUrlUpdater)
         Dim sConfig As String = Path.Combine(sCarpeta, "TorneRa.config")
         oConfig.Save(sConfig)
@@ -480,6 +482,162 @@ Public Class Part021MenusTests
         Dim frmAcerca As Generic.UtilityForms.FormSplash = Application.OpenForms.OfType(Of Generic.UtilityForms.FormSplash)().Single()
         Check.IsTrue(frmAcerca.StatusText.Contains("TorneRa 4.20"), "version shown: " & frmAcerca.StatusText)
         frmAcerca.Close()
+        frm.Close()
+    End Sub
+
+    ''' <summary>
+    ''' A certificate of the college's authority (TIPOS_Entidades_Certificadoras) put with its key into the user's store
+    ''' (Mono's CurrentUser My, as start.sh does: certmgr) for the test, and taken out again; its serial number is random.
+    ''' </summary>
+    Private Shared Function EnAlmacen() As X509Certificate2
+        Dim oCert As X509Certificate2 = Part001Tests.CrearCertificado("CN=PRUEBA FIRMA - COLEXIO ARQUITECTOS GALICIA-CA", New Random().Next(&H100000, &H7FFFFFFF))
+        Dim sFichero As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "cert-" & Guid.NewGuid().ToString("N"))
+        File.WriteAllBytes(sFichero & ".cer", oCert.Export(X509ContentType.Cert))
+        File.WriteAllBytes(sFichero & ".pfx", oCert.Export(X509ContentType.Pkcs12, "clave"))
+        For Each sArgumentos As String In {"-add -c My """ & sFichero & ".cer""", "-importKey -c -p clave My """ & sFichero & ".pfx"""}
+            Using oProceso As Process = Process.Start(New ProcessStartInfo("certmgr", sArgumentos) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                oProceso.StandardOutput.ReadToEnd()
+                oProceso.WaitForExit()
+            End Using
+        Next
+        Return oCert
+    End Function
+
+    Private Shared Sub FueraDelAlmacen(ByVal oCert As X509Certificate2)
+        Using oAlmacen As New X509Store(StoreName.My, StoreLocation.CurrentUser)
+            oAlmacen.Open(OpenFlags.ReadWrite)
+            oAlmacen.Remove(oCert)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Waits for the certificate list's refresh thread of FormCertificadosCliente to end (it stops at its next turn once
+    ''' the screen closes), as the test's application domain would abort it on unloading and its handler then shows a box.
+    ''' </summary>
+    Private Shared Sub SinRefresco(ByVal frmCertificados As Form)
+        If frmCertificados Is Nothing Then Return
+        Dim oCodigo As Object = frmCertificados.GetType().GetProperty("m_frmCertificadosClienteCode", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmCertificados)
+        Dim oHilo As Threading.Thread = CType(oCodigo.GetType().GetField("m_oThreadRefresh", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oCodigo), Threading.Thread)
+        If oHilo IsNot Nothing Then oHilo.Join(10000)
+    End Sub
+
+    ''' <summary>In FormCertificadosCliente, the row of the certificate (by its serial number) chosen and Aceptar pressed.</summary>
+    Private Shared Sub Elegir(ByVal f As Form, ByVal oCert As X509Certificate2)
+        Dim oLista As ListView = Control(Of ListView)(f, "listViewCertificados")
+        Dim oFila As ListViewItem = oLista.Items.Cast(Of ListViewItem)().FirstOrDefault(Function(o) o.SubItems(3).Text = oCert.GetSerialNumberString())
+        If oFila Is Nothing Then Return
+        oLista.SelectedItems.Clear()
+        oFila.Selected = True
+        Pulsado(Control(Of Button)(f, "WinButtonAceptar"))
+    End Sub
+
+    ''' <summary>
+    ''' Herramientas > Firmar PDF: the PDF chosen in the file dialog is signed with the certificate chosen in
+    ''' FormCertificadosCliente (001's CE2), and the program's own check of the signatures passes.
+    ''' </summary>
+    <Test>
+    Public Sub FirmarPdfFirmaElFicheroElegido()
+        Dim sActual As String = Directory.GetCurrentDirectory()
+        Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory)
+        Try
+            EnElPrograma(AddressOf FirmarPdfEn)
+        Finally
+            Directory.SetCurrentDirectory(sActual)
+        End Try
+    End Sub
+
+    Public Shared Sub FirmarPdfEn()
+        Dim frm As MDI = Ventana()
+        Dim sPdf As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "firmar-" & Guid.NewGuid().ToString("N") & ".pdf")
+        Using fs As New FileStream(sPdf, FileMode.Create)
+            Dim oDoc As New iTextSharp.text.Document(iTextSharp.text.PageSize.A4)
+            iTextSharp.text.pdf.PdfWriter.GetInstance(oDoc, fs)
+            oDoc.Open()
+            oDoc.Add(New iTextSharp.text.Paragraph("Memoria"))
+            oDoc.Close()
+        End Using
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop, Environment.SpecialFolderOption.DoNotVerify))
+        Dim oCert As X509Certificate2 = EnAlmacen()
+        Dim frmCertificados As Form = Nothing
+        Try
+            Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasFirmarPdf",
+                Sub(f)
+                    If f.GetType().Name = "DialogForm" Then
+                        Dim oNombre As ComboBox = Todos(f).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+                        oNombre.Text = sPdf
+                        Pulsado(Todos(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Open"))
+                    ElseIf TypeOf f Is SolteVan.EvlaRex.Seguridad.FormCertificadosCliente Then
+                        frmCertificados = f
+                        Elegir(f, oCert)
+                    Else
+                        f.Close()
+                    End If
+                End Sub)
+            Check.IsTrue(oVistas.Exists(Function(s) s.StartsWith("WinMsgForm: " & ResourcesPool.GetString("TextFirmadoConExito"))), "signed: " & String.Join(" / ", oVistas))
+        Finally
+            SinRefresco(frmCertificados)
+            FueraDelAlmacen(oCert)
+        End Try
+        Dim oFirmantes As ArrayList = New AldeVex.CEv2.CE2().ObtenerCertificadosDocumento(sPdf, False)
+        Check.AreEqual(1, oFirmantes.Count, "one signature")
+        Check.AreEqual(oCert.Thumbprint, New X509Certificate2(CType(oFirmantes(0), Org.BouncyCastle.X509.X509Certificate).GetEncoded()).Thumbprint, "by the certificate chosen")
+        Check.IsTrue(New SolteVan.EvlaRex.Seguridad.CertificadoTORTAFEN().VerificarIntegridadFirmas(sPdf), "the signature verifies")
+        frm.Close()
+    End Sub
+
+    ''' <summary>Herramientas > Ver certificados: FormCertificadosCliente lists the certificates of the user's store.</summary>
+    <Test>
+    Public Sub VerCertificadosLosLista()
+        EnElPrograma(AddressOf VerCertificadosEn)
+    End Sub
+
+    Public Shared Sub VerCertificadosEn()
+        Dim frm As MDI = Ventana()
+        Dim oCert As X509Certificate2 = EnAlmacen()
+        Dim asSeries As New List(Of String)
+        Dim frmCertificados As Form = Nothing
+        Try
+            Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasVerCertificados",
+                Sub(f)
+                    If TypeOf f Is SolteVan.EvlaRex.Seguridad.FormCertificadosCliente Then
+                        frmCertificados = f
+                        asSeries.AddRange(Control(Of ListView)(f, "listViewCertificados").Items.Cast(Of ListViewItem)().Select(Function(o) o.SubItems(3).Text))
+                        Pulsado(Control(Of Button)(f, "WinButtonCancelar"))
+                    Else
+                        f.Close()
+                    End If
+                End Sub)
+            Check.IsTrue(oVistas.Count = 1 AndAlso oVistas(0).StartsWith("FormCertificadosCliente"), "the screen only: " & String.Join(" / ", oVistas))
+        Finally
+            SinRefresco(frmCertificados)
+            FueraDelAlmacen(oCert)
+        End Try
+        Check.IsTrue(asSeries.Contains(oCert.GetSerialNumberString()), "the certificate listed: " & String.Join(", ", asSeries))
+        frm.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Herramientas > Sincroniza tabla de certificados: the server's certificates of the members the installation
+    ''' authorises come through the web-service stand-in into the local Certificados.
+    ''' </summary>
+    <Test>
+    Public Sub SincronizaTablaCertificadosTraeLosDelServidor()
+        Using oEntorno As New Part021EnviarRecibirTests.Entorno()
+            oEntorno.Servidor("INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Id_Autoridad_Certificacion, Fecha_Inicio_Validez, Fecha_Fin_Validez, Id_Tipo_Uso_Certificado, Ultima_Modificacion_Fecha) " &
+                              "VALUES (7, 1, '', '1A2B3C4D', 1, '2024-01-01', '2030-01-01', 1, '2024-01-01');" & vbLf)
+            EnElPrograma(AddressOf SincronizaTablaCertificadosEn, Nothing, Nothing, Part021EnviarRecibirTests.PUERTO)
+        End Using
+    End Sub
+
+    Public Shared Sub SincronizaTablaCertificadosEn()
+        Dim frm As MDI = Ventana()
+        EstadoDeUsuario.IdEntidadUsuario = "1"
+        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');" & vbLf &
+                            "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (1, 1234, 1);" & vbLf &
+                            "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario, Firma_Instalacion) VALUES (1, 1234, 1, 'firma');")
+        Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasSincronizaTablaCertificados", AddressOf Cerrar)
+        Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextSincronizacionOK"))), "done: " & String.Join(" / ", oVistas))
+        Check.AreEqual("1A2B3C4D", CStr(Valor("SELECT Numero_Serie FROM Certificados WHERE Id_Certificado = 7 AND Id_Entidad = 1")), "the server's certificate")
         frm.Close()
     End Sub
 
