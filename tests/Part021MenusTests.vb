@@ -635,6 +635,15 @@ Public Class Part021MenusTests
         StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');" & vbLf &
                             "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (1, 1234, 1);" & vbLf &
                             "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario, Firma_Instalacion) VALUES (1, 1234, 1, 'firma');")
+        ' 020's My.Settings (the old web service's address, which the clock check calls) reads the process's own
+        ' configuration under Mono, not this domain's: it gets the address that this domain's App.config gives.
+        Dim oSeccion As Configuration.ClientSettingsSection = CType(Configuration.ConfigurationManager.GetSection("applicationSettings/SolteVan.TorneRa.My.MySettings"), Configuration.ClientSettingsSection)
+        Dim oAjustes As Configuration.ApplicationSettingsBase = CType(GetType(SolteVan.TorneRa.MejoraEnviarRecibir).Assembly.GetType("SolteVan.TorneRa.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        For Each oAjuste As Configuration.SettingElement In oSeccion.Settings
+            oAjustes(oAjuste.Name) = oAjuste.Value.ValueXml.InnerText
+        Next
+        ' What the start does first: the college's newest version names the improved web service's address.
+        SolteVan.TorneRa.Util_EnviarRecibir.CompruebaVersionActualizacion(False)
         Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasSincronizaTablaCertificados", AddressOf Cerrar)
         Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextSincronizacionOK"))), "done: " & String.Join(" / ", oVistas))
         Check.AreEqual("1A2B3C4D", CStr(Valor("SELECT Numero_Serie FROM Certificados WHERE Id_Certificado = 7 AND Id_Entidad = 1")), "the server's certificate")
