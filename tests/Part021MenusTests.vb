@@ -617,6 +617,18 @@ Public Class Part021MenusTests
     End Sub
 
     ''' <summary>
+    ''' 020's My.Settings (the old web service's address, which the clock check calls) reads the process's own
+    ''' configuration under Mono, not this domain's: it gets the addresses that this domain's App.config gives.
+    ''' </summary>
+    Private Shared Sub AjustesDelPrograma()
+        Dim oSeccion As Configuration.ClientSettingsSection = CType(Configuration.ConfigurationManager.GetSection("applicationSettings/SolteVan.TorneRa.My.MySettings"), Configuration.ClientSettingsSection)
+        Dim oAjustes As Configuration.ApplicationSettingsBase = CType(GetType(SolteVan.TorneRa.MejoraEnviarRecibir).Assembly.GetType("SolteVan.TorneRa.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        For Each oAjuste As Configuration.SettingElement In oSeccion.Settings
+            oAjustes(oAjuste.Name) = oAjuste.Value.ValueXml.InnerText
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Herramientas > Sincroniza tabla de certificados: the server's certificates of the members the installation
     ''' authorises come through the web-service stand-in into the local Certificados.
     ''' </summary>
@@ -635,18 +647,36 @@ Public Class Part021MenusTests
         StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');" & vbLf &
                             "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (1, 1234, 1);" & vbLf &
                             "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario, Firma_Instalacion) VALUES (1, 1234, 1, 'firma');")
-        ' 020's My.Settings (the old web service's address, which the clock check calls) reads the process's own
-        ' configuration under Mono, not this domain's: it gets the address that this domain's App.config gives.
-        Dim oSeccion As Configuration.ClientSettingsSection = CType(Configuration.ConfigurationManager.GetSection("applicationSettings/SolteVan.TorneRa.My.MySettings"), Configuration.ClientSettingsSection)
-        Dim oAjustes As Configuration.ApplicationSettingsBase = CType(GetType(SolteVan.TorneRa.MejoraEnviarRecibir).Assembly.GetType("SolteVan.TorneRa.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
-        For Each oAjuste As Configuration.SettingElement In oSeccion.Settings
-            oAjustes(oAjuste.Name) = oAjuste.Value.ValueXml.InnerText
-        Next
+        AjustesDelPrograma()
         ' What the start does first: the college's newest version names the improved web service's address.
         SolteVan.TorneRa.Util_EnviarRecibir.CompruebaVersionActualizacion(False)
         Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasSincronizaTablaCertificados", AddressOf Cerrar)
         Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextSincronizacionOK"))), "done: " & String.Join(" / ", oVistas))
         Check.AreEqual("1A2B3C4D", CStr(Valor("SELECT Numero_Serie FROM Certificados WHERE Id_Certificado = 7 AND Id_Entidad = 1")), "the server's certificate")
+        frm.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Herramientas > Renovar certificado: past the connection check with the college (the stand-in), the renewal asks for
+    ''' the member's token (the token stand-in holds the user's certificates, of another member here); answered Cancelar,
+    ''' it ends there as its code handles it, with no renewal.
+    ''' </summary>
+    <Test>
+    Public Sub RenovarCertificadoPideElToken()
+        Using oEntorno As New Part021EnviarRecibirTests.Entorno()
+            EnElPrograma(AddressOf RenovarCertificadoEn, Nothing, Nothing, Part021EnviarRecibirTests.PUERTO)
+        End Using
+    End Sub
+
+    Public Shared Sub RenovarCertificadoEn()
+        Dim frm As MDI = Ventana()
+        EstadoDeUsuario.IdEntidadUsuario = "1"
+        AjustesDelPrograma()
+        Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasRenuevaCertificado", Sub(f)
+                                                                                              f.DialogResult = DialogResult.Cancel
+                                                                                              f.Close()
+                                                                                          End Sub)
+        Check.IsTrue(oVistas.Count = 1 AndAlso (oVistas(0).Contains(ResourcesPool.GetString("Textinsertartoken")) OrElse oVistas(0).Contains(ResourcesPool.GetString("TextTokenInsertadoNodeUsuario"))), "the token asked for: " & String.Join(" / ", oVistas))
         frm.Close()
     End Sub
 

@@ -213,10 +213,10 @@ Partial Public Class MDICode
 
         Try
 
-            ' Any OS reporting major version 6 or above with minor version 2 or above is
+            ' Any Windows reporting major version 6 or above with minor version 2 or above is
             ' refused here, so 6.2 and 6.3 stop while 6.1 and 10.0 go on. Both comparisons are
             ' always evaluated, since And does not short-circuit.
-            Dim lEsWin8 As Boolean = Environment.OSVersion.Version.Major >= 6 And Environment.OSVersion.Version.Minor >= 2
+            Dim lEsWin8 As Boolean = Environment.OSVersion.Platform = PlatformID.Win32NT And Environment.OSVersion.Version.Major >= 6 And Environment.OSVersion.Version.Minor >= 2
             If lEsWin8 Then
                 WinMsgForm.ShowError("Opción no disponible en Windows 8")
                 Return
