@@ -618,7 +618,8 @@ Public Class Part021MenusTests
 
     ''' <summary>
     ''' 020's My.Settings (the old web service's address, which the clock check calls) reads the process's own
-    ''' configuration under Mono, not this domain's: it gets the addresses that this domain's App.config gives.
+    ''' configuration under Mono, not this domain's: it gets the addresses that this domain's App.config gives. And the
+    ''' improved web service's address, as the start takes it.
     ''' </summary>
     Private Shared Sub AjustesDelPrograma()
         Dim oSeccion As Configuration.ClientSettingsSection = CType(Configuration.ConfigurationManager.GetSection("applicationSettings/SolteVan.TorneRa.My.MySettings"), Configuration.ClientSettingsSection)
@@ -626,6 +627,8 @@ Public Class Part021MenusTests
         For Each oAjuste As Configuration.SettingElement In oSeccion.Settings
             oAjustes(oAjuste.Name) = oAjuste.Value.ValueXml.InnerText
         Next
+        ' What the start does first: the college's newest version names the improved web service's address.
+        SolteVan.TorneRa.Util_EnviarRecibir.CompruebaVersionActualizacion(False)
     End Sub
 
     ''' <summary>
@@ -648,8 +651,6 @@ Public Class Part021MenusTests
                             "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (1, 1234, 1);" & vbLf &
                             "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario, Firma_Instalacion) VALUES (1, 1234, 1, 'firma');")
         AjustesDelPrograma()
-        ' What the start does first: the college's newest version names the improved web service's address.
-        SolteVan.TorneRa.Util_EnviarRecibir.CompruebaVersionActualizacion(False)
         Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasSincronizaTablaCertificados", AddressOf Cerrar)
         Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextSincronizacionOK"))), "done: " & String.Join(" / ", oVistas))
         Check.AreEqual("1A2B3C4D", CStr(Valor("SELECT Numero_Serie FROM Certificados WHERE Id_Certificado = 7 AND Id_Entidad = 1")), "the server's certificate")
@@ -657,12 +658,12 @@ Public Class Part021MenusTests
     End Sub
 
     ''' <summary>
-    ''' Herramientas > Renovar certificado: past the connection check with the college (the stand-in), the renewal asks for
-    ''' the member's token (the token stand-in holds the user's certificates, of another member here); answered Cancelar,
-    ''' it ends there as its code handles it, with no renewal.
+    ''' Herramientas > Renovar certificado: past the connection check with the college (the stand-in), the member's token
+    ''' (the token stand-in holds the user's certificates) is his by the local Certificados; the college has no renewed
+    ''' certificate for him, so the renewal ends in the expiry check of his certificates, as its code handles it.
     ''' </summary>
     <Test>
-    Public Sub RenovarCertificadoPideElToken()
+    Public Sub RenovarCertificadoSinCertificadoPendiente()
         Using oEntorno As New Part021EnviarRecibirTests.Entorno()
             EnElPrograma(AddressOf RenovarCertificadoEn, Nothing, Nothing, Part021EnviarRecibirTests.PUERTO)
         End Using
@@ -672,11 +673,15 @@ Public Class Part021MenusTests
         Dim frm As MDI = Ventana()
         EstadoDeUsuario.IdEntidadUsuario = "1"
         AjustesDelPrograma()
-        Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasRenuevaCertificado", Sub(f)
-                                                                                              f.DialogResult = DialogResult.Cancel
-                                                                                              f.Close()
-                                                                                          End Sub)
-        Check.IsTrue(oVistas.Count = 1 AndAlso (oVistas(0).Contains(ResourcesPool.GetString("Textinsertartoken")) OrElse oVistas(0).Contains(ResourcesPool.GetString("TextTokenInsertadoNodeUsuario"))), "the token asked for: " & String.Join(" / ", oVistas))
+        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Fecha_Inicio_Validez, Fecha_Fin_Validez) VALUES (7, 1, '', '1A2B3C4D', #01/01/2024#, #01/01/2030#);")
+        Dim oCert As X509Certificate2 = EnAlmacen()
+        Dim oVistas As List(Of String)
+        Try
+            oVistas = Pulsar(frm, "MenuHerramientasRenuevaCertificado", AddressOf Cerrar)
+        Finally
+            FueraDelAlmacen(oCert)
+        End Try
+        Check.IsTrue(oVistas.Count = 1 AndAlso (oVistas(0).Contains(ResourcesPool.GetString("TextMessageFaltaRequisitosSolicitarNuevoCertificado")) OrElse oVistas(0).Contains(ResourcesPool.GetString("TextMessageNoEsNecesarioSolicitarNuevoCertificado"))), "the expiry check: " & String.Join(" / ", oVistas))
         frm.Close()
     End Sub
 

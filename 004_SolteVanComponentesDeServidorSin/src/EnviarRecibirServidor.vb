@@ -125,7 +125,7 @@ Public Class EnviarRecibirServidor
     ''' <summary>
     ''' The certificate waiting to replace the entity's (FirmaDigital's renewal certificate) when it is not the one on
     ''' the token (sNumeroSerie): "&lt;True=path=container=password/&gt;", the path being the file that
-    ''' RemoteFileServer.Read hands out; "&lt;False/&gt;" when there is none to import.
+    ''' RemoteFileServer.Read hands out; "&lt;False=/&gt;" when there is none to import (the client reads the flag before the first "=").
     ''' </summary>
     Public Function DameInfoImportacionPfx(ByVal iIdEntidad As Integer, ByVal sNumeroSerie As String) As String
         Dim dTable As DataTable = New SolteVan.ComponentesDeServidor.Seguridad.FirmaDigital().DameCertificados(iIdEntidad, False).Tables("CertificadosRenovacion")
@@ -134,7 +134,7 @@ Public Class EnviarRecibirServidor
             Return "<True=" & CStr(dRow("Ruta_Certificado")) & "=" & CStr(If(IsDBNull(dRow("NombreContenedor")), "-", dRow("NombreContenedor"))) & "=" & _
                 CStr(If(IsDBNull(dRow("Password")), "", dRow("Password"))) & "/>"
         Next
-        Return "<False/>"
+        Return "<False=/>"
     End Function
 
     ''' <summary>
