@@ -11,4 +11,11 @@ if [ -n "$need" ]; then
     apt-get update -q && apt-get install -y -q $need
 fi
 dotnet build TorneRa.slnx -nologo -v q -clp:ErrorsOnly
-MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono tests/bin/Debug/TorneRa.Tests.exe "$@"
+# libgdiplus now and then aborts the process natively (a double free when it deletes a font): such a run, ended by
+# a signal rather than by the runner, is made once more.
+for intento in 1 2; do
+    rc=0
+    MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono tests/bin/Debug/TorneRa.Tests.exe "$@" || rc=$?
+    [ "$rc" -lt 128 ] && break
+done
+exit "$rc"
