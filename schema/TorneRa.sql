@@ -425,6 +425,8 @@ CREATE TABLE TIPOS_Expedientes_Atributos (
     Fecha_Inicial DATETIME,
     Fecha_Final DATETIME
 );
+-- A case file's attributes are read with their description and value (Expediente.GetExpediente).
+ALTER TABLE TIPOS_Expedientes_Atributos ADD Descripcion VARCHAR(255);
 CREATE TABLE TIPOS_Expedientes_Atributos_Idiomas (
     Id_Atributo INTEGER NOT NULL,
     Id_Idioma INTEGER NOT NULL,
@@ -479,6 +481,8 @@ CREATE TABLE Configuracion_Servidor (
     Valor VARCHAR(255),
     id_clave INTEGER NOT NULL PRIMARY KEY
 );
+-- The counter of the addresses given on this machine (Constantes.Secuencias.Domicilios).
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (9, 'Domicilios', 0);
 CREATE TABLE DATOS_Domicilios (
     id_domicilio INTEGER NOT NULL PRIMARY KEY,
     id_localidad INTEGER,
@@ -582,6 +586,11 @@ CREATE TABLE TIPOS_Areas_Geograficas_Idiomas (
     Id_Area INTEGER,
     id_idioma INTEGER
 );
+-- The first synchronisation fills the places of addresses and the organisms' types from the server's cache of types.
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('Tipos_Areas_Geograficas', '2000-01-01');
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Areas_Geograficas_Idiomas', '2000-01-01');
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Organismos', '2000-01-01');
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Organismos_Idiomas', '2000-01-01');
 CREATE TABLE tipos_arq_colegiados (
     Id_Tipo_Colegiado INTEGER NOT NULL PRIMARY KEY
 );
@@ -823,6 +832,8 @@ CREATE TABLE CARPETAS (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Carpeta)
 );
+-- The case file's documents are listed with their folder's name (Expediente.GetDocumentosDeExpediente).
+ALTER TABLE CARPETAS ADD Descripcion VARCHAR(255);
 CREATE TABLE DOCUMENTOS_ATRIBUTOS (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -840,6 +851,9 @@ CREATE TABLE DOCUMENTOS_Fases_Edificacion (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Fase, Grupo)
 );
+-- A case file's building phases with their share and installation (Expediente.GetExpediente).
+ALTER TABLE DOCUMENTOS_Fases_Edificacion ADD Porcentaje FLOAT;
+ALTER TABLE DOCUMENTOS_Fases_Edificacion ADD Instalacion BIT;
 CREATE TABLE DOCUMENTOS_DatosTecnicos (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1039,6 +1053,15 @@ CREATE TABLE DOCUMENTOS_TIPOS_MODIFICACIONES (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento)
 );
+-- The case file's documents with the kind of their changes and their group of works (Expediente.GetDocumentosDeExpediente).
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Nuevo_Documento BIT;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Modificaciones BIT;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Afectan_Edificacion BIT;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD No_Afectan_Edificacion BIT;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Documentacion_Adicional BIT;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Sustancial BIT;
+ALTER TABLE Documentos ADD Id_Tipo_Autorizacion_Municipal INTEGER;
+ALTER TABLE Documentos ADD Id_Tipo_Grupo_Obra INTEGER;
 CREATE TABLE DOCUMENTOS_REFORMAS_PARCIALES (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1196,6 +1219,7 @@ CREATE TABLE Expedientes_Atributos (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_atributo)
 );
+ALTER TABLE Expedientes_Atributos ADD Valor VARCHAR(255);
 CREATE TABLE Estructura_Documental_Archivos (
     Id_Estructura INTEGER NOT NULL,
     Id_Archivo INTEGER NOT NULL,
@@ -1374,6 +1398,15 @@ CREATE TABLE Expedientes_Relacionados (
     Id_Expediente INTEGER,
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
+);
+-- A case file's related case files with the kind of relation, by language (Expediente.GetExpediente).
+ALTER TABLE Expedientes_Relacionados ADD Id_Expediente_Rel INTEGER;
+ALTER TABLE Expedientes_Relacionados ADD Id_Tipo_Relacion INTEGER;
+ALTER TABLE Expedientes_Relacionados ADD Observaciones VARCHAR(255);
+CREATE TABLE TIPOS_Expedientes_Relacion_Idiomas (
+    Id_Tipo_Relacion INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
 );
 CREATE TABLE Estudios_Seguridad_Salud_Colegiados (
     Id_Expediente INTEGER,
@@ -1713,6 +1746,6 @@ CREATE TABLE TIPOS_Domicilios_Agrupados (
     Id_Tipo_Domicilio INTEGER NOT NULL,
     Id_Agrupador_De_Tipos INTEGER NOT NULL
 );
-INSERT INTO TIPOS_Domicilios (Id_Tipo_Domicilio, Fecha_Inicial) VALUES (1, '2000-01-01');
-INSERT INTO TIPOS_Domicilios_Idiomas (Nombre, Id_Tipo_Domicilio, id_idioma) VALUES ('Emplazamiento', 1, 1);
-INSERT INTO TIPOS_Domicilios_Agrupados (Id_Tipo_Domicilio, Id_Agrupador_De_Tipos) VALUES (1, 1);
+INSERT INTO TIPOS_Domicilios (Id_Tipo_Domicilio, Fecha_Inicial) VALUES (3, '2000-01-01');
+INSERT INTO TIPOS_Domicilios_Idiomas (Nombre, Id_Tipo_Domicilio, id_idioma) VALUES ('Emplazamiento', 3, 1);
+INSERT INTO TIPOS_Domicilios_Agrupados (Id_Tipo_Domicilio, Id_Agrupador_De_Tipos) VALUES (3, 1);
