@@ -672,6 +672,67 @@ CREATE TABLE TIPOS_Organismos_Idiomas (
     Nombre VARCHAR(255),
     CONSTRAINT PK_TIPOS_Organismos_Idiomas PRIMARY KEY (Id_Tipo_Organismo, Id_Idioma)
 );
+-- The kinds of files a document's structure holds, by extension, and the states of its files, with their names
+-- (032 FormEstructuraDocumental).
+CREATE TABLE TIPOS_Archivos (
+    Id_Tipo_Archivo INTEGER NOT NULL PRIMARY KEY,
+    Extension VARCHAR(10),
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Archivos_Idiomas (
+    Id_Tipo_Archivo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255),
+    CONSTRAINT PK_TIPOS_Archivos_Idiomas PRIMARY KEY (Id_Tipo_Archivo, Id_Idioma)
+);
+INSERT INTO TIPOS_Archivos (Id_Tipo_Archivo, Extension, Fecha_Inicial) VALUES (1, 'pdf', '2000-01-01');
+INSERT INTO TIPOS_Archivos_Idiomas (Id_Tipo_Archivo, Id_Idioma, Nombre) VALUES (1, 1, 'PDF');
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion_Funciones (
+    Id_Grupo_Documental INTEGER NOT NULL,
+    Id_Documentacion INTEGER NOT NULL,
+    Id_Funcion INTEGER NOT NULL,
+    Firma BIT
+);
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion_Idiomas (
+    Id_Grupo_Documental INTEGER NOT NULL,
+    Id_Documentacion INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
+);
+CREATE TABLE TIPOS_Estatus_Informatico (
+    Id_Estado_Informatico INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Estatus_Informatico_Idiomas (
+    Id_Estado_Informatico INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255),
+    CONSTRAINT PK_TIPOS_Estatus_Informatico_Idiomas PRIMARY KEY (Id_Estado_Informatico, Id_Idioma)
+);
+CREATE TABLE TIPOS_Estatus_Verificado_Archivo (
+    Id_Estatus_Verificado INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Estatus_Verificado_Archivo_Idiomas (
+    Id_Estatus_Verificado INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255),
+    CONSTRAINT PK_TIPOS_Estatus_Verificado_Archivo_Idiomas PRIMARY KEY (Id_Estatus_Verificado, Id_Idioma)
+);
+CREATE TABLE TIPOS_Entrada_Archivos (
+    Id_Entrada_Archivo INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Entrada_Archivos_Idiomas (
+    Id_Entrada_Archivo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255),
+    CONSTRAINT PK_TIPOS_Entrada_Archivos_Idiomas PRIMARY KEY (Id_Entrada_Archivo, Id_Idioma)
+);
 CREATE TABLE TIPOS_Telefonos (
     id_tipo_telefono INTEGER NOT NULL PRIMARY KEY
 );
@@ -820,6 +881,10 @@ CREATE TABLE Documentos_Colegiados (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
 );
+-- A document's members with their share, who collects and whether they sign (037 Documento).
+ALTER TABLE Documentos_Colegiados ADD Porcentaje FLOAT;
+ALTER TABLE Documentos_Colegiados ADD Id_Gestion_Cobro INTEGER;
+ALTER TABLE Documentos_Colegiados ADD Firma INTEGER;
 -- The case file's form reads the commission document each document came with (as the server's Documentos holds it).
 ALTER TABLE Documentos ADD id_doc_encomenda INTEGER;
 ALTER TABLE Documentos ADD Titulo VARCHAR(255);
@@ -993,6 +1058,8 @@ CREATE TABLE DOCUMENTOS_Colegiados_Sociedades (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado, Id_Colegiado_Sociedad)
 );
+-- Whether the society signs the document, as on the server (the document's members, 037 Documento).
+ALTER TABLE DOCUMENTOS_Colegiados_Sociedades ADD Firma INTEGER;
 CREATE TABLE Estructura_Documental (
     envio_completo INTEGER,
     fecha_final DATETIME,
@@ -1062,6 +1129,7 @@ ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Documentacion_Adicional BIT;
 ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Sustancial BIT;
 ALTER TABLE Documentos ADD Id_Tipo_Autorizacion_Municipal INTEGER;
 ALTER TABLE Documentos ADD Id_Tipo_Grupo_Obra INTEGER;
+ALTER TABLE Documentos ADD Modalidad_Presentacion INTEGER;
 CREATE TABLE DOCUMENTOS_REFORMAS_PARCIALES (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1117,6 +1185,9 @@ CREATE TABLE DOCUMENTOS_Profesionales (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Profesional)
 );
+-- The other professionals of a document with their share and whether they sign (the document structure, 037 Documento).
+ALTER TABLE DOCUMENTOS_Profesionales ADD Porcentaje FLOAT;
+ALTER TABLE DOCUMENTOS_Profesionales ADD Firma INTEGER;
 CREATE TABLE DOCUMENTOS_Profesionales_Funciones (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1272,6 +1343,8 @@ ALTER TABLE Documentos ADD Numero_Viviendas_Afectadas INTEGER;
 ALTER TABLE Documentos ADD Titulo_Complementario VARCHAR(255);
 ALTER TABLE Documentos_Encargantes ADD id_documento INTEGER;
 ALTER TABLE Documentos_Encargantes ADD id_expediente INTEGER;
+-- The clients of a case file's documents with their share (the document structure, 037 Documento).
+ALTER TABLE Documentos_Encargantes ADD Porcentaje FLOAT;
 ALTER TABLE encargantes_representantes ADD id_encargante INTEGER;
 ALTER TABLE Expedientes ADD ANTECEDENTE VARCHAR(255);
 ALTER TABLE Expedientes ADD CondConvenidas VARCHAR(255);

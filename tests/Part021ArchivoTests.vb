@@ -67,7 +67,11 @@ Public Class Part021ArchivoTests
         Dim oMensajes As New Timer With {.Interval = 100}
         AddHandler oMensajes.Tick, Sub()
                                        For Each frmAbierto As Form In Application.OpenForms
-                                           If TypeOf frmAbierto Is WinMsgForm AndAlso frmAbierto.Visible Then s_iMensajes += 1 : frmAbierto.DialogResult = DialogResult.Yes : Exit For
+                                           If TypeOf frmAbierto Is WinMsgForm AndAlso frmAbierto.Visible Then
+                                               s_iMensajes += 1
+                                               s_sMensajes &= Campo(Of Control)(frmAbierto, "labelMessage").Text & "|"
+                                               frmAbierto.DialogResult = DialogResult.Yes : Exit For
+                                           End If
                                        Next
                                    End Sub
         oMensajes.Start()
@@ -75,10 +79,13 @@ Public Class Part021ArchivoTests
         frm.Show()
         GuiColores.Esperar()
         s_iMensajes = 0
+        s_sMensajes = ""
         Return frm
     End Function
 
     Private Shared s_iMensajes As Integer
+    ''' <summary>The texts of the messages answered, each followed by |.</summary>
+    Private Shared s_sMensajes As String = ""
 
     Private Shared Function Miembro(ByVal frm As MDI, ByVal sNombre As String) As Object
         Return GetType(MDI).GetProperty(sNombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frm)
@@ -382,22 +389,7 @@ Public Class Part021ArchivoTests
 
     Public Shared Sub NuevoExpediente()
         Using frm As MDI = Ventana()
-            Menu(frm, "MenuArchivoNuevoExpediente")
-            Check.AreEqual(0, s_iMensajes, "no message")
-            Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single()
-            Check.AreEqual(-1, frmExpediente.IdExpediente, "a new case file")
-            frmExpediente.WinTextBoxTitulo.Text = "Vivienda en Lugo"
-            Campo(Of Control)(frmExpediente, "WinTextBoxCodigo").Text = "E2600001"
-            ' The client's kind and the typology, as picked in their trees: the first leaf of each.
-            For Each sArbol As String In New String() {"WinComboTreeTipoEncargante", "WinComboTreeTipologia"}
-                Dim oArbol As WinComboTree = Campo(Of WinComboTree)(frmExpediente, sArbol)
-                Dim oNodo As TreeNode = oArbol.m_tree.Nodes(0)
-                While oNodo.Nodes.Count > 0
-                    oNodo = oNodo.Nodes(0)
-                End While
-                oArbol.m_tree.SelectedNode = oNodo
-                oArbol.SelectedNode = oNodo
-            Next
+            Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = ExpedienteNuevo(frm)
             ' Saved, the new case file asks for its addresses in a modal box: closed as the user's Cancelar.
             Dim oDirecciones As New Timer With {.Interval = 200}
             AddHandler oDirecciones.Tick, Sub()
@@ -412,6 +404,88 @@ Public Class Part021ArchivoTests
             Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT Titulo FROM Expedientes WHERE Id_Expediente = " & frmExpediente.IdExpediente)
                 Check.AreEqual("Vivienda en Lugo", CStr(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the case file stored")
             End Using
+        End Using
+    End Sub
+
+    ''' <summary>Nuevo > Expediente's form with the case file's title, code, client's kind and typology typed in.</summary>
+    Private Shared Function ExpedienteNuevo(ByVal frm As MDI) As SolteVan.TorneRa.RegistroDocumental.FormExpediente
+        Menu(frm, "MenuArchivoNuevoExpediente")
+        Check.AreEqual(0, s_iMensajes, "no message")
+        Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single()
+        Check.AreEqual(-1, frmExpediente.IdExpediente, "a new case file")
+        frmExpediente.WinTextBoxTitulo.Text = "Vivienda en Lugo"
+        Campo(Of Control)(frmExpediente, "WinTextBoxCodigo").Text = "E2600001"
+        ' The client's kind and the typology, as picked in their trees: the first leaf of each.
+        For Each sArbol As String In New String() {"WinComboTreeTipoEncargante", "WinComboTreeTipologia"}
+            Dim oArbol As WinComboTree = Campo(Of WinComboTree)(frmExpediente, sArbol)
+            Dim oNodo As TreeNode = oArbol.m_tree.Nodes(0)
+            While oNodo.Nodes.Count > 0
+                oNodo = oNodo.Nodes(0)
+            End While
+            oArbol.m_tree.SelectedNode = oNodo
+            oArbol.SelectedNode = oNodo
+        Next
+        Return frmExpediente
+    End Function
+
+    ''' <summary>
+    ''' A new case file is saved without an error box; its address is given in the box that follows (places as the
+    ''' synchronisation brings them) and stored, and the case file's structure opens for its first document.
+    ''' </summary>
+    <Test>
+    Public Sub NuevoExpedienteGuardaSuEmplazamiento()
+        EnTorneRa(AddressOf NuevoExpedienteConEmplazamiento)
+    End Sub
+
+    Public Shared Sub NuevoExpedienteConEmplazamiento()
+        Using frm As MDI = Ventana()
+            StandInDatabase.Run(Database.Item("DBCentral"),
+                "INSERT INTO TIPOS_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (100, NULL, 1);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (71, 100, 2);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (36, 71, 3);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (36057, 36, 4);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (50000, NULL, 5);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('España', 100, 1);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Galicia', 71, 1);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Pontevedra', 36, 1);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf &
+                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Sin especificar', 50000, 1);" & vbLf)
+            Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = ExpedienteNuevo(frm)
+            Dim bDirecciones As Boolean = False
+            Dim sMensajesAlGuardar As String = Nothing
+            Dim oModales As New Timer With {.Interval = 200}
+            AddHandler oModales.Tick, Sub()
+                                          For Each frmAbierto As Form In Application.OpenForms
+                                              If TypeOf frmAbierto Is SolteVan.EvlaRex.FormDirecciones AndAlso frmAbierto.Visible AndAlso Not bDirecciones Then
+                                                  bDirecciones = True
+                                                  sMensajesAlGuardar = s_sMensajes
+                                                  Try
+                                                      ' Given by hand (the cadastre's reference unchecked), each place picked in its list.
+                                                      Campo(Of WinCheckGroup)(frmAbierto, "WinGroupDirecciones").Checked = False
+                                                      Campo(Of WinComboBox)(frmAbierto, "WinComboPais").SelectedValue = 100
+                                                      Campo(Of WinComboBox)(frmAbierto, "WinComboRegion").SelectedValue = 71
+                                                      Campo(Of WinComboBox)(frmAbierto, "WinComboProvincia").SelectedValue = 36
+                                                      Campo(Of WinComboBox)(frmAbierto, "WinComboMunicipio").SelectedValue = 36057
+                                                      Campo(Of Control)(frmAbierto, "WinTextBoxCalle").Text = "Rua do Principe"
+                                                      Campo(Of Button)(frmAbierto, "WinButtonAceptar").PerformClick()
+                                                      Campo(Of Button)(frmAbierto, "WinButtonCancelar").PerformClick()
+                                                  Finally
+                                                      If frmAbierto.Visible Then frmAbierto.DialogResult = DialogResult.Cancel
+                                                  End Try
+                                                  Exit For
+                                              End If
+                                          Next
+                                      End Sub
+            oModales.Start()
+            Campo(Of Button)(frmExpediente, "WinButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+            oModales.Stop()
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT d.Calle FROM DATOS_Domicilios d INNER JOIN DATOS_Objetos_Domicilios o ON o.Id_Domicilio = d.Id_Domicilio WHERE o.Id_Objeto_Con_Domicilio = " & frmExpediente.IdExpediente)
+                Check.AreEqual("Rua do Principe", CStr(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the address stored")
+            End Using
+            Check.AreEqual("", sMensajesAlGuardar, "saved with no message")
+            Check.IsTrue(Not s_sMensajes.Contains(Generic.Resources.ResourcesPool.DefaultError), "no error box: " & s_sMensajes)
+            Check.IsTrue(Pestanias(frm).Exists(Function(f) f.GetType().Name = "FormEstructuraDocumental"), "the case file's structure opened for its first document")
         End Using
     End Sub
 
