@@ -178,7 +178,7 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
-    ''' <summary>An organism given through Nuevo > Organismo, of a type the synchronisation brought, is found by Buscar > Organismo by its name and opened.</summary>
+    ''' <summary>An organism given through Nuevo > Organismo, of one of the organisms' types, is found by Buscar > Organismo by its name and opened.</summary>
     <Test>
     Public Sub NuevoOrganismoSeEncuentraYSeAbre()
         EnTorneRa(AddressOf NuevoOrganismo)
@@ -186,9 +186,6 @@ Public Class Part021ArchivoTests
 
     Public Shared Sub NuevoOrganismo()
         Using frm As MDI = Ventana()
-            StandInDatabase.Run(Database.Item("DBCentral"),
-                "INSERT INTO TIPOS_Organismos (descripcion, Id_Tipo_Organismo, Fecha_Inicial) VALUES ('Concello', 4, '2000-01-01');" & vbLf &
-                "INSERT INTO TIPOS_Organismos_Idiomas (Id_Tipo_Organismo, Id_Idioma, Nombre) VALUES (4, 1, 'Ayuntamiento');" & vbLf)
             Menu(frm, "MenuArchivoNuevoOrganismo")
             Dim frmOrganismo As SolteVan.TorneRa.Entidades.FormFichaOrganismo = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaOrganismo).Single()
             Campo(Of TextBox)(frmOrganismo, "WinTextBoxNIF").Text = "P3600000A"
@@ -228,8 +225,7 @@ Public Class Part021ArchivoTests
                 "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Ultima_Modificacion_Fecha) VALUES (5, 1, 1, '" & sHoy & "');" & vbLf &
                 "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Ultima_Modificacion_Fecha) VALUES (5, 2, 1, '" & sHoy & "');" & vbLf &
                 "INSERT INTO DATOS_Domicilios (id_domicilio, id_municipio, calle) VALUES (1, 36057, 'Rua do Principe');" & vbLf &
-                "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf &
-                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf)
+                "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf)
 
             Menu(frm, "MenuArchivoColaVisado")
 
@@ -255,9 +251,7 @@ Public Class Part021ArchivoTests
             "INSERT INTO Documentos_Encargantes (id_encargante, id_expediente, id_documento) VALUES (" & iEncargante & ", 5, 1);" & vbLf &
             "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (5, 1, 1234);" & vbLf &
             "INSERT INTO DATOS_Domicilios (id_domicilio, id_municipio, calle) VALUES (1, 36057, 'Rua do Principe');" & vbLf &
-            "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf &
-            "INSERT INTO TIPOS_Areas_Geograficas (Id_Area) VALUES (36057);" & vbLf &
-            "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf)
+            "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf)
     End Sub
 
     ''' <summary>Clicks the toolbar's button.</summary>
@@ -429,8 +423,8 @@ Public Class Part021ArchivoTests
     End Function
 
     ''' <summary>
-    ''' A new case file is saved without an error box; its address is given in the box that follows (places as the
-    ''' synchronisation brings them) and stored, and the case file's structure opens for its first document.
+    ''' A new case file is saved without an error box; its address is given in the box that follows (each place picked
+    ''' in its list) and stored, and the case file's structure opens for its first document.
     ''' </summary>
     <Test>
     Public Sub NuevoExpedienteGuardaSuEmplazamiento()
@@ -439,17 +433,6 @@ Public Class Part021ArchivoTests
 
     Public Shared Sub NuevoExpedienteConEmplazamiento()
         Using frm As MDI = Ventana()
-            StandInDatabase.Run(Database.Item("DBCentral"),
-                "INSERT INTO TIPOS_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (100, NULL, 1);" & vbLf &
-                "INSERT INTO TIPOS_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (71, 100, 2);" & vbLf &
-                "INSERT INTO TIPOS_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (36, 71, 3);" & vbLf &
-                "INSERT INTO TIPOS_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (36057, 36, 4);" & vbLf &
-                "INSERT INTO TIPOS_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (50000, NULL, 5);" & vbLf &
-                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('España', 100, 1);" & vbLf &
-                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Galicia', 71, 1);" & vbLf &
-                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Pontevedra', 36, 1);" & vbLf &
-                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf &
-                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Sin especificar', 50000, 1);" & vbLf)
             Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = ExpedienteNuevo(frm)
             Dim bDirecciones As Boolean = False
             Dim sMensajesAlGuardar As String = Nothing
