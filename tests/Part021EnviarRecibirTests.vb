@@ -9,7 +9,7 @@ Imports Generic.Databases
 ''' </summary>
 Public Class Part021EnviarRecibirTests
 
-    Private Const PUERTO As Integer = 18317
+    Friend Const PUERTO As Integer = 18317
     Private Const COLEGIADO As Integer = 1234
 
     <Test>
@@ -41,6 +41,38 @@ Public Class Part021EnviarRecibirTests
     End Sub
 
     <Test>
+    Public Sub EnviarRecibir_SubeElExpedienteConSuDocumentoYSuArchivo()
+        Using oEntorno As New Entorno()
+            oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Id_Objeto_Unico_Avisable, Ultima_Modificacion_Fecha) VALUES (-1, '-1', 'EST-2', -5, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, EnvioCompleto, Id_Objeto_Unico_Avisable, Id_Objeto_Unico_WorkFlow, Ultima_Modificacion_Fecha) VALUES (-1, 1, 'Proyecto básico', 1, -6, -7, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (-1, 1, 1234);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Expedientes (Id_Expediente, Esperando_Importacion) VALUES (-1, 0);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Documentos (Id_Expediente, Id_Documento, Esperando_Importacion) VALUES (-1, 1, 0);" & vbLf & _
+                           "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, titulo, Ultima_Modificacion_Fecha) VALUES (-1, 1, -10, 'Memoria', '2030-01-01');" & vbLf & _
+                           "INSERT INTO Archivos (Id_Archivo, Ruta, Ultima_Modificacion_Fecha) VALUES (-20, '-1\1\Documentacion\-10\Memoria.pdf', '2030-01-01');" & vbLf & _
+                           "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Ultima_Modificacion_Fecha) VALUES (-10, -20, '2030-01-01');" & vbLf)
+            oEntorno.ArchivoLocal("-1\1\Documentacion\-10\Memoria.pdf", "%PDF-1.4 memoria")
+
+            Dim sResultado As String = oEntorno.EnviarRecibir()
+
+            Check.IsTrue(sResultado.StartsWith("True"), "EnviarRecibir: " & sResultado)
+            Dim dSetServidor As DataSet = oEntorno.ConsultaServidor("SELECT d.Id_Expediente, d.Titulo, a.Ruta FROM ((Documentos d INNER JOIN Expedientes e ON e.Id_Expediente = d.Id_Expediente) " & _
+                "INNER JOIN Estructura_Documental ed ON ed.Id_Expediente = d.Id_Expediente AND ed.Id_Documento = d.Id_Documento) INNER JOIN Estructura_Documental_Archivos ea ON ea.Id_Estructura = ed.Id_Estructura " & _
+                "INNER JOIN Archivos a ON a.Id_Archivo = ea.Id_Archivo WHERE e.Expediente_Codigo_Estudio = 'EST-2' AND a.Id_Archivo > 0")
+            Check.AreEqual(1, dSetServidor.Tables(0).Rows.Count, "the case file, its document and its file on the server")
+            Check.AreEqual("Proyecto básico", CStr(dSetServidor.Tables(0).Rows(0)("Titulo")), "the document's title")
+            Dim sRuta As String = CStr(dSetServidor.Tables(0).Rows(0)("Ruta"))
+            Check.AreEqual(CStr(dSetServidor.Tables(0).Rows(0)("Id_Expediente")) & "\1\Documentacion\-10\Memoria.pdf", sRuta, "the file's path under the case file's server code")
+            Check.AreEqual("%PDF-1.4 memoria", oEntorno.ArchivoServidor(sRuta), "the document's file on the server")
+
+            ' A second Enviar/Recibir has nothing new: it ends well and sends nothing again.
+            sResultado = oEntorno.EnviarRecibir()
+            Check.IsTrue(sResultado.StartsWith("True") AndAlso sResultado.Contains("Sincronización realizada correctamente"), "second EnviarRecibir: " & sResultado)
+            Check.AreEqual(1, oEntorno.ConsultaServidor("SELECT Id_Archivo FROM Archivos").Tables(0).Rows.Count, "no file sent twice")
+        End Using
+    End Sub
+
+    <Test>
     Public Sub CompruebaEsColegiado_NumeroDesconocidoNoDaNif()
         Using oEntorno As New Entorno()
             Check.AreEqual("", oEntorno.NifDeColegiado(9999), "unknown member")
@@ -52,7 +84,7 @@ Public Class Part021EnviarRecibirTests
     ''' A server database with the member, the web-service stand-in serving it, TorneRa's local file with its owner and
     ''' TorneRa's configuration pointed at both (TorneRa runs in a process of its own with it).
     ''' </summary>
-    Private Class Entorno
+    Friend Class Entorno
         Implements IDisposable
 
         Private ReadOnly m_sCarpeta As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "sync-" & Guid.NewGuid().ToString("N"))
@@ -115,6 +147,19 @@ Public Class Part021EnviarRecibirTests
         Public Sub CarpetaLocal(ByVal sCodigo As String)
             Directory.CreateDirectory(Path.Combine(m_sCarpeta, "Datos", "Documentos", sCodigo))
         End Sub
+
+        ''' <summary>A document's file in TorneRa's documents' folder (its path relative to it, as Archivos.Ruta holds it).</summary>
+        Public Sub ArchivoLocal(ByVal sRuta As String, ByVal sContenido As String)
+            Dim sFichero As String = Path.Combine(m_sCarpeta, "Datos", "Documentos", sRuta.Replace("\"c, Path.DirectorySeparatorChar))
+            Directory.CreateDirectory(Path.GetDirectoryName(sFichero))
+            File.WriteAllText(sFichero, sContenido)
+        End Sub
+
+        ''' <summary>The content of a file in the server's documents' folder, or "" when there is none.</summary>
+        Public Function ArchivoServidor(ByVal sRuta As String) As String
+            Dim sFichero As String = Path.Combine(m_sCarpeta, "Servidor", "Documentos", sRuta.Replace("\"c, Path.DirectorySeparatorChar))
+            Return If(File.Exists(sFichero), File.ReadAllText(sFichero), "")
+        End Function
 
         Public Sub Servidor(ByVal sSql As String)
             Dim sScript As String = Path.Combine(m_sCarpeta, "script.sql")
@@ -183,9 +228,10 @@ End Class
 ''' <summary>TorneRa in a process of its own (Part021EnviarRecibirTests starts it): its user's state and its main window's code, driven as the program does.</summary>
 Public Class TorneRaEnProceso
 
-    ''' <summary>MDICode.EnviarRecibir for the owner, the message boxes it shows closed as they open (their texts follow the result).</summary>
+    ''' <summary>MDICode.EnviarRecibir for the owner (the program runs as TorneRa, as Sub Main sets), the message boxes it shows closed as they open (their texts follow the result).</summary>
     Public Shared Function EnviarRecibir(ByVal sIdEntidad As String, ByVal sUsuario As String) As String
-        CargarRecursos()
+        Part021InicioTests.CargarRecursos()
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
         SolteVan.EvlaRex.EstadoDeUsuario.IdEntidadUsuario = sIdEntidad
         SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = sUsuario
         SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectadoEsPropietario = True
@@ -211,18 +257,6 @@ Public Class TorneRaEnProceso
             End Try
         End Using
     End Function
-
-    ''' <summary>The shared resources and the language, as TorneRa's Sub Main loads them.</summary>
-    Private Shared Sub CargarRecursos()
-        Dim oRecursos As New Generic.Resources.ResourceItem()
-        oRecursos.ResourceName = Configuration.ConfigurationManager.AppSettings("Assembly con los ficheros de recursos compartidos")
-        oRecursos.AddLanguage(Generic.Resources.LanguagesClass.Languages.Spanish, Configuration.ConfigurationManager.AppSettings("Fichero de recursos compartidos español"))
-        oRecursos.AddLanguage(Generic.Resources.LanguagesClass.Languages.Galician, Configuration.ConfigurationManager.AppSettings("Fichero de recursos compartidos gallego"))
-        oRecursos.AddImagesResource("imagenestraza")
-        Generic.Resources.ResourcesPool.AddResourceItem(1, oRecursos)
-        Generic.Resources.ResourcesPool.DefaultErrorKey = Configuration.ConfigurationManager.AppSettings("Clave del mensaje genérico de error")
-        Generic.Resources.ResourcesPool.LoadLanguage(Generic.Resources.LanguagesClass.Languages.Spanish)
-    End Sub
 
     ''' <summary>The owner's check of the start: the member's NIF that the college gives for the number.</summary>
     Public Shared Function NifDeColegiado(ByVal sColegiado As String) As String
