@@ -61,7 +61,11 @@ Public Class Part021ArchivoTests
         Dim oMensajes As New Timer With {.Interval = 100}
         AddHandler oMensajes.Tick, Sub()
                                        For Each frmAbierto As Form In Application.OpenForms
-                                           If TypeOf frmAbierto Is WinMsgForm AndAlso frmAbierto.Visible Then s_iMensajes += 1 : frmAbierto.DialogResult = DialogResult.Yes : Exit For
+                                           If TypeOf frmAbierto Is WinMsgForm AndAlso frmAbierto.Visible Then
+                                               s_iMensajes += 1
+                                               s_sMensajes &= Campo(Of Control)(frmAbierto, "labelMessage").Text & "|"
+                                               frmAbierto.DialogResult = DialogResult.Yes : Exit For
+                                           End If
                                        Next
                                    End Sub
         oMensajes.Start()
@@ -69,10 +73,13 @@ Public Class Part021ArchivoTests
         frm.Show()
         GuiColores.Esperar()
         s_iMensajes = 0
+        s_sMensajes = ""
         Return frm
     End Function
 
     Private Shared s_iMensajes As Integer
+    ''' <summary>The texts of the messages answered, each followed by |.</summary>
+    Private Shared s_sMensajes As String = ""
 
     Private Shared Function Miembro(ByVal frm As MDI, ByVal sNombre As String) As Object
         Return GetType(MDI).GetProperty(sNombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frm)
@@ -165,7 +172,7 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
-    ''' <summary>An organism given through Nuevo > Organismo, of a type the synchronisation brought, is found by Buscar > Organismo by its name and opened.</summary>
+    ''' <summary>An organism given through Nuevo > Organismo, of one of the organisms' types, is found by Buscar > Organismo by its name and opened.</summary>
     <Test>
     Public Sub NuevoOrganismoSeEncuentraYSeAbre()
         EnTorneRa(AddressOf NuevoOrganismo)
@@ -173,9 +180,6 @@ Public Class Part021ArchivoTests
 
     Public Shared Sub NuevoOrganismo()
         Using frm As MDI = Ventana()
-            StandInDatabase.Run(Database.Item("DBCentral"),
-                "INSERT INTO TIPOS_Organismos (descripcion, Id_Tipo_Organismo, Fecha_Inicial) VALUES ('Concello', 4, '2000-01-01');" & vbLf &
-                "INSERT INTO TIPOS_Organismos_Idiomas (Id_Tipo_Organismo, Id_Idioma, Nombre) VALUES (4, 1, 'Ayuntamiento');" & vbLf)
             Menu(frm, "MenuArchivoNuevoOrganismo")
             Dim frmOrganismo As SolteVan.TorneRa.Entidades.FormFichaOrganismo = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaOrganismo).Single()
             Campo(Of TextBox)(frmOrganismo, "WinTextBoxNIF").Text = "P3600000A"
@@ -215,8 +219,7 @@ Public Class Part021ArchivoTests
                 "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Ultima_Modificacion_Fecha) VALUES (5, 1, 1, '" & sHoy & "');" & vbLf &
                 "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Ultima_Modificacion_Fecha) VALUES (5, 2, 1, '" & sHoy & "');" & vbLf &
                 "INSERT INTO DATOS_Domicilios (id_domicilio, id_municipio, calle) VALUES (1, 36057, 'Rua do Principe');" & vbLf &
-                "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf &
-                "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf)
+                "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf)
 
             Menu(frm, "MenuArchivoColaVisado")
 
@@ -242,9 +245,7 @@ Public Class Part021ArchivoTests
             "INSERT INTO Documentos_Encargantes (id_encargante, id_expediente, id_documento) VALUES (" & iEncargante & ", 5, 1);" & vbLf &
             "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (5, 1, 1234);" & vbLf &
             "INSERT INTO DATOS_Domicilios (id_domicilio, id_municipio, calle) VALUES (1, 36057, 'Rua do Principe');" & vbLf &
-            "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf &
-            "INSERT INTO TIPOS_Areas_Geograficas (Id_Area) VALUES (36057);" & vbLf &
-            "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);" & vbLf)
+            "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio) VALUES (5, 1);" & vbLf)
     End Sub
 
     ''' <summary>Clicks the toolbar's button.</summary>
@@ -376,22 +377,7 @@ Public Class Part021ArchivoTests
 
     Public Shared Sub NuevoExpediente()
         Using frm As MDI = Ventana()
-            Menu(frm, "MenuArchivoNuevoExpediente")
-            Check.AreEqual(0, s_iMensajes, "no message")
-            Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single()
-            Check.AreEqual(-1, frmExpediente.IdExpediente, "a new case file")
-            frmExpediente.WinTextBoxTitulo.Text = "Vivienda en Lugo"
-            Campo(Of Control)(frmExpediente, "WinTextBoxCodigo").Text = "E2600001"
-            ' The client's kind and the typology, as picked in their trees: the first leaf of each.
-            For Each sArbol As String In New String() {"WinComboTreeTipoEncargante", "WinComboTreeTipologia"}
-                Dim oArbol As WinComboTree = Campo(Of WinComboTree)(frmExpediente, sArbol)
-                Dim oNodo As TreeNode = oArbol.m_tree.Nodes(0)
-                While oNodo.Nodes.Count > 0
-                    oNodo = oNodo.Nodes(0)
-                End While
-                oArbol.m_tree.SelectedNode = oNodo
-                oArbol.SelectedNode = oNodo
-            Next
+            Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = ExpedienteNuevo(frm)
             ' Saved, the new case file asks for its addresses in a modal box: closed as the user's Cancelar.
             Dim oDirecciones As New Timer With {.Interval = 200}
             AddHandler oDirecciones.Tick, Sub()
@@ -406,6 +392,77 @@ Public Class Part021ArchivoTests
             Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT Titulo FROM Expedientes WHERE Id_Expediente = " & frmExpediente.IdExpediente)
                 Check.AreEqual("Vivienda en Lugo", CStr(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the case file stored")
             End Using
+        End Using
+    End Sub
+
+    ''' <summary>Nuevo > Expediente's form with the case file's title, code, client's kind and typology typed in.</summary>
+    Private Shared Function ExpedienteNuevo(ByVal frm As MDI) As SolteVan.TorneRa.RegistroDocumental.FormExpediente
+        Menu(frm, "MenuArchivoNuevoExpediente")
+        Check.AreEqual(0, s_iMensajes, "no message")
+        Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single()
+        Check.AreEqual(-1, frmExpediente.IdExpediente, "a new case file")
+        frmExpediente.WinTextBoxTitulo.Text = "Vivienda en Lugo"
+        Campo(Of Control)(frmExpediente, "WinTextBoxCodigo").Text = "E2600001"
+        ' The client's kind and the typology, as picked in their trees: the first leaf of each.
+        For Each sArbol As String In New String() {"WinComboTreeTipoEncargante", "WinComboTreeTipologia"}
+            Dim oArbol As WinComboTree = Campo(Of WinComboTree)(frmExpediente, sArbol)
+            Dim oNodo As TreeNode = oArbol.m_tree.Nodes(0)
+            While oNodo.Nodes.Count > 0
+                oNodo = oNodo.Nodes(0)
+            End While
+            oArbol.m_tree.SelectedNode = oNodo
+            oArbol.SelectedNode = oNodo
+        Next
+        Return frmExpediente
+    End Function
+
+    ''' <summary>
+    ''' A new case file is saved without an error box; its address is given in the box that follows (each place picked
+    ''' in its list) and stored, and the case file's structure opens for its first document.
+    ''' </summary>
+    <Test>
+    Public Sub NuevoExpedienteGuardaSuEmplazamiento()
+        EnTorneRa(AddressOf NuevoExpedienteConEmplazamiento)
+    End Sub
+
+    Public Shared Sub NuevoExpedienteConEmplazamiento()
+        Using frm As MDI = Ventana()
+            Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = ExpedienteNuevo(frm)
+            Dim bDirecciones As Boolean = False
+            Dim sMensajesAlGuardar As String = Nothing
+            Dim oModales As New Timer With {.Interval = 200}
+            AddHandler oModales.Tick, Sub()
+                                          For Each frmAbierto As Form In Application.OpenForms
+                                              If TypeOf frmAbierto Is SolteVan.EvlaRex.FormDirecciones AndAlso frmAbierto.Visible AndAlso Not bDirecciones Then
+                                                  bDirecciones = True
+                                                  sMensajesAlGuardar = s_sMensajes
+                                                  Try
+                                                      ' Given by hand (the cadastre's reference unchecked), each place picked in its list.
+                                                      Campo(Of WinCheckGroup)(frmAbierto, "WinGroupDirecciones").Checked = False
+                                                      Campo(Of WinComboBox)(frmAbierto, "WinComboPais").SelectedValue = 100
+                                                      Campo(Of WinComboBox)(frmAbierto, "WinComboRegion").SelectedValue = 71
+                                                      Campo(Of WinComboBox)(frmAbierto, "WinComboProvincia").SelectedValue = 36
+                                                      Campo(Of WinComboBox)(frmAbierto, "WinComboMunicipio").SelectedValue = 36057
+                                                      Campo(Of Control)(frmAbierto, "WinTextBoxCalle").Text = "Rua do Principe"
+                                                      Campo(Of Button)(frmAbierto, "WinButtonAceptar").PerformClick()
+                                                      Campo(Of Button)(frmAbierto, "WinButtonCancelar").PerformClick()
+                                                  Finally
+                                                      If frmAbierto.Visible Then frmAbierto.DialogResult = DialogResult.Cancel
+                                                  End Try
+                                                  Exit For
+                                              End If
+                                          Next
+                                      End Sub
+            oModales.Start()
+            Campo(Of Button)(frmExpediente, "WinButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+            oModales.Stop()
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT d.Calle FROM DATOS_Domicilios d INNER JOIN DATOS_Objetos_Domicilios o ON o.Id_Domicilio = d.Id_Domicilio WHERE o.Id_Objeto_Con_Domicilio = " & frmExpediente.IdExpediente)
+                Check.AreEqual("Rua do Principe", CStr(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the address stored")
+            End Using
+            Check.AreEqual("", sMensajesAlGuardar, "saved with no message")
+            Check.IsTrue(Not s_sMensajes.Contains(Generic.Resources.ResourcesPool.DefaultError), "no error box: " & s_sMensajes)
+            Check.IsTrue(Pestanias(frm).Exists(Function(f) f.GetType().Name = "FormEstructuraDocumental"), "the case file's structure opened for its first document")
         End Using
     End Sub
 
