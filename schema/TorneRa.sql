@@ -108,7 +108,7 @@ CREATE TABLE WORKFLOW_Transiciones_Caminos_Deshacer (
 
 -- Entities (SolteVan.ComponentesDeServidor.Entidad): persons and organisms, their NIF history, banks,
 -- bank offices and accounts; counters 3 (entities) and Cuentas (bank accounts).
-INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (3, 'EntidadesExpedientes', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (3, 'EntidadesExpedientes', 1);
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (60, 'Cuentas', 0);
 CREATE TABLE DATOS_ENTIDADES_Entidades (
     Id_Entidad INTEGER NOT NULL PRIMARY KEY,
@@ -141,6 +141,9 @@ CREATE TABLE DATOS_ENTIDADES_Organismos (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+-- The college (entity 1, TiposEntidadesCertificadorasReconocidas.TORTAFEN): the owner's residence and delegation that
+-- the first start gives her (ARQ_Colegiados.Id_Ultima_Residencia); the entities' counter starts after it.
+INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre, Id_Tipo_Organismo) VALUES (1, 'Sede colegial', 4);
 CREATE TABLE HISTO_NIF (
     Id_Entidad INTEGER NOT NULL,
     NIF VARCHAR(20),
@@ -357,6 +360,9 @@ CREATE TABLE TIPOS_ARQ_Estatus_Colegial_Idiomas (
     Nombre VARCHAR(100),
     CONSTRAINT PK_TIPOS_ARQ_Estatus_Colegial_Idiomas PRIMARY KEY (Id_Estatus_Colegial, Id_Idioma)
 );
+-- The states the first start gives the owner (TiposEstatusColegial.Alta, TiposEstatusLaboral.Ejerciente), named.
+INSERT INTO TIPOS_ARQ_Estatus_Colegial_Idiomas (Id_Estatus_Colegial, Id_Idioma, Nombre) VALUES (1, 1, 'Alta');
+INSERT INTO TIPOS_ARQ_Estatus_Laboral_Idiomas (Id_Estatus_Laboral, Id_Idioma, Nombre) VALUES (5, 1, 'Ejerciente');
 CREATE TABLE ARQ_Internet (
     Id_Colegiado INTEGER NOT NULL PRIMARY KEY
 );
@@ -614,6 +620,19 @@ INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES 
 INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Pontevedra', 36038, 1);
 INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 1);
 INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Sin especificar', 50000, 1);
+-- The places in Galician (language 2), in which the structure screen reads a case file's addresses (DameDatosExpediente).
+INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('España', 100, 2);
+INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Galicia', 71, 2);
+INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('A Coruña', 15, 2);
+INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Lugo', 27, 2);
+INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Ourense', 32, 2);
+INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Pontevedra', 36, 2);
+INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('A Coruña', 15030, 2);
+INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Lugo', 27028, 2);
+INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Ourense', 32054, 2);
+INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Pontevedra', 36038, 2);
+INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Vigo', 36057, 2);
+INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Sen especificar', 50000, 2);
 CREATE TABLE tipos_arq_colegiados (
     Id_Tipo_Colegiado INTEGER NOT NULL PRIMARY KEY
 );
@@ -1851,4 +1870,5 @@ CREATE TABLE TIPOS_Domicilios_Agrupados (
 );
 INSERT INTO TIPOS_Domicilios (Id_Tipo_Domicilio, Fecha_Inicial) VALUES (3, '2000-01-01');
 INSERT INTO TIPOS_Domicilios_Idiomas (Nombre, Id_Tipo_Domicilio, id_idioma) VALUES ('Emplazamiento', 3, 1);
+INSERT INTO TIPOS_Domicilios_Idiomas (Nombre, Id_Tipo_Domicilio, id_idioma) VALUES ('Emprazamento', 3, 2);
 INSERT INTO TIPOS_Domicilios_Agrupados (Id_Tipo_Domicilio, Id_Agrupador_De_Tipos) VALUES (3, 1);

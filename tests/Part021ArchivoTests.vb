@@ -237,8 +237,7 @@ Public Class Part021ArchivoTests
         Dim iArquitecta As Integer = oEntidad.InsertPersona("32000222J", "Berta", "Lois", "Mato", New Date(1970, 5, 1), "M", False, True, False, "", "prueba")
         Dim iEncargante As Integer = oEntidad.InsertPersona("32000333K", "Carlos", "Rial", "Vidal", New Date(1970, 5, 1), "H", False, False, True, "", "prueba")
         StandInDatabase.Run(Database.Item("DBCentral"),
-            "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Colegiado_Actual, Id_Tipo_Colegiado, Id_Ultima_Residencia) VALUES (" & iArquitecta & ", 1234, 1234, 1, 3);" & vbLf &
-            "INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre, Id_Tipo_Organismo) VALUES (3, 'Delegacion de Vigo', 1);" & vbLf &
+            "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Colegiado_Actual, Id_Tipo_Colegiado, Id_Ultima_Residencia) VALUES (" & iArquitecta & ", 1234, 1234, 1, 1);" & vbLf &
             "INSERT INTO Encargantes (id_encargante, id_tipo) VALUES (" & iEncargante & ", 1);" & vbLf &
             "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, TITULO, Fecha_Entrada) VALUES (5, '2400005', 'EST-5', 'Vivienda unifamiliar', '" & sHoy & "');" & vbLf &
             "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Fecha_Entrada, id_objeto_unico_workflow, Id_Visado_Tramite, Id_Tipo_Documento_Titulo) VALUES (5, 1, 'Proyecto basico', '" & sHoy & "', 50, 0, 1);" & vbLf &
@@ -254,7 +253,10 @@ Public Class Part021ArchivoTests
         GuiColores.Esperar()
     End Sub
 
-    ''' <summary>Buscar > Arquitecto finds the architect by her member number (a digit picks that criterion) and opens her card.</summary>
+    ''' <summary>
+    ''' Buscar > Arquitecto finds the architect by her member number (a digit picks that criterion) and opens her card; she
+    ''' has the first start's data: the college as her residence and her states open.
+    ''' </summary>
     <Test>
     Public Sub BuscarArquitectoPorNumeroAbreSuFicha()
         EnTorneRa(AddressOf BuscarArquitecto)
@@ -263,6 +265,9 @@ Public Class Part021ArchivoTests
     Public Shared Sub BuscarArquitecto()
         Using frm As MDI = Ventana()
             ArquitectoEncarganteYExpediente()
+            ' Her states, open (no end date), as the first start stores them.
+            Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusColegial(1234, Now, Date.MinValue, Constantes.TiposEntidadesCertificadorasReconocidas.TORTAFEN, Nothing, Constantes.TiposEstatusColegial.Alta, "", ""))
+            Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusLaboral(1234, Now, Date.MinValue, Constantes.TiposEstatusLaboral.Ejerciente, "", ""))
             Menu(frm, "MenuArchivoBuscarArquitecto")
             Buscar(frm, "1234")
             Dim frmFicha As Form = Pestanias(frm).Single()
@@ -462,7 +467,27 @@ Public Class Part021ArchivoTests
             End Using
             Check.AreEqual("", sMensajesAlGuardar, "saved with no message")
             Check.IsTrue(Not s_sMensajes.Contains(Generic.Resources.ResourcesPool.DefaultError), "no error box: " & s_sMensajes)
-            Check.IsTrue(Pestanias(frm).Exists(Function(f) f.GetType().Name = "FormEstructuraDocumental"), "the case file's structure opened for its first document")
+            Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental).Single()
+            ' Nuevo documento on the case file's node opens the new-document wizard.
+            Dim bAsistente As Boolean = False
+            Dim oAsistente As New Timer With {.Interval = 200}
+            AddHandler oAsistente.Tick, Sub()
+                                            For Each frmAbierto As Form In Application.OpenForms
+                                                If TypeOf frmAbierto Is Generic.UtilityForms.FormWizardNuevo AndAlso frmAbierto.Visible Then
+                                                    bAsistente = True
+                                                    frmAbierto.DialogResult = DialogResult.Cancel
+                                                    Exit For
+                                                End If
+                                            Next
+                                        End Sub
+            oAsistente.Start()
+            s_sMensajes = ""
+            frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0)
+            frmEstructura.NuevoTrabajo(False)
+            GuiColores.Esperar()
+            oAsistente.Stop()
+            Check.IsTrue(Not s_sMensajes.Contains(Generic.Resources.ResourcesPool.GetString("TextNuevoDocumentoRequisitos")), "its requirements met: " & s_sMensajes)
+            Check.IsTrue(bAsistente, "the new-document wizard opened: " & s_sMensajes)
         End Using
     End Sub
 

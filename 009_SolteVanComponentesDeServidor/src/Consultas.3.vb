@@ -676,9 +676,9 @@ Partial Public Module Consultas
                            "fecha_cambio " & _
                            sAuditInsertInto & ")")
                sSQL.Append(" VALUES ( " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdEntidad) & " , " & Database.Item("DBCentral").QueryLiteral.FromString(sNIF) & " ")
-               ' fecha_final is given the literal that FromDateTime makes for DateTime.MinValue,
-               ' not NULL. The close step in dbCmdUpdateFechaFinalNIF matches only rows where
-               ' fecha_final Is null.
+               ' fecha_final is left open: FromDateTime writes DateTime.MinValue as NULL, so the
+               ' close step in dbCmdUpdateFechaFinalNIF, which matches only rows where
+               ' fecha_final Is null, finds this row.
                sSQL.Append(", " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtFechaInicial) & " , " & Database.Item("DBCentral").QueryLiteral.FromDateTime(System.DateTime.MinValue) & " ")
                ' fecha_cambio gets the same value as fecha_inicial, not the current time.
                sSQL.Append(", " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtFechaInicial) & " ")

@@ -1489,7 +1489,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 		End Sub
 
 		''' <summary>
-		''' Requires a NumeroTramite on the selected node. Before the new complexity calculation
+		''' Requires the case file's address (Emplazamiento) on the selected node. Before the new complexity calculation
 		''' starts, the plain document form opens. After that date, a case file with no documents
 		''' must start with an assignment notice. A file with documents but no notice gets a notice
 		''' plus other works. Otherwise a new work is allowed only if
@@ -1502,7 +1502,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 			Dim oDatasetDocumento As New DataSet
 			Dim oDatasetTipos As New DataSet
 			Try
-				If m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.NumeroTramite) <> "" Then
+				If m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.Emplazamiento) <> "" Then
 					If ComprobarNuevasTablasTipos() Then
 						If Not bEntradaEnVigorNuevoCalculoComplejidad(Now) Then
 							oNuevoDoc = New FormDocumento(iIdExpediente)
@@ -1557,7 +1557,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 			Dim oDatasetTipos As New DataSet
 			Dim obCrearComunicacionEncargo As Boolean = True
 			Try
-				If m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.NumeroTramite) <> "" Then
+				If m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.Emplazamiento) <> "" Then
 					If Not bEntradaEnVigorNuevoCalculoComplejidad(Now) Then
 						oNuevoDoc = New FormDocumento(iIdExpediente)
 						m_frm.OnFormShow(oNuevoDoc, True)

@@ -5,7 +5,7 @@ Namespace Generic.Databases
     ''' <summary>
     ''' Writes values as literals of one database's SQL dialect: SQL Server ('text', 1/0, ISO 8601 dates
     ''' in quotes) or the Access file through OleDb ('text', True/False, #MM/dd/yyyy HH:mm:ss#).
-    ''' Nothing and DBNull give NULL.
+    ''' Nothing and DBNull give NULL; so does Date.MinValue, which the callers pass for "no date".
     ''' </summary>
     Public Class QueryLiteral
 
@@ -67,7 +67,7 @@ Namespace Generic.Databases
         End Function
 
         Public Function FromDateTime(ByVal oValue As Object) As String
-            If IsNull(oValue) Then Return NULL_LITERAL
+            If IsNull(oValue) OrElse CDate(oValue) = Date.MinValue Then Return NULL_LITERAL
             Dim dtValue As Date = CDate(oValue)
             If IsAccess Then Return dtValue.ToString("\#MM\/dd\/yyyy HH\:mm\:ss\#", CultureInfo.InvariantCulture)
             Return dtValue.ToString("\'yyyy\-MM\-dd\THH\:mm\:ss\'", CultureInfo.InvariantCulture)
@@ -75,7 +75,7 @@ Namespace Generic.Databases
 
         ''' <summary>The day alone, at midnight.</summary>
         Public Function FromDate(ByVal oValue As Object) As String
-            If IsNull(oValue) Then Return NULL_LITERAL
+            If IsNull(oValue) OrElse CDate(oValue) = Date.MinValue Then Return NULL_LITERAL
             Dim dtValue As Date = CDate(oValue).Date
             If IsAccess Then Return dtValue.ToString("\#MM\/dd\/yyyy\#", CultureInfo.InvariantCulture)
             Return dtValue.ToString("\'yyyy\-MM\-dd\T00\:00\:00\'", CultureInfo.InvariantCulture)
