@@ -646,6 +646,9 @@ CREATE TABLE Tipos_Autorizacion_Municipal_Idiomas (
     Id_Tipo_Autorizacion_Municipal INTEGER,
     id_idioma INTEGER
 );
+-- The document form lists the municipal permits in force (CacheBDCliente.DameTablaEnIdioma).
+ALTER TABLE Tipos_Autorizacion_Municipal ADD Fecha_Inicial DATETIME;
+ALTER TABLE Tipos_Autorizacion_Municipal ADD Fecha_Final DATETIME;
 CREATE TABLE Tipos_Documentos_Funciones_Colegiados (
     id_Funcion INTEGER NOT NULL PRIMARY KEY,
     Descripcion VARCHAR(255),
@@ -831,6 +834,9 @@ CREATE TABLE Tipos_Wizard_Fases_Idiomas (
     Id_Tipo_Fase INTEGER,
     id_idioma INTEGER
 );
+-- The document form lists the phases in force (CacheBDCliente.DameTablaEnIdioma).
+ALTER TABLE Tipos_Wizard_Fases ADD Fecha_Inicial DATETIME;
+ALTER TABLE Tipos_Wizard_Fases ADD Fecha_Final DATETIME;
 CREATE TABLE Tipos_Wizard_Grupos_Raiz_Idiomas (
     Id_Tipo_Grupo_Raiz INTEGER,
     Nombre VARCHAR(255),
@@ -851,6 +857,9 @@ CREATE TABLE Tipos_Wizard_Grupos_Tematicos_Idiomas (
     Id_Tipo_Grupo_Tematico INTEGER,
     Id_Idioma INTEGER
 );
+-- The document form lists the groups of works in force (CacheBDCliente.DameTablaEnIdioma).
+ALTER TABLE Tipos_Wizard_Grupos_Tematicos ADD Fecha_Inicial DATETIME;
+ALTER TABLE Tipos_Wizard_Grupos_Tematicos ADD Fecha_Final DATETIME;
 CREATE TABLE Validacion_Usuarios (
     Id INTEGER,
     IdEntidad INTEGER,
@@ -948,6 +957,44 @@ CREATE TABLE CARPETAS (
 );
 -- The case file's documents are listed with their folder's name (Expediente.GetDocumentosDeExpediente).
 ALTER TABLE CARPETAS ADD Descripcion VARCHAR(255);
+-- The document form (FormDocumentos, Documento.DameDatosBasicosDocumentoNuevo): a folder's date, a document's remarks and
+-- phase, and the formats a document is handled in (ComponentesDeServidor.Constantes.TiposFormatos).
+ALTER TABLE CARPETAS ADD Fecha DATETIME;
+ALTER TABLE Documentos ADD Observaciones VARCHAR(255);
+ALTER TABLE Documentos ADD Id_Tipo_Fase INTEGER;
+CREATE TABLE TIPOS_Formatos (
+    Id_Formato INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Formatos_Idiomas (
+    Id_Formato INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Formatos_Idiomas PRIMARY KEY (Id_Formato, Id_Idioma)
+);
+INSERT INTO TIPOS_Formatos (Id_Formato, Fecha_Inicial) VALUES (2, '2000-01-01');
+INSERT INTO TIPOS_Formatos_Idiomas (Id_Formato, Id_Idioma, Nombre) VALUES (2, 1, 'Digital');
+-- The works a document is of (ComponentesDeServidor.Constantes.TiposTrabajos) and the folders' names offered.
+CREATE TABLE TIPOS_Documentos_Trabajos (
+    Id_Tipo_Trabajo INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Documentos_Trabajos_Idiomas (
+    Id_Tipo_Trabajo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Documentos_Trabajos_Idiomas PRIMARY KEY (Id_Tipo_Trabajo, Id_Idioma)
+);
+INSERT INTO TIPOS_Documentos_Trabajos (Id_Tipo_Trabajo, Fecha_Inicial) VALUES (1, '2000-01-01');
+INSERT INTO TIPOS_Documentos_Trabajos_Idiomas (Id_Tipo_Trabajo, Id_Idioma, Nombre) VALUES (1, 1, 'Edificación');
+CREATE TABLE TIPOS_Carpetas_Idiomas (
+    Id_Carpeta INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100)
+);
+INSERT INTO TIPOS_Carpetas_Idiomas (Id_Carpeta, Id_Idioma, Nombre) VALUES (1, 1, 'Proyecto');
 CREATE TABLE DOCUMENTOS_ATRIBUTOS (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -955,6 +1002,20 @@ CREATE TABLE DOCUMENTOS_ATRIBUTOS (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Atributo)
+);
+-- The documents' attributes (each kept for the titles listed, ',1,2,', or for all) and their values.
+ALTER TABLE DOCUMENTOS_ATRIBUTOS ADD Valor VARCHAR(255);
+CREATE TABLE TIPOS_Documentos_Atributos (
+    Id_Atributo INTEGER NOT NULL PRIMARY KEY,
+    Ids_Tipos_Titulos_Documentos_Afectados VARCHAR(255),
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Documentos_Atributos_Idiomas (
+    Id_Atributo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Documentos_Atributos_Idiomas PRIMARY KEY (Id_Atributo, Id_Idioma)
 );
 CREATE TABLE DOCUMENTOS_Fases_Edificacion (
     Id_Expediente INTEGER NOT NULL,
@@ -1176,6 +1237,8 @@ ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Afectan_Edificacion BIT;
 ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD No_Afectan_Edificacion BIT;
 ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Documentacion_Adicional BIT;
 ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Sustancial BIT;
+-- The document form reads whether the administration required the changes.
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Requerido_administracion BIT;
 ALTER TABLE Documentos ADD Id_Tipo_Autorizacion_Municipal INTEGER;
 ALTER TABLE Documentos ADD Id_Tipo_Grupo_Obra INTEGER;
 ALTER TABLE Documentos ADD Modalidad_Presentacion INTEGER;
@@ -1573,11 +1636,20 @@ CREATE TABLE Archivos_Historico_Aperturas (
 );
 ALTER TABLE Minutas ADD Id_Entidad INTEGER;
 ALTER TABLE Expedientes ADD Expediente_Codigo_Archivo VARCHAR(50);
+-- The documents' states (the server's table) and their names per language, as the document form's list reads them
+-- (CacheBDCliente.DameTablaEnIdioma) and FormVisado joins them.
 CREATE TABLE TIPOS_Estados_Documento (
+    Id_Estado_Documento INTEGER NOT NULL PRIMARY KEY,
+    Id_Estado_Documento_Padre INTEGER,
+    Descripcion VARCHAR(255),
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Estados_Documento_Idiomas (
     Id_Estado_Documento INTEGER NOT NULL,
     Id_Idioma INTEGER NOT NULL,
-    Descripcion VARCHAR(255),
-    PRIMARY KEY (Id_Estado_Documento, Id_Idioma)
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Estados_Documento_Idiomas PRIMARY KEY (Id_Estado_Documento, Id_Idioma)
 );
 
 -- The search panel (SolteVan.EvlaRex.PanelBusquedaSencilla, FiltrosPredefinidosServidor): the criteria each searchable
@@ -1811,6 +1883,23 @@ CREATE TABLE TIPOS_Documentacion (
 ALTER TABLE TIPOS_Documentos_Titulos ADD Multiplicador_Complejidad DOUBLE;
 ALTER TABLE TIPOS_Documentos_Titulos ADD Tramitacion_Exclusiva_Fisica BIT;
 ALTER TABLE TIPOS_Documentos_Titulos ADD Dificultad_Fija DOUBLE;
+-- The document form's lists (FormDocumentos): the titles always offered, the procedures a document is visaed by
+-- (ComponentesDeServidor.Constantes.tiposTramite).
+ALTER TABLE TIPOS_Documentos_Titulos ADD Siempre_Activo_Estudio BIT;
+CREATE TABLE TIPOS_Documentos_VisadoTramite (
+    Id_Visado_Tramite INTEGER NOT NULL PRIMARY KEY,
+    Descripcion VARCHAR(100),
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Documentos_VisadoTramite_Idiomas (
+    Id_Visado_Tramite INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_Documentos_VisadoTramite_Idiomas PRIMARY KEY (Id_Visado_Tramite, Id_Idioma)
+);
+INSERT INTO TIPOS_Documentos_VisadoTramite (Id_Visado_Tramite, Descripcion, Fecha_Inicial) VALUES (0, 'Visado', '2000-01-01');
+INSERT INTO TIPOS_Documentos_VisadoTramite_Idiomas (Id_Visado_Tramite, Id_Idioma, Nombre) VALUES (0, 1, 'Visado');
 ALTER TABLE Tipos_Wizard_Documentos_Grupos_Tematicos ADD Correcciones_Basicas_Es_Nuevo BIT;
 ALTER TABLE Tipos_Documentos_Funciones_Colegiados ADD Equivalencia_Nuevas_Funciones INTEGER;
 ALTER TABLE Tipos_Documentos_Funciones_Colegiados ADD Equivalencia_Nuevas_Funciones_Codigo VARCHAR(50);

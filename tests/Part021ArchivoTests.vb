@@ -423,7 +423,7 @@ Public Class Part021ArchivoTests
 
     ''' <summary>
     ''' A new case file is saved without an error box; its address is given in the box that follows (each place picked
-    ''' in its list) and stored, and the case file's structure opens for its first document.
+    ''' in its list) and stored, and the case file's structure opens for its first document, whose form follows.
     ''' </summary>
     <Test>
     Public Sub NuevoExpedienteGuardaSuEmplazamiento()
@@ -467,27 +467,11 @@ Public Class Part021ArchivoTests
             End Using
             Check.AreEqual("", sMensajesAlGuardar, "saved with no message")
             Check.IsTrue(Not s_sMensajes.Contains(Generic.Resources.ResourcesPool.DefaultError), "no error box: " & s_sMensajes)
-            Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental).Single()
-            ' Nuevo documento on the case file's node opens the new-document wizard.
-            Dim bAsistente As Boolean = False
-            Dim oAsistente As New Timer With {.Interval = 200}
-            AddHandler oAsistente.Tick, Sub()
-                                            For Each frmAbierto As Form In Application.OpenForms
-                                                If TypeOf frmAbierto Is Generic.UtilityForms.FormWizardNuevo AndAlso frmAbierto.Visible Then
-                                                    bAsistente = True
-                                                    frmAbierto.DialogResult = DialogResult.Cancel
-                                                    Exit For
-                                                End If
-                                            Next
-                                        End Sub
-            oAsistente.Start()
-            s_sMensajes = ""
-            frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0)
-            frmEstructura.NuevoTrabajo(False)
-            GuiColores.Esperar()
-            oAsistente.Stop()
+            Check.IsTrue(Pestanias(frm).Exists(Function(f) f.GetType().Name = "FormEstructuraDocumental"), "the case file's structure opened for its first document")
+            ' It goes on to the case file's first document: it meets the requirements (an address), and the document form
+            ' opens (TorneRa's own, while no date of the new complexity calculation is set).
             Check.IsTrue(Not s_sMensajes.Contains(Generic.Resources.ResourcesPool.GetString("TextNuevoDocumentoRequisitos")), "its requirements met: " & s_sMensajes)
-            Check.IsTrue(bAsistente, "the new-document wizard opened: " & s_sMensajes)
+            Check.AreEqual(1, Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Count(), "the document form opened")
         End Using
     End Sub
 
