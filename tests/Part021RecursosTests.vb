@@ -65,6 +65,8 @@ Public Class Part021RecursosTests
                          Return New List(Of String)
                      End Function
         Dim rLector As New Regex("ResourcesPool\.(GetString|GetStringServidor|GetBitmap|GetObject|GetIcon)\s*\(\s*(\(\s*""[^""]*""\s*\)|""[^""]*""|\(\s*[\w.]+\s*\)|CStr\(\s*\w+\s*\(\s*\w+\s*\)\s*\)|[\w.]+)\s*\)(\s*,\s*(?:System\.Drawing\.)?Icon\b)?", RegexOptions.IgnoreCase)
+        ' The server components ask in the caller's language: GetStringServidor(key, language).
+        Dim rServidor As New Regex("\bGetStringServidor\s*\(\s*(""[^""]*""|[\w.]+)\s*,", RegexOptions.IgnoreCase)
         Dim rPropiedad As New Regex("\.ResourceKey(For(?:Text|Title|Tooltip|Question|RegistersText|GroupText|DateCheckError|PageText|OfText|NextButton|PreviousButtonText|TootipMessage|Picture|Image|ImageOver|ImageDown|BgImage|Tick))?\s*=\s*(""[^""]*""|[\w.]+)\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
         Dim oFaltan As New List(Of String)
         Dim nClaves As Integer = 0
@@ -88,6 +90,11 @@ Public Class Part021RecursosTests
                 Dim sTipo As String = If(sLector.StartsWith("getstring"), "Text", If(sLector = "geticon" OrElse m.Groups(3).Success, "Icon", "Image"))
                 For Each sClave As String In Claves(m.Groups(2).Value)
                     Comprobar(sClave, sTipo)
+                Next
+            Next
+            For Each m As Match In rServidor.Matches(sFuente)
+                For Each sClave As String In Claves(m.Groups(1).Value)
+                    Comprobar(sClave, "Text")
                 Next
             Next
             For Each m As Match In rPropiedad.Matches(sFuente)
