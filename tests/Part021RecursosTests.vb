@@ -92,6 +92,12 @@ Public Class Part021RecursosTests
                     Comprobar(sClave, sTipo)
                 Next
             Next
+            ' A file that imports ResourcesPool reads a key with a bare GetString("key").
+            If sFuente.Contains("Imports Generic.Resources.ResourcesPool") Then
+                For Each m As Match In Regex.Matches(sFuente, "(?<![.\w])GetString\s*\(\s*""([^""]+)""\s*\)")
+                    Comprobar(m.Groups(1).Value, "Text")
+                Next
+            End If
             For Each m As Match In rServidor.Matches(sFuente)
                 For Each sClave As String In Claves(m.Groups(1).Value)
                     Comprobar(sClave, "Text")
