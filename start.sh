@@ -16,7 +16,7 @@ for p in 021_SolteVanTorneRaAplicacion4/src/SolteVanTorneRaAplicacion4.vbproj 00
     dotnet build "$ROOT/$p" --artifacts-path "$ARTIFACTS" -nologo -v q
 done
 
-mkdir -p "$RUN/TorneRa" "$RUN/Servidor"
+mkdir -p "$RUN/TorneRa" "$RUN/Servidor" "$RUN/Datos/Documentos"   # the documents folder: RemoteDocStructPath
 cp -r "$ARTIFACTS/bin/SolteVanTorneRaAplicacion4/debug/." "$RUN/TorneRa/"
 cp "$ARTIFACTS/bin/Prueba/debug/Prueba.exe" "$RUN/"
 printf '<TorneRa><Config><AppFolderName>TorneRa</AppFolderName></Config></TorneRa>\n' > "$RUN/TorneRa.config"
