@@ -17,7 +17,11 @@ Public Class Part021EnviarRecibirTests
         Using oEntorno As New Entorno()
             oEntorno.Servidor("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Ultima_Modificacion_Fecha) VALUES (700, '700', '2030-01-01');" & vbLf & _
                               "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Ultima_Modificacion_Fecha) VALUES (700, 1, 'Cambiado en el colegio', '2030-01-01');" & vbLf & _
-                              "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (700, 1, 1234);" & vbLf)
+                              "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (700, 1, 1234);" & vbLf & _
+                              "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, titulo, Ultima_Modificacion_Fecha) VALUES (700, 1, 30, 'Planos', '2030-01-01');" & vbLf & _
+                              "INSERT INTO Archivos (Id_Archivo, Ruta) VALUES (30, '700\1\Documentacion\30\Plano.pdf');" & vbLf & _
+                              "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Ultima_Modificacion_Fecha) VALUES (30, 30, '2030-01-01');" & vbLf)
+            oEntorno.ArchivoServidor("700\1\Documentacion\30\Plano.pdf", "%PDF-1.4 plano")
             oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Id_Objeto_Unico_Avisable, Ultima_Modificacion_Fecha) VALUES (-1, '-1', 'EST-1', -5, '2030-01-01');" & vbLf & _
                            "INSERT INTO Documentos (Id_Expediente, Id_Documento, EnvioCompleto, Id_Objeto_Unico_Avisable, Id_Objeto_Unico_WorkFlow, Ultima_Modificacion_Fecha) VALUES (-1, 1, 1, -6, -7, '2030-01-01');" & vbLf & _
                            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (-1, 1, 1234);" & vbLf & _
@@ -37,6 +41,8 @@ Public Class Part021EnviarRecibirTests
             Dim dSetLocal As DataSet = oEntorno.ConsultaLocal("SELECT Id_Expediente FROM Expedientes ORDER BY Id_Expediente")
             Check.AreEqual(String.Join(",", {iIdServidor, 700}.OrderBy(Function(i) i)), String.Join(",", dSetLocal.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))), "local case files: the server's id and the server's own")
             Check.AreEqual("Cambiado en el colegio", CStr(oEntorno.ConsultaLocal("SELECT Titulo FROM Documentos WHERE Id_Expediente = 700").Tables(0).Rows(0)(0)), "the server's change")
+            Check.AreEqual("700\1\Documentacion\30\Plano.pdf", CStr(oEntorno.ConsultaLocal("SELECT a.Ruta FROM Archivos a INNER JOIN Estructura_Documental_Archivos ea ON ea.Id_Archivo = a.Id_Archivo WHERE ea.Id_Estructura = 30").Tables(0).Rows(0)(0)), "the server's file and its link")
+            Check.AreEqual("%PDF-1.4 plano", oEntorno.ArchivoLocal("700\1\Documentacion\30\Plano.pdf"), "the server's file in the local documents' folder")
         End Using
     End Sub
 
@@ -151,6 +157,19 @@ Public Class Part021EnviarRecibirTests
         ''' <summary>A document's file in TorneRa's documents' folder (its path relative to it, as Archivos.Ruta holds it).</summary>
         Public Sub ArchivoLocal(ByVal sRuta As String, ByVal sContenido As String)
             Dim sFichero As String = Path.Combine(m_sCarpeta, "Datos", "Documentos", sRuta.Replace("\"c, Path.DirectorySeparatorChar))
+            Directory.CreateDirectory(Path.GetDirectoryName(sFichero))
+            File.WriteAllText(sFichero, sContenido)
+        End Sub
+
+        ''' <summary>The content of a file in TorneRa's documents' folder, or "" when there is none.</summary>
+        Public Function ArchivoLocal(ByVal sRuta As String) As String
+            Dim sFichero As String = Path.Combine(m_sCarpeta, "Datos", "Documentos", sRuta.Replace("\"c, Path.DirectorySeparatorChar))
+            Return If(File.Exists(sFichero), File.ReadAllText(sFichero), "")
+        End Function
+
+        ''' <summary>A document's file in the server's documents' folder.</summary>
+        Public Sub ArchivoServidor(ByVal sRuta As String, ByVal sContenido As String)
+            Dim sFichero As String = Path.Combine(m_sCarpeta, "Servidor", "Documentos", sRuta.Replace("\"c, Path.DirectorySeparatorChar))
             Directory.CreateDirectory(Path.GetDirectoryName(sFichero))
             File.WriteAllText(sFichero, sContenido)
         End Sub

@@ -236,11 +236,7 @@ Public Class EnviarRecibirServidor
                 dTable.PrimaryKey = dTable.Columns.Cast(Of DataColumn)().ToArray()
             End If
         Next
-        Dim dTableArchivos As DataTable = dSetRespuesta.Tables.Add(TABLA_ARCHIVOS_DESCARGAR)
-        dTableArchivos.Columns.Add("Ruta", GetType(String))
-        dTableArchivos.Columns.Add("Tamano_Fichero", GetType(Integer))
-        dTableArchivos.Columns.Add("Fecha_Modificacion", GetType(Date))
-        dTableArchivos.Columns.Add("Bajar_Archivo", GetType(Integer))
+        ArchivosDelServidor(dSetRespuesta, sColegiados, dtDesde, oIds)
         dSetRespuesta.Merge(oMejora.SincronizaTablaCertificados(dtDesde, sColegiados))
 
         Dim sZip As String = SolteVan.ComponentesDeServidor.Utilidades.zip_Response(XmlUtils.GetXmlDataAndSchemaFromDataset(dSetRespuesta), dSetRespuesta.DataSetName & ".xml", FicheroRespuesta())
@@ -536,6 +532,44 @@ Public Class EnviarRecibirServidor
                 If File.Exists(sDestino) Then File.Delete(sDestino)
                 File.Move(sOrigen, sDestino)
             End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The files of the members' case files that the server linked or changed since the client's previous synchronisation
+    ''' (all on a first one, the whole case file when a document of it is pending a resynchronisation): their links
+    ''' (SERVIDOR_Estructura_Documental_Archivos), their rows (SERVIDOR_Archivos) and the list of those to download
+    ''' (SERVIDOR_NOACTUALIZABLE_Archivos_Descargar: path, size and date of the file in the server's documents' folder),
+    ''' but for the files that the client sent in this synchronisation.
+    ''' </summary>
+    Private Sub ArchivosDelServidor(ByVal dSetRespuesta As DataSet, ByVal sColegiados As String, ByVal dtDesde As Date, ByVal oIds As Dictionary(Of String, Dictionary(Of Long, Long)))
+        Dim dTableDescargar As DataTable = dSetRespuesta.Tables.Add(TABLA_ARCHIVOS_DESCARGAR)
+        dTableDescargar.Columns.Add("Ruta", GetType(String))
+        dTableDescargar.Columns.Add("Tamano_Fichero", GetType(Integer))
+        dTableDescargar.Columns.Add("Fecha_Modificacion", GetType(Date))
+        dTableDescargar.Columns.Add("Bajar_Archivo", GetType(Integer))
+        If sColegiados = "" OrElse TablaServidor("Archivos") Is Nothing OrElse TablaServidor("Estructura_Documental_Archivos") Is Nothing Then Return
+        Dim sEnlaces As String = "FROM Estructura_Documental_Archivos ea INNER JOIN Estructura_Documental ed ON ed.Id_Estructura = ea.Id_Estructura " & _
+            "WHERE ed.Id_Expediente IN (SELECT dc.Id_Expediente FROM Documentos_Colegiados dc WHERE dc.Id_Colegiado IN (" & ListaIds(sColegiados) & "))"
+        If dtDesde <> Date.MinValue Then sEnlaces &= " AND (ea.Ultima_Modificacion_Fecha > {0} OR ed.Id_Expediente IN (SELECT r.Id_Expediente FROM Documentos_Resincronizar r WHERE r.Id_Estado_Resincronizacion = {1}))"
+        Dim dSet As New DataSet
+        Consultar(dSet, PREFIJO_SERVIDOR & "Estructura_Documental_Archivos", "SELECT ea.Id_Estructura, ea.Id_Archivo, ea.Fecha_Final, ea.Ultima_Modificacion_Usuario, ea.Ultima_Modificacion_Fecha " & sEnlaces, _
+                  dtDesde, CInt(SolteVan.ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.Pendiente))
+        Consultar(dSet, PREFIJO_SERVIDOR & "Archivos", "SELECT a.Id_Archivo, a.Ruta, a.Id_Estado_Informatico, a.Id_Tipo_Archivo, a.Id_Estatus_Verificado, a.Id_Entrada_Archivo, a.Id_Formato, " & _
+                  "a.Usuario_Validacion, a.Fecha_Validacion, a.Id_Elemento_Firmado FROM Archivos a WHERE a.Id_Archivo IN (SELECT ea.Id_Archivo " & sEnlaces & ")", _
+                  dtDesde, CInt(SolteVan.ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.Pendiente))
+        Dim oEnviados As New HashSet(Of Long)
+        If oIds.ContainsKey("Id_Archivo") Then oEnviados.UnionWith(oIds("Id_Archivo").Values)
+        For Each dTable As DataTable In dSet.Tables.Cast(Of DataTable)().ToList()
+            dSet.Tables.Remove(dTable)
+            If dSetRespuesta.Tables.Contains(dTable.TableName) Then Continue For
+            dTable.PrimaryKey = If(dTable.Columns.Contains("Id_Estructura"), {dTable.Columns("Id_Estructura"), dTable.Columns("Id_Archivo")}, {dTable.Columns("Id_Archivo")})
+            dSetRespuesta.Tables.Add(dTable)
+        Next
+        For Each dRow As DataRow In dSetRespuesta.Tables(PREFIJO_SERVIDOR & "Archivos").Rows
+            If IsDBNull(dRow("Ruta")) OrElse oEnviados.Contains(CLng(dRow("Id_Archivo"))) OrElse Not File.Exists(RutaDocumentos(CStr(dRow("Ruta")))) Then Continue For
+            Dim oFichero As New FileInfo(RutaDocumentos(CStr(dRow("Ruta"))))
+            dTableDescargar.Rows.Add(CStr(dRow("Ruta")), CInt(oFichero.Length), oFichero.LastWriteTime, 1)
         Next
     End Sub
 
