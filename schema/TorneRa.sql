@@ -427,6 +427,8 @@ CREATE TABLE TIPOS_Expedientes_Atributos (
     Fecha_Inicial DATETIME,
     Fecha_Final DATETIME
 );
+-- A case file's attributes are read with their description and value (Expediente.GetExpediente).
+ALTER TABLE TIPOS_Expedientes_Atributos ADD Descripcion VARCHAR(255);
 CREATE TABLE TIPOS_Expedientes_Atributos_Idiomas (
     Id_Atributo INTEGER NOT NULL,
     Id_Idioma INTEGER NOT NULL,
@@ -481,6 +483,8 @@ CREATE TABLE Configuracion_Servidor (
     Valor VARCHAR(255),
     id_clave INTEGER NOT NULL PRIMARY KEY
 );
+-- The counter of the addresses given on this machine (Constantes.Secuencias.Domicilios).
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (9, 'Domicilios', 0);
 CREATE TABLE DATOS_Domicilios (
     id_domicilio INTEGER NOT NULL PRIMARY KEY,
     id_localidad INTEGER,
@@ -584,6 +588,11 @@ CREATE TABLE TIPOS_Areas_Geograficas_Idiomas (
     Id_Area INTEGER,
     id_idioma INTEGER
 );
+-- The first synchronisation fills the places of addresses and the organisms' types from the server's cache of types.
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('Tipos_Areas_Geograficas', '2000-01-01');
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Areas_Geograficas_Idiomas', '2000-01-01');
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Organismos', '2000-01-01');
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Organismos_Idiomas', '2000-01-01');
 CREATE TABLE tipos_arq_colegiados (
     Id_Tipo_Colegiado INTEGER NOT NULL PRIMARY KEY
 );
@@ -664,6 +673,67 @@ CREATE TABLE TIPOS_Organismos_Idiomas (
     Id_Idioma INTEGER NOT NULL,
     Nombre VARCHAR(255),
     CONSTRAINT PK_TIPOS_Organismos_Idiomas PRIMARY KEY (Id_Tipo_Organismo, Id_Idioma)
+);
+-- The kinds of files a document's structure holds, by extension, and the states of its files, with their names
+-- (032 FormEstructuraDocumental).
+CREATE TABLE TIPOS_Archivos (
+    Id_Tipo_Archivo INTEGER NOT NULL PRIMARY KEY,
+    Extension VARCHAR(10),
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Archivos_Idiomas (
+    Id_Tipo_Archivo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255),
+    CONSTRAINT PK_TIPOS_Archivos_Idiomas PRIMARY KEY (Id_Tipo_Archivo, Id_Idioma)
+);
+INSERT INTO TIPOS_Archivos (Id_Tipo_Archivo, Extension, Fecha_Inicial) VALUES (1, 'pdf', '2000-01-01');
+INSERT INTO TIPOS_Archivos_Idiomas (Id_Tipo_Archivo, Id_Idioma, Nombre) VALUES (1, 1, 'PDF');
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion_Funciones (
+    Id_Grupo_Documental INTEGER NOT NULL,
+    Id_Documentacion INTEGER NOT NULL,
+    Id_Funcion INTEGER NOT NULL,
+    Firma BIT
+);
+CREATE TABLE TIPOS_Grupos_Documentales_Documentacion_Idiomas (
+    Id_Grupo_Documental INTEGER NOT NULL,
+    Id_Documentacion INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
+);
+CREATE TABLE TIPOS_Estatus_Informatico (
+    Id_Estado_Informatico INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Estatus_Informatico_Idiomas (
+    Id_Estado_Informatico INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255),
+    CONSTRAINT PK_TIPOS_Estatus_Informatico_Idiomas PRIMARY KEY (Id_Estado_Informatico, Id_Idioma)
+);
+CREATE TABLE TIPOS_Estatus_Verificado_Archivo (
+    Id_Estatus_Verificado INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Estatus_Verificado_Archivo_Idiomas (
+    Id_Estatus_Verificado INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255),
+    CONSTRAINT PK_TIPOS_Estatus_Verificado_Archivo_Idiomas PRIMARY KEY (Id_Estatus_Verificado, Id_Idioma)
+);
+CREATE TABLE TIPOS_Entrada_Archivos (
+    Id_Entrada_Archivo INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Entrada_Archivos_Idiomas (
+    Id_Entrada_Archivo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255),
+    CONSTRAINT PK_TIPOS_Entrada_Archivos_Idiomas PRIMARY KEY (Id_Entrada_Archivo, Id_Idioma)
 );
 CREATE TABLE TIPOS_Telefonos (
     id_tipo_telefono INTEGER NOT NULL PRIMARY KEY
@@ -813,6 +883,10 @@ CREATE TABLE Documentos_Colegiados (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
 );
+-- A document's members with their share, who collects and whether they sign (037 Documento).
+ALTER TABLE Documentos_Colegiados ADD Porcentaje FLOAT;
+ALTER TABLE Documentos_Colegiados ADD Id_Gestion_Cobro INTEGER;
+ALTER TABLE Documentos_Colegiados ADD Firma INTEGER;
 -- The case file's form reads the commission document each document came with (as the server's Documentos holds it).
 ALTER TABLE Documentos ADD id_doc_encomenda INTEGER;
 ALTER TABLE Documentos ADD Titulo VARCHAR(255);
@@ -825,6 +899,8 @@ CREATE TABLE CARPETAS (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Carpeta)
 );
+-- The case file's documents are listed with their folder's name (Expediente.GetDocumentosDeExpediente).
+ALTER TABLE CARPETAS ADD Descripcion VARCHAR(255);
 CREATE TABLE DOCUMENTOS_ATRIBUTOS (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -842,6 +918,9 @@ CREATE TABLE DOCUMENTOS_Fases_Edificacion (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Fase, Grupo)
 );
+-- A case file's building phases with their share and installation (Expediente.GetExpediente).
+ALTER TABLE DOCUMENTOS_Fases_Edificacion ADD Porcentaje FLOAT;
+ALTER TABLE DOCUMENTOS_Fases_Edificacion ADD Instalacion BIT;
 CREATE TABLE DOCUMENTOS_DatosTecnicos (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -981,6 +1060,8 @@ CREATE TABLE DOCUMENTOS_Colegiados_Sociedades (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado, Id_Colegiado_Sociedad)
 );
+-- Whether the society signs the document, as on the server (the document's members, 037 Documento).
+ALTER TABLE DOCUMENTOS_Colegiados_Sociedades ADD Firma INTEGER;
 CREATE TABLE Estructura_Documental (
     envio_completo INTEGER,
     fecha_final DATETIME,
@@ -1041,6 +1122,16 @@ CREATE TABLE DOCUMENTOS_TIPOS_MODIFICACIONES (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento)
 );
+-- The case file's documents with the kind of their changes and their group of works (Expediente.GetDocumentosDeExpediente).
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Nuevo_Documento BIT;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Modificaciones BIT;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Afectan_Edificacion BIT;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD No_Afectan_Edificacion BIT;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Documentacion_Adicional BIT;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Sustancial BIT;
+ALTER TABLE Documentos ADD Id_Tipo_Autorizacion_Municipal INTEGER;
+ALTER TABLE Documentos ADD Id_Tipo_Grupo_Obra INTEGER;
+ALTER TABLE Documentos ADD Modalidad_Presentacion INTEGER;
 CREATE TABLE DOCUMENTOS_REFORMAS_PARCIALES (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1096,6 +1187,9 @@ CREATE TABLE DOCUMENTOS_Profesionales (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Profesional)
 );
+-- The other professionals of a document with their share and whether they sign (the document structure, 037 Documento).
+ALTER TABLE DOCUMENTOS_Profesionales ADD Porcentaje FLOAT;
+ALTER TABLE DOCUMENTOS_Profesionales ADD Firma INTEGER;
 CREATE TABLE DOCUMENTOS_Profesionales_Funciones (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1198,6 +1292,7 @@ CREATE TABLE Expedientes_Atributos (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_atributo)
 );
+ALTER TABLE Expedientes_Atributos ADD Valor VARCHAR(255);
 CREATE TABLE Estructura_Documental_Archivos (
     Id_Estructura INTEGER NOT NULL,
     Id_Archivo INTEGER NOT NULL,
@@ -1250,6 +1345,8 @@ ALTER TABLE Documentos ADD Numero_Viviendas_Afectadas INTEGER;
 ALTER TABLE Documentos ADD Titulo_Complementario VARCHAR(255);
 ALTER TABLE Documentos_Encargantes ADD id_documento INTEGER;
 ALTER TABLE Documentos_Encargantes ADD id_expediente INTEGER;
+-- The clients of a case file's documents with their share (the document structure, 037 Documento).
+ALTER TABLE Documentos_Encargantes ADD Porcentaje FLOAT;
 ALTER TABLE encargantes_representantes ADD id_encargante INTEGER;
 ALTER TABLE Expedientes ADD ANTECEDENTE VARCHAR(255);
 ALTER TABLE Expedientes ADD CondConvenidas VARCHAR(255);
@@ -1376,6 +1473,15 @@ CREATE TABLE Expedientes_Relacionados (
     Id_Expediente INTEGER,
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
+);
+-- A case file's related case files with the kind of relation, by language (Expediente.GetExpediente).
+ALTER TABLE Expedientes_Relacionados ADD Id_Expediente_Rel INTEGER;
+ALTER TABLE Expedientes_Relacionados ADD Id_Tipo_Relacion INTEGER;
+ALTER TABLE Expedientes_Relacionados ADD Observaciones VARCHAR(255);
+CREATE TABLE TIPOS_Expedientes_Relacion_Idiomas (
+    Id_Tipo_Relacion INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
 );
 CREATE TABLE Estudios_Seguridad_Salud_Colegiados (
     Id_Expediente INTEGER,
@@ -1715,6 +1821,6 @@ CREATE TABLE TIPOS_Domicilios_Agrupados (
     Id_Tipo_Domicilio INTEGER NOT NULL,
     Id_Agrupador_De_Tipos INTEGER NOT NULL
 );
-INSERT INTO TIPOS_Domicilios (Id_Tipo_Domicilio, Fecha_Inicial) VALUES (1, '2000-01-01');
-INSERT INTO TIPOS_Domicilios_Idiomas (Nombre, Id_Tipo_Domicilio, id_idioma) VALUES ('Emplazamiento', 1, 1);
-INSERT INTO TIPOS_Domicilios_Agrupados (Id_Tipo_Domicilio, Id_Agrupador_De_Tipos) VALUES (1, 1);
+INSERT INTO TIPOS_Domicilios (Id_Tipo_Domicilio, Fecha_Inicial) VALUES (3, '2000-01-01');
+INSERT INTO TIPOS_Domicilios_Idiomas (Nombre, Id_Tipo_Domicilio, id_idioma) VALUES ('Emplazamiento', 3, 1);
+INSERT INTO TIPOS_Domicilios_Agrupados (Id_Tipo_Domicilio, Id_Agrupador_De_Tipos) VALUES (3, 1);
