@@ -1504,6 +1504,44 @@ CREATE TABLE HISTO_Colegiados_Expediente (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+-- A document's delete (037 Documento.BorrarDocumento, as a resynchronisation runs it) clears these by document and structure.
+ALTER TABLE Documentos_Relacionados ADD Id_Documento INTEGER;
+ALTER TABLE Documentos_Relacionados ADD Id_Documento_Rel INTEGER;
+ALTER TABLE HISTO_Encargantes_Expediente ADD Id_Documento INTEGER;
+ALTER TABLE HISTO_Colegiados_Expediente ADD Id_Documento INTEGER;
+CREATE TABLE Superficies_Estructuras (
+    Id_Estructura INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+CREATE TABLE Trabajos_Superficies_Supervision_Tecnica (
+    Id_Superficie INTEGER NOT NULL PRIMARY KEY,
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Id_Fila_Transformacion INTEGER NOT NULL,
+    Id_Tipo_Planta INTEGER NOT NULL,
+    Nivel VARCHAR(50),
+    Numero_Plantas INTEGER NOT NULL,
+    Edificacion INTEGER,
+    Mayor_Estructura INTEGER,
+    Mayor_Envolvente INTEGER,
+    Mayor_Reforma_Interior INTEGER,
+    Instalaciones INTEGER,
+    Acabados INTEGER,
+    Id_Uso INTEGER,
+    Superficie DOUBLE NOT NULL,
+    Fecha_Eliminacion DATETIME,
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50)
+);
+ALTER TABLE Tp_Versiones ADD Id_Expediente_Genera_Version INTEGER;
+ALTER TABLE Tp_Versiones ADD Id_Documento_Genera_Version INTEGER;
+CREATE TABLE Tp_Versiones_Estructura_Documental (
+    Id_Version INTEGER NOT NULL,
+    Id_Estructura INTEGER NOT NULL,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
 CREATE TABLE Cola_Avisos_Pendientes (
     Id_entidad INTEGER,
     Ultima_Modificacion_Usuario VARCHAR(50),

@@ -79,6 +79,28 @@ Public Class Part021EnviarRecibirTests
     End Sub
 
     <Test>
+    Public Sub EnviarRecibir_DocumentoResincronizadoSeSustituyePorElDelServidor()
+        Using oEntorno As New Entorno()
+            oEntorno.Servidor("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Ultima_Modificacion_Fecha) VALUES (800, '800', '2030-01-01');" & vbLf & _
+                              "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Ultima_Modificacion_Fecha) VALUES (800, 1, 'Copia del colegio', '2030-01-01');" & vbLf & _
+                              "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (800, 1, 1234);" & vbLf & _
+                              "INSERT INTO Documentos_Resincronizar (Id_Expediente, Id_Documento, Id_Estado_Resincronizacion) VALUES (800, 1, 0);" & vbLf)
+            oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Ultima_Modificacion_Fecha) VALUES (800, '800', '2020-01-01');" & vbLf & _
+                           "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Carpeta, Titulo, Ultima_Modificacion_Fecha) VALUES (800, 1, 1, 'Copia local', '2020-01-01');" & vbLf & _
+                           "INSERT INTO Carpetas (Id_Expediente, Id_Carpeta, Id_Documento) VALUES (800, 1, 1);" & vbLf & _
+                           "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (800, 1, 1234);" & vbLf & _
+                           "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, titulo, Ultima_Modificacion_Fecha) VALUES (800, 1, 40, 'Solo local', '2020-01-01');" & vbLf)
+
+            Dim sResultado As String = oEntorno.EnviarRecibir()
+
+            Check.IsTrue(sResultado.StartsWith("True"), "EnviarRecibir: " & sResultado)
+            Check.AreEqual("Copia del colegio", CStr(oEntorno.ConsultaLocal("SELECT Titulo FROM Documentos WHERE Id_Expediente = 800").Tables(0).Rows(0)(0)), "the server's copy")
+            Check.AreEqual(0, oEntorno.ConsultaLocal("SELECT Id_Estructura FROM Estructura_Documental WHERE Id_Expediente = 800").Tables(0).Rows.Count, "the local copy's structure gone")
+            Check.AreEqual(0, oEntorno.ConsultaServidor("SELECT Id_Documento FROM Documentos_Resincronizar WHERE Id_Estado_Resincronizacion = 0").Tables(0).Rows.Count, "no longer pending on the server")
+        End Using
+    End Sub
+
+    <Test>
     Public Sub CompruebaEsColegiado_NumeroDesconocidoNoDaNif()
         Using oEntorno As New Entorno()
             Check.AreEqual("", oEntorno.NifDeColegiado(9999), "unknown member")

@@ -375,7 +375,7 @@ Public Class CacheBDCliente
             dsServidor = New DataSet
             dSetLocal = New DataSet
             dbCmdSelect = dbCmdSelectTabla("Tipos_Ultimas_Modificaciones")
-            Database.Item("DBCache").GetDataSetFromQuery(dbCmdSelect, dSetLocal, "Tipos_Ultimas_Modificaciones")
+            Database.Item("DBCache").GetDataSetFromQuery(dbCmdSelect, dSetLocal, "Tipos_Ultimas_Modificaciones", True, 0)
             ' DoEvents lets the form repaint during the sync. Any UI events queued meanwhile run
             ' at this point.
             Application.DoEvents()

@@ -1,7 +1,7 @@
 ' Stand-in for the SQL dialects of SQL Server (T-SQL) and of the Access/Jet engine: rewrites only what
 ' SQLite lacks of each (TOP, DELETE without FROM, string + and &, N'', #dates#, ISO dates, @@IDENTITY, IDENTITY columns,
 ' CONVERT/DATEDIFF with a type or date part for first argument, functions SQLite parses otherwise, Jet's ';' ending a subquery,
-' ALTER COLUMN, dbo., joins nested without parentheses, SELECT Alias = expression, UPDATE t SET t.c, text compared
+' ALTER COLUMN, dbo., joins nested without parentheses, DELETE from a join, SELECT Alias = expression, UPDATE t SET t.c, text compared
 ' regardless of case);
 ' the functions the queries call that SQLite has not are SQLite functions (Functions.vb).
 Imports System.Collections.Generic
@@ -20,6 +20,7 @@ Friend Class Dialect
     ''' <summary>The statement in SQLite's dialect.</summary>
     Public Shared Function ToSqlite(ByVal sSql As String, ByVal eDialect As SqlDialect) As String
         Dim oTokens As List(Of SqlToken) = SqlTokens.Split(sSql, eDialect = SqlDialect.Jet)
+        DeleteFromJoin(oTokens)
         Dim sAlterColumn As String = AlterColumn(oTokens)
         If Not sAlterColumn Is Nothing Then Return sAlterColumn
         Dim iParameter As Integer = 0
@@ -479,6 +480,26 @@ Friend Class Dialect
                 iStart = j + 1
             End If
         Next
+    End Sub
+
+    ''' <summary>
+    ''' DELETE [t[.*]] FROM (a INNER JOIN t ON ...) WHERE ... deletes the rows of t (of the first table when none is
+    ''' named) that the join selects; SQLite deletes from one table: DELETE FROM t WHERE rowid IN (SELECT t.rowid FROM ...).
+    ''' </summary>
+    Private Shared Sub DeleteFromJoin(ByVal oTokens As List(Of SqlToken))
+        Dim iDelete As Integer = SqlTokens.NextSolid(oTokens, 0)
+        If iDelete < 0 OrElse Not oTokens(iDelete).IsWord("DELETE") Then Return
+        Dim iFrom As Integer = -1
+        For j As Integer = iDelete + 1 To oTokens.Count - 1
+            If oTokens(j).IsWord("FROM") Then iFrom = j : Exit For
+        Next
+        If iFrom < 0 OrElse Not oTokens.Skip(iFrom + 1).Any(Function(t) t.IsWord("JOIN")) Then Return
+        Dim sTarget As String = SqlTokens.Join(oTokens.GetRange(iDelete + 1, iFrom - iDelete - 1)).Trim()
+        If sTarget.EndsWith("*") Then sTarget = sTarget.Substring(0, sTarget.Length - 1).TrimEnd().TrimEnd("."c).TrimEnd()
+        If sTarget = "" Then sTarget = oTokens.Skip(iFrom + 1).First(Function(t) t.Kind = TokenKind.Word OrElse t.Kind = TokenKind.Bracketed).Value
+        oTokens.RemoveRange(iDelete + 1, iFrom - iDelete)
+        oTokens.InsertRange(iDelete + 1, SqlTokens.Split(" FROM " & sTarget & " WHERE rowid IN (SELECT " & sTarget & ".rowid FROM", False))
+        oTokens.Add(New SqlToken(TokenKind.Symbol, ")"))
     End Sub
 
     ''' <summary>UPDATE t SET t.c = ...: the columns SET names are t's own, unqualified in SQLite.</summary>
