@@ -493,7 +493,17 @@ Friend Class Dialect
         For j As Integer = iDelete + 1 To oTokens.Count - 1
             If oTokens(j).IsWord("FROM") Then iFrom = j : Exit For
         Next
-        If iFrom < 0 OrElse Not oTokens.Skip(iFrom + 1).Any(Function(t) t.IsWord("JOIN")) Then Return
+        If iFrom < 0 Then Return
+        ' the join is the source itself, before the statement's WHERE (not a subquery's)
+        Dim iDepth As Integer = 0
+        Dim bJoin As Boolean = False
+        For j As Integer = iFrom + 1 To oTokens.Count - 1
+            If oTokens(j).IsSymbol("(") Then iDepth += 1
+            If oTokens(j).IsSymbol(")") Then iDepth -= 1
+            If iDepth = 0 AndAlso oTokens(j).IsWord("WHERE") Then Exit For
+            If oTokens(j).IsWord("JOIN") Then bJoin = True
+        Next
+        If Not bJoin Then Return
         Dim sTarget As String = SqlTokens.Join(oTokens.GetRange(iDelete + 1, iFrom - iDelete - 1)).Trim()
         If sTarget.EndsWith("*") Then sTarget = sTarget.Substring(0, sTarget.Length - 1).TrimEnd().TrimEnd("."c).TrimEnd()
         If sTarget = "" Then sTarget = oTokens.Skip(iFrom + 1).First(Function(t) t.Kind = TokenKind.Word OrElse t.Kind = TokenKind.Bracketed).Value
