@@ -65,6 +65,23 @@ INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES 
 INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (2, 'Arquitecto', 'Autorizado', 'Segundo', 1);
 INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (5678, 2, 1);
 INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Id_Autoridad_Certificacion, Fecha_Inicio_Validez, Fecha_Fin_Validez, Id_Tipo_Uso_Certificado) VALUES (1, 1, '', '$SERIE', 1, '$DESDE', '$HASTA', 1);
+-- The college's delegations (their stores) and payment channels, which the first synchronisation brings into TorneRa's cache.
+INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (1, 'CO', '2024-01-01');
+INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (2, 'FE', '2024-01-01');
+INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (3, 'LU', '2024-01-01');
+INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (4, 'OU', '2024-01-01');
+INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (5, 'VI', '2024-01-01');
+INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (6, 'PO', '2024-01-01');
+INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (7, 'SA', '2024-01-01');
+INSERT INTO TIPOS_Canales_Operaciones (Id_Canal, Fecha_Inicial, Ultima_Modificacion_Fecha) VALUES (1, '2000-01-01', '2024-01-01');
+INSERT INTO TIPOS_Canales_Operaciones (Id_Canal, Fecha_Inicial, Ultima_Modificacion_Fecha) VALUES (2, '2000-01-01', '2024-01-01');
+INSERT INTO TIPOS_Canales_Operaciones_Idiomas (Id_Canal, Id_Idioma, Nombre, Descripcion, Ultima_Modificacion_Fecha) VALUES (1, 1, 'Domiciliación', 'Domiciliación', '2024-01-01');
+INSERT INTO TIPOS_Canales_Operaciones_Idiomas (Id_Canal, Id_Idioma, Nombre, Descripcion, Ultima_Modificacion_Fecha) VALUES (1, 2, 'Domiciliación', 'Domiciliación', '2024-01-01');
+INSERT INTO TIPOS_Canales_Operaciones_Idiomas (Id_Canal, Id_Idioma, Nombre, Descripcion, Ultima_Modificacion_Fecha) VALUES (2, 1, 'Transferencia', 'Transferencia', '2024-01-01');
+INSERT INTO TIPOS_Canales_Operaciones_Idiomas (Id_Canal, Id_Idioma, Nombre, Descripcion, Ultima_Modificacion_Fecha) VALUES (2, 2, 'Transferencia', 'Transferencia', '2024-01-01');
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('DATOS_ENTIDADES_Colegios_Delegaciones', '2024-01-01');
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Canales_Operaciones', '2024-01-01');
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Canales_Operaciones_Idiomas', '2024-01-01');
 SQL
     mono "$STANDIN" crear-base "$RUN/Servidor/Servidor.mdf" "$RUN/Servidor/Semilla.sql" sqlserver
 fi

@@ -531,7 +531,25 @@ CREATE TABLE Eco_Contadores_Entidades_Externas (
 );
 CREATE TABLE DATOS_ENTIDADES_Colegios_Delegaciones (
     Id_Entidad_Delegacion int NOT NULL PRIMARY KEY,
-    Codigo_Delegacion nvarchar(5) NULL
+    Codigo_Delegacion nvarchar(5) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+-- The payment channels, by language. With the delegations, type tables that TorneRa's cache takes (CacheBDServidor:
+-- a table named in Tipos_Ultimas_Modificaciones goes whole, or its rows changed since the client's date).
+CREATE TABLE TIPOS_Canales_Operaciones (
+    Id_Canal int NOT NULL PRIMARY KEY,
+    Fecha_Inicial datetime NULL,
+    Fecha_Final datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL
+);
+CREATE TABLE TIPOS_Canales_Operaciones_Idiomas (
+    Id_Canal int NOT NULL,
+    Id_Idioma int NOT NULL,
+    Nombre nvarchar(100) NULL,
+    Descripcion nvarchar(255) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Canal, Id_Idioma)
 );
 -- The secretariat's register (037 SecreRegistro, 032 FormRegistro and its ABM screens): entries by office, group and year,
 -- with their revisions, and the type tables of groups, documents, senders/recipients and departments with their names.

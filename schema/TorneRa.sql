@@ -1693,6 +1693,11 @@ CREATE TABLE Tipos_canales_operaciones_Idiomas (
     Descripcion VARCHAR(255),
     PRIMARY KEY (id_canal, id_Idioma)
 );
+-- The college's type tables that this file holds before the first synchronisation: the cache (CacheBDCliente)
+-- updates them from the server's rows changed since this date.
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('DATOS_ENTIDADES_Colegios_Delegaciones', '2000-01-01');
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Canales_Operaciones', '2000-01-01');
+INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Canales_Operaciones_Idiomas', '2000-01-01');
 -- Certificados (Administración, for userwebcall): the renewal certificate waiting for each entity.
 CREATE TABLE Certificados_Renovacion (
     Id_Entidad INTEGER NOT NULL,

@@ -17,7 +17,9 @@ Public Class Part021EnviarRecibirTests
         Using oEntorno As New Entorno()
             oEntorno.Servidor("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Ultima_Modificacion_Fecha) VALUES (700, '700', '2030-01-01');" & vbLf & _
                               "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, Ultima_Modificacion_Fecha) VALUES (700, 1, 'Cambiado en el colegio', '2030-01-01');" & vbLf & _
-                              "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (700, 1, 1234);" & vbLf)
+                              "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (700, 1, 1234);" & vbLf & _
+                              "INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (1, 'CO', '2030-01-01');" & vbLf & _
+                              "INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('DATOS_ENTIDADES_Colegios_Delegaciones', '2030-01-01');" & vbLf)
             oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Id_Objeto_Unico_Avisable, Ultima_Modificacion_Fecha) VALUES (-1, '-1', 'EST-1', -5, '2030-01-01');" & vbLf & _
                            "INSERT INTO Documentos (Id_Expediente, Id_Documento, EnvioCompleto, Id_Objeto_Unico_Avisable, Id_Objeto_Unico_WorkFlow, Ultima_Modificacion_Fecha) VALUES (-1, 1, 1, -6, -7, '2030-01-01');" & vbLf & _
                            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (-1, 1, 1234);" & vbLf & _
@@ -37,6 +39,7 @@ Public Class Part021EnviarRecibirTests
             Dim dSetLocal As DataSet = oEntorno.ConsultaLocal("SELECT Id_Expediente FROM Expedientes ORDER BY Id_Expediente")
             Check.AreEqual(String.Join(",", {iIdServidor, 700}.OrderBy(Function(i) i)), String.Join(",", dSetLocal.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))), "local case files: the server's id and the server's own")
             Check.AreEqual("Cambiado en el colegio", CStr(oEntorno.ConsultaLocal("SELECT Titulo FROM Documentos WHERE Id_Expediente = 700").Tables(0).Rows(0)(0)), "the server's change")
+            Check.AreEqual("CO", CStr(oEntorno.ConsultaLocal("SELECT codigo_delegacion FROM datos_entidades_colegios_delegaciones WHERE id_entidad_delegacion = 1").Tables(0).Rows(0)(0)), "the server's delegation in the cache")
         End Using
     End Sub
 

@@ -171,26 +171,11 @@ Public Class EnviarRecibirServidor
     End Function
 
     ''' <summary>
-    ''' The client's cache of types (its Tipos_Ultimas_Modificaciones) against the server's: one table, with all its
-    ''' rows, for each table of types that the client lacks or holds older than the server.
+    ''' The client's cache of types (its Tipos_Ultimas_Modificaciones) against the server's (CacheBDServidor): the whole
+    ''' of each table of types that the client lacks, the rows changed since the client's date of one it holds older.
     ''' </summary>
     Public Function SincronizaCache(ByVal sXmlCliente As String) As String
-        Dim dSetCliente As DataSet = XmlUtils.GetDataSetFromXmlString(sXmlCliente)
-        Dim dSetServidor As New DataSet
-        Dim dSet As New DataSet("Cache")
-        Consultar(dSetServidor, "Tipos_Ultimas_Modificaciones", "SELECT Id_Nombre_Tabla, Ultima_Modificacion FROM Tipos_Ultimas_Modificaciones")
-        For Each dRow As DataRow In dSetServidor.Tables(0).Rows
-            Dim sTabla As String = CStr(dRow("Id_Nombre_Tabla"))
-            Dim bAlDia As Boolean = False
-            If dSetCliente.Tables.Count > 0 Then
-                For Each dRowCliente As DataRow In dSetCliente.Tables(0).Rows
-                    If String.Equals(CStr(dRowCliente("Id_Nombre_Tabla")), sTabla, StringComparison.OrdinalIgnoreCase) AndAlso _
-                        CDate(dRowCliente("Ultima_Modificacion")) >= CDate(dRow("Ultima_Modificacion")) Then bAlDia = True
-                Next
-            End If
-            If Not bAlDia Then Consultar(dSet, sTabla, "SELECT * FROM " & sTabla)
-        Next
-        Return XmlUtils.GetXmlDataAndSchemaFromDataset(dSet)
+        Return XmlUtils.GetXmlDataAndSchemaFromDataset(New CacheBDServidor().CompruebaTablas(XmlUtils.GetDataSetFromXmlString(sXmlCliente)))
     End Function
 
     ''' <summary>

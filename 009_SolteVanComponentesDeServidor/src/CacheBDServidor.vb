@@ -75,14 +75,14 @@ Public Class CacheBDServidor
         If (cacheCambiadoRow Is Nothing) Then
           dbCmdSelectDatos = dbCmdSelectTabla(CType(cacheTablasCambiadasRow.Item("Id_Nombre_Tabla"), String))
           ' The client has no copy of this table, so all of it is returned.
-          Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectDatos, dsResult, CType(cacheTablasCambiadasRow.Item("Id_Nombre_Tabla"), String))
+          Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectDatos, dsResult, CType(cacheTablasCambiadasRow.Item("Id_Nombre_Tabla"), String), True, 0)
         ElseIf cacheTablasCambiadasRow.Item("Ultima_Modificacion") > cacheCambiadoRow.Item("Ultima_Modificacion") Then
           ' Certificados is never fetched by date. When it has changed, the whole filtered
           ' certificate set is reloaded. If TORNERA is set, changed certificates are
           ' not returned at all.
           If cacheTablasCambiadasRow.Item("Id_Nombre_Tabla").ToString.ToLower() <> TABLA_CERTIFICADOS.ToLower() Then
             dbCmdSelectDatos = dbCmdSelectValoresTablaModificados(CType(cacheTablasCambiadasRow.Item("Id_Nombre_Tabla"), String), CType(cacheCambiadoRow.Item("Ultima_Modificacion"), Date))
-            Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectDatos, dsResult, CType(cacheTablasCambiadasRow.Item("Id_Nombre_Tabla"), String))
+            Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectDatos, dsResult, CType(cacheTablasCambiadasRow.Item("Id_Nombre_Tabla"), String), True, 0)
           ElseIf Not Constantes.TORNERA Then
 
             dbCmdSelectDatos = dbCmdSelectCertificados()
@@ -166,11 +166,11 @@ Public Class CacheBDServidor
             If Utilities.CompareDatesInSeconds(fechaUltimaModificacionCacheServidor, fechaUltimaModificacionCacheCliente) > 0 Then
 
               dbCmdSelectDatos = dbCmdSelectValoresTablaModificadosTorneRa(CType(cacheTablasCambiadasRow.Item("Id_Nombre_Tabla"), String), fechaUltimaModificacionCacheCliente)
-              Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectDatos, dsResult, CType(cacheTablasCambiadasRow.Item("Id_Nombre_Tabla"), String))
+              Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectDatos, dsResult, CType(cacheTablasCambiadasRow.Item("Id_Nombre_Tabla"), String), True, 0)
             End If
           Else
             dbCmdSelectDatos = dbCmdSelectTabla(CType(cacheTablasCambiadasRow.Item("Id_Nombre_Tabla"), String))
-            Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectDatos, dsResult, CType(cacheTablasCambiadasRow.Item("Id_Nombre_Tabla"), String))
+            Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectDatos, dsResult, CType(cacheTablasCambiadasRow.Item("Id_Nombre_Tabla"), String), True, 0)
           End If
         End If
       Next

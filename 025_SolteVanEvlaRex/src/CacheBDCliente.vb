@@ -375,7 +375,7 @@ Public Class CacheBDCliente
             dsServidor = New DataSet
             dSetLocal = New DataSet
             dbCmdSelect = dbCmdSelectTabla("Tipos_Ultimas_Modificaciones")
-            Database.Item("DBCache").GetDataSetFromQuery(dbCmdSelect, dSetLocal, "Tipos_Ultimas_Modificaciones")
+            Database.Item("DBCache").GetDataSetFromQuery(dbCmdSelect, dSetLocal, "Tipos_Ultimas_Modificaciones", True, 0)
             ' DoEvents lets the form repaint during the sync. Any UI events queued meanwhile run
             ' at this point.
             Application.DoEvents()
@@ -385,9 +385,8 @@ Public Class CacheBDCliente
             If dsServidor.Tables.Count > 0 Then
                 For Each dTableServidor In dsServidor.Tables
                     Application.DoEvents()
-                    ' Rows.Find needs a primary key on the loaded local DataTable and throws
-                    ' MissingPrimaryKeyException without one. The value looked up is the server
-                    ' table's name.
+                    ' The local table was loaded with its primary key (Id_Nombre_Tabla), which
+                    ' Rows.Find looks up by the server table's name.
                     dRowLocal = dSetLocal.Tables(0).Rows.Find(dTableServidor.TableName)
                     If dRowLocal Is Nothing Then
                         ' Creation and filling share one transaction, committed only after the
@@ -902,6 +901,7 @@ Public Class CacheBDCliente
                             dbTransUpdate.Rollback()
                             Database.Item("DBCache").CloseTransaction(dbTransUpdate)
                             Database.Item("DBCache").CloseConnection(dbConnectUpdate)
+                            dbTransUpdate = Nothing
                         End If
                         Database.Item("DBCache").CheckExceptionType(ex)
 

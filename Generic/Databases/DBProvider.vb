@@ -189,11 +189,11 @@ Namespace Generic.Databases
         End Sub
 
         ''' <summary>
-        ''' As above for a long select: the command waits up to iTimeout milliseconds, and with
-        ''' bAddWithKey the table also takes the select's primary key.
+        ''' As above for a long select: the command waits up to iTimeout milliseconds (0: no limit), and with
+        ''' bAddWithKey the table also takes the select's primary key and column lengths.
         ''' </summary>
         Public Sub GetDataSetFromQuery(ByVal dbCmd As IDbCommand, ByVal dsData As DataSet, ByVal sTableName As String, ByVal bAddWithKey As Boolean, ByVal iTimeout As Integer)
-            dbCmd.CommandTimeout = Math.Max(1, iTimeout \ 1000)
+            dbCmd.CommandTimeout = iTimeout \ 1000
             Dim bOwn As Boolean = Connect(dbCmd)
             Try
                 Dim dbAdapter As DbDataAdapter = m_oFactory.CreateDataAdapter()
