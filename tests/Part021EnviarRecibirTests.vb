@@ -20,7 +20,9 @@ Public Class Part021EnviarRecibirTests
                               "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (700, 1, 1234);" & vbLf & _
                               "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, titulo, Ultima_Modificacion_Fecha) VALUES (700, 1, 30, 'Planos', '2030-01-01');" & vbLf & _
                               "INSERT INTO Archivos (Id_Archivo, Ruta) VALUES (30, '700\1\Documentacion\30\Plano.pdf');" & vbLf & _
-                              "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Ultima_Modificacion_Fecha) VALUES (30, 30, '2030-01-01');" & vbLf)
+                              "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Ultima_Modificacion_Fecha) VALUES (30, 30, '2030-01-01');" & vbLf & _
+                              "INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (1, 'CO', '2030-01-01');" & vbLf & _
+                              "INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('DATOS_ENTIDADES_Colegios_Delegaciones', '2030-01-01');" & vbLf)
             oEntorno.ArchivoServidor("700\1\Documentacion\30\Plano.pdf", "%PDF-1.4 plano")
             oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Id_Objeto_Unico_Avisable, Ultima_Modificacion_Fecha) VALUES (-1, '-1', 'EST-1', -5, '2030-01-01');" & vbLf & _
                            "INSERT INTO Documentos (Id_Expediente, Id_Documento, EnvioCompleto, Id_Objeto_Unico_Avisable, Id_Objeto_Unico_WorkFlow, Ultima_Modificacion_Fecha) VALUES (-1, 1, 1, -6, -7, '2030-01-01');" & vbLf & _
@@ -43,6 +45,7 @@ Public Class Part021EnviarRecibirTests
             Check.AreEqual("Cambiado en el colegio", CStr(oEntorno.ConsultaLocal("SELECT Titulo FROM Documentos WHERE Id_Expediente = 700").Tables(0).Rows(0)(0)), "the server's change")
             Check.AreEqual("700\1\Documentacion\30\Plano.pdf", CStr(oEntorno.ConsultaLocal("SELECT a.Ruta FROM Archivos a INNER JOIN Estructura_Documental_Archivos ea ON ea.Id_Archivo = a.Id_Archivo WHERE ea.Id_Estructura = 30").Tables(0).Rows(0)(0)), "the server's file and its link")
             Check.AreEqual("%PDF-1.4 plano", oEntorno.ArchivoLocal("700\1\Documentacion\30\Plano.pdf"), "the server's file in the local documents' folder")
+            Check.AreEqual("CO", CStr(oEntorno.ConsultaLocal("SELECT codigo_delegacion FROM datos_entidades_colegios_delegaciones WHERE id_entidad_delegacion = 1").Tables(0).Rows(0)(0)), "the server's delegation in the cache")
         End Using
     End Sub
 
