@@ -108,7 +108,7 @@ CREATE TABLE WORKFLOW_Transiciones_Caminos_Deshacer (
 
 -- Entities (SolteVan.ComponentesDeServidor.Entidad): persons and organisms, their NIF history, banks,
 -- bank offices and accounts; counters 3 (entities) and Cuentas (bank accounts).
-INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (3, 'EntidadesExpedientes', 1);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (3, 'EntidadesExpedientes', 0);
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (60, 'Cuentas', 0);
 CREATE TABLE DATOS_ENTIDADES_Entidades (
     Id_Entidad INTEGER NOT NULL PRIMARY KEY,
