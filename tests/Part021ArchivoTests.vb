@@ -129,6 +129,8 @@ Public Class Part021ArchivoTests
 
     Public Shared Sub NuevaPersona()
         Using frm As MDI = Ventana()
+            ' Sub Main numbers the local records downwards, until a synchronisation gives them the college's ids.
+            Database.Item("DBCentral").Sequences.Ascending = False
             Menu(frm, "MenuArchivoNuevoPersona")
             Dim frmPersona As SolteVan.TorneRa.Entidades.FormFichaPersona = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaPersona).Single()
             frmPersona.UcDatosPersona.WinTextBoxNIF.Text = "32000111K"
@@ -137,7 +139,7 @@ Public Class Part021ArchivoTests
             Campo(Of Button)(frmPersona, "WinButtonAceptar").PerformClick()
             GuiColores.Esperar()
             Check.AreEqual(0, s_iMensajes, "no message")
-            Check.IsTrue(frmPersona.IdEntidad > 0, "saved")
+            Check.IsTrue(frmPersona.IdEntidad < 0, "saved with a local id")
             CerrarPestanias(frm)
 
             Menu(frm, "MenuArchivoBuscarPersona")
@@ -180,6 +182,8 @@ Public Class Part021ArchivoTests
 
     Public Shared Sub NuevoOrganismo()
         Using frm As MDI = Ventana()
+            ' Sub Main numbers the local records downwards, until a synchronisation gives them the college's ids.
+            Database.Item("DBCentral").Sequences.Ascending = False
             Menu(frm, "MenuArchivoNuevoOrganismo")
             Dim frmOrganismo As SolteVan.TorneRa.Entidades.FormFichaOrganismo = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaOrganismo).Single()
             Campo(Of TextBox)(frmOrganismo, "WinTextBoxNIF").Text = "P3600000A"
@@ -188,7 +192,7 @@ Public Class Part021ArchivoTests
             Campo(Of Button)(frmOrganismo, "WinButtonAceptar").PerformClick()
             GuiColores.Esperar()
             Check.AreEqual(0, s_iMensajes, "no message")
-            Check.IsTrue(frmOrganismo.IdEntidad > 0, "saved")
+            Check.IsTrue(frmOrganismo.IdEntidad < 0, "saved with a local id")
             CerrarPestanias(frm)
 
             Menu(frm, "MenuArchivoBuscarOrganismo")

@@ -1100,8 +1100,8 @@ Public Class Arquitecto
                 cmd1 = Database("DBCentral").NewCommand(sqlQuery)
                 aColegiadoId(0) = Database("DBCentral").GetScalarFromQuery(cmd1)
 
-                ' A Nothing result means the range holds no code yet.
-                If aColegiadoId(0) Is Nothing Then
+                ' A Nothing or NULL maximum means the range holds no code yet.
+                If aColegiadoId(0) Is Nothing OrElse IsDBNull(aColegiadoId(0)) Then
                     aColegiadoId(0) = CODIGO_COLEGIADO_MIN
                 Else
                     aColegiadoId(0) = aColegiadoId(0) + 1
@@ -1117,7 +1117,7 @@ Public Class Arquitecto
                 cmd2 = Database("DBCentral").NewCommand(sqlQuery)
                 aColegiadoId(1) = Database("DBCentral").GetScalarFromQuery(cmd2)
 
-                If aColegiadoId(1) Is Nothing Then
+                If aColegiadoId(1) Is Nothing OrElse IsDBNull(aColegiadoId(1)) Then
                     aColegiadoId(1) = CODIGO_COLEGIADO_SOCIEDAD_MIN
                 Else
                     aColegiadoId(1) = aColegiadoId(1) + 1
@@ -1131,7 +1131,7 @@ Public Class Arquitecto
                 cmd3 = Database("DBCentral").NewCommand(sqlQuery)
                 aColegiadoId(2) = Database("DBCentral").GetScalarFromQuery(cmd3)
 
-                If aColegiadoId(2) Is Nothing Then
+                If aColegiadoId(2) Is Nothing OrElse IsDBNull(aColegiadoId(2)) Then
                     aColegiadoId(2) = CODIGO_COLEGIADO_HABILITADO_MIN
                 Else
                     aColegiadoId(2) = aColegiadoId(2) + 1
@@ -1146,7 +1146,7 @@ Public Class Arquitecto
                 cmd4 = Database("DBCentral").NewCommand(sqlQuery)
                 aColegiadoId(3) = Database("DBCentral").GetScalarFromQuery(cmd4)
 
-                If aColegiadoId(3) Is Nothing Then
+                If aColegiadoId(3) Is Nothing OrElse IsDBNull(aColegiadoId(3)) Then
                     aColegiadoId(3) = CODIGO_COLEGIADO_SOCIEDAD_PROFESIONAL_MIN
                 Else
                     aColegiadoId(3) = aColegiadoId(3) + 1
@@ -1162,7 +1162,7 @@ Public Class Arquitecto
                 cmd5 = Database("DBCentral").NewCommand(sqlQuery)
                 aColegiadoId(4) = Database("DBCentral").GetScalarFromQuery(cmd5)
 
-                If aColegiadoId(4) Is Nothing Then
+                If aColegiadoId(4) Is Nothing OrElse IsDBNull(aColegiadoId(4)) Then
                     aColegiadoId(4) = CODIGO_COLEGIADO_SOCIEDAD_MULTIDISCIPLINAR_MIN
                 Else
                     aColegiadoId(4) = aColegiadoId(4) + 1
@@ -1183,7 +1183,7 @@ Public Class Arquitecto
                 cmd1 = Database("DBCentral").NewCommand(sqlQuery)
                 aColegiadoId(0) = Database("DBCentral").GetScalarFromQuery(cmd1)
 
-                If aColegiadoId(0) Is Nothing Then
+                If aColegiadoId(0) Is Nothing OrElse IsDBNull(aColegiadoId(0)) Then
                     aColegiadoId(0) = -1
                 Else
                     aColegiadoId(0) = aColegiadoId(0) - 1
@@ -1199,7 +1199,7 @@ Public Class Arquitecto
                 cmd2 = Database("DBCentral").NewCommand(sqlQuery)
                 aColegiadoId(1) = Database("DBCentral").GetScalarFromQuery(cmd2)
 
-                If aColegiadoId(1) Is Nothing Then
+                If aColegiadoId(1) Is Nothing OrElse IsDBNull(aColegiadoId(1)) Then
                     ' -9000 is the negative of the firm range start.
                     aColegiadoId(1) = CODIGO_COLEGIADO_SOCIEDAD_MIN * (-1)
                 Else
@@ -1214,7 +1214,7 @@ Public Class Arquitecto
                 cmd3 = Database("DBCentral").NewCommand(sqlQuery)
                 aColegiadoId(2) = Database("DBCentral").GetScalarFromQuery(cmd3)
 
-                If aColegiadoId(2) Is Nothing Then
+                If aColegiadoId(2) Is Nothing OrElse IsDBNull(aColegiadoId(2)) Then
                     aColegiadoId(2) = CODIGO_COLEGIADO_HABILITADO_MIN
                 Else
                     aColegiadoId(2) = aColegiadoId(2) + 1
@@ -1228,7 +1228,7 @@ Public Class Arquitecto
                 cmd4 = Database("DBCentral").NewCommand(sqlQuery)
                 aColegiadoId(3) = Database("DBCentral").GetScalarFromQuery(cmd4)
 
-                If aColegiadoId(3) Is Nothing Then
+                If aColegiadoId(3) Is Nothing OrElse IsDBNull(aColegiadoId(3)) Then
                     aColegiadoId(3) = CODIGO_COLEGIADO_SOCIEDAD_PROFESIONAL_MIN
                 Else
                     aColegiadoId(3) = aColegiadoId(3) + 1
@@ -1241,7 +1241,7 @@ Public Class Arquitecto
                 cmd5 = Database("DBCentral").NewCommand(sqlQuery)
                 aColegiadoId(4) = Database("DBCentral").GetScalarFromQuery(cmd5)
 
-                If aColegiadoId(4) Is Nothing Then
+                If aColegiadoId(4) Is Nothing OrElse IsDBNull(aColegiadoId(4)) Then
                     aColegiadoId(4) = CODIGO_COLEGIADO_SOCIEDAD_MULTIDISCIPLINAR_MIN
                 Else
                     aColegiadoId(4) = aColegiadoId(4) + 1
