@@ -342,6 +342,26 @@ CREATE TABLE ARQ_Estatus_Laboral (
     Fecha_Final DATETIME,
     Id_Estatus_Laboral INTEGER NOT NULL
 );
+-- The architect's record (012's dbCmdSelectColegiados): his habilitado and payment states and the member's other columns.
+CREATE TABLE ARQ_Estatus_Habilitado (
+    Id_Colegiado INTEGER NOT NULL,
+    Fecha_Inicial DATETIME NOT NULL,
+    Fecha_Final DATETIME,
+    Id_Estatus_Habilitado INTEGER NOT NULL,
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50)
+);
+CREATE TABLE ARQ_Estatus_Pagos (
+    Id_Colegiado INTEGER NOT NULL,
+    Fecha_Inicial DATETIME NOT NULL,
+    Fecha_Final DATETIME,
+    Id_Estatus_Pagos INTEGER NOT NULL
+);
+ALTER TABLE ARQ_Colegiados ADD NumConsejoSup VARCHAR(50);
+ALTER TABLE ARQ_Colegiados ADD Id_Colegio_Origen INTEGER;
+ALTER TABLE ARQ_Colegiados ADD Codigo_Origen VARCHAR(50);
+ALTER TABLE ARQ_Colegiados ADD Id_Gestion_Cobro INTEGER;
+ALTER TABLE ARQ_Colegiados ADD Extranjero BIT;
 CREATE TABLE ARQ_Sociedades (
     Id_Colegiado_Sociedad INTEGER
 );

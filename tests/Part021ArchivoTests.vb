@@ -272,11 +272,13 @@ Public Class Part021ArchivoTests
             ' Her states, open (no end date), as the first start stores them.
             Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusColegial(1234, Now, Date.MinValue, Constantes.TiposEntidadesCertificadorasReconocidas.TORTAFEN, Nothing, Constantes.TiposEstatusColegial.Alta, "", ""))
             Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusLaboral(1234, Now, Date.MinValue, Constantes.TiposEstatusLaboral.Ejerciente, "", ""))
+            Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertHabilitados(1234, Now, True, "SYSTEM"))
             Menu(frm, "MenuArchivoBuscarArquitecto")
             Buscar(frm, "1234")
             Dim frmFicha As Form = Pestanias(frm).Single()
             Check.AreEqual("SolteVan.TorneRa.Arquitectos.FormFichaArquitecto", frmFicha.GetType().FullName, "the architect's card")
             Check.AreEqual(1234, CInt(frmFicha.GetType().GetProperty("IdColegiado", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmFicha)), "her number")
+            Check.AreEqual(0, s_iMensajes, "no error box: " & s_sMensajes)
         End Using
     End Sub
 

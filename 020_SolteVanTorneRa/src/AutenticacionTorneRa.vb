@@ -1229,6 +1229,11 @@ Public Class AutenticacionTorneRa
                 dbCmdEstatusLaboral = SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusLaboral(iNumColegiado, Now, Date.MinValue, SolteVan.ComponentesDeServidor.Constantes.TiposEstatusLaboral.Ejerciente, sAuditInsertInto, sAuditInsertValues)
                 dbCmdEstatusLaboral.Transaction = dbtrans
                 Database.Item("DBCentral").ExecuteQuery(dbCmdEstatusLaboral)
+
+                '   Insertamos en la tabla de Estatus Habilitado
+                dbCmdEstatusLaboral = SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertHabilitados(iNumColegiado, Now, True, "SYSTEM")
+                dbCmdEstatusLaboral.Transaction = dbtrans
+                Database.Item("DBCentral").ExecuteQuery(dbCmdEstatusLaboral)
             End If
 
 
