@@ -366,6 +366,10 @@ Public Class AutenticacionTorneRa
                             dbCmdEstatusLaboral.Transaction = dbTrans
                             Database.Item("DBCentral").ExecuteQuery(dbCmdEstatusLaboral)
 
+                            dbCmdEstatusLaboral = SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertHabilitados(iNumColegiado, Now, True, "SYSTEM")
+                            dbCmdEstatusLaboral.Transaction = dbTrans
+                            Database.Item("DBCentral").ExecuteQuery(dbCmdEstatusLaboral)
+
                             Dim dlgDatosUsuario As New EvlaRex.Seguridad.FormUsuario()
                             If CInt(Database.Item("DBCentral").GetScalarFromQuery(Consultas.dbCmdSelectSelectCountArqPropietario)) = 0 Then
                                 dlgDatosUsuario.ResourceKeyForText = "TextAltaPropietario"
