@@ -253,13 +253,15 @@ Public Class EnviarRecibirServidor
     ''' <summary>The server's changes for the members the client names (Autorizados) since their last synchronisation, by table (Expedientes, Documentos...).</summary>
     Public Function ComprobarSincronizacion(ByVal sXmlCliente As String) As String
         Dim dSetCliente As DataSet = XmlUtils.GetDataSetFromXmlString(sXmlCliente)
+        Dim sColegiados As String = ColegiadosAutorizados(dSetCliente)
+        Dim dtDesde As Date = UltimaSincronizacion(dSetCliente)
         Dim dSet As New DataSet("Sincronizacion")
         For Each sTabla As String In New String() {"Expedientes", "Documentos", "Documentos_Colegiados", "Estructura_Documental"}
             Dim dTableServidor As DataTable = TablaServidor(sTabla)
             If dTableServidor Is Nothing Then Continue For
             Dim dTableCliente As DataTable = dTableServidor.Clone()
             dTableCliente.TableName = "Modif_" & sTabla
-            Dim dTable As DataTable = CambiosDelServidor(dTableServidor, dTableCliente, ColegiadosAutorizados(dSetCliente), UltimaSincronizacion(dSetCliente))
+            Dim dTable As DataTable = CambiosDelServidor(dTableServidor, dTableCliente, sColegiados, dtDesde)
             If dTable Is Nothing Then Continue For
             dTable.TableName = sTabla
             dSet.Tables.Add(dTable)
