@@ -473,13 +473,7 @@ Public Class Part021MenusTests
 
     Public Shared Sub AltaDeAutorizadoEn()
         Dim frm As MDI = Ventana()
-        ' Mono reads application settings from the configuration of the domain's entry program, which this domain lacks:
-        ' 020's proxies get their addresses from TorneRa's App.config here (the improved service's as the start sets it).
-        Dim oAjustes As Object = GetType(SolteVan.TorneRa.AccesoWebService).Assembly.GetType("SolteVan.TorneRa.My.MySettings").GetProperty("Default").GetValue(Nothing)
-        For Each oAjuste As Configuration.SettingElement In CType(Configuration.ConfigurationManager.GetSection("applicationSettings/SolteVan.TorneRa.My.MySettings"), Configuration.ClientSettingsSection).Settings
-            oAjustes.GetType().GetProperty("Item", {GetType(String)}).SetValue(oAjustes, oAjuste.Value.ValueXml.InnerText, {oAjuste.Name})
-        Next
-        SolteVan.TorneRa.Util_EnviarRecibir.UrlMejoraServicioWebTortafen = Configuration.ConfigurationManager.AppSettings("SolteVan.TorneRa.SolteVan.Web.Des.MejoraServicioWebTortafen")
+        AjustesDelPrograma()
         Dim Alta = Function(sNumero As String) As List(Of String)
                        Return Pulsar(frm, "MenuHerramientasAltaAutorizado",
                            Sub(f)
