@@ -337,7 +337,7 @@ Public Class Part021ArchivoTests
 
     ''' <summary>
     ''' The start panel's link Nuevo expediente opens a new case file's form; Ventana lists the open tabs and its
-    ''' item brings the tab back; Archivo > Salir closes the main window.
+    ''' item brings the tab back; Cerrar todo closes them and brings the start panel back; Archivo > Salir closes the main window.
     ''' </summary>
     <Test>
     Public Sub InicioVentanaYSalir()
@@ -359,6 +359,11 @@ Public Class Part021ArchivoTests
         GuiColores.Esperar()
         Dim oPestanias As TabControl = DirectCast(Miembro(frm, "tabctlpestanias"), TabControl)
         Check.AreEqual(0, oPestanias.SelectedIndex, "the case file's tab selected")
+        Dim oInicio As PanelInicio = frm.Controls.OfType(Of PanelInicio)().Single()
+        Check.IsTrue(Not oInicio.Visible, "the start panel under the tabs")
+
+        CerrarPestanias(frm)
+        Check.IsTrue(oInicio.Visible, "the start panel back after Cerrar todo")
 
         Menu(frm, "MenuArchivoSalir")
         Check.IsTrue(frm.IsDisposed, "main window closed")
