@@ -369,6 +369,52 @@ Public Class Part021ArchivoTests
         Check.IsTrue(frm.IsDisposed, "main window closed")
     End Sub
 
+    ''' <summary>
+    ''' Archivo > Explorador de expedientes hides and shows the explorer; in its case-file mode, refreshed, it lists the case
+    ''' file saved through Nuevo > Expediente (with its first document's structure) and a double click opens it.
+    ''' </summary>
+    <Test>
+    Public Sub ExploradorListaYAbreElExpediente()
+        EnTorneRa(AddressOf Explorador)
+    End Sub
+
+    Public Shared Sub Explorador()
+        Using frm As MDI = Ventana()
+            Dim frmNuevo As SolteVan.TorneRa.RegistroDocumental.FormExpediente = ExpedienteNuevo(frm)
+            ' Saved, the new case file asks for its addresses in a modal box: closed as the user's Cancelar.
+            Dim oDirecciones As New Timer With {.Interval = 200}
+            AddHandler oDirecciones.Tick, Sub()
+                                              For Each frmAbierto As Form In Application.OpenForms
+                                                  If frmAbierto.Modal AndAlso Not TypeOf frmAbierto Is WinMsgForm Then frmAbierto.DialogResult = DialogResult.Cancel : Exit For
+                                              Next
+                                          End Sub
+            oDirecciones.Start()
+            Campo(Of Button)(frmNuevo, "WinButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+            oDirecciones.Stop()
+            Dim iExpediente As Integer = frmNuevo.IdExpediente
+            StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Ultima_Modificacion_Fecha) VALUES (" &
+                                iExpediente & ", 1, 1, '" & Date.Today.ToString("yyyy-MM-dd") & " 09:00:00');" & vbLf)
+            CerrarPestanias(frm)
+
+            Dim oPanel As Control = DirectCast(Miembro(frm, "WinPanelExplorador"), Control)
+            Menu(frm, "MenuVerExplorardorExpedientes")
+            Check.IsTrue(Not oPanel.Visible, "explorer hidden")
+            Menu(frm, "MenuVerExplorardorExpedientes")
+            Check.IsTrue(oPanel.Visible, "explorer shown")
+            Dim oExplorador As SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes = DirectCast(Miembro(frm, "UcExploradorExpedientes1"), SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes)
+            For Each sBoton As String In New String() {"WinPictureNuevoExp", "WinPictureRefrescar"}
+                GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Campo(Of Control)(oExplorador, sBoton), New Object() {EventArgs.Empty})
+                GuiColores.Esperar()
+            Next
+            oExplorador.TreeView.SelectedNode = oExplorador.TreeView.Nodes.Cast(Of TreeNode).Single(Function(oNodo) oNodo.Text.StartsWith("E2600001"))
+            GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oExplorador.TreeView, New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Check.AreEqual(iExpediente, Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single().IdExpediente, "the case file opened")
+            Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
+        End Using
+    End Sub
+
     ''' <summary>Buscar > Documento finds the case file's document by its title and opens it in its form.</summary>
     <Test>
     Public Sub BuscarDocumentoPorTituloLoAbre()

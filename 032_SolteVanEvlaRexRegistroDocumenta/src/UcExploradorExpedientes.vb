@@ -46,7 +46,7 @@ Public Class UcExploradorExpedientes
     End Enum
 
     ''' <summary>
-    ''' Values are explicit, so inserting a member does not shift the others. Keep them unique.
+    ''' Values are explicit, so inserting a member does not shift the others. Keep them unique (IdExpedienteDigital is IdExpediente's other name).
     ''' </summary>
     Enum TipoAtributos
         TipoNodo = 0
@@ -116,7 +116,8 @@ Public Class UcExploradorExpedientes
         DocumentacionArchivoNombre = 64
         GrupoDocumentalId = 65
         TipoDocumento = 66
-        IdExpedienteDigital = 67
+        ' The case file's id under the name TorneRa's main window reads: the attribute IdExpediente holds.
+        IdExpedienteDigital = IdExpediente
         RequiereVisado = 68
         DocumentoCerradoPorTramitador = 69
         Descripcion = 70
