@@ -39,6 +39,9 @@ Public Class WinTabControl
     Public Sub RemoveTab(ByVal oPage As WinTabPage)
         Try
             oPage.FormToShow.oWTPCurrentTab = Nothing
+            ' Mono raises ControlRemoved (the main window then selects a tab) before it moves its selection off the page
+            ' taken out: the last tab selected would be read past the end, so the selection goes first to the last but one.
+            If Me.SelectedIndex = Me.TabCount - 1 Then Me.SelectedIndex = Me.TabCount - 2
             Me.TabPages.Remove(oPage)
             If Me.TabCount = 0 Then
                 RaiseEvent ZeroTabsLeft(Me)
