@@ -185,6 +185,8 @@ CREATE TABLE Preferencias (
     Atributo VARCHAR(100) NOT NULL PRIMARY KEY,
     Valor VARCHAR(255)
 );
+-- How many recent case files the start panel's Últimos documentos lists (the value TorneRa's version updates set).
+INSERT INTO Preferencias (Atributo, Valor) VALUES ('NumeroExpedientesRecientes', '5');
 -- Predefined texts (SolteVan.ComponentesDeServidor.TextosPredefinidos), counter 5; written by position.
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (5, 'TextosPredefinidos', 0);
 CREATE TABLE Textos_Predefinidos (
@@ -1340,6 +1342,8 @@ CREATE TABLE DOCUMENTOS_Colegiados_Funciones (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado, Id_Funcion, Fecha_Inicial)
 );
+-- The document structure's members read their current functions (no end date).
+ALTER TABLE DOCUMENTOS_Colegiados_Funciones ADD Fecha_Final DATETIME;
 CREATE TABLE DOCUMENTOS_Colegiados_Sociedades_funciones (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,

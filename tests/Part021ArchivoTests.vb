@@ -337,7 +337,8 @@ Public Class Part021ArchivoTests
 
     ''' <summary>
     ''' The start panel's link Nuevo expediente opens a new case file's form; Ventana lists the open tabs and its
-    ''' item brings the tab back; Cerrar todo closes them and brings the start panel back; Archivo > Salir closes the main window.
+    ''' item brings the tab back; Cerrar todo closes them (four, the last one selected) and brings the start panel back;
+    ''' Archivo > Salir closes the main window.
     ''' </summary>
     <Test>
     Public Sub InicioVentanaYSalir()
@@ -359,6 +360,9 @@ Public Class Part021ArchivoTests
         GuiColores.Esperar()
         Dim oPestanias As TabControl = DirectCast(Miembro(frm, "tabctlpestanias"), TabControl)
         Check.AreEqual(0, oPestanias.SelectedIndex, "the case file's tab selected")
+        ' Two tabs more, the last one selected.
+        Menu(frm, "MenuArchivoNuevoOrganismo")
+        Menu(frm, "MenuArchivoColaVisado")
         Dim oInicio As PanelInicio = frm.Controls.OfType(Of PanelInicio)().Single()
         Check.IsTrue(Not oInicio.Visible, "the start panel under the tabs")
 
@@ -411,6 +415,37 @@ Public Class Part021ArchivoTests
             GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oExplorador.TreeView, New Object() {EventArgs.Empty})
             GuiColores.Esperar()
             Check.AreEqual(iExpediente, Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single().IdExpediente, "the case file opened")
+            Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The start panel's Últimos documentos lists, once a synchronisation has run, the case file's document; a click on it
+    ''' opens the case file's document structure.
+    ''' </summary>
+    <Test>
+    Public Sub UltimosDocumentosAbreLaEstructura()
+        EnTorneRa(AddressOf UltimosDocumentos)
+    End Sub
+
+    Public Shared Sub UltimosDocumentos()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            ' The document's folder and structure, as its saving leaves them.
+            StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Ultima_Modificacion_Fecha) VALUES (5, 1, 1, '" &
+                                Date.Today.ToString("yyyy-MM-dd") & " 09:00:00');" & vbLf & "INSERT INTO CARPETAS (Id_Expediente, Id_Carpeta) VALUES (5, 1);" & vbLf &
+                                "UPDATE Documentos SET Id_Carpeta = 1, EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 1 WHERE Id_Expediente = 5;" & vbLf &
+                                "UPDATE Documentos_Colegiados SET Firma = 1 WHERE Id_Expediente = 5;" & vbLf)
+            ' What the main window does after Enviar/Recibir: the start panel shows the recent documents.
+            Dim oCodigo As Object = GetType(MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+            oCodigo.GetType().GetMethod("MuestraPanelInicioExploradorTrasEnviarRecibir", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, Nothing)
+            GuiColores.Esperar()
+            Dim oLista As ListView = Campo(Of ListView)(frm.Controls.OfType(Of PanelInicio)().Single(), "WinListViewDocumentos")
+            Check.AreEqual(1, oLista.Items.Count, "the document listed")
+            oLista.Items(0).Selected = True
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oLista, New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Check.AreEqual("SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental", Pestanias(frm).Single().GetType().FullName, "the case file's structure")
             Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
         End Using
     End Sub
