@@ -1709,6 +1709,28 @@ CREATE TABLE TIPOS_Estados_Documento_Idiomas (
     Nombre VARCHAR(100),
     CONSTRAINT PK_TIPOS_Estados_Documento_Idiomas PRIMARY KEY (Id_Estado_Documento, Id_Idioma)
 );
+-- What the document's form reads when Buscar > Documento opens a document (037 Consultas: its open states in the
+-- progress bar, its members' open functions, its technical data and fees; the sum of its visa charges by concept type).
+ALTER TABLE TIPOS_Estados_Documento ADD Orden_Barra_Progreso INTEGER;
+ALTER TABLE TIPOS_Estados_Documento_Idiomas ADD Nombre_Corto VARCHAR(50);
+ALTER TABLE DOCUMENTOS_Colegiados_Funciones ADD Fecha_Final DATETIME;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD PEM DOUBLE;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Numero_Viviendas INTEGER;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Numero_Viviendas_Afectadas INTEGER;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Superficie DOUBLE;
+ALTER TABLE Honorarios ADD Honorarios_Referencia DOUBLE;
+ALTER TABLE Honorarios ADD Honorarios_Finales DOUBLE;
+ALTER TABLE Honorarios ADD Honorarios_Reales DOUBLE;
+ALTER TABLE Honorarios ADD Dificultad DOUBLE;
+ALTER TABLE Honorarios ADD Precio DOUBLE;
+ALTER TABLE Honorarios ADD Dificultad_Final DOUBLE;
+ALTER TABLE Honorarios ADD Precio_Final DOUBLE;
+ALTER TABLE Honorarios ADD Id_Motivo INTEGER;
+CREATE TABLE Tipos_Conceptos_Economicos (
+    Id_Tipo_Concepto INTEGER NOT NULL PRIMARY KEY,
+    Descripcion VARCHAR(255),
+    Identificador INTEGER
+);
 
 -- The search panel (SolteVan.EvlaRex.PanelBusquedaSencilla, FiltrosPredefinidosServidor): the criteria each searchable
 -- entity (Constantes.TiposEntidadesBuscables) offers, in the order of their buttons (the panel handles some criteria by
