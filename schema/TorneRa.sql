@@ -1144,8 +1144,6 @@ CREATE TABLE Estudios_Seguridad_Salud (
     PRIMARY KEY (Id_Expediente, Id_Fase_SS, ID_Orden)
 );
 CREATE TABLE Conceptos_Economicos (
-    Id_Documento INTEGER,
-    Id_Expediente INTEGER,
     Descripcion VARCHAR(255),
     Estatus_Concepto INTEGER,
     Fecha DATETIME,
