@@ -373,10 +373,19 @@ Public Class Part021ArchivoTests
     Public Shared Sub BuscarDocumento()
         Using frm As MDI = Ventana()
             ArquitectoEncarganteYExpediente()
+            ' A visa charge of the document (its concept type is one of those the summary adds up as contributions).
+            StandInDatabase.Run(Database.Item("DBCentral"),
+                "INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Identificador) VALUES (1, 2);" & vbLf &
+                "INSERT INTO Conceptos_Economicos (Id_Concepto, Id_Tipo_Concepto, Importe, Importe_Irpf, Iva) VALUES (7, 1, 100, 0, 21);" & vbLf &
+                "INSERT INTO Conceptos_Economicos_Visado (Id_Expediente, Id_Documento, Id_Concepto) VALUES (5, 1, 7);" & vbLf)
             Menu(frm, "MenuArchivoBuscarDocumento")
             Buscar(frm, "Proyecto")
             Dim frmDocumento As Form = Pestanias(frm).Single()
             Check.AreEqual("SolteVan.TorneRa.RegistroDocumental.FormDocumento", frmDocumento.GetType().FullName, "the document's form")
+            ' What the form reads of the document on the local file: its states for the progress bar and its summary.
+            Dim oDocumento As New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento()
+            Check.AreEqual(0, oDocumento.DameEstadosDocumentoBarraProgreso(1, 5, 1).Rows.Count, "no state yet")
+            Check.AreEqual(121.0, CDbl(oDocumento.dTableGetResumenDatosTecnicosAportacionesMinutasEnDocumento(5, 1).Rows(0).Item("Aport.")), "its contributions")
         End Using
     End Sub
 
