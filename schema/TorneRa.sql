@@ -1340,8 +1340,6 @@ CREATE TABLE DOCUMENTOS_Colegiados_Funciones (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado, Id_Funcion, Fecha_Inicial)
 );
--- The document structure's members read their current functions (no end date).
-ALTER TABLE DOCUMENTOS_Colegiados_Funciones ADD Fecha_Final DATETIME;
 CREATE TABLE DOCUMENTOS_Colegiados_Sociedades_funciones (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
