@@ -524,7 +524,8 @@ Public Class Part021ArchivoTests
 
     ''' <summary>
     ''' A new case file is saved without an error box; its address is given in the box that follows (each place picked
-    ''' in its list) and stored, and the case file's structure opens for its first document, whose form follows.
+    ''' in its list), stored and listed once, and the case file's structure opens for its first document, whose form follows.
+    ''' Buscar > Expediente finds it by its title and opens it with the typology, client's kind and address it was saved with.
     ''' </summary>
     <Test>
     Public Sub NuevoExpedienteGuardaSuEmplazamiento()
@@ -536,6 +537,7 @@ Public Class Part021ArchivoTests
             Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = ExpedienteNuevo(frm)
             Dim bDirecciones As Boolean = False
             Dim sMensajesAlGuardar As String = Nothing
+            Dim iDomiciliosListados As Integer
             Dim oModales As New Timer With {.Interval = 200}
             AddHandler oModales.Tick, Sub()
                                           For Each frmAbierto As Form In Application.OpenForms
@@ -551,6 +553,7 @@ Public Class Part021ArchivoTests
                                                       Campo(Of WinComboBox)(frmAbierto, "WinComboMunicipio").SelectedValue = 36057
                                                       Campo(Of Control)(frmAbierto, "WinTextBoxCalle").Text = "Rua do Principe"
                                                       Campo(Of Button)(frmAbierto, "WinButtonAceptar").PerformClick()
+                                                      iDomiciliosListados = Campo(Of ListView)(frmAbierto, "WinListViewDomicilios").Items.Count
                                                       Campo(Of Button)(frmAbierto, "WinButtonCancelar").PerformClick()
                                                   Finally
                                                       If frmAbierto.Visible Then frmAbierto.DialogResult = DialogResult.Cancel
@@ -573,6 +576,21 @@ Public Class Part021ArchivoTests
             ' opens (TorneRa's own, while no date of the new complexity calculation is set).
             Check.IsTrue(Not s_sMensajes.Contains(Generic.Resources.ResourcesPool.GetString("TextNuevoDocumentoRequisitos")), "its requirements met: " & s_sMensajes)
             Check.AreEqual(1, Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Count(), "the document form opened")
+            Check.AreEqual(1, iDomiciliosListados, "the address listed once in its box")
+            ' Found again by its title, the case file opens with its typology, client's kind and address.
+            Dim oGuardados As New Dictionary(Of String, Object)
+            For Each sArbol As String In New String() {"WinComboTreeTipologia", "WinComboTreeTipoEncargante"}
+                oGuardados(sArbol) = Campo(Of WinComboTree)(frmExpediente, sArbol).SelectedNode.Tag
+            Next
+            CerrarPestanias(frm)
+            Menu(frm, "MenuArchivoBuscarExpediente")
+            Buscar(frm, "Vivienda en Lugo")
+            Dim frmReabierto As SolteVan.TorneRa.RegistroDocumental.FormExpediente = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single()
+            For Each sArbol As String In oGuardados.Keys
+                Dim oArbol As WinComboTree = Campo(Of WinComboTree)(frmReabierto, sArbol)
+                Check.IsTrue(oArbol.SelectedNode IsNot Nothing AndAlso CStr(oArbol.SelectedNode.Tag) = CStr(oGuardados(sArbol)), sArbol & " shown: " & oArbol.Text)
+            Next
+            Check.AreEqual(1, Campo(Of ListView)(frmReabierto, "WinListViewDirecciones").Items.Count, "its address")
         End Using
     End Sub
 

@@ -24,10 +24,8 @@ Partial Public Module Consultas
         Try
             sbSqlSelect = New StringBuilder(728)
 
-            ' Only the municipality name is filtered by language in the WHERE below. Province,
-            ' region, country and address-type names are joined in every language, so an
-            ' address can return one row per combination of those names. DISTINCT removes only
-            ' rows that are identical in every column.
+            ' Every name (municipality, province, region, country and address type) is read in the
+            ' language asked for in the WHERE below, so each address comes back once.
             sbSqlSelect.Append(" Select DISTINCT ")
             sbSqlSelect.Append(" DATOS_Domicilios.Id_Domicilio, TIPOS_Domicilios_Idiomas.Nombre AS TipoDomicilio, DATOS_Domicilios.Calle, DATOS_Domicilios.Numero,  ")
             sbSqlSelect.Append("DATOS_Domicilios.Piso, DATOS_Domicilios.Codigo_Postal AS cp, TIPOS_Areas_Geograficas_Idiomas.Nombre AS Municipio,  ")
@@ -65,6 +63,7 @@ Partial Public Module Consultas
 
 
             sbSqlSelect.Append(") AND (tipos_areas_geograficas_idiomas.id_idioma = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdIdioma) & ")")
+            sbSqlSelect.Append(" AND TIPOS_Domicilios_Idiomas.Id_Idioma = TIPOS_Areas_Geograficas_Idiomas.Id_Idioma AND TIPOS_Areas_Geograficas_Idiomas_Provincias.Id_Idioma = TIPOS_Areas_Geograficas_Idiomas.Id_Idioma AND TIPOS_Areas_Geograficas_Idiomas_Region.Id_Idioma = TIPOS_Areas_Geograficas_Idiomas.Id_Idioma AND TIPOS_Areas_Geograficas_Idiomas_Pais.Id_Idioma = TIPOS_Areas_Geograficas_Idiomas.Id_Idioma")
 
             Return Database.Item("DBCentral").NewCommand(sbSqlSelect.ToString)
 

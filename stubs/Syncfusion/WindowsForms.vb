@@ -145,6 +145,8 @@ Namespace Syncfusion.Windows.Forms
             End Get
             Set(ByVal value As Control)
                 m_oParentControl = value
+                ' Bound to its control, the popup's controls are live before it first shows: a node selected in code is selected (AfterSelect).
+                If value IsNot Nothing Then Me.CreateControl()
             End Set
         End Property
 
