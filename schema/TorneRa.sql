@@ -995,6 +995,8 @@ CREATE TABLE TIPOS_Formatos_Idiomas (
 );
 INSERT INTO TIPOS_Formatos (Id_Formato, Fecha_Inicial) VALUES (2, '2000-01-01');
 INSERT INTO TIPOS_Formatos_Idiomas (Id_Formato, Id_Idioma, Nombre) VALUES (2, 1, 'Digital');
+INSERT INTO TIPOS_Formatos (Id_Formato, Fecha_Inicial) VALUES (9, '2000-01-01');
+INSERT INTO TIPOS_Formatos_Idiomas (Id_Formato, Id_Idioma, Nombre) VALUES (9, 1, 'Papel');
 -- The works a document is of (ComponentesDeServidor.Constantes.TiposTrabajos) and the folders' names offered.
 CREATE TABLE TIPOS_Documentos_Trabajos (
     Id_Tipo_Trabajo INTEGER NOT NULL PRIMARY KEY,
@@ -1007,7 +1009,24 @@ CREATE TABLE TIPOS_Documentos_Trabajos_Idiomas (
     Nombre VARCHAR(100),
     CONSTRAINT PK_TIPOS_Documentos_Trabajos_Idiomas PRIMARY KEY (Id_Tipo_Trabajo, Id_Idioma)
 );
-INSERT INTO TIPOS_Documentos_Trabajos (Id_Tipo_Trabajo, Fecha_Inicial) VALUES (1, '2000-01-01');
+-- The numbers of each case file's documents (Documento.GetIdDocumentoNuevo), as 021's update CreaTablaContadoresDocumento makes it.
+CREATE TABLE Documentos_Contadores (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    PRIMARY KEY (Id_Expediente, Id_Documento)
+);
+-- A work's group (the document form's CambioTitulo) and the processing offices of each municipality (Documento's economic office).
+ALTER TABLE TIPOS_Documentos_Trabajos ADD Id_Tipo_Trabajo_Grupo INTEGER;
+CREATE TABLE TIPOS_Municipios_Delegaciones (
+    Id_Municipio INTEGER NOT NULL,
+    Id_Delegacion INTEGER NOT NULL,
+    Id_Delegacion_Tramite INTEGER NOT NULL,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+INSERT INTO TIPOS_Documentos_Trabajos (Id_Tipo_Trabajo, Fecha_Inicial, Id_Tipo_Trabajo_Grupo) VALUES (1, '2000-01-01', 1);
 INSERT INTO TIPOS_Documentos_Trabajos_Idiomas (Id_Tipo_Trabajo, Id_Idioma, Nombre) VALUES (1, 1, 'Edificación');
 CREATE TABLE TIPOS_Carpetas_Idiomas (
     Id_Carpeta INTEGER NOT NULL,
@@ -1056,6 +1075,11 @@ CREATE TABLE DOCUMENTOS_DatosTecnicos (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento)
 );
+-- The summary of a document's technical data on its form (FormDocumentos' RellenarResumenDatosTecnicos).
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD PEM DOUBLE;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Numero_Viviendas INTEGER;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Numero_Viviendas_Afectadas INTEGER;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Superficie DOUBLE;
 CREATE TABLE DOCUMENTOS_Superficies_Baremar (
     ct DOUBLE,
     cu DOUBLE,
@@ -1105,6 +1129,15 @@ CREATE TABLE Honorarios (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento)
 );
+-- A document's fees as its form's summary reads them (Consultas.dbCmdSelectHonorarios).
+ALTER TABLE Honorarios ADD Honorarios_Referencia DOUBLE;
+ALTER TABLE Honorarios ADD Honorarios_Finales DOUBLE;
+ALTER TABLE Honorarios ADD Honorarios_Reales DOUBLE;
+ALTER TABLE Honorarios ADD Dificultad DOUBLE;
+ALTER TABLE Honorarios ADD Precio DOUBLE;
+ALTER TABLE Honorarios ADD Dificultad_Final DOUBLE;
+ALTER TABLE Honorarios ADD Precio_Final DOUBLE;
+ALTER TABLE Honorarios ADD Id_Motivo INTEGER;
 CREATE TABLE Honorarios_Edificacion (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1206,6 +1239,12 @@ CREATE TABLE Estructura_Documental (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Estructura)
 );
+-- A node's documentary group and the node it was copied from (EstructuraDocumentalBBDD.InsertarUnaEstructura).
+ALTER TABLE Estructura_Documental ADD Id_Grupo_Documental INTEGER;
+ALTER TABLE Estructura_Documental ADD Id_Estructura_Original INTEGER;
+-- The counters of the structure's nodes and of its files (EstructuraDocumentalBBDD, by description).
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (110, 'Estructura_Documental', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (111, 'Archivos', 0);
 CREATE TABLE Documentos_DatosTecnicos_ObraOficial (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1709,6 +1748,9 @@ CREATE TABLE TIPOS_Estados_Documento_Idiomas (
     Nombre VARCHAR(100),
     CONSTRAINT PK_TIPOS_Estados_Documento_Idiomas PRIMARY KEY (Id_Estado_Documento, Id_Idioma)
 );
+-- A state's short name and place on the document form's progress bar (Consultas.dbCmdSelectEstadosDocumentoBarraProgreso).
+ALTER TABLE TIPOS_Estados_Documento_Idiomas ADD Nombre_Corto VARCHAR(50);
+ALTER TABLE TIPOS_Estados_Documento ADD Orden_Barra_Progreso INTEGER;
 
 -- The search panel (SolteVan.EvlaRex.PanelBusquedaSencilla, FiltrosPredefinidosServidor): the criteria each searchable
 -- entity (Constantes.TiposEntidadesBuscables) offers, in the order of their buttons (the panel handles some criteria by
@@ -1975,7 +2017,13 @@ INSERT INTO Tipos_Trabajos_Usos_Idiomas (ID, Id_Tipo_Trabajo_Uso, nombre, orden,
 INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Nivel_Documentacion, Visible, Orden, Fecha_Inicial) VALUES (205, 1, 1, 1, 1, '2000-01-01');
 INSERT INTO TIPOS_Documentacion (Id_Documentacion, Fecha_Inicial) VALUES (1, '2000-01-01');
 INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (1, 1, 'Memoria');
-INSERT INTO TIPOS_Documentos_Titulos (Id_Tipo_Documento_Titulo, Solo_Modificados, Dificultad_Fija, Fecha_Inicial) VALUES (1, 1, 1, '2000-01-01');
+-- A title's work (the document form's CambioTitulo) and the municipalities it is valid in (Documento.bCompruebaDocumentoValidoEnMunicipio).
+ALTER TABLE TIPOS_Documentos_Titulos ADD Id_Tipo_Trabajo INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Valido_En_Municipios VARCHAR(255);
+-- Whether a title is mandatory (the document's members' form, Documento.bDocumentoObligatorio) and has a fixed price.
+ALTER TABLE TIPOS_Documentos_Titulos ADD Obligatorio INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Precio_Fijo INTEGER;
+INSERT INTO TIPOS_Documentos_Titulos (Id_Tipo_Documento_Titulo, Solo_Modificados, Dificultad_Fija, Fecha_Inicial, Id_Tipo_Trabajo) VALUES (1, 1, 1, '2000-01-01', 1);
 INSERT INTO TIPOS_Documentos_Titulos_Idiomas (Id_Tipo_Documento_Titulo, id_idioma, Nombre) VALUES (1, 1, 'Proyecto básico');
 -- The new case file's form (032 FormExpediente): the building phases of its bar and the kinds of client of its tree.
 CREATE TABLE Tipos_Fases_Edificacion (
@@ -1990,6 +2038,17 @@ CREATE TABLE Tipos_Fases_Edificacion_Idiomas (
     Id_Idioma INTEGER NOT NULL,
     Nombre VARCHAR(255),
     Nombre_Corto VARCHAR(50)
+);
+-- The phases a new document of each title gets, through their groups (Documento.InsertarFasesSegunDocumentoTitulo).
+CREATE TABLE Tipos_Fases_Edificacion_Grupos (
+    Id_Grupo INTEGER NOT NULL,
+    Id_Fase INTEGER NOT NULL,
+    PRIMARY KEY (Id_Grupo, Id_Fase)
+);
+CREATE TABLE Tipos_Documentos_Titulos_Grupos_Fases_Edificacion (
+    Id_Tipo_Documento_Titulo INTEGER NOT NULL,
+    Id_Grupo INTEGER NOT NULL,
+    PRIMARY KEY (Id_Tipo_Documento_Titulo, Id_Grupo)
 );
 INSERT INTO tipos_encargantes (id_tipo, nivel1, nivel2) VALUES (1, 1, NULL);
 INSERT INTO tipos_encargantes (id_tipo, nivel1, nivel2) VALUES (2, 1, 1);

@@ -429,7 +429,8 @@ Public Class Part021ArchivoTests
 
     ''' <summary>
     ''' A new case file is saved without an error box; its address is given in the box that follows (each place picked
-    ''' in its list) and stored, and the case file's structure opens for its first document, whose form follows.
+    ''' in its list) and stored, and the case file's structure opens for its first document, whose form follows: the
+    ''' document typed there is saved, found by Buscar > Documento and opened again.
     ''' </summary>
     <Test>
     Public Sub NuevoExpedienteGuardaSuEmplazamiento()
@@ -438,6 +439,10 @@ Public Class Part021ArchivoTests
 
     Public Shared Sub NuevoExpedienteConEmplazamiento()
         Using frm As MDI = Ventana()
+            ' Sub Main numbers the local records downwards, until a synchronisation gives them the college's ids.
+            Database.Item("DBCentral").Sequences.Ascending = False
+            ' Its first start has taken the owner's local entity from the counter that case files share.
+            Call New SolteVan.ComponentesDeServidor.Entidad().GetNextIdEntidad()
             Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = ExpedienteNuevo(frm)
             Dim bDirecciones As Boolean = False
             Dim sMensajesAlGuardar As String = Nothing
@@ -478,6 +483,37 @@ Public Class Part021ArchivoTests
             ' opens (TorneRa's own, while no date of the new complexity calculation is set).
             Check.IsTrue(Not s_sMensajes.Contains(Generic.Resources.ResourcesPool.GetString("TextNuevoDocumentoRequisitos")), "its requirements met: " & s_sMensajes)
             Check.AreEqual(1, Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Count(), "the document form opened")
+
+            ' The user picks the document's title and ticks it as a new document, and saves it.
+            Dim frmDocumento As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Campo(Of WinComboBox)(frmDocumento, "comboTitulo").SelectedValue = 1
+            Campo(Of CheckBox)(frmDocumento, "CheckBoxNuevoDocumento").Checked = True
+            ' Saved, the document asks for its members in a modal box: closed as the user's Cancelar.
+            Dim oFicha As New Timer With {.Interval = 200}
+            AddHandler oFicha.Tick, Sub()
+                                        For Each frmAbierto As Form In Application.OpenForms
+                                            If frmAbierto.Modal AndAlso Not TypeOf frmAbierto Is WinMsgForm Then frmAbierto.DialogResult = DialogResult.Cancel : Exit For
+                                        Next
+                                    End Sub
+            s_sMensajes = ""
+            oFicha.Start()
+            Campo(Of Button)(frmDocumento, "ButtonGuardar").PerformClick()
+            GuiColores.Esperar()
+            oFicha.Stop()
+            Check.AreEqual("", s_sMensajes, "the document saved with no message")
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT Titulo FROM Documentos WHERE Id_Expediente = " & frmExpediente.IdExpediente & " AND Id_Documento = " & frmDocumento.IdDocumento)
+                Check.AreEqual("Proyecto básico", CStr(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the document stored")
+            End Using
+            CerrarPestanias(frm)
+
+            ' Buscar > Documento finds it by its title and opens it again.
+            Menu(frm, "MenuArchivoBuscarDocumento")
+            Buscar(frm, "Proyecto")
+            Dim frmDeNuevo As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Check.AreEqual(frmDocumento.IdDocumento, frmDeNuevo.IdDocumento, "the document opened")
+            Check.AreEqual(frmExpediente.IdExpediente, frmDeNuevo.IdExpediente, "of the case file")
+            Check.AreEqual("Proyecto básico", Campo(Of Control)(frmDeNuevo, "comboTitulo").Text, "its title")
+            Check.AreEqual(0, s_iMensajes, "opened with no message: " & s_sMensajes)
         End Using
     End Sub
 

@@ -326,9 +326,9 @@ Partial Public Class FormDocumentosCode
                 End If
 
                 '26/10/2011
-                If (m_bNuevoModeloTrabajos = True AndAlso ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(m_dSetDocumento.Tables("Documento").Rows(0).Item("Id_Tipo_Documento_Titulo"))) _
+                If (m_bNuevoModeloTrabajos = True AndAlso ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(m_iIdTituloDocumento)) _
                     Or _
-                   (m_dSetDocumento.Tables("Documento").Rows(0).Item("Id_Tipo_Documento_Titulo") = 219) Then
+                   (m_iIdTituloDocumento = 219) Then
 
                     m_frm.CheckBoxNuevoCalculoModificaciones.Enabled = False
 

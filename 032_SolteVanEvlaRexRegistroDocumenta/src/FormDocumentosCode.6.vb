@@ -208,7 +208,7 @@ Partial Public Class FormDocumentosCode
             ' certificates, title 219, or modification-only jobs.
             If ComponentesDeServidor.Constantes.TORNERA = False AndAlso PermisosUsuario.TienePermisosPara(Funcionalidades.EdicionRegistro) Then
             Else
-                If SolteVan.ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(CInt(m_dSetDocumento.Tables("Documento").Rows(0).Item("Id_Tipo_Documento_Titulo"))) Or m_dSetDocumento.Tables("Documento").Rows(0).Item("Id_Tipo_Documento_Titulo") = 219 OrElse bTrabajoSoloModificaciones() Then
+                If SolteVan.ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(m_iIdTituloDocumento) Or m_iIdTituloDocumento = 219 OrElse bTrabajoSoloModificaciones() Then
                     m_frm.checkBoxNuevoCalculoNuevoDocumento.Enabled = False
                     m_frm.CheckBoxNuevoCalculoModificaciones.Enabled = False
                 End If

@@ -614,10 +614,11 @@ Partial Public Class Documento
                 'Primero comprobamos el último documento del expediente
                 dbCmdDocumento = dbCmdSelectCarpetaUltimoDocumentoNoEnvioCompleto(iIdExpediente)
                 dbCmdDocumento.Transaction = dbTrans
-                idCarpeta = CInt(item("DBCentral").GetScalarFromQuery(dbCmdDocumento))
+                ' The MAX of no folder is null: 0, so the case file's first folder is number 1.
+                idCarpeta = Val(item("DBCentral").GetScalarFromQuery(dbCmdDocumento).ToString())
                 dbCmdSave = dbCmdSelectMaxIdCarpeta(iIdExpediente)
                 dbCmdSave.Transaction = dbTrans
-                Dim iIdCarpetaMax As Integer = CInt(item("DBCentral").GetScalarFromQuery(dbCmdSave))
+                Dim iIdCarpetaMax As Integer = Val(item("DBCentral").GetScalarFromQuery(dbCmdSave).ToString())
                 'si no el documento que estamos añadiendo es un envio completo, 
                 'sabemos que la carpeta en la que se va a añadir es |la carpeta del útimo documento|+1
                 If idCarpeta = 0 Or iIdCarpetaMax > idCarpeta Then

@@ -98,7 +98,9 @@ Partial Public Class Documento
                        End Try
 
 
-                       iContador = Database.Item("DBCentral").GetScalarFromQuery(dbcontadores) + 1
+                       ' MAX is null while the case file has no document yet: its first one is number 1.
+                       Dim oMaximo As Object = Database.Item("DBCentral").GetScalarFromQuery(dbcontadores)
+                       iContador = If(IsDBNull(oMaximo), 0, CInt(oMaximo)) + 1
 
                        sSQLDocumento = "SELECT MAX(id_documento) FROM " &
                                      "documentos WHERE id_expediente = " & iIdExpediente
@@ -107,8 +109,9 @@ Partial Public Class Documento
                        ' The result is the larger of the counter-based number and the highest
                        ' number in the file plus one. This maximum has no 200 bound, so with
                        ' counters up to 7 and a document 201 the result is 202.
-                       If iContador < Database.Item("DBCentral").GetScalarFromQuery(dbcmd) + 1 Then
-                           iContador = Database.Item("DBCentral").GetScalarFromQuery(dbcmd) + 1
+                       oMaximo = Database.Item("DBCentral").GetScalarFromQuery(dbcmd)
+                       If Not IsDBNull(oMaximo) AndAlso iContador < oMaximo + 1 Then
+                           iContador = oMaximo + 1
                        End If
 
                        Return iContador
