@@ -963,6 +963,20 @@ CREATE TABLE Documentos_Colegiados (
 ALTER TABLE Documentos_Colegiados ADD Porcentaje FLOAT;
 ALTER TABLE Documentos_Colegiados ADD Id_Gestion_Cobro INTEGER;
 ALTER TABLE Documentos_Colegiados ADD Firma INTEGER;
+-- The channel a document's member is paid through (037 Documento's members, ConceptosEconomicos.DameCanalPagoColegiadoEnDocumento)
+-- and an architect's incompatibilities, whose open ones the document's members' form checks.
+ALTER TABLE Documentos_Colegiados ADD Id_Canal INTEGER;
+CREATE TABLE ARQ_Incompatibilidades (
+    Num_Incompatibilidad INTEGER NOT NULL PRIMARY KEY,
+    Id_Colegiado INTEGER NOT NULL,
+    ID_Tipo_Incompatibilidad INTEGER,
+    Descripcion VARCHAR(255),
+    Num_Cargo INTEGER,
+    Excedencia BIT,
+    Observaciones VARCHAR(255),
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
 -- The case file's form reads the commission document each document came with (as the server's Documentos holds it).
 ALTER TABLE Documentos ADD id_doc_encomenda INTEGER;
 ALTER TABLE Documentos ADD Titulo VARCHAR(255);
@@ -1075,11 +1089,6 @@ CREATE TABLE DOCUMENTOS_DatosTecnicos (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento)
 );
--- The summary of a document's technical data on its form (FormDocumentos' RellenarResumenDatosTecnicos).
-ALTER TABLE DOCUMENTOS_DatosTecnicos ADD PEM DOUBLE;
-ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Numero_Viviendas INTEGER;
-ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Numero_Viviendas_Afectadas INTEGER;
-ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Superficie DOUBLE;
 CREATE TABLE DOCUMENTOS_Superficies_Baremar (
     ct DOUBLE,
     cu DOUBLE,
@@ -1129,15 +1138,6 @@ CREATE TABLE Honorarios (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento)
 );
--- A document's fees as its form's summary reads them (Consultas.dbCmdSelectHonorarios).
-ALTER TABLE Honorarios ADD Honorarios_Referencia DOUBLE;
-ALTER TABLE Honorarios ADD Honorarios_Finales DOUBLE;
-ALTER TABLE Honorarios ADD Honorarios_Reales DOUBLE;
-ALTER TABLE Honorarios ADD Dificultad DOUBLE;
-ALTER TABLE Honorarios ADD Precio DOUBLE;
-ALTER TABLE Honorarios ADD Dificultad_Final DOUBLE;
-ALTER TABLE Honorarios ADD Precio_Final DOUBLE;
-ALTER TABLE Honorarios ADD Id_Motivo INTEGER;
 CREATE TABLE Honorarios_Edificacion (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1748,9 +1748,28 @@ CREATE TABLE TIPOS_Estados_Documento_Idiomas (
     Nombre VARCHAR(100),
     CONSTRAINT PK_TIPOS_Estados_Documento_Idiomas PRIMARY KEY (Id_Estado_Documento, Id_Idioma)
 );
--- A state's short name and place on the document form's progress bar (Consultas.dbCmdSelectEstadosDocumentoBarraProgreso).
-ALTER TABLE TIPOS_Estados_Documento_Idiomas ADD Nombre_Corto VARCHAR(50);
+-- What the document's form reads when Buscar > Documento opens a document (037 Consultas: its open states in the
+-- progress bar, its members' open functions, its technical data and fees; the sum of its visa charges by concept type).
 ALTER TABLE TIPOS_Estados_Documento ADD Orden_Barra_Progreso INTEGER;
+ALTER TABLE TIPOS_Estados_Documento_Idiomas ADD Nombre_Corto VARCHAR(50);
+ALTER TABLE DOCUMENTOS_Colegiados_Funciones ADD Fecha_Final DATETIME;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD PEM DOUBLE;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Numero_Viviendas INTEGER;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Numero_Viviendas_Afectadas INTEGER;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Superficie DOUBLE;
+ALTER TABLE Honorarios ADD Honorarios_Referencia DOUBLE;
+ALTER TABLE Honorarios ADD Honorarios_Finales DOUBLE;
+ALTER TABLE Honorarios ADD Honorarios_Reales DOUBLE;
+ALTER TABLE Honorarios ADD Dificultad DOUBLE;
+ALTER TABLE Honorarios ADD Precio DOUBLE;
+ALTER TABLE Honorarios ADD Dificultad_Final DOUBLE;
+ALTER TABLE Honorarios ADD Precio_Final DOUBLE;
+ALTER TABLE Honorarios ADD Id_Motivo INTEGER;
+CREATE TABLE Tipos_Conceptos_Economicos (
+    Id_Tipo_Concepto INTEGER NOT NULL PRIMARY KEY,
+    Descripcion VARCHAR(255),
+    Identificador INTEGER
+);
 
 -- The search panel (SolteVan.EvlaRex.PanelBusquedaSencilla, FiltrosPredefinidosServidor): the criteria each searchable
 -- entity (Constantes.TiposEntidadesBuscables) offers, in the order of their buttons (the panel handles some criteria by
@@ -2023,7 +2042,30 @@ ALTER TABLE TIPOS_Documentos_Titulos ADD Valido_En_Municipios VARCHAR(255);
 -- Whether a title is mandatory (the document's members' form, Documento.bDocumentoObligatorio) and has a fixed price.
 ALTER TABLE TIPOS_Documentos_Titulos ADD Obligatorio INTEGER;
 ALTER TABLE TIPOS_Documentos_Titulos ADD Precio_Fijo INTEGER;
-INSERT INTO TIPOS_Documentos_Titulos (Id_Tipo_Documento_Titulo, Solo_Modificados, Dificultad_Fija, Fecha_Inicial, Id_Tipo_Trabajo) VALUES (1, 1, 1, '2000-01-01', 1);
+-- The rest of a title's row, as the document form reads it (Consultas.dbCmdSelectDocumentoTipoDocumento: tdt.*).
+ALTER TABLE TIPOS_Documentos_Titulos ADD Descripcion VARCHAR(255);
+ALTER TABLE TIPOS_Documentos_Titulos ADD Barema INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Visa INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Devenga INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Sella INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD VisaAdm INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Genera_Certificado INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Prioridad INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Genera_Copias INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Precio DOUBLE;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Dificultad DOUBLE;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Proporcion_PE DOUBLE;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Coeficiente_Precio DOUBLE;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Siempre_Activo_Gestion BIT;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Avisos_Registro INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Avisos_Economicos INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Custodia INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Visado INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Visible_Administracion INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Mostrar_En_Certificado_Obras_Tramitadas INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Necesita_Cumplir_Politica_Firma INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Ordinal_Fase INTEGER;
+INSERT INTO TIPOS_Documentos_Titulos (Id_Tipo_Documento_Titulo, Solo_Modificados, Dificultad_Fija, Fecha_Inicial, Id_Tipo_Trabajo, Barema) VALUES (1, 1, 1, '2000-01-01', 1, 0);
 INSERT INTO TIPOS_Documentos_Titulos_Idiomas (Id_Tipo_Documento_Titulo, id_idioma, Nombre) VALUES (1, 1, 'Proyecto básico');
 -- The new case file's form (032 FormExpediente): the building phases of its bar and the kinds of client of its tree.
 CREATE TABLE Tipos_Fases_Edificacion (

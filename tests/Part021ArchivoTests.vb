@@ -430,7 +430,7 @@ Public Class Part021ArchivoTests
     ''' <summary>
     ''' A new case file is saved without an error box; its address is given in the box that follows (each place picked
     ''' in its list) and stored, and the case file's structure opens for its first document, whose form follows: the
-    ''' document typed there is saved, found by Buscar > Documento and opened again.
+    ''' document typed there is saved, found by Buscar > Documento and opened again, and opened from the case-file explorer.
     ''' </summary>
     <Test>
     Public Sub NuevoExpedienteGuardaSuEmplazamiento()
@@ -513,6 +513,26 @@ Public Class Part021ArchivoTests
             Check.AreEqual(frmDocumento.IdDocumento, frmDeNuevo.IdDocumento, "the document opened")
             Check.AreEqual(frmExpediente.IdExpediente, frmDeNuevo.IdExpediente, "of the case file")
             Check.AreEqual("Proyecto básico", Campo(Of Control)(frmDeNuevo, "comboTitulo").Text, "its title")
+            Check.AreEqual(0, s_iMensajes, "opened with no message: " & s_sMensajes)
+            CerrarPestanias(frm)
+
+            ' The case-file explorer, in its case-file mode and refreshed, lists it under the case file; a double click opens it.
+            Dim oExplorador As SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes = DirectCast(Miembro(frm, "UcExploradorExpedientes1"), SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes)
+            For Each sBoton As String In New String() {"WinPictureNuevoExp", "WinPictureRefrescar"}
+                GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Campo(Of Control)(oExplorador, sBoton), New Object() {EventArgs.Empty})
+                GuiColores.Esperar()
+            Next
+            Dim oNodo As TreeNode = oExplorador.TreeView.Nodes.Cast(Of TreeNode).Single(Function(oExp) oExp.Text.StartsWith("E2600001"))
+            oNodo.ExpandAll()
+            While Not oNodo.Text.StartsWith(frmDocumento.IdDocumento & " - ")
+                oNodo = If(oNodo.Nodes.Count > 0, oNodo.Nodes(0), oNodo.NextNode)
+            End While
+            oExplorador.TreeView.SelectedNode = oNodo
+            GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oExplorador.TreeView, New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            frmDeNuevo = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Check.AreEqual(frmDocumento.IdDocumento, frmDeNuevo.IdDocumento, "the document opened from the explorer")
+            Check.AreEqual(frmExpediente.IdExpediente, frmDeNuevo.IdExpediente, "of its case file")
             Check.AreEqual(0, s_iMensajes, "opened with no message: " & s_sMensajes)
         End Using
     End Sub

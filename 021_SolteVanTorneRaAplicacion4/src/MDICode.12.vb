@@ -255,8 +255,8 @@ Partial Public Class MDICode
         Try
             m_frmMeMDI.Cursor = Cursors.WaitCursor
 
-            Dim IdEntidad As Integer = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdExpedienteDigital)
-            Dim IdDoc As Integer = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.RequiereVisado)
+            Dim IdEntidad As Integer = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdExpediente)
+            Dim IdDoc As Integer = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdDocumento)
             ' A positive id opens that document within the node's project. Zero or negative starts
             ' a new document, but only once the new type tables exist.
             If IdDoc > 0 Then
