@@ -977,6 +977,24 @@ CREATE TABLE ARQ_Incompatibilidades (
     Fecha_Inicial DATETIME,
     Fecha_Final DATETIME
 );
+-- The architect's personal discounts, which adding him to a document reads (037, his open ones),
+CREATE TABLE ARQ_Descuentos_Personales (
+    Id_Colegiado INTEGER NOT NULL,
+    Identificador_Descuento INTEGER NOT NULL,
+    Porcentaje_Descuento DOUBLE,
+    Fecha_Inicial DATETIME NOT NULL,
+    Fecha_Final DATETIME,
+    PRIMARY KEY (Id_Colegiado, Identificador_Descuento, Fecha_Inicial)
+);
+-- and his sanctions, whose ones in force refuse him as a document's member.
+CREATE TABLE ARQ_Sanciones (
+    Num_Sancion INTEGER NOT NULL PRIMARY KEY,
+    Id_Colegiado INTEGER NOT NULL,
+    Descripcion VARCHAR(255),
+    Inhabilita_IXMEVIO BIT,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
 -- The case file's form reads the commission document each document came with (as the server's Documentos holds it).
 ALTER TABLE Documentos ADD id_doc_encomenda INTEGER;
 ALTER TABLE Documentos ADD Titulo VARCHAR(255);
