@@ -965,6 +965,38 @@ CREATE TABLE Documentos_Colegiados (
 ALTER TABLE Documentos_Colegiados ADD Porcentaje FLOAT;
 ALTER TABLE Documentos_Colegiados ADD Id_Gestion_Cobro INTEGER;
 ALTER TABLE Documentos_Colegiados ADD Firma INTEGER;
+-- The channel a document's member is paid through (037 Documento's members, ConceptosEconomicos.DameCanalPagoColegiadoEnDocumento)
+-- and an architect's incompatibilities, whose open ones the document's members' form checks.
+ALTER TABLE Documentos_Colegiados ADD Id_Canal INTEGER;
+CREATE TABLE ARQ_Incompatibilidades (
+    Num_Incompatibilidad INTEGER NOT NULL PRIMARY KEY,
+    Id_Colegiado INTEGER NOT NULL,
+    ID_Tipo_Incompatibilidad INTEGER,
+    Descripcion VARCHAR(255),
+    Num_Cargo INTEGER,
+    Excedencia BIT,
+    Observaciones VARCHAR(255),
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+-- The architect's personal discounts, which adding him to a document reads (037, his open ones),
+CREATE TABLE ARQ_Descuentos_Personales (
+    Id_Colegiado INTEGER NOT NULL,
+    Identificador_Descuento INTEGER NOT NULL,
+    Porcentaje_Descuento DOUBLE,
+    Fecha_Inicial DATETIME NOT NULL,
+    Fecha_Final DATETIME,
+    PRIMARY KEY (Id_Colegiado, Identificador_Descuento, Fecha_Inicial)
+);
+-- and his sanctions, whose ones in force refuse him as a document's member.
+CREATE TABLE ARQ_Sanciones (
+    Num_Sancion INTEGER NOT NULL PRIMARY KEY,
+    Id_Colegiado INTEGER NOT NULL,
+    Descripcion VARCHAR(255),
+    Inhabilita_IXMEVIO BIT,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
 -- The case file's form reads the commission document each document came with (as the server's Documentos holds it).
 ALTER TABLE Documentos ADD id_doc_encomenda INTEGER;
 ALTER TABLE Documentos ADD Titulo VARCHAR(255);
@@ -997,6 +1029,8 @@ CREATE TABLE TIPOS_Formatos_Idiomas (
 );
 INSERT INTO TIPOS_Formatos (Id_Formato, Fecha_Inicial) VALUES (2, '2000-01-01');
 INSERT INTO TIPOS_Formatos_Idiomas (Id_Formato, Id_Idioma, Nombre) VALUES (2, 1, 'Digital');
+INSERT INTO TIPOS_Formatos (Id_Formato, Fecha_Inicial) VALUES (9, '2000-01-01');
+INSERT INTO TIPOS_Formatos_Idiomas (Id_Formato, Id_Idioma, Nombre) VALUES (9, 1, 'Papel');
 -- The works a document is of (ComponentesDeServidor.Constantes.TiposTrabajos) and the folders' names offered.
 CREATE TABLE TIPOS_Documentos_Trabajos (
     Id_Tipo_Trabajo INTEGER NOT NULL PRIMARY KEY,
@@ -1009,7 +1043,24 @@ CREATE TABLE TIPOS_Documentos_Trabajos_Idiomas (
     Nombre VARCHAR(100),
     CONSTRAINT PK_TIPOS_Documentos_Trabajos_Idiomas PRIMARY KEY (Id_Tipo_Trabajo, Id_Idioma)
 );
-INSERT INTO TIPOS_Documentos_Trabajos (Id_Tipo_Trabajo, Fecha_Inicial) VALUES (1, '2000-01-01');
+-- The numbers of each case file's documents (Documento.GetIdDocumentoNuevo), as 021's update CreaTablaContadoresDocumento makes it.
+CREATE TABLE Documentos_Contadores (
+    Id_Expediente INTEGER NOT NULL,
+    Id_Documento INTEGER NOT NULL,
+    Ultima_Modificacion_Fecha DATETIME,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    PRIMARY KEY (Id_Expediente, Id_Documento)
+);
+-- A work's group (the document form's CambioTitulo) and the processing offices of each municipality (Documento's economic office).
+ALTER TABLE TIPOS_Documentos_Trabajos ADD Id_Tipo_Trabajo_Grupo INTEGER;
+CREATE TABLE TIPOS_Municipios_Delegaciones (
+    Id_Municipio INTEGER NOT NULL,
+    Id_Delegacion INTEGER NOT NULL,
+    Id_Delegacion_Tramite INTEGER NOT NULL,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+INSERT INTO TIPOS_Documentos_Trabajos (Id_Tipo_Trabajo, Fecha_Inicial, Id_Tipo_Trabajo_Grupo) VALUES (1, '2000-01-01', 1);
 INSERT INTO TIPOS_Documentos_Trabajos_Idiomas (Id_Tipo_Trabajo, Id_Idioma, Nombre) VALUES (1, 1, 'Edificación');
 CREATE TABLE TIPOS_Carpetas_Idiomas (
     Id_Carpeta INTEGER NOT NULL,
@@ -1206,6 +1257,12 @@ CREATE TABLE Estructura_Documental (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Estructura)
 );
+-- A node's documentary group and the node it was copied from (EstructuraDocumentalBBDD.InsertarUnaEstructura).
+ALTER TABLE Estructura_Documental ADD Id_Grupo_Documental INTEGER;
+ALTER TABLE Estructura_Documental ADD Id_Estructura_Original INTEGER;
+-- The counters of the structure's nodes and of its files (EstructuraDocumentalBBDD, by description).
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (110, 'Estructura_Documental', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (111, 'Archivos', 0);
 CREATE TABLE Documentos_DatosTecnicos_ObraOficial (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1997,7 +2054,36 @@ INSERT INTO Tipos_Trabajos_Usos_Idiomas (ID, Id_Tipo_Trabajo_Uso, nombre, orden,
 INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Nivel_Documentacion, Visible, Orden, Fecha_Inicial) VALUES (205, 1, 1, 1, 1, '2000-01-01');
 INSERT INTO TIPOS_Documentacion (Id_Documentacion, Fecha_Inicial) VALUES (1, '2000-01-01');
 INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (1, 1, 'Memoria');
-INSERT INTO TIPOS_Documentos_Titulos (Id_Tipo_Documento_Titulo, Solo_Modificados, Dificultad_Fija, Fecha_Inicial) VALUES (1, 1, 1, '2000-01-01');
+-- A title's work (the document form's CambioTitulo) and the municipalities it is valid in (Documento.bCompruebaDocumentoValidoEnMunicipio).
+ALTER TABLE TIPOS_Documentos_Titulos ADD Id_Tipo_Trabajo INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Valido_En_Municipios VARCHAR(255);
+-- Whether a title is mandatory (the document's members' form, Documento.bDocumentoObligatorio) and has a fixed price.
+ALTER TABLE TIPOS_Documentos_Titulos ADD Obligatorio INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Precio_Fijo INTEGER;
+-- The rest of a title's row, as the document form reads it (Consultas.dbCmdSelectDocumentoTipoDocumento: tdt.*).
+ALTER TABLE TIPOS_Documentos_Titulos ADD Descripcion VARCHAR(255);
+ALTER TABLE TIPOS_Documentos_Titulos ADD Barema INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Visa INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Devenga INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Sella INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD VisaAdm INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Genera_Certificado INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Prioridad INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Genera_Copias INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Precio DOUBLE;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Dificultad DOUBLE;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Proporcion_PE DOUBLE;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Coeficiente_Precio DOUBLE;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Siempre_Activo_Gestion BIT;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Avisos_Registro INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Avisos_Economicos INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Custodia INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Visado INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Visible_Administracion INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Mostrar_En_Certificado_Obras_Tramitadas INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Necesita_Cumplir_Politica_Firma INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Ordinal_Fase INTEGER;
+INSERT INTO TIPOS_Documentos_Titulos (Id_Tipo_Documento_Titulo, Solo_Modificados, Dificultad_Fija, Fecha_Inicial, Id_Tipo_Trabajo, Barema) VALUES (1, 1, 1, '2000-01-01', 1, 0);
 INSERT INTO TIPOS_Documentos_Titulos_Idiomas (Id_Tipo_Documento_Titulo, id_idioma, Nombre) VALUES (1, 1, 'Proyecto básico');
 -- The new case file's form (032 FormExpediente): the building phases of its bar and the kinds of client of its tree.
 CREATE TABLE Tipos_Fases_Edificacion (
@@ -2012,6 +2098,17 @@ CREATE TABLE Tipos_Fases_Edificacion_Idiomas (
     Id_Idioma INTEGER NOT NULL,
     Nombre VARCHAR(255),
     Nombre_Corto VARCHAR(50)
+);
+-- The phases a new document of each title gets, through their groups (Documento.InsertarFasesSegunDocumentoTitulo).
+CREATE TABLE Tipos_Fases_Edificacion_Grupos (
+    Id_Grupo INTEGER NOT NULL,
+    Id_Fase INTEGER NOT NULL,
+    PRIMARY KEY (Id_Grupo, Id_Fase)
+);
+CREATE TABLE Tipos_Documentos_Titulos_Grupos_Fases_Edificacion (
+    Id_Tipo_Documento_Titulo INTEGER NOT NULL,
+    Id_Grupo INTEGER NOT NULL,
+    PRIMARY KEY (Id_Tipo_Documento_Titulo, Id_Grupo)
 );
 INSERT INTO tipos_encargantes (id_tipo, nivel1, nivel2) VALUES (1, 1, NULL);
 INSERT INTO tipos_encargantes (id_tipo, nivel1, nivel2) VALUES (2, 1, 1);

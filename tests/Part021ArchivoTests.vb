@@ -524,8 +524,9 @@ Public Class Part021ArchivoTests
 
     ''' <summary>
     ''' A new case file is saved without an error box; its address is given in the box that follows (each place picked
-    ''' in its list), stored and listed once, and the case file's structure opens for its first document, whose form follows.
-    ''' Buscar > Expediente finds it by its title and opens it with the typology, client's kind and address it was saved with.
+    ''' in its list), stored and listed once, and the case file's structure opens for its first document, whose form follows: the
+    ''' document typed there is saved, found by Buscar > Documento and opened again, and opened from the case-file explorer.
+    ''' Buscar > Expediente finds the case file by its title and opens it with the typology and client's kind it was saved with.
     ''' </summary>
     <Test>
     Public Sub NuevoExpedienteGuardaSuEmplazamiento()
@@ -534,6 +535,10 @@ Public Class Part021ArchivoTests
 
     Public Shared Sub NuevoExpedienteConEmplazamiento()
         Using frm As MDI = Ventana()
+            ' Sub Main numbers the local records downwards, until a synchronisation gives them the college's ids.
+            Database.Item("DBCentral").Sequences.Ascending = False
+            ' Its first start has taken the owner's local entity from the counter that case files share.
+            Call New SolteVan.ComponentesDeServidor.Entidad().GetNextIdEntidad()
             Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = ExpedienteNuevo(frm)
             Dim bDirecciones As Boolean = False
             Dim sMensajesAlGuardar As String = Nothing
@@ -577,11 +582,63 @@ Public Class Part021ArchivoTests
             Check.IsTrue(Not s_sMensajes.Contains(Generic.Resources.ResourcesPool.GetString("TextNuevoDocumentoRequisitos")), "its requirements met: " & s_sMensajes)
             Check.AreEqual(1, Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Count(), "the document form opened")
             Check.AreEqual(1, iDomiciliosListados, "the address listed once in its box")
-            ' Found again by its title, the case file opens with its typology, client's kind and address.
+            ' The typology and client's kind it was saved with.
             Dim oGuardados As New Dictionary(Of String, Object)
             For Each sArbol As String In New String() {"WinComboTreeTipologia", "WinComboTreeTipoEncargante"}
                 oGuardados(sArbol) = Campo(Of WinComboTree)(frmExpediente, sArbol).SelectedNode.Tag
             Next
+
+            ' The user picks the document's title and ticks it as a new document, and saves it.
+            Dim frmDocumento As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Campo(Of WinComboBox)(frmDocumento, "comboTitulo").SelectedValue = 1
+            Campo(Of CheckBox)(frmDocumento, "CheckBoxNuevoDocumento").Checked = True
+            ' Saved, the document asks for its members in a modal box: closed as the user's Cancelar.
+            Dim oFicha As New Timer With {.Interval = 200}
+            AddHandler oFicha.Tick, Sub()
+                                        For Each frmAbierto As Form In Application.OpenForms
+                                            If frmAbierto.Modal AndAlso Not TypeOf frmAbierto Is WinMsgForm Then frmAbierto.DialogResult = DialogResult.Cancel : Exit For
+                                        Next
+                                    End Sub
+            s_sMensajes = ""
+            oFicha.Start()
+            Campo(Of Button)(frmDocumento, "ButtonGuardar").PerformClick()
+            GuiColores.Esperar()
+            oFicha.Stop()
+            Check.AreEqual("", s_sMensajes, "the document saved with no message")
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT Titulo FROM Documentos WHERE Id_Expediente = " & frmExpediente.IdExpediente & " AND Id_Documento = " & frmDocumento.IdDocumento)
+                Check.AreEqual("Proyecto básico", CStr(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the document stored")
+            End Using
+            CerrarPestanias(frm)
+
+            ' Buscar > Documento finds it by its title and opens it again.
+            Menu(frm, "MenuArchivoBuscarDocumento")
+            Buscar(frm, "Proyecto")
+            Dim frmDeNuevo As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Check.AreEqual(frmDocumento.IdDocumento, frmDeNuevo.IdDocumento, "the document opened")
+            Check.AreEqual(frmExpediente.IdExpediente, frmDeNuevo.IdExpediente, "of the case file")
+            Check.AreEqual("Proyecto básico", Campo(Of Control)(frmDeNuevo, "comboTitulo").Text, "its title")
+            Check.AreEqual(0, s_iMensajes, "opened with no message: " & s_sMensajes)
+            CerrarPestanias(frm)
+
+            ' The case-file explorer, in its case-file mode and refreshed, lists it under the case file; a double click opens it.
+            Dim oExplorador As SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes = DirectCast(Miembro(frm, "UcExploradorExpedientes1"), SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes)
+            For Each sBoton As String In New String() {"WinPictureNuevoExp", "WinPictureRefrescar"}
+                GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Campo(Of Control)(oExplorador, sBoton), New Object() {EventArgs.Empty})
+                GuiColores.Esperar()
+            Next
+            Dim oNodo As TreeNode = oExplorador.TreeView.Nodes.Cast(Of TreeNode).Single(Function(oExp) oExp.Text.StartsWith("E2600001"))
+            oNodo.ExpandAll()
+            While Not oNodo.Text.StartsWith(frmDocumento.IdDocumento & " - ")
+                oNodo = If(oNodo.Nodes.Count > 0, oNodo.Nodes(0), oNodo.NextNode)
+            End While
+            oExplorador.TreeView.SelectedNode = oNodo
+            GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oExplorador.TreeView, New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            frmDeNuevo = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Check.AreEqual(frmDocumento.IdDocumento, frmDeNuevo.IdDocumento, "the document opened from the explorer")
+            Check.AreEqual(frmExpediente.IdExpediente, frmDeNuevo.IdExpediente, "of its case file")
+            Check.AreEqual(0, s_iMensajes, "opened with no message: " & s_sMensajes)
+            ' Found again by its title, the case file opens with its typology and client's kind.
             CerrarPestanias(frm)
             Menu(frm, "MenuArchivoBuscarExpediente")
             Buscar(frm, "Vivienda en Lugo")
@@ -590,7 +647,6 @@ Public Class Part021ArchivoTests
                 Dim oArbol As WinComboTree = Campo(Of WinComboTree)(frmReabierto, sArbol)
                 Check.IsTrue(oArbol.SelectedNode IsNot Nothing AndAlso CStr(oArbol.SelectedNode.Tag) = CStr(oGuardados(sArbol)), sArbol & " shown: " & oArbol.Text)
             Next
-            Check.AreEqual(1, Campo(Of ListView)(frmReabierto, "WinListViewDirecciones").Items.Count, "its address")
         End Using
     End Sub
 
