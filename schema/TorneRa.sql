@@ -545,7 +545,7 @@ CREATE TABLE datos_entidades_colegios (
 );
 CREATE TABLE datos_entidades_colegios_delegaciones (
     codigo_delegacion VARCHAR(255),
-    id_entidad_delegacion INTEGER
+    id_entidad_delegacion INTEGER NOT NULL PRIMARY KEY
 );
 CREATE TABLE datos_entidades_delegadas (
     id_entidad INTEGER,

@@ -104,6 +104,28 @@ Public Class Part021EnviarRecibirTests
     End Sub
 
     <Test>
+    Public Sub EnviarRecibir_TablaDeTiposActualizaSusFilasYConservaLasDemas()
+        Using oEntorno As New Entorno()
+            ' The server changed delegation 1 after the local copy's date; delegation 2 is older and does not come again.
+            oEntorno.Servidor("INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (1, 'COR', '2030-01-01');" & vbLf & _
+                              "INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (2, 'FE', '2020-01-01');" & vbLf & _
+                              "INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('DATOS_ENTIDADES_Colegios_Delegaciones', '2030-01-01');" & vbLf)
+            ' The local copy as an earlier synchronisation left it (the server's definition, with its key).
+            oEntorno.Local("DROP TABLE datos_entidades_colegios_delegaciones;" & vbLf & _
+                           "CREATE TABLE DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion INTEGER NOT NULL PRIMARY KEY, Codigo_Delegacion VARCHAR(5), Ultima_Modificacion_Fecha DATETIME);" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (1, 'CO', '2020-01-01');" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (2, 'FE', '2020-01-01');" & vbLf & _
+                           "UPDATE Tipos_Ultimas_Modificaciones SET Ultima_Modificacion = '2025-01-01' WHERE Id_Nombre_Tabla = 'DATOS_ENTIDADES_Colegios_Delegaciones';" & vbLf)
+
+            Dim sResultado As String = oEntorno.EnviarRecibir()
+
+            Check.IsTrue(sResultado.StartsWith("True"), "EnviarRecibir: " & sResultado)
+            Dim dSetLocal As DataSet = oEntorno.ConsultaLocal("SELECT Codigo_Delegacion FROM DATOS_ENTIDADES_Colegios_Delegaciones ORDER BY Id_Entidad_Delegacion")
+            Check.AreEqual("COR,FE", String.Join(",", dSetLocal.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))), "the changed delegation updated, the other kept")
+        End Using
+    End Sub
+
+    <Test>
     Public Sub CompruebaEsColegiado_NumeroDesconocidoNoDaNif()
         Using oEntorno As New Entorno()
             Check.AreEqual("", oEntorno.NifDeColegiado(9999), "unknown member")

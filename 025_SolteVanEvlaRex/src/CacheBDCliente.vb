@@ -780,10 +780,11 @@ Public Class CacheBDCliente
             dbTransUpdate = Database.Item("DBCache").OpenTransaction()
             dbConnectUpdate = dbTransUpdate.Connection
             dsLocal = New DataSet
-            ' The local rows come through DameTabla with the cache on. When the hashtable already
-            ' holds an entry for this table, that stored copy is what the server rows are matched
-            ' against.
-            dtLocal = DameTabla(dsLocal, dTable.TableName)
+            ' The local rows are read with their primary key (Rows.Find looks them up by it).
+            dbCmd = dbCmdSelectTabla(dTable.TableName)
+            Database.Item("DBCache").GetDataSetFromQuery(dbCmd, dsLocal, dTable.TableName, True, 0)
+            dbCmd.Dispose()
+            dtLocal = dsLocal.Tables(dTable.TableName)
             ' The key columns come from the server table. With an empty PrimaryKey no local row is
             ' ever found, and every row takes the INSERT path.
             dColumns = dTable.PrimaryKey
