@@ -51,6 +51,20 @@ Public Class WinTabControl
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The selected tab's index. While a tab is being taken out (its ControlRemoved handlers run), Mono's control still
+    ''' holds the old selection, past the last tab, and fails on reading it; a new index is then left to the control,
+    ''' which moves the selection itself once the tab is out, as Windows' does.
+    ''' </summary>
+    Public Shadows Property SelectedIndex() As Integer
+        Get
+            Return MyBase.SelectedIndex
+        End Get
+        Set(ByVal value As Integer)
+            If MyBase.SelectedIndex < Me.TabCount Then MyBase.SelectedIndex = value
+        End Set
+    End Property
+
     Protected Overrides Sub OnDeselecting(ByVal e As TabControlCancelEventArgs)
         iPreviousSelectedIndex = e.TabPageIndex
         MyBase.OnDeselecting(e)
