@@ -236,7 +236,7 @@ Public Class Part021ArchivoTests
 
     ''' <summary>
     ''' Closing every tab (as Enviar/Recibir and the close-all button do) with the last of four tabs selected: the tabs go
-    ''' with no error, the only message being the question.
+    ''' with no error, the only message being the question, and the start panel comes back.
     ''' </summary>
     <Test>
     Public Sub CerrarTodoConLaUltimaPestaniaSeleccionada()
@@ -256,6 +256,7 @@ Public Class Part021ArchivoTests
             GuiColores.Esperar()
             Check.AreEqual(0, Pestanias(frm).Count, "tabs closed")
             Check.AreEqual(Generic.Resources.ResourcesPool.GetString("TextCerrarTodo") & "|", s_sMensajes, "the question only")
+            Check.IsTrue(Enlace(frm, "Nuevo expediente").Parent.Visible, "the start panel back")
         End Using
     End Sub
 

@@ -34,15 +34,12 @@ Public Class WinTabControl
     End Sub
 
     ''' <summary>
-    ''' Takes the tab out; the caller closes its form. With no tab left ZeroTabsLeft is raised.
+    ''' Takes the tab out; the caller closes its form.
     ''' </summary>
     Public Sub RemoveTab(ByVal oPage As WinTabPage)
         Try
             oPage.FormToShow.oWTPCurrentTab = Nothing
             Me.TabPages.Remove(oPage)
-            If Me.TabCount = 0 Then
-                RaiseEvent ZeroTabsLeft(Me)
-            End If
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
@@ -64,6 +61,12 @@ Public Class WinTabControl
             If MyBase.SelectedIndex < Me.TabCount Then MyBase.SelectedIndex = value
         End Set
     End Property
+
+    ''' <summary>With no tab left, however the last went (RemoveTab or its page disposed, as closing all tabs does), ZeroTabsLeft is raised.</summary>
+    Protected Overrides Sub OnControlRemoved(ByVal e As ControlEventArgs)
+        MyBase.OnControlRemoved(e)
+        If Me.TabCount = 0 Then RaiseEvent ZeroTabsLeft(Me)
+    End Sub
 
     Protected Overrides Sub OnDeselecting(ByVal e As TabControlCancelEventArgs)
         iPreviousSelectedIndex = e.TabPageIndex
