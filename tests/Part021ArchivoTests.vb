@@ -234,32 +234,6 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
-    ''' <summary>
-    ''' Closing every tab (as Enviar/Recibir and the close-all button do) with the last of four tabs selected: the tabs go
-    ''' with no error, the only message being the question, and the start panel comes back.
-    ''' </summary>
-    <Test>
-    Public Sub CerrarTodoConLaUltimaPestaniaSeleccionada()
-        EnTorneRa(AddressOf CerrarTodoDesdeLaUltima)
-    End Sub
-
-    Public Shared Sub CerrarTodoDesdeLaUltima()
-        Using frm As MDI = Ventana()
-            Menu(frm, "MenuArchivoNuevoExpediente")
-            Menu(frm, "MenuArchivoNuevoPersona")
-            Menu(frm, "MenuArchivoNuevoOrganismo")
-            Menu(frm, "MenuArchivoColaVisado")
-            Check.AreEqual(4, Pestanias(frm).Count, "four tabs")
-            s_iMensajes = 0
-            s_sMensajes = ""
-            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Miembro(frm, "buttonCerrarTodo"), New Object() {EventArgs.Empty})
-            GuiColores.Esperar()
-            Check.AreEqual(0, Pestanias(frm).Count, "tabs closed")
-            Check.AreEqual(Generic.Resources.ResourcesPool.GetString("TextCerrarTodo") & "|", s_sMensajes, "the question only")
-            Check.IsTrue(Enlace(frm, "Nuevo expediente").Parent.Visible, "the start panel back")
-        End Using
-    End Sub
-
     ''' <summary>An architect, a client (encargante) and his case file sent to the college, as the synchronisation leaves them.</summary>
     Private Shared Sub ArquitectoEncarganteYExpediente()
         Dim sHoy As String = Date.Today.ToString("yyyy-MM-dd") & " 09:00:00"

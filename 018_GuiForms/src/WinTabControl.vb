@@ -34,7 +34,7 @@ Public Class WinTabControl
     End Sub
 
     ''' <summary>
-    ''' Takes the tab out; the caller closes its form.
+    ''' Takes the tab out; the caller closes its form. With no tab left ZeroTabsLeft is raised.
     ''' </summary>
     Public Sub RemoveTab(ByVal oPage As WinTabPage)
         Try
@@ -43,32 +43,15 @@ Public Class WinTabControl
             ' taken out: the last tab selected would be read past the end, so the selection goes first to the last but one.
             If Me.SelectedIndex = Me.TabCount - 1 Then Me.SelectedIndex = Me.TabCount - 2
             Me.TabPages.Remove(oPage)
+            If Me.TabCount = 0 Then
+                RaiseEvent ZeroTabsLeft(Me)
+            End If
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
-    End Sub
-
-    ''' <summary>
-    ''' The selected tab's index. While a tab is being taken out (its ControlRemoved handlers run), Mono's control still
-    ''' holds the old selection, past the last tab, and fails on reading it; a new index is then left to the control,
-    ''' which moves the selection itself once the tab is out, as Windows' does.
-    ''' </summary>
-    Public Shadows Property SelectedIndex() As Integer
-        Get
-            Return MyBase.SelectedIndex
-        End Get
-        Set(ByVal value As Integer)
-            If MyBase.SelectedIndex < Me.TabCount Then MyBase.SelectedIndex = value
-        End Set
-    End Property
-
-    ''' <summary>With no tab left, however the last went (RemoveTab or its page disposed, as closing all tabs does), ZeroTabsLeft is raised.</summary>
-    Protected Overrides Sub OnControlRemoved(ByVal e As ControlEventArgs)
-        MyBase.OnControlRemoved(e)
-        If Me.TabCount = 0 Then RaiseEvent ZeroTabsLeft(Me)
     End Sub
 
     Protected Overrides Sub OnDeselecting(ByVal e As TabControlCancelEventArgs)
