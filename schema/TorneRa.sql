@@ -1146,8 +1146,6 @@ CREATE TABLE Estudios_Seguridad_Salud (
     PRIMARY KEY (Id_Expediente, Id_Fase_SS, ID_Orden)
 );
 CREATE TABLE Conceptos_Economicos (
-    Id_Documento INTEGER,
-    Id_Expediente INTEGER,
     Descripcion VARCHAR(255),
     Estatus_Concepto INTEGER,
     Fecha DATETIME,
@@ -1342,8 +1340,6 @@ CREATE TABLE DOCUMENTOS_Colegiados_Funciones (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado, Id_Funcion, Fecha_Inicial)
 );
--- The document structure's members read their current functions (no end date).
-ALTER TABLE DOCUMENTOS_Colegiados_Funciones ADD Fecha_Final DATETIME;
 CREATE TABLE DOCUMENTOS_Colegiados_Sociedades_funciones (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1712,6 +1708,28 @@ CREATE TABLE TIPOS_Estados_Documento_Idiomas (
     Id_Idioma INTEGER NOT NULL,
     Nombre VARCHAR(100),
     CONSTRAINT PK_TIPOS_Estados_Documento_Idiomas PRIMARY KEY (Id_Estado_Documento, Id_Idioma)
+);
+-- What the document's form reads when Buscar > Documento opens a document (037 Consultas: its open states in the
+-- progress bar, its members' open functions, its technical data and fees; the sum of its visa charges by concept type).
+ALTER TABLE TIPOS_Estados_Documento ADD Orden_Barra_Progreso INTEGER;
+ALTER TABLE TIPOS_Estados_Documento_Idiomas ADD Nombre_Corto VARCHAR(50);
+ALTER TABLE DOCUMENTOS_Colegiados_Funciones ADD Fecha_Final DATETIME;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD PEM DOUBLE;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Numero_Viviendas INTEGER;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Numero_Viviendas_Afectadas INTEGER;
+ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Superficie DOUBLE;
+ALTER TABLE Honorarios ADD Honorarios_Referencia DOUBLE;
+ALTER TABLE Honorarios ADD Honorarios_Finales DOUBLE;
+ALTER TABLE Honorarios ADD Honorarios_Reales DOUBLE;
+ALTER TABLE Honorarios ADD Dificultad DOUBLE;
+ALTER TABLE Honorarios ADD Precio DOUBLE;
+ALTER TABLE Honorarios ADD Dificultad_Final DOUBLE;
+ALTER TABLE Honorarios ADD Precio_Final DOUBLE;
+ALTER TABLE Honorarios ADD Id_Motivo INTEGER;
+CREATE TABLE Tipos_Conceptos_Economicos (
+    Id_Tipo_Concepto INTEGER NOT NULL PRIMARY KEY,
+    Descripcion VARCHAR(255),
+    Identificador INTEGER
 );
 
 -- The search panel (SolteVan.EvlaRex.PanelBusquedaSencilla, FiltrosPredefinidosServidor): the criteria each searchable
