@@ -882,7 +882,8 @@ Namespace Syncfusion.Windows.Forms.Grid
         Public Property BackColor() As Color
             Get
                 Dim oBrush As Syncfusion.Drawing.BrushInfo = Interior
-                If oBrush Is Nothing Then Return Color.Empty
+                ' With no interior of its own a cell shows the standard style's: the window colour.
+                If oBrush Is Nothing Then Return SystemColors.Window
                 Return oBrush.BackColor
             End Get
             Set(ByVal value As Color)
