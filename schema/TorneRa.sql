@@ -815,6 +815,9 @@ CREATE TABLE tipos_telefonos_idiomas (
     id_tipo_telefono INTEGER,
     id_idioma INTEGER
 );
+-- The cache reads type tables open at the date (Alta de encargante's phone types).
+ALTER TABLE TIPOS_Telefonos ADD Fecha_Inicial DATETIME;
+ALTER TABLE TIPOS_Telefonos ADD Fecha_Final DATETIME;
 CREATE TABLE Tipos_Trabajos_Usos (
     Id_Tipo_Trabajo_Uso INTEGER NOT NULL PRIMARY KEY,
     fecha_inicio_Aplicacion DATETIME,
