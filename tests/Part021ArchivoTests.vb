@@ -85,6 +85,35 @@ Public Class Part021ArchivoTests
         Return GetType(MDI).GetProperty(sNombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frm)
     End Function
 
+    ''' <summary>Starts a timer that closes each modal box but a message as the user's Cancelar (stopped after the click).</summary>
+    Private Shared Function CancelaLasFichas() As Timer
+        Dim oTimer As New Timer With {.Interval = 200}
+        AddHandler oTimer.Tick, Sub()
+                                    For Each frmAbierto As Form In Application.OpenForms
+                                        If frmAbierto.Modal AndAlso Not TypeOf frmAbierto Is WinMsgForm Then frmAbierto.DialogResult = DialogResult.Cancel : Exit For
+                                    Next
+                                End Sub
+        oTimer.Start()
+        Return oTimer
+    End Function
+
+    ''' <summary>The main window's case-file explorer, put in its case-file mode and refreshed.</summary>
+    Private Shared Function ExploradorDeExpedientes(ByVal frm As MDI) As SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes
+        Dim oExplorador As SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes = DirectCast(Miembro(frm, "UcExploradorExpedientes1"), SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes)
+        For Each sBoton As String In New String() {"WinPictureNuevoExp", "WinPictureRefrescar"}
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Campo(Of Control)(oExplorador, sBoton), New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+        Next
+        Return oExplorador
+    End Function
+
+    ''' <summary>Selects the explorer's node and double-clicks it, as the user opens what it names.</summary>
+    Private Shared Sub AbrirNodo(ByVal oExplorador As SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes, ByVal oNodo As TreeNode)
+        oExplorador.TreeView.SelectedNode = oNodo
+        GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oExplorador.TreeView, New Object() {EventArgs.Empty})
+        GuiColores.Esperar()
+    End Sub
+
     Private Shared Function Campo(Of T As Control)(ByVal oDentro As Control, ByVal sNombre As String) As T
         Return DirectCast(oDentro.Controls.Find(sNombre, True)(0), T)
     End Function
@@ -386,13 +415,7 @@ Public Class Part021ArchivoTests
         Using frm As MDI = Ventana()
             Dim frmNuevo As SolteVan.TorneRa.RegistroDocumental.FormExpediente = ExpedienteNuevo(frm)
             ' Saved, the new case file asks for its addresses in a modal box: closed as the user's Cancelar.
-            Dim oDirecciones As New Timer With {.Interval = 200}
-            AddHandler oDirecciones.Tick, Sub()
-                                              For Each frmAbierto As Form In Application.OpenForms
-                                                  If frmAbierto.Modal AndAlso Not TypeOf frmAbierto Is WinMsgForm Then frmAbierto.DialogResult = DialogResult.Cancel : Exit For
-                                              Next
-                                          End Sub
-            oDirecciones.Start()
+            Dim oDirecciones As Timer = CancelaLasFichas()
             Campo(Of Button)(frmNuevo, "WinButtonAceptar").PerformClick()
             GuiColores.Esperar()
             oDirecciones.Stop()
@@ -406,14 +429,8 @@ Public Class Part021ArchivoTests
             Check.IsTrue(Not oPanel.Visible, "explorer hidden")
             Menu(frm, "MenuVerExplorardorExpedientes")
             Check.IsTrue(oPanel.Visible, "explorer shown")
-            Dim oExplorador As SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes = DirectCast(Miembro(frm, "UcExploradorExpedientes1"), SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes)
-            For Each sBoton As String In New String() {"WinPictureNuevoExp", "WinPictureRefrescar"}
-                GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Campo(Of Control)(oExplorador, sBoton), New Object() {EventArgs.Empty})
-                GuiColores.Esperar()
-            Next
-            oExplorador.TreeView.SelectedNode = oExplorador.TreeView.Nodes.Cast(Of TreeNode).Single(Function(oNodo) oNodo.Text.StartsWith("E2600001"))
-            GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oExplorador.TreeView, New Object() {EventArgs.Empty})
-            GuiColores.Esperar()
+            Dim oExplorador As SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes = ExploradorDeExpedientes(frm)
+            AbrirNodo(oExplorador, oExplorador.TreeView.Nodes.Cast(Of TreeNode).Single(Function(oNodo) oNodo.Text.StartsWith("E2600001")))
             Check.AreEqual(iExpediente, Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormExpediente).Single().IdExpediente, "the case file opened")
             Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
         End Using
@@ -485,13 +502,7 @@ Public Class Part021ArchivoTests
         Using frm As MDI = Ventana()
             Dim frmExpediente As SolteVan.TorneRa.RegistroDocumental.FormExpediente = ExpedienteNuevo(frm)
             ' Saved, the new case file asks for its addresses in a modal box: closed as the user's Cancelar.
-            Dim oDirecciones As New Timer With {.Interval = 200}
-            AddHandler oDirecciones.Tick, Sub()
-                                              For Each frmAbierto As Form In Application.OpenForms
-                                                  If frmAbierto.Modal AndAlso Not TypeOf frmAbierto Is WinMsgForm Then frmAbierto.DialogResult = DialogResult.Cancel : Exit For
-                                              Next
-                                          End Sub
-            oDirecciones.Start()
+            Dim oDirecciones As Timer = CancelaLasFichas()
             Campo(Of Button)(frmExpediente, "WinButtonAceptar").PerformClick()
             GuiColores.Esperar()
             oDirecciones.Stop()
@@ -593,14 +604,8 @@ Public Class Part021ArchivoTests
             Campo(Of WinComboBox)(frmDocumento, "comboTitulo").SelectedValue = 1
             Campo(Of CheckBox)(frmDocumento, "CheckBoxNuevoDocumento").Checked = True
             ' Saved, the document asks for its members in a modal box: closed as the user's Cancelar.
-            Dim oFicha As New Timer With {.Interval = 200}
-            AddHandler oFicha.Tick, Sub()
-                                        For Each frmAbierto As Form In Application.OpenForms
-                                            If frmAbierto.Modal AndAlso Not TypeOf frmAbierto Is WinMsgForm Then frmAbierto.DialogResult = DialogResult.Cancel : Exit For
-                                        Next
-                                    End Sub
             s_sMensajes = ""
-            oFicha.Start()
+            Dim oFicha As Timer = CancelaLasFichas()
             Campo(Of Button)(frmDocumento, "ButtonGuardar").PerformClick()
             GuiColores.Esperar()
             oFicha.Stop()
@@ -621,19 +626,13 @@ Public Class Part021ArchivoTests
             CerrarPestanias(frm)
 
             ' The case-file explorer, in its case-file mode and refreshed, lists it under the case file; a double click opens it.
-            Dim oExplorador As SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes = DirectCast(Miembro(frm, "UcExploradorExpedientes1"), SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes)
-            For Each sBoton As String In New String() {"WinPictureNuevoExp", "WinPictureRefrescar"}
-                GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Campo(Of Control)(oExplorador, sBoton), New Object() {EventArgs.Empty})
-                GuiColores.Esperar()
-            Next
+            Dim oExplorador As SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes = ExploradorDeExpedientes(frm)
             Dim oNodo As TreeNode = oExplorador.TreeView.Nodes.Cast(Of TreeNode).Single(Function(oExp) oExp.Text.StartsWith("E2600001"))
             oNodo.ExpandAll()
             While Not oNodo.Text.StartsWith(frmDocumento.IdDocumento & " - ")
                 oNodo = If(oNodo.Nodes.Count > 0, oNodo.Nodes(0), oNodo.NextNode)
             End While
-            oExplorador.TreeView.SelectedNode = oNodo
-            GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oExplorador.TreeView, New Object() {EventArgs.Empty})
-            GuiColores.Esperar()
+            AbrirNodo(oExplorador, oNodo)
             frmDeNuevo = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
             Check.AreEqual(frmDocumento.IdDocumento, frmDeNuevo.IdDocumento, "the document opened from the explorer")
             Check.AreEqual(frmExpediente.IdExpediente, frmDeNuevo.IdExpediente, "of its case file")
