@@ -4,7 +4,8 @@ Imports Generic.Resources
 
 ''' <summary>
 ''' 021's shared resources, registered as TorneRa's start registers them (SolteVan.TorneRa.Recursos, key 1):
-''' every key that the code reads with a literal or a constant is there with the type its reader expects,
+''' every key that the code reads with a literal or a constant (also a side menu's item and a grid's column header) is there
+''' with the type its reader expects,
 ''' and Galician gives the Spanish text of a key it lacks.
 ''' </summary>
 Public Class Part021RecursosTests
@@ -67,6 +68,10 @@ Public Class Part021RecursosTests
         Dim rLector As New Regex("ResourcesPool\.(GetString|GetStringServidor|GetBitmap|GetObject|GetIcon)\s*\(\s*(\(\s*""[^""]*""\s*\)|""[^""]*""|\(\s*[\w.]+\s*\)|CStr\(\s*\w+\s*\(\s*\w+\s*\)\s*\)|[\w.]+)\s*\)(\s*,\s*(?:System\.Drawing\.)?Icon\b)?", RegexOptions.IgnoreCase)
         ' The server components ask in the caller's language: GetStringServidor(key, language).
         Dim rServidor As New Regex("\bGetStringServidor\s*\(\s*(""[^""]*""|[\w.]+)\s*,", RegexOptions.IgnoreCase)
+        ' A side menu's item gets its text from the key passed to AddMenuItem.
+        Dim rMenu As New Regex("\.AddMenuItem\(\s*(?:_\s*)?(""[^""\s]*""|[\w.]+)\s*(?:_\s*)?,", RegexOptions.IgnoreCase)
+        ' A grid's header is "TextColumn" and the name (or alias) of the column a TablesManagerColumn adds, unless it is hidden.
+        Dim rColumna As New Regex("(\w+)\s*=\s*New\s+(?:[\w.]*\.)?TablesManagerColumn\b(.*?)\.AddColumn\(\s*\1\s*\)", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
         Dim rPropiedad As New Regex("\.ResourceKey(For(?:Text|Title|Tooltip|Question|RegistersText|GroupText|DateCheckError|PageText|OfText|NextButton|PreviousButtonText|TootipMessage|Picture|Image|ImageOver|ImageDown|BgImage|Tick))?\s*=\s*(""[^""]*""|[\w.]+)\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
         Dim oFaltan As New List(Of String)
         Dim nClaves As Integer = 0
@@ -101,6 +106,20 @@ Public Class Part021RecursosTests
             For Each m As Match In rServidor.Matches(sFuente)
                 For Each sClave As String In Claves(m.Groups(1).Value)
                     Comprobar(sClave, "Text")
+                Next
+            Next
+            For Each m As Match In rMenu.Matches(sFuente)
+                For Each sClave As String In Claves(m.Groups(1).Value)
+                    Comprobar(sClave, "Text")
+                Next
+            Next
+            For Each m As Match In rColumna.Matches(sFuente)
+                Dim sMiembro As String = "(?:\b" & m.Groups(1).Value & "|^\s*)\."
+                If Regex.IsMatch(m.Groups(2).Value, sMiembro & "Visibility\s*=\s*\S*Hidden", RegexOptions.Multiline Or RegexOptions.IgnoreCase) Then Continue For
+                Dim mNombre As Match = Regex.Match(m.Groups(2).Value, sMiembro & "ColumnAlias\s*=\s*(""[^""]*""|[\w.]+)", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+                If Not mNombre.Success Then mNombre = Regex.Match(m.Groups(2).Value, sMiembro & "ColumnName\s*=\s*(""[^""]*""|[\w.]+)", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+                For Each sColumna As String In Claves(mNombre.Groups(1).Value)
+                    Comprobar("TextColumn" & sColumna, "Text")
                 Next
             Next
             For Each m As Match In rPropiedad.Matches(sFuente)
