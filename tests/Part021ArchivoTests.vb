@@ -545,6 +545,9 @@ Public Class Part021ArchivoTests
     End Sub
 
     Public Shared Sub NuevoExpedienteConEmplazamiento()
+        ' In the culture that start.sh gives the program (its lists write and read back dates as day/month/year), in this
+        ' test's own application domain.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
         Using frm As MDI = Ventana()
             ' Sub Main numbers the local records downwards, until a synchronisation gives them the college's ids.
             Database.Item("DBCentral").Sequences.Ascending = False
@@ -622,6 +625,7 @@ Public Class Part021ArchivoTests
             Check.AreEqual(frmDocumento.IdDocumento, frmDeNuevo.IdDocumento, "the document opened")
             Check.AreEqual(frmExpediente.IdExpediente, frmDeNuevo.IdExpediente, "of the case file")
             Check.AreEqual("Proyecto básico", Campo(Of Control)(frmDeNuevo, "comboTitulo").Text, "its title")
+            Check.IsTrue(Campo(Of CheckBox)(frmDeNuevo, "CheckBoxNuevoDocumento").Checked, "ticked as a new document")
             Check.AreEqual(0, s_iMensajes, "opened with no message: " & s_sMensajes)
             CerrarPestanias(frm)
 
@@ -646,6 +650,9 @@ Public Class Part021ArchivoTests
                 Dim oArbol As WinComboTree = Campo(Of WinComboTree)(frmReabierto, sArbol)
                 Check.IsTrue(oArbol.SelectedNode IsNot Nothing AndAlso CStr(oArbol.SelectedNode.Tag) = CStr(oGuardados(sArbol)), sArbol & " shown: " & oArbol.Text)
             Next
+            ' It lists its document (by its title) and its address.
+            Check.AreEqual("Proyecto básico", frmReabierto.WinListViewDocumentos.Items.Cast(Of ListViewItem).Single().SubItems(1).Text, "its document listed")
+            Check.AreEqual(1, frmReabierto.WinListViewDirecciones.Items.Count, "its address listed")
         End Using
     End Sub
 

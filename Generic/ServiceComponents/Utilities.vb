@@ -122,10 +122,10 @@ Namespace Generic.ServiceComponents
             Next
         End Sub
 
-        ''' <summary>Removes the columns named (those the table has).</summary>
+        ''' <summary>Keeps only the columns named (in any case): removes every other column of the table.</summary>
         Public Shared Sub DeleteColumnsFromTable(ByVal dTable As DataTable, ByVal ParamArray asColumnas() As String)
-            For Each sColumna As String In asColumnas
-                If dTable.Columns.Contains(sColumna) Then dTable.Columns.Remove(sColumna)
+            For i As Integer = dTable.Columns.Count - 1 To 0 Step -1
+                If Array.FindIndex(asColumnas, Function(s) String.Compare(s, dTable.Columns(i).ColumnName, True) = 0) < 0 Then dTable.Columns.RemoveAt(i)
             Next
         End Sub
 
