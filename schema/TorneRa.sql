@@ -450,6 +450,10 @@ CREATE TABLE TIPOS_Expedientes_Tarifas_Idiomas (
     Nombre VARCHAR(100),
     CONSTRAINT PK_TIPOS_Expedientes_Tarifas_Idiomas PRIMARY KEY (Id_Tarifa, Id_Idioma)
 );
+-- The local read of a case file gives it tariff 10 (Consultas.dbCmdSelectExpedientes): its form's tariff list holds it,
+-- so that a reopened case file saves again.
+INSERT INTO TIPOS_Expedientes_Tarifas (Id_Tarifa, Fecha_Inicial) VALUES (10, '2000-01-01');
+INSERT INTO TIPOS_Expedientes_Tarifas_Idiomas (Id_Tarifa, Id_Idioma, Nombre) VALUES (10, 1, 'General');
 CREATE TABLE TIPOS_Expedientes_Atributos (
     Id_Atributo INTEGER NOT NULL PRIMARY KEY,
     Fecha_Inicial DATETIME,

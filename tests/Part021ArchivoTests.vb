@@ -653,6 +653,16 @@ Public Class Part021ArchivoTests
             ' It lists its document (by its title) and its address.
             Check.AreEqual("Proyecto básico", frmReabierto.WinListViewDocumentos.Items.Cast(Of ListViewItem).Single().SubItems(1).Text, "its document listed")
             Check.AreEqual(1, frmReabierto.WinListViewDirecciones.Items.Count, "its address listed")
+            ' Editar datos, a note typed, Aceptar: saved again with no message.
+            s_iMensajes = 0
+            frmReabierto.GetType().GetMethod("MenuEditarDatos", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmReabierto, New Object() {Nothing, EventArgs.Empty})
+            Campo(Of Control)(frmReabierto, "WinTextBoxObservaciones").Text = "Segunda vez"
+            Campo(Of Button)(frmReabierto, "WinButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+            Check.AreEqual(0, s_iMensajes, "saved again with no message: " & s_sMensajes)
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT Observaciones FROM Expedientes WHERE Id_Expediente = " & frmExpediente.IdExpediente)
+                Check.AreEqual("Segunda vez", CStr(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "its note stored")
+            End Using
         End Using
     End Sub
 
