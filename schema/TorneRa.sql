@@ -450,6 +450,10 @@ CREATE TABLE TIPOS_Expedientes_Tarifas_Idiomas (
     Nombre VARCHAR(100),
     CONSTRAINT PK_TIPOS_Expedientes_Tarifas_Idiomas PRIMARY KEY (Id_Tarifa, Id_Idioma)
 );
+-- The local read of a case file gives it tariff 10 (Consultas.dbCmdSelectExpedientes): its form's tariff list holds it,
+-- so that a reopened case file saves again.
+INSERT INTO TIPOS_Expedientes_Tarifas (Id_Tarifa, Fecha_Inicial) VALUES (10, '2000-01-01');
+INSERT INTO TIPOS_Expedientes_Tarifas_Idiomas (Id_Tarifa, Id_Idioma, Nombre) VALUES (10, 1, 'General');
 CREATE TABLE TIPOS_Expedientes_Atributos (
     Id_Atributo INTEGER NOT NULL PRIMARY KEY,
     Fecha_Inicial DATETIME,
@@ -1311,14 +1315,14 @@ CREATE TABLE DOCUMENTOS_TIPOS_MODIFICACIONES (
     PRIMARY KEY (Id_Expediente, Id_Documento)
 );
 -- The case file's documents with the kind of their changes and their group of works (Expediente.GetDocumentosDeExpediente).
-ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Nuevo_Documento BIT;
-ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Modificaciones BIT;
-ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Afectan_Edificacion BIT;
-ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD No_Afectan_Edificacion BIT;
-ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Documentacion_Adicional BIT;
-ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Sustancial BIT;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Nuevo_Documento BYTE;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Modificaciones BYTE;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Afectan_Edificacion BYTE;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD No_Afectan_Edificacion BYTE;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Documentacion_Adicional BYTE;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Sustancial BYTE;
 -- The document form reads whether the administration required the changes.
-ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Requerido_administracion BIT;
+ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Requerido_administracion BYTE;
 ALTER TABLE Documentos ADD Id_Tipo_Autorizacion_Municipal INTEGER;
 ALTER TABLE Documentos ADD Id_Tipo_Grupo_Obra INTEGER;
 ALTER TABLE Documentos ADD Modalidad_Presentacion INTEGER;
