@@ -513,6 +513,9 @@ CREATE TABLE Configuracion_Servidor (
 );
 -- The counter of the addresses given on this machine (Constantes.Secuencias.Domicilios).
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (9, 'Domicilios', 0);
+-- The counters of the phones and mails given on this machine (Constantes.Secuencias.Telefonos, Mails).
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (7, 'Telefonos', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (8, 'Mails', 0);
 CREATE TABLE DATOS_Domicilios (
     id_domicilio INTEGER NOT NULL PRIMARY KEY,
     id_localidad INTEGER,
@@ -818,6 +821,28 @@ CREATE TABLE tipos_telefonos_idiomas (
 -- The cache reads type tables open at the date (Alta de encargante's phone types).
 ALTER TABLE TIPOS_Telefonos ADD Fecha_Inicial DATETIME;
 ALTER TABLE TIPOS_Telefonos ADD Fecha_Final DATETIME;
+-- The kinds of phone the code names (SolteVan.ComponentesDeServidor.Constantes.TiposTelefonos).
+INSERT INTO TIPOS_Telefonos (id_tipo_telefono, Fecha_Inicial) VALUES (1, '2000-01-01');
+INSERT INTO TIPOS_Telefonos (id_tipo_telefono, Fecha_Inicial) VALUES (2, '2000-01-01');
+INSERT INTO TIPOS_Telefonos (id_tipo_telefono, Fecha_Inicial) VALUES (3, '2000-01-01');
+INSERT INTO TIPOS_Telefonos (id_tipo_telefono, Fecha_Inicial) VALUES (4, '2000-01-01');
+INSERT INTO TIPOS_Telefonos (id_tipo_telefono, Fecha_Inicial) VALUES (5, '2000-01-01');
+INSERT INTO TIPOS_Telefonos (id_tipo_telefono, Fecha_Inicial) VALUES (6, '2000-01-01');
+INSERT INTO TIPOS_Telefonos (id_tipo_telefono, Fecha_Inicial) VALUES (7, '2000-01-01');
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Particular fijo', 1, 1);
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Particular fixo', 1, 2);
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Particular móvil', 2, 1);
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Particular móbil', 2, 2);
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Estudio fijo', 3, 1);
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Estudio fixo', 3, 2);
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Estudio móvil', 4, 1);
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Estudio móbil', 4, 2);
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Fax estudio', 5, 1);
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Fax estudio', 5, 2);
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Contacto', 6, 1);
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Contacto', 6, 2);
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Fax', 7, 1);
+INSERT INTO tipos_telefonos_idiomas (nombre, id_tipo_telefono, id_idioma) VALUES ('Fax', 7, 2);
 CREATE TABLE Tipos_Trabajos_Usos (
     Id_Tipo_Trabajo_Uso INTEGER NOT NULL PRIMARY KEY,
     fecha_inicio_Aplicacion DATETIME,
@@ -2146,3 +2171,8 @@ INSERT INTO TIPOS_Domicilios (Id_Tipo_Domicilio, Fecha_Inicial) VALUES (3, '2000
 INSERT INTO TIPOS_Domicilios_Idiomas (Nombre, Id_Tipo_Domicilio, id_idioma) VALUES ('Emplazamiento', 3, 1);
 INSERT INTO TIPOS_Domicilios_Idiomas (Nombre, Id_Tipo_Domicilio, id_idioma) VALUES ('Emprazamento', 3, 2);
 INSERT INTO TIPOS_Domicilios_Agrupados (Id_Tipo_Domicilio, Id_Agrupador_De_Tipos) VALUES (3, 1);
+-- An encargante's address is particular (SolteVan.ComponentesDeServidor.Constantes.TiposDomicilios, AgrupadoresTipos).
+INSERT INTO TIPOS_Domicilios (Id_Tipo_Domicilio, Fecha_Inicial) VALUES (1, '2000-01-01');
+INSERT INTO TIPOS_Domicilios_Idiomas (Nombre, Id_Tipo_Domicilio, id_idioma) VALUES ('Particular', 1, 1);
+INSERT INTO TIPOS_Domicilios_Idiomas (Nombre, Id_Tipo_Domicilio, id_idioma) VALUES ('Particular', 1, 2);
+INSERT INTO TIPOS_Domicilios_Agrupados (Id_Tipo_Domicilio, Id_Agrupador_De_Tipos) VALUES (1, 3);

@@ -334,6 +334,62 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Alta de encargante, as a new document's save opens it: a person with a phone of the kind offered and the address
+    ''' kind of clients is saved as the document's client, found by Buscar > Encargante by his surname and opened with
+    ''' his phone and address.
+    ''' </summary>
+    <Test>
+    Public Sub AltaDeEncarganteConTelefonoSeEncuentra()
+        EnTorneRa(AddressOf AltaDeEncargante)
+    End Sub
+
+    Public Shared Sub AltaDeEncargante()
+        Using frm As MDI = Ventana()
+            Database.Item("DBCentral").Sequences.Ascending = False
+            StandInDatabase.Run(Database.Item("DBCentral"),
+                "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, TITULO) VALUES (5, '2400005', 'Vivienda unifamiliar');" & vbLf &
+                "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, id_objeto_unico_workflow, Id_Visado_Tramite, Id_Tipo_Documento_Titulo) VALUES (5, 1, 'Proyecto basico', 0, 0, 1);" & vbLf)
+            Using frmEncargante As New SolteVan.EvlaRex.Entidades.FormFichaEncargante(5, 1, "2400005")
+                ' As the document form opens it: its lists in the user's language, then shown.
+                frmEncargante.ChangeLanguage(Generic.Resources.ResourcesPool.Manager)
+                frmEncargante.Show()
+                GuiColores.Esperar()
+                Dim oPersona As Control = Campo(Of Control)(frmEncargante, "ucDatosPersona")
+                Campo(Of Control)(oPersona, "WinTextBoxNIF").Text = "32000444L"
+                Campo(Of Control)(oPersona, "WinTextBoxNombre").Text = "Xoan"
+                Campo(Of Control)(oPersona, "WinTextBoxPApellido").Text = "Souto"
+                Dim oArbol As WinComboTree = Campo(Of WinComboTree)(frmEncargante, "WinComboTreeTipo")
+                Dim oNodo As TreeNode = oArbol.m_tree.Nodes(0)
+                While oNodo.Nodes.Count > 0
+                    oNodo = oNodo.Nodes(0)
+                End While
+                oArbol.m_tree.SelectedNode = oNodo
+                oArbol.SelectedNode = oNodo
+                Campo(Of Control)(frmEncargante, "WinTextBoxCalle").Text = "Rua Nova"
+                Campo(Of Control)(frmEncargante, "WinTextBoxCodPostal").Text = "36201"
+                Campo(Of WinComboBox)(frmEncargante, "WinComboProvincia").SelectedValue = 36
+                Campo(Of WinComboBox)(frmEncargante, "WinComboMunicipio").SelectedValue = 36057
+                Campo(Of Control)(frmEncargante, "WinTextBoxTelefono").Text = "986000111"
+                Check.AreEqual(1, CInt(Campo(Of WinComboBox)(frmEncargante, "WinComboTipoTelefono").SelectedValue), "a fixed phone of his own, as offered")
+                Campo(Of Button)(frmEncargante, "WinButtonAceptar").PerformClick()
+                GuiColores.Esperar()
+                Check.AreEqual(0, s_iMensajes, "saved with no message: " & s_sMensajes)
+            End Using
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT p.Apellido1 FROM Documentos_Encargantes de INNER JOIN DATOS_ENTIDADES_Personas p ON p.Id_Entidad = de.Id_Encargante WHERE de.Id_Expediente = 5 AND de.Id_Documento = 1")
+                Check.AreEqual("Souto", CStr(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the document's client, a person")
+            End Using
+            CerrarPestanias(frm)
+
+            Menu(frm, "MenuArchivoBuscarEncargante")
+            Buscar(frm, "Souto")
+            Dim frmFicha As SolteVan.TorneRa.Entidades.FormFichaPersona = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaPersona).Single()
+            Check.AreEqual("32000444L", frmFicha.UcDatosPersona.WinTextBoxNIF.Text, "the client found")
+            Check.AreEqual(1, Campo(Of ListView)(frmFicha, "WinListViewTelefonos").Items.Count, "his phone")
+            Check.AreEqual(1, Campo(Of ListView)(frmFicha, "WinListViewDomicilios").Items.Count, "his address")
+        End Using
+    End Sub
+
     ''' <summary>Buscar > Expediente finds the case file by its code and opens it in its form.</summary>
     <Test>
     Public Sub BuscarExpedientePorCodigoLoAbre()

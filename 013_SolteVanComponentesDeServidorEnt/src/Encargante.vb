@@ -140,14 +140,25 @@ Public Class Encargante : Inherits MarshalByRefObject
 
     ''' <summary>
     ''' Saves the encargante of the ficha (DatosBasicos and its address, phone and mail): a new entity, or
-    ''' the one whose Id_entidad the row holds, and marks it as encargante. Returns its Id_Entidad.
+    ''' the one whose Id_entidad the row holds, marks it as encargante and adds it to the document with its share.
+    ''' Returns its Id_Entidad.
     ''' </summary>
     Public Function InsertEncargante(ByVal dSet As DataSet, ByVal bEsNuevo As Boolean, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal sUsuario As String) As Integer
         Dim iIdEntidad As Integer
         Try
             iIdEntidad = GuardarEntidad(dSet, bEsNuevo, sUsuario)
             If CInt(Escalar("SELECT COUNT(*) FROM Encargantes WHERE id_encargante = {0}", iIdEntidad)) = 0 Then
-                Ejecutar(Comando("INSERT INTO Encargantes (id_encargante, ultima_modificacion_usuario, ultima_modificacion_fecha) VALUES ({0}, {1}, {2})", iIdEntidad, sUsuario, Now))
+                ' DatosBasicos' Id_tipo_entidad holds the encargante's kind (the form's type tree), which Encargantes keeps as id_tipo.
+                Ejecutar(Comando("INSERT INTO Encargantes (id_encargante, id_tipo, ultima_modificacion_usuario, ultima_modificacion_fecha) VALUES ({0}, {1}, {2}, {3})", iIdEntidad, dSet.Tables(TABLA_DATOS_BASICOS).Rows(0)(ID_TIPO_ENTIDAD), sUsuario, Now))
+            End If
+            If CInt(Escalar("SELECT COUNT(*) FROM Documentos_Encargantes WHERE Id_Expediente = {0} AND Id_Documento = {1} AND Id_Encargante = {2}", iIdExpediente, iIdDocumento, iIdEntidad)) = 0 Then
+                Ejecutar(Comando("INSERT INTO Documentos_Encargantes (Id_Expediente, Id_Documento, Id_Encargante, Porcentaje, Ultima_Modificacion_Usuario, Ultima_Modificacion_Fecha) VALUES ({0}, {1}, {2}, {3}, {4}, {5})", _
+                                 iIdExpediente, iIdDocumento, iIdEntidad, dSet.Tables(TABLA_DATOS_PORCENTAJE).Rows(0)(PORCENTAJE), sUsuario, Now))
+            End If
+            If CBool(dSet.Tables(TABLA_DATOS_PORCENTAJE).Rows(0)(PORCENTAJE_EQUITATIVO)) Then
+                ' An equitable share splits the document's 100 % evenly among its encargantes.
+                Ejecutar(Comando("UPDATE Documentos_Encargantes SET Porcentaje = {0} WHERE Id_Expediente = {1} AND Id_Documento = {2}", _
+                                 100 / CInt(Escalar("SELECT COUNT(*) FROM Documentos_Encargantes WHERE Id_Expediente = {0} AND Id_Documento = {1}", iIdExpediente, iIdDocumento)), iIdExpediente, iIdDocumento))
             End If
             Return iIdEntidad
         Catch ex As LogSavedException
@@ -279,7 +290,8 @@ Public Class Encargante : Inherits MarshalByRefObject
         Dim oEntidad As New SolteVan.ComponentesDeServidor.Entidad
         Dim iIdEntidad As Integer
         Dim oAudit() As Object = {sUsuario}
-        If CInt(dRow("Id_tipo_entidad")) = CInt(SolteVan.ComponentesDeServidor.Constantes.TiposEntidades.Personas) Then
+        ' The forms mark a person with an organism type of -1 (Id_tipo_entidad is the encargante's or professional's kind).
+        If CInt(dRow(ID_TIPO_ORGANISMO)) = -1 Then
             Dim oPersona As New Persona
             Dim dtNacimiento As DateTime = If(IsDBNull(dRow("fecha_nacimiento")), Nothing, CDate(dRow("fecha_nacimiento")))
             If bEsNuevo Then
@@ -303,14 +315,15 @@ Public Class Encargante : Inherits MarshalByRefObject
                 Organismo.Actualizar(iIdEntidad, dtOrganismo.Rows(0), sUsuario)
             End If
         End If
+        ' Every address gets the predefined town 50000 (FormDireccionesCode.ID_LOCALIDAD_PREDEFINIDA), which the address lists join.
         For Each dDir As DataRow In dSet.Tables(TABLA_DATOS_DIRECCION).Rows
             If IsDBNull(dDir("calle")) OrElse CStr(dDir("calle")) = "" Then Continue For
             If IsDBNull(dDir("id_domicilio")) OrElse CInt(dDir("id_domicilio")) <= 0 Then
                 oEntidad.InsertDomicilio(iIdEntidad, CInt(dDir("id_tipo_domicilio")), False, Now, CStr(dDir("calle")), dDir("numero").ToString(), dDir("piso").ToString(), _
-                                         dDir("codigopostal").ToString(), CInt(dDir("municipio")), Nothing, oAudit)
+                                         dDir("codigopostal").ToString(), CInt(dDir("municipio")), New Number(50000), oAudit)
             Else
                 oEntidad.UpdateDomicilio(CInt(dDir("id_domicilio")), iIdEntidad, CInt(dDir("id_tipo_domicilio")), CStr(dDir("calle")), dDir("numero").ToString(), dDir("piso").ToString(), _
-                                         dDir("codigopostal").ToString(), CInt(dDir("municipio")), Nothing, False, oAudit, Nothing)
+                                         dDir("codigopostal").ToString(), CInt(dDir("municipio")), New Number(50000), False, oAudit, Nothing)
             End If
         Next
         For Each dTel As DataRow In dSet.Tables(TABLA_DATOS_TELEFONO).Rows
