@@ -439,6 +439,9 @@ CREATE TABLE Tipos_Gestion_Cobro_Idiomas (
     Nombre VARCHAR(100),
     CONSTRAINT PK_Tipos_Gestion_Cobro_Idiomas PRIMARY KEY (Id_Gestion_Cobro, Id_Idioma)
 );
+-- The members box (Alta de colegiado) requires a collection management and preselects 1.
+INSERT INTO Tipos_Gestion_Cobro (Id_Gestion_Cobro, Fecha_Inicial) VALUES (1, '2000-01-01');
+INSERT INTO Tipos_Gestion_Cobro_Idiomas (Id_Gestion_Cobro, Id_Idioma, Nombre) VALUES (1, 1, 'Colegio');
 CREATE TABLE TIPOS_Expedientes_Tarifas (
     Id_Tarifa INTEGER NOT NULL PRIMARY KEY,
     Fecha_Inicial DATETIME,
@@ -686,6 +689,12 @@ CREATE TABLE TIPOS_Documentos_Funciones_Colegiados_Idiomas (
     Nombre_Corto VARCHAR(255),
     id_Funcion INTEGER
 );
+-- The architect's functions in a document (037's NuevasFuncionesDeColegiado): the members box offers those with default_arquitecto = 1.
+ALTER TABLE Tipos_Documentos_Funciones_Colegiados ADD default_arquitecto BIT;
+INSERT INTO Tipos_Documentos_Funciones_Colegiados (id_Funcion, Descripcion, Codigo, Exclusivo_Arquitecto, Fecha_Inicial, default_arquitecto) VALUES (30, 'Proyectista', 'PRO', '0', '2000-01-01', 1);
+INSERT INTO Tipos_Documentos_Funciones_Colegiados (id_Funcion, Descripcion, Codigo, Exclusivo_Arquitecto, Fecha_Inicial, default_arquitecto) VALUES (31, 'Director de obra', 'DO', '0', '2000-01-01', 1);
+INSERT INTO TIPOS_Documentos_Funciones_Colegiados_Idiomas (Id_Idioma, Nombre, Nombre_Corto, id_Funcion) VALUES (1, 'Proyectista', 'PRO', 30);
+INSERT INTO TIPOS_Documentos_Funciones_Colegiados_Idiomas (Id_Idioma, Nombre, Nombre_Corto, id_Funcion) VALUES (1, 'Director de obra', 'DO', 31);
 CREATE TABLE TIPOS_Documentos_Titulos (
     Id_Tipo_Documento_Titulo INTEGER NOT NULL PRIMARY KEY,
     Url_Tramite_Web VARCHAR(255),
@@ -971,6 +980,8 @@ ALTER TABLE Documentos_Colegiados ADD Firma INTEGER;
 -- The channel a document's member is paid through (037 Documento's members, ConceptosEconomicos.DameCanalPagoColegiadoEnDocumento)
 -- and an architect's incompatibilities, whose open ones the document's members' form checks.
 ALTER TABLE Documentos_Colegiados ADD Id_Canal INTEGER;
+-- The withholding the member's fees carry (037 Documento.InsertarColegiadoDeDocumento, as on the server).
+ALTER TABLE Documentos_Colegiados ADD Id_Irpf INTEGER;
 CREATE TABLE ARQ_Incompatibilidades (
     Num_Incompatibilidad INTEGER NOT NULL PRIMARY KEY,
     Id_Colegiado INTEGER NOT NULL,
