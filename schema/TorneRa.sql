@@ -1710,6 +1710,10 @@ ALTER TABLE Documentos_Relacionados ADD Id_Documento INTEGER;
 ALTER TABLE Documentos_Relacionados ADD Id_Documento_Rel INTEGER;
 ALTER TABLE HISTO_Encargantes_Expediente ADD Id_Documento INTEGER;
 ALTER TABLE HISTO_Colegiados_Expediente ADD Id_Documento INTEGER;
+-- A member added to a document is written here with its function and start date (037 Documento.InsertarDocumentosFuncionesColegiado).
+ALTER TABLE HISTO_Colegiados_Expediente ADD Id_Colegiado INTEGER;
+ALTER TABLE HISTO_Colegiados_Expediente ADD Id_Funcion INTEGER;
+ALTER TABLE HISTO_Colegiados_Expediente ADD Fecha_Inicial DATETIME;
 CREATE TABLE Superficies_Estructuras (
     Id_Estructura INTEGER NOT NULL,
     Ultima_Modificacion_Usuario VARCHAR(50),
