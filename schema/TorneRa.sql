@@ -1506,6 +1506,8 @@ CREATE TABLE Estructura_Documental_Archivos (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Estructura, Id_Archivo)
 );
+-- A document's files with the date each entered its folder (037 EstructuraDocumental, as the server has it: opening a document's node read it).
+ALTER TABLE Estructura_Documental_Archivos ADD Fecha_Inicial DATETIME;
 CREATE TABLE Archivos (
     fecha_validacion DATETIME,
     id_entrada_archivo INTEGER,
@@ -1597,6 +1599,11 @@ CREATE TABLE Instancias_Nuevas_Firmas (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+-- A document's structure with its signatures (037 EstructuraDocumentalBBDD.DameEstructuraDocumental) reads these, as the server has them.
+ALTER TABLE Instancias_Nuevas_Firmas ADD Fecha_Inicio_Validez_Certificado DATETIME;
+ALTER TABLE Instancias_Nuevas_Firmas ADD Fecha_Fin_Validez_Certificado DATETIME;
+ALTER TABLE Instancias_Nuevas_Firmas ADD Firma_Certificacion INTEGER;
+ALTER TABLE Instancias_Nuevas_Firmas ADD Fecha_Final DATETIME;
 CREATE TABLE Tp_Acciones_Estructura_Documental (
     Id_Version INTEGER,
     Id_Accion INTEGER NOT NULL PRIMARY KEY,
