@@ -439,6 +439,9 @@ CREATE TABLE Tipos_Gestion_Cobro_Idiomas (
     Nombre VARCHAR(100),
     CONSTRAINT PK_Tipos_Gestion_Cobro_Idiomas PRIMARY KEY (Id_Gestion_Cobro, Id_Idioma)
 );
+-- The members box (Alta de colegiado) requires a collection management and preselects 1.
+INSERT INTO Tipos_Gestion_Cobro (Id_Gestion_Cobro, Fecha_Inicial) VALUES (1, '2000-01-01');
+INSERT INTO Tipos_Gestion_Cobro_Idiomas (Id_Gestion_Cobro, Id_Idioma, Nombre) VALUES (1, 1, 'Colegio');
 CREATE TABLE TIPOS_Expedientes_Tarifas (
     Id_Tarifa INTEGER NOT NULL PRIMARY KEY,
     Fecha_Inicial DATETIME,
@@ -693,6 +696,12 @@ CREATE TABLE TIPOS_Documentos_Funciones_Colegiados_Idiomas (
     Nombre_Corto VARCHAR(255),
     id_Funcion INTEGER
 );
+-- The architect's functions in a document (037's NuevasFuncionesDeColegiado): the members box offers those with default_arquitecto = 1.
+ALTER TABLE Tipos_Documentos_Funciones_Colegiados ADD default_arquitecto BIT;
+INSERT INTO Tipos_Documentos_Funciones_Colegiados (id_Funcion, Descripcion, Codigo, Exclusivo_Arquitecto, Fecha_Inicial, default_arquitecto) VALUES (30, 'Proyectista', 'PRO', '0', '2000-01-01', 1);
+INSERT INTO Tipos_Documentos_Funciones_Colegiados (id_Funcion, Descripcion, Codigo, Exclusivo_Arquitecto, Fecha_Inicial, default_arquitecto) VALUES (31, 'Director de obra', 'DO', '0', '2000-01-01', 1);
+INSERT INTO TIPOS_Documentos_Funciones_Colegiados_Idiomas (Id_Idioma, Nombre, Nombre_Corto, id_Funcion) VALUES (1, 'Proyectista', 'PRO', 30);
+INSERT INTO TIPOS_Documentos_Funciones_Colegiados_Idiomas (Id_Idioma, Nombre, Nombre_Corto, id_Funcion) VALUES (1, 'Director de obra', 'DO', 31);
 CREATE TABLE TIPOS_Documentos_Titulos (
     Id_Tipo_Documento_Titulo INTEGER NOT NULL PRIMARY KEY,
     Url_Tramite_Web VARCHAR(255),
@@ -1000,6 +1009,8 @@ ALTER TABLE Documentos_Colegiados ADD Firma INTEGER;
 -- The channel a document's member is paid through (037 Documento's members, ConceptosEconomicos.DameCanalPagoColegiadoEnDocumento)
 -- and an architect's incompatibilities, whose open ones the document's members' form checks.
 ALTER TABLE Documentos_Colegiados ADD Id_Canal INTEGER;
+-- The withholding the member's fees carry (037 Documento.InsertarColegiadoDeDocumento, as on the server).
+ALTER TABLE Documentos_Colegiados ADD Id_Irpf INTEGER;
 CREATE TABLE ARQ_Incompatibilidades (
     Num_Incompatibilidad INTEGER NOT NULL PRIMARY KEY,
     Id_Colegiado INTEGER NOT NULL,
@@ -1520,6 +1531,8 @@ CREATE TABLE Estructura_Documental_Archivos (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Estructura, Id_Archivo)
 );
+-- A document's files with the date each entered its folder (037 EstructuraDocumental, as the server has it: opening a document's node read it).
+ALTER TABLE Estructura_Documental_Archivos ADD Fecha_Inicial DATETIME;
 CREATE TABLE Archivos (
     fecha_validacion DATETIME,
     id_entrada_archivo INTEGER,
@@ -1611,6 +1624,11 @@ CREATE TABLE Instancias_Nuevas_Firmas (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+-- A document's structure with its signatures (037 EstructuraDocumentalBBDD.DameEstructuraDocumental) reads these, as the server has them.
+ALTER TABLE Instancias_Nuevas_Firmas ADD Fecha_Inicio_Validez_Certificado DATETIME;
+ALTER TABLE Instancias_Nuevas_Firmas ADD Fecha_Fin_Validez_Certificado DATETIME;
+ALTER TABLE Instancias_Nuevas_Firmas ADD Firma_Certificacion INTEGER;
+ALTER TABLE Instancias_Nuevas_Firmas ADD Fecha_Final DATETIME;
 CREATE TABLE Tp_Acciones_Estructura_Documental (
     Id_Version INTEGER,
     Id_Accion INTEGER NOT NULL PRIMARY KEY,
@@ -1728,6 +1746,10 @@ ALTER TABLE Documentos_Relacionados ADD Id_Documento INTEGER;
 ALTER TABLE Documentos_Relacionados ADD Id_Documento_Rel INTEGER;
 ALTER TABLE HISTO_Encargantes_Expediente ADD Id_Documento INTEGER;
 ALTER TABLE HISTO_Colegiados_Expediente ADD Id_Documento INTEGER;
+-- A member added to a document is written here with its function and start date (037 Documento.InsertarDocumentosFuncionesColegiado).
+ALTER TABLE HISTO_Colegiados_Expediente ADD Id_Colegiado INTEGER;
+ALTER TABLE HISTO_Colegiados_Expediente ADD Id_Funcion INTEGER;
+ALTER TABLE HISTO_Colegiados_Expediente ADD Fecha_Inicial DATETIME;
 CREATE TABLE Superficies_Estructuras (
     Id_Estructura INTEGER NOT NULL,
     Ultima_Modificacion_Usuario VARCHAR(50),
