@@ -353,6 +353,24 @@ CREATE TABLE ARQ_Estatus_Habilitado (
     Ultima_Modificacion_Fecha DATETIME,
     Ultima_Modificacion_Usuario VARCHAR(50)
 );
+-- The architect's card's "Estado de habilitación" list (026 ABMEstatusHabilitado) names the states of TiposHabilitados.
+CREATE TABLE TIPOS_ARQ_Estatus_Habilitado (
+    Id_Estatus_Habilitado INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_ARQ_Estatus_Habilitado_Idiomas (
+    Id_Estatus_Habilitado INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    CONSTRAINT PK_TIPOS_ARQ_Estatus_Habilitado_Idiomas PRIMARY KEY (Id_Estatus_Habilitado, Id_Idioma)
+);
+INSERT INTO TIPOS_ARQ_Estatus_Habilitado (Id_Estatus_Habilitado, Fecha_Inicial) VALUES (1, '2000-01-01');
+INSERT INTO TIPOS_ARQ_Estatus_Habilitado (Id_Estatus_Habilitado, Fecha_Inicial) VALUES (2, '2000-01-01');
+INSERT INTO TIPOS_ARQ_Estatus_Habilitado_Idiomas (Id_Estatus_Habilitado, Id_Idioma, Nombre) VALUES (1, 1, 'No habilitado');
+INSERT INTO TIPOS_ARQ_Estatus_Habilitado_Idiomas (Id_Estatus_Habilitado, Id_Idioma, Nombre) VALUES (2, 1, 'Habilitado');
+INSERT INTO TIPOS_ARQ_Estatus_Habilitado_Idiomas (Id_Estatus_Habilitado, Id_Idioma, Nombre) VALUES (1, 2, 'Non habilitado');
+INSERT INTO TIPOS_ARQ_Estatus_Habilitado_Idiomas (Id_Estatus_Habilitado, Id_Idioma, Nombre) VALUES (2, 2, 'Habilitado');
 CREATE TABLE ARQ_Estatus_Pagos (
     Id_Colegiado INTEGER NOT NULL,
     Fecha_Inicial DATETIME NOT NULL,
@@ -400,6 +418,33 @@ CREATE TABLE Tipos_Arq_Estatus_Colegial (
     Fecha_Inicial DATETIME,
     Fecha_Final DATETIME
 );
+-- The states that TiposEstatusLaboral and TiposEstatusColegial name, in force, so the card's lists and the state grids
+-- show their names (the type cache keeps a type from its Fecha_Inicial).
+INSERT INTO Tipos_Arq_Estatus_Laboral (Id_Estatus_Laboral, Fecha_Inicial) VALUES (1, '2000-01-01');
+INSERT INTO Tipos_Arq_Estatus_Laboral (Id_Estatus_Laboral, Fecha_Inicial) VALUES (2, '2000-01-01');
+INSERT INTO Tipos_Arq_Estatus_Laboral (Id_Estatus_Laboral, Fecha_Inicial) VALUES (3, '2000-01-01');
+INSERT INTO Tipos_Arq_Estatus_Laboral (Id_Estatus_Laboral, Fecha_Inicial) VALUES (4, '2000-01-01');
+INSERT INTO Tipos_Arq_Estatus_Laboral (Id_Estatus_Laboral, Fecha_Inicial) VALUES (5, '2000-01-01');
+INSERT INTO TIPOS_ARQ_Estatus_Laboral_Idiomas (Id_Estatus_Laboral, Id_Idioma, Nombre) VALUES (1, 1, 'Activo');
+INSERT INTO TIPOS_ARQ_Estatus_Laboral_Idiomas (Id_Estatus_Laboral, Id_Idioma, Nombre) VALUES (2, 1, 'Jubilado');
+INSERT INTO TIPOS_ARQ_Estatus_Laboral_Idiomas (Id_Estatus_Laboral, Id_Idioma, Nombre) VALUES (3, 1, 'Fallecido');
+INSERT INTO TIPOS_ARQ_Estatus_Laboral_Idiomas (Id_Estatus_Laboral, Id_Idioma, Nombre) VALUES (4, 1, 'Activo no ejerciente');
+INSERT INTO TIPOS_ARQ_Estatus_Laboral_Idiomas (Id_Estatus_Laboral, Id_Idioma, Nombre) VALUES (1, 2, 'Activo');
+INSERT INTO TIPOS_ARQ_Estatus_Laboral_Idiomas (Id_Estatus_Laboral, Id_Idioma, Nombre) VALUES (2, 2, 'Xubilado');
+INSERT INTO TIPOS_ARQ_Estatus_Laboral_Idiomas (Id_Estatus_Laboral, Id_Idioma, Nombre) VALUES (3, 2, 'Falecido');
+INSERT INTO TIPOS_ARQ_Estatus_Laboral_Idiomas (Id_Estatus_Laboral, Id_Idioma, Nombre) VALUES (4, 2, 'Activo non exercente');
+INSERT INTO TIPOS_ARQ_Estatus_Laboral_Idiomas (Id_Estatus_Laboral, Id_Idioma, Nombre) VALUES (5, 2, 'Exercente');
+INSERT INTO Tipos_Arq_Estatus_Colegial (Id_Estatus_Colegial, Fecha_Inicial) VALUES (1, '2000-01-01');
+INSERT INTO Tipos_Arq_Estatus_Colegial (Id_Estatus_Colegial, Fecha_Inicial) VALUES (2, '2000-01-01');
+INSERT INTO Tipos_Arq_Estatus_Colegial (Id_Estatus_Colegial, Fecha_Inicial) VALUES (3, '2000-01-01');
+INSERT INTO Tipos_Arq_Estatus_Colegial (Id_Estatus_Colegial, Fecha_Inicial) VALUES (4, '2000-01-01');
+INSERT INTO TIPOS_ARQ_Estatus_Colegial_Idiomas (Id_Estatus_Colegial, Id_Idioma, Nombre) VALUES (2, 1, 'Baja');
+INSERT INTO TIPOS_ARQ_Estatus_Colegial_Idiomas (Id_Estatus_Colegial, Id_Idioma, Nombre) VALUES (3, 1, 'Cambio de residencia');
+INSERT INTO TIPOS_ARQ_Estatus_Colegial_Idiomas (Id_Estatus_Colegial, Id_Idioma, Nombre) VALUES (4, 1, 'Alta especial');
+INSERT INTO TIPOS_ARQ_Estatus_Colegial_Idiomas (Id_Estatus_Colegial, Id_Idioma, Nombre) VALUES (1, 2, 'Alta');
+INSERT INTO TIPOS_ARQ_Estatus_Colegial_Idiomas (Id_Estatus_Colegial, Id_Idioma, Nombre) VALUES (2, 2, 'Baixa');
+INSERT INTO TIPOS_ARQ_Estatus_Colegial_Idiomas (Id_Estatus_Colegial, Id_Idioma, Nombre) VALUES (3, 2, 'Cambio de residencia');
+INSERT INTO TIPOS_ARQ_Estatus_Colegial_Idiomas (Id_Estatus_Colegial, Id_Idioma, Nombre) VALUES (4, 2, 'Alta especial');
 CREATE TABLE TIPOS_Expedientes_Clases_Encargo (
     Id_Clase_Encargo INTEGER NOT NULL PRIMARY KEY,
     Fecha_Inicial DATETIME,
@@ -664,6 +709,19 @@ CREATE TABLE tipos_arq_colegiados (
 );
 ALTER TABLE tipos_arq_colegiados ADD Fecha_Inicial DATETIME;
 ALTER TABLE tipos_arq_colegiados ADD Fecha_Final DATETIME;
+-- The kinds of member that TiposColegiados names (the card's "Tipo de colegiado"; its Sociedades item opens by it).
+INSERT INTO tipos_arq_colegiados (Id_Tipo_Colegiado, Fecha_Inicial) VALUES (1, '2000-01-01');
+INSERT INTO tipos_arq_colegiados (Id_Tipo_Colegiado, Fecha_Inicial) VALUES (2, '2000-01-01');
+INSERT INTO tipos_arq_colegiados (Id_Tipo_Colegiado, Fecha_Inicial) VALUES (3, '2000-01-01');
+INSERT INTO tipos_arq_colegiados (Id_Tipo_Colegiado, Fecha_Inicial) VALUES (4, '2000-01-01');
+INSERT INTO Tipos_Arq_Colegiados_Idiomas (Id_Tipo_Colegiado, Id_Idioma, Nombre) VALUES (1, 1, 'Arquitecto');
+INSERT INTO Tipos_Arq_Colegiados_Idiomas (Id_Tipo_Colegiado, Id_Idioma, Nombre) VALUES (2, 1, 'Sociedad');
+INSERT INTO Tipos_Arq_Colegiados_Idiomas (Id_Tipo_Colegiado, Id_Idioma, Nombre) VALUES (3, 1, 'Sociedad profesional');
+INSERT INTO Tipos_Arq_Colegiados_Idiomas (Id_Tipo_Colegiado, Id_Idioma, Nombre) VALUES (4, 1, 'Sociedad multidisciplinar');
+INSERT INTO Tipos_Arq_Colegiados_Idiomas (Id_Tipo_Colegiado, Id_Idioma, Nombre) VALUES (1, 2, 'Arquitecto');
+INSERT INTO Tipos_Arq_Colegiados_Idiomas (Id_Tipo_Colegiado, Id_Idioma, Nombre) VALUES (2, 2, 'Sociedade');
+INSERT INTO Tipos_Arq_Colegiados_Idiomas (Id_Tipo_Colegiado, Id_Idioma, Nombre) VALUES (3, 2, 'Sociedade profesional');
+INSERT INTO Tipos_Arq_Colegiados_Idiomas (Id_Tipo_Colegiado, Id_Idioma, Nombre) VALUES (4, 2, 'Sociedade multidisciplinar');
 CREATE TABLE Tipos_Autorizacion_Municipal (
     Id_Tipo_Autorizacion_Municipal INTEGER NOT NULL PRIMARY KEY
 );
@@ -1643,6 +1701,11 @@ CREATE TABLE ARQ_SociedadesColegiados (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+-- The member's firms (026 FormSociedades, 012's firm queries): each partner's share and dates.
+ALTER TABLE ARQ_SociedadesColegiados ADD Porcentaje_Participacion DOUBLE;
+ALTER TABLE ARQ_SociedadesColegiados ADD Fecha_Inicial DATETIME;
+ALTER TABLE ARQ_SociedadesColegiados ADD Fecha_Final DATETIME;
+ALTER TABLE ARQ_SociedadesColegiados ADD Fecha_Cambio DATETIME;
 ALTER TABLE Documentos ADD Id_Tipo_Rama INTEGER;
 ALTER TABLE Documentos_Encargantes ADD Ultima_Modificacion_Usuario VARCHAR(50);
 ALTER TABLE Documentos_Encargantes ADD Ultima_Modificacion_Fecha DATETIME;
