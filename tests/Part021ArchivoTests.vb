@@ -312,6 +312,48 @@ Public Class Part021ArchivoTests
     End Sub
 
     ''' <summary>
+    ''' The architect's card names her kind and states, and its side menu's screens open on them: Sociedades de arquitectos
+    ''' lists her firms only (by her kind), Estado de habilitación opens with no error box.
+    ''' </summary>
+    <Test>
+    Public Sub FichaArquitectoNombraSusEstadosYAbreSusPantallas()
+        EnTorneRa(AddressOf FichaArquitectoPantallas)
+    End Sub
+
+    Public Shared Sub FichaArquitectoPantallas()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusColegial(1234, Now, Date.MinValue, Constantes.TiposEntidadesCertificadorasReconocidas.TORTAFEN, Nothing, Constantes.TiposEstatusColegial.Alta, "", ""))
+            Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusLaboral(1234, Now, Date.MinValue, Constantes.TiposEstatusLaboral.Ejerciente, "", ""))
+            Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertHabilitados(1234, Now, True, "SYSTEM"))
+            ' Her firm and another member's.
+            StandInDatabase.Run(Database.Item("DBCentral"),
+                "INSERT INTO ARQ_Sociedades (Id_Colegiado_Sociedad) VALUES (900);" & vbLf &
+                "INSERT INTO ARQ_Sociedades (Id_Colegiado_Sociedad) VALUES (901);" & vbLf &
+                "INSERT INTO ARQ_SociedadesColegiados (Id_Colegiado_Sociedad, Id_Colegiado, Porcentaje_Participacion, Fecha_Inicial) VALUES (900, 1234, 50, '2020-01-01');" & vbLf &
+                "INSERT INTO ARQ_SociedadesColegiados (Id_Colegiado_Sociedad, Id_Colegiado, Porcentaje_Participacion, Fecha_Inicial) VALUES (901, 5678, 50, '2020-01-01');" & vbLf)
+            Menu(frm, "MenuArchivoBuscarArquitecto")
+            Buscar(frm, "1234")
+            Dim frmFicha As Form = Pestanias(frm).Single()
+            Check.AreEqual("Arquitecto", Campo(Of Control)(frmFicha, "WinComboBoxTipoColegiado").Text, "her kind")
+            Check.AreEqual("Ejerciente", Campo(Of Control)(frmFicha, "WinComboBoxSituacion").Text, "her labour state")
+            Check.AreEqual("Alta", Campo(Of Control)(frmFicha, "WinComboBoxEstado").Text, "her college state")
+            Dim oClick As MethodInfo = GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Dim oHabilitado As Timer = CancelaLasFichas()
+            oClick.Invoke(frmFicha.GetType().GetProperty("WinMenuEditarEstatusHabilitado", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frmFicha), New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            oHabilitado.Stop()
+            oClick.Invoke(frmFicha.GetType().GetProperty("WinMenuEditarSociedades", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frmFicha), New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Check.AreEqual(0, s_iMensajes, "no error box: " & s_sMensajes)
+            Dim frmSociedades As Form = Pestanias(frm).Single(Function(f) f.GetType().Name = "FormSociedades")
+            Dim oFirmas As DataView = DirectCast(Campo(Of WinDataGrid)(frmSociedades, "GridSociedades").DataSource, DataView)
+            Check.AreEqual(1, oFirmas.Count, "her firms")
+            Check.AreEqual(900, CInt(oFirmas(0)("Num_soc")), "her firm")
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The toolbar's Encargante and Otros tecnicos buttons open the search panel; the client is found by his surname
     ''' through both and his card opens.
     ''' </summary>
