@@ -58,9 +58,7 @@ Public Class WinCheckGroup
             MyBase.Text() = Value
             m_CheckBox.Text = Value
             Dim theGraphics As Graphics
-            ' Measured on a graphics of its own: the control's (CreateGraphics) would make its window before it has a
-            ' parent, and Mono then never shows a group hidden at first (FormDirecciones' address fields).
-            theGraphics = Graphics.FromImage(New Bitmap(1, 1))
+            theGraphics = Me.CreateGraphics
             Dim theStringSize As SizeF
             theStringSize = theGraphics.MeasureString(MyBase.Text(), Font)
             ' The extra 20 pixels leave room for the check glyph, so a caption measuring 80 wide
