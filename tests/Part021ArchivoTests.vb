@@ -267,7 +267,7 @@ Public Class Part021ArchivoTests
     Private Shared Sub ArquitectoEncarganteYExpediente()
         Dim sHoy As String = Date.Today.ToString("yyyy-MM-dd") & " 09:00:00"
         Dim oEntidad As New SolteVan.ComponentesDeServidor.Entidad()
-        Dim iArquitecta As Integer = oEntidad.InsertPersona("32000222J", "Berta", "Lois", "Mato", New Date(1970, 5, 1), "M", False, True, False, "", "prueba")
+        Dim iArquitecta As Integer = oEntidad.InsertPersona("32000222T", "Berta", "Lois", "Mato", New Date(1970, 5, 1), "M", False, True, False, "", "prueba")
         Dim iEncargante As Integer = oEntidad.InsertPersona("32000333K", "Carlos", "Rial", "Vidal", New Date(1970, 5, 1), "H", False, False, True, "", "prueba")
         StandInDatabase.Run(Database.Item("DBCentral"),
             "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Colegiado_Actual, Id_Tipo_Colegiado, Id_Ultima_Residencia) VALUES (" & iArquitecta & ", 1234, 1234, 1, 1);" & vbLf &
@@ -312,8 +312,8 @@ Public Class Part021ArchivoTests
     End Sub
 
     ''' <summary>
-    ''' The architect's card names her kind and states, and its side menu's screens open on them: Sociedades de arquitectos
-    ''' lists her firms only (by her kind), Estado de habilitación opens with no error box.
+    ''' The architect's card names her kind and states, and its side menu's screens open on them: Estado de habilitación
+    ''' opens with no error box, Direcciones takes a new address, Sociedades de arquitectos lists her firms only (by her kind).
     ''' </summary>
     <Test>
     Public Sub FichaArquitectoNombraSusEstadosYAbreSusPantallas()
@@ -322,12 +322,15 @@ Public Class Part021ArchivoTests
 
     Public Shared Sub FichaArquitectoPantallas()
         Using frm As MDI = Ventana()
+            ' Sub Main numbers the local records downwards (the case file's address holds 1).
+            Database.Item("DBCentral").Sequences.Ascending = False
             ArquitectoEncarganteYExpediente()
             Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusColegial(1234, Now, Date.MinValue, Constantes.TiposEntidadesCertificadorasReconocidas.TORTAFEN, Nothing, Constantes.TiposEstatusColegial.Alta, "", ""))
             Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusLaboral(1234, Now, Date.MinValue, Constantes.TiposEstatusLaboral.Ejerciente, "", ""))
             Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertHabilitados(1234, Now, True, "SYSTEM"))
-            ' Her firm and another member's.
+            ' She is the installation's owner, whose contacts the card edits; her firm and another member's.
             StandInDatabase.Run(Database.Item("DBCentral"),
+                "INSERT INTO ARQ_Autorizados (Id_Colegiado, Id_Entidad, EsPropietario) SELECT id_colegiado, id_entidad, 1 FROM ARQ_Colegiados WHERE id_colegiado = 1234;" & vbLf &
                 "INSERT INTO ARQ_Sociedades (Id_Colegiado_Sociedad) VALUES (900);" & vbLf &
                 "INSERT INTO ARQ_Sociedades (Id_Colegiado_Sociedad) VALUES (901);" & vbLf &
                 "INSERT INTO ARQ_SociedadesColegiados (Id_Colegiado_Sociedad, Id_Colegiado, Porcentaje_Participacion, Fecha_Inicial) VALUES (900, 1234, 50, '2020-01-01');" & vbLf &
@@ -343,6 +346,31 @@ Public Class Part021ArchivoTests
             oClick.Invoke(frmFicha.GetType().GetProperty("WinMenuEditarEstatusHabilitado", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frmFicha), New Object() {EventArgs.Empty})
             GuiColores.Esperar()
             oHabilitado.Stop()
+            ' Direcciones > Nuevo: an address given by hand, of the kind the box offers first (Particular).
+            Dim iListadas As Integer
+            Dim oDirecciones As New Timer With {.Interval = 200}
+            AddHandler oDirecciones.Tick, Sub()
+                                              For Each frmAbierto As Form In Application.OpenForms
+                                                  If TypeOf frmAbierto Is SolteVan.EvlaRex.FormDirecciones AndAlso frmAbierto.Visible Then
+                                                      oDirecciones.Stop()
+                                                      Try
+                                                          Campo(Of Button)(frmAbierto, "btnNuevo").PerformClick()
+                                                          Campo(Of WinComboBox)(frmAbierto, "WinComboProvincia").SelectedValue = 36
+                                                          Campo(Of WinComboBox)(frmAbierto, "WinComboMunicipio").SelectedValue = 36057
+                                                          Campo(Of Control)(frmAbierto, "WinTextBoxCalle").Text = "Rua do Principe"
+                                                          Campo(Of Button)(frmAbierto, "WinButtonAceptar").PerformClick()
+                                                          iListadas = Campo(Of ListView)(frmAbierto, "WinListViewDomicilios").Items.Count
+                                                      Finally
+                                                          frmAbierto.DialogResult = DialogResult.Cancel
+                                                      End Try
+                                                      Exit For
+                                                  End If
+                                              Next
+                                          End Sub
+            oDirecciones.Start()
+            oClick.Invoke(frmFicha.GetType().GetProperty("WinMenuEditarDirecciones", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frmFicha), New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Check.AreEqual(1, iListadas, "her address listed: " & s_sMensajes)
             oClick.Invoke(frmFicha.GetType().GetProperty("WinMenuEditarSociedades", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frmFicha), New Object() {EventArgs.Empty})
             GuiColores.Esperar()
             Check.AreEqual(0, s_iMensajes, "no error box: " & s_sMensajes)
