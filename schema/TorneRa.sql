@@ -231,6 +231,46 @@ CREATE TABLE TIPOS_Mail_Idiomas (
     Nombre VARCHAR(100),
     CONSTRAINT PK_TIPOS_Mail_Idiomas PRIMARY KEY (Id_Tipo_Mail, Id_Idioma)
 );
+-- The kinds of mail the code names (SolteVan.ComponentesDeServidor.Constantes.TiposMail): Alta de encargante's mail types.
+INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial) VALUES (1, '2000-01-01');
+INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial) VALUES (2, '2000-01-01');
+INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial) VALUES (3, '2000-01-01');
+INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial) VALUES (4, '2000-01-01');
+INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial) VALUES (5, '2000-01-01');
+INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial) VALUES (6, '2000-01-01');
+INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial) VALUES (7, '2000-01-01');
+INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial) VALUES (8, '2000-01-01');
+INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial) VALUES (9, '2000-01-01');
+INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial) VALUES (10, '2000-01-01');
+INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial) VALUES (11, '2000-01-01');
+INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial) VALUES (12, '2000-01-01');
+INSERT INTO TIPOS_Mail (Id_Tipo_Mail, Fecha_Inicial) VALUES (13, '2000-01-01');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (1, 1, 'Tortafen');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (1, 2, 'Tortafen');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (2, 1, 'Novedades web Tortafen');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (2, 2, 'Novidades web Tortafen');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (3, 1, 'Visados Tortafen');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (3, 2, 'Visados Tortafen');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (4, 1, 'Concursos');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (4, 2, 'Concursos');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (5, 1, 'Estudio');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (5, 2, 'Estudo');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (6, 1, 'Particular');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (6, 2, 'Particular');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (7, 1, 'Sociedad');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (7, 2, 'Sociedade');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (8, 1, 'Trabajador');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (8, 2, 'Traballador');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (9, 1, 'Aviso');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (9, 2, 'Aviso');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (10, 1, 'Trabajo');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (10, 2, 'Traballo');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (11, 1, 'Profesionales');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (11, 2, 'Profesionais');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (12, 1, 'Trabajo profesional');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (12, 2, 'Traballo profesional');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (13, 1, 'General profesional');
+INSERT INTO TIPOS_Mail_Idiomas (Id_Tipo_Mail, Id_Idioma, Nombre) VALUES (13, 2, 'Xeral profesional');
 -- The searches users keep (SolteVan.ComponentesDeServidor.FiltrosPredefinidosServidor), counter 1.
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (1, 'FiltrosPredefinidos', 0);
 CREATE TABLE Filtros_Predefinidos (

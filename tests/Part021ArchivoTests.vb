@@ -372,6 +372,8 @@ Public Class Part021ArchivoTests
                 Campo(Of WinComboBox)(frmEncargante, "WinComboMunicipio").SelectedValue = 36057
                 Campo(Of Control)(frmEncargante, "WinTextBoxTelefono").Text = "986000111"
                 Check.AreEqual(1, CInt(Campo(Of WinComboBox)(frmEncargante, "WinComboTipoTelefono").SelectedValue), "a fixed phone of his own, as offered")
+                Campo(Of Control)(frmEncargante, "WinTextBoxMail").Text = "xoan@example.org"
+                Check.AreEqual(6, CInt(Campo(Of WinComboBox)(frmEncargante, "WinComboTipoMail").SelectedValue), "a mail of his own, as offered")
                 Campo(Of Button)(frmEncargante, "WinButtonAceptar").PerformClick()
                 GuiColores.Esperar()
                 Check.AreEqual(0, s_iMensajes, "saved with no message: " & s_sMensajes)
