@@ -1624,7 +1624,6 @@ ALTER TABLE Expedientes_Atributos ADD Valor VARCHAR(255);
 CREATE TABLE Estructura_Documental_Archivos (
     Id_Estructura INTEGER NOT NULL,
     Id_Archivo INTEGER NOT NULL,
-    Fecha_Inicial DATETIME,
     Fecha_Final DATETIME,
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME,
