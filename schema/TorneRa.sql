@@ -1361,7 +1361,7 @@ ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Sustancial BYTE;
 ALTER TABLE DOCUMENTOS_TIPOS_MODIFICACIONES ADD Requerido_administracion BYTE;
 ALTER TABLE Documentos ADD Id_Tipo_Autorizacion_Municipal INTEGER;
 ALTER TABLE Documentos ADD Id_Tipo_Grupo_Obra INTEGER;
-ALTER TABLE Documentos ADD Modalidad_Presentacion INTEGER;
+ALTER TABLE Documentos ADD Modalidad_Presentacion INTEGER DEFAULT 0;
 CREATE TABLE DOCUMENTOS_REFORMAS_PARCIALES (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -2108,6 +2108,31 @@ INSERT INTO Tipos_Trabajos_Usos_Idiomas (ID, Id_Tipo_Trabajo_Uso, nombre, orden,
 INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Nivel_Documentacion, Visible, Orden, Fecha_Inicial) VALUES (205, 1, 1, 1, 1, '2000-01-01');
 INSERT INTO TIPOS_Documentacion (Id_Documentacion, Fecha_Inicial) VALUES (1, '2000-01-01');
 INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (1, 1, 'Memoria');
+-- A new document's basic folders (EstructuraDocumentalBBDD.DameEstructuraSegunTipo, run when its node first opens): the
+-- groups of each document type and what their folders allow; Memoria's group 205 for type 1.
+ALTER TABLE TIPOS_Documentos_Grupos_Documentales ADD Modalidad_Presentacion INTEGER;
+ALTER TABLE TIPOS_Documentos_Grupos_Documentales ADD Fecha_Inicial DATETIME;
+ALTER TABLE TIPOS_Documentos_Grupos_Documentales ADD Fecha_Final DATETIME;
+CREATE TABLE TIPOS_Grupos_Documentales (
+    Id_Grupo_Documental INTEGER NOT NULL PRIMARY KEY,
+    Observaciones VARCHAR(255),
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Grupos_Documentales_Idiomas (
+    Id_Grupo_Documental INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
+);
+ALTER TABLE TIPOS_Documentacion ADD Formato_Digital BIT;
+ALTER TABLE TIPOS_Documentacion ADD Formato_Fisico BIT;
+ALTER TABLE TIPOS_Grupos_Documentales_Documentacion ADD Firma_Arquitectos BIT;
+ALTER TABLE TIPOS_Grupos_Documentales_Documentacion ADD Firma_Otros_Tecnicos BIT;
+ALTER TABLE TIPOS_Grupos_Documentales_Documentacion ADD Descripcion_Contenido_Carpeta VARCHAR(255);
+INSERT INTO TIPOS_Documentos_Grupos_Documentales (Id_Tipo_Documento, Id_Grupo_Documental, Fecha_Inicial) VALUES (1, 205, '2000-01-01');
+INSERT INTO TIPOS_Grupos_Documentales (Id_Grupo_Documental, Fecha_Inicial) VALUES (205, '2000-01-01');
+INSERT INTO TIPOS_Grupos_Documentales_Idiomas (Id_Grupo_Documental, Id_Idioma, Nombre) VALUES (205, 1, 'Documentación');
+INSERT INTO TIPOS_Grupos_Documentales_Documentacion_Idiomas (Id_Grupo_Documental, Id_Documentacion, Id_Idioma, Nombre) VALUES (205, 1, 1, 'Memoria');
 -- A title's work (the document form's CambioTitulo) and the municipalities it is valid in (Documento.bCompruebaDocumentoValidoEnMunicipio).
 ALTER TABLE TIPOS_Documentos_Titulos ADD Id_Tipo_Trabajo INTEGER;
 ALTER TABLE TIPOS_Documentos_Titulos ADD Valido_En_Municipios VARCHAR(255);

@@ -215,7 +215,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 End If
 
                 'Aquí se comprueba que no accedemos a documentos cuando estamos en vista temática y no estamos en la raíz
-                If m_frm.bModoVistatematica AndAlso btrtematica And oRow("id_documentacion_padre") Is System.DBNull.Value Then
+                If m_frm.bModoVistatematica AndAlso btrtematica AndAlso oRow("id_documentacion_padre") Is System.DBNull.Value Then
                     bnodo = True
                 End If
 
