@@ -505,7 +505,7 @@ Public Class Part021ArchivoTests
         Using frm As MDI = Ventana()
             ArquitectoEncarganteYExpediente()
             ' The document's folder and structure, as its saving leaves them.
-            StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Ultima_Modificacion_Fecha) VALUES (5, 1, 1, '" &
+            StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Tipo_Estructura, Titulo, Envio_Completo, Ultima_Modificacion_Fecha) VALUES (5, 1, 1, 5, 'ENTREGA', 0, '" &
                                 Date.Today.ToString("yyyy-MM-dd") & " 09:00:00');" & vbLf & "INSERT INTO CARPETAS (Id_Expediente, Id_Carpeta) VALUES (5, 1);" & vbLf &
                                 "UPDATE Documentos SET Id_Carpeta = 1, EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 1 WHERE Id_Expediente = 5;" & vbLf &
                                 "UPDATE Documentos_Colegiados SET Firma = 1 WHERE Id_Expediente = 5;" & vbLf)
@@ -519,6 +519,12 @@ Public Class Part021ArchivoTests
             GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oLista, New Object() {EventArgs.Empty})
             GuiColores.Esperar()
             Check.AreEqual("SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental", Pestanias(frm).Single().GetType().FullName, "the case file's structure")
+            ' The document's node opens: its structure is read into it.
+            Dim oArbol As TreeView = DirectCast(Pestanias(frm).Single(), SolteVan.EvlaRex.RegistroDocumental.FormEstructuraDocumental).treeEstructura
+            oArbol.SelectedNode = oArbol.Nodes(0)
+            GuiColores.Esperar()
+            oArbol.SelectedNode = oArbol.Nodes(0).Nodes(0)
+            GuiColores.Esperar()
             Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
         End Using
     End Sub

@@ -254,7 +254,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 					If m_frm.m_MenuGestionarDirectoriosFasesTemporales IsNot Nothing Then m_frm.m_MenuGestionarDirectoriosFasesTemporales.Enabled = False
 					If m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstructuraIdTipoEstructura) = TiposEstructuras.Fichero Then
 						If m_frm.m_MenuBorrarDirectorio IsNot Nothing Then m_frm.m_MenuBorrarDirectorio.Enabled = False
-					Else : m_frm.m_MenuBorrarDirectorio.Enabled = Not m_frm.m_MenuEnvioCompleto.Checked
+					Else : If m_frm.m_MenuBorrarDirectorio IsNot Nothing Then m_frm.m_MenuBorrarDirectorio.Enabled = Not m_frm.m_MenuEnvioCompleto.Checked
 					End If
 					' Files can be added only when the template accepts changes and
 					' EstatusInformatico is not 100.
