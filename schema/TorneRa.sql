@@ -2129,6 +2129,8 @@ ALTER TABLE TIPOS_Documentacion ADD Formato_Fisico BIT;
 ALTER TABLE TIPOS_Grupos_Documentales_Documentacion ADD Firma_Arquitectos BIT;
 ALTER TABLE TIPOS_Grupos_Documentales_Documentacion ADD Firma_Otros_Tecnicos BIT;
 ALTER TABLE TIPOS_Grupos_Documentales_Documentacion ADD Descripcion_Contenido_Carpeta VARCHAR(255);
+ALTER TABLE TIPOS_Grupos_Documentales_Documentacion_Funciones ADD Fecha_Final DATETIME;
+ALTER TABLE TIPOS_Grupos_Documentales_Documentacion_Funciones ADD Aplicacion_Modificados BIT;
 INSERT INTO TIPOS_Documentos_Grupos_Documentales (Id_Tipo_Documento, Id_Grupo_Documental, Fecha_Inicial) VALUES (1, 205, '2000-01-01');
 INSERT INTO TIPOS_Grupos_Documentales (Id_Grupo_Documental, Fecha_Inicial) VALUES (205, '2000-01-01');
 INSERT INTO TIPOS_Grupos_Documentales_Idiomas (Id_Grupo_Documental, Id_Idioma, Nombre) VALUES (205, 1, 'Documentación');

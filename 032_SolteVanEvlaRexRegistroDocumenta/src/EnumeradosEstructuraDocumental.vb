@@ -173,7 +173,8 @@ Public Enum TipoAtributos
     CERTIFICADO_DIJeI2007 = 128
     CheckBoxSinFormato = 129
     CodigoSubfase = 130
-    TemplateAceptaModif = 131
+    ' A folder takes files when its template folder allows attaching them (TIPOS_Grupos_Documentales_Documentacion.Permite_Anexar_Archivos).
+    TemplateAceptaModif = DirectorioPermiteAnexarArchivos
     PermitirEliminarFichero = 132
     IdFlujo = 133
     NumeroTramite = 134
