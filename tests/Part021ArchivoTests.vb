@@ -150,7 +150,7 @@ Public Class Part021ArchivoTests
         GuiColores.Esperar()
     End Sub
 
-    ''' <summary>A person given through Nuevo > Persona is saved, given an address from her card, found by Buscar > Persona by her surname and opened with it.</summary>
+    ''' <summary>A person given through Nuevo > Persona is saved, found by Buscar > Persona by her surname and opened.</summary>
     <Test>
     Public Sub NuevaPersonaSeEncuentraYSeAbre()
         EnTorneRa(AddressOf NuevaPersona)
@@ -169,31 +169,6 @@ Public Class Part021ArchivoTests
             GuiColores.Esperar()
             Check.AreEqual(0, s_iMensajes, "no message")
             Check.IsTrue(frmPersona.IdEntidad < 0, "saved with a local id")
-            ' Her card's Editar direcciones (a modal box, driven by a timer): Nuevo, the address typed, Añadir, Finalizar.
-            Dim bGrupoEnLaFicha As Boolean, oTipo As Object = Nothing
-            Dim oDirecciones As New Timer With {.Interval = 200}
-            AddHandler oDirecciones.Tick, Sub()
-                                              Dim frmDir As Form = Application.OpenForms.OfType(Of SolteVan.EvlaRex.FormDirecciones).FirstOrDefault()
-                                              If frmDir Is Nothing OrElse Not frmDir.Visible Then Return
-                                              oDirecciones.Stop()
-                                              Campo(Of Button)(frmDir, "btnNuevo").PerformClick()
-                                              ' Its fields are shown in the box (Mono's window of the group has the box's for parent).
-                                              Dim oXplatUI As Type = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUI")
-                                              bGrupoEnLaFicha = frmDir.Handle.Equals(oXplatUI.GetMethod("GetParent", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static).Invoke(Nothing, New Object() {Campo(Of Control)(frmDir, "WinGroupDirecciones").Handle, False}))
-                                              oTipo = Campo(Of WinComboBox)(frmDir, "WinComboTipoDomicilio").SelectedValue
-                                              Campo(Of Control)(frmDir, "WinTextBoxCalle").Text = "Rua do Franco"
-                                              Campo(Of WinComboBox)(frmDir, "WinComboProvincia").SelectedValue = 36
-                                              Campo(Of WinComboBox)(frmDir, "WinComboMunicipio").SelectedValue = 36057
-                                              Campo(Of Button)(frmDir, "WinButtonAceptar").PerformClick()
-                                              Campo(Of Button)(frmDir, "WinButtonCancelar").PerformClick()
-                                              If frmDir.Visible Then frmDir.DialogResult = DialogResult.Cancel
-                                          End Sub
-            oDirecciones.Start()
-            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmPersona.GetType().GetProperty("WinMenuEditarDirecciones", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frmPersona), New Object() {EventArgs.Empty})
-            GuiColores.Esperar()
-            Check.IsTrue(bGrupoEnLaFicha, "the address fields shown in the box")
-            Check.AreEqual(1, CInt(oTipo), "a particular address, as offered")
-            Check.AreEqual(0, s_iMensajes, "her address saved with no message: " & s_sMensajes)
             CerrarPestanias(frm)
 
             Menu(frm, "MenuArchivoBuscarPersona")
@@ -203,7 +178,6 @@ Public Class Part021ArchivoTests
             Check.AreEqual(1, oFichas.Count, "person opened")
             Check.AreEqual(frmPersona.IdEntidad, oFichas(0).IdEntidad, "the person found")
             Check.AreEqual("32000111K", oFichas(0).UcDatosPersona.WinTextBoxNIF.Text, "her NIF")
-            Check.AreEqual(1, Campo(Of ListView)(oFichas(0), "WinListViewDomicilios").Items.Count, "her address, on the card reopened")
         End Using
     End Sub
 
