@@ -58,9 +58,7 @@ Public Class WinCheckGroup
             MyBase.Text() = Value
             m_CheckBox.Text = Value
             Dim theGraphics As Graphics
-            ' Before the box has a window (set in the designer, before it joins its form) the text is measured
-            ' on a bitmap: a window made here, with no parent, stays outside the form under Mono.
-            If Me.IsHandleCreated Then theGraphics = Me.CreateGraphics Else theGraphics = Graphics.FromImage(New Bitmap(1, 1))
+            theGraphics = Me.CreateGraphics
             Dim theStringSize As SizeF
             theStringSize = theGraphics.MeasureString(MyBase.Text(), Font)
             ' The extra 20 pixels leave room for the check glyph, so a caption measuring 80 wide
