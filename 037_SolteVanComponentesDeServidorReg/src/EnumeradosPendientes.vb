@@ -80,7 +80,7 @@ Public Enum eTipoDomicilio
 End Enum
 
 Public Enum eTipoEstructura
-    Entrega = TiposEstructuras.Entrega
+    Entrega = 1
 End Enum
 
 Public Enum eTituloDocumento
