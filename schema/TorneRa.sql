@@ -1328,6 +1328,17 @@ CREATE TABLE Incidencias_DOCUMENTOS (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Num_Incidencia)
 );
+-- The kinds of a document's incidences and their titles per language (037 Documento.GetDocumentoObservaciones: a document's node opened).
+CREATE TABLE Tipos_Incidencias_Incidencias (
+    Id_Incidencia INTEGER NOT NULL PRIMARY KEY,
+    Retiene INTEGER
+);
+CREATE TABLE Tipos_Incidencias_Incidencias_Idiomas (
+    Id_Incidencia INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Titulo VARCHAR(255),
+    PRIMARY KEY (Id_Incidencia, Id_Idioma)
+);
 CREATE TABLE Estudios_Seguridad_Salud (
     Id_Documento INTEGER,
     Id_Expediente INTEGER NOT NULL,
@@ -1401,6 +1412,9 @@ CREATE TABLE Estructura_Documental (
 -- A node's documentary group and the node it was copied from (EstructuraDocumentalBBDD.InsertarUnaEstructura).
 ALTER TABLE Estructura_Documental ADD Id_Grupo_Documental INTEGER;
 ALTER TABLE Estructura_Documental ADD Id_Estructura_Original INTEGER;
+-- A file's place in its folder and its phase (EstructuraDocumentalBBDD.ActualizarInformacionTrazaEstructura: a file added to a folder).
+ALTER TABLE Estructura_Documental ADD Orden INTEGER;
+ALTER TABLE Estructura_Documental ADD Id_Fase INTEGER;
 -- The counters of the structure's nodes and of its files (EstructuraDocumentalBBDD, by description).
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (110, 'Estructura_Documental', 0);
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (111, 'Archivos', 0);
@@ -1901,6 +1915,10 @@ CREATE TABLE Archivos_Historico_Envios (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+-- When each file was sent and left (037 EstructuraDocumentalBBDD.ActualizarArchivo/InsertarArchivo: a file added to a folder).
+ALTER TABLE Archivos_Historico_Envios ADD Fecha_Envio DATETIME;
+ALTER TABLE Archivos_Historico_Envios ADD Fecha_Baja DATETIME;
+ALTER TABLE Archivos_Historico_Envios ADD Id_Archivo_Original INTEGER;
 CREATE TABLE Archivos_Historico_Aperturas (
     Id_Archivo INTEGER,
     Ultima_Modificacion_Usuario VARCHAR(50),

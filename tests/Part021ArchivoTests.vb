@@ -601,6 +601,30 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Saving the structure after a file is added to a folder (FormEstructuraDocumentalCode.buttonGuardar_Click): the
+    ''' new folder is stored in the document's open delivery with its file, and the XML returned gives both their ids.
+    ''' </summary>
+    <Test>
+    Public Sub GuardarEstructuraAlmacenaLaCarpetaNueva()
+        EnTorneRa(AddressOf GuardarEstructura)
+    End Sub
+
+    Public Shared Sub GuardarEstructura()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Tipo_Estructura, Titulo, Envio_Completo) VALUES (5, 1, 900, 5, 'ENTREGA', 0);" & vbLf)
+            Dim oDevuelto As New Xml.XmlDocument()
+            oDevuelto.LoadXml(New SolteVan.ComponentesDeServidor.RegistroDocumental.EstructuraDocumental().ConsolidaEstructuraDocumental(
+                "<Expediente ID=""5""><Documento ID=""1"" ENVIOCOMPLETO=""0""><Directorio IDDOCUMENTACION=""1"" IDGRUPODOCUMENTAL=""205"" IDFICHEROCLIENTE=""2"" ENVIOCOMPLETO=""0"" TIPO=""2""><TITULO><![CDATA[Memoria]]></TITULO>" &
+                "<ESTRUCTURA><Archivo IDFICHEROCLIENTE=""3"" TIPO=""4"" ENVIOCOMPLETO=""0"" CREARIDARCHIVO=""True"" VERIFICADO=""0"" ORDEN=""1"" IDTIPOACCION=""7"" IDFASE=""0""><TITULO><![CDATA[memoria.pdf]]></TITULO></Archivo></ESTRUCTURA></Directorio></Documento></Expediente>", New Object() {"prueba"}))
+            Dim sCarpeta As String = oDevuelto.SelectSingleNode("//Directorio/@ID").Value
+            Dim oDb As DBProvider = Database.Item("DBCentral")
+            Check.AreEqual("Memoria", CStr(oDb.GetScalarFromQuery(oDb.NewCommand("SELECT Titulo FROM Estructura_Documental WHERE Id_Expediente = 5 AND Id_Estructura = " & sCarpeta & " AND Id_Estructura_Padre = 900"))), "the folder stored in the delivery")
+            Check.AreEqual("memoria.pdf", CStr(oDb.GetScalarFromQuery(oDb.NewCommand("SELECT Titulo FROM Estructura_Documental WHERE Id_Expediente = 5 AND Id_Estructura = " & oDevuelto.SelectSingleNode("//Archivo/@ID").Value & " AND Id_Estructura_Padre = " & sCarpeta))), "its file")
+        End Using
+    End Sub
+
     ''' <summary>Buscar > Documento finds the case file's document by its title and opens it in its form.</summary>
     <Test>
     Public Sub BuscarDocumentoPorTituloLoAbre()

@@ -80,7 +80,7 @@ Public Enum eTipoDomicilio
 End Enum
 
 Public Enum eTipoEstructura
-    Entrega = 1
+    Entrega = TiposEstructuras.Entrega
 End Enum
 
 Public Enum eTituloDocumento

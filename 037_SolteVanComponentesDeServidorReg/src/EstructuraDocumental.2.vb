@@ -312,15 +312,15 @@ Partial Public Class EstructuraDocumental
             ' The root is taken as the last top-level node, so nothing such as a comment may
             ' follow the root element. Its ID attribute is the project id.
             xmlDocumentos = xmlStructure.LastChild
-            iIdExpediente = CType(xmlDocumentos.Attributes.Item(NOMBRE_ATRIBUTO_ID).Value, Integer)
+            iIdExpediente = CType(xmlDocumentos.Attributes.ItemOf(NOMBRE_ATRIBUTO_ID).Value, Integer)
             oDocumento = New Documento
             ' This is fetched once per project, before the loop, and is consulted only outside
             ' study mode.
             dsEnviosCompletos = oDocumento.DameDocumentosConEnvioCompleto(iIdExpediente, 1)
             For Each documento As XmlNode In xmlDocumentos.ChildNodes
                 If documento.Name = NOMBRE_NODO_DOCUMENTO Then
-                    iIdDocumento = CType(documento.Attributes.Item(NOMBRE_ATRIBUTO_ID).Value, Integer)
-                    iEnvioCompleto = CType(documento.Attributes.Item(NOMBRE_ATRIBUTO_ENVIO_COMPLETO).Value, Integer)
+                    iIdDocumento = CType(documento.Attributes.ItemOf(NOMBRE_ATRIBUTO_ID).Value, Integer)
+                    iEnvioCompleto = CType(documento.Attributes.ItemOf(NOMBRE_ATRIBUTO_ENVIO_COMPLETO).Value, Integer)
                     'Si no es el estudio del TORTAFEN se fuerza la grabación como si fuese envío completo
                     If Constantes.TORNERA = False Then
                         ' Outside study mode, the ENVIOCOMPLETO attribute read above is
@@ -373,17 +373,17 @@ Partial Public Class EstructuraDocumental
                     End If
 
                 ElseIf documento.Name = NOMBRE_NODO_BORRADO Then
-                    iIdEstructura = CType(documento.Attributes.Item(NOMBRE_ATRIBUTO_ID).Value, Integer)
-                    If documento.Attributes.Item(NOMBRE_ATRIBUTO_ID_TIPO_ACCION) IsNot Nothing Then
-                        iIdTipoAccion = CType(documento.Attributes.Item(NOMBRE_ATRIBUTO_ID_TIPO_ACCION).Value, Integer)
+                    iIdEstructura = CType(documento.Attributes.ItemOf(NOMBRE_ATRIBUTO_ID).Value, Integer)
+                    If documento.Attributes.ItemOf(NOMBRE_ATRIBUTO_ID_TIPO_ACCION) IsNot Nothing Then
+                        iIdTipoAccion = CType(documento.Attributes.ItemOf(NOMBRE_ATRIBUTO_ID_TIPO_ACCION).Value, Integer)
                     End If
-                    If documento.Attributes.Item(NOMBRE_ATRIBUTO_IMPORTADA_VERSION_PROCEDENCIA) IsNot Nothing Then
-                        iIdVersionProcedencia = CType(documento.Attributes.Item(NOMBRE_ATRIBUTO_IMPORTADA_VERSION_PROCEDENCIA).Value, Integer)
+                    If documento.Attributes.ItemOf(NOMBRE_ATRIBUTO_IMPORTADA_VERSION_PROCEDENCIA) IsNot Nothing Then
+                        iIdVersionProcedencia = CType(documento.Attributes.ItemOf(NOMBRE_ATRIBUTO_IMPORTADA_VERSION_PROCEDENCIA).Value, Integer)
                     End If
                     Dim iNumEstructurasAnteriores As Integer = 0
                     ' This counts IDESTRUCTURAANTERIOR0, IDESTRUCTURAANTERIOR1 and so on up to
                     ' the first missing index. With 0, 1 and 3 present, only two are taken.
-                    While documento.Attributes.Item(NOMBRE_ATRIBUTO_ID_ESTRUCTURA_ANTERIOR & iNumEstructurasAnteriores.ToString) IsNot Nothing
+                    While documento.Attributes.ItemOf(NOMBRE_ATRIBUTO_ID_ESTRUCTURA_ANTERIOR & iNumEstructurasAnteriores.ToString) IsNot Nothing
                         iNumEstructurasAnteriores += 1
                     End While
                     If iNumEstructurasAnteriores > 0 Then
@@ -392,8 +392,8 @@ Partial Public Class EstructuraDocumental
                         ' stop at the same gap.
                         ReDim Preserve asEstructurasAnterioresABorrar(iNumEstructurasAnteriores - 1)
                         iNumEstructurasAnteriores = 0
-                        While documento.Attributes.Item(NOMBRE_ATRIBUTO_ID_ESTRUCTURA_ANTERIOR & iNumEstructurasAnteriores.ToString) IsNot Nothing
-                            asEstructurasAnterioresABorrar(iNumEstructurasAnteriores) = documento.Attributes.Item(NOMBRE_ATRIBUTO_ID_ESTRUCTURA_ANTERIOR & CType(iNumEstructurasAnteriores, String)).Value
+                        While documento.Attributes.ItemOf(NOMBRE_ATRIBUTO_ID_ESTRUCTURA_ANTERIOR & iNumEstructurasAnteriores.ToString) IsNot Nothing
+                            asEstructurasAnterioresABorrar(iNumEstructurasAnteriores) = documento.Attributes.ItemOf(NOMBRE_ATRIBUTO_ID_ESTRUCTURA_ANTERIOR & CType(iNumEstructurasAnteriores, String)).Value
                             iNumEstructurasAnteriores += 1
                         End While
                     End If
