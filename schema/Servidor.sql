@@ -1219,6 +1219,29 @@ CREATE TABLE Estructura_Documental_Archivos (
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
     Ultima_Modificacion_Fecha datetime NULL
 );
+CREATE TABLE Estructura_Documental_Observaciones (
+    Id_Observacion int NOT NULL,
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Estructura int NOT NULL,
+    Observacion1 nvarchar(255) NULL,
+    Observacion2 nvarchar(255) NULL,
+    Fecha_Alta datetime NULL,
+    Fecha_Revision datetime NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Estructura, Id_Observacion)
+);
+CREATE TABLE Estructura_Documental_Observaciones_Motivos (
+    Id_Observacion int NOT NULL,
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Id_Estructura int NOT NULL,
+    Id_Motivo int NOT NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Estructura, Id_Observacion, Id_Motivo)
+);
 CREATE TABLE TIPOS_Entidades_Certificadoras (
     Id_Entidad_Certificadora int NOT NULL PRIMARY KEY,
     Descripcion nvarchar(100) NOT NULL
