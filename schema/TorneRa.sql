@@ -2250,6 +2250,8 @@ ALTER TABLE TIPOS_Documentacion ADD Formato_Fisico BIT;
 ALTER TABLE TIPOS_Grupos_Documentales_Documentacion ADD Firma_Arquitectos BIT;
 ALTER TABLE TIPOS_Grupos_Documentales_Documentacion ADD Firma_Otros_Tecnicos BIT;
 ALTER TABLE TIPOS_Grupos_Documentales_Documentacion ADD Descripcion_Contenido_Carpeta VARCHAR(255);
+-- How a folder's files are stamped: Envío completo leaves out of the signature check the folders stamped never (0) or only without the member's signature (2) (037 EstructuraDocumentalv2.dTableCarpetasSinSello).
+ALTER TABLE TIPOS_Grupos_Documentales_Documentacion ADD Modalidad_Sellado INTEGER;
 ALTER TABLE TIPOS_Grupos_Documentales_Documentacion_Funciones ADD Fecha_Final DATETIME;
 ALTER TABLE TIPOS_Grupos_Documentales_Documentacion_Funciones ADD Aplicacion_Modificados BIT;
 INSERT INTO TIPOS_Documentos_Grupos_Documentales (Id_Tipo_Documento, Id_Grupo_Documental, Fecha_Inicial) VALUES (1, 205, '2000-01-01');
@@ -2286,6 +2288,8 @@ ALTER TABLE TIPOS_Documentos_Titulos ADD Mostrar_En_Certificado_Obras_Tramitadas
 ALTER TABLE TIPOS_Documentos_Titulos ADD Necesita_Cumplir_Politica_Firma INTEGER;
 ALTER TABLE TIPOS_Documentos_Titulos ADD Ordinal_Fase INTEGER;
 INSERT INTO TIPOS_Documentos_Titulos (Id_Tipo_Documento_Titulo, Solo_Modificados, Dificultad_Fija, Fecha_Inicial, Id_Tipo_Trabajo, Barema) VALUES (1, 1, 1, '2000-01-01', 1, 0);
+-- The Proyecto básico goes through visado: Envío completo asks for its files (Documento.ObtenerVisabilidadDelDocumento).
+UPDATE TIPOS_Documentos_Titulos SET Visa = 1 WHERE Id_Tipo_Documento_Titulo = 1;
 INSERT INTO TIPOS_Documentos_Titulos_Idiomas (Id_Tipo_Documento_Titulo, id_idioma, Nombre) VALUES (1, 1, 'Proyecto básico');
 -- The new case file's form (032 FormExpediente): the building phases of its bar and the kinds of client of its tree.
 CREATE TABLE Tipos_Fases_Edificacion (

@@ -168,8 +168,9 @@ Public Enum TipoAtributos
     TipologiaTrabajo = 124
     Tooltip = 125
     VersionDescargada = 126
+    ' TorneRa's structure screen (023 FormEstructuraDocumentalCode) offers Envío completo once the document has its basic structure:
+    PermitirCrearEstructurasBasicas = EstructuraCreada
     ' Read by TorneRa's structure screen (023 FormEstructuraDocumentalCode), which this screen's nodes do not carry:
-    PermitirCrearEstructurasBasicas = 127
     CERTIFICADO_DIJeI2007 = 128
     CheckBoxSinFormato = 129
     CodigoSubfase = 130

@@ -140,7 +140,7 @@ Partial Public Class FormEstructuraDocumentalCode
             iIdEstructura = ObtenerValorAtributoEnNodo(tNode, TipoAtributos.EstructuraIdEstructura)
             rutaArchivo = estructuraDoc.DameRutaDeArchivo(iIdExpediente, iIdDocumento, iIdEstructura)
 
-            If CInt(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.TipoNodo)) = 4 Then
+            If CInt(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.TipoNodo)) = TipoNodo.Fichero Then
 
                 'Terminamos de montar la ruta del archivo a estampar en función de si estamos en DORLAVEX o en Tornera
                 If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA Then 'DORLAVEX
