@@ -1946,6 +1946,9 @@ CREATE TABLE TIPOS_Estados_Documento_Idiomas (
 ALTER TABLE TIPOS_Estados_Documento ADD Orden_Barra_Progreso INTEGER;
 ALTER TABLE TIPOS_Estados_Documento_Idiomas ADD Nombre_Corto VARCHAR(50);
 ALTER TABLE DOCUMENTOS_Colegiados_Funciones ADD Fecha_Final DATETIME;
+-- and those of the members for their firms and of the other professionals, read with them when a document is signed (Documento.GetFuncionesAgenteDocumento).
+ALTER TABLE DOCUMENTOS_Colegiados_Sociedades_funciones ADD Fecha_Final DATETIME;
+ALTER TABLE DOCUMENTOS_Profesionales_Funciones ADD Fecha_Final DATETIME;
 ALTER TABLE DOCUMENTOS_DatosTecnicos ADD PEM DOUBLE;
 ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Numero_Viviendas INTEGER;
 ALTER TABLE DOCUMENTOS_DatosTecnicos ADD Numero_Viviendas_Afectadas INTEGER;

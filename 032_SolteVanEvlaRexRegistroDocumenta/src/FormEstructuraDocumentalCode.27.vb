@@ -265,9 +265,9 @@ Partial Public Class FormEstructuraDocumentalCode
 
         Try
             j = ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.TipoNodo)
-            ' Type 4 is a file node. A file imported from another version falls to the folder
+            ' Files are signed; a file imported from another version falls to the folder
             ' branch and is only walked for children, so it is never signed here.
-            If j = 4 AndAlso Not ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.ImportadaVersionProcedencia) = 1 Then
+            If j = TipoNodo.Fichero AndAlso Not ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.ImportadaVersionProcedencia) = 1 Then
                 'FICHERO
                 Try
                     ' A failure on one file is swallowed so the rest of the tree still gets

@@ -467,7 +467,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 Exit Sub
             End If
             iTipoEstructura = ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.TipoNodo)
-            If iTipoEstructura = 3 Then
+            If iTipoEstructura = TipoNodo.Directorio Then
                 Dim oIdEstructura As Integer = ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.EstructuraIdEstructura)
                 If Not oIdsCarpetas.Contains(oIdEstructura) Then
                     oIdsCarpetas.Add(oIdEstructura)
@@ -475,7 +475,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 End If
             End If
             ' File nodes are treated as leaves, and their children are never visited.
-            If iTipoEstructura = 4 Then
+            If iTipoEstructura = TipoNodo.Fichero Then
                 Dim oIdArchivo As Integer = ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdArchivo)
                 Dim sRutaArchivo As String = ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoRutaServidor)
                 Dim o As New SolteVan.ComponentesDeServidor.RegistroDocumental.EstructuraDocumental
@@ -539,7 +539,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Try
 
             iTipoEstructura = ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.TipoNodo)
-            If iTipoEstructura = 4 Then
+            If iTipoEstructura = TipoNodo.Fichero Then
                 AsignarAtributoANodo(oNodo, "FirmaRequeridaCompletada", TipoAtributos.FirmaRequeridaCompletada, False, GetType(Boolean), ComprobarFirmaRequeridaCompletaArchivo(oNodo))
                 PonIconoSegunNodo(oNodo)
             Else
