@@ -1415,9 +1415,13 @@ ALTER TABLE Estructura_Documental ADD Id_Estructura_Original INTEGER;
 -- A file's place in its folder and its phase (EstructuraDocumentalBBDD.ActualizarInformacionTrazaEstructura: a file added to a folder).
 ALTER TABLE Estructura_Documental ADD Orden INTEGER;
 ALTER TABLE Estructura_Documental ADD Id_Fase INTEGER;
+-- A delivery closed by Envío completo waits for its stamp in the background (EstructuraDocumentalBBDD.ActualizarSelloBackGroundEstructura).
+ALTER TABLE Estructura_Documental ADD Sello_Background INTEGER;
 -- The counters of the structure's nodes and of its files (EstructuraDocumentalBBDD, by description).
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (110, 'Estructura_Documental', 0);
 INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (111, 'Archivos', 0);
+-- and of the signed elements a signature of a file gives (003 Constantes.SECUENCIA_ELEMENTOS_FIRMADOS).
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (112, 'Elementos_Firmados', 0);
 CREATE TABLE Documentos_DatosTecnicos_ObraOficial (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1512,6 +1516,10 @@ CREATE TABLE DOCUMENTOS_SUPERFICIES_SUPERVISION_TECNICA (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Superficie)
 );
+-- A document's surfaces as Envío completo's check reads them (DatosTecnicos.GetDocumentoSuperficies).
+ALTER TABLE DOCUMENTOS_SUPERFICIES_SUPERVISION_TECNICA ADD Fecha_Eliminacion DATETIME;
+ALTER TABLE DOCUMENTOS_SUPERFICIES_SUPERVISION_TECNICA ADD Es_Reforma BIT;
+ALTER TABLE DOCUMENTOS_SUPERFICIES_SUPERVISION_TECNICA ADD Es_Sup_No_Requiere_Rev_Normativa BIT;
 CREATE TABLE DOCUMENTOS_REFORMAS_PARCIALES_INSTALACIONES (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1732,7 +1740,7 @@ CREATE TABLE Instancias_Nuevas_Firmas (
     Id_entidad_certificadora INTEGER,
     numero_serie INTEGER,
     Id_Elemento_Firmado INTEGER NOT NULL,
-    Id_Certificado INTEGER NOT NULL,
+    Id_Certificado INTEGER,
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
@@ -1741,6 +1749,8 @@ ALTER TABLE Instancias_Nuevas_Firmas ADD Fecha_Inicio_Validez_Certificado DATETI
 ALTER TABLE Instancias_Nuevas_Firmas ADD Fecha_Fin_Validez_Certificado DATETIME;
 ALTER TABLE Instancias_Nuevas_Firmas ADD Firma_Certificacion INTEGER;
 ALTER TABLE Instancias_Nuevas_Firmas ADD Fecha_Final DATETIME;
+-- A file's new signature is stored with no transformation (003 Consultas.dbCmdInsertElementosFirmadosSinTransformacion) and with no certificate row (Instancias_Nuevas_Firmas.Id_Certificado is not written).
+ALTER TABLE Elementos_Firmados ADD Id_Transformacion INTEGER;
 CREATE TABLE Tp_Acciones_Estructura_Documental (
     Id_Version INTEGER,
     Id_Accion INTEGER NOT NULL PRIMARY KEY,

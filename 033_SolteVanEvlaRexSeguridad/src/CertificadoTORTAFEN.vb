@@ -1522,6 +1522,8 @@ Public Class CertificadoTORTAFEN
                     dtFirmas.Columns.Add("Nombre")
                     dtFirmas.Columns.Add("NombreCa")
                     dtFirmas.Columns.Add("FechaFirma", GetType(DateTime))
+                    dtFirmas.Columns.Add("FechaInicioValidezCertificado", GetType(DateTime))
+                    dtFirmas.Columns.Add("FechaFinValidezCertificado", GetType(DateTime))
                 End If
 
                 ' Se crea un registro para cada certificado firmante
@@ -1531,6 +1533,9 @@ Public Class CertificadoTORTAFEN
                 oRow("Nombre") = getNombreCertificado(oCert, iCA)
                 oRow("NombreCA") = getCACertificado(oCert, iCA)
                 oRow("NIF") = sDni
+                ' The file's signatures table (FormEstructuraDocumentalCode.CreaTablaFirmasDesdeArchivo) and their saving read the certificate's validity.
+                oRow("FechaInicioValidezCertificado") = oCert.NotBefore
+                oRow("FechaFinValidezCertificado") = oCert.NotAfter
 
                 Select Case iCA
 
