@@ -1749,8 +1749,6 @@ ALTER TABLE Instancias_Nuevas_Firmas ADD Fecha_Inicio_Validez_Certificado DATETI
 ALTER TABLE Instancias_Nuevas_Firmas ADD Fecha_Fin_Validez_Certificado DATETIME;
 ALTER TABLE Instancias_Nuevas_Firmas ADD Firma_Certificacion INTEGER;
 ALTER TABLE Instancias_Nuevas_Firmas ADD Fecha_Final DATETIME;
--- A file's new signature is stored with no transformation (003 Consultas.dbCmdInsertElementosFirmadosSinTransformacion) and with no certificate row (Instancias_Nuevas_Firmas.Id_Certificado is not written).
-ALTER TABLE Elementos_Firmados ADD Id_Transformacion INTEGER;
 CREATE TABLE Tp_Acciones_Estructura_Documental (
     Id_Version INTEGER,
     Id_Accion INTEGER NOT NULL PRIMARY KEY,
@@ -1828,6 +1826,8 @@ CREATE TABLE Elementos_Firmados (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+-- A file's new signature is stored with no transformation (003 Consultas.dbCmdInsertElementosFirmadosSinTransformacion), and with no certificate row (Instancias_Nuevas_Firmas.Id_Certificado is not written).
+ALTER TABLE Elementos_Firmados ADD Id_Transformacion INTEGER;
 CREATE TABLE Documentos_Relacionados (
     Id_Expediente INTEGER,
     Ultima_Modificacion_Usuario VARCHAR(50),
