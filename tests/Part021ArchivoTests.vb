@@ -824,4 +824,90 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
+    ''' <summary>A member's certificate with its key, issued in the name of the college's authority (TIPOS_Entidades_Certificadoras 1).</summary>
+    Private Shared Function CertificadoDelColegio(ByVal sTitular As String) As Security.Cryptography.X509Certificates.X509Certificate2
+        Dim oGenClaves As New Org.BouncyCastle.Crypto.Generators.RsaKeyPairGenerator()
+        oGenClaves.Init(New Org.BouncyCastle.Crypto.KeyGenerationParameters(New Org.BouncyCastle.Security.SecureRandom(), 2048))
+        Dim oClaves As Org.BouncyCastle.Crypto.AsymmetricCipherKeyPair = oGenClaves.GenerateKeyPair()
+        Dim oGenCert As New Org.BouncyCastle.X509.X509V3CertificateGenerator()
+        oGenCert.SetSerialNumber(Org.BouncyCastle.Math.BigInteger.ValueOf(7301))
+        oGenCert.SetIssuerDN(New Org.BouncyCastle.Asn1.X509.X509Name("CN=COLEXIO ARQUITECTOS GALICIA-CA, O=COLEXIO ARQUITECTOS GALICIA"))
+        oGenCert.SetSubjectDN(New Org.BouncyCastle.Asn1.X509.X509Name(sTitular))
+        oGenCert.SetNotBefore(DateTime.UtcNow.AddDays(-1))
+        oGenCert.SetNotAfter(DateTime.UtcNow.AddDays(30))
+        oGenCert.SetPublicKey(oClaves.Public)
+        Dim oAlmacen As Org.BouncyCastle.Pkcs.Pkcs12Store = New Org.BouncyCastle.Pkcs.Pkcs12StoreBuilder().Build()
+        oAlmacen.SetKeyEntry("prueba", New Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(oClaves.Private), New Org.BouncyCastle.Pkcs.X509CertificateEntry() {
+                             New Org.BouncyCastle.Pkcs.X509CertificateEntry(oGenCert.Generate(New Org.BouncyCastle.Crypto.Operators.Asn1SignatureFactory("SHA256WITHRSA", oClaves.Private)))})
+        Using ms As New MemoryStream()
+            oAlmacen.Save(ms, "clave".ToCharArray(), New Org.BouncyCastle.Security.SecureRandom())
+            Return New Security.Cryptography.X509Certificates.X509Certificate2(ms.ToArray(), "clave", Security.Cryptography.X509Certificates.X509KeyStorageFlags.Exportable)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Envío completo on the document's node of TorneRa's structure (the side menu's item): offered once the document
+    ''' has its structure, and with its member, client and a file its member signed, it closes the delivery and marks
+    ''' the document sent in full (Documentos.EnvioCompleto, what the synchronisation sends).
+    ''' </summary>
+    <Test>
+    Public Sub EnvioCompletoMarcaElDocumento()
+        EnTorneRa(AddressOf EnvioCompleto)
+    End Sub
+
+    Public Shared Sub EnvioCompleto()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            Dim oDb As DBProvider = Database.Item("DBCentral")
+            Dim iArquitecta As Integer = CInt(oDb.GetScalarFromQuery(oDb.NewCommand("SELECT id_entidad FROM ARQ_Colegiados WHERE id_colegiado = 1234")))
+            Dim oCert As Security.Cryptography.X509Certificates.X509Certificate2 = CertificadoDelColegio("CN=BERTA LOIS MATO, SERIALNUMBER=32000222T")
+            ' The owner (the first start's member), the digital document's delivery, its folder and the PDF the member signed, as
+            ' signing and saving leave them.
+            StandInDatabase.Run(oDb, "INSERT INTO ARQ_Autorizados (id_entidad, id_colegiado, EsPropietario) VALUES (" & iArquitecta & ", 1234, 1);" & vbLf &
+                "INSERT INTO CARPETAS (Id_Expediente, Id_Carpeta) VALUES (5, 1);" & vbLf &
+                "UPDATE Documentos SET Id_Carpeta = 1, EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 2 WHERE Id_Expediente = 5;" & vbLf &
+                "UPDATE Documentos_Colegiados SET Firma = 1, Porcentaje = 100 WHERE Id_Expediente = 5;" & vbLf &
+                "INSERT INTO Documentos_Colegiados_Funciones (Id_Expediente, Id_Documento, Id_Colegiado, Id_Funcion, Fecha_Inicial) VALUES (5, 1, 1234, 30, '2024-03-01 09:00:00');" & vbLf &
+                "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Tipo_Estructura, Titulo, Envio_Completo) VALUES (5, 1, 1, 5, 'ENTREGA', 0);" & vbLf &
+                "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Envio_Completo, Id_Documentacion, Id_Grupo_Documental) VALUES (5, 1, 2, 1, 2, 'Memoria', 0, 1, 205);" & vbLf &
+                "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Envio_Completo, Id_Documentacion, Id_Grupo_Documental) VALUES (5, 1, 3, 2, 4, 'memoria.pdf', 0, 1, 205);" & vbLf &
+                "INSERT INTO Archivos (Id_Archivo, Ruta, Id_Estado_Informatico, Id_Tipo_Archivo, Id_Elemento_Firmado) VALUES (1, '2400005\1\memoria.pdf', 0, 1, 1);" & vbLf &
+                "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo) VALUES (3, 1);" & vbLf &
+                "INSERT INTO Certificados (Id_Certificado, Id_Entidad, Numero_Serie, Id_Autoridad_Certificacion) VALUES (1, " & iArquitecta & ", '" & oCert.SerialNumber & "', 1);" & vbLf &
+                "INSERT INTO Elementos_Firmados (Id_Elemento_Firmado) VALUES (1);" & vbLf &
+                "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Id_Entidad_Certificadora, Numero_Serie, Nif_En_Archivo, Fecha_Firma, Fecha_Inicio_Validez_Certificado, Fecha_Fin_Validez_Certificado) VALUES (1, " &
+                iArquitecta & ", 1, '" & oCert.SerialNumber & "', '32000222T', '" & Date.Today.ToString("yyyy-MM-dd") & " 08:00:00', '2020-01-01 00:00:00', '2040-01-01 00:00:00');" & vbLf)
+            Dim sFichero As String = Path.Combine(Configuration.ConfigurationManager.AppSettings("RemoteDocStructPath"), "2400005", "1", "memoria.pdf")
+            Directory.CreateDirectory(Path.GetDirectoryName(sFichero))
+            ' The member's certificate (the college's authority) and the PDF signed with it.
+            Using fs As New FileStream(sFichero, FileMode.Create)
+                Dim oPdf As New iTextSharp.text.Document(iTextSharp.text.PageSize.A4)
+                iTextSharp.text.pdf.PdfWriter.GetInstance(oPdf, fs)
+                oPdf.Open()
+                oPdf.Add(New iTextSharp.text.Paragraph("Memoria"))
+                oPdf.Close()
+            End Using
+            Check.IsTrue(New AldeVex.CEv2.CE2().FirmarEstamparProtegerPdfServidor(sFichero, sFichero, oCert, "", False, False, AldeVex.CEv2.Misc.SelloOrganizacion.Encima, -1, "", Now, "", True), "the file signed")
+            ' The start panel's recent documents open the case file's structure; the document's node is read into it.
+            Dim oCodigo As Object = GetType(MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+            oCodigo.GetType().GetMethod("MuestraPanelInicioExploradorTrasEnviarRecibir", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, Nothing)
+            GuiColores.Esperar()
+            Dim oLista As ListView = Campo(Of ListView)(frm.Controls.OfType(Of PanelInicio)().Single(), "WinListViewDocumentos")
+            oLista.Items(0).Selected = True
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oLista, New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Dim frmEstructura As SolteVan.EvlaRex.RegistroDocumental.FormEstructuraDocumental = DirectCast(Pestanias(frm).Single(), SolteVan.EvlaRex.RegistroDocumental.FormEstructuraDocumental)
+            frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0)
+            GuiColores.Esperar()
+            frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0).Nodes(0)
+            GuiColores.Esperar()
+            Check.IsTrue(frmEstructura.m_MenuEnvioCompleto.Enabled, "Envío completo offered: " & s_sMensajes)
+            ' The item's click (answered Yes to its question) runs only while it is enabled.
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmEstructura.m_MenuEnvioCompleto, New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Check.AreEqual(1, CInt(oDb.GetScalarFromQuery(oDb.NewCommand("SELECT EnvioCompleto FROM Documentos WHERE Id_Expediente = 5 AND Id_Documento = 1"))), "the document sent in full: " & s_sMensajes)
+            Check.AreEqual(1, CInt(oDb.GetScalarFromQuery(oDb.NewCommand("SELECT Envio_Completo FROM Estructura_Documental WHERE Id_Expediente = 5 AND Id_Estructura = 1"))), "its delivery closed")
+        End Using
+    End Sub
+
 End Class
