@@ -1924,6 +1924,15 @@ CREATE TABLE Archivos_Historico_Aperturas (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+-- The files a structure's save has still to copy to the documents folder (032 dbCmdInsertarArchivoPorSubir, on DBCache;
+-- GestorArchivosPorSubir offers the rest at the next start).
+CREATE TABLE Archivos_Por_Subir (
+    Id_Estructura INTEGER,
+    Ruta VARCHAR(255),
+    Id_Tipo_Archivo INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
 ALTER TABLE Minutas ADD Id_Entidad INTEGER;
 ALTER TABLE Expedientes ADD Expediente_Codigo_Archivo VARCHAR(50);
 -- The documents' states (the server's table) and their names per language, as the document form's list reads them

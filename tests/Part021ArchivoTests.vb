@@ -582,15 +582,7 @@ Public Class Part021ArchivoTests
                                 "UPDATE Documentos SET Id_Carpeta = 1, EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 1 WHERE Id_Expediente = 5;" & vbLf &
                                 "UPDATE Documentos_Colegiados SET Firma = 1 WHERE Id_Expediente = 5;" & vbLf)
             ' What the main window does after Enviar/Recibir: the start panel shows the recent documents.
-            Dim oCodigo As Object = GetType(MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
-            oCodigo.GetType().GetMethod("MuestraPanelInicioExploradorTrasEnviarRecibir", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, Nothing)
-            GuiColores.Esperar()
-            Dim oLista As ListView = Campo(Of ListView)(frm.Controls.OfType(Of PanelInicio)().Single(), "WinListViewDocumentos")
-            Check.AreEqual(1, oLista.Items.Count, "the document listed")
-            oLista.Items(0).Selected = True
-            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oLista, New Object() {EventArgs.Empty})
-            GuiColores.Esperar()
-            Check.AreEqual("SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental", Pestanias(frm).Single().GetType().FullName, "the case file's structure")
+            EstructuraDesdeUltimosDocumentos(frm)
             ' The document's node opens: its structure is read into it.
             Dim oArbol As TreeView = DirectCast(Pestanias(frm).Single(), SolteVan.EvlaRex.RegistroDocumental.FormEstructuraDocumental).treeEstructura
             oArbol.SelectedNode = oArbol.Nodes(0)
@@ -601,9 +593,24 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
+    ''' <summary>The start panel as the main window shows it after Enviar/Recibir, and its one recent document clicked: the case file's structure that opens.</summary>
+    Private Shared Function EstructuraDesdeUltimosDocumentos(ByVal frm As MDI) As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental
+        Dim oCodigo As Object = GetType(MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+        oCodigo.GetType().GetMethod("MuestraPanelInicioExploradorTrasEnviarRecibir", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, Nothing)
+        GuiColores.Esperar()
+        Dim oLista As ListView = Campo(Of ListView)(frm.Controls.OfType(Of PanelInicio)().Single(), "WinListViewDocumentos")
+        Check.AreEqual(1, oLista.Items.Count, "the document listed")
+        oLista.Items(0).Selected = True
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oLista, New Object() {EventArgs.Empty})
+        GuiColores.Esperar()
+        Check.AreEqual("SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental", Pestanias(frm).Single().GetType().FullName, "the case file's structure")
+        Return DirectCast(Pestanias(frm).Single(), SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental)
+    End Function
+
     ''' <summary>
-    ''' Saving the structure after a file is added to a folder (FormEstructuraDocumentalCode.buttonGuardar_Click): the
-    ''' new folder is stored in the document's open delivery with its file, and the XML returned gives both their ids.
+    ''' Añadir fichero on a basic folder of the document's structure (032 AnhadirFichero_Click, what follows the file dialog)
+    ''' and the save that 023's m_MenuAniadirFichero_Click runs after it (buttonGuardar_Click(Agregar)): the folder is stored
+    ''' in the document's open delivery with its file (by its name), and the file is copied to the documents' folder.
     ''' </summary>
     <Test>
     Public Sub GuardarEstructuraAlmacenaLaCarpetaNueva()
@@ -613,15 +620,45 @@ Public Class Part021ArchivoTests
     Public Shared Sub GuardarEstructura()
         Using frm As MDI = Ventana()
             ArquitectoEncarganteYExpediente()
-            StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Tipo_Estructura, Titulo, Envio_Completo) VALUES (5, 1, 900, 5, 'ENTREGA', 0);" & vbLf)
-            Dim oDevuelto As New Xml.XmlDocument()
-            oDevuelto.LoadXml(New SolteVan.ComponentesDeServidor.RegistroDocumental.EstructuraDocumental().ConsolidaEstructuraDocumental(
-                "<Expediente ID=""5""><Documento ID=""1"" ENVIOCOMPLETO=""0""><Directorio IDDOCUMENTACION=""1"" IDGRUPODOCUMENTAL=""205"" IDFICHEROCLIENTE=""2"" ENVIOCOMPLETO=""0"" TIPO=""2""><TITULO><![CDATA[Memoria]]></TITULO>" &
-                "<ESTRUCTURA><Archivo IDFICHEROCLIENTE=""3"" TIPO=""4"" ENVIOCOMPLETO=""0"" CREARIDARCHIVO=""True"" VERIFICADO=""0"" ORDEN=""1"" IDTIPOACCION=""7"" IDFASE=""0""><TITULO><![CDATA[memoria.pdf]]></TITULO></Archivo></ESTRUCTURA></Directorio></Documento></Expediente>", New Object() {"prueba"}))
-            Dim sCarpeta As String = oDevuelto.SelectSingleNode("//Directorio/@ID").Value
+            StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Tipo_Estructura, Titulo, Envio_Completo, Ultima_Modificacion_Fecha) VALUES (5, 1, 900, 5, 'ENTREGA', 0, '" &
+                                Date.Today.ToString("yyyy-MM-dd") & " 09:00:00');" & vbLf & "INSERT INTO CARPETAS (Id_Expediente, Id_Carpeta) VALUES (5, 1);" & vbLf &
+                                "UPDATE Documentos SET Id_Carpeta = 1, EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 1 WHERE Id_Expediente = 5;" & vbLf &
+                                "UPDATE Documentos_Colegiados SET Firma = 1 WHERE Id_Expediente = 5;" & vbLf)
+            Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = EstructuraDesdeUltimosDocumentos(frm)
+            Dim oArbol As TreeView = frmEstructura.treeEstructura
+            oArbol.SelectedNode = oArbol.Nodes(0)
+            GuiColores.Esperar()
+            oArbol.SelectedNode = oArbol.Nodes(0).Nodes(0)
+            GuiColores.Esperar()
+            Dim oMemoria As TreeNode = oArbol.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Memoria")
+            oArbol.SelectedNode = oMemoria
+            GuiColores.Esperar()
+            Dim sPdf As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "memoria.pdf")
+            Directory.CreateDirectory(Path.GetDirectoryName(sPdf))
+            Using fs As New FileStream(sPdf, FileMode.Create)
+                Dim oPdf As New iTextSharp.text.Document(iTextSharp.text.PageSize.A4)
+                iTextSharp.text.pdf.PdfWriter.GetInstance(oPdf, fs)
+                oPdf.Open()
+                oPdf.Add(New iTextSharp.text.Paragraph("Memoria"))
+                oPdf.Close()
+            End Using
+            ' The ordering notice (a modal box) is closed as the user does.
+            Dim oAviso As Timer = CancelaLasFichas()
+            Dim oCodigo As Object = GetType(SolteVan.EvlaRex.RegistroDocumental.FormEstructuraDocumental).GetField("m_oFrmCode", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmEstructura)
+            Check.IsTrue(CBool(oCodigo.GetType().GetMethod("AnhadirFichero_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {1, New String() {sPdf}, oMemoria})), "the file added")
+            oAviso.Stop()
+            Dim oHijo As Object = GetType(SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental).GetField("m_oFormCodeHijo", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmEstructura)
+            Check.IsTrue(CBool(oHijo.GetType().GetMethod("buttonGuardar_Click", BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Type() {GetType(Constantes.TiposAcciones)}, Nothing).Invoke(oHijo, New Object() {Constantes.TiposAcciones.Agregar})), "the structure saved")
             Dim oDb As DBProvider = Database.Item("DBCentral")
-            Check.AreEqual("Memoria", CStr(oDb.GetScalarFromQuery(oDb.NewCommand("SELECT Titulo FROM Estructura_Documental WHERE Id_Expediente = 5 AND Id_Estructura = " & sCarpeta & " AND Id_Estructura_Padre = 900"))), "the folder stored in the delivery")
-            Check.AreEqual("memoria.pdf", CStr(oDb.GetScalarFromQuery(oDb.NewCommand("SELECT Titulo FROM Estructura_Documental WHERE Id_Expediente = 5 AND Id_Estructura = " & oDevuelto.SelectSingleNode("//Archivo/@ID").Value & " AND Id_Estructura_Padre = " & sCarpeta))), "its file")
+            Dim dSet As New DataSet()
+            oDb.GetDataSetFromQuery(oDb.NewCommand("SELECT f.Id_Estructura, c.Titulo FROM Estructura_Documental f INNER JOIN Estructura_Documental c ON c.Id_Estructura = f.Id_Estructura_Padre " &
+                                                   "WHERE f.Id_Expediente = 5 AND f.Titulo = 'memoria.pdf' AND f.Id_Tipo_Estructura = 4 AND c.Id_Estructura_Padre = 900"), dSet, "Archivo")
+            Check.AreEqual("Memoria", CStr(dSet.Tables("Archivo").Rows(0)("Titulo")), "the file stored in its folder of the delivery")
+            Dim sCopia As String = System.Configuration.ConfigurationManager.AppSettings("RemoteDocStructPath") & "\" &
+                New SolteVan.ComponentesDeServidor.RegistroDocumental.EstructuraDocumental().DameRutaDeFichero(5, 1, CInt(dSet.Tables("Archivo").Rows(0)("Id_Estructura"))) & "memoria.pdf"
+            Check.IsTrue(File.Exists(sCopia), "the file copied to " & sCopia)
+            File.Delete(sCopia)
+            Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
         End Using
     End Sub
 

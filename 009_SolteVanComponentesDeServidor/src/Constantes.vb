@@ -890,7 +890,8 @@ Public Module Constantes
         Agregar = 4
         Eliminar = 5
         Accion_IniciarTrabajoConFichero = 6
-        Annadir_Documento = 7
+        ' A file added to a folder (032 AniadirFichero): the client sends Agregar.
+        Annadir_Documento = Agregar
         DiligenciaArchivoExcluir = 8
         DiligenciaCertificadoSustituyeArchivo = 9
         ' Saves of the structure screen (023) that only check it: they copy no file to the server.

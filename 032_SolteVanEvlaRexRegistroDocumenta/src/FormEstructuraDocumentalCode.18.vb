@@ -304,11 +304,11 @@ Partial Public Class FormEstructuraDocumentalCode
 
                 ' DOCUMENTACION ASOCIADA A LA SECCION Y DOCUMENTACIÓN TEMÁTICA (Secciones y directorios)
                 oNodoHijo = oNodoSeleccionado.Parent.Nodes.Insert(oNodoSeleccionado.Index, _
-                                                                  sNombreFileInsertar.Substring(sNombreFileInsertar.LastIndexOf("\") + 1))
+                                                                  Generic.ServiceComponents.IOUtils.GetFileNameFromPath(sNombreFileInsertar))
             Else
                 ' CARGA INICIAL LEYENDOD EL XML
-                oNodoHijo = oNodoSeleccionado.Nodes.Add(sNombreFileInsertar.Substring(sNombreFileInsertar.LastIndexOf("\") + 1))
-                oNodoHijo.Text = sNombreFileInsertar.Substring(sNombreFileInsertar.LastIndexOf("\") + 1)
+                oNodoHijo = oNodoSeleccionado.Nodes.Add(Generic.ServiceComponents.IOUtils.GetFileNameFromPath(sNombreFileInsertar))
+                oNodoHijo.Text = Generic.ServiceComponents.IOUtils.GetFileNameFromPath(sNombreFileInsertar)
             End If
 
             'Tratamiento para pasar los atributos del padre si procede
@@ -370,7 +370,7 @@ Partial Public Class FormEstructuraDocumentalCode
             m_iContadorNodos += 1
             AsignarAtributoANodo(oNodoHijo, "TipoDeNodo", TipoAtributos.TipoNodo, _
                                  False, GetType(TipoNodo), TipoNodo.Fichero)
-            AsignarAtributoANodo(oNodoHijo, "IdTipoEstructura", TipoAtributos.EstructuraIdTipoEstructura, False, GetType(ComponentesDeServidor.RegistroDocumental.TiposEstructuras), ComponentesDeServidor.RegistroDocumental.TiposEstructuras.Directorio)
+            AsignarAtributoANodo(oNodoHijo, "IdTipoEstructura", TipoAtributos.EstructuraIdTipoEstructura, False, GetType(ComponentesDeServidor.RegistroDocumental.TiposEstructuras), ComponentesDeServidor.RegistroDocumental.TiposEstructuras.Fichero)
             AsignarAtributoANodo(oNodoHijo, "FechaInicial", TipoAtributos.EstructuraFechaInicial, False, GetType(Date), Now)
 
             'Pongo aquí la comprobación para poder incluir la firma
