@@ -622,7 +622,7 @@ Public Class Part021ArchivoTests
             ArquitectoEncarganteYExpediente()
             StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Tipo_Estructura, Titulo, Envio_Completo, Ultima_Modificacion_Fecha) VALUES (5, 1, 900, 5, 'ENTREGA', 0, '" &
                                 Date.Today.ToString("yyyy-MM-dd") & " 09:00:00');" & vbLf & "INSERT INTO CARPETAS (Id_Expediente, Id_Carpeta) VALUES (5, 1);" & vbLf &
-                                "UPDATE Documentos SET Id_Carpeta = 1, EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 1 WHERE Id_Expediente = 5;" & vbLf &
+                                "UPDATE Documentos SET Id_Carpeta = 1, EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 2 WHERE Id_Expediente = 5;" & vbLf &
                                 "UPDATE Documentos_Colegiados SET Firma = 1 WHERE Id_Expediente = 5;" & vbLf)
             Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = EstructuraDesdeUltimosDocumentos(frm)
             Dim oArbol As TreeView = frmEstructura.treeEstructura
@@ -657,7 +657,42 @@ Public Class Part021ArchivoTests
             Dim sCopia As String = System.Configuration.ConfigurationManager.AppSettings("RemoteDocStructPath") & "\" &
                 New SolteVan.ComponentesDeServidor.RegistroDocumental.EstructuraDocumental().DameRutaDeFichero(5, 1, CInt(dSet.Tables("Archivo").Rows(0)("Id_Estructura"))) & "memoria.pdf"
             Check.IsTrue(File.Exists(sCopia), "the file copied to " & sCopia)
+            ' The file's record (the digital document's file, which Enviar/Recibir sends), at the copy's route.
+            Using dbCmd As IDbCommand = oDb.NewCommand("SELECT a.Ruta FROM Archivos a INNER JOIN Estructura_Documental_Archivos e ON e.Id_Archivo = a.Id_Archivo WHERE e.Id_Estructura = " & CInt(dSet.Tables("Archivo").Rows(0)("Id_Estructura")))
+                Check.AreEqual(sCopia.Substring(System.Configuration.ConfigurationManager.AppSettings("RemoteDocStructPath").Length + 1), CStr(oDb.GetScalarFromQuery(dbCmd)), "the file's record")
+            End Using
             File.Delete(sCopia)
+            Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A new document of the case file (MDICode.MenuNuevoDocumento, TorneRa's own document form), its title picked and saved,
+    ''' is stored in the digital format (the one whose added files get their record, so that Enviar/Recibir sends them).
+    ''' </summary>
+    <Test>
+    Public Sub NuevoDocumentoSeGuardaDigital()
+        EnTorneRa(AddressOf NuevoDocumentoDigital)
+    End Sub
+
+    Public Shared Sub NuevoDocumentoDigital()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            StandInDatabase.Run(Database.Item("DBCentral"), "UPDATE Expedientes SET Expediente_Codigo_Archivo = '2400005' WHERE Id_Expediente = 5;" & vbLf)
+            Dim oCodigo As Object = GetType(MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+            oCodigo.GetType().GetMethod("MenuNuevoDocumento", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {5})
+            GuiColores.Esperar()
+            Dim frmDocumento As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Campo(Of WinComboBox)(frmDocumento, "comboTitulo").SelectedValue = 1
+            Campo(Of CheckBox)(frmDocumento, "CheckBoxNuevoDocumento").Checked = True
+            ' Saved, the document asks for its members in a modal box: closed as the user's Cancelar.
+            Dim oFicha As Timer = CancelaLasFichas()
+            Campo(Of Button)(frmDocumento, "ButtonGuardar").PerformClick()
+            GuiColores.Esperar()
+            oFicha.Stop()
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT Id_Tratamiento_Formato FROM Documentos WHERE Id_Expediente = 5 AND Id_Documento = " & frmDocumento.IdDocumento)
+                Check.AreEqual(CInt(RegistroDocumental.Constantes.TratamientoFormatoDocumento.Digital), CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the new document's format")
+            End Using
             Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
         End Using
     End Sub

@@ -214,7 +214,7 @@ Partial Public Class FormDocumentosCode
                     SeleccionarValoresTrabajoUsuario()
                     RellenarComboTituloDocumento(DisplayModes.Edit)
                 Else
-                    m_frm.comboTratamiento.SelectedValue = ComponentesDeServidor.Constantes.TiposFormatos.Papel
+                    m_frm.comboTratamiento.SelectedValue = ComponentesDeServidor.Constantes.TiposFormatos.Digital
                 End If
             End If
             MoverGridColegiadosEncargantesParaVerProfesionales()
