@@ -919,7 +919,8 @@ CREATE TABLE datos_entidades_entidades_mail (
     id_tipo_mail int NULL,
     fecha_final datetime NULL,
     mandar_aviso bit NULL,
-    fecha_inicial datetime NULL
+    fecha_inicial datetime NULL,
+    PRIMARY KEY (id_entidad, ID_MAIL)
 );
 CREATE TABLE datos_entidades_entidades_telefonos (
     id_entidad int NULL REFERENCES DATOS_ENTIDADES_Entidades (id_entidad),
@@ -927,7 +928,8 @@ CREATE TABLE datos_entidades_entidades_telefonos (
     id_tipo_telefono int NULL,
     fecha_final datetime NULL,
     fecha_inicial datetime NULL,
-    mandar_aviso bit NULL
+    mandar_aviso bit NULL,
+    PRIMARY KEY (id_entidad, ID_TELEFONO)
 );
 CREATE TABLE DATOS_Objetos_Domicilios (
     id_objeto_con_domicilio int NULL,
@@ -935,7 +937,8 @@ CREATE TABLE DATOS_Objetos_Domicilios (
     Fecha_Final datetime NULL,
     mandarfactura bit NULL,
     Id_Tipo_Domicilio int NULL,
-    Fecha_Inicial datetime NULL
+    Fecha_Inicial datetime NULL,
+    PRIMARY KEY (id_objeto_con_domicilio, id_domicilio, Id_Tipo_Domicilio)
 );
 
 -- 037 RegistroDocumental: the documents (works) of an expediente, their professionals, their files, and the

@@ -59,7 +59,15 @@ Public Class Part021EnviarRecibirTests
                            "INSERT INTO Actualizaciones_Documentos (Id_Expediente, Id_Documento, Esperando_Importacion) VALUES (-1, 1, 0);" & vbLf & _
                            "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, titulo, Ultima_Modificacion_Fecha) VALUES (-1, 1, -10, 'Memoria', '2030-01-01');" & vbLf & _
                            "INSERT INTO Archivos (Id_Archivo, Ruta, Ultima_Modificacion_Fecha) VALUES (-20, '-1\1\Documentacion\-10\Memoria.pdf', '2030-01-01');" & vbLf & _
-                           "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Ultima_Modificacion_Fecha) VALUES (-10, -20, '2030-01-01');" & vbLf)
+                           "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Ultima_Modificacion_Fecha) VALUES (-10, -20, '2030-01-01');" & vbLf & _
+                           "INSERT INTO DATOS_Domicilios (Id_Domicilio, Calle, Id_Municipio) VALUES (-30, 'Rua Sincro', 36057);" & vbLf & _
+                           "INSERT INTO DATOS_Objetos_Domicilios (Id_Objeto_Con_Domicilio, Id_Domicilio, Id_Tipo_Domicilio, Fecha_Inicial) VALUES (-1, -30, 3, '2030-01-01');" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (-4, 1, '12345678Z');" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, EsEncargante) VALUES (-4, 'Ana', 'Perez', 1);" & vbLf & _
+                           "INSERT INTO Encargantes (Id_Encargante, Id_Tipo) VALUES (-4, 2);" & vbLf & _
+                           "INSERT INTO Documentos_Encargantes (Id_Encargante, Id_Expediente, Id_Documento, Porcentaje) VALUES (-4, -1, 1, 100);" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Telefonos (Id_Telefono, Telefono) VALUES (-2, '986000000');" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Entidades_Telefonos (Id_Entidad, Id_Telefono, Id_Tipo_Telefono, Fecha_Inicial) VALUES (-4, -2, 1, '2030-01-01');" & vbLf)
             oEntorno.ArchivoLocal("-1\1\Documentacion\-10\Memoria.pdf", "%PDF-1.4 memoria")
 
             Dim sResultado As String = oEntorno.EnviarRecibir()
@@ -73,6 +81,11 @@ Public Class Part021EnviarRecibirTests
             Dim sRuta As String = CStr(dSetServidor.Tables(0).Rows(0)("Ruta"))
             Check.AreEqual(CStr(dSetServidor.Tables(0).Rows(0)("Id_Expediente")) & "\1\Documentacion\-10\Memoria.pdf", sRuta, "the file's path under the case file's server code")
             Check.AreEqual("%PDF-1.4 memoria", oEntorno.ArchivoServidor(sRuta), "the document's file on the server")
+            ' The case file's address and its client's phone, linked on the server by the server's ids.
+            Check.AreEqual(1, oEntorno.ConsultaServidor("SELECT o.Id_Domicilio FROM DATOS_Objetos_Domicilios o INNER JOIN DATOS_Domicilios d ON d.Id_Domicilio = o.Id_Domicilio " & _
+                "WHERE d.Calle = 'Rua Sincro' AND o.Id_Objeto_Con_Domicilio = " & CStr(dSetServidor.Tables(0).Rows(0)("Id_Expediente"))).Tables(0).Rows.Count, "the case file's address on the server")
+            Check.AreEqual(1, oEntorno.ConsultaServidor("SELECT t.Telefono FROM (DATOS_ENTIDADES_Entidades_Telefonos et INNER JOIN DATOS_ENTIDADES_Telefonos t ON t.Id_Telefono = et.Id_Telefono) " & _
+                "INNER JOIN Documentos_Encargantes de ON de.Id_Encargante = et.Id_Entidad WHERE t.Telefono = '986000000' AND de.Id_Expediente = " & CStr(dSetServidor.Tables(0).Rows(0)("Id_Expediente"))).Tables(0).Rows.Count, "its client's phone on the server")
 
             ' A second Enviar/Recibir has nothing new: it ends well and sends nothing again.
             sResultado = oEntorno.EnviarRecibir()

@@ -26,8 +26,8 @@ Public Class EnviarRecibirServidor
     ''' the columns of any table that hold that id.
     ''' </summary>
     Private Shared ReadOnly m_aoIdsNuevos(,) As String = { _
-        {"Nuevos_Expedientes", "Id_Expediente", "Expedientes", "Expedientes", "Id_Expediente"}, _
-        {"Nuevos_DATOS_ENTIDADES_Entidades", "Id_Entidad", "DATOS_ENTIDADES_Entidades", "DATOS_ENTIDADES_Entidades", "Id_Entidad,Id_Encargante,Id_Representante,Id_Profesional,Id_Entidad_Destino"}, _
+        {"Nuevos_Expedientes", "Id_Expediente", "Expedientes", "Expedientes", "Id_Expediente,Id_Objeto_Con_Domicilio"}, _
+        {"Nuevos_DATOS_ENTIDADES_Entidades", "Id_Entidad", "DATOS_ENTIDADES_Entidades", "DATOS_ENTIDADES_Entidades", "Id_Entidad,Id_Encargante,Id_Representante,Id_Profesional,Id_Entidad_Destino,Id_Objeto_Con_Domicilio"}, _
         {"Nuevos_DATOS_Domicilios", "Id_Domicilio", "DATOS_Domicilios", "DATOS_Domicilios", "Id_Domicilio"}, _
         {"Nuevos_DATOS_Entidades_Telefonos", "Id_Telefono", "DATOS_ENTIDADES_Telefonos", "DATOS_ENTIDADES_Telefonos", "Id_Telefono"}, _
         {"Nuevos_DATOS_Entidades_Mail", "Id_Mail", "DATOS_ENTIDADES_Mail", "DATOS_ENTIDADES_Mail", "Id_Mail"}, _
@@ -415,7 +415,7 @@ Public Class EnviarRecibirServidor
                 oPares(CLng(dRow("Id_Antiguo"))) = CLng(dRow("Id_Nuevo"))
             Next
             For Each sColumna As String In m_aoIdsNuevos(i, 4).Split(","c)
-                If sColumna <> "" Then oIds(sColumna) = oPares
+                If sColumna <> "" Then oIds(sColumna) = If(oIds.ContainsKey(sColumna), oIds(sColumna).Concat(oPares).ToDictionary(Function(p) p.Key, Function(p) p.Value), oPares)
             Next
             ' The keys of a table whose ids no other table holds are replaced in that table only.
             If m_aoIdsNuevos(i, 4) = "" Then oIds(m_aoIdsNuevos(i, 2) & "." & m_aoIdsNuevos(i, 1)) = oPares
@@ -437,6 +437,10 @@ Public Class EnviarRecibirServidor
     Private Sub GuardarDatos(ByVal dSetCliente As DataSet, ByVal oIds As Dictionary(Of String, Dictionary(Of Long, Long)), ByVal dtAhora As Date, ByVal iIdEntidad As Integer, ByVal sUsuario As String, ByVal sMetodo As String)
         ' The new rows go first and the changed ones after them, so that a row sent both ways is stored as changed.
         Dim dSetDatos As New DataSet
+        ' The tables whose new ids other tables hold go first, so that a row is stored before the rows that refer to it.
+        For i As Integer = 0 To m_aoIdsNuevos.GetLength(0) - 1
+            If m_aoIdsNuevos(i, 2) <> "" AndAlso dSetCliente.Tables.Contains(m_aoIdsNuevos(i, 0)) AndAlso TablaServidor(m_aoIdsNuevos(i, 2)) IsNot Nothing AndAlso Not dSetDatos.Tables.Contains(TablaServidor(m_aoIdsNuevos(i, 2)).TableName) Then dSetDatos.Tables.Add(TablaServidor(m_aoIdsNuevos(i, 2)).TableName)
+        Next
         For Each sPrefijo As String In New String() {"Nuevos_", "Nuevas_", "Modif_"}
             For Each dTableCliente As DataTable In dSetCliente.Tables
                 If Not dTableCliente.TableName.StartsWith(sPrefijo, StringComparison.OrdinalIgnoreCase) Then Continue For
