@@ -73,6 +73,8 @@ INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo
 INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (5, 'VI', '2024-01-01');
 INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (6, 'PO', '2024-01-01');
 INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (7, 'SA', '2024-01-01');
+-- Counter 3 gives the ids of new entities and case files: it starts above the entities seeded here (1-2, delegations 1-7).
+UPDATE Secuencias SET Cuenta_Actual = 7 WHERE Id_Secuencia = 3;
 INSERT INTO TIPOS_Canales_Operaciones (Id_Canal, Fecha_Inicial, Ultima_Modificacion_Fecha) VALUES (1, '2000-01-01', '2024-01-01');
 INSERT INTO TIPOS_Canales_Operaciones (Id_Canal, Fecha_Inicial, Ultima_Modificacion_Fecha) VALUES (2, '2000-01-01', '2024-01-01');
 INSERT INTO TIPOS_Canales_Operaciones_Idiomas (Id_Canal, Id_Idioma, Nombre, Descripcion, Ultima_Modificacion_Fecha) VALUES (1, 1, 'Domiciliación', 'Domiciliación', '2024-01-01');

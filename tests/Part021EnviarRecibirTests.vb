@@ -84,6 +84,7 @@ Public Class Part021EnviarRecibirTests
             ' The case file's address and its client's phone, linked on the server by the server's ids.
             Check.AreEqual(1, oEntorno.ConsultaServidor("SELECT o.Id_Domicilio FROM DATOS_Objetos_Domicilios o INNER JOIN DATOS_Domicilios d ON d.Id_Domicilio = o.Id_Domicilio " & _
                 "WHERE d.Calle = 'Rua Sincro' AND o.Id_Objeto_Con_Domicilio = " & CStr(dSetServidor.Tables(0).Rows(0)("Id_Expediente"))).Tables(0).Rows.Count, "the case file's address on the server")
+            Check.AreEqual(0, oEntorno.ConsultaServidor("SELECT Id_Entidad FROM DATOS_ENTIDADES_Entidades WHERE Id_Entidad = " & CStr(dSetServidor.Tables(0).Rows(0)("Id_Expediente"))).Tables(0).Rows.Count, "no entity (the owner's) has the case file's server id")
             Check.AreEqual(1, oEntorno.ConsultaServidor("SELECT t.Telefono FROM (DATOS_ENTIDADES_Entidades_Telefonos et INNER JOIN DATOS_ENTIDADES_Telefonos t ON t.Id_Telefono = et.Id_Telefono) " & _
                 "INNER JOIN Documentos_Encargantes de ON de.Id_Encargante = et.Id_Entidad WHERE t.Telefono = '986000000' AND de.Id_Expediente = " & CStr(dSetServidor.Tables(0).Rows(0)("Id_Expediente"))).Tables(0).Rows.Count, "its client's phone on the server")
 
@@ -166,7 +167,8 @@ Public Class Part021EnviarRecibirTests
             Ejecutar("crear-base """ & BaseServidor() & """ """ & Esquema("Servidor.sql") & """ sqlserver")
             Servidor("INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');" & vbLf & _
                      "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (1, 'Arquitecta', 'De', 'Prueba', 1);" & vbLf & _
-                     "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 1, 1);" & vbLf)
+                     "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 1, 1);" & vbLf & _
+                     "UPDATE Secuencias SET Cuenta_Actual = 1 WHERE Id_Secuencia = 3;" & vbLf)
             Ejecutar("crear-base """ & BaseLocal() & """ """ & Esquema("TorneRa.sql") & """ jet")
             Local("INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');" & vbLf & _
                   "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (1, 1234, 1);" & vbLf & _

@@ -44,8 +44,13 @@ Public Class EnviarRecibirServidor
         {"Nuevos_IdsAvisos", "Id_Objeto_Unico_Avisable", "", "IdsAvisos", "Id_Objeto_Unico_Avisable"}, _
         {"Nuevos_IdsWorkflow", "Id_Objeto_Unico_Workflow", "", "IdsWorkflow", "Id_Objeto_Unico_Workflow"}, _
         {"FicherosEnviar", "Id_Archivo", "Archivos", "IdsArchivos", "Id_Archivo"}}
-    ''' <summary>The ids that no table holds (objects of notices and of workflow) come from the server's sequences.</summary>
+    ''' <summary>
+    ''' The ids that come from the server's sequences: those that no table holds (objects of notices and of workflow) and
+    ''' those of case files and entities, which share one counter (Id_Objeto_Con_Domicilio holds either).
+    ''' </summary>
     Private Shared ReadOnly m_oSecuencias As New Dictionary(Of String, Integer) From { _
+        {"Expedientes", SolteVan.ComponentesDeServidor.Constantes.Secuencias.EntidadesExpedientes}, _
+        {"DATOS_ENTIDADES_Entidades", SolteVan.ComponentesDeServidor.Constantes.Secuencias.EntidadesExpedientes}, _
         {"IdsAvisos", SolteVan.ComponentesDeServidor.Constantes.Secuencias.ObjetoAvisable}, _
         {"IdsWorkflow", SolteVan.ComponentesDeServidor.Constantes.Secuencias.ObjetoWorkflow}}
     ''' <summary>The tables of pairs that the client always reads (those of the objects of workflow and notices are the server's own).</summary>
@@ -369,7 +374,7 @@ Public Class EnviarRecibirServidor
 
     ''' <summary>
     ''' The pairs (Id_Antiguo, Id_Nuevo) for the negative ids of the client's new rows: the server's next ones (after
-    ''' the highest of its table, or from its sequence when no table holds them).
+    ''' the highest of its table, or from its sequence when it has one).
     ''' </summary>
     Private Function AsignarIds(ByVal dTableNuevos As DataTable, ByVal sColumna As String, ByVal sTabla As String, ByVal sNombre As String) As DataTable
         Dim dTableIds As New DataTable(sNombre)
@@ -377,7 +382,7 @@ Public Class EnviarRecibirServidor
         dTableIds.Columns.Add("Id_Nuevo", GetType(Integer))
         If Not dTableNuevos.Columns.Contains(sColumna) Then Return dTableIds
         Dim lSiguiente As Long
-        If sTabla <> "" Then
+        If sTabla <> "" AndAlso Not m_oSecuencias.ContainsKey(sNombre) Then
             Dim dSet As New DataSet
             Consultar(dSet, "Maximo", "SELECT MAX(" & sColumna & ") FROM " & sTabla)
             lSiguiente = If(IsDBNull(dSet.Tables(0).Rows(0)(0)), 0, CLng(dSet.Tables(0).Rows(0)(0))) + 1
@@ -385,7 +390,7 @@ Public Class EnviarRecibirServidor
         For Each dRow As DataRow In dTableNuevos.Rows
             If IsDBNull(dRow(sColumna)) OrElse CLng(dRow(sColumna)) >= 0 Then Continue For
             If dTableIds.Select("Id_Antiguo = " & CLng(dRow(sColumna))).Length > 0 Then Continue For
-            If sTabla = "" Then lSiguiente = Database.Item("DBCentral").Sequences.GetNextSequence(m_oSecuencias(sNombre))
+            If m_oSecuencias.ContainsKey(sNombre) Then lSiguiente = Database.Item("DBCentral").Sequences.GetNextSequence(m_oSecuencias(sNombre))
             dTableIds.Rows.Add(CInt(dRow(sColumna)), CInt(lSiguiente))
             lSiguiente += 1
         Next
