@@ -26,8 +26,8 @@ Public Class EnviarRecibirServidor
     ''' the columns of any table that hold that id.
     ''' </summary>
     Private Shared ReadOnly m_aoIdsNuevos(,) As String = { _
-        {"Nuevos_Expedientes", "Id_Expediente", "Expedientes", "Expedientes", "Id_Expediente"}, _
-        {"Nuevos_DATOS_ENTIDADES_Entidades", "Id_Entidad", "DATOS_ENTIDADES_Entidades", "DATOS_ENTIDADES_Entidades", "Id_Entidad,Id_Encargante,Id_Representante,Id_Profesional,Id_Entidad_Destino"}, _
+        {"Nuevos_Expedientes", "Id_Expediente", "Expedientes", "Expedientes", "Id_Expediente,Id_Objeto_Con_Domicilio"}, _
+        {"Nuevos_DATOS_ENTIDADES_Entidades", "Id_Entidad", "DATOS_ENTIDADES_Entidades", "DATOS_ENTIDADES_Entidades", "Id_Entidad,Id_Encargante,Id_Representante,Id_Profesional,Id_Entidad_Destino,Id_Objeto_Con_Domicilio"}, _
         {"Nuevos_DATOS_Domicilios", "Id_Domicilio", "DATOS_Domicilios", "DATOS_Domicilios", "Id_Domicilio"}, _
         {"Nuevos_DATOS_Entidades_Telefonos", "Id_Telefono", "DATOS_ENTIDADES_Telefonos", "DATOS_ENTIDADES_Telefonos", "Id_Telefono"}, _
         {"Nuevos_DATOS_Entidades_Mail", "Id_Mail", "DATOS_ENTIDADES_Mail", "DATOS_ENTIDADES_Mail", "Id_Mail"}, _
@@ -44,8 +44,13 @@ Public Class EnviarRecibirServidor
         {"Nuevos_IdsAvisos", "Id_Objeto_Unico_Avisable", "", "IdsAvisos", "Id_Objeto_Unico_Avisable"}, _
         {"Nuevos_IdsWorkflow", "Id_Objeto_Unico_Workflow", "", "IdsWorkflow", "Id_Objeto_Unico_Workflow"}, _
         {"FicherosEnviar", "Id_Archivo", "Archivos", "IdsArchivos", "Id_Archivo"}}
-    ''' <summary>The ids that no table holds (objects of notices and of workflow) come from the server's sequences.</summary>
+    ''' <summary>
+    ''' The ids that come from the server's sequences: those that no table holds (objects of notices and of workflow) and
+    ''' those of case files and entities, which share one counter (Id_Objeto_Con_Domicilio holds either).
+    ''' </summary>
     Private Shared ReadOnly m_oSecuencias As New Dictionary(Of String, Integer) From { _
+        {"Expedientes", SolteVan.ComponentesDeServidor.Constantes.Secuencias.EntidadesExpedientes}, _
+        {"DATOS_ENTIDADES_Entidades", SolteVan.ComponentesDeServidor.Constantes.Secuencias.EntidadesExpedientes}, _
         {"IdsAvisos", SolteVan.ComponentesDeServidor.Constantes.Secuencias.ObjetoAvisable}, _
         {"IdsWorkflow", SolteVan.ComponentesDeServidor.Constantes.Secuencias.ObjetoWorkflow}}
     ''' <summary>The tables of pairs that the client always reads (those of the objects of workflow and notices are the server's own).</summary>
@@ -369,7 +374,7 @@ Public Class EnviarRecibirServidor
 
     ''' <summary>
     ''' The pairs (Id_Antiguo, Id_Nuevo) for the negative ids of the client's new rows: the server's next ones (after
-    ''' the highest of its table, or from its sequence when no table holds them).
+    ''' the highest of its table, or from its sequence when it has one).
     ''' </summary>
     Private Function AsignarIds(ByVal dTableNuevos As DataTable, ByVal sColumna As String, ByVal sTabla As String, ByVal sNombre As String) As DataTable
         Dim dTableIds As New DataTable(sNombre)
@@ -377,7 +382,7 @@ Public Class EnviarRecibirServidor
         dTableIds.Columns.Add("Id_Nuevo", GetType(Integer))
         If Not dTableNuevos.Columns.Contains(sColumna) Then Return dTableIds
         Dim lSiguiente As Long
-        If sTabla <> "" Then
+        If sTabla <> "" AndAlso Not m_oSecuencias.ContainsKey(sNombre) Then
             Dim dSet As New DataSet
             Consultar(dSet, "Maximo", "SELECT MAX(" & sColumna & ") FROM " & sTabla)
             lSiguiente = If(IsDBNull(dSet.Tables(0).Rows(0)(0)), 0, CLng(dSet.Tables(0).Rows(0)(0))) + 1
@@ -385,7 +390,7 @@ Public Class EnviarRecibirServidor
         For Each dRow As DataRow In dTableNuevos.Rows
             If IsDBNull(dRow(sColumna)) OrElse CLng(dRow(sColumna)) >= 0 Then Continue For
             If dTableIds.Select("Id_Antiguo = " & CLng(dRow(sColumna))).Length > 0 Then Continue For
-            If sTabla = "" Then lSiguiente = Database.Item("DBCentral").Sequences.GetNextSequence(m_oSecuencias(sNombre))
+            If m_oSecuencias.ContainsKey(sNombre) Then lSiguiente = Database.Item("DBCentral").Sequences.GetNextSequence(m_oSecuencias(sNombre))
             dTableIds.Rows.Add(CInt(dRow(sColumna)), CInt(lSiguiente))
             lSiguiente += 1
         Next
@@ -415,7 +420,7 @@ Public Class EnviarRecibirServidor
                 oPares(CLng(dRow("Id_Antiguo"))) = CLng(dRow("Id_Nuevo"))
             Next
             For Each sColumna As String In m_aoIdsNuevos(i, 4).Split(","c)
-                If sColumna <> "" Then oIds(sColumna) = oPares
+                If sColumna <> "" Then oIds(sColumna) = If(oIds.ContainsKey(sColumna), oIds(sColumna).Concat(oPares).ToDictionary(Function(p) p.Key, Function(p) p.Value), oPares)
             Next
             ' The keys of a table whose ids no other table holds are replaced in that table only.
             If m_aoIdsNuevos(i, 4) = "" Then oIds(m_aoIdsNuevos(i, 2) & "." & m_aoIdsNuevos(i, 1)) = oPares
@@ -437,6 +442,10 @@ Public Class EnviarRecibirServidor
     Private Sub GuardarDatos(ByVal dSetCliente As DataSet, ByVal oIds As Dictionary(Of String, Dictionary(Of Long, Long)), ByVal dtAhora As Date, ByVal iIdEntidad As Integer, ByVal sUsuario As String, ByVal sMetodo As String)
         ' The new rows go first and the changed ones after them, so that a row sent both ways is stored as changed.
         Dim dSetDatos As New DataSet
+        ' The tables whose new ids other tables hold go first, so that a row is stored before the rows that refer to it.
+        For i As Integer = 0 To m_aoIdsNuevos.GetLength(0) - 1
+            If m_aoIdsNuevos(i, 2) <> "" AndAlso dSetCliente.Tables.Contains(m_aoIdsNuevos(i, 0)) AndAlso TablaServidor(m_aoIdsNuevos(i, 2)) IsNot Nothing AndAlso Not dSetDatos.Tables.Contains(TablaServidor(m_aoIdsNuevos(i, 2)).TableName) Then dSetDatos.Tables.Add(TablaServidor(m_aoIdsNuevos(i, 2)).TableName)
+        Next
         For Each sPrefijo As String In New String() {"Nuevos_", "Nuevas_", "Modif_"}
             For Each dTableCliente As DataTable In dSetCliente.Tables
                 If Not dTableCliente.TableName.StartsWith(sPrefijo, StringComparison.OrdinalIgnoreCase) Then Continue For
