@@ -142,16 +142,17 @@ Public Class Part001Tests
     End Sub
 
     ''' <summary>
-    ''' A self-signed RSA certificate with its private key, made with BouncyCastle and read back from a PFX.
+    ''' A self-signed RSA certificate with its private key (or one in the name of the issuer given), made with BouncyCastle
+    ''' and read back from a PFX.
     ''' </summary>
-    Friend Shared Function CrearCertificado(Optional ByVal sNombre As String = "CN=Prueba CE2, SERIALNUMBER=12345678Z", Optional ByVal lSerie As Long = 1001) As X509Certificate2
+    Friend Shared Function CrearCertificado(Optional ByVal sNombre As String = "CN=Prueba CE2, SERIALNUMBER=12345678Z", Optional ByVal lSerie As Long = 1001, Optional ByVal sEmisor As String = Nothing) As X509Certificate2
         Dim oGenClaves As New Org.BouncyCastle.Crypto.Generators.RsaKeyPairGenerator()
         oGenClaves.Init(New Org.BouncyCastle.Crypto.KeyGenerationParameters(New Org.BouncyCastle.Security.SecureRandom(), 2048))
         Dim oClaves As Org.BouncyCastle.Crypto.AsymmetricCipherKeyPair = oGenClaves.GenerateKeyPair()
         Dim oNombre As New Org.BouncyCastle.Asn1.X509.X509Name(sNombre)
         Dim oGenCert As New Org.BouncyCastle.X509.X509V3CertificateGenerator()
         oGenCert.SetSerialNumber(Org.BouncyCastle.Math.BigInteger.ValueOf(lSerie))
-        oGenCert.SetIssuerDN(oNombre)
+        oGenCert.SetIssuerDN(If(sEmisor Is Nothing, oNombre, New Org.BouncyCastle.Asn1.X509.X509Name(sEmisor)))
         oGenCert.SetSubjectDN(oNombre)
         oGenCert.SetNotBefore(DateTime.UtcNow.AddDays(-1))
         oGenCert.SetNotAfter(DateTime.UtcNow.AddDays(30))

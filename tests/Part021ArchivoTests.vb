@@ -607,6 +607,17 @@ Public Class Part021ArchivoTests
         Return DirectCast(Pestanias(frm).Single(), SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental)
     End Function
 
+    ''' <summary>A one-page PDF, "Memoria", at the path given.</summary>
+    Private Shared Sub EscribePdf(ByVal sRuta As String)
+        Using fs As New FileStream(sRuta, FileMode.Create)
+            Dim oPdf As New iTextSharp.text.Document(iTextSharp.text.PageSize.A4)
+            iTextSharp.text.pdf.PdfWriter.GetInstance(oPdf, fs)
+            oPdf.Open()
+            oPdf.Add(New iTextSharp.text.Paragraph("Memoria"))
+            oPdf.Close()
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Añadir fichero on a basic folder of the document's structure (032 AnhadirFichero_Click, what follows the file dialog)
     ''' and the save that 023's m_MenuAniadirFichero_Click runs after it (buttonGuardar_Click(Agregar)): the folder is stored
@@ -635,13 +646,7 @@ Public Class Part021ArchivoTests
             GuiColores.Esperar()
             Dim sPdf As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "memoria.pdf")
             Directory.CreateDirectory(Path.GetDirectoryName(sPdf))
-            Using fs As New FileStream(sPdf, FileMode.Create)
-                Dim oPdf As New iTextSharp.text.Document(iTextSharp.text.PageSize.A4)
-                iTextSharp.text.pdf.PdfWriter.GetInstance(oPdf, fs)
-                oPdf.Open()
-                oPdf.Add(New iTextSharp.text.Paragraph("Memoria"))
-                oPdf.Close()
-            End Using
+            EscribePdf(sPdf)
             ' The ordering notice (a modal box) is closed as the user does.
             Dim oAviso As Timer = CancelaLasFichas()
             Dim oCodigo As Object = GetType(SolteVan.EvlaRex.RegistroDocumental.FormEstructuraDocumental).GetField("m_oFrmCode", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmEstructura)
@@ -896,27 +901,6 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
-    ''' <summary>A member's certificate with its key, issued in the name of the college's authority (TIPOS_Entidades_Certificadoras 1).</summary>
-    Private Shared Function CertificadoDelColegio(ByVal sTitular As String) As Security.Cryptography.X509Certificates.X509Certificate2
-        Dim oGenClaves As New Org.BouncyCastle.Crypto.Generators.RsaKeyPairGenerator()
-        oGenClaves.Init(New Org.BouncyCastle.Crypto.KeyGenerationParameters(New Org.BouncyCastle.Security.SecureRandom(), 2048))
-        Dim oClaves As Org.BouncyCastle.Crypto.AsymmetricCipherKeyPair = oGenClaves.GenerateKeyPair()
-        Dim oGenCert As New Org.BouncyCastle.X509.X509V3CertificateGenerator()
-        oGenCert.SetSerialNumber(Org.BouncyCastle.Math.BigInteger.ValueOf(7301))
-        oGenCert.SetIssuerDN(New Org.BouncyCastle.Asn1.X509.X509Name("CN=COLEXIO ARQUITECTOS GALICIA-CA, O=COLEXIO ARQUITECTOS GALICIA"))
-        oGenCert.SetSubjectDN(New Org.BouncyCastle.Asn1.X509.X509Name(sTitular))
-        oGenCert.SetNotBefore(DateTime.UtcNow.AddDays(-1))
-        oGenCert.SetNotAfter(DateTime.UtcNow.AddDays(30))
-        oGenCert.SetPublicKey(oClaves.Public)
-        Dim oAlmacen As Org.BouncyCastle.Pkcs.Pkcs12Store = New Org.BouncyCastle.Pkcs.Pkcs12StoreBuilder().Build()
-        oAlmacen.SetKeyEntry("prueba", New Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(oClaves.Private), New Org.BouncyCastle.Pkcs.X509CertificateEntry() {
-                             New Org.BouncyCastle.Pkcs.X509CertificateEntry(oGenCert.Generate(New Org.BouncyCastle.Crypto.Operators.Asn1SignatureFactory("SHA256WITHRSA", oClaves.Private)))})
-        Using ms As New MemoryStream()
-            oAlmacen.Save(ms, "clave".ToCharArray(), New Org.BouncyCastle.Security.SecureRandom())
-            Return New Security.Cryptography.X509Certificates.X509Certificate2(ms.ToArray(), "clave", Security.Cryptography.X509Certificates.X509KeyStorageFlags.Exportable)
-        End Using
-    End Function
-
     ''' <summary>
     ''' Envío completo on the document's node of TorneRa's structure (the side menu's item): offered once the document
     ''' has its structure, and with its member, client and a file its member signed, it closes the delivery and marks
@@ -932,7 +916,7 @@ Public Class Part021ArchivoTests
             ArquitectoEncarganteYExpediente()
             Dim oDb As DBProvider = Database.Item("DBCentral")
             Dim iArquitecta As Integer = CInt(oDb.GetScalarFromQuery(oDb.NewCommand("SELECT id_entidad FROM ARQ_Colegiados WHERE id_colegiado = 1234")))
-            Dim oCert As Security.Cryptography.X509Certificates.X509Certificate2 = CertificadoDelColegio("CN=BERTA LOIS MATO, SERIALNUMBER=32000222T")
+            Dim oCert As Security.Cryptography.X509Certificates.X509Certificate2 = Part001Tests.CrearCertificado("CN=BERTA LOIS MATO, SERIALNUMBER=32000222T", 7301, "CN=COLEXIO ARQUITECTOS GALICIA-CA, O=COLEXIO ARQUITECTOS GALICIA")
             ' The owner (the first start's member), the digital document's delivery, its folder and the PDF the member signed, as
             ' signing and saving leave them.
             StandInDatabase.Run(oDb, "INSERT INTO ARQ_Autorizados (id_entidad, id_colegiado, EsPropietario) VALUES (" & iArquitecta & ", 1234, 1);" & vbLf &
@@ -952,23 +936,10 @@ Public Class Part021ArchivoTests
             Dim sFichero As String = Path.Combine(Configuration.ConfigurationManager.AppSettings("RemoteDocStructPath"), "2400005", "1", "memoria.pdf")
             Directory.CreateDirectory(Path.GetDirectoryName(sFichero))
             ' The member's certificate (the college's authority) and the PDF signed with it.
-            Using fs As New FileStream(sFichero, FileMode.Create)
-                Dim oPdf As New iTextSharp.text.Document(iTextSharp.text.PageSize.A4)
-                iTextSharp.text.pdf.PdfWriter.GetInstance(oPdf, fs)
-                oPdf.Open()
-                oPdf.Add(New iTextSharp.text.Paragraph("Memoria"))
-                oPdf.Close()
-            End Using
+            EscribePdf(sFichero)
             Check.IsTrue(New AldeVex.CEv2.CE2().FirmarEstamparProtegerPdfServidor(sFichero, sFichero, oCert, "", False, False, AldeVex.CEv2.Misc.SelloOrganizacion.Encima, -1, "", Now, "", True), "the file signed")
             ' The start panel's recent documents open the case file's structure; the document's node is read into it.
-            Dim oCodigo As Object = GetType(MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
-            oCodigo.GetType().GetMethod("MuestraPanelInicioExploradorTrasEnviarRecibir", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, Nothing)
-            GuiColores.Esperar()
-            Dim oLista As ListView = Campo(Of ListView)(frm.Controls.OfType(Of PanelInicio)().Single(), "WinListViewDocumentos")
-            oLista.Items(0).Selected = True
-            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oLista, New Object() {EventArgs.Empty})
-            GuiColores.Esperar()
-            Dim frmEstructura As SolteVan.EvlaRex.RegistroDocumental.FormEstructuraDocumental = DirectCast(Pestanias(frm).Single(), SolteVan.EvlaRex.RegistroDocumental.FormEstructuraDocumental)
+            Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = EstructuraDesdeUltimosDocumentos(frm)
             frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0)
             GuiColores.Esperar()
             frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0).Nodes(0)
