@@ -411,6 +411,8 @@ Public Class Part021MenusTests
         Check.AreEqual(1, asCopias.Length, "the copy's folder")
         Check.IsTrue(File.Exists(Path.Combine(asCopias(0), "mdb", "TorneRa.mdb")), "the database in the copy")
         Check.IsTrue(File.Exists(Path.Combine(asCopias(0), "Documentos", "E-1", "plano.pdf")), "the documents in the copy")
+        Check.IsTrue(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "Datos", "mdb", "TorneRa.mdb")), "the database left in its folder")
+        Check.AreEqual("ana", CStr(Valor("SELECT Id_Nombre_Usuario FROM Usuarios")), "the database read after the backup")
         oVistas = Pulsar(frm, "MenuHerramientasRestore", Carpeta(asCopias(0), ResourcesPool.GetString("TextPreguntaRestoreCopiaSeguridad")))
         Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextRestauracionCopiaDeSeguridadFinalizada"))), "restored: " & String.Join(" / ", oVistas))
         Check.AreEqual("ana", CStr(Valor("SELECT Id_Nombre_Usuario FROM Usuarios")), "the database back")

@@ -110,7 +110,7 @@ Partial Public Class BackUp
 
     ''' <summary>
     ''' Copies the database and downloaded-documents folders into a new Datos_TorneRa_ folder under
-    ''' sPath. bMoviendo is passed on to move the files rather than copy them.
+    ''' sPath. The files are copied: the program goes on working with its database.
     ''' </summary>
     Public Function HacerCopiaDeSeguridad(ByVal sPath As String, ByVal bMoviendo As Boolean) As HacerCopiaSeguridad
 

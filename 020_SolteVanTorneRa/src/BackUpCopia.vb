@@ -4,20 +4,17 @@ Imports System.IO
 Partial Public Class BackUp
 
     ''' <summary>
-    ''' Copies (or, with bMoviendo, moves) the folder sOrigen with its subfolders into sDestino, counting
-    ''' each file in m_iNumeroFicheroCopiado and showing "n de iNumeroFicheros" for the folder sCarpeta
-    ''' in the progress window.
+    ''' Copies the folder sOrigen with its subfolders into sDestino, counting each file in m_iNumeroFicheroCopiado
+    ''' and showing "n de iNumeroFicheros" for the folder sCarpeta in the progress window. The files are copied also
+    ''' with bMoviendo: a backup leaves the database that the program has open in place, and a restore that moves
+    ''' deletes its copy once both folders are back.
     ''' </summary>
     Private Sub CopyDirectories(ByVal sOrigen As String, ByVal sDestino As String, ByVal sCarpeta As String, ByVal iNumeroFicheros As Integer, ByVal bMoviendo As Boolean)
         Directory.CreateDirectory(sDestino)
         For Each sFichero As String In Directory.GetFiles(sOrigen)
             Dim sCopia As String = Path.Combine(sDestino, Path.GetFileName(sFichero))
             If File.Exists(sCopia) Then File.Delete(sCopia)
-            If bMoviendo Then
-                File.Move(sFichero, sCopia)
-            Else
-                File.Copy(sFichero, sCopia)
-            End If
+            File.Copy(sFichero, sCopia)
             m_iNumeroFicheroCopiado += 1
             Util_EnviarRecibir.ActualizaInfoProgresoArchivo(sCarpeta & vbCrLf & " " & m_iNumeroFicheroCopiado & ResourcesPool.GetString("TextFichero") & " de " & iNumeroFicheros)
         Next
