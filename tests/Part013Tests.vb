@@ -52,4 +52,48 @@ Public Class Part013Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' As TorneRa joins it (its own App.config: the WS_Catastro client endpoint, DBCentral the local Access file made from
+    ''' schema/TorneRa.sql), the registry's stand-in holding the properties of its data file (Inmuebles.xml): each held
+    ''' reference gives the local places (province and town) and its street; an unknown one the registry's error text.
+    ''' </summary>
+    <Test>
+    Public Sub DatosCatastroInTorneRaGivesTheLocalPlacesOfTheHeldReferences()
+        Dim oDominio As AppDomain = AppDomain.CreateDomain("TorneRa-Catastro", Nothing, New AppDomainSetup() With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory,
+            .ConfigurationFile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SolteVan.TorneRa.Aplicacion4.exe.config")})
+        Try
+            oDominio.DoCallBack(AddressOf DatosCatastroEnTorneRa)
+        Finally
+            AppDomain.Unload(oDominio)
+        End Try
+    End Sub
+
+    Public Shared Sub DatosCatastroEnTorneRa()
+        ' TorneRa's DBCentral is |DataDirectory|\..\Datos\mdb\TorneRa.mdb: a fresh folder holds the program's folder and Datos.
+        Dim sCarpeta As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "db-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(sCarpeta, "TorneRa"))
+        Directory.CreateDirectory(Path.Combine(sCarpeta, "Datos", "mdb"))
+        AppDomain.CurrentDomain.SetData("DataDirectory", Path.Combine(sCarpeta, "TorneRa"))
+        StandInDatabase.Run(Generic.Databases.Database.Item("DBCentral"), File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema", "TorneRa.sql")))
+        Using oRegistro As New CatastroStandIn.ServidorCatastro(DireccionCatastro())
+            oRegistro.Cargar(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Inmuebles.xml"))
+            Check.IsTrue(oRegistro.Inmuebles.Count > 0, "the registry's properties")
+            Dim sError As String = ""
+            For Each oInmueble As CatastroStandIn.Inmueble In oRegistro.Inmuebles
+                Dim oDatos As DataRow = New EntidadGenerica().GetDatosCatastro(oInmueble.RefCat, 1, sError).Tables("DatosCatastro").Rows(0)
+                Check.AreEqual("", sError, "no error for " & oInmueble.RefCat)
+                Check.IsTrue(CInt(oDatos("Id_Provincia")) <> 0 AndAlso CInt(oDatos("Id_Municipio")) <> 0, "a local province and town for " & oInmueble.RefCat)
+            Next
+            Dim oFila As DataRow = New EntidadGenerica().GetDatosCatastro("3652117NG2735S0001LW", 1, sError).Tables("DatosCatastro").Rows(0)
+            Check.AreEqual(36, CInt(oFila("Id_Provincia")), "province")
+            Check.AreEqual(36057, CInt(oFila("Id_Municipio")), "town")
+            Check.AreEqual(71, CInt(oFila("Id_Region")), "region")
+            Check.AreEqual(100, CInt(oFila("Id_Pais")), "country")
+            Check.AreEqual("RUA DO PRINCIPE", CStr(oFila("Calle")), "street")
+            Check.AreEqual("22", CStr(oFila("Numero")), "number")
+            Check.IsTrue(New EntidadGenerica().GetDatosCatastro("9999999XX9999X0001AB", 1, sError) Is Nothing, "no data")
+            Check.IsTrue(sError.Contains("9999999XX9999X0001AB"), "the registry's error: " & sError)
+        End Using
+    End Sub
+
 End Class

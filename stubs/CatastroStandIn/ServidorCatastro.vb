@@ -3,7 +3,8 @@
 ' the address its caller gives (the proxy's client endpoint in the configuration), and answers the one operation the
 ' program calls, Consulta_DNPRC (the property data of a cadastral reference), from the properties it holds (Inmuebles):
 ' a 20-character reference names one property, a 14-character one the parcel (all its properties); a reference of
-' another length, or one that names nothing, gets the service's error answer (lerr/err with cod and des).
+' another length, or one that names nothing, gets the service's error answer (lerr/err with cod and des). The properties
+' come from the caller or from a data file (Cargar; Inmuebles.xml beside this assembly holds the registry's records).
 Imports System.Collections.Generic
 Imports System.IO
 Imports System.Net
@@ -36,6 +37,13 @@ Public Class ServidorCatastro
             Return m_oInmuebles
         End Get
     End Property
+
+    ''' <summary>Adds the properties of a data file (a list of Inmueble, as Inmuebles.xml).</summary>
+    Public Sub Cargar(ByVal sFichero As String)
+        Using oLector As New StreamReader(sFichero)
+            m_oInmuebles.AddRange(CType(New Serialization.XmlSerializer(GetType(List(Of Inmueble))).Deserialize(oLector), List(Of Inmueble)))
+        End Using
+    End Sub
 
     Private Sub Escuchar()
         Try

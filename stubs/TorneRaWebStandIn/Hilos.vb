@@ -6,7 +6,9 @@
 ' DBCentral is |DataDirectory|\Servidor.mdf, in the folder of the server database the host is given. The mail server and
 ' MailChimp can't be had: the host starts their stand-ins (stubs/SmtpStandIn, stubs/MailChimpStandIn) at the
 ' addresses of ServidorCorreo and MailChimpApiUrl; the mails they take are written to Correo\ and the lists to
-' MailChimp.json, beside the server database.
+' MailChimp.json, beside the server database. The land registry's cadastre service, which TorneRa calls (013's
+' WS_Catastro) at the address of its client endpoint, can't be had either: the host starts its stand-in
+' (stubs/CatastroStandIn) at UrlCatastro, with the properties of its data file (Inmuebles.xml, beside the host).
 Imports System.Configuration
 Imports Mono.Unix
 Imports Mono.Unix.Native
@@ -17,8 +19,9 @@ Public Module Hilos
 
     Private m_oCorreo As SmtpStandIn.SmtpServer
     Private m_oMailChimp As MailChimpStandIn.ServidorMailChimp
+    Private m_oCatastro As CatastroStandIn.ServidorCatastro
 
-    ''' <summary>Starts the stand-ins of the mail server and MailChimp, then the jobs, on the server database given.</summary>
+    ''' <summary>Starts the stand-ins of the mail server, MailChimp and the cadastre, then the jobs, on the server database given.</summary>
     Public Sub Arrancar(ByVal sBaseServidor As String)
         Dim sCarpeta As String = Path.GetDirectoryName(Path.GetFullPath(sBaseServidor))
 
@@ -26,6 +29,8 @@ Public Module Hilos
         m_oCorreo = New SmtpStandIn.SmtpServer(CInt(sServidorCorreo.Substring(sServidorCorreo.IndexOf(":"c) + 1)))
         m_oCorreo.Carpeta = Path.Combine(sCarpeta, "Correo")
         m_oMailChimp = New MailChimpStandIn.ServidorMailChimp(ConfigurationManager.AppSettings("MailChimpApiUrl"), Path.Combine(sCarpeta, "MailChimp.json"))
+        m_oCatastro = New CatastroStandIn.ServidorCatastro(ConfigurationManager.AppSettings("UrlCatastro"))
+        m_oCatastro.Cargar(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Inmuebles.xml"))
 
         ' The installation's folder where SincroMailChimp leaves the log it mails.
         Directory.CreateDirectory(Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CompressionPath"))
@@ -50,6 +55,7 @@ Public Module Hilos
         SincroMailChimp.FinalizaHilo()
         AdminWorflowEngine.FinalizaHilo()
         Generic.WorkFlow.WorkFlowEngine.EndThread()
+        m_oCatastro.Dispose()
         m_oMailChimp.Dispose()
         m_oCorreo.Dispose()
         Console.WriteLine("Hilos del servidor finalizados")
