@@ -133,6 +133,23 @@ Public Class Part021RecursosTests
         Check.AreEqual(0, oFaltan.Count, "keys missing from the Spanish resources: " & String.Join(", ", oFaltan.Distinct().Take(40)))
     End Sub
 
+    ''' <summary>
+    ''' A file's Firmas grid in the structure screen binds the table that 032 builds in code (PrepararDatosFirmasArchivoParaListView,
+    ''' which the scan above can't read): each header, "TextColumn" and the column's name, has its Spanish text.
+    ''' </summary>
+    <Test>
+    Public Sub LaRejillaDeFirmasDeUnFicheroTieneSusCabecerasEnEspanol()
+        ResourcesPool.LoadLanguage(LanguagesClass.Languages.Spanish)
+        Dim tCodigo As Type = GetType(SolteVan.EvlaRex.RegistroDocumental.FormEstructuraDocumentalCode)
+        Dim oCodigo As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(tCodigo)
+        Using oRejilla As New Gui.Forms.WinListView()
+            oRejilla.Bind(DirectCast(tCodigo.GetMethod("PrepararDatosFirmasArchivoParaListView", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oCodigo, New Object() {Nothing}), DataTable))
+            Dim asCabeceras As String() = oRejilla.Columns.Cast(Of ColumnHeader)().Select(Function(c) c.Text).ToArray()
+            Check.AreEqual(7, asCabeceras.Length, "the grid's columns")
+            Check.AreEqual("", String.Join(", ", asCabeceras.Where(Function(s) s.StartsWith("TextColumn", StringComparison.OrdinalIgnoreCase))), "headers without their text")
+        End Using
+    End Sub
+
     <Test>
     Public Sub GallegoDaSuTextoYElEspanolDeLaClaveQueNoTiene()
         Try
