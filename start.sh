@@ -87,6 +87,11 @@ INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) 
 SQL
     mono "$STANDIN" crear-base "$RUN/Servidor/Servidor.mdf" "$RUN/Servidor/Semilla.sql" sqlserver
 fi
+# The certificate token (its stand-in stubs/CryptoWrapper: a store of its own) is empty on a new machine. TOKEN=1 puts the
+# member's certificate with its key on it, as the stand-in's ImportPFX does (Renovar certificado's import).
+if [ -n "${TOKEN:-}" ]; then
+    csharp -r:"$RUN/TorneRa/CryptoWrapper.dll" -e "new CryptoWrapper.Authentication().ImportPFX(0, \"$RUN/Servidor/Certificado/colegiado.pfx\", \"prueba\", \"\", \"\");" > /dev/null
+fi
 
 MONO_IOMAP=all mono "$STANDIN" servir "http://localhost:$PORT/" "$ROOT/stubs/TorneRaWebStandIn/www" "$RUN/Servidor/Servidor.mdf" "$ROOT/schema/Servidor.sql" \
     > "$RUN/Servidor/TorneRaWebStandIn.log" 2>&1 &

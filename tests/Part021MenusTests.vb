@@ -556,9 +556,10 @@ Public Class Part021MenusTests
     ''' <summary>
     ''' A certificate of the college's authority (TIPOS_Entidades_Certificadoras) put with its key into the user's store
     ''' (Mono's CurrentUser My, as start.sh does: certmgr) for the test, and taken out again; its serial number is random.
+    ''' bEnToken puts it on the token too (016's ImportPFX, as start.sh's TOKEN=1 does).
     ''' </summary>
-    Private Shared Function EnAlmacen() As X509Certificate2
-        Dim oCert As X509Certificate2 = Part001Tests.CrearCertificado("CN=PRUEBA FIRMA - COLEXIO ARQUITECTOS GALICIA-CA", New Random().Next(&H100000, &H7FFFFFFF))
+    Friend Shared Function EnAlmacen(Optional ByVal oCert As X509Certificate2 = Nothing, Optional ByVal bEnToken As Boolean = False) As X509Certificate2
+        If oCert Is Nothing Then oCert = Part001Tests.CrearCertificado("CN=PRUEBA FIRMA - COLEXIO ARQUITECTOS GALICIA-CA", New Random().Next(&H100000, &H7FFFFFFF))
         Dim sFichero As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "cert-" & Guid.NewGuid().ToString("N"))
         File.WriteAllBytes(sFichero & ".cer", oCert.Export(X509ContentType.Cert))
         File.WriteAllBytes(sFichero & ".pfx", oCert.Export(X509ContentType.Pkcs12, "clave"))
@@ -568,10 +569,12 @@ Public Class Part021MenusTests
                 oProceso.WaitForExit()
             End Using
         Next
+        If bEnToken Then Call New Generic.Security.Authentication().ImportPFX(0, sFichero & ".pfx", "clave", "", "")
         Return oCert
     End Function
 
-    Private Shared Sub FueraDelAlmacen(ByVal oCert As X509Certificate2)
+    Friend Shared Sub FueraDelAlmacen(ByVal oCert As X509Certificate2)
+        Call New Generic.Security.Authentication().DeleteCertificate(0)
         Using oAlmacen As New X509Store(StoreName.My, StoreLocation.CurrentUser)
             oAlmacen.Open(OpenFlags.ReadWrite)
             oAlmacen.Remove(oCert)
@@ -582,7 +585,7 @@ Public Class Part021MenusTests
     ''' Waits for the certificate list's refresh thread of FormCertificadosCliente to end (it stops at its next turn once
     ''' the screen closes), as the test's application domain would abort it on unloading and its handler then shows a box.
     ''' </summary>
-    Private Shared Sub SinRefresco(ByVal frmCertificados As Form)
+    Friend Shared Sub SinRefresco(ByVal frmCertificados As Form)
         If frmCertificados Is Nothing Then Return
         Dim oCodigo As Object = frmCertificados.GetType().GetProperty("m_frmCertificadosClienteCode", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmCertificados)
         Dim oHilo As Threading.Thread = CType(oCodigo.GetType().GetField("m_oThreadRefresh", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oCodigo), Threading.Thread)
@@ -590,7 +593,7 @@ Public Class Part021MenusTests
     End Sub
 
     ''' <summary>In FormCertificadosCliente, the row of the certificate (by its serial number) chosen and Aceptar pressed.</summary>
-    Private Shared Sub Elegir(ByVal f As Form, ByVal oCert As X509Certificate2)
+    Friend Shared Sub Elegir(ByVal f As Form, ByVal oCert As X509Certificate2)
         Dim oLista As ListView = Control(Of ListView)(f, "listViewCertificados")
         Dim oFila As ListViewItem = oLista.Items.Cast(Of ListViewItem)().FirstOrDefault(Function(o) o.SubItems(3).Text = oCert.GetSerialNumberString())
         If oFila Is Nothing Then Return
@@ -727,7 +730,7 @@ Public Class Part021MenusTests
 
     ''' <summary>
     ''' Herramientas > Renovar certificado: past the connection check with the college (the stand-in), the member's token
-    ''' (the token stand-in holds the user's certificates) is his by the local Certificados; the college has no renewed
+    ''' (his certificate on it) is his by the local Certificados; the college has no renewed
     ''' certificate for him, so the renewal ends in the expiry check of his certificates, as its code handles it.
     ''' </summary>
     <Test>
@@ -742,7 +745,7 @@ Public Class Part021MenusTests
         EstadoDeUsuario.IdEntidadUsuario = "1"
         AjustesDelPrograma()
         StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Fecha_Inicio_Validez, Fecha_Fin_Validez) VALUES (7, 1, '', '1A2B3C4D', #01/01/2024#, #01/01/2030#);")
-        Dim oCert As X509Certificate2 = EnAlmacen()
+        Dim oCert As X509Certificate2 = EnAlmacen(Nothing, True)
         Dim oVistas As List(Of String)
         Try
             oVistas = Pulsar(frm, "MenuHerramientasRenuevaCertificado", AddressOf Cerrar)

@@ -93,13 +93,13 @@ Public Class Authentication
     End Function
 
     ''' <summary>
-    ''' The certificates on the token, in its order: those with a private key in the current user's
-    ''' personal store, where CryptoWrapper's ImportPFX puts the token's certificates.
+    ''' The certificates on the token, in its order: those with a private key in CryptoWrapper's
+    ''' store of the token, where its ImportPFX puts them.
     ''' </summary>
     Private Function TokenCertificates() As List(Of X509Certificate2)
-        Dim oStore As New X509Store(StoreName.My, StoreLocation.CurrentUser)
+        Dim oStore As X509Store = CryptoWrapper.Authentication.Almacen()
         Dim oCertificates As New List(Of X509Certificate2)
-        oStore.Open(OpenFlags.ReadOnly Or OpenFlags.OpenExistingOnly)
+        oStore.Open(OpenFlags.ReadOnly)
         Try
             For Each oCertificate As X509Certificate2 In oStore.Certificates
                 If oCertificate.HasPrivateKey Then oCertificates.Add(oCertificate)
@@ -191,7 +191,7 @@ Public Class Authentication
 
     ''' <summary>Removes the token's certificates (with their keys) from the store that holds them.</summary>
     Public Sub DeleteCertificate(ByVal iSessionHandle As Integer)
-        Dim oStore As New X509Store(StoreName.My, StoreLocation.CurrentUser)
+        Dim oStore As X509Store = CryptoWrapper.Authentication.Almacen()
         oStore.Open(OpenFlags.ReadWrite)
         Try
             For Each oCertificate As X509Certificate2 In TokenCertificates()

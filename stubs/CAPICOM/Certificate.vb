@@ -87,17 +87,13 @@ Namespace CAPICOM
 
     End Class
 
-    ''' <summary>A certificate store of this machine (X509Store); this machine has no smart card service.</summary>
+    ''' <summary>A certificate store of this machine (X509Store); the smart card's is the token's (the CryptoWrapper stand-in's).</summary>
     Public Class Store
 
         Private m_oCertificates As New Certificates
 
         Public Sub Open(ByVal iLocation As CAPICOM_STORE_LOCATION, ByVal sName As String)
-            If iLocation = CAPICOM_STORE_LOCATION.CAPICOM_SMART_CARD_USER_STORE Then
-                ' SCARD_E_NO_SERVICE: the smart card resource manager is not running.
-                Throw New System.Runtime.InteropServices.COMException("The Smart card resource manager is not running.", &H8010001D)
-            End If
-            Dim oStore As New X509Store(sName, If(iLocation = CAPICOM_STORE_LOCATION.CAPICOM_LOCAL_MACHINE_STORE, StoreLocation.LocalMachine, StoreLocation.CurrentUser))
+            Dim oStore As X509Store = If(iLocation = CAPICOM_STORE_LOCATION.CAPICOM_SMART_CARD_USER_STORE, CryptoWrapper.Authentication.Almacen(), New X509Store(sName, If(iLocation = CAPICOM_STORE_LOCATION.CAPICOM_LOCAL_MACHINE_STORE, StoreLocation.LocalMachine, StoreLocation.CurrentUser)))
             oStore.Open(OpenFlags.ReadOnly)
             Try
                 m_oCertificates = New Certificates(oStore.Certificates)
