@@ -729,6 +729,55 @@ Public Class Part021MenusTests
     End Sub
 
     ''' <summary>
+    ''' The first start's check of the owner's certificate (020 AutenticacionTorneRa.ComprobarFirmaColegiadoPropietario, as
+    ''' 021's start calls it): his certificate, chosen in the selection, signs the installation; the token's PIN (TokenPIN)
+    ''' is asked first only when the token holds that certificate, not when the token is empty.
+    ''' </summary>
+    <Test>
+    Public Sub PrimerInicioPidePinSoloConElCertificadoEnElToken()
+        EnElPrograma(AddressOf PrimerInicioEn)
+    End Sub
+
+    Public Shared Sub PrimerInicioEn()
+        Dim frm As MDI = Ventana()
+        EstadoDeUsuario.IdEntidadUsuario = "1"
+        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');" & vbLf &
+                            "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (1, 1234, 1);" & vbLf &
+                            "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario) VALUES (1, 1234, 1);")
+        For Each bEnToken As Boolean In {False, True}
+            Dim oCert As X509Certificate2 = EnAlmacen(Nothing, bEnToken)
+            StandInDatabase.Run(Database.Item("DBCentral"), "UPDATE arq_autorizados SET Firma_Instalacion = NULL;" & vbLf & "DELETE FROM Certificados;" & vbLf &
+                                "INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Id_Autoridad_Certificacion, Fecha_Inicio_Validez, Fecha_Fin_Validez, Id_Tipo_Uso_Certificado) VALUES (7, 1, '', '" &
+                                oCert.SerialNumber & "', 1, #01/01/2024#, #01/01/2040#, 1);")
+            Dim oVistas As New List(Of String)
+            Dim frmCertificados As Form = Nothing
+            Dim bFirmada As Boolean
+            Try
+                Using oTimer As Timer = Respondedor(frm, oVistas,
+                    Sub(f)
+                        If TypeOf f Is SolteVan.EvlaRex.Seguridad.FormCertificadosCliente Then
+                            frmCertificados = f
+                            Elegir(f, oCert)
+                        ElseIf TypeOf f Is FormInputBox Then
+                            Control(Of TextBox)(f, "TextBoxRespuesta").Text = "0000"
+                            Pulsado(Control(Of Button)(f, "WinButtonAceptar"))
+                        Else
+                            f.Close()
+                        End If
+                    End Sub)
+                    bFirmada = New SolteVan.TorneRa.AutenticacionTorneRa().ComprobarFirmaColegiadoPropietario()
+                End Using
+            Finally
+                SinRefresco(frmCertificados)
+                FueraDelAlmacen(oCert)
+            End Try
+            Check.IsTrue(bFirmada AndAlso Not IsDBNull(Valor("SELECT Firma_Instalacion FROM arq_autorizados")), "the installation signed (token " & bEnToken & "): " & String.Join(" / ", oVistas))
+            Check.AreEqual(bEnToken, oVistas.Exists(Function(s) s.StartsWith("FormInputBox")), "the PIN asked (token " & bEnToken & "): " & String.Join(" / ", oVistas))
+        Next
+        frm.Close()
+    End Sub
+
+    ''' <summary>
     ''' Herramientas > Renovar certificado: past the connection check with the college (the stand-in), the member's token
     ''' (his certificate on it) is his by the local Certificados; the college has no renewed
     ''' certificate for him, so the renewal ends in the expiry check of his certificates, as its code handles it.
