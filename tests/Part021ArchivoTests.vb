@@ -903,8 +903,9 @@ Public Class Part021ArchivoTests
 
     ''' <summary>
     ''' Envío completo on the document's node of TorneRa's structure (the side menu's item): offered once the document
-    ''' has its structure, and with its member, client and a file its member signed, it closes the delivery and marks
-    ''' the document sent in full (Documentos.EnvioCompleto, what the synchronisation sends).
+    ''' has its structure, and with its member, client and a file its member signed (Firmar, the side item, on its folder,
+    ''' with his certificate in the user's store and none on the token), it closes the delivery and marks the document
+    ''' sent in full (Documentos.EnvioCompleto, what the synchronisation sends).
     ''' </summary>
     <Test>
     Public Sub EnvioCompletoMarcaElDocumento()
@@ -916,9 +917,9 @@ Public Class Part021ArchivoTests
             ArquitectoEncarganteYExpediente()
             Dim oDb As DBProvider = Database.Item("DBCentral")
             Dim iArquitecta As Integer = CInt(oDb.GetScalarFromQuery(oDb.NewCommand("SELECT id_entidad FROM ARQ_Colegiados WHERE id_colegiado = 1234")))
-            Dim oCert As Security.Cryptography.X509Certificates.X509Certificate2 = Part001Tests.CrearCertificado("CN=BERTA LOIS MATO, SERIALNUMBER=32000222T", 7301, "CN=COLEXIO ARQUITECTOS GALICIA-CA, O=COLEXIO ARQUITECTOS GALICIA")
-            ' The owner (the first start's member), the digital document's delivery, its folder and the PDF the member signed, as
-            ' signing and saving leave them.
+            ' The member's certificate (the college's authority) in the user's store, none on the token.
+            Dim oCert As Security.Cryptography.X509Certificates.X509Certificate2 = Part021MenusTests.EnAlmacen("CN=BERTA LOIS MATO, SERIALNUMBER=32000222T", 7301, "CN=COLEXIO ARQUITECTOS GALICIA-CA, O=COLEXIO ARQUITECTOS GALICIA")
+            ' The owner (the first start's member), the digital document's delivery, its folder and its PDF, as saving leaves them.
             StandInDatabase.Run(oDb, "INSERT INTO ARQ_Autorizados (id_entidad, id_colegiado, EsPropietario) VALUES (" & iArquitecta & ", 1234, 1);" & vbLf &
                 "INSERT INTO CARPETAS (Id_Expediente, Id_Carpeta) VALUES (5, 1);" & vbLf &
                 "UPDATE Documentos SET Id_Carpeta = 1, EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 2 WHERE Id_Expediente = 5;" & vbLf &
@@ -927,22 +928,49 @@ Public Class Part021ArchivoTests
                 "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Tipo_Estructura, Titulo, Envio_Completo) VALUES (5, 1, 1, 5, 'ENTREGA', 0);" & vbLf &
                 "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Envio_Completo, Id_Documentacion, Id_Grupo_Documental) VALUES (5, 1, 2, 1, 2, 'Memoria', 0, 1, 205);" & vbLf &
                 "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Envio_Completo, Id_Documentacion, Id_Grupo_Documental) VALUES (5, 1, 3, 2, 4, 'memoria.pdf', 0, 1, 205);" & vbLf &
-                "INSERT INTO Archivos (Id_Archivo, Ruta, Id_Estado_Informatico, Id_Tipo_Archivo, Id_Elemento_Firmado) VALUES (1, '2400005\1\memoria.pdf', 0, 1, 1);" & vbLf &
+                "INSERT INTO Archivos (Id_Archivo, Ruta, Id_Estado_Informatico, Id_Tipo_Archivo) VALUES (1, '2400005\1\memoria.pdf', 0, 1);" & vbLf &
                 "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo) VALUES (3, 1);" & vbLf &
-                "INSERT INTO Certificados (Id_Certificado, Id_Entidad, Numero_Serie, Id_Autoridad_Certificacion) VALUES (1, " & iArquitecta & ", '" & oCert.SerialNumber & "', 1);" & vbLf &
-                "INSERT INTO Elementos_Firmados (Id_Elemento_Firmado) VALUES (1);" & vbLf &
-                "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Id_Entidad_Certificadora, Numero_Serie, Nif_En_Archivo, Fecha_Firma, Fecha_Inicio_Validez_Certificado, Fecha_Fin_Validez_Certificado) VALUES (1, " &
-                iArquitecta & ", 1, '" & oCert.SerialNumber & "', '32000222T', '" & Date.Today.ToString("yyyy-MM-dd") & " 08:00:00', '2020-01-01 00:00:00', '2040-01-01 00:00:00');" & vbLf)
+                "INSERT INTO Certificados (Id_Certificado, Id_Entidad, Numero_Serie, Id_Autoridad_Certificacion) VALUES (1, " & iArquitecta & ", '" & oCert.SerialNumber & "', 1);" & vbLf)
             Dim sFichero As String = Path.Combine(Configuration.ConfigurationManager.AppSettings("RemoteDocStructPath"), "2400005", "1", "memoria.pdf")
             Directory.CreateDirectory(Path.GetDirectoryName(sFichero))
-            ' The member's certificate (the college's authority) and the PDF signed with it.
             EscribePdf(sFichero)
-            Check.IsTrue(New AldeVex.CEv2.CE2().FirmarEstamparProtegerPdfServidor(sFichero, sFichero, oCert, "", False, False, AldeVex.CEv2.Misc.SelloOrganizacion.Encima, -1, "", Now, "", True), "the file signed")
+            Dim oConfiguracionCE2 As New Part001Tests()   ' CE2's configuration, which signing reads
             ' The start panel's recent documents open the case file's structure; the document's node is read into it.
             Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = EstructuraDesdeUltimosDocumentos(frm)
             frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0)
             GuiColores.Esperar()
-            frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0).Nodes(0)
+            Dim oDocumento As TreeNode = frmEstructura.treeEstructura.Nodes(0).Nodes(0)
+            frmEstructura.treeEstructura.SelectedNode = oDocumento
+            GuiColores.Esperar()
+            ' Firmar on the folder Memoria, the member's certificate chosen: the file is signed.
+            oDocumento.ExpandAll()
+            Dim oMemoria As TreeNode = oDocumento
+            While oMemoria.Text <> "Memoria"
+                oMemoria = If(oMemoria.Nodes.Count > 0, oMemoria.Nodes(0), oMemoria.NextNode)
+            End While
+            frmEstructura.treeEstructura.SelectedNode = oMemoria
+            GuiColores.Esperar()
+            Dim frmCertificados As Form = Nothing
+            Try
+                Using oFirma As New Timer With {.Interval = 200}
+                    AddHandler oFirma.Tick, Sub()
+                                                Dim f As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(o) o.Modal AndAlso Not TypeOf o Is WinMsgForm)
+                                                If TypeOf f Is SolteVan.EvlaRex.Seguridad.FormCertificadosCliente Then
+                                                    frmCertificados = f
+                                                    Part021MenusTests.Elegir(f, oCert)
+                                                ElseIf f IsNot Nothing Then
+                                                    f.Close()
+                                                End If
+                                            End Sub
+                    oFirma.Start()
+                    frmEstructura.m_MenuFirmar_Click(Nothing, EventArgs.Empty)
+                End Using
+            Finally
+                Part021MenusTests.SinRefresco(frmCertificados)
+                Part021MenusTests.FueraDelAlmacen(oCert)
+            End Try
+            Check.AreEqual(1, New AldeVex.CEv2.CE2().ObtenerCertificadosDocumento(sFichero, False).Count, "the file signed: " & s_sMensajes)
+            frmEstructura.treeEstructura.SelectedNode = oDocumento
             GuiColores.Esperar()
             Check.IsTrue(frmEstructura.m_MenuEnvioCompleto.Enabled, "Envío completo offered: " & s_sMensajes)
             ' The item's click (answered Yes to its question) runs only while it is enabled.

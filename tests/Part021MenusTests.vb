@@ -555,11 +555,14 @@ Public Class Part021MenusTests
 
     ''' <summary>
     ''' A certificate of the college's authority (TIPOS_Entidades_Certificadoras) put with its key into the user's store
-    ''' (Mono's CurrentUser My, as start.sh does: certmgr) for the test, and taken out again; its serial number is random.
+    ''' (Mono's CurrentUser My, as start.sh does: certmgr) for the test, and taken out again; its serial number is random unless given.
     ''' bEnToken puts it on the token too (016's ImportPFX, as start.sh's TOKEN=1 does).
     ''' </summary>
-    Friend Shared Function EnAlmacen(Optional ByVal oCert As X509Certificate2 = Nothing, Optional ByVal bEnToken As Boolean = False) As X509Certificate2
-        If oCert Is Nothing Then oCert = Part001Tests.CrearCertificado("CN=PRUEBA FIRMA - COLEXIO ARQUITECTOS GALICIA-CA", New Random().Next(&H100000, &H7FFFFFFF))
+    Friend Shared Function EnAlmacen(Optional ByVal sNombre As String = "CN=PRUEBA FIRMA - COLEXIO ARQUITECTOS GALICIA-CA", Optional ByVal lSerie As Long = 0, Optional ByVal sEmisor As String = Nothing, Optional ByVal bEnToken As Boolean = False) As X509Certificate2
+        Dim oCert As X509Certificate2
+        Do  ' Mono reads back the key of only some of the PFX files it writes (start.sh meets it too): a new key until it does
+            oCert = Part001Tests.CrearCertificado(sNombre, If(lSerie = 0, New Random().Next(&H100000, &H7FFFFFFF), lSerie), sEmisor)
+        Loop While New X509Certificate2(oCert.Export(X509ContentType.Pkcs12, "clave"), "clave").PrivateKey Is Nothing
         Dim sFichero As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "cert-" & Guid.NewGuid().ToString("N"))
         File.WriteAllBytes(sFichero & ".cer", oCert.Export(X509ContentType.Cert))
         File.WriteAllBytes(sFichero & ".pfx", oCert.Export(X509ContentType.Pkcs12, "clave"))
@@ -745,7 +748,7 @@ Public Class Part021MenusTests
                             "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (1, 1234, 1);" & vbLf &
                             "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario) VALUES (1, 1234, 1);")
         For Each bEnToken As Boolean In {False, True}
-            Dim oCert As X509Certificate2 = EnAlmacen(Nothing, bEnToken)
+            Dim oCert As X509Certificate2 = EnAlmacen(bEnToken:=bEnToken)
             StandInDatabase.Run(Database.Item("DBCentral"), "UPDATE arq_autorizados SET Firma_Instalacion = NULL;" & vbLf & "DELETE FROM Certificados;" & vbLf &
                                 "INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Id_Autoridad_Certificacion, Fecha_Inicio_Validez, Fecha_Fin_Validez, Id_Tipo_Uso_Certificado) VALUES (7, 1, '', '" &
                                 oCert.SerialNumber & "', 1, #01/01/2024#, #01/01/2040#, 1);")
@@ -794,7 +797,7 @@ Public Class Part021MenusTests
         EstadoDeUsuario.IdEntidadUsuario = "1"
         AjustesDelPrograma()
         StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Fecha_Inicio_Validez, Fecha_Fin_Validez) VALUES (7, 1, '', '1A2B3C4D', #01/01/2024#, #01/01/2030#);")
-        Dim oCert As X509Certificate2 = EnAlmacen(Nothing, True)
+        Dim oCert As X509Certificate2 = EnAlmacen(bEnToken:=True)
         Dim oVistas As List(Of String)
         Try
             oVistas = Pulsar(frm, "MenuHerramientasRenuevaCertificado", AddressOf Cerrar)
