@@ -557,10 +557,14 @@ Public Class Part021MenusTests
 
     ''' <summary>
     ''' A certificate of the college's authority (TIPOS_Entidades_Certificadoras) put with its key into the user's store
-    ''' (Mono's CurrentUser My, as start.sh does: certmgr) for the test, and taken out again; its serial number is random.
+    ''' (Mono's CurrentUser My, as start.sh does: certmgr) for the test, and taken out again; its serial number is random unless given.
+    ''' bEnToken puts it on the token too (016's ImportPFX, as start.sh's TOKEN=1 does).
     ''' </summary>
-    Private Shared Function EnAlmacen() As X509Certificate2
-        Dim oCert As X509Certificate2 = Part001Tests.CrearCertificado("CN=PRUEBA FIRMA - COLEXIO ARQUITECTOS GALICIA-CA", New Random().Next(&H100000, &H7FFFFFFF))
+    Friend Shared Function EnAlmacen(Optional ByVal sNombre As String = "CN=PRUEBA FIRMA - COLEXIO ARQUITECTOS GALICIA-CA", Optional ByVal lSerie As Long = 0, Optional ByVal sEmisor As String = Nothing, Optional ByVal bEnToken As Boolean = False) As X509Certificate2
+        Dim oCert As X509Certificate2
+        Do  ' Mono reads back the key of only some of the PFX files it writes (start.sh meets it too): a new key until it does
+            oCert = Part001Tests.CrearCertificado(sNombre, If(lSerie = 0, New Random().Next(&H100000, &H7FFFFFFF), lSerie), sEmisor)
+        Loop While New X509Certificate2(oCert.Export(X509ContentType.Pkcs12, "clave"), "clave").PrivateKey Is Nothing
         Dim sFichero As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "cert-" & Guid.NewGuid().ToString("N"))
         File.WriteAllBytes(sFichero & ".cer", oCert.Export(X509ContentType.Cert))
         File.WriteAllBytes(sFichero & ".pfx", oCert.Export(X509ContentType.Pkcs12, "clave"))
@@ -570,10 +574,12 @@ Public Class Part021MenusTests
                 oProceso.WaitForExit()
             End Using
         Next
+        If bEnToken Then Call New Generic.Security.Authentication().ImportPFX(0, sFichero & ".pfx", "clave", "", "")
         Return oCert
     End Function
 
-    Private Shared Sub FueraDelAlmacen(ByVal oCert As X509Certificate2)
+    Friend Shared Sub FueraDelAlmacen(ByVal oCert As X509Certificate2)
+        Call New Generic.Security.Authentication().DeleteCertificate(0)
         Using oAlmacen As New X509Store(StoreName.My, StoreLocation.CurrentUser)
             oAlmacen.Open(OpenFlags.ReadWrite)
             oAlmacen.Remove(oCert)
@@ -584,7 +590,7 @@ Public Class Part021MenusTests
     ''' Waits for the certificate list's refresh thread of FormCertificadosCliente to end (it stops at its next turn once
     ''' the screen closes), as the test's application domain would abort it on unloading and its handler then shows a box.
     ''' </summary>
-    Private Shared Sub SinRefresco(ByVal frmCertificados As Form)
+    Friend Shared Sub SinRefresco(ByVal frmCertificados As Form)
         If frmCertificados Is Nothing Then Return
         Dim oCodigo As Object = frmCertificados.GetType().GetProperty("m_frmCertificadosClienteCode", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmCertificados)
         Dim oHilo As Threading.Thread = CType(oCodigo.GetType().GetField("m_oThreadRefresh", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oCodigo), Threading.Thread)
@@ -592,7 +598,7 @@ Public Class Part021MenusTests
     End Sub
 
     ''' <summary>In FormCertificadosCliente, the row of the certificate (by its serial number) chosen and Aceptar pressed.</summary>
-    Private Shared Sub Elegir(ByVal f As Form, ByVal oCert As X509Certificate2)
+    Friend Shared Sub Elegir(ByVal f As Form, ByVal oCert As X509Certificate2)
         Dim oLista As ListView = Control(Of ListView)(f, "listViewCertificados")
         Dim oFila As ListViewItem = oLista.Items.Cast(Of ListViewItem)().FirstOrDefault(Function(o) o.SubItems(3).Text = oCert.GetSerialNumberString())
         If oFila Is Nothing Then Return
@@ -728,8 +734,57 @@ Public Class Part021MenusTests
     End Sub
 
     ''' <summary>
+    ''' The first start's check of the owner's certificate (020 AutenticacionTorneRa.ComprobarFirmaColegiadoPropietario, as
+    ''' 021's start calls it): his certificate, chosen in the selection, signs the installation; the token's PIN (TokenPIN)
+    ''' is asked first only when the token holds that certificate, not when the token is empty.
+    ''' </summary>
+    <Test>
+    Public Sub PrimerInicioPidePinSoloConElCertificadoEnElToken()
+        EnElPrograma(AddressOf PrimerInicioEn)
+    End Sub
+
+    Public Shared Sub PrimerInicioEn()
+        Dim frm As MDI = Ventana()
+        EstadoDeUsuario.IdEntidadUsuario = "1"
+        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');" & vbLf &
+                            "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (1, 1234, 1);" & vbLf &
+                            "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario) VALUES (1, 1234, 1);")
+        For Each bEnToken As Boolean In {False, True}
+            Dim oCert As X509Certificate2 = EnAlmacen(bEnToken:=bEnToken)
+            StandInDatabase.Run(Database.Item("DBCentral"), "UPDATE arq_autorizados SET Firma_Instalacion = NULL;" & vbLf & "DELETE FROM Certificados;" & vbLf &
+                                "INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Id_Autoridad_Certificacion, Fecha_Inicio_Validez, Fecha_Fin_Validez, Id_Tipo_Uso_Certificado) VALUES (7, 1, '', '" &
+                                oCert.SerialNumber & "', 1, #01/01/2024#, #01/01/2040#, 1);")
+            Dim oVistas As New List(Of String)
+            Dim frmCertificados As Form = Nothing
+            Dim bFirmada As Boolean
+            Try
+                Using oTimer As Timer = Respondedor(frm, oVistas,
+                    Sub(f)
+                        If TypeOf f Is SolteVan.EvlaRex.Seguridad.FormCertificadosCliente Then
+                            frmCertificados = f
+                            Elegir(f, oCert)
+                        ElseIf TypeOf f Is FormInputBox Then
+                            Control(Of TextBox)(f, "TextBoxRespuesta").Text = "0000"
+                            Pulsado(Control(Of Button)(f, "WinButtonAceptar"))
+                        Else
+                            f.Close()
+                        End If
+                    End Sub)
+                    bFirmada = New SolteVan.TorneRa.AutenticacionTorneRa().ComprobarFirmaColegiadoPropietario()
+                End Using
+            Finally
+                SinRefresco(frmCertificados)
+                FueraDelAlmacen(oCert)
+            End Try
+            Check.IsTrue(bFirmada AndAlso Not IsDBNull(Valor("SELECT Firma_Instalacion FROM arq_autorizados")), "the installation signed (token " & bEnToken & "): " & String.Join(" / ", oVistas))
+            Check.AreEqual(bEnToken, oVistas.Exists(Function(s) s.StartsWith("FormInputBox")), "the PIN asked (token " & bEnToken & "): " & String.Join(" / ", oVistas))
+        Next
+        frm.Close()
+    End Sub
+
+    ''' <summary>
     ''' Herramientas > Renovar certificado: past the connection check with the college (the stand-in), the member's token
-    ''' (the token stand-in holds the user's certificates) is his by the local Certificados; the college has no renewed
+    ''' (his certificate on it) is his by the local Certificados; the college has no renewed
     ''' certificate for him, so the renewal ends in the expiry check of his certificates, as its code handles it.
     ''' </summary>
     <Test>
@@ -744,7 +799,7 @@ Public Class Part021MenusTests
         EstadoDeUsuario.IdEntidadUsuario = "1"
         AjustesDelPrograma()
         StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Fecha_Inicio_Validez, Fecha_Fin_Validez) VALUES (7, 1, '', '1A2B3C4D', #01/01/2024#, #01/01/2030#);")
-        Dim oCert As X509Certificate2 = EnAlmacen()
+        Dim oCert As X509Certificate2 = EnAlmacen(bEnToken:=True)
         Dim oVistas As List(Of String)
         Try
             oVistas = Pulsar(frm, "MenuHerramientasRenuevaCertificado", AddressOf Cerrar)
