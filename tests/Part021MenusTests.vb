@@ -313,7 +313,7 @@ Public Class Part021MenusTests
         frm.Close()
     End Sub
 
-    ''' <summary>Herramientas > Rotar PDFs: the file chosen in the dialog is rotated by the angle chosen and saved.</summary>
+    ''' <summary>Herramientas > Rotar PDFs: the file chosen in the dialog is rotated by the angle chosen and saved, twice in one session.</summary>
     <Test>
     Public Sub RotarPdfsGiraElFicheroElegido()
         EnElPrograma(AddressOf RotarPdfsEn)
@@ -331,30 +331,34 @@ Public Class Part021MenusTests
         End Using
         ' Mono's file dialog opens on the desktop folder and stops on a box where the machine has none.
         Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop, Environment.SpecialFolderOption.DoNotVerify))
-        Dim iPaso As Integer
-        Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasRotarPdfs",
-            Sub(f)
-                If TypeOf f Is Generic.UtilityForms.FormRotarPdfs Then
-                    iPaso += 1
-                    If iPaso = 1 Then
-                        Control(Of ComboBox)(f, "comboAngulo").SelectedIndex = Control(Of ComboBox)(f, "comboAngulo").FindStringExact("90")
-                        Pulsado(Control(Of Button)(f, "buttonAceptar"))
+        ' The same file twice in one session: the first rotation leaves it closed for the second.
+        For Each iAngulo As Integer In {90, 180}
+            Dim iPaso As Integer = 0
+            Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasRotarPdfs",
+                Sub(f)
+                    If TypeOf f Is Generic.UtilityForms.FormRotarPdfs Then
+                        iPaso += 1
+                        If iPaso = 1 Then
+                            Control(Of ComboBox)(f, "comboAngulo").SelectedIndex = Control(Of ComboBox)(f, "comboAngulo").FindStringExact(iAngulo.ToString())
+                            Pulsado(Control(Of Button)(f, "buttonAceptar"))
+                        Else
+                            f.Close()
+                        End If
+                    ElseIf f.GetType().Name = "DialogForm" Then
+                        ' Mono's file dialog: the name typed in, then Open.
+                        Dim oNombre As ComboBox = Todos(f).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+                        oNombre.Text = sPdf
+                        Pulsado(Todos(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Open"))
                     Else
                         f.Close()
                     End If
-                ElseIf f.GetType().Name = "DialogForm" Then
-                    ' Mono's file dialog: the name typed in, then Open.
-                    Dim oNombre As ComboBox = Todos(f).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
-                    oNombre.Text = sPdf
-                    Pulsado(Todos(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Open"))
-                Else
-                    f.Close()
-                End If
-            End Sub)
-        Check.IsTrue(oVistas.Exists(Function(s) s.StartsWith("WinMsgForm: 1 ")), "one file rotated: " & String.Join(" / ", oVistas))
-        Dim oLector As New iTextSharp.text.pdf.PdfReader(sPdf)
-        Check.AreEqual(90, oLector.GetPageRotation(1), "page rotated")
-        oLector.Close()
+                End Sub)
+            Check.IsTrue(oVistas.Exists(Function(s) s.StartsWith("WinMsgForm: 1 ")), "one file rotated: " & String.Join(" / ", oVistas))
+            Dim oLector As New iTextSharp.text.pdf.PdfReader(sPdf)
+            Check.AreEqual(1, oLector.NumberOfPages, "page kept")
+            Check.AreEqual(iAngulo, oLector.GetPageRotation(1), "page rotated")
+            oLector.Close()
+        Next
         frm.Close()
     End Sub
 

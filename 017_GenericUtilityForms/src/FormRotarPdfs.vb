@@ -380,8 +380,10 @@ Public Class FormRotarPdfs
                     pageDict.Put(PdfName.ROTATE, rotate)
                 Next
                 ' Closing the stamper is what writes the rotated file.
-                stamper = New PdfStamper(reader, New FileStream(sruta, FileMode.Create))
-                stamper.Close()
+                Using oSalida As New FileStream(sruta, FileMode.Create) ' the served iTextSharp leaves the stream open
+                    stamper = New PdfStamper(reader, oSalida)
+                    stamper.Close()
+                End Using
                 reader.Close()
                 ' Clearing both references stops the Finally block from closing them a second
                 ' time.
