@@ -978,6 +978,8 @@ Public Class Part021ArchivoTests
             GuiColores.Esperar()
             Check.AreEqual(1, CInt(oDb.GetScalarFromQuery(oDb.NewCommand("SELECT EnvioCompleto FROM Documentos WHERE Id_Expediente = 5 AND Id_Documento = 1"))), "the document sent in full: " & s_sMensajes)
             Check.AreEqual(1, CInt(oDb.GetScalarFromQuery(oDb.NewCommand("SELECT Envio_Completo FROM Estructura_Documental WHERE Id_Expediente = 5 AND Id_Estructura = 1"))), "its delivery closed")
+            ' Each save of the structure (signing's and Envío completo's) sends the file's signature again: it stays one row.
+            Check.AreEqual(1, CInt(oDb.GetScalarFromQuery(oDb.NewCommand("SELECT COUNT(*) FROM Instancias_Nuevas_Firmas"))), "one signature row for the signed file")
         End Using
     End Sub
 

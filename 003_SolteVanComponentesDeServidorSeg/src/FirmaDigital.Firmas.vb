@@ -205,12 +205,18 @@ Partial Public Class FirmaDigital
                                                       sAutoridadCertificadoraEnArchivo, DateTime.MinValue, DateTime.MinValue, iFirmaCertificacion, oAuditValues, dbTrans)
     End Function
 
-    ''' <summary>Stores the entity's signature on a signed element.</summary>
+    ''' <summary>Stores the entity's signature on a signed element; one of that entity and date already there (a structure's save sends every signature again) is updated.</summary>
     Public Sub GuardaNuevaFirmaDigital(ByVal iIdElementoFirmado As Integer, ByVal iIdEntidad As Integer, ByVal iIdEntidadCertificadora As Integer, ByVal sNumeroSerie As String, ByVal dFechaFirma As DateTime, _
                                        ByVal sNifEnArchivo As String, ByVal sNombreEnArchivo As String, ByVal sAutoridadCertificadoraEnArchivo As String, _
                                        ByVal dtFechaInicioValidezCertificado As DateTime, ByVal dtFechaFinValidezCertificado As DateTime, _
                                        ByVal iFirmaCertificacion As Integer, ByVal oAuditValues() As Object, ByVal dbTrans As IDbTransaction)
         Try
+            Dim dbCmd As IDbCommand = Consultas.dbCmdSelectHayInstanciaNuevaFirma(iIdElementoFirmado, iIdEntidad, dFechaFirma)
+            dbCmd.Transaction = dbTrans
+            If CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)) > 0 Then
+                Ejecuta(Consultas.dbCmdUpdateInstanciasNuevasFirmas(iIdElementoFirmado, iIdEntidad, dFechaFirma, iIdEntidadCertificadora, sNumeroSerie, AuditoriaUpdate(oAuditValues)), dbTrans)
+                Return
+            End If
             Ejecuta(Consultas.dbCmdInsertInstanciasNuevasFirmas(iIdElementoFirmado, iIdEntidad, iIdEntidadCertificadora, sNumeroSerie, dFechaFirma, sNifEnArchivo, sNombreEnArchivo, _
                                                                  sAutoridadCertificadoraEnArchivo, dtFechaInicioValidezCertificado, dtFechaFinValidezCertificado, iFirmaCertificacion, oAuditValues), dbTrans)
         Catch ex As LogSavedException
