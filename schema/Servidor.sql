@@ -1394,7 +1394,8 @@ CREATE TABLE Instancias_Firmas (
     Firma ntext NULL,
     Id_Elemento_Firmado_Forzar_Envio tinyint NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Elemento_Firmado, Id_Certificado)
 );
 CREATE TABLE Instancias_Nuevas_Firmas (
     Id_Elemento_Firmado int NOT NULL,
@@ -1404,7 +1405,7 @@ CREATE TABLE Instancias_Nuevas_Firmas (
     Nif_En_Archivo nvarchar(20) NULL,
     Nombre_En_Archivo nvarchar(255) NULL,
     NombreCa_En_Archivo nvarchar(255) NULL,
-    Fecha_Firma datetime NULL,
+    Fecha_Firma datetime NOT NULL,
     Fecha_Inicio_Validez_Certificado datetime NULL,
     Fecha_Fin_Validez_Certificado datetime NULL,
     Firma_Certificacion int NULL,
@@ -1412,7 +1413,8 @@ CREATE TABLE Instancias_Nuevas_Firmas (
     Retencion tinyint NULL,
     Fecha_Final datetime NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Elemento_Firmado, Id_Entidad, Fecha_Firma)
 );
 
 -- RTF reports (SolteVan.ComponentesDeservidor.InformesRtf): the XSL templates by report type, group and

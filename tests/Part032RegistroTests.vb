@@ -322,7 +322,7 @@ Public Class Part032RegistroTests
             "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (7, 1, '12345678Z');",
             "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2) VALUES (7, 'Ana ', 'Pena ', 'Rios');",
             "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Colegiado_Actual, Id_Tipo_Colegiado) VALUES (1, 7, 123, 1);",
-            "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Id_Entidad_Certificadora, Numero_Serie) VALUES (40, 7, 4, 'ABC');"}))
+            "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Id_Entidad_Certificadora, Numero_Serie, Fecha_Firma) VALUES (40, 7, 4, 'ABC', '2026-01-01');"}))
         Using frm As New FormFirmasDocumento(1, 1)
             ' Mono's DataGridView makes no column for a Byte[] one, as Windows Forms does for the certificate: one stands in for it.
             Campo(Of DataGridView)(frm, "GridFirmasGenerico").Columns.Add(New DataGridViewImageColumn With {.Name = "Certificado", .DataPropertyName = "Certificado"})

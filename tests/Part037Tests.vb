@@ -115,7 +115,7 @@ Public Class Part037Tests
         Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
         StandInDatabase.Run(oDatabase, "INSERT INTO Archivos (Id_Archivo, Id_Elemento_Firmado) VALUES (20, 8);" & vbLf &
                                        "INSERT INTO Archivos (Id_Archivo) VALUES (21);" & vbLf &
-                                       "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Numero_Serie, Fecha_Inicio_Validez_Certificado, Fecha_Fin_Validez_Certificado) VALUES (8, 10, 'AB12', '2020-01-01 00:00:00', '2030-01-01 00:00:00');" & vbLf)
+                                       "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Numero_Serie, Fecha_Firma, Fecha_Inicio_Validez_Certificado, Fecha_Fin_Validez_Certificado) VALUES (8, 10, 'AB12', '2024-01-01 00:00:00', '2020-01-01 00:00:00', '2030-01-01 00:00:00');" & vbLf)
         Dim dSetArchivos As New DataSet
         Dim dtArchivos As DataTable = dSetArchivos.Tables.Add("Archivos")
         dtArchivos.Columns.Add("id_archivo", GetType(Integer))

@@ -55,6 +55,9 @@ Public Class EnviarRecibirServidor
         {"IdsWorkflow", SolteVan.ComponentesDeServidor.Constantes.Secuencias.ObjetoWorkflow}}
     ''' <summary>The tables of pairs that the client always reads (those of the objects of workflow and notices are the server's own).</summary>
     Private Shared ReadOnly m_asTablasIds() As String = {"CodsExpedientes"}
+    ''' <summary>The server's tables that the client names otherwise: its signed elements (their ids only) and their signatures.</summary>
+    Private Shared ReadOnly m_oTablasCliente As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From { _
+        {"IdsElementosFirmados", "Elementos_Firmados"}, {"InstanciasFirmas", "Instancias_Firmas"}, {"InstanciasNuevasFirmas", "Instancias_Nuevas_Firmas"}}
 
 #Region " Comprobaciones "
 
@@ -450,6 +453,7 @@ Public Class EnviarRecibirServidor
             For Each dTableCliente As DataTable In dSetCliente.Tables
                 If Not dTableCliente.TableName.StartsWith(sPrefijo, StringComparison.OrdinalIgnoreCase) Then Continue For
                 Dim sTabla As String = dTableCliente.TableName.Substring(sPrefijo.Length)
+                If m_oTablasCliente.ContainsKey(sTabla) Then sTabla = m_oTablasCliente(sTabla)
                 Dim dTableServidor As DataTable = TablaServidor(sTabla)
                 If dTableServidor Is Nothing Then Continue For
                 Dim dTable As DataTable = dSetDatos.Tables(dTableServidor.TableName)
@@ -460,6 +464,8 @@ Public Class EnviarRecibirServidor
                     End If
                 Next
                 For Each dRowCliente As DataRow In dTableCliente.Rows
+                    ' A signed element that the server holds (one signed again) keeps its row: only the new ones are added.
+                    If dTableCliente.TableName = "Nuevos_IdsElementosFirmados" AndAlso CLng(dRowCliente(0)) >= 0 Then Continue For
                     Dim dRow As DataRow = dTable.NewRow()
                     For Each dCol As DataColumn In dTable.Columns
                         If dTableCliente.Columns.Contains(dCol.ColumnName) Then dRow(dCol) = IdServidor(oIds, dTable.TableName, dCol.ColumnName, dRowCliente(dCol.ColumnName))
