@@ -1738,7 +1738,7 @@ CREATE TABLE Instancias_Nuevas_Firmas (
     Fecha_firma DATETIME,
     Id_entidad INTEGER,
     Id_entidad_certificadora INTEGER,
-    numero_serie INTEGER,
+    numero_serie VARCHAR(100),
     Id_Elemento_Firmado INTEGER NOT NULL,
     Id_Certificado INTEGER,
     Ultima_Modificacion_Usuario VARCHAR(50),

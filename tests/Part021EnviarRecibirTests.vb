@@ -60,7 +60,7 @@ Public Class Part021EnviarRecibirTests
                            "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, titulo, Ultima_Modificacion_Fecha) VALUES (-1, 1, -10, 'Memoria', '2030-01-01');" & vbLf & _
                            "INSERT INTO Archivos (Id_Archivo, Ruta, Id_Elemento_Firmado, Ultima_Modificacion_Fecha) VALUES (-20, '-1\1\Documentacion\-10\Memoria.pdf', -60, '2030-01-01');" & vbLf & _
                            "INSERT INTO Elementos_Firmados (Id_Elemento_Firmado, Ultima_Modificacion_Fecha) VALUES (-60, '2030-01-01');" & vbLf & _
-                           "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Id_Entidad_Certificadora, Numero_Serie, Fecha_Firma, Ultima_Modificacion_Fecha) VALUES (-60, 1, 1, 7301, '2030-01-01 10:00:00', '2030-01-01');" & vbLf & _
+                           "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Id_Entidad_Certificadora, Numero_Serie, Fecha_Firma, Ultima_Modificacion_Fecha) VALUES (-60, 1, 1, '16E1384E3DC527EB', '2030-01-01 10:00:00', '2030-01-01');" & vbLf & _
                            "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Ultima_Modificacion_Fecha) VALUES (-10, -20, '2030-01-01');" & vbLf & _
                            "INSERT INTO DATOS_Domicilios (Id_Domicilio, Calle, Id_Municipio) VALUES (-30, 'Rua Sincro', 36057);" & vbLf & _
                            "INSERT INTO DATOS_Objetos_Domicilios (Id_Objeto_Con_Domicilio, Id_Domicilio, Id_Tipo_Domicilio, Fecha_Inicial) VALUES (-1, -30, 3, '2030-01-01');" & vbLf & _
@@ -90,8 +90,10 @@ Public Class Part021EnviarRecibirTests
             Check.AreEqual(1, oEntorno.ConsultaServidor("SELECT t.Telefono FROM (DATOS_ENTIDADES_Entidades_Telefonos et INNER JOIN DATOS_ENTIDADES_Telefonos t ON t.Id_Telefono = et.Id_Telefono) " & _
                 "INNER JOIN Documentos_Encargantes de ON de.Id_Encargante = et.Id_Entidad WHERE t.Telefono = '986000000' AND de.Id_Expediente = " & CStr(dSetServidor.Tables(0).Rows(0)("Id_Expediente"))).Tables(0).Rows.Count, "its client's phone on the server")
             ' The file's signature (as signing leaves it): its signed element, by the server's id, and the member's signature.
-            Const FIRMA As String = "SELECT f.Id_Entidad FROM (Archivos a INNER JOIN Elementos_Firmados e ON e.Id_Elemento_Firmado = a.Id_Elemento_Firmado) INNER JOIN Instancias_Nuevas_Firmas f ON f.Id_Elemento_Firmado = e.Id_Elemento_Firmado WHERE a.Id_Archivo > 0 AND e.Id_Elemento_Firmado > 0"
-            Check.AreEqual(1, oEntorno.ConsultaServidor(FIRMA).Tables(0).Rows.Count, "the file's signed element and its signature on the server")
+            Const FIRMA As String = "SELECT f.Numero_Serie FROM (Archivos a INNER JOIN Elementos_Firmados e ON e.Id_Elemento_Firmado = a.Id_Elemento_Firmado) INNER JOIN Instancias_Nuevas_Firmas f ON f.Id_Elemento_Firmado = e.Id_Elemento_Firmado WHERE a.Id_Archivo > 0 AND e.Id_Elemento_Firmado > 0"
+            Dim dtFirma As DataTable = oEntorno.ConsultaServidor(FIRMA).Tables(0)
+            Check.AreEqual(1, dtFirma.Rows.Count, "the file's signed element and its signature on the server")
+            Check.AreEqual("16E1384E3DC527EB", CStr(dtFirma.Rows(0)(0)), "its certificate's serial number")
 
             ' A second Enviar/Recibir has nothing new: it ends well and sends nothing again.
             sResultado = oEntorno.EnviarRecibir()
