@@ -417,9 +417,14 @@ Public Class Part021MenusTests
         Check.IsTrue(File.Exists(Path.Combine(asCopias(0), "Documentos", "E-1", "plano.pdf")), "the documents in the copy")
         Check.IsTrue(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "Datos", "mdb", "TorneRa.mdb")), "the database left in its folder")
         Check.AreEqual("ana", CStr(Valor("SELECT Id_Nombre_Usuario FROM Usuarios")), "the database read after the backup")
+        ' The database open across the restore, as the connection of an ended transaction stays open.
+        Dim dbConexion As IDbConnection = Database.Item("DBCentral").OpenConnection()
         oVistas = Pulsar(frm, "MenuHerramientasRestore", Carpeta(asCopias(0), ResourcesPool.GetString("TextPreguntaRestoreCopiaSeguridad")))
         Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextRestauracionCopiaDeSeguridadFinalizada"))), "restored: " & String.Join(" / ", oVistas))
         Check.AreEqual("ana", CStr(Valor("SELECT Id_Nombre_Usuario FROM Usuarios")), "the database back")
+        ' The program goes on writing to it (the restore copies over the open database, as it must on Windows).
+        StandInDatabase.Run(Database.Item("DBCentral"), "UPDATE Usuarios SET activado = 0 WHERE Id_Nombre_Usuario = 'ana';")
+        Database.Item("DBCentral").CloseConnection(dbConexion)
         frm.Close()
     End Sub
 

@@ -13,8 +13,7 @@ Partial Public Class BackUp
         Directory.CreateDirectory(sDestino)
         For Each sFichero As String In Directory.GetFiles(sOrigen)
             Dim sCopia As String = Path.Combine(sDestino, Path.GetFileName(sFichero))
-            If File.Exists(sCopia) Then File.Delete(sCopia)
-            File.Copy(sFichero, sCopia)
+            File.Copy(sFichero, sCopia, True)
             m_iNumeroFicheroCopiado += 1
             Util_EnviarRecibir.ActualizaInfoProgresoArchivo(sCarpeta & vbCrLf & " " & m_iNumeroFicheroCopiado & ResourcesPool.GetString("TextFichero") & " de " & iNumeroFicheros)
         Next
