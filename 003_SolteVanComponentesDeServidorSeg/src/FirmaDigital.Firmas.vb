@@ -211,12 +211,13 @@ Partial Public Class FirmaDigital
                                        ByVal dtFechaInicioValidezCertificado As DateTime, ByVal dtFechaFinValidezCertificado As DateTime, _
                                        ByVal iFirmaCertificacion As Integer, ByVal oAuditValues() As Object, ByVal dbTrans As IDbTransaction)
         Try
-            Dim dbCmd As IDbCommand = Consultas.dbCmdSelectHayInstanciaNuevaFirma(iIdElementoFirmado, iIdEntidad, dFechaFirma)
-            dbCmd.Transaction = dbTrans
-            If CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)) > 0 Then
-                Ejecuta(Consultas.dbCmdUpdateInstanciasNuevasFirmas(iIdElementoFirmado, iIdEntidad, dFechaFirma, iIdEntidadCertificadora, sNumeroSerie, AuditoriaUpdate(oAuditValues)), dbTrans)
-                Return
-            End If
+            Using dbCmd As IDbCommand = Consultas.dbCmdSelectHayInstanciaNuevaFirma(iIdElementoFirmado, iIdEntidad, dFechaFirma)
+                dbCmd.Transaction = dbTrans
+                If CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)) > 0 Then
+                    Ejecuta(Consultas.dbCmdUpdateInstanciasNuevasFirmas(iIdElementoFirmado, iIdEntidad, dFechaFirma, iIdEntidadCertificadora, sNumeroSerie, AuditoriaUpdate(oAuditValues)), dbTrans)
+                    Return
+                End If
+            End Using
             Ejecuta(Consultas.dbCmdInsertInstanciasNuevasFirmas(iIdElementoFirmado, iIdEntidad, iIdEntidadCertificadora, sNumeroSerie, dFechaFirma, sNifEnArchivo, sNombreEnArchivo, _
                                                                  sAutoridadCertificadoraEnArchivo, dtFechaInicioValidezCertificado, dtFechaFinValidezCertificado, iFirmaCertificacion, oAuditValues), dbTrans)
         Catch ex As LogSavedException
