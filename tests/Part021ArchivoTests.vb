@@ -416,41 +416,7 @@ Public Class Part021ArchivoTests
 
     Public Shared Sub AltaDeEncargante()
         Using frm As MDI = Ventana()
-            Database.Item("DBCentral").Sequences.Ascending = False
-            StandInDatabase.Run(Database.Item("DBCentral"),
-                "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, TITULO) VALUES (5, '2400005', 'Vivienda unifamiliar');" & vbLf &
-                "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, id_objeto_unico_workflow, Id_Visado_Tramite, Id_Tipo_Documento_Titulo) VALUES (5, 1, 'Proyecto basico', 0, 0, 1);" & vbLf)
-            Using frmEncargante As New SolteVan.EvlaRex.Entidades.FormFichaEncargante(5, 1, "2400005")
-                ' As the document form opens it: its lists in the user's language, then shown.
-                frmEncargante.ChangeLanguage(Generic.Resources.ResourcesPool.Manager)
-                frmEncargante.Show()
-                GuiColores.Esperar()
-                Dim oPersona As Control = Campo(Of Control)(frmEncargante, "ucDatosPersona")
-                Campo(Of Control)(oPersona, "WinTextBoxNIF").Text = "32000444L"
-                Campo(Of Control)(oPersona, "WinTextBoxNombre").Text = "Xoan"
-                Campo(Of Control)(oPersona, "WinTextBoxPApellido").Text = "Souto"
-                Dim oArbol As WinComboTree = Campo(Of WinComboTree)(frmEncargante, "WinComboTreeTipo")
-                Dim oNodo As TreeNode = oArbol.m_tree.Nodes(0)
-                While oNodo.Nodes.Count > 0
-                    oNodo = oNodo.Nodes(0)
-                End While
-                oArbol.m_tree.SelectedNode = oNodo
-                oArbol.SelectedNode = oNodo
-                Campo(Of Control)(frmEncargante, "WinTextBoxCalle").Text = "Rua Nova"
-                Campo(Of Control)(frmEncargante, "WinTextBoxCodPostal").Text = "36201"
-                Campo(Of WinComboBox)(frmEncargante, "WinComboProvincia").SelectedValue = 36
-                Campo(Of WinComboBox)(frmEncargante, "WinComboMunicipio").SelectedValue = 36057
-                Campo(Of Control)(frmEncargante, "WinTextBoxTelefono").Text = "986000111"
-                Check.AreEqual(1, CInt(Campo(Of WinComboBox)(frmEncargante, "WinComboTipoTelefono").SelectedValue), "a fixed phone of his own, as offered")
-                Campo(Of Control)(frmEncargante, "WinTextBoxMail").Text = "xoan@example.org"
-                Check.AreEqual(6, CInt(Campo(Of WinComboBox)(frmEncargante, "WinComboTipoMail").SelectedValue), "a mail of his own, as offered")
-                Campo(Of Button)(frmEncargante, "WinButtonAceptar").PerformClick()
-                GuiColores.Esperar()
-                Check.AreEqual(0, s_iMensajes, "saved with no message: " & s_sMensajes)
-            End Using
-            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT p.Apellido1 FROM Documentos_Encargantes de INNER JOIN DATOS_ENTIDADES_Personas p ON p.Id_Entidad = de.Id_Encargante WHERE de.Id_Expediente = 5 AND de.Id_Documento = 1")
-                Check.AreEqual("Souto", CStr(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the document's client, a person")
-            End Using
+            NuevoEncarganteDelExpediente5()
             CerrarPestanias(frm)
 
             Menu(frm, "MenuArchivoBuscarEncargante")
@@ -459,6 +425,87 @@ Public Class Part021ArchivoTests
             Check.AreEqual("32000444L", frmFicha.UcDatosPersona.WinTextBoxNIF.Text, "the client found")
             Check.AreEqual(1, Campo(Of ListView)(frmFicha, "WinListViewTelefonos").Items.Count, "his phone")
             Check.AreEqual(1, Campo(Of ListView)(frmFicha, "WinListViewDomicilios").Items.Count, "his address")
+        End Using
+    End Sub
+
+    ''' <summary>Case file 2400005's document and its new client Xoan Souto (32000444L), given in Alta de encargante.</summary>
+    Private Shared Sub NuevoEncarganteDelExpediente5()
+        Database.Item("DBCentral").Sequences.Ascending = False
+        StandInDatabase.Run(Database.Item("DBCentral"),
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, TITULO) VALUES (5, '2400005', 'Vivienda unifamiliar');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, id_objeto_unico_workflow, Id_Visado_Tramite, Id_Tipo_Documento_Titulo) VALUES (5, 1, 'Proyecto basico', 0, 0, 1);" & vbLf)
+        Using frmEncargante As New SolteVan.EvlaRex.Entidades.FormFichaEncargante(5, 1, "2400005")
+            ' As the document form opens it: its lists in the user's language, then shown.
+            frmEncargante.ChangeLanguage(Generic.Resources.ResourcesPool.Manager)
+            frmEncargante.Show()
+            GuiColores.Esperar()
+            Dim oPersona As Control = Campo(Of Control)(frmEncargante, "ucDatosPersona")
+            Campo(Of Control)(oPersona, "WinTextBoxNIF").Text = "32000444L"
+            Campo(Of Control)(oPersona, "WinTextBoxNombre").Text = "Xoan"
+            Campo(Of Control)(oPersona, "WinTextBoxPApellido").Text = "Souto"
+            Dim oArbol As WinComboTree = Campo(Of WinComboTree)(frmEncargante, "WinComboTreeTipo")
+            Dim oNodo As TreeNode = oArbol.m_tree.Nodes(0)
+            While oNodo.Nodes.Count > 0
+                oNodo = oNodo.Nodes(0)
+            End While
+            oArbol.m_tree.SelectedNode = oNodo
+            oArbol.SelectedNode = oNodo
+            Campo(Of Control)(frmEncargante, "WinTextBoxCalle").Text = "Rua Nova"
+            Campo(Of Control)(frmEncargante, "WinTextBoxCodPostal").Text = "36201"
+            Campo(Of WinComboBox)(frmEncargante, "WinComboProvincia").SelectedValue = 36
+            Campo(Of WinComboBox)(frmEncargante, "WinComboMunicipio").SelectedValue = 36057
+            Campo(Of Control)(frmEncargante, "WinTextBoxTelefono").Text = "986000111"
+            Check.AreEqual(1, CInt(Campo(Of WinComboBox)(frmEncargante, "WinComboTipoTelefono").SelectedValue), "a fixed phone of his own, as offered")
+            Campo(Of Control)(frmEncargante, "WinTextBoxMail").Text = "xoan@example.org"
+            Check.AreEqual(6, CInt(Campo(Of WinComboBox)(frmEncargante, "WinComboTipoMail").SelectedValue), "a mail of his own, as offered")
+            Campo(Of Button)(frmEncargante, "WinButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+            Check.AreEqual(0, s_iMensajes, "saved with no message: " & s_sMensajes)
+        End Using
+        Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT p.Apellido1 FROM Documentos_Encargantes de INNER JOIN DATOS_ENTIDADES_Personas p ON p.Id_Entidad = de.Id_Encargante WHERE de.Id_Expediente = 5 AND de.Id_Documento = 1")
+            Check.AreEqual("Souto", CStr(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the document's client, a person")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Alta de encargante takes a client of one case file, found by the box's search bar, as the client of another case
+    ''' file's document; the same client chosen again for that document gives the code's message.
+    ''' </summary>
+    <Test>
+    Public Sub AltaDeEncarganteEligeUnClienteExistente()
+        EnTorneRa(AddressOf EncarganteExistente)
+    End Sub
+
+    Public Shared Sub EncarganteExistente()
+        Using frm As MDI = Ventana()
+            NuevoEncarganteDelExpediente5()
+            StandInDatabase.Run(Database.Item("DBCentral"),
+                "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, TITULO) VALUES (6, '2400006', 'Garaxe');" & vbLf &
+                "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, id_objeto_unico_workflow, Id_Visado_Tramite, Id_Tipo_Documento_Titulo) VALUES (6, 1, 'Proyecto basico', 0, 0, 1);" & vbLf)
+            For iVez As Integer = 1 To 2
+                Using frmEncargante As New SolteVan.EvlaRex.Entidades.FormFichaEncargante(6, 1, "2400006")
+                    frmEncargante.ChangeLanguage(Generic.Resources.ResourcesPool.Manager)
+                    frmEncargante.Show()
+                    GuiColores.Esperar()
+                    Dim oTexto As Control = Campo(Of Control)(frmEncargante, "textBoxBusqueda")
+                    oTexto.Text = "3"
+                    oTexto.Text = "32000444L"
+                    Campo(Of Button)(frmEncargante, "buttonBuscar").PerformClick()
+                    GuiColores.Esperar()
+                    Check.AreEqual("Souto", Campo(Of Control)(frmEncargante, "WinTextBoxPApellido").Text, "the client chosen, loaded: " & s_sMensajes)
+                    If iVez = 2 Then
+                        Check.AreEqual(Generic.Resources.ResourcesPool.GetString("TextEncarganteYaExisteParaDocumento") & "|", s_sMensajes, "already the document's client")
+                        Exit For
+                    End If
+                    Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
+                    Campo(Of Button)(frmEncargante, "WinButtonAceptar").PerformClick()
+                    GuiColores.Esperar()
+                    Check.AreEqual(0, s_iMensajes, "saved with no message: " & s_sMensajes)
+                End Using
+            Next
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT COUNT(*) FROM Documentos_Encargantes de INNER JOIN DATOS_ENTIDADES_Personas p ON p.Id_Entidad = de.Id_Encargante WHERE p.Apellido1 = 'Souto' AND de.Id_Documento = 1 AND de.Id_Expediente IN (5, 6)")
+                Check.AreEqual(2, CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the client of both case files")
+            End Using
         End Using
     End Sub
 

@@ -113,10 +113,11 @@ Public Class Encargante : Inherits MarshalByRefObject
                  "p.Fecha_Nacimiento, p.Sexo, p.EsEmpleado, p.EsArquitecto, p.EsEncargante, o.Id_Tipo_Organismo, NULL AS id_colegiado_actual, en.id_tipo " & _
                  "FROM DATOS_ENTIDADES_Entidades e LEFT JOIN DATOS_ENTIDADES_Personas p ON p.Id_Entidad = e.Id_Entidad " & _
                  "LEFT JOIN DATOS_ENTIDADES_Organismos o ON o.Id_Entidad = e.Id_Entidad LEFT JOIN Encargantes en ON en.id_encargante = e.Id_Entidad WHERE e.Id_Entidad = {0}", iIdEntidad)
-            dSet.Tables.Add(TABLA_DATOS_PORCENTAJE).Columns.Add("Porcentaje", GetType(Single))
+            Leer(dSet, TABLA_DATOS_PORCENTAJE, "SELECT Porcentaje FROM Documentos_Encargantes WHERE Id_Expediente = {0} AND Id_Documento = {1} AND Id_Encargante = {2}", iIdExpediente, iIdDocumento, iIdEntidad)
             Leer(dSet, TABLA_DATOS_DIRECCION, "SELECT d.id_domicilio AS Id_domicilio, od.Id_Tipo_Domicilio AS TipoDomicilio, d.calle AS Calle, d.numero AS Numero, d.piso AS Piso, " & _
-                 "d.codigo_postal AS CP, NULL AS Pais, NULL AS Region, NULL AS Provincia, d.id_municipio AS Municipio FROM DATOS_Domicilios d " & _
-                 "INNER JOIN DATOS_Objetos_Domicilios od ON od.id_domicilio = d.id_domicilio WHERE od.id_objeto_con_domicilio = {0} AND od.Fecha_Final IS NULL", iIdEntidad)
+                 "d.codigo_postal AS CP, r.Id_Padre_Area AS Pais, p.Id_Padre_Area AS Region, m.Id_Padre_Area AS Provincia, d.id_municipio AS Municipio FROM (((DATOS_Domicilios d " & _
+                 "INNER JOIN DATOS_Objetos_Domicilios od ON od.id_domicilio = d.id_domicilio) LEFT JOIN Tipos_Areas_Geograficas m ON m.Id_Area = d.id_municipio) " & _
+                 "LEFT JOIN Tipos_Areas_Geograficas p ON p.Id_Area = m.Id_Padre_Area) LEFT JOIN Tipos_Areas_Geograficas r ON r.Id_Area = p.Id_Padre_Area WHERE od.id_objeto_con_domicilio = {0} AND od.Fecha_Final IS NULL", iIdEntidad)
             Leer(dSet, TABLA_DATOS_TELEFONO, "SELECT t.id_telefono AS Id_telefono, et.id_tipo_telefono AS Id_Tipo_Telefono, t.telefono AS Telefono FROM datos_entidades_telefonos t " & _
                  "INNER JOIN datos_entidades_entidades_telefonos et ON et.ID_TELEFONO = t.id_telefono WHERE et.id_entidad = {0} AND et.fecha_final IS NULL", iIdEntidad)
             Leer(dSet, TABLA_DATOS_EMAIL, "SELECT m.id_mail AS Id_mail, em.id_tipo_mail AS Id_Tipo_Mail, m.mail AS Mail FROM datos_entidades_mail m " & _

@@ -657,7 +657,7 @@ Public Class FormFichaEncarganteCode
         Try
             drFila = CType(DataRowsCollection(0), DataRow)
 
-            Me.m_iIdEncargante = CInt(drFila("id_entidad"))
+            Me.m_iIdEncargante = CInt(drFila("Id_Encargante"))
             Me.m_iTipoOrganismo = CInt(drFila("TipoOrganismo"))
 
             If Not (Me.m_dSetDatosEncargante Is Nothing) Then
