@@ -506,6 +506,9 @@ Public Class Part021ArchivoTests
             Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT COUNT(*) FROM Documentos_Encargantes de INNER JOIN DATOS_ENTIDADES_Personas p ON p.Id_Entidad = de.Id_Encargante WHERE p.Apellido1 = 'Souto' AND de.Id_Documento = 1 AND de.Id_Expediente IN (5, 6)")
                 Check.AreEqual(2, CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the client of both case files")
             End Using
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT COUNT(*) FROM DATOS_Objetos_Domicilios od INNER JOIN DATOS_ENTIDADES_Personas p ON p.Id_Entidad = od.Id_Objeto_Con_Domicilio WHERE p.Apellido1 = 'Souto'")
+                Check.AreEqual(1, CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "his address kept, not given again")
+            End Using
         End Using
     End Sub
 

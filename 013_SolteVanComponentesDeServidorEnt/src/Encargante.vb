@@ -319,7 +319,7 @@ Public Class Encargante : Inherits MarshalByRefObject
         ' Every address gets the predefined town 50000 (FormDireccionesCode.ID_LOCALIDAD_PREDEFINIDA), which the address lists join.
         For Each dDir As DataRow In dSet.Tables(TABLA_DATOS_DIRECCION).Rows
             If IsDBNull(dDir("calle")) OrElse CStr(dDir("calle")) = "" Then Continue For
-            If IsDBNull(dDir("id_domicilio")) OrElse CInt(dDir("id_domicilio")) <= 0 Then
+            If bEsNuevo OrElse IsDBNull(dDir("id_domicilio")) OrElse CInt(dDir("id_domicilio")) = 0 Then
                 oEntidad.InsertDomicilio(iIdEntidad, CInt(dDir("id_tipo_domicilio")), False, Now, CStr(dDir("calle")), dDir("numero").ToString(), dDir("piso").ToString(), _
                                          dDir("codigopostal").ToString(), CInt(dDir("municipio")), New Number(50000), oAudit)
             Else
@@ -329,7 +329,7 @@ Public Class Encargante : Inherits MarshalByRefObject
         Next
         For Each dTel As DataRow In dSet.Tables(TABLA_DATOS_TELEFONO).Rows
             If IsDBNull(dTel("telefono")) OrElse CStr(dTel("telefono")) = "" Then Continue For
-            If IsDBNull(dTel("id_telefono")) OrElse CInt(dTel("id_telefono")) <= 0 Then
+            If bEsNuevo OrElse IsDBNull(dTel("id_telefono")) OrElse CInt(dTel("id_telefono")) = 0 Then
                 oEntidad.InsertTelefono(Nothing, iIdEntidad, CInt(dTel("id_tipo_telefono")), CStr(dTel("telefono")), False, oAudit)
             Else
                 oEntidad.UpdateTelefono(Nothing, CInt(dTel("id_telefono")), iIdEntidad, CInt(dTel("id_tipo_telefono")), CStr(dTel("telefono")), False, oAudit)
@@ -337,7 +337,7 @@ Public Class Encargante : Inherits MarshalByRefObject
         Next
         For Each dMail As DataRow In dSet.Tables(TABLA_DATOS_EMAIL).Rows
             If IsDBNull(dMail("mail")) OrElse CStr(dMail("mail")) = "" Then Continue For
-            If IsDBNull(dMail("id_mail")) OrElse CInt(dMail("id_mail")) <= 0 Then
+            If bEsNuevo OrElse IsDBNull(dMail("id_mail")) OrElse CInt(dMail("id_mail")) = 0 Then
                 oEntidad.InsertMail(Nothing, iIdEntidad, CInt(dMail("id_tipo_mail")), CStr(dMail("mail")), False, oAudit)
             Else
                 oEntidad.UpdateMail(Nothing, CInt(dMail("id_mail")), iIdEntidad, CInt(dMail("id_tipo_mail")), CStr(dMail("mail")), False, oAudit)
