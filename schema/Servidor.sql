@@ -740,7 +740,8 @@ CREATE TABLE Documentos_Encargantes (
     Id_Encargante int NULL,
     Id_Expediente int NULL,
     Id_Documento int NULL,
-    Porcentaje float NULL
+    Porcentaje float NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Encargante)
 );
 CREATE TABLE Encargantes (
     ultima_modificacion_usuario nvarchar(255) NULL,
@@ -1041,12 +1042,17 @@ INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALU
 -- document declares and its open incidences.
 CREATE TABLE Expedientes_Tipologias (
     Id_Expediente int NOT NULL,
-    Id_Tipologia int NOT NULL
+    Id_Tipologia int NOT NULL,
+    Id_tipo_tipologia int NOT NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Tipologia, Id_tipo_tipologia)
 );
 CREATE TABLE Carpetas (
     Id_Carpeta int NOT NULL,
     Id_Expediente int NOT NULL,
-    Descripcion nvarchar(255) NULL
+    Descripcion nvarchar(255) NULL,
+    PRIMARY KEY (Id_Expediente, Id_Carpeta)
 );
 CREATE TABLE Documentos_Tipos_Modificaciones (
     Id_Expediente int NOT NULL,
@@ -1056,13 +1062,15 @@ CREATE TABLE Documentos_Tipos_Modificaciones (
     No_Afectan_Edificacion bit NULL,
     Documentacion_Adicional bit NULL,
     Sustancial bit NULL,
-    En_Revision bit NULL
+    En_Revision bit NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento)
 );
 CREATE TABLE Incidencias_Documentos (
     Id_Expediente int NOT NULL,
     Id_Documento int NOT NULL,
     Num_Incidencia int NOT NULL,
-    Fecha_Baja datetime NULL
+    Fecha_Baja datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Num_Incidencia)
 );
 -- The members who sign a document, on their own or for their firm (the signing certificates a document's structure shows).
 CREATE TABLE Documentos_Colegiados (
@@ -1138,7 +1146,7 @@ CREATE TABLE TP_Versiones_Estructura_Documental (
     Ultima_Modificacion_Fecha datetime NULL
 );
 CREATE TABLE TP_Acciones_Estructura_Documental (
-    Id_Accion int NOT NULL,
+    Id_Accion int NOT NULL PRIMARY KEY,
     Id_Estructura int NULL,
     Id_Estructura_Anterior int NULL,
     Id_Tipo_Accion int NULL,
@@ -1202,7 +1210,8 @@ CREATE TABLE Documentos_Colegiados_Funciones (
     Fecha_Inicial datetime NULL,
     Fecha_Final datetime NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado, Id_Funcion, Fecha_Inicial)
 );
 CREATE TABLE Documentos_Colegiados_Sociedades (
     Id_Expediente int NOT NULL,
@@ -1211,7 +1220,8 @@ CREATE TABLE Documentos_Colegiados_Sociedades (
     Id_Colegiado int NOT NULL,
     Firma tinyint NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado, Id_Colegiado_Sociedad)
 );
 -- The files of a document's structures, and the certification authorities their signatures name (032 FormFirmasDocumento).
 CREATE TABLE Estructura_Documental_Archivos (
@@ -1220,7 +1230,8 @@ CREATE TABLE Estructura_Documental_Archivos (
     Fecha_Inicial datetime NULL,
     Fecha_Final datetime NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Estructura, Id_Archivo)
 );
 CREATE TABLE Estructura_Documental_Observaciones (
     Id_Observacion int NOT NULL,
@@ -1357,7 +1368,8 @@ CREATE TABLE Documentos_Profesionales (
     Irpf int NULL,
     Firma tinyint NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Profesional)
 );
 CREATE TABLE Documentos_Profesionales_Funciones (
     Id_Expediente int NOT NULL,
@@ -1367,7 +1379,8 @@ CREATE TABLE Documentos_Profesionales_Funciones (
     Fecha_Inicial datetime NULL,
     Fecha_Final datetime NULL,
     Ultima_Modificacion_Usuario nvarchar(50) NULL,
-    Ultima_Modificacion_Fecha datetime NULL
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento, Id_Profesional, Id_Funcion, Fecha_Inicial)
 );
 CREATE TABLE Archivos (
     Id_Archivo int NOT NULL PRIMARY KEY,
@@ -1617,7 +1630,10 @@ CREATE TABLE Documentos_tipo_obra (
     Reforma_Completa bit NULL,
     Reforma_Parcial bit NULL,
     Demolicion_Parcial bit NULL,
-    Cambio_Uso bit NULL
+    Cambio_Uso bit NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento)
 );
 -- The quality system's incidences (SolteVan.ComponentesDeServidor.Entidades.Persona's SGC methods; FormGC, FormGCEdicion).
 CREATE TABLE SGC_Incidencias (

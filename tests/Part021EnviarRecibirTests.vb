@@ -104,6 +104,60 @@ Public Class Part021EnviarRecibirTests
     End Sub
 
     <Test>
+    Public Sub EnviarRecibir_SubeVariosExpedientesEnUnaYEnDosSincronizaciones()
+        Using oEntorno As New Entorno()
+            ' Two new case files in one synchronisation, then a third in another: each row that the server sends back
+            ' (a folder, a member's function, a client...) reaches its own row by its key.
+            ExpedienteNuevo(oEntorno, 1)
+            ExpedienteNuevo(oEntorno, 2)
+            For iExpedientes As Integer = 2 To 3
+                If iExpedientes = 3 Then ExpedienteNuevo(oEntorno, 3)
+                Dim sResultado As String = oEntorno.EnviarRecibir()
+                Check.IsTrue(sResultado.StartsWith("True") AndAlso sResultado.Contains("Sincronización realizada correctamente"), "EnviarRecibir: " & sResultado)
+                ' Each case file once, with its rows joined by the server's ids, on the server and locally alike.
+                Const EXPEDIENTES As String = "SELECT e.Expediente_Codigo_Estudio, e.Id_Expediente, c.Descripcion, a.Ruta FROM ((((((((Expedientes e INNER JOIN Carpetas c ON c.Id_Expediente = e.Id_Expediente) " & _
+                    "INNER JOIN Documentos d ON d.Id_Expediente = e.Id_Expediente) INNER JOIN Documentos_Colegiados_Funciones f ON f.Id_Expediente = d.Id_Expediente AND f.Id_Documento = d.Id_Documento) " & _
+                    "INNER JOIN Documentos_Encargantes de ON de.Id_Expediente = d.Id_Expediente AND de.Id_Documento = d.Id_Documento) " & _
+                    "INNER JOIN Estructura_Documental ed ON ed.Id_Expediente = d.Id_Expediente AND ed.Id_Documento = d.Id_Documento) INNER JOIN Estructura_Documental_Archivos ea ON ea.Id_Estructura = ed.Id_Estructura) " & _
+                    "INNER JOIN Archivos a ON a.Id_Archivo = ea.Id_Archivo) INNER JOIN Elementos_Firmados ef ON ef.Id_Elemento_Firmado = a.Id_Elemento_Firmado) " & _
+                    "INNER JOIN Instancias_Nuevas_Firmas nf ON nf.Id_Elemento_Firmado = ef.Id_Elemento_Firmado WHERE e.Expediente_Codigo_Estudio LIKE 'NUEVO-%' ORDER BY e.Expediente_Codigo_Estudio"
+                Dim asServidor As List(Of String) = oEntorno.ConsultaServidor(EXPEDIENTES).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)).ToList()
+                Check.AreEqual(String.Join(",", Enumerable.Range(1, iExpedientes).Select(Function(i) "NUEVO-" & i)), String.Join(",", asServidor.Select(Function(s) s.Split(" "c)(0))), "the case files on the server")
+                Check.AreEqual(String.Join(" | ", asServidor), String.Join(" | ", oEntorno.ConsultaLocal(EXPEDIENTES).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray))), "locally under the server's ids")
+                For Each sFila As String In asServidor
+                    Dim asCampos() As String = sFila.Split(" "c)
+                    Check.IsTrue(CInt(asCampos(1)) > 0 AndAlso asCampos(3).StartsWith(asCampos(1) & "\"), "a server id and the file under it: " & sFila)
+                    Check.AreEqual("%PDF-1.4 " & asCampos(0), oEntorno.ArchivoLocal(asCampos(3)), "the file in the local documents' folder: " & sFila)
+                Next
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A new case file -n (study code NUEVO-n) as saving, Firmar and Envío completo leave it locally: its folder, document,
+    ''' member and his function, client, structure and signed file.
+    ''' </summary>
+    Private Shared Sub ExpedienteNuevo(ByVal oEntorno As Entorno, ByVal n As Integer)
+        oEntorno.Local(("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Id_Objeto_Unico_Avisable, Ultima_Modificacion_Fecha) VALUES (-#, '-#', 'NUEVO-#', -#5, '2030-01-01');" & vbLf & _
+            "INSERT INTO Carpetas (Id_Expediente, Id_Carpeta, Id_Documento, Descripcion, Ultima_Modificacion_Fecha) VALUES (-#, 1, 1, 'Provisional', '2030-01-01');" & vbLf & _
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Carpeta, Titulo, EnvioCompleto, Id_Objeto_Unico_Avisable, Id_Objeto_Unico_WorkFlow, Ultima_Modificacion_Fecha) VALUES (-#, 1, 1, 'Proyecto básico', 1, -#6, -#7, '2030-01-01');" & vbLf & _
+            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (-#, 1, 1234);" & vbLf & _
+            "INSERT INTO Documentos_Colegiados_Funciones (Id_Expediente, Id_Documento, Id_Colegiado, Id_Funcion, Fecha_Inicial, Ultima_Modificacion_Fecha) VALUES (-#, 1, 1234, 30, '2024-03-01 09:00:00', '2030-01-01');" & vbLf & _
+            "INSERT INTO Actualizaciones_Expedientes (Id_Expediente, Esperando_Importacion) VALUES (-#, 0);" & vbLf & _
+            "INSERT INTO Actualizaciones_Documentos (Id_Expediente, Id_Documento, Esperando_Importacion) VALUES (-#, 1, 0);" & vbLf & _
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (-#4, 1, '#2345678Z');" & vbLf & _
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, EsEncargante) VALUES (-#4, 'Cliente', '#', 1);" & vbLf & _
+            "INSERT INTO Encargantes (Id_Encargante, Id_Tipo) VALUES (-#4, 2);" & vbLf & _
+            "INSERT INTO Documentos_Encargantes (Id_Encargante, Id_Expediente, Id_Documento, Porcentaje, Ultima_Modificacion_Fecha) VALUES (-#4, -#, 1, 100, '2030-01-01');" & vbLf & _
+            "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, titulo, Ultima_Modificacion_Fecha) VALUES (-#, 1, -#0, 'Memoria', '2030-01-01');" & vbLf & _
+            "INSERT INTO Archivos (Id_Archivo, Ruta, Id_Elemento_Firmado, Ultima_Modificacion_Fecha) VALUES (-#0, '-#\1\Documentacion\-#0\Memoria.pdf', -#0, '2030-01-01');" & vbLf & _
+            "INSERT INTO Elementos_Firmados (Id_Elemento_Firmado, Ultima_Modificacion_Fecha) VALUES (-#0, '2030-01-01');" & vbLf & _
+            "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Id_Entidad_Certificadora, Numero_Serie, Fecha_Firma, Ultima_Modificacion_Fecha) VALUES (-#0, 1, 1, '16E1384E3DC527EB', '2030-01-01 10:00:00', '2030-01-01');" & vbLf & _
+            "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Ultima_Modificacion_Fecha) VALUES (-#0, -#0, '2030-01-01');" & vbLf).Replace("#", CStr(n)))
+        oEntorno.ArchivoLocal(("-#\1\Documentacion\-#0\Memoria.pdf").Replace("#", CStr(n)), "%PDF-1.4 NUEVO-" & n)
+    End Sub
+
+    <Test>
     Public Sub EnviarRecibir_DocumentoResincronizadoSeSustituyePorElDelServidor()
         Using oEntorno As New Entorno()
             oEntorno.Servidor("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Ultima_Modificacion_Fecha) VALUES (800, '800', '2030-01-01');" & vbLf & _
