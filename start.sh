@@ -58,13 +58,13 @@ if [ ! -f "$RUN/Servidor/Servidor.mdf" ]; then
     DESDE="$(date -d "$(openssl x509 -in "$CERT/colegiado.crt" -noout -startdate | cut -d= -f2)" "+%Y-%m-%d %H:%M:%S")"
     HASTA="$(date -d "$(openssl x509 -in "$CERT/colegiado.crt" -noout -enddate | cut -d= -f2)" "+%Y-%m-%d %H:%M:%S")"
     cat > "$RUN/Servidor/Semilla.sql" <<SQL
-INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');
-INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (1, 'Arquitecta', 'De', 'Prueba', 1);
-INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 1, 1);
-INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (2, 1, '11111111H');
-INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (2, 'Arquitecto', 'Autorizado', 'Segundo', 1);
-INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (5678, 2, 1);
-INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Id_Autoridad_Certificacion, Fecha_Inicio_Validez, Fecha_Fin_Validez, Id_Tipo_Uso_Certificado) VALUES (1, 1, '', '$SERIE', 1, '$DESDE', '$HASTA', 1);
+INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (8, 1, '00000000T');
+INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (8, 'Arquitecta', 'De', 'Prueba', 1);
+INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 8, 1);
+INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (9, 1, '11111111H');
+INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (9, 'Arquitecto', 'Autorizado', 'Segundo', 1);
+INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (5678, 9, 1);
+INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Id_Autoridad_Certificacion, Fecha_Inicio_Validez, Fecha_Fin_Validez, Id_Tipo_Uso_Certificado) VALUES (1, 8, '', '$SERIE', 1, '$DESDE', '$HASTA', 1);
 -- The college's delegations (their stores) and payment channels, which the first synchronisation brings into TorneRa's cache.
 INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (1, 'CO', '2024-01-01');
 INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (2, 'FE', '2024-01-01');
@@ -73,8 +73,9 @@ INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo
 INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (5, 'VI', '2024-01-01');
 INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (6, 'PO', '2024-01-01');
 INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion, Ultima_Modificacion_Fecha) VALUES (7, 'SA', '2024-01-01');
--- Counter 3 gives the ids of new entities and case files: it starts above the entities seeded here (1-2, delegations 1-7).
-UPDATE Secuencias SET Cuenta_Actual = 7 WHERE Id_Secuencia = 3;
+-- Counter 3 gives the ids of new entities and case files: it starts above the entities seeded here (delegations 1-7, the
+-- college 1 among them, as TorneRa's local file has it; the members 8-9).
+UPDATE Secuencias SET Cuenta_Actual = 9 WHERE Id_Secuencia = 3;
 INSERT INTO TIPOS_Canales_Operaciones (Id_Canal, Fecha_Inicial, Ultima_Modificacion_Fecha) VALUES (1, '2000-01-01', '2024-01-01');
 INSERT INTO TIPOS_Canales_Operaciones (Id_Canal, Fecha_Inicial, Ultima_Modificacion_Fecha) VALUES (2, '2000-01-01', '2024-01-01');
 INSERT INTO TIPOS_Canales_Operaciones_Idiomas (Id_Canal, Id_Idioma, Nombre, Descripcion, Ultima_Modificacion_Fecha) VALUES (1, 1, 'Domiciliación', 'Domiciliación', '2024-01-01');

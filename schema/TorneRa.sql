@@ -2242,6 +2242,8 @@ INSERT INTO TIPOS_Documentos_VisadoTramite_Idiomas (Id_Visado_Tramite, Id_Idioma
 ALTER TABLE Tipos_Wizard_Documentos_Grupos_Tematicos ADD Correcciones_Basicas_Es_Nuevo BIT;
 ALTER TABLE Tipos_Documentos_Funciones_Colegiados ADD Equivalencia_Nuevas_Funciones INTEGER;
 ALTER TABLE Tipos_Documentos_Funciones_Colegiados ADD Equivalencia_Nuevas_Funciones_Codigo VARCHAR(50);
+-- A new function (30 and above) stands for itself (037's PreparaTablaConFuncionesDeColegiadoEnExpediente reads it).
+UPDATE Tipos_Documentos_Funciones_Colegiados SET Equivalencia_Nuevas_Funciones = id_Funcion, Equivalencia_Nuevas_Funciones_Codigo = Codigo WHERE id_Funcion >= 30;
 INSERT INTO Tipos_Usos_Supervision_Tecnica (Id_Uso, Orden, Visible, Id_Version, Fecha_Inicial) VALUES (1, 1, 1, 1, '2000-01-01');
 INSERT INTO Tipos_Usos_Supervision_Tecnica_Idiomas (Id_Uso, Id_Idioma, Nombre, Nombre_Corto) VALUES (1, 1, 'Vivienda', 'VIV');
 INSERT INTO Tipos_Elementos_Singulares (Id_Elemento_Singular, Ordinal, Fecha_Inicial) VALUES (14, 1, '2000-01-01');

@@ -60,7 +60,7 @@ Public Class Part021EnviarRecibirTests
                            "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, titulo, Ultima_Modificacion_Fecha) VALUES (-1, 1, -10, 'Memoria', '2030-01-01');" & vbLf & _
                            "INSERT INTO Archivos (Id_Archivo, Ruta, Id_Elemento_Firmado, Ultima_Modificacion_Fecha) VALUES (-20, '-1\1\Documentacion\-10\Memoria.pdf', -60, '2030-01-01');" & vbLf & _
                            "INSERT INTO Elementos_Firmados (Id_Elemento_Firmado, Ultima_Modificacion_Fecha) VALUES (-60, '2030-01-01');" & vbLf & _
-                           "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Id_Entidad_Certificadora, Numero_Serie, Fecha_Firma, Ultima_Modificacion_Fecha) VALUES (-60, 1, 1, '16E1384E3DC527EB', '2030-01-01 10:00:00', '2030-01-01');" & vbLf & _
+                           "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Id_Entidad_Certificadora, Numero_Serie, Fecha_Firma, Ultima_Modificacion_Fecha) VALUES (-60, 8, 1, '16E1384E3DC527EB', '2030-01-01 10:00:00', '2030-01-01');" & vbLf & _
                            "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Ultima_Modificacion_Fecha) VALUES (-10, -20, '2030-01-01');" & vbLf & _
                            "INSERT INTO DATOS_Domicilios (Id_Domicilio, Calle, Id_Municipio) VALUES (-30, 'Rua Sincro', 36057);" & vbLf & _
                            "INSERT INTO DATOS_Objetos_Domicilios (Id_Objeto_Con_Domicilio, Id_Domicilio, Id_Tipo_Domicilio, Fecha_Inicial) VALUES (-1, -30, 3, '2030-01-01');" & vbLf & _
@@ -173,14 +173,14 @@ Public Class Part021EnviarRecibirTests
             Directory.CreateDirectory(Path.Combine(m_sCarpeta, "www"))
             Directory.CreateDirectory(Path.Combine(m_sCarpeta, "TorneRa"))
             Ejecutar("crear-base """ & BaseServidor() & """ """ & Esquema("Servidor.sql") & """ sqlserver")
-            Servidor("INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');" & vbLf & _
-                     "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (1, 'Arquitecta', 'De', 'Prueba', 1);" & vbLf & _
-                     "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 1, 1);" & vbLf & _
-                     "UPDATE Secuencias SET Cuenta_Actual = 1 WHERE Id_Secuencia = 3;" & vbLf)
+            Servidor("INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (8, 1, '00000000T');" & vbLf & _
+                     "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (8, 'Arquitecta', 'De', 'Prueba', 1);" & vbLf & _
+                     "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 8, 1);" & vbLf & _
+                     "UPDATE Secuencias SET Cuenta_Actual = 8 WHERE Id_Secuencia = 3;" & vbLf)
             Ejecutar("crear-base """ & BaseLocal() & """ """ & Esquema("TorneRa.sql") & """ jet")
-            Local("INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');" & vbLf & _
-                  "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (1, 1234, 1);" & vbLf & _
-                  "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario, Firma_Instalacion) VALUES (1, 1234, 1, 'firma');" & vbLf)
+            Local("INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (8, 1, '00000000T');" & vbLf & _
+                  "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (8, 1234, 1);" & vbLf & _
+                  "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario, Firma_Instalacion) VALUES (8, 1234, 1, 'firma');" & vbLf)
             For Each sFichero As String In Directory.GetFiles(Path.Combine(m_sRaiz, "stubs", "TorneRaWebStandIn", "www"))
                 File.WriteAllText(Path.Combine(m_sCarpeta, "www", Path.GetFileName(sFichero)), File.ReadAllText(sFichero).Replace("localhost:18021", "localhost:" & PUERTO))
             Next

@@ -475,9 +475,9 @@ Public Class Part021MenusTests
     <Test>
     Public Sub AltaDeAutorizadoRegistraAlSegundoColegiado()
         Using oEntorno As New Part021EnviarRecibirTests.Entorno()
-            oEntorno.Servidor("INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (2, 1, '11111111H');" & vbLf &
-                              "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (2, 'Arquitecto', 'Autorizado', 'Segundo', 1);" & vbLf &
-                              "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (5678, 2, 1);" & vbLf)
+            oEntorno.Servidor("INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (9, 1, '11111111H');" & vbLf &
+                              "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (9, 'Arquitecto', 'Autorizado', 'Segundo', 1);" & vbLf &
+                              "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (5678, 9, 1);" & vbLf)
             EnElPrograma(AddressOf AltaDeAutorizadoEn, Nothing, Nothing, Part021EnviarRecibirTests.PUERTO)
         End Using
     End Sub
@@ -724,21 +724,21 @@ Public Class Part021MenusTests
     Public Sub SincronizaTablaCertificadosTraeLosDelServidor()
         Using oEntorno As New Part021EnviarRecibirTests.Entorno()
             oEntorno.Servidor("INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Id_Autoridad_Certificacion, Fecha_Inicio_Validez, Fecha_Fin_Validez, Id_Tipo_Uso_Certificado, Ultima_Modificacion_Fecha) " &
-                              "VALUES (7, 1, '', '1A2B3C4D', 1, '2024-01-01', '2030-01-01', 1, '2024-01-01');" & vbLf)
+                              "VALUES (7, 8, '', '1A2B3C4D', 1, '2024-01-01', '2030-01-01', 1, '2024-01-01');" & vbLf)
             EnElPrograma(AddressOf SincronizaTablaCertificadosEn, Nothing, Nothing, Part021EnviarRecibirTests.PUERTO)
         End Using
     End Sub
 
     Public Shared Sub SincronizaTablaCertificadosEn()
         Dim frm As MDI = Ventana()
-        EstadoDeUsuario.IdEntidadUsuario = "1"
-        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');" & vbLf &
-                            "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (1, 1234, 1);" & vbLf &
-                            "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario, Firma_Instalacion) VALUES (1, 1234, 1, 'firma');")
+        EstadoDeUsuario.IdEntidadUsuario = "8"
+        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (8, 1, '00000000T');" & vbLf &
+                            "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (8, 1234, 1);" & vbLf &
+                            "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario, Firma_Instalacion) VALUES (8, 1234, 1, 'firma');")
         AjustesDelPrograma()
         Dim oVistas As List(Of String) = Pulsar(frm, "MenuHerramientasSincronizaTablaCertificados", AddressOf Cerrar)
         Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextSincronizacionOK"))), "done: " & String.Join(" / ", oVistas))
-        Check.AreEqual("1A2B3C4D", CStr(Valor("SELECT Numero_Serie FROM Certificados WHERE Id_Certificado = 7 AND Id_Entidad = 1")), "the server's certificate")
+        Check.AreEqual("1A2B3C4D", CStr(Valor("SELECT Numero_Serie FROM Certificados WHERE Id_Certificado = 7 AND Id_Entidad = 8")), "the server's certificate")
         frm.Close()
     End Sub
 
@@ -754,14 +754,14 @@ Public Class Part021MenusTests
 
     Public Shared Sub PrimerInicioEn()
         Dim frm As MDI = Ventana()
-        EstadoDeUsuario.IdEntidadUsuario = "1"
-        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (1, 1, '00000000T');" & vbLf &
-                            "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (1, 1234, 1);" & vbLf &
-                            "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario) VALUES (1, 1234, 1);")
+        EstadoDeUsuario.IdEntidadUsuario = "8"
+        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (8, 1, '00000000T');" & vbLf &
+                            "INSERT INTO ARQ_Colegiados (id_entidad, id_colegiado, Id_Tipo_Colegiado) VALUES (8, 1234, 1);" & vbLf &
+                            "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario) VALUES (8, 1234, 1);")
         For Each bEnToken As Boolean In {False, True}
             Dim oCert As X509Certificate2 = EnAlmacen(bEnToken:=bEnToken)
             StandInDatabase.Run(Database.Item("DBCentral"), "UPDATE arq_autorizados SET Firma_Instalacion = NULL;" & vbLf & "DELETE FROM Certificados;" & vbLf &
-                                "INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Id_Autoridad_Certificacion, Fecha_Inicio_Validez, Fecha_Fin_Validez, Id_Tipo_Uso_Certificado) VALUES (7, 1, '', '" &
+                                "INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Id_Autoridad_Certificacion, Fecha_Inicio_Validez, Fecha_Fin_Validez, Id_Tipo_Uso_Certificado) VALUES (7, 8, '', '" &
                                 oCert.SerialNumber & "', 1, #01/01/2024#, #01/01/2040#, 1);")
             Dim oVistas As New List(Of String)
             Dim frmCertificados As Form = Nothing
@@ -805,9 +805,9 @@ Public Class Part021MenusTests
 
     Public Shared Sub RenovarCertificadoEn()
         Dim frm As MDI = Ventana()
-        EstadoDeUsuario.IdEntidadUsuario = "1"
+        EstadoDeUsuario.IdEntidadUsuario = "8"
         AjustesDelPrograma()
-        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Fecha_Inicio_Validez, Fecha_Fin_Validez) VALUES (7, 1, '', '1A2B3C4D', #01/01/2024#, #01/01/2030#);")
+        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Certificados (Id_Certificado, Id_Entidad, NombreContenedor, Numero_Serie, Fecha_Inicio_Validez, Fecha_Fin_Validez) VALUES (7, 8, '', '1A2B3C4D', #01/01/2024#, #01/01/2030#);")
         Dim oCert As X509Certificate2 = EnAlmacen(bEnToken:=True)
         Dim oVistas As List(Of String)
         Try

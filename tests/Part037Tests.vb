@@ -109,6 +109,32 @@ Public Class Part037Tests
         Check.AreEqual(3, CInt(dtFunciones.Rows(0)(0)), "function kept")
     End Sub
 
+    ''' <summary>
+    ''' The case file's card (Expediente.GetExpediente on TorneRa's local file): member 1234, with the entity the first start
+    ''' takes from start.sh's server seed, Proyectista on the case file's document, is listed once with her name and PRO.
+    ''' </summary>
+    <Test>
+    Public Sub FichaDeExpedienteListaAlColegiadoConSuFuncion()
+        Part009Tests.EnTorneRa(AddressOf FichaDeExpediente)
+    End Sub
+
+    Public Shared Sub FichaDeExpediente()
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
+        StandInDatabase.Run(StandInDatabase.Create("DBCentral"),
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (8, 1, '00000000T');" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2) VALUES (8, 'Arquitecta', 'De', 'Prueba');" & vbLf &
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 8, 1);" & vbLf &
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, TITULO) VALUES (5, '2600005', 'Casa');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo) VALUES (5, 1, 'Proyecto basico');" & vbLf &
+            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (5, 1, 1234);" & vbLf &
+            "INSERT INTO Documentos_Colegiados_Funciones (Id_Expediente, Id_Documento, Id_Colegiado, Id_Funcion, Fecha_Inicial) VALUES (5, 1, 1234, 30, '2026-01-01 09:00:00');" & vbLf)
+
+        Dim dtColegiados As DataTable = New Expediente().GetExpediente(5, 1, "prueba").Tables("Colegiados")
+
+        Check.AreEqual(1, dtColegiados.Rows.Count, "listed once")
+        Check.AreEqual("Arquitecta De Prueba|PRO", CStr(dtColegiados.Rows(0)("nombre")) & "|" & CStr(dtColegiados.Rows(0)("funcion")).Trim(), "her name and function")
+    End Sub
+
     ''' <summary>Files to approve: one without a signature fails the check, naming the file.</summary>
     <Test>
     Public Sub ArchivoSinFirmaNoPasaLaComprobacion()
