@@ -198,7 +198,7 @@ Public Class Part021EnviarRecibirTests
         End Sub
 
         Public Function EnviarRecibir() As String
-            Return EnTorneRa("EnviarRecibir", "1", CStr(COLEGIADO))
+            Return EnTorneRa("EnviarRecibir", "8", CStr(COLEGIADO))
         End Function
 
         Public Function NifDeColegiado(ByVal iColegiado As Integer) As String
