@@ -152,7 +152,7 @@ Public Class Part021EnviarRecibirTests
             "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, titulo, Ultima_Modificacion_Fecha) VALUES (-#, 1, -#0, 'Memoria', '2030-01-01');" & vbLf & _
             "INSERT INTO Archivos (Id_Archivo, Ruta, Id_Elemento_Firmado, Ultima_Modificacion_Fecha) VALUES (-#0, '-#\1\Documentacion\-#0\Memoria.pdf', -#0, '2030-01-01');" & vbLf & _
             "INSERT INTO Elementos_Firmados (Id_Elemento_Firmado, Ultima_Modificacion_Fecha) VALUES (-#0, '2030-01-01');" & vbLf & _
-            "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Id_Entidad_Certificadora, Numero_Serie, Fecha_Firma, Ultima_Modificacion_Fecha) VALUES (-#0, 1, 1, '16E1384E3DC527EB', '2030-01-01 10:00:00', '2030-01-01');" & vbLf & _
+            "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Id_Entidad_Certificadora, Numero_Serie, Fecha_Firma, Ultima_Modificacion_Fecha) VALUES (-#0, 8, 1, '16E1384E3DC527EB', '2030-01-01 10:00:00', '2030-01-01');" & vbLf & _
             "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Ultima_Modificacion_Fecha) VALUES (-#0, -#0, '2030-01-01');" & vbLf).Replace("#", CStr(n)))
         oEntorno.ArchivoLocal(("-#\1\Documentacion\-#0\Memoria.pdf").Replace("#", CStr(n)), "%PDF-1.4 NUEVO-" & n)
     End Sub
