@@ -404,6 +404,51 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
+    ''' <summary>Buscar > Persona opens the client's card, whose Ver documentos opens the document she is the client of.</summary>
+    <Test>
+    Public Sub FichaPersonaVerDocumentosAbreSuDocumento()
+        EnTorneRa(AddressOf FichaPersonaVerDocumentos)
+    End Sub
+
+    Public Shared Sub FichaPersonaVerDocumentos()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            Menu(frm, "MenuArchivoBuscarPersona")
+            Buscar(frm, "Rial")
+            VerDocumentos(frm, GetType(SolteVan.EvlaRex.Entidades.FormFichaPersona))
+        End Using
+    End Sub
+
+    ''' <summary>Buscar > Organismo opens the card of an organism that is the document's client, whose Ver documentos opens it.</summary>
+    <Test>
+    Public Sub FichaOrganismoVerDocumentosAbreSuDocumento()
+        EnTorneRa(AddressOf FichaOrganismoVerDocumentos)
+    End Sub
+
+    Public Shared Sub FichaOrganismoVerDocumentos()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            Dim iOrganismo As Integer = New SolteVan.ComponentesDeServidor.Entidad().InsertOrganismo(Nothing, "P3600000A", "Concello de Vigo", 4, "", "prueba")
+            StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Documentos_Encargantes (id_encargante, id_expediente, id_documento) VALUES (" & iOrganismo & ", 5, 1);" & vbLf)
+            Menu(frm, "MenuArchivoBuscarOrganismo")
+            Buscar(frm, "Vigo")
+            VerDocumentos(frm, GetType(SolteVan.EvlaRex.Entidades.FormFichaOrganismo))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Clicks Ver documentos on the card (its item declared by tFicha): the one document found, case file 2400005's, opens
+    ''' in its form (what the form then reads of the test's bare document is not this job's).
+    ''' </summary>
+    Private Shared Sub VerDocumentos(ByVal frm As MDI, ByVal tFicha As Type)
+        Dim frmFicha As Form = Pestanias(frm).Single()
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tFicha.GetProperty("WinMenuVerDocumentos", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmFicha), New Object() {EventArgs.Empty})
+        GuiColores.Esperar()
+        Dim frmDocumento As Form = Pestanias(frm).SingleOrDefault(Function(f) f.GetType().FullName = "SolteVan.TorneRa.RegistroDocumental.FormDocumento")
+        Check.IsTrue(frmDocumento IsNot Nothing, "the document opened: " & s_sMensajes)
+        Check.AreEqual(1, CInt(frmDocumento.GetType().GetProperty("IdDocumento").GetValue(frmDocumento)), "case file 2400005's document")
+    End Sub
+
     ''' <summary>
     ''' Alta de encargante, as a new document's save opens it: a person with a phone of the kind offered and the address
     ''' kind of clients is saved as the document's client, found by Buscar > Encargante by his surname and opened with

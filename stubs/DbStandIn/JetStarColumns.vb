@@ -1,8 +1,8 @@
 ' Stand-in for the Access/Jet engine's naming of the columns of SELECT * over several tables: Jet names a column that
 ' several of the tables hold "table.column" (the name or alias the table goes by), and in a derived table
 ' (SELECT * FROM a, b ...) AS x it lets the outer query reach the inner tables' columns through their own names;
-' SQLite does neither. The star becomes the column list, with those names, and the outer references go through
-' the derived table's alias.
+' SQLite does neither. The star becomes the column list, with those names, and the outer references (in the SELECT
+' that holds the derived table, not in another UNION branch) go through the derived table's alias.
 Imports System.Collections.Generic
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
@@ -13,6 +13,8 @@ Friend Class JetStarColumns
     Private Shared ReadOnly s_oSource As New Regex("(?:\bfrom|\bjoin|,)[\s(]*(\w+)(?:\s+(?:as\s+)?(?!(?:on|inner|left|right|outer|cross|join|where|group|order|union|having)\b)(\w+))?", RegexOptions.IgnoreCase)
     Private Shared ReadOnly s_oClauseEnd As New Regex("\b(where|group|order|union|having)\b", RegexOptions.IgnoreCase)
     Private Shared ReadOnly s_oAlias As New Regex("^\s*(?:as\s+)?(\w+)", RegexOptions.IgnoreCase)
+    Private Shared ReadOnly s_oSelect As New Regex("\bselect\b", RegexOptions.IgnoreCase)
+    Private Shared ReadOnly s_oUnion As New Regex("\bunion\b", RegexOptions.IgnoreCase)
 
     ''' <summary>The statement with each such star spelled out for SQLite.</summary>
     Public Shared Function Expand(ByVal sSql As String, ByVal oConnection As SqliteConnection) As String
@@ -61,9 +63,51 @@ Friend Class JetStarColumns
         Return sSql
     End Function
 
-    ''' <summary>The outer references to an inner table that the outer query does not name itself go through the alias.</summary>
+    ''' <summary>
+    ''' The outer references to an inner table that the outer query does not name itself go through the alias; the outer
+    ''' query is the SELECT that holds the derived table, up to a UNION of its own level (another branch is a query of its own).
+    ''' </summary>
     Private Shared Sub Reference(ByRef sBefore As String, ByRef sAfter As String, ByVal sDerived As String,
                                  ByVal oColumns As List(Of KeyValuePair(Of String, String)), ByVal oCount As Dictionary(Of String, Integer))
+        Dim iStart As Integer = 0
+        Dim iEnd As Integer = sAfter.Length
+        Dim iDepth As Integer = 0
+        Dim iSelectDepth As Integer = Integer.MinValue
+        Dim bQuoted As Boolean = False
+        Dim oSelects As New HashSet(Of Integer)
+        For Each oSelect As Match In s_oSelect.Matches(sBefore)
+            oSelects.Add(oSelect.Index)
+        Next
+        For i As Integer = sBefore.TrimEnd().Length - 2 To 0 Step -1
+            If sBefore(i) = "'"c Then bQuoted = Not bQuoted
+            If bQuoted Then Continue For
+            If sBefore(i) = ")"c Then iDepth += 1
+            If sBefore(i) = "("c Then iDepth -= 1
+            If iDepth <= 0 AndAlso oSelects.Contains(i) Then iStart = i : iSelectDepth = iDepth : Exit For
+        Next
+        Dim oUnions As New HashSet(Of Integer)
+        For Each oUnion As Match In s_oUnion.Matches(sAfter)
+            oUnions.Add(oUnion.Index)
+        Next
+        iDepth = 0
+        For i As Integer = 0 To sAfter.Length - 1
+            If sAfter(i) = "'"c Then bQuoted = Not bQuoted
+            If bQuoted Then Continue For
+            If sAfter(i) = "("c Then iDepth += 1
+            If sAfter(i) = ")"c Then iDepth -= 1
+            If iDepth < iSelectDepth OrElse (iDepth = iSelectDepth AndAlso oUnions.Contains(i)) Then iEnd = i : Exit For
+        Next
+        Dim sHead As String = sBefore.Substring(0, iStart)
+        Dim sTail As String = sAfter.Substring(iEnd)
+        sBefore = sBefore.Substring(iStart)
+        sAfter = sAfter.Substring(0, iEnd)
+        ReferenceInBranch(sBefore, sAfter, sDerived, oColumns, oCount)
+        sBefore = sHead & sBefore
+        sAfter = sAfter & sTail
+    End Sub
+
+    Private Shared Sub ReferenceInBranch(ByRef sBefore As String, ByRef sAfter As String, ByVal sDerived As String,
+                                         ByVal oColumns As List(Of KeyValuePair(Of String, String)), ByVal oCount As Dictionary(Of String, Integer))
         For Each sName As String In New HashSet(Of String)(oColumns.ConvertAll(Function(o) o.Key), StringComparer.OrdinalIgnoreCase)
             If String.Equals(sName, sDerived, StringComparison.OrdinalIgnoreCase) Then Continue For
             If Regex.IsMatch(sBefore & " " & sAfter, "(?<![\w.])" & sName & "\b(?!\s*\.)", RegexOptions.IgnoreCase) Then Continue For
