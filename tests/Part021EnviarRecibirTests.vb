@@ -155,6 +155,37 @@ Public Class Part021EnviarRecibirTests
         End Using
     End Sub
 
+    <Test>
+    Public Sub EnviarRecibir_TrasUnFalloSigueConSuCopiaYSeAcompasaConElServidor()
+        Using oEntorno As New Entorno()
+            oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Id_Objeto_Unico_Avisable, Ultima_Modificacion_Fecha) VALUES (-1, 'E2600001', 'EST-3', -5, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, EnvioCompleto, Id_Objeto_Unico_Avisable, Id_Objeto_Unico_WorkFlow, Ultima_Modificacion_Fecha) VALUES (-1, 1, 'Proyecto básico', 1, -6, -7, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (-1, 1, 1234);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Expedientes (Id_Expediente, Esperando_Importacion) VALUES (-1, 0);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Documentos (Id_Expediente, Id_Documento, Esperando_Importacion) VALUES (-1, 1, 0);" & vbLf & _
+                           "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, titulo, Ultima_Modificacion_Fecha) VALUES (-1, 1, -10, 'Memoria', '2030-01-01');" & vbLf & _
+                           "INSERT INTO Archivos (Id_Archivo, Ruta, Ultima_Modificacion_Fecha) VALUES (-20, 'E2600001\1\Documentacion\-10\Memoria.pdf', '2030-01-01');" & vbLf & _
+                           "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo, Ultima_Modificacion_Fecha) VALUES (-10, -20, '2030-01-01');" & vbLf & _
+                           "CREATE TRIGGER Falla BEFORE UPDATE ON Documentos BEGIN SELECT RAISE(ABORT, 'falla'); END;" & vbLf)
+            oEntorno.ArchivoLocal("E2600001\1\Documentacion\-10\Memoria.pdf", "%PDF-1.4 memoria")
+
+            ' The trigger aborts TorneRa's take-back of the documents once the server has stored the package; TorneRa puts its
+            ' copy back, drops the trigger through its database in the same session and synchronises again.
+            Dim asResultados() As String = oEntorno.EnTorneRa("EnviarRecibirEscribeYEnviarRecibir", "1", CStr(COLEGIADO)).Split(New String() {" || "}, StringSplitOptions.None)
+
+            Check.IsTrue(Not asResultados(0).StartsWith("True") AndAlso asResultados(0).Contains("Error al recibir la información"), "first EnviarRecibir fails: " & asResultados(0))
+            Check.IsTrue(asResultados.Length = 2 AndAlso asResultados(1).StartsWith("True") AndAlso asResultados(1).Contains("Sincronización realizada correctamente"), "a write, then EnviarRecibir in the same session: " & String.Join(" || ", asResultados))
+            Dim dtServidor As DataTable = oEntorno.ConsultaServidor("SELECT Id_Expediente FROM Expedientes WHERE Expediente_Codigo_Estudio = 'EST-3'").Tables(0)
+            Check.AreEqual(1, dtServidor.Rows.Count, "the case file once on the server")
+            Dim sIdServidor As String = CStr(dtServidor.Rows(0)(0))
+            Check.AreEqual(sIdServidor, String.Join(",", oEntorno.ConsultaLocal("SELECT Id_Expediente FROM Expedientes").Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))), "the local case file under the server's id")
+            Dim sRuta As String = sIdServidor & "\1\Documentacion\-10\Memoria.pdf"
+            Check.AreEqual(sRuta, CStr(oEntorno.ConsultaLocal("SELECT Ruta FROM Archivos").Tables(0).Rows(0)(0)), "its file's path under the server's code")
+            Check.AreEqual("%PDF-1.4 memoria", oEntorno.ArchivoLocal(sRuta), "its file in place locally")
+            Check.AreEqual("%PDF-1.4 memoria", oEntorno.ArchivoServidor(sRuta), "and on the server")
+        End Using
+    End Sub
+
     ''' <summary>
     ''' A server database with the member, the web-service stand-in serving it, TorneRa's local file with its owner and
     ''' TorneRa's configuration pointed at both (TorneRa runs in a process of its own with it).
@@ -206,7 +237,7 @@ Public Class Part021EnviarRecibirTests
         End Function
 
         ''' <summary>Runs the method of TorneRaEnProceso in TorneRa's process and gives what it returns.</summary>
-        Private Function EnTorneRa(ByVal sMetodo As String, ByVal ParamArray asArgumentos() As String) As String
+        Friend Function EnTorneRa(ByVal sMetodo As String, ByVal ParamArray asArgumentos() As String) As String
             Dim oInicio As New ProcessStartInfo("mono", """" & Path.Combine(m_sCarpeta, "TorneRa", "TorneRa.Tests.exe") & """ --proceso " & GetType(TorneRaEnProceso).FullName & "." & sMetodo & " " & String.Join(" ", asArgumentos)) _
                 With {.UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = Path.Combine(m_sCarpeta, "TorneRa")}
             oInicio.EnvironmentVariables("MONO_PATH") = AppDomain.CurrentDomain.BaseDirectory
@@ -352,6 +383,15 @@ Public Class TorneRaEnProceso
         Dim dSet As DataSet = New SolteVan.TorneRa.MejoraEnviarRecibir().CompruebaEsColegiadodeTORTAFEN(CInt(sColegiado))
         If dSet.Tables("Nif").Rows.Count = 0 Then Return ""
         Return CStr(dSet.Tables("Nif").Rows(0)("Nif"))
+    End Function
+
+    ''' <summary>Enviar/Recibir, a write to TorneRa's database (the trigger Falla dropped), Enviar/Recibir again, in one session of the program.</summary>
+    Public Shared Function EnviarRecibirEscribeYEnviarRecibir(ByVal sIdEntidad As String, ByVal sUsuario As String) As String
+        ' The database open across the sync, as the connection of an ended transaction stays open.
+        Dim dbConexion As IDbConnection = Database.Item("DBCentral").OpenConnection()
+        Dim sPrimera As String = EnviarRecibir(sIdEntidad, sUsuario)
+        Database.Item("DBCentral").ExecuteQuery(Database.Item("DBCentral").NewCommand("DROP TRIGGER Falla"))
+        Return sPrimera & " || " & EnviarRecibir(sIdEntidad, sUsuario)
     End Function
 
 End Class

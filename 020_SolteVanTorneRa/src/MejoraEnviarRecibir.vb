@@ -780,8 +780,8 @@ Public Class MejoraEnviarRecibir
             ' The backup is taken only after the pending state has been applied and confirmed.
             oBackupUltSinc.hacerBackupSincronizacion(sPathRelativoMDB)
         Catch ex As Exception
-            If ex.InnerException.InnerException.GetType.Equals(GetType(DirectoryNotFoundException)) Then
-            ElseIf ((ex.InnerException.InnerException.GetType.Equals(GetType(FileNotFoundException))) _
+            If TypeOf ex.InnerException?.InnerException Is DirectoryNotFoundException Then
+            ElseIf ((TypeOf ex.InnerException?.InnerException Is FileNotFoundException) _
                     AndAlso (DirectCast(ex.InnerException.InnerException, FileNotFoundException).FileName.StartsWith(ConfigurationSettings.AppSettings("FicheroDatosRelacionalesSincro")))) Then
             Else
                 WinMsgForm.ShowMsg(ResourcesPool.GetString(RESOURCE_ERROR_INTEGRIDAD_DOCUMENTAL))

@@ -2,7 +2,9 @@
 ' file its connection string names: AttachDbFilename for SQL Server, Data Source for the Access file,
 ' with |DataDirectory| read from the application domain. All the open connections of one file in the
 ' process share one SQLite connection, and their transactions nest on it as savepoints, so that one
-' connection can write while another one's transaction is open, as on the servers.
+' connection can write while another one's transaction is open, as on the servers. A connection goes on
+' with the file that stands at its path: when another file takes its place (a copy put back where the file
+' was deleted), it lets go of the one it held and opens that one.
 Imports System.Collections.Generic
 Imports System.Data.Common
 Imports Mono.Data.Sqlite
@@ -28,6 +30,10 @@ Public Class StandInConnection
     Friend ReadOnly Property File() As SharedFile
         Get
             If m_oFile Is Nothing Then Throw New InvalidOperationException("The connection is not open.")
+            If m_oTransactions.Count = 0 AndAlso m_oFile.Moved() Then
+                m_oFile.Release()
+                m_oFile = SharedFile.Open(FilePath)
+            End If
             Return m_oFile
         End Get
     End Property
@@ -139,6 +145,8 @@ Friend Class SharedFile
     Public Owner As Threading.Thread
     Private m_iUsers As Integer
     Private Shared s_iSavepoint As Integer
+    ''' <summary>The file's inode: another file put at its path has another one.</summary>
+    Private ReadOnly m_lInode As Long
 
     Private Sub New(ByVal sPath As String)
         Path = sPath
@@ -148,11 +156,25 @@ Friend Class SharedFile
         Using oPragma As New SqliteCommand("PRAGMA foreign_keys = ON", Connection)
             oPragma.ExecuteNonQuery()
         End Using
+        m_lInode = Inode(sPath)
     End Sub
+
+    Private Shared Function Inode(ByVal sPath As String) As Long
+        Dim oFichero As New Mono.Unix.UnixFileInfo(sPath)
+        Return If(oFichero.Exists, oFichero.Inode, -1)
+    End Function
+
+    ''' <summary>True when another file stands at the path (none standing there, the one held stays).</summary>
+    Public Function Moved() As Boolean
+        Dim lInode As Long = Inode(Path)
+        Return lInode <> -1 AndAlso lInode <> m_lInode
+    End Function
 
     Public Shared Function Open(ByVal sPath As String) As SharedFile
         SyncLock s_oFiles
             Dim oFile As SharedFile = Nothing
+            ' the one held by the connections still open on it stays theirs until they move on
+            If s_oFiles.TryGetValue(sPath, oFile) AndAlso oFile.Moved() Then s_oFiles.Remove(sPath)
             If Not s_oFiles.TryGetValue(sPath, oFile) Then
                 oFile = New SharedFile(sPath)
                 s_oFiles.Add(sPath, oFile)
@@ -166,7 +188,7 @@ Friend Class SharedFile
         SyncLock s_oFiles
             m_iUsers -= 1
             If m_iUsers = 0 Then
-                s_oFiles.Remove(Path)
+                If s_oFiles.ContainsKey(Path) AndAlso s_oFiles(Path) Is Me Then s_oFiles.Remove(Path)
                 Connection.Close()
                 Connection.Dispose()
             End If
