@@ -225,7 +225,7 @@ Public Class Part021EnviarRecibirTests
 
             ' The trigger aborts TorneRa's take-back of the documents once the server has stored the package; TorneRa puts its
             ' copy back, drops the trigger through its database in the same session and synchronises again.
-            Dim asResultados() As String = oEntorno.EnTorneRa("EnviarRecibirEscribeYEnviarRecibir", "1", CStr(COLEGIADO)).Split(New String() {" || "}, StringSplitOptions.None)
+            Dim asResultados() As String = oEntorno.EnTorneRa("EnviarRecibirEscribeYEnviarRecibir", "8", CStr(COLEGIADO)).Split(New String() {" || "}, StringSplitOptions.None)
 
             Check.IsTrue(Not asResultados(0).StartsWith("True") AndAlso asResultados(0).Contains("Error al recibir la información"), "first EnviarRecibir fails: " & asResultados(0))
             Check.IsTrue(asResultados.Length = 2 AndAlso asResultados(1).StartsWith("True") AndAlso asResultados(1).Contains("Sincronización realizada correctamente"), "a write, then EnviarRecibir in the same session: " & String.Join(" || ", asResultados))
