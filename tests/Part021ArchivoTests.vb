@@ -1078,4 +1078,40 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Alta de colegiado's function box (032 Utilidades.ObtenerFunciones and MostrarSeleccionFunciones, as the member's
+    ''' box calls them on a document before the new complexity calculation): it lists the local functions with their
+    ''' description and code, the one the box holds ticked.
+    ''' </summary>
+    <Test>
+    Public Sub AltaDeColegiadoListaLasFuncionesConSuCodigo()
+        EnTorneRa(AddressOf FuncionesDeColegiado)
+    End Sub
+
+    Public Shared Sub FuncionesDeColegiado()
+        Part021InicioTests.CargarRecursos()
+        StandInDatabase.Create("DBCentral")
+        Dim asFilas As New List(Of String)
+        Using oLeer As New Timer With {.Interval = 200}
+            AddHandler oLeer.Tick, Sub()
+                                       Dim frmCaja As SolteVan.EvlaRex.FormSeleccionElementos = Application.OpenForms.OfType(Of SolteVan.EvlaRex.FormSeleccionElementos).FirstOrDefault()
+                                       If frmCaja Is Nothing OrElse Not frmCaja.Visible Then Return
+                                       GuiColores.Esperar()
+                                       Dim oGrid As WinDataGrid = frmCaja.GridElementos
+                                       For iFila As Integer = 1 To oGrid.Binder.RecordCount
+                                           Dim sFila As String = ""
+                                           For iCol As Integer = 1 To oGrid.Model.ColCount
+                                               If Not oGrid.GetColHidden(iCol) Then sFila &= oGrid(iFila, iCol).Text.Trim() & ";"
+                                           Next
+                                           asFilas.Add(sFila)
+                                       Next
+                                       frmCaja.DialogResult = DialogResult.Cancel
+                                   End Sub
+            oLeer.Start()
+            Dim dtFunciones As DataTable = SolteVan.EvlaRex.RegistroDocumental.Utilidades.ObtenerFunciones(False, 0, 0, 0)
+            SolteVan.EvlaRex.RegistroDocumental.Utilidades.MostrarSeleccionFunciones(False, dtFunciones, "Proyectista", Constantes.TiposColegiados.COLEGIADO, "", "Nombre")
+        End Using
+        Check.AreEqual("Proyectista;PRO;0;|Director de obra;DO;0;", String.Join("|", asFilas))
+    End Sub
+
 End Class

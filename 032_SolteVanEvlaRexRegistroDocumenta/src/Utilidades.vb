@@ -1848,8 +1848,6 @@ Public Class Utilidades
                 End If
             Next iCont
 
-            ' The value is captured here, before Finally runs. Setting the function name to
-            ' Nothing in Finally therefore does not clear what the caller receives.
             Return DameFuncionesActivasDeAgente
 
         Catch ex As Generic.Log.LogSavedException
@@ -1857,9 +1855,6 @@ Public Class Utilidades
         Catch ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException
-        Finally
-            DameFuncionesActivasDeAgente = Nothing
-
         End Try
     End Function
 
