@@ -1098,10 +1098,18 @@ Public Class Part021ArchivoTests
                                        If frmCaja Is Nothing OrElse Not frmCaja.Visible Then Return
                                        GuiColores.Esperar()
                                        Dim oGrid As WinDataGrid = frmCaja.GridElementos
+                                       ' What the grid draws: a text cell whose rectangle holds no dark pixel shows nothing.
+                                       Dim oVista As DataGridView = oGrid.Controls.OfType(Of DataGridView)().First()
+                                       Dim oImagen As New System.Drawing.Bitmap(oVista.Width, oVista.Height)
+                                       oVista.DrawToBitmap(oImagen, New System.Drawing.Rectangle(0, 0, oVista.Width, oVista.Height))
+                                       Dim bSeVe As Func(Of Integer, Integer, Boolean) = Function(iFila, iCol)
+                                                                                             Dim oCelda As System.Drawing.Rectangle = oVista.GetCellDisplayRectangle(iCol - 1, iFila - 1, True)
+                                                                                             Return TypeOf oVista.Columns(iCol - 1) Is DataGridViewCheckBoxColumn OrElse Enumerable.Range(oCelda.Left, oCelda.Width).Any(Function(x) Enumerable.Range(oCelda.Top, oCelda.Height).Any(Function(y) oImagen.GetPixel(x, y).GetBrightness() < 0.3))
+                                                                                         End Function
                                        For iFila As Integer = 1 To oGrid.Binder.RecordCount
                                            Dim sFila As String = ""
                                            For iCol As Integer = 1 To oGrid.Model.ColCount
-                                               If Not oGrid.GetColHidden(iCol) Then sFila &= oGrid(iFila, iCol).Text.Trim() & ";"
+                                               If Not oGrid.GetColHidden(iCol) Then sFila &= oGrid(iFila, iCol).Text.Trim() & If(bSeVe(iFila, iCol), "", " (no se ve)") & ";"
                                            Next
                                            asFilas.Add(sFila)
                                        Next

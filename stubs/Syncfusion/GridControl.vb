@@ -1122,7 +1122,8 @@ Namespace Syncfusion.Windows.Forms.Grid
                 If m_oView.RowHeadersVisible Then m_oView.RowHeadersWidth = Math.Max(4, m_oModel.ColWidths(0))
                 m_oView.ColumnHeadersVisible = m_oModel.Properties.ColHeaders AndAlso Not m_oModel.HideRows(0) AndAlso m_oModel.RowHeights(0) > 0
                 If m_oView.ColumnHeadersVisible Then m_oView.ColumnHeadersHeight = Math.Max(4, m_oModel.RowHeights(0))
-                m_oView.RowTemplate.Height = Math.Max(2, m_oModel.RowHeights.DefaultSize)
+                ' Mono's cells draw no text that the row is too low for: a row is at least as high as the table's font needs.
+                m_oView.RowTemplate.Height = Math.Max(Math.Max(2, m_oModel.RowHeights.DefaultSize), m_oModel.ResolveFont(m_oModel.TableStyle).Height + 4)
                 If iCols = 0 Then iRows = 0
                 If m_oView.RowCount <> iRows Then
                     If m_oView.IsCurrentCellInEditMode Then m_oView.CancelEdit()
