@@ -92,8 +92,9 @@ Public Class StandInCommand
             Throw New InvalidOperationException("ExecuteReader requires an open and available Connection.")
         End If
         Dim sSql As String = m_sCommandText
-        If m_eDialect = SqlDialect.Jet Then sSql = JetStarColumns.Expand(sSql, m_oConnection.File.Connection)
-        Dim oCommand As New SqliteCommand(Dialect.ToSqlite(sSql, m_eDialect), m_oConnection.File.Connection)
+        Dim oConnection As SqliteConnection = m_oConnection.File.Connection
+        If m_eDialect = SqlDialect.Jet Then sSql = JetStarColumns.Expand(sSql, oConnection)
+        Dim oCommand As New SqliteCommand(Dialect.ToSqlite(sSql, m_eDialect), oConnection)
         oCommand.CommandTimeout = m_iTimeout
         For i As Integer = 0 To m_oParameters.Parameters.Count - 1
             Dim oParameter As SqliteParameter = m_oParameters.Parameters(i)
