@@ -382,6 +382,63 @@ Public Class Part021ArchivoTests
     End Sub
 
     ''' <summary>
+    ''' The card's state lists (Estado laboral, Estado colegial, Estado de habilitación) open read-only; a click on each of
+    ''' two data rows gives the grid's RowClick the row clicked, and the list stays open with no error box.
+    ''' </summary>
+    <Test>
+    Public Sub FichaArquitectoEstadosDanLaFilaPulsada()
+        EnTorneRa(AddressOf FichaArquitectoEstados)
+    End Sub
+
+    Public Shared Sub FichaArquitectoEstados()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            ' Two open rows of each state.
+            For Each dFecha As Date In {New Date(2020, 1, 2), New Date(2022, 3, 4)}
+                Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusColegial(1234, dFecha, Date.MinValue, Constantes.TiposEntidadesCertificadorasReconocidas.TORTAFEN, Nothing, Constantes.TiposEstatusColegial.Alta, "", ""))
+                Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertEstatusLaboral(1234, dFecha, Date.MinValue, Constantes.TiposEstatusLaboral.Ejerciente, "", ""))
+                Database.Item("DBCentral").ExecuteQuery(SolteVan.ComponentesDeServidor.Arquitectos.Consultas.dbCmdInsertHabilitados(1234, dFecha, True, "SYSTEM"))
+            Next
+            Menu(frm, "MenuArchivoBuscarArquitecto")
+            Buscar(frm, "1234")
+            Dim frmFicha As Form = Pestanias(frm).Single()
+            For Each sEntrada As String In {"WinMenuEditarEstatusLaboral", "WinMenuEditarEstatusColegial", "WinMenuEditarEstatusHabilitado"}
+                Dim sVisto As String = "no list"
+                Dim oLista As New Timer With {.Interval = 200}
+                AddHandler oLista.Tick, Sub()
+                                            Dim frmLista As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "FormTablesManager" AndAlso f.Visible)
+                                            If frmLista Is Nothing Then Return
+                                            oLista.Stop()
+                                            Try
+                                                Dim oGrid As WinDataGrid = Campo(Of WinDataGrid)(frmLista, "oGrid")
+                                                Dim dtFilas As DataTable = DirectCast(oGrid.DataSource, DataTable)
+                                                Dim oPulsadas As New List(Of DataRow)
+                                                AddHandler oGrid.RowClick, Sub(sender, dRow) oPulsadas.Add(dRow)
+                                                Dim oVista As DataGridView = oGrid.Controls.OfType(Of DataGridView)().First()
+                                                sVisto = ""
+                                                For iFila As Integer = 0 To 1
+                                                    GetType(DataGridView).GetMethod("OnCellMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oVista, New Object() {New DataGridViewCellMouseEventArgs(1, iFila, 5, 5, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))})
+                                                    If oPulsadas.Count <> iFila + 1 OrElse Not oPulsadas(iFila).ItemArray.SequenceEqual(dtFilas.DefaultView(iFila).Row.ItemArray) Then sVisto &= "row " & iFila & " not given;"
+                                                Next
+                                                If dtFilas.DefaultView.Count <> 2 Then sVisto &= dtFilas.DefaultView.Count & " rows;"
+                                                If Not frmLista.Visible Then sVisto &= "list closed;"
+                                            Catch ex As Exception
+                                                sVisto = ex.ToString()
+                                            Finally
+                                                frmLista.Close()
+                                            End Try
+                                        End Sub
+                oLista.Start()
+                GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmFicha.GetType().GetProperty(sEntrada, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frmFicha), New Object() {EventArgs.Empty})
+                GuiColores.Esperar()
+                oLista.Dispose()
+                Check.AreEqual("", sVisto, sEntrada)
+            Next
+            Check.AreEqual(0, s_iMensajes, "no error box: " & s_sMensajes)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The toolbar's Encargante and Otros tecnicos buttons open the search panel; the client is found by his surname
     ''' through both and his card opens.
     ''' </summary>

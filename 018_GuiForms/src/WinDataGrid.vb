@@ -85,8 +85,8 @@ Public Class WinDataGrid
 #Region " Variables privadas "
 
     ''' <summary>
-    ''' View over the bound data. OnCellClick takes its column schema from here, so Bind must have
-    ''' run before a row click is handled.
+    ''' View over the bound data, from which OnCellClick takes its column schema: Bind sets it, and a
+    ''' click takes the table of a grid bound through DataSource instead.
     ''' </summary>
     Private WithEvents m_dTableSource As DataView
 
@@ -1095,8 +1095,9 @@ Public Class WinDataGrid
         Try
             'La fila cero no es una fila de datos, en general es el nombre de la columna
             If e.RowIndex > 0 Then
+                If TypeOf Me.DataSource Is DataTable Then m_dTableSource = CType(Me.DataSource, DataTable).DefaultView
                 'Se dispara el evento rowclick solo si se permite el comportamiento del cursor "mano"
-                If m_bShowHandCursor Then
+                If m_bShowHandCursor AndAlso m_dTableSource IsNot Nothing Then
                     dRowToRebound = m_dTableSource.Table.NewRow
                     ' Table column n is read from grid column n + 1 because grid column 0 is the
                     ' row header.
