@@ -16,7 +16,7 @@ Public Class Part021ArchivoTests
     ''' Runs the test in an application domain configured as TorneRa is: DBCentral is the local Access
     ''' file (Part009Tests.EnTorneRa) and the main window's settings are those of TorneRa's App.config.
     ''' </summary>
-    Private Shared Sub EnTorneRa(ByVal oPrueba As CrossAppDomainDelegate)
+    Friend Shared Sub EnTorneRa(ByVal oPrueba As CrossAppDomainDelegate)
         Dim oTorneRa As New Xml.XmlDocument()
         oTorneRa.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SolteVan.TorneRa.Aplicacion4.exe.config"))
         Dim oConfig As New Xml.XmlDocument()
@@ -50,7 +50,7 @@ Public Class Part021ArchivoTests
     ''' TorneRa's main window for an owner who has synchronised, with its resources loaded as the start does;
     ''' every message box is counted and answered Yes.
     ''' </summary>
-    Private Shared Function Ventana() As MDI
+    Friend Shared Function Ventana() As MDI
         GuiColores.Cargar()
         Part021InicioTests.CargarRecursos()
         StandInDatabase.Create("DBCentral")
@@ -77,9 +77,9 @@ Public Class Part021ArchivoTests
         Return frm
     End Function
 
-    Private Shared s_iMensajes As Integer
+    Friend Shared s_iMensajes As Integer
     ''' <summary>The texts of the messages answered, each followed by |.</summary>
-    Private Shared s_sMensajes As String = ""
+    Friend Shared s_sMensajes As String = ""
 
     Private Shared Function Miembro(ByVal frm As MDI, ByVal sNombre As String) As Object
         Return GetType(MDI).GetProperty(sNombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frm)

@@ -12,7 +12,7 @@ Public Class Part029Tests
         GuiColores.Cargar()
     End Sub
 
-    Private Shared Function Campo(Of T As Control)(ByVal frm As Form, ByVal sNombre As String) As T
+    Private Shared Function Campo(Of T As Control)(ByVal frm As Control, ByVal sNombre As String) As T
         Return DirectCast(frm.Controls.Find(sNombre, True)(0), T)
     End Function
 
@@ -59,6 +59,55 @@ Public Class Part029Tests
             Check.AreEqual("Pérez", Campo(Of TextBox)(frm, "WinTextBoxPApellido").Text, "first surname")
             Check.AreEqual("Ruiz", Campo(Of TextBox)(frm, "WinTextBoxSApellido").Text, "second surname")
             Check.IsTrue(Campo(Of RadioButton)(frm, "WinRadioButtonMujer").Checked, "sex")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Alta de encargante in TorneRa, as a document's save opens it: a new organism typed by hand is the document's
+    ''' client once it has its name; without the name the box says data are missing and saves nothing.
+    ''' </summary>
+    <Test>
+    Public Sub AltaDeEncarganteGuardaUnOrganismoNuevo()
+        Part021ArchivoTests.EnTorneRa(AddressOf OrganismoEncargante)
+    End Sub
+
+    Public Shared Sub OrganismoEncargante()
+        Using frm As Form = Part021ArchivoTests.Ventana()
+            Dim oDatabase As DBProvider = Database.Item("DBCentral")
+            oDatabase.Sequences.Ascending = False
+            StandInDatabase.Run(oDatabase,
+                "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, TITULO) VALUES (5, '2400005', 'Vivienda unifamiliar');" & vbLf &
+                "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, id_objeto_unico_workflow, Id_Visado_Tramite, Id_Tipo_Documento_Titulo) VALUES (5, 1, 'Proyecto basico', 0, 0, 1);" & vbLf)
+            Using frmEncargante As New FormFichaEncargante(5, 1, "2400005")
+                frmEncargante.ChangeLanguage(Generic.Resources.ResourcesPool.Manager)
+                frmEncargante.Show()
+                GuiColores.Esperar()
+                Campo(Of RadioButton)(frmEncargante, "WinRadioOrganismo").Checked = True
+                Dim oOrganismo As Control = Campo(Of Control)(frmEncargante, "ucDatosOrganismo")
+                Campo(Of Control)(oOrganismo, "WinTextBoxNIF").Text = "B27000009"
+                Campo(Of WinComboBox)(oOrganismo, "WinComboBoxTipos").SelectedValue = 2
+                Dim oArbol As WinComboTree = Campo(Of WinComboTree)(frmEncargante, "WinComboTreeTipo")
+                Dim oNodo As TreeNode = oArbol.m_tree.Nodes(0)
+                While oNodo.Nodes.Count > 0
+                    oNodo = oNodo.Nodes(0)
+                End While
+                oArbol.m_tree.SelectedNode = oNodo
+                oArbol.SelectedNode = oNodo
+                Campo(Of Control)(frmEncargante, "WinTextBoxCalle").Text = "Rua Nova"
+                Campo(Of Control)(frmEncargante, "WinTextBoxCodPostal").Text = "36201"
+                Campo(Of WinComboBox)(frmEncargante, "WinComboProvincia").SelectedValue = 36
+                Campo(Of WinComboBox)(frmEncargante, "WinComboMunicipio").SelectedValue = 36057
+                Campo(Of Button)(frmEncargante, "WinButtonAceptar").PerformClick()
+                GuiColores.Esperar()
+                Check.AreEqual(Generic.Resources.ResourcesPool.GetString("TextFaltanDatos") & "|", Part021ArchivoTests.s_sMensajes, "no name: data missing")
+                Campo(Of Control)(oOrganismo, "WinTextBoxNombre").Text = "Construcciones Miño"
+                Campo(Of Button)(frmEncargante, "WinButtonAceptar").PerformClick()
+                GuiColores.Esperar()
+                Check.AreEqual(1, Part021ArchivoTests.s_iMensajes, "saved with no further message: " & Part021ArchivoTests.s_sMensajes)
+            End Using
+            Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT o.Nombre FROM Documentos_Encargantes de INNER JOIN DATOS_ENTIDADES_Organismos o ON o.Id_Entidad = de.Id_Encargante WHERE de.Id_Expediente = 5 AND de.Id_Documento = 1")
+                Check.AreEqual("Construcciones Miño", CStr(oDatabase.GetScalarFromQuery(dbCmd)), "the document's client, an organism")
+            End Using
         End Using
     End Sub
 

@@ -128,9 +128,6 @@ Public Class FormFichaOrganismoCode
                 'El formulario de direcciones siempre está habilitado..
                 Me.m_frmMeFormFichaOrganismo.WinRoundPanel1.Enabled = True
 
-                ' No parent entity is asked for until Aceptar finds the NIF taken.
-                Me.m_frmMeFormFichaOrganismo.UcDatosOrganismo.comboNifDelegado.CurrentEditionMode = Gui.EditionModes.None
-
                 'Cambiamos las propiedades del form
                 Me.EstablecerPropiedadesFormulario("nuevo")
 

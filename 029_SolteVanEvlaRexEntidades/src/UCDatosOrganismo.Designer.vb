@@ -86,7 +86,7 @@ Partial Public Class UCDatosOrganismo
         '
         Me.comboNifDelegado.AllowChangeColor = False
         Me.comboNifDelegado.AutoComplete = True
-        Me.comboNifDelegado.CurrentEditionMode = Global.Gui.EditionModes.NotMandatory
+        Me.comboNifDelegado.CurrentEditionMode = Global.Gui.EditionModes.None
         Me.comboNifDelegado.DisplayMember = Nothing
         Me.comboNifDelegado.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.comboNifDelegado.Font = New System.Drawing.Font("Tahoma", 10.0!)
