@@ -797,6 +797,50 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' After the version update's step that copies App.config's IntroduccionDatosTecnicosNuevoDocumento and
+    ''' IntroduccionDatosEconomicosNuevoDocumento into the local preferences (as Restaurar and Administración's version
+    ''' update run it), a new document's Alta de colegiado, ended with Continuar, goes on to its Alta de encargante.
+    ''' </summary>
+    <Test>
+    Public Sub NuevoDocumentoTrasActualizarVersionPideSusEncargantes()
+        EnTorneRa(AddressOf NuevoDocumentoTrasActualizarVersion)
+    End Sub
+
+    Public Shared Sub NuevoDocumentoTrasActualizarVersion()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            StandInDatabase.Run(Database.Item("DBCentral"), "UPDATE Expedientes SET Expediente_Codigo_Archivo = '2400005' WHERE Id_Expediente = 5;" & vbLf)
+            GetType(Actualizaciones).GetMethod("CreaPreferenciasIntroduccionDatosTecnicosEconomicos", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New Actualizaciones(True), Nothing)
+            Check.AreEqual("0|0", Utilidades.DameValorDeAtributo("IntroduccionDatosTecnicosNuevoDocumento") & "|" & Utilidades.DameValorDeAtributo("IntroduccionDatosEconomicosNuevoDocumento"), "the values the step copied")
+            Dim oCodigo As Object = GetType(MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+            oCodigo.GetType().GetMethod("MenuNuevoDocumento", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {5})
+            GuiColores.Esperar()
+            Dim frmDocumento As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Campo(Of WinComboBox)(frmDocumento, "comboTitulo").SelectedValue = 1
+            Campo(Of CheckBox)(frmDocumento, "CheckBoxNuevoDocumento").Checked = True
+            ' The member's box is ended with its Continuar (asked whether to go on with no member: Yes); the client's box is noted and cancelled.
+            Dim asCajas As New List(Of String)
+            Using oCajas As New Timer With {.Interval = 200}
+                AddHandler oCajas.Tick, Sub()
+                                            Dim frmCaja As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal AndAlso Not TypeOf f Is WinMsgForm)
+                                            If frmCaja Is Nothing OrElse (asCajas.Count > 0 AndAlso asCajas(asCajas.Count - 1) = frmCaja.GetType().Name) Then Return
+                                            asCajas.Add(frmCaja.GetType().Name)
+                                            If TypeOf frmCaja Is SolteVan.EvlaRex.RegistroDocumental.FormFichaColegiadosDocumento Then
+                                                Dim oContinuar As Button = Campo(Of Button)(frmCaja, "WinButtonCancelar")
+                                                oContinuar.BeginInvoke(New MethodInvoker(AddressOf oContinuar.PerformClick))
+                                            Else
+                                                frmCaja.DialogResult = DialogResult.Cancel
+                                            End If
+                                        End Sub
+                oCajas.Start()
+                Campo(Of Button)(frmDocumento, "ButtonGuardar").PerformClick()
+                GuiColores.Esperar()
+            End Using
+            Check.AreEqual("FormFichaColegiadosDocumento|FormFichaEncargante", String.Join("|", asCajas), "the boxes: " & s_sMensajes)
+        End Using
+    End Sub
+
     ''' <summary>Buscar > Documento finds the case file's document by its title and opens it in its form.</summary>
     <Test>
     Public Sub BuscarDocumentoPorTituloLoAbre()

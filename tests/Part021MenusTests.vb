@@ -465,6 +465,7 @@ Public Class Part021MenusTests
         Dim frm As MDI = Ventana()
         Dim oVistas As List(Of String) = Pulsar(frm, "MenuAdministracionComprobarActualizacionesVersion", AddressOf Cerrar)
         Check.IsTrue(oVistas.Count = 1 AndAlso oVistas(0).Contains(ResourcesPool.GetString("TextVerificacionFinalizado")), "checked: " & String.Join(" / ", oVistas))
+        Check.AreEqual("0|0", SolteVan.ComponentesDeServidor.Utilidades.DameValorDeAtributo("IntroduccionDatosTecnicosNuevoDocumento") & "|" & SolteVan.ComponentesDeServidor.Utilidades.DameValorDeAtributo("IntroduccionDatosEconomicosNuevoDocumento"), "a new document's steps, as App.config gives them")
         frm.Close()
     End Sub
 
