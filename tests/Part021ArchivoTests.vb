@@ -767,6 +767,148 @@ Public Class Part021ArchivoTests
     End Sub
 
     ''' <summary>
+    ''' The case file's digital document with its open delivery, its folder Memoria and memoria.pdf in it (as saving leaves
+    ''' them, the file in the documents' folder), its structure opened from the start panel, expanded, the document's node selected.
+    ''' </summary>
+    Private Shared Function EstructuraConMemoria(ByVal frm As MDI) As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental
+        ArquitectoEncarganteYExpediente()
+        StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO CARPETAS (Id_Expediente, Id_Carpeta) VALUES (5, 1);" & vbLf &
+            "UPDATE Documentos SET Id_Carpeta = 1, EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 2 WHERE Id_Expediente = 5;" & vbLf &
+            "UPDATE Documentos_Colegiados SET Firma = 1, Porcentaje = 100 WHERE Id_Expediente = 5;" & vbLf &
+            "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Tipo_Estructura, Titulo, Envio_Completo, Fecha_Inicial) VALUES (5, 1, 1, 5, 'ENTREGA', 0, '2024-03-01 09:00:00');" & vbLf &
+            "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Envio_Completo, Id_Documentacion, Id_Grupo_Documental, Fecha_Inicial) VALUES (5, 1, 2, 1, 2, 'Memoria', 0, 1, 205, '2024-03-01 09:00:00');" & vbLf &
+            "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Envio_Completo, Id_Documentacion, Id_Grupo_Documental, Fecha_Inicial) VALUES (5, 1, 3, 2, 4, 'memoria.pdf', 0, 1, 205, '2024-03-01 09:00:00');" & vbLf &
+            "INSERT INTO Archivos (Id_Archivo, Ruta, Id_Estado_Informatico, Id_Tipo_Archivo) VALUES (1, '2400005\1\ENTREGA\Memoria\memoria.pdf', 0, 1);" & vbLf &
+            "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo) VALUES (3, 1);" & vbLf)
+        Dim sFichero As String = Path.Combine(Configuration.ConfigurationManager.AppSettings("RemoteDocStructPath"), "2400005", "1", "ENTREGA", "Memoria", "memoria.pdf")
+        Directory.CreateDirectory(Path.GetDirectoryName(sFichero))
+        EscribePdf(sFichero)
+        Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = EstructuraDesdeUltimosDocumentos(frm)
+        frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0)
+        GuiColores.Esperar()
+        frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0).Nodes(0)
+        GuiColores.Esperar()
+        frmEstructura.treeEstructura.Nodes(0).Nodes(0).ExpandAll()
+        Return frmEstructura
+    End Function
+
+    ''' <summary>
+    ''' Comunicaciones visado on the document's node (the side menu's item): the box lists the motives of a communication
+    ''' by their names; a motive ticked, a text typed and Aceptar store them, and the box opened again shows both.
+    ''' </summary>
+    <Test>
+    Public Sub ComunicacionesVisadoGuardaMotivoYTexto()
+        EnTorneRa(AddressOf ComunicacionesVisado)
+    End Sub
+
+    Public Shared Sub ComunicacionesVisado()
+        Using frm As MDI = Ventana()
+            Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = EstructuraConMemoria(frm)
+            Dim asVisto As New List(Of String)
+            Using oCaja As New Timer With {.Interval = 200}
+                AddHandler oCaja.Tick, Sub()
+                                           Dim frmCaja As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "FormComunicacionesVisado")
+                                           If frmCaja Is Nothing Then Return
+                                           Dim oMotivos As CheckedListBox = Campo(Of CheckedListBox)(frmCaja, "checkedListMotivos")
+                                           Dim oTexto As TextBox = Campo(Of TextBox)(Campo(Of Control)(frmCaja, "UCHtmlEditTextoComunicacionArchivo"), "HtmlEditorControl")
+                                           asVisto.Add(String.Join(",", oMotivos.Items.Cast(Of DataRowView).Select(Function(r) CStr(r("Nombre")))) & "|" &
+                                                       String.Join(",", oMotivos.CheckedIndices.Cast(Of Integer)) & "|" & oTexto.Text)
+                                           ' The first time a motive is ticked, a text typed and Aceptar pressed; else Cancelar.
+                                           If asVisto.Count = 1 AndAlso oMotivos.Items.Count > 1 Then
+                                               oMotivos.SetItemChecked(1, True)
+                                               oTexto.Text = "<html><body>Se cambian los planos</body></html>"
+                                               Campo(Of Button)(frmCaja, "btnAceptar").PerformClick()
+                                           End If
+                                           If frmCaja.Visible Then frmCaja.DialogResult = DialogResult.Cancel
+                                       End Sub
+                oCaja.Start()
+                For iVez As Integer = 1 To 2
+                    GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmEstructura.m_oMenuComunicacionesVisado, New Object() {EventArgs.Empty})
+                    GuiColores.Esperar()
+                Next
+            End Using
+            Check.AreEqual("Subsanación de deficiencias,Modificación de documentación,Aclaración técnica||", asVisto(0), "the box as it first opens")
+            Check.AreEqual("Subsanación de deficiencias,Modificación de documentación,Aclaración técnica|1|<html><body>Se cambian los planos</body></html>", asVisto(1), "the box opened again")
+            Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Exportar a disco of the document with its open delivery (032's export at its folders' level, the folder that the dialog
+    ''' chose): the delivery's files are copied under the case file's and the document's folders, each in its folder.
+    ''' </summary>
+    <Test>
+    Public Sub ExportarADiscoEscribeLosFicherosDelDocumento()
+        EnTorneRa(AddressOf ExportarADisco)
+    End Sub
+
+    Public Shared Sub ExportarADisco()
+        Using frm As MDI = Ventana()
+            Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = EstructuraConMemoria(frm)
+            Dim sDestino As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "Exportado-" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(sDestino)
+            Dim oCodigo As Object = GetType(SolteVan.EvlaRex.RegistroDocumental.FormEstructuraDocumental).GetField("m_oFrmCode", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmEstructura)
+            oCodigo.GetType().GetMethod("ExportarEstructuraDocADisco", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {5, 1, sDestino, CByte(1)})
+            Check.IsTrue(File.Exists(Path.Combine(sDestino, "Exp_2400005", "1", "Memoria", "memoria.pdf")), "the file exported: " & String.Join(", ", Directory.GetFiles(sDestino, "*", SearchOption.AllDirectories)))
+            Directory.Delete(sDestino, True)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Sustituir fichero on a file of the open delivery (032's replacement, what follows the file dialog, and the save that
+    ''' 023's m_MenuSustituirFichero_Click runs after it): the new file takes the old one's place in its folder, in the tree
+    ''' and in the structure stored.
+    ''' </summary>
+    <Test>
+    Public Sub SustituirFicheroPoneElNuevoEnSuLugar()
+        EnTorneRa(AddressOf SustituirFichero)
+    End Sub
+
+    Public Shared Sub SustituirFichero()
+        Using frm As MDI = Ventana()
+            ' Sub Main numbers the local records downwards, until a synchronisation gives them the college's ids.
+            Database.Item("DBCentral").Sequences.Ascending = False
+            ArquitectoEncarganteYExpediente()
+            StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Tipo_Estructura, Titulo, Envio_Completo, Ultima_Modificacion_Fecha) VALUES (5, 1, 900, 5, 'ENTREGA', 0, '" &
+                                Date.Today.ToString("yyyy-MM-dd") & " 09:00:00');" & vbLf & "INSERT INTO CARPETAS (Id_Expediente, Id_Carpeta) VALUES (5, 1);" & vbLf &
+                                "UPDATE Documentos SET Id_Carpeta = 1, EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 2 WHERE Id_Expediente = 5;" & vbLf &
+                                "UPDATE Documentos_Colegiados SET Firma = 1 WHERE Id_Expediente = 5;" & vbLf)
+            Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = EstructuraDesdeUltimosDocumentos(frm)
+            frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0)
+            GuiColores.Esperar()
+            frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0).Nodes(0)
+            GuiColores.Esperar()
+            Dim oMemoria As TreeNode = frmEstructura.treeEstructura.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Memoria")
+            frmEstructura.treeEstructura.SelectedNode = oMemoria
+            GuiColores.Esperar()
+            ' memoria.pdf added to the folder (Añadir fichero, its ordering notice closed) and saved, then selected.
+            Dim oCodigo As Object = GetType(SolteVan.EvlaRex.RegistroDocumental.FormEstructuraDocumental).GetField("m_oFrmCode", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmEstructura)
+            Dim oHijo As Object = GetType(SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental).GetField("m_oFormCodeHijo", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmEstructura)
+            Dim oGuardar As MethodInfo = oHijo.GetType().GetMethod("buttonGuardar_Click", BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Type() {GetType(Constantes.TiposAcciones)}, Nothing)
+            Dim sMemoria As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "memoria.pdf")
+            Directory.CreateDirectory(Path.GetDirectoryName(sMemoria))
+            EscribePdf(sMemoria)
+            Dim oAviso As Timer = CancelaLasFichas()
+            oCodigo.GetType().GetMethod("AnhadirFichero_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {1, New String() {sMemoria}, oMemoria})
+            oAviso.Stop()
+            Check.IsTrue(CBool(oGuardar.Invoke(oHijo, New Object() {Constantes.TiposAcciones.Agregar})), "the file added")
+            frmEstructura.treeEstructura.SelectedNode = oMemoria.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "memoria.pdf")
+            GuiColores.Esperar()
+            Dim sPdf As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "memoria2.pdf")
+            Directory.CreateDirectory(Path.GetDirectoryName(sPdf))
+            EscribePdf(sPdf)
+            Check.IsTrue(CBool(oCodigo.GetType().GetMethod("SustituirFichero_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {1, New String() {sPdf}})), "the file replaced: " & s_sMensajes)
+            Check.IsTrue(CBool(oGuardar.Invoke(oHijo, New Object() {Constantes.TiposAcciones.Sustituir})), "the structure saved")
+            Check.AreEqual("memoria2.pdf", String.Join(",", oMemoria.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text)), "the folder's files in the tree")
+            Dim oDb As DBProvider = Database.Item("DBCentral")
+            Dim dSet As New DataSet()
+            oDb.GetDataSetFromQuery(oDb.NewCommand("SELECT f.Titulo FROM Estructura_Documental f INNER JOIN Estructura_Documental c ON c.Id_Estructura = f.Id_Estructura_Padre WHERE f.Id_Expediente = 5 AND c.Titulo = 'Memoria' AND c.Id_Estructura_Padre = 900 AND f.Fecha_Final IS NULL"), dSet, "Ficheros")
+            Check.AreEqual("memoria2.pdf", String.Join(",", dSet.Tables("Ficheros").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Titulo")))), "the folder's files stored")
+            Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' A new document of the case file (MDICode.MenuNuevoDocumento, TorneRa's own document form), its title picked and saved,
     ''' is stored in the digital format (the one whose added files get their record, so that Enviar/Recibir sends them).
     ''' </summary>

@@ -163,7 +163,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                         sNombreFichero = sFichero
 
-                        oNodoFichero = AniadirFichero(oNodoSeleccionado, sNombreFichero, sFichero, ComponentesDeServidor.Constantes.TiposAcciones.Agregar)
+                        oNodoFichero = AniadirFichero(oNodoSeleccionado, sNombreFichero, sFichero, ComponentesDeServidor.Constantes.TiposAcciones.Sustituir)
 
                         AsignarAtributoANodo(oNodoFichero, _
                             "ImportadaVersionProcedencia", TipoAtributos.ImportadaVersionProcedencia, False, _

@@ -164,12 +164,26 @@ Namespace Generic.Databases
             End Try
         End Function
 
-        ''' <summary>Fills the data set's table of this name with the rows of the select.</summary>
+        ''' <summary>
+        ''' Fills the data set's table of this name with the rows of the select. A table filled again takes the rows by the
+        ''' select's key (those of its columns that the table holds): a row of the same key completes the one there.
+        ''' </summary>
         Public Sub GetDataSetFromQuery(ByVal dbCmd As IDbCommand, ByVal dsData As DataSet, ByVal sTableName As String)
             Dim bOwn As Boolean = Connect(dbCmd)
             Try
                 Dim dbAdapter As DbDataAdapter = m_oFactory.CreateDataAdapter()
                 dbAdapter.SelectCommand = CType(dbCmd, DbCommand)
+                Dim dtTable As DataTable = dsData.Tables(sTableName)
+                If dtTable IsNot Nothing AndAlso dtTable.Rows.Count > 0 AndAlso dtTable.PrimaryKey.Length = 0 Then
+                    Dim aoKey() As DataColumn = Array.FindAll(dbAdapter.FillSchema(New DataTable(), SchemaType.Source).PrimaryKey, Function(c) dtTable.Columns.Contains(c.ColumnName))
+                    If aoKey.Length > 0 Then
+                        Dim dtRows As New DataTable()
+                        dbAdapter.Fill(dtRows)
+                        dtTable.PrimaryKey = Array.ConvertAll(aoKey, Function(c) dtTable.Columns(c.ColumnName))
+                        dtTable.Merge(dtRows, False, MissingSchemaAction.Add)
+                        Return
+                    End If
+                End If
                 dbAdapter.Fill(dsData, sTableName)
             Finally
                 Disconnect(dbCmd, bOwn)
