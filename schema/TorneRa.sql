@@ -2213,7 +2213,8 @@ CREATE TABLE Tipos_Estructura_Documental_Observaciones_Motivos (
     Tipo INTEGER,
     Descripcion VARCHAR(255)
 );
--- The motives of a visa communication (Tipo 1) and of an urgent visa (Tipo 2) with their names per language, as the
+-- The motives of a visa communication (Tipo 1) and of an urgent visa (Tipo 2, motive 7, which 037 ConsultasEstructuras
+-- dbCmdSelectDocumentoObservaciones tells urgent notes by) with their names per language, as the
 -- communication box lists them (032 FormComunicacionesVisadoCode.CargarTiposMotivos, CacheBDCliente.DameTablaEnIdioma).
 ALTER TABLE Tipos_Estructura_Documental_Observaciones_Motivos ADD Fecha_Inicial DATETIME;
 ALTER TABLE Tipos_Estructura_Documental_Observaciones_Motivos ADD Fecha_Final DATETIME;
@@ -2226,15 +2227,15 @@ CREATE TABLE Tipos_Estructura_Documental_Observaciones_Motivos_Idiomas (
 INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos (Id_Motivo, Tipo, Descripcion, Fecha_Inicial) VALUES (1, 1, 'Subsanación de deficiencias', '2000-01-01');
 INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos (Id_Motivo, Tipo, Descripcion, Fecha_Inicial) VALUES (2, 1, 'Modificación de documentación', '2000-01-01');
 INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos (Id_Motivo, Tipo, Descripcion, Fecha_Inicial) VALUES (3, 1, 'Aclaración técnica', '2000-01-01');
-INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos (Id_Motivo, Tipo, Descripcion, Fecha_Inicial) VALUES (4, 2, 'Visado urgente', '2000-01-01');
+INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos (Id_Motivo, Tipo, Descripcion, Fecha_Inicial) VALUES (7, 2, 'Visado urgente', '2000-01-01');
 INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos_Idiomas (Id_Motivo, Id_Idioma, Nombre) VALUES (1, 1, 'Subsanación de deficiencias');
 INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos_Idiomas (Id_Motivo, Id_Idioma, Nombre) VALUES (1, 2, 'Emenda de deficiencias');
 INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos_Idiomas (Id_Motivo, Id_Idioma, Nombre) VALUES (2, 1, 'Modificación de documentación');
 INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos_Idiomas (Id_Motivo, Id_Idioma, Nombre) VALUES (2, 2, 'Modificación de documentación');
 INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos_Idiomas (Id_Motivo, Id_Idioma, Nombre) VALUES (3, 1, 'Aclaración técnica');
 INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos_Idiomas (Id_Motivo, Id_Idioma, Nombre) VALUES (3, 2, 'Aclaración técnica');
-INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos_Idiomas (Id_Motivo, Id_Idioma, Nombre) VALUES (4, 1, 'Visado urgente');
-INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos_Idiomas (Id_Motivo, Id_Idioma, Nombre) VALUES (4, 2, 'Visado urxente');
+INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos_Idiomas (Id_Motivo, Id_Idioma, Nombre) VALUES (7, 1, 'Visado urgente');
+INSERT INTO Tipos_Estructura_Documental_Observaciones_Motivos_Idiomas (Id_Motivo, Id_Idioma, Nombre) VALUES (7, 2, 'Visado urxente');
 CREATE TABLE TIPOS_Documentacion (
     Id_Documentacion INTEGER NOT NULL PRIMARY KEY,
     Alias_Contenido_Nombre_Archivo VARCHAR(255),

@@ -794,7 +794,8 @@ Public Class Part021ArchivoTests
 
     ''' <summary>
     ''' Comunicaciones visado on the document's node (the side menu's item): the box lists the motives of a communication
-    ''' by their names; a motive ticked, a text typed and Aceptar store them, and the box opened again shows both.
+    ''' by their names; a motive ticked, a text typed and Aceptar store them, and the box opened again shows both. Visado urgente's
+    ''' box likewise, with the urgent visa's motive ticked.
     ''' </summary>
     <Test>
     Public Sub ComunicacionesVisadoGuardaMotivoYTexto()
@@ -810,25 +811,29 @@ Public Class Part021ArchivoTests
                                            Dim frmCaja As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "FormComunicacionesVisado")
                                            If frmCaja Is Nothing Then Return
                                            Dim oMotivos As CheckedListBox = Campo(Of CheckedListBox)(frmCaja, "checkedListMotivos")
-                                           Dim oTexto As TextBox = Campo(Of TextBox)(Campo(Of Control)(frmCaja, "UCHtmlEditTextoComunicacionArchivo"), "HtmlEditorControl")
+                                           ' The editor shown: the communication's, or in the urgent box the urgent visa's.
+                                           Dim oTexto As TextBox = Campo(Of TextBox)(Campo(Of Control)(frmCaja, If(asVisto.Count < 2, "UCHtmlEditTextoComunicacionArchivo", "UCHtmlEditTextoComunicacionVisadoUrgente")), "HtmlEditorControl")
                                            asVisto.Add(String.Join(",", oMotivos.Items.Cast(Of DataRowView).Select(Function(r) CStr(r("Nombre")))) & "|" &
                                                        String.Join(",", oMotivos.CheckedIndices.Cast(Of Integer)) & "|" & oTexto.Text)
-                                           ' The first time a motive is ticked, a text typed and Aceptar pressed; else Cancelar.
-                                           If asVisto.Count = 1 AndAlso oMotivos.Items.Count > 1 Then
-                                               oMotivos.SetItemChecked(1, True)
+                                           ' The first time in each box a motive is ticked (the urgent box ticks its own), a text typed and Aceptar pressed; else Cancelar.
+                                           If asVisto.Count Mod 2 = 1 AndAlso oMotivos.Items.Count > 0 Then
+                                               oMotivos.SetItemChecked(oMotivos.Items.Count \ 2, True)
                                                oTexto.Text = "<html><body>Se cambian los planos</body></html>"
                                                Campo(Of Button)(frmCaja, "btnAceptar").PerformClick()
                                            End If
                                            If frmCaja.Visible Then frmCaja.DialogResult = DialogResult.Cancel
                                        End Sub
                 oCaja.Start()
-                For iVez As Integer = 1 To 2
-                    GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmEstructura.m_oMenuComunicacionesVisado, New Object() {EventArgs.Empty})
+                ' Comunicaciones visado twice, then Visado urgente twice.
+                For Each oMenu As Control In New Control() {frmEstructura.m_oMenuComunicacionesVisado, frmEstructura.m_oMenuComunicacionesVisado, frmEstructura.m_MenuVisadoUrgente, frmEstructura.m_MenuVisadoUrgente}
+                    GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oMenu, New Object() {EventArgs.Empty})
                     GuiColores.Esperar()
                 Next
             End Using
             Check.AreEqual("Subsanación de deficiencias,Modificación de documentación,Aclaración técnica||", asVisto(0), "the box as it first opens")
             Check.AreEqual("Subsanación de deficiencias,Modificación de documentación,Aclaración técnica|1|<html><body>Se cambian los planos</body></html>", asVisto(1), "the box opened again")
+            ' The urgent box lists the urgent motive, ticked; its saved text shows again.
+            Check.AreEqual("Visado urgente|0||Visado urgente|0|<html><body>Se cambian los planos</body></html>", asVisto(2) & "|" & asVisto(3), "the urgent box, opened twice")
             Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
         End Using
     End Sub
