@@ -450,6 +450,70 @@ Public Class Part021ArchivoTests
     End Sub
 
     ''' <summary>
+    ''' Editar direcciones on the client's card and Emplazamiento on his case file's card open the address box: Nuevo shows
+    ''' its address fields on the box, and in the case file's box a click on the group's check box switches from the
+    ''' cadastral reference to entry by hand.
+    ''' </summary>
+    <Test>
+    Public Sub FichasMuestranLosCamposDeSuDireccion()
+        EnTorneRa(AddressOf FichasCamposDeDireccion)
+    End Sub
+
+    ''' <summary>Whether the screen shows the field where it stands on its form: most of its pixels of its back colour.</summary>
+    Private Shared Function EnPantalla(ByVal oCampo As Control) As Boolean
+        Dim oRect As Drawing.Rectangle = oCampo.RectangleToScreen(oCampo.ClientRectangle)
+        Using oImagen As New Drawing.Bitmap(oRect.Width, oRect.Height), oPantalla As Drawing.Graphics = Drawing.Graphics.FromImage(oImagen)
+            oPantalla.CopyFromScreen(oRect.Location, Drawing.Point.Empty, oRect.Size)
+            Return Enumerable.Range(0, oRect.Width).Count(Function(x) oImagen.GetPixel(x, oRect.Height \ 2).ToArgb() = oCampo.BackColor.ToArgb()) > oRect.Width \ 2
+        End Using
+    End Function
+
+    Public Shared Sub FichasCamposDeDireccion()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            Dim oClick As MethodInfo = GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Dim asVisto As New List(Of String)
+            Dim oDirecciones As New Timer With {.Interval = 200}
+            AddHandler oDirecciones.Tick, Sub()
+                                              For Each frmAbierto As Form In Application.OpenForms
+                                                  If TypeOf frmAbierto Is SolteVan.EvlaRex.FormDirecciones AndAlso frmAbierto.Visible Then
+                                                      oDirecciones.Stop()
+                                                      Try
+                                                          Campo(Of Button)(frmAbierto, "btnNuevo").PerformClick()
+                                                          GuiColores.Esperar()
+                                                          Dim oCalle As Control = Campo(Of Control)(frmAbierto, "WinTextBoxCalle")
+                                                          Dim oGrupo As WinCheckGroup = Campo(Of WinCheckGroup)(frmAbierto, "WinGroupDirecciones")
+                                                          If oGrupo.CheckVisible Then
+                                                              asVisto.Add("by hand " & oCalle.Enabled)
+                                                              ' A click on the check box's glyph, at the group's top left: the control there takes it.
+                                                              oClick.Invoke(oGrupo.GetChildAtPoint(New Drawing.Point(14, 8)), New Object() {EventArgs.Empty})
+                                                              asVisto.Add("by hand " & oCalle.Enabled)
+                                                              GuiColores.Esperar()
+                                                          End If
+                                                          asVisto.Add("Calle on screen " & EnPantalla(oCalle))
+                                                      Finally
+                                                          frmAbierto.DialogResult = DialogResult.Cancel
+                                                      End Try
+                                                      Exit For
+                                                  End If
+                                              Next
+                                          End Sub
+            For Each sBusqueda As String() In {New String() {"MenuArchivoBuscarPersona", "Rial"}, New String() {"MenuArchivoBuscarExpediente", "2400005"}}
+                Menu(frm, sBusqueda(0))
+                Buscar(frm, sBusqueda(1))
+                Dim frmFicha As Form = Pestanias(frm).Single()
+                Dim oItem As Object = If(frmFicha.GetType().GetProperty("WinMenuEditarDirecciones", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(frmFicha), frmFicha.GetType().GetField("WinMenuEditarDirecciones", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(frmFicha))
+                oDirecciones.Start()
+                oClick.Invoke(oItem, New Object() {EventArgs.Empty})
+                GuiColores.Esperar()
+                oDirecciones.Stop()
+                CerrarPestanias(frm)
+            Next
+            Check.AreEqual("Calle on screen True|by hand False|by hand True|Calle on screen True", String.Join("|", asVisto))
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Alta de encargante, as a new document's save opens it: a person with a phone of the kind offered and the address
     ''' kind of clients is saved as the document's client, found by Buscar > Encargante by his surname and opened with
     ''' his phone and address.

@@ -58,7 +58,9 @@ Public Class WinCheckGroup
             MyBase.Text() = Value
             m_CheckBox.Text = Value
             Dim theGraphics As Graphics
-            theGraphics = Me.CreateGraphics
+            ' Until the box has a window (set in the designer, before it joins its form) the text is measured on a bitmap:
+            ' a window made here, with no parent, stays outside the form under Mono, and a box hidden at first never shows.
+            If Me.IsHandleCreated Then theGraphics = Me.CreateGraphics Else theGraphics = Graphics.FromImage(New Bitmap(1, 1))
             Dim theStringSize As SizeF
             theStringSize = theGraphics.MeasureString(MyBase.Text(), Font)
             ' The extra 20 pixels leave room for the check glyph, so a caption measuring 80 wide
@@ -138,6 +140,12 @@ Public Class WinCheckGroup
         EnableDisableControls()
         ' The sender is the inner checkbox, not this group.
         RaiseEvent CheckedChanged(sender, e)
+    End Sub
+
+    Protected Overrides Sub OnCreateControl()
+        MyBase.OnCreateControl()
+        ' WinGroupBox brings its title label to the front: the check box goes over it, so it can still be ticked.
+        m_CheckBox.BringToFront()
     End Sub
 
     Private Sub pic_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_PictureBox.MouseClick
