@@ -209,6 +209,18 @@ Public Class Part021EnviarRecibirTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' TorneRa's own address box (022, a case file card's Emplazamiento) validates a cadastral reference with the college:
+    ''' the property's street, number and postcode and the ids of its town and province, or the registry's error.
+    ''' </summary>
+    <Test>
+    Public Sub DatosCatastro_ElColegioDaElInmuebleDeLaReferencia()
+        Using oEntorno As New Entorno()
+            Check.AreEqual("RUA REAL|45|15003|15030|15", oEntorno.EnTorneRa("DatosCatastro", "9872023VH5797S0001WX"), "the property")
+            Check.AreEqual("|NO EXISTE NINGÚN INMUEBLE CON LA REFERENCIA CATASTRAL 0000000AA0000A0001AA", oEntorno.EnTorneRa("DatosCatastro", "0000000AA0000A0001AA"), "an unknown reference")
+        End Using
+    End Sub
+
     <Test>
     Public Sub EnviarRecibir_TrasUnFalloSigueConSuCopiaYSeAcompasaConElServidor()
         Using oEntorno As New Entorno()
@@ -437,6 +449,16 @@ Public Class TorneRaEnProceso
         Dim dSet As DataSet = New SolteVan.TorneRa.MejoraEnviarRecibir().CompruebaEsColegiadodeTORTAFEN(CInt(sColegiado))
         If dSet.Tables("Nif").Rows.Count = 0 Then Return ""
         Return CStr(dSet.Tables("Nif").Rows(0)("Nif"))
+    End Function
+
+    ''' <summary>The college's data of the cadastral reference as 022's address box asks for it, and the error text.</summary>
+    Public Shared Function DatosCatastro(ByVal sReferencia As String) As String
+        Dim sError As String = ""
+        Dim dSet As DataSet = SolteVan.TorneRa.Util_EnviarRecibir.GetDatosCatastro(sReferencia, 1, sError)
+        ' As the box reads it (FormDireccionesCode.CargarDatosCatastro): the error first.
+        If sError <> "" Then Return "|" & sError
+        Dim oFila As DataRow = dSet.Tables(0).Rows(0)
+        Return String.Join("|", oFila("Calle"), oFila("Numero"), oFila("Codigo_Postal"), oFila("Id_Municipio"), oFila("Id_Provincia"))
     End Function
 
     ''' <summary>Enviar/Recibir, a write to TorneRa's database (the trigger Falla dropped), Enviar/Recibir again, in one session of the program.</summary>

@@ -5,7 +5,8 @@
 ' and Generic assemblies beside it, whose DBCentral its App.config points at |DataDirectory|\Servidor.mdf, the folder
 ' of the server database given) and runs the named method with the parameters; the result (compressed for the
 ' authenticated calls) or the fault goes back. The files of WSE's calls travel as the WSE2 stand-in carries them
-' (Microsoft.Web.Services2.RequestSoapContext / ResponseSoapContext). SincroFechaHora answers the server's time.
+' (Microsoft.Web.Services2.RequestSoapContext / ResponseSoapContext). SincroFechaHora answers the server's time,
+' GetDatosCatastro the land registry's data of a reference (013 EntidadGenerica.GetDatosCatastro).
 ' The college's WCF file service (SOAPAction http://tempuri.org/IService/...) is ServicioFicheros.
 ' Any other GET is a file of the web folder (Default.xml for a folder). The server components' folders (its App.config) are
 ' beside the server database. Usage:
@@ -27,6 +28,8 @@ Public Module Servidor
     Private m_sCarpetaWeb As String
     Private m_sBaseServidor As String
     Private m_oEnsamblados As List(Of Assembly)
+    ''' <summary>The ByRef parameters of the operation answered, which follow its result.</summary>
+    Private m_oSalidas As New Dictionary(Of String, String)
 
     Public Function Main(ByVal args() As String) As Integer
         If args.Length >= 3 AndAlso args(0) = "crear-base" Then
@@ -120,6 +123,7 @@ Public Module Servidor
         ResponseSoapContext.Current.Attachments.Clear()
         Adjuntos.Leer(oSobre, RequestSoapContext.Current.Attachments)
         Dim oOperacion As XmlElement = CType(oSobre.SelectSingleNode("/soap:Envelope/soap:Body/*", oNs), XmlElement)
+        m_oSalidas.Clear()
         Dim oResultado As Object = Operar(oOperacion)
         Responder(oContexto, 200, "text/xml; charset=utf-8", Respuesta(oOperacion.LocalName, oOperacion.NamespaceURI, oResultado))
     End Sub
@@ -145,6 +149,14 @@ Public Module Servidor
                 If TypeOf oResultado Is DataSet Then oResultado = XmlUtils.GetXmlDataAndSchemaFromDataset(CType(oResultado, DataSet))
                 ' The authenticated calls answer their text compressed (the client unzips it).
                 If oOperacion.LocalName <> "Ejecutar" Then oResultado = SolteVan.ComponentesDeServidor.Utilidades.zip_Response(CStr(oResultado))
+                Return oResultado
+            Case "GetDatosCatastro"
+                ' The land registry's data of a reference, as the server's components give it (013 EntidadGenerica, on the
+                ' registry's stand-in that this host starts); its ByRef sError follows the result.
+                Dim aoParametros() As Object = {Hijo(oOperacion, "sReferenciaCatastral").InnerText, CInt(Hijo(oOperacion, "iIdIdioma").InnerText), ""}
+                Dim oEntidad As Type = TipoDeServidor("EntidadGenerica")
+                Dim oResultado As Object = oEntidad.GetMethod("GetDatosCatastro").Invoke(Activator.CreateInstance(oEntidad), aoParametros)
+                m_oSalidas("sError") = CStr(aoParametros(2))
                 Return oResultado
             Case Else
                 Throw New NotSupportedException("Operación no atendida: " & oOperacion.LocalName)
@@ -270,6 +282,10 @@ Public Module Servidor
                 oEscritor.WriteStartElement(sOperacion & "Response", sNamespace)
                 oEscritor.WriteStartElement(sOperacion & "Result", sNamespace)
                 EscribirValor(oEscritor, oResultado)
+                oEscritor.WriteEndElement()
+                For Each oSalida As KeyValuePair(Of String, String) In m_oSalidas
+                    oEscritor.WriteElementString(oSalida.Key, sNamespace, oSalida.Value)
+                Next
                 oEscritor.WriteEndDocument()
             End Using
             Return oMemoria.ToArray()
@@ -279,6 +295,9 @@ Public Module Servidor
     Private Sub EscribirValor(ByVal oEscritor As XmlWriter, ByVal oValor As Object)
         If oValor Is Nothing Then
             oEscritor.WriteAttributeString("nil", XSI, "true")
+        ElseIf TypeOf oValor Is DataSet Then
+            ' Its schema and its rows (a diffgram), as a web service's DataSet travels.
+            CType(oValor, Serialization.IXmlSerializable).WriteXml(oEscritor)
         ElseIf TypeOf oValor Is Byte() Then
             oEscritor.WriteAttributeString("type", XSI, "xsd:base64Binary")
             oEscritor.WriteBase64(CType(oValor, Byte()), 0, CType(oValor, Byte()).Length)
