@@ -18,11 +18,8 @@ Public Class Part013Tests
     <Test>
     Public Sub DatosCatastroGivesTheAreasAndStreetOfTheReference()
         Dim oBase As Generic.Databases.DBProvider = StandInDatabase.Create("DBCentral")
-        StandInDatabase.Run(oBase, "INSERT INTO Tipos_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (1, NULL, 1);" & vbLf &
-            "INSERT INTO Tipos_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (12, 1, 2);" & vbLf &
-            "INSERT INTO Tipos_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (15, 12, 3);" & vbLf &
-            "INSERT INTO Tipos_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (1578, 15, 4);" & vbLf &
-            "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('A Coruña', 15, 1);" & vbLf &
+        ' A town of the province of A Coruña (15, in Galicia, 71, in Spain, 100, as the server's places give them).
+        StandInDatabase.Run(oBase, "INSERT INTO Tipos_Areas_Geograficas (Id_Area, Id_Padre_Area, Id_Ambito_Area) VALUES (1578, 15, 4);" & vbLf &
             "INSERT INTO TIPOS_Areas_Geograficas_Idiomas (Nombre, Id_Area, id_idioma) VALUES ('Santiago de Compostela', 1578, 1);" & vbLf)
         Using oRegistro As New CatastroStandIn.ServidorCatastro(DireccionCatastro())
             oRegistro.Inmuebles.Add(New CatastroStandIn.Inmueble With {.RefCat = "1548506NH3414N0001WX", .Provincia = "A CORUÑA",
@@ -33,8 +30,8 @@ Public Class Part013Tests
             Dim oFila As DataRow = dSet.Tables("DatosCatastro").Rows(0)
             Check.AreEqual(15, CInt(oFila("Id_Provincia")), "province")
             Check.AreEqual(1578, CInt(oFila("Id_Municipio")), "town")
-            Check.AreEqual(12, CInt(oFila("Id_Region")), "region")
-            Check.AreEqual(1, CInt(oFila("Id_Pais")), "country")
+            Check.AreEqual(71, CInt(oFila("Id_Region")), "region")
+            Check.AreEqual(100, CInt(oFila("Id_Pais")), "country")
             Check.AreEqual("RUA DO VILAR", CStr(oFila("Calle")), "street")
             Check.AreEqual("12", CStr(oFila("Numero")), "number")
             Check.AreEqual("15705", CStr(oFila("Codigo_Postal")), "postcode")
