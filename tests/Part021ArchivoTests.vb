@@ -16,7 +16,7 @@ Public Class Part021ArchivoTests
     ''' Runs the test in an application domain configured as TorneRa is: DBCentral is the local Access
     ''' file (Part009Tests.EnTorneRa) and the main window's settings are those of TorneRa's App.config.
     ''' </summary>
-    Private Shared Sub EnTorneRa(ByVal oPrueba As CrossAppDomainDelegate)
+    Friend Shared Sub EnTorneRa(ByVal oPrueba As CrossAppDomainDelegate)
         Dim oTorneRa As New Xml.XmlDocument()
         oTorneRa.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SolteVan.TorneRa.Aplicacion4.exe.config"))
         Dim oConfig As New Xml.XmlDocument()
@@ -50,7 +50,7 @@ Public Class Part021ArchivoTests
     ''' TorneRa's main window for an owner who has synchronised, with its resources loaded as the start does;
     ''' every message box is counted and answered Yes.
     ''' </summary>
-    Private Shared Function Ventana() As MDI
+    Friend Shared Function Ventana() As MDI
         GuiColores.Cargar()
         Part021InicioTests.CargarRecursos()
         StandInDatabase.Create("DBCentral")
@@ -77,16 +77,16 @@ Public Class Part021ArchivoTests
         Return frm
     End Function
 
-    Private Shared s_iMensajes As Integer
+    Friend Shared s_iMensajes As Integer
     ''' <summary>The texts of the messages answered, each followed by |.</summary>
-    Private Shared s_sMensajes As String = ""
+    Friend Shared s_sMensajes As String = ""
 
     Private Shared Function Miembro(ByVal frm As MDI, ByVal sNombre As String) As Object
         Return GetType(MDI).GetProperty(sNombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frm)
     End Function
 
     ''' <summary>Starts a timer that closes each modal box but a message as the user's Cancelar (stopped after the click).</summary>
-    Private Shared Function CancelaLasFichas() As Timer
+    Friend Shared Function CancelaLasFichas() As Timer
         Dim oTimer As New Timer With {.Interval = 200}
         AddHandler oTimer.Tick, Sub()
                                     For Each frmAbierto As Form In Application.OpenForms
@@ -114,18 +114,18 @@ Public Class Part021ArchivoTests
         GuiColores.Esperar()
     End Sub
 
-    Private Shared Function Campo(Of T As Control)(ByVal oDentro As Control, ByVal sNombre As String) As T
+    Friend Shared Function Campo(Of T As Control)(ByVal oDentro As Control, ByVal sNombre As String) As T
         Return DirectCast(oDentro.Controls.Find(sNombre, True)(0), T)
     End Function
 
     ''' <summary>Clicks the main menu's item.</summary>
-    Private Shared Sub Menu(ByVal frm As MDI, ByVal sItem As String)
+    Friend Shared Sub Menu(ByVal frm As MDI, ByVal sItem As String)
         DirectCast(Miembro(frm, sItem), MenuItem).PerformClick()
         GuiColores.Esperar()
     End Sub
 
     ''' <summary>Closes every tab with the main window's button.</summary>
-    Private Shared Sub CerrarPestanias(ByVal frm As MDI)
+    Friend Shared Sub CerrarPestanias(ByVal frm As MDI)
         GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Miembro(frm, "buttonCerrarTodo"), New Object() {EventArgs.Empty})
         GuiColores.Esperar()
         Check.AreEqual(0, Pestanias(frm).Count, "tabs closed")
@@ -133,7 +133,7 @@ Public Class Part021ArchivoTests
     End Sub
 
     ''' <summary>The forms the main window's tabs hold, in order.</summary>
-    Private Shared Function Pestanias(ByVal frm As MDI) As List(Of Form)
+    Friend Shared Function Pestanias(ByVal frm As MDI) As List(Of Form)
         Dim oFormularios As New List(Of Form)
         For Each oTab As WinTabPage In DirectCast(Miembro(frm, "tabctlpestanias"), TabControl).TabPages
             oFormularios.Add(oTab.FormToShow)
@@ -142,7 +142,7 @@ Public Class Part021ArchivoTests
     End Function
 
     ''' <summary>Types the text in the open search panel, as a user does (its first letter picks the criterion), and searches.</summary>
-    Private Shared Sub Buscar(ByVal frm As MDI, ByVal sTexto As String)
+    Friend Shared Sub Buscar(ByVal frm As MDI, ByVal sTexto As String)
         Dim oTexto As Control = Campo(Of Control)(frm, "textBoxBusqueda")
         oTexto.Text = sTexto.Substring(0, 1)
         oTexto.Text = sTexto
@@ -264,7 +264,7 @@ Public Class Part021ArchivoTests
     End Sub
 
     ''' <summary>An architect, a client (encargante) and his case file sent to the college, as the synchronisation leaves them.</summary>
-    Private Shared Sub ArquitectoEncarganteYExpediente()
+    Friend Shared Sub ArquitectoEncarganteYExpediente()
         Dim sHoy As String = Date.Today.ToString("yyyy-MM-dd") & " 09:00:00"
         Dim oEntidad As New SolteVan.ComponentesDeServidor.Entidad()
         Dim iArquitecta As Integer = oEntidad.InsertPersona("32000222T", "Berta", "Lois", "Mato", New Date(1970, 5, 1), "M", False, True, False, "", "prueba")

@@ -170,6 +170,62 @@ Public Class Part032Tests
     End Sub
 
     ''' <summary>
+    ''' TorneRa's document card (023 FormDocumento over FormDocumentos) of a document made through Nuevo documento: opened
+    ''' again by Buscar > Documento, in the edit mode it opens in, a changed Observaciones and Título complementario are saved
+    ''' with Aceptar and no message; back in view mode, Editar documento clicked in the side menu (its link taking the focus
+    ''' as under the mouse) puts the card in edit mode with the window alive, and a changed Observaciones is saved again.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentoEditarGuardaSusObservaciones()
+        Part021ArchivoTests.EnTorneRa(AddressOf DocumentoEditar)
+    End Sub
+
+    Public Shared Sub DocumentoEditar()
+        Using frm As SolteVan.TorneRa.Aplicacion4.MDI = Part021ArchivoTests.Ventana()
+            Part021ArchivoTests.ArquitectoEncarganteYExpediente()
+            Dim oDb As Generic.Databases.DBProvider = Generic.Databases.Database.Item("DBCentral")
+            StandInDatabase.Run(oDb, "UPDATE Expedientes SET Expediente_Codigo_Archivo = '2400005' WHERE Id_Expediente = 5;" & vbLf)
+            Dim oCodigo As Object = GetType(SolteVan.TorneRa.Aplicacion4.MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+            oCodigo.GetType().GetMethod("MenuNuevoDocumento", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {5})
+            GuiColores.Esperar()
+            Dim frmNuevo As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Part021ArchivoTests.Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Part021ArchivoTests.Campo(Of WinComboBox)(frmNuevo, "comboTitulo").SelectedValue = 1
+            Part021ArchivoTests.Campo(Of CheckBox)(frmNuevo, "CheckBoxNuevoDocumento").Checked = True
+            Dim oFicha As Timer = Part021ArchivoTests.CancelaLasFichas()
+            Part021ArchivoTests.Campo(Of Button)(frmNuevo, "ButtonGuardar").PerformClick()
+            GuiColores.Esperar()
+            oFicha.Stop()
+            Dim sDocumento As String = "SELECT Observaciones || '/' || Titulo_Complementario FROM Documentos WHERE Id_Expediente = 5 AND Id_Documento = " & frmNuevo.IdDocumento
+            Part021ArchivoTests.CerrarPestanias(frm)
+            Part021ArchivoTests.Menu(frm, "MenuArchivoBuscarDocumento")
+            Part021ArchivoTests.Buscar(frm, "Proyecto básico")
+            Dim frmDocumento As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Part021ArchivoTests.Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Part021ArchivoTests.s_sMensajes = ""
+            Part021ArchivoTests.Campo(Of Control)(frmDocumento, "textBoxObservaciones").Text = "Obs prueba"
+            Part021ArchivoTests.Campo(Of Control)(frmDocumento, "TextoBoxTituloComplementario").Text = "Fase uno"
+            Part021ArchivoTests.Campo(Of Button)(frmDocumento, "ButtonGuardar").PerformClick()
+            GuiColores.Esperar()
+            Check.AreEqual("", Part021ArchivoTests.s_sMensajes, "saved in the mode the card opens in, with no message")
+            Using dbCmd As IDbCommand = oDb.NewCommand(sDocumento)
+                Check.AreEqual("Obs prueba/Fase uno", CStr(oDb.GetScalarFromQuery(dbCmd)), "stored")
+            End Using
+            Dim oEnlace As Control = CType(GetType(WinXPContextMenuItem).GetProperty("m_winLabel", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmDocumento.m_oWCMEditarDatos), Control)
+            oEnlace.Focus()
+            GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oEnlace, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oEnlace, New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Check.IsTrue(Not frmDocumento.IsDisposed AndAlso frmDocumento.DisplayMode = Gui.DisplayModes.Edit, "Editar documento: the card in edit mode")
+            Part021ArchivoTests.Campo(Of Control)(frmDocumento, "textBoxObservaciones").Text = "Obs dos"
+            Part021ArchivoTests.Campo(Of Button)(frmDocumento, "ButtonGuardar").PerformClick()
+            GuiColores.Esperar()
+            Check.AreEqual("", Part021ArchivoTests.s_sMensajes, "saved again with no message")
+            Using dbCmd As IDbCommand = oDb.NewCommand(sDocumento)
+                Check.AreEqual("Obs dos/Fase uno", CStr(oDb.GetScalarFromQuery(dbCmd)), "stored again")
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The structure tree keeps one picked node on a plain selection, and ToggleNode adds and drops nodes,
     ''' remembering the dropped one so the screen can give it back its colour.
     ''' </summary>

@@ -115,6 +115,26 @@ Public Class WinLinkLabel
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Mono's LinkLabel keeps the index of its focused link when LinkArea rebuilds the links (a side menu item that its own
+    ''' click disables sets LinkArea(0, 0) while it holds the focus) and reads it past the end of the emptied list when the
+    ''' focus leaves or comes back; out of the message loop, the exception closed the main window. The control's own focus
+    ''' events have run by then: with no link left to mark, the focus moves on.
+    ''' </summary>
+    Protected Overrides Sub OnLostFocus(ByVal e As EventArgs)
+        Try
+            MyBase.OnLostFocus(e)
+        Catch ex As IndexOutOfRangeException
+        End Try
+    End Sub
+
+    Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
+        Try
+            MyBase.OnGotFocus(e)
+        Catch ex As IndexOutOfRangeException
+        End Try
+    End Sub
+
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso m_oBlinkTimer IsNot Nothing Then m_oBlinkTimer.Dispose()
         MyBase.Dispose(disposing)

@@ -60,6 +60,9 @@ Partial Public Class FormDocumentosCode
             Me.PresentarCheckBoxAtributo()
 
             If iMode = DisplayModes.Edit Then
+                ' The base form's switch has shown every combo; the delivery office goes with its
+                ' label, as EdicionDocumento has it.
+                If Not m_frm.labelDelegacionEntrega.Visible Then m_frm.ComboBoxEntregadoEn.Visible = False
 
                 If m_bActivarTraza = True Then
                     ' Inside this branch m_bActivarTraza is True, so the last term never holds.

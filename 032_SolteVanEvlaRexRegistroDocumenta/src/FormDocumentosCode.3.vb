@@ -392,9 +392,10 @@ Partial Public Class FormDocumentosCode
 
             dSet.Dispose()
 
-            ' Rebinding drops the selection, so in view mode the stored title is reselected.
+            ' Rebinding drops the selection, so the stored title is reselected, in either mode (a
+            ' stored document's card refilled for editing kept only the title's text).
             ' Only positive ids are used, so a free-text title (-1) keeps its text.
-            If iMode = DisplayModes.View Then
+            If iMode = DisplayModes.View OrElse Not m_frm.bEsDocumentoNuevo Then
                 If m_iIdTituloDocumento > 0 Then
                     m_bLanzarEvento = False
                     m_frm.comboTitulo.SelectedValue = m_iIdTituloDocumento
