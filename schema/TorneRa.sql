@@ -1339,6 +1339,71 @@ CREATE TABLE Tipos_Incidencias_Incidencias_Idiomas (
     Titulo VARCHAR(255),
     PRIMARY KEY (Id_Incidencia, Id_Idioma)
 );
+-- The incidents screen of a document (032 FormIncidenciasDocumentoNuevo, TorneRa's side menu Situaciones incidencias and the
+-- start panel's tree): the document's work group by name (037 Documento.GetTipoTrabajoTipoTituloDeDocumento), the catalogue's
+-- groups, their links to works and titles, and each group's incidences (UCCatalogoIncidencias), with a few catalogue rows.
+CREATE TABLE Tipos_Documentos_Trabajos_Grupos_Idiomas (
+    Id_Tipo_Trabajo_Grupo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(100),
+    PRIMARY KEY (Id_Tipo_Trabajo_Grupo, Id_Idioma)
+);
+INSERT INTO Tipos_Documentos_Trabajos_Grupos_Idiomas (Id_Tipo_Trabajo_Grupo, Id_Idioma, Nombre) VALUES (1, 1, 'Edificación');
+INSERT INTO Tipos_Documentos_Trabajos_Grupos_Idiomas (Id_Tipo_Trabajo_Grupo, Id_Idioma, Nombre) VALUES (1, 2, 'Edificación');
+CREATE TABLE Tipos_Incidencias_Grupos_Tmp (
+    Id_Grupo INTEGER NOT NULL PRIMARY KEY,
+    Id_Grupo_Padre INTEGER,
+    Texto VARCHAR(255),
+    Texto_Corto VARCHAR(50),
+    Orden INTEGER,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_Incidencias_Grupos_Tmp_Idiomas (
+    Id_Grupo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Texto VARCHAR(255),
+    Texto_Corto VARCHAR(50),
+    PRIMARY KEY (Id_Grupo, Id_Idioma)
+);
+CREATE TABLE Tipos_Incidencias_Relaciones (
+    Id_Grupo INTEGER NOT NULL,
+    Id_Tipo_Relacion INTEGER NOT NULL,
+    Id_Tabla_Relacionada INTEGER NOT NULL,
+    Nodo_Titulo INTEGER,
+    PRIMARY KEY (Id_Grupo, Id_Tipo_Relacion, Id_Tabla_Relacionada)
+);
+CREATE TABLE Tipos_Incidencias_Grupos_Incidencias (
+    Id_Grupo INTEGER NOT NULL,
+    Id_Incidencia INTEGER NOT NULL,
+    PRIMARY KEY (Id_Grupo, Id_Incidencia)
+);
+ALTER TABLE Tipos_Incidencias_Incidencias ADD Titulo VARCHAR(255);
+ALTER TABLE Tipos_Incidencias_Incidencias ADD Shortcut VARCHAR(20);
+ALTER TABLE Tipos_Incidencias_Incidencias ADD Formato INTEGER;
+ALTER TABLE Tipos_Incidencias_Incidencias ADD OrdenalIncidencia INTEGER;
+ALTER TABLE Tipos_Incidencias_Incidencias ADD Fecha_Final DATETIME;
+ALTER TABLE Tipos_Incidencias_Incidencias_Idiomas ADD Texto VARCHAR(255);
+INSERT INTO Tipos_Incidencias_Grupos_Tmp (Id_Grupo, Id_Grupo_Padre, Texto, Texto_Corto, Orden) VALUES (1, NULL, 'Edificación', 'EDIF', 1);
+INSERT INTO Tipos_Incidencias_Grupos_Tmp (Id_Grupo, Id_Grupo_Padre, Texto, Texto_Corto, Orden) VALUES (11, 1, 'Documentación administrativa', 'ADM', 1);
+INSERT INTO Tipos_Incidencias_Grupos_Tmp (Id_Grupo, Id_Grupo_Padre, Texto, Texto_Corto, Orden) VALUES (12, 1, 'Proyecto', 'PRO', 2);
+INSERT INTO Tipos_Incidencias_Grupos_Tmp_Idiomas (Id_Grupo, Id_Idioma, Texto, Texto_Corto) VALUES (1, 1, 'Edificación', 'EDIF');
+INSERT INTO Tipos_Incidencias_Grupos_Tmp_Idiomas (Id_Grupo, Id_Idioma, Texto, Texto_Corto) VALUES (1, 2, 'Edificación', 'EDIF');
+INSERT INTO Tipos_Incidencias_Grupos_Tmp_Idiomas (Id_Grupo, Id_Idioma, Texto, Texto_Corto) VALUES (11, 1, 'Documentación administrativa', 'ADM');
+INSERT INTO Tipos_Incidencias_Grupos_Tmp_Idiomas (Id_Grupo, Id_Idioma, Texto, Texto_Corto) VALUES (11, 2, 'Documentación administrativa', 'ADM');
+INSERT INTO Tipos_Incidencias_Grupos_Tmp_Idiomas (Id_Grupo, Id_Idioma, Texto, Texto_Corto) VALUES (12, 1, 'Proyecto', 'PRO');
+INSERT INTO Tipos_Incidencias_Grupos_Tmp_Idiomas (Id_Grupo, Id_Idioma, Texto, Texto_Corto) VALUES (12, 2, 'Proxecto', 'PRO');
+INSERT INTO Tipos_Incidencias_Incidencias (Id_Incidencia, Retiene, Titulo, Formato, OrdenalIncidencia) VALUES (1, 1, 'Falta la hoja de encargo', 2, 1);
+INSERT INTO Tipos_Incidencias_Incidencias (Id_Incidencia, Retiene, Titulo, Formato, OrdenalIncidencia) VALUES (2, 0, 'Falta la firma del promotor', 2, 2);
+INSERT INTO Tipos_Incidencias_Incidencias (Id_Incidencia, Retiene, Titulo, Formato, OrdenalIncidencia) VALUES (3, 1, 'Falta la memoria constructiva', 2, 3);
+INSERT INTO Tipos_Incidencias_Incidencias_Idiomas (Id_Incidencia, Id_Idioma, Titulo, Texto) VALUES (1, 1, 'Falta la hoja de encargo', 'Aporte la hoja de encargo firmada.');
+INSERT INTO Tipos_Incidencias_Incidencias_Idiomas (Id_Incidencia, Id_Idioma, Titulo, Texto) VALUES (1, 2, 'Falta a folla de encarga', 'Achegue a folla de encarga asinada.');
+INSERT INTO Tipos_Incidencias_Incidencias_Idiomas (Id_Incidencia, Id_Idioma, Titulo, Texto) VALUES (2, 1, 'Falta la firma del promotor', 'El promotor debe firmar el documento.');
+INSERT INTO Tipos_Incidencias_Incidencias_Idiomas (Id_Incidencia, Id_Idioma, Titulo, Texto) VALUES (2, 2, 'Falta a sinatura do promotor', 'O promotor debe asinar o documento.');
+INSERT INTO Tipos_Incidencias_Incidencias_Idiomas (Id_Incidencia, Id_Idioma, Titulo, Texto) VALUES (3, 1, 'Falta la memoria constructiva', 'Aporte la memoria constructiva.');
+INSERT INTO Tipos_Incidencias_Incidencias_Idiomas (Id_Incidencia, Id_Idioma, Titulo, Texto) VALUES (3, 2, 'Falta a memoria construtiva', 'Achegue a memoria construtiva.');
+INSERT INTO Tipos_Incidencias_Grupos_Incidencias (Id_Grupo, Id_Incidencia) VALUES (11, 1);
+INSERT INTO Tipos_Incidencias_Grupos_Incidencias (Id_Grupo, Id_Incidencia) VALUES (11, 2);
+INSERT INTO Tipos_Incidencias_Grupos_Incidencias (Id_Grupo, Id_Incidencia) VALUES (12, 3);
 CREATE TABLE Estudios_Seguridad_Salud (
     Id_Documento INTEGER,
     Id_Expediente INTEGER NOT NULL,

@@ -169,6 +169,24 @@ Public Class Part032Tests
         Check.AreEqual("True,False|False|True,False|False", String.Join("|", asResultados))
     End Sub
 
+    ''' <summary>The case file's new document, given its title and saved through Nuevo documento as TorneRa makes one; tabs closed.</summary>
+    Private Shared Function DocumentoNuevo(ByVal frm As SolteVan.TorneRa.Aplicacion4.MDI) As Integer
+        Part021ArchivoTests.ArquitectoEncarganteYExpediente()
+        StandInDatabase.Run(Generic.Databases.Database.Item("DBCentral"), "UPDATE Expedientes SET Expediente_Codigo_Archivo = '2400005' WHERE Id_Expediente = 5;" & vbLf)
+        Dim oCodigo As Object = GetType(SolteVan.TorneRa.Aplicacion4.MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+        oCodigo.GetType().GetMethod("MenuNuevoDocumento", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {5})
+        GuiColores.Esperar()
+        Dim frmNuevo As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Part021ArchivoTests.Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+        Part021ArchivoTests.Campo(Of WinComboBox)(frmNuevo, "comboTitulo").SelectedValue = 1
+        Part021ArchivoTests.Campo(Of CheckBox)(frmNuevo, "CheckBoxNuevoDocumento").Checked = True
+        Dim oFicha As Timer = Part021ArchivoTests.CancelaLasFichas()
+        Part021ArchivoTests.Campo(Of Button)(frmNuevo, "ButtonGuardar").PerformClick()
+        GuiColores.Esperar()
+        oFicha.Stop()
+        Part021ArchivoTests.CerrarPestanias(frm)
+        Return frmNuevo.IdDocumento
+    End Function
+
     ''' <summary>
     ''' TorneRa's document card (023 FormDocumento over FormDocumentos) of a document made through Nuevo documento: opened
     ''' again by Buscar > Documento, in the edit mode it opens in, a changed Observaciones and Título complementario are saved
@@ -182,21 +200,9 @@ Public Class Part032Tests
 
     Public Shared Sub DocumentoEditar()
         Using frm As SolteVan.TorneRa.Aplicacion4.MDI = Part021ArchivoTests.Ventana()
-            Part021ArchivoTests.ArquitectoEncarganteYExpediente()
             Dim oDb As Generic.Databases.DBProvider = Generic.Databases.Database.Item("DBCentral")
-            StandInDatabase.Run(oDb, "UPDATE Expedientes SET Expediente_Codigo_Archivo = '2400005' WHERE Id_Expediente = 5;" & vbLf)
-            Dim oCodigo As Object = GetType(SolteVan.TorneRa.Aplicacion4.MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
-            oCodigo.GetType().GetMethod("MenuNuevoDocumento", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {5})
-            GuiColores.Esperar()
-            Dim frmNuevo As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Part021ArchivoTests.Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
-            Part021ArchivoTests.Campo(Of WinComboBox)(frmNuevo, "comboTitulo").SelectedValue = 1
-            Part021ArchivoTests.Campo(Of CheckBox)(frmNuevo, "CheckBoxNuevoDocumento").Checked = True
-            Dim oFicha As Timer = Part021ArchivoTests.CancelaLasFichas()
-            Part021ArchivoTests.Campo(Of Button)(frmNuevo, "ButtonGuardar").PerformClick()
-            GuiColores.Esperar()
-            oFicha.Stop()
-            Dim sDocumento As String = "SELECT Observaciones || '/' || Titulo_Complementario FROM Documentos WHERE Id_Expediente = 5 AND Id_Documento = " & frmNuevo.IdDocumento
-            Part021ArchivoTests.CerrarPestanias(frm)
+            Dim iDocumento As Integer = DocumentoNuevo(frm)
+            Dim sDocumento As String = "SELECT Observaciones || '/' || Titulo_Complementario FROM Documentos WHERE Id_Expediente = 5 AND Id_Documento = " & iDocumento
             Part021ArchivoTests.Menu(frm, "MenuArchivoBuscarDocumento")
             Part021ArchivoTests.Buscar(frm, "Proyecto básico")
             Dim frmDocumento As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Part021ArchivoTests.Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
@@ -223,6 +229,51 @@ Public Class Part032Tests
                 Check.AreEqual("Obs dos/Fase uno", CStr(oDb.GetScalarFromQuery(dbCmd)), "stored again")
             End Using
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Situaciones incidencias of a document: from the card's side menu and from the start panel's tree (the document's
+    ''' Incidencias node of its last documents, MDICode.TreeWiewIrAIncidencias_Click), the incidents screen opens for that document of that case file
+    ''' with no message, and its tree shows the catalogue that the local file holds.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentoIncidenciasCargaSuCatalogo()
+        Part021ArchivoTests.EnTorneRa(AddressOf DocumentoIncidencias)
+    End Sub
+
+    Public Shared Sub DocumentoIncidencias()
+        Using frm As SolteVan.TorneRa.Aplicacion4.MDI = Part021ArchivoTests.Ventana()
+            Dim iDocumento As Integer = DocumentoNuevo(frm)
+            Part021ArchivoTests.Menu(frm, "MenuArchivoBuscarDocumento")
+            Part021ArchivoTests.Buscar(frm, "Proyecto básico")
+            Dim frmDocumento As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Part021ArchivoTests.Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Part021ArchivoTests.s_sMensajes = ""
+            GetType(SolteVan.TorneRa.RegistroDocumental.FormDocumento).GetMethod("MenuMuestraIncidencias", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmDocumento, New Object() {Nothing, EventArgs.Empty})
+            GuiColores.Esperar()
+            IncidenciasDelDocumento(frm, iDocumento, "side menu")
+            Part021ArchivoTests.CerrarPestanias(frm)
+            Part021ArchivoTests.s_sMensajes = ""
+            Dim oExplorador As UcExploradorExpedientes = CType(GetType(SolteVan.TorneRa.Aplicacion4.MDI).GetProperty("UcExploradorExpedientes1", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frm), UcExploradorExpedientes)
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Part021ArchivoTests.Campo(Of Control)(oExplorador, "WinPictureRefrescar"), New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Dim oNodo As TreeNode = oExplorador.TreeViewDocs.Nodes.Cast(Of TreeNode).Single(Function(n) CInt(oExplorador.ObtenerValorAtributoEnNodo(n, UcExploradorExpedientes.TipoAtributos.IdDocumento)) = iDocumento)
+            oNodo.Expand()
+            oExplorador.TreeViewDocs.SelectedNode = oNodo.Nodes.Cast(Of TreeNode).Single(Function(n) CInt(oExplorador.ObtenerValorAtributoEnNodo(n, UcExploradorExpedientes.TipoAtributos.TipoNodo)) = UcExploradorExpedientes.TipoNodo.Incidencias)
+            GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oExplorador.TreeViewDocs, New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            IncidenciasDelDocumento(frm, iDocumento, "start panel's tree")
+        End Using
+    End Sub
+
+    ''' <summary>The incidents screen open in a tab, for the document of case file 5, with the catalogue in its tree.</summary>
+    Private Shared Sub IncidenciasDelDocumento(ByVal frm As SolteVan.TorneRa.Aplicacion4.MDI, ByVal iDocumento As Integer, ByVal sDesde As String)
+        Dim frmIncidencias As FormIncidenciasDocumentoNuevo = Part021ArchivoTests.Pestanias(frm).OfType(Of FormIncidenciasDocumentoNuevo).Single()
+        Check.AreEqual("5," & iDocumento, CStr(GetType(FormIncidenciasDocumentoNuevo).GetField("m_iIdExpediente", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmIncidencias)) & "," &
+                       CStr(GetType(FormIncidenciasDocumentoNuevo).GetField("m_iIdDocumento", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmIncidencias)), sDesde & ": the document's case file and number")
+        Dim oArbol As TreeView = Part021ArchivoTests.Campo(Of TreeView)(frmIncidencias, "treeGrupos")
+        oArbol.ExpandAll()
+        Check.AreEqual("Edificación|Documentación administrativa|Proyecto", String.Join("|", {oArbol.Nodes(0).Text}.Concat(oArbol.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))), sDesde & ": the catalogue")
+        Check.AreEqual("", Part021ArchivoTests.s_sMensajes, sDesde & ": no message")
     End Sub
 
     ''' <summary>
