@@ -232,9 +232,9 @@ Public Class Part032Tests
     End Sub
 
     ''' <summary>
-    ''' Situaciones incidencias of a document: from the card's side menu and from the start panel's tree (the document's
-    ''' Incidencias node of its last documents, MDICode.TreeWiewIrAIncidencias_Click), the incidents screen opens for that document of that case file
-    ''' with no message, and its tree shows the catalogue that the local file holds.
+    ''' Situaciones incidencias of a document: from the card's side menu and from the start panel's tree (the Incidencias
+    ''' node under the document in its last documents, MDICode.TreeWiewIrAIncidencias_Click), the incidents screen opens for
+    ''' that document of that case file with no message, and its tree shows the catalogue that the local file holds.
     ''' </summary>
     <Test>
     Public Sub DocumentoIncidenciasCargaSuCatalogo()
