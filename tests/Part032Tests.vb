@@ -169,6 +169,113 @@ Public Class Part032Tests
         Check.AreEqual("True,False|False|True,False|False", String.Join("|", asResultados))
     End Sub
 
+    ''' <summary>The case file's new document, given its title and saved through Nuevo documento as TorneRa makes one; tabs closed.</summary>
+    Private Shared Function DocumentoNuevo(ByVal frm As SolteVan.TorneRa.Aplicacion4.MDI) As Integer
+        Part021ArchivoTests.ArquitectoEncarganteYExpediente()
+        StandInDatabase.Run(Generic.Databases.Database.Item("DBCentral"), "UPDATE Expedientes SET Expediente_Codigo_Archivo = '2400005' WHERE Id_Expediente = 5;" & vbLf)
+        Dim oCodigo As Object = GetType(SolteVan.TorneRa.Aplicacion4.MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+        oCodigo.GetType().GetMethod("MenuNuevoDocumento", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {5})
+        GuiColores.Esperar()
+        Dim frmNuevo As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Part021ArchivoTests.Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+        Part021ArchivoTests.Campo(Of WinComboBox)(frmNuevo, "comboTitulo").SelectedValue = 1
+        Part021ArchivoTests.Campo(Of CheckBox)(frmNuevo, "CheckBoxNuevoDocumento").Checked = True
+        Dim oFicha As Timer = Part021ArchivoTests.CancelaLasFichas()
+        Part021ArchivoTests.Campo(Of Button)(frmNuevo, "ButtonGuardar").PerformClick()
+        GuiColores.Esperar()
+        oFicha.Stop()
+        Part021ArchivoTests.CerrarPestanias(frm)
+        Return frmNuevo.IdDocumento
+    End Function
+
+    ''' <summary>
+    ''' TorneRa's document card (023 FormDocumento over FormDocumentos) of a document made through Nuevo documento: opened
+    ''' again by Buscar > Documento, in the edit mode it opens in, a changed Observaciones and Título complementario are saved
+    ''' with Aceptar and no message; back in view mode, Editar documento clicked in the side menu (its link taking the focus
+    ''' as under the mouse) puts the card in edit mode with the window alive, and a changed Observaciones is saved again.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentoEditarGuardaSusObservaciones()
+        Part021ArchivoTests.EnTorneRa(AddressOf DocumentoEditar)
+    End Sub
+
+    Public Shared Sub DocumentoEditar()
+        Using frm As SolteVan.TorneRa.Aplicacion4.MDI = Part021ArchivoTests.Ventana()
+            Dim oDb As Generic.Databases.DBProvider = Generic.Databases.Database.Item("DBCentral")
+            Dim iDocumento As Integer = DocumentoNuevo(frm)
+            Dim sDocumento As String = "SELECT Observaciones || '/' || Titulo_Complementario FROM Documentos WHERE Id_Expediente = 5 AND Id_Documento = " & iDocumento
+            Part021ArchivoTests.Menu(frm, "MenuArchivoBuscarDocumento")
+            Part021ArchivoTests.Buscar(frm, "Proyecto básico")
+            Dim frmDocumento As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Part021ArchivoTests.Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Part021ArchivoTests.s_sMensajes = ""
+            Part021ArchivoTests.Campo(Of Control)(frmDocumento, "textBoxObservaciones").Text = "Obs prueba"
+            Part021ArchivoTests.Campo(Of Control)(frmDocumento, "TextoBoxTituloComplementario").Text = "Fase uno"
+            Part021ArchivoTests.Campo(Of Button)(frmDocumento, "ButtonGuardar").PerformClick()
+            GuiColores.Esperar()
+            Check.AreEqual("", Part021ArchivoTests.s_sMensajes, "saved in the mode the card opens in, with no message")
+            Using dbCmd As IDbCommand = oDb.NewCommand(sDocumento)
+                Check.AreEqual("Obs prueba/Fase uno", CStr(oDb.GetScalarFromQuery(dbCmd)), "stored")
+            End Using
+            Dim oEnlace As Control = CType(GetType(WinXPContextMenuItem).GetProperty("m_winLabel", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmDocumento.m_oWCMEditarDatos), Control)
+            oEnlace.Focus()
+            GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oEnlace, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oEnlace, New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Check.IsTrue(Not frmDocumento.IsDisposed AndAlso frmDocumento.DisplayMode = Gui.DisplayModes.Edit, "Editar documento: the card in edit mode")
+            Part021ArchivoTests.Campo(Of Control)(frmDocumento, "textBoxObservaciones").Text = "Obs dos"
+            Part021ArchivoTests.Campo(Of Button)(frmDocumento, "ButtonGuardar").PerformClick()
+            GuiColores.Esperar()
+            Check.AreEqual("", Part021ArchivoTests.s_sMensajes, "saved again with no message")
+            Using dbCmd As IDbCommand = oDb.NewCommand(sDocumento)
+                Check.AreEqual("Obs dos/Fase uno", CStr(oDb.GetScalarFromQuery(dbCmd)), "stored again")
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Situaciones incidencias of a document: from the card's side menu and from the start panel's tree (the Incidencias
+    ''' node under the document in its last documents, MDICode.TreeWiewIrAIncidencias_Click), the incidents screen opens for
+    ''' that document of that case file with no message, and its tree shows the catalogue that the local file holds.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentoIncidenciasCargaSuCatalogo()
+        Part021ArchivoTests.EnTorneRa(AddressOf DocumentoIncidencias)
+    End Sub
+
+    Public Shared Sub DocumentoIncidencias()
+        Using frm As SolteVan.TorneRa.Aplicacion4.MDI = Part021ArchivoTests.Ventana()
+            Dim iDocumento As Integer = DocumentoNuevo(frm)
+            Part021ArchivoTests.Menu(frm, "MenuArchivoBuscarDocumento")
+            Part021ArchivoTests.Buscar(frm, "Proyecto básico")
+            Dim frmDocumento As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Part021ArchivoTests.Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Part021ArchivoTests.s_sMensajes = ""
+            GetType(SolteVan.TorneRa.RegistroDocumental.FormDocumento).GetMethod("MenuMuestraIncidencias", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmDocumento, New Object() {Nothing, EventArgs.Empty})
+            GuiColores.Esperar()
+            IncidenciasDelDocumento(frm, iDocumento, "side menu")
+            Part021ArchivoTests.CerrarPestanias(frm)
+            Part021ArchivoTests.s_sMensajes = ""
+            Dim oExplorador As UcExploradorExpedientes = CType(GetType(SolteVan.TorneRa.Aplicacion4.MDI).GetProperty("UcExploradorExpedientes1", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frm), UcExploradorExpedientes)
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Part021ArchivoTests.Campo(Of Control)(oExplorador, "WinPictureRefrescar"), New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Dim oNodo As TreeNode = oExplorador.TreeViewDocs.Nodes.Cast(Of TreeNode).Single(Function(n) CInt(oExplorador.ObtenerValorAtributoEnNodo(n, UcExploradorExpedientes.TipoAtributos.IdDocumento)) = iDocumento)
+            oNodo.Expand()
+            oExplorador.TreeViewDocs.SelectedNode = oNodo.Nodes.Cast(Of TreeNode).Single(Function(n) CInt(oExplorador.ObtenerValorAtributoEnNodo(n, UcExploradorExpedientes.TipoAtributos.TipoNodo)) = UcExploradorExpedientes.TipoNodo.Incidencias)
+            GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oExplorador.TreeViewDocs, New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            IncidenciasDelDocumento(frm, iDocumento, "start panel's tree")
+        End Using
+    End Sub
+
+    ''' <summary>The incidents screen open in a tab, for the document of case file 5, with the catalogue in its tree.</summary>
+    Private Shared Sub IncidenciasDelDocumento(ByVal frm As SolteVan.TorneRa.Aplicacion4.MDI, ByVal iDocumento As Integer, ByVal sDesde As String)
+        Dim frmIncidencias As FormIncidenciasDocumentoNuevo = Part021ArchivoTests.Pestanias(frm).OfType(Of FormIncidenciasDocumentoNuevo).Single()
+        Check.AreEqual("5," & iDocumento, CStr(GetType(FormIncidenciasDocumentoNuevo).GetField("m_iIdExpediente", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmIncidencias)) & "," &
+                       CStr(GetType(FormIncidenciasDocumentoNuevo).GetField("m_iIdDocumento", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmIncidencias)), sDesde & ": the document's case file and number")
+        Dim oArbol As TreeView = Part021ArchivoTests.Campo(Of TreeView)(frmIncidencias, "treeGrupos")
+        oArbol.ExpandAll()
+        Check.AreEqual("Edificación|Documentación administrativa|Proyecto", String.Join("|", {oArbol.Nodes(0).Text}.Concat(oArbol.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))), sDesde & ": the catalogue")
+        Check.AreEqual("", Part021ArchivoTests.s_sMensajes, sDesde & ": no message")
+    End Sub
+
     ''' <summary>
     ''' The structure tree keeps one picked node on a plain selection, and ToggleNode adds and drops nodes,
     ''' remembering the dropped one so the screen can give it back its colour.
