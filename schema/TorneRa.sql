@@ -1109,6 +1109,9 @@ ALTER TABLE Documentos_Colegiados ADD Firma INTEGER;
 ALTER TABLE Documentos_Colegiados ADD Id_Canal INTEGER;
 -- The withholding the member's fees carry (037 Documento.InsertarColegiadoDeDocumento, as on the server).
 ALTER TABLE Documentos_Colegiados ADD Id_Irpf INTEGER;
+-- The member's review text (reseña) that Valores de trabajo sets for new documents' members (037 Documento.InsertarColegiadoDeDocumento)
+-- and the economic concepts screen shows and saves.
+ALTER TABLE Documentos_Colegiados ADD Resena VARCHAR(255);
 CREATE TABLE ARQ_Incompatibilidades (
     Num_Incompatibilidad INTEGER NOT NULL PRIMARY KEY,
     Id_Colegiado INTEGER NOT NULL,
@@ -1277,6 +1280,16 @@ CREATE TABLE Baremacion (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Documento_Incluido)
 );
+-- The budget figures that the technical data screen reads with the document's surfaces (037 Consultas.dbCmdSelectBaremacionPresupuestos).
+ALTER TABLE Baremacion ADD Mc_Positivo DOUBLE;
+ALTER TABLE Baremacion ADD Mc_Negativo DOUBLE;
+ALTER TABLE Baremacion ADD Mc_Anterior DOUBLE;
+ALTER TABLE Baremacion ADD Id_Modulo INTEGER;
+ALTER TABLE Baremacion ADD Ca DOUBLE;
+ALTER TABLE Baremacion ADD Ca_Anual DOUBLE;
+ALTER TABLE Baremacion ADD Pmb DOUBLE;
+ALTER TABLE Baremacion ADD Pmb_Entrada DOUBLE;
+ALTER TABLE Baremacion ADD Pmb_Aplicacion DOUBLE;
 CREATE TABLE Baremacion_OtrosTrabajos (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1374,6 +1387,8 @@ CREATE TABLE Minutas (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Minuta)
 );
+-- The withholding rate of a fee (the economic concepts screen's fees, 037 Consultas.dbCmdSelectConceptosEconomicosInfoMinutas).
+ALTER TABLE Minutas ADD Id_Irpf INTEGER;
 CREATE TABLE Conceptos_Economicos_Visado (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1459,6 +1474,13 @@ CREATE TABLE DOCUMENTOS_TIPO_OBRA (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento)
 );
+-- The kind of work that the technical data screen takes (037 Consultas.dbCmdSelectDocumentosTipoObra).
+ALTER TABLE DOCUMENTOS_TIPO_OBRA ADD Edificacion BIT;
+ALTER TABLE DOCUMENTOS_TIPO_OBRA ADD Obra_Nueva BIT;
+ALTER TABLE DOCUMENTOS_TIPO_OBRA ADD Reforma_Completa BIT;
+ALTER TABLE DOCUMENTOS_TIPO_OBRA ADD Reforma_Parcial BIT;
+ALTER TABLE DOCUMENTOS_TIPO_OBRA ADD Demolicion_Parcial BIT;
+ALTER TABLE DOCUMENTOS_TIPO_OBRA ADD Cambio_Uso BIT;
 CREATE TABLE DOCUMENTOS_TIPOS_MODIFICACIONES (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1494,6 +1516,9 @@ CREATE TABLE DOCUMENTOS_DOCUMENTACION_PARCIAL_VISADA (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Documentacion_Parcial)
 );
+-- The value the technical data screen gives each partial reform and partial documentation of the document.
+ALTER TABLE DOCUMENTOS_REFORMAS_PARCIALES ADD Valor DOUBLE;
+ALTER TABLE DOCUMENTOS_DOCUMENTACION_PARCIAL_VISADA ADD Valor DOUBLE;
 CREATE TABLE DOCUMENTOS_ELEMENTOS_SINGULARES (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1529,6 +1554,7 @@ CREATE TABLE DOCUMENTOS_REFORMAS_PARCIALES_INSTALACIONES (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Reforma_Parcial, Id_Reforma_Parcial_Instalacion)
 );
+ALTER TABLE DOCUMENTOS_REFORMAS_PARCIALES_INSTALACIONES ADD Valor DOUBLE;
 CREATE TABLE DOCUMENTOS_Profesionales (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -1699,6 +1725,8 @@ ALTER TABLE Documentos_Encargantes ADD id_documento INTEGER;
 ALTER TABLE Documentos_Encargantes ADD id_expediente INTEGER;
 -- The clients of a case file's documents with their share (the document structure, 037 Documento).
 ALTER TABLE Documentos_Encargantes ADD Porcentaje FLOAT;
+-- Whether a client withholds on the fees (the economic concepts screen's clients, 037 Consultas.dbCmdSelectConceptosEconomicosInfoEncargantes).
+ALTER TABLE Documentos_Encargantes ADD Irpf INTEGER;
 ALTER TABLE encargantes_representantes ADD id_encargante INTEGER;
 ALTER TABLE Expedientes ADD ANTECEDENTE VARCHAR(255);
 ALTER TABLE Expedientes ADD CondConvenidas VARCHAR(255);
@@ -1985,6 +2013,46 @@ CREATE TABLE Tipos_Conceptos_Economicos (
     Descripcion VARCHAR(255),
     Identificador INTEGER
 );
+-- The economic concepts screen (032 FormDatosEconomicos, CargarTablasTipos): the concept types in force with their names, and the
+-- withholding rates, of which the members' rows name one (Documentos_Colegiados.Id_Irpf: 0 while no setting gives the reduced one).
+ALTER TABLE Tipos_Conceptos_Economicos ADD Fecha_Inicial DATETIME;
+ALTER TABLE Tipos_Conceptos_Economicos ADD Fecha_Final DATETIME;
+ALTER TABLE Tipos_Conceptos_Economicos ADD Editable BIT;
+ALTER TABLE Tipos_Conceptos_Economicos ADD Id_Delegacion INTEGER;
+ALTER TABLE Tipos_Conceptos_Economicos ADD Automatico BIT;
+-- The summaries and settlements a concept may be in (037 Consultas.dbCmdSelectConceptosEconomicosDocumentoConResumenOleDB), as on the server.
+CREATE TABLE Resumenes_Economicos (
+    Id_Resumen INTEGER NOT NULL PRIMARY KEY
+);
+CREATE TABLE Resumenes_Conceptos_Economicos (
+    Id_Resumen INTEGER NOT NULL,
+    Id_Concepto INTEGER NOT NULL,
+    PRIMARY KEY (Id_Resumen, Id_Concepto)
+);
+CREATE TABLE Resumenes_Tortafen_Liquidaciones (
+    Id_Resumen_Tortafen INTEGER NOT NULL PRIMARY KEY,
+    Liquidacion_Num VARCHAR(20)
+);
+CREATE TABLE Resumenes_Externos (
+    Id_Resumen_Externo INTEGER NOT NULL PRIMARY KEY,
+    Resumen_Num VARCHAR(20)
+);
+CREATE TABLE Tipos_Conceptos_Economicos_Idiomas (
+    Id_Tipo_Concepto INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
+);
+CREATE TABLE TIPOS_Conceptos_Economicos_Irpf (
+    Id_Irpf INTEGER NOT NULL PRIMARY KEY,
+    Porcentaje DOUBLE,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador, Fecha_Inicial, Editable, Id_Delegacion, Automatico) VALUES (5, 'Minuta de honorarios', 5, '2000-01-01', 1, 1, 0);
+INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (5, 1, 'Minuta de honorarios');
+INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (5, 2, 'Minuta de honorarios');
+INSERT INTO TIPOS_Conceptos_Economicos_Irpf (Id_Irpf, Porcentaje, Fecha_Inicial) VALUES (0, 15, '2000-01-01');
+INSERT INTO TIPOS_Conceptos_Economicos_Irpf (Id_Irpf, Porcentaje, Fecha_Inicial) VALUES (1, 7, '2000-01-01');
 
 -- The search panel (SolteVan.EvlaRex.PanelBusquedaSencilla, FiltrosPredefinidosServidor): the criteria each searchable
 -- entity (Constantes.TiposEntidadesBuscables) offers, in the order of their buttons (the panel handles some criteria by
@@ -2163,12 +2231,58 @@ CREATE TABLE Tipos_Coeficientes_Calculo_Complejidad (
     Id_Coeficiente INTEGER NOT NULL PRIMARY KEY,
     Coeficiente DOUBLE
 );
+-- The rest of the types that the technical data screen's complexity calculation loads (032 CalculoComplejidad.CargaDataSetTipos);
+-- the title's values (its fixed complexity, as TIPOS_Documentos_Titulos gives it); with no row for a coefficient, its values are 0.
+CREATE TABLE Tipos_Baremacion_Motivos_Honorarios_Manuales (
+    Id_Motivo INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE Tipos_Baremacion_Motivos_Honorarios_Manuales_Idiomas (
+    Id_Motivo INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
+);
+CREATE TABLE Tipos_Documentos_Titulos_Complejidad_Valores (
+    Id_Tipo_Documento_Titulo INTEGER NOT NULL PRIMARY KEY,
+    Dificultad_Fija BIT,
+    Dificultad DOUBLE,
+    Requiere_Superficies BIT,
+    Permite_Documentacion_Previa_Visada BIT,
+    Permite_Cambio_Uso BIT,
+    Ocultar_Tipo_Obra BIT,
+    Proporcion_PE DOUBLE,
+    Coeficiente_Precio DOUBLE,
+    Id_Multiplicador_Complejidad INTEGER
+);
+INSERT INTO Tipos_Documentos_Titulos_Complejidad_Valores VALUES (1, 1, 1, 0, 0, 0, 0, 1, 1, 1);
+CREATE TABLE Tipos_Usos_Supervision_Tecnica_Intervalos (
+    Id_Uso INTEGER NOT NULL
+);
+CREATE TABLE TIPOS_Baremacion_Plantas (
+    Id_Tipo_Planta INTEGER NOT NULL PRIMARY KEY,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
+CREATE TABLE TIPOS_Baremacion_Plantas_Idiomas (
+    Id_Tipo_Planta INTEGER NOT NULL,
+    Id_Idioma INTEGER NOT NULL,
+    Nombre VARCHAR(255)
+);
+CREATE TABLE Tipos_Coeficientes_Calculo_Complejidad_Multiplicadores (
+    Id_Multiplicador_Complejidad INTEGER NOT NULL,
+    Multiplicador_Complejidad DOUBLE,
+    Fecha_Inicial DATETIME,
+    Fecha_Final DATETIME
+);
 CREATE TABLE Tipos_Elementos_Singulares (
     Id_Elemento_Singular INTEGER NOT NULL PRIMARY KEY,
     Ordinal INTEGER,
     Fecha_Inicial DATETIME,
     Fecha_Final DATETIME
 );
+-- What a singular element adds to the complexity (the technical data screen's elements, 037 DatosTecnicos.GetDocumentoSuperficies).
+ALTER TABLE Tipos_Elementos_Singulares ADD Valor DOUBLE;
 CREATE TABLE Tipos_Elementos_Singulares_Idiomas (
     Id_Elemento_Singular INTEGER NOT NULL,
     Id_Idioma INTEGER NOT NULL,
@@ -2179,6 +2293,9 @@ CREATE TABLE Tipos_Documentacion_Parcial (
     Fecha_Inicial DATETIME,
     Fecha_Final DATETIME
 );
+-- Its share of the calculation and its ceiling, which the technical data screen reads (037 DatosTecnicos.GetTiposDocumentacionParcial).
+ALTER TABLE Tipos_Documentacion_Parcial ADD Porcentaje DOUBLE;
+ALTER TABLE Tipos_Documentacion_Parcial ADD Maximo DOUBLE;
 CREATE TABLE Tipos_Documentacion_Parcial_Idiomas (
     Id_Documentacion_Parcial INTEGER NOT NULL,
     Id_Idioma INTEGER NOT NULL,
@@ -2208,6 +2325,10 @@ CREATE TABLE Tipos_Documentos_Titulos_Baremacion (
     Id_Tipo_Documento_Titulo INTEGER NOT NULL PRIMARY KEY,
     Calcula_Precio BIT
 );
+-- A title's pricing method in force (032 Utilidades.ComprobarHayMetodoPlantillaParaCalculoPrecio, FormDatosTecnicosOtrosTrabajos).
+ALTER TABLE Tipos_Documentos_Titulos_Baremacion ADD Id_Metodo_Baremacion INTEGER;
+ALTER TABLE Tipos_Documentos_Titulos_Baremacion ADD Fecha_Inicial DATETIME;
+ALTER TABLE Tipos_Documentos_Titulos_Baremacion ADD Fecha_Final DATETIME;
 CREATE TABLE Tipos_Estructura_Documental_Observaciones_Motivos (
     Id_Motivo INTEGER NOT NULL PRIMARY KEY,
     Tipo INTEGER,
@@ -2222,6 +2343,10 @@ CREATE TABLE TIPOS_Documentacion (
 ALTER TABLE TIPOS_Documentos_Titulos ADD Multiplicador_Complejidad DOUBLE;
 ALTER TABLE TIPOS_Documentos_Titulos ADD Tramitacion_Exclusiva_Fisica BIT;
 ALTER TABLE TIPOS_Documentos_Titulos ADD Dificultad_Fija DOUBLE;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Id_Multiplicador_Complejidad INTEGER;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Requiere_Superficies BIT;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Permite_Cambio_Uso BIT;
+ALTER TABLE TIPOS_Documentos_Titulos ADD Ocultar_Tipo_Obra BIT;
 -- The document form's lists (FormDocumentos): the titles always offered, the procedures a document is visaed by
 -- (ComponentesDeServidor.Constantes.tiposTramite).
 ALTER TABLE TIPOS_Documentos_Titulos ADD Siempre_Activo_Estudio BIT;
@@ -2314,6 +2439,9 @@ ALTER TABLE TIPOS_Documentos_Titulos ADD Ordinal_Fase INTEGER;
 INSERT INTO TIPOS_Documentos_Titulos (Id_Tipo_Documento_Titulo, Solo_Modificados, Dificultad_Fija, Fecha_Inicial, Id_Tipo_Trabajo, Barema) VALUES (1, 1, 1, '2000-01-01', 1, 0);
 -- The Proyecto básico goes through visado: Envío completo asks for its files (Documento.ObtenerVisabilidadDelDocumento).
 UPDATE TIPOS_Documentos_Titulos SET Visa = 1 WHERE Id_Tipo_Documento_Titulo = 1;
+-- Its technical data (032 FormDatosTecnicosCode.ComprobarComplejidadYPrecioFijos, RellenarControles): no fixed price, its fixed complexity 1,
+-- the kind of work shown, no change of use, no surfaces required.
+UPDATE TIPOS_Documentos_Titulos SET Precio_Fijo = 0, Dificultad = 1, Requiere_Superficies = 0, Permite_Cambio_Uso = 0, Ocultar_Tipo_Obra = 0 WHERE Id_Tipo_Documento_Titulo = 1;
 INSERT INTO TIPOS_Documentos_Titulos_Idiomas (Id_Tipo_Documento_Titulo, id_idioma, Nombre) VALUES (1, 1, 'Proyecto básico');
 -- The new case file's form (032 FormExpediente): the building phases of its bar and the kinds of client of its tree.
 CREATE TABLE Tipos_Fases_Edificacion (
@@ -2351,6 +2479,8 @@ CREATE TABLE tipos_expedientes_tipologias (
     nivel2 INTEGER,
     nivel3 INTEGER
 );
+-- The typologies in force, which the technical data screen reads for the case file's (032 FormDatosTecnicosCode.sQueryTiposDeTipologia).
+ALTER TABLE tipos_expedientes_tipologias ADD Fecha_Final DATETIME;
 CREATE TABLE tipos_expedientes_tipologias_idiomas (
     id_tipologia INTEGER NOT NULL,
     id_idioma INTEGER NOT NULL,

@@ -148,8 +148,9 @@ Friend Class Dialect
                     oTokens(j).Value = ""
                 Next
             End If
-        ElseIf oToken.IsWord("CONVERT", "DATEDIFF", "DATEADD", "DATEPART") AndAlso bCall AndAlso eDialect = SqlDialect.SqlServer Then
-            ' the first argument is a type or a date part: it goes in as text
+        ElseIf oToken.IsWord("CONVERT", "DATEDIFF", "DATEADD", "DATEPART") AndAlso bCall AndAlso (eDialect = SqlDialect.SqlServer OrElse oToken.IsWord("CONVERT")) Then
+            ' the first argument is a type or a date part: it goes in as text (CONVERT(type, value) also on the Jet file, where
+            ' TorneRa's technical data screen sends it: 037 Consultas.dbCmdSelectDocumentoSuperficies)
             Dim iFirst As Integer = SqlTokens.NextSolid(oTokens, iNext + 1)
             Dim iDepth As Integer = 0
             Dim j As Integer = iFirst
