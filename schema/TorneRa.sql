@@ -1387,8 +1387,17 @@ CREATE TABLE Minutas (
     Ultima_Modificacion_Fecha DATETIME,
     PRIMARY KEY (Id_Minuta)
 );
--- The withholding rate of a fee (the economic concepts screen's fees, 037 Consultas.dbCmdSelectConceptosEconomicosInfoMinutas).
+-- The withholding rate of a fee, its number, text, date and status (the economic concepts screen's fees, 037 Consultas.dbCmdSelectConceptosEconomicosInfoMinutas,
+-- 011 Consultas.dbCmdInsertMinuta), and the economic delegation of a concept (011 ResumenesEconomicos.InsertaConceptoEconomico, as on the server).
 ALTER TABLE Minutas ADD Id_Irpf INTEGER;
+ALTER TABLE Minutas ADD Minuta_Num VARCHAR(20);
+ALTER TABLE Minutas ADD Concepto VARCHAR(255);
+ALTER TABLE Minutas ADD Fecha DATETIME;
+ALTER TABLE Minutas ADD Status VARCHAR(1);
+ALTER TABLE Conceptos_Economicos ADD Id_Delegacion_Economica INTEGER;
+-- The counters of the concepts and fees given on this machine (011 ResumenesEconomicos.InsertaConceptoEconomico, InsertaMinuta, by description).
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (146, 'Conceptos_Economicos', 0);
+INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (147, 'Minutas', 0);
 CREATE TABLE Conceptos_Economicos_Visado (
     Id_Expediente INTEGER NOT NULL,
     Id_Documento INTEGER NOT NULL,
@@ -2020,6 +2029,13 @@ ALTER TABLE Tipos_Conceptos_Economicos ADD Fecha_Final DATETIME;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Editable BIT;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Id_Delegacion INTEGER;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Automatico BIT;
+-- The year's fee concept that a member's fee takes its VAT and its text from (037 ConceptosEconomicos, dSetGetInfoDescuentoFromDb(5, year, delegation)).
+ALTER TABLE Tipos_Conceptos_Economicos ADD Ano INTEGER;
+ALTER TABLE Tipos_Conceptos_Economicos ADD Signo INTEGER;
+ALTER TABLE Tipos_Conceptos_Economicos ADD Porcentaje DOUBLE;
+ALTER TABLE Tipos_Conceptos_Economicos ADD PorcentajeIva DOUBLE;
+ALTER TABLE Tipos_Conceptos_Economicos ADD PorcentajeIrpf DOUBLE;
+ALTER TABLE Tipos_Conceptos_Economicos ADD DescripcionMov VARCHAR(255);
 -- The summaries and settlements a concept may be in (037 Consultas.dbCmdSelectConceptosEconomicosDocumentoConResumenOleDB), as on the server.
 CREATE TABLE Resumenes_Economicos (
     Id_Resumen INTEGER NOT NULL PRIMARY KEY
@@ -2048,7 +2064,7 @@ CREATE TABLE TIPOS_Conceptos_Economicos_Irpf (
     Fecha_Inicial DATETIME,
     Fecha_Final DATETIME
 );
-INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador, Fecha_Inicial, Editable, Id_Delegacion, Automatico) VALUES (5, 'Minuta de honorarios', 5, '2000-01-01', 1, 1, 0);
+INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador, Fecha_Inicial, Editable, Id_Delegacion, Automatico, Ano, Signo, Porcentaje, PorcentajeIva, PorcentajeIrpf, DescripcionMov) VALUES (5, 'Minuta de honorarios', 5, '2000-01-01', 1, 1, 0, Year(Now()), 1, 0, 21, 15, 'Minuta de honorarios ');
 INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (5, 1, 'Minuta de honorarios');
 INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (5, 2, 'Minuta de honorarios');
 INSERT INTO TIPOS_Conceptos_Economicos_Irpf (Id_Irpf, Porcentaje, Fecha_Inicial) VALUES (0, 15, '2000-01-01');
@@ -2255,7 +2271,7 @@ CREATE TABLE Tipos_Documentos_Titulos_Complejidad_Valores (
     Coeficiente_Precio DOUBLE,
     Id_Multiplicador_Complejidad INTEGER
 );
-INSERT INTO Tipos_Documentos_Titulos_Complejidad_Valores VALUES (1, 1, 1, 0, 0, 0, 0, 1, 1, 1);
+INSERT INTO Tipos_Documentos_Titulos_Complejidad_Valores VALUES (1, 1, 1, 0, 0, 0, 0, 0, 1, 1);
 CREATE TABLE Tipos_Usos_Supervision_Tecnica_Intervalos (
     Id_Uso INTEGER NOT NULL
 );
@@ -2440,8 +2456,8 @@ INSERT INTO TIPOS_Documentos_Titulos (Id_Tipo_Documento_Titulo, Solo_Modificados
 -- The Proyecto básico goes through visado: Envío completo asks for its files (Documento.ObtenerVisabilidadDelDocumento).
 UPDATE TIPOS_Documentos_Titulos SET Visa = 1 WHERE Id_Tipo_Documento_Titulo = 1;
 -- Its technical data (032 FormDatosTecnicosCode.ComprobarComplejidadYPrecioFijos, RellenarControles): no fixed price, its fixed complexity 1,
--- the kind of work shown, no change of use, no surfaces required.
-UPDATE TIPOS_Documentos_Titulos SET Precio_Fijo = 0, Dificultad = 1, Requiere_Superficies = 0, Permite_Cambio_Uso = 0, Ocultar_Tipo_Obra = 0 WHERE Id_Tipo_Documento_Titulo = 1;
+-- no share of the budget (so no surfaces required), the kind of work shown, no change of use.
+UPDATE TIPOS_Documentos_Titulos SET Precio_Fijo = 0, Dificultad = 1, Proporcion_PE = 0, Coeficiente_Precio = 1, Requiere_Superficies = 0, Permite_Cambio_Uso = 0, Ocultar_Tipo_Obra = 0 WHERE Id_Tipo_Documento_Titulo = 1;
 INSERT INTO TIPOS_Documentos_Titulos_Idiomas (Id_Tipo_Documento_Titulo, id_idioma, Nombre) VALUES (1, 1, 'Proyecto básico');
 -- The new case file's form (032 FormExpediente): the building phases of its bar and the kinds of client of its tree.
 CREATE TABLE Tipos_Fases_Edificacion (

@@ -570,7 +570,9 @@ Partial Public Class Documento
 
         Try
             dbCmd = Consultas.dbCmdSelectDocumentoConceptosEconomicosAportaciones(iIdExpediente, iIdDocumento, sIdentificadoresTiposConceptos)
-            Dim dImporteConceptoColegio As Double = Database.Item("DBCentral").GetScalarFromQuery(dbCmd)
+            ' The sum of no concepts is NULL: the document has none of these (0), as the card's summary shows it.
+            Dim oImporteConceptoColegio As Object = Database.Item("DBCentral").GetScalarFromQuery(dbCmd)
+            Dim dImporteConceptoColegio As Double = If(IsDBNull(oImporteConceptoColegio), 0, oImporteConceptoColegio)
 
             If Not TORNERA Then
                 dbCmd = Consultas.dbCmdSelectDocumentoConceptosEconomicosAportacionesNav(iIdExpediente, iIdDocumento, sIdentificadoresTiposConceptos)
