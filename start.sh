@@ -85,6 +85,8 @@ INSERT INTO TIPOS_Canales_Operaciones_Idiomas (Id_Canal, Id_Idioma, Nombre, Desc
 INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('DATOS_ENTIDADES_Colegios_Delegaciones', '2024-01-01');
 INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Canales_Operaciones', '2024-01-01');
 INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TIPOS_Canales_Operaciones_Idiomas', '2024-01-01');
+-- The fee concept type of TorneRa's economic concepts (schema/TorneRa.sql), which the fees that the sync brings name.
+INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador, Id_Delegacion, PorcentajeIva) VALUES (5, 'Minuta de honorarios', 5, 1, 21);
 SQL
     mono "$STANDIN" crear-base "$RUN/Servidor/Servidor.mdf" "$RUN/Servidor/Semilla.sql" sqlserver
 fi

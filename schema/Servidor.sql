@@ -1085,6 +1085,8 @@ CREATE TABLE Documentos_Colegiados (
     Ultima_Modificacion_Fecha datetime NULL,
     PRIMARY KEY (Id_Expediente, Id_Documento, Id_Colegiado)
 );
+-- The member's review text that TorneRa's new documents take from Valores de trabajo (037 Documento.InsertarColegiadoDeDocumento), which the sync carries.
+ALTER TABLE Documentos_Colegiados ADD Resena nvarchar(255) NULL;
 -- Professional works and their branches and versions (037 Expediente, EstructuraDocumental: the last version of a
 -- document's branch that the structure screens compare with).
 CREATE TABLE TP_Trabajos_Profesionales (

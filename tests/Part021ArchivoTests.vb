@@ -27,6 +27,10 @@ Public Class Part021ArchivoTests
         Dim oCache As Xml.XmlElement = CType(oConfig.SelectSingleNode("/configuration/connectionStrings/add[@name='DBCache']"), Xml.XmlElement)
         oCache.SetAttribute("providerName", oLocal.GetAttribute("providerName"))
         oCache.SetAttribute("connectionString", oLocal.GetAttribute("connectionString"))
+        ' So is the connection that TorneRa's economic concepts open their transaction on (its App.config's DBCentralNavision).
+        Dim oNavision As Xml.XmlElement = CType(oConfig.SelectSingleNode("/configuration/connectionStrings/add[@name='DBCentralNavision']"), Xml.XmlElement)
+        oNavision.SetAttribute("providerName", oLocal.GetAttribute("providerName"))
+        oNavision.SetAttribute("connectionString", oLocal.GetAttribute("connectionString"))
         For Each oAjuste As Xml.XmlElement In oTorneRa.SelectNodes("/configuration/appSettings/add")
             If oAjustes.SelectSingleNode("add[@key='" & oAjuste.GetAttribute("key") & "']") Is Nothing Then oAjustes.AppendChild(oConfig.ImportNode(oAjuste, True))
         Next
@@ -822,6 +826,133 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The case file's document as Nuevo documento, Alta de colegiado (Valores de trabajo's reseña set) and Alta de encargante leave it,
+    ''' opened from Buscar > Documento: its card.
+    ''' </summary>
+    Private Shared Function FichaDeDocumento(ByVal frm As MDI) As Form
+        ArquitectoEncarganteYExpediente()
+        StandInDatabase.Run(Database.Item("DBCentral"), "UPDATE Documentos SET EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 2, Id_Delegacion_Tramite = 1 WHERE Id_Expediente = 5;" & vbLf &
+            "INSERT INTO Expedientes_Tipologias (Id_Expediente, Id_Tipologia, Id_tipo_tipologia) VALUES (5, 3, 1);" & vbLf &
+            "INSERT INTO Documentos_Tipos_Modificaciones (Id_Expediente, Id_Documento, Nuevo_Documento, Modificaciones, Afectan_Edificacion, No_Afectan_Edificacion, Documentacion_Adicional) VALUES (5, 1, 1, 0, 0, 0, 0);" & vbLf &
+            "DELETE FROM Documentos_Colegiados WHERE Id_Expediente = 5;" & vbLf &
+            "UPDATE Documentos_Encargantes SET Porcentaje = 100 WHERE Id_Expediente = 5;" & vbLf)
+        SolteVan.ComponentesDeServidor.Utilidades.ActualizaValorDeAtributo("DatosEconomicosResena", "Prueba")
+        Call New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento().DardeAltaColegiadoDeDocumento(5, 1, 1234, "30", 100, 1, Nothing, 1, False, New Object() {"prueba"})
+        Menu(frm, "MenuArchivoBuscarDocumento")
+        Buscar(frm, "Proyecto")
+        s_iMensajes = 0
+        s_sMensajes = ""
+        Return Pestanias(frm).Single()
+    End Function
+
+    ''' <summary>Runs the card's side-menu item (its handler) and returns the screen it opens in a tab.</summary>
+    Private Shared Function DesdeLaFicha(ByVal frm As MDI, ByVal frmFicha As Form, ByVal sMenu As String) As Form
+        frmFicha.GetType().GetMethod(sMenu, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmFicha, New Object() {Nothing, EventArgs.Empty})
+        GuiColores.Esperar()
+        Return Pestanias(frm).Last()
+    End Function
+
+    ''' <summary>
+    ''' Datos técnicos from the document's card: its technical data screen opens with no message, Editar, Guardar with the PEM
+    ''' empty gives the code's message, with the PEM and the complexity typed it saves them (the rows read back), and opened
+    ''' again it shows them.
+    ''' </summary>
+    <Test>
+    Public Sub FichaDocumentoDatosTecnicosSeGuardanYSeMuestran()
+        EnTorneRa(AddressOf DatosTecnicosDeLaFicha)
+    End Sub
+
+    Public Shared Sub DatosTecnicosDeLaFicha()
+        Using frm As MDI = Ventana()
+            Dim frmFicha As Form = FichaDeDocumento(frm)
+            Dim frmDatos As Form = DesdeLaFicha(frm, frmFicha, "MenuMuestraDatosTecnicos")
+            Check.AreEqual("SolteVan.TorneRa.RegistroDocumental.FormDatosTecnicos", frmDatos.GetType().FullName, "the technical data screen")
+            Check.AreEqual("", s_sMensajes, "opened with no message")
+            frmDatos.GetType().GetMethod("MenuEditar", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmDatos, New Object() {Nothing, EventArgs.Empty})
+            Campo(Of Control)(frmDatos, "txtNumeroViviendas").Text = "2"
+            Campo(Of Button)(frmDatos, "buttonGuardar").PerformClick()
+            GuiColores.Esperar()
+            Check.AreEqual(Generic.Resources.ResourcesPool.GetString("TextMessageIntroducirPEM") & "|", s_sMensajes, "the PEM asked for")
+            s_sMensajes = ""
+            Campo(Of Control)(frmDatos, "txtPEM").Text = "150000"
+            Campo(Of Control)(frmDatos, "txtCdvFinal").Text = "1"
+            Campo(Of Button)(frmDatos, "buttonGuardar").PerformClick()
+            GuiColores.Esperar()
+            Check.AreEqual("", s_sMensajes, "saved with no message")
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT d.PEM, d.Numero_Viviendas, h.Dificultad_Final FROM Documentos_DatosTecnicos d INNER JOIN Honorarios h ON h.Id_Expediente = d.Id_Expediente AND h.Id_Documento = d.Id_Documento WHERE d.Id_Expediente = 5 AND d.Id_Documento = 1")
+                Dim dSet As New DataSet()
+                Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, "Datos")
+                Check.AreEqual("150000|2|1", String.Join("|", dSet.Tables(0).Rows(0).ItemArray.Select(Function(o) CDbl(o).ToString())), "PEM, dwellings and complexity stored")
+            End Using
+            CerrarPestanias(frm)
+            frmFicha = FichaDeDocumento2(frm)
+            frmDatos = DesdeLaFicha(frm, frmFicha, "MenuMuestraDatosTecnicos")
+            Check.AreEqual(150000.0, CDbl(Campo(Of Control)(frmDatos, "txtPEM").Text), "the PEM shown again")
+            Check.AreEqual("2", Campo(Of Control)(frmDatos, "txtNumeroViviendas").Text, "the dwellings shown again")
+            Check.AreEqual("", s_sMensajes, "opened again with no message")
+        End Using
+    End Sub
+
+    ''' <summary>The card opened again by Buscar > Documento.</summary>
+    Private Shared Function FichaDeDocumento2(ByVal frm As MDI) As Form
+        Menu(frm, "MenuArchivoBuscarDocumento")
+        Buscar(frm, "Proyecto")
+        s_sMensajes = ""
+        Return Pestanias(frm).Single()
+    End Function
+
+    ''' <summary>
+    ''' Conceptos económicos from the document's card: the screen loads the concept types in the user's language and the
+    ''' document's member with the reseña that Valores de trabajo gave him; Editar información, a fee of the member to the
+    ''' client with its amount, Aceptar: the concept and its fee are stored, the screen opened again lists them, and the card's
+    ''' summary adds it up.
+    ''' </summary>
+    <Test>
+    Public Sub FichaDocumentoConceptosEconomicosGuardanUnaMinuta()
+        EnTorneRa(AddressOf ConceptosEconomicosDeLaFicha)
+    End Sub
+
+    Public Shared Sub ConceptosEconomicosDeLaFicha()
+        Using frm As MDI = Ventana()
+            Dim frmFicha As Form = FichaDeDocumento(frm)
+            Dim frmConceptos As Form = DesdeLaFicha(frm, frmFicha, "MenuMuestraConceptosEconomicos")
+            Check.AreEqual("SolteVan.TorneRa.RegistroDocumental.FormConceptosEconomicos", frmConceptos.GetType().FullName, "the economic concepts screen")
+            Check.AreEqual("", s_sMensajes, "opened with no message")
+            Dim oCodigo As Object = GetType(SolteVan.EvlaRex.RegistroDocumental.FormDatosEconomicos).GetField("_m_oFormCode", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmConceptos)
+            Dim dSetTipos As DataSet = CType(oCodigo.GetType().GetField("m_dSetTipos", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oCodigo), DataSet)
+            Check.AreEqual("Minuta de honorarios", CStr(dSetTipos.Tables("Tipos_Conceptos_Economicos").Rows(0)("Nombre")), "the concept types")
+            Dim dColegiados As DataTable = CType(Campo(Of WinDataGrid)(frmConceptos, "GridColegiadosInfo").Binder.DataSource, DataTable)
+            Check.AreEqual("1234|Prueba", dColegiados.Rows(0)("Id_Colegiado").ToString() & "|" & dColegiados.Rows(0)("Resena").ToString(), "the member with his reseña")
+            frmConceptos.GetType().GetMethod("EditarConceptosEconomicosInfoColegiados", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmConceptos, New Object() {Nothing, EventArgs.Empty})
+            GuiColores.Esperar()
+            Dim dMinutas As DataTable = CType(Campo(Of WinDataGrid)(frmConceptos, "gridMinutasInfo").Binder.DataSource, DataTable)
+            Dim dEncargantes As DataTable = CType(Campo(Of WinDataGrid)(frmConceptos, "gridEncargantesInfo").Binder.DataSource, DataTable)
+            Dim dRow As DataRow = dMinutas.NewRow()
+            dRow("id_entidad_emisora") = dColegiados.Rows(0)("id_entidad")
+            dRow("id_entidad_destino") = dEncargantes.Rows(0)("id_encargante")
+            dRow("Importe") = 1000
+            dRow("Id_Irpf") = 0
+            dMinutas.Rows.Add(dRow)
+            Campo(Of Button)(frmConceptos, "ButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+            Check.AreEqual("", s_sMensajes, "saved with no message")
+            Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT c.Importe, c.Importe_Irpf, c.Iva, c.Id_Tipo_Concepto FROM Conceptos_Economicos c INNER JOIN Conceptos_Economicos_Visado v ON v.Id_Concepto = c.Id_Concepto INNER JOIN Minutas m ON m.Id_Concepto = c.Id_Concepto WHERE v.Id_Expediente = 5 AND v.Id_Documento = 1")
+                Dim dSet As New DataSet()
+                Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, "Conceptos")
+                Check.AreEqual("1000|150|210|5", String.Join("|", dSet.Tables(0).Rows(0).ItemArray.Select(Function(o) CDbl(o).ToString())), "the fee stored with its IRPF and VAT")
+            End Using
+            CerrarPestanias(frm)
+            frmFicha = FichaDeDocumento2(frm)
+            frmConceptos = DesdeLaFicha(frm, frmFicha, "MenuMuestraConceptosEconomicos")
+            Dim dConceptos As DataTable = CType(Campo(Of WinDataGrid)(frmConceptos, "GridConceptosMinutas").Binder.DataSource, DataTable)
+            Check.AreEqual(1000.0, CDbl(dConceptos.Rows(0)("Importe")), "the fee listed again")
+            Check.AreEqual("", s_sMensajes, "opened again with no message")
+            Dim dResumen As DataTable = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento().dTableGetResumenDatosTecnicosAportacionesMinutasEnDocumento(5, 1)
+            Check.AreEqual(1060.0, Double.Parse(CStr(dResumen.Rows(0)("Minutas")), Globalization.NumberStyles.Currency), "the card's fees")
+        End Using
+    End Sub
+
     ''' <summary>Nuevo > Expediente passes the check of the college's type tables, opens a new case file's form and stores it.</summary>
     <Test>
     Public Sub NuevoExpedienteAbreSuFicha()
@@ -1121,5 +1252,7 @@ Public Class Part021ArchivoTests
         End Using
         Check.AreEqual("Proyectista;PRO;0;|Director de obra;DO;0;", String.Join("|", asFilas))
     End Sub
+
+
 
 End Class

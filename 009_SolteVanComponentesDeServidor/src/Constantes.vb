@@ -1746,7 +1746,8 @@ Public Module Constantes
         DescuentoCentroUnidadadAdministrativa = 20
         FacturacionHonorarios = 21
         Editable_por_el_Colegiado = 22
-        Minutas = 23
+        ''' <summary>The fees' identifier (037 PreparaMinutasProvisionalesParaGrabacion), that of their concept type, TipoDescuentoMinuta.</summary>
+        Minutas = 5
     End Enum
 
 #End Region
