@@ -455,6 +455,11 @@ Public Class WinDataGrid
 
             Case DisplayModes.View
                 Me.BackColor = Color.White
+                ' Leaving Edit keeps the add-new setting here too, so that Edit gives it back (a grid bound to take new rows
+                ' and shown first for viewing, as the economic concepts' fees, had none when edited).
+                If m_iDisplayMode = DisplayModes.Edit Then
+                    m_bAllowNew = Me.EnableAddNew
+                End If
                 Me.EnableAddNew = False
                 Me.Properties.DisplayHorzLines = True
                 Me.Properties.DisplayVertLines = False
