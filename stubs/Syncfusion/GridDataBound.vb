@@ -461,7 +461,8 @@ Namespace Syncfusion.Windows.Forms.Grid
             If Not oStyle.HasValue("CellValueType") Then oStyle.CellValueType = If(Nullable.GetUnderlyingType(oProperty.PropertyType), oProperty.PropertyType)
             Dim oRecord As Object = GetRecord(iRow)
             If oRecord Is Nothing Then
-                oStyle.CellValue = Nothing
+                ' The new row's fields are empty, as those of a record just added (DBNull): 018 WinDataGrid.OnCellClick copies them into a DataRow.
+                oStyle.CellValue = DBNull.Value
             Else
                 oStyle.CellValue = oProperty.GetValue(oRecord)
             End If
