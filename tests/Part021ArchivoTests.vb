@@ -926,7 +926,11 @@ Public Class Part021ArchivoTests
             Check.AreEqual("1234|Prueba", dColegiados.Rows(0)("Id_Colegiado").ToString() & "|" & dColegiados.Rows(0)("Resena").ToString(), "the member with his reseña")
             frmConceptos.GetType().GetMethod("EditarConceptosEconomicosInfoColegiados", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmConceptos, New Object() {Nothing, EventArgs.Empty})
             GuiColores.Esperar()
-            Dim dMinutas As DataTable = CType(Campo(Of WinDataGrid)(frmConceptos, "gridMinutasInfo").Binder.DataSource, DataTable)
+            ' The fees' grid offers its new row, empty (a click on it copies its cells into a DataRow).
+            Dim oMinutas As WinDataGrid = Campo(Of WinDataGrid)(frmConceptos, "gridMinutasInfo")
+            Check.IsTrue(oMinutas.EnableAddNew, "the fees' grid takes a new row")
+            Check.IsTrue(IsDBNull(oMinutas(1, 1).CellValue), "the new row's member is empty")
+            Dim dMinutas As DataTable = CType(oMinutas.Binder.DataSource, DataTable)
             Dim dEncargantes As DataTable = CType(Campo(Of WinDataGrid)(frmConceptos, "gridEncargantesInfo").Binder.DataSource, DataTable)
             Dim dRow As DataRow = dMinutas.NewRow()
             dRow("id_entidad_emisora") = dColegiados.Rows(0)("id_entidad")
