@@ -77,7 +77,7 @@ Namespace Generic.Databases
         Public Function FromDate(ByVal oValue As Object) As String
             If IsNull(oValue) OrElse CDate(oValue) = Date.MinValue Then Return NULL_LITERAL
             Dim dtValue As Date = CDate(oValue).Date
-            If IsAccess Then Return dtValue.ToString("\#MM\/dd\/yyyy\#", CultureInfo.InvariantCulture)
+            If IsAccess Then Return dtValue.ToString("\#yyyy\-MM\-dd\#", CultureInfo.InvariantCulture)
             Return dtValue.ToString("\'yyyy\-MM\-dd\T00\:00\:00\'", CultureInfo.InvariantCulture)
         End Function
 
