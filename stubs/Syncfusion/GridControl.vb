@@ -1664,7 +1664,7 @@ Namespace Syncfusion.Windows.Forms.Grid
         End Sub
 
         Private Sub m_oView_RowEnter(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles m_oView.RowEnter
-            If m_bQuietMove Then Return
+            If m_bQuietMove OrElse m_oView.MovingInRow Then Return
             OnViewRowEnter(e.RowIndex + 1)
         End Sub
 
@@ -1674,6 +1674,7 @@ Namespace Syncfusion.Windows.Forms.Grid
         End Sub
 
         Private Sub m_oView_RowLeave(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles m_oView.RowLeave
+            If m_oView.MovingInRow Then Return
             m_iEditingRow = -1
             If m_bQuietMove Then Return
             OnViewRowLeave(e.RowIndex + 1)
@@ -1892,6 +1893,18 @@ Namespace Syncfusion.Windows.Forms.Grid
             Friend Sub BaseSetCursor(ByRef m As Message)
                 MyBase.WndProc(m)
             End Sub
+
+            ''' <summary>True while the current cell moves to another cell of its row (Mono's view raises RowLeave and RowEnter then too).</summary>
+            Friend MovingInRow As Boolean
+
+            Protected Overrides Function SetCurrentCellAddressCore(ByVal columnIndex As Integer, ByVal rowIndex As Integer, ByVal setAnchorCellAddress As Boolean, ByVal validateCurrentCell As Boolean, ByVal throughMouseClick As Boolean) As Boolean
+                MovingInRow = rowIndex = CurrentCellAddress.Y
+                Try
+                    Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
+                Finally
+                    MovingInRow = False
+                End Try
+            End Function
         End Class
 
     End Class

@@ -821,6 +821,12 @@ Namespace Syncfusion.Windows.Forms.Grid
             End Try
         End Function
 
+        ''' <summary>The focus leaving the grid commits the record added from the new row, as leaving its row does.</summary>
+        Protected Overrides Sub OnValidating(ByVal e As CancelEventArgs)
+            If m_oBinder.PendingRowIndex > 0 AndAlso Not OnViewRowValidating(m_oBinder.PendingRowIndex) Then e.Cancel = True
+            MyBase.OnValidating(e)
+        End Sub
+
         Friend Overrides Function OnViewCancelRow(ByVal iRow As Integer) As Boolean
             If m_oBinder.PendingRowIndex <> iRow Then Return False
             m_oBinder.CancelPendingRecord()
