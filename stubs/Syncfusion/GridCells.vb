@@ -480,12 +480,13 @@ Namespace Syncfusion.Windows.Forms.Grid
                 m_oPopup = New GridDropDownContainer()
                 m_oPopup.Controls.Add(m_oListBox)
             End If
+            ' Bound to the grid first: the list takes its data source's items before it is measured (the first drop-down showed one line).
+            m_oPopup.ParentControl = Grid
             Dim oCell As Rectangle = GetCellBoundsCore(m_iDropDownRow, m_iDropDownCol)
             m_oPopup.Size = New Size(Math.Max(oCell.Width, 60), Math.Min(Math.Max(m_oListBox.Items.Count, 1), 8) * m_oListBox.ItemHeight + 4)
             m_oListBox.Font = Grid.Font
             SelectCurrentValue()
             m_bChosen = False
-            m_oPopup.ParentControl = Grid
             m_oPopup.ShowPopup(Grid.PointToScreen(New Point(oCell.Left, oCell.Bottom)))
             m_oListBox.Focus()
         End Sub
