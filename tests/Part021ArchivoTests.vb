@@ -437,6 +437,148 @@ Public Class Part021ArchivoTests
     End Sub
 
     ''' <summary>
+    ''' A new person's card, Editar teléfonos: a phone typed in the new row gets today's date and her id and is saved with its
+    ''' type; a second phone of another type, a change of the first and the deletion of the second are kept, and the card lists
+    ''' what is left.
+    ''' </summary>
+    <Test>
+    Public Sub FichaPersonaEditaSusTelefonos()
+        EnTorneRa(AddressOf FichaPersonaTelefonos)
+    End Sub
+
+    Public Shared Sub FichaPersonaTelefonos()
+        ' In the culture that start.sh gives the program (it reads dates as day/month/year), in this test's own application domain.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Using frm As MDI = Ventana()
+            Database.Item("DBCentral").Sequences.Ascending = False
+            Menu(frm, "MenuArchivoNuevoPersona")
+            Dim frmPersona As SolteVan.TorneRa.Entidades.FormFichaPersona = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaPersona).Single()
+            frmPersona.UcDatosPersona.WinTextBoxNIF.Text = "44556677L"
+            frmPersona.UcDatosPersona.WinTextBoxNombre.Text = "Marta"
+            frmPersona.UcDatosPersona.WinTextBoxPApellido.Text = "Lopez"
+            Campo(Of Button)(frmPersona, "WinButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+            Dim oMenu As Control = DirectCast(GetType(SolteVan.EvlaRex.Entidades.FormFichaPersona).GetProperty("WinMenuEditarTelefonos", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmPersona), Control)
+            Dim sNueva As String = ""
+            Dim iTiposVistos As Integer
+            EnLaTabla(oMenu, Sub(oGrid)
+                                 Escribir(oGrid, 1, "Telefono", "986111222")
+                                 oGrid.CurrentCell.MoveTo(1, Columna(oGrid, "Id_Tipo_Telefono"))
+                                 Dim oTipos As Syncfusion.Windows.Forms.Grid.GridComboBoxCellRenderer = DirectCast(oGrid.CurrentCell.Renderer, Syncfusion.Windows.Forms.Grid.GridComboBoxCellRenderer)
+                                 oTipos.ShowDropDown()
+                                 iTiposVistos = oTipos.DropDownContainer.Height \ oTipos.ListBoxPart.ItemHeight
+                                 oTipos.CloseDropDown(Syncfusion.Windows.Forms.PopupCloseType.Canceled)
+                                 Escribir(oGrid, 1, "Id_Tipo_Telefono", "Particular fijo")
+                                 sNueva = Convert.ToString(oGrid(1, Columna(oGrid, "Fecha_Inicial")).CellValue) & " " & Convert.ToString(oGrid(1, Columna(oGrid, "Id_Entidad")).CellValue)
+                             End Sub)
+            Check.AreEqual(Today.ToString() & " " & frmPersona.IdEntidad, sNueva, "the new row's date and her id")
+            Check.AreEqual(7, iTiposVistos, "the phone types dropped down")
+            EnLaTabla(oMenu, Sub(oGrid)
+                                 Escribir(oGrid, 2, "Telefono", "600111222")
+                                 Escribir(oGrid, 2, "Id_Tipo_Telefono", "Particular móvil")
+                             End Sub)
+            Check.AreEqual("", s_sMensajes, "no message")
+            Dim sTelefonos As String = "SELECT group_concat(t.Telefono || ' ' || et.Id_Tipo_Telefono || ' ' || substr(et.Fecha_Inicial, 1, 10) || ' ' || ifnull(substr(et.Fecha_Final, 1, 10), '-'), ', ') FROM DATOS_ENTIDADES_Telefonos t INNER JOIN DATOS_ENTIDADES_Entidades_Telefonos et ON et.Id_Telefono = t.Id_Telefono WHERE et.Id_Entidad = " & frmPersona.IdEntidad
+            Dim sHoy As String = Today.ToString("yyyy-MM-dd")
+            Check.AreEqual("986111222 1 " & sHoy & " -, 600111222 2 " & sHoy & " -", Escalar(sTelefonos & " ORDER BY t.Id_Telefono DESC"), "both phones and their links")
+
+            ' The first changed, the second deleted.
+            EnLaTabla(oMenu, Sub(oGrid)
+                                 Escribir(oGrid, Fila(oGrid, "Telefono", "986111222"), "Telefono", "986333444")
+                                 oGrid.Selections.Add(Syncfusion.Windows.Forms.Grid.GridRangeInfo.Row(Fila(oGrid, "Telefono", "600111222")))
+                                 Campo(Of Button)(oGrid.FindForm(), "btDelete").PerformClick()
+                                 GuiColores.Esperar()
+                             End Sub)
+            Check.AreEqual("", s_sMensajes, "no message")
+            Check.AreEqual("986333444 1 " & sHoy & " -, 600111222 2 " & sHoy & " " & sHoy, Escalar(sTelefonos & " ORDER BY t.Id_Telefono DESC"), "the phone changed, the other ended")
+            Dim oLista As ListView = Campo(Of ListView)(frmPersona, "WinListViewTelefonos")
+            Check.AreEqual("Particular fijo 986333444", String.Join("|", oLista.Items.Cast(Of ListViewItem).Select(Function(o) String.Join(" ", o.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(c) c.Text)))), "the card lists her phone")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A new organism's card, Editar correos electrónicos: a mail typed in the new row is saved with today's date, its type
+    ''' and its link to the organism; changed in the box again, the card lists the new mail.
+    ''' </summary>
+    <Test>
+    Public Sub FichaOrganismoEditaSusCorreos()
+        EnTorneRa(AddressOf FichaOrganismoCorreos)
+    End Sub
+
+    Public Shared Sub FichaOrganismoCorreos()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Using frm As MDI = Ventana()
+            Database.Item("DBCentral").Sequences.Ascending = False
+            Menu(frm, "MenuArchivoNuevoOrganismo")
+            Dim frmOrganismo As SolteVan.TorneRa.Entidades.FormFichaOrganismo = Pestanias(frm).OfType(Of SolteVan.TorneRa.Entidades.FormFichaOrganismo).Single()
+            Campo(Of TextBox)(frmOrganismo, "WinTextBoxNIF").Text = "B12345674"
+            Campo(Of TextBox)(frmOrganismo, "WinTextBoxNombre").Text = "Construcciones Vigo"
+            Campo(Of WinComboBox)(frmOrganismo, "WinComboBoxTipos").SelectedValue = 4
+            Campo(Of Button)(frmOrganismo, "WinButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+            Dim oMenu As Control = DirectCast(GetType(SolteVan.EvlaRex.Entidades.FormFichaOrganismo).GetProperty("WinMenuEditarMails", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmOrganismo), Control)
+            EnLaTabla(oMenu, Sub(oGrid)
+                                 Escribir(oGrid, 1, "Mail", "obras@example.org")
+                                 Escribir(oGrid, 1, "Id_Tipo_Mail", "Estudio")
+                             End Sub)
+            Check.AreEqual("", s_sMensajes, "no message")
+            Dim sCorreos As String = "SELECT group_concat(m.Mail || ' ' || em.Id_Tipo_Mail || ' ' || substr(em.Fecha_Inicial, 1, 10), ', ') FROM DATOS_ENTIDADES_Mail m INNER JOIN DATOS_ENTIDADES_Entidades_Mail em ON em.Id_Mail = m.Id_Mail WHERE em.Fecha_Final IS NULL AND em.Id_Entidad = " & frmOrganismo.IdEntidad
+            Check.AreEqual("obras@example.org 5 " & Today.ToString("yyyy-MM-dd"), Escalar(sCorreos), "the mail and its link")
+            EnLaTabla(oMenu, Sub(oGrid) Escribir(oGrid, 1, "Mail", "info@example.org"))
+            Check.AreEqual("", s_sMensajes, "no message")
+            Check.AreEqual("info@example.org 5 " & Today.ToString("yyyy-MM-dd"), Escalar(sCorreos), "the mail changed")
+            Dim oLista As ListView = Campo(Of ListView)(frmOrganismo, "WinListViewMails")
+            Check.AreEqual("Estudio info@example.org", String.Join("|", oLista.Items.Cast(Of ListViewItem).Select(Function(o) String.Join(" ", o.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(c) c.Text)))), "the card lists its mail")
+        End Using
+    End Sub
+
+    ''' <summary>Opens the box with the card's item and, once it shows, runs the edit on its grid and saves.</summary>
+    Private Shared Sub EnLaTabla(ByVal oItem As Control, ByVal oEdicion As Action(Of WinDataGrid))
+        Dim oTimer As New Timer With {.Interval = 200}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim frmTabla As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "FormTablesManager" AndAlso f.Visible)
+                                    If frmTabla Is Nothing Then Return
+                                    oTimer.Stop()
+                                    Dim oGrid As WinDataGrid = frmTabla.Controls.Find("oGrid", True).Cast(Of WinDataGrid).First()
+                                    oEdicion(oGrid)
+                                    frmTabla.ActiveControl = Campo(Of Button)(frmTabla, "btSave")
+                                    Campo(Of Button)(frmTabla, "btSave").PerformClick()
+                                End Sub
+        oTimer.Start()
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oItem, New Object() {EventArgs.Empty})
+        GuiColores.Esperar()
+        oTimer.Dispose()
+    End Sub
+
+    ''' <summary>The grid column of the table's column.</summary>
+    Private Shared Function Columna(ByVal oGrid As WinDataGrid, ByVal sColumna As String) As Integer
+        Return DirectCast(oGrid.DataSource, DataTable).Columns(sColumna).Ordinal + 1
+    End Function
+
+    ''' <summary>The grid row whose cell of the column shows the text.</summary>
+    Private Shared Function Fila(ByVal oGrid As WinDataGrid, ByVal sColumna As String, ByVal sTexto As String) As Integer
+        For iFila As Integer = 1 To oGrid.Binder.RecordCount
+            If oGrid(iFila, Columna(oGrid, sColumna)).Text = sTexto Then Return iFila
+        Next
+        Return -1
+    End Function
+
+    ''' <summary>Types the text in the row's cell of the column, as a user does, and leaves the cell for the notice's tick.</summary>
+    Private Shared Sub Escribir(ByVal oGrid As WinDataGrid, ByVal iFila As Integer, ByVal sColumna As String, ByVal sTexto As String)
+        oGrid.CurrentCell.MoveTo(iFila, Columna(oGrid, sColumna))
+        oGrid.CurrentCell.BeginEdit()
+        oGrid.CurrentCell.Renderer.Control.Text = sTexto
+        oGrid.CurrentCell.MoveTo(iFila, Columna(oGrid, "Mandar_Aviso"))
+        GuiColores.Esperar()
+    End Sub
+
+    Private Shared Function Escalar(ByVal sConsulta As String) As String
+        Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand(sConsulta)
+            Return Convert.ToString(Database.Item("DBCentral").GetScalarFromQuery(dbCmd))
+        End Using
+    End Function
+
+    ''' <summary>
     ''' Clicks Ver documentos on the card (its item declared by tFicha): the one document found, case file 2400005's, opens
     ''' in its form (what the form then reads of the test's bare document is not this job's).
     ''' </summary>
