@@ -461,6 +461,7 @@ Public Class Part021ArchivoTests
             Dim oMenu As Control = DirectCast(GetType(SolteVan.EvlaRex.Entidades.FormFichaPersona).GetProperty("WinMenuEditarTelefonos", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmPersona), Control)
             Dim sNueva As String = ""
             Dim iTiposVistos As Integer
+            Dim bEliminarVisible As Boolean
             EnLaTabla(oMenu, Sub(oGrid)
                                  Escribir(oGrid, 1, "Telefono", "986111222")
                                  oGrid.CurrentCell.MoveTo(1, Columna(oGrid, "Id_Tipo_Telefono"))
@@ -486,10 +487,13 @@ Public Class Part021ArchivoTests
             EnLaTabla(oMenu, Sub(oGrid)
                                  Escribir(oGrid, Fila(oGrid, "Telefono", "986111222"), "Telefono", "986333444")
                                  oGrid.Selections.Add(Syncfusion.Windows.Forms.Grid.GridRangeInfo.Row(Fila(oGrid, "Telefono", "600111222")))
-                                 Campo(Of Button)(oGrid.FindForm(), "btDelete").PerformClick()
+                                 Dim oEliminar As Button = Campo(Of Button)(oGrid.FindForm(), "btDelete")
+                                 bEliminarVisible = oEliminar.Parent.ClientRectangle.Contains(oEliminar.Bounds)
+                                 oEliminar.PerformClick()
                                  GuiColores.Esperar()
                              End Sub)
             Check.AreEqual("", s_sMensajes, "no message")
+            Check.IsTrue(bEliminarVisible, "Eliminar within its panel")
             Check.AreEqual("986333444 1 " & sHoy & " -, 600111222 2 " & sHoy & " " & sHoy, Escalar(sTelefonos & " ORDER BY t.Id_Telefono DESC"), "the phone changed, the other ended")
             Dim oLista As ListView = Campo(Of ListView)(frmPersona, "WinListViewTelefonos")
             Check.AreEqual("Particular fijo 986333444", String.Join("|", oLista.Items.Cast(Of ListViewItem).Select(Function(o) String.Join(" ", o.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(c) c.Text)))), "the card lists her phone")

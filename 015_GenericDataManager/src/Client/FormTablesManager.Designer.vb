@@ -119,7 +119,7 @@ Namespace Client
         Me.btSave.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.btSave.FlatStyle = System.Windows.Forms.FlatStyle.System
         Me.btSave.Font = New System.Drawing.Font("Tahoma", 8.0!)
-        Me.btSave.Location = New System.Drawing.Point(8, 8)
+        Me.btSave.Location = New System.Drawing.Point(128, 8)
         Me.btSave.Name = "btSave"
         Me.btSave.ResourceKeyForBgImage = Nothing
         Me.btSave.ResourceKeyForTooltip = Nothing
@@ -214,9 +214,9 @@ Namespace Client
         Me.WinRoundPanel1.Controls.Add(Me.btDelete)
         Me.WinRoundPanel1.Controls.Add(Me.btRejectChanges)
         Me.WinRoundPanel1.Font = New System.Drawing.Font("Tahoma", 10.0!)
-        Me.WinRoundPanel1.Location = New System.Drawing.Point(352, 32)
+        Me.WinRoundPanel1.Location = New System.Drawing.Point(232, 32)
         Me.WinRoundPanel1.Name = "WinRoundPanel1"
-        Me.WinRoundPanel1.Size = New System.Drawing.Size(288, 40)
+        Me.WinRoundPanel1.Size = New System.Drawing.Size(408, 40)
         Me.WinRoundPanel1.TabIndex = 13
         '
         'btCancel
@@ -225,7 +225,7 @@ Namespace Client
         Me.btCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.btCancel.FlatStyle = System.Windows.Forms.FlatStyle.System
         Me.btCancel.Font = New System.Drawing.Font("Tahoma", 8.0!)
-        Me.btCancel.Location = New System.Drawing.Point(128, 8)
+        Me.btCancel.Location = New System.Drawing.Point(248, 8)
         Me.btCancel.Name = "btCancel"
         Me.btCancel.ResourceKeyForBgImage = Nothing
         Me.btCancel.ResourceKeyForTooltip = Nothing
@@ -239,7 +239,7 @@ Namespace Client
         Me.btRestore.BackColor = System.Drawing.Color.Aqua
         Me.btRestore.FlatStyle = System.Windows.Forms.FlatStyle.System
         Me.btRestore.Font = New System.Drawing.Font("Tahoma", 8.0!)
-        Me.btRestore.Location = New System.Drawing.Point(-112, 8)
+        Me.btRestore.Location = New System.Drawing.Point(8, 8)
         Me.btRestore.Name = "btRestore"
         Me.btRestore.ResourceKeyForBgImage = Nothing
         Me.btRestore.ResourceKeyForTooltip = Nothing
@@ -253,7 +253,7 @@ Namespace Client
         Me.btDelete.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.btDelete.FlatStyle = System.Windows.Forms.FlatStyle.System
         Me.btDelete.Font = New System.Drawing.Font("Tahoma", 8.0!)
-        Me.btDelete.Location = New System.Drawing.Point(-112, 8)
+        Me.btDelete.Location = New System.Drawing.Point(8, 8)
         Me.btDelete.Name = "btDelete"
         Me.btDelete.ResourceKeyForBgImage = Nothing
         Me.btDelete.ResourceKeyForTooltip = Nothing
