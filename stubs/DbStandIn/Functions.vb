@@ -1,6 +1,6 @@
 ' Stand-in for the built-in functions of SQL Server (GETDATE, LEN, CHARINDEX, CONVERT, DATEDIFF, DATEADD,
 ' DATEPART, YEAR, MONTH, DAY, LEFT, RIGHT, HASHBYTES, fn_varbintohexstr) and of the Access/Jet engine (Now,
-' Mid, Nz, IsNull, Len, InStr, UCase, LCase, CStr, CInt, CLng, CDbl, Val) that the queries call and SQLite has not: SQLite functions.
+' Mid, Nz, IsNull, a two-argument IIf, Len, InStr, UCase, LCase, CStr, CInt, CLng, CDbl, Val) that the queries call and SQLite has not: SQLite functions.
 ' Dates are kept as text yyyy-MM-dd HH:mm:ss.
 Imports System.Globalization
 Imports Mono.Data.Sqlite
@@ -293,6 +293,16 @@ Friend Class Functions
         Public Overrides Function Invoke(ByVal args() As Object) As Object
             If Not IsNull(args(0)) Then Return args(0)
             Return If(args.Length > 1, args(1), "")
+        End Function
+    End Class
+
+    ''' <summary>IIf(test, value) with its otherwise part left out (037's list of a document's concepts sends one): the value, or Null; SQLite's own iif takes the three.</summary>
+    <SqliteFunction(Name:="IIF", Arguments:=2, FuncType:=FunctionType.Scalar)>
+    Private Class IifWithoutOtherwise
+        Inherits SqliteFunction
+        Public Overrides Function Invoke(ByVal args() As Object) As Object
+            If Not IsNull(args(0)) AndAlso CDbl(args(0)) <> 0 Then Return args(1)
+            Return DBNull.Value
         End Function
     End Class
 
