@@ -206,6 +206,9 @@ Public Class Part032Tests
             Part021ArchivoTests.Menu(frm, "MenuArchivoBuscarDocumento")
             Part021ArchivoTests.Buscar(frm, "Proyecto básico")
             Dim frmDocumento As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Part021ArchivoTests.Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Dim cbTratamiento As Control = Part021ArchivoTests.Campo(Of Control)(frmDocumento, "comboTratamiento")
+            Dim oDelante As Control = cbTratamiento.Parent.Controls.Cast(Of Control)().First(Function(c) c.Visible AndAlso c.Bounds.Contains(cbTratamiento.Location))
+            Check.AreEqual("Digital", oDelante.Text, "the Tratamiento row shows the document's format")
             Part021ArchivoTests.s_sMensajes = ""
             Part021ArchivoTests.Campo(Of Control)(frmDocumento, "textBoxObservaciones").Text = "Obs prueba"
             Part021ArchivoTests.Campo(Of Control)(frmDocumento, "TextoBoxTituloComplementario").Text = "Fase uno"

@@ -472,6 +472,9 @@ Partial Public Class FormDocumentosCode
             m_frm.comboTipoTramiteMunicipal.ChangeDisplayMode(DisplayModes.View)
             m_frm.comboTipoGrupoObra.ChangeDisplayMode(DisplayModes.View)
             m_frm.ComboFaseDocumentacion.ChangeDisplayMode(DisplayModes.View)
+            ' That switch shows the phase's read-only label even where the old model hides the phase;
+            ' hidden again, its empty label no longer covers Tratamiento at the same place.
+            If Not m_bNuevoModeloTrabajos Then m_frm.ComboFaseDocumentacion.Visible = False
 
             ' The technical data list is shown only outside Estudio.
             m_frm.listViewDatosTecnicos.Visible = (Not TORNERA)
