@@ -2094,7 +2094,8 @@ ALTER TABLE Tipos_Conceptos_Economicos ADD Fecha_Final DATETIME;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Editable BIT;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Id_Delegacion INTEGER;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Automatico BIT;
--- The year's fee concept that a member's fee takes its VAT and its text from (037 ConceptosEconomicos, dSetGetInfoDescuentoFromDb(5, year, delegation)).
+-- The year's fee concept that a member's fee takes its VAT and its text from (037 ConceptosEconomicos, dSetGetInfoDescuentoFromDb(5, year, delegation)),
+-- for the economic delegation a new document takes: 9, the digital one, when TIPOS_Municipios_Delegaciones names none (037 Documento.13).
 ALTER TABLE Tipos_Conceptos_Economicos ADD Ano INTEGER;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Signo INTEGER;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Porcentaje DOUBLE;
@@ -2129,7 +2130,7 @@ CREATE TABLE TIPOS_Conceptos_Economicos_Irpf (
     Fecha_Inicial DATETIME,
     Fecha_Final DATETIME
 );
-INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador, Fecha_Inicial, Editable, Id_Delegacion, Automatico, Ano, Signo, Porcentaje, PorcentajeIva, PorcentajeIrpf, DescripcionMov) VALUES (5, 'Minuta de honorarios', 5, '2000-01-01', 1, 1, 0, Year(Now()), 1, 0, 21, 15, 'Minuta de honorarios ');
+INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador, Fecha_Inicial, Editable, Id_Delegacion, Automatico, Ano, Signo, Porcentaje, PorcentajeIva, PorcentajeIrpf, DescripcionMov) VALUES (5, 'Minuta de honorarios', 5, '2000-01-01', 1, 9, 0, Year(Now()), 1, 0, 21, 15, 'Minuta de honorarios ');
 INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (5, 1, 'Minuta de honorarios');
 INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (5, 2, 'Minuta de honorarios');
 INSERT INTO TIPOS_Conceptos_Economicos_Irpf (Id_Irpf, Porcentaje, Fecha_Inicial) VALUES (0, 15, '2000-01-01');

@@ -1290,7 +1290,7 @@ Public Class Part021ArchivoTests
     ''' </summary>
     Private Shared Function FichaDeDocumento(ByVal frm As MDI) As Form
         ArquitectoEncarganteYExpediente()
-        StandInDatabase.Run(Database.Item("DBCentral"), "UPDATE Documentos SET EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 2, Id_Delegacion_Tramite = 1 WHERE Id_Expediente = 5;" & vbLf &
+        StandInDatabase.Run(Database.Item("DBCentral"), "UPDATE Documentos SET EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 2, Id_Delegacion_Tramite = 1, Id_Delegacion_Economica = 9 WHERE Id_Expediente = 5;" & vbLf &
             "INSERT INTO Expedientes_Tipologias (Id_Expediente, Id_Tipologia, Id_tipo_tipologia) VALUES (5, 3, 1);" & vbLf &
             "INSERT INTO Documentos_Tipos_Modificaciones (Id_Expediente, Id_Documento, Nuevo_Documento, Modificaciones, Afectan_Edificacion, No_Afectan_Edificacion, Documentacion_Adicional) VALUES (5, 1, 1, 0, 0, 0, 0);" & vbLf &
             "DELETE FROM Documentos_Colegiados WHERE Id_Expediente = 5;" & vbLf &
