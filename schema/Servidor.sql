@@ -962,8 +962,8 @@ CREATE TABLE datos_entidades_entidades_mail (
     PRIMARY KEY (id_entidad, ID_MAIL)
 );
 CREATE TABLE datos_entidades_entidades_telefonos (
-    id_entidad int NULL REFERENCES DATOS_ENTIDADES_Entidades (id_entidad),
-    ID_TELEFONO int NULL REFERENCES datos_entidades_telefonos (id_telefono),
+    id_entidad int NULL,
+    ID_TELEFONO int NULL,
     id_tipo_telefono int NULL,
     fecha_final datetime NULL,
     fecha_inicial datetime NULL,

@@ -104,6 +104,52 @@ Public Class Part021EnviarRecibirTests
     End Sub
 
     <Test>
+    Public Sub EnviarRecibir_EncarganteNuevoConTelefonoEnUnaSegundaSincronizacion()
+        Using oEntorno As New Entorno()
+            ' A case file whose first document (client Ana, her phone) went in a first synchronisation; then a second
+            ' document with a new client (Luis, his phone) not yet marked Envío completo, and a third with the member only. The
+            ' phone's link goes before its client (TorneRa sends the new phones of every document, its clients only with
+            ' Envío completo): the server stores it all the same.
+            oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Id_Objeto_Unico_Avisable, Ultima_Modificacion_Fecha) VALUES (-1, '-1', 'EST-4', -2, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, EnvioCompleto, Id_Objeto_Unico_Avisable, Id_Objeto_Unico_WorkFlow, Ultima_Modificacion_Fecha) VALUES (-1, 1, 'Proyecto básico', 1, -3, -4, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (-1, 1, 1234);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Expedientes (Id_Expediente, Esperando_Importacion) VALUES (-1, 0);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Documentos (Id_Expediente, Id_Documento, Esperando_Importacion) VALUES (-1, 1, 0);" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (-4, 1, '12345678Z');" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, EsEncargante) VALUES (-4, 'Ana', 'Perez', 1);" & vbLf & _
+                           "INSERT INTO Encargantes (Id_Encargante, Id_Tipo) VALUES (-4, 2);" & vbLf & _
+                           "INSERT INTO Documentos_Encargantes (Id_Encargante, Id_Expediente, Id_Documento, Porcentaje) VALUES (-4, -1, 1, 100);" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Telefonos (Id_Telefono, Telefono) VALUES (-1, '986000000');" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Entidades_Telefonos (Id_Entidad, Id_Telefono, Id_Tipo_Telefono, Fecha_Inicial) VALUES (-4, -1, 1, '2020-01-01');" & vbLf)
+            oEntorno.CarpetaLocal("-1")
+            Dim sResultado As String = oEntorno.EnviarRecibir()
+            Check.IsTrue(sResultado.StartsWith("True"), "first EnviarRecibir: " & sResultado)
+            Dim sId As String = CStr(oEntorno.ConsultaLocal("SELECT Id_Expediente FROM Expedientes WHERE Expediente_Codigo_Estudio = 'EST-4'").Tables(0).Rows(0)(0))
+
+            oEntorno.Local(("INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, EnvioCompleto, Id_Objeto_Unico_Avisable, Id_Objeto_Unico_WorkFlow, Ultima_Modificacion_Fecha) VALUES (#, 2, 'Proyecto de ejecución', 0, -6, -7, '2030-01-01');" & vbLf & _
+                            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, EnvioCompleto, Id_Objeto_Unico_Avisable, Id_Objeto_Unico_WorkFlow, Ultima_Modificacion_Fecha) VALUES (#, 3, 'Final de obra', 0, -8, -9, '2030-01-01');" & vbLf & _
+                            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (#, 2, 1234);" & vbLf & _
+                            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (#, 3, 1234);" & vbLf & _
+                            "INSERT INTO Actualizaciones_Documentos (Id_Expediente, Id_Documento, Esperando_Importacion) VALUES (#, 2, 0);" & vbLf & _
+                            "INSERT INTO Actualizaciones_Documentos (Id_Expediente, Id_Documento, Esperando_Importacion) VALUES (#, 3, 0);" & vbLf & _
+                            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (-5, 1, '87654321X');" & vbLf & _
+                            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, EsEncargante) VALUES (-5, 'Luis', 'Gomez', 1);" & vbLf & _
+                            "INSERT INTO Encargantes (Id_Encargante, Id_Tipo) VALUES (-5, 2);" & vbLf & _
+                            "INSERT INTO Documentos_Encargantes (Id_Encargante, Id_Expediente, Id_Documento, Porcentaje) VALUES (-5, #, 2, 100);" & vbLf & _
+                            "INSERT INTO DATOS_ENTIDADES_Telefonos (Id_Telefono, Telefono) VALUES (-2, '986111111');" & vbLf & _
+                            "INSERT INTO DATOS_ENTIDADES_Entidades_Telefonos (Id_Entidad, Id_Telefono, Id_Tipo_Telefono, Fecha_Inicial) VALUES (-5, -2, 1, '2020-01-01');" & vbLf).Replace("#", sId))
+            sResultado = oEntorno.EnviarRecibir()
+            Check.IsTrue(sResultado.StartsWith("True") AndAlso sResultado.Contains("Sincronización realizada correctamente"), "second EnviarRecibir: " & sResultado)
+            ' Luis goes, with his phone, when his document is marked Envío completo.
+            oEntorno.Local("UPDATE Documentos SET EnvioCompleto = 1 WHERE Id_Documento = 2;" & vbLf)
+            sResultado = oEntorno.EnviarRecibir()
+            Check.IsTrue(sResultado.StartsWith("True") AndAlso sResultado.Contains("Sincronización realizada correctamente"), "third EnviarRecibir: " & sResultado)
+            Check.AreEqual(1, oEntorno.ConsultaServidor("SELECT t.Telefono FROM (DATOS_ENTIDADES_Entidades_Telefonos et INNER JOIN DATOS_ENTIDADES_Telefonos t ON t.Id_Telefono = et.Id_Telefono) " & _
+                "INNER JOIN DATOS_ENTIDADES_Entidades e ON e.Id_Entidad = et.Id_Entidad WHERE t.Telefono = '986111111' AND e.NIF = '87654321X' AND e.Id_Entidad > 0").Tables(0).Rows.Count, "Luis's phone on the server")
+        End Using
+    End Sub
+
+    <Test>
     Public Sub EnviarRecibir_SubeVariosExpedientesEnUnaYEnDosSincronizaciones()
         Using oEntorno As New Entorno()
             ' Two new case files in one synchronisation, then a third in another: each row that the server sends back
