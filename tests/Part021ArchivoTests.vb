@@ -1297,11 +1297,9 @@ Public Class Part021ArchivoTests
             "UPDATE Documentos_Encargantes SET Porcentaje = 100 WHERE Id_Expediente = 5;" & vbLf)
         SolteVan.ComponentesDeServidor.Utilidades.ActualizaValorDeAtributo("DatosEconomicosResena", "Prueba")
         Call New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento().DardeAltaColegiadoDeDocumento(5, 1, 1234, "30", 100, 1, Nothing, 1, False, New Object() {"prueba"})
-        Menu(frm, "MenuArchivoBuscarDocumento")
-        Buscar(frm, "Proyecto")
+        Dim frmFicha As Form = AbreLaFichaDelDocumento(frm)
         s_iMensajes = 0
-        s_sMensajes = ""
-        Return Pestanias(frm).Single()
+        Return frmFicha
     End Function
 
     ''' <summary>Runs the card's side-menu item (its handler) and returns the screen it opens in a tab.</summary>
@@ -1344,7 +1342,7 @@ Public Class Part021ArchivoTests
                 Check.AreEqual("150000|2|1", String.Join("|", dSet.Tables(0).Rows(0).ItemArray.Select(Function(o) CDbl(o).ToString())), "PEM, dwellings and complexity stored")
             End Using
             CerrarPestanias(frm)
-            frmFicha = FichaDeDocumento2(frm)
+            frmFicha = AbreLaFichaDelDocumento(frm)
             frmDatos = DesdeLaFicha(frm, frmFicha, "MenuMuestraDatosTecnicos")
             Check.AreEqual(150000.0, CDbl(Campo(Of Control)(frmDatos, "txtPEM").Text), "the PEM shown again")
             Check.AreEqual("2", Campo(Of Control)(frmDatos, "txtNumeroViviendas").Text, "the dwellings shown again")
@@ -1353,7 +1351,8 @@ Public Class Part021ArchivoTests
     End Sub
 
     ''' <summary>The card opened again by Buscar > Documento.</summary>
-    Private Shared Function FichaDeDocumento2(ByVal frm As MDI) As Form
+    ''' <summary>Buscar > Documento "Proyecto": the document's card, its messages counted from there.</summary>
+    Private Shared Function AbreLaFichaDelDocumento(ByVal frm As MDI) As Form
         Menu(frm, "MenuArchivoBuscarDocumento")
         Buscar(frm, "Proyecto")
         s_sMensajes = ""
@@ -1405,7 +1404,7 @@ Public Class Part021ArchivoTests
                 Check.AreEqual("1000|150|210|5", String.Join("|", dSet.Tables(0).Rows(0).ItemArray.Select(Function(o) CDbl(o).ToString())), "the fee stored with its IRPF and VAT")
             End Using
             CerrarPestanias(frm)
-            frmFicha = FichaDeDocumento2(frm)
+            frmFicha = AbreLaFichaDelDocumento(frm)
             frmConceptos = DesdeLaFicha(frm, frmFicha, "MenuMuestraConceptosEconomicos")
             Dim dConceptos As DataTable = CType(Campo(Of WinDataGrid)(frmConceptos, "GridConceptosMinutas").Binder.DataSource, DataTable)
             Check.AreEqual(1000.0, CDbl(dConceptos.Rows(0)("Importe")), "the fee listed again")
