@@ -1381,8 +1381,24 @@ Public Class Part021ArchivoTests
             Check.AreEqual("Minuta de honorarios", CStr(dSetTipos.Tables("Tipos_Conceptos_Economicos").Rows(0)("Nombre")), "the concept types")
             Dim dColegiados As DataTable = CType(Campo(Of WinDataGrid)(frmConceptos, "GridColegiadosInfo").Binder.DataSource, DataTable)
             Check.AreEqual("1234|Prueba", dColegiados.Rows(0)("Id_Colegiado").ToString() & "|" & dColegiados.Rows(0)("Resena").ToString(), "the member with his reseña")
+            Dim oGridColegiados As WinDataGrid = Campo(Of WinDataGrid)(frmConceptos, "GridColegiadosInfo")
+            Check.AreEqual("Prueba|True", oGridColegiados(1, 12).Text & "|" & (oGridColegiados.GetColWidth(12) > 0 AndAlso Not oGridColegiados.GetColHidden(12)), "the reseña shown in the members' grid")
             frmConceptos.GetType().GetMethod("EditarConceptosEconomicosInfoColegiados", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmConceptos, New Object() {Nothing, EventArgs.Empty})
             GuiColores.Esperar()
+            ' Editar reseña: its box lists the member with his reseña (read as it opens, then closed).
+            Dim sResenaDeLaCaja As String = Nothing
+            Using oCaja As New Timer With {.Interval = 200}
+                AddHandler oCaja.Tick, Sub()
+                                           Dim frmResenas As Form = Application.OpenForms.OfType(Of SolteVan.EvlaRex.RegistroDocumental.FormResenas)().FirstOrDefault()
+                                           If frmResenas Is Nothing OrElse Not frmResenas.Visible Then Return
+                                           sResenaDeLaCaja = Campo(Of WinDataGrid)(frmResenas, "GridResenas")(1, 12).Text
+                                           frmResenas.DialogResult = DialogResult.Cancel
+                                       End Sub
+                oCaja.Start()
+                frmConceptos.GetType().GetMethod("MenuEditarResena", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmConceptos, New Object() {Nothing, EventArgs.Empty})
+                GuiColores.Esperar()
+            End Using
+            Check.AreEqual("Prueba|", sResenaDeLaCaja & "|" & s_sMensajes, "the reseña box shows the member's reseña")
             ' The fees' grid offers its new row, empty (a click on it copies its cells into a DataRow).
             Dim oMinutas As WinDataGrid = Campo(Of WinDataGrid)(frmConceptos, "gridMinutasInfo")
             Check.IsTrue(oMinutas.EnableAddNew, "the fees' grid takes a new row")
