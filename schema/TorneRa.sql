@@ -2102,6 +2102,8 @@ ALTER TABLE Tipos_Conceptos_Economicos ADD Porcentaje DOUBLE;
 ALTER TABLE Tipos_Conceptos_Economicos ADD PorcentajeIva DOUBLE;
 ALTER TABLE Tipos_Conceptos_Economicos ADD PorcentajeIrpf DOUBLE;
 ALTER TABLE Tipos_Conceptos_Economicos ADD DescripcionMov VARCHAR(255);
+-- Previsualizar aportaciones (037 Consultas.dbCmdSelectTiposConceptosEconomicos): a type may hold for one of the documents' formats only.
+ALTER TABLE Tipos_Conceptos_Economicos ADD Id_Tratamiento_Formato INTEGER;
 -- The summaries and settlements a concept may be in (037 Consultas.dbCmdSelectConceptosEconomicosDocumentoConResumenOleDB), as on the server.
 CREATE TABLE Resumenes_Economicos (
     Id_Resumen INTEGER NOT NULL PRIMARY KEY

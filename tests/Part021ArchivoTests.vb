@@ -1362,8 +1362,8 @@ Public Class Part021ArchivoTests
     ''' <summary>
     ''' Conceptos económicos from the document's card: the screen loads the concept types in the user's language and the
     ''' document's member with the reseña that Valores de trabajo gave him; Editar información, a fee of the member to the
-    ''' client with its amount, Aceptar: the concept and its fee are stored, the screen opened again lists them, and the card's
-    ''' summary adds it up.
+    ''' client with its amount, Aceptar: the concept and its fee are stored, the screen opened again lists them and previews
+    ''' the contributions, and the card's summary adds it up.
     ''' </summary>
     <Test>
     Public Sub FichaDocumentoConceptosEconomicosGuardanUnaMinuta()
@@ -1409,6 +1409,8 @@ Public Class Part021ArchivoTests
             Dim dConceptos As DataTable = CType(Campo(Of WinDataGrid)(frmConceptos, "GridConceptosMinutas").Binder.DataSource, DataTable)
             Check.AreEqual(1000.0, CDbl(dConceptos.Rows(0)("Importe")), "the fee listed again")
             Check.AreEqual("", s_sMensajes, "opened again with no message")
+            frmConceptos.GetType().GetMethod("ConceptosEconomicosPrevisualizar", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmConceptos, New Object() {Nothing, EventArgs.Empty})
+            Check.AreEqual("", s_sMensajes, "Previsualizar aportaciones with no message")
             Dim dResumen As DataTable = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento().dTableGetResumenDatosTecnicosAportacionesMinutasEnDocumento(5, 1)
             Check.AreEqual(1060.0, Double.Parse(CStr(dResumen.Rows(0)("Minutas")), Globalization.NumberStyles.Currency), "the card's fees")
         End Using
