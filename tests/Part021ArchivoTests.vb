@@ -1347,6 +1347,22 @@ Public Class Part021ArchivoTests
             Check.AreEqual(150000.0, CDbl(Campo(Of Control)(frmDatos, "txtPEM").Text), "the PEM shown again")
             Check.AreEqual("2", Campo(Of Control)(frmDatos, "txtNumeroViviendas").Text, "the dwellings shown again")
             Check.AreEqual("", s_sMensajes, "opened again with no message")
+            ' From the document's node of its structure (the card's Ir a la estructura), Datos técnicos shows them too.
+            StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO CARPETAS (Id_Expediente, Id_Carpeta) VALUES (5, 1);" & vbLf & "UPDATE Documentos SET Id_Carpeta = 1 WHERE Id_Expediente = 5;" & vbLf)
+            CerrarPestanias(frm)
+            frmFicha = AbreLaFichaDelDocumento(frm)
+            CType(frmFicha, SolteVan.TorneRa.RegistroDocumental.FormDocumento).MenuMostrarEstructuraDocumental(Nothing, EventArgs.Empty)
+            GuiColores.Esperar()
+            Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental)().Single()
+            frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0)
+            GuiColores.Esperar()
+            frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0).Nodes(0)
+            GuiColores.Esperar()
+            frmEstructura.m_MenuIrADatosTecnicos_Click(Nothing, EventArgs.Empty)
+            GuiColores.Esperar()
+            frmDatos = Pestanias(frm).Last()
+            Check.AreEqual("SolteVan.TorneRa.RegistroDocumental.FormDatosTecnicos", frmDatos.GetType().FullName, "the technical data screen from the structure")
+            Check.AreEqual(150000.0, CDbl(Campo(Of Control)(frmDatos, "txtPEM").Text), "the PEM shown from the structure")
         End Using
     End Sub
 
