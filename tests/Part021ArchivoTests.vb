@@ -1312,7 +1312,7 @@ Public Class Part021ArchivoTests
     ''' <summary>
     ''' Datos técnicos from the document's card: its technical data screen opens with no message, Editar, Guardar with the PEM
     ''' empty gives the code's message, with the PEM and the complexity typed it saves them (the rows read back), and opened
-    ''' again it shows them.
+    ''' again, from the card and from the document's node of its structure, it shows them.
     ''' </summary>
     <Test>
     Public Sub FichaDocumentoDatosTecnicosSeGuardanYSeMuestran()
