@@ -201,8 +201,8 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 					' Full delivery can be enabled only when it is unchecked and the node allows
 					' basic structures.
 					m_frm.m_MenuEnvioCompleto.Enabled = (Not m_frm.m_MenuEnvioCompleto.Checked And m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.PermitirCrearEstructurasBasicas))
-					If m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.IdTipoDocumentoTitulo) IsNot Nothing Then
-						If Not ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.IdTipoDocumentoTitulo)) Then
+					If m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.IdTipoTituloDocumento) IsNot Nothing Then
+						If Not ComponentesDeServidor.Utilidades.CompruebaEsDocumentoTipoCertificadoFinalObra(m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.IdTipoTituloDocumento)) Then
 							If m_frm.m_MenuAniadirDirectorio IsNot Nothing Then m_frm.m_MenuAniadirDirectorio.Enabled = Not m_frm.m_MenuEnvioCompleto.Checked
 						End If
 					End If
@@ -846,7 +846,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 				Dim idTipoDoc As Integer
 				Dim idTipoAgrupacion As Integer = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDelegacionTramite)
 
-				idTipoDoc = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoDocumentoTitulo)
+				idTipoDoc = m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoTituloDocumento)
 				frmIncidencias = New FormIncidenciasDocumentoNuevo(m_frm.m_iIdExpediente, idFase, idTipoFormato, idTipoDoc, idTipoAgrupacion)
 				Dim sCodFase As String = m_frm.textBoxExpediente.Text & ", " & idFase
 				frmIncidencias.CodigoDocumento = sCodFase
@@ -894,7 +894,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 
 		Friend Sub MuestraDatosEconomicos()
 			Try
-				Dim frmConceptosEconomicos As New FormConceptosEconomicos(m_frm.m_iIdExpediente, m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDocumento), m_frm.textBoxExpediente.Text, m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoTrabajo), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.Formato), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.EnvioCompleto), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoDocumentoTitulo), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDelegacionTramite))
+				Dim frmConceptosEconomicos As New FormConceptosEconomicos(m_frm.m_iIdExpediente, m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDocumento), m_frm.textBoxExpediente.Text, m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoTrabajo), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.Formato), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.EnvioCompleto), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoTituloDocumento), m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDelegacionTramite))
 				UtilidadesCE.MostrarModal(frmConceptosEconomicos, 296, 818, m_frm, FormBorderStyle.FixedSingle, True)
 			Catch excp As Generic.Log.LogSavedException
 				Throw excp
