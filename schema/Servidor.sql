@@ -446,7 +446,7 @@ CREATE TABLE Tipos_Conceptos_Economicos (
 );
 CREATE TABLE Conceptos_Economicos (
     Id_Concepto int NOT NULL PRIMARY KEY,
-    Id_Tipo_Concepto int NOT NULL REFERENCES Tipos_Conceptos_Economicos (Id_Tipo_Concepto),
+    Id_Tipo_Concepto int NULL REFERENCES Tipos_Conceptos_Economicos (Id_Tipo_Concepto),
     Id_Entidad_Emisora int NULL,
     Id_Entidad_Destino int NULL,
     Descripcion nvarchar(255) NULL,
@@ -462,7 +462,7 @@ CREATE TABLE Conceptos_Economicos (
     Ultima_Modificacion_Fecha datetime NULL
 );
 CREATE TABLE Conceptos_Economicos_Visado (
-    Id_Concepto int NOT NULL PRIMARY KEY REFERENCES Conceptos_Economicos (Id_Concepto),
+    Id_Concepto int NOT NULL PRIMARY KEY,
     Id_Expediente int NOT NULL,
     Id_Documento int NOT NULL
 );
@@ -953,8 +953,8 @@ CREATE TABLE Validacion_Usuarios (
     Observacions nvarchar(255) NULL
 );
 CREATE TABLE datos_entidades_entidades_mail (
-    id_entidad int NULL REFERENCES DATOS_ENTIDADES_Entidades (id_entidad),
-    ID_MAIL int NULL REFERENCES datos_entidades_mail (id_mail),
+    id_entidad int NULL,
+    ID_MAIL int NULL,
     id_tipo_mail int NULL,
     fecha_final datetime NULL,
     mandar_aviso bit NULL,
@@ -1091,6 +1091,33 @@ CREATE TABLE Carpetas (
     Id_Expediente int NOT NULL,
     Descripcion nvarchar(255) NULL,
     PRIMARY KEY (Id_Expediente, Id_Carpeta)
+);
+-- A document's technical data and fees (Datos técnicos), as Enviar y recibir sends them (Modif_DOCUMENTOS_DatosTecnicos, Modif_Honorarios).
+CREATE TABLE DOCUMENTOS_DatosTecnicos (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    PEM float NULL,
+    Numero_Viviendas int NULL,
+    Numero_Viviendas_Afectadas int NULL,
+    Superficie float NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento)
+);
+CREATE TABLE Honorarios (
+    Id_Expediente int NOT NULL,
+    Id_Documento int NOT NULL,
+    Honorarios_Referencia float NULL,
+    Honorarios_Finales float NULL,
+    Honorarios_Reales float NULL,
+    Dificultad float NULL,
+    Precio float NULL,
+    Dificultad_Final float NULL,
+    Precio_Final float NULL,
+    Id_Motivo int NULL,
+    Ultima_Modificacion_Usuario nvarchar(50) NULL,
+    Ultima_Modificacion_Fecha datetime NULL,
+    PRIMARY KEY (Id_Expediente, Id_Documento)
 );
 CREATE TABLE Documentos_Tipos_Modificaciones (
     Id_Expediente int NOT NULL,

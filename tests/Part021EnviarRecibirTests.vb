@@ -150,6 +150,49 @@ Public Class Part021EnviarRecibirTests
     End Sub
 
     <Test>
+    Public Sub EnviarRecibir_MinutaDeUnDocumentoAntesYDespuesDelEnvioCompleto()
+        Using oEntorno As New Entorno()
+            ' A new case file whose document, not yet marked Envío completo, has a new client (Ana, her mail), technical data
+            ' and a fee, as Conceptos económicos saves it. TorneRa sends the fee's new id at once, its rows only with Envío completo.
+            oEntorno.Servidor("INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion) VALUES (5, 'Minuta de honorarios');" & vbLf)
+            oEntorno.Local("INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Estudio, Id_Objeto_Unico_Avisable, Ultima_Modificacion_Fecha) VALUES (-1, '-1', 'EST-5', -2, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo, EnvioCompleto, Id_Objeto_Unico_Avisable, Id_Objeto_Unico_WorkFlow, Ultima_Modificacion_Fecha) VALUES (-1, 1, 'Proyecto básico', 0, -3, -4, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (-1, 1, 1234);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Expedientes (Id_Expediente, Esperando_Importacion) VALUES (-1, 0);" & vbLf & _
+                           "INSERT INTO Actualizaciones_Documentos (Id_Expediente, Id_Documento, Esperando_Importacion) VALUES (-1, 1, 0);" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (-4, 1, '12345678Z');" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, EsEncargante) VALUES (-4, 'Ana', 'Perez', 1);" & vbLf & _
+                           "INSERT INTO Encargantes (Id_Encargante, Id_Tipo) VALUES (-4, 2);" & vbLf & _
+                           "INSERT INTO Documentos_Encargantes (Id_Encargante, Id_Expediente, Id_Documento, Porcentaje) VALUES (-4, -1, 1, 100);" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Mail (Id_Mail, Mail) VALUES (-1, 'ana@example.com');" & vbLf & _
+                           "INSERT INTO DATOS_ENTIDADES_Entidades_Mail (Id_Entidad, Id_Mail, Id_Tipo_Mail, Fecha_Inicial) VALUES (-4, -1, 1, '2020-01-01');" & vbLf & _
+                           "INSERT INTO Conceptos_Economicos (Id_Concepto, id_delegacion, Id_Tipo_Concepto, Id_Entidad_Emisora, Id_Entidad_Destino, Descripcion, Importe, Importe_IRPF, Iva, Estatus_Concepto, Fecha, Ultima_Modificacion_Fecha) " & _
+                           "VALUES (-2, 3, 5, 8, -4, 'Minuta de honorarios', 1500, 225, 315, 0, '2030-01-01', '2030-01-01');" & vbLf & _
+                           "INSERT INTO Conceptos_Economicos_Visado (Id_Expediente, Id_Documento, Id_Concepto, Ultima_Modificacion_Fecha) VALUES (-1, 1, -2, '2030-01-01');" & vbLf & _
+                           "INSERT INTO DOCUMENTOS_DatosTecnicos (Id_Expediente, Id_Documento, PEM, Numero_Viviendas_Afectadas, Ultima_Modificacion_Fecha) VALUES (-1, 1, 120000, 1, '2030-01-01');" & vbLf & _
+                           "INSERT INTO Honorarios (Id_Expediente, Id_Documento, Dificultad, Precio, Ultima_Modificacion_Fecha) VALUES (-1, 1, 1, 0, '2030-01-01');" & vbLf)
+            oEntorno.CarpetaLocal("-1")
+            Const MINUTA As String = "SELECT c.Id_Concepto, c.Id_Tipo_Concepto, c.Importe FROM (Conceptos_Economicos c INNER JOIN Conceptos_Economicos_Visado v ON v.Id_Concepto = c.Id_Concepto) " & _
+                "INNER JOIN Expedientes e ON e.Id_Expediente = v.Id_Expediente WHERE e.Expediente_Codigo_Estudio = 'EST-5' AND v.Id_Documento = 1"
+            For Each bEnvioCompleto As Boolean In {False, True, True}
+                If bEnvioCompleto Then oEntorno.Local("UPDATE Documentos SET EnvioCompleto = 1;" & vbLf)
+                Dim sResultado As String = oEntorno.EnviarRecibir()
+                Check.IsTrue(sResultado.StartsWith("True") AndAlso sResultado.Contains("Sincronización realizada correctamente"), "EnviarRecibir (Envío completo " & bEnvioCompleto & "): " & sResultado)
+            Next
+            ' The fee on the server, once, with its type and amount under a server id, as locally.
+            Dim dtMinuta As DataTable = oEntorno.ConsultaServidor(MINUTA).Tables(0)
+            Check.AreEqual("5 1500", String.Join(" | ", dtMinuta.Rows.Cast(Of DataRow)().Select(Function(r) r("Id_Tipo_Concepto") & " " & CDbl(r("Importe")))), "the fee on the server")
+            Check.IsTrue(CInt(dtMinuta.Rows(0)("Id_Concepto")) > 0 AndAlso oEntorno.ConsultaServidor("SELECT Id_Concepto FROM Conceptos_Economicos").Tables(0).Rows.Count = 1, "one fee, a server id")
+            Check.AreEqual(CStr(dtMinuta.Rows(0)("Id_Concepto")), CStr(oEntorno.ConsultaLocal(MINUTA).Tables(0).Rows(0)("Id_Concepto")), "locally under the server's id")
+            ' Its technical data.
+            Check.AreEqual("120000 1", String.Join(" | ", oEntorno.ConsultaServidor("SELECT d.PEM, h.Dificultad FROM (DOCUMENTOS_DatosTecnicos d INNER JOIN Honorarios h ON h.Id_Expediente = d.Id_Expediente AND h.Id_Documento = d.Id_Documento) " & _
+                "INNER JOIN Expedientes e ON e.Id_Expediente = d.Id_Expediente WHERE e.Expediente_Codigo_Estudio = 'EST-5'").Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CDbl(r(0)) & " " & CDbl(r(1)))), "the technical data on the server")
+            Check.AreEqual(1, oEntorno.ConsultaServidor("SELECT m.Mail FROM (DATOS_ENTIDADES_Entidades_Mail em INNER JOIN DATOS_ENTIDADES_Mail m ON m.Id_Mail = em.Id_Mail) " & _
+                "INNER JOIN DATOS_ENTIDADES_Entidades e ON e.Id_Entidad = em.Id_Entidad WHERE m.Mail = 'ana@example.com' AND e.NIF = '12345678Z' AND e.Id_Entidad > 0").Tables(0).Rows.Count, "Ana's mail on the server")
+        End Using
+    End Sub
+
+    <Test>
     Public Sub EnviarRecibir_SubeVariosExpedientesEnUnaYEnDosSincronizaciones()
         Using oEntorno As New Entorno()
             ' Two new case files in one synchronisation, then a third in another: each row that the server sends back
