@@ -2359,6 +2359,8 @@ CREATE TABLE Tipos_Coeficientes_Calculo_Complejidad_Multiplicadores (
     Fecha_Inicial DATETIME,
     Fecha_Final DATETIME
 );
+-- The price per unit of complexity in force for the title's multiplier (032 CalculoComplejidad.Calcula_Complejidad_Documento; none gives a price of 0).
+INSERT INTO Tipos_Coeficientes_Calculo_Complejidad_Multiplicadores VALUES (1, 100, '2000-01-01', '2100-01-01');
 CREATE TABLE Tipos_Elementos_Singulares (
     Id_Elemento_Singular INTEGER NOT NULL PRIMARY KEY,
     Ordinal INTEGER,

@@ -1341,6 +1341,7 @@ Public Class Part021ArchivoTests
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, "Datos")
                 Check.AreEqual("150000|2|1", String.Join("|", dSet.Tables(0).Rows(0).ItemArray.Select(Function(o) CDbl(o).ToString())), "PEM, dwellings and complexity stored")
             End Using
+            Check.IsTrue(CDbl(Escalar("SELECT Precio_Final FROM Honorarios WHERE Id_Expediente = 5 AND Id_Documento = 1")) > 0, "a price calculated and stored")
             CerrarPestanias(frm)
             frmFicha = AbreLaFichaDelDocumento(frm)
             frmDatos = DesdeLaFicha(frm, frmFicha, "MenuMuestraDatosTecnicos")
