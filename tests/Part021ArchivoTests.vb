@@ -1367,7 +1367,6 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
-    ''' <summary>The card opened again by Buscar > Documento.</summary>
     ''' <summary>Buscar > Documento "Proyecto": the document's card, its messages counted from there.</summary>
     Private Shared Function AbreLaFichaDelDocumento(ByVal frm As MDI) As Form
         Menu(frm, "MenuArchivoBuscarDocumento")
@@ -1748,7 +1747,5 @@ Public Class Part021ArchivoTests
         End Using
         Check.AreEqual("Proyectista;PRO;0;|Director de obra;DO;0;", String.Join("|", asFilas))
     End Sub
-
-
 
 End Class
