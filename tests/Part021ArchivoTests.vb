@@ -1285,6 +1285,35 @@ Public Class Part021ArchivoTests
     End Sub
 
     ''' <summary>
+    ''' The document's card lists its encargantes with their CIF/NIF and name: an organism and a person whose NIF begins
+    ''' with a letter (037's Jet query takes the text for its IIf's test: where it holds one).
+    ''' </summary>
+    <Test>
+    Public Sub FichaDocumentoListaEncargantesOrganismoYPersona()
+        EnTorneRa(AddressOf EncargantesDeLaFicha)
+    End Sub
+
+    Public Shared Sub EncargantesDeLaFicha()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            Dim oEntidad As New SolteVan.ComponentesDeServidor.Entidad()
+            Dim iOrganismo As Integer = oEntidad.InsertOrganismo(Nothing, "B12345674", "Comunidade Rua Real 45", 4, "", "prueba")
+            Dim iPersona As Integer = oEntidad.InsertPersona("X1234567L", "Ana", "Pena", "Rey", New Date(1980, 2, 1), "M", False, False, True, "", "prueba")
+            StandInDatabase.Run(Database.Item("DBCentral"),
+                "DELETE FROM Documentos_Encargantes WHERE Id_Expediente = 5;" & vbLf &
+                "INSERT INTO Documentos_Encargantes (id_encargante, id_expediente, id_documento, porcentaje) VALUES (" & iOrganismo & ", 5, 1, 50);" & vbLf &
+                "INSERT INTO Documentos_Encargantes (id_encargante, id_expediente, id_documento, porcentaje) VALUES (" & iPersona & ", 5, 1, 50);" & vbLf)
+            Dim oGrid As WinDataGrid = Campo(Of WinDataGrid)(AbreLaFichaDelDocumento(frm), "winDataGridEncargantesDocumento")
+            Dim asFilas As New List(Of String)
+            For iFila As Integer = 1 To oGrid.Binder.RecordCount
+                asFilas.Add(oGrid(iFila, Columna(oGrid, "nif")).Text.Trim() & " " & oGrid(iFila, Columna(oGrid, "Nombre")).Text.Trim())
+            Next
+            asFilas.Sort()
+            Check.AreEqual("B12345674 Comunidade Rua Real 45|X1234567L Ana Pena  Rey", String.Join("|", asFilas), "the card's encargantes: " & s_sMensajes)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The case file's document as Nuevo documento, Alta de colegiado (Valores de trabajo's reseña set) and Alta de encargante leave it,
     ''' opened from Buscar > Documento: its card.
     ''' </summary>

@@ -1,6 +1,6 @@
 ' Stand-in for the built-in functions of SQL Server (GETDATE, LEN, CHARINDEX, CONVERT, DATEDIFF, DATEADD,
 ' DATEPART, YEAR, MONTH, DAY, LEFT, RIGHT, HASHBYTES, fn_varbintohexstr) and of the Access/Jet engine (Now,
-' Mid, Nz, IsNull, a two-argument IIf, Len, InStr, UCase, LCase, CStr, CInt, CLng, CDbl, Val) that the queries call and SQLite has not: SQLite functions.
+' Mid, Nz, IsNull, IIf, Len, InStr, UCase, LCase, CStr, CInt, CLng, CDbl, Val) that the queries call and SQLite has not: SQLite functions.
 ' Dates are kept as text yyyy-MM-dd HH:mm:ss.
 Imports System.Globalization
 Imports Mono.Data.Sqlite
@@ -296,15 +296,28 @@ Friend Class Functions
         End Function
     End Class
 
-    ''' <summary>IIf(test, value) with its otherwise part left out (037's list of a document's concepts sends one): the value, or Null; SQLite's own iif takes the three.</summary>
-    <SqliteFunction(Name:="IIF", Arguments:=2, FuncType:=FunctionType.Scalar)>
-    Private Class IifWithoutOtherwise
+    ''' <summary>
+    ''' Jet's IIf(test, value[, otherwise]): the value where the test holds (IsTrue), else the otherwise part, or Null where it is
+    ''' left out (037's list of a document's concepts sends one); it takes the place of SQLite's own iif, which reads a text by its
+    ''' leading digits.
+    ''' </summary>
+    <SqliteFunction(Name:="IIF", Arguments:=-1, FuncType:=FunctionType.Scalar)>
+    Private Class JetIif
         Inherits SqliteFunction
         Public Overrides Function Invoke(ByVal args() As Object) As Object
-            If Not IsNull(args(0)) AndAlso CDbl(args(0)) <> 0 Then Return args(1)
-            Return DBNull.Value
+            If IsTrue(args(0)) Then Return args(1)
+            Return If(args.Length > 2, args(2), DBNull.Value)
         End Function
     End Class
+
+    ''' <summary>Jet's truth of a test: Null is false; a text where it has one (037's IIf(NIF, NIF, ' ')), or where read as a number it is not 0; a number or a boolean where it is not 0.</summary>
+    Private Shared Function IsTrue(ByVal oValue As Object) As Boolean
+        Dim dValue As Double
+        If IsNull(oValue) Then Return False
+        If Not TypeOf oValue Is String Then Return CDbl(oValue) <> 0
+        If Double.TryParse(Text(oValue), NumberStyles.Float, CultureInfo.InvariantCulture, dValue) Then Return dValue <> 0
+        Return Text(oValue) <> ""
+    End Function
 
     ''' <summary>Jet's IsNull(value): whether it is null.</summary>
     <SqliteFunction(Name:="JETISNULL", Arguments:=1, FuncType:=FunctionType.Scalar)>
