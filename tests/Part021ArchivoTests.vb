@@ -931,6 +931,45 @@ Public Class Part021ArchivoTests
     End Sub
 
     ''' <summary>
+    ''' The explorer's Datos técnicos node of a document with stored technical data (its case file > Estructura documental >
+    ''' the document > Datos técnicos), double-clicked: the technical data screen of that case file and document opens with
+    ''' the stored PEM, with no message.
+    ''' </summary>
+    <Test>
+    Public Sub ExploradorAbreLosDatosTecnicosDelDocumento()
+        EnTorneRa(AddressOf ExploradorDatosTecnicos)
+    End Sub
+
+    Public Shared Sub ExploradorDatosTecnicos()
+        Using frm As MDI = Ventana()
+            ' The PEM stored as the card's technical data screen saves it.
+            Dim frmDatos As Form = DesdeLaFicha(frm, FichaDeDocumento(frm), "MenuMuestraDatosTecnicos")
+            frmDatos.GetType().GetMethod("MenuEditar", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmDatos, New Object() {Nothing, EventArgs.Empty})
+            Campo(Of Control)(frmDatos, "txtPEM").Text = "150000"
+            Campo(Of Control)(frmDatos, "txtCdvFinal").Text = "1"
+            Campo(Of Button)(frmDatos, "buttonGuardar").PerformClick()
+            GuiColores.Esperar()
+            CerrarPestanias(frm)
+            ' Its delivery's structure, which the explorer lists the case file by.
+            StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Tipo_Estructura, Titulo, Envio_Completo, Ultima_Modificacion_Fecha) VALUES (5, 1, 1, 5, 'ENTREGA', 0, '" &
+                                Date.Today.ToString("yyyy-MM-dd") & " 09:00:00');" & vbLf & "INSERT INTO CARPETAS (Id_Expediente, Id_Carpeta) VALUES (5, 1);" & vbLf & "UPDATE Documentos SET Id_Carpeta = 1 WHERE Id_Expediente = 5;" & vbLf)
+            Dim oExplorador As SolteVan.EvlaRex.RegistroDocumental.UcExploradorExpedientes = ExploradorDeExpedientes(frm)
+            Dim oNodo As TreeNode = oExplorador.TreeView.Nodes.Cast(Of TreeNode).Single(Function(o) o.Text.StartsWith("2400005"))
+            ' Each node, selected as the user opens it, lists its children.
+            For Each sHijo As String In New String() {"Estructura", "1", "Datos"}
+                oExplorador.TreeView.SelectedNode = oNodo
+                GuiColores.Esperar()
+                oNodo = oNodo.Nodes.Cast(Of TreeNode).First(Function(o) o.Text.StartsWith(sHijo))
+            Next
+            AbrirNodo(oExplorador, oNodo)
+            Dim frmTecnicos As SolteVan.TorneRa.RegistroDocumental.FormDatosTecnicos = Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDatosTecnicos).Single()
+            Check.AreEqual("5|1|2400005,1", frmTecnicos.IdExpediente & "|" & frmTecnicos.IdDocumento & "|" & frmTecnicos.ExpedienteCodigo, "the case file's document and its code")
+            Check.AreEqual(150000.0, CDbl(Campo(Of Control)(frmTecnicos, "txtPEM").Text), "the stored PEM shown")
+            Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The start panel's Últimos documentos lists, once a synchronisation has run, the case file's document; a click on it
     ''' opens the case file's document structure.
     ''' </summary>

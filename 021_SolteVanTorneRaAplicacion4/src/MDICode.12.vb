@@ -313,22 +313,22 @@ Partial Public Class MDICode
         Dim dFechaEntradaNuevoCalculo As Date
         Dim dFechaAlta As Date
         Dim bDocCerradoPorTramitador As Byte
-        Dim bRequiereVisadoResto As Integer
+        Dim iIdDelegacionTramite As Integer
         Dim iIdDocumento As Integer
         Dim bExisteCalculo As Boolean
         Dim iIdExpediente As Integer
         Dim iIdFormato As SolteVan.ComponentesDeServidor.Constantes.TiposFormatos
         Dim objrDatosTecnicos As New SolteVan.ComponentesDeServidor.RegistroDocumental.DatosTecnicos
         Dim CodigoTipoTrabajo As Integer
-        Dim bRequiereVisado As Byte
+        Dim iIdTipoDocumentoTitulo As Integer
         Dim iTipoTrabajo As SolteVan.ComponentesDeServidor.Constantes.TiposTrabajos
-        Dim sDescripcion As String
+        Dim sExpedienteCodigo As String
 
         Try
             m_frmMeMDI.Cursor = Cursors.WaitCursor
 
             iIdExpediente = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdExpedienteDigital)
-            bRequiereVisado = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.RequiereVisado)
+            iIdTipoDocumentoTitulo = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdTipoDocumentoTitulo)
             iIdFormato = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.Formato)
             iTipoTrabajo = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdTipoTrabajo)
             ' IdDocumento stays 0 when the node holds DBNull for it.
@@ -336,9 +336,9 @@ Partial Public Class MDICode
                 iIdDocumento = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdDocumento)
             End If
 
-            bDocCerradoPorTramitador = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.DocumentoCerradoPorTramitador)
-            sDescripcion = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.Descripcion)
-            bRequiereVisadoResto = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.RequiereVisadoresto)
+            bDocCerradoPorTramitador = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.EnvioCompleto)
+            sExpedienteCodigo = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ExpedienteCodigo)
+            iIdDelegacionTramite = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.IdDelegacionTramite)
             dFechaAlta = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.FechaEntrada)
             bExisteCalculo = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ExisteCalculo)
             CodigoTipoTrabajo = m_frmMeMDI.UcExploradorExpedientes1.ObtenerValorAtributoEnNodo(tNode, UcExploradorExpedientes.TipoAtributos.ColgAportaciones)
@@ -359,14 +359,13 @@ Partial Public Class MDICode
             ' Both conversions use the current culture.
             If CType(dFechaAlta.ToShortDateString, Date) >= dFechaEntradaNuevoCalculo Then
                 'nuevo cálculo
-                If objrDatosTecnicos.bExisteCalculoBase(iIdExpediente, bRequiereVisado) <> 0 Then
+                If objrDatosTecnicos.bExisteCalculoBase(iIdExpediente, iIdDocumento) <> 0 Then
                     'ya se calculó su importe base
                     ' nunca deberia habr un calculo hecho (caso abs anteriores a este calculo)
                     If ComprobarNuevasTablasTipos() = True Then
-                        ' The description sent to the screen carries the visado flag after a
-                        ' comma. For example "Reforma" with bRequiereVisado = 1 becomes
-                        ' "Reforma,1".
-                        LanzaPantallaDatosTecnicosCalculoBases(iIdExpediente, bRequiereVisado, sDescripcion & "," & bRequiereVisado.ToString, iTipoTrabajo, iIdFormato, bDocCerradoPorTramitador, iIdDocumento, bRequiereVisadoResto)
+                        ' The code sent to the screen carries the document after a comma. For
+                        ' example case file "E2600001" with document 1 becomes "E2600001,1".
+                        LanzaPantallaDatosTecnicosCalculoBases(iIdExpediente, iIdDocumento, sExpedienteCodigo & "," & iIdDocumento.ToString, iTipoTrabajo, iIdFormato, bDocCerradoPorTramitador, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
                     Else
                         Exit Sub
                     End If
@@ -380,13 +379,13 @@ Partial Public Class MDICode
                         TreeWiewIrADocumento_Click(tNode)
                         Exit Sub
                     Else
-                        LanzaPantallaDatosTecnicosCalculoDificultades(iIdExpediente, bRequiereVisado, sDescripcion & "," & bRequiereVisado.ToString, iTipoTrabajo, iIdFormato, bDocCerradoPorTramitador, iIdDocumento, bRequiereVisadoResto, dFechaAlta)
+                        LanzaPantallaDatosTecnicosCalculoDificultades(iIdExpediente, iIdDocumento, sExpedienteCodigo & "," & iIdDocumento.ToString, iTipoTrabajo, iIdFormato, bDocCerradoPorTramitador, iIdTipoDocumentoTitulo, iIdDelegacionTramite, dFechaAlta)
                         Exit Sub
                     End If
                 End If
             Else
                 If ComprobarNuevasTablasTipos() = True Then
-                    LanzaPantallaDatosTecnicosCalculoBases(iIdExpediente, bRequiereVisado, sDescripcion & "," & bRequiereVisado.ToString, iTipoTrabajo, iIdFormato, bDocCerradoPorTramitador, iIdDocumento, bRequiereVisadoResto)
+                    LanzaPantallaDatosTecnicosCalculoBases(iIdExpediente, iIdDocumento, sExpedienteCodigo & "," & iIdDocumento.ToString, iTipoTrabajo, iIdFormato, bDocCerradoPorTramitador, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
                 Else
                     Exit Sub
                 End If
