@@ -1131,6 +1131,38 @@ Public Class Part021ArchivoTests
     End Sub
 
     ''' <summary>
+    ''' Exportar a disco's Compendio del documento on the document's node (032's m_MenuExportarADiscoGenerandoCompendio_Click,
+    ''' the folder dialog answered with a folder): the document's PDF is written under the case file's folder in the chosen one.
+    ''' </summary>
+    <Test>
+    Public Sub ExportarCompendioDelNodoDelDocumentoEscribeSuPdf()
+        EnTorneRa(AddressOf ExportarCompendio)
+    End Sub
+
+    Public Shared Sub ExportarCompendio()
+        Using frm As MDI = Ventana()
+            Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = EstructuraConMemoria(frm)
+            Dim sDestino As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "Compendio-" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(sDestino)
+            Dim oCodigo As Object = GetType(SolteVan.EvlaRex.RegistroDocumental.FormEstructuraDocumental).GetField("m_oFrmCode", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmEstructura)
+            Using oCarpeta As New Timer With {.Interval = 200}
+                AddHandler oCarpeta.Tick, Sub()
+                                              Dim frmDialogo As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "DialogForm")
+                                              If frmDialogo Is Nothing Then Return
+                                              oCarpeta.Stop()
+                                              Dim oDialogo As FolderBrowserDialog = CType(frmDialogo.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmDialogo), FolderBrowserDialog)
+                                              oDialogo.SelectedPath = sDestino
+                                              CType(GetType(FolderBrowserDialog).GetField("okButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oDialogo), Button).PerformClick()
+                                          End Sub
+                oCarpeta.Start()
+                oCodigo.GetType().GetMethod("m_MenuExportarADiscoGenerandoCompendio_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {False})
+            End Using
+            Check.AreEqual(1, Directory.GetFiles(Path.Combine(sDestino, "Exp_2400005"), "*.pdf", SearchOption.AllDirectories).Length, "the compendium written: " & String.Join(", ", Directory.GetFiles(sDestino, "*", SearchOption.AllDirectories)) & " " & s_sMensajes)
+            Directory.Delete(sDestino, True)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Sustituir fichero on a file of the open delivery (032's replacement, what follows the file dialog, and the save that
     ''' 023's m_MenuSustituirFichero_Click runs after it): the new file takes the old one's place in its folder, in the tree
     ''' and in the structure stored.

@@ -45,10 +45,10 @@ Public Enum TipoDeSuperficie
     ComputoDeIncremento = 1
 End Enum
 
-''' <summary>What an export of the structure tree starts from.</summary>
+''' <summary>What an export of the structure tree starts from; the values are the tree's node kinds (TipoNodo) that the export compares them with.</summary>
 Public Enum TiposEstructura
     Expediente = 0
-    Documento = 1
+    Documento = 2
 End Enum
 
 ''' <summary>Action of the manual-avisos screen opened from an expediente; NUEVO opens it with no document.</summary>
