@@ -1428,7 +1428,7 @@ CREATE TABLE Estudios_Seguridad_Salud (
 );
 CREATE TABLE Conceptos_Economicos (
     Descripcion VARCHAR(255),
-    Estatus_Concepto INTEGER,
+    Estatus_Concepto VARCHAR(1),
     Fecha DATETIME,
     Id_Concepto_Relacionado INTEGER,
     id_delegacion INTEGER,
@@ -2093,7 +2093,7 @@ ALTER TABLE Tipos_Conceptos_Economicos ADD Fecha_Inicial DATETIME;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Fecha_Final DATETIME;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Editable BIT;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Id_Delegacion INTEGER;
-ALTER TABLE Tipos_Conceptos_Economicos ADD Automatico BIT;
+ALTER TABLE Tipos_Conceptos_Economicos ADD Automatico INTEGER;
 -- The year's fee concept that a member's fee takes its VAT and its text from (037 ConceptosEconomicos, dSetGetInfoDescuentoFromDb(5, year, delegation)),
 -- for the economic delegation a new document takes: 9, the digital one, when TIPOS_Municipios_Delegaciones names none (037 Documento.13).
 ALTER TABLE Tipos_Conceptos_Economicos ADD Ano INTEGER;
@@ -2135,6 +2135,25 @@ CREATE TABLE TIPOS_Conceptos_Economicos_Irpf (
 INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador, Fecha_Inicial, Editable, Id_Delegacion, Automatico, Ano, Signo, Porcentaje, PorcentajeIva, PorcentajeIrpf, DescripcionMov) VALUES (5, 'Minuta de honorarios', 5, '2000-01-01', 1, 9, 0, Year(Now()), 1, 0, 21, 15, 'Minuta de honorarios ');
 INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (5, 1, 'Minuta de honorarios');
 INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (5, 2, 'Minuta de honorarios');
+-- Previsualizar aportaciones (037 ConceptosEconomicos.GeneraPreciosFijos > AplicaPrecioColegiado): each member's contribution, his share
+-- of the document's price, takes its type, VAT and text from the year's type of identifier 3 (TiposAyudaTramite.DescuentoRefundidoFijo;
+-- 6 for oficio oficial) of his economic delegation (ObtenerDelEcoColegiadosDocumento): the document's, 9 as above, for a paper document
+-- (format 1); else his residence, the college's 1 that the first start gives TorneRa's members. For every format (Id_Tratamiento_Formato NULL).
+-- The rows it adds to the document's concepts (037 Consultas.dbCmdSelectConceptosEconomicosDocumentoOleDB) hold the status 'A' and Automatico
+-- "1" (AñadirConceptoCalculado): Conceptos_Economicos.Estatus_Concepto is the one-letter status, as on the server, and Automatico the number
+-- that the code compares with 1.
+INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador, Fecha_Inicial, Editable, Id_Delegacion, Automatico, Ano, Signo, Porcentaje, PorcentajeIva, PorcentajeIrpf, DescripcionMov) VALUES (6, 'Aportación colegial', 3, '2000-01-01', 0, 1, 1, Year(Now()), 1, 0, 21, 0, 'Aportación colegial');
+INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (6, 1, 'Aportación colegial');
+INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (6, 2, 'Achega colexial');
+INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador, Fecha_Inicial, Editable, Id_Delegacion, Automatico, Ano, Signo, Porcentaje, PorcentajeIva, PorcentajeIrpf, DescripcionMov) VALUES (7, 'Aportación colegial', 3, '2000-01-01', 0, 9, 1, Year(Now()), 1, 0, 21, 0, 'Aportación colegial');
+INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (7, 1, 'Aportación colegial');
+INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (7, 2, 'Achega colexial');
+INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador, Fecha_Inicial, Editable, Id_Delegacion, Automatico, Ano, Signo, Porcentaje, PorcentajeIva, PorcentajeIrpf, DescripcionMov) VALUES (8, 'Aportación colegial oficio oficial', 6, '2000-01-01', 0, 1, 1, Year(Now()), 1, 0, 21, 0, 'Aportación colegial oficio oficial');
+INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (8, 1, 'Aportación colegial oficio oficial');
+INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (8, 2, 'Achega colexial oficio oficial');
+INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador, Fecha_Inicial, Editable, Id_Delegacion, Automatico, Ano, Signo, Porcentaje, PorcentajeIva, PorcentajeIrpf, DescripcionMov) VALUES (9, 'Aportación colegial oficio oficial', 6, '2000-01-01', 0, 9, 1, Year(Now()), 1, 0, 21, 0, 'Aportación colegial oficio oficial');
+INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (9, 1, 'Aportación colegial oficio oficial');
+INSERT INTO Tipos_Conceptos_Economicos_Idiomas (Id_Tipo_Concepto, Id_Idioma, Nombre) VALUES (9, 2, 'Achega colexial oficio oficial');
 INSERT INTO TIPOS_Conceptos_Economicos_Irpf (Id_Irpf, Porcentaje, Fecha_Inicial) VALUES (0, 15, '2000-01-01');
 INSERT INTO TIPOS_Conceptos_Economicos_Irpf (Id_Irpf, Porcentaje, Fecha_Inicial) VALUES (1, 7, '2000-01-01');
 

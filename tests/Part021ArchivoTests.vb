@@ -1394,7 +1394,7 @@ Public Class Part021ArchivoTests
             Check.AreEqual("", s_sMensajes, "opened with no message")
             Dim oCodigo As Object = GetType(SolteVan.EvlaRex.RegistroDocumental.FormDatosEconomicos).GetField("_m_oFormCode", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frmConceptos)
             Dim dSetTipos As DataSet = CType(oCodigo.GetType().GetField("m_dSetTipos", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oCodigo), DataSet)
-            Check.AreEqual("Minuta de honorarios", CStr(dSetTipos.Tables("Tipos_Conceptos_Economicos").Rows(0)("Nombre")), "the concept types")
+            Check.AreEqual(1, dSetTipos.Tables("Tipos_Conceptos_Economicos").Select("Nombre = 'Minuta de honorarios'").Length, "the concept types")
             Dim dColegiados As DataTable = CType(Campo(Of WinDataGrid)(frmConceptos, "GridColegiadosInfo").Binder.DataSource, DataTable)
             Check.AreEqual("1234|Prueba", dColegiados.Rows(0)("Id_Colegiado").ToString() & "|" & dColegiados.Rows(0)("Resena").ToString(), "the member with his reseña")
             Dim oGridColegiados As WinDataGrid = Campo(Of WinDataGrid)(frmConceptos, "GridColegiadosInfo")
@@ -1445,6 +1445,48 @@ Public Class Part021ArchivoTests
             Check.AreEqual("", s_sMensajes, "Previsualizar aportaciones with no message")
             Dim dResumen As DataTable = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento().dTableGetResumenDatosTecnicosAportacionesMinutasEnDocumento(5, 1)
             Check.AreEqual(1060.0, Double.Parse(CStr(dResumen.Rows(0)("Minutas")), Globalization.NumberStyles.Currency), "the card's fees")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Previsualizar aportaciones on a document with Datos técnicos: Efectos lists the member's contribution, his share (all)
+    ''' of the document's price, and lists it again once a fee of his has been typed in the fees' grid and saved.
+    ''' </summary>
+    <Test>
+    Public Sub FichaDocumentoConceptosEconomicosPrevisualizanLaAportacion()
+        EnTorneRa(AddressOf AportacionDeLaFicha)
+    End Sub
+
+    Public Shared Sub AportacionDeLaFicha()
+        Using frm As MDI = Ventana()
+            Dim frmDatos As Form = DesdeLaFicha(frm, FichaDeDocumento(frm), "MenuMuestraDatosTecnicos")
+            frmDatos.GetType().GetMethod("MenuEditar", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmDatos, New Object() {Nothing, EventArgs.Empty})
+            Campo(Of Control)(frmDatos, "txtPEM").Text = "150000"
+            Campo(Of Control)(frmDatos, "txtCdvFinal").Text = "1"
+            Campo(Of Button)(frmDatos, "buttonGuardar").PerformClick()
+            GuiColores.Esperar()
+            Dim dPrecio As Double = CDbl(Escalar("SELECT Precio_Final FROM Honorarios WHERE Id_Expediente = 5 AND Id_Documento = 1"))
+            CerrarPestanias(frm)
+            Dim frmConceptos As Form = DesdeLaFicha(frm, AbreLaFichaDelDocumento(frm), "MenuMuestraConceptosEconomicos")
+            For Each sMinuta As String In New String() {"without a fee", "with a fee"}
+                If sMinuta = "with a fee" Then
+                    frmConceptos.GetType().GetMethod("EditarConceptosEconomicosInfoColegiados", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmConceptos, New Object() {Nothing, EventArgs.Empty})
+                    GuiColores.Esperar()
+                    Dim dMinutas As DataTable = CType(Campo(Of WinDataGrid)(frmConceptos, "gridMinutasInfo").Binder.DataSource, DataTable)
+                    Dim dRow As DataRow = dMinutas.NewRow()
+                    dRow("id_entidad_emisora") = CType(Campo(Of WinDataGrid)(frmConceptos, "GridColegiadosInfo").Binder.DataSource, DataTable).Rows(0)("id_entidad")
+                    dRow("id_entidad_destino") = CType(Campo(Of WinDataGrid)(frmConceptos, "gridEncargantesInfo").Binder.DataSource, DataTable).Rows(0)("id_encargante")
+                    dRow("Importe") = 1500
+                    dRow("Id_Irpf") = 0
+                    dMinutas.Rows.Add(dRow)
+                    Campo(Of Button)(frmConceptos, "ButtonAceptar").PerformClick()
+                    GuiColores.Esperar()
+                End If
+                frmConceptos.GetType().GetMethod("ConceptosEconomicosPrevisualizar", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmConceptos, New Object() {Nothing, EventArgs.Empty})
+                Check.AreEqual("", s_sMensajes, "Previsualizar aportaciones with no message, " & sMinuta)
+                Dim dCuotas As DataTable = CType(Campo(Of WinDataGrid)(frmConceptos, "GridConceptos").Binder.DataSource, DataTable)
+                Check.AreEqual("Aportación colegial 2400005, 1|" & dPrecio, CStr(dCuotas.Rows(0)("Descripcion")) & "|" & CDbl(dCuotas.Rows(0)("Importe")), "the member's contribution, " & sMinuta)
+            Next
         End Using
     End Sub
 
