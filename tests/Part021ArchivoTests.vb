@@ -959,6 +959,37 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' From the start panel's recent document, its structure's Ir al documento opens the document's card in the main window,
+    ''' and there the card's Ir al expediente and Datos técnicos open the case file's card and the technical data screen.
+    ''' </summary>
+    <Test>
+    Public Sub UltimosDocumentosIrAlDocumentoAbreLasPantallasDeSuFicha()
+        EnTorneRa(AddressOf FichaDesdeLaEstructura)
+    End Sub
+
+    Public Shared Sub FichaDesdeLaEstructura()
+        Using frm As MDI = Ventana()
+            ArquitectoEncarganteYExpediente()
+            StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Tipo_Estructura, Titulo, Envio_Completo, Ultima_Modificacion_Fecha) VALUES (5, 1, 1, 5, 'ENTREGA', 0, '" &
+                                Date.Today.ToString("yyyy-MM-dd") & " 09:00:00');" & vbLf & "INSERT INTO CARPETAS (Id_Expediente, Id_Carpeta) VALUES (5, 1);" & vbLf &
+                                "UPDATE Documentos SET Id_Carpeta = 1, EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 1 WHERE Id_Expediente = 5;" & vbLf &
+                                "UPDATE Documentos_Colegiados SET Firma = 1 WHERE Id_Expediente = 5;" & vbLf)
+            Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = EstructuraDesdeUltimosDocumentos(frm)
+            frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0)
+            GuiColores.Esperar()
+            frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0).Nodes(0)
+            GuiColores.Esperar()
+            frmEstructura.m_MenuIrADocumento_Click(Nothing, EventArgs.Empty)
+            GuiColores.Esperar()
+            Dim frmFicha As Form = Pestanias(frm).Last()
+            Check.AreEqual("SolteVan.TorneRa.RegistroDocumental.FormDocumento", frmFicha.GetType().FullName, "the document's card")
+            Check.AreEqual("SolteVan.TorneRa.RegistroDocumental.FormExpediente", DesdeLaFicha(frm, frmFicha, "MenuMostrarExpediente").GetType().FullName, "the case file's card")
+            Check.AreEqual("SolteVan.TorneRa.RegistroDocumental.FormDatosTecnicos", DesdeLaFicha(frm, frmFicha, "MenuMuestraDatosTecnicos").GetType().FullName, "the technical data screen")
+            Check.AreEqual(4, Pestanias(frm).Count, "each in a tab of its own")
+        End Using
+    End Sub
+
     ''' <summary>The start panel as the main window shows it after Enviar/Recibir, and its one recent document clicked: the case file's structure that opens.</summary>
     Private Shared Function EstructuraDesdeUltimosDocumentos(ByVal frm As MDI) As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental
         Dim oCodigo As Object = GetType(MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)

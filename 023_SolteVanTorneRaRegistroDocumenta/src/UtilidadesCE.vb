@@ -111,19 +111,21 @@ Public Class UtilidadesCE
 
     ''' <summary>
     ''' Working in modal windows, shows the screen as a dialog of the given size (iAlto -1 keeps its own
-    ''' height); otherwise it opens as the other screens do, through the owner's OnFormShow, and stays open.
+    ''' height), which can be maximized where bMaximizable says so; otherwise it opens as the other screens
+    ''' do, through the owner's OnFormShow, with the screens it opens in turn, and stays open.
     ''' </summary>
     Public Shared Sub MostrarModal(ByVal frm As Gui.Forms.WinForm, ByVal iAlto As Integer, ByVal iAncho As Integer, ByVal frmPadre As Form, _
-                                   Optional ByVal eBorde As FormBorderStyle = FormBorderStyle.FixedSingle, Optional ByVal bHasChildren As Boolean = True)
+                                   Optional ByVal eBorde As FormBorderStyle = FormBorderStyle.FixedSingle, Optional ByVal bMaximizable As Boolean = True)
         Try
             If ValoresTrabajoUsuario.TrabajosEnVentanaModal Then
                 If iAlto <> -1 Then frm.Height = iAlto
                 frm.Width = iAncho
                 frm.FormBorderStyle = eBorde
+                frm.MaximizeBox = bMaximizable
                 frm.StartPosition = FormStartPosition.CenterScreen
                 frm.ShowDialog(frmPadre)
             ElseIf TypeOf frmPadre Is Gui.Forms.WinForm Then
-                CType(frmPadre, Gui.Forms.WinForm).OnFormShow(frm, bHasChildren)
+                CType(frmPadre, Gui.Forms.WinForm).OnFormShow(frm, True)
             Else
                 frm.Show()
             End If
