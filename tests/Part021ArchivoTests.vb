@@ -943,12 +943,7 @@ Public Class Part021ArchivoTests
     Public Shared Sub ExploradorDatosTecnicos()
         Using frm As MDI = Ventana()
             ' The PEM stored as the card's technical data screen saves it.
-            Dim frmDatos As Form = DesdeLaFicha(frm, FichaDeDocumento(frm), "MenuMuestraDatosTecnicos")
-            frmDatos.GetType().GetMethod("MenuEditar", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmDatos, New Object() {Nothing, EventArgs.Empty})
-            Campo(Of Control)(frmDatos, "txtPEM").Text = "150000"
-            Campo(Of Control)(frmDatos, "txtCdvFinal").Text = "1"
-            Campo(Of Button)(frmDatos, "buttonGuardar").PerformClick()
-            GuiColores.Esperar()
+            GuardaDatosTecnicosDesdeLaFicha(frm)
             CerrarPestanias(frm)
             ' Its delivery's structure, which the explorer lists the case file by.
             StandInDatabase.Run(Database.Item("DBCentral"), "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Tipo_Estructura, Titulo, Envio_Completo, Ultima_Modificacion_Fecha) VALUES (5, 1, 1, 5, 'ENTREGA', 0, '" &
@@ -1441,6 +1436,16 @@ Public Class Part021ArchivoTests
         Return Pestanias(frm).Last()
     End Function
 
+    ''' <summary>The case file's document's card > Datos técnicos, Editar, PEM 150000 and one dwelling, Guardar: the technical data stored.</summary>
+    Private Shared Sub GuardaDatosTecnicosDesdeLaFicha(ByVal frm As MDI)
+        Dim frmDatos As Form = DesdeLaFicha(frm, FichaDeDocumento(frm), "MenuMuestraDatosTecnicos")
+        frmDatos.GetType().GetMethod("MenuEditar", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmDatos, New Object() {Nothing, EventArgs.Empty})
+        Campo(Of Control)(frmDatos, "txtPEM").Text = "150000"
+        Campo(Of Control)(frmDatos, "txtCdvFinal").Text = "1"
+        Campo(Of Button)(frmDatos, "buttonGuardar").PerformClick()
+        GuiColores.Esperar()
+    End Sub
+
     ''' <summary>
     ''' Datos técnicos from the document's card: its technical data screen opens with no message, Editar, Guardar with the PEM
     ''' empty gives the code's message, with the PEM and the complexity typed it saves them (the rows read back), and opened
@@ -1591,12 +1596,7 @@ Public Class Part021ArchivoTests
 
     Public Shared Sub AportacionDeLaFicha()
         Using frm As MDI = Ventana()
-            Dim frmDatos As Form = DesdeLaFicha(frm, FichaDeDocumento(frm), "MenuMuestraDatosTecnicos")
-            frmDatos.GetType().GetMethod("MenuEditar", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmDatos, New Object() {Nothing, EventArgs.Empty})
-            Campo(Of Control)(frmDatos, "txtPEM").Text = "150000"
-            Campo(Of Control)(frmDatos, "txtCdvFinal").Text = "1"
-            Campo(Of Button)(frmDatos, "buttonGuardar").PerformClick()
-            GuiColores.Esperar()
+            GuardaDatosTecnicosDesdeLaFicha(frm)
             Dim dPrecio As Double = CDbl(Escalar("SELECT Precio_Final FROM Honorarios WHERE Id_Expediente = 5 AND Id_Documento = 1"))
             CerrarPestanias(frm)
             Dim frmConceptos As Form = DesdeLaFicha(frm, AbreLaFichaDelDocumento(frm), "MenuMuestraConceptosEconomicos")
