@@ -512,11 +512,11 @@ namespace AldeVex.CEv2.Estampaciones
 
                     // aenor
                     DateTime dHoy = System.DateTime.Now;
-                    // These limits are parsed with the current culture, so the day/month order
-                    // depends on the machine locale. Before the first limit the layout includes
+                    // These limits are parsed as day/month/year whatever the machine locale.
+                    // Before the first limit the layout includes
                     // the second logo and its column; from it on, the later columns shift left.
-                    DateTime dAenorFechaImpresionIni = System.DateTime.Parse("26/04/2016 00:00:00");
-                    DateTime dAenorFechaImpresionFin = System.DateTime.Parse("01/10/2016 00:00:00");
+                    DateTime dAenorFechaImpresionIni = System.DateTime.ParseExact("26/04/2016 00:00:00", "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture);
+                    DateTime dAenorFechaImpresionFin = System.DateTime.ParseExact("01/10/2016 00:00:00", "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture);
 
 
                     // Default x positions for the diligence and correction texts. They are
