@@ -78,7 +78,10 @@ namespace AldeVex.CEv2.Ficheros
             {
                 // Only the temporary file is removed; the original output is never touched by
                 // rollback.
-                BorrarTemporal(sRuta);
+                if (File.Exists(sRuta))
+                {
+                    BorrarTemporal(sRuta);
+                }
             }
             catch (Exception ex)
             {
