@@ -529,7 +529,8 @@ namespace AldeVex.CEv2.Firmados
 			}
 			catch (Exception ex)
 			{
-				Remove(sRutaDocumentoEntrada);
+				if (stamper != null)
+					Remove(sRutaDocumentoEntrada);
 				Trazar.Error(ex);
 				throw ex;
 			}
@@ -601,7 +602,8 @@ namespace AldeVex.CEv2.Firmados
             }
             catch (Exception ex)
             {
-                Remove(sRutaDocumentoEntrada);
+                if (stamper != null)
+                    Remove(sRutaDocumentoEntrada);
                 Trazar.Error(ex);
                 throw ex;
             }
@@ -670,7 +672,8 @@ namespace AldeVex.CEv2.Firmados
 			}
 			catch (Exception ex)
 			{
-				Remove(sRutaDocumentoEntrada);
+				if (stamper != null)
+					Remove(sRutaDocumentoEntrada);
 				Trazar.Error(ex);
 				throw ex;
 			}
@@ -736,7 +739,8 @@ namespace AldeVex.CEv2.Firmados
 			}
 			catch (Exception ex)
 			{
-				Remove(sRutaDocumentoEntrada);
+				if (stamper != null)
+					Remove(sRutaDocumentoEntrada);
 				Trazar.Error(ex);
 				throw ex;
 			}
@@ -833,7 +837,8 @@ namespace AldeVex.CEv2.Firmados
 			}
 			catch (Exception ex)
 			{
-				Remove(sRutaDocumentoEntrada);
+				if (stamper != null)
+					Remove(sRutaDocumentoEntrada);
 				Trazar.Error(ex);
 				throw ex;
 			}
@@ -901,7 +906,8 @@ namespace AldeVex.CEv2.Firmados
 			}
 			catch (Exception ex)
 			{
-				Remove(sRutaDocumentoEntrada);
+				if (stamper != null)
+					Remove(sRutaDocumentoEntrada);
 				Trazar.Error(ex);
 				throw ex;
 			}
@@ -967,7 +973,8 @@ namespace AldeVex.CEv2.Firmados
 			}
 			catch (Exception ex)
 			{
-				Remove(sRutaDocumentoEntrada);
+				if (stamper != null)
+					Remove(sRutaDocumentoEntrada);
 				Trazar.Error(ex);
 				throw ex;
 			}
@@ -1058,7 +1065,8 @@ namespace AldeVex.CEv2.Firmados
 			}
 			catch (Exception ex)
 			{
-				Remove(sRutaDocumentoEntrada);
+				if (stamper != null)
+					Remove(sRutaDocumentoEntrada);
 				Trazar.Error(ex);
 				throw ex;
 			}
@@ -1175,7 +1183,8 @@ namespace AldeVex.CEv2.Firmados
 			}
 			catch (Exception ex)
 			{
-				Remove(sRutaDocumentoEntrada);
+				if (Contains(sRutaDocumentoEntrada))
+					Remove(sRutaDocumentoEntrada);
 				Trazar.Error(ex);
 				throw ex;
 			}
