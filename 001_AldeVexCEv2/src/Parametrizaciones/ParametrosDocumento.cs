@@ -15,7 +15,7 @@ namespace AldeVex.CEv2.Parametrizaciones
         # region Atributtes
 
         /// <summary>
-        /// Each key is written once by its property setter, and this dictionary is the only thing
+        /// Each key is written by its property setter, and this dictionary is the only thing
         /// passed to the XMP writer.
         /// </summary>
         private Dictionary<string, string> _data = new Dictionary<string, string>();
@@ -33,39 +33,39 @@ namespace AldeVex.CEv2.Parametrizaciones
         {
             // Reading a property that was never set throws KeyNotFoundException.
             get { return _data["Author"]; }
-            // Dictionary.Add throws ArgumentException if the key already exists, so each property
-            // can be set only once per instance.
-            set { _data.Add("Author", value); }
+            // Assigning through the indexer replaces any earlier value, so each property
+            // can be set again.
+            set { _data["Author"] = value; }
         }
 
         public string Title
         {
             get { return _data["Title"]; }
-            set { _data.Add("Title", value); }
+            set { _data["Title"] = value; }
         }
 
         public string Subject
         {
             get { return _data["Subject"]; }
-            set { _data.Add("Subject", value); }
+            set { _data["Subject"] = value; }
         }
 
         public string Keywords
         {
             get { return _data["Keywords"]; }
-            set { _data.Add("Keywords", value); }
+            set { _data["Keywords"] = value; }
         }
 
         public string Producer
         {
             get { return _data["Producer"]; }
-            set { _data.Add("Producer", value); }
+            set { _data["Producer"] = value; }
         }
 
         public string Creator
         {
             get { return _data["Creator"]; }
-            set { _data.Add("Creator", value); }
+            set { _data["Creator"] = value; }
         }
                 
         #endregion
@@ -76,8 +76,8 @@ namespace AldeVex.CEv2.Parametrizaciones
 
         public ParametrosDocumento(string author, string title, string subject, string keywords, string producer, string creator)
         {
-            // Every property is set exactly once here, so a later assignment to any of them
-            // throws.
+            // Every property is set here; a later assignment to any of them replaces the
+            // value.
             this.Author = author;
             this.Title = title;
             this.Subject = subject;
