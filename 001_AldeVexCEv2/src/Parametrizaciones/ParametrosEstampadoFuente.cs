@@ -26,9 +26,8 @@ namespace AldeVex.CEv2.Parametrizaciones
         public string Size
         {
             get { return (string)_data["Size"]; }
-            // Hashtable.Add throws ArgumentException on a repeated key, so each property can be
-            // set only once per instance; a second assignment fails.
-            set { _data.Add("Size", value); }
+            // The indexer replaces any value already stored, so each property can be set again.
+            set { _data["Size"] = value; }
         }
         /// <summary>
         /// Guarda el nombre de la fuente a utilizar.
@@ -36,7 +35,7 @@ namespace AldeVex.CEv2.Parametrizaciones
         public string RutaFuente
         {
             get { return (string)_data["RutaFuente"]; }
-            set { _data.Add("RutaFuente", value); }
+            set { _data["RutaFuente"] = value; }
         }
         /// <summary>
         /// Guarda el nombre de la fuente a utilizar si es en Negrita Demi.
@@ -44,7 +43,7 @@ namespace AldeVex.CEv2.Parametrizaciones
         public string RutaFuenteDemi
         {
             get { return (string)_data["RutaFuenteDemi"]; }
-            set { _data.Add("RutaFuenteDemi", value); }
+            set { _data["RutaFuenteDemi"] = value; }
         }
         /// <summary>
         /// Guarda el nombre de la fuente a utilizar si es en Negrita Med.
@@ -52,7 +51,7 @@ namespace AldeVex.CEv2.Parametrizaciones
         public string RutaFuenteMed
         {
             get { return (string)_data["RutaFuenteMed"]; }
-            set { _data.Add("RutaFuenteMed", value); }
+            set { _data["RutaFuenteMed"] = value; }
         }
         /// <summary>
         /// Guarda el nombre de la fuente a utilizar si es en Negrita Book.
@@ -60,7 +59,7 @@ namespace AldeVex.CEv2.Parametrizaciones
         public string RutaFuenteBook
         {
             get { return (string)_data["RutaFuenteBook"]; }
-            set { _data.Add("RutaFuenteBook", value); }
+            set { _data["RutaFuenteBook"] = value; }
         }
         /// <summary>
         /// Codificación de la fuente que usaremos para el texto. Si está vacío se coge la codificación del sistema.
@@ -70,7 +69,7 @@ namespace AldeVex.CEv2.Parametrizaciones
             get { return (string)_data["Codificacion"]; }
             // An empty value is stored as given. The default described above is left to the code
             // that reads it.
-            set { _data.Add("Codificacion", value); }
+            set { _data["Codificacion"] = value; }
         }
         /// <summary>
         /// Valor que establece si se embebe la fuente en el PDF. Tiene que tener el valor "true" o "false"
@@ -79,7 +78,7 @@ namespace AldeVex.CEv2.Parametrizaciones
         {
             // Kept as text, so any value other than "true" or "false" is stored without checking.
             get { return (string)_data["Embebida"]; }
-            set { _data.Add("Embebida", value); }
+            set { _data["Embebida"] = value; }
         }
         #endregion Miembros
         #region Constructor
@@ -96,8 +95,7 @@ namespace AldeVex.CEv2.Parametrizaciones
         /// </summary>
         public ParametrosEstampadoFuente(string size, string rutaFuente, string rutaFuenteDemi,string rutaFuenteMed,string RutaFuenteBook,string codificacion, string embebida)
         {
-            // All seven keys are added, including empty or null values, so none of these
-            // properties can be set again on this instance.
+            // All seven keys are added, including empty or null values.
             this.Size = size;
             this.RutaFuente = rutaFuente;
             this.RutaFuenteDemi = rutaFuenteDemi;
