@@ -114,6 +114,9 @@ namespace AldeVex.CEv2.Protecciones
 
                 Proteger(stamper, sOwnerPasswordSalida);
 
+                stamper.Close();
+                stamper = null;
+
                 // The method never returns false; any failure is thrown.
                 return true;
             }
