@@ -5,7 +5,6 @@ namespace AldeVex.CEv2.Parametrizaciones
 {
     /// <summary>
     /// Datos del sello: tamaño, ángulo, posición, desplazamiento para A3, organización, tipos de sello y logos.
-    /// Como en ParametrosEstampadoFuente, cada valor se guarda una sola vez por instancia.
     /// </summary>
     [XmlInclude(typeof(ParametrosEstampadoTipoSello))]
     public class ParametrosEstampadoSello
@@ -15,12 +14,12 @@ namespace AldeVex.CEv2.Parametrizaciones
         public string Ancho
         {
             get { return (string)_data["Ancho"]; }
-            set { _data.Add("Ancho", value); }
+            set { _data["Ancho"] = value; }
         }
         public string Alto
         {
             get { return (string)_data["Alto"]; }
-            set { _data.Add("Alto", value); }
+            set { _data["Alto"] = value; }
         }
         /// <summary>
         /// Ángulo en radianes.
@@ -28,27 +27,27 @@ namespace AldeVex.CEv2.Parametrizaciones
         public string Angulo
         {
             get { return (string)_data["Angulo"]; }
-            set { _data.Add("Angulo", value); }
+            set { _data["Angulo"] = value; }
         }
         public string X
         {
             get { return (string)_data["X"]; }
-            set { _data.Add("X", value); }
+            set { _data["X"] = value; }
         }
         public string Y
         {
             get { return (string)_data["Y"]; }
-            set { _data.Add("Y", value); }
+            set { _data["Y"] = value; }
         }
         public string DesplazamientoX
         {
             get { return (string)_data["DesplazamientoX"]; }
-            set { _data.Add("DesplazamientoX", value); }
+            set { _data["DesplazamientoX"] = value; }
         }
         public string DesplazamientoY
         {
             get { return (string)_data["DesplazamientoY"]; }
-            set { _data.Add("DesplazamientoY", value); }
+            set { _data["DesplazamientoY"] = value; }
         }
         /// <summary>
         /// Nombre de un valor de SelloOrganizacion.
@@ -56,7 +55,7 @@ namespace AldeVex.CEv2.Parametrizaciones
         public string Organizacion
         {
             get { return (string)_data["Organizacion"]; }
-            set { _data.Add("Organizacion", value); }
+            set { _data["Organizacion"] = value; }
         }
         /// <summary>
         /// Nombre de un valor de SelloPosicion.
@@ -64,23 +63,23 @@ namespace AldeVex.CEv2.Parametrizaciones
         public string Posicion
         {
             get { return (string)_data["Posicion"]; }
-            set { _data.Add("Posicion", value); }
+            set { _data["Posicion"] = value; }
         }
         [XmlArrayItem(typeof(ParametrosEstampadoTipoSello), ElementName = "TipoSello")]
         public ArrayList TiposSellos
         {
             get { return (ArrayList)_data["TiposSellos"]; }
-            set { _data.Add("TiposSellos", value); }
+            set { _data["TiposSellos"] = value; }
         }
         public string RutaLogoTortafen
         {
             get { return (string)_data["RutaLogoTortafen"]; }
-            set { _data.Add("RutaLogoTortafen", value); }
+            set { _data["RutaLogoTortafen"] = value; }
         }
         public string RutaLogoAenor
         {
             get { return (string)_data["RutaLogoAenor"]; }
-            set { _data.Add("RutaLogoAenor", value); }
+            set { _data["RutaLogoAenor"] = value; }
         }
 
         public ParametrosEstampadoSello() { }
