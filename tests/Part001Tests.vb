@@ -185,6 +185,12 @@ Public Class Part001Tests
         Check.IsTrue(oReader.AcroFields.VerifySignature(oReader.AcroFields.GetSignatureNames()(0)).Verify(), "the signature covers the document")
         oReader.Close()
         Check.AreEqual(1, Directory.GetFiles(m_sCarpeta, "firmar.pdf*").Length, "the working copy is removed")
+
+        ' A file that is no PDF fails with the reader's own error, not with the queue's or the working copy's.
+        Dim sDanado As String = Path.Combine(m_sCarpeta, "danado.pdf")
+        File.WriteAllText(sDanado, "no es un pdf")
+        Dim exDanado As Exception = Check.Throws(Of Exception)(Sub() oFirmador.FirmarEstamparProtegerPdfServidor(sDanado, sDanado, oCert, "", False, False, SelloOrganizacion.Encima, -1, "", Now, "", True))
+        Check.IsTrue(exDanado.Message.Contains("PDF"), "the reader's error: " & exDanado.Message)
     End Sub
 
     <Test>
