@@ -94,7 +94,7 @@ namespace AldeVex.CEv2.Firmados
                 // No se puede añadir si está en la cola, con bloqueo de ficheros o accediendo a alguno
                 if (cola.ContainsKey(sRutaDocumentoEntrada))
                 {
-                    if (((AldeVex.CEv2.Misc.ElementoEncolado)cola[sRutaDocumentoEntrada]).DebeBorrarse)
+                    if (cola[sRutaDocumentoEntrada].DebeBorrarse)
                     {
                         // Si ya se había terminado de firmar, y es otra vez la misma petición
                         Remove(sRutaDocumentoEntrada);
@@ -186,7 +186,7 @@ namespace AldeVex.CEv2.Firmados
 					throw new Exception(Resources.ERROR_FILE_NOT_QUEUED);
 				}
 				else
-					return ((AldeVex.CEv2.Misc.ElementoEncolado)cola[sRutaDocumentoEntrada]).RutaTemporal;
+					return cola[sRutaDocumentoEntrada].RutaTemporal;
 			}
 			catch (Exception ex)
 			{
@@ -214,7 +214,7 @@ namespace AldeVex.CEv2.Firmados
 					throw new Exception(Resources.ERROR_FILE_NOT_QUEUED);
 				}
 				else
-					return ((AldeVex.CEv2.Misc.ElementoEncolado)cola[sRutaDocumentoEntrada]).RutaSalidaOriginal;
+					return cola[sRutaDocumentoEntrada].RutaSalidaOriginal;
 			}
 			catch (Exception ex)
 			{
