@@ -59,7 +59,7 @@ namespace AldeVex.CEv2.Protecciones
                     DocWriter.GetIsoBytes(oCE2Config.ProtegidoUserPassword)
                     , DocWriter.GetIsoBytes(sOwnerPassword)
                     , iPermisos
-                    , 8);
+                    , PdfWriter.STANDARD_ENCRYPTION_40 | PdfWriter.DO_NOT_ENCRYPT_METADATA);
             }
             catch (Exception e)
             {
