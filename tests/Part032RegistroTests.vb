@@ -4,7 +4,7 @@ Imports Gui.Forms
 Imports SolteVan.EvlaRex.RegistroDocumental
 
 ''' <summary>
-''' 032's secretariat register and the screens around the document structure (issue 21): each opens through
+''' 032's secretariat register and the screens around the document structure: each opens through
 ''' its own code on the database stand-in, shows the stored data and saves through the server's members.
 ''' </summary>
 Public Class Part032RegistroTests
