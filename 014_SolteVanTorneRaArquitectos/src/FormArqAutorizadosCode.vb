@@ -289,12 +289,12 @@ Public Class FormArqAutorizadosCode
                 ' The owner flag is editable as a number only for userwebcall. Everyone else
                 ' sees it as static text.
                 If SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado.ToLower <> "userwebcall" Then
-                    .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.[Static])
+                    .SetColumnCellType(Columnas.espropietario, Gui.Forms.WinDataGrid.CellTypes.[Static])
                 Else
-                    .SetColumnCellType(2, Gui.Forms.WinDataGrid.CellTypes.TextBox)
+                    .SetColumnCellType(Columnas.espropietario, Gui.Forms.WinDataGrid.CellTypes.TextBox)
                 End If
-                .SetColumnCellType(3, Gui.Forms.WinDataGrid.CellTypes.MonthCalendar)
-                .SetColumnCellType(6, Gui.Forms.WinDataGrid.CellTypes.MonthCalendar)
+                .SetColumnCellType(Columnas.Fecha_ultima_Sincro, Gui.Forms.WinDataGrid.CellTypes.MonthCalendar)
+                .SetColumnCellType(Columnas.Fecha_ultima_Sincro_servidor, Gui.Forms.WinDataGrid.CellTypes.MonthCalendar)
 
                 ' Model.ColWidths counts the row header as column 0, so index n is data column
                 ' n-1. For example, 1 is id_entidad, 3 is espropietario, 4 is
