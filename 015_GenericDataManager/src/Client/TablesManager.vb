@@ -291,7 +291,7 @@ Public Class TablesManager
                             ' bound-column index in ReBindOneTable, so the two lists must stay in
                             ' the same order. A foreign table name missing from the DataSet binds
                             ' Nothing.
-                            ReBindOneTable(MasterTables.Tables(CType(oColum, TablesManagerColumn).ForeignTableName), i)
+                            ReBindOneTable(MasterTables.Tables(oColum.ForeignTableName), i)
                         End If
                     Next
                 End If
@@ -805,14 +805,14 @@ Public Class TablesManager
                                 oGrid.SetColWidth(iGridColIndex + 1, iGridColIndex + 1, oCol.Width)
                             End If
 
-                            If CType(oCol, TablesManagerColumn).ForeignKey Then
+                            If oCol.ForeignKey Then
                                 'Set combobox in grid column
                                 oGrid.SetColumnCellType(iGridColIndex, WinDataGrid.CellTypes.ComboBox)
 
                                 'Indicar para columnas con fk, cual es datasource para presentarlo.
-                                oGridColumn.StyleInfo.DataSource = MasterTables.Tables(CType(oCol, TablesManagerColumn).ForeignTableName)
-                                oGridColumn.StyleInfo.DisplayMember = CType(oCol, TablesManagerColumn).ForeignDisplayMember
-                                oGridColumn.StyleInfo.ValueMember = CType(oCol, TablesManagerColumn).ForeignColumnName
+                                oGridColumn.StyleInfo.DataSource = MasterTables.Tables(oCol.ForeignTableName)
+                                oGridColumn.StyleInfo.DisplayMember = oCol.ForeignDisplayMember
+                                oGridColumn.StyleInfo.ValueMember = oCol.ForeignColumnName
                                 oGridColumn.StyleInfo.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Left
                             End If
 
