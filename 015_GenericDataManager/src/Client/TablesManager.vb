@@ -572,8 +572,8 @@ Public Class TablesManager
 
                 ' Hidden and VeryHidden are both hidden at start. m_bVisibleAll marks only the
                 ' VeryHidden ones.
-                m_bHiddens(i) = CBool(oColumn.Visibility <> TablesManagerColumn.iVisibility.Visible)
-                m_bVisibleAll(i) = CBool(oColumn.Visibility = TablesManagerColumn.iVisibility.VeryHidden)
+                m_bHiddens(i) = (oColumn.Visibility <> TablesManagerColumn.iVisibility.Visible)
+                m_bVisibleAll(i) = (oColumn.Visibility = TablesManagerColumn.iVisibility.VeryHidden)
 
                 'Crear columnas que son PK
                 If oColumn.IsPK Then
