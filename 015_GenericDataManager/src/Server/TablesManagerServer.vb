@@ -353,7 +353,7 @@ Public Class TablesManagerServer
             oCmd = Database.Item(sDBProviderKey).NewCommand()
             Dim hQueries As System.Collections.Hashtable = GetHashTableOfQueries(oTablesManagerTables)
             Dim hQueriesSelect As System.Collections.Hashtable = GetHashTableOfQueries(oTablesManagerTables)
-            sQueryInsertDataSet(oTablesManagerTables, oTablesManagerColumns, DirectCast(hQueries, System.Collections.Hashtable), sAuditInsertInto)
+            sQueryInsertDataSet(oTablesManagerTables, oTablesManagerColumns, hQueries, sAuditInsertInto)
             For Each oRowAdded As DataRow In dTable.Rows
                 For Each oTablesManagerColumn As TablesManagerColumn In oTablesManagerColumns
                     If Not oTablesManagerColumn.IsNotManage Then
