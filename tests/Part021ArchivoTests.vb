@@ -645,7 +645,7 @@ Public Class Part021ArchivoTests
 
     ''' <summary>
     ''' Clicks Ver documentos on the card (its item declared by tFicha): the one document found, case file 2400005's, opens
-    ''' in its form (what the form then reads of the test's bare document is not this job's).
+    ''' in its form (what the form then reads of the test's bare document is not checked here).
     ''' </summary>
     Private Shared Sub VerDocumentos(ByVal frm As MDI, ByVal tFicha As Type)
         Dim frmFicha As Form = Pestanias(frm).Single()
