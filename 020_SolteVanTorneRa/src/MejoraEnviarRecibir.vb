@@ -926,15 +926,15 @@ Public Class MejoraEnviarRecibir
         Try
             If dTableDocs.Rows.Count > 0 Then
                 For Each dsRowDocsRetirar In dTableDocs.Rows
-                    If dsRowDocsRetirar("Id_Estado_Resincronizacion") = CType(0, ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion) Then
+                    If dsRowDocsRetirar("Id_Estado_Resincronizacion") = ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.Pendiente Then
 
                         oExpediente.UpdateActualizacionExpedienteServidor(dsRowDocsRetirar("Id_Expediente"), dateSincRec, False)
                         iResult = oDocumento.BorrarDocumento(dsRowDocsRetirar("Id_Expediente"), dsRowDocsRetirar("Id_Documento"), True)
 
                         If iResult = 1 Then
-                            dsRowDocsRetirar("Id_Estado_Resincronizacion") = CType(1, ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion)
+                            dsRowDocsRetirar("Id_Estado_Resincronizacion") = ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.EliminadoEnCliente
                         Else
-                            dsRowDocsRetirar("Id_Estado_Resincronizacion") = CType(3, ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion)
+                            dsRowDocsRetirar("Id_Estado_Resincronizacion") = ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.EliminacionNoPermitidaEnTraza
                         End If
                     End If
                 Next
@@ -978,11 +978,11 @@ Public Class MejoraEnviarRecibir
             If dTableReArmadoReSincro.Rows.Count > 0 Then
                 For Each dsRowDocsTratados In dTableReArmadoReSincro.Rows
                     If oDocumento.bExisteDocumento(CInt(dsRowDocsTratados("Id_Expediente")), CInt(dsRowDocsTratados("Id_Documento"))) Then
-                        If dsRowDocsTratados("Id_Estado_Resincronizacion") = CType(1, ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion) Then
-                            dsRowDocsTratados("Id_Estado_Resincronizacion") = CType(2, ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion)
+                        If dsRowDocsTratados("Id_Estado_Resincronizacion") = ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.EliminadoEnCliente Then
+                            dsRowDocsTratados("Id_Estado_Resincronizacion") = ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.Resincronizado
                         End If
                     Else
-                        dsRowDocsTratados("Id_Estado_Resincronizacion") = CType(1, ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion)
+                        dsRowDocsTratados("Id_Estado_Resincronizacion") = ComponentesDeServidor.Constantes.iTiposEstadosResincronizacion.EliminadoEnCliente
                     End If
                 Next
             End If
