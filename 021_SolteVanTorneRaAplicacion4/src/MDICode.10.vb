@@ -435,7 +435,7 @@ Partial Public Class MDICode
         Try
             ' The type is set before the floating explorer's contents are imported into the
             ' docked one.
-            m_frmMeMDI.UcExploradorExpedientes1.TipoExplorador = 0
+            m_frmMeMDI.UcExploradorExpedientes1.TipoExplorador = UcExploradorExpedientes.TiposExplorador.Mdi
             m_frmMeMDI.UcExploradorExpedientes1.ImportaContenidoDeExploradorTortafen(ucExploradorexpedientesFlotante)
 
         Catch ex As LogSavedException
