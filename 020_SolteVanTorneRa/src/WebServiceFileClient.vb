@@ -186,7 +186,7 @@ Public Class WebServiceFileClient
                 Next
             End If
             oBinaryWriter.Flush()
-            oFicheroAEnviar = CType(oMemoryStream.GetBuffer(), Byte())
+            oFicheroAEnviar = oMemoryStream.GetBuffer()
 
         Catch ex As LogSavedException
             Throw ex

@@ -227,7 +227,7 @@ Public Class FormDocumentoCode
             If m_frmDocumento.textBoxExpediente.Text.IndexOf(",") > 0 Then
                 expediente = m_frmDocumento.textBoxExpediente.Text.Substring(0, m_frmDocumento.textBoxExpediente.Text.IndexOf(","))
             End If
-            Dim frmDatosTecnicos As WinForm = UtilidadesCE.IrADatosTecnicos(CType(m_frmDocumento.dtPickerFechaEntrada.Value, Date), m_frmDocumento.IdExpediente, m_frmDocumento.IdDocumento, expediente, CType(m_frmDocumento.comboTrabajoDe.SelectedValue, Integer), m_frmDocumento.TipoFormato, m_frmDocumento.EnvioCompleto, m_frmDocumento.comboTitulo.SelectedValue, m_frmDocumento.IdDelegacionTramite, CODIGO_TIPO_CONVOCATORIA_ANTIGUA)
+            Dim frmDatosTecnicos As WinForm = UtilidadesCE.IrADatosTecnicos(m_frmDocumento.dtPickerFechaEntrada.Value, m_frmDocumento.IdExpediente, m_frmDocumento.IdDocumento, expediente, CType(m_frmDocumento.comboTrabajoDe.SelectedValue, Integer), m_frmDocumento.TipoFormato, m_frmDocumento.EnvioCompleto, m_frmDocumento.comboTitulo.SelectedValue, m_frmDocumento.IdDelegacionTramite, CODIGO_TIPO_CONVOCATORIA_ANTIGUA)
             'ponemos el titulo del documento antes (y tiene que estar asi en UtilidadesCE.IrADatostecnicos)
             If (Not frmDatosTecnicos Is Nothing) Then
                 If Not m_frmDocumento.bEsDocumentoNuevo Then

@@ -1211,7 +1211,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 				Dim validacion As Boolean
 				Dim frmDatosTecnicos As WinForm
 				frmDatosTecnicos = UtilidadesCE.IrADatosTecnicos(Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.FechaEntrada), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdExpediente), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDocumento), Me.m_frm.textBoxExpediente.Text & ", " & Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDocumento), 1, Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.Formato), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.EnvioCompleto), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdTipoTituloDocumento), Me.m_frm.ObtenerValorAtributoEnNodo(Me.m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDelegacionTramite), 0)
-				If frmDatosTecnicos IsNot Nothing Then m_frm.OnFormShow(CType(frmDatosTecnicos, WinForm), True)
+				If frmDatosTecnicos IsNot Nothing Then m_frm.OnFormShow(frmDatosTecnicos, True)
 			Catch excp As Generic.Log.LogSavedException
 				Throw excp
 			Catch ex As Exception

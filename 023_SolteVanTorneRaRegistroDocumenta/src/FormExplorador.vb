@@ -238,7 +238,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
                         MyBase.OnFormShow(oForm, True)
 
                     Else
-                        Dim oFormEstructuraDocumental As New FormEstructuraDocumental(CInt(iIdExpediente), CInt(iIdDocumento))
+                        Dim oFormEstructuraDocumental As New FormEstructuraDocumental(iIdExpediente, iIdDocumento)
                         ' The structure form receives the document id as text in its Tag.
                         oFormEstructuraDocumental.Tag = iIdDocumento.ToString
                         MyBase.OnFormShow(oFormEstructuraDocumental, True)
