@@ -165,9 +165,7 @@ Public Partial Class EnviarRecibir
         Try
             dbComando = ComponentesDeServidor.Consultas.dbCmdSelectIdEntidadDeColegiado(iIdColegiado)
             ' CInt turns a Nothing scalar into 0, but throws on DBNull.
-            Dim iIdEntidad As Integer = CInt(Database("DBCentral").GetScalarFromQuery(dbComando))
-
-            Return iIdEntidad
+            Return CInt(Database("DBCentral").GetScalarFromQuery(dbComando))
         Catch exLog As Log.LogSavedException
             Throw exLog
         Catch exc As Exception
