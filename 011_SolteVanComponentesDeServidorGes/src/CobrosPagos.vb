@@ -1144,11 +1144,11 @@ Public Class CobrosPagos
         Dim iIdCobroPago As Integer
         Try
             Try
-                If iIdCanal = 4 AndAlso dTableResumenesCobro.Rows.Count > 0 Then
+                If iIdCanal = ComponentesDeServidor.Constantes.iTiposCanalesEconomicos.Domiciliacion AndAlso dTableResumenesCobro.Rows.Count > 0 Then
                     For iIndice = 0 To dTableResumenesCobro.Rows.Count - 1
                         drowCobro = dTableResumenesCobro.Rows(iIndice)
 
-                        dTableCanal = dTableGetCanalPagoCobroEntidad(drowCobro.Item(ID_ENTIDAD_COLEGIADO), 1, "", dtFecha, iIdDelegacion, dbtrans, 4)
+                        dTableCanal = dTableGetCanalPagoCobroEntidad(drowCobro.Item(ID_ENTIDAD_COLEGIADO), 1, "", dtFecha, iIdDelegacion, dbtrans, ComponentesDeServidor.Constantes.iTiposCanalesEconomicos.Domiciliacion)
 
                         If dTableCanal.Rows.Count = 0 Then
                             Generic.Log.Server.LogServer.SaveErrorInLogFile("No hay canal de pago asociado a domiciliación de liquidaciones para el colegiado " & drowCobro.Item(ID_ENTIDAD_COLEGIADO).ToString & " en la delegacion " & iIdDelegacion.ToString)
@@ -1501,11 +1501,11 @@ Public Class CobrosPagos
                                 ' at iNumTalon + 1. For example, with iNumTalon = 100 and
                                 ' three channel-2 summaries, the numbers are 101, 102 and 103.
                                 ' Payments on other channels do not consume a number.
-                                If iIdCanal = 2 Then
+                                If iIdCanal = ComponentesDeServidor.Constantes.iTiposCanalesEconomicos.Talon Then
                                     iNumTalonSinitializar = iNumTalonSinitializar + 1
                                     iNumTalon = iNumTalonSinitializar
                                     cmdInsert = Consultas.dbCmdInsertCobrosPagos(iIdCobroPagoNew, 1, iIdCanal, sCuenta, dtFecha.ToShortDateString, drowResumen.Item(IMPORTE), "Transfer Liq: " & drowResumen.Item(RESUMEN_NUM), New Number(iNumTalon), New Number(DBNull.Value), sUsuario)
-                                ElseIf iIdCanal = 1 Then
+                                ElseIf iIdCanal = ComponentesDeServidor.Constantes.iTiposCanalesEconomicos.Transferencia Then
                                     cmdInsert = Consultas.dbCmdInsertCobrosPagos(iIdCobroPagoNew, 1, iIdCanal, sCuenta, dtFecha.ToShortDateString, drowResumen.Item(IMPORTE), "Transfer Liq: " & drowResumen.Item(RESUMEN_NUM), New Number(DBNull.Value), New Number(0), sUsuario)
                                 Else
                                     cmdInsert = Consultas.dbCmdInsertCobrosPagos(iIdCobroPagoNew, 1, iIdCanal, sCuenta, dtFecha.ToShortDateString, drowResumen.Item(IMPORTE), "Transfer Liq: " & drowResumen.Item(RESUMEN_NUM), New Number(DBNull.Value), New Number(DBNull.Value), sUsuario)
