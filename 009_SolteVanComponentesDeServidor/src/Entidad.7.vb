@@ -423,7 +423,7 @@ Partial Public Class Entidad
             For Each drColegiado In dtColegiados.Rows
                 ' Only member rows whose id_tipo_colegiado is 1 are processed; every other row is
                 ' skipped without error.
-                If drColegiado("id_tipo_colegiado") = 1 Then
+                If drColegiado("id_tipo_colegiado") = TiposColegiados.Arquitectos Then
                     ' The member id column has different names depending on the table passed in:
                     ' id_colegiado is used when that column exists, otherwise id_colegiado_actual.
                     ' The same column supplies both the entity lookup and the id written to the
