@@ -145,7 +145,7 @@ Partial Public Class Entidad
             sCampos = "Nombre, id_tipo_organismo"
             Me.CopiaRegistroTablaEntidad(dbtrans, iIdEntidad, iIdEntidadOriginal, "datos_entidades_organismos", sCampos, sUsuario)
             '2-b.obtenemos id mail para el caso de que haya que copiar el mail
-            iIdMail = CType(Database.Item("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.Mails), Integer)
+            iIdMail = Database.Item("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.Mails)
 
             sCampos = "mail" 'ojo!! campo calculado
             ' The mail row and its link row get the same iIdMail, so the new link points at the
@@ -154,13 +154,13 @@ Partial Public Class Entidad
             sCampos = "id_tipo_mail, fecha_inicial, mandar_aviso"
             Me.CopiaRegistroTablasEntidadMailDomicilioTelefono(dbtrans, iIdEntidad, iIdMail, iIdEntidadOriginal, "mail", "datos_entidades_entidades_mail", sCampos, sUsuario)
             'idMail=iiddomicilio.. no hay bronca porque son de tablas distintas y no poddra ser una entidad mail y domicilio al tiempo
-            iIdDomicilio = CType(Database.Item("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.Domicilios), Integer)
+            iIdDomicilio = Database.Item("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.Domicilios)
             sCampos = "calle, numero, piso, id_municipio, id_localidad, codigo_postal,Alias"
             Me.CopiaRegistroTablasEntidadMailDomicilioTelefono(dbtrans, iIdEntidad, iIdDomicilio, iIdEntidadOriginal, "domicilio", "datos_domicilios", sCampos, sUsuario)
             sCampos = "id_tipo_domicilio, fecha_inicial, mandarfactura"
             Me.CopiaRegistroTablasEntidadMailDomicilioTelefono(dbtrans, iIdEntidad, iIdDomicilio, iIdEntidadOriginal, "domicilio", "datos_objetos_domicilios", sCampos, sUsuario)
             '2-c.obtenemos id telefono para el caso de que haya que copiar el telefono
-            iIdTelefono = CType(Database.Item("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.Telefonos), Integer)
+            iIdTelefono = Database.Item("DBCentral").Sequences.GetNextSequence(Constantes.Secuencias.Telefonos)
 
             ' Phones follow the same two-step pattern as mail: first the phone row, then the link
             ' row, both with iIdTelefono.
@@ -226,7 +226,7 @@ Partial Public Class Entidad
 
             ' Callers ignore the returned count, so a copy that matched no rows is not treated as
             ' a failure.
-            Return CType(Database.Item("DBCentral").ExecuteQuery(dbCmd), Integer)
+            Return Database.Item("DBCentral").ExecuteQuery(dbCmd)
 
         Catch ex As LogSavedException
             Throw ex
