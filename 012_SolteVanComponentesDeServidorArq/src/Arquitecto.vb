@@ -2866,13 +2866,13 @@ Public Class Arquitecto
     ''' </summary>
     Public Function CSAEDameDatosArquitecto(ByVal sIdentificador As String) As Boolean
 
-        Dim oldesArqSoapClient As IXMEVIO.Busqueda_ArquitectosResponseBusqueda_ArquitectosResult
+        Dim oResultadoBusqueda As IXMEVIO.Busqueda_ArquitectosResponseBusqueda_ArquitectosResult
         Dim oRegConso As IXMEVIO.Registro_Consolidado
 
         Try
 
             oRegConso = New IXMEVIO.Registro_Consolidado()
-            oldesArqSoapClient = oRegConso.Busqueda_Arquitectos(sIdentificador)
+            oResultadoBusqueda = oRegConso.Busqueda_Arquitectos(sIdentificador)
             Return True
 
         Catch ex As LogSavedException
