@@ -544,7 +544,7 @@ Partial Public Class Documento
 
                 If Not ComponentesDeServidor.Constantes.TORNERA Then
                     WorkFlow = New Generic.WorkFlow.WorkFlowEngine
-                    WorkFlow.InsertObjectInTestedQueue(IdWorkFlow, 2, dbTrans)
+                    WorkFlow.InsertObjectInTestedQueue(IdWorkFlow, GRAFO_DOCUMENTO, dbTrans)
                 End If
             End If
 

@@ -365,7 +365,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                 Dim workFlowMotor As New WorkFlowEngine
                 ' The queue entry is written with dbTrans, so it is committed or rolled back
                 ' together with the closing updates above.
-                workFlowMotor.InsertObjectInTestedQueue(iIdWorkFlowDocumento, 2, dbTrans)
+                workFlowMotor.InsertObjectInTestedQueue(iIdWorkFlowDocumento, GRAFO_DOCUMENTO, dbTrans)
             End If
 
             'Si es TORTAFEN creamos registro en ActualizarExpediente y ActualizarDocumento

@@ -1865,7 +1865,7 @@ Friend Class EstructuraDocumentalBBDDSqlServer
                 dbCmd.Transaction = dbTrans
                 iIdWorkFlowDocumento = CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd))
                 docWorkFlow = New WorkFlowEngine
-                docWorkFlow.InsertObjectInTestedQueue(iIdWorkFlowDocumento, 2, dbTrans)
+                docWorkFlow.InsertObjectInTestedQueue(iIdWorkFlowDocumento, GRAFO_DOCUMENTO, dbTrans)
             End If
 
             If Constantes.TORNERA Then
