@@ -382,7 +382,7 @@ Partial Public Class FormDocumentos
                     ' The template lookup is only reached when Proporcion_Pe is 0 or negative,
                     ' because OrElse short-circuits.
                     If m_oFormDocumentosCode.m_dSetDocumento.Tables("TipoDocumento").Rows(0)("Proporcion_Pe") > 0 OrElse _
-                        Utilidades.ComprobarHayMetodoPlantillaParaCalculoPrecio(Me.comboTitulo.SelectedValue, Me.dtPickerFechaEntrada.Value) = 1 Then
+                        Utilidades.ComprobarHayMetodoPlantillaParaCalculoPrecio(Me.comboTitulo.SelectedValue, Me.dtPickerFechaEntrada.Value) = Utilidades.TiposMetodosCalculoDificultad.MetodoSociedadGallega Then
                         If m_oFormDocumentosCode.m_dSetDocumento.Tables("Tipos_Modificaciones").Rows.Count > 0 Then
                             ' A DBNull flag counts as False, so a row with only Modificaciones = 1
                             ' and nulls elsewhere does not scale-price.

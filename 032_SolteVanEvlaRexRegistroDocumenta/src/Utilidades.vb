@@ -1352,11 +1352,11 @@ Public Class Utilidades
         Dim sTiposDocumentosObraOficial As String
 
         Try
-            Dim bbbHoHayMetodoPlantillaParaCalculoPrecio As Byte
-            ' 1 opens the other-works screen, 0 opens the general or official-works screen, and 2
-            ' returns Nothing because the missing-types error has already been shown.
-            bbbHoHayMetodoPlantillaParaCalculoPrecio = ComprobarHayMetodoPlantillaParaCalculoPrecio(iIdTipoDocumentoTitulo, dtFechaEntrada)
-            If bbbHoHayMetodoPlantillaParaCalculoPrecio = 0 Then
+            Dim iTipoMetodoCalculo As Byte
+            ' MetodoSociedadGallega opens the other-works screen, MetodoDificultades opens the general or official-works
+            ' screen, and SinMetodoPlantilla returns Nothing because the missing-types error has already been shown.
+            iTipoMetodoCalculo = ComprobarHayMetodoPlantillaParaCalculoPrecio(iIdTipoDocumentoTitulo, dtFechaEntrada)
+            If iTipoMetodoCalculo = TiposMetodosCalculoDificultad.MetodoDificultades Then
                 Try
                     ' TiposDocumentosObraOficial holds a single numeric title id. A non-numeric
                     ' value throws in the conversion below and surfaces as a LogSavedException.
@@ -1366,7 +1366,7 @@ Public Class Utilidades
                 End Try
 
                 ' Only the one configured title id opens the official-works screen. Every other
-                ' title with code 0 gets FormDatosTecnicos.
+                ' title with MetodoDificultades gets FormDatosTecnicos.
                 If CType(sTiposDocumentosObraOficial, Double) <> iIdTipoDocumentoTitulo Then
 
                     oDatostecnicos = New FormDatosTecnicos(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
@@ -1376,7 +1376,7 @@ Public Class Utilidades
                     oDatosTecnicosObraOficial = New FormObraOficialAportaciones(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
                     LanzaPantallaDatosTecnicosCalculoDificultades = oDatosTecnicosObraOficial
                 End If
-            ElseIf bbbHoHayMetodoPlantillaParaCalculoPrecio = 1 Then
+            ElseIf iTipoMetodoCalculo = TiposMetodosCalculoDificultad.MetodoSociedadGallega Then
 
                 oDatosTecnicosAportaciones = New FormDatosTecnicosOtrosTrabajos(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
                 LanzaPantallaDatosTecnicosCalculoDificultades = oDatosTecnicosAportaciones
@@ -1409,9 +1409,9 @@ Public Class Utilidades
         Dim sTiposDocumentosObraOficial As String
 
         Try
-            Dim bbbHoHayMetodoPlantillaParaCalculoPrecio As Byte
-            bbbHoHayMetodoPlantillaParaCalculoPrecio = ComprobarHayMetodoPlantillaParaCalculoPrecio(iIdTipoDocumentoTitulo, dtFechaEntrada)
-            If bbbHoHayMetodoPlantillaParaCalculoPrecio = 0 Then
+            Dim iTipoMetodoCalculo As Byte
+            iTipoMetodoCalculo = ComprobarHayMetodoPlantillaParaCalculoPrecio(iIdTipoDocumentoTitulo, dtFechaEntrada)
+            If iTipoMetodoCalculo = TiposMetodosCalculoDificultad.MetodoDificultades Then
                 Try
                     sTiposDocumentosObraOficial = Configuration.ConfigurationSettings.AppSettings("TiposDocumentosObraOficial")
                 Catch ex As Exception
@@ -1427,7 +1427,7 @@ Public Class Utilidades
                     oDatosTecnicosObraOficial = New FormObraOficialAportaciones(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
                     LanzaPantallaDatosTecnicosCalculoDificultadesNuevaComplejidad = oDatosTecnicosObraOficial
                 End If
-            ElseIf bbbHoHayMetodoPlantillaParaCalculoPrecio = 1 Then
+            ElseIf iTipoMetodoCalculo = TiposMetodosCalculoDificultad.MetodoSociedadGallega Then
                 oDatosTecnicosAportaciones = New FormDatosTecnicosOtrosTrabajos(iIdExpediente, iIdDocumento, sExpedienteCodigo, iIdTipoTrabajo, iIdFormato, iEnvioCompleto, iIdTipoDocumentoTitulo, iIdDelegacionTramite)
                 LanzaPantallaDatosTecnicosCalculoDificultadesNuevaComplejidad = oDatosTecnicosAportaciones
             Else
