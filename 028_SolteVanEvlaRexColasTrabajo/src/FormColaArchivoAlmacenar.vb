@@ -36,12 +36,12 @@ Partial Public Class FormColaArchivoAlmacenar
         Dim oWinXPContextMenu As WinXPContextMenu = New WinXPContextMenu
         oWinXPContextMenu.ResourceKeyForText = "TextMenuArchivo"
 
-        ' Process 26 adds an archive item and 33 a recover item. Both call procesar, so only the
+        ' EsperandoAAlmacenar adds an archive item and EsperandoARecuperarAlmacen a recover item. Both call procesar, so only the
         ' label differs. Any other value leaves the ARCHIVO menu added with no item.
-        If m_iProceso = 26 Then
+        If m_iProceso = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.EsperandoAAlmacenar Then
             oWinXPContextMenu.AddMenuItem("TextArchivar", AddressOf procesar)
 
-            ElseIf m_iProceso = 33 Then
+            ElseIf m_iProceso = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.EsperandoARecuperarAlmacen Then
                 oWinXPContextMenu.AddMenuItem("TextRecuperar", AddressOf procesar)
             End If
         m_WXPcontextMenu.AddContextMenu(oWinXPContextMenu)
@@ -69,9 +69,9 @@ Partial Public Class FormColaArchivoAlmacenar
         ' The code-behind object is created before InitializeComponent, so it exists before any
         ' handler that delegates to it can run.
         m_oMeFormColaArchivoAlmacenarCode = New FormColaArchivoAlmacenarCode(Me)
-        'Por defecto iProceso = 26 (Coste Alta) e iEstado = 23 (Notificado)
-        'Cuando se llama con New() se llama con iProceso = 26 (Coste Alta)
-        m_iProceso = CType(26, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow)
+        'Por defecto iProceso = EsperandoAAlmacenar (Coste Alta) e iEstado = 23 (Notificado)
+        'Cuando se llama con New() se llama con iProceso = EsperandoAAlmacenar (Coste Alta)
+        m_iProceso = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.EsperandoAAlmacenar
         m_iEstado = CType(23, ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento)
 
         'This call is required by the Windows Form Designer.
@@ -79,7 +79,7 @@ Partial Public Class FormColaArchivoAlmacenar
         IResourceKeys_SetResourceKeys()
         InitWXPContextMenu()
 
-        ' This id differs from the one the two-argument constructor gives for the same process 26.
+        ' This id differs from the one the two-argument constructor gives for the same process EsperandoAAlmacenar.
         FormId = "ColaAlmacenado"
         Me.Text = ResourcesPool.GetString("TextColaArchivoAlmacenar")
     End Sub
@@ -98,7 +98,7 @@ Partial Public Class FormColaArchivoAlmacenar
         IResourceKeys_SetResourceKeys()
         InitWXPContextMenu()
 
-        If iProceso = 26 Then
+        If iProceso = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.EsperandoAAlmacenar Then
             FormId = "ColaArchivoAlmacenar"
             Me.Text = ResourcesPool.GetString("TextColaArchivoAlmacenar")
 
@@ -111,11 +111,11 @@ Partial Public Class FormColaArchivoAlmacenar
     End Sub
 
     Private Sub IResourceKeys_SetResourceKeys() Implements Generic.Resources.IResourceKeys.SetResourceKeys
-        ' The title key follows the process, 26 for archive and 33 for recover. Any other value
+        ' The title key follows the process, EsperandoAAlmacenar for archive and EsperandoARecuperarAlmacen for recover. Any other value
         ' leaves ResourceKeyForText as it was.
-        If m_iProceso = 26 Then
+        If m_iProceso = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.EsperandoAAlmacenar Then
             Me.ResourceKeyForText = "TextColaArchivoAlmacenar"
-        ElseIf m_iProceso = 33 Then
+        ElseIf m_iProceso = ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.EsperandoARecuperarAlmacen Then
             Me.ResourceKeyForText = "TextColaArchivoRecuperar"
         End If
 
