@@ -84,12 +84,12 @@ Public Class FormColaTrabajoSelladoCopias
 
 #Region "KeyResources"
     Private Sub SetResourceKeys() Implements Generic.Resources.IResourceKeys.SetResourceKeys
-        ' Compared against raw numbers, not enum members. m_iProceso is already set by its field
-        ' initializer at this point. Any value other than 30 or 32 falls through to TextProcesar.
-        If m_iProceso = 30 Then
+        ' m_iProceso is already set by its field initializer at this point. Any value other than
+        ' PendienteSellar or PendienteSellarCopiaColegial falls through to TextProcesar.
+        If m_iProceso = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.PendienteSellar Then
             Me.ResourceKeyForText = "TextSellado"
         Else
-            If m_iProceso = 32 Then
+            If m_iProceso = SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosWorkflow.PendienteSellarCopiaColegial Then
                 Me.ResourceKeyForText = "TextSelladoColegial"
             Else
                 Me.ResourceKeyForText = "TextProcesar"
