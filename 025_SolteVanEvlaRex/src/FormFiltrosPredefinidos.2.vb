@@ -453,7 +453,7 @@ Partial Public Class FormFiltrosPredefinidos
 #End Region
 
     ''' <summary>
-    ''' Mode 1 hides the field list and disables save, clear and the left bracket. Any other mode
+    ''' View mode hides the field list and disables save, clear and the left bracket. Any other mode
     ''' restores all three, so switching back needs no extra step. The remaining controls follow the
     ''' mode through their own ChangeDisplayMode.
     ''' </summary>
@@ -461,14 +461,14 @@ Partial Public Class FormFiltrosPredefinidos
         Try
             Me.textBoxNombreNuevoFiltro.ChangeDisplayMode(iMode)
             Me.textBoxValor.ChangeDisplayMode(iMode)
-            Me.listBoxCampos.Visible = IIf(iMode = 1, False, True)
+            Me.listBoxCampos.Visible = IIf(iMode = Gui.DisplayModes.View, False, True)
             Me.radioButtonOperadorAND.ChangeDisplayMode(iMode)
             Me.radioButtonOperadorOR.ChangeDisplayMode(iMode)
             Me.checkBoxOperadorNOT.ChangeDisplayMode(iMode)
             Me.ComboBoxOperador.ChangeDisplayMode(iMode)
-            Me.buttonGuardarFiltro.Enabled = IIf(iMode = 1, False, True)
-            Me.buttonLimpiarFiltro.Enabled = IIf(iMode = 1, False, True)
-            Me.buttonParentesisIzquierdo.Enabled = IIf(iMode = 1, False, True)
+            Me.buttonGuardarFiltro.Enabled = IIf(iMode = Gui.DisplayModes.View, False, True)
+            Me.buttonLimpiarFiltro.Enabled = IIf(iMode = Gui.DisplayModes.View, False, True)
+            Me.buttonParentesisIzquierdo.Enabled = IIf(iMode = Gui.DisplayModes.View, False, True)
         Catch oEx As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oEx.Message)
         Catch oEx As Exception
