@@ -222,7 +222,7 @@ Partial Public Class Documento
 
                 'CAMBIOS EN SECUENCIA28 para resincronización de documentos con sinergia. en el caso de borrado fisico con oficina abierta
                 'si la secuencia 29 esta activa no tiene sentido este control de resincronizacion
-                If TORNERA = False And shtTipoFormato = 2 Then
+                If TORNERA = False And shtTipoFormato = Constantes.TratamientoFormatoDocumento.Digital Then
                     ' This is the same update-then-insert resync as in the other overload,
                     ' with the row count kept in iRows.
                     dbCmd = Consultas.dbCmdUpdateDocumentosResincronizar(iIdExpediente, iIdDocumento, iIdExpediente, iIdDocumento, 0, Now, Nothing, New Object() {"sa"})
