@@ -1640,9 +1640,9 @@ Public Class GestorAvisos
                 iIdExpediente = dsDatosDocumento.Tables(0).Rows(0).Item("id_expediente")
                 iIdDocumento = dsDatosDocumento.Tables(0).Rows(0).Item("id_documento")
                 iIdDocumentoFormato = dsDatosDocumento.Tables(0).Rows(0).Item("id_tratamiento_Formato")
-                ' Only documents whose id_tratamiento_Formato equals 2 go on; any other value
+                ' Only documents whose id_tratamiento_Formato is Digital go on; any other value
                 ' does nothing.
-                If iIdDocumentoFormato = 2 Then
+                If iIdDocumentoFormato = Constantes.TiposFormatos.Digital Then
                     Call GenerarAvisoCfoVisadoParaBellarex(iIdExpediente, iIdDocumento, sUsuario)
                 End If
             End If
