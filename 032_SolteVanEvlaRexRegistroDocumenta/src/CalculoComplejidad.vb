@@ -1565,8 +1565,7 @@ Public Class CalculoComplejidad
                 dComplejidadTotal = dComplejidadTotal + Me.coef_Porcentaje_Extra_Reforma_Parcial_Sin_Cambio_Uso
             End If
 
-            Dim RetornoValue As Double = dComplejidadTotal
-            Return RetornoValue
+            Return dComplejidadTotal
 
         Catch ex1 As LogSavedException
             Throw ex1
