@@ -175,7 +175,7 @@ Public Class FormBajaEncarganteCode
             Dim dsEncargantes As DataSet = oDocs.DameEncargantesDeDocumento(m_iIdExpediente, m_iIdDocumento)
             ' The list is bound to a copy of the table, not to the table held by the returned
             ' DataSet.
-            Dim dt As DataTable = CType(dsEncargantes.Tables("Encargantes"), DataTable).Copy
+            Dim dt As DataTable = dsEncargantes.Tables("Encargantes").Copy
             m_frm.listViewEncargantes.Bind(dt)
             ' The id columns are hidden with width zero rather than removed, because their
             ' subitem text is read back when a row is removed.

@@ -504,13 +504,13 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
                 If m_bPlantillaCargada = False Then
                     OperacionesPreviasCambioTrabajo()
                     DameDocumentoOtrosTrabajosDatosTecnicos()
-                    CargarTrabajo(CType(CType(m_dSet.Tables("Baremacion_OtrosTrabajos"), DataTable).Rows(0).Item(ID_TRABAJO), Integer))
-                    m_oFrm.comboTrabajo.SelectedValue = CType(m_dSet.Tables("Baremacion_OtrosTrabajos"), DataTable).Rows(0).Item(ID_TRABAJO)
+                    CargarTrabajo(CType(m_dSet.Tables("Baremacion_OtrosTrabajos").Rows(0).Item(ID_TRABAJO), Integer))
+                    m_oFrm.comboTrabajo.SelectedValue = m_dSet.Tables("Baremacion_OtrosTrabajos").Rows(0).Item(ID_TRABAJO)
                 ElseIf m_bPlantillaCargada And m_iIdTrabajo <> m_dSet.Tables("Baremacion_OtrosTrabajos").Rows(0).Item(ID_TRABAJO) Then
                     OperacionesPreviasCambioTrabajo()
                     DameDocumentoOtrosTrabajosDatosTecnicos()
-                    CargarTrabajo(CType(CType(m_dSet.Tables("Baremacion_OtrosTrabajos"), DataTable).Rows(0).Item(ID_TRABAJO), Integer))
-                    m_oFrm.comboTrabajo.SelectedValue = CType(m_dSet.Tables("Baremacion_OtrosTrabajos"), DataTable).Rows(0).Item(ID_TRABAJO)
+                    CargarTrabajo(CType(m_dSet.Tables("Baremacion_OtrosTrabajos").Rows(0).Item(ID_TRABAJO), Integer))
+                    m_oFrm.comboTrabajo.SelectedValue = m_dSet.Tables("Baremacion_OtrosTrabajos").Rows(0).Item(ID_TRABAJO)
                 ElseIf m_bPlantillaCargada And m_iIdTrabajo = m_dSet.Tables("Baremacion_OtrosTrabajos").Rows(0).Item(ID_TRABAJO) Then
                     ' Same job, template still loaded: reapplying the parameter values held in
                     ' m_dSet undoes the grid edits, which are not written to m_dSet until a save.
