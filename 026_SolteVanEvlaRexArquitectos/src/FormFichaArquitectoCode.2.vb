@@ -420,7 +420,7 @@ Partial Public Class FormFichaArquitectoCode
                         frm.oWinPaginationDataGrid.RegisterCount = iNumRegistrosBusqueda '(para informar el datatable)
 
                         'columnas primarias
-                        frm.BasicColumns = frm.DameColumnasBasicas(DirectCast(dtResultados, DataTable), TiposEntidadesBuscables.Expedientes)
+                        frm.BasicColumns = frm.DameColumnasBasicas(dtResultados, TiposEntidadesBuscables.Expedientes)
                         'adjudicamos el manejador del evento que nos envia niColegiado
                         AddHandler frm.DataSelected, AddressOf Me.m_frmMeFormFichaArquitecto.LevantarElementosSeleccionados
                         '//añadimos el manejador del evento clickbutton del datagrid, para repaginar
@@ -502,7 +502,7 @@ Partial Public Class FormFichaArquitectoCode
                     frm.oWinPaginationDataGrid.RegisterCount = iNumRegistrosBusqueda '(para informar el datatable)
 
                     'columnas primarias
-                    frm.BasicColumns = frm.DameColumnasBasicas(DirectCast(dtResultados, DataTable), TiposEntidadesBuscables.Documentos)
+                    frm.BasicColumns = frm.DameColumnasBasicas(dtResultados, TiposEntidadesBuscables.Documentos)
                     'adjudicamos el manejador del evento que nos envia niColegiado
                     AddHandler frm.DataSelected, AddressOf Me.m_frmMeFormFichaArquitecto.LevantarElementosSeleccionados
                     '//añadimos el manejador del evento clickbutton del datagrid, para repaginar

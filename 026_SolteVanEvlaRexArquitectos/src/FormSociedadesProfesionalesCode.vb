@@ -1792,7 +1792,7 @@ Public Class FormSociedadesProfesionalesCode
         Try
             m_frmResultadosBusqueda = CType(form, FormResultados)
             EstablecerAspectoFormularioResultados(m_frmResultadosBusqueda)
-            CType(m_frmResultadosBusqueda, FormResultados).ShowDialog()
+            m_frmResultadosBusqueda.ShowDialog()
         Catch errsav As LogSavedException
             Throw errsav
         Catch ex As Exception
