@@ -77,7 +77,7 @@ Public Class FormConfirmacionAvisado
 
             ' The code object is created only after all controls are filled. Every button and
             ' menu handler forwards to it.
-            m_oMeFormConfirmacionAvisado = New FormConfirmacionAvisadoCode(CType(Me, FormConfirmacionAvisado), iIdAviso)
+            m_oMeFormConfirmacionAvisado = New FormConfirmacionAvisadoCode(Me, iIdAviso)
 
             ' Changin display mode to read_only
             WinTextBoxCanal.ChangeDisplayMode(DisplayModes.View)
@@ -143,7 +143,7 @@ Public Class FormConfirmacionAvisado
 
             InitWXPContextMenu()
 
-            m_oMeFormConfirmacionAvisado = New FormConfirmacionAvisadoCode(CType(Me, FormConfirmacionAvisado), iIdAviso)
+            m_oMeFormConfirmacionAvisado = New FormConfirmacionAvisadoCode(Me, iIdAviso)
 
             ' Changin display mode to read_only
             buttonAceptar.Enabled = False
