@@ -451,7 +451,7 @@ Partial Friend Class FormFiltrosPredefinidosCode
         Try
             ' obtener la consulta e iniciar el constructor
             sConsulta = m_Formulario.richTextConsulta.Text
-            iStart = CType(Me.m_Formulario.richTextConsulta.Text.Length, Integer)
+            iStart = Me.m_Formulario.richTextConsulta.Text.Length
             ' ver que sea posible añadir la parte seleccionada
             If m_Formulario.listBoxCampos.SelectedIndex <> -1 Then
                 ' iniciar el constructor
