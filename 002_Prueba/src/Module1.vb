@@ -19,9 +19,10 @@ Module Module1
                 MessageBox.Show("No se encuentra el archivo TorneRa.config")
             End If
         Catch ex As Exception
-            ' Malformed XML or a missing AppFolderName ends here with no message shown.
+            ' Malformed XML or a missing AppFolderName ends here and the error message is shown.
             Dim sMsg As String
             sMsg = ex.Message
+            MessageBox.Show(sMsg)
         End Try
 
     End Sub
