@@ -22,6 +22,8 @@ Public Class ProcessLauncher
                 Case True
                     oStartedProcess.WaitForExit()
             End Select
+            oStartedProcess.Dispose()
+            oProcess.Dispose()
             Return nProcessID
         Catch ex As Exception
             Throw (ex)
@@ -47,6 +49,8 @@ Public Class ProcessLauncher
                 Case True
                     oStartedProcess.WaitForExit()
             End Select
+            oStartedProcess.Dispose()
+            oProcess.Dispose()
             Return nProcessID
         Catch ex As Exception
             Throw (ex)
