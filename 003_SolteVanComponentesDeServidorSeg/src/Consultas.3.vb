@@ -107,8 +107,10 @@ Partial Public Module Consultas
             dbCmdInsertInstanciasFirmas = Database.Item("DBCentral").NewCommand(sbSQL.ToString())
 
         Catch ex As Exception
-            dbCmdInsertInstanciasFirmas.Dispose()
-            dbCmdInsertInstanciasFirmas = Nothing
+            If Not dbCmdInsertInstanciasFirmas Is Nothing Then
+                dbCmdInsertInstanciasFirmas.Dispose()
+                dbCmdInsertInstanciasFirmas = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -173,8 +175,10 @@ Partial Public Module Consultas
             dbCmdInsertInstanciasNuevasFirmas = Database.Item("DBCentral").NewCommand(sbSQL.ToString())
 
         Catch ex As Exception
-            dbCmdInsertInstanciasNuevasFirmas.Dispose()
-            dbCmdInsertInstanciasNuevasFirmas = Nothing
+            If Not dbCmdInsertInstanciasNuevasFirmas Is Nothing Then
+                dbCmdInsertInstanciasNuevasFirmas.Dispose()
+                dbCmdInsertInstanciasNuevasFirmas = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -216,13 +220,15 @@ Partial Public Module Consultas
             sbSQL.Append( _
                     ", " & Database.Item("DBCentral").QueryLiteral.FromString(sNumeroSerie) & " ")
             sbSQL.Append( _
-                   ", " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dFecha) & " " & sSQLAuditValues & " ")
+                   ", " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dFecha) & " " & sSQLAuditValues & " ) ")
 
             dbCmdInsertInstanciasNuevasFirmasRespuestaOCSP = Database.Item("DBCentral").NewCommand(sbSQL.ToString())
 
         Catch ex As Exception
-            dbCmdInsertInstanciasNuevasFirmasRespuestaOCSP.Dispose()
-            dbCmdInsertInstanciasNuevasFirmasRespuestaOCSP = Nothing
+            If Not dbCmdInsertInstanciasNuevasFirmasRespuestaOCSP Is Nothing Then
+                dbCmdInsertInstanciasNuevasFirmasRespuestaOCSP.Dispose()
+                dbCmdInsertInstanciasNuevasFirmasRespuestaOCSP = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -259,8 +265,10 @@ Partial Public Module Consultas
 
 
         Catch ex As Exception
-            dbCmdSelectOrdenFirma.Dispose()
-            dbCmdSelectOrdenFirma = Nothing
+            If Not dbCmdSelectOrdenFirma Is Nothing Then
+                dbCmdSelectOrdenFirma.Dispose()
+                dbCmdSelectOrdenFirma = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -300,8 +308,10 @@ Partial Public Module Consultas
             dbCmdUpdateInstanciasFirmas = Database.Item("DBCentral").NewCommand(sbSQL.ToString())
 
         Catch ex As Exception
-            dbCmdUpdateInstanciasFirmas.Dispose()
-            dbCmdUpdateInstanciasFirmas = Nothing
+            If Not dbCmdUpdateInstanciasFirmas Is Nothing Then
+                dbCmdUpdateInstanciasFirmas.Dispose()
+                dbCmdUpdateInstanciasFirmas = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -339,8 +349,10 @@ Partial Public Module Consultas
             dbCmdUpdateInstanciasNuevasFirmas = Database.Item("DBCentral").NewCommand(sbSQL.ToString())
 
         Catch ex As Exception
-            dbCmdUpdateInstanciasNuevasFirmas.Dispose()
-            dbCmdUpdateInstanciasNuevasFirmas = Nothing
+            If Not dbCmdUpdateInstanciasNuevasFirmas Is Nothing Then
+                dbCmdUpdateInstanciasNuevasFirmas.Dispose()
+                dbCmdUpdateInstanciasNuevasFirmas = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -374,8 +386,10 @@ Partial Public Module Consultas
             dbCmdUpdateInstanciasNuevasFirmasRetencion = Database.Item("DBCentral").NewCommand(sbSQL.ToString())
 
         Catch ex As Exception
-            dbCmdUpdateInstanciasNuevasFirmasRetencion.Dispose()
-            dbCmdUpdateInstanciasNuevasFirmasRetencion = Nothing
+            If Not dbCmdUpdateInstanciasNuevasFirmasRetencion Is Nothing Then
+                dbCmdUpdateInstanciasNuevasFirmasRetencion.Dispose()
+                dbCmdUpdateInstanciasNuevasFirmasRetencion = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -410,8 +424,10 @@ Partial Public Module Consultas
             dbCmdUpdateInstanciasNuevasFirmasFirma = Database.Item("DBCentral").NewCommand(sbSQL.ToString())
 
         Catch ex As Exception
-            dbCmdUpdateInstanciasNuevasFirmasFirma.Dispose()
-            dbCmdUpdateInstanciasNuevasFirmasFirma = Nothing
+            If Not dbCmdUpdateInstanciasNuevasFirmasFirma Is Nothing Then
+                dbCmdUpdateInstanciasNuevasFirmasFirma.Dispose()
+                dbCmdUpdateInstanciasNuevasFirmasFirma = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -443,8 +459,10 @@ Partial Public Module Consultas
             dbCmdUpdateInstanciasNuevasFirmasIdEntidadInexistente = Database.Item("DBCentral").NewCommand(sbSQL.ToString())
 
         Catch ex As Exception
-            dbCmdUpdateInstanciasNuevasFirmasIdEntidadInexistente.Dispose()
-            dbCmdUpdateInstanciasNuevasFirmasIdEntidadInexistente = Nothing
+            If Not dbCmdUpdateInstanciasNuevasFirmasIdEntidadInexistente Is Nothing Then
+                dbCmdUpdateInstanciasNuevasFirmasIdEntidadInexistente.Dispose()
+                dbCmdUpdateInstanciasNuevasFirmasIdEntidadInexistente = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -486,8 +504,10 @@ Partial Public Module Consultas
             dbCmdUpdateFechaFinalInstanciasNuevasFirmas = Database.Item("DBCentral").NewCommand(sbSQL.ToString())
 
         Catch ex As Exception
-            dbCmdUpdateFechaFinalInstanciasNuevasFirmas.Dispose()
-            dbCmdUpdateFechaFinalInstanciasNuevasFirmas = Nothing
+            If Not dbCmdUpdateFechaFinalInstanciasNuevasFirmas Is Nothing Then
+                dbCmdUpdateFechaFinalInstanciasNuevasFirmas.Dispose()
+                dbCmdUpdateFechaFinalInstanciasNuevasFirmas = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
