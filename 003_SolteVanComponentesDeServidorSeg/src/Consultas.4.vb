@@ -211,13 +211,12 @@ Partial Public Module Consultas
             lngSQL.Append("Select id_entidad ")
             lngSQL.Append("FROM certificados ")
             lngSQL.Append("WHERE ( numero_serie = " & Database("DBCentral").QueryLiteral.FromString(sNumSerie) & " ")
-            ' And binds tighter than Or, so this reads as "end date is NULL, or (start <= now
-            ' and end >= now)". A row with a NULL end date therefore matches whatever its
-            ' start date is, unlike dbCmdSelectCertificadoPorNumSerie, which always requires
-            ' the start date.
-            lngSQL.Append(") And ( ( fecha_fin_validez Is NULL ) Or ( fecha_inicio_validez ")
+            ' This reads as "start <= now, and (end date is NULL or end >= now)". As in
+            ' dbCmdSelectCertificadoPorNumSerie, a NULL end date counts as no expiry, but the
+            ' start date is always required.
+            lngSQL.Append(") And ( fecha_inicio_validez ")
             lngSQL.Append("< = " & Database("DBCentral").QueryLiteral.FromDateTime(Now) & " ")
-            lngSQL.Append(") And ( fecha_fin_validez > = " & Database("DBCentral").QueryLiteral.FromDateTime(Now) & " ")
+            lngSQL.Append(") And ( ( fecha_fin_validez Is NULL ) Or ( fecha_fin_validez > = " & Database("DBCentral").QueryLiteral.FromDateTime(Now) & " ")
             lngSQL.Append(") ) And ( (id_tipo_uso_certificado = 1) Or (id_tipo_uso_certificado ")
             lngSQL.Append("= 3) Or (id_tipo_uso_certificado = 5) Or ")
             lngSQL.Append("(id_tipo_uso_certificado = 7) ) ")
