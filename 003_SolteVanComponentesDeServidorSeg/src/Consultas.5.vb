@@ -126,8 +126,10 @@ Public Module Consultas
             dbRetorno = Database.Item("DBCentral").NewCommand(sbSqlDelete.ToString)
 
         Catch exc As Exception
-            dbRetorno.Dispose()
-            dbRetorno = Nothing
+            If Not dbRetorno Is Nothing Then
+                dbRetorno.Dispose()
+                dbRetorno = Nothing
+            End If
             'Grabar la pila
             LogServer.SaveErrorInLogFile(exc)
         Finally
@@ -157,8 +159,10 @@ Public Module Consultas
             dbRetorno = Database.Item("DBCentral").NewCommand(sbSqlDelete.ToString)
 
         Catch exc As Exception
-            dbRetorno.Dispose()
-            dbRetorno = Nothing
+            If Not dbRetorno Is Nothing Then
+                dbRetorno.Dispose()
+                dbRetorno = Nothing
+            End If
             'Grabar la pila
             LogServer.SaveErrorInLogFile(exc)
         Finally
@@ -188,8 +192,10 @@ Public Module Consultas
             dbRetorno = Database.Item("DBCentral").NewCommand(sbSqlDelete.ToString)
 
         Catch exc As Exception
-            dbRetorno.Dispose()
-            dbRetorno = Nothing
+            If Not dbRetorno Is Nothing Then
+                dbRetorno.Dispose()
+                dbRetorno = Nothing
+            End If
             'Grabar la pila
             LogServer.SaveErrorInLogFile(exc)
         Finally
@@ -222,8 +228,10 @@ Public Module Consultas
             dbRetorno = Database.Item("DBCentral").NewCommand(sbSqlDelete.ToString)
 
         Catch exc As Exception
-            dbRetorno.Dispose()
-            dbRetorno = Nothing
+            If Not dbRetorno Is Nothing Then
+                dbRetorno.Dispose()
+                dbRetorno = Nothing
+            End If
             'Grabar la pila
             LogServer.SaveErrorInLogFile(exc)
         Finally
@@ -257,8 +265,10 @@ Public Module Consultas
 
             dbRetorno = Database.Item("DBCentral").NewCommand(sbSqlDelete.ToString)
         Catch exc As Exception
-            dbRetorno.Dispose()
-            dbRetorno = Nothing
+            If Not dbRetorno Is Nothing Then
+                dbRetorno.Dispose()
+                dbRetorno = Nothing
+            End If
             'Grabar la pila
             LogServer.SaveErrorInLogFile(exc)
         Finally
