@@ -434,8 +434,10 @@ Partial Public Module Consultas
 
         Catch exc As Exception
 
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
 
             Log.Server.LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException()
@@ -467,8 +469,10 @@ Partial Public Module Consultas
 
         Catch exc As Exception
 
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
 
             Log.Server.LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException()
@@ -504,8 +508,10 @@ Partial Public Module Consultas
 
         Catch exc As Exception
 
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
 
             Log.Server.LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException()
@@ -541,8 +547,10 @@ Partial Public Module Consultas
 
         Catch exc As Exception
 
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
 
             Log.Server.LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException()
@@ -579,8 +587,10 @@ Partial Public Module Consultas
 
         Catch exc As Exception
 
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
 
             Log.Server.LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException()
@@ -608,7 +618,7 @@ Partial Public Module Consultas
 
             sb.Append(" Select Validacion_Usuarios.Id, Validacion_Usuarios.Usuario, Validacion_Usuarios_Claves.Id_Colegiado, Validacion_Usuarios_Claves.Es_Usuario_Delegado, Validacion_Usuarios_Claves.Es_Sociedad, ")
             sb.Append(" Validacion_Usuarios_Claves.Mail, Validacion_Usuarios_Claves.Fecha_Ultima_Conexion, Validacion_Usuarios_Claves.ClientID, Validacion_Usuarios_Claves.ClientSecret, ")
-            sb.Append(" DATOS_ENTIDADES_Entidades.Id_Entidad, COALESCE(RTrim(DATOS_ENTIDADES_Personas.Nombre + ' ' + apellido1 + ' ' + apellido2), DATOS_ENTIDADES_Organismos.Nombre) AS Nombre ")
+            sb.Append(" DATOS_ENTIDADES_Entidades.Id_Entidad, COALESCE(RTrim(DATOS_ENTIDADES_Personas.Nombre + ' ' + apellido1 + ' ' + COALESCE(apellido2, '')), DATOS_ENTIDADES_Organismos.Nombre) AS Nombre ")
             sb.Append(" From DATOS_ENTIDADES_Personas RIGHT OUTER Join ")
             sb.Append(" DATOS_ENTIDADES_Entidades On DATOS_ENTIDADES_Personas.Id_Entidad = DATOS_ENTIDADES_Entidades.Id_Entidad LEFT OUTER Join ")
             sb.Append(" DATOS_ENTIDADES_Organismos On DATOS_ENTIDADES_Entidades.Id_Entidad = DATOS_ENTIDADES_Organismos.Id_Entidad RIGHT OUTER Join ")
@@ -623,8 +633,10 @@ Partial Public Module Consultas
 
         Catch exc As Exception
 
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
 
             Log.Server.LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException()
@@ -664,8 +676,10 @@ Partial Public Module Consultas
 
         Catch exc As Exception
 
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
 
             Log.Server.LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException()
@@ -701,8 +715,10 @@ Partial Public Module Consultas
 
         Catch exc As Exception
 
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
 
             Log.Server.LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException()
@@ -741,8 +757,10 @@ Partial Public Module Consultas
 
         Catch exc As Exception
 
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
 
             Log.Server.LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException()
@@ -779,8 +797,10 @@ Partial Public Module Consultas
 
         Catch exc As Exception
 
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
 
             Log.Server.LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException()
@@ -815,8 +835,10 @@ Partial Public Module Consultas
 
         Catch exc As Exception
 
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
 
             Log.Server.LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException()
