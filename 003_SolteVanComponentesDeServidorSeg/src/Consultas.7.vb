@@ -41,7 +41,7 @@ Partial Public Module Consultas
             CommandSelect = Database.Item("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            CommandSelect.Dispose()
+            If CommandSelect IsNot Nothing Then CommandSelect.Dispose()
             CommandSelect = Nothing
             ' The error is logged first, and callers then receive a LogSavedException instead of
             ' the original exception.
@@ -92,7 +92,7 @@ Partial Public Module Consultas
             CommandSelect = Database.Item("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            CommandSelect.Dispose()
+            If CommandSelect IsNot Nothing Then CommandSelect.Dispose()
             CommandSelect = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -128,7 +128,7 @@ Partial Public Module Consultas
             ' Creamos el comando
             CommandSelect = Database.Item("DBCentral").NewCommand(sSQL.ToString)
         Catch ex As Exception
-            CommandSelect.Dispose()
+            If CommandSelect IsNot Nothing Then CommandSelect.Dispose()
             CommandSelect = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -172,7 +172,7 @@ Partial Public Module Consultas
             CommandSelect = Database.Item("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            CommandSelect.Dispose()
+            If CommandSelect IsNot Nothing Then CommandSelect.Dispose()
             CommandSelect = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -203,7 +203,7 @@ Partial Public Module Consultas
             ' Creamos el comando
             CommandDelete = Database.Item("DBCentral").NewCommand(sSQL.ToString)
         Catch ex As Exception
-            CommandDelete.Dispose()
+            If CommandDelete IsNot Nothing Then CommandDelete.Dispose()
             CommandDelete = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -246,7 +246,7 @@ Partial Public Module Consultas
             ' Creamos el comando
             CommandInsert = Database.Item("DBCentral").NewCommand(sSQL.ToString)
         Catch ex As Exception
-            CommandInsert.Dispose()
+            If CommandInsert IsNot Nothing Then CommandInsert.Dispose()
             CommandInsert = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -288,7 +288,7 @@ Partial Public Module Consultas
             ' Creamos el comando
             CommandUpdate = Database.Item("DBCentral").NewCommand(sSQL.ToString)
         Catch ex As Exception
-            CommandUpdate.Dispose()
+            If CommandUpdate IsNot Nothing Then CommandUpdate.Dispose()
             CommandUpdate = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -326,7 +326,7 @@ Partial Public Module Consultas
             ' Creamos el comando
             CommandSelect = Database.Item("DBCentral").NewCommand(sSQL.ToString)
         Catch ex As Exception
-            CommandSelect.Dispose()
+            If CommandSelect IsNot Nothing Then CommandSelect.Dispose()
             CommandSelect = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -374,7 +374,7 @@ Partial Public Module Consultas
             ' Creamos el comando
             cmmInsert = Database.Item("DBCentral").NewCommand(sSql.ToString)
         Catch ex As Exception
-            cmmInsert.Dispose()
+            If cmmInsert IsNot Nothing Then cmmInsert.Dispose()
             cmmInsert = Nothing
             LogServer.SaveErrorInLogFile(ex)
             ' Unlike the other builders, this one attaches a message that identifies the failed
