@@ -43,8 +43,10 @@ Partial Public Module Consultas
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, _
                     iId_Funcionalidad, _
                     sDescripcion, _
@@ -188,8 +190,10 @@ Partial Public Module Consultas
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, _
                     lId_Funcionalidad, _
                     iId_Idioma, _
@@ -220,8 +224,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException("Error al crear la SQL para seleccionar los idiomas.")
         Finally
@@ -248,8 +254,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, iId_Idioma)
             Throw New LogSavedException("Error al crear la SQL para seleccionar las funcionalidades.")
         Finally
@@ -278,8 +286,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, sUsuario)
             Throw New LogSavedException("Error al crear la SQL para seleccionar los permisos de un usuario.")
         Finally
@@ -315,8 +325,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException("Error al crear la SQL para seleccionar los permisos de un usuario.")
         Finally
@@ -347,8 +359,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException("Error al crear la SQL para seleccionar los permisos de un usuario.")
         Finally
@@ -374,8 +388,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, sUsuario)
             Throw New LogSavedException("Error al crear la SQL para seleccionar un usuario.")
         Finally
@@ -402,8 +418,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, sUsuario)
             Throw New LogSavedException("Error al crear la SQL para seleccionar un usuario.")
         Finally
@@ -473,8 +491,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, _
                     sUsuario, _
                     iId_Funcionalidad, _
@@ -522,8 +542,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, sUsuario, sClausulaIn)
             Throw New LogSavedException("Error al crear la SQL que borra permisos.")
         Finally
@@ -563,8 +585,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, _
                         sUsuario, _
                         iId_Funcionalidad, _
@@ -600,8 +624,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, iId_Idioma)
             Throw New LogSavedException("Error al crear la SQL que selecciona los roles.")
         Finally
@@ -632,8 +658,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, iId_Rol, iId_Idioma)
             Throw New LogSavedException("Error al crear la SQL que selecciona las funcionalidades de un rol.")
         Finally
@@ -686,8 +714,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, sUsuario)
             Throw New LogSavedException
         Finally
@@ -715,8 +745,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, sUsuario)
             Throw New LogSavedException
         Finally
@@ -742,8 +774,10 @@ Partial Public Module Consultas
             dbcmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbcmd.Dispose()
-            dbcmd = Nothing
+            If Not dbcmd Is Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex, sUsuario)
             Throw New LogSavedException
         Finally
