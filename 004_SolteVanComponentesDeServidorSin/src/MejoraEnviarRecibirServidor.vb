@@ -171,7 +171,7 @@ Public Class MejoraEnviarRecibirServidor
     Public Function GetFileStream(ByVal sFile As String, ByVal sFileMode As FileMode, ByRef sStream As Stream) As Boolean
 
         Try
-            sStream = New FileStream(sFile, IO.FileMode.Open)
+            sStream = New FileStream(sFile, sFileMode)
             Return True
 
         Catch ex As Exception
@@ -321,7 +321,7 @@ Public Class MejoraEnviarRecibirServidor
 
                         'Obtener el filtro sin la condición de fechas que sigue al AND
 
-                        If Not iPosSeguidaAND = -1 Then
+                        If Not iPosSeguidaAND = -1 AndAlso iPosSeguidaAND < iPosSeguidaOR Then
 
 
                             sFiltro = sFiltrosRestantes.Substring(0, iPosSeguidaAND - 1)
