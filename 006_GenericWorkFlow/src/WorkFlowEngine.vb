@@ -119,9 +119,9 @@ Public Class WorkFlowEngine
 
             'wake up de testing thread
             SyncLock GetType(WorkFlowEngine)
-                ' A pulse only reaches a thread already in Monitor.Wait. If the testing thread
-                ' is busy, the pulse is lost, but the thread queries the queue again before it
-                ' waits.
+                ' A pulse only reaches a thread already in Monitor.Wait, so the insert is also
+                ' recorded in bQueueChanged, which the testing thread checks before it waits.
+                bQueueChanged = True
                 Monitor.PulseAll(GetType(WorkFlowEngine))
             End SyncLock
 
@@ -185,6 +185,8 @@ Public Class WorkFlowEngine
     End Function
 
     Private Shared bEndTestingThread As Boolean = False
+    ' Set under the monitor by InsertObjectInTestedQueue and cleared by the testing thread.
+    Private Shared bQueueChanged As Boolean = False
     Public Shared Sub EndThread()
         Try
 
@@ -281,8 +283,11 @@ Public Class WorkFlowEngine
                     'wait until objects are increased
                     SyncLock GetType(WorkFlowEngine)
                         ' Empty queue: sleep until InsertObjectInTestedQueue or EndThread
-                        ' pulses.
-                        Monitor.Wait(GetType(WorkFlowEngine))
+                        ' pulses, unless an insert was recorded since the last wait.
+                        If Not bQueueChanged Then
+                            Monitor.Wait(GetType(WorkFlowEngine))
+                        End If
+                        bQueueChanged = False
                     End SyncLock
                 End If
 
