@@ -420,8 +420,8 @@ Friend Module Consultas
 
             sqlBuilder = New System.Text.StringBuilder(963)
 
-            sqlBuilder.Append("SELECT iif ( isnull ( ded.calle ) , 0 , ded.calle ) +' '+IIF ( isnull ")
-            sqlBuilder.Append("( ded.numero ) , 0 , ded.numero ) +' '+IIF ( isnull ( ded.piso ) , 0 ")
+            sqlBuilder.Append("SELECT iif ( isnull ( ded.calle ) , '' , ded.calle ) +' '+IIF ( isnull ")
+            sqlBuilder.Append("( ded.numero ) , '' , ded.numero ) +' '+IIF ( isnull ( ded.piso ) , '' ")
             sqlBuilder.Append(", ded.piso ) ")
             ' direccion is street, number and floor separated by spaces, followed by ". " and
             ' the municipality name.
@@ -673,8 +673,10 @@ Friend Module Consultas
             Return iDBCommand
 
         Catch ex As Exception
-            iDBCommand.Dispose()
-            iDBCommand = Nothing
+            If Not iDBCommand Is Nothing Then
+                iDBCommand.Dispose()
+                iDBCommand = Nothing
+            End If
 
             Server.LogServer.SaveErrorInLogFile(ex)
             ' Registra informacion en el LOG sobre la excepcion capturada
@@ -1023,7 +1025,7 @@ Friend Module Consultas
             sqlBuilder.Append("( isnull ( personas.apellido2 ) , ' ' , personas.apellido2 ) ) AS nome ")
             sqlBuilder.Append(", iif ( isnull ( [calle] ) , ' ' , [calle] ) +iif ( isnull ( [numero] ")
             sqlBuilder.Append(") , ' ' , ' , '+[NUMERO] ) +iif ( isnull ( [piso] ) , ' ' , ' , '+[PISO] ")
-            sqlBuilder.Append(") AS domicilio , datos_entidades_entidades.nif , iif ( isnull ( [tagilocalidad.nombre] ")
+            sqlBuilder.Append(") AS domicilio , datos_entidades_entidades.nif , iif ( isnull ( [tagimunicipio.nombre] ")
             sqlBuilder.Append(") , ' ' , [tagimunicipio.nombre] ) AS municipio , iif ( isnull ( [tagilocalidad.nombre] ")
             sqlBuilder.Append(") , ' ' , [tagilocalidad.nombre] ) AS localidad , documentos_encargantes.id_encargante ")
             sqlBuilder.Append(", datos_domicilios.codigo_postal AS cp , tipos_areas_geograficas_idiomas.nombre ")
@@ -1042,11 +1044,11 @@ Friend Module Consultas
             sqlBuilder.Append("LEFT JOIN datos_entidades_personas AS personas ON datos_entidades_entidades.id_entidad ")
             sqlBuilder.Append("= personas.id_entidad ) ")
             sqlBuilder.Append("LEFT JOIN tipos_areas_geograficas_idiomas AS tagilocalidad ON datos_domicilios.id_localidad ")
-            sqlBuilder.Append("= tagilocalidad.id_area ) ")
+            sqlBuilder.Append("= tagilocalidad.id_area AND tagilocalidad.id_idioma = tagimunicipio.id_idioma ) ")
             sqlBuilder.Append("LEFT JOIN tipos_areas_geograficas ON tagimunicipio.id_area = tipos_areas_geograficas.id_area ")
             sqlBuilder.Append(") ")
             sqlBuilder.Append("LEFT JOIN tipos_areas_geograficas_idiomas ON tipos_areas_geograficas.id_padre_area ")
-            sqlBuilder.Append("= tipos_areas_geograficas_idiomas.id_area ")
+            sqlBuilder.Append("= tipos_areas_geograficas_idiomas.id_area AND tipos_areas_geograficas_idiomas.id_idioma = tagimunicipio.id_idioma ")
             ' The language filter on tagimunicipio sits in WHERE. A requester with no address,
             ' or whose municipality has no name in language 2, gives no row.
             sqlBuilder.Append("WHERE ( ( ( tagimunicipio.id_idioma ) = 2 ) AND ( ( documentos_encargantes.id_expediente ")
@@ -1207,8 +1209,10 @@ Friend Module Consultas
             Return IDBcommand
 
         Catch ex As Exception
-            IDBcommand.Dispose()
-            IDBcommand = Nothing
+            If Not IDBcommand Is Nothing Then
+                IDBcommand.Dispose()
+                IDBcommand = Nothing
+            End If
 
             Server.LogServer.SaveErrorInLogFile(ex)
             ' Registra informacion en el LOG sobre la excepcion capturada
@@ -1364,8 +1368,8 @@ Friend Module Consultas
 
             sqlBuilder = New System.Text.StringBuilder(1229)
             sqlBuilder.Append("SELECT DISTINCT tdi.nombre AS td , iif ( isnull ( [ded].[calle] ) , ")
-            sqlBuilder.Append("0 , [ded].[calle] ) +' , '+IIF ( isnull ( [ded].[numero] ) , 0 , [ded].[numero] ")
-            sqlBuilder.Append(") +' '+IIF ( isnull ( [ded].[piso] ) , 0 , [ded].[piso] ) AS calle , ")
+            sqlBuilder.Append("'' , [ded].[calle] ) +' , '+IIF ( isnull ( [ded].[numero] ) , '' , [ded].[numero] ")
+            sqlBuilder.Append(") +' '+IIF ( isnull ( [ded].[piso] ) , '' , [ded].[piso] ) AS calle , ")
             sqlBuilder.Append("ded.codigo_postal AS cp , tagi_mun.nombre AS municipio , tagi_loc.nombre ")
             sqlBuilder.Append("AS localidad , tipos_areas_geograficas_idiomas.nombre AS provincia ")
             sqlBuilder.Append("FROM ( ( datos_domicilios AS ded ")
@@ -1504,8 +1508,10 @@ Friend Module Consultas
             Return IDBcommand
 
         Catch ex As Exception
-            IDBcommand.Dispose()
-            IDBcommand = Nothing
+            If Not IDBcommand Is Nothing Then
+                IDBcommand.Dispose()
+                IDBcommand = Nothing
+            End If
 
 
             Server.LogServer.SaveErrorInLogFile(ex)
@@ -1547,8 +1553,10 @@ Friend Module Consultas
             Return IDBcommand
 
         Catch ex As Exception
-            IDBcommand.Dispose()
-            IDBcommand = Nothing
+            If Not IDBcommand Is Nothing Then
+                IDBcommand.Dispose()
+                IDBcommand = Nothing
+            End If
 
             Server.LogServer.SaveErrorInLogFile(ex)
             ' Registra informacion en el LOG sobre la excepcion capturada
