@@ -405,7 +405,7 @@ Public Class InformeRtf
             dbCmdDocumento.Transaction = dbTransLocal
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDocumento, dSetResult, "Documento")
 
-            dbCmdDocumento.Transaction = dbTransLocal
+            dbCmdDocumentoDatosAdicionales.Transaction = dbTransLocal
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDocumentoDatosAdicionales, dSetResult, "DOCUMENTO_PEM")
 
             ' The entry date of the first Documento row is the valuation date. The module and
@@ -534,6 +534,7 @@ Public Class InformeRtf
             For iNumeroEncargante = 0 To dSetResult.Tables("Encargantes").Rows.Count() - 1
                 dbCmdSelectTelefonoPersona = Consultas.dbCmdSelectXMLTelefonoEntidad(CInt(dSetResult.Tables("Encargantes").Rows(iNumeroEncargante)("id_entidad")))
                 dbCmdSelectTelefonoPersona.Transaction = dbTransLocal
+                dSetTelefonoPersona.Clear()
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectTelefonoPersona, dSetTelefonoPersona, "Telefonos")
 
                 dRow = dTableEncargantesTelefonos.NewRow
@@ -699,6 +700,7 @@ Public Class InformeRtf
 
                 dbCmdSelectTelefono = Consultas.dbCmdSelectXMLTelefonoEntidad(CInt(dSetResult.Tables("EncargantesSinTfno").Rows(iNumeroEncargante)("id_entidad")))
                 dbCmdSelectTelefono.Transaction = dbTransLocal
+                dSetTelefonoEncargante.Clear()
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectTelefono, dSetTelefonoEncargante, "TelefonoEncargante")
                 dRow("telefonoencargante") = dSetTelefonoEncargante.Tables(0).Rows(0)("telefono").ToString()
 
@@ -706,6 +708,7 @@ Public Class InformeRtf
                 ' Only the first row is used.
                 dbCmdSelectRepresentante = Consultas.dbCmdSelectXMLRepresentanteDeEncargante(iIdExpediente, iIdDocumento, CInt(dSetResult.Tables("EncargantesSinTfno").Rows(iNumeroEncargante)("id_entidad")))
                 dbCmdSelectRepresentante.Transaction = dbTransLocal
+                dSetRepresenante.Clear()
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectRepresentante, dSetRepresenante, "Representante")
 
                 ' Without a representative those columns stay DBNull, and GetXml omits null
@@ -717,6 +720,7 @@ Public Class InformeRtf
                     dRow("cprepresentante") = dSetRepresenante.Tables(0).Rows(0)("cp").ToString()
                     dbCmdSelectTelefono = Consultas.dbCmdSelectXMLTelefonoEntidad(CInt(dSetRepresenante.Tables(0).Rows(0)("id_entidad")))
                     dbCmdSelectTelefono.Transaction = dbTransLocal
+                    dSetTelefonoRepresentante.Clear()
                     Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectTelefono, dSetTelefonoRepresentante, "TelefonoRepresentante")
                     dRow("telefonorepresentante") = dSetTelefonoRepresentante.Tables(0).Rows(0)("telefono").ToString()
                 Else
@@ -777,11 +781,13 @@ Public Class InformeRtf
 
                 dbCmdSelectTelefono = Consultas.dbCmdSelectXMLTelefonoEntidad(CInt(dSetResult.Tables("Colegiados").Rows(iNumeroEncargante)("id_entidad")))
                 dbCmdSelectTelefono.Transaction = dbTransLocal
+                dSetTelefonoColegiado.Clear()
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectTelefono, dSetTelefonoColegiado, "TelefonoColegiado")
                 dRow("telefonocolegiado") = dSetTelefonoColegiado.Tables(0).Rows(0)("telefono").ToString()
 
                 dbCmdSelectDomicilio = Consultas.dbCmdSelectXMLDomiclioColegiado(CInt(dSetResult.Tables("Colegiados").Rows(iNumeroEncargante)("id_entidad")))
                 dbCmdSelectDomicilio.Transaction = dbTransLocal
+                dSetDomicilioColegiado.Clear()
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectDomicilio, dSetDomicilioColegiado, "Domicilio")
 
                 ' With no address row, NIF, address and postcode stay DBNull and are left out of
