@@ -66,6 +66,10 @@ Public Class CacheBDServidor
       Console.WriteLine("======> Tienen que ir los siguientes cachés, en el formato: <Nombre> <Fecha cambio>")
 #End If
       For Each cacheTablasCambiadasRow In dsResultadoCambiadas.Tables("Tipos_Ultimas_Modificaciones").Rows
+        If Not dbCmdSelectDatos Is Nothing Then
+          dbCmdSelectDatos.Dispose()
+          dbCmdSelectDatos = Nothing
+        End If
 #If DEBUG Then
         Console.WriteLine("=======> " & cacheTablasCambiadasRow.Item("Id_Nombre_Tabla").ToString & " " & cacheTablasCambiadasRow.Item("Ultima_Modificacion").ToString)
 #End If
@@ -146,6 +150,10 @@ Public Class CacheBDServidor
 #End If
 
       For Each cacheTablasCambiadasRow In dsResultadoCambiadas.Tables("Tipos_Ultimas_Modificaciones").Rows
+        If Not dbCmdSelectDatos Is Nothing Then
+          dbCmdSelectDatos.Dispose()
+          dbCmdSelectDatos = Nothing
+        End If
 #If DEBUG Then
         Console.WriteLine("=======> " & cacheTablasCambiadasRow.Item("Id_Nombre_Tabla").ToString & " " & cacheTablasCambiadasRow.Item("Ultima_Modificacion").ToString)
 #End If
@@ -233,7 +241,7 @@ Public Class CacheBDServidor
 
     Catch exc As Exception
 
-      dbCmd.Dispose()
+      If dbCmd IsNot Nothing Then dbCmd.Dispose()
       dbCmd = Nothing
       Generic.Log.Server.LogServer.SaveErrorInLogFile(exc)
 
@@ -277,7 +285,7 @@ Public Class CacheBDServidor
 
     Catch exc As Exception
 
-      dbCmd.Dispose()
+      If dbCmd IsNot Nothing Then dbCmd.Dispose()
       dbCmd = Nothing
       Generic.Log.Server.LogServer.SaveErrorInLogFile(exc)
 
@@ -322,9 +330,8 @@ Public Class CacheBDServidor
       End If
 
       If sTableName.ToLower() = TIPO_ENTIDADES_CRITERIOS.ToLower() Then
-        ' Both conditions must hold, so this drops every row whose entity is 1 and every row
-        ' whose criterion is 56.
-        sCommand.Append(" AND  (id_entidad <> " & ID_TIPO_ENTIDAD_BUSQUEDA_EXPEDIENTE & " AND id_Criterio_Busqueda<>" & ID_TIPO_CRITERIO_BUSQUEDA_EXPEDIENTE_CODIGO_ARCHIVO & ")")
+        ' This drops only the rows whose entity is 1 and whose criterion is 56.
+        sCommand.Append(" AND  (id_entidad <> " & ID_TIPO_ENTIDAD_BUSQUEDA_EXPEDIENTE & " OR id_Criterio_Busqueda<>" & ID_TIPO_CRITERIO_BUSQUEDA_EXPEDIENTE_CODIGO_ARCHIVO & ")")
       End If
 
 
@@ -337,7 +344,7 @@ Public Class CacheBDServidor
 
     Catch exc As Exception
 
-      dbCmd.Dispose()
+      If dbCmd IsNot Nothing Then dbCmd.Dispose()
       dbCmd = Nothing
       Generic.Log.Server.LogServer.SaveErrorInLogFile(exc)
 
@@ -378,7 +385,7 @@ Public Class CacheBDServidor
 
     Catch exc As Exception
 
-      dbCmd.Dispose()
+      If dbCmd IsNot Nothing Then dbCmd.Dispose()
       dbCmd = Nothing
       Generic.Log.Server.LogServer.SaveErrorInLogFile(exc)
 
