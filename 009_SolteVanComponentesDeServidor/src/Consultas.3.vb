@@ -401,8 +401,10 @@ Partial Public Module Consultas
 			
 			dbCom = Database.Item("DBCentral").NewCommand(sSQL.ToString())
 		Catch ex As Exception
-			dbCom.Dispose()
-			dbCom = Nothing
+			If Not dbCom Is Nothing Then
+				dbCom.Dispose()
+				dbCom = Nothing
+			End If
 			LogServer.SaveErrorInLogFile(ex)
 			Throw New Generic.Log.LogSavedException
 		Finally
@@ -465,8 +467,10 @@ Partial Public Module Consultas
 
 			dbCom = Database.Item("DBCentral").NewCommand(sSQL.ToString())
 		Catch ex As Exception
-			dbCom.Dispose()
-			dbCom = Nothing
+			If Not dbCom Is Nothing Then
+				dbCom.Dispose()
+				dbCom = Nothing
+			End If
 			LogServer.SaveErrorInLogFile(ex)
                Throw New Generic.Log.LogSavedException
 		Finally
@@ -594,8 +598,10 @@ Partial Public Module Consultas
 
 			dbCom = Database.Item("DBCentral").NewCommand(sSQL.ToString())
 		Catch ex As Exception
-			dbCom.Dispose()
-			dbCom = Nothing
+			If Not dbCom Is Nothing Then
+				dbCom.Dispose()
+				dbCom = Nothing
+			End If
 			LogServer.SaveErrorInLogFile(ex)
                Throw New Generic.Log.LogSavedException
 		Finally
@@ -689,8 +695,10 @@ Partial Public Module Consultas
 
                dbCom = Database.Item("DBCentral").NewCommand(sSQL.ToString())
            Catch ex As Exception
-               dbCom.Dispose()
-               dbCom = Nothing
+               If Not dbCom Is Nothing Then
+                   dbCom.Dispose()
+                   dbCom = Nothing
+               End If
                LogServer.SaveErrorInLogFile(ex)
                Throw New Generic.Log.LogSavedException
            Finally
