@@ -90,8 +90,10 @@ Partial Public Module Consultas
 			sqlQry.Append("WHERE atributo = " & Database.Item("DBCentral").QueryLiteral.FromString(sAtributo) & " ")
 			cmd = Database.Item("DBCentral").NewCommand(sqlQry.ToString)
 		Catch ex As Exception
-			cmd.Dispose()
-			cmd = Nothing
+			If Not cmd Is Nothing Then
+				cmd.Dispose()
+				cmd = Nothing
+			End If
 			SaveErrorInLogFile(ex)
 			Throw New Generic.Log.LogSavedException
 		Finally
@@ -112,8 +114,10 @@ Partial Public Module Consultas
 
 			cmd = Database.Item("DBCentral").NewCommand(sqlQry.ToString)
 		Catch ex As Exception
-			cmd.Dispose()
-			cmd = Nothing
+			If Not cmd Is Nothing Then
+				cmd.Dispose()
+				cmd = Nothing
+			End If
 			SaveErrorInLogFile(ex)
 			Throw New Generic.Log.LogSavedException
 		Finally
@@ -484,8 +488,10 @@ Partial Public Module Consultas
 			cmd = Database.Item("DBCentral").NewCommand(sqlQry.ToString)
 
 		Catch ex As Exception
-			cmd.Dispose()
-			cmd = Nothing
+			If Not cmd Is Nothing Then
+				cmd.Dispose()
+				cmd = Nothing
+			End If
 			SaveErrorInLogFile(ex)
 			Throw New Generic.Log.LogSavedException
 		Finally
