@@ -166,7 +166,7 @@ Partial Public Module Consultas
             oCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch exc As Exception
-            oCommand.Dispose()
+            If Not oCommand Is Nothing Then oCommand.Dispose()
             oCommand = Nothing
 
             LogServer.SaveErrorInLogFile(exc)
@@ -202,7 +202,7 @@ Partial Public Module Consultas
             oCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch exc As Exception
-            oCommand.Dispose()
+            If Not oCommand Is Nothing Then oCommand.Dispose()
             oCommand = Nothing
 
             LogServer.SaveErrorInLogFile(exc)
@@ -373,7 +373,7 @@ Partial Public Module Consultas
             oCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch exc As Exception
-            oCommand.Dispose()
+            If Not oCommand Is Nothing Then oCommand.Dispose()
             oCommand = Nothing
 
             LogServer.SaveErrorInLogFile(exc)
@@ -546,7 +546,7 @@ Partial Public Module Consultas
 
         Catch exc As Exception
 
-            oCmd.Dispose()
+            If Not oCmd Is Nothing Then oCmd.Dispose()
             oCmd = Nothing
 
             LogServer.SaveErrorInLogFile(exc)
@@ -594,7 +594,7 @@ Partial Public Module Consultas
             oCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch exc As Exception
-            oCommand.Dispose()
+            If Not oCommand Is Nothing Then oCommand.Dispose()
             oCommand = Nothing
 
             LogServer.SaveErrorInLogFile(exc)
