@@ -37,8 +37,10 @@ Partial Public Module Consultas
             ' Liberar recursos y evitar que se devuelva una instancia promocionable 
             ' a "Nothing" para que el sistema libere la referencia y quede 
             ' recolectable por el GarbageCollector
-            oSqlCommand.Dispose()
-            oSqlCommand = Nothing
+            If Not oSqlCommand Is Nothing Then
+                oSqlCommand.Dispose()
+                oSqlCommand = Nothing
+            End If
 
             ' Guardar el error
             LogServer.SaveErrorInLogFile(ex)
@@ -90,7 +92,7 @@ Partial Public Module Consultas
             ' Liberar recursos y evitar que se devuelva una instancia promocionable 
             ' a "Nothing" para que el sistema libere la referencia y quede 
             ' recolectable por el GarbageCollector
-            oSqlCommand.Dispose()
+            If Not oSqlCommand Is Nothing Then oSqlCommand.Dispose()
             oSqlCommand = Nothing
 
             ' Guardar el error
@@ -437,8 +439,10 @@ Partial Public Module Consultas
             ' Liberar recursos y evitar que se devuelva una instancia promocionable 
             ' a "Nothing" para que el sistema libere la referencia y quede 
             ' recolectable por el GarbageCollector
-            oSqlCommand.Dispose()
-            oSqlCommand = Nothing
+            If Not oSqlCommand Is Nothing Then
+                oSqlCommand.Dispose()
+                oSqlCommand = Nothing
+            End If
 
             ' Guardar el error
             LogServer.SaveErrorInLogFile(ex)
@@ -520,8 +524,10 @@ Partial Public Module Consultas
             ' Liberar recursos y evitar que se devuelva una instancia promocionable 
             ' a "Nothing" para que el sistema libere la referencia y quede 
             ' recolectable por el GarbageCollector
-            oSqlCommand.Dispose()
-            oSqlCommand = Nothing
+            If Not oSqlCommand Is Nothing Then
+                oSqlCommand.Dispose()
+                oSqlCommand = Nothing
+            End If
 
             ' Guardar el error
             LogServer.SaveErrorInLogFile(ex)
@@ -587,7 +593,7 @@ Partial Public Module Consultas
             ' Liberar recursos y evitar que se devuelva una instancia promocionable 
             ' a "Nothing" para que el sistema libere la referencia y quede 
             ' recolectable por el GarbageCollector
-            oSqlCommand.Dispose()
+            If Not oSqlCommand Is Nothing Then oSqlCommand.Dispose()
             oSqlCommand = Nothing
 
             ' Guardar el error
@@ -648,7 +654,7 @@ Partial Public Module Consultas
             ' Liberar recursos y evitar que se devuelva una instancia promocionable 
             ' a "Nothing" para que el sistema libere la referencia y quede 
             ' recolectable por el GarbageCollector
-            oSqlCommand.Dispose()
+            If Not oSqlCommand Is Nothing Then oSqlCommand.Dispose()
             oSqlCommand = Nothing
 
             ' Guardar el error
@@ -707,7 +713,7 @@ Partial Public Module Consultas
             ' Liberar recursos y evitar que se devuelva una instancia promocionable 
             ' a "Nothing" para que el sistema libere la referencia y quede 
             ' recolectable por el GarbageCollector
-            oSqlCommand.Dispose()
+            If Not oSqlCommand Is Nothing Then oSqlCommand.Dispose()
             oSqlCommand = Nothing
 
             ' Guardar el error
@@ -758,7 +764,7 @@ Partial Public Module Consultas
             ' Liberar recursos y evitar que se devuelva una instancia promocionable 
             ' a "Nothing" para que el sistema libere la referencia y quede 
             ' recolectable por el GarbageCollector
-            oSqlCommand.Dispose()
+            If Not oSqlCommand Is Nothing Then oSqlCommand.Dispose()
             oSqlCommand = Nothing
 
             ' Guardar el error
@@ -804,7 +810,7 @@ Partial Public Module Consultas
             ' Liberar recursos y evitar que se devuelva una instancia promocionable 
             ' a "Nothing" para que el sistema libere la referencia y quede 
             ' recolectable por el GarbageCollector
-            oSqlCommand.Dispose()
+            If Not oSqlCommand Is Nothing Then oSqlCommand.Dispose()
             oSqlCommand = Nothing
 
             ' Guardar el error
