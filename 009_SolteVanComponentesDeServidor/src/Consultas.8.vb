@@ -110,8 +110,10 @@ Partial Public Module Consultas
             _dbCommand = Database("DBCentral").NewCommand(_commandText.ToString)
             Return _dbCommand
         Catch ex As Exception
-            _dbCommand.Dispose()
-            _dbCommand = Nothing
+            If _dbCommand IsNot Nothing Then
+                _dbCommand.Dispose()
+                _dbCommand = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
@@ -273,7 +275,7 @@ Partial Public Module Consultas
             dbCmdCommand = Database("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmdCommand.Dispose()
+            If dbCmdCommand IsNot Nothing Then dbCmdCommand.Dispose()
             dbCmdCommand = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
