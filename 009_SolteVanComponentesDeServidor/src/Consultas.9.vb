@@ -227,8 +227,10 @@ Partial Public Module Consultas
             cmdInsert = [Database].Item("DBCentral").NewCommand(sbInsert.ToString)
 
         Catch ex As Exception
-            cmdInsert.Dispose()
-            cmdInsert = Nothing
+            If Not cmdInsert Is Nothing Then
+                cmdInsert.Dispose()
+                cmdInsert = Nothing
+            End If
             Call LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -257,8 +259,10 @@ Partial Public Module Consultas
             cmdInsert = [Database].Item("DBCentral").NewCommand(sbInsert.ToString)
 
         Catch ex As Exception
-            cmdInsert.Dispose()
-            cmdInsert = Nothing
+            If Not cmdInsert Is Nothing Then
+                cmdInsert.Dispose()
+                cmdInsert = Nothing
+            End If
             Call LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -285,8 +289,10 @@ Partial Public Module Consultas
             cmdSelect = [Database].Item("DBCentral").NewCommand(sbSelect.ToString)
 
         Catch ex As Exception
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
             Call LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -330,8 +336,10 @@ Partial Public Module Consultas
             cmd = [Database].Item("DBCentral").NewCommand(sbQuery.ToString)
 
         Catch ex As Exception
-            cmd.Dispose()
-            cmd = Nothing
+            If Not cmd Is Nothing Then
+                cmd.Dispose()
+                cmd = Nothing
+            End If
             Call LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -440,8 +448,10 @@ Partial Public Module Consultas
             cmdSelect = [Database].Item("DBCentral").NewCommand(sbSelect.ToString)
 
         Catch ex As Exception
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
             Call LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -471,8 +481,10 @@ Partial Public Module Consultas
             cmdSelect = [Database].Item("DBCentral").NewCommand(sbSelect.ToString)
 
         Catch ex As Exception
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
             Call LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -513,8 +525,10 @@ Partial Public Module Consultas
             cmdSelect = [Database].Item("DBCentral").NewCommand(sbSelect.ToString)
 
         Catch ex As Exception
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
             Call LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -559,8 +573,10 @@ Partial Public Module Consultas
             cmdSelect = [Database].Item("DBCentral").NewCommand(sbSelect.ToString)
 
         Catch ex As Exception
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
             Call LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
@@ -606,8 +622,10 @@ Partial Public Module Consultas
             cmdSelect = [Database].Item("DBCentral").NewCommand(sbSelect.ToString)
 
         Catch ex As Exception
-            cmdSelect.Dispose()
-            cmdSelect = Nothing
+            If Not cmdSelect Is Nothing Then
+                cmdSelect.Dispose()
+                cmdSelect = Nothing
+            End If
             Call LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
