@@ -23,7 +23,7 @@ Partial Public Module Consultas
 			dbCmdSelectNombresDeTextosPredefinidos = Database("DBCentral").NewCommand(vSql.ToString)
 
 		Catch err As Exception
-			dbCmdSelectNombresDeTextosPredefinidos.Dispose()
+			If Not dbCmdSelectNombresDeTextosPredefinidos Is Nothing Then dbCmdSelectNombresDeTextosPredefinidos.Dispose()
 			dbCmdSelectNombresDeTextosPredefinidos = Nothing
 			' The error is written to the log first. Callers then get only a LogSavedException,
 			' without the original exception attached, so the details exist only in the log file.
@@ -47,7 +47,7 @@ Partial Public Module Consultas
 
 			dbCmdSelectTextoPredefinido = Database("DBCentral").NewCommand(vSql.ToString)
 		Catch err As Exception
-			dbCmdSelectTextoPredefinido.Dispose()
+			If Not dbCmdSelectTextoPredefinido Is Nothing Then dbCmdSelectTextoPredefinido.Dispose()
 			dbCmdSelectTextoPredefinido = Nothing
 			LogServer.SaveErrorInLogFile(err)
 
@@ -72,7 +72,7 @@ Partial Public Module Consultas
 
 			dbCmdUpdateTextosPredefinidos = Database("DBCentral").NewCommand(vSql.ToString)
 		Catch err As Exception
-			dbCmdUpdateTextosPredefinidos.Dispose()
+			If Not dbCmdUpdateTextosPredefinidos Is Nothing Then dbCmdUpdateTextosPredefinidos.Dispose()
 			dbCmdUpdateTextosPredefinidos = Nothing
 			LogServer.SaveErrorInLogFile(err)
 
@@ -121,7 +121,7 @@ Partial Public Module Consultas
 
 			dbCmdDeleteTextosTiposTextos = Database("DBCentral").NewCommand(lstrSql.ToString)
 		Catch err As Exception
-			dbCmdDeleteTextosTiposTextos.Dispose()
+			If Not dbCmdDeleteTextosTiposTextos Is Nothing Then dbCmdDeleteTextosTiposTextos.Dispose()
 			dbCmdDeleteTextosTiposTextos = Nothing
 			LogServer.SaveErrorInLogFile(err)
 
@@ -148,7 +148,7 @@ Partial Public Module Consultas
 
 			dbCmdSelectTextoPredefinidos = Database("DBCentral").NewCommand(lstrSql.ToString)
 		Catch err As Exception
-			dbCmdSelectTextoPredefinidos.Dispose()
+			If Not dbCmdSelectTextoPredefinidos Is Nothing Then dbCmdSelectTextoPredefinidos.Dispose()
 			dbCmdSelectTextoPredefinidos = Nothing
 			LogServer.SaveErrorInLogFile(err)
 
@@ -174,7 +174,7 @@ Partial Public Module Consultas
 
 			dbCmdInsertTextosPredefinidos = Database("DBCentral").NewCommand(lstrSql.ToString)
 		Catch err As Exception
-			dbCmdInsertTextosPredefinidos.Dispose()
+			If Not dbCmdInsertTextosPredefinidos Is Nothing Then dbCmdInsertTextosPredefinidos.Dispose()
 			dbCmdInsertTextosPredefinidos = Nothing
 			LogServer.SaveErrorInLogFile(err)
 			Throw New Generic.Log.LogSavedException()
@@ -195,7 +195,7 @@ Partial Public Module Consultas
 
 			dbCmdInsertTextosTiposTexto = Database("DBCentral").NewCommand(vSql.ToString)
 		Catch err As Exception
-			dbCmdInsertTextosTiposTexto.Dispose()
+			If Not dbCmdInsertTextosTiposTexto Is Nothing Then dbCmdInsertTextosTiposTexto.Dispose()
 			dbCmdInsertTextosTiposTexto = Nothing
 			LogServer.SaveErrorInLogFile(err)
 
@@ -333,7 +333,7 @@ Partial Public Module Consultas
 			lstrSql.Append(sAuditInsertValues & " ) ")
 			dbCmdInsertEntidades = Database("DBCentral").NewCommand(lstrSql.ToString)
 		Catch err As Exception
-			dbCmdInsertEntidades.Dispose()
+			If Not dbCmdInsertEntidades Is Nothing Then dbCmdInsertEntidades.Dispose()
 			dbCmdInsertEntidades = Nothing
 			LogServer.SaveErrorInLogFile(err)
 			Throw New Generic.Log.LogSavedException()
@@ -366,7 +366,7 @@ Partial Public Module Consultas
 			lstrSql.Append(") ")
 			dbCmdInsertPersonas = Database("DBCentral").NewCommand(lstrSql.ToString)
 		Catch err As Exception
-			dbCmdInsertPersonas.Dispose()
+			If Not dbCmdInsertPersonas Is Nothing Then dbCmdInsertPersonas.Dispose()
 			dbCmdInsertPersonas = Nothing
 			LogServer.SaveErrorInLogFile(err)
 			Throw New Generic.Log.LogSavedException()
@@ -506,7 +506,7 @@ Partial Public Module Consultas
 			dbCmdSelectDomiciliosSqlServer = Database("DBCentral").NewCommand(strSql.ToString)
 
 		Catch err As Exception
-			dbCmdSelectDomiciliosSqlServer.Dispose()
+			If Not dbCmdSelectDomiciliosSqlServer Is Nothing Then dbCmdSelectDomiciliosSqlServer.Dispose()
 			dbCmdSelectDomiciliosSqlServer = Nothing
 			LogServer.SaveErrorInLogFile(err)
 			Throw New Generic.Log.LogSavedException()
@@ -552,7 +552,7 @@ Partial Public Module Consultas
 
 			dbCmdSelectDomiciliosOleDB = Database("DBCentral").NewCommand(strSql.ToString)
 		Catch err As Exception
-			dbCmdSelectDomiciliosOleDB.Dispose()
+			If Not dbCmdSelectDomiciliosOleDB Is Nothing Then dbCmdSelectDomiciliosOleDB.Dispose()
 			dbCmdSelectDomiciliosOleDB = Nothing
 			LogServer.SaveErrorInLogFile(err)
 			Throw New Generic.Log.LogSavedException()
