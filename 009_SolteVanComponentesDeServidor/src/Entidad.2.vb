@@ -303,9 +303,9 @@ Partial Public Class Entidad
     ''' </summary>
     Public Function CompruebaExisteNIFDevuelveEntidadesDelegadas(ByVal sNIF As String) As System.Data.DataSet
         Dim dSetDatos As System.Data.DataSet
+        Dim dbCmd As System.Data.IDbCommand
         Try
             dSetDatos = New System.Data.DataSet()
-            Dim dbCmd As System.Data.IDbCommand
             Dim drFila As DataRow
             ' This table is built first because dSetDatos is replaced below. It holds one row with
             ' one Boolean column, and that row reports whether any entity has this NIF.
@@ -333,6 +333,11 @@ Partial Public Class Entidad
         Catch ex As System.Exception
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
+        Finally
+            If dbCmd IsNot Nothing Then
+                dbCmd.Dispose()
+                dbCmd = Nothing
+            End If
         End Try
         Return dSetDatos
     End Function
@@ -356,6 +361,11 @@ Partial Public Class Entidad
         Catch ex As System.Exception
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
+        Finally
+            If dbcmd IsNot Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
         End Try
 
         Return bExisteNIF
@@ -380,6 +390,11 @@ Partial Public Class Entidad
         Catch ex As System.Exception
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
+        Finally
+            If dbcmd IsNot Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
         End Try
 
         Return bExisteNIF
@@ -404,6 +419,7 @@ Partial Public Class Entidad
                 ' kept and returned.
                 If iIdEntidad < 0 Then
                 Else
+                    dbcmd.Dispose()
                     dbcmd = Consultas.dbCmdSelectIdEntidadFromNIF(sNIF, True)
                     iIdEntidad = Database.Item("DBCentral").GetScalarFromQuery(dbcmd)
                 End If
@@ -413,6 +429,11 @@ Partial Public Class Entidad
         Catch ex As System.Exception
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
+        Finally
+            If dbcmd IsNot Nothing Then
+                dbcmd.Dispose()
+                dbcmd = Nothing
+            End If
         End Try
 
         Return iIdEntidad
@@ -623,23 +644,23 @@ Partial Public Class Entidad
 
     Public Function DameIdsDomiciliosTelefonosMails(ByVal iIdEntidad As Integer, ByVal dbtrans As IDbTransaction) As System.Data.DataSet
         Dim dSetDatos As System.Data.DataSet
+        Dim dbCmdDom As System.Data.IDbCommand
+        Dim dbCmdTls As System.Data.IDbCommand
+        Dim dbCmdMls As System.Data.IDbCommand
         Try
             ' One DataSet is filled with three tables: "Domicilios", "Telefonos" and "Mails". Each
             ' query is bound to the same transaction, so all three read a consistent view when a
             ' transaction is given.
             dSetDatos = New System.Data.DataSet()
             'Obtener los id_domicilios
-            Dim dbCmdDom As System.Data.IDbCommand
             dbCmdDom = Consultas.dbCmdSelectIdDomiciliosDeEntidad(iIdEntidad)
             dbCmdDom.Transaction = dbtrans
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDom, dSetDatos, "Domicilios")
 
-            Dim dbCmdTls As System.Data.IDbCommand
             dbCmdTls = Consultas.dbCmdSelectIdTelefonosDeEntidad(iIdEntidad)
             dbCmdTls.Transaction = dbtrans
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdTls, dSetDatos, "Telefonos")
 
-            Dim dbCmdMls As System.Data.IDbCommand
             dbCmdMls = Consultas.dbCmdSelectIdMailsDeEntidad(iIdEntidad)
             dbCmdMls.Transaction = dbtrans
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdMls, dSetDatos, "Mails")
@@ -649,6 +670,19 @@ Partial Public Class Entidad
         Catch ex As System.Exception
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
+        Finally
+            If dbCmdDom IsNot Nothing Then
+                dbCmdDom.Dispose()
+                dbCmdDom = Nothing
+            End If
+            If dbCmdTls IsNot Nothing Then
+                dbCmdTls.Dispose()
+                dbCmdTls = Nothing
+            End If
+            If dbCmdMls IsNot Nothing Then
+                dbCmdMls.Dispose()
+                dbCmdMls = Nothing
+            End If
         End Try
         Return dSetDatos
     End Function
