@@ -186,13 +186,17 @@ Partial Public Class Entidad
             Dim iNumProfesional As Integer
             ' The id is an Integer, so the text joined into the SQL holds only digits and perhaps
             ' a minus sign.
-            Dim iNumEncargante As Integer = CInt(Database.Item("DBCentral").GetScalarFromQuery(Database.Item("DBCentral").NewCommand("select count(id_encargante) from documentos_encargantes where id_encargante=" & iIdEntidad.ToString())))
+            dbCmd = Database.Item("DBCentral").NewCommand("select count(id_encargante) from documentos_encargantes where id_encargante=" & iIdEntidad.ToString())
+            dbCmd.Transaction = dbtrans
+            Dim iNumEncargante As Integer = CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd))
             If iNumEncargante = 0 Then
                 dbCmd = Consultas.dbCmdDeleteGenerico(iIdEntidad, "Encargantes", "Id_Encargante")
                 dbCmd.Transaction = dbtrans
                 Database.Item("DBCentral").ExecuteQuery(dbCmd)
             End If
-            iNumProfesional = CInt(Database.Item("DBCentral").GetScalarFromQuery(Database.Item("DBCentral").NewCommand("select count(id_profesional) from documentos_profesionales where id_profesional=" & iIdEntidad.ToString())))
+            dbCmd = Database.Item("DBCentral").NewCommand("select count(id_profesional) from documentos_profesionales where id_profesional=" & iIdEntidad.ToString())
+            dbCmd.Transaction = dbtrans
+            iNumProfesional = CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd))
             If iNumProfesional = 0 Then
                 dbCmd = Consultas.dbCmdDeleteGenerico(iIdEntidad, "Profesionales", "Id_Profesional")
                 dbCmd.Transaction = dbtrans
@@ -217,8 +221,9 @@ Partial Public Class Entidad
     Public Function BorrarEntidadProfesional(ByVal iIdEntidad As Integer, ByVal dbtrans As IDbTransaction) As Integer
         Dim iResultado As Integer
         Try
-            Dim dbCmd As IDbCommand
-            Dim iNumProfesional As Integer = CInt(Database.Item("DBCentral").GetScalarFromQuery(Database.Item("DBCentral").NewCommand("select count(id_profesional) from documentos_profesionales where id_profesional=" & iIdEntidad.ToString())))
+            Dim dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("select count(id_profesional) from documentos_profesionales where id_profesional=" & iIdEntidad.ToString())
+            dbCmd.Transaction = dbtrans
+            Dim iNumProfesional As Integer = CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd))
             If iNumProfesional = 0 Then
                 dbCmd = Consultas.dbCmdDeleteGenerico(iIdEntidad, "Profesionales", "Id_Profesional")
                 dbCmd.Transaction = dbtrans
@@ -241,8 +246,9 @@ Partial Public Class Entidad
     Public Function BorrarEntidadEncarganteTorneRa(ByVal iIdEntidad As Integer, ByVal dbtrans As IDbTransaction) As Integer
         Dim iResultado As Integer
         Try
-            Dim dbCmd As IDbCommand
-            Dim iNumEncargante As Integer = CInt(Database.Item("DBCentral").GetScalarFromQuery(Database.Item("DBCentral").NewCommand("select count(id_encargante) from documentos_encargantes where id_encargante=" & iIdEntidad.ToString())))
+            Dim dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("select count(id_encargante) from documentos_encargantes where id_encargante=" & iIdEntidad.ToString())
+            dbCmd.Transaction = dbtrans
+            Dim iNumEncargante As Integer = CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd))
             If iNumEncargante = 0 Then
                 dbCmd = Consultas.dbCmdDeleteGenerico(iIdEntidad, "Encargantes", "Id_Encargante")
                 dbCmd.Transaction = dbtrans
