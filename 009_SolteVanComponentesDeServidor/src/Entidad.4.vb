@@ -503,6 +503,7 @@ Partial Public Class Entidad
         Dim tipoDomicilioObjeto As Integer = 0
         Dim nRegGeoreferencia As Integer 'El número de registros del dSetGeoreferencias
         Dim dbTrans As IDbTransaction = Nothing
+        Dim dbConn As IDbConnection = Nothing
 
         Try
             ' Obtenemos las columnas de Auditoria
@@ -521,6 +522,7 @@ Partial Public Class Entidad
 
             ' Comenzando la transaccion
             dbTrans = Database.Item("DBCentral").OpenTransaction()
+            dbConn = dbTrans.Connection
 
             ' Modificamos los datos del domicilio
             commandD = Consultas.dbCmdUpdateDatosDomicilios(iIdDomicilio, sCalle, sNumero, sPiso, iIdMunicipio, iIdLocalidad, sCodigoPostal, sqlUpdateValues)
@@ -540,14 +542,14 @@ Partial Public Class Entidad
         Catch logEx As LogSavedException
             ' Provenimos de un error ya controlado y logado
             ' Deshacemos los posibles traspasos de registros
-            dbTrans.Rollback()
+            If Not (dbTrans Is Nothing) Then dbTrans.Rollback()
             ' Lanzar excepción controlada
             Throw logEx
 
         Catch ex As Exception
             ' Provenimos de un error NO controlado y debemos loguearlo y lanzar la excepcion controlada
             ' Deshacemos los posibles traspasos de registros
-            dbTrans.Rollback()
+            If Not (dbTrans Is Nothing) Then dbTrans.Rollback()
             ' Log del error
             Server.LogServer.SaveErrorInLogFile(ex)
             ' Lanzar excepción controlada
@@ -560,6 +562,10 @@ Partial Public Class Entidad
             If Not (commandOD Is Nothing) Then
                 commandOD.Dispose()
                 commandOD = Nothing
+            End If
+            If Not (dbTrans Is Nothing) Then
+                Database.Item("DBCentral").CloseTransaction(dbTrans)
+                Database.Item("DBCentral").CloseConnection(dbConn)
             End If
         End Try
 
