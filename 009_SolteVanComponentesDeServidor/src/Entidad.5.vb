@@ -144,6 +144,9 @@ Partial Public Class Entidad
 
             'Obtenemos ruta completa del archivo
             sRutaCompleto = System.IO.Path.Combine(sRutaDocumentacion, sFile)
+            If Not EstaDentroDeRuta(sRutaDocumentacion, sRutaCompleto) Then
+                Throw New ArgumentException("Nombre de archivo no valido", "sFile")
+            End If
             If System.IO.File.Exists(sRutaCompleto) Then
                 sRutaDestino = System.IO.Path.Combine(sRutaDocumentacion, sRutaEliminados)
                 'Comprobamos si la ruta existe
@@ -154,6 +157,9 @@ Partial Public Class Entidad
                 'Movemos el archivo Añadiendo como prefijo la palabra "Eliminado"+Usuario+Fecha_Actual al nombre del archivo a eliminar
                 sFecha = Now.ToString().Replace("/", "").Replace(" ", "").Replace(":", "")
                 sNombreFinal = "Eliminado_" + sUsuario + "_" + sFecha + "_" + sFile
+                If Not EstaDentroDeRuta(sRutaDestino, System.IO.Path.Combine(sRutaDestino, sNombreFinal)) Then
+                    Throw New ArgumentException("Nombre de archivo no valido", "sUsuario")
+                End If
                 sRutaDestino = System.IO.Path.Combine(sRutaDestino, sNombreFinal)
 
                 System.IO.File.Move(sRutaCompleto, sRutaDestino)
