@@ -32,7 +32,9 @@ Partial Public Class Entidad
             Dim dsetDatos As New DataSet
             Dim dbcmdComand As IDbCommand
             dbcmdComand = Consultas.dbCmdSelectEntidadesCSW(sIdsEntidades)
+            Using dbcmdComand
             Database.Item("DBCentral").GetDataSetFromQuery(dbcmdComand, dsetDatos, "Entidad")
+            End Using
 
             ' If the first query adds no table, the DataSet is returned with no child tables at
             ' all, not with empty ones.
@@ -55,7 +57,9 @@ Partial Public Class Entidad
                     sIdsPersonas = sIdsPersonas.Substring(0, sIdsPersonas.LastIndexOf(",")) + ")"
                     Dim dbcmdCommandPersonas As IDbCommand
                     dbcmdCommandPersonas = Consultas.dbCmdSelectPersonasCSW(sIdsPersonas)
+                    Using dbcmdCommandPersonas
                     Database.Item("DBCentral").GetDataSetFromQuery(dbcmdCommandPersonas, dsetDatos, "Personas")
+                    End Using
                 Else
                     ' An empty table with the same name is added so callers can always index
                     ' Tables("Personas") whether or not any person was found.
@@ -67,7 +71,9 @@ Partial Public Class Entidad
                     sIdsOrganismos = sIdsOrganismos.Substring(0, sIdsOrganismos.LastIndexOf(",")) + ")"
                     Dim dbcmdCommandOrganismos As IDbCommand
                     dbcmdCommandOrganismos = Consultas.dbCmdSelectOrganismosCSW(sIdsOrganismos)
+                    Using dbcmdCommandOrganismos
                     Database.Item("DBCentral").GetDataSetFromQuery(dbcmdCommandOrganismos, dsetDatos, "Organismos")
+                    End Using
                 Else
                     ' An empty table is added so Tables("Organismos") always exists in the result.
                     dsetDatos.Tables.Add(New DataTable("Organismos"))
@@ -77,7 +83,9 @@ Partial Public Class Entidad
                     sIdsColegiados = sIdsColegiados.Substring(0, sIdsColegiados.LastIndexOf(",")) + ")"
                     Dim dbcmdComandColegiados As IDbCommand
                     dbcmdComandColegiados = Consultas.dbCmdSelectColegiadosCSW(sIdsColegiados)
+                    Using dbcmdComandColegiados
                     Database.Item("DBCentral").GetDataSetFromQuery(dbcmdComandColegiados, dsetDatos, "Colegiados")
+                    End Using
                 Else
                     ' An empty table is added so Tables("Colegiados") always exists in the result.
                     dsetDatos.Tables.Add(New DataTable("Colegiados"))
@@ -209,7 +217,7 @@ Partial Public Class Entidad
 
         Dim dbCommandInsertEntidades As IDbCommand = Nothing
         Dim dbCommandInsertPersona As IDbCommand = Nothing
-        Dim dbCommandInsertNuevoNIF As IDbCommand
+        Dim dbCommandInsertNuevoNIF As IDbCommand = Nothing
 
         Dim arrDbCommand(2) As IDbCommand
         Dim oEntidad As Entidad
@@ -270,6 +278,11 @@ Partial Public Class Entidad
                 dbCommandInsertPersona = Nothing
             End If
 
+            If Not dbCommandInsertNuevoNIF Is Nothing Then
+                dbCommandInsertNuevoNIF.Dispose()
+                dbCommandInsertNuevoNIF = Nothing
+            End If
+
         End Try
 
     End Function
@@ -291,7 +304,7 @@ Partial Public Class Entidad
 
         Dim dbCommandInsertEntidades As IDbCommand = Nothing
         Dim dbCommandInsertPersona As IDbCommand = Nothing
-        Dim dbCommandInsertNuevoNIF As IDbCommand
+        Dim dbCommandInsertNuevoNIF As IDbCommand = Nothing
 
         Dim oEntidad As Entidad
         Try
@@ -348,6 +361,11 @@ Partial Public Class Entidad
                 dbCommandInsertPersona.Dispose()
                 dbCommandInsertPersona = Nothing
             End If
+
+            If Not dbCommandInsertNuevoNIF Is Nothing Then
+                dbCommandInsertNuevoNIF.Dispose()
+                dbCommandInsertNuevoNIF = Nothing
+            End If
         End Try
 
     End Function
@@ -357,7 +375,7 @@ Partial Public Class Entidad
     ''' entity or NIF row is written here.
     ''' </summary>
     Public Sub InsertarOrganismo(ByVal dbTrans As System.Data.IDbTransaction, ByVal iIdEntidad As Integer, ByVal iIdTipoOrganismo As Integer, ByVal sNombre As String, ByVal sUsuario As String)
-        Dim dbCommandInsertOrganismos As IDbCommand
+        Dim dbCommandInsertOrganismos As IDbCommand = Nothing
 
         Try
             dbCommandInsertOrganismos = Consultas.dbCmdInsertOrganismos(iIdEntidad, sNombre, iIdTipoOrganismo, sUsuario)
@@ -370,6 +388,10 @@ Partial Public Class Entidad
             Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
+            If Not dbCommandInsertOrganismos Is Nothing Then
+                dbCommandInsertOrganismos.Dispose()
+                dbCommandInsertOrganismos = Nothing
+            End If
         End Try
     End Sub
 
@@ -392,6 +414,7 @@ Partial Public Class Entidad
 
             ' The organism update runs whatever the entity update affected. The other
             ' UpdateOrganismo overload skips it when no entity row matched.
+            dbCommandUpdate.Dispose()
             dbCommandUpdate = Consultas.dbCmdUpdateOrganismos(iIdEntidad, sNombre, iIdTipoOrganismo, sUsuario)
             dbCommandUpdate.Transaction = dbTrans
             Database.Item("DBCentral").ExecuteQuery(dbCommandUpdate)
@@ -418,11 +441,13 @@ Partial Public Class Entidad
         Try
             Dim dbCommandUpdateProfesionales As IDbCommand = Consultas.dbCmdUpdateProfesionales(iIdProfesional,
                 iIdTipoProfesional, sNumColegiado, sUsuario)
+            Using dbCommandUpdateProfesionales
             dbCommandUpdateProfesionales.Transaction = dbTrans
             Dim iReturn As Integer = Database.Item("DBCentral").ExecuteQuery(dbCommandUpdateProfesionales)
             ' True only when at least one row was updated. False means no professional row matched
             ' the id.
             Return iReturn > 0
+            End Using
 
         Catch exLog As LogSavedException
             Throw exLog
@@ -440,10 +465,12 @@ Partial Public Class Entidad
         Try
             Dim dbCommandUpdateEncargantes As IDbCommand = Consultas.dbCmdUpdateEncargantes(iIdEncargante,
                 iIdTipoEncargante, sUsuario)
+            Using dbCommandUpdateEncargantes
             dbCommandUpdateEncargantes.Transaction = dbTrans
             Dim iReturn As Integer = Database.Item("DBCentral").ExecuteQuery(dbCommandUpdateEncargantes)
             ' True only when at least one row was updated. False means no row matched the id.
             Return iReturn > 0
+            End Using
 
         Catch exLog As LogSavedException
             Throw exLog
@@ -461,12 +488,14 @@ Partial Public Class Entidad
         Dim bExisteEncargante As Boolean
         Try
             Dim dbCommandSelectCountEncargante As IDbCommand = Consultas.dbCmdSelectCountEncargante(iIdEncargante)
+            Using dbCommandSelectCountEncargante
             If Not dbTrans Is Nothing Then
                 dbCommandSelectCountEncargante.Transaction = dbTrans
             End If
             ' The scalar is read as a row count. Any value above zero counts as existing.
             Dim iReturn As Integer = CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCommandSelectCountEncargante))
             If iReturn > 0 Then bExisteEncargante = True
+            End Using
 
         Catch exLog As LogSavedException
             Throw exLog
@@ -628,7 +657,7 @@ Partial Public Class Entidad
 
         Dim dbCommandInsertEntidades As IDbCommand = Nothing
         Dim dbCommandInsertOrganismos As IDbCommand = Nothing
-        Dim dbCommandInsertNuevoNIF As IDbCommand
+        Dim dbCommandInsertNuevoNIF As IDbCommand = Nothing
 
         Dim oEntidad As Entidad
         Try
@@ -682,6 +711,11 @@ Partial Public Class Entidad
                 dbCommandInsertOrganismos.Dispose()
                 dbCommandInsertOrganismos = Nothing
             End If
+
+            If Not dbCommandInsertNuevoNIF Is Nothing Then
+                dbCommandInsertNuevoNIF.Dispose()
+                dbCommandInsertNuevoNIF = Nothing
+            End If
         End Try
     End Function
 
@@ -694,11 +728,13 @@ Partial Public Class Entidad
         Dim bExisteProfesional As Boolean
         Try
             Dim dbCommandSelectCountProfesional As IDbCommand = Consultas.dbCmdSelectCountProfesional(iIdProfesional)
+            Using dbCommandSelectCountProfesional
             If Not dbTrans Is Nothing Then
                 dbCommandSelectCountProfesional.Transaction = dbTrans
             End If
             Dim iReturn As Integer = CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCommandSelectCountProfesional))
             If iReturn > 0 Then bExisteProfesional = True
+            End Using
 
         Catch exLog As LogSavedException
             Throw exLog
