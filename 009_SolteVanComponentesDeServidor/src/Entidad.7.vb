@@ -442,7 +442,7 @@ Partial Public Class Entidad
                         ' already holds a copy of the same NIF has it updated rather than
                         ' receiving a second one.
                         If Not ExisteEntidadPropietario(dbTrans, sNifEntidad, iIdEntidadColegiado) Then
-                            iIdEntidadCopia = CopiarEntidad(dbTransGlobal, bEsPromotor, iIdEntidadActual, iIdEntidadColegiado, False, sUsuario, "", "")
+                            iIdEntidadCopia = CopiarEntidad(dbTrans, bEsPromotor, iIdEntidadActual, iIdEntidadColegiado, False, sUsuario, "", "")
                             ' The new copy is registered twice. The first link names the copy as
                             ' its own current entity for that member. The second link ties the job
                             ' record to that member and points it at the new copy.
@@ -543,7 +543,7 @@ Partial Public Class Entidad
             Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            If dbtransGlobal Is Nothing AndAlso dbTrans IsNot Nothing AndAlso dbTrans.Connection IsNot Nothing Then
+            If dbtransGlobal Is Nothing AndAlso dbTrans IsNot Nothing Then
                 Database.Item("DBCentral").CloseTransaction(dbTrans)
                 Database.Item("DBCentral").CloseConnection(dbConn)
             End If
