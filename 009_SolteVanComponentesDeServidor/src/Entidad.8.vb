@@ -116,7 +116,7 @@ Partial Public Class Entidad
                     'Paso la actividad principal del organismo ( id = 15 )
                     UpdateOrganismo(dbtrans, iIdEntidad, 15, sNombre, sObservaciones, sUsuario)
             End Select
-            If sMail = "" Then ActualizaMailEntidadDePromotorUOtroAgente(dbtrans, iIdEntidad, sMail, sUsuario)
+            If sMail <> "" Then ActualizaMailEntidadDePromotorUOtroAgente(dbtrans, iIdEntidad, sMail, sUsuario)
         Catch Ex As LogSavedException
             Throw Ex
         Catch Ex As Exception
