@@ -345,27 +345,27 @@ Partial Public Class Entidad
             Select Case sCaseMailDomTel
                 Case "mail"
                     If sTabla = "datos_entidades_mail" Then
-                        ' Only one row is copied. With no ORDER BY, the database chooses which one
-                        ' when the original entity has several mails, addresses or phones.
-                        sql = "insert into " & sTabla & " (Id_Mail ," & sCampos & " ) Select top 1 " & iIdMailDomTel & ",  " & sCamposValues & " from " & sTabla & " inner join Datos_entidades_entidades_mail On Datos_entidades_entidades_mail.id_mail=datos_entidades_mail.id_mail" & " where id_entidad=" & iIdEntidadOriginal.ToString
+                        ' Only one row is copied: the one with the lowest original id, so record
+                        ' and link row come from the same original when there are several.
+                        sql = "insert into " & sTabla & " (Id_Mail ," & sCampos & " ) Select top 1 " & iIdMailDomTel & ",  " & sCamposValues & " from " & sTabla & " inner join Datos_entidades_entidades_mail On Datos_entidades_entidades_mail.id_mail=datos_entidades_mail.id_mail" & " where id_entidad=" & iIdEntidadOriginal.ToString & " order by datos_entidades_mail.id_mail"
                     ElseIf sTabla = "datos_entidades_entidades_mail" Then
                         ' The link row takes the new entity id and the new mail id. Its remaining
                         ' columns are copied from the original's link row.
-                        sql = "insert into " & sTabla & " (id_Entidad,Id_Mail ," & sCampos & " ) Select top 1 " & iIdEntidad & "," & iIdMailDomTel & ",  " & sCamposValues & " from " & sTabla & " inner join Datos_entidades_mail On Datos_entidades_entidades_mail.id_mail=datos_entidades_mail.id_mail" & " where id_entidad=" & iIdEntidadOriginal.ToString
+                        sql = "insert into " & sTabla & " (id_Entidad,Id_Mail ," & sCampos & " ) Select top 1 " & iIdEntidad & "," & iIdMailDomTel & ",  " & sCamposValues & " from " & sTabla & " inner join Datos_entidades_mail On Datos_entidades_entidades_mail.id_mail=datos_entidades_mail.id_mail" & " where id_entidad=" & iIdEntidadOriginal.ToString & " order by datos_entidades_mail.id_mail"
                     End If
                 Case "domicilio"
                     If sTabla = "datos_domicilios" Then
                         ' Addresses are matched on id_objeto_con_domicilio, not on id_entidad, in
                         ' both address tables.
-                        sql = "insert into " & sTabla & " (Id_Domicilio ," & sCampos & " ) Select top 1 " & iIdMailDomTel & ",  " & sCamposValues & " from " & sTabla & " inner join Datos_objetos_domicilios On Datos_objetos_domicilios.id_domicilio=datos_domicilios.id_domicilio" & " where id_objeto_con_domicilio=" & iIdEntidadOriginal.ToString
+                        sql = "insert into " & sTabla & " (Id_Domicilio ," & sCampos & " ) Select top 1 " & iIdMailDomTel & ",  " & sCamposValues & " from " & sTabla & " inner join Datos_objetos_domicilios On Datos_objetos_domicilios.id_domicilio=datos_domicilios.id_domicilio" & " where id_objeto_con_domicilio=" & iIdEntidadOriginal.ToString & " order by datos_domicilios.id_domicilio"
                     ElseIf sTabla = "datos_objetos_domicilios" Then
-                        sql = "insert into " & sTabla & " (id_objeto_con_domicilio,Id_Domicilio ," & sCampos & " ) Select top 1 " & iIdEntidad & "," & iIdMailDomTel & ",  " & sCamposValues & " from " & sTabla & " inner join Datos_domicilios On Datos_objetos_domicilios.id_domicilio=datos_domicilios.id_domicilio" & " where id_objeto_con_domicilio=" & iIdEntidadOriginal.ToString
+                        sql = "insert into " & sTabla & " (id_objeto_con_domicilio,Id_Domicilio ," & sCampos & " ) Select top 1 " & iIdEntidad & "," & iIdMailDomTel & ",  " & sCamposValues & " from " & sTabla & " inner join Datos_domicilios On Datos_objetos_domicilios.id_domicilio=datos_domicilios.id_domicilio" & " where id_objeto_con_domicilio=" & iIdEntidadOriginal.ToString & " order by datos_domicilios.id_domicilio"
                     End If
                 Case "telefono"
                     If sTabla = "datos_entidades_telefonos" Then
-                        sql = "insert into " & sTabla & " (Id_Telefono ," & sCampos & " ) Select top 1 " & iIdMailDomTel & ",  " & sCamposValues & " from " & sTabla & " inner join Datos_entidades_entidades_telefonos On Datos_entidades_entidades_telefonos.id_telefono=datos_entidades_telefonos.id_telefono" & " where id_entidad=" & iIdEntidadOriginal.ToString
+                        sql = "insert into " & sTabla & " (Id_Telefono ," & sCampos & " ) Select top 1 " & iIdMailDomTel & ",  " & sCamposValues & " from " & sTabla & " inner join Datos_entidades_entidades_telefonos On Datos_entidades_entidades_telefonos.id_telefono=datos_entidades_telefonos.id_telefono" & " where id_entidad=" & iIdEntidadOriginal.ToString & " order by datos_entidades_telefonos.id_telefono"
                     ElseIf sTabla = "datos_entidades_entidades_telefonos" Then
-                        sql = "insert into " & sTabla & " (id_Entidad,Id_telefono ," & sCampos & " ) Select top 1 " & iIdEntidad & "," & iIdMailDomTel & ",  " & sCamposValues & " from " & sTabla & " inner join Datos_entidades_telefonos On Datos_entidades_entidades_telefonos.id_telefono=datos_entidades_telefonos.id_telefono" & " where id_entidad=" & iIdEntidadOriginal.ToString
+                        sql = "insert into " & sTabla & " (id_Entidad,Id_telefono ," & sCampos & " ) Select top 1 " & iIdEntidad & "," & iIdMailDomTel & ",  " & sCamposValues & " from " & sTabla & " inner join Datos_entidades_telefonos On Datos_entidades_entidades_telefonos.id_telefono=datos_entidades_telefonos.id_telefono" & " where id_entidad=" & iIdEntidadOriginal.ToString & " order by datos_entidades_telefonos.id_telefono"
                     End If
             End Select
 
