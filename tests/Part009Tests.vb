@@ -69,13 +69,14 @@ Public Class Part009Tests
         End Using
     End Sub
 
-    ''' <summary>A mail without the Receipt marker is not sent: the error is logged and LogSavedException thrown.</summary>
+    ''' <summary>A mail without the Receipt marker is sent as it is, with no receipt block.</summary>
     <Test>
-    Public Sub CorreoSinMarcaDeConfirmacionNoSeEnvia()
+    Public Sub CorreoSinMarcaDeConfirmacionSeEnviaSinElla()
         Using oServidor As New SmtpStandIn.SmtpServer(2525)
-            Check.Throws(Of LogSavedException)(Sub() Call New EnvioCorreoHtml().EnviaCorreoHtml("<p>Sin marca</p>", "colegiado@tortafen.test",
-                                                                                               Generic.Resources.LanguagesClass.Languages.Spanish, "http://localhost/leido"))
-            Check.AreEqual(0, oServidor.Mensajes.Count, "messages")
+            Call New EnvioCorreoHtml().EnviaCorreoHtml("<p>Sin marca</p>", "colegiado@tortafen.test",
+                                                       Generic.Resources.LanguagesClass.Languages.Spanish, "http://localhost/leido")
+            Check.AreEqual(1, oServidor.Mensajes.Count, "messages")
+            Check.IsTrue(oServidor.Mensajes(0).Cuerpo.Contains("<p>Sin marca</p>") AndAlso Not oServidor.Mensajes(0).Cuerpo.Contains("http://localhost/leido"), "body as given: " & oServidor.Mensajes(0).Cuerpo)
         End Using
     End Sub
 

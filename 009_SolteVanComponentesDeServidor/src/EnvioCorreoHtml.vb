@@ -70,7 +70,7 @@ Public Class EnvioCorreoHtml
                                     ByVal iIdiomaEnElQueVieneElMensaje As Generic.Resources.LanguagesClass.Languages, _
                                     ByVal sUrlParaConfirmarLectura As String) As String
         Dim iIndexMensaje As Integer
-        Dim oStringReturn As System.Text.StringBuilder = Nothing
+        Dim oStringReturn As System.Text.StringBuilder = New System.Text.StringBuilder(sMensajeHTML)
         Try
             ' The marker must match exactly, with no whitespace or content inside the span.
             iIndexMensaje = sMensajeHTML.IndexOf(m_TOKEN_HTML_MENSAJE)
