@@ -136,8 +136,9 @@ Public Class FiltrosPredefinidosServidor
             Database("DBCentral").ExecuteQuery(dbCmdExec)
             dbTrn.Commit()
         Catch ex As Exception
-            dbTrn.Rollback()
-            'No mostramos nada, ya que este error no es importante.
+            If Not dbTrn Is Nothing Then dbTrn.Rollback()
+            'Lo registramos, pero no mostramos nada, ya que este error no es importante.
+            LogServer.SaveErrorInLogFile(ex)
         Finally
             Database("DBCentral").CloseTransaction(dbTrn)
             Database("DBCentral").CloseConnection(dbConn)
@@ -289,6 +290,8 @@ Public Class FiltrosPredefinidosServidor
                     GeneraConsultaOrganismos(sConsulta, iIdioma, sbConsulta, bSinParametrosOrdenacion)
                 Case TiposEntidadesBuscables.Colegios
                     GeneraConsultaColegios(sConsulta, iIdioma, sbConsulta, bSinParametrosOrdenacion)
+                Case TiposEntidadesBuscables.Sociedades
+                    GeneraConsultaSociedades(sConsulta, iIdioma, sbConsulta, bSinParametrosOrdenacion)
                 Case TiposEntidadesBuscables.PersonasYOrganismos
                     GeneraConsultaPersonasYOrganismos(sConsulta, iIdioma, sbConsulta, bSinParametrosOrdenacion)
 
@@ -782,7 +785,7 @@ Public Class FiltrosPredefinidosServidor
             dbCmdQuery = Database("DBCentral").NewCommand(sbQuery.ToString())
 
         Catch ex As Exception
-            dbCmdQuery.Dispose()
+            If Not dbCmdQuery Is Nothing Then dbCmdQuery.Dispose()
             dbCmdQuery = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -812,7 +815,7 @@ Public Class FiltrosPredefinidosServidor
             dbCmdQuery = Database("DBCentral").NewCommand(sbQuery.ToString())
 
         Catch ex As Exception
-            dbCmdQuery.Dispose()
+            If Not dbCmdQuery Is Nothing Then dbCmdQuery.Dispose()
             dbCmdQuery = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -843,7 +846,7 @@ Public Class FiltrosPredefinidosServidor
             dbCmdQuery = Database("DBCentral").NewCommand(sbQuery.ToString())
 
         Catch ex As Exception
-            dbCmdQuery.Dispose()
+            If Not dbCmdQuery Is Nothing Then dbCmdQuery.Dispose()
             dbCmdQuery = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -875,7 +878,7 @@ Public Class FiltrosPredefinidosServidor
             dbCmdQuery = Database("DBCentral").NewCommand(sbQuery.ToString())
 
         Catch ex As Exception
-            dbCmdQuery.Dispose()
+            If Not dbCmdQuery Is Nothing Then dbCmdQuery.Dispose()
             dbCmdQuery = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -896,6 +899,10 @@ Public Class FiltrosPredefinidosServidor
         Dim dbCmdQuery As IDbCommand
 
         Try
+            If Not EsIdentificadorValido(sNombreTabla) OrElse Not EsIdentificadorValido(sCampo) Then
+                Throw New ArgumentException("Identificador no válido")
+            End If
+
             sbQuery = New Text.StringBuilder(153)
 
             sbQuery.Append("SELECT ")
@@ -910,7 +917,7 @@ Public Class FiltrosPredefinidosServidor
             dbCmdQuery = Database("DBCentral").NewCommand(sbQuery.ToString())
 
         Catch ex As Exception
-            dbCmdQuery.Dispose()
+            If Not dbCmdQuery Is Nothing Then dbCmdQuery.Dispose()
             dbCmdQuery = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -950,7 +957,7 @@ Public Class FiltrosPredefinidosServidor
             dbCmdQuery = Database("DBCentral").NewCommand(sbQuery.ToString())
 
         Catch ex As Exception
-            dbCmdQuery.Dispose()
+            If Not dbCmdQuery Is Nothing Then dbCmdQuery.Dispose()
             dbCmdQuery = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -989,7 +996,7 @@ Public Class FiltrosPredefinidosServidor
             dbCmdQuery = Database("DBCentral").NewCommand(sbQuery.ToString())
 
         Catch ex As Exception
-            dbCmdQuery.Dispose()
+            If Not dbCmdQuery Is Nothing Then dbCmdQuery.Dispose()
             dbCmdQuery = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -1016,7 +1023,7 @@ Public Class FiltrosPredefinidosServidor
             dbCmdQuery = Database("DBCentral").NewCommand(sbQuery.ToString())
 
         Catch ex As Exception
-            dbCmdQuery.Dispose()
+            If Not dbCmdQuery Is Nothing Then dbCmdQuery.Dispose()
             dbCmdQuery = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -1158,7 +1165,7 @@ Public Class FiltrosPredefinidosServidor
                 End If
 
                 sordenar = "AND " & sConsulta
-            Else
+            ElseIf sCodigosDeColegiados <> "" Then
                 sordenar = " AND arq_colegiados.id_colegiado_actual in (" & sCodigosDeColegiados & ")"
             End If
 
@@ -2267,7 +2274,9 @@ Public Class FiltrosPredefinidosServidor
 
                 sbExpedientes_Atributos.Remove(0, sbExpedientes_Atributos.Length)
                 sbExpedientes_Atributos.Append(CreaConsultaReemplazoExpedientes_Atributos(ETiposExpedientesAtributos.ObraOficial, sValor))
+                Dim sAnteriorExp As String = sConsulta
                 sConsulta = sConsulta.Replace("Expedientes_Atributos_$" & Trim(sTipo) & " " & sValor, sbExpedientes_Atributos.ToString)
+                If sConsulta = sAnteriorExp Then Exit Do
 
             Loop
 
@@ -2349,7 +2358,9 @@ Public Class FiltrosPredefinidosServidor
 
                 sbArquitectos_Atributos.Remove(0, sbArquitectos_Atributos.Length)
                 sbArquitectos_Atributos.Append(CreaConsultaReemplazoARQ_Atributos(AmbitosAtributosColegiados.DatosPublicosWeb, CType(TiposDatosPublicosWeb.CorreoElectronico, Integer), sValor))
+                Dim sAnteriorArq As String = sConsulta
                 sConsulta = sConsulta.Replace("ARQ_Atributos_$" & Trim(sTipo) & " " & sValor, sbArquitectos_Atributos.ToString)
+                If sConsulta = sAnteriorArq Then Exit Do
 
             Loop
 
@@ -2385,6 +2396,10 @@ Public Class FiltrosPredefinidosServidor
         End Try
 
         Return sResultado
+    End Function
+
+    Private Function EsIdentificadorValido(ByVal sNombre As String) As Boolean
+        Return Not sNombre Is Nothing AndAlso System.Text.RegularExpressions.Regex.IsMatch(sNombre, "^\w+$")
     End Function
 
 #End Region
