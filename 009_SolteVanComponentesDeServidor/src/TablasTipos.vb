@@ -61,6 +61,7 @@ Public Class TablasTipos
 
             If iIdioma > 0 Then sFiltro = sFiltro & " And id_idioma=" & iIdioma.ToString
 
+            dbCmd.Dispose()
             dbCmd = dbCmdSelectTablaValor(sNombreTabla & "_idiomas", "nombre", sFiltro)
 
             sResultado = Database("DBCentral").GetScalarFromQuery(dbCmd)
@@ -144,7 +145,7 @@ Public Class TablasTipos
             dbCmd = Database("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
 
             LogServer.SaveErrorInLogFile(ex)
@@ -174,7 +175,7 @@ Public Class TablasTipos
             dbCmd = Database("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
 
             LogServer.SaveErrorInLogFile(ex)
@@ -208,7 +209,7 @@ Public Class TablasTipos
             dbCmd = Database("DBCentral").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
 
             LogServer.SaveErrorInLogFile(ex)
@@ -221,7 +222,7 @@ Public Class TablasTipos
     End Function
 
     Public Function GetTablaTipos(ByVal sNombreTabla As String, ByVal bDescartarDadosBaja As Boolean) As DataSet
-        Dim dbCmd As IDbCommand = Nothing, dbcmd1 As IDbCommand, dbcmd2 As IDbCommand
+        Dim dbCmd As IDbCommand = Nothing, dbcmd1 As IDbCommand = Nothing, dbcmd2 As IDbCommand = Nothing
         Dim dSetConsulta As New DataSet
         Dim sNombreJoin As String = ""
 
@@ -240,7 +241,7 @@ Public Class TablasTipos
                 dSetConsulta.Tables(sNombreTabla).Columns.Remove("ultima_modificacion_usuario")
                 dSetConsulta.Tables(sNombreTabla).Columns.Remove("ultima_modificacion_fecha")
                 dSetConsulta.Tables(sNombreTabla).Columns.Remove("fecha_inicial")
-                dSetConsulta.Tables(sNombreTabla).Columns.Remove("fecha_final")
+                If dSetConsulta.Tables(sNombreTabla).Columns.Contains("fecha_final") Then dSetConsulta.Tables(sNombreTabla).Columns.Remove("fecha_final")
 
                 dSetConsulta.AcceptChanges()
             End If
@@ -254,6 +255,8 @@ Public Class TablasTipos
                 dbCmd.Dispose()
                 dbCmd = Nothing
             End If
+            If dbcmd1 IsNot Nothing Then dbcmd1.Dispose()
+            If dbcmd2 IsNot Nothing Then dbcmd2.Dispose()
         End Try
         Return dSetConsulta
     End Function
@@ -301,7 +304,7 @@ Public Class TablasTipos
         End Try
     End Function
     Public Function GetTablaTiposConIdioma(ByVal sNombreTabla As String, ByVal bDescartarDadosBaja As Boolean, ByVal iIdioma As Byte) As DataSet
-        Dim dbCmd As IDbCommand = Nothing, dbCmd1 As IDbCommand, dbCmd2 As IDbCommand
+        Dim dbCmd As IDbCommand = Nothing, dbCmd1 As IDbCommand = Nothing, dbCmd2 As IDbCommand = Nothing
         Dim dSetConsulta As New DataSet
         Dim sNombreJoin As String = ""
 
@@ -353,7 +356,7 @@ Public Class TablasTipos
                 dSetConsulta.AcceptChanges()
             Else
                 If Database("DBCentral").GetScalarFromQuery(dbCmd1) <> "" Then
-                    dSetConsulta = GetTablaTipos(sNombreTabla, True)
+                    dSetConsulta = GetTablaTipos(sNombreTabla, bDescartarDadosBaja)
                 End If
             End If
 
@@ -372,6 +375,8 @@ Public Class TablasTipos
                 dbCmd.Dispose()
                 dbCmd = Nothing
             End If
+            If dbCmd1 IsNot Nothing Then dbCmd1.Dispose()
+            If dbCmd2 IsNot Nothing Then dbCmd2.Dispose()
         End Try
         Return dSetConsulta
 
@@ -607,7 +612,7 @@ Public Class TablasTipos
 
     Public Function GetInfoCarpetaTrabajo(ByVal iIdTipoTrabajo As Integer, ByVal iTipoTramite As Constantes.tiposTramite, ByVal iTrabajoEsModificado As Byte, ByVal iIdIdioma As Byte, ByVal iIdGrupoDocumental As Integer, ByVal iIdDocumentacion As Integer) As DataSet
         Try
-            Return GetInfoCarpetasTrabajo(iIdTipoTrabajo, iTipoTramite, iTrabajoEsModificado, iIdIdioma, iIdGrupoDocumental, iIdDocumentacion)
+            Return GetInfoCarpetasTrabajo(iIdTipoTrabajo, iTipoTramite, iTrabajoEsModificado, iIdIdioma, iIdDocumentacion, iIdGrupoDocumental)
 
         Catch ex As LogSavedException
             Throw ex
@@ -691,7 +696,7 @@ Public Class TablasTipos
             End If
 
             If iIdDocumentacionEnEstructura = 0 Then
-                sFiltro = "Fecha_Final Is NULL And Id_Documentacion_Padre Is NULL And id_documentacion<>-1 And Id_Grupo_Documental = " & iIdGrupoDocumental
+                sFiltro = "Fecha_Final Is NULL And Id_Documentacion_Padre Is NULL And id_documentacion<>-1 And Id_Grupo_Documental = " & IIf(iIdGrupoDocumental > 0, iIdGrupoDocumental, iIdGrupoDocumentalEnEstructura)
 
             Else
                 If iIdGrupoDocumentalEnEstructura = 0 Then
@@ -749,7 +754,9 @@ Public Class TablasTipos
                         Try
 
                             sDescripcionCarpeta = dSetConsultaTipos.Tables("Tipos_Grupos_Documentales_Documentacion_Idiomas").Select(sFiltro)(0)("Descripcion_Contenido_Carpeta")
-                            sEpigrafeCarpeta = dSetConsultaTipos.Tables("Tipos_Grupos_Documentales_Documentacion_Idiomas").Select(sFiltro)(0)("Epigrafe")
+                            If dSetConsultaTipos.Tables("Tipos_Grupos_Documentales_Documentacion_Idiomas").Select(sFiltro)(0)("Epigrafe") IsNot DBNull.Value Then
+                                sEpigrafeCarpeta = dSetConsultaTipos.Tables("Tipos_Grupos_Documentales_Documentacion_Idiomas").Select(sFiltro)(0)("Epigrafe")
+                            End If
 
                             'Prefijos del nombre con el que se guarda el archivo en documentación
                             sFiltro = "Id_Documentacion = " & iIdDocumentacion
@@ -1099,10 +1106,10 @@ Public Class TablasTipos
             Next
 
             If sFirmasRequeridas <> "" Then
-                If sFirmasRequeridas.LastIndexOf(" | ") > -1 Then
-                    sFirmasRequeridas = sFirmasRequeridas.Substring(0, sFirmasRequeridas.LastIndexOf(" | "))
-                Else
-                    sFirmasRequeridas = sFirmasRequeridas.Substring(0, sFirmasRequeridas.LastIndexOf("+"))
+                If sFirmasRequeridas.EndsWith(" | ") Then
+                    sFirmasRequeridas = sFirmasRequeridas.Substring(0, sFirmasRequeridas.Length - 3)
+                ElseIf sFirmasRequeridas.EndsWith("+") Then
+                    sFirmasRequeridas = sFirmasRequeridas.Substring(0, sFirmasRequeridas.Length - 1)
                 End If
             End If
             If iIdGrupoDocumental = -1 Then sFirmasRequeridas = "Autor"
