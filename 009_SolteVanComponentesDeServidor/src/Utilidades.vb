@@ -45,6 +45,7 @@ Public Module Utilidades
             oZipManager.CompressionLevel = CompressionLevelEnum.BestSpeed
             oZipManager.CreateZipFile(sFicheroComprimido)
             oZipManager.AddFileToCurrentZip(sFichero)
+            oZipManager.CloseCurrentZipFile()
             ' The zip is read into memory before both temporary files are deleted, so the returned
             ' bytes do not depend on them.
             bSalida = Generic.ServiceComponents.IOUtils.readFileContent(sFicheroComprimido)
@@ -86,6 +87,7 @@ Public Module Utilidades
             sFicheroComprimido = sDirectorioCompresion & "\" & Compressed_File_Name
             oZipManager.CreateZipFile(sFicheroComprimido)
             oZipManager.AddFileToCurrentZip(sFicheroOriginal)
+            oZipManager.CloseCurrentZipFile()
             ' Only the uncompressed file is deleted. The zip is kept because its path is the
             ' return value, and the caller is responsible for it.
             File.Delete(sFicheroOriginal)
@@ -159,6 +161,7 @@ Public Module Utilidades
             ' above stay in the compression directory.
             sFicheroDescomprimido = sDirectorioCompresion & "\" & oZipManager.GetFileList.Item(0)
             sSalida = Generic.ServiceComponents.IOUtils.readFileContentAsString(sFicheroDescomprimido)
+            oZipManager.CloseCurrentZipFile()
             File.Delete(sFichero)
             File.Delete(sFicheroDescomprimido)
         Catch ex1 As LogSavedException
@@ -190,6 +193,7 @@ Public Module Utilidades
             ' The destination is overwritten if it exists. The zip whose path the caller passed is
             ' then deleted, so the caller must not use it after this call.
             File.Copy(sFicheroDescomprimido, sFileDestination, True)
+            oZipManager.CloseCurrentZipFile()
             File.Delete(CompressedFileName)
             File.Delete(sFicheroDescomprimido)
         Catch ex1 As LogSavedException
@@ -411,7 +415,8 @@ Public Module Utilidades
         ' The format is day_month_year_hour_minute, with no seconds. For example, day 5, month 3,
         ' hour 14 and minute 7 give "05_03_<year>_14_07". The year keeps all its digits because
         ' "00" only sets a minimum width. Two calls within the same minute return the same string.
-        Return Now.Day.ToString("00") & "_" & Now.Month.ToString("00") & "_" & Now.Year.ToString("00") & "_" & Now.Hour.ToString("00") & "_" & Now.Minute.ToString("00")
+        Dim dAhora As Date = Now
+        Return dAhora.Day.ToString("00") & "_" & dAhora.Month.ToString("00") & "_" & dAhora.Year.ToString("00") & "_" & dAhora.Hour.ToString("00") & "_" & dAhora.Minute.ToString("00")
     End Function
     Public Function CompruebaEsDocumentoTipoSolicitanCOAATs(ByVal iIdTituloDocumento As Integer) As Boolean
         Dim bTipoCertificadoFinObra As Boolean
