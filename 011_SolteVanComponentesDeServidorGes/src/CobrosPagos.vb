@@ -472,7 +472,7 @@ Public Class CobrosPagos
             Dim irow As Integer
 
             For irow = 0 To dtableresumenes.Rows.Count - 1
-                bComprobarExisteResumenCobroPago = bComprobarExisteResumenCobroPago(dtableresumenes.Rows(irow)(ID_RESUMEN))
+                If bComprobarExisteResumenCobroPago(dtableresumenes.Rows(irow)(ID_RESUMEN)) Then Return True
             Next
         Catch ex As Generic.Log.LogSavedException
             Throw ex
@@ -950,6 +950,7 @@ Public Class CobrosPagos
             Dim dsLiquidacion As DataSet
             Dim dtableLineasCobro As DataTable
             Dim i As Integer
+            Dim j As Integer
             Dim iIdEntidadDestino As Integer
             Dim iEntidadDestinoAsociadaDocumento As Integer
             Dim ObjResumenesEconomicos As New ResumenesEconomicos
@@ -980,10 +981,13 @@ Public Class CobrosPagos
                             drowLineaCobro.Item(ID_COBRO_PAGO_LINEA) = 1
                             drowLineaCobro.Item(CUENTA) = CUENTA_COBROS_DOMICILIADOS
                             drowLineaCobro.Item(FECHA) = dtFechaFactura
-                            ' The single line carries the amount of the first liquidation row
-                            ' only, while the whole liquidation table is passed as the
+                            ' The single line carries the sum of the amounts of all liquidation
+                            ' rows, and the whole liquidation table is passed as the
                             ' summaries to collect.
-                            drowLineaCobro.Item(IMPORTE) = dsLiquidacion.Tables(RESUMENES_GENERADOS).Rows(0)(IMPORTE)
+                            drowLineaCobro.Item(IMPORTE) = 0
+                            For j = 0 To dsLiquidacion.Tables(RESUMENES_GENERADOS).Rows.Count - 1
+                                drowLineaCobro.Item(IMPORTE) = drowLineaCobro.Item(IMPORTE) + dsLiquidacion.Tables(RESUMENES_GENERADOS).Rows(j)(IMPORTE)
+                            Next
                             dtableLineasCobro.Rows.Add(drowLineaCobro)
                             Try
                                 ' When CobrarResumenesLiquidacion throws BusinessException it
@@ -1424,7 +1428,7 @@ Public Class CobrosPagos
             ResumenesEconomicos.ActualizaEstatusResumenEconomico(dTableResumenes, "T", dbTrans, sUsuario)
             ResumenesEconomicos.ActualizarEstatusConceptosEconomicos(dTableResumenes, "T", dbTrans, sUsuario)
 
-            GeneraMovimientosTransferenciaResumenes(dTableResumenes, sCuenta, dtFecha, iIdDelegacion, dbTrans, sUsuario)
+            GeneraMovimientosTransferenciaResumenes(dTableResumenes, sCuentaTrans, dtFecha, iIdDelegacion, dbTrans, sUsuario)
 
             dbTrans.Commit()
 
