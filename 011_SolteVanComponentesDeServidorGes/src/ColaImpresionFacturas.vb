@@ -10,7 +10,7 @@ Public Class ColaImpresionFacturas
     Shared Sub New()
         Try
             If IsNumeric(System.Configuration.ConfigurationSettings.AppSettings.Get("PeriodoRefrescoHiloComprobacionImpresionFactura")) Then
-                ' The setting is in seconds and is converted to milliseconds for Thread.Sleep;
+                ' The setting is in seconds and is converted to milliseconds for Monitor.Wait;
                 ' "30" gives 30000.
                 m_iPeriodoRefrescoHiloComprobacionImpresionFactura = 1000 * System.Configuration.ConfigurationSettings.AppSettings.Get("PeriodoRefrescoHiloComprobacionImpresionFactura")
             Else
@@ -61,14 +61,22 @@ Public Class ColaImpresionFacturas
                 oFacturacion = New Facturacion
                 oFacturacion.TestingImpresion()
 
-                ' Sleep is not woken by the PulseAll in FinalizaHilo, so stopping can take up to
-                ' one full period.
-                System.Threading.Thread.Sleep(m_iPeriodoRefrescoHiloComprobacionImpresionFactura)
+                ' Monitor.Wait is woken by the PulseAll in FinalizaHilo, so stopping does not
+                ' have to wait for a full period.
+                SyncLock GetType(ColaImpresionFacturas)
+                    If Not bEndTestingThread Then
+                        Monitor.Wait(GetType(ColaImpresionFacturas), m_iPeriodoRefrescoHiloComprobacionImpresionFactura)
+                    End If
+                End SyncLock
 
             Catch ex As Exception
                 ' Waiting before the next pass keeps a repeating failure from looping without
-                ' pause.
-                System.Threading.Thread.Sleep(m_iPeriodoRefrescoHiloComprobacionImpresionFactura)
+                ' pause; FinalizaHilo wakes this wait too.
+                SyncLock GetType(ColaImpresionFacturas)
+                    If Not bEndTestingThread Then
+                        Monitor.Wait(GetType(ColaImpresionFacturas), m_iPeriodoRefrescoHiloComprobacionImpresionFactura)
+                    End If
+                End SyncLock
                 Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Finally
                 oFacturacion = Nothing
