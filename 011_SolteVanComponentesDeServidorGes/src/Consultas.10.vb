@@ -488,9 +488,9 @@ Partial Public Module Consultas
             query.Append("= tipos_conceptos_economicos.id_tipo_concepto ")
             query.Append("INNER JOIN resumenes_economicos ON resumenes_conceptos_economicos.id_resumen ")
             query.Append("= resumenes_economicos.id_resumen ")
-            ' A row is returned only when both facturable_tortafen and facturable_externo are
+            ' A row is returned only when facturable_tortafen is 0 and facturable_externo is
             ' 1 for the concept type. The date comes from the summary, not from any invoice.
-            query.Append("WHERE ( tipos_conceptos_economicos.facturable_tortafen = 1 ) AND ")
+            query.Append("WHERE ( tipos_conceptos_economicos.facturable_tortafen = 0 ) AND ")
             query.Append("( resumenes_conceptos_economicos.id_resumen = ")
             query.Append(iIdResumen)
             query.Append(" ) AND ")
