@@ -134,8 +134,8 @@ Partial Public Module Consultas
             sCm = New System.Text.StringBuilder(905)
             ' Two output columns are both named nombre: the first is the office (ob), the
             ' second the bank (oo). Tell them apart by position.
-            sCm.Append("SELECT a.id_entidad , numero_entidad , numero_oficina , dc.numero_dc ,d.numero_cuenta , ob.nombre , oo.nombre  ")
-            sCm.Append("FROM arq_colegiados a , datos_entidades_cuentas_bancarias dc , datos_entidades_operaciones_canales_economicos c")
+            sCm.Append("SELECT a.id_entidad , numero_entidad , numero_oficina , dc.numero_dc ,dc.numero_cuenta , ob.nombre , oo.nombre  ")
+            sCm.Append("FROM arq_colegiados a , datos_entidades_cuentas_bancarias dc , datos_entidades_operaciones_canales_economicos c , ")
             sCm.Append("datos_entidades_bancos_oficinas bo , datos_entidades_bancos b , ")
             sCm.Append("Datos_entidades_organismos ob , datos_entidades_organismos oo ")
             sCm.Append(" WHERE  ")
@@ -151,7 +151,7 @@ Partial Public Module Consultas
             ' Each of the three optional filters is skipped when its argument is -1.
             If iIdTipoPago <> -1 Then sCm.Append(" AND id_pago= " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdTipoPago))
             If iIdDelegacion <> -1 Then sCm.Append(" AND id_delegacion= " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDelegacion))
-            If iIdCanal <> -1 Then sCm.Append(" AND o.id_canal= " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdCanal))
+            If iIdCanal <> -1 Then sCm.Append(" AND c.id_canal= " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdCanal))
             dbCmClausulas = Database.Item("DBCentral").NewCommand(sCm.ToString())
             Return dbCmClausulas
 
