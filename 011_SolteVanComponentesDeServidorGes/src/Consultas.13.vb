@@ -521,6 +521,7 @@ Partial Public Module Consultas
             sbSql = New StringBuilder(991)
             sbSql.Append("UPDATE dynamicsnav..[TORTAFEN$TORTAFEN File Concept] SET ")
             sbSql.Append(" [Id Entidad Emisora] = " & Database.Item("DBCentralNavision").QueryLiteral.FromNumber(iIdEntidadEmisora))
+            sbSql.Append(",[Id Tipo Concepto] = " & Database.Item("DBCentralNavision").QueryLiteral.FromNumber(iIdTipoConcepto))
             sbSql.Append(",[Id Entidad Destino] = " & Database.Item("DBCentralNavision").QueryLiteral.FromNumber(iIdEntidadDestino))
             sbSql.Append(", Descripción = " & Database.Item("DBCentralNavision").QueryLiteral.FromString(sDescripcion))
             sbSql.Append(",Importe  = " & Database.Item("DBCentralNavision").QueryLiteral.FromNumber(dImporte))
