@@ -281,7 +281,7 @@ Partial Public Module Consultas
             sdbSelect = New StringBuilder(149)
             sdbSelect.Append(" SELECT  e.[Nº Documento Navision],convert(int,[ID Colegiado]) as [ID Colegiado], e.[Nº Cliente], e.[Fecha registro] as Fecha,sum(convert(decimal(15,2),e.Importe)) as Importe, [PDF File Path]")
             sdbSelect.Append(" FROM dynamicsnav..[TORTAFEN$TORTAFEN File Concept]f INNER JOIN dynamicsnav..[TORTAFEN$TORTAFEN Economic Concept] e  ON f.[Id Concepto Económico]=e.[Nº documento TORTAFEN] ")
-            sdbSelect.Append(" WHERE " & sFiltro)
+            If sFiltro <> "" Then sdbSelect.Append(" WHERE " & sFiltro) Else sdbSelect.Append(" WHERE 1=1")
             If sIdDelegacion <> "" Then sdbSelect.Append(" And [Delegación Tramitación]=" & Database.Item("DBCentralNavision").QueryLiteral.FromString(sIdDelegacion))
             If iIdColegiado <> -1 Then sdbSelect.Append(" And [Id Colegiado]=" & iIdColegiado.ToString & "")
             If Not sdtFechaInicial Is Nothing Then sdbSelect.Append(" And e.[Fecha registro]>=" & Database.Item("DBCentralNavision").QueryLiteral.FromDate(sdtFechaInicial))
