@@ -310,6 +310,7 @@ Partial Public Module Consultas
                 If iCsb <> -1 Then
                     .Append(" AND c.Estatus_CSB = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iCsb))
                 End If
+                .Append(" AND d.id_pago= " & Database.Item("DBCentral").QueryLiteral.FromNumber(1))
                 If iCanal <> -1 Then
                     .Append(" AND d.id_canal = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iCanal))
                 End If
