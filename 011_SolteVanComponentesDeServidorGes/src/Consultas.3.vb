@@ -337,7 +337,7 @@ Partial Public Module Consultas
         Try
             ' Passing -1 for the office removes the office filter, so charges from every
             ' office are returned.
-            Return dbCmdSelectConceptosEconomicosEntidadDestino(iIdEntidad, dtFechaInicial, dtFechaFinal, -1, sEstatus, CInt(bDomiciliados), -1, -1)
+            Return dbCmdSelectConceptosEconomicosEntidadDestino(iIdEntidad, dtFechaInicial, dtFechaFinal, -1, sEstatus, CInt(Not bDomiciliados), -1, -1)
         Catch eExc As Exception
             LogServer.SaveErrorInLogFile(eExc)
             Throw New LogSavedException
