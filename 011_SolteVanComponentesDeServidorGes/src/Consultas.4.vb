@@ -31,9 +31,8 @@ Partial Public Module Consultas
         Try
             sql = New StringBuilder(221)
             sql.Append("UPDATE resumenes_economicos SET ")
-            ' The date is sent as CStr text in the current culture's format, while the audit stamp
-            ' uses FromDateTime. The server has to be able to read that text as a date.
-            sql.Append(" fecha = " & Database.Item("DBCentral").QueryLiteral.FromString(CStr(dtFecha)))
+            ' The date is sent through FromDateTime, the same as the audit stamp.
+            sql.Append(" fecha = " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtFecha))
             ' The audit stamp comes from the application server's clock, not the database's.
             sql.Append(",ultima_modificacion_fecha = " & Database.Item("DBCentral").QueryLiteral.FromDateTime(Now))
             sql.Append(",ultima_modificacion_usuario = " & Database.Item("DBCentral").QueryLiteral.FromString(sUsuario))
@@ -426,9 +425,9 @@ Partial Public Module Consultas
             sql.Append(" FROM resumenes_conceptos_economicos r, conceptos_Economicos c,tipos_Conceptos_economicos t")
             sql.Append(" WHERE r.id_concepto=c.id_concepto ")
             sql.Append(" AND c.id_tipo_concepto=t.id_tipo_concepto ")
-            ' Only types flagged both facturable_tortafen and facturable_Externo are returned.
+            ' Only types not flagged facturable_tortafen but flagged facturable_Externo are returned.
             ' There are no file columns, because visado is not joined.
-            sql.Append(" AND  t.facturable_tortafen = 1")
+            sql.Append(" AND  t.facturable_tortafen = 0")
             sql.Append(" AND t.facturable_Externo=1")
             sql.Append(" AND r.id_resumen = ")
             sql.Append(iId_Resumen)
