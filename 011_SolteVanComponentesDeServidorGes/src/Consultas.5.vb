@@ -447,7 +447,7 @@ Partial Public Module Consultas
                     ByVal iIdCanal As Integer, _
                      ByVal dImporte As Double, _
                      ByVal dtFecha As Date, _
-                     ByVal sDescripcion As Date, _
+                     ByVal sDescripcion As String, _
                       ByVal sUsuario As String) As IDbCommand
 
         Dim dbCmd As IDbCommand = Nothing
@@ -460,6 +460,7 @@ Partial Public Module Consultas
             sSql.Append(" set importe =" & Database.Item("DBCentral").QueryLiteral.FromNumber(dImporte))
             sSql.Append(" ,fecha =" & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtFecha))
             sSql.Append(" ,id_canal =" & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdCanal))
+            sSql.Append(" ,concepto =" & Database.Item("DBCentral").QueryLiteral.FromString(sDescripcion))
             sSql.Append(",ultima_modificacion_fecha=" & Database.Item("DBCentral").QueryLiteral.FromDateTime(Now))
             sSql.Append(",ultima_modificacion_usuario=" & Database.Item("DBCentral").QueryLiteral.FromString(sUsuario))
 
