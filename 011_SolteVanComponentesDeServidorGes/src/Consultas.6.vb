@@ -36,7 +36,7 @@ Partial Public Module Consultas
             sdbSelect.Append(" coalesce(p1.apellido1+' '+p1.apellido2+', '+ p1.Nombre, o1.nombre) as Nombre, ")
             ' Every advance row matched to a summary is added together. A summary with none shows
             ' 0 instead of null.
-            sdbSelect.Append(" r.Importe,isnull(sum(an.importe),0) as anticipos,r.Fecha,Estatus_Resumen as Estatus,r.id_delegacion,id_Entidad_Encargante ")
+            sdbSelect.Append(" r.Importe,isnull((select sum(ant.importe) from anticipos ant where ant.id_resumen = r.id_resumen),0) as anticipos,r.Fecha,Estatus_Resumen as Estatus,r.id_delegacion,id_Entidad_Encargante ")
             sdbSelect.Append(" FROM ")
             sdbSelect.Append(" Resumenes_Economicos r, Resumenes_externos l, resumenes_cobros_pagos rp, arq_colegiados a, anticipos an,")
             sdbSelect.Append(" datos_Entidades_personas p1, datos_entidades_organismos o1, datos_entidades_entidades de1,")
