@@ -66,8 +66,10 @@ Partial Public Module Consultas
             _InternalC = Database.Item("DBCentral").NewCommand(_InternalStringBuilder.ToString)
             Return _InternalC
         Catch ex As Exception
-            _InternalC.Dispose()
-            _InternalC = Nothing
+            If _InternalC IsNot Nothing Then
+                _InternalC.Dispose()
+                _InternalC = Nothing
+            End If
             ' Only LogServer's log file keeps the original exception. The caller sees a bare
             ' LogSavedException.
             LogServer.SaveErrorInLogFile(ex)
