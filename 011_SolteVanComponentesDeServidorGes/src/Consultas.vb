@@ -471,8 +471,8 @@ Partial Public Module Consultas
 
       ' Style 103 formats the date without a time, so only the day is compared. A payment at
       ' 14:30 on the final day still matches when dtFechaFinal is at midnight.
-      sbQuery.Append(" AND CONVERT(datetime,convert(varchar,c.Fecha,103))>= " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtFechaInicial))
-      sbQuery.Append(" AND CONVERT(datetime,convert(varchar,c.Fecha,103))<= " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtFechaFinal))
+      sbQuery.Append(" AND CONVERT(datetime,convert(varchar,c.Fecha,103),103)>= " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtFechaInicial))
+      sbQuery.Append(" AND CONVERT(datetime,convert(varchar,c.Fecha,103),103)<= " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtFechaFinal))
 
 
       dbCmd = Database.Item("DBCentral").NewCommand(sbQuery.ToString)
