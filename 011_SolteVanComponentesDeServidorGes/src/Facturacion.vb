@@ -229,6 +229,7 @@ Public Class Facturacion
                         m_dimportetotalneto = dtbFactura.Rows(0).Item(IMPORTE)
                         m_dimporte_iva = dtbFactura.Rows(0).Item(IVA)
                         m_i_idTipoIVA = dtbFactura.Rows(0).Item(TIPO_IVA)
+                        m_dimporteIRPF = 0
                         ' TORTAFEN invoices carry no IRPF, so the total is net plus VAT, for
                         ' example 100 + 21 = 121.
                         m_dImporteTotal = dtbFactura.Rows(0).Item(IMPORTE) + dtbFactura.Rows(0).Item(IVA)
@@ -244,6 +245,7 @@ Public Class Facturacion
                         Aplica_Tratamiento_IVA()
                         'insertar Factura
                         m_iIdFactura = InsertaFactura(dbTrans)
+                        blnFacturaInsertada = True
 
                     End If
 
@@ -280,11 +282,14 @@ Public Class Facturacion
                     Aplica_Tratamiento_IVA()
                     'insertar Factura
                     InsertaFactura(dbTrans)
+                    blnFacturaInsertada = True
                 End If
 
                 dtbFacturaExterno = Nothing
 
             End If
+
+            Return blnFacturaInsertada
 
 
         Catch ex As Generic.Log.LogSavedException
@@ -1027,10 +1032,9 @@ Public Class Facturacion
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException()
         Finally
-            Database.Item("DBCentral").CloseTransaction(dbtrans)
-            If dbTransLocal Is Nothing Then
-                dbTransLocal = Database.Item("DBCentral").OpenTransaction()
-                dbConeccion = dbTransLocal.Connection
+            If Not dbTransLocal Is Nothing Then
+                Database.Item("DBCentral").CloseTransaction(dbTransLocal)
+                Database.Item("DBCentral").CloseConnection(dbConeccion)
             End If
 
         End Try
