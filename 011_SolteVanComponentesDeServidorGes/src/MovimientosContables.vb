@@ -477,7 +477,11 @@ Public Class MovimientosContables
 
                 ' Obtenemos el comentario:
                 ' Num_liq del resumen
-                tApunteContable.sComentario = "Liq. resumen:" & dTableResumenes.Rows(iPos).Item("resumen_num")
+                Try
+                    tApunteContable.sComentario = "Liq. resumen:" & dTableResumenes.Rows(iPos).Item("resumen_num")
+                Catch ex As Exception
+                    tApunteContable.sComentario = "Liq. resumen:" & dTableResumenes.Rows(iPos).Item("num_liq")
+                End Try
                 tApunteContable.sCuenta = GetCuentaColegiado(dTableResumenes.Rows(iPos).Item("id_colegiado"), PREFIJO_CUENTA_TRANSITORIA_COLEGIADO)
                 tApunteContable.sSigno = "D"
 
@@ -798,10 +802,9 @@ Public Class MovimientosContables
                 sb.Remove(sb.Length - 1, 1)
                 sb.Append(")")
 
+                dbCmd = Consultas.dbCmdUpdateEstadoDocumentos(sCuentaMovimientos, sEstado, "", iIdDelegacion, sb.ToString)
+                Database.Item("DBCentral").ExecuteQuery(dbCmd)
             End If
-
-            dbCmd = Consultas.dbCmdUpdateEstadoDocumentos(sCuentaMovimientos, sEstado, "", iIdDelegacion, sb.ToString)
-            Database.Item("DBCentral").ExecuteQuery(dbCmd)
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
@@ -850,7 +853,7 @@ Public Class MovimientosContables
                 dbCmd = Consultas.dbCmdSelectResumenesExternosGenerados(iIdResumen)
             End If
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, "RESUMENES_COBRO")
-            If dSet.Tables(0).Rows.Count > 0 Then
+            If dSet.Tables("RESUMENES_COBRO").Rows.Count > 0 Then
                 dtFecha = dSet.Tables("RESUMENES_COBRO").Rows(0).Item("FECHA")
             End If
             'COBRO
