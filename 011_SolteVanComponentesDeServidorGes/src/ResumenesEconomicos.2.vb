@@ -162,11 +162,12 @@ Partial Public Class ResumenesEconomicos
                         ' The code is read before the counter for this year, delegation and
                         ' obra-oficial flag is advanced by 1. A minuta concept therefore gets its
                         ' code and then moves the counter on.
-                        sCodigoMinuta = sDameCodigoMinuta(dtFechaResumen.Year, iIdDelegacionTramite, bObraOficial)
+                        sCodigoMinuta = sDameCodigoMinuta(dtFechaResumen.Year, iIdDelegacionTramite, bObraOficial, dbtrans)
                         dbcmdUpdateCodigoMinuta = Consultas.dbCmdUpdateCodigoMinuta(CType(drowConcepto(ID_CONCEPTO), Integer), sCodigoMinuta, sUsuario)
                         dbcmdUpdateCodigoMinuta.Transaction = dbtrans
                         Database.Item("DBCentral").ExecuteQuery(dbcmdUpdateCodigoMinuta)
                         dbcmdUpdateContadorMinuta = Consultas.dbCmdUpdateContadorMinuta(dtFechaResumen.Date.Year, CStr(iIdDelegacionTramite), bObraOficial, 1, sUsuario)
+                        dbcmdUpdateContadorMinuta.Transaction = dbtrans
                         Database.Item("DBCentral").ExecuteQuery(dbcmdUpdateContadorMinuta)
                     End If
                 Next
