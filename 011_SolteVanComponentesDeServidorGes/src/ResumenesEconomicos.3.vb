@@ -392,12 +392,12 @@ Partial Public Class ResumenesEconomicos
             If besObraoficial Then
                 bProcedeEspeciales = True
                 sCodigo &= "O"
-                dbCmdMaxNum = Consultas.dbCmdSelectUltimoCodigoMinuta(Now.Date.Year, iIdDelegacion, True)
+                dbCmdMaxNum = Consultas.dbCmdSelectUltimoCodigoMinuta(iAno, iIdDelegacion, True)
 
             Else
                 bProcedeEspeciales = False
                 sCodigo &= "H"
-                dbCmdMaxNum = Consultas.dbCmdSelectUltimoCodigoMinuta(Now.Date.Year, iIdDelegacion, False)
+                dbCmdMaxNum = Consultas.dbCmdSelectUltimoCodigoMinuta(iAno, iIdDelegacion, False)
 
             End If
 
