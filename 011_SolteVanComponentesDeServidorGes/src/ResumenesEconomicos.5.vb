@@ -158,6 +158,7 @@ Partial Public Class ResumenesEconomicos
                         ' The year goes back to Integer and -1 is the step applied to the counter.
                         ' The delegation may be the digital one set above.
                         dbcmd = Consultas.dbCmdUpdateContadorMinuta(CType(sYear, Integer), iDeleg, bTortafen, -1, sUsuario)
+                        dbcmd.Transaction = dbtransVisado
                         Database.Item("DBCentral").ExecuteQuery(dbcmd)
                     End If
 
@@ -447,12 +448,13 @@ Partial Public Class ResumenesEconomicos
     ''' </summary>
     Public Sub ActualizarConceptosEconomicosEditablesDocumento(ByVal dTableConceptosEditables As DataTable, ByVal sUsuario As String, ByVal iIdDelegacionTramite As Integer)
 
-        Dim dbtransConexion As IDbTransaction
+        Dim dbtransConexion As IDbConnection
         Dim dbtrans As IDbTransaction
         Dim dbtransNav As IDbTransaction
 
         Try
             dbtrans = Database.Item("DBCentral").OpenTransaction()
+            dbtransConexion = dbtrans.Connection
             dbtransNav = Database.Item("DBCentral").OpenTransaction()
 
             For i As Integer = 0 To dTableConceptosEditables.Rows.Count - 1
@@ -531,18 +533,24 @@ Partial Public Class ResumenesEconomicos
 
             Next i
 
-            ' All inserts, updates and deletes above belong to dbtrans and become visible only
-            ' with this commit.
+            ' All inserts, updates and deletes above belong to dbtrans or dbtransNav and become
+            ' visible only with these commits.
             dbtrans.Commit()
+            dbtransNav.Commit()
 
         Catch ex As Generic.Log.LogSavedException
             Throw ex
         Catch ex As Exception
             If Not dbtrans Is Nothing Then dbtrans.Rollback()
+            If Not dbtransNav Is Nothing Then dbtransNav.Rollback()
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
         Finally
+
+            If Not dbtransNav Is Nothing Then
+                Database.Item("DBCentral").CloseTransaction(dbtransNav)
+            End If
 
             If Not dbtrans Is Nothing Then
                 Database.Item("DBCentral").CloseTransaction(dbtrans)
