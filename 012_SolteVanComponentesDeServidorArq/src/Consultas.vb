@@ -1677,7 +1677,7 @@ Public Module Consultas
             sb.Append(", " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtFechaInicioRepresentacionAdm) & " ")
             sb.Append(", " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtFechaFinRepresentacionAdm) & " ")
             sb.Append(", " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdTipoActuacionAdm) & " ")
-            sb.Append(", " & Database.Item("DBCentral").QueryLiteral.FromString(CType(Now, String)) & " , " & Database.Item("DBCentral").QueryLiteral.FromString(sUsuario) & " ")
+            sb.Append(", " & Database.Item("DBCentral").QueryLiteral.FromDateTime(Now) & " , " & Database.Item("DBCentral").QueryLiteral.FromString(sUsuario) & " ")
             sb.Append(") ")
             Return Database.Item("DBCentral").NewCommand(sb.ToString)
         Catch ex As Exception
@@ -1697,8 +1697,8 @@ Public Module Consultas
         Try
             sb = New StringBuilder(346)
             sb.Append("INSERT INTO ARQ_SociedadesProfesionales(id_colegiado_Sociedad ,Id_entidad  ")
-            sb.Append(" ,Fecha_Inicial , Fecha_Alta ,  profesion, porcentaje_participacion, profesional, arquitecto ")
-            sb.Append(" ,administrador , Colegio, Num_Colegiado, Fecha_Inicial_Representacion_Adm, Fecha_final_Representacion_Adm, Id_Tipo_Actuacion_Adm, ultima_modificacion_fecha,  ultima_modificacion_usuario ) ")
+            sb.Append(" ,Fecha_Inicial , Fecha_Alta ,  profesion, porcentaje_participacion, administrador, profesional, arquitecto ")
+            sb.Append(" , Colegio, Num_Colegiado, Fecha_Inicial_Representacion_Adm, Fecha_final_Representacion_Adm, Id_Tipo_Actuacion_Adm, ultima_modificacion_fecha,  ultima_modificacion_usuario ) ")
             sb.Append(" VALUES ( " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdColegiadoSociedad) & " ")
             sb.Append(", " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdEntidad))
             sb.Append(", " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtFechaInicial) & " ")
