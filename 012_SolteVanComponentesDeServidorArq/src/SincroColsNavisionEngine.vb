@@ -50,11 +50,11 @@ Public Class SincroColsNavisionEngine
         While m_bProcesar
 
             Dim oArquitecto As New Arquitecto
-            Dim dUltimaVez As String = Utilidades.DameValorConfiguracionServidor(ID_CLAVE_FECHA_ULTIMA_GENERACION_SINCRO_COLEGIADOS_NAVISION)
             ' The same string is used as the period end and stored as the next start, so runs
             ' follow on without gaps. Milliseconds are dropped.
             Dim dAhora As String = Now.ToShortDateString & " " & Now.Hour.ToString("00") & ":" & Now.Minute.ToString("00") & ":" & Now.Second.ToString("00")
             Try
+                Dim dUltimaVez As String = Utilidades.DameValorConfiguracionServidor(ID_CLAVE_FECHA_ULTIMA_GENERACION_SINCRO_COLEGIADOS_NAVISION)
                 oArquitecto.GeneraXmlSincrolCols(CDate(dUltimaVez), CDate(dAhora))
                 ' The new time is saved only after the XML is generated. If generation fails,
                 ' the old value stays and the next pass covers the same period again.
