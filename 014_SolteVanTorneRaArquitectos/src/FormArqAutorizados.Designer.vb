@@ -439,7 +439,7 @@ Partial Public Class FormArqAutorizados
         Me.ComboBoxMb.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.ComboBoxMb.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.ComboBoxMb.ItemHeight = 13
-        Me.ComboBoxMb.Items.AddRange(New Object() {"0", "0,5", "1", "1,5", "2", "3", "3", "4", "5", "6", "7", "8", "9", "10", "12", "14", "16", "18", "20"})
+        Me.ComboBoxMb.Items.AddRange(New Object() {"0", "0,5", "1", "1,5", "2", "2,5", "3", "4", "5", "6", "7", "8", "9", "10", "12", "14", "16", "18", "20"})
         Me.ComboBoxMb.Location = New System.Drawing.Point(328, 17)
         Me.ComboBoxMb.Name = "ComboBoxMb"
         Me.ComboBoxMb.ResourceKeyForTooltip = Nothing
