@@ -290,7 +290,7 @@ Partial Public Class FormArqAutorizados
 
     Private Sub buttonPath_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttonPath.Click
         Try
-            Dim obFolder As New Windows.Forms.FolderBrowserDialog
+            Using obFolder As New Windows.Forms.FolderBrowserDialog
             ' This text is a literal, not a resource key, so it is not translated on a
             ' language change.
             obFolder.Description = "Path carpeta Datos"
@@ -304,6 +304,7 @@ Partial Public Class FormArqAutorizados
                     Me.txtpathDatos.Text = obFolder.SelectedPath
                 End If
             End If
+            End Using
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
