@@ -1106,7 +1106,7 @@ Public Class FormArqAutorizadosCode
                 Application.Exit()
                 Try
                     arrProcessNames = System.Diagnostics.Process.GetProcessesByName("SolteVan.TorneRa.Aplicacion")
-                    For iProcesses = 0 To arrProcessNames.GetLength(0)
+                    For iProcesses = 0 To arrProcessNames.GetLength(0) - 1
                         Try
                             arrProcessNames(iProcesses).Kill()
                         Catch
