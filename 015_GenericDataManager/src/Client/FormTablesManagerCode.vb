@@ -137,6 +137,8 @@ Friend Class FormTablesManagerCode
                     m_form.Cursor = Cursors.Default
                     m_form.Close()
                     m_form.Dispose()
+                Else
+                    m_form.Cursor = Cursors.Default
                 End If
             Else
                 Gui.Forms.WinMsgForm.ShowError(Resources.ResourcesPool.DefaultError, Resources.ResourcesPool.GetString("TextCellErrorMessage"))
