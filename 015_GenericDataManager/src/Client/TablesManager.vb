@@ -338,7 +338,7 @@ Public Class TablesManager
 
     Friend m_bHasLogicDelete As Boolean = False
     <System.ComponentModel.Category("TablesManager Configuration"), _
-    System.ComponentModel.DefaultValue(True)> _
+    System.ComponentModel.DefaultValue(False)> _
     Public Property HasLogicDelete() As Boolean
         Get
             Return m_bHasLogicDelete
@@ -838,7 +838,7 @@ Public Class TablesManager
 
                 'Ocultar las columnas necesarias
                 For i As Integer = 1 To oGrid.Binder.InternalColumns.Count Step 1
-                    If m_bHiddens.Length > i Then
+                    If m_bHiddens.Length >= i Then
                         oGrid.SetColHidden(i, i, m_bHiddens(i - 1))
                     End If
                 Next
