@@ -423,8 +423,10 @@ Public Class TablesManagerServer
             Select Case oCell.GetType.ToString()
                 Case "System.String"
                     Return " " & Database.Item(sDBPRoviderKey).QueryLiteral.FromString(oCell) & " "
-                Case "System.DateTime", "System.TimeSpam"
+                Case "System.DateTime"
                     Return " " & Database.Item(sDBPRoviderKey).QueryLiteral.FromDateTime(oCell) & " "
+                Case "System.TimeSpan"
+                    Return " " & Database.Item(sDBPRoviderKey).QueryLiteral.FromString(oCell.ToString()) & " "
                 Case "System.DBNull"
                     Return " null "
                 Case Else
@@ -476,6 +478,7 @@ Public Class TablesManagerServer
                 oTablesManagerReturnData.AddTable(TablesManagerReturnData.TablesManagerDBErrorType.ErrorFK, dTable)
                 oTablesManagerReturnData.AddRow(TablesManagerReturnData.TablesManagerDBErrorType.ErrorFK, dTable.TableName, dRow)
             Else
+                Generic.Log.Server.LogServer.SaveErrorInLogFile(exc)
                 Throw New LogSavedException
             End If
         Catch ex As LogSavedException
