@@ -131,9 +131,11 @@ Public Class Encryption
             ' is limited to the key size minus 11 bytes. For a 1024-bit key that is 117 bytes, or
             ' 58 characters after UTF-16 encoding.
             aEncryptedData = oRsaCrypto.Encrypt(aDataToEncrypt, False)
-            ' AsymetricDecryptionSW turns this string back into bytes with the same UTF-16
-            ' encoding.
-            sEncryptedData = Encoding.Unicode.GetString(aEncryptedData)
+            ' Each byte pair becomes one UTF-16 code unit as is, so no invalid pair is replaced;
+            ' AsymetricDecryptionSW turns this string back into the same bytes.
+            Dim aEncryptedChars(aEncryptedData.Length \ 2 - 1) As Char
+            Buffer.BlockCopy(aEncryptedData, 0, aEncryptedChars, 0, aEncryptedData.Length)
+            sEncryptedData = New String(aEncryptedChars)
 
             Return sEncryptedData
         Catch oEx As Exception
@@ -171,7 +173,8 @@ Public Class Encryption
                 oRSAParameters = oPrivateKey.ExportParameters(True)
                 oRsaCrypto = New RSACryptoServiceProvider
                 oRsaCrypto.ImportParameters(oRSAParameters)
-                aDataToDecrypt = Encoding.Unicode.GetBytes(sEncryptedData)
+                ReDim aDataToDecrypt(sEncryptedData.Length * 2 - 1)
+                Buffer.BlockCopy(sEncryptedData.ToCharArray(), 0, aDataToDecrypt, 0, aDataToDecrypt.Length)
                 aDecryptedData = oRsaCrypto.Decrypt(aDataToDecrypt, False)
                 sDecryptedData = Encoding.Unicode.GetString(aDecryptedData)
             End If
@@ -238,13 +241,15 @@ Public Class Encryption
                 bExit = (sSerialNumber = sCertificateSerialNumber.ToUpper)
                 iCounter += 1
             Loop
-            oX509CertificateStore.Close()
             ' On False, oCertificate still holds the last certificate examined, or is unchanged if
             ' the store was empty. Callers must check the result first.
             Return bExit
         Catch oEx As Exception
             Throw oEx
         Finally
+            If Not oX509CertificateStore Is Nothing Then
+                oX509CertificateStore.Close()
+            End If
             oX509CertificateStore = Nothing
         End Try
     End Function
