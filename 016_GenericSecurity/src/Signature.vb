@@ -78,7 +78,11 @@ Public Class Signature
             oFileReader = New System.IO.BinaryReader(oFileStream)
 
             'Obtener el valor del contenido del fichero
-            sFileContent = System.Text.Encoding.Unicode.GetString(oFileReader.ReadBytes(Convert.ToInt32(oFileStream.Length)))
+            'Cada par de bytes pasa tal cual a un caracter UTF-16 (un byte final suelto, al ultimo), sin reemplazar pares no validos
+            Dim aFileBytes As Byte() = oFileReader.ReadBytes(Convert.ToInt32(oFileStream.Length))
+            Dim aFileChars((aFileBytes.Length + 1) \ 2 - 1) As Char
+            Buffer.BlockCopy(aFileBytes, 0, aFileChars, 0, aFileBytes.Length)
+            sFileContent = New String(aFileChars)
 
             'Firmamos
             sResult = Me.Sign(sCertificateSerialNumber, sFileContent)
@@ -132,8 +136,6 @@ Public Class Signature
         Dim oSignedData As CAPICOM.SignedData
         Dim oTheSigner As CAPICOM.Signer
         Dim oTheCertificate As CAPICOM.Certificate
-        Dim i As Integer
-        Dim oCertificates As IEnumerator
 
         Try
             oTheCertificate = New CAPICOM.Certificate
@@ -145,16 +147,9 @@ Public Class Signature
                 oSignedData.Verify(sSignature, True, CAPICOM.CAPICOM_SIGNED_DATA_VERIFY_FLAG.CAPICOM_VERIFY_SIGNATURE_ONLY)
 
                 If oSignedData.Certificates.Count > 0 Then
-                    oCertificates = oSignedData.Certificates.GetEnumerator()
-                    oCertificates.Reset()
-
-                    'Bucle por todos los certificados para obtener el que hace la firma
-                    For i = 0 To oSignedData.Certificates.Count - 1
-                        oCertificates.MoveNext()
-                    Next
-
-                    'Se ha encontrado el signer. Ya el resto.
-                    oCertificate = oCertificates.Current
+                    'El certificado del que hace la firma. Ya el resto.
+                    oTheSigner = oSignedData.Signers.Item(1)
+                    oCertificate = oTheSigner.Certificate
 
                     If oCertificate.SerialNumber = oTheCertificate.SerialNumber AndAlso _
                         oCertificate.IssuerName = oTheCertificate.IssuerName Then
@@ -203,7 +198,11 @@ Public Class Signature
             oFileReader = New System.IO.BinaryReader(oFileStream)
 
             'Obtener el valor del contenido del fichero
-            sFileContent = System.Text.Encoding.Unicode.GetString(oFileReader.ReadBytes(Convert.ToInt32(oFileStream.Length)))
+            'Cada par de bytes pasa tal cual a un caracter UTF-16 (un byte final suelto, al ultimo), sin reemplazar pares no validos
+            Dim aFileBytes As Byte() = oFileReader.ReadBytes(Convert.ToInt32(oFileStream.Length))
+            Dim aFileChars((aFileBytes.Length + 1) \ 2 - 1) As Char
+            Buffer.BlockCopy(aFileBytes, 0, aFileChars, 0, aFileBytes.Length)
+            sFileContent = New String(aFileChars)
 
             Return Me.VerifySignature(sCertificatePath, sSignature, sFileContent)
 

@@ -9,10 +9,22 @@ Namespace CAPICOM
         Public Property Certificate() As Certificate
     End Class
 
+    ''' <summary>The signers of the signature last verified, numbered from 1.</summary>
+    Public Class Signers
+        Friend ReadOnly Items As New List(Of Signer)
+
+        Default Public ReadOnly Property Item(ByVal iIndex As Integer) As Signer
+            Get
+                Return Items(iIndex - 1)
+            End Get
+        End Property
+    End Class
+
     ''' <summary>Signs its text Content (as UTF-16 bytes) and checks signatures over it.</summary>
     Public Class SignedData
 
         Private m_oCertificates As New Certificates
+        Private m_oSigners As New Signers
 
         Public Property Content() As String
 
@@ -20,6 +32,13 @@ Namespace CAPICOM
         Public ReadOnly Property Certificates() As Certificates
             Get
                 Return m_oCertificates
+            End Get
+        End Property
+
+        ''' <summary>Who made the signature last verified.</summary>
+        Public ReadOnly Property Signers() As Signers
+            Get
+                Return m_oSigners
             End Get
         End Property
 
@@ -43,10 +62,18 @@ Namespace CAPICOM
             oCms.CheckSignature(iVerifyFlag = CAPICOM_SIGNED_DATA_VERIFY_FLAG.CAPICOM_VERIFY_SIGNATURE_ONLY)
             If Not bDetached Then Content = System.Text.Encoding.Unicode.GetString(oCms.ContentInfo.Content)
             m_oCertificates = New Certificates(oCms.Certificates)
+            m_oSigners = New Signers
+            For Each oInfo As SignerInfo In oCms.SignerInfos
+                m_oSigners.Items.Add(New Signer With {.Certificate = New Certificate(oInfo.Certificate)})
+            Next
         End Sub
 
+        ''' <summary>The UTF-16 code units of Content as they are (CAPICOM takes a BSTR's bytes): none is replaced.</summary>
         Private Function ContentBytes() As Byte()
-            Return System.Text.Encoding.Unicode.GetBytes(If(Content, ""))
+            Dim aChars As Char() = If(Content, "").ToCharArray()
+            Dim aBytes(aChars.Length * 2 - 1) As Byte
+            Buffer.BlockCopy(aChars, 0, aBytes, 0, aBytes.Length)
+            Return aBytes
         End Function
 
         ''' <summary>Base64 in lines, as the program expects (it strips the line ends itself).</summary>
