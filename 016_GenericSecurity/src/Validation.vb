@@ -127,11 +127,11 @@ Public Class Validation
         Try
             'Formamos el comando
             Dim sCommandLine As String
-            sCommandLine = GetAbsoluteDirectoryFromRelativePathInConfigLocal(PATH_OPENSSL) + EXE_OPENSSL + PARAMETER_OCSP
-            sCommandLine = sCommandLine + PARAMETER_ISSUER + GetPathFileCertificate(iTypeCertificate) + FILE_CERT_ISSUER
+            sCommandLine = """" + GetAbsoluteDirectoryFromRelativePathInConfigLocal(PATH_OPENSSL) + EXE_OPENSSL.TrimEnd() + """ " + PARAMETER_OCSP
+            sCommandLine = sCommandLine + PARAMETER_ISSUER + """" + GetPathFileCertificate(iTypeCertificate) + FILE_CERT_ISSUER.TrimEnd() + """ "
             sCommandLine = sCommandLine + PARAMETER_SERIAL + sSerialNumberCertificate + " "
             sCommandLine = sCommandLine + PARAMETER_URL + GetUrlOcsp(iTypeCertificate)
-            sCommandLine = sCommandLine + PARAMETER_OUT + sFileOut
+            sCommandLine = sCommandLine + PARAMETER_OUT + """" + sFileOut.TrimEnd() + """ "
 
             Return sCommandLine
 
@@ -144,8 +144,8 @@ Public Class Validation
             'Formamos el comando
             Dim sCommandLine As String
             sCommandLine = GetCommandOcsp(iTypeCertificate, sSerialNumberCertificate, sFileOut)
-            sCommandLine = sCommandLine + PARAMETER_CAFILE + GetPathFileCertificate(iTypeCertificate) + FILE_CERT_CAFILE
-            sCommandLine = sCommandLine + PARAMETER_VAFILE + GetPathFileCertificate(iTypeCertificate) + FILE_CERT_VAFILE
+            sCommandLine = sCommandLine + PARAMETER_CAFILE + """" + GetPathFileCertificate(iTypeCertificate) + FILE_CERT_CAFILE.TrimEnd() + """ "
+            sCommandLine = sCommandLine + PARAMETER_VAFILE + """" + GetPathFileCertificate(iTypeCertificate) + FILE_CERT_VAFILE.TrimEnd() + """ "
 
             Return sCommandLine
 
