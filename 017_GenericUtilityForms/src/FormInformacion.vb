@@ -421,6 +421,8 @@ Public Class FormInformacion
     Public Sub ShowInfo(ByVal sTitulo As String, ByVal sTexto As String)
 
         Try
+            Me.m_sTitulo = sTitulo
+            Me.m_sTexto = sTexto
 
             Me.ShowDialog()
 
