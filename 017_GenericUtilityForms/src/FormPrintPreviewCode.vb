@@ -61,8 +61,8 @@ Public Class FormPrintPreviewCode
                 m_iTotalPages = 0
                 If ((value Is Nothing)) Then
                     m_frm.panelButtons.Enabled = False
-                    m_frm.numericUpDownPage.Value = 0
                     m_frm.numericUpDownPage.Minimum = 0
+                    m_frm.numericUpDownPage.Value = 0
                     m_frm.numericUpDownPage.Maximum = 0
                     m_frm.numericUpDownPage.Enabled = False
                 Else
@@ -188,8 +188,10 @@ Public Class FormPrintPreviewCode
         Try
             ' PrintPage fires once for each page the preview renders. Raising Maximum here
             ' lets the user move only to pages that have been rendered so far.
-            m_iTotalPages += 1
-            m_frm.numericUpDownPage.Maximum = CDec(m_iTotalPages)
+            If ((m_oPrintDoc.PrintController.IsPreview)) Then
+                m_iTotalPages += 1
+                m_frm.numericUpDownPage.Maximum = CDec(m_iTotalPages)
+            End If
         Catch exception1 As LogSavedException
             Throw exception1
         Catch ex As Exception
