@@ -156,14 +156,17 @@ Public Class FormRtfViewerCode
        openfile.Filter = "Formato rico de texto (*.rtf)|*.rtf|Todos los archivos (*.*)|*.*"
        ' Cancelling the dialog leaves the text that is already shown unchanged.
        If openfile.ShowDialog() = DialogResult.OK Then
-         Dim archivoSteam As FileStream = New FileStream(openfile.FileName, System.IO.FileMode.Open)
+         Dim archivoSteam As FileStream = New FileStream(openfile.FileName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
          Dim archivoLectura As StreamReader = New StreamReader(archivoSteam)
-         Dim texto As String = archivoLectura.ReadToEnd()
-         ' The "All files" filter lets non-RTF files through. The Rtf setter throws on text that
-         ' is not valid RTF, and that error is logged below.
-         m_frmMeFormRtfViwer.RichTextViewer.Rtf = texto
-         m_frmMeFormRtfViwer.RichTextViewer.ReadOnly = True
-         archivoLectura.Close()
+         Try
+           Dim texto As String = archivoLectura.ReadToEnd()
+           ' The "All files" filter lets non-RTF files through. The Rtf setter throws on text that
+           ' is not valid RTF, and that error is logged below.
+           m_frmMeFormRtfViwer.RichTextViewer.Rtf = texto
+           m_frmMeFormRtfViwer.RichTextViewer.ReadOnly = True
+         Finally
+           archivoLectura.Close()
+         End Try
        End If
      Catch exLog As LogSavedException
        Throw exLog
