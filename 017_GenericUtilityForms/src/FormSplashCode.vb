@@ -1,4 +1,5 @@
 Imports System.Threading
+Imports System.Windows.Forms
 Imports Generic.Log
 
 ''' <summary>
@@ -156,8 +157,8 @@ Public Class FormSplashCode
                 ' Steps are skipped once the form is disposed, but the loop keeps running until
                 ' the flag is cleared.
                 If Not m_oFrm Is Nothing AndAlso Not m_oFrm.IsDisposed Then
-                    MoveDots()
-                    m_oFrm.Refresh()
+                    m_oFrm.Invoke(New MethodInvoker(AddressOf MoveDots))
+                    m_oFrm.Invoke(New MethodInvoker(AddressOf m_oFrm.Refresh))
                 End If
 
                 ' One step every 200 ms, so a full cycle of ten dot counts takes about 2 seconds.
@@ -166,10 +167,11 @@ Public Class FormSplashCode
             End While
 
         Catch ex As LogSavedException
-            Throw ex
+            ' Already logged; on this background thread nothing is passed on, the loop just ends.
+            m_bRefreshing = False
         Catch ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
-            Throw New LogSavedException
+            m_bRefreshing = False
         End Try
 
     End Sub
