@@ -86,6 +86,7 @@ Public Class RTFPrintDocument
 
         Try
             ' Runs once per print job, after the last page.
+            m_firstChar = 0
             m_richTextBox.FormatRangeDone()
         Catch ex As LogSavedException
             Throw ex
