@@ -210,9 +210,6 @@ Public Class UCHtmlEditor
         Catch ex As Exception
             Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException
-        Finally
-            HtmlEditorControl.Dispose()
-            HtmlEditorControl = Nothing
         End Try
     End Sub
 #End Region
