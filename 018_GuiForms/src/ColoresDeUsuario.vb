@@ -149,8 +149,8 @@ Public Class ColoresDeUsuario
     End Sub
     ''' <summary>
     ''' Overwrites the fields from appSettings. AppSettings.Get returns Nothing for a key that is
-    ''' absent, so running this after the defaults replaces the default with Nothing for every
-    ''' missing key. Only the first nine colours are read; the others keep their current values. If
+    ''' absent, and a field whose key is missing keeps its current value.
+    ''' Only the first nine colours are read; the others keep their current values. If
     ''' an exception occurs, the fields read before it stay updated.
     ''' </summary>
     Public Shared Sub LeeColoresDeConfig()
@@ -158,33 +158,39 @@ Public Class ColoresDeUsuario
         Try
 
 
-            ColorForm = ConfigurationSettings.AppSettings.Get("ColorForm")
+            ColorForm = LeeColor("ColorForm", ColorForm)
 
-            ColorLabel = ConfigurationSettings.AppSettings.Get("ColorLabel")
+            ColorLabel = LeeColor("ColorLabel", ColorLabel)
 
-            ColorTextboxMandatory = ConfigurationSettings.AppSettings.Get("ColorTextboxMandatory")
-            ColorTextboxNotMandatory = ConfigurationSettings.AppSettings.Get("ColorTextboxNotMandatory")
-            ColorTextboxView = ConfigurationSettings.AppSettings.Get("ColorTextboxView")
+            ColorTextboxMandatory = LeeColor("ColorTextboxMandatory", ColorTextboxMandatory)
+            ColorTextboxNotMandatory = LeeColor("ColorTextboxNotMandatory", ColorTextboxNotMandatory)
+            ColorTextboxView = LeeColor("ColorTextboxView", ColorTextboxView)
 
             ' The config key names differ from the field names: "ColorMenusContextuales..." feeds
             ' ColorMenuContextual....
-            ColorMenuContextualLabel = ConfigurationSettings.AppSettings.Get("ColorMenusContextualesLabels")
-            ColorMenuContextualFondo = ConfigurationSettings.AppSettings.Get("ColorMenusContextualesFondo")
-            ColorMenuContextualBordes = ConfigurationSettings.AppSettings.Get("ColorMenusContextualesBordes")
+            ColorMenuContextualLabel = LeeColor("ColorMenusContextualesLabels", ColorMenuContextualLabel)
+            ColorMenuContextualFondo = LeeColor("ColorMenusContextualesFondo", ColorMenuContextualFondo)
+            ColorMenuContextualBordes = LeeColor("ColorMenusContextualesBordes", ColorMenuContextualBordes)
             'color titulo groupbox
-            ColorTituloGroupBox = ConfigurationSettings.AppSettings.Get("ColorTituloGroupBox")
+            ColorTituloGroupBox = LeeColor("ColorTituloGroupBox", ColorTituloGroupBox)
 
             'colores toolbar
-            ColorPanelToolBar = ConfigurationSettings.AppSettings.Get("ColorPanelToolBar")
+            ColorPanelToolBar = LeeColor("ColorPanelToolBar", ColorPanelToolBar)
 
             'progress bar
-            ColorProgressBar = ConfigurationSettings.AppSettings.Get("ColorProgressBar")
+            ColorProgressBar = LeeColor("ColorProgressBar", ColorProgressBar)
 
         Catch ex As Exception
 
         End Try
 
     End Sub
+
+    Private Shared Function LeeColor(ByVal clave As String, ByVal actual As String) As String
+        Dim valor As String = ConfigurationSettings.AppSettings.Get(clave)
+        If valor Is Nothing Then Return actual
+        Return valor
+    End Function
 #End Region
 
 End Class
