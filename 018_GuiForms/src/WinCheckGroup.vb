@@ -58,11 +58,14 @@ Public Class WinCheckGroup
             MyBase.Text() = Value
             m_CheckBox.Text = Value
             Dim theGraphics As Graphics
+            Dim theBitmap As Bitmap = Nothing
             ' Until the box has a window (set in the designer, before it joins its form) the text is measured on a bitmap:
             ' a window made here, with no parent, stays outside the form under Mono, and a box hidden at first never shows.
-            If Me.IsHandleCreated Then theGraphics = Me.CreateGraphics Else theGraphics = Graphics.FromImage(New Bitmap(1, 1))
+            If Me.IsHandleCreated Then theGraphics = Me.CreateGraphics Else theBitmap = New Bitmap(1, 1) : theGraphics = Graphics.FromImage(theBitmap)
             Dim theStringSize As SizeF
             theStringSize = theGraphics.MeasureString(MyBase.Text(), Font)
+            theGraphics.Dispose()
+            If theBitmap IsNot Nothing Then theBitmap.Dispose()
             ' The extra 20 pixels leave room for the check glyph, so a caption measuring 80 wide
             ' gives a checkbox 100 wide.
             m_CheckBox.Size = New System.Drawing.Size(theStringSize.Width + 20, theStringSize.Height)
