@@ -353,9 +353,10 @@ Public Class WinComboBox
 					' mode it includes the blank entry at 0.
 					iItem = Me.FindString(m_sInnerText)
 					If iItem <> Me.SelectedIndex Then
-						' A match at index 0 or no match (-1) leaves the control with no real
-						' item selected.
-						If iItem < Me.Items.Count AndAlso iItem > 0 Then
+						' In table mode a match at the blank entry (index 0), or no match (-1),
+						' leaves the control with no real item selected.
+						If iItem < Me.Items.Count AndAlso iItem >= 0 AndAlso _
+						   (iItem > 0 OrElse m_bIsList OrElse m_oDataSource Is Nothing) Then
 							If Not m_bIsList AndAlso (Not m_oDataSource Is Nothing) Then
 								'Se trabaja en la representación del desplegable
 								Me.SelectedIndex = iItem - 1
@@ -389,6 +390,8 @@ Public Class WinComboBox
 				Else
 					MyBase.OnKeyPress(e)
 				End If
+			Else
+				MyBase.OnKeyPress(e)
 			End If
 		Catch ex As LogSavedException
 		Catch ex As Exception
@@ -420,6 +423,9 @@ Public Class WinComboBox
 			' Table mode rebuilds from scratch on every call, so setting DataSource,
 			' DisplayMember and ValueMember one after another rebuilds the list once per
 			' setter.
+			If Not MyBase.DataSource Is Nothing Then
+				MyBase.DataSource = Nothing
+			End If
 			Me.Items.Clear()
 			If Not m_oDataSource Is Nothing Then
 				If TypeOf m_oDataSource Is DataSet Then
@@ -682,7 +688,7 @@ Public Class WinComboBox
 				' equal value wins.
 				For i = 1 To Me.Items.Count - 1
 					oComboBoxItem = DirectCast(Me.Items(i), WinComboBoxItem)
-					If oValue = oComboBoxItem.Value Then
+					If ValuesEqual(oValue, oComboBoxItem.Value) Then
 						bFound = True
 						Exit For
 					End If
@@ -702,6 +708,13 @@ Public Class WinComboBox
 		End Try
 
 		Return i
+	End Function
+	Private Function ValuesEqual(ByVal oLeft As Object, ByVal oRight As Object) As Boolean
+		Try
+			Return CBool(oLeft = oRight)
+		Catch ex As InvalidCastException
+			Return Object.Equals(oLeft, oRight)
+		End Try
 	End Function
 #End Region
 
