@@ -118,7 +118,7 @@ Public Class WinDateTimePicker
          m_labelReadOnly.Name = "label" + Me.Name
          m_labelReadOnly.Size = Me.Size
          m_labelReadOnly.TabIndex = Me.TabIndex
-         m_labelReadOnly.Visible = True
+         m_labelReadOnly.Visible = m_iDisplayMode <> DisplayModes.Edit
          m_labelReadOnly.Anchor = Me.Anchor
          m_labelReadOnly.Font = Me.Font
          ' The label holds a copy of Value from when BuildLabel ran and is refreshed on the
@@ -178,6 +178,8 @@ Public Class WinDateTimePicker
             End If
          Catch objException As Generic.Log.LogSavedException
          Catch objException As Exception
+            ' Only logged, not rethrown: screens set Text right after Value with the same date
+            ' (FormGCEdicion, FormCFOTramitacion), and the base may refuse that string.
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(objException)
 
          End Try
