@@ -191,8 +191,10 @@ Partial Public Class WinForm : Inherits Form : Implements IMultiLanguage, IMulti
 
     Private Sub buttonWinFormClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttonWinFormClose.Click
         Me.Close()
-        ' Dispose runs even if a FormClosing handler cancels the Close.
-        Me.Dispose()
+        ' Dispose runs only if the Close was not cancelled by a FormClosing handler.
+        If Not Me.IsDisposed AndAlso Not Me.Visible Then
+            Me.Dispose()
+        End If
     End Sub
 
     'MÉTODOS PARA RECIBIR NOTIFICACIONES-------------------------------------
