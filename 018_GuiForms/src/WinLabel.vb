@@ -160,7 +160,7 @@ Public Class WinLabel
 
             ' Without a parent, or with AllowChangeColor set, the label keeps its own back
             ' colour.
-            If Not Parent Is Nothing And Not m_AllowChangeColor Then
+            If Not Parent Is Nothing AndAlso Not Parent.BackColor.Equals(Color.Transparent) And Not m_AllowChangeColor Then
                 BackColor = Parent.BackColor
             End If
 
