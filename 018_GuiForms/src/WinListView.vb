@@ -285,6 +285,9 @@ Public Class WinListView
 
             Throw New LogSavedException
         Finally
+            If Not (dTableSource Is Nothing) Then
+                Me.Visible = True
+            End If
         End Try
 
     End Sub
