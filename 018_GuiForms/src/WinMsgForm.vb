@@ -111,6 +111,7 @@ Partial Public Class WinMsgForm
             oMsgForm.Controls.Add(oBtOK)
 
             oMsgForm.ShowDialog()
+            oMsgForm.Dispose()
         Catch ex As Exception
             Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             System.Windows.Forms.MessageBox.Show(sDefaultMessage)
@@ -145,6 +146,7 @@ Partial Public Class WinMsgForm
             oMsgForm.ActiveControl = oBtOK
 
             oMsgForm.ShowDialog()
+            oMsgForm.Dispose()
         Catch ex As Exception
             Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             System.Windows.Forms.MessageBox.Show(sMessage)
@@ -288,7 +290,9 @@ Partial Public Class WinMsgForm
                     oMsgForm.Controls.Add(btn)
             End Select
             'Show dialog
-            Return oMsgForm.ShowDialog
+            Dim eResult As DialogResult = oMsgForm.ShowDialog
+            oMsgForm.Dispose()
+            Return eResult
         Catch ex As Exception
             ' The question text is logged together with the exception. When this Catch runs,
             ' the function returns the default DialogResult, None (0).
@@ -344,6 +348,7 @@ Partial Public Class WinMsgForm
 
             'Show dialog
             oResult = oMsgForm.ShowDialog
+            oMsgForm.Dispose()
             ' This is a DialogResult converted to Integer, equal to the pressed button's
             ' position plus one.
             Return oResult
@@ -388,10 +393,14 @@ Partial Public Class WinMsgForm
         Catch ex As Exception
             Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             System.Windows.Forms.MessageBox.Show(ResourcesPool.DefaultError)
+            If oMsgForm IsNot Nothing Then oMsgForm.Dispose()
+            Return DialogResult.Cancel
         End Try
         ' ShowDialog runs outside the Try, so any exception it raises reaches the caller
         ' instead of the remote log.
-        Return oMsgForm.ShowDialog
+        Dim eTokenResult As DialogResult = oMsgForm.ShowDialog
+        oMsgForm.Dispose()
+        Return eTokenResult
     End Function
 
     Public Sub Show()
@@ -461,27 +470,27 @@ Partial Public Class WinMsgForm
             ' Adds the stored offset to the cursor position to get the new top left corner.
             screenPos.Offset(m_oMouseOffset.X, m_oMouseOffset.Y)
 
-            ' Limits use the working area's Width and Height, measured from screen origin 0,0.
-            ' For a 1920 x 1040 area and a 376 x 163 form, X stays within 0..1544 and Y within
+            ' Limits use the working area's bounds, including its origin. For a 1920 x 1040
+            ' area at 0,0 and a 376 x 163 form, X stays within 0..1544 and Y within
             ' 0..877.
             Dim scrArea As Rectangle = Screen.GetWorkingArea(Me)
 
-            If screenPos.X + Me.Width > scrArea.Width Then
-                screenPos.X = scrArea.Width - Me.Width
+            If screenPos.X + Me.Width > scrArea.Right Then
+                screenPos.X = scrArea.Right - Me.Width
             End If
             ' The left edge is checked after the right, so a form wider than the area ends at
-            ' X = 0.
-            If screenPos.X < 0 Then
-                screenPos.X = 0
+            ' the area's left edge.
+            If screenPos.X < scrArea.Left Then
+                screenPos.X = scrArea.Left
             End If
 
-            If screenPos.Y + Me.Height > scrArea.Height Then
-                screenPos.Y = scrArea.Height - Me.Height
+            If screenPos.Y + Me.Height > scrArea.Bottom Then
+                screenPos.Y = scrArea.Bottom - Me.Height
             End If
-            ' The top is checked after the bottom, so a form taller than the area ends at Y =
-            ' 0.
-            If screenPos.Y < 0 Then
-                screenPos.Y = 0
+            ' The top is checked after the bottom, so a form taller than the area ends at the
+            ' area's top edge.
+            If screenPos.Y < scrArea.Top Then
+                screenPos.Y = scrArea.Top
             End If
 
             Me.Location = screenPos
