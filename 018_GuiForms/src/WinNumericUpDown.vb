@@ -177,6 +177,7 @@ Public Class WinNumericUpDown
 
     Protected Overloads Overrides Sub OnCreateControl()
         Try
+            MyBase.OnCreateControl()
             BuildLabel()
         Catch exSaved As LogSavedException
             Throw exSaved
