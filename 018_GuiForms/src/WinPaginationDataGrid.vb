@@ -206,9 +206,9 @@ Public Class WinPaginationDataGrid
 
     Public ReadOnly Property OrderingColumnName() As String
         Get
-            ' Indexes InternalColumns with the grid column index as stored, without the offset
+            ' Indexes InternalColumns with the grid column index less 1, the same offset
             ' used in Grid_CellClick.
-            Return Grid.Binder.InternalColumns.Item(m_iOrderingColumn).MappingName
+            Return Grid.Binder.InternalColumns.Item(m_iOrderingColumn - 1).MappingName
         End Get
     End Property
 
@@ -422,6 +422,7 @@ Public Class WinPaginationDataGrid
     Private Sub Grid_CellClick(ByVal sender As Object, ByVal e As Syncfusion.Windows.Forms.Grid.GridCellClickEventArgs) Handles Grid.CellClick
         Try
             If e.RowIndex = 0 Then
+                If e.ColIndex < 1 Then Exit Sub
                 'Cuando se hace un click encima de la fila de las cabeceras, es para que se reordene la malla.
                 If e.ColIndex = m_iOrderingColumn Then
                     If m_iOrderingDirection = Generic.ServiceComponents.Utilities.DataOrdering.Ascending Then
