@@ -359,7 +359,7 @@ Public Class WinProgressBar
 
     ''' <summary>
     ''' The colour setters below call Refresh before the lists exist. m_iSteps is assigned
-    ''' directly, so the lists stay empty until TotalNumberOfSteps is set, and painting labels
+    ''' directly, and TotalNumberOfSteps fills the lists once they exist, since painting labels
     ''' needs one entry per step.
     ''' </summary>
     Public Sub New()
@@ -382,6 +382,7 @@ Public Class WinProgressBar
             m_oArrayLit = New ArrayList()
             m_oArrayText = New ArrayList()
             m_oArrayBoldText = New ArrayList()
+            TotalNumberOfSteps = m_iSteps
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
@@ -589,9 +590,9 @@ Public Class WinProgressBar
 
                     ' The colour advances for every step, lit or not, so a lit step always
                     ' shows the colour of its position in the gradient.
-                    colorStep = Color.FromArgb(iGetTruncateByteValue(colorStep.R + fRedIncrement), _
-                    iGetTruncateByteValue(colorStep.G + fGreenIncrement), _
-                    iGetTruncateByteValue(colorStep.B + fBlueIncrement))
+                    colorStep = Color.FromArgb(iGetTruncateByteValue(m_colorFirstStep.R + fRedIncrement * i), _
+                    iGetTruncateByteValue(m_colorFirstStep.G + fGreenIncrement * i), _
+                    iGetTruncateByteValue(m_colorFirstStep.B + fBlueIncrement * i))
                     If CBool(m_oArrayLit(i)) Then
                         br = New SolidBrush(colorStep)
                         If i < m_iSteps - 1 Then
@@ -675,7 +676,7 @@ Public Class WinProgressBar
                 If i > 1 Then
                     ' As in the horizontal case, the colour advances for unlit steps too, so
                     ' each lit step keeps its gradient position.
-                    colorStep = Color.FromArgb(iGetTruncateByteValue(colorStep.R + fRedIncrement), iGetTruncateByteValue(colorStep.G + fGreenIncrement), iGetTruncateByteValue(colorStep.B + fBlueIncrement))
+                    colorStep = Color.FromArgb(iGetTruncateByteValue(m_colorFirstStep.R + fRedIncrement * (i - 1)), iGetTruncateByteValue(m_colorFirstStep.G + fGreenIncrement * (i - 1)), iGetTruncateByteValue(m_colorFirstStep.B + fBlueIncrement * (i - 1)))
                 End If
 
                 If CBool(m_oArrayLit(i - 1)) Then
@@ -694,9 +695,6 @@ Public Class WinProgressBar
                         e.Graphics.DrawLine(oBackPen, rectBar.Left + 1, rectBar.Top + fTop, rectBar.Left + 1, rectBar.Top + fTop - fBarHeightWithoutSteps + 3)
                         e.Graphics.DrawLine(oBackPen, rectBar.Left + rectBar.Width - 2, rectBar.Top + fTop, rectBar.Left + rectBar.Width - 2, rectBar.Top + fTop - fBarHeightWithoutSteps + 3)
                         br.Dispose()
-                        ' From here the following steps are one pixel shorter than the first,
-                        ' as in DrawVerticalSteps.
-                        fBarHeightWithoutSteps -= 1
                     Else
                         br = New SolidBrush(colorStep)
                         ' One cubito
@@ -712,6 +710,11 @@ Public Class WinProgressBar
                         End If
                         br.Dispose()
                     End If
+                End If
+                ' From here the following steps are one pixel shorter than the first,
+                ' as in DrawVerticalSteps, whether or not the first step was lit.
+                If i = 1 Then
+                    fBarHeightWithoutSteps -= 1
                 End If
                 ' Moves fTop to the bottom edge of the next slot, whether or not this step was
                 ' lit.
@@ -814,14 +817,14 @@ Public Class WinProgressBar
 
                 br.Dispose()
                 ' variation of steps change
-                For i = 2 To m_iCurrentStep
+                For i = 2 To Math.Min(m_iCurrentStep, m_iSteps)
                     ' i is the 1-based step number. fLeft moves one pitch (step plus 2 px gap)
                     ' to that step's left edge.
                     fLeft += fBarWidthWithoutSteps + 2
 
-                    colorStep = Color.FromArgb(iGetTruncateByteValue(colorStep.R + fRedIncrement), _
-                    iGetTruncateByteValue(colorStep.G + fGreenIncrement), _
-                    iGetTruncateByteValue(colorStep.B + fBlueIncrement))
+                    colorStep = Color.FromArgb(iGetTruncateByteValue(m_colorFirstStep.R + fRedIncrement * (i - 1)), _
+                    iGetTruncateByteValue(m_colorFirstStep.G + fGreenIncrement * (i - 1)), _
+                    iGetTruncateByteValue(m_colorFirstStep.B + fBlueIncrement * (i - 1)))
 
                     br = New SolidBrush(colorStep)
                     ' Only step number m_iSteps gets the rounded right end, so a partly filled
@@ -917,12 +920,12 @@ Public Class WinProgressBar
                 fBarHeightWithoutSteps -= 1
 
                 ' variation of steps change
-                For i = 2 To m_iCurrentStep
+                For i = 2 To Math.Min(m_iCurrentStep, m_iSteps)
                     fTop += fBarHeightWithoutSteps + 2
 
-                    colorStep = Color.FromArgb(iGetTruncateByteValue(colorStep.R + fRedIncrement), _
-                    iGetTruncateByteValue(colorStep.G + fGreenIncrement), _
-                    iGetTruncateByteValue(colorStep.B + fBlueIncrement))
+                    colorStep = Color.FromArgb(iGetTruncateByteValue(m_colorFirstStep.R + fRedIncrement * (i - 1)), _
+                    iGetTruncateByteValue(m_colorFirstStep.G + fGreenIncrement * (i - 1)), _
+                    iGetTruncateByteValue(m_colorFirstStep.B + fBlueIncrement * (i - 1)))
                     br = New SolidBrush(colorStep)
                     ' Only step number m_iSteps gets the rounded bottom, so a partly filled
                     ' bar ends square.
@@ -1042,8 +1045,6 @@ Public Class WinProgressBar
 
             End If
 
-            ' Restore values
-            fontBold.Dispose()
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
@@ -1051,6 +1052,10 @@ Public Class WinProgressBar
             Throw New LogSavedException
         Finally
             br.Dispose()
+            ' Restore values
+            If fontBold IsNot Nothing Then
+                fontBold.Dispose()
+            End If
         End Try
     End Sub
 
@@ -1137,9 +1142,9 @@ Public Class WinProgressBar
 
     ''' <summary>
     ''' Each channel arrives as a Single, and VB rounds it to the nearest Integer (ties to even)
-    ''' before the clamp. Callers then add the next increment to the rounded byte, so fractional
-    ''' increments drift. First R 200 and last R 150 over 4 steps give -16.67 per step and 200,
-    ''' 183, 166, 149, one short of 150. Values out of range are clamped: -7 becomes 0 and 300
+    ''' before the clamp. Callers compute each step from FirstStepColor, so rounding does not
+    ''' accumulate. First R 200 and last R 150 over 4 steps give -16.67 per step and 200,
+    ''' 183, 167, 150. Values out of range are clamped: -7 becomes 0 and 300
     ''' becomes 255. The Byte comes back boxed as an Object.
     ''' </summary>
     Private Function iGetTruncateByteValue(ByVal Value As Integer) As Object
