@@ -223,7 +223,7 @@ Public Class WinRadioButton
                 If m_iDisplayMode = DisplayModes.Edit Then
                     Return MyBase.Visible
                 Else
-                    Return m_labelReadOnly.Visible
+                    Return MyBase.Visible
                 End If
 
             Catch ex As LogSavedException
