@@ -60,35 +60,6 @@ Public Class WinRoundPanel
         Dim relleno As Brush = New SolidBrush(Me.Parent.BackColor)
         Dim miRectangulo As Rectangle
         Try
-            ' The top strip is drawn only when the two user colours differ. Both are colour
-            ' strings converted by ColorStringToRGB.
-            If ColoresDeUsuario.ColorPanelIzquierda <> ColoresDeUsuario.ColorPanelIzquierdaDegradado Then
-                grafico = Me.CreateGraphics
-
-
-                ' The 5-pixel band starts at y=2 and is inset one pixel on each side. With width
-                ' 100 it spans x=1..98.
-                miRectangulo = New Rectangle(1, 2, Me.ClientRectangle.Width - 2, 5)
-                ' Creando un pincel de degradado
-                x1 = New LinearGradientBrush(miRectangulo, Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelIzquierdaDegradado), Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelIzquierda), LinearGradientMode.Vertical)
-
-                ' Finalmente, se rellena el rectángulo
-                grafico.FillRectangle(x1, miRectangulo)
-
-                ' Both ends of this brush use the same colour, so the 2-pixel band at y=1 is
-                ' solid. It is inset 2 pixels to stay inside the rounded corners.
-                miRectangulo = New Rectangle(2, 1, Me.ClientRectangle.Width - 4, 2)
-                ' Creando un pincel de degradado
-                x1 = New LinearGradientBrush(miRectangulo, Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelIzquierdaDegradado), Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelIzquierdaDegradado), LinearGradientMode.Vertical)
-
-                ' Finalmente, se rellena el rectángulo
-                grafico.FillRectangle(x1, miRectangulo)
-
-
-                grafico.Dispose()
-                x1.Dispose()
-            End If
-
             ' This runs first so the pixels outside the corner arcs show the parent's colour.
             ' Parent must be set before the first paint.
             e.Graphics.FillRectangle(relleno, Me.ClientRectangle)
@@ -106,6 +77,32 @@ Public Class WinRoundPanel
             e.Graphics.FillPie(fillBrush, Me.ClientRectangle.Width - 7, 0, 7, 7, 270, 90)
             e.Graphics.FillPie(fillBrush, 0, Me.ClientRectangle.Height - 8, 7, 7, 90, 90)
             e.Graphics.FillPie(fillBrush, Me.ClientRectangle.Width - 7, Me.ClientRectangle.Height - 8, 7, 7, 0, 90)
+
+            ' The top strip is drawn only when the two user colours differ. Both are colour
+            ' strings converted by ColorStringToRGB.
+            If ColoresDeUsuario.ColorPanelIzquierda <> ColoresDeUsuario.ColorPanelIzquierdaDegradado Then
+                grafico = e.Graphics
+
+
+                ' The 5-pixel band starts at y=2 and is inset one pixel on each side. With width
+                ' 100 it spans x=1..98.
+                miRectangulo = New Rectangle(1, 2, Me.ClientRectangle.Width - 2, 5)
+                ' Creando un pincel de degradado
+                x1 = New LinearGradientBrush(miRectangulo, Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelIzquierdaDegradado), Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelIzquierda), LinearGradientMode.Vertical)
+
+                ' Finalmente, se rellena el rectángulo
+                grafico.FillRectangle(x1, miRectangulo)
+                x1.Dispose()
+
+                ' Both ends of this brush use the same colour, so the 2-pixel band at y=1 is
+                ' solid. It is inset 2 pixels to stay inside the rounded corners.
+                miRectangulo = New Rectangle(2, 1, Me.ClientRectangle.Width - 4, 2)
+                ' Creando un pincel de degradado
+                x1 = New LinearGradientBrush(miRectangulo, Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelIzquierdaDegradado), Utilities.ColorStringToRGB(ColoresDeUsuario.ColorPanelIzquierdaDegradado), LinearGradientMode.Vertical)
+
+                ' Finalmente, se rellena el rectángulo
+                grafico.FillRectangle(x1, miRectangulo)
+            End If
 
             ' Right and bottom border lines sit at Width-1 and Height-1, the last visible pixel.
             e.Graphics.DrawLine(borderPen, 3, 0, Me.ClientRectangle.Width - 4, 0)
@@ -127,6 +124,7 @@ Public Class WinRoundPanel
             borderPen.Dispose()
             fillBrush.Dispose()
             relleno.Dispose()
+            If x1 IsNot Nothing Then x1.Dispose()
         End Try
     End Sub 'OnPaint
 
