@@ -253,7 +253,9 @@ Public Class WinTextBox
                 ' never touches the text.
                 If Value Then
                     RefreshNumberFromText()
-                    RefreshTextFromNumber()
+                    m_bStoreDecimalNumber = Value
+                    ' An empty box stays empty: screens read Text = "" as no number given.
+                    If Text <> "" Then RefreshTextFromNumber()
                 End If
                 m_bStoreDecimalNumber = Value
             Catch e As BusinessException
@@ -336,6 +338,8 @@ Public Class WinTextBox
                 Else
                     Throw New BusinessException("", ResourcesPool.GetString(KEY_DECIMAL_DIGITS_CANNOT_BE_NEGATIVE))
                 End If
+            Catch e As BusinessException
+                Throw e
             Catch e As LogSavedException
                 Throw e
             Catch e As Exception
@@ -464,13 +468,14 @@ Public Class WinTextBox
                     ' parentheses, and digit grouping. With 2 digits and a culture that writes
                     ' "1.234,50 €", 1234.5 becomes that string.
                     sAux = FormatCurrency(m_dDecimalNumberStoredInTextBox, m_iDecimalDigits, TriState.True, TriState.False, TriState.True)
-                    ' The last character is dropped only when a euro or dollar sign is
-                    ' present, which assumes the symbol trails the number. Otherwise Text is
-                    ' not replaced here and is only trimmed below.
-                    If sAux.IndexOf("€") <> -1 Or sAux.IndexOf("$") <> -1 Then
-                        Text = sAux.Substring(0, sAux.Length - 1)
+                    ' The current culture's currency symbol is removed wherever it appears,
+                    ' before or after the number.
+                    Dim sSymbol As String = System.Globalization.NumberFormatInfo.CurrentInfo.CurrencySymbol
+                    If sSymbol <> "" Then
+                        sAux = sAux.Replace(sSymbol, "")
                     End If
-                    ' Trim removes the space left between the number and the dropped symbol,
+                    Text = sAux
+                    ' Trim removes the space left between the number and the removed symbol,
                     ' e.g. "1.234,50 " becomes "1.234,50".
                     Text = Text.Trim
                 End If
