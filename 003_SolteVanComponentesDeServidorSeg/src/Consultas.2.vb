@@ -84,8 +84,10 @@ Partial Public Module Consultas
       dbcmdCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
     Catch oEx As Exception
-      dbcmdCommand.Dispose()
-      dbcmdCommand = Nothing
+      If dbcmdCommand IsNot Nothing Then
+        dbcmdCommand.Dispose()
+        dbcmdCommand = Nothing
+      End If
       'Save the error in the Log File
       SaveErrorInLogFile(oEx)
       'Throw OUR exception
@@ -113,8 +115,10 @@ Partial Public Module Consultas
       dbcmdCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
     Catch oEx As Exception
-      dbcmdCommand.Dispose()
-      dbcmdCommand = Nothing
+      If dbcmdCommand IsNot Nothing Then
+        dbcmdCommand.Dispose()
+        dbcmdCommand = Nothing
+      End If
       'Save the error in the Log File
       SaveErrorInLogFile(oEx)
       'Throw OUR exception
@@ -143,8 +147,10 @@ Partial Public Module Consultas
       dbcmdCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
     Catch oEx As Exception
-      dbcmdCommand.Dispose()
-      dbcmdCommand = Nothing
+      If dbcmdCommand IsNot Nothing Then
+        dbcmdCommand.Dispose()
+        dbcmdCommand = Nothing
+      End If
       'Save the error in the Log File
       SaveErrorInLogFile(oEx)
       'Throw OUR exception
@@ -175,8 +181,10 @@ Partial Public Module Consultas
       dbcmdCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
     Catch oEx As Exception
-      dbcmdCommand.Dispose()
-      dbcmdCommand = Nothing
+      If dbcmdCommand IsNot Nothing Then
+        dbcmdCommand.Dispose()
+        dbcmdCommand = Nothing
+      End If
       'Save the error in the Log File
       SaveErrorInLogFile(oEx)
       'Throw OUR exception
@@ -239,8 +247,10 @@ Partial Public Module Consultas
       dbcmdCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
     Catch oEx As Exception
-      dbcmdCommand.Dispose()
-      dbcmdCommand = Nothing
+      If dbcmdCommand IsNot Nothing Then
+        dbcmdCommand.Dispose()
+        dbcmdCommand = Nothing
+      End If
       'Save the error in the Log File
       SaveErrorInLogFile( _
           oEx, _
@@ -279,8 +289,10 @@ Partial Public Module Consultas
       dbcmdCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
     Catch oEx As Exception
-      dbcmdCommand.Dispose()
-      dbcmdCommand = Nothing
+      If dbcmdCommand IsNot Nothing Then
+        dbcmdCommand.Dispose()
+        dbcmdCommand = Nothing
+      End If
       'Save the error in the Log File
       SaveErrorInLogFile( _
           oEx, _
@@ -315,8 +327,10 @@ Partial Public Module Consultas
       dbcmdCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
     Catch oEx As Exception
-      dbcmdCommand.Dispose()
-      dbcmdCommand = Nothing
+      If dbcmdCommand IsNot Nothing Then
+        dbcmdCommand.Dispose()
+        dbcmdCommand = Nothing
+      End If
       'Save the error in the Log File
       SaveErrorInLogFile( _
           oEx, _
@@ -373,8 +387,10 @@ Partial Public Module Consultas
       dbcmdCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
     Catch oEx As Exception
-      dbcmdCommand.Dispose()
-      dbcmdCommand = Nothing
+      If dbcmdCommand IsNot Nothing Then
+        dbcmdCommand.Dispose()
+        dbcmdCommand = Nothing
+      End If
       'Save the error in the Log File
       SaveErrorInLogFile( _
           oEx, _
@@ -409,8 +425,10 @@ Partial Public Module Consultas
       dbcmdCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
     Catch oEx As Exception
-      dbcmdCommand.Dispose()
-      dbcmdCommand = Nothing
+      If dbcmdCommand IsNot Nothing Then
+        dbcmdCommand.Dispose()
+        dbcmdCommand = Nothing
+      End If
       'Save the error in the Log File
       SaveErrorInLogFile( _
           oEx, _
@@ -462,8 +480,10 @@ Partial Public Module Consultas
       dbcmdCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
     Catch oEx As Exception
-      dbcmdCommand.Dispose()
-      dbcmdCommand = Nothing
+      If dbcmdCommand IsNot Nothing Then
+        dbcmdCommand.Dispose()
+        dbcmdCommand = Nothing
+      End If
       'Save the error in the Log File
       SaveErrorInLogFile( _
           oEx, sUsurio, sUsuarioModificacion)
@@ -491,8 +511,10 @@ Partial Public Module Consultas
       dbcmdCommand = Database("DBCentral").NewCommand(sbSQL.ToString)
 
     Catch oEx As Exception
-      dbcmdCommand.Dispose()
-      dbcmdCommand = Nothing
+      If dbcmdCommand IsNot Nothing Then
+        dbcmdCommand.Dispose()
+        dbcmdCommand = Nothing
+      End If
       'Save the error in the Log File
       SaveErrorInLogFile( _
           oEx, sUsurio, sUsuarioModificacion)
