@@ -23,4 +23,15 @@ Public Class Part004Tests
         Check.Throws(Of FileNotFoundException)(Sub() Call New MejoraEnviarRecibirServidor().GetFileStream(Path.Combine(Path.GetTempPath(), "Part004_no_existe.zip"), FileMode.Open, oStream))
     End Sub
 
+    <Test>
+    Public Sub GetFileStream_ModoCreateCreaElFichero()
+        Dim sFichero As String = Path.Combine(Path.GetTempPath(), "Part004_Nuevo.xml")
+        File.Delete(sFichero)
+        Dim oStream As Stream = Nothing
+
+        Check.IsTrue(New MejoraEnviarRecibirServidor().GetFileStream(sFichero, FileMode.Create, oStream), "stream obtained")
+        oStream.Dispose()
+        Check.IsTrue(File.Exists(sFichero), "file created")
+    End Sub
+
 End Class
