@@ -68,7 +68,7 @@ Partial Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(sbSqlSelect.ToString)
 
         Catch Ex As Exception
-            dbCmdSelectDomiciliosCompleto.Dispose()
+            If Not dbCmdSelectDomiciliosCompleto Is Nothing Then dbCmdSelectDomiciliosCompleto.Dispose()
             dbCmdSelectDomiciliosCompleto = Nothing
             ' The exception is logged and replaced by LogSavedException, so callers receive
             ' that type instead of the original.
@@ -101,7 +101,7 @@ Partial Public Module Consultas
 
             Return Database.Item("DBCentral").NewCommand(sbSqlSelect.ToString)
         Catch Ex As Exception
-            dbCmdSelectGeoreferencias.Dispose()
+            If Not dbCmdSelectGeoreferencias Is Nothing Then dbCmdSelectGeoreferencias.Dispose()
             dbCmdSelectGeoreferencias = Nothing
             LogServer.SaveErrorInLogFile(Ex)
             Throw New Generic.Log.LogSavedException
@@ -132,7 +132,7 @@ Partial Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(sbSqlSelect.ToString)
 
         Catch Ex As Exception
-            dbCmdSelectDatosGeoreferencias.Dispose()
+            If Not dbCmdSelectDatosGeoreferencias Is Nothing Then dbCmdSelectDatosGeoreferencias.Dispose()
             dbCmdSelectDatosGeoreferencias = Nothing
             LogServer.SaveErrorInLogFile(Ex)
             Throw New Generic.Log.LogSavedException
@@ -171,7 +171,7 @@ Partial Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(sbSqlInsert.ToString)
 
         Catch Ex As Exception
-            dbCmdInsertGeoreferencia.Dispose()
+            If Not dbCmdInsertGeoreferencia Is Nothing Then dbCmdInsertGeoreferencia.Dispose()
             dbCmdInsertGeoreferencia = Nothing
             LogServer.SaveErrorInLogFile(Ex)
             Throw New Generic.Log.LogSavedException
@@ -241,7 +241,7 @@ Partial Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(sbSqlInsert.ToString)
 
         Catch Ex As Exception
-            dbCmdInsertGeoreferencia.Dispose()
+            If Not dbCmdInsertGeoreferencia Is Nothing Then dbCmdInsertGeoreferencia.Dispose()
             dbCmdInsertGeoreferencia = Nothing
             LogServer.SaveErrorInLogFile(Ex)
             Throw New Generic.Log.LogSavedException
@@ -304,7 +304,7 @@ Partial Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(sbSqlUpdate.ToString)
 
         Catch Ex As Exception
-            dbCmdUpdateGeoreferencia.Dispose()
+            If Not dbCmdUpdateGeoreferencia Is Nothing Then dbCmdUpdateGeoreferencia.Dispose()
             dbCmdUpdateGeoreferencia = Nothing
             LogServer.SaveErrorInLogFile(Ex)
             Throw New Generic.Log.LogSavedException
@@ -339,7 +339,7 @@ Partial Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(sbSqlUpdate.ToString)
 
         Catch Ex As Exception
-            dbCmdDeleteGeoreferenciasDomicilio.Dispose()
+            If Not dbCmdDeleteGeoreferenciasDomicilio Is Nothing Then dbCmdDeleteGeoreferenciasDomicilio.Dispose()
             dbCmdDeleteGeoreferenciasDomicilio = Nothing
             LogServer.SaveErrorInLogFile(Ex)
             Throw New Generic.Log.LogSavedException
@@ -376,7 +376,7 @@ Partial Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(sbSqlSelect.ToString)
 
         Catch Ex As Exception
-            dbCmdSelectDatosDomicilios.Dispose()
+            If Not dbCmdSelectDatosDomicilios Is Nothing Then dbCmdSelectDatosDomicilios.Dispose()
             dbCmdSelectDatosDomicilios = Nothing
             LogServer.SaveErrorInLogFile(Ex)
             Throw New Generic.Log.LogSavedException
@@ -420,7 +420,7 @@ Partial Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(sbSqlSelect.ToString)
 
         Catch Ex As Exception
-            dbCmdSelectTelefonos.Dispose()
+            If Not dbCmdSelectTelefonos Is Nothing Then dbCmdSelectTelefonos.Dispose()
             dbCmdSelectTelefonos = Nothing
             LogServer.SaveErrorInLogFile(Ex)
             Throw New Generic.Log.LogSavedException
@@ -459,7 +459,7 @@ Partial Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(sbSqlSelect.ToString)
 
         Catch Ex As Exception
-            dbCmdSelectTelefonoVigente.Dispose()
+            If Not dbCmdSelectTelefonoVigente Is Nothing Then dbCmdSelectTelefonoVigente.Dispose()
             dbCmdSelectTelefonoVigente = Nothing
             LogServer.SaveErrorInLogFile(Ex)
             Throw New Generic.Log.LogSavedException
@@ -496,7 +496,7 @@ Partial Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(sbSqlSelect.ToString)
 
         Catch Ex As Exception
-            dbCmdSelectIdTelefonoVigente.Dispose()
+            If Not dbCmdSelectIdTelefonoVigente Is Nothing Then dbCmdSelectIdTelefonoVigente.Dispose()
             dbCmdSelectIdTelefonoVigente = Nothing
             LogServer.SaveErrorInLogFile(Ex)
             Throw New Generic.Log.LogSavedException
@@ -539,7 +539,7 @@ Partial Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(sbSqlSelect.ToString)
 
         Catch Ex As Exception
-            dbCmdSelectMails.Dispose()
+            If Not dbCmdSelectMails Is Nothing Then dbCmdSelectMails.Dispose()
             dbCmdSelectMails = Nothing
             LogServer.SaveErrorInLogFile(Ex)
             Throw New Generic.Log.LogSavedException
@@ -579,7 +579,7 @@ Partial Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(sbSqlSelect.ToString)
 
         Catch Ex As Exception
-            dbCmdSelectMailVigente.Dispose()
+            If Not dbCmdSelectMailVigente Is Nothing Then dbCmdSelectMailVigente.Dispose()
             dbCmdSelectMailVigente = Nothing
             LogServer.SaveErrorInLogFile(Ex)
             Throw New Generic.Log.LogSavedException
@@ -617,7 +617,7 @@ Partial Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(sbSqlSelect.ToString)
 
         Catch Ex As Exception
-            dbCmdSelectIdMailVigente.Dispose()
+            If Not dbCmdSelectIdMailVigente Is Nothing Then dbCmdSelectIdMailVigente.Dispose()
             dbCmdSelectIdMailVigente = Nothing
             LogServer.SaveErrorInLogFile(Ex)
             Throw New Generic.Log.LogSavedException
