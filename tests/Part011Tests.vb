@@ -37,11 +37,11 @@ Public Class Part011Tests
             "INSERT INTO Resumenes_Conceptos_Economicos (Id_Resumen, Id_Concepto) VALUES (" & iId & ", " & iId & ");" & vbLf)
     End Sub
 
-    Private Shared Sub Facturar(ByVal oDatabase As DBProvider, ByVal iIdResumen As Integer)
+    Private Shared Function Facturar(ByVal oDatabase As DBProvider, ByVal iIdResumen As Integer) As Boolean
         Dim dbTrans As IDbTransaction = oDatabase.OpenTransaction()
-        Call New Facturacion().GeneraFacturaDeResumen(iIdResumen, "A", "1", New Date(2014, 3, 10), "test", dbTrans)
+        Facturar = New Facturacion().GeneraFacturaDeResumen(iIdResumen, "A", "1", New Date(2014, 3, 10), "test", dbTrans)
         dbTrans.Commit()
-    End Sub
+    End Function
 
     ''' <summary>
     ''' An external invoice: total = net + IVA - IRPF, and the member's IVA numbers count up per
@@ -53,7 +53,7 @@ Public Class Part011Tests
         NuevaMinuta(oDatabase, 1, 1000, 150, 210)
         NuevaMinuta(oDatabase, 2, 200, 30, 42)
 
-        Facturar(oDatabase, 1)
+        Check.IsTrue(Facturar(oDatabase, 1), "first invoice reported inserted")
         Facturar(oDatabase, 2)
 
         Check.AreEqual(1060.0, CDbl(Escalar(oDatabase, "SELECT Importe_Total FROM Facturas WHERE Id_Factura = 1")), "total")
@@ -131,6 +131,27 @@ Public Class Part011Tests
         Dim dTable As DataTable = oResumenes.dTableGetConceptosEconomicosProvisionalesDocumento(5, 1, True, Nothing)
         Check.AreEqual(1, dTable.Rows.Count, "without ASEMAS")
         Check.AreEqual(41, CInt(dTable.Rows(0)("Id_Concepto")), "the member's concept")
+    End Sub
+
+    ''' <summary>An edited concept in status A: its new type reaches Navision's concept table.</summary>
+    <Test>
+    Public Sub EditedConceptTypeReachesNavision()
+        Dim oDatabase As DBProvider = NuevaBaseEconomica()
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO Tipos_Conceptos_Economicos (Id_Tipo_Concepto, Descripcion, Identificador) VALUES (6, 'Tasa', 6);" & vbLf &
+            "INSERT INTO Conceptos_Economicos (Id_Concepto, Id_Tipo_Concepto, Id_Entidad_Emisora, Id_Entidad_Destino, Importe, Estatus_Concepto) VALUES (51, 5, 0, 10, 100, 'A');" & vbLf &
+            "INSERT INTO [TORTAFEN$TORTAFEN File Concept] ([Id Concepto Económico], [Id Tipo Concepto], [Id Entidad Emisora], [Id Entidad Destino], Importe, [Estatus Concepto]) VALUES (51, 5, 0, 10, 100, 'A');" & vbLf)
+        Dim dTable As New DataTable
+        For Each sColumna As String In New String() {"Id_Concepto", "Id_Tipo_Concepto", "Id_Entidad_Emisora", "Id_Entidad_Destino", "Descripcion", "Importe", "Irpf", "Iva", "Estatus", "Fecha"}
+            dTable.Columns.Add(sColumna)
+        Next
+        dTable.Rows.Add(51, 5, 0, 10, "Tasa", 100, 0, 0, "A", New Date(2014, 3, 1))
+        dTable.AcceptChanges()
+        dTable.Rows(0)("Id_Tipo_Concepto") = 6
+
+        Call New ResumenesEconomicos().ActualizarConceptosEconomicosEditablesDocumento(dTable, "test", 1)
+
+        Check.AreEqual(6, CInt(Escalar(oDatabase, "SELECT [Id Tipo Concepto] FROM [TORTAFEN$TORTAFEN File Concept] WHERE [Id Concepto Económico] = 51")), "concept type")
     End Sub
 
     ''' <summary>Navision's treasury flags of its customers: cash payment by NIF, blocked visa by member.</summary>
