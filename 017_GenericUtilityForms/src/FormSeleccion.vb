@@ -193,6 +193,7 @@ Public Class FormSeleccion
 
     Public Sub ShowInfo(ByVal sTitulo As String, ByVal sTexto As String)
         Try
+            Me.m_sTitulo = sTitulo
             Me.ShowDialog()
             Exit Sub
         Catch exLog As LogSavedException
