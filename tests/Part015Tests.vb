@@ -100,4 +100,19 @@ Public Class Part015Tests
         End Using
     End Sub
 
+    ''' <summary>A column marked Hidden is hidden in the grid, also when it is the last one.</summary>
+    <Test>
+    Public Sub HiddenLastColumnIsHidden()
+        NuevaBaseDeDatos()
+        Dim oTablesManager As TablesManager = Editor(False)
+        DirectCast(oTablesManager.Columns(oTablesManager.Columns.Count - 1), TablesManagerColumn).Visibility = TablesManagerColumn.iVisibility.Hidden
+        Using frm As Form = oTablesManager.GetForm("DBCentral")
+            FilasMostradas(frm)
+            Dim oGrid As WinDataGrid = GridVisible(frm)
+            Dim iUltima As Integer = oGrid.Binder.InternalColumns.Count
+            Check.IsTrue(oGrid.GetColHidden(iUltima), "Fecha_Baja hidden")
+            Check.IsTrue(Not oGrid.GetColHidden(iUltima - 1), "Fecha_Alta shown")
+        End Using
+    End Sub
+
 End Class
