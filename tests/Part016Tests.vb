@@ -41,6 +41,39 @@ Public Class Part016Tests
         Check.IsTrue(Not oSignature.VerifySignature(Path.Combine(Path.GetTempPath(), "Part016_firmante.cer"), sFirma, TEXTO & "."), "altered text")
     End Sub
 
+    ''' <summary>A file whose bytes are no valid UTF-16 (a lone surrogate) is signed byte for byte: one differing there does not verify.</summary>
+    <Test>
+    Public Sub FirmaDeFichero_CubreLosBytesQueNoSonUtf16()
+        Dim sCarpeta As String = ConfigurationManager.AppSettings("RutaCertificados")
+        Directory.CreateDirectory(sCarpeta)
+        Dim sCer As String = Path.Combine(Path.GetTempPath(), "Part016_firmante.cer")
+        Dim sSerie As String = CrearCertificado(Path.Combine(sCarpeta, "firmante.pfx"), sCer)
+        Dim sFichero As String = Path.Combine(Path.GetTempPath(), "Part016_fichero.bin")
+        Dim sOtro As String = Path.Combine(Path.GetTempPath(), "Part016_otro.bin")
+        File.WriteAllBytes(sFichero, New Byte() {&H0, &HD8, &H41, &H0})
+        File.WriteAllBytes(sOtro, New Byte() {&H1, &HD8, &H41, &H0})
+
+        Dim oSignature As New Signature
+        Dim sFirma As String = oSignature.SignFile(sSerie, sFichero)
+        Check.IsTrue(oSignature.VerifySignatureFile(sCer, sFirma, sFichero), "signature of the file")
+        Check.IsTrue(Not oSignature.VerifySignatureFile(sCer, sFirma, sOtro), "another file")
+    End Sub
+
+    ''' <summary>The text encrypted with a certificate comes back with its private key from the string's code units, each time.</summary>
+    <Test>
+    Public Sub CifradoAsimetrico_SeDescifraConLaClavePrivada()
+        Dim sPfx As String = Path.Combine(Path.GetTempPath(), "Part016_cifrado.pfx")
+        Dim sCer As String = Path.Combine(Path.GetTempPath(), "Part016_cifrado.cer")
+        CrearCertificado(sPfx, sCer)
+        Dim oClave As RSACryptoServiceProvider = DirectCast(New X509Certificates.X509Certificate2(sPfx, "", X509Certificates.X509KeyStorageFlags.Exportable).PrivateKey, RSACryptoServiceProvider)
+        For i As Integer = 1 To 8
+            Dim sCifrado As String = New Encryption().AsymetricEncryption(sCer, TEXTO)
+            Dim aCifrado(sCifrado.Length * 2 - 1) As Byte
+            Buffer.BlockCopy(sCifrado.ToCharArray(), 0, aCifrado, 0, aCifrado.Length)
+            Check.AreEqual(TEXTO, Text.Encoding.Unicode.GetString(oClave.Decrypt(aCifrado, False)))
+        Next
+    End Sub
+
     <Test>
     Public Sub NumeroDeSerie_SeDaConLosParesInvertidos()
         Dim sCer As String = Path.Combine(Path.GetTempPath(), "Part016_serie.cer")
