@@ -133,4 +133,42 @@ Public Class Part017Tests
         End Using
     End Sub
 
+    ''' <summary>Runs a print job as PrintDocument.Print does, on a picture in memory (this machine has no printer).</summary>
+    Private Class DocumentoEnMemoria
+        Inherits RTFPrintDocument
+
+        Public Sub New(ByVal oCaja As RichTextBox)
+            MyBase.New(oCaja)
+        End Sub
+
+        ''' <summary>The pages printed.</summary>
+        Public Function Imprimir() As Integer
+            Dim iPaginas As Integer
+            Using oPagina As New Drawing.Bitmap(850, 1100), oGraficos As Drawing.Graphics = Drawing.Graphics.FromImage(oPagina)
+                OnBeginPrint(New Drawing.Printing.PrintEventArgs())
+                Dim e As Drawing.Printing.PrintPageEventArgs
+                Do
+                    e = New Drawing.Printing.PrintPageEventArgs(oGraficos, New Drawing.Rectangle(100, 100, 650, 900), New Drawing.Rectangle(0, 0, 850, 1100), Nothing)
+                    iPaginas += 1
+                    OnPrintPage(e)
+                Loop While e.HasMorePages AndAlso iPaginas < 1000
+                OnEndPrint(New Drawing.Printing.PrintEventArgs())
+            End Using
+            Return iPaginas
+        End Function
+    End Class
+
+    ''' <summary>A rich text document gives all its pages again on a second job (a preview, then the print).</summary>
+    <Test>
+    Public Sub RtfDocumentPrintsAllPagesAgain()
+        Using oCaja As New Gui.Forms.WinRichTextBox
+            oCaja.Text = String.Join(vbLf, Enumerable.Repeat("Linea del informe que se imprime en varias paginas.", 300))
+            Using oDocumento As New DocumentoEnMemoria(oCaja)
+                Dim iPaginas As Integer = oDocumento.Imprimir()
+                Check.IsTrue(iPaginas > 1, "several pages")
+                Check.AreEqual(iPaginas, oDocumento.Imprimir(), "pages of the second job")
+            End Using
+        End Using
+    End Sub
+
 End Class
