@@ -171,4 +171,20 @@ Public Class Part017Tests
         End Using
     End Sub
 
+    ''' <summary>ShowInfo shows the title it is given, not the constructor's.</summary>
+    <Test>
+    Public Sub InformacionShowInfoShowsTheTitleGiven()
+        Using frm As New FormInformacion("Titulo inicial", "Texto inicial")
+            Dim sTitulo As String = Nothing
+            Using oCierre As New Timer With {.Interval = 200}
+                AddHandler oCierre.Tick, Sub()
+                                             If frm.Visible Then sTitulo = frm.Controls.Find("LabelTitulo", True)(0).Text : frm.Close()
+                                         End Sub
+                oCierre.Start()
+                frm.ShowInfo("Titulo nuevo", "Texto nuevo")
+            End Using
+            Check.AreEqual("Titulo nuevo", sTitulo)
+        End Using
+    End Sub
+
 End Class
