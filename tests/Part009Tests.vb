@@ -26,6 +26,49 @@ Public Class Part009Tests
         Check.IsTrue(Not oEntidad.ExisteNIF("99999999R"), "unknown NIF")
     End Sub
 
+    ''' <summary>TorneRa's cache gets the changed search criteria of expedientes (entity 1), all but the archive code (56).</summary>
+    <Test>
+    Public Sub CacheDeTorneRaRecibeLosCriteriosDeExpedientes()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "ALTER TABLE TIPOS_Entidades_Criterios ADD Ultima_Modificacion_Fecha datetime NULL;" & vbLf &
+            "INSERT INTO TIPOS_Criterios_Entidades_Buscables (Id_Criterio_Busqueda, Nombre_Campo_Real, EsNumerico) VALUES (12, 'expedientes.titulo', 0);" & vbLf &
+            "INSERT INTO TIPOS_Criterios_Entidades_Buscables (Id_Criterio_Busqueda, Nombre_Campo_Real, EsNumerico) VALUES (56, 'Expedientes.Expediente_Codigo_Archivo', 0);" & vbLf &
+            "INSERT INTO TIPOS_Entidades_Criterios (Id_Entidad, Id_Criterio_Busqueda, Ultima_Modificacion_Fecha) VALUES (1, 12, '2024-03-01');" & vbLf &
+            "INSERT INTO TIPOS_Entidades_Criterios (Id_Entidad, Id_Criterio_Busqueda, Ultima_Modificacion_Fecha) VALUES (1, 56, '2024-03-01');" & vbLf &
+            "INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('Tipos_Entidades_Criterios', '2024-03-01');" & vbLf)
+        Dim dsCache As DataSet = CacheDelCliente(New Date(2022, 1, 1))
+        dsCache.Tables("Tipos_Ultimas_Modificaciones").Rows.Add("Tipos_Entidades_Criterios", New Date(2022, 1, 1))
+
+        Dim dtCriterios As DataTable = New CacheBDServidor().CompruebaTablas(dsCache, New String() {}).Tables("Tipos_Entidades_Criterios")
+
+        Check.AreEqual(1, dtCriterios.Rows.Count, "changed criteria")
+        Check.AreEqual(12, CInt(dtCriterios.Rows(0)("Id_Criterio_Busqueda")), "criterion of expedientes")
+    End Sub
+
+    ''' <summary>A folder signed by one of some functions and by all of others lists them all: "ARQ | PRO+COL".</summary>
+    <Test>
+    Public Sub FirmasRequeridasDeCarpetaConAmbasFormas()
+        Dim dsTipos As New DataSet()
+        Dim dtFunciones As DataTable = dsTipos.Tables.Add("Tipos_Grupos_Documentales_Documentacion_Funciones")
+        dtFunciones.Columns.Add("Id_Grupo_Documental", GetType(Integer))
+        dtFunciones.Columns.Add("Id_Funcion", GetType(Integer))
+        dtFunciones.Columns.Add("Firma", GetType(Integer))
+        dtFunciones.Rows.Add(7, 1, 2)
+        dtFunciones.Rows.Add(7, 2, 3)
+        dtFunciones.Rows.Add(7, 3, 3)
+        Dim dtNombres As DataTable = dsTipos.Tables.Add("TIPOS_Documentos_Funciones_Colegiados_Idiomas")
+        dtNombres.Columns.Add("Id_Funcion", GetType(Integer))
+        dtNombres.Columns.Add("Id_Idioma", GetType(Integer))
+        dtNombres.Columns.Add("Nombre_Corto", GetType(String))
+        dtNombres.Columns.Add("Nombre", GetType(String))
+        dtNombres.Rows.Add(1, 1, "ARQ", "Arquitecto")
+        dtNombres.Rows.Add(2, 1, "PRO", "Promotor")
+        dtNombres.Rows.Add(3, 1, "COL", "Colexio")
+
+        Check.AreEqual("ARQ | PRO+COL", New TablasTipos().GetFirmasRequeridasCarpeta(7, 0, 1, 1, dsTipos), "required signatures")
+    End Sub
+
     <Test>
     Public Sub CuentaBancariaGuardadaSeLeeEnElServidor()
         CuentaBancariaGuardadaSeLee()
@@ -151,6 +194,11 @@ Public Class Part009Tests
         dtBancos = oFiltros.ObtenerResultados(TiposEntidadesBuscables.Bancos, "", 2, iColumna, DataOrdering.Descending)
         Check.AreEqual("Banco do Noroeste", CStr(dtBancos.Rows(0)("Nombre")), "first by name descending")
         Check.AreEqual("Abanca", CStr(dtBancos.Rows(1)("Nombre")), "second by name descending")
+        StandInDatabase.Run(oDatabase, "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Colegiado_Actual, Id_Tipo_Colegiado) VALUES (5, 13, 5, 2);" & vbLf)
+        iColumna = 0
+        Dim dtSociedades As DataTable = oFiltros.ObtenerResultados(TiposEntidadesBuscables.Sociedades, "", 2, iColumna, eOrden)
+        Check.AreEqual(1, dtSociedades.Rows.Count, "societies found")
+        Check.AreEqual("Abanca", CStr(dtSociedades.Rows(0)("Nombre_Sociedad")), "society found")
     End Sub
 
     ''' <summary>An answer zipped for the wire (in the setting CompressionPath's folder) unzips to the same text.</summary>
