@@ -69,6 +69,25 @@ Public Class Part009Tests
         Check.AreEqual("ARQ | PRO+COL", New TablasTipos().GetFirmasRequeridasCarpeta(7, 0, 1, 1, dsTipos), "required signatures")
     End Sub
 
+    ''' <summary>A professional updated with a mail has that mail as its current one.</summary>
+    <Test>
+    Public Sub ProfesionalActualizadoGuardaSuCorreo()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase, "INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (8, 'Mails', 0);" & vbLf)
+        Dim oEntidad As New Entidad()
+        Dim iIdEntidad As Integer = oEntidad.InsertPersona("32000333M", "Ana", "Pereira", "Souto", New Date(1970, 5, 1), "M", False, True, False, "", "prueba")
+
+        oEntidad.WebCeActualizaEntidadProfesional(Nothing, iIdEntidad, SolteVan.ComponentesDeServidor.Constantes.TiposEntidades.Personas, "Ana", "Pereira", "Souto", 0, "",
+                                                  "ana@tortafen.test", SolteVan.ComponentesDeServidor.Constantes.TiposProfesionales.Arquitecto, "", "prueba")
+
+        Dim dsMail As New DataSet()
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT m.mail FROM datos_entidades_mail m INNER JOIN datos_entidades_entidades_mail em ON em.ID_MAIL = m.id_mail WHERE em.fecha_final IS NULL")
+            oDatabase.GetDataSetFromQuery(dbCmd, dsMail, "Mail")
+        End Using
+        Check.AreEqual(1, dsMail.Tables("Mail").Rows.Count, "current mails")
+        Check.AreEqual("ana@tortafen.test", CStr(dsMail.Tables("Mail").Rows(0)("mail")), "mail")
+    End Sub
+
     <Test>
     Public Sub CuentaBancariaGuardadaSeLeeEnElServidor()
         CuentaBancariaGuardadaSeLee()
