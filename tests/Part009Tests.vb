@@ -218,6 +218,10 @@ Public Class Part009Tests
         Dim dtSociedades As DataTable = oFiltros.ObtenerResultados(TiposEntidadesBuscables.Sociedades, "", 2, iColumna, eOrden)
         Check.AreEqual(1, dtSociedades.Rows.Count, "societies found")
         Check.AreEqual("Abanca", CStr(dtSociedades.Rows(0)("Nombre_Sociedad")), "society found")
+        StandInDatabase.Run(oDatabase, "CREATE TABLE Expedientes_Atributos (Id_Expediente int NOT NULL, Id_Tipo_Atributo int NOT NULL, Valor nvarchar(255) NULL);" & vbLf)
+        iColumna = 0
+        Dim dtExpedientes As DataTable = oFiltros.ObtenerResultados(TiposEntidadesBuscables.Expedientes, "Expedientes.Titulo = 'Local 2$ B)'", 2, iColumna, eOrden)
+        Check.AreEqual(0, dtExpedientes.Rows.Count, "works of a title with a dollar sign")
     End Sub
 
     ''' <summary>An answer zipped for the wire (in the setting CompressionPath's folder) unzips to the same text.</summary>
