@@ -3,7 +3,9 @@ Imports Generic.ServiceComponents
 
 ''' <summary>
 ''' 018 Gui.Forms: the grid shows the rows it is bound to, a number box refuses text that is no
-''' number, and the MDI's tab strip shows the form of the selected tab.
+''' number and shows a stored one formatted, a combo finds values, a read-only radio button stays
+''' shown, a list stays shown after a failed bind, and the MDI's tab strip shows the form of the
+''' selected tab.
 ''' </summary>
 Public Class Part018Tests
 
@@ -47,6 +49,88 @@ Public Class Part018Tests
         Check.Throws(Of BusinessException)(Sub()
                                                 Dim d As Double = oBox.DecimalNumber
                                             End Sub)
+    End Sub
+
+    ''' <summary>A box that stores a number shows it in the culture's format, without the currency sign.</summary>
+    <Test>
+    Public Sub WinTextBoxShowsStoredNumber()
+        Dim oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            Dim oEmpty As New WinTextBox
+            oEmpty.StoreDecimalNumber = True
+            Check.AreEqual("", oEmpty.Text, "an empty box stays empty")
+
+            Dim oBox As New WinTextBox
+            oBox.Text = "12"
+            oBox.StoreDecimalNumber = True
+            Check.AreEqual("12.00", oBox.Text, "reformatted when storing starts")
+            oBox.DecimalNumber = 1234.5
+            Check.AreEqual("1,234.50", oBox.Text)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oCulture
+        End Try
+    End Sub
+
+    ''' <summary>A combo bound to a table finds a value past a null one; bound to a list it takes its members one by one.</summary>
+    <Test>
+    Public Sub WinComboBoxSelectsValue()
+        Dim dTable As New DataTable("Estados")
+        dTable.Columns.Add("Nombre", GetType(String))
+        dTable.Columns.Add("Id", GetType(Integer))
+        dTable.Rows.Add("Sin estado", DBNull.Value)
+        dTable.Rows.Add("Visado", 2)
+        Dim aItems As New List(Of WinComboBoxItem)
+        For Each sNombre As String In New String() {"Uno", "Dos"}
+            Dim oItem As New WinComboBoxItem
+            oItem.DisplayText = sNombre
+            oItem.Value = sNombre.Length + aItems.Count
+            aItems.Add(oItem)
+        Next
+
+        Using frm As New Form, oTabla As New WinComboBox, oLista As New WinComboBox
+            frm.Controls.Add(oTabla)
+            frm.Controls.Add(oLista)
+            frm.Show()
+            oTabla.DisplayMember = "Nombre"
+            oTabla.ValueMember = "Id"
+            oTabla.DataSource = dTable
+            oTabla.SelectedValue = 2
+            Check.AreEqual(1, oTabla.SelectedIndex, "the row after the null one")
+
+            oLista.DataSource = aItems
+            oLista.DisplayMember = "DisplayText"
+            oLista.ValueMember = "Value"
+            oLista.SelectedValue = 4
+            Check.AreEqual("Dos", oLista.Text)
+        End Using
+    End Sub
+
+    ''' <summary>A radio button in read-only mode stays shown, disabled.</summary>
+    <Test>
+    Public Sub WinRadioButtonVisibleInViewMode()
+        Using frm As New Form, oRadio As New WinRadioButton
+            frm.Controls.Add(oRadio)
+            frm.Show()
+            oRadio.ChangeDisplayMode(Gui.DisplayModes.View)
+            Check.IsTrue(oRadio.Visible AndAlso Not oRadio.Enabled, "shown, disabled")
+        End Using
+    End Sub
+
+    ''' <summary>A list bound to a table it cannot show says so and stays on screen.</summary>
+    <Test>
+    Public Sub WinListViewShownAfterFailedBind()
+        Dim dTable As New DataTable("Ficheros")
+        dTable.Columns.Add("Nombre", GetType(String))
+        dTable.Columns.Add("Datos", GetType(Byte()))
+        dTable.Rows.Add("a.pdf", New Byte() {1, 2})
+
+        Using frm As New Form, oList As New WinListView
+            frm.Controls.Add(oList)
+            frm.Show()
+            Check.Throws(Of Generic.Log.LogSavedException)(Sub() oList.Bind(dTable))
+            Check.IsTrue(oList.Visible, "the list is still shown")
+        End Using
     End Sub
 
     ''' <summary>Selecting a tab shows its form; taking the last tab out says no tab is left.</summary>
