@@ -26,6 +26,68 @@ Public Class Part009Tests
         Check.IsTrue(Not oEntidad.ExisteNIF("99999999R"), "unknown NIF")
     End Sub
 
+    ''' <summary>TorneRa's cache gets the changed search criteria of expedientes (entity 1), all but the archive code (56).</summary>
+    <Test>
+    Public Sub CacheDeTorneRaRecibeLosCriteriosDeExpedientes()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "ALTER TABLE TIPOS_Entidades_Criterios ADD Ultima_Modificacion_Fecha datetime NULL;" & vbLf &
+            "INSERT INTO TIPOS_Criterios_Entidades_Buscables (Id_Criterio_Busqueda, Nombre_Campo_Real, EsNumerico) VALUES (12, 'expedientes.titulo', 0);" & vbLf &
+            "INSERT INTO TIPOS_Criterios_Entidades_Buscables (Id_Criterio_Busqueda, Nombre_Campo_Real, EsNumerico) VALUES (56, 'Expedientes.Expediente_Codigo_Archivo', 0);" & vbLf &
+            "INSERT INTO TIPOS_Entidades_Criterios (Id_Entidad, Id_Criterio_Busqueda, Ultima_Modificacion_Fecha) VALUES (1, 12, '2024-03-01');" & vbLf &
+            "INSERT INTO TIPOS_Entidades_Criterios (Id_Entidad, Id_Criterio_Busqueda, Ultima_Modificacion_Fecha) VALUES (1, 56, '2024-03-01');" & vbLf &
+            "INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('Tipos_Entidades_Criterios', '2024-03-01');" & vbLf)
+        Dim dsCache As DataSet = CacheDelCliente(New Date(2022, 1, 1))
+        dsCache.Tables("Tipos_Ultimas_Modificaciones").Rows.Add("Tipos_Entidades_Criterios", New Date(2022, 1, 1))
+
+        Dim dtCriterios As DataTable = New CacheBDServidor().CompruebaTablas(dsCache, New String() {}).Tables("Tipos_Entidades_Criterios")
+
+        Check.AreEqual(1, dtCriterios.Rows.Count, "changed criteria")
+        Check.AreEqual(12, CInt(dtCriterios.Rows(0)("Id_Criterio_Busqueda")), "criterion of expedientes")
+    End Sub
+
+    ''' <summary>A folder signed by one of some functions and by all of others lists them all: "ARQ | PRO+COL".</summary>
+    <Test>
+    Public Sub FirmasRequeridasDeCarpetaConAmbasFormas()
+        Dim dsTipos As New DataSet()
+        Dim dtFunciones As DataTable = dsTipos.Tables.Add("Tipos_Grupos_Documentales_Documentacion_Funciones")
+        dtFunciones.Columns.Add("Id_Grupo_Documental", GetType(Integer))
+        dtFunciones.Columns.Add("Id_Funcion", GetType(Integer))
+        dtFunciones.Columns.Add("Firma", GetType(Integer))
+        dtFunciones.Rows.Add(7, 1, 2)
+        dtFunciones.Rows.Add(7, 2, 3)
+        dtFunciones.Rows.Add(7, 3, 3)
+        Dim dtNombres As DataTable = dsTipos.Tables.Add("TIPOS_Documentos_Funciones_Colegiados_Idiomas")
+        dtNombres.Columns.Add("Id_Funcion", GetType(Integer))
+        dtNombres.Columns.Add("Id_Idioma", GetType(Integer))
+        dtNombres.Columns.Add("Nombre_Corto", GetType(String))
+        dtNombres.Columns.Add("Nombre", GetType(String))
+        dtNombres.Rows.Add(1, 1, "ARQ", "Arquitecto")
+        dtNombres.Rows.Add(2, 1, "PRO", "Promotor")
+        dtNombres.Rows.Add(3, 1, "COL", "Colexio")
+
+        Check.AreEqual("ARQ | PRO+COL", New TablasTipos().GetFirmasRequeridasCarpeta(7, 0, 1, 1, dsTipos), "required signatures")
+    End Sub
+
+    ''' <summary>A professional updated with a mail has that mail as its current one.</summary>
+    <Test>
+    Public Sub ProfesionalActualizadoGuardaSuCorreo()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase, "INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (8, 'Mails', 0);" & vbLf)
+        Dim oEntidad As New Entidad()
+        Dim iIdEntidad As Integer = oEntidad.InsertPersona("32000333M", "Ana", "Pereira", "Souto", New Date(1970, 5, 1), "M", False, True, False, "", "prueba")
+
+        oEntidad.WebCeActualizaEntidadProfesional(Nothing, iIdEntidad, SolteVan.ComponentesDeServidor.Constantes.TiposEntidades.Personas, "Ana", "Pereira", "Souto", 0, "",
+                                                  "ana@tortafen.test", SolteVan.ComponentesDeServidor.Constantes.TiposProfesionales.Arquitecto, "", "prueba")
+
+        Dim dsMail As New DataSet()
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT m.mail FROM datos_entidades_mail m INNER JOIN datos_entidades_entidades_mail em ON em.ID_MAIL = m.id_mail WHERE em.fecha_final IS NULL")
+            oDatabase.GetDataSetFromQuery(dbCmd, dsMail, "Mail")
+        End Using
+        Check.AreEqual(1, dsMail.Tables("Mail").Rows.Count, "current mails")
+        Check.AreEqual("ana@tortafen.test", CStr(dsMail.Tables("Mail").Rows(0)("mail")), "mail")
+    End Sub
+
     <Test>
     Public Sub CuentaBancariaGuardadaSeLeeEnElServidor()
         CuentaBancariaGuardadaSeLee()
@@ -69,13 +131,14 @@ Public Class Part009Tests
         End Using
     End Sub
 
-    ''' <summary>A mail without the Receipt marker is not sent: the error is logged and LogSavedException thrown.</summary>
+    ''' <summary>A mail without the Receipt marker is sent as it is, with no receipt block.</summary>
     <Test>
-    Public Sub CorreoSinMarcaDeConfirmacionNoSeEnvia()
+    Public Sub CorreoSinMarcaDeConfirmacionSeEnviaSinElla()
         Using oServidor As New SmtpStandIn.SmtpServer(2525)
-            Check.Throws(Of LogSavedException)(Sub() Call New EnvioCorreoHtml().EnviaCorreoHtml("<p>Sin marca</p>", "colegiado@tortafen.test",
-                                                                                               Generic.Resources.LanguagesClass.Languages.Spanish, "http://localhost/leido"))
-            Check.AreEqual(0, oServidor.Mensajes.Count, "messages")
+            Call New EnvioCorreoHtml().EnviaCorreoHtml("<p>Sin marca</p>", "colegiado@tortafen.test",
+                                                       Generic.Resources.LanguagesClass.Languages.Spanish, "http://localhost/leido")
+            Check.AreEqual(1, oServidor.Mensajes.Count, "messages")
+            Check.IsTrue(oServidor.Mensajes(0).Cuerpo.Contains("<p>Sin marca</p>") AndAlso Not oServidor.Mensajes(0).Cuerpo.Contains("http://localhost/leido"), "body as given: " & oServidor.Mensajes(0).Cuerpo)
         End Using
     End Sub
 
@@ -150,6 +213,15 @@ Public Class Part009Tests
         dtBancos = oFiltros.ObtenerResultados(TiposEntidadesBuscables.Bancos, "", 2, iColumna, DataOrdering.Descending)
         Check.AreEqual("Banco do Noroeste", CStr(dtBancos.Rows(0)("Nombre")), "first by name descending")
         Check.AreEqual("Abanca", CStr(dtBancos.Rows(1)("Nombre")), "second by name descending")
+        StandInDatabase.Run(oDatabase, "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Colegiado_Actual, Id_Tipo_Colegiado) VALUES (5, 13, 5, 2);" & vbLf)
+        iColumna = 0
+        Dim dtSociedades As DataTable = oFiltros.ObtenerResultados(TiposEntidadesBuscables.Sociedades, "", 2, iColumna, eOrden)
+        Check.AreEqual(1, dtSociedades.Rows.Count, "societies found")
+        Check.AreEqual("Abanca", CStr(dtSociedades.Rows(0)("Nombre_Sociedad")), "society found")
+        StandInDatabase.Run(oDatabase, "CREATE TABLE Expedientes_Atributos (Id_Expediente int NOT NULL, Id_Tipo_Atributo int NOT NULL, Valor nvarchar(255) NULL);" & vbLf)
+        iColumna = 0
+        Dim dtExpedientes As DataTable = oFiltros.ObtenerResultados(TiposEntidadesBuscables.Expedientes, "Expedientes.Titulo = 'Local 2$ B)'", 2, iColumna, eOrden)
+        Check.AreEqual(0, dtExpedientes.Rows.Count, "works of a title with a dollar sign")
     End Sub
 
     ''' <summary>An answer zipped for the wire (in the setting CompressionPath's folder) unzips to the same text.</summary>
