@@ -133,9 +133,7 @@ Public Class Encryption
             aEncryptedData = oRsaCrypto.Encrypt(aDataToEncrypt, False)
             ' Each byte pair becomes one UTF-16 code unit as is, so no invalid pair is replaced;
             ' AsymetricDecryptionSW turns this string back into the same bytes.
-            Dim aEncryptedChars(aEncryptedData.Length \ 2 - 1) As Char
-            Buffer.BlockCopy(aEncryptedData, 0, aEncryptedChars, 0, aEncryptedData.Length)
-            sEncryptedData = New String(aEncryptedChars)
+            sEncryptedData = Signature.BytesToCodeUnits(aEncryptedData)
 
             Return sEncryptedData
         Catch oEx As Exception

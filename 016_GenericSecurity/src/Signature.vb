@@ -78,11 +78,7 @@ Public Class Signature
             oFileReader = New System.IO.BinaryReader(oFileStream)
 
             'Obtener el valor del contenido del fichero
-            'Cada par de bytes pasa tal cual a un caracter UTF-16 (un byte final suelto, al ultimo), sin reemplazar pares no validos
-            Dim aFileBytes As Byte() = oFileReader.ReadBytes(Convert.ToInt32(oFileStream.Length))
-            Dim aFileChars((aFileBytes.Length + 1) \ 2 - 1) As Char
-            Buffer.BlockCopy(aFileBytes, 0, aFileChars, 0, aFileBytes.Length)
-            sFileContent = New String(aFileChars)
+            sFileContent = BytesToCodeUnits(oFileReader.ReadBytes(Convert.ToInt32(oFileStream.Length)))
 
             'Firmamos
             sResult = Me.Sign(sCertificateSerialNumber, sFileContent)
@@ -198,11 +194,7 @@ Public Class Signature
             oFileReader = New System.IO.BinaryReader(oFileStream)
 
             'Obtener el valor del contenido del fichero
-            'Cada par de bytes pasa tal cual a un caracter UTF-16 (un byte final suelto, al ultimo), sin reemplazar pares no validos
-            Dim aFileBytes As Byte() = oFileReader.ReadBytes(Convert.ToInt32(oFileStream.Length))
-            Dim aFileChars((aFileBytes.Length + 1) \ 2 - 1) As Char
-            Buffer.BlockCopy(aFileBytes, 0, aFileChars, 0, aFileBytes.Length)
-            sFileContent = New String(aFileChars)
+            sFileContent = BytesToCodeUnits(oFileReader.ReadBytes(Convert.ToInt32(oFileStream.Length)))
 
             Return Me.VerifySignature(sCertificatePath, sSignature, sFileContent)
 
@@ -420,5 +412,12 @@ Public Class Signature
         End Try
     End Function
 
+
+    'Cada par de bytes pasa tal cual a un caracter UTF-16 (un byte final suelto, al ultimo), sin reemplazar pares no validos
+    Friend Shared Function BytesToCodeUnits(ByVal aBytes As Byte()) As String
+        Dim aChars((aBytes.Length + 1) \ 2 - 1) As Char
+        Buffer.BlockCopy(aBytes, 0, aChars, 0, aBytes.Length)
+        Return New String(aChars)
+    End Function
 
 End Class
