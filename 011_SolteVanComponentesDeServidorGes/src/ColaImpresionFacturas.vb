@@ -61,27 +61,26 @@ Public Class ColaImpresionFacturas
                 oFacturacion = New Facturacion
                 oFacturacion.TestingImpresion()
 
-                ' Monitor.Wait is woken by the PulseAll in FinalizaHilo, so stopping does not
-                ' have to wait for a full period.
-                SyncLock GetType(ColaImpresionFacturas)
-                    If Not bEndTestingThread Then
-                        Monitor.Wait(GetType(ColaImpresionFacturas), m_iPeriodoRefrescoHiloComprobacionImpresionFactura)
-                    End If
-                End SyncLock
+                EsperaPeriodo()
 
             Catch ex As Exception
                 ' Waiting before the next pass keeps a repeating failure from looping without
-                ' pause; FinalizaHilo wakes this wait too.
-                SyncLock GetType(ColaImpresionFacturas)
-                    If Not bEndTestingThread Then
-                        Monitor.Wait(GetType(ColaImpresionFacturas), m_iPeriodoRefrescoHiloComprobacionImpresionFactura)
-                    End If
-                End SyncLock
+                ' pause.
+                EsperaPeriodo()
                 Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Finally
                 oFacturacion = Nothing
             End Try
 
         End While
+    End Sub
+
+    'Espera un periodo. FinalizaHilo despierta la espera, así que parar no tiene que esperar un periodo entero.
+    Private Shared Sub EsperaPeriodo()
+        SyncLock GetType(ColaImpresionFacturas)
+            If Not bEndTestingThread Then
+                Monitor.Wait(GetType(ColaImpresionFacturas), m_iPeriodoRefrescoHiloComprobacionImpresionFactura)
+            End If
+        End SyncLock
     End Sub
 End Class
