@@ -157,8 +157,8 @@ Public Class FormSplashCode
                 ' Steps are skipped once the form is disposed, but the loop keeps running until
                 ' the flag is cleared.
                 If Not m_oFrm Is Nothing AndAlso Not m_oFrm.IsDisposed Then
+                    ' MoveDots refreshes the form itself.
                     m_oFrm.Invoke(New MethodInvoker(AddressOf MoveDots))
-                    m_oFrm.Invoke(New MethodInvoker(AddressOf m_oFrm.Refresh))
                 End If
 
                 ' One step every 200 ms, so a full cycle of ten dot counts takes about 2 seconds.
