@@ -753,9 +753,10 @@ Public Class TablasTipos
                         sPrefijosNombreArchivo = ""
                         Try
 
-                            sDescripcionCarpeta = dSetConsultaTipos.Tables("Tipos_Grupos_Documentales_Documentacion_Idiomas").Select(sFiltro)(0)("Descripcion_Contenido_Carpeta")
-                            If dSetConsultaTipos.Tables("Tipos_Grupos_Documentales_Documentacion_Idiomas").Select(sFiltro)(0)("Epigrafe") IsNot DBNull.Value Then
-                                sEpigrafeCarpeta = dSetConsultaTipos.Tables("Tipos_Grupos_Documentales_Documentacion_Idiomas").Select(sFiltro)(0)("Epigrafe")
+                            Dim dRowCarpeta As DataRow = dSetConsultaTipos.Tables("Tipos_Grupos_Documentales_Documentacion_Idiomas").Select(sFiltro)(0)
+                            sDescripcionCarpeta = dRowCarpeta("Descripcion_Contenido_Carpeta")
+                            If dRowCarpeta("Epigrafe") IsNot DBNull.Value Then
+                                sEpigrafeCarpeta = dRowCarpeta("Epigrafe")
                             End If
 
                             'Prefijos del nombre con el que se guarda el archivo en documentación
