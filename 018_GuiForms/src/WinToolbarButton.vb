@@ -91,10 +91,12 @@ Public Class WinToolbarButton
             Dim i As Int32
             m_oContextMenu = value
             'Add the click event to the menuItems
-            For i = 0 To m_oContextMenu.MenuItems.Count - 1
-               oMenu = CType(m_oContextMenu.MenuItems(i), WinMenuItem)
-               AddHandler oMenu.Click, AddressOf ProcessMenuItemClick
-            Next
+            If (Not m_oContextMenu Is Nothing) Then
+               For i = 0 To m_oContextMenu.MenuItems.Count - 1
+                  oMenu = CType(m_oContextMenu.MenuItems(i), WinMenuItem)
+                  AddHandler oMenu.Click, AddressOf ProcessMenuItemClick
+               Next
+            End If
          Catch ex As LogSavedException
             Throw ex
          Catch ex As Exception
@@ -174,7 +176,7 @@ Public Class WinToolbarButton
                   Image = m_imgButtonDown
                End If
             Else
-               If (Not m_imgButtonOver Is Nothing) Then
+               If (Not m_imgButton Is Nothing) Then
                   Image = m_imgButton
                End If
             End If
@@ -248,7 +250,9 @@ Public Class WinToolbarButton
                Me.Image = m_imgButtonDown
                ' Repaints now so the down image is drawn before the menu opens.
                Me.Refresh()
-               ContextMenu.Show(Me, New Point(0, Height))
+               If (Not m_oContextMenu Is Nothing) Then
+                  ContextMenu.Show(Me, New Point(0, Height))
+               End If
             End If
          End If
          BaseMouseUp(e)
