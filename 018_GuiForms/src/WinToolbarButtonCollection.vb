@@ -82,6 +82,7 @@ Public Class WinToolbarButtonCollection
 
             ' The button is read before RemoveAt so ButtonRemoved can still report it.
             oToolButton = CType(Me.List.Item(iIndex), WinToolbarButton)
+            RemoveHandler oToolButton.Click, AddressOf Me.ProcessClick
             Me.List.RemoveAt(iIndex)
             RaiseEvent ButtonRemoved(oToolButton)
             RaiseEvent CollectionModified()
@@ -107,6 +108,7 @@ Public Class WinToolbarButtonCollection
             ' A button not in the list raises no ButtonRemoved.
             If (Me.List.IndexOf(oToolbarButton) <> -1) Then
                 Me.List.Remove(oToolbarButton)
+                RemoveHandler oToolbarButton.Click, AddressOf Me.ProcessClick
                 RaiseEvent ButtonRemoved(oToolbarButton)
             End If
             ' This is raised even when nothing was removed.
