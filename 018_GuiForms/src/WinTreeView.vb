@@ -622,7 +622,7 @@ Public Class WinTreeView
         m_oRootValue = Nothing
         m_iTableIndex = 0
         m_imageListNodes = Nothing
-        m_dSetTreeData = Nothing
+        m_dSetTreeData = dSetHierarchyData
         m_xDocToDisplay = New XmlDocument
         m_sXMLFile = ""
         m_sXMLText = ""
@@ -653,7 +653,7 @@ Public Class WinTreeView
         m_oRootValue = Nothing
         m_iTableIndex = 0
         m_imageListNodes = Nothing
-        m_dSetTreeData = Nothing
+        m_dSetTreeData = dSetHierarchyData
         m_xDocToDisplay = New XmlDocument
         m_sXMLFile = ""
         m_sXMLText = ""
@@ -686,7 +686,7 @@ Public Class WinTreeView
         m_oRootValue = oRootValue
         m_iTableIndex = 0
         m_imageListNodes = Nothing
-        m_dSetTreeData = Nothing
+        m_dSetTreeData = dSetHierarchyData
         m_xDocToDisplay = New XmlDocument
         m_sXMLFile = ""
         m_sXMLText = ""
@@ -718,10 +718,10 @@ Public Class WinTreeView
         m_sIdColumn = sIdColumn
         m_sDescriptionColumn = sDescriptionColumn
         m_tNodeRoot = tNodeRoot
-        m_oRootValue = Nothing
+        m_oRootValue = oRootValue
         m_iTableIndex = 0
         m_imageListNodes = Nothing
-        m_dSetTreeData = Nothing
+        m_dSetTreeData = dSetHierarchyData
         m_xDocToDisplay = New XmlDocument
         m_sXMLFile = ""
         m_sXMLText = ""
@@ -756,7 +756,7 @@ Public Class WinTreeView
         m_sTableName = sTableName
         m_iTableIndex = 0
         m_imageListNodes = Nothing
-        m_dSetTreeData = Nothing
+        m_dSetTreeData = dSetHierarchyData
         m_xDocToDisplay = New XmlDocument
         m_sXMLFile = ""
         m_sXMLText = ""
@@ -790,7 +790,7 @@ Public Class WinTreeView
         m_sTableName = sTableName
         m_iTableIndex = 0
         m_imageListNodes = Nothing
-        m_dSetTreeData = Nothing
+        m_dSetTreeData = dSetHierarchyData
         m_xDocToDisplay = New XmlDocument
         m_sXMLFile = ""
         m_sXMLText = ""
@@ -825,7 +825,7 @@ Public Class WinTreeView
         m_sTableName = sTableName
         m_iTableIndex = 0
         m_imageListNodes = Nothing
-        m_dSetTreeData = Nothing
+        m_dSetTreeData = dSetHierarchyData
         m_xDocToDisplay = New XmlDocument
         m_sXMLFile = ""
         m_sXMLText = ""
@@ -857,11 +857,11 @@ Public Class WinTreeView
         m_sIdColumn = sIdColumn
         m_sDescriptionColumn = sDescriptionColumn
         m_tNodeRoot = tNodeRoot
-        m_oRootValue = Nothing
+        m_oRootValue = oRootValue
         m_sTableName = sTableName
         m_iTableIndex = 0
         m_imageListNodes = Nothing
-        m_dSetTreeData = Nothing
+        m_dSetTreeData = dSetHierarchyData
         m_xDocToDisplay = New XmlDocument
         m_sXMLFile = ""
         m_sXMLText = ""
@@ -1001,6 +1001,7 @@ Public Class WinTreeView
 
                 Me.Cursor = Cursors.WaitCursor
                 Me.BeginUpdate()
+                Try
                 Me.Nodes.Clear()
 
                 'variable para almacenar la condicion para los select en la tabla
@@ -1067,8 +1068,10 @@ Public Class WinTreeView
 
                 ' ExpandAll runs before EndUpdate, so the expanded tree is drawn once.
                 If m_bExpandAll Then ExpandAll()
+                Finally
                 Me.EndUpdate()
                 Me.Cursor = Cursors.Default
+                End Try
             End If
         Catch ex As LogSavedException
             Throw ex
@@ -1273,6 +1276,7 @@ Public Class WinTreeView
         Try
             Me.Cursor = Cursors.WaitCursor
             Me.BeginUpdate()
+            Try
             Me.Nodes.Clear()
 
             Dim xRootElement As XmlNode
@@ -1357,8 +1361,10 @@ Public Class WinTreeView
             End If
 
             If bExpandAll Then ExpandAll()
+            Finally
             Me.EndUpdate()
             Me.Cursor = Cursors.Default
+            End Try
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
@@ -1443,7 +1449,7 @@ Public Class WinTreeView
                 ' gave it with its own trimmed OuterXml. Example: <item id="3"/> is shown as
                 ' <item id="3" />. An element holding only text or CDATA still has children,
                 ' so it keeps its name or its CDATA text.
-                tNodeIn.Text = xNodeIn.OuterXml.Trim
+                If tNodeIn IsNot Nothing Then tNodeIn.Text = xNodeIn.OuterXml.Trim
             End If
         Catch ex As LogSavedException
             Throw ex
@@ -1485,7 +1491,7 @@ Public Class WinTreeView
             m_labelReadOnly.Name = "label" & Me.Name
             m_labelReadOnly.Size = Me.Size
             m_labelReadOnly.TabIndex = Me.TabIndex
-            m_labelReadOnly.Visible = True
+            m_labelReadOnly.Visible = (m_iDisplayMode <> DisplayModes.Edit)
             m_labelReadOnly.Anchor = Me.Anchor
             m_labelReadOnly.Font = Me.Font
             m_labelReadOnly.Text = Me.SelectedPath
