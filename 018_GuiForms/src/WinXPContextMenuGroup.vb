@@ -81,7 +81,7 @@ Public Class WinXPContextMenuGroup
             Me.Controls.Add(oContextMenu)
 
             ' Expand width if needed
-            If (Me.Width + 16) < (oContextMenu.Width) Then
+            If (Me.Width) < (oContextMenu.Width + 16) Then
                 ' Menus are placed at Left = 8, so 16 leaves an 8-pixel margin on both sides. For
                 ' example, a 200-wide menu in a 180-wide panel widens the panel to 216. The panel
                 ' never shrinks here.
@@ -107,6 +107,10 @@ Public Class WinXPContextMenuGroup
             ' ArrayList.Remove does nothing if the menu is not in the list.
             m_oArrayMenus.Remove(oContextMenu)
             Me.Controls.Remove(oContextMenu)
+            RemoveHandler oContextMenu.Expand, AddressOf ExpandMenu
+            RemoveHandler oContextMenu.Collapse, AddressOf CollapseMenu
+            RemoveHandler oContextMenu.ItemCountChanged, AddressOf MenuItemsChanged
+            RemoveHandler oContextMenu.NeedRelocation, AddressOf RedrawMenuGroup
             RedrawMenuGroup()
         Catch ex As Log.LogSavedException
             Throw (ex)
@@ -123,6 +127,10 @@ Public Class WinXPContextMenuGroup
             Dim oTempMenu As WinXPContextMenu = DirectCast(m_oArrayMenus(iIndex), WinXPContextMenu)
             Me.Controls.Remove(oTempMenu)
             m_oArrayMenus.RemoveAt(iIndex)
+            RemoveHandler oTempMenu.Expand, AddressOf ExpandMenu
+            RemoveHandler oTempMenu.Collapse, AddressOf CollapseMenu
+            RemoveHandler oTempMenu.ItemCountChanged, AddressOf MenuItemsChanged
+            RemoveHandler oTempMenu.NeedRelocation, AddressOf RedrawMenuGroup
             RedrawMenuGroup()
         Catch ex As Log.LogSavedException
             Throw (ex)
