@@ -394,7 +394,7 @@ Public Class WinXPContextMenuItem
         ' Both the label and the picture route here, so clicking the check mark behaves like
         ' clicking the text.
         Try
-            If m_bCheckable Then
+            If m_bCheckable AndAlso m_bEnabled Then
                 Checked = Not Checked
             End If
 
@@ -466,8 +466,10 @@ Public Class WinXPContextMenuItem
                     ' Only an item with this exact Name gets a bold font, rebuilt each time it is
                     ' enabled.
                     If Name = "WinXPContextMenuItemTextEnvioCompleto" Then
+                        Dim oOldFont As Font = m_Font
                         m_Font = New Font("tahoma", 8.0F, FontStyle.Bold)
                         m_winLabel.Font = m_Font
+                        If oOldFont IsNot Nothing Then oOldFont.Dispose()
                     End If
 
                     m_winLabel.Cursor = Cursors.Hand
