@@ -140,7 +140,7 @@ Partial Public Class MDI
             ' the forced unload, so the two shutdown paths do not run together.
             Me.Tag = "Close"
             ' GetProcessesByName returns every process with this name, including the current
-            ' one, so this loop also ends the process that is running it. Renaming the
+            ' one; this loop ends only the process that is running it. Renaming the
             ' executable stops it from finding any instance.
             Dim appInstances() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName("SolteVan.TorneRa.Aplicacion")
             Dim i As Integer
@@ -149,7 +149,7 @@ Partial Public Class MDI
                     ' A failed Kill, such as on an instance that has already exited, is
                     ' swallowed for that entry only, so the loop moves on to the remaining
                     ' instances.
-                    appInstances(i).Kill()
+                    If appInstances(i).Id = System.Diagnostics.Process.GetCurrentProcess().Id Then appInstances(i).Kill()
                 Catch exx As Exception
 
                 End Try
