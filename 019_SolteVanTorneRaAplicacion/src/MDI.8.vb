@@ -169,6 +169,7 @@ Partial Public Class MDI
             ' The fill is 2 pixels wider than the brush rectangle (730 in the example above). The
             ' gradient runs vertically, so the extra width repeats the same colours.
             e.Graphics.FillRectangle(aLinear, e.Bounds.X, e.Bounds.Y, Me.ClientRectangle.Right - (e.Bounds.X - ((0 - Me.ClientRectangle.X)) - 4) + 2, 19)
+            aLinear.Dispose()
 
             Me.ResumeLayout()
         Catch ex As LogSavedException
@@ -251,6 +252,7 @@ Partial Public Class MDI
         Catch ex As LogSavedException
 
         Catch ex As Exception
+            LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         End Try
     End Sub
