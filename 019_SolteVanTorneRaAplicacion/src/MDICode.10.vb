@@ -167,6 +167,7 @@ Partial Public Class MDICode
                     WinMsgForm.ShowMsg(ResourcesPool.GetString("TextDatosAutorizados"))
                 End If
             Else
+                frmForm.Dispose()
                 frmForm = Nothing
             End If
         Catch ex As LogSavedException
