@@ -129,11 +129,11 @@ Partial Public Class MDICode
             ' an error.
             Try
                 Dim procesos() As Process
-                ' Every process with this name is targeted, not just the current one.
+                ' Only the current process is ended, not another open instance of the same name.
                 procesos = Diagnostics.Process.GetProcessesByName("SolteVan.TorneRa.Aplicacion")
                 For i = 0 To procesos.GetLength(0)
                     Try
-                        procesos(i).Kill()
+                        If procesos(i).Id = Diagnostics.Process.GetCurrentProcess().Id Then procesos(i).Kill()
                     Catch ex As Exception
                     End Try
                 Next
@@ -294,7 +294,7 @@ Partial Public Class MDICode
                                 ' Si se ha ejecutado la funcion hasta el final
 
 
-                                MenuEnviarRecibir = True
+                                If Not bNuevaSincro Then MenuEnviarRecibir = True
 
                                 ' The progress panel is closed here and again in Finally, so
                                 ' CierraInfoProgreso is called twice on this path.
