@@ -152,6 +152,7 @@ Partial Class MDICode
             f.ChangeLanguage(ResourcesPool.Manager)
             f.ApplyStyle(EvlaRex.Constantes.oEstilo)
             f.ShowDialog()
+            f.Dispose()
         Catch objError As LogSavedException
             Throw objError
         Catch objException As Exception
@@ -230,6 +231,7 @@ Partial Class MDICode
                     frmRotarPdfs.ChangeLanguage(ResourcesPool.Manager)
                     frmRotarPdfs.ChangeColor()
                     frmRotarPdfs.ShowDialog()
+                    frmRotarPdfs.Dispose()
                 End If
             End If
 
@@ -443,6 +445,8 @@ Partial Class MDICode
                                     booVersionCorrecta = (miAuthentication.ImportPFX(intSlot, strPath, strCertificadosCN, strDireccionCertificado, strAlmacenCertificados) <> 0)
 
                                 End If
+                                'Cerramos el token
+                                miAuthentication.TokenClose(intSlot)
                                 Me.m_frmMeMDI.Cursor = Cursors.WaitCursor
                                 ' The downloaded pfx is removed as soon as the import attempt
                                 ' ends, whether it worked or not, so the key file does not
@@ -491,6 +495,8 @@ Partial Class MDICode
                                     WinMsgForm.ShowMsg(GetString("TextDefaultError"))
                                 End If
                             Else
+                                'Cerramos el token
+                                miAuthentication.TokenClose(intSlot)
                                 'Si no es el cancelar es porque es un PIN incorrecto
                                 If intRespuestaPin <> 2 Then
                                     CierraInfoProgreso()
