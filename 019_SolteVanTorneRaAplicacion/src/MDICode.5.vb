@@ -446,6 +446,7 @@ Partial Public Class MDICode
                     EstadoDeUsuario.TokenIntroducido = False
                     EstadoDeUsuario.TokenPropietarioIntroducido = False
                     EstadoDeUsuario.TokenValidado = False
+                    ActualizarImagenToken()
                 End If
             End If
 
