@@ -69,10 +69,10 @@ Partial Public Class MDICode
             'Determinamos si hay token validado
             EstadoDeUsuario.TokenIntroducido = bTkIntroducidoCorrecto
 
-            ' And, unlike AndAlso, evaluates both sides. So IdEntidadUsuario must convert to a
-            ' number even when no token is present; if it does not, the load ends in the
-            ' general catch and the form is disposed.
-            If EstadoDeUsuario.TokenIntroducido And (CDbl(EstadoDeUsuario.IdEntidadUsuario) <> iIdentidadTkInsertada) Then
+            ' AndAlso evaluates the right side only when a token is present, so
+            ' IdEntidadUsuario is converted to a number only in that case; if it does not
+            ' convert, the load ends in the general catch and the form is disposed.
+            If EstadoDeUsuario.TokenIntroducido AndAlso (CDbl(EstadoDeUsuario.IdEntidadUsuario) <> iIdentidadTkInsertada) Then
 
                 EstadoDeUsuario.TokenIntroducido = False
                 EstadoDeUsuario.TokenValidado = False
@@ -510,6 +510,9 @@ Partial Public Class MDICode
             'Quitar captura
             m_frmMeMDI.Controls.Remove(m_frmMeMDI.imgCaptura)
             m_frmMeMDI.imgCaptura.Visible = False
+            m_frmMeMDI.imgCaptura.Image = Nothing
+            m_frmMeMDI.imgCaptura.Dispose()
+            oCaptura.Dispose()
             m_bCapturaPantalla = True
         Catch ex As LogSavedException
             Throw ex
