@@ -250,7 +250,7 @@ Partial Public Class MDICode
                     ' Applied after the new group is added so that its texts are also translated.
                     m_frmMeMDI.panelMenuContextual.ChangeLanguage(ResourcesPool.Manager)
 
-                    m_frmMeMDI.Dock = DockStyle.None
+                    m_frmMeMDI.GrupoMenusContextuales.Dock = DockStyle.None
                     m_frmMeMDI.GrupoMenusContextuales.Top = 0
                     m_frmMeMDI.GrupoMenusContextuales.Left = 0
                     If TypeOf m_frmMeMDI.GrupoMenusContextuales Is WinXPContextMenuGroup Then
@@ -271,6 +271,11 @@ Partial Public Class MDICode
                     End If
                 Else
                     m_frmMeMDI.GrupoMenusContextuales.Hide()
+                    'Quitamos la captura de pantalla
+                    If m_bCapturaPantalla Then
+                        If m_frmMeMDI.Controls.Contains(m_frmMeMDI.imgCaptura) Then m_frmMeMDI.Controls.Remove(m_frmMeMDI.imgCaptura)
+                        If Not m_frmMeMDI.imgCaptura Is Nothing Then m_frmMeMDI.imgCaptura.Visible = False
+                    End If
                     'Si no tiene menu contextual se oculta el mismo
                     If m_frmMeMDI.tabctlpestanias.TabCount = 0 Then
                         ' Both sides go through the same string conversion, so the colours are
