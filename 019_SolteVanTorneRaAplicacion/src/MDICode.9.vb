@@ -206,8 +206,11 @@ Partial Public Class MDICode
         Try
             frmResult = CType(sender, FormResultado)
 
-            ' The ordering column and direction are never read from the grid here, so both
-            ' keep the Integer default of 0. The request always asks for page 1 with the new
+            iOrderingColumn = frmResult.oWinPaginationDataGrid.OrderingColumn
+            iOrderingDirection = frmResult.oWinPaginationDataGrid.OrderingDirection
+
+            ' The ordering column and direction are read from the grid, so the sort order is
+            ' kept. The request always asks for page 1 with the new
             ' page size, so the form returns to the first page after a size change.
             dt = oFiltrosPredefinidosServidor.ObtenerResultadosPaginados _
                 (frmResult.EntidadABuscar, _
@@ -549,7 +552,9 @@ Partial Public Class MDICode
             Throw New LogSavedException
         Finally
             Me.m_frmMeMDI.Cursor = Cursors.Default
-            frmArq.Dispose()
+            If frmArq IsNot Nothing Then
+                frmArq.Dispose()
+            End If
             frmArq = Nothing
         End Try
 
