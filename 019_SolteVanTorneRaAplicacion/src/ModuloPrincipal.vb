@@ -103,7 +103,7 @@ Friend Module ModuloPrincipal
                 ' while "0" or an error loads the language set in IdiomaPredefinido.
                 sValorIdioma = 0
             End Try
-            If CDbl(sValorIdioma) > 0 Then
+            If sValorIdioma <> "" AndAlso CDbl(sValorIdioma) > 0 Then
                 Resources.ResourcesPool.LoadLanguage(CInt(sValorIdioma))
             Else
                 Resources.ResourcesPool.LoadLanguage(CInt(ConfigurationSettings.AppSettings.Item(CLAVE_IDIOMA_PREDEFINIDO)))
@@ -456,7 +456,7 @@ Friend Module ModuloPrincipal
                         File.Delete(Application.StartupPath & "\w.txt")
                     End If
 
-                    File.Create(Application.StartupPath & "\w.txt")
+                    File.Create(Application.StartupPath & "\w.txt").Close()
                 End If
 
             Catch ex As Exception
@@ -484,7 +484,11 @@ Friend Module ModuloPrincipal
             k = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(sClaveRegistro)
 
             If Not k Is Nothing Then
-                leervalorclaveRegistro = k.GetValue(sValor)
+                Try
+                    leervalorclaveRegistro = k.GetValue(sValor)
+                Finally
+                    k.Close()
+                End Try
             End If
 
         Catch ex As Exception
