@@ -88,6 +88,7 @@ Public Class PanelInicioCode
         Dim obj As IEnumerator = m_pnl.Controls.GetEnumerator
         obj.MoveNext()
         For i = 0 To cont
+            If i > m_pnl.Controls.Count - 1 Then Exit For
             Dim c As System.Windows.Forms.Control
             c = CType(obj.Current, System.Windows.Forms.Control)
             If TypeOf (c) Is WinLinkLabel Or TypeOf (c) Is WinPictureBox Then
@@ -1087,6 +1088,8 @@ Public Class PanelInicioCode
                 m_pnl.WinListViewDocumentos.EndUpdate()
 
             Catch ex As Exception
+                LogClient.SaveErrorInRemoteLogFile(ex)
+                m_pnl.WinListViewDocumentos.EndUpdate()
             End Try
         Catch ex As Exception
         Finally
