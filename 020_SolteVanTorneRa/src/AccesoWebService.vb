@@ -233,7 +233,6 @@ Public Class AccesoWebService
             SyncLock m_oDummyForSync
                 m_sResultWebService = "False"
             End SyncLock
-            Throw ex
 
         Catch ex As Exception
             ' Free pool threads are logged so the entry shows whether the pool had room left
@@ -245,7 +244,6 @@ Public Class AccesoWebService
             SyncLock m_oDummyForSync
                 m_sResultWebService = "False"
             End SyncLock
-            Throw New Log.LogSavedException()
         Finally
             ' Terminado el método, liberamos el servicio web
             If Not m_oEnviarRecibirServidor Is Nothing Then
@@ -482,10 +480,11 @@ Public Class AccesoWebService
             'Como las aplicaciones utilizan el sincronismo para validar los certificados de firma
             '(y en general mas cosas), solamente utilizamos la condicion de while para reintentar tantas veces
             Do
-                ' bpulso becomes True only for a string result that has no error marker and
-                ' that bCombruebasiWebException does not flag. Every other outcome repeats the
-                ' call with a new proxy.
+                ' bpulso becomes True for a result that is not a string, or for a string result
+                ' that has no error marker and that bCombruebasiWebException does not flag.
+                ' Every other outcome repeats the call with a new proxy.
                 iIndex = iIndex + 1    'Ya van n-1 intentos
+                m_sResultWebService = Nothing
                 Call ObtenerConexionConfigurada()
 
                 'Llamada Asincrona al servicio web
@@ -539,6 +538,8 @@ Public Class AccesoWebService
                         End If
                     End If
 
+                Else
+                    bpulso = True
                 End If
 
             Loop While Not bpulso
