@@ -385,8 +385,7 @@ Public Class AutenticacionTorneRa
                             Loop
                             ' OK with a created user commits every insert. A failed user
                             ' creation rolls all of them back. A dialog closed any other way
-                            ' still commits, which leaves the entity, certificate,
-                            ' authorization and member rows in place with no local user.
+                            ' also rolls all of them back.
                             If dlgResultado = Windows.Forms.DialogResult.OK Then
                                 Dim sPassword As String = Generic.ServiceComponents.Utilities.GeneraHash(dlgDatosUsuario.Password)
                                 Dim usuarios As New SolteVan.ComponentesDeServidor.Seguridad.Usuarios
@@ -411,8 +410,8 @@ Public Class AutenticacionTorneRa
                                     dbTrans.Rollback()
                                 End If
                             Else
-                                bResultado = True
-                                dbTrans.Commit()
+                                bResultado = False
+                                dbTrans.Rollback()
                             End If
 
                             ' The client cache is cleared after the commit or rollback, so its
@@ -1242,10 +1241,10 @@ Public Class AutenticacionTorneRa
 
 
         Catch exLog As Generic.Log.LogSavedException
-            ' A LogSavedException is shown to the user and not rethrown, so the caller
-            ' receives the entity id reached so far, 0 if none, and carries on with its
-            ' transaction.
+            ' A LogSavedException is shown to the user and rethrown, so the caller rolls
+            ' back its transaction.
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+            Throw exLog
         Catch ex As Exception
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
