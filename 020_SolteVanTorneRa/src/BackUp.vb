@@ -159,7 +159,7 @@ Partial Public Class BackUp
                     ' Calculamos los ficheros a copiar
                     Dim iNumeroFicheros As Integer = DirectoryFilesCount(sPathDocumentos)
 
-                    Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextHaciendoCopiaSeguridad") & " " & sCarpetaDocumentosDescargados & vbCrLf & " 0" & ResourcesPool.GetString("TextFichero") & " de " & iNumeroFicheros.ToString, "imgRestaurandoBackup", True)
+                    Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextHaciendoCopiaSeguridad") & " " & sCarpetaDocumentosDescargados & vbCrLf & " 0" & ResourcesPool.GetString("TextFichero") & " de " & iNumeroFicheros.ToString, "imgCopiandoBackup", True)
                     CopyDirectories(sPathDocumentos, sPath & "\" & sFolderName & "\" & sCarpetaDocumentosDescargados & "\", sCarpetaDocumentosDescargados, iNumeroFicheros, bMoviendo)
                 Else
                     HacerCopiaDeSeguridad = HacerCopiaSeguridad.NoExisteCarpetaDocumentos
@@ -207,7 +207,7 @@ Partial Public Class BackUp
                 Dim iNumeroFicheros As Integer
                 If bExisteCarpetaMDB Then
                     ' Si el fichero existe lo borramos primero
-                    If System.IO.File.Exists(sCarpetaDB) Then
+                    If System.IO.Directory.Exists(sCarpetaDB) Then
                         Directory.Delete(sCarpetaDB, True)
                     End If
                     m_iNumeroFicheroCopiado = 0
@@ -229,7 +229,7 @@ Partial Public Class BackUp
 
                 If bExisteCarpetaDocumentos Then
                     ' Si el fichero existe lo borramos primero
-                    If System.IO.File.Exists(sCarpetaDocumentosDescargados) Then
+                    If System.IO.Directory.Exists(sCarpetaDocumentosDescargados) Then
                         Directory.Delete(sCarpetaDocumentosDescargados, True)
                     End If
                     m_iNumeroFicheroCopiado = 0
