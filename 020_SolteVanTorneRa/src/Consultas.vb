@@ -929,8 +929,10 @@ Public Module Consultas
             Return Database.Item("DBCentral").NewCommand(oSBQuery.ToString)
 
         Catch ex As Exception
-            dbCmdInsertNombreApellidosPersonaArquitecto.Dispose()
-            dbCmdInsertNombreApellidosPersonaArquitecto = Nothing
+            If Not dbCmdInsertNombreApellidosPersonaArquitecto Is Nothing Then
+                dbCmdInsertNombreApellidosPersonaArquitecto.Dispose()
+                dbCmdInsertNombreApellidosPersonaArquitecto = Nothing
+            End If
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
@@ -1145,7 +1147,7 @@ Public Module Consultas
             oSbQuery.Append("actualizaciones_expedientes.id_expediente ")
             oSbQuery.Append("WHERE ( ( ( datos_entidades_entidades.id_entidad ) <0 ) AND ( ( ")
             oSbQuery.Append("DOCUMENTOS.ENVIOCOMPLETO ) = 1 ) AND ( ( actualizaciones_expedientes.esperando_importacion ")
-            oSbQuery.Append(") = 0 ) ) ; ")
+            oSbQuery.Append(") = 0 ) ) ")
 
             oSbQuery.Append("UNION ")
 
