@@ -122,7 +122,7 @@ Public Class EnviarInformacion
 
             ' Runs on success and on failure, so the temporary zip is removed after the upload
             ' attempt.
-            File.Delete(sFicheroZip)
+            If Not sFicheroZip Is Nothing Then File.Delete(sFicheroZip)
 
         End Try
 
@@ -134,8 +134,8 @@ Public Class EnviarInformacion
     ''' server reply.
     ''' </summary>
     Private Function EnviarFicheros(ByVal oArrayDocs As ArrayList, ByVal dsInformacion As DataSet) As String
-        Dim iBytesEnviados As Integer
-        Dim iBytesTotales As Integer
+        Dim iBytesEnviados As Long
+        Dim iBytesTotales As Long
         Dim iFicheroActual As Integer
         Dim iTotalFicheros As Integer
         Dim sRutaCorta As String
@@ -173,9 +173,9 @@ Public Class EnviarInformacion
                     If CBool(dsInformacion.Tables("FicherosEnviarConHash").Rows(iFila)("SUBIR")) Then
                         oFichero = New FileInfo(CStr(sRutaBase & "\" & dsInformacion.Tables("FicherosEnviarConHash").Rows(iFila)("ruta_local")))
                         dsInformacion.Tables("FicherosEnviarConHash").Rows(iFila)("Tamano_Ficheros") = oFichero.Length
-                        ' Sizes are summed in an Integer. A total above Integer.MaxValue (about 2
-                        ' GB) raises an overflow, which ends up as a LogSavedException.
-                        iBytesTotales = CInt(iBytesTotales + oFichero.Length)
+                        ' Sizes are summed in a Long, so a total above Integer.MaxValue (about 2
+                        ' GB) does not overflow.
+                        iBytesTotales = CLng(iBytesTotales + oFichero.Length)
                         iTotalFicheros += 1
                     End If
                 Next
@@ -221,9 +221,10 @@ Public Class EnviarInformacion
 
                             ' The current file is counted before its upload, so the remaining
                             ' bytes used for the estimate already exclude it.
-                            iBytesEnviados = CInt(iBytesEnviados + oRow("Tamano_Ficheros"))
+                            iBytesEnviados = CLng(iBytesEnviados + oRow("Tamano_Ficheros"))
                             Util_EnviarRecibir.ActualizaBarraProgreso(1)
 
+                            sRes = Nothing
                             Try
                                 sRes = MejoraAccesoWebService.EnviarConMtom(CInt(SolteVan.EvlaRex.EstadoDeUsuario.IdEntidadUsuario), sRutaFichero, CStr(oRow("ruta_local")), CInt(ConfigurationSettings.AppSettings.Get("NumerodeIntentos")), SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado)
                             Catch ex As Exception
