@@ -359,7 +359,7 @@ Partial Public Class EnviarRecibir
                 Resultadowebsv = WinMsgForm.ShowQuestion(ResourcesPool.GetString("TextMessageNoCoincidenFechasYHoras") & _
                     ": " & vbCrLf & dtFechaServidor.ToShortDateString _
                     & " " & dtFechaServidor.Hour _
-                    & ":" & dtFechaServidor.Minute & " " & vbCrLf & ResourcesPool.GetString("TextDeseaContinuar"), MessageBoxButtons.YesNo)
+                    & ":" & dtFechaServidor.Minute.ToString.PadLeft(2, "0"c) & " " & vbCrLf & ResourcesPool.GetString("TextDeseaContinuar"), MessageBoxButtons.YesNo)
                 If Resultadowebsv = DialogResult.Yes Then
                     'Continuar
                     Return True
