@@ -227,13 +227,13 @@ Partial Public Class EnviarRecibir
             'borrado de domicilios
             BorrarIdsAntiguos(dbTrans, "DATOS_Domicilios", "Id_Domicilio", dSetActualizado.Tables("DATOS_Domicilios"))
 
+            BorrarIdsAntiguos(dbTrans, "Profesionales", "id_profesional", dSetActualizado.Tables("Datos_Entidades_Entidades"))
             'borrar entidades
             'Organismos y personas
             BorrarIdsAntiguos(dbTrans, "DATOS_ENTIDADES_Entidades", "Id_Entidad", dSetActualizado.Tables("DATOS_ENTIDADES_Entidades"))
 
             ' Expedientes comes after every table above that is keyed by Id_Expediente.
             BorrarIdsAntiguos(dbTrans, "Expedientes", "Id_Expediente", dSetActualizado.Tables("Expedientes"))
-            BorrarIdsAntiguos(dbTrans, "Profesionales", "id_profesional", dSetActualizado.Tables("Datos_Entidades_Entidades"))
 
             ' A failure on observations is ignored and does not abort the rest of the
             ' deletions.
