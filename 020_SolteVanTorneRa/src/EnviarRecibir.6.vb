@@ -151,8 +151,10 @@ Partial Public Class EnviarRecibir
             Select Case oValue.GetType.ToString
                 Case "System.String"
                     sResult = " " + Database("DBCentral").QueryLiteral.FromString(CType(oValue, String)) + " "
-                Case "System.DateTime", "System.TimeSpan"
+                Case "System.DateTime"
                     sResult = " " + Database("DBCentral").QueryLiteral.FromDateTime(CType(oValue, DateTime)) + " "
+                Case "System.TimeSpan"
+                    sResult = " " + Database("DBCentral").QueryLiteral.FromString(CType(oValue, TimeSpan).ToString) + " "
                 Case "System.DBNull"
                     sResult = " null "
                 Case Else
@@ -361,6 +363,7 @@ Partial Public Class EnviarRecibir
 
             ' Client addresses are appended to the ids already collected. An id returned by both
             ' queries is added twice.
+            dbCmd.Dispose()
             dbCmd = TorneRa.Consultas.dbCmdSelectDomiciliosEncarganteNuevosEnviar()
             dsDatosAuxiliares = New DataSet
             Database("DBCentral").GetDataSetFromQuery(dbCmd, dsDatosAuxiliares, "DATOS_Objetos_Domicilios")
