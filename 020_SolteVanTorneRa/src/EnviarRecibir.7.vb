@@ -357,6 +357,11 @@ Partial Public Class EnviarRecibir
                                         ' the table at the same index maps old to new values
                                         ' for that field. Names match case-insensitively, and
                                         ' only the first matching entry is used.
+                                        If dSetTablaIdsNuevos.Tables(sNombreTabla).Rows(numRows)(numCols) Is DBNull.Value Then
+                                            sbQuery.Append("null")
+                                            bCampoEncontrado = True
+                                            Exit For
+                                        End If
                                         dArrayRows = CType(oArrayTables(numCampos), DataTable).Select("Id_Antiguo = " & dSetTablaIdsNuevos.Tables(sNombreTabla).Rows(numRows)(numCols))
                                         If dArrayRows.Length > 0 Then
                                             sbQuery.Append(dArrayRows(0)(1))
@@ -660,6 +665,8 @@ Partial Public Class EnviarRecibir
                                 dbCmdUpdate = Database.Item("DBCentral").NewCommand(sbQuery.ToString())
                                 dbCmdUpdate.Transaction = dbTrans
                                 Database.Item("DBCentral").ExecuteQuery(dbCmdUpdate)
+                                dbCmdUpdate.Dispose()
+                                dbCmdUpdate = Nothing
                             End If
                             sbQuery = New StringBuilder
                             sbQuery.Length = 0
