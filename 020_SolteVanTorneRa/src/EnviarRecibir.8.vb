@@ -50,20 +50,25 @@ Public Partial Class EnviarRecibir
             iDataRow = Consultas.dbCmdSelectDatosEncargantesNuevos("DATOS_ENTIDADES_MAIL", "DATOS_ENTIDADES_ENTIDADES_MAIL", "ID_MAIL", IIf(sWhere.ToString() = "", "-1", sWhere.ToString()))
             Database("DBCentral").GetDataSetFromQuery(iDataRow, dSetDatosGestion, "DATOS_ENTIDADES_MAIL")
 
+            iDataRow.Dispose()
             iDataRow = Consultas.dbCmdSelectDatosEncargantesNuevos("", "DATOS_ENTIDADES_ENTIDADES_MAIL", "", IIf(sWhere.ToString() = "", "-1", sWhere.ToString()))
             Database("DBCentral").GetDataSetFromQuery(iDataRow, dSetDatosGestion, "DATOS_ENTIDADES_ENTIDADES_MAIL")
 
 
+            iDataRow.Dispose()
             iDataRow = Consultas.dbCmdSelectDatosEncargantesNuevos("DATOS_ENTIDADES_TELEFONOS", "DATOS_ENTIDADES_ENTIDADES_TELEFONOS", "ID_TELEFONO", IIf(sWhere.ToString() = "", "-1", sWhere.ToString()))
             Database("DBCentral").GetDataSetFromQuery(iDataRow, dSetDatosGestion, "DATOS_ENTIDADES_TELEFONOS")
 
+            iDataRow.Dispose()
             iDataRow = Consultas.dbCmdSelectDatosEncargantesNuevos("", "DATOS_ENTIDADES_ENTIDADES_TELEFONOS", "", IIf(sWhere.ToString() = "", "-1", sWhere.ToString()))
             Database("DBCentral").GetDataSetFromQuery(iDataRow, dSetDatosGestion, "DATOS_ENTIDADES_ENTIDADES_TELEFONOS")
 
 
+            iDataRow.Dispose()
             iDataRow = Consultas.dbCmdSelectDatosEncargantesNuevos("DATOS_DOMICILIOS", "DATOS_OBJETOS_DOMICILIOS", "ID_DOMICILIO", IIf(sWhere.ToString() = "", "-1", sWhere.ToString()))
             Database("DBCentral").GetDataSetFromQuery(iDataRow, dSetDatosGestion, "DATOS_DOMICILIOS")
 
+            iDataRow.Dispose()
             iDataRow = Consultas.dbCmdSelectDatosEncargantesNuevos("", "DATOS_OBJETOS_DOMICILIOS", "", IIf(sWhere.ToString() = "", "-1", sWhere.ToString()))
             Database("DBCentral").GetDataSetFromQuery(iDataRow, dSetDatosGestion, "DATOS_OBJETOS_DOMICILIOS")
 
@@ -76,6 +81,8 @@ Public Partial Class EnviarRecibir
             ' only need to handle that type.
             SaveErrorInLogFile(exc)
             Throw New Log.LogSavedException()
+        Finally
+            If iDataRow IsNot Nothing Then iDataRow.Dispose()
         End Try
     End Sub
 
