@@ -65,8 +65,8 @@ Partial Class EnviarRecibir
             Dim ruta_local As String
             Dim ruta As String
             Dim iMediaKbPorFichero As Double
-            Dim iNumeroArchivosSubidosHastaAquí As Integer = 0
-            Dim iKbSubidos As Integer
+            Dim iNumeroArchivosSubidosHastaAquí As Long = 0
+            Dim iKbSubidos As Long
             Dim sMensajeProgresoEnvío As String
             Dim bSuscesfull As Boolean
             Dim sTiempoEstimadoRestante As String
@@ -221,7 +221,7 @@ Partial Class EnviarRecibir
             ' BusinessException and LogSavedException are rethrown unchanged. Any other error is
             ' written to the log and replaced by a LogSavedException.
             LogServer.SaveErrorInLogFile(ex)
-            Throw New LogSavedException(ErrorPersonalization.sWebErrorPersonalization(Net.WebExceptionStatus.ProxyNameResolutionFailure))
+            Throw New LogSavedException()
 
         Finally
 
