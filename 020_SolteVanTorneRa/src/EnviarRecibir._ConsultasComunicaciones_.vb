@@ -172,7 +172,7 @@ Partial Public Class EnviarRecibir
             Throw New LogSavedException()
         End Try
     End Sub
-    Private Function sEstimacionTemporal(ByVal dSecondsUploadLastFile As Double, ByVal iBytesLastFile As Integer, ByVal iBytesPendingFiles As Integer, ByVal iSecondsOffset As Integer) As String
+    Private Function sEstimacionTemporal(ByVal dSecondsUploadLastFile As Double, ByVal iBytesLastFile As Integer, ByVal iBytesPendingFiles As Long, ByVal iSecondsOffset As Integer) As String
         ' Adaptación ("Throughput" a la media es mucho > 100%, por ej 179% en prueba realizada con dicha web) 
         ' Cálculo Estimación en segundos --> iSeconds = (dSecondsLastFile * iBytesPendingFiles) / iBytesLastFile + 60sec (lookup sObject) 
         Try
@@ -189,10 +189,10 @@ Partial Public Class EnviarRecibir
                 iMinutos = iSeconds \ 60
                 iSegundos = iSeconds Mod 60
 
-                iSeconds = CInt(Format(0.6 * iSegundos, "0#"))
+                iSeconds = iSegundos
 
 
-                sEstimacion = iMinutos.ToString & ":" & iSeconds.ToString & " min."
+                sEstimacion = iMinutos.ToString & ":" & iSeconds.ToString("00") & " min."
             Else
                 sEstimacion = iSeconds.ToString & " sec."
             End If
