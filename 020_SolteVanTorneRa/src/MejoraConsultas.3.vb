@@ -39,7 +39,7 @@ Partial Module MejoraConsultas
             ' does not depend on the local date format.
             StrSQL.Append(") IS NULL OR ( datos_entidades_entidades_mail.fecha_inicial ) < " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtmHoy) & " ")
             StrSQL.Append(" ) AND ( ( datos_entidades_entidades_mail.fecha_final ) IS NULL ")
-            StrSQL.Append("OR ( datos_entidades_entidades_mail.fecha_final ) < " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtmHoy) & " ) ) AND Actualizaciones_Expedientes.Esperando_Importacion = 0 ")
+            StrSQL.Append("OR ( datos_entidades_entidades_mail.fecha_final ) > " & Database.Item("DBCentral").QueryLiteral.FromDateTime(dtmHoy) & " ) ) AND Actualizaciones_Expedientes.Esperando_Importacion = 0 ")
 
             ' The command is returned without being disposed, so the caller owns it.
             dbCmdSelectMails = Database.Item("DBCentral").NewCommand(StrSQL.ToString)
