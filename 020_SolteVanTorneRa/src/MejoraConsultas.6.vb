@@ -420,11 +420,11 @@ Partial Module MejoraConsultas
 		Dim sSQL As New System.Text.StringBuilder(130)
 		Try
 			sSQL.Append(" SELECT Tp_Trabajos_Profesionales.* ")
-			sSQL.Append(" FROM (((Tp_Ramas INNER JOIN Tp_Trabajos_Profesionales ON Tp_Ramas.Id_Trabajo_Profesional = Tp_Trabajos_Profesionales.Id_Trabajo_Profesional) ")
+			sSQL.Append(" FROM ((((Tp_Ramas INNER JOIN Tp_Trabajos_Profesionales ON Tp_Ramas.Id_Trabajo_Profesional = Tp_Trabajos_Profesionales.Id_Trabajo_Profesional) ")
 			sSQL.Append(" INNER JOIN Tp_Trabajos_Profesionales_Expedientes ON Tp_Trabajos_Profesionales.Id_Trabajo_Profesional = Tp_Trabajos_Profesionales_Expedientes.Id_Trabajo_Profesional) ")
 			sSQL.Append(" INNER JOIN Tp_Ramas_Documentos ON Tp_Ramas.Id_Rama = Tp_Ramas_Documentos.Id_Rama) INNER JOIN Documentos ON (Tp_Ramas_Documentos.Id_Documento = Documentos.Id_Documento) ")
-			sSQL.Append(" AND (Tp_Ramas_Documentos.Id_Expediente = Documentos.Id_Expediente); ")
-			sSQL.Append(" WHERE (  Tp_Trabajos_Profesionales_Expedientes.id_trabajo_profesional  < 0  AND documentos.enviocompleto = 1 AND Actualizaciones_Expedientes.Esperando_Importacion = 0 ")
+			sSQL.Append(" AND (Tp_Ramas_Documentos.Id_Expediente = Documentos.Id_Expediente)) INNER JOIN Actualizaciones_Expedientes ON Documentos.Id_Expediente = Actualizaciones_Expedientes.Id_Expediente ")
+			sSQL.Append(" WHERE (  Tp_Trabajos_Profesionales_Expedientes.id_trabajo_profesional  < 0  AND documentos.enviocompleto = 1 AND Actualizaciones_Expedientes.Esperando_Importacion = 0) ")
 			dbCmd = Database.Item("DBCentral").NewCommand(sSQL.ToString)
 			Return dbCmd
 		Catch objException As System.Exception
@@ -444,11 +444,11 @@ Partial Module MejoraConsultas
 		Dim sSQL As New System.Text.StringBuilder(130)
 		Try
 			sSQL.Append(" SELECT Tp_Trabajos_Profesionales_Expedientes.* ")
-			sSQL.Append(" FROM (((Tp_Ramas INNER JOIN Tp_Trabajos_Profesionales ON Tp_Ramas.Id_Trabajo_Profesional = Tp_Trabajos_Profesionales.Id_Trabajo_Profesional) ")
+			sSQL.Append(" FROM ((((Tp_Ramas INNER JOIN Tp_Trabajos_Profesionales ON Tp_Ramas.Id_Trabajo_Profesional = Tp_Trabajos_Profesionales.Id_Trabajo_Profesional) ")
 			sSQL.Append(" INNER JOIN Tp_Trabajos_Profesionales_Expedientes ON Tp_Trabajos_Profesionales.Id_Trabajo_Profesional = Tp_Trabajos_Profesionales_Expedientes.Id_Trabajo_Profesional) ")
 			sSQL.Append(" INNER JOIN Tp_Ramas_Documentos ON Tp_Ramas.Id_Rama = Tp_Ramas_Documentos.Id_Rama) INNER JOIN Documentos ON (Tp_Ramas_Documentos.Id_Documento = Documentos.Id_Documento) ")
-			sSQL.Append(" AND (Tp_Ramas_Documentos.Id_Expediente = Documentos.Id_Expediente); ")
-			sSQL.Append(" WHERE ( Tp_Trabajos_Profesionales_Expedientes.id_expediente  < 0  or  Tp_Trabajos_Profesionales_Expedientes.id_trabajo_profesional  < 0   AND documentos.enviocompleto = 1 AND Actualizaciones_Expedientes.Esperando_Importacion = 0 ")
+			sSQL.Append(" AND (Tp_Ramas_Documentos.Id_Expediente = Documentos.Id_Expediente)) INNER JOIN Actualizaciones_Expedientes ON Documentos.Id_Expediente = Actualizaciones_Expedientes.Id_Expediente ")
+			sSQL.Append(" WHERE ( ( Tp_Trabajos_Profesionales_Expedientes.id_expediente  < 0  or  Tp_Trabajos_Profesionales_Expedientes.id_trabajo_profesional  < 0 )  AND documentos.enviocompleto = 1 AND Actualizaciones_Expedientes.Esperando_Importacion = 0) ")
 			dbCmd = Database.Item("DBCentral").NewCommand(sSQL.ToString)
 			Return dbCmd
 		Catch objException As System.Exception
