@@ -406,12 +406,12 @@ Public Class RecibirInformacion
 				arrTablas.Add(dSetActualizado.Tables("IdsAvisos"))
 			End If
 
-			arrCampos.Add("Id_Objeto_Unico_Workflow")
-			If Not (dSetActualizado.Tables("IdsAvisos") Is Nothing) Then
+			If Not (dSetActualizado.Tables("IdsWorkflow") Is Nothing) Then
+				arrCampos.Add("Id_Objeto_Unico_Workflow")
 				arrTablas.Add(dSetActualizado.Tables("IdsWorkflow"))
 			End If
 
-			' Documentos copies remap both the avisable and the workflow ids.
+			' Documentos copies remap the avisable id and, when IdsWorkflow was received, the workflow id.
 			InsertarNuevosIds(dbTrans, "Documentos", "Id_Expediente", dSetActualizado.Tables("Expedientes"), arrCampos, arrTablas)
 
 			Application.DoEvents()
@@ -694,9 +694,9 @@ Public Class RecibirInformacion
 				ActualizarIdsEnTabla(dbTrans, "Instancias_Nuevas_Firmas", "Id_Elemento_Firmado", dSetActualizado.Tables("IdsElementosFirmados"))
 				ActualizarIdsEnTabla(dbTrans, "Tp_Acciones_Estructura_Documental", "Id_Estructura", dSetActualizado.Tables("IdsEstructuraDocumental"))
 				ActualizarIdsEnTabla(dbTrans, "Tp_Acciones_Estructura_Documental", "Id_Estructura_Anterior", dSetActualizado.Tables("IdsEstructuraDocumental"))
-				ActualizarIdsEnTabla(dbTrans, "Tp_Fases", "Id_fase", dSetActualizado.Tables("IdsTpFases"))
 				ActualizarIdsEnTabla(dbTrans, "Tp_Fases_Estructura_Documental", "Id_fase", dSetActualizado.Tables("IdsTpFases"))
 				ActualizarIdsEnTabla(dbTrans, "Tp_Fases_Estructura_Documental", "Id_estructura_padre", dSetActualizado.Tables("IdsEstructuraDocumental"))
+				ActualizarIdsEnTabla(dbTrans, "Tp_Fases", "Id_fase", dSetActualizado.Tables("IdsTpFases"))
 			Catch ex As Exception
 
 			End Try
@@ -1081,6 +1081,11 @@ Public Class RecibirInformacion
                                             ' oArrayTables(iH) must be the map for
                                             ' oArrayCampos(iH). Fewer tables than fields makes
                                             ' Item(iH) throw.
+                                            If oDataSet.Tables(sNombreTabla).Rows(iFila).Item(i) Is DBNull.Value Then
+                                                strBStringComand.Append("null")
+                                                bFlagCampo = True
+                                                Exit For
+                                            End If
                                             oRowExtraida = CType(oArrayTables.Item(iH), DataTable).Select("Id_Antiguo = " & oDataSet.Tables(sNombreTabla).Rows(iFila).Item(i))
                                             If oRowExtraida.Length > 0 Then
                                                 strBStringComand.Append(oRowExtraida(0).Item(1))
@@ -1488,7 +1493,7 @@ Public Class RecibirInformacion
 	End Sub
 
 	''' <summary>
-	''' Turns a cell into a space-padded SQL literal by runtime type: strings through FromString,
+	''' Turns a cell into a space-padded SQL literal by runtime type: strings and TimeSpan values through FromString,
 	''' dates through FromDateTime, DBNull as null, and anything else through FromNumber. oValue
 	''' must not be Nothing; DataRow cells hold DBNull instead.
 	''' </summary>
@@ -1499,8 +1504,10 @@ Public Class RecibirInformacion
 			valueType = oValue.GetType.ToString
 			If valueType = "System.String" Then
 				Return " " & Database.Item("DBCentral").QueryLiteral.FromString(CStr(oValue)) & " "
-			ElseIf valueType = "System.DateTime" OrElse valueType = "System.TimeSpan" Then
+			ElseIf valueType = "System.DateTime" Then
 				Return " " & Database.Item("DBCentral").QueryLiteral.FromDateTime(CDate(oValue)) & " "
+			ElseIf valueType = "System.TimeSpan" Then
+				Return " " & Database.Item("DBCentral").QueryLiteral.FromString(CType(oValue, TimeSpan).ToString) & " "
 			ElseIf valueType = "System.DBNull" Then
 				Return " null "
 			Else
@@ -1742,9 +1749,9 @@ Public Class RecibirInformacion
                         sResultado = "ok"
 
                         If (sCodExped & "\" & sNombreProgreso).Length > 60 Then
-                            Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextRecibiendoArchivos") & "   Recibidos " & Format(Math.Ceiling(iTamanoArchivosRecibidoBytes / 1024), "#,0") & " de " & Format(Math.Ceiling(lTotalTamannoBytes / 1024), "#,0") & " Kb. (" & CStr(iCantidadArchivosProcesados) & " de " & CStr(iCantidadArchivosTotalesParaBajar) & ")", False, False)
+                            Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextRecibiendoArchivos") & "   Recibidos " & Format(Math.Ceiling(iTamanoArchivosRecibidoBytes / 1024), "#,0") & " de " & Format(Math.Ceiling(lTotalTamannoBytes / 1024), "#,0") & " Kb. (" & CStr(iCantidadArchivosProcesados - 1) & " de " & CStr(iCantidadArchivosTotalesParaBajar) & ")", False, False)
                         Else
-                            Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextRecibiendoArchivos") & "   Recibidos " & Format(Math.Ceiling(iTamanoArchivosRecibidoBytes / 1024), "#,0") & " de " & Format(Math.Ceiling(lTotalTamannoBytes / 1024), "#,0") & " Kb. (" & CStr(iCantidadArchivosProcesados) & " de " & CStr(iCantidadArchivosTotalesParaBajar) & ") ", False, False)
+                            Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextRecibiendoArchivos") & "   Recibidos " & Format(Math.Ceiling(iTamanoArchivosRecibidoBytes / 1024), "#,0") & " de " & Format(Math.Ceiling(lTotalTamannoBytes / 1024), "#,0") & " Kb. (" & CStr(iCantidadArchivosProcesados - 1) & " de " & CStr(iCantidadArchivosTotalesParaBajar) & ") ", False, False)
                         End If
 
                     Else
