@@ -503,10 +503,10 @@ Public Module Util_EnviarRecibir
                 ' a comma, so Cols "7,15," lists 7 and 15.
                 If dsSincro.Tables.Item(0).Rows(0).Item("Sincro") = 1 Then
                     bMejora = True
-                    If Not dsSincro.Tables.Item(0).Rows(0).Item("Cols").ToString.IndexOf(EstadoDeUsuario.IdEntidadUsuario & ",") = -1 Then bMejora = False
+                    If Not ("," & dsSincro.Tables.Item(0).Rows(0).Item("Cols").ToString).IndexOf("," & EstadoDeUsuario.IdEntidadUsuario & ",") = -1 Then bMejora = False
                 ElseIf dsSincro.Tables.Item(0).Rows(0).Item("Sincro") = 0 Then
                     bMejora = False
-                    If Not dsSincro.Tables.Item(0).Rows(0).Item("Cols").ToString.IndexOf(EstadoDeUsuario.IdEntidadUsuario & ",") = -1 Then bMejora = True
+                    If Not ("," & dsSincro.Tables.Item(0).Rows(0).Item("Cols").ToString).IndexOf("," & EstadoDeUsuario.IdEntidadUsuario & ",") = -1 Then bMejora = True
                 Else
                     bMejora = True
                 End If
@@ -1034,7 +1034,7 @@ Public Module Util_EnviarRecibir
     ''' bytes pending and an offset of 5, gives 6 + 5 = 11, shown as "11 sec.". With iBytesLastFile
     ''' 0 the offset is not added and "0 sec." is shown.
     ''' </summary>
-    Public Function sEstimacionTemporal(ByVal dSecondsUploadLastFile As Double, ByVal iBytesLastFile As Integer, ByVal iBytesPendingFiles As Integer, ByVal iSecondsOffset As Integer) As String
+    Public Function sEstimacionTemporal(ByVal dSecondsUploadLastFile As Double, ByVal iBytesLastFile As Integer, ByVal iBytesPendingFiles As Long, ByVal iSecondsOffset As Integer) As String
         Dim iSecondsPendingFiles As Integer
         Dim iMinutes As Integer
         Dim iSeconds As Integer
