@@ -40,24 +40,30 @@ Partial Public Class Actualizaciones
                 ' is negated in the same statement even though only the Conceptos_Economicos
                 ' counter was read.
                 strQuery = "Update Secuencias set Cuenta_Actual = Cuenta_actual * -1 where descripcion_secuencia = 'Conceptos_Economicos' OR descripcion_secuencia = 'Minutas'"
+                cmdImp.Dispose()
                 cmdImp = Database("DBCentral").NewCommand
                 cmdImp.CommandText = strQuery
                 Database("DBCentral").ExecuteQuery(cmdImp)
 
                 ' One command per table and key column. Minutas is processed twice, once for
                 ' id_concepto and once for id_minuta.
+                cmdImp.Dispose()
                 cmdImp = Consultas.dbCmdProblemaSecuencias("Conceptos_economicos", "id_concepto", strSet)
                 Database("DBCentral").ExecuteQuery(cmdImp)
 
+                cmdImp.Dispose()
                 cmdImp = Consultas.dbCmdProblemaSecuencias("Conceptos_economicos_visado", "id_concepto", strSet)
                 Database("DBCentral").ExecuteQuery(cmdImp)
 
+                cmdImp.Dispose()
                 cmdImp = Consultas.dbCmdProblemaSecuencias("Conceptos_economicos_Contabilidad", "id_concepto", strSet)
                 Database("DBCentral").ExecuteQuery(cmdImp)
 
+                cmdImp.Dispose()
                 cmdImp = Consultas.dbCmdProblemaSecuencias("Minutas", "id_concepto", strSet)
                 Database("DBCentral").ExecuteQuery(cmdImp)
 
+                cmdImp.Dispose()
                 cmdImp = Consultas.dbCmdProblemaSecuencias("Minutas", "id_minuta", strSet)
                 Database("DBCentral").ExecuteQuery(cmdImp)
 
@@ -251,42 +257,49 @@ Partial Public Class Actualizaciones
     End Sub
 
     Public Sub Actualizacion_5()
+        Dim cmdImp As IDbCommand = Nothing
         Try
             ' Damos mas tamaño al campo
             Dim strQuery As String = "alter table libro_incidencias  alter column Autoridad_Laboral_Receptora varchar(250) "
             ' The seven columns are widened one after another. The first failure stops the
             ' rest and goes to the remote log instead of being swallowed like the column
             ' inserts.
-            Dim cmdImp As IDbCommand = Database("DBCentral").NewCommand
+            cmdImp = Database("DBCentral").NewCommand
             cmdImp.CommandText = strQuery
             Database("DBCentral").ExecuteQuery(cmdImp)
 
             strQuery = "alter table libro_incidencias  alter column Direccion_Facultativa varchar(250) "
+            cmdImp.Dispose()
             cmdImp = Database("DBCentral").NewCommand
             cmdImp.CommandText = strQuery
             Database("DBCentral").ExecuteQuery(cmdImp)
 
             strQuery = "alter table libro_incidencias  alter column Constructor varchar(250) "
+            cmdImp.Dispose()
             cmdImp = Database("DBCentral").NewCommand
             cmdImp.CommandText = strQuery
             Database("DBCentral").ExecuteQuery(cmdImp)
 
             strQuery = "alter table libro_incidencias  alter column Propietario varchar(250) "
+            cmdImp.Dispose()
             cmdImp = Database("DBCentral").NewCommand
             cmdImp.CommandText = strQuery
             Database("DBCentral").ExecuteQuery(cmdImp)
 
             strQuery = "alter table libro_incidencias  alter column Colegio varchar(250) "
+            cmdImp.Dispose()
             cmdImp = Database("DBCentral").NewCommand
             cmdImp.CommandText = strQuery
             Database("DBCentral").ExecuteQuery(cmdImp)
 
             strQuery = "alter table libro_incidencias  alter column Delegacion varchar(250) "
+            cmdImp.Dispose()
             cmdImp = Database("DBCentral").NewCommand
             cmdImp.CommandText = strQuery
             Database("DBCentral").ExecuteQuery(cmdImp)
 
             strQuery = "alter table libro_incidencias  alter column Oficina_Supervision varchar(250) "
+            cmdImp.Dispose()
             cmdImp = Database("DBCentral").NewCommand
             cmdImp.CommandText = strQuery
             Database("DBCentral").ExecuteQuery(cmdImp)
@@ -296,6 +309,8 @@ Partial Public Class Actualizaciones
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
+        Finally
+            If Not cmdImp Is Nothing Then cmdImp.Dispose()
         End Try
     End Sub
 
