@@ -154,7 +154,7 @@ Partial Public Class Actualizaciones
 
         Try
 
-            bVista = Environment.OSVersion.Version.Major >= 6 And Environment.OSVersion.Version.Minor >= 2
+            bVista = Environment.OSVersion.Version.Major >= 6
             If bVista Then
                 strPathMsi = Application.StartupPath + "\Microsoft WSE 3.0 Runtime.msi"
                 existeWSEvista = System.IO.File.Exists(strPathMsi)
@@ -360,13 +360,17 @@ Partial Public Class Actualizaciones
         Dim cmd As IDbCommand
 
         Try
-            ' Both statements share one Try, so if this first ALTER fails, the Antecedente column
-            ' is not attempted either.
+            ' The first ALTER has its own Try, so if it fails, the Antecedente column is still
+            ' attempted.
             Dim instruc As String = "ALTER TABLE Expedientes ADD  Id_Delegacion_Almacen int null"
 
             cmd = Database.Item("DBCentral").NewCommand()
             cmd.CommandText = instruc
-            Database.Item("DBCentral").ExecuteQuery(cmd)
+            Try
+                Database.Item("DBCentral").ExecuteQuery(cmd)
+            Catch exAlmacen As Exception
+                'es normal, la columna ya puede existir
+            End Try
 
             instruc = "ALTER TABLE Expedientes ADD  Antecedente varchar(8) null"
 
@@ -380,8 +384,9 @@ Partial Public Class Actualizaciones
         End Try
     End Sub
     ''' <summary>
-    ''' One Try covers every step, and its Catch hides every failure. If the first update fails, the
-    ''' second update and the Almacen attribute are skipped silently.
+    ''' One Try covers every step, and its Catch logs any failure and rethrows it as a
+    ''' LogSavedException. If the first update fails, the second update and the Almacen attribute
+    ''' are skipped.
     ''' </summary>
     Private Sub CreaPreferenciasAlmacenDocumentacionFisica()
         Dim cmd As IDbCommand = Nothing
@@ -439,8 +444,11 @@ Partial Public Class Actualizaciones
                 SolteVan.ComponentesDeServidor.Utilidades.ActualizaValorDeAtributo("Almacen", strIdDelegacionAlmacen)
             End If
 
+        Catch exSaved As LogSavedException
+            Throw exSaved
         Catch ex As Exception
-            'es normal, la primera vez indicarara que ya existe la columna nueva, las restantes que hubo error
+            LogClient.SaveErrorInRemoteLogFile(ex)
+            Throw New LogSavedException(ex.Message)
         Finally
             cmd = Nothing
         End Try
