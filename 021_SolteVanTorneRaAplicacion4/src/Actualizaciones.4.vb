@@ -155,8 +155,8 @@ Partial Public Class Actualizaciones
     End Sub
 
     ''' <summary>
-    ''' EliminaTiposAreasGeograficasExtranjeras swallows all of its own errors, so the handlers here
-    ''' are never reached from it.
+    ''' EliminaTiposAreasGeograficasExtranjeras logs its own errors and then throws
+    ''' LogSavedException, which the handler here catches.
     ''' </summary>
     Public Sub Actualizacion_12()
         Try
@@ -203,11 +203,13 @@ Partial Public Class Actualizaciones
 
     End Sub
     ''' <summary>
-    ''' Every delete has its own Try, so a failure on one table or id list does not stop the others,
-    ''' and no error reaches the caller. Running this again only deletes rows that are still
+    ''' Every delete has its own Try, so a failure on one table or id list does not stop the others.
+    ''' Failures are logged, and once all deletes have run a LogSavedException reports them to the
+    ''' caller. Running this again only deletes rows that are still
     ''' present.
     ''' </summary>
     Private Sub EliminaTiposAreasGeograficasExtranjeras()
+        Dim fallo As Boolean = False
         Try
             Dim sqlQuery As String
             Dim comm As IDbCommand
@@ -222,7 +224,8 @@ Partial Public Class Actualizaciones
 
                 Database.Item("DBCentral").ExecuteQuery(comm)
             Catch ex As Exception
-
+                LogClient.SaveErrorInRemoteLogFile(ex)
+                fallo = True
             End Try
             Try
                 sqlQuery = "delete  from TIPOS_aREAS_GEOGRAFICAS where id_Area in (998,9995,9996,9997,60000,60001)"
@@ -231,7 +234,8 @@ Partial Public Class Actualizaciones
 
                 Database.Item("DBCentral").ExecuteQuery(comm)
             Catch ex As Exception
-
+                LogClient.SaveErrorInRemoteLogFile(ex)
+                fallo = True
             End Try
 
             Try
@@ -241,7 +245,8 @@ Partial Public Class Actualizaciones
 
                 Database.Item("DBCentral").ExecuteQuery(comm)
             Catch ex As Exception
-
+                LogClient.SaveErrorInRemoteLogFile(ex)
+                fallo = True
             End Try
             Try
                 sqlQuery = "delete  from TIPOS_aREAS_GEOGRAFICAS where id_Area in (98,995,996,997)"
@@ -250,7 +255,8 @@ Partial Public Class Actualizaciones
 
                 Database.Item("DBCentral").ExecuteQuery(comm)
             Catch ex As Exception
-
+                LogClient.SaveErrorInRemoteLogFile(ex)
+                fallo = True
             End Try
 
 
@@ -261,7 +267,8 @@ Partial Public Class Actualizaciones
 
                 Database.Item("DBCentral").ExecuteQuery(comm)
             Catch ex As Exception
-
+                LogClient.SaveErrorInRemoteLogFile(ex)
+                fallo = True
             End Try
             Try
                 sqlQuery = "delete  from TIPOS_aREAS_GEOGRAFICAS where id_Area in (80,95,96,103)"
@@ -270,7 +277,8 @@ Partial Public Class Actualizaciones
 
                 Database.Item("DBCentral").ExecuteQuery(comm)
             Catch ex As Exception
-
+                LogClient.SaveErrorInRemoteLogFile(ex)
+                fallo = True
             End Try
             Try
                 ' Id 103 was already deleted by the previous pair, so repeating it here only
@@ -281,7 +289,8 @@ Partial Public Class Actualizaciones
 
                 Database.Item("DBCentral").ExecuteQuery(comm)
             Catch ex As Exception
-
+                LogClient.SaveErrorInRemoteLogFile(ex)
+                fallo = True
             End Try
             Try
                 sqlQuery = " delete  from TIPOS_aREAS_GEOGRAFICAS where id_Area in (101,102,104,105,103,106)"
@@ -290,7 +299,8 @@ Partial Public Class Actualizaciones
 
                 Database.Item("DBCentral").ExecuteQuery(comm)
             Catch ex As Exception
-
+                LogClient.SaveErrorInRemoteLogFile(ex)
+                fallo = True
             End Try
 
 
@@ -299,6 +309,7 @@ Partial Public Class Actualizaciones
         Catch ex As Exception
 
         End Try
+        If fallo Then Throw New LogSavedException
 
     End Sub
 
