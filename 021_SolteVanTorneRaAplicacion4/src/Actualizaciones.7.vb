@@ -575,7 +575,7 @@ Partial Public Class Actualizaciones
         Try
             Try
                 poFormMainProcess = Process.GetProcessesByName("SolteVan.TorneRa.Aplicacion")
-                For i = 0 To poFormMainProcess.GetLength(0)
+                For i = 0 To poFormMainProcess.GetLength(0) - 1
                     Try
                         poFormMainProcess(i).Kill()
                     Catch ExptKill As Exception
