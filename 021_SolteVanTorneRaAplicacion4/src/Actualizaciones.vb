@@ -84,7 +84,7 @@ Partial Public Class Actualizaciones
                     File.Delete(Application.StartupPath & "\Version1.24.txt")
                     File.Delete(Application.StartupPath & "\Version1.25.txt")
 
-                    File.Create(Application.StartupPath & "\Version1.35.txt")
+                    File.Create(Application.StartupPath & "\Version1.35.txt").Close()
 
 
                     File.Delete(m_sFileConfigVersionActual)
@@ -394,6 +394,7 @@ Partial Public Class Actualizaciones
         Dim cmd As IDbCommand
         Dim cnn As IDbConnection
         Dim trans As IDbTransaction
+        Dim bDeshecha As Boolean = False
         Try
             Dim sSql As String
             trans = Database.Item("DBCentral").OpenTransaction
@@ -481,6 +482,8 @@ Partial Public Class Actualizaciones
 
             Catch ex As Exception
                 If Not trans Is Nothing Then trans.Rollback()
+                bDeshecha = True
+                Throw
 
             Finally
                 If Not cmd Is Nothing Then cmd.Dispose()
@@ -510,7 +513,7 @@ Partial Public Class Actualizaciones
             End Try
 
         Catch oEx As Exception
-            If Not trans Is Nothing Then trans.Rollback()
+            If Not trans Is Nothing AndAlso Not bDeshecha Then trans.Rollback()
         Finally
             If Not cmd Is Nothing Then cmd.Dispose()
 
