@@ -108,28 +108,27 @@ Partial Public Class MDI
     End Sub
 
     ''' <summary>
-    ''' Unlike the other menu handlers, the help handlers do not show errors. They log with the
-    ''' sender and event arguments as context and raise LogSavedException, so the failure leaves the
-    ''' Click event marked as already logged.
+    ''' Like the other menu handlers, the help handlers show errors. They log with the
+    ''' sender and event arguments as context.
     ''' </summary>
     Private Sub MenuAyudaContenidos_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuAyudaContenidos.Click
         Try
             m_oMDI.MenuAyudaContenidos_Click()
         Catch Excpt As LogSavedException
-            Throw Excpt
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, Excpt.Message)
         Catch ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex, New String() {sender.ToString, e.ToString})
-            Throw New LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub
     Private Sub MenuAyudaFAQ_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuAyudaFAQ.Click
         Try
             m_oMDI.MenuAyudaFAQ_Click()
         Catch Excpt As LogSavedException
-            Throw Excpt
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, Excpt.Message)
         Catch ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex, New String() {sender.ToString, e.ToString})
-            Throw New LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub
 
@@ -137,10 +136,10 @@ Partial Public Class MDI
         Try
             m_oMDI.MenuAyudaOnline_Click()
         Catch Excpt As LogSavedException
-            Throw Excpt
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, Excpt.Message)
         Catch ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex, New String() {sender.ToString, e.ToString})
-            Throw New LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub
 
@@ -162,6 +161,7 @@ Partial Public Class MDI
                 sVersion = "v1.02"
             End If
 
+            If Not FormSplashAcercaDe Is Nothing AndAlso Not FormSplashAcercaDe.IsDisposed Then CerrarAcercaDe()
             FormSplashAcercaDe = New FormSplash
             FormSplashAcercaDe.ChangeColor()
             ' The year comes from the clock when the screen opens. The result looks like " v1.02 ©
