@@ -50,7 +50,7 @@ Partial Public Class MDI
             Dim procesos() As Process = System.Diagnostics.Process.GetProcessesByName("SolteVan.TorneRa.Aplicacion4")
             ' The inner Try around each Kill keeps one failed Kill, such as a process that has
             ' already exited, from skipping the rest of the list.
-            For i = 0 To procesos.GetLength(0)
+            For i = 0 To procesos.GetLength(0) - 1
                 Try
                     procesos(i).Kill()
                 Catch ex As Exception
