@@ -91,6 +91,7 @@ Partial Public Class MDI
             ' This fill is 2 px wider than the brush rectangle (806 in the example). The gradient
             ' is vertical, so the extra columns get the same colours.
             e.Graphics.FillRectangle(linearGradientBrush, e.Bounds.X, e.Bounds.Y, Me.ClientRectangle.Right - (e.Bounds.X - (0 - Me.ClientRectangle.X) - 4) + 2, 19)
+            linearGradientBrush.Dispose()
 
             Me.ResumeLayout()
 
@@ -221,6 +222,7 @@ Partial Public Class MDI
 
         Catch ex As Generic.Log.LogSavedException
         Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException
         End Try
     End Sub
