@@ -81,7 +81,9 @@ Partial Public Class MDICode
         Finally
             ' Runs on success and on failure, so the wait cursor never stays on.
             m_frmMeMDI.Cursor = Cursors.Default
-            frmDatosArquitecto.Dispose()
+            If frmDatosArquitecto IsNot Nothing Then
+                frmDatosArquitecto.Dispose()
+            End If
             frmDatosArquitecto = Nothing
         End Try
     End Sub
@@ -134,7 +136,7 @@ Partial Public Class MDICode
             End If
 
             oFormInformacion = New FormInformacion("TorneRa inicialización", sMensaje)
-            oFormInformacion.ShowCancel = True
+            oFormInformacion.ShowCancel = (oBotones = MessageBoxButtons.OKCancel)
             oFormInformacion.ShowCheck = False
             oFormInformacion.Height = 300
             ' Send/receive runs only when the dialog returns OK. Any other result leaves the
