@@ -219,13 +219,14 @@ Partial Public Class MDICode
                     End If
                 End If
             End If
-            m_frmMeMDI.UcExploradorExpedientes1.ResumeLayout()
 
         Catch expLs As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.GetString("TextMessageErrorExplorador"), expLs.Message)
         Catch expE As Exception
             Client.LogClient.SaveErrorInRemoteLogFile(expE)
             WinMsgForm.ShowError(ResourcesPool.GetString("TextMessageErrorExplorador"), expE.Message)
+        Finally
+            m_frmMeMDI.UcExploradorExpedientes1.ResumeLayout()
         End Try
 
     End Sub
