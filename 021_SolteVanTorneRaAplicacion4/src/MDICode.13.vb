@@ -117,7 +117,7 @@ Partial Public Class MDICode
         Dim iIdTipoDocumentoTitulo As Integer
         Dim iIdFormato As ComponentesDeServidor.Constantes.TiposFormatos
         Dim iIdTipoTrabajo As ComponentesDeServidor.Constantes.TiposTrabajos
-        Dim iIdDocumento As Byte
+        Dim iIdDocumento As Integer
         Dim dtFechaEntrada As Date
         Dim iIdDelegacionTramiteVisadoEncurso As Integer
 
