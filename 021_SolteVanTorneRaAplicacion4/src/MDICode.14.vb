@@ -115,7 +115,7 @@ Partial Public Class MDICode
     End Sub
 
     Friend Sub MenuHerramientasColoresUsuario()
-        Dim frm_ColoresUsuario As FormColoresUsuario
+        Dim frm_ColoresUsuario As FormColoresUsuario = Nothing
         Try
             frm_ColoresUsuario = New FormColoresUsuario()
             frm_ColoresUsuario.ChangeLanguage(Generic.Resources.ResourcesPool.Manager)
@@ -129,8 +129,7 @@ Partial Public Class MDICode
             AddHandler frm_ColoresUsuario.Aceptar, AddressOf Me.ChangeColor
             If frm_ColoresUsuario.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             End If
-            ' Dispose is reached only when no exception is thrown above.
-            frm_ColoresUsuario.Dispose()
+            ' The dialog is disposed in the Finally block, whether or not an exception is thrown.
 
         Catch lse As Generic.Log.LogSavedException
             ' This error is already logged, so it is only shown to the user.
@@ -141,6 +140,10 @@ Partial Public Class MDICode
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, Generic.Resources.ResourcesPool.GetString("TextErrCambiarIdioma"))
             '##########################
+        Finally
+            If frm_ColoresUsuario IsNot Nothing Then
+                frm_ColoresUsuario.Dispose()
+            End If
         End Try
     End Sub
 
