@@ -162,7 +162,7 @@ Partial Public Class MDICode
 
     '''<summary>Presenta Formulario con los Certificados del Cliente</summary>
     Friend Sub MenuHerramientasVerCertificados()
-        Dim lFormulario As New FormCertificadosCliente
+        Dim lFormulario As FormCertificadosCliente
         Try
             m_frmMeMDI.Cursor = Cursors.WaitCursor
             m_frmMeMDI.Refresh()
@@ -359,6 +359,7 @@ Partial Public Class MDICode
                                     lPasswordPFX = lPassword
                                     lImportarCorrecto = lAuth.ImportPFX(lIdToken, lRutaPFX, lDatoPFX, lPasswordPFX, lPassword) <> 0
                                 End If
+                                lAuth.TokenClose(lIdToken)
                                 'usando el certificado descargado anteriormente, el PIN y la password necesitamos renovar el certificado del usuario
                                 m_frmMeMDI.Cursor = Cursors.WaitCursor
                                 If IO.File.Exists(lRutaPFX) Then
@@ -396,6 +397,7 @@ Partial Public Class MDICode
                                     WinMsgForm.ShowMsg(ResourcesPool.GetString("TextDefaultError"))
                                 End If
                             ElseIf lDevuelto <> DialogResult.Cancel Then
+                                lAuth.TokenClose(lIdToken)
                                 CierraInfoProgreso()
                                 NotificaSincronizacion(EstadoDeUsuario.IdEntidadUsuario, ResourcesPool.GetString("TextNotificandoRenovacionCertificado"), Now.ToString & "  El usuario intento renovar el certificado y no se ha podido autenticar el PIN ", Nothing, Nothing, Nothing)
                                 WinMsgForm.ShowMsg(ResourcesPool.GetString("TextPinIncorrecto"))
