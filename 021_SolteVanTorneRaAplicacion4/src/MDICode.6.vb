@@ -485,10 +485,9 @@ Partial Public Class MDICode
                         oMej = New MejoraEnviarRecibir
                         Dim strNif As String
                         Dim strToken As String
-                        ' strNif and strToken are sent to the marking step with whatever
-                        ' values this call leaves in them.
-                        Util_EnviarRecibir.bComprobarAutenticacion(strNif, strToken)
-                        If oMej.MarcarDocumentosComoPendienteModificacionTecnica(strNif, strToken, oFormSeleccionAvisos.dTableSeleccion) Then
+                        ' strNif and strToken are sent to the marking step only when this
+                        ' call succeeds.
+                        If Util_EnviarRecibir.bComprobarAutenticacion(strNif, strToken) AndAlso oMej.MarcarDocumentosComoPendienteModificacionTecnica(strNif, strToken, oFormSeleccionAvisos.dTableSeleccion) Then
                             ' The send/receive window opens only if the marking succeeded.
                             Me.MenuEnviarRecibir()
                         End If
@@ -506,6 +505,7 @@ Partial Public Class MDICode
             LogClient.SaveErrorInRemoteLogFile(ex, ResourcesPool.ActualLanguage.ToString)
         Finally
             oMej = Nothing
+            If oFormSeleccionAvisos IsNot Nothing Then oFormSeleccionAvisos.Dispose()
             'Evitamos que aparezca 2 veces el formulario
             Utilidades.ActualizaValorDeAtributo("AvisarRetenerDocumentosObsoletos", "1")
 
