@@ -127,7 +127,19 @@ Partial Public Class MDICode
         Catch excgen As Exception
             LogClient.SaveErrorInRemoteLogFile(excgen)
             Throw New Generic.Log.LogSavedException
+        Finally
+            If m_frmMeMDI.Controls.Contains(m_frmMeMDI.imgCaptura) Then
+                m_frmMeMDI.Controls.Remove(m_frmMeMDI.imgCaptura)
+            End If
+            m_bCapturaPantalla = True
+            LiberarCaptura()
         End Try
+    End Sub
+
+    Private Sub LiberarCaptura()
+        If m_frmMeMDI.imgCaptura Is Nothing Then Return
+        If Not m_frmMeMDI.imgCaptura.Image Is Nothing Then m_frmMeMDI.imgCaptura.Image.Dispose()
+        m_frmMeMDI.imgCaptura.Dispose()
     End Sub
 
     ''' <summary>
@@ -312,12 +324,12 @@ Partial Public Class MDICode
                 CerrarTodasPestanias = True
             End If
 
-            ' After a LogSavedException, the error is shown and the function returns the value it
-            ' held at that point. That value is True if closing had already begun.
+            ' After a LogSavedException, the error is shown and the function returns False.
             Return CerrarTodasPestanias
 
         Catch exec As Generic.Log.LogSavedException
             m_frmMeMDI.Cursor = Cursors.Default
+            CerrarTodasPestanias = False
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
         Catch excgen As Exception
             m_frmMeMDI.Cursor = Cursors.Default
@@ -336,6 +348,7 @@ Partial Public Class MDICode
                 m_frmMeMDI.imgCaptura.Visible = False
             End If
             m_bCapturaPantalla = True
+            LiberarCaptura()
 
         End Try
     End Function
@@ -397,6 +410,7 @@ Partial Public Class MDICode
 
         Catch exec As Generic.Log.LogSavedException
             m_frmMeMDI.Cursor = Cursors.Default
+            CerrarTodasPestaniasParaSincro = False
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
         Catch excgen As Exception
             m_frmMeMDI.Cursor = Cursors.Default
@@ -413,6 +427,7 @@ Partial Public Class MDICode
                 m_frmMeMDI.imgCaptura.Visible = False
             End If
             m_bCapturaPantalla = True
+            LiberarCaptura()
 
         End Try
     End Function
@@ -469,7 +484,7 @@ Partial Public Class MDICode
             End If
 
         Catch exec As Generic.Log.LogSavedException
-            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+            Throw exec
         Catch excgen As Exception
             LogClient.SaveErrorInRemoteLogFile(excgen)
             Throw New Generic.Log.LogSavedException
