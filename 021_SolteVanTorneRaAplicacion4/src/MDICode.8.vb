@@ -281,7 +281,7 @@ Partial Public Class MDICode
 
                         drocurEncargante = DataRowsCollection(i)
                         iIdEncargante = (drocurEncargante.Item("id_entidad"))
-                        Dim iTipoOrganismo As Integer
+                        Dim iTipoOrganismo As Integer = 0
                         ' Rows whose tipo is "persona", in any letter case, pass -1 as the
                         ' organism type.
                         If ((drocurEncargante.Item("tipo")).tolower = "persona") Then iTipoOrganismo = "-1"
