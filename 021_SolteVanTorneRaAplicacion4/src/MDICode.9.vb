@@ -172,6 +172,7 @@ Partial Public Class MDICode
     ''' </summary>
     Private Sub frmResultados_PaginarCambioTamanio(ByVal sender As Object, ByVal iRowsPerPage As Integer)
         Dim iTotalRows As Integer
+        Dim iDataOrderColumn As Integer
         Dim iDataOrderType As Integer
 
         Dim frmResultado As FormResultado
@@ -181,15 +182,18 @@ Partial Public Class MDICode
         Try
             frmResultado = DirectCast(sender, FormResultado)
 
-            ' The new size goes only to this request and is not stored in
-            ' m_iNumeroResultadosPorPagina, which is the size frmResultados_AfterPrint uses to
-            ' rebuild the page.
+            iDataOrderColumn = frmResultado.oWinPaginationDataGrid.OrderingColumn
+            iDataOrderType = frmResultado.oWinPaginationDataGrid.OrderingDirection
+
+            ' The new size is stored in m_iNumeroResultadosPorPagina, which is the size
+            ' frmResultados_AfterPrint uses to rebuild the page.
+            m_iNumeroResultadosPorPagina = iRowsPerPage
             frmResultado.Bind(oFiltrosPredefinidosServidor.ObtenerResultadosPaginados(frmResultado.EntidadABuscar,
                                             frmResultado.Consulta,
                                             iRowsPerPage,
                                             1,
                                             Generic.Resources.ResourcesPool.ActualLanguage,
-                                            iTotalRows,
+                                            iDataOrderColumn,
                                             iDataOrderType))
 
         Catch oLogEx As LogSavedException
