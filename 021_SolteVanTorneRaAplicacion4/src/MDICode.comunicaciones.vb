@@ -177,7 +177,7 @@ Partial Public Class MDICode
                                 oEnviarRecibir.Sincronizar(sDDBBPath, sCadenaConexion, sHashCadenaConexion)
                             End If
 
-                            EnviarRecibir = True
+                            If Not bSincroNueva Then EnviarRecibir = True
 
                             Util_EnviarRecibir.CierraInfoProgreso()
                             ' A failure while showing the start panel is discarded, so it cannot
