@@ -306,7 +306,7 @@ Module ModuloPrincipal
                         If EstadoDeUsuario.InstalacionFirma = "" Then
                             bAutenticado = False
                             If Util_EnviarRecibir.PrimeraSincronizacionTablaCertificados() Then
-                                If Environment.OSVersion.Version.Major >= 6 And Environment.OSVersion.Version.Minor >= 2 Then
+                                If (Environment.OSVersion.Version.Major = 6 And Environment.OSVersion.Version.Minor >= 2) Or Environment.OSVersion.Version.Major > 6 Then
                                     WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageCertificadoDixitalValidoNecesarioWindows8"))
                                 Else
                                     WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageCertificadoDixitalValidoNecesario"))
@@ -403,7 +403,7 @@ Module ModuloPrincipal
             If Environment.OSVersion.Version.Major = 6 Then
                 Try
                     If File.Exists(Application.StartupPath & "\w.txt") Then File.Delete(Application.StartupPath & "\w.txt")
-                    File.Create(Application.StartupPath & "\w.txt")
+                    File.Create(Application.StartupPath & "\w.txt").Close()
                     bPodemosEscribir = True
                 Catch ex As Exception
                     bPodemosEscribir = False
