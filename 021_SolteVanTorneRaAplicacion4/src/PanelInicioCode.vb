@@ -958,8 +958,9 @@ Public Class PanelInicioCode
 
             m_pnl.Refresh()
 
-            ' The panel is refreshed first, and only then is layout suspended.
+            ' The panel is refreshed first, and only then is layout suspended and resumed.
             m_pnl.SuspendLayout()
+            m_pnl.ResumeLayout()
 
         Catch ex As Exception
 
@@ -1018,8 +1019,9 @@ Public Class PanelInicioCode
             ' new-project link, which is 0.
             pres_Link.TabIndex = 2
             m_pnl.Refresh()
-            ' Layout is suspended after the final refresh.
+            ' Layout is suspended and resumed after the final refresh.
             m_pnl.SuspendLayout()
+            m_pnl.ResumeLayout()
 
         Catch ex As Exception
 
@@ -1406,8 +1408,9 @@ Public Class PanelInicioCode
             m_pnl.labelNota.Visible = True
             ' The panel is repainted once the legend is complete.
             m_pnl.Refresh()
-            ' Layout is suspended after the final refresh.
+            ' Layout is suspended and resumed after the final refresh.
             m_pnl.SuspendLayout()
+            m_pnl.ResumeLayout()
 
         Catch ex As Exception
 
@@ -1438,7 +1441,7 @@ Public Class PanelInicioCode
                 ' The image list is attached before binding so that the ImageIndex values resolve.
                 m_pnl.WinListViewDocumentos.SmallImageList = m_pnl.ImageListDocumentos
                 ' BeginUpdate is paired with the EndUpdate below. Any exception between them is
-                ' swallowed by the inner handler before EndUpdate runs.
+                ' handled by the inner handlers, which also call EndUpdate.
                 m_pnl.WinListViewDocumentos.BeginUpdate()
 
 
@@ -1488,8 +1491,13 @@ Public Class PanelInicioCode
                 ' EndUpdate pairs with the BeginUpdate above.
                 m_pnl.WinListViewDocumentos.EndUpdate()
 
+            Catch ex As Log.LogSavedException
+                m_pnl.WinListViewDocumentos.EndUpdate()
+                WinMsgForm.ShowError(Resources.ResourcesPool.DefaultError)
             Catch ex As Exception
-
+                m_pnl.WinListViewDocumentos.EndUpdate()
+                Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+                WinMsgForm.ShowError(Resources.ResourcesPool.DefaultError)
             End Try
 
         Catch ex As Exception
