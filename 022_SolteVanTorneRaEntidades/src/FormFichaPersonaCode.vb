@@ -133,6 +133,8 @@ Public Class FormFichaPersonaCode
 
                     Loop
 
+                    frmAltaUsuario.Dispose()
+
                 Else
 
                     Dim sUsuario As String
