@@ -59,6 +59,7 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 						If IResp = DialogResult.Yes Then
 							bValidado = True
 						Else
+							bValidado = False
 							CType(m_frm.textBoxNombreFichero, Control).Focus()
 						End If
 					End If
@@ -71,9 +72,12 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 						' This StreamWriter constructor truncates an existing file, which is why
 						' the overwrite question comes first.
 						writer = New System.IO.StreamWriter(sNombre)
-						writer.Write(sTextoRtf)
-						writer.Flush()
-						writer.Close()
+						Try
+							writer.Write(sTextoRtf)
+							writer.Flush()
+						Finally
+							writer.Close()
+						End Try
 					ElseIf CType(m_frm.radioPDF, RadioButton).Checked = True Then
 						Dim doc As New PrintDocument
 						doc = New PrintDocument
