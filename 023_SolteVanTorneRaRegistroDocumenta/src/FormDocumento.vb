@@ -64,15 +64,22 @@ Public Class FormDocumento
         Try
 
             ''''Tarea Render Acceso 
-            Dim objExpediente = New ComponentesDeServidor.RegistroDocumental.Expediente
-            ' The import check runs before the code object is created, so it must not rely on
-            ' m_frmMeCode.
-            m_bEsperandoImportacion = objExpediente.ExpedienteEsperandoImportacion(iExpediente)
-            If m_bEsperandoImportacion = True Then
-                ' This message appears while the form is still being constructed, before it is
-                ' shown.
-                Call WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString(KEY_TEXT_EXPEDIENTE_ESPERANDO_IMPORTACION))
-            End If
+            Try
+                Dim objExpediente = New ComponentesDeServidor.RegistroDocumental.Expediente
+                ' The import check runs before the code object is created, so it must not rely on
+                ' m_frmMeCode.
+                m_bEsperandoImportacion = objExpediente.ExpedienteEsperandoImportacion(iExpediente)
+                If m_bEsperandoImportacion = True Then
+                    ' This message appears while the form is still being constructed, before it is
+                    ' shown.
+                    Call WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString(KEY_TEXT_EXPEDIENTE_ESPERANDO_IMPORTACION))
+                End If
+            Catch ex As LogSavedException
+                WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
+            Catch ex As Exception
+                LogClient.SaveErrorInRemoteLogFile(ex)
+                WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+            End Try
 
 
             '****************
@@ -116,11 +123,18 @@ Public Class FormDocumento
             Me.bPermisosAdministrador = True
 
             ''''Tarea Render Acceso 
-            Dim objExpediente = New ComponentesDeServidor.RegistroDocumental.Expediente
-            m_bEsperandoImportacion = objExpediente.ExpedienteEsperandoImportacion(iExpediente)
-            If m_bEsperandoImportacion = True Then
-                Call WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString(KEY_TEXT_EXPEDIENTE_ESPERANDO_IMPORTACION))
-            End If
+            Try
+                Dim objExpediente = New ComponentesDeServidor.RegistroDocumental.Expediente
+                m_bEsperandoImportacion = objExpediente.ExpedienteEsperandoImportacion(iExpediente)
+                If m_bEsperandoImportacion = True Then
+                    Call WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString(KEY_TEXT_EXPEDIENTE_ESPERANDO_IMPORTACION))
+                End If
+            Catch ex As LogSavedException
+                WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
+            Catch ex As Exception
+                LogClient.SaveErrorInRemoteLogFile(ex)
+                WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+            End Try
 
             '****************
             m_frmMeCode = New FormDocumentoCode(Me)
