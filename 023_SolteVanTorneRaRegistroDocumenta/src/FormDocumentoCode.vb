@@ -70,7 +70,7 @@ Public Class FormDocumentoCode
                     iRet = oDocumento.BorrarDocumento(m_frmDocumento.IdExpediente, m_frmDocumento.IdDocumento, True)
                 End If
                 ' Each negative result shows its own message and leaves the form open. A value not
-                ' listed here causes no action.
+                ' listed here only restores the cursor.
                 Select Case iRet
                     Case -1
                         m_frmDocumento.Cursor = Cursors.Default
@@ -92,6 +92,8 @@ Public Class FormDocumentoCode
                         m_frmDocumento.Cursor = Cursors.Default
                         m_frmDocumento.Close()
                         m_frmDocumento.Dispose()
+                    Case Else
+                        m_frmDocumento.Cursor = Cursors.Default
                 End Select
             End If
         Catch eLogSave As LogSavedException
