@@ -456,7 +456,8 @@ Public Class FormEstructuraDocumental
         Try
             ' The base returns a count. Only a positive count, meaning something was actually
             ' removed, triggers a save with the BorrarFichero action.
-            If MyBase.m_MenuBorrarFichero_Click(sender, e) > 0 Then
+            iResultado = MyBase.m_MenuBorrarFichero_Click(sender, e)
+            If iResultado > 0 Then
                 'Cambio de estado y lo guardo
                 MyBase.Cursor = Cursors.WaitCursor
                 m_oFormCodeHijo.buttonGuardar_Click(ComponentesDeServidor.Constantes.TiposAcciones.Eliminar)
