@@ -671,9 +671,10 @@ Public Class FormExpedienteCode
     Friend Sub MenuEditarDirecciones()
 
 
+        Dim oFormDirecciones As TorneRa.Entidades.FormDirecciones
+
         Try
 
-            Dim oFormDirecciones As TorneRa.Entidades.FormDirecciones
             oFormDirecciones = New SolteVan.TorneRa.Entidades.FormDirecciones(m_frmExpediente.IdExpediente, ComponentesDeServidor.Constantes.AgrupadoresTipos.Expediente, False)
             oFormDirecciones.ChangeLanguage(ResourcesPool.Manager)
             oFormDirecciones.ChangeColor()
@@ -688,6 +689,12 @@ Public Class FormExpedienteCode
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
+
+        Finally
+            If Not oFormDirecciones Is Nothing Then
+                oFormDirecciones.Dispose()
+                oFormDirecciones = Nothing
+            End If
 
         End Try
 
