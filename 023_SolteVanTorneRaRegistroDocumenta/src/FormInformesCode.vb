@@ -75,13 +75,16 @@ Namespace SolteVan.TorneRa.RegistroDocumental
                     ' FileMode.Open throws if the file no longer exists.
                     fileStr = New System.IO.FileStream(dlgAbrirFichero.FileName, IO.FileMode.Open)
 
-
-                    srStreamFile = New IO.StreamReader(fileStr)
-                    strRTF = srStreamFile.ReadToEnd
-                    m_frmMeFormInformes.RichTextInforme.Load(strRTF, TXTextControl.StringStreamType.RichTextFormat)
-                    ' Keeps the raw file text so that saving stores what was loaded from disk.
-                    Me.m_RTF = strRTF
-                    srStreamFile.Close()
+                    Try
+                        srStreamFile = New IO.StreamReader(fileStr)
+                        strRTF = srStreamFile.ReadToEnd
+                        m_frmMeFormInformes.RichTextInforme.Load(strRTF, TXTextControl.StringStreamType.RichTextFormat)
+                        ' Keeps the raw file text so that saving stores what was loaded from disk.
+                        Me.m_RTF = strRTF
+                        srStreamFile.Close()
+                    Finally
+                        fileStr.Close()
+                    End Try
                 End If
 
             Catch excGeneraFW As Generic.Log.LogSavedException
