@@ -66,9 +66,10 @@ Public Class FormCambioNif
         Try
             'Se valida que se puedan modificar los datos
             m_frmCambioNifCode.Aceptar()
-            ' This runs whenever Aceptar returns without throwing, including when it only showed a
-            ' message.
-            m_sNIF = Me.WinTextBoxNuevoNif.Text
+            ' This runs only when Aceptar saved the change and set DialogResult to OK.
+            If Me.DialogResult = DialogResult.OK Then
+                m_sNIF = Me.WinTextBoxNuevoNif.Text
+            End If
         Catch LogSavedEx As Generic.Log.LogSavedException
             Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, LogSavedEx.Message)
         Catch ex As Exception
@@ -166,7 +167,7 @@ Public Class FormCambioNifCode
     Private Function ComprobarCamposObligatorios() As Boolean
         Try
             ComprobarCamposObligatorios = True
-            If m_frmCambioNif.WinTextBoxNuevoNif.Text = "" Then
+            If m_frmCambioNif.WinTextBoxNuevoNif.Text.Trim = "" Then
                 ComprobarCamposObligatorios = False
                 Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.GetString("TextFaltanDatos"))
                 ' Only the missing NIF error moves focus.
