@@ -425,6 +425,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            DialogoColor.Dispose()
         End Try
     End Sub
 
