@@ -846,8 +846,8 @@ Public Class FormDireccionesCode
                     m_MefrmFormDirecciones.CheckBoxEnvios.Checked = False
                 End If
             End If
-            ' The georeference is fetched per address. With no georeference rows the box keeps
-            ' whatever text it already had.
+            ' The georeference is fetched per address. With no georeference rows the box is
+            ' cleared.
             If (bMostrarTelefono AndAlso Not IsDBNull(LineaDireccion.SubItems(Columnas.Id_Domicilio))) Then
                 m_dSetGeoreferencias = New DataSet
                 oEntidad.GetGeoreferencias(CInt(m_iIdDomicilio), m_dSetGeoreferencias)
@@ -855,6 +855,8 @@ Public Class FormDireccionesCode
                 If (m_dSetGeoreferencias IsNot Nothing AndAlso m_dSetGeoreferencias.Tables.Count > 0 AndAlso _
                     m_dSetGeoreferencias.Tables(0).Rows.Count > 0) Then
                     m_MefrmFormDirecciones.txtReferenciaCatastral.Text = CStr(m_dSetGeoreferencias.Tables(0).Rows(0)("Georeferencia"))
+                Else
+                    m_MefrmFormDirecciones.txtReferenciaCatastral.Text = ""
                 End If
 
             End If
@@ -1128,8 +1130,10 @@ Public Class FormDireccionesCode
             End If
 
         Catch ex As LogSavedException
+            Throw ex
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
+            Throw New LogSavedException
         End Try
         Return bMunicipiosDistintos
     End Function
@@ -1157,7 +1161,7 @@ Public Class FormDireccionesCode
                     ' When an existing address is edited, the box follows that address's
                     ' stored flag. A new one starts unchecked.
                     If Not m_bEsNuevo Then
-                        If m_MefrmFormDirecciones.WinListViewDomicilios.SelectedIndices IsNot Nothing Then
+                        If m_MefrmFormDirecciones.WinListViewDomicilios.SelectedIndices.Count > 0 Then
                             Dim lvItem As System.Windows.Forms.ListViewItem
                             lvItem = m_MefrmFormDirecciones.WinListViewDomicilios.Items(m_MefrmFormDirecciones.WinListViewDomicilios.SelectedIndices(0))
 
@@ -1241,11 +1245,11 @@ Public Class FormDireccionesCode
                 Dim sNumero As String = dSetDatosCatastro.Tables(0).Rows(0)("Numero")
                 Dim sPlanta As String = dSetDatosCatastro.Tables(0).Rows(0)("Planta")
                 Dim sCp As String = dSetDatosCatastro.Tables(0).Rows(0)("Codigo_Postal")
+                m_MefrmFormDirecciones.WinComboPais.SelectedValue = iPais
+                m_MefrmFormDirecciones.WinComboRegion.SelectedValue = iRegion
+
                 m_MefrmFormDirecciones.WinComboProvincia.SelectedValue = iProvincia
                 m_MefrmFormDirecciones.WinComboMunicipio.SelectedValue = iMunicipio
-
-                m_MefrmFormDirecciones.WinComboRegion.SelectedValue = iRegion
-                m_MefrmFormDirecciones.WinComboPais.SelectedValue = iPais
                 m_MefrmFormDirecciones.WinTextBoxCalle.Text = sCalle
                 m_MefrmFormDirecciones.WinTextBoxNumero.Text = sNumero
                 m_MefrmFormDirecciones.WinTextBoxPiso.Text = sPlanta
