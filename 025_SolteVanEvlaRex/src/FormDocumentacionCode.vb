@@ -261,8 +261,8 @@ Public Class FormDocumentacionCode
                                 ' the list, because the removal loop below is not reached.
                                 oAbonado.EliminarDocumento(m_frm.m_sRutaDocumentacionServidor, sNombreDocumento, EstadoDeUsuario.UsuarioConectado)
 
-                                If File.Exists(m_frm.m_sRutaDocumentacionCliente & sNombreDocumento) Then
-                                    File.Delete(m_frm.m_sRutaDocumentacionCliente & sNombreDocumento)
+                                If File.Exists(Application.StartupPath & "\" & Path.Combine(m_frm.m_sRutaDocumentacionCliente, sNombreDocumento)) Then
+                                    File.Delete(Application.StartupPath & "\" & Path.Combine(m_frm.m_sRutaDocumentacionCliente, sNombreDocumento))
                                 End If
                             Else
                                 WinMsgForm.ShowError(sMensajeEnAlmacen)
@@ -295,8 +295,8 @@ Public Class FormDocumentacionCode
 
                             oAbonado.EliminarDocumento(m_frm.m_sRutaDocumentacionServidor, sNombreDocumento, EstadoDeUsuario.UsuarioConectado)
 
-                            If File.Exists(m_frm.m_sRutaDocumentacionCliente & sNombreDocumento) Then
-                                File.Delete(m_frm.m_sRutaDocumentacionCliente & sNombreDocumento)
+                            If File.Exists(Application.StartupPath & "\" & Path.Combine(m_frm.m_sRutaDocumentacionCliente, sNombreDocumento)) Then
+                                File.Delete(Application.StartupPath & "\" & Path.Combine(m_frm.m_sRutaDocumentacionCliente, sNombreDocumento))
                             End If
 
                             m_frm.WinListViewDocumentos.SelectedItems.Item(0).Remove()
@@ -534,6 +534,7 @@ Public Class FormDocumentacionCode
         Try
             'Eliminamos el contenido del control
             m_frm.Controls.Remove(m_frm.WinListViewDocumentos)
+            m_frm.WinListViewDocumentos.Dispose()
 
             'Creamos uno nuevo
             m_frm.WinListViewDocumentos = New WinListView()
@@ -623,8 +624,8 @@ Public Class FormDocumentacionCode
             ' BusinessException passes through unchanged so its own type reaches the caller.
             Throw exLog
         Catch Ex As Exception
-            ' The original exception is replaced here without being sent to the remote log
-            ' first.
+            ' The original exception is sent to the remote log and then replaced here.
+            LogClient.SaveErrorInRemoteLogFile(Ex)
             Throw New LogSavedException
         Finally
             ' Closes the stream when Write threw before the Close above.
