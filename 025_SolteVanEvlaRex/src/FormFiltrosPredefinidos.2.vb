@@ -483,6 +483,7 @@ Partial Public Class FormFiltrosPredefinidos
     ''' </summary>
     Protected Overrides Sub OnVisibleChanged(ByVal e As System.EventArgs)
         Try
+            MyBase.OnVisibleChanged(e)
             Me.oWinDataGridFiltros.ChangeLanguage(ResourcesPool.Manager)
         Catch oEx As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oEx.Message)
