@@ -506,6 +506,7 @@ Public Class FormFiltrosPredefinidos
     ''' Applies the current language to the grid each time the form is shown or hidden.
     ''' </summary>
     Protected Overrides Sub OnVisibleChanged(ByVal e As System.EventArgs)
+        MyBase.OnVisibleChanged(e)
         Try
             Me.oWinDataGridFiltros.ChangeLanguage(ResourcesPool.Manager)
         Catch oFault As Generic.Log.LogSavedException
