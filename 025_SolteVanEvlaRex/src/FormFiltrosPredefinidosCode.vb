@@ -91,10 +91,10 @@ Partial Friend Class FormFiltrosPredefinidosCode
             m_oFPS = New ComponentesDeServidor.FiltrosPredefinidosServidor()
             ' asignar la entidad
             EntidadDelFiltro = iEntidad
-            ' asignar usuario
-            UsuarioActual = sUsuarioActual
             ' llamar a la inicialización
             Call InicializacionComun()
+            ' asignar usuario
+            UsuarioActual = sUsuarioActual
 
         Catch ex As LogSavedException
 
@@ -797,6 +797,9 @@ Partial Friend Class FormFiltrosPredefinidosCode
                 iboxForm.StartPosition = FormStartPosition.CenterScreen
                 If iboxForm.ShowDialog = DialogResult.OK Then
                     sValor = iboxForm.Respuesta
+                ElseIf EsParametroNumerico(sConsulta, iFirstIndexOf) Then
+                    ' sin valor para un campo numérico se abandona la consulta
+                    Return Nothing
                 End If
                 ' un parámetro sin comillas corresponde a un campo numérico
                 If EsParametroNumerico(sConsulta, iFirstIndexOf) AndAlso Not IsNumeric(sValor) Then
@@ -845,6 +848,7 @@ Partial Friend Class FormFiltrosPredefinidosCode
         Try
             ' preguntar al usuario valores de postponer
             sConsulta = PreguntarDatosOpcionales(m_sConsultaReal, m_Formulario.richTextConsulta.Text)
+            If sConsulta Is Nothing Then Exit Sub
 
             ' lanzar el evento para que el control padre realice la búsqueda
             RaiseEvent Busqueda(sConsulta, m_Formulario.richTextConsulta.Text)
@@ -870,6 +874,7 @@ Partial Friend Class FormFiltrosPredefinidosCode
             ' preguntar al usuario valores de postponer
             iCount = -1
             sConsultaReal = PreguntarDatosOpcionales(m_sConsultaReal, m_Formulario.richTextConsulta.Text)
+            If sConsultaReal Is Nothing Then Return iCount
 
             iCount = m_oFPS.ObtenerCuentaResultados(CType(m_iEntidad, TiposEntidadesBuscables), sConsultaReal, ResourcesPool.ActualLanguage)
             m_Formulario.labelCuenta.Text = iCount.ToString
@@ -1103,6 +1108,7 @@ Partial Friend Class FormFiltrosPredefinidosCode
                     ' obtener los valores reales para componer la segunda consulta
                     ' tratamiento para obtener el valor real
                     oArrayValoresPred = CType(m_oArrayListValoresPredefinidos(m_Formulario.listBoxCampos.SelectedIndex), ArrayList)
+                    If oArrayValoresPred IsNot Nothing AndAlso m_Formulario.listBoxPosiblesValores.SelectedIndex = -1 Then Exit Sub
                     ' rellenando la consulta visible por el usuario
                     sCampoSeleccionado = m_Formulario.listBoxCampos.SelectedItem.ToString
                     sOperadorSeleccionado = m_Formulario.ComboBoxOperador.SelectedItem.ToString
