@@ -164,8 +164,8 @@ Public Class FormResultadosCode
                 sbConsulta.Append(" Datos_Entidades_Entidades.Id_Entidad IN ( ")
 
                 ' Each row adds one ID. With IDs 4, 7 and 9 the result is "
-                ' Datos_Entidades_Entidades.Id_Entidad IN ( 4, 7, 9  )". With no rows nothing
-                ' is appended, giving " Datos_Entidades_Entidades.Id_Entidad IN (  )".
+                ' Datos_Entidades_Entidades.Id_Entidad IN ( 4, 7, 9  )". With no rows NULL
+                ' is appended, giving " Datos_Entidades_Entidades.Id_Entidad IN ( NULL )".
                 For i = 0 To tbResultados.Rows.Count - 1
                     ' The column is chosen from the form's EntidadABuscar, while the rows were
                     ' fetched with this helper's EntidadABuscar. For Encargantes the table
@@ -185,6 +185,7 @@ Public Class FormResultadosCode
                     End If
                 Next
 
+                If tbResultados.Rows.Count = 0 Then sbConsulta.Append("NULL")
                 sbConsulta.Append(" )")
                 Return sbConsulta.ToString
 
