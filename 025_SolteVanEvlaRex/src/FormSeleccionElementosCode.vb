@@ -357,7 +357,7 @@ Friend Class FormSeleccionElementosCode
                 If fila > 0 And m_oform.GridElementos.Item(fila, cellcurrent.ColIndex).Text = 1 Then
                     If Not m_oform.m_sNombresColumnasSeleccion Is Nothing Then
                         'Si pulso sobre una celda con el valor 1
-                        For i = 1 To m_oform.GridElementos.Binder.RecordCount - 1
+                        For i = 1 To m_oform.GridElementos.Binder.RecordCount
                             ' Clears every other 1 in the same column, so at most one row
                             ' stays ticked per column.
                             If Not fila = i And m_oform.GridElementos.Item(i, cellcurrent.ColIndex).Text = "1" Then
