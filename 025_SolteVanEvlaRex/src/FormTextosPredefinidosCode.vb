@@ -231,11 +231,12 @@ Friend Class FormTextosPredefinidosCode
     Friend Sub ChangeLanguage(ByVal oMultiLanguage As ResourcesPool)
         Try
 
+            Dim iTipoAnterior As Integer = m_iTipoTextoSeleccionado
             'Cargar el combo de tipos
             CargarComboTipos()
             ' Reloading the combo for the new language replaces its data source, so the previously
             ' chosen category is selected again by its id.
-            m_frmMeFormTextosPredefinidos.WinComboBoxTipos.SelectedValue = m_iTipoTextoSeleccionado
+            m_frmMeFormTextosPredefinidos.WinComboBoxTipos.SelectedValue = iTipoAnterior
 
         Catch oEx As LogSavedException
             Throw
@@ -304,7 +305,7 @@ Friend Class FormTextosPredefinidosCode
 
             m_frmMeFormTextosPredefinidos.WinComboBoxTipos.DataSource = m_dSetTiposTextos.Tables(TIPOS_TEXTOS_PREDEFINIDOS)
             m_frmMeFormTextosPredefinidos.WinComboBoxTipos.DisplayMember = "Nombre"
-            m_frmMeFormTextosPredefinidos.WinComboBoxTipos.ValueMember = TIPOS_TEXTOS_PREDEFINIDOS & ".Id_Tipo_Texto"
+            m_frmMeFormTextosPredefinidos.WinComboBoxTipos.ValueMember = "Id_Tipo_Texto"
 
 
         Catch oEx As LogSavedException
