@@ -235,7 +235,7 @@ Public Class FormValoresTrabajoUsuario
                 If valor3 = "1" Then
                     Me.CheckBoxDescargaAdministracion.Checked = True
                 Else
-                    Me.checkBoxPedirDatosTecnicos.Checked = False
+                    Me.CheckBoxDescargaAdministracion.Checked = False
                 End If
                 ' Nothing means the attribute was never stored; only then does the app setting
                 ' decide. Any stored value other than "1" unchecks the box.
@@ -462,6 +462,7 @@ Public Class FormValoresTrabajoUsuario
                 ValoresTrabajoUsuario.TrabajosEnVentanaModal = SolteVan.ComponentesDeServidor.Utilidades.DameValorDeAtributo("ModoPresentacionTrabajos")
             Else
                 'Tortafen 3
+                Entidades.ActualizaValorDeAtributo("IntroduccionDatosTecnicosNuevoDocumento", IIf(Me.checkBoxPedirDatosTecnicos.Checked = True, "1", "0"))
                 Entidades.ActualizaValorDeAtributo("IntroduccionDatosEconomicosNuevoDocumento", IIf(Me.checkBoxPedirDatosEconomicos.Checked = True, "1", "0"))
                 Entidades.ActualizaValorDeAtributo("ColumnasIncidencias", Me.ComboBoxColumnasIncidencias.Text)
                 Entidades.ActualizaValorDeAtributo("VerExploraradorTortafenInicioAplicacion", IIf(Me.CheckBoxVerExplorador.Checked = True, "1", "0"))
@@ -688,6 +689,8 @@ Public Class FormValoresTrabajoUsuario
         Catch oException As Exception
             LogClient.SaveErrorInRemoteLogFile(oException)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            colorDialog.Dispose()
         End Try
     End Sub
 
