@@ -104,13 +104,11 @@ Public Class GestorBusquedaAvanzada
             End Try
         End Get
         Set(ByVal Value As Integer)
-            ' The filter form only receives the new entity while it is visible. The titles are
+            ' The filter form always receives the new entity. The titles are
             ' then recomputed from the filter form's own entity, not from m_iEntidad.
             Try
                 Me.m_iEntidad = Value
-                If Me.m_oFormularioFiltros.Visible Then
-                    Me.m_oFormularioFiltros.EntidadDelFiltro = m_iEntidad
-                End If
+                Me.m_oFormularioFiltros.EntidadDelFiltro = m_iEntidad
                 ActualizarTextoFormularios()
             Catch ex As LogSavedException
                 Throw ex
@@ -406,6 +404,7 @@ Public Class GestorBusquedaAvanzada
 
                 ' The filter form is closed before the results form is created and shown.
                 Me.m_oFormularioFiltros.Close()
+                If Not Me.m_oFormularioResultados Is Nothing Then Me.m_oFormularioResultados.Close()
                 'Abrir formulario de resultados.
                 Me.m_oFormularioResultados = New FormResultados
 
