@@ -226,6 +226,7 @@ Public Class UCBusquedayResultados
 
             gridResultados.Grid.Bind(dTablaResultados)
             gridResultados.RegisterCount = iCuentaResultados
+            m_sConsulta = sConsultaReal
 
             gridResultados.Grid.ActivateCurrentCellBehavior = GridCellActivateAction.None
             gridResultados.Grid.Model.ReadOnly = True
