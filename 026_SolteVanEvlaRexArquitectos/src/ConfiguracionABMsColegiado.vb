@@ -771,6 +771,12 @@ Public Class ConfiguracionABMsColegiado
                 m_oTablesManager.Enabled = False
             End If
 
+            '5. Con Borrado lógico.
+            m_oTablesManager.HasLogicDelete = True
+            m_oTablesManager.LogicDeleteFilter = " Convert(isNull(Fecha_Final,''),System.String) <> '' "
+            m_oTablesManager.RestoreRowDelegate = New TablesManager.DeleteRestoreRow(AddressOf RestoreRowsSanciones)
+            m_oTablesManager.DeleteRowDelegate = New TablesManager.DeleteRestoreRow(AddressOf DeletedRowsSanciones)
+
             '7. Actualizamos la tabla de auditoria
             m_oTablesManager.AuditDBValues = New Object() {EstadoDeUsuario.UsuarioConectado}
 
