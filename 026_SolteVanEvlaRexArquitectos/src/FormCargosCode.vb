@@ -284,7 +284,7 @@ Public Class FormCargosCode
                 m_frmFormCargos.WinDataGridCargos.Visible = True
                 m_frmFormCargos.WinDataGridCargosEliminados.Visible = False
 
-                m_frmFormCargos.WBAlmacenar.Enabled = True
+                m_frmFormCargos.WBAlmacenar.Enabled = bPermisoGestionArquitecto
 
                 ' eliminados
             Else
@@ -354,6 +354,9 @@ Public Class FormCargosCode
             If m_frmFormCargos.radioShowCurrent.Checked Then
                 CargarDatosCargos()
                 ConfiguraGrid()
+                If m_bLoad AndAlso Not bPermisoGestionArquitecto Then
+                    EstablecerModoConsulta()
+                End If
                 ' Row 1, column 1 is the first data row, so after a reload the panel follows that
                 ' row.
                 m_frmFormCargos.WinDataGridCargos.CurrentCell.MoveTo(1, 1)
