@@ -91,7 +91,7 @@ Partial Public Class FormCuentasBancarias
             ' Both ids are stored before InitializeComponent, so they are already in place when
             ' the form loads.
             m_iIdEntidad = iIdEntidad
-            m_sEntidad = sEntidad
+            Integer.TryParse(sEntidad, m_sEntidad)
             InitializeComponent()
             SetResourceKeys()
         Catch oLogSavedException As LogSavedException
