@@ -255,7 +255,7 @@ Public Class FormCuentasBancariasCode
                         'Lo que haremos simplemente sera poner la fecha de baja vacia, ya que cuando guardemos 
                         'las cuentas se bajaran conforme no tenga fecha
                         If oWinDatagrid.Item(GCelda.RowIndex, CInt(iColumnsCuentasBancarias.Fecha_Final) + 1).Text.Trim = "" Then
-                            m_dTableCuentasActuales.Rows(GCelda.RowIndex - 1).Item(CInt(iColumnsCuentasBancarias.Fecha_Final)) = DBNull.Value
+                            m_dTableCuentasEliminadas.Rows(GCelda.RowIndex - 1).Item(CInt(iColumnsCuentasBancarias.Fecha_Final)) = DBNull.Value
                         End If
                     End If
 
