@@ -82,14 +82,15 @@ Partial Public Class FormFichaArquitecto
             Dim stopWatchInit As New Generic.ServiceComponents.Stopwatch
             stopWatchInit.Start()
             InitializeComponent()
-            SetResourceKeys()
-            ' The helper is created only after InitializeComponent and SetResourceKeys, so the
-            ' controls it receives already exist.
-            m_oMeFormFichaArquitectoCode = New FormFichaArquitectoCode(Me)
             stopWatchInit.Stop("FICHA ARQUITECTO: initializecomponent")
 
             stopWatchInit.Start()
+            SetResourceKeys()
             stopWatchInit.Stop("FICHA ARQUITECTO: setResourceKeys")
+
+            ' The helper is created only after InitializeComponent and SetResourceKeys, so the
+            ' controls it receives already exist.
+            m_oMeFormFichaArquitectoCode = New FormFichaArquitectoCode(Me)
 
             stopWatchInit.Start()
             ' Permissions are loaded after the controls and the helper exist, and before the
