@@ -114,6 +114,8 @@ Partial Public Class FormFichaArquitecto
         Catch ex As System.Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frmDetalleTest.Dispose()
         End Try
     End Sub
 
@@ -126,25 +128,25 @@ Partial Public Class FormFichaArquitecto
             If (Me.Tag = "") Then
                 ' The controls inside the three user controls are disposed first, then the form's
                 ' own controls.
-                For Each ctl In CType(UcDatosOrganismo1, System.Windows.Forms.Control).Controls
+                For Each ctl In New System.Collections.ArrayList(CType(UcDatosOrganismo1, System.Windows.Forms.Control).Controls)
                     If ctl IsNot Nothing Then
                         ctl.Dispose()
                         ctl = Nothing
                     End If
                 Next
-                For Each ctl In CType(UcDatosPersona1, System.Windows.Forms.Control).Controls
+                For Each ctl In New System.Collections.ArrayList(CType(UcDatosPersona1, System.Windows.Forms.Control).Controls)
                     If ctl IsNot Nothing Then
                         ctl.Dispose()
                         ctl = Nothing
                     End If
                 Next
-                For Each ctl In CType(UcDirecciones1, System.Windows.Forms.Control).Controls
+                For Each ctl In New System.Collections.ArrayList(CType(UcDirecciones1, System.Windows.Forms.Control).Controls)
                     If ctl IsNot Nothing Then
                         ctl.Dispose()
                         ctl = Nothing
                     End If
                 Next
-                For Each ctl In Me.Controls
+                For Each ctl In New System.Collections.ArrayList(Me.Controls)
                     If ctl IsNot Nothing Then
                         ctl.Dispose()
                         ctl = Nothing
@@ -207,7 +209,7 @@ Partial Public Class FormFichaArquitecto
     ''' </summary>
     Protected Function GuardarNuevoColegiado() As Boolean
         Try
-            m_oMeFormFichaArquitectoCode.GuardarNuevoColegiado()
+            Return m_oMeFormFichaArquitectoCode.GuardarNuevoColegiado()
         Catch oEx As LogSavedException
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, oEx.Message)
         Catch ex As System.Exception
@@ -222,6 +224,7 @@ Partial Public Class FormFichaArquitecto
     Protected Function GuardarCambios() As Boolean
         Try
             m_oMeFormFichaArquitectoCode.GuardarCambios()
+            Return True
         Catch oEx As LogSavedException
             WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, oEx.Message)
         Catch ex As System.Exception
