@@ -59,9 +59,10 @@ Partial Public Class FormFichaArquitectoCode
         Try
             If Not m_frmMeFormFichaArquitecto.IdEntidad = Nothing Then
                 ' The menu item is made checkable and checked while the accounts list is open.
-                ' It is unchecked after the dialog closes, but only on the normal path.
+                ' It is unchecked after the dialog closes, or if opening it fails.
                 m_frmMeFormFichaArquitecto.WinMenuEditarCobrosPagos.Checkable = True
                 m_frmMeFormFichaArquitecto.WinMenuEditarCobrosPagos.Checked = True
+                Try
 
                 '----------------------------------------------------------------------
                 'Obtengo las Cuentas del colegiado
@@ -71,7 +72,7 @@ Partial Public Class FormFichaArquitectoCode
                 ' The guard above tests IdEntidad, but the accounts are fetched by
                 ' IdColegiado, passed as a string. The list is bound to the "Cuentas" table of
                 ' the result.
-                Dim formSeleccionElementos As New FormSeleccionElementos(currentNavision.DameCuentasColegiados(m_frmMeFormFichaArquitecto.IdColegiado.ToString()).tables("Cuentas"), False, "Cuentas", Nothing)
+                Using formSeleccionElementos As New FormSeleccionElementos(currentNavision.DameCuentasColegiados(m_frmMeFormFichaArquitecto.IdColegiado.ToString()).tables("Cuentas"), False, "Cuentas", Nothing)
                 formSeleccionElementos.Width = 350
                 formSeleccionElementos.ChangeLanguage(Generic.Resources.ResourcesPool.Manager)
                 formSeleccionElementos.ChangeColor()
@@ -79,7 +80,10 @@ Partial Public Class FormFichaArquitectoCode
                 ' ShowDialog blocks until the list is closed, so the menu item stays checked
                 ' exactly while the accounts list is open.
                 formSeleccionElementos.ShowDialog()
+                End Using
+                Finally
                 m_frmMeFormFichaArquitecto.WinMenuEditarCobrosPagos.Checked = False
+                End Try
             Else
                 WinMsgForm.ShowError(GetString("TextCondicionEditar"))
             End If
