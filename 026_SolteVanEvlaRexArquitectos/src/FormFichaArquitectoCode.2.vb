@@ -308,9 +308,10 @@ Partial Public Class FormFichaArquitectoCode
     Friend Sub UcDatosPersona1_WinPictureBox_Click()
         Try
             If Not Me.m_bitmapFotoColegiado Is Nothing Then
-                Dim frm As New FormFoto(Me.m_bitmapFotoColegiado, ITAMAÑOFOTOX, ITAMAÑOFOTOY, False)
+                Using frm As New FormFoto(Me.m_bitmapFotoColegiado, ITAMAÑOFOTOX, ITAMAÑOFOTOY, False)
                 frm.ApplyStyle(Constantes.oEstilo)
                 frm.ShowDialog()
+                End Using
             End If
         Catch logError As LogSavedException
             Throw logError
@@ -327,9 +328,10 @@ Partial Public Class FormFichaArquitectoCode
     Friend Sub UcDatosPersona1_WinPictureBoxFirma_Click()
         Try
             If Not Me.m_bitmapFirmaColegiado Is Nothing Then
-                Dim frm As New FormFoto(Me.m_bitmapFirmaColegiado, ITAMAÑOFIRMAX, ITAMAÑOFIRMAY, True)
+                Using frm As New FormFoto(Me.m_bitmapFirmaColegiado, ITAMAÑOFIRMAX, ITAMAÑOFIRMAY, True)
                 frm.ApplyStyle(Constantes.oEstilo)
                 frm.ShowDialog()
+                End Using
             End If
         Catch logError As LogSavedException
             Throw logError
