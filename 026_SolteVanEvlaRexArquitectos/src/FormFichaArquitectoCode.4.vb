@@ -326,6 +326,7 @@ Partial Public Class FormFichaArquitectoCode
             frm.DisabledButtonAceptar = True
             frm.Text = "Servicios"
             frm.ShowDialog()
+            frm.Dispose()
         Catch ex As Log.LogSavedException
             Throw ex
         Catch ex As Exception
@@ -350,6 +351,7 @@ Partial Public Class FormFichaArquitectoCode
             frm.DisabledButtonAceptar = True
             frm.Text = "Servicios"
             frm.ShowDialog()
+            frm.Dispose()
         Catch ex As Log.LogSavedException
             Throw ex
         Catch ex As Exception
@@ -440,10 +442,10 @@ Partial Public Class FormFichaArquitectoCode
                     Dim ambit As String
                     ' 30 is only the starting capacity; the builder grows as needed.
                     Dim nombreCompleto As StringBuilder = New StringBuilder(30)
-                    ' First surname, second surname and name are joined with no separator, so
-                    ' "AB", "CD" and "EF" give "ABCDEF".
-                    nombreCompleto.Append(m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxPApellido.Text)
-                    nombreCompleto.Append(m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxSApellido.Text)
+                    ' First surname, second surname and name are joined with a space between
+                    ' them, so "AB", "CD" and "EF" give "AB CD EF".
+                    nombreCompleto.Append(m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxPApellido.Text).Append(" ")
+                    nombreCompleto.Append(m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxSApellido.Text).Append(" ")
                     nombreCompleto.Append(m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxNombre.Text)
                     ambit = nombreCompleto.ToString()
                     Dim frm As New FormSociedades(m_frmMeFormFichaArquitecto.IdColegiado, CInt(m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue), ambit, m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxNIF.Text)
