@@ -379,7 +379,7 @@ Partial Public Class FormFichaArquitectoCode
             ' is empty, then insert when the enabled state flipped, then update when anything
             ' else changed. With no change, no call is made, but the id and AcceptChanges
             ' below still run.
-            If oRowEntidad(CAMPO_NIF) = "" Then
+            If IsDBNull(oRowEntidad(CAMPO_NIF)) OrElse oRowEntidad(CAMPO_NIF) = "" Then
                 ' CLng throws on an empty or non-numeric member number. The exception is
                 ' logged remotely and rethrown as LogSavedException. CInt turns a combo with
                 ' no selection (Nothing) into 0.
@@ -396,8 +396,8 @@ Partial Public Class FormFichaArquitectoCode
                 oArquitecto.InsertColegiado(CLng(m_frmMeFormFichaArquitecto.WinTextBoxNumColegiado.Text), nTipoEntidad, sNIF, _
                                        sObservaciones, CInt(m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue), CInt(m_frmMeFormFichaArquitecto.WinComboBoxDelegacion.SelectedValue), m_frmMeFormFichaArquitecto.WinDateTimePickerAlta.Value, _
                                        m_frmMeFormFichaArquitecto.WinTextBoxNumConSup.Text.Trim(), New Generic.ServiceComponents.Number(m_frmMeFormFichaArquitecto.WinComboBoxColOrigen.SelectedValue), m_frmMeFormFichaArquitecto.WinTextBoxCodOrigen.Text.Trim(), CInt(m_frmMeFormFichaArquitecto.WinComboBoxGesCobro.SelectedValue), _
-                                       m_frmMeFormFichaArquitecto.WinCheckBoxExtranjero.Checked, m_frmMeFormFichaArquitecto.WinCheckBoxHabilitado.Checked, sNombre, m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxPApellido.Text, _
-                                       m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxSApellido.Text, dFechaNacimiento, sSexo, m_frmMeFormFichaArquitecto.UcDatosPersona1.WinCheckBoxEmpleado.Checked, _
+                                       m_frmMeFormFichaArquitecto.WinCheckBoxExtranjero.Checked, m_frmMeFormFichaArquitecto.WinCheckBoxHabilitado.Checked, sNombre, m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxPApellido.Text.Trim(), _
+                                       m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxSApellido.Text.Trim(), dFechaNacimiento, sSexo, m_frmMeFormFichaArquitecto.UcDatosPersona1.WinCheckBoxEmpleado.Checked, _
                                        m_frmMeFormFichaArquitecto.UcDatosPersona1.WinCheckBoxArquitecto.Checked, m_frmMeFormFichaArquitecto.UcDatosPersona1.WinCheckBoxEncargante.Checked, CInt(m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinComboBoxTipos.SelectedValue), EstadoDeUsuario.UsuarioConectado, False, True, CInt(m_dSetColegiado.Tables(TABLA_COLEGIADOS).Rows(0)(CAMPO_ID_COLEGIADO, DataRowVersion.Original)))
 
             ElseIf m_bHaHabidoCambio Then
@@ -405,8 +405,8 @@ Partial Public Class FormFichaArquitectoCode
                 oArquitecto.UpdateColegiado(CLng(m_frmMeFormFichaArquitecto.WinTextBoxNumColegiado.Text), nTipoEntidad, sNIF, _
                                        sObservaciones, CInt(m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue), CInt(m_frmMeFormFichaArquitecto.WinComboBoxDelegacion.SelectedValue), m_frmMeFormFichaArquitecto.WinDateTimePickerAlta.Value, _
                                        m_frmMeFormFichaArquitecto.WinTextBoxNumConSup.Text.Trim(), New Generic.ServiceComponents.Number(m_frmMeFormFichaArquitecto.WinComboBoxColOrigen.SelectedValue), m_frmMeFormFichaArquitecto.WinTextBoxCodOrigen.Text.Trim(), CInt(m_frmMeFormFichaArquitecto.WinComboBoxGesCobro.SelectedValue), _
-                                       m_frmMeFormFichaArquitecto.WinCheckBoxExtranjero.Checked, m_frmMeFormFichaArquitecto.WinCheckBoxHabilitado.Checked, sNombre, m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxPApellido.Text, _
-                                       m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxSApellido.Text, dFechaNacimiento, sSexo, m_frmMeFormFichaArquitecto.UcDatosPersona1.WinCheckBoxEmpleado.Checked, _
+                                       m_frmMeFormFichaArquitecto.WinCheckBoxExtranjero.Checked, m_frmMeFormFichaArquitecto.WinCheckBoxHabilitado.Checked, sNombre, m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxPApellido.Text.Trim(), _
+                                       m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxSApellido.Text.Trim(), dFechaNacimiento, sSexo, m_frmMeFormFichaArquitecto.UcDatosPersona1.WinCheckBoxEmpleado.Checked, _
                                        m_frmMeFormFichaArquitecto.UcDatosPersona1.WinCheckBoxArquitecto.Checked, m_frmMeFormFichaArquitecto.UcDatosPersona1.WinCheckBoxEncargante.Checked, CInt(m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinComboBoxTipos.SelectedValue), EstadoDeUsuario.UsuarioConectado)
             End If
 
