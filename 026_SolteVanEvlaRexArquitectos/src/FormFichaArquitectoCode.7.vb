@@ -67,7 +67,11 @@ Partial Public Class FormFichaArquitectoCode
             End If
 
             dtEntidades.Columns.Add(CAMPO_OBSERVACIONES, Type.GetType("System.String"))
-            aColumnsEntidades(3) = m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxObservaciones.Text.Trim()
+            If m_frmMeFormFichaArquitecto.WinComboBoxTipoColegiado.SelectedValue = ComponentesDeServidor.Constantes.TiposColegiados.Arquitectos Then
+                aColumnsEntidades(3) = m_frmMeFormFichaArquitecto.UcDatosPersona1.WinTextBoxObservaciones.Text.Trim()
+            Else
+                aColumnsEntidades(3) = m_frmMeFormFichaArquitecto.UcDatosOrganismo1.WinTextBoxObservaciones.Text.Trim()
+            End If
             dtEntidades.Rows.Add(aColumnsEntidades)
 
             m_dSetColegiado.Tables.Add(dtEntidades)
