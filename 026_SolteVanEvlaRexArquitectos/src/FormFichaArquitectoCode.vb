@@ -103,7 +103,7 @@ Partial Public Class FormFichaArquitectoCode
 
             ' LogSavedException means the error has already been logged, so it is passed on
             ' unchanged. Any other exception is logged once and replaced by LogSavedException.
-            ' Every method in this class follows this pattern.
+            ' Every method in this class follows this pattern, except the worker threads, which only log.
             Throw OExLogSave
 
         Catch Ex As Exception
@@ -384,19 +384,19 @@ Partial Public Class FormFichaArquitectoCode
             oResponse = oWR.GetResponse()
             'le asignamos un stream
             oStream = oResponse.GetResponseStream
-            m_bitmapFotoColegiado = New Bitmap(oStream)
-            Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
-            Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFotoCol.Image = Me.m_bitmapFotoColegiado
+            Using bmpDescarga As New Bitmap(oStream)
+                m_bitmapFotoColegiado = New Bitmap(bmpDescarga)
+            End Using
+            Me.m_frmMeFormFichaArquitecto.Invoke(New MethodInvoker(AddressOf Me.MostrarFotoColegiado))
 
         Catch oExcWeb As Net.WebException
 
+            If (Not oExcWeb.Response Is Nothing) Then oExcWeb.Response.Close()
             ' Any failure while showing the placeholder is swallowed, so a missing photo never
             ' surfaces as an error.
             Try
                 'en vez de dejarlo en blanco ponemos una foto mostrando que si no hay foto y que habra q escanearla
-                Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
-                Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFotoCol.Image = Generic.Resources.ResourcesPool.GetBitmap("imgFotoNoDisponiblePequena")
-                Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFotoCol.Cursor = Cursors.Default
+                Me.m_frmMeFormFichaArquitecto.Invoke(New MethodInvoker(AddressOf Me.MostrarFotoNoDisponible))
             Catch ex As Exception
                 'Se produce la excepcion por que no existe fichero foto.
             End Try
@@ -406,7 +406,7 @@ Partial Public Class FormFichaArquitectoCode
 
         Catch Ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(Ex)
-            Throw New Generic.Log.LogSavedException
+            ' Nothing on this thread can handle the error, so it is only logged.
 
         Finally
 
@@ -426,6 +426,17 @@ Partial Public Class FormFichaArquitectoCode
 
         End Try
 
+    End Sub
+
+    Private Sub MostrarFotoColegiado()
+        Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
+        Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFotoCol.Image = Me.m_bitmapFotoColegiado
+    End Sub
+
+    Private Sub MostrarFotoNoDisponible()
+        Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
+        Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFotoCol.Image = Generic.Resources.ResourcesPool.GetBitmap("imgFotoNoDisponiblePequena")
+        Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFotoCol.Cursor = Cursors.Default
     End Sub
 
     ''' <summary>
@@ -481,21 +492,18 @@ Partial Public Class FormFichaArquitectoCode
             oResponse = oWR.GetResponse()
             'le asignamos un stream
             oStream = oResponse.GetResponseStream
-            m_bitmapFirmaColegiado = New Bitmap(oStream)
-            Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFirmaCol.SizeMode = PictureBoxSizeMode.StretchImage
-            Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFirmaCol.Image = Me.m_bitmapFirmaColegiado
-            'habra q poner algo para saber que podemos pulsar en la firma para ampliarla
-            Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFirmaCol.Cursor = Cursors.Hand
+            Using bmpDescarga As New Bitmap(oStream)
+                m_bitmapFirmaColegiado = New Bitmap(bmpDescarga)
+            End Using
+            Me.m_frmMeFormFichaArquitecto.Invoke(New MethodInvoker(AddressOf Me.MostrarFirmaColegiado))
 
         Catch oExcWeb As Net.WebException
 
+            If (Not oExcWeb.Response Is Nothing) Then oExcWeb.Response.Close()
             Try
 
                 'en vez de dejarlo en blanco ponemos una foto mostrando que si no hay foto y que habra q escanearla
-                Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFirmaCol.SizeMode = PictureBoxSizeMode.StretchImage
-                Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFirmaCol.Image = Generic.Resources.ResourcesPool.GetBitmap("imgIconoVacio")
-                ' Reset here so the hand cursor is only shown when a real signature was loaded.
-                Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFirmaCol.Cursor = Cursors.Default
+                Me.m_frmMeFormFichaArquitecto.Invoke(New MethodInvoker(AddressOf Me.MostrarFirmaVacia))
             Catch ex As Exception
                 'Se produce la excepcion por que no existe fichero foto.
             End Try
@@ -505,7 +513,7 @@ Partial Public Class FormFichaArquitectoCode
 
         Catch Ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(Ex)
-            Throw New Generic.Log.LogSavedException
+            ' Nothing on this thread can handle the error, so it is only logged.
 
         Finally
 
@@ -523,6 +531,20 @@ Partial Public Class FormFichaArquitectoCode
 
         End Try
 
+    End Sub
+
+    Private Sub MostrarFirmaColegiado()
+        Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFirmaCol.SizeMode = PictureBoxSizeMode.StretchImage
+        Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFirmaCol.Image = Me.m_bitmapFirmaColegiado
+        'habra q poner algo para saber que podemos pulsar en la firma para ampliarla
+        Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFirmaCol.Cursor = Cursors.Hand
+    End Sub
+
+    Private Sub MostrarFirmaVacia()
+        Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFirmaCol.SizeMode = PictureBoxSizeMode.StretchImage
+        Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFirmaCol.Image = Generic.Resources.ResourcesPool.GetBitmap("imgIconoVacio")
+        ' Reset here so the hand cursor is only shown when a real signature was loaded.
+        Me.m_frmMeFormFichaArquitecto.UcDatosPersona1.WinPictureBoxFirmaCol.Cursor = Cursors.Default
     End Sub
 
 #End Region
