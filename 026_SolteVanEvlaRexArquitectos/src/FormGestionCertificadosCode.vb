@@ -320,7 +320,7 @@ Public Class FormGestionCertificadosCode
 
         Try
 
-            ' Only the last renewal row's dates decide this, and an empty renewal grid blocks the
+            ' Every renewal row's dates must be in range, and an empty renewal grid blocks the
             ' save.
             If CompruebaFechasCertificadosColrenovacion() Then
                 firmaDigital = New FirmaDigital
@@ -794,12 +794,13 @@ Public Class FormGestionCertificadosCode
                 dFechaInicio = CDate(winDataGrid.Item(iGrid + 1, 5).Text).ToShortDateString
                 dFechaFin = CDate(winDataGrid.Item(iGrid + 1, 6).Text).ToShortDateString
                 dFechaActual = Now
-                ' Each pass overwrites the result, so only the last row counts. With no rows the
+                ' The first out-of-range row ends the check with False. With no rows the
                 ' function returns False.
                 If dFechaActual >= dFechaInicio And dFechaActual <= dFechaFin Then
                     CompruebaFechasCertificadosColrenovacion = True
                 Else
                     CompruebaFechasCertificadosColrenovacion = False
+                    Exit For
                 End If
             Next
             winDataGrid = Nothing
@@ -831,8 +832,8 @@ Public Class FormGestionCertificadosCode
             CompruebaFechasCertificadosCol = True
             winDataGrid = m_frmGestionCertificados.WinDataGridCertificados
             For iGrid = 0 To winDataGrid.Binder.RecordCount - 1
-                ' An unparsable date sets the tally to -1, which fails the check unless a later
-                ' current row in the same tally brings it back to 0 or 1.
+                ' An unparsable date sets the tally to -1, which fails the check; later current
+                ' rows in the same tally leave it at -1.
                 If Not IsDate(winDataGrid.Item(iGrid + 1, 6).Text) OrElse Not IsDate(winDataGrid.Item(iGrid + 1, 7).Text) Then
                     iCertificadosVigentes = -1
                 Else
@@ -841,14 +842,15 @@ Public Class FormGestionCertificadosCode
                     dFechaActual = Now
                     ' Here the bounds are strict, unlike the inclusive check on renewals.
                     If dFechaActual > dFechaInicio And dFechaActual < dFechaFin Then
-                        iCertificadosVigentes = iCertificadosVigentes + 1
+                        If iCertificadosVigentes <> -1 Then iCertificadosVigentes = iCertificadosVigentes + 1
                         sCertificadosVig = sCertificadosVig & " " & winDataGrid.Item(iGrid + 1, 9).Text
                     End If
                 End If
-                ' Rows are read in grid order. The tally is evaluated and reset whenever column 2
-                ' differs from the last value seen, and at the final row, so it relies on one
+                ' Rows are read in grid order. The tally is evaluated and reset at the final row and
+                ' whenever the next row's column 2 differs from this row's, so it relies on one
                 ' member's rows being adjacent.
-                If iIdCer <> winDataGrid.Item(iGrid + 1, 2).Text Or iGrid + 1 = winDataGrid.Binder.RecordCount Then
+                If iGrid + 1 = winDataGrid.Binder.RecordCount OrElse winDataGrid.Item(iGrid + 2, 2).Text <> winDataGrid.Item(iGrid + 1, 2).Text Then
+                    iIdCer = winDataGrid.Item(iGrid + 1, 2).Text
                     ' 0 or 1 current certificates pass. Any other tally shows a message, moves to
                     ' the date column and fails, and the loop goes on, so several messages can
                     ' appear.
@@ -904,10 +906,9 @@ Public Class FormGestionCertificadosCode
                     iCer = iGrid
                 End If
                 If iGrid + 1 = winDataGrid.Binder.RecordCount Then
-                    ' The message appears only when that last missing index is neither 0 nor 1.
-                    ' For example, missing files in rows 0 and 3 give index 3 and list both, while
-                    ' a single miss in row 1 passes.
-                    If iCer <> 1 And iCer <> 0 Then
+                    ' The message appears when any pfx file is missing and lists every missing
+                    ' name.
+                    If sPfxNoexiste <> "" Then
                         CompruebaPfx = False
                         WinMsgForm.ShowMsg("Pfx no disponibles " & sPfxNoexiste)
                         winDataGrid.CurrentCell.MoveTo(iGrid + 1, 7)
@@ -949,9 +950,9 @@ Public Class FormGestionCertificadosCode
                     iCer = iGrid
                 End If
                 If iGrid + 1 = winDataGrid.Binder.RecordCount Then
-                    ' This uses the same last-missing-index rule as CompruebaPfx: a miss found
-                    ' only at index 0 or 1 shows nothing.
-                    If iCer <> 1 And iCer <> 0 Then
+                    ' As in CompruebaPfx, any missing file shows the message with every missing
+                    ' name.
+                    If sCerNoexiste <> "" Then
                         CompruebaCer = False
                         WinMsgForm.ShowMsg("Cer no disponibles  " & sCerNoexiste)
                         winDataGrid.CurrentCell.MoveTo(iGrid + 1, 7)
