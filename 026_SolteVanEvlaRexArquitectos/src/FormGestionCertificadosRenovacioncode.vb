@@ -824,6 +824,17 @@ Public Class FormGestionCertificadosRenovacioncode
             With m_frmGestionCertificadosRenovacion.WinDataGridCertificados
                 For iCount = 0 To .Binder.RecordCount - 1
 
+                    If iIdEntidad <> CDbl(.Item(iCount + 1, 7).Text) Then
+                        If Not (iEstuvo = 1 Or iEstuvo = 0) Then
+                            CompruebaFechasCertificadosCol = False
+                            WinMsgForm.ShowMsg(iIdEntidad.ToString & " " & ResourcesPool.GetString("TextMessageSoloUnCertificadoVigente") & " " & sValor)
+                            .CurrentCell.MoveTo(iCount, 12)
+                        End If
+                        iIdEntidad = CInt(.Item(iCount + 1, 7).Text)
+                        iEstuvo = 0
+                        sValor = ""
+                    End If
+
                     ' Grid rows start at 1 here, since row 0 is the header, so record iCount
                     ' is read from row iCount + 1.
                     If IsDate(.Item(iCount + 1, 11).Text) AndAlso _
@@ -837,7 +848,7 @@ Public Class FormGestionCertificadosRenovacioncode
                         If dtFechaAlta > dtFechaInicioValidez _
                             And dtFechaAlta < dtFechaFinValidez Then
 
-                            iEstuvo = iEstuvo + 1
+                            If iEstuvo <> -1 Then iEstuvo = iEstuvo + 1
                             sValor = sValor & " " & .Item(iCount + 1, 14).Text
                         End If
                     Else
@@ -851,7 +862,7 @@ Public Class FormGestionCertificadosRenovacioncode
                     ' one entity must arrive next to each other; the group is judged when that
                     ' value changes or the last row is reached, and the counters are then
                     ' reset for the next group.
-                    If iIdEntidad <> CDbl(.Item(iCount + 1, 7).Text) Or iCount + 1 = .Binder.RecordCount Then
+                    If iCount + 1 = .Binder.RecordCount Then
                         ' A group passes only with zero or one currently valid certificate. A
                         ' count of 2 or more, or the -1 set by an unreadable date, makes the
                         ' result False. Checking goes on after a failure, so every failing
