@@ -173,9 +173,8 @@ Public Class FormRegistroSociedadCode
 			' Without a chosen row this does nothing and shows no message.
 			If m_iIdRegistroEliminar <> 0 Then
 				If m_frmMeFormRegistroSociedad.cmbTiposBorrado.SelectedIndex > -1 Then
-					' The reason sent is the item's position in the combo list, not its bound
-					' value.
-					iMotivoBaja = m_frmMeFormRegistroSociedad.cmbTiposBorrado.SelectedIndex
+					' The reason sent is the item's bound value, the reason id.
+					iMotivoBaja = CInt(m_frmMeFormRegistroSociedad.cmbTiposBorrado.SelectedValue)
 					oArquitectos = New Arquitecto
                        oArquitectos.UpdateFechaBajaRegistroSociedad(m_iIdRegistroEliminar, iMotivoBaja, EstadoDeUsuario.UsuarioConectado)
 					Me.CargarDatosRegistro()
@@ -211,10 +210,10 @@ Public Class FormRegistroSociedadCode
 	Friend Sub MenuNuevaInscripcion()
 		Dim dView As DataView
 		Try
-			' Calling this with True switches the shared view, and so the grid, to current
-			' rows. A new registration is only offered while the member has no current
+			' A separate view counts the current rows, so the shared view and the grid keep
+			' their filter. A new registration is only offered while the member has no current
 			' registration.
-			dView = Me.GetDataViewRegistros(True)
+			dView = New DataView(m_dSetRegistro.Tables(0), "Fecha_Baja IS NULL ", "", DataViewRowState.CurrentRows)
 			If dView.Count = 0 Then
 				m_frmMeFormRegistroSociedad.GridRegistro.ChangeDisplayMode(DisplayModes.View)
 				m_frmMeFormRegistroSociedad.rbtVigentes.ChangeDisplayMode(DisplayModes.View)
@@ -338,7 +337,7 @@ Public Class FormRegistroSociedadCode
                        .SetColumnCellType(9, WinDataGrid.CellTypes.ComboBox)
                        .Binder.InternalColumns(9).StyleInfo.DataSource = m_dSetTipos.Tables(0)
                        .Binder.InternalColumns(9).StyleInfo.DisplayMember = m_dSetTipos.Tables(0).Columns("Nombre").ColumnName
-                       .Binder.InternalColumns(9).StyleInfo.ValueMember = m_dSetTipos.Tables(0).Columns("Tipos_Arq_SociedadesProfesionales_Motivos_Baja.id_tipo_motivo_baja").ColumnName
+                       .Binder.InternalColumns(9).StyleInfo.ValueMember = m_dSetTipos.Tables(0).Columns("Id_Tipo_motivo_Baja").ColumnName
                        .Binder.InternalColumns(9).StyleInfo.CellValueType = _
                        Type.GetType("System.Int32")
                        .Binder.InternalColumns(9).StyleInfo.ExclusiveChoiceList = True
