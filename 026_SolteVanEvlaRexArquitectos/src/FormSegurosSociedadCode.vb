@@ -192,7 +192,12 @@ Public Class FormSegurosSociedadCode
                         ' Reads only the first row of the ExisteNif table, so the call is expected
                         ' to return exactly one result row for the NIF.
                         If Not dSet.Tables("ExisteNif").Rows(0)("ExisteNif") = True Then
-                            GuardarNuevoOrganismo()
+                            If Not GuardarNuevoOrganismo() Then
+                                m_iIdEntidadSeguro = -1
+                                m_frmMeFormSegurosSociedad.Cursor = Cursors.Default
+                                WinMsgForm.ShowError(ResourcesPool.DefaultError)
+                                Exit Sub
+                            End If
                         Else
                             bNuevoOrganismo = False
                         End If
@@ -243,7 +248,7 @@ Public Class FormSegurosSociedadCode
                 ' Hay Elemento activo en la grid
                 If m_frmMeFormSegurosSociedad.cmbTiposBorrado.SelectedIndex > -1 Then
                     ' Se ha elegido el tipo de motivo de la baja
-                    iTipoMotivoBaja = m_frmMeFormSegurosSociedad.cmbTiposBorrado.SelectedIndex
+                    iTipoMotivoBaja = CInt(m_frmMeFormSegurosSociedad.cmbTiposBorrado.SelectedValue)
                     ' Hidden grid columns are read by fixed position (2, 1 and 6). Any change to
                     ' the column order returned by GetSegurosSociedad shifts these reads. A cell
                     ' that cannot be converted to Integer or Date raises, and the error is logged.
@@ -668,7 +673,7 @@ Public Class FormSegurosSociedadCode
                 ' while storing Int32 ids. ExclusiveChoiceList limits the cell to those entries.
                 oGrid.Binder.InternalColumns(Columnas.Historico).StyleInfo.DataSource = m_dSetTipos.Tables(0)
                 oGrid.Binder.InternalColumns(Columnas.Historico).StyleInfo.DisplayMember = m_dSetTipos.Tables(0).Columns(CAMPO_NOMBRE).ColumnName
-                oGrid.Binder.InternalColumns(Columnas.Historico).StyleInfo.ValueMember = m_dSetTipos.Tables(0).Columns("Tipos_Arq_SociedadesProfesionales_Motivos_Baja.id_tipo_motivo_baja").ColumnName
+                oGrid.Binder.InternalColumns(Columnas.Historico).StyleInfo.ValueMember = m_dSetTipos.Tables(0).Columns("Id_Tipo_Motivo_Baja").ColumnName
                 oGrid.Binder.InternalColumns(Columnas.Historico).StyleInfo.CellValueType = System.Type.GetType("System.Int32")
                 oGrid.Binder.InternalColumns(Columnas.Historico).StyleInfo.ExclusiveChoiceList = True
                 oGrid.Binder.InternalColumns(Columnas.Historico).StyleInfo.HorizontalAlignment = Syncfusion.Windows.Forms.Grid.GridHorizontalAlignment.Center
@@ -779,7 +784,7 @@ Public Class FormSegurosSociedadCode
             m_frmMeFormSegurosSociedad.UcDatosOrganismo1.WinTextBoxNombre.Text = CStr(drFilaAux.Item(CAMPO_NOMBRE))
             m_frmMeFormSegurosSociedad.UcDatosOrganismo1.WinTextBoxNIF.Text = CStr(drFilaAux.Item(CAMPO_NIF))
             m_frmMeFormSegurosSociedad.UcDatosOrganismo1.WinComboBoxTipos.Text = CStr(drFilaAux.Item("TipoOrganismo"))
-            m_frmMeFormSegurosSociedad.UcDatosOrganismo1.WinTextBoxObservaciones.Text = CStr(drFilaAux.Item(CAMPO_OBSERVACIONES))
+            m_frmMeFormSegurosSociedad.UcDatosOrganismo1.WinTextBoxObservaciones.Text = Convert.ToString(drFilaAux.Item(CAMPO_OBSERVACIONES))
 
             m_frmMeFormSegurosSociedad.UcDatosOrganismo1.comboNifDelegado.Visible = False
             m_frmMeFormSegurosSociedad.UcDatosOrganismo1.WinLabelNifDelegado.Visible = False
