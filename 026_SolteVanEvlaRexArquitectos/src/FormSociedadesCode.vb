@@ -325,9 +325,9 @@ Public Class FormSociedadesCode
                 For i = 0 To m_dSetDatos.Tables(0).Rows.Count - 1
 
                     ' Rows in Deleted state are skipped. Soft-deleted links, which only have
-                    ' Fecha_Final set, are still ordinary rows, so their percentages count
-                    ' toward the total.
-                    If m_dSetDatos.Tables(0).Rows(i).RowState <> DataRowState.Deleted Then
+                    ' Fecha_Final set, are skipped too, so only current links count toward
+                    ' the total.
+                    If m_dSetDatos.Tables(0).Rows(i).RowState <> DataRowState.Deleted AndAlso m_dSetDatos.Tables(0).Rows(i).Item("Fecha_Final") Is DBNull.Value Then
                         If m_dSetDatos.Tables(0).Rows(i).Item("porcentaje") IsNot DBNull.Value Then
                             ' A negative percentage adds 200, which alone pushes the total
                             ' past 100, so any negative entry blocks saving. For example, 60
