@@ -644,6 +644,7 @@ Public Class FormSociedadesProfesionalesCode
                 ' Only dates are compared here; times of day are ignored.
                 If CDate(dtFechaBaja.ToShortDateString) > CDate(dtFechaFinal.ToShortDateString) Then
                     WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageFechaFinalAnteriorFechaInicial"))
+                    bCamposObligatoriosOk = False
                 End If
             End If
             If bCamposObligatoriosOk And bHayCambiosEnControles Then
@@ -1885,8 +1886,8 @@ Public Class FormSociedadesProfesionalesCode
     End Sub
 
     ''' <summary>
-    ''' Returns True when notes, birth date or sex differ from the cached row. Each differing value
-    ''' is also written into that row.
+    ''' Returns True when name, surnames, notes, birth date or sex differ from the cached row. Each
+    ''' differing note, birth date or sex value is also written into that row.
     ''' </summary>
     Private Function ComprobarCambiosPersona() As Boolean
         Dim bHayCambios As Boolean
@@ -1896,6 +1897,7 @@ Public Class FormSociedadesProfesionalesCode
             dRowPersona = m_dSetDatosPersona.Tables(0).Rows(0)
 
             If m_frmFormSociedades.UcDatosPersona.WinTextBoxNombre.Text.Trim <> dRowPersona.Item(CAMPO_NOMBRE) OrElse m_frmFormSociedades.UcDatosPersona.WinTextBoxPApellido.Text.Trim <> dRowPersona.Item(CAMPO_APELLIDO1) OrElse m_frmFormSociedades.UcDatosPersona.WinTextBoxSApellido.Text.Trim <> dRowPersona.Item(CAMPO_APELLIDO2) OrElse bHayCambios Then
+                bHayCambios = True
 
             End If
 
@@ -2153,9 +2155,8 @@ Public Class FormSociedadesProfesionalesCode
                 ' its time part.
                 .dtPickerFechaInicio.Value = CDate(ValoresTrabajoUsuario.FechaTrabajoAltas.ToShortDateString)
 
-                ' The photo is loaded for whatever m_iIdColegiado holds when the worker thread
-                ' runs.
-                CargarFotoColegiado()
+                ' With no colegiado selected the placeholder photo is shown.
+                MostrarFotoColegiado(ResourcesPool.GetBitmap("imgFotoNoDisponiblePequena"), Cursors.Default)
 
                 .checkBoxAdmin.Checked = False
                 .dtTimePickerFechaFinRep.Checked = False
@@ -2727,25 +2728,23 @@ Public Class FormSociedadesProfesionalesCode
             oRequestFoto = System.Net.WebRequest.Create(sRutaArchivo)
             oResponseFoto = oRequestFoto.GetResponse
             oStream = oResponseFoto.GetResponseStream()
-            bmpFotoColegiado = New Bitmap(oStream)
-            m_frmFormSociedades.UcDatosPersona.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
-            m_frmFormSociedades.UcDatosPersona.WinPictureBoxFotoCol.Image = bmpFotoColegiado
-            m_frmFormSociedades.UcDatosPersona.WinPictureBoxFotoCol.Cursor = Cursors.Hand
+            Using bmpDescarga As New Bitmap(oStream)
+                bmpFotoColegiado = New Bitmap(bmpDescarga)
+            End Using
+            m_frmFormSociedades.Invoke(New DelegadoMostrarFoto(AddressOf MostrarFotoColegiado), New Object() {bmpFotoColegiado, Cursors.Hand})
         Catch exWeb As WebException
+            If (Not exWeb.Response Is Nothing) Then exWeb.Response.Close()
             'Por si no existe la foto
             Try
                 ' A WebException, such as a missing photo, shows the placeholder image. Errors
                 ' while doing that are ignored.
-                m_frmFormSociedades.UcDatosPersona.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
-                m_frmFormSociedades.UcDatosPersona.WinPictureBoxFotoCol.Image = ResourcesPool.GetBitmap("imgFotoNoDisponiblePequena")
-                m_frmFormSociedades.UcDatosPersona.WinPictureBoxFotoCol.Cursor = Cursors.Default
+                m_frmFormSociedades.Invoke(New DelegadoMostrarFoto(AddressOf MostrarFotoColegiado), New Object() {ResourcesPool.GetBitmap("imgFotoNoDisponiblePequena"), Cursors.Default})
             Catch ex As Exception
             End Try
         Catch expGuar As LogSavedException
-            Throw expGuar
+            ' Already logged. Nothing is rethrown on this background thread.
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
-            Throw New LogSavedException
         Finally
             ' The stream and the response are closed whatever the outcome, so connections are
             ' released.
@@ -2761,6 +2760,17 @@ Public Class FormSociedadesProfesionalesCode
                 oRequestFoto = Nothing
             End If
         End Try
+    End Sub
+
+    Private Delegate Sub DelegadoMostrarFoto(ByVal imgFoto As Image, ByVal oCursor As Cursor)
+
+    ''' <summary>
+    ''' Shows the given photo in the person panel. It must run on the form's thread.
+    ''' </summary>
+    Private Sub MostrarFotoColegiado(ByVal imgFoto As Image, ByVal oCursor As Cursor)
+        m_frmFormSociedades.UcDatosPersona.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
+        m_frmFormSociedades.UcDatosPersona.WinPictureBoxFotoCol.Image = imgFoto
+        m_frmFormSociedades.UcDatosPersona.WinPictureBoxFotoCol.Cursor = oCursor
     End Sub
 #End Region
 
