@@ -511,6 +511,7 @@ Public Class FormAvisosHistoricoCode
                     ' Close runs whether the dialog was accepted or not. The reference is released
                     ' in Finally even when an exception occurs.
                     formAvisosAcuseRecibo.Close()
+                    formAvisosAcuseRecibo.Dispose()
                 Else
                     WinMsgForm.ShowError("Aviso sin acuse")
 
