@@ -20,7 +20,7 @@ Public Class FormAvisosManuales
     Private m_sCodigoDoc As String
     Private m_sTitulo As String
     ''' <summary>
-    ''' Series given at construction. Only the first constructor sets it.
+    ''' Series given at construction.
     ''' </summary>
     Private m_EnumSerieInicial As ETipoSerie
     Friend m_bLoad As Boolean
@@ -206,6 +206,7 @@ Public Class FormAvisosManuales
         Me.Id_Expediente = Id_Expediente
         Me.Id_Documento = Id_Documento
         Me.EnumSerieAviso = EnumSerieAviso
+        Me.m_EnumSerieInicial = EnumSerieAviso
         Me.m_oMeFormAvisosManualesCode = New FormAvisosManualesCode(Me)
         InitializeComponent()
         Me.m_bDocumentodeRenuncia = False
@@ -737,9 +738,8 @@ Public Class FormAvisosManuales
 
                 ETipoReceptor = EReceptoresAvisosManuales.Colegiados
                 ' Restores the series passed to the constructor, which undoes the
-                ' NoColegiadoTieneMinutas set by the Encargantes radio. Only the first constructor
-                ' fills m_EnumSerieInicial, so after the other constructor it holds the enum
-                ' default.
+                ' NoColegiadoTieneMinutas set by the Encargantes radio. Both constructors fill
+                ' m_EnumSerieInicial.
                 EnumSerieAviso = m_EnumSerieInicial
 
 
