@@ -121,6 +121,7 @@ Partial Public Class FormAvisosManualesCode
                         ' cancelled picker.
                         iIdPlantilla = -1
                     End If
+                    Formulario.Dispose()
 
                     ' Only a positive id sends a notice. -1 shows the "not available" message,
                     ' and -2 ends silently.
@@ -281,6 +282,7 @@ Partial Public Class FormAvisosManualesCode
                         iIdPlantilla = -1
 
                     End If
+                    Formulario.Dispose()
 
                     If iIdPlantilla > 0 Then
 
@@ -447,6 +449,7 @@ Partial Public Class FormAvisosManualesCode
                     ElseIf oDataSetPlantillas.Tables(0).Rows.Count = 0 Then
                         iIdPlantilla = -1
                     End If
+                    Formulario.Dispose()
 
                     If iIdPlantilla > 0 Then
 
