@@ -107,6 +107,7 @@ Partial Public Class FormAvisosManualesCode
 				ElseIf dsPlantillas.Tables(0).Rows.Count = 0 Then
 					iPlantilla = -1
 				End If
+				frmSeleccionarTipoPlantilla.Dispose()
 
 				' Only a positive template id creates a notice. The datasets are replaced
 				' before Refrescar reloads them.
