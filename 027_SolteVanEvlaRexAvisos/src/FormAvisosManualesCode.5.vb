@@ -175,7 +175,7 @@ Partial Public Class FormAvisosManualesCode
     ''' <summary>
     ''' Strips markup by cutting, on each pass, from the first "&lt;" to the first "&gt;":
     ''' "a&lt;b&gt;c" becomes "ac". If the first "&gt;" comes before the first "&lt;", or no
-    ''' "&gt;" follows it, the joined parts come out longer than the text, so the whole text is
+    ''' "&gt;" follows it, the joined parts come out no shorter than the text, so the whole text is
     ''' emptied: "a&lt;b" returns "".
     ''' </summary>
     Private Function QuitarTagsHTML(ByVal sTexto As String) As String
@@ -199,7 +199,7 @@ Partial Public Class FormAvisosManualesCode
                 iPosFin = sTextoSalida.IndexOf(">")
                 sParte1 = sTextoSalida.Substring(0, iPosInicio)
                 sParte2 = sTextoSalida.Substring(iPosFin + 1)
-                If (sParte1 + sParte2).Length > sTextoSalida.Length Then
+                If (sParte1 + sParte2).Length >= sTextoSalida.Length Then
                     iPosFin = 0 : iPosInicio = 0 : sParte1 = "" : sParte2 = ""
                 End If
                 sTextoSalida = sParte1 + sParte2
