@@ -130,6 +130,7 @@ Partial Public Class FormAvisosManualesCode
                 ElseIf (oDatSetPlantillas.Tables(0).Rows.Count = 0) Then
                     nIdPlantilla = -1
                 End If
+                frmDlgTiposAviso.Dispose()
 
 
                 ' nIdPlantilla starts at 0. A template id of 0 or a dialog returning 0
@@ -239,9 +240,12 @@ Partial Public Class FormAvisosManualesCode
                     ' Repaints the main form where the dialog was.
                     nOrganismoSeleccionado = frmDlgComboSeleccion.iValorSeleccionado
                     m_frmMeFormAvisosManuales.Refresh()
-                    frmDlgComboSeleccion.Close()
-                    frmDlgComboSeleccion.Dispose()
+                ElseIf nIdPlantilla > 0 Then
+                    nIdPlantilla = -2
                 End If
+                frmDlgComboSeleccion.Close()
+                frmDlgComboSeleccion.Dispose()
+                frmDlgTiposAviso.Dispose()
 
                 If nIdPlantilla > 0 Then
 
@@ -332,9 +336,12 @@ Partial Public Class FormAvisosManualesCode
                 If frmDlgComboSeleccion.ShowDialog() = Windows.Forms.DialogResult.OK Then
                     nOrganismoSeleccionado = frmDlgComboSeleccion.iValorSeleccionado
                     m_frmMeFormAvisosManuales.Refresh()
-                    frmDlgComboSeleccion.Close()
-                    frmDlgComboSeleccion.Dispose()
+                ElseIf nIdPlantilla > 0 Then
+                    nIdPlantilla = -2
                 End If
+                frmDlgComboSeleccion.Close()
+                frmDlgComboSeleccion.Dispose()
+                frmDlgTiposAviso.Dispose()
 
                 If nIdPlantilla > 0 Then
 
@@ -423,9 +430,12 @@ Partial Public Class FormAvisosManualesCode
                 If frmDlgComboSeleccion.ShowDialog() = Windows.Forms.DialogResult.OK Then
                     nOrganismoSeleccionado = frmDlgComboSeleccion.iValorSeleccionado
                     m_frmMeFormAvisosManuales.Refresh()
-                    frmDlgComboSeleccion.Close()
-                    frmDlgComboSeleccion.Dispose()
+                ElseIf nIdPlantilla > 0 Then
+                    nIdPlantilla = -2
                 End If
+                frmDlgComboSeleccion.Close()
+                frmDlgComboSeleccion.Dispose()
+                frmDlgTiposAviso.Dispose()
 
 
                 If nIdPlantilla > 0 Then
@@ -515,9 +525,12 @@ Partial Public Class FormAvisosManualesCode
                 If frmDlgComboSeleccion.ShowDialog() = Windows.Forms.DialogResult.OK Then
                     nOrganismoSeleccionado = frmDlgComboSeleccion.iValorSeleccionado
                     m_frmMeFormAvisosManuales.Refresh()
-                    frmDlgComboSeleccion.Close()
-                    frmDlgComboSeleccion.Dispose()
+                ElseIf nIdPlantilla > 0 Then
+                    nIdPlantilla = -2
                 End If
+                frmDlgComboSeleccion.Close()
+                frmDlgComboSeleccion.Dispose()
+                frmDlgTiposAviso.Dispose()
 
 
                 If nIdPlantilla > 0 Then
@@ -600,6 +613,7 @@ Partial Public Class FormAvisosManualesCode
                 ElseIf (oDatSetPlantillas.Tables(0).Rows.Count = 0) Then
                     nIdPlantilla = -1
                 End If
+                frmDlgTiposAviso.Dispose()
 
                 If nIdPlantilla > 0 Then
 
