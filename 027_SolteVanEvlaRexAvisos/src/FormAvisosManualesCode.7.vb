@@ -75,6 +75,7 @@ Partial Public Class FormAvisosManualesCode
                 ElseIf dsPlantillas.Tables(0).Rows.Count = 0 Then
                     iPlantilla = -1
                 End If
+                frmPlantilla.Dispose()
 
                 ' Both notice DataSets are replaced with empty ones before each send.
                 If iPlantilla > 0 Then
@@ -103,7 +104,7 @@ Partial Public Class FormAvisosManualesCode
                             oValues)
 
                     Catch MensajeError
-
+                        Throw
                     End Try
 
                     Refrescar()
@@ -190,6 +191,7 @@ Partial Public Class FormAvisosManualesCode
                                 .Refresh()
                             End If
                             frmAvisosAcuseRecibo.Close()
+                            frmAvisosAcuseRecibo.Dispose()
 
                         Else
                             WinMsgForm.ShowError("Aviso sin acuse: " + vbCrLf + vbCrLf + sCodigoDestinatario + " " + vbCrLf + sDestinatario)
@@ -340,6 +342,8 @@ Partial Public Class FormAvisosManualesCode
             ElseIf dsPTomar.Tables(0).Rows.Count = 0 Then
                 iPlantilla = -1
             End If
+            frmPlantilla.Dispose()
+            If iPlantilla <= 0 Then Exit Sub
 
             'Generación masiva del aviso 
             oGestorAvisos = New GestorAvisos
@@ -461,6 +465,8 @@ Partial Public Class FormAvisosManualesCode
             ElseIf dsPTomar.Tables(0).Rows.Count = 0 Then
                 iPlantilla = -1
             End If
+            frmPlantilla.Dispose()
+            If iPlantilla <= 0 Then Exit Sub
 
             'Generación masiva del aviso 
             oGestorAvisos = New GestorAvisos
