@@ -128,7 +128,7 @@ Partial Public Class FormAvisosManualesCode
             ElseIf m_frmMeFormAvisosManuales.EnumSerieAviso = ComponentesDeServidor.Constantes.ETipoSerie.ListadoPeticDocTrib Then
                 m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.Visible = True
                 m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesEnc.Visible = False
-                m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesEnc.SelectedValue = m_frmMeFormAvisosManuales.EnumSerieAviso
+                m_frmMeFormAvisosManuales.WinComboBoxTiposSeriesCol.SelectedValue = m_frmMeFormAvisosManuales.EnumSerieAviso
             End If
 
             CargarComboEntidadesColegiados(m_frmMeFormAvisosManuales.Id_Expediente, m_frmMeFormAvisosManuales.Id_Documento)
