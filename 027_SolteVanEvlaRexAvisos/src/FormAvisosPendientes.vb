@@ -48,8 +48,8 @@ Partial Public Class FormAvisosPendientes
             oContextMenu = New WinXPContextMenu()
             oContextMenu.ResourceKeyForText = "TextVacio"
             oContextMenu.AddMenuItem("TextColegio", AddressOf RefrescarColegio)
+            m_WXPcontextMenu.AddContextMenu(oContextMenu)
         End If
-        m_WXPcontextMenu.AddContextMenu(oContextMenu)
 
         oContextMenu = New WinXPContextMenu()
         oContextMenu.ResourceKeyForText = "TextVacio"
