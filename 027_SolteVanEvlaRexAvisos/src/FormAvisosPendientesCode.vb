@@ -289,6 +289,7 @@ Public Class FormAvisosPendientesCode
                 ' Grid row iContador + 1 corresponds to table row iContador, and grid column
                 ' 18 is the selection column.
                 If m_frmMeFormAvisosPendientes.WinDataGridAvisosPendientes.Item(iContador + 1, 18).Text = 1 Then
+                    If objHtmlEditor IsNot Nothing Then objHtmlEditor.Dispose()
                     objHtmlEditor = New UCHtmlEditor()
                     objHtmlEditor.Show()
                     ' The message is stored HTML-escaped in the grid. Only &lt; and &gt; are
@@ -477,6 +478,7 @@ Public Class FormAvisosPendientesCode
                                 .Refresh()
                             End If
                             frmAvisosAcuseRecibo.Close()
+                            frmAvisosAcuseRecibo.Dispose()
                         Else
                             WinMsgForm.ShowError("Aviso sin acuse")
                             Return
@@ -755,6 +757,7 @@ Public Class FormAvisosPendientesCode
     Friend Sub Disposed()
         Try
             'Borramos los ficheros temporales
+            If Not Directory.Exists(System.IO.Path.Combine(Application.StartupPath, ConfigurationSettings.AppSettings.Get("CarpetaTemporales"))) Then Return
             For Each fichero As String In Directory.GetFiles(System.IO.Path.Combine(Application.StartupPath, ConfigurationSettings.AppSettings.Get("CarpetaTemporales")), "*" & AVISOSPDF & "*")
                 Try
                     File.Delete(fichero)
