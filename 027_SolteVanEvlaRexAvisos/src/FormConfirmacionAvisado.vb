@@ -330,6 +330,10 @@ Public Class FormConfirmacionAvisado
 
     Private Sub InicializaVisorHtml()
         Try
+            If Not UcHtmlMensaje Is Nothing Then
+                Me.Controls.Remove(UcHtmlMensaje)
+                UcHtmlMensaje.Dispose()
+            End If
             UcHtmlMensaje = New UCHtmlEditor
             UcHtmlMensaje.BackColor = Color.FromArgb(251, 251, 253)
 
