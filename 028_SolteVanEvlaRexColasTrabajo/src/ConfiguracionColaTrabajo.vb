@@ -606,12 +606,11 @@ Public Class ConfiguracionColaTrabajo
                                   ByVal iIdEntidadUsuario As Integer) As Integer
         Try
             Dim doc As New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
-            ' Unlike FillPendienteModificacionesTecnicas, which calls the plain overload, this
-            ' count goes through the overload with two state arrays. The slots are the reverse
-            ' of queue II: Nothing first, then an array holding ESTADO_EN_REVISION_TECNICO.
-            Return doc.DameNumeroDocumentosEnEstadoWorkFlow(EstadosWorkflow.ESTADO_EN_REVISION_TECNICO, Nothing, _
-                                                             New EstadosWorkflow() {EstadosWorkflow.ESTADO_EN_REVISION_TECNICO}, _
-                                                                    iDelegacion, sFechaInicial, sFechaFinal, iIdEntidadUsuario)
+            ' Like FillPendienteModificacionesTecnicas, this count calls the plain overload
+            ' with the same state and filters.
+            Return doc.DameNumeroDocumentosEnEstadoWorkFlow(EstadosWorkflow.ESTADO_EN_REVISION_TECNICO, iDelegacion, _
+                                                                    sFechaInicial, _
+                                                                    sFechaFinal, iIdEntidadUsuario)
         Catch tfe As LogSavedException
             Throw tfe
         Catch ex As Exception
