@@ -147,7 +147,7 @@ Public Class FormColaTrabajoCobrosCode
                 Me.m_frmMeFormColaTrabajoCobros.labelimporte.Text = FormatCurrency(sumaimportespendientes, 2, TriState.True, TriState.False, TriState.True)
             Else
                 Me.m_frmMeFormColaTrabajoCobros.LabelImporteMinutas.Visible = False
-                Me.m_frmMeFormColaTrabajoCobros.LabelImporteMinutas.Visible = False
+                Me.m_frmMeFormColaTrabajoCobros.labelimporte.Visible = False
                 Me.m_frmMeFormColaTrabajoCobros.winLabelImportePendente.Visible = False
                 Me.m_frmMeFormColaTrabajoCobros.WinLabelImportePendenteMinutas.Visible = False
             End If
