@@ -52,7 +52,7 @@ Partial Public Class MDI
             ' already exited, from skipping the rest of the list.
             For i = 0 To procesos.GetLength(0) - 1
                 Try
-                    procesos(i).Kill()
+                    If procesos(i).Id = Process.GetCurrentProcess().Id Then procesos(i).Kill()
                 Catch ex As Exception
                 End Try
             Next

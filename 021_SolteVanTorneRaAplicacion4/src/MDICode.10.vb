@@ -237,6 +237,7 @@ Partial Public Class MDICode
                 End If
 
             Else
+                oFrmFichaAutorizado.Dispose()
                 oFrmFichaAutorizado = Nothing
             End If
 

@@ -69,6 +69,7 @@ Partial Public Class MDICode
                     lform.ChangeLanguage(ResourcesPool.Manager)
                     lform.ChangeColor()
                     lform.ShowDialog()
+                    lform.Dispose()
                 End If
             End If
 

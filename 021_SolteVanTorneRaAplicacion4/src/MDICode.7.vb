@@ -530,7 +530,7 @@ Partial Public Class MDICode
 
                     End If
 
-                    m_frmMeMDI.Dock = DockStyle.None
+                    m_frmMeMDI.GrupoMenusContextuales.Dock = DockStyle.None
 
 
                     m_frmMeMDI.GrupoMenusContextuales.Top = 0
@@ -563,6 +563,10 @@ Partial Public Class MDICode
                     End If
                 Else
                     m_frmMeMDI.GrupoMenusContextuales.Hide()
+                    If m_bCapturaPantalla Then
+                        If m_frmMeMDI.Controls.Contains(m_frmMeMDI.imgCaptura) Then m_frmMeMDI.Controls.Remove(m_frmMeMDI.imgCaptura)
+                        If Not m_frmMeMDI.imgCaptura Is Nothing Then m_frmMeMDI.imgCaptura.Visible = False
+                    End If
                     ' Both colours are compared in their string form. The "no contextual menu"
                     ' image appears only when no tabs remain and the panel has that exact colour.
                     If m_frmMeMDI.tabctlpestanias.TabCount = 0 AndAlso _

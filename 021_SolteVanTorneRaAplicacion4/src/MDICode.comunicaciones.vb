@@ -604,6 +604,7 @@ Partial Public Class MDICode
             oForm011.ChangeLanguage(ResourcesPool.Manager)
             oForm011.ApplyStyle(SolteVan.EvlaRex.Constantes.oEstilo)
             oForm011.ShowDialog()
+            oForm011.Dispose()
 
         Catch oLEx As Generic.Log.LogSavedException
             Throw oLEx

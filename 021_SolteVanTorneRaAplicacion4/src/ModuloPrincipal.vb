@@ -104,7 +104,7 @@ Module ModuloPrincipal
 
             ' A stored value of 0 or less means no preferred language, so the IdiomaPredefinido
             ' app setting decides. Both values are cast straight to LanguagesClass.Languages.
-            If CDbl(sIdioma) > 0 Then
+            If sIdioma <> "" AndAlso CDbl(sIdioma) > 0 Then
                 ResourcesPool.LoadLanguage(CType(CInt(sIdioma), LanguagesClass.Languages))
             Else
                 ResourcesPool.LoadLanguage(CType(CInt(ConfigurationSettings.AppSettings(CLAVE_IDIOMA_PREDEFINIDO)), LanguagesClass.Languages))
@@ -529,8 +529,9 @@ Module ModuloPrincipal
     Private Function leervalorclaveRegistro(ByVal sClaveRegistro As String, ByVal sValor As String) As String
         Dim sResultado As String = Nothing
         Try
-            Dim oClave As RegistryKey = Registry.LocalMachine.OpenSubKey(sClaveRegistro)
-            If oClave IsNot Nothing Then sResultado = CStr(oClave.GetValue(sValor))
+            Using oClave As RegistryKey = Registry.LocalMachine.OpenSubKey(sClaveRegistro)
+                If oClave IsNot Nothing Then sResultado = CStr(oClave.GetValue(sValor))
+            End Using
         Catch ex As Exception
         End Try
         Return sResultado
