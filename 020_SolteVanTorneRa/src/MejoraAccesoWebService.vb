@@ -180,7 +180,6 @@ Public Class MejoraAccesoWebService
             SyncLock m_oDummyForSync
                 m_sResultWebService = "False"
             End SyncLock
-            Throw ex
         Catch ex As Exception
             Dim iworkerThreads, iCompletionPortThreads As Integer
             ThreadPool.GetAvailableThreads(iworkerThreads, iCompletionPortThreads)
@@ -188,7 +187,6 @@ Public Class MejoraAccesoWebService
             SyncLock m_oDummyForSync
                 m_sResultWebService = "False"
             End SyncLock
-            Throw New LogSavedException
         Finally
             If Not m_oEnviarRecibirServidor Is Nothing Then
                 m_oEnviarRecibirServidor.Dispose()
