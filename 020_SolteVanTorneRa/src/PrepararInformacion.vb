@@ -790,9 +790,12 @@ Public Class PrepararInformacion
 
                 sValue = " " & Database("DBCentral").QueryLiteral.FromString(CStr(oValue)) & " "
 
-            ElseIf sTipo = "System.DateTime" OrElse sTipo = "System.TimeSpan" Then
+            ElseIf sTipo = "System.DateTime" Then
 
                 sValue = " " & Database("DBCentral").QueryLiteral.FromDateTime(CDate(oValue)) & " "
+
+            ElseIf sTipo = "System.TimeSpan" Then
+                sValue = " " & Database("DBCentral").QueryLiteral.FromString(CType(oValue, TimeSpan).ToString) & " "
 
             ElseIf sTipo = "System.DBNull" Then
                 sValue = " null "
