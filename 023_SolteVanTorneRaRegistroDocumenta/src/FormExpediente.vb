@@ -81,12 +81,19 @@ Public Class FormExpediente
             '   No se puede editar, ni intervenir en él.
             '   Se considera como un Expediente PADRE al que solo se le pueden crear nuevos trabajos profesionales
             '   IMPORTAR EXPEDIENTE
-            m_bEsperandoImportacion = objExpediente.ExpedienteEsperandoImportacion(iIdExpediente)
-            ' The import check and message must come before DoInit, because HabilitaMenu reads
-            ' m_bEsperandoImportacion. The message appears while the form is still being built.
-            If m_bEsperandoImportacion = True Then
-                Gui.Forms.WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString(KEY_TEXT_EXPEDIENTE_ESPERANDO_IMPORTACION))
-            End If
+            Try
+                m_bEsperandoImportacion = objExpediente.ExpedienteEsperandoImportacion(iIdExpediente)
+                ' The import check and message must come before DoInit, because HabilitaMenu reads
+                ' m_bEsperandoImportacion. The message appears while the form is still being built.
+                If m_bEsperandoImportacion = True Then
+                    Gui.Forms.WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString(KEY_TEXT_EXPEDIENTE_ESPERANDO_IMPORTACION))
+                End If
+            Catch ue As Generic.Log.LogSavedException
+                Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ue.Message)
+            Catch ex As Exception
+                Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+                Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+            End Try
 
             Me.m_frmMeCode = New FormExpedienteCode(Me)
             Me.DoInit()
