@@ -55,6 +55,8 @@ Partial Public Class FormColoresUsuario
             ' generic error text, without the exception details.
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -77,6 +79,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -99,6 +103,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -122,6 +128,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -147,6 +155,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -164,6 +174,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -180,6 +192,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -197,6 +211,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -214,6 +230,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -230,6 +248,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -254,6 +274,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -278,6 +300,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -308,6 +332,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -338,6 +364,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -364,6 +392,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -387,6 +417,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -410,6 +442,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -490,6 +524,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 #End Region
