@@ -32,6 +32,8 @@ Partial Public Class FormColoresUsuario
         Catch ex As Exception
             Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Gui.Forms.WinMsgForm.ShowError(Resources.ResourcesPool.DefaultError)
+        Finally
+            dlgColor.Dispose()
         End Try
 
     End Sub
