@@ -273,6 +273,7 @@ Partial Public Class FormFichaArquitectoCode
 				formNueva = New FormCuentasBancarias(m_frmMeFormFichaArquitecto.IdEntidad, m_frmMeFormFichaArquitecto.IdColegiado)
 				formNueva.ChangeLanguage(ResourcesPool.Manager)
 				formNueva.ShowDialog()
+				formNueva.Dispose()
 				m_frmMeFormFichaArquitecto.WinMenuEditarCuentas.Checked = False
 			Else
 				WinMsgForm.ShowError(ResourcesPool.GetString("TextCondicionEditar"))
@@ -319,6 +320,7 @@ Partial Public Class FormFichaArquitectoCode
 				formExp.FormBorderStyle = FormBorderStyle.FixedSingle
 				formExp.ChangeLanguage(ResourcesPool.Manager)
 				formExp.ShowDialog()
+				formExp.Dispose()
 			Else
 				WinMsgForm.ShowError(ResourcesPool.GetString("TextCondicionEditar"))
 			End If
