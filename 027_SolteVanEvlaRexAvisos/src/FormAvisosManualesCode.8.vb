@@ -71,10 +71,10 @@ Partial Public Class FormAvisosManualesCode
             ElseIf dsTipos.Tables(0).Rows.Count = 0 Then
                 iPlantilla = -1
             End If
+            uForm.Dispose()
+            If iPlantilla <= 0 Then Exit Sub
 
             gestorAvisos1 = New GestorAvisos
-            ' iPlantilla goes to GeneraAvisoCanal whatever value the selection produced, including
-            ' -1 or -2.
             For Each tempDataRow In dsDocs.Tables(0).Rows
 
                 strSqlString = "SELECT id_entidad,arq_colegiados.id_colegiado FROM documentos_colegiados, arq_colegiados " & "WHERE  documentos_colegiados.id_colegiado= arq_colegiados.id_colegiado" & " AND id_expediente=" & tempDataRow.Item("id_Expediente").ToString & " And id_documento= " & tempDataRow.Item("Id_documento").ToString
@@ -144,6 +144,7 @@ Partial Public Class FormAvisosManualesCode
                 ElseIf dsTipos.Tables(0).Rows.Count = 0 Then
                     iPlantilla = -1
                 End If
+                uForm.Dispose()
 
 
                 ' Only a real template id proceeds. -1 tells the user no template exists, and -2
@@ -218,6 +219,7 @@ Partial Public Class FormAvisosManualesCode
                 ElseIf dsTipos.Tables(0).Rows.Count = 0 Then
                     iPlantilla = -1
                 End If
+                uForm.Dispose()
 
 
                 If iPlantilla > 0 Then
