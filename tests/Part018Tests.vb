@@ -160,6 +160,26 @@ Public Class Part018Tests
         End Using
     End Sub
 
+    ''' <summary>A tree built from a table under a root node and a root id shows the rows below that id.</summary>
+    <Test>
+    Public Sub WinTreeViewShowsRowsBelowRootValue()
+        Dim dSet As New DataSet
+        Dim dTable As DataTable = dSet.Tables.Add("Carpetas")
+        dTable.Columns.Add("Id", GetType(Integer))
+        dTable.Columns.Add("Padre", GetType(Integer))
+        dTable.Columns.Add("Nombre", GetType(String))
+        dTable.Rows.Add(1, DBNull.Value, "Expediente")
+        dTable.Rows.Add(2, 1, "Proyecto")
+        dTable.Rows.Add(3, 2, "Planos")
+        Dim tRoot As New TreeNode("Raiz")
+
+        Using oTree As New WinTreeView("Id", "Padre", "Nombre", dSet, tRoot, 1)
+            Check.AreEqual(1, tRoot.Nodes.Count, "one node below the root")
+            Check.AreEqual("Proyecto", tRoot.Nodes(0).Text)
+            Check.AreEqual("Planos", tRoot.Nodes(0).Nodes(0).Text)
+        End Using
+    End Sub
+
 End Class
 
 ''' <summary>
