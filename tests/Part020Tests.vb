@@ -24,6 +24,18 @@ Public Class Part020Tests
         Part009Tests.EnTorneRa(AddressOf SinFechaDeSincro)
     End Sub
 
+    <Test>
+    Public Sub EncargantesNuevosParaEnviarSeLeen()
+        Part009Tests.EnTorneRa(AddressOf EncargantesNuevos)
+    End Sub
+
+    ''' <summary>An upload of more than 2 GB in all gets its time estimate (50 minutes for 3 GB at 1 MB/s).</summary>
+    <Test>
+    Public Sub EstimacionDeSubidaDeMasDe2GB()
+        Dim lPendientes As Long = 3000000000L
+        Check.AreEqual("50:0 min.", Util_EnviarRecibir.sEstimacionTemporal(1, 1000000, lPendientes, 0), "estimate")
+    End Sub
+
     ''' <summary>
     ''' The owner (entity 12, member 3456, installation signed) is found and let in; entity 99, not
     ''' authorised on this installation, is refused and has no installation signature.
@@ -47,6 +59,16 @@ Public Class Part020Tests
             "INSERT INTO arq_autorizados (id_colegiado, id_entidad, esPropietario) VALUES (3456, 12, 1);" & vbLf)
 
         Check.Throws(Of Generic.Log.LogSavedException)(Sub() Util_EnviarRecibir.GetFechaUltimaSincro())
+    End Sub
+
+    ''' <summary>The query of the new encargantes (and their representantes) that Enviar sends runs on the local file.</summary>
+    Public Shared Sub EncargantesNuevos()
+        Dim dSet As New DataSet
+        Dim oLocal As Generic.Databases.DBProvider = StandInDatabase.Create("DBCentral")
+        Using dbCmd As IDbCommand = SolteVan.TorneRa.Consultas.dbCmdSelectEncargantesNuevosEnviar()
+            oLocal.GetDataSetFromQuery(dbCmd, dSet, "Encargantes")
+        End Using
+        Check.AreEqual(0, dSet.Tables("Encargantes").Rows.Count, "no new encargantes")
     End Sub
 
     ''' <summary>
