@@ -1313,6 +1313,20 @@ Public Class Part021ArchivoTests
         End Using
     End Sub
 
+    ''' <summary>Version 9's step, on a file that has the storage column and lacks Antecedente: the Antecedente column is added.</summary>
+    <Test>
+    Public Sub ActualizacionConAlmacenYaPresenteAnadeAntecedente()
+        EnTorneRa(AddressOf AnadeAntecedente)
+    End Sub
+
+    Public Shared Sub AnadeAntecedente()
+        StandInDatabase.Run(StandInDatabase.Create("DBCentral"), "ALTER TABLE Expedientes DROP COLUMN Antecedente;" & vbLf)
+        GetType(Actualizaciones).GetMethod("InsertarColumnasAntecedenteYAlmacen", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New Actualizaciones(True), Nothing)
+        Using dbCmd As IDbCommand = Database.Item("DBCentral").NewCommand("SELECT COUNT(Antecedente) FROM Expedientes")
+            Check.AreEqual(0, CInt(Database.Item("DBCentral").GetScalarFromQuery(dbCmd)), "the Antecedente column")
+        End Using
+    End Sub
+
     ''' <summary>
     ''' After the version update's step that copies App.config's IntroduccionDatosTecnicosNuevoDocumento and
     ''' IntroduccionDatosEconomicosNuevoDocumento into the local preferences (as Restaurar and Administración's version
