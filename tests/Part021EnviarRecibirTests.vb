@@ -290,6 +290,17 @@ Public Class Part021EnviarRecibirTests
         End Using
     End Sub
 
+    ''' <summary>An authorised member the college does not know: the college refuses the synchronisation, and EnviarRecibir says it failed.</summary>
+    <Test>
+    Public Sub EnviarRecibir_RechazadaPorElColegioDevuelveFalse()
+        Using oEntorno As New Entorno()
+            oEntorno.Local("INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (9, 1, '22222222J');" & vbLf & _
+                           "INSERT INTO arq_autorizados (id_entidad, id_colegiado, esPropietario) VALUES (9, 4321, 0);" & vbLf)
+            Dim sResultado As String = oEntorno.EnviarRecibir()
+            Check.IsTrue(sResultado.StartsWith("False"), "EnviarRecibir: " & sResultado)
+        End Using
+    End Sub
+
     <Test>
     Public Sub CompruebaEsColegiado_NumeroDesconocidoNoDaNif()
         Using oEntorno As New Entorno()
