@@ -62,6 +62,26 @@ Public Class Part023Tests
             End Using
         End Using
     End Sub
+
+    ''' <summary>Answering No to overwriting an existing file keeps the file, and the dialog stays open.</summary>
+    <Test>
+    Public Sub AlmacenarNoSobrescribeSiSeRespondeNo()
+        Dim sFichero As String = Path.Combine(Carpeta(), "informe.rtf")
+        File.WriteAllText(sFichero, "anterior")
+        Using oRespuesta As New Timer With {.Interval = 100}
+            AddHandler oRespuesta.Tick, Sub()
+                                            For Each frmAbierto As Form In Application.OpenForms
+                                                If TypeOf frmAbierto Is WinMsgForm Then frmAbierto.DialogResult = DialogResult.No : frmAbierto.Close() : Exit For
+                                            Next
+                                        End Sub
+            oRespuesta.Start()
+            Using frm As FormAlmacenarRTF = Dialogo("{\rtf1 nuevo}", Path.GetDirectoryName(sFichero), "informe")
+                Control(Of Button)(frm, "butonAlmacenar").PerformClick()
+                Check.AreEqual("anterior", File.ReadAllText(sFichero), "file kept")
+                Check.IsTrue(Not frm.IsDisposed, "still open")
+            End Using
+        End Using
+    End Sub
     ''' <summary>
     ''' Before the general calculation (entry in 2005) with no complexity calculation, a work other than
     ''' building (type 2) opens TorneRa's other-works screen; a building work (type 1) the building base screen.
