@@ -78,6 +78,27 @@ Public Class Part025Tests
         End Using
     End Sub
 
+    ''' <summary>A new NIF of blanks is a missing NIF: the box says so and the entity keeps its NIF.</summary>
+    <Test>
+    Public Sub CambioNifEnBlancoNoSeGuarda()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase, "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (7, 1, '00000000T');" & vbLf)
+        Using oCierre As New Timer With {.Interval = 100}
+            AddHandler oCierre.Tick, Sub()
+                                         For Each frmAbierto As Form In Application.OpenForms
+                                             If TypeOf frmAbierto Is Gui.Forms.WinMsgForm Then frmAbierto.Close() : Exit For
+                                         Next
+                                     End Sub
+            oCierre.Start()
+            Using frm As New SolteVan.EvlaRex.FormCambioNif(7, "00000000T")
+                frm.Show()
+                Control(Of TextBox)(frm, "WinTextBoxNuevoNif").Text = "   "
+                Pulsar(frm, "WinButtonAceptar")
+            End Using
+        End Using
+        Check.AreEqual("00000000T", oDatabase.GetScalarFromQuery(oDatabase.NewCommand("SELECT NIF FROM DATOS_ENTIDADES_Entidades WHERE Id_Entidad = 7")), "NIF kept")
+    End Sub
+
     Private Shared Function Control(Of T As Control)(ByVal frm As Form, ByVal sNombre As String) As T
         Return DirectCast(frm.Controls.Find(sNombre, True)(0), T)
     End Function
