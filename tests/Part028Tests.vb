@@ -150,6 +150,20 @@ Public Class Part028Tests
         Check.AreEqual("Revisar planos", CStr(Valor(oDatabase, "SELECT Asunto FROM Tareas")), "the other task stays")
     End Sub
 
+    ''' <summary>The technical modifications queue counts a document in revision, also one back in revision a second time.</summary>
+    <Test>
+    Public Sub ModificacionesTecnicasCountsADocumentBackInRevision()
+        Dim oDatabase As DBProvider = NuevaBase()
+        StandInDatabase.Run(oDatabase,
+            "CREATE TABLE WORKFLOW_Titularidad_Objetos (Id_Objeto_Unico_Workflow int, Id_Entidad_Visador int);" & vbLf &
+            "INSERT INTO WORKFLOW_Procesos (Id_Proceso, Nombre_Proceso) VALUES (42, 'Revision');" & vbLf &
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (40, 'E40');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Objeto_Unico_WorkFlow, Titulo) VALUES (40, 1, 71, 'Proyecto');" & vbLf &
+            "INSERT INTO WORKFLOW_Procesos_Objetos (Id_Objeto, Id_Proceso, Fecha_Inicial, Fecha_Final, Procesar) VALUES (71, 42, '2024-01-02', '2024-01-03', 0);" & vbLf &
+            "INSERT INTO WORKFLOW_Procesos_Objetos (Id_Objeto, Id_Proceso, Fecha_Inicial, Procesar) VALUES (71, 42, '2024-01-05', 0);" & vbLf)
+        Check.AreEqual(1, New ConfiguracionColaTrabajo().CountPendienteModificacionesTecnicas(New Generic.ServiceComponents.Number(), "", "", 0), "counted")
+    End Sub
+
     ''' <summary>Without a description the incidence is not saved.</summary>
     <Test>
     Public Sub IncidenciaWithoutDescripcionIsNotSaved()
