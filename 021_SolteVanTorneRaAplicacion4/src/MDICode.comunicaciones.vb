@@ -177,7 +177,7 @@ Partial Public Class MDICode
                                 oEnviarRecibir.Sincronizar(sDDBBPath, sCadenaConexion, sHashCadenaConexion)
                             End If
 
-                            EnviarRecibir = True
+                            If Not bSincroNueva Then EnviarRecibir = True
 
                             Util_EnviarRecibir.CierraInfoProgreso()
                             ' A failure while showing the start panel is discarded, so it cannot
@@ -604,6 +604,7 @@ Partial Public Class MDICode
             oForm011.ChangeLanguage(ResourcesPool.Manager)
             oForm011.ApplyStyle(SolteVan.EvlaRex.Constantes.oEstilo)
             oForm011.ShowDialog()
+            oForm011.Dispose()
 
         Catch oLEx As Generic.Log.LogSavedException
             Throw oLEx

@@ -104,7 +104,7 @@ Module ModuloPrincipal
 
             ' A stored value of 0 or less means no preferred language, so the IdiomaPredefinido
             ' app setting decides. Both values are cast straight to LanguagesClass.Languages.
-            If CDbl(sIdioma) > 0 Then
+            If sIdioma <> "" AndAlso CDbl(sIdioma) > 0 Then
                 ResourcesPool.LoadLanguage(CType(CInt(sIdioma), LanguagesClass.Languages))
             Else
                 ResourcesPool.LoadLanguage(CType(CInt(ConfigurationSettings.AppSettings(CLAVE_IDIOMA_PREDEFINIDO)), LanguagesClass.Languages))
@@ -306,7 +306,7 @@ Module ModuloPrincipal
                         If EstadoDeUsuario.InstalacionFirma = "" Then
                             bAutenticado = False
                             If Util_EnviarRecibir.PrimeraSincronizacionTablaCertificados() Then
-                                If Environment.OSVersion.Version.Major >= 6 And Environment.OSVersion.Version.Minor >= 2 Then
+                                If (Environment.OSVersion.Version.Major = 6 And Environment.OSVersion.Version.Minor >= 2) Or Environment.OSVersion.Version.Major > 6 Then
                                     WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageCertificadoDixitalValidoNecesarioWindows8"))
                                 Else
                                     WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageCertificadoDixitalValidoNecesario"))
@@ -403,7 +403,7 @@ Module ModuloPrincipal
             If Environment.OSVersion.Version.Major = 6 Then
                 Try
                     If File.Exists(Application.StartupPath & "\w.txt") Then File.Delete(Application.StartupPath & "\w.txt")
-                    File.Create(Application.StartupPath & "\w.txt")
+                    File.Create(Application.StartupPath & "\w.txt").Close()
                     bPodemosEscribir = True
                 Catch ex As Exception
                     bPodemosEscribir = False
@@ -529,8 +529,9 @@ Module ModuloPrincipal
     Private Function leervalorclaveRegistro(ByVal sClaveRegistro As String, ByVal sValor As String) As String
         Dim sResultado As String = Nothing
         Try
-            Dim oClave As RegistryKey = Registry.LocalMachine.OpenSubKey(sClaveRegistro)
-            If oClave IsNot Nothing Then sResultado = CStr(oClave.GetValue(sValor))
+            Using oClave As RegistryKey = Registry.LocalMachine.OpenSubKey(sClaveRegistro)
+                If oClave IsNot Nothing Then sResultado = CStr(oClave.GetValue(sValor))
+            End Using
         Catch ex As Exception
         End Try
         Return sResultado
