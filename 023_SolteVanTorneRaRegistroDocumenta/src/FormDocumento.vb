@@ -64,22 +64,7 @@ Public Class FormDocumento
         Try
 
             ''''Tarea Render Acceso 
-            Try
-                Dim objExpediente = New ComponentesDeServidor.RegistroDocumental.Expediente
-                ' The import check runs before the code object is created, so it must not rely on
-                ' m_frmMeCode.
-                m_bEsperandoImportacion = objExpediente.ExpedienteEsperandoImportacion(iExpediente)
-                If m_bEsperandoImportacion = True Then
-                    ' This message appears while the form is still being constructed, before it is
-                    ' shown.
-                    Call WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString(KEY_TEXT_EXPEDIENTE_ESPERANDO_IMPORTACION))
-                End If
-            Catch ex As LogSavedException
-                WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
-            Catch ex As Exception
-                LogClient.SaveErrorInRemoteLogFile(ex)
-                WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
-            End Try
+            ComprobarEsperandoImportacion(iExpediente)
 
 
             '****************
@@ -105,6 +90,28 @@ Public Class FormDocumento
     End Sub
 
     ''' <summary>
+    ''' The import check of both constructors. An error in it is shown and the form is built on.
+    ''' </summary>
+    Private Sub ComprobarEsperandoImportacion(ByVal iExpediente As Integer)
+        Try
+            Dim objExpediente = New ComponentesDeServidor.RegistroDocumental.Expediente
+            ' The import check runs before the code object is created, so it must not rely on
+            ' m_frmMeCode.
+            m_bEsperandoImportacion = objExpediente.ExpedienteEsperandoImportacion(iExpediente)
+            If m_bEsperandoImportacion = True Then
+                ' This message appears while the form is still being constructed, before it is
+                ' shown.
+                Call WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString(KEY_TEXT_EXPEDIENTE_ESPERANDO_IMPORTACION))
+            End If
+        Catch ex As LogSavedException
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
+        Catch ex As Exception
+            LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Same steps as the single-id constructor, but the permissions are set before the import check
     ''' rather than after it.
     ''' </summary>
@@ -123,18 +130,7 @@ Public Class FormDocumento
             Me.bPermisosAdministrador = True
 
             ''''Tarea Render Acceso 
-            Try
-                Dim objExpediente = New ComponentesDeServidor.RegistroDocumental.Expediente
-                m_bEsperandoImportacion = objExpediente.ExpedienteEsperandoImportacion(iExpediente)
-                If m_bEsperandoImportacion = True Then
-                    Call WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString(KEY_TEXT_EXPEDIENTE_ESPERANDO_IMPORTACION))
-                End If
-            Catch ex As LogSavedException
-                WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
-            Catch ex As Exception
-                LogClient.SaveErrorInRemoteLogFile(ex)
-                WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
-            End Try
+            ComprobarEsperandoImportacion(iExpediente)
 
             '****************
             m_frmMeCode = New FormDocumentoCode(Me)
