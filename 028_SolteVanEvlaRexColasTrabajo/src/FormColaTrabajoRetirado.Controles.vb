@@ -772,6 +772,7 @@ Public Class FormColaTrabajoRetiradoCode
         Dim dtDocsDelGrid As DataTable
         Dim bAceptar As Boolean
         Dim i As Integer
+        Dim bEnActualizacion As Boolean
 
         Try
             m_bLanzarEvento = False
@@ -796,6 +797,7 @@ Public Class FormColaTrabajoRetiradoCode
             m_frmMeFormColaTrabajoRetirado.GridColaRetirado.SuspendLayout()
 
             m_frmMeFormColaTrabajoRetirado.GridColaRetirado.BeginUpdate(Syncfusion.Windows.Forms.BeginUpdateOptions.Invalidate)
+            bEnActualizacion = True
             'Si se ha pulsado sobre el boton de validar
             If bAceptar Then
                 'Comprobamos que sea numerico el valor
@@ -836,6 +838,7 @@ Public Class FormColaTrabajoRetiradoCode
 
             m_frmMeFormColaTrabajoRetirado.GridColaRetirado.EndUpdate(True)
             m_frmMeFormColaTrabajoRetirado.GridColaRetirado.ResumeLayout()
+            bEnActualizacion = False
             m_frmMeFormColaTrabajoRetirado.TextoBoxRegistros.Text = m_frmMeFormColaTrabajoRetirado.GridColaRetirado.Binder.RecordCount
 
             m_bLanzarEvento = True
@@ -848,6 +851,12 @@ Public Class FormColaTrabajoRetiradoCode
         Finally
             oDoc = Nothing
             dtDocsColegiado = Nothing
+            If bEnActualizacion Then
+                m_frmMeFormColaTrabajoRetirado.GridColaRetirado.EndUpdate(True)
+                m_frmMeFormColaTrabajoRetirado.GridColaRetirado.ResumeLayout()
+            End If
+            m_bLanzarEvento = True
+            frmInput.Dispose()
             frmInput = Nothing
             m_frmMeFormColaTrabajoRetirado.Cursor = Cursors.Default
         End Try
