@@ -1265,7 +1265,11 @@ Friend Class FormColasTrabajoCode
             col = column
         End Sub
         Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
-            Return String.Compare(CType(x, ListViewItem).SubItems(col).Text, CType(y, ListViewItem).SubItems(col).Text)
+            Dim iResult As Integer = String.Compare(CType(x, ListViewItem).SubItems(col).Text, CType(y, ListViewItem).SubItems(col).Text)
+            If Not CType(x, ListViewItem).ListView Is Nothing AndAlso CType(x, ListViewItem).ListView.Sorting = SortOrder.Descending Then
+                Return -iResult
+            End If
+            Return iResult
         End Function
 
     End Class
