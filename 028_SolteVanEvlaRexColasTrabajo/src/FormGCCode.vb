@@ -316,12 +316,17 @@ Public Class FormGCCode
 
 
             Dim iIdDocumento As Integer = -1
-            ' Only exactly empty text means no document filter. Any other text, including spaces
-            ' only, goes to CInt, and a failed conversion ends Refrescar through its outer Catch.
-            If m_frm.txtDocumento.Text = "" Then
+            ' Blank text means no document filter. Text that CInt cannot convert is cleared and
+            ' also treated as no filter.
+            If m_frm.txtDocumento.Text.Trim = "" Then
                 iIdDocumento = -1
             Else
-                iIdDocumento = CInt(m_frm.txtDocumento.Text.Trim)
+                Try
+                    iIdDocumento = CInt(m_frm.txtDocumento.Text.Trim)
+                Catch ex As Exception
+                    m_frm.txtDocumento.Text = ""
+                    iIdDocumento = -1
+                End Try
             End If
 
 
@@ -476,12 +481,13 @@ Public Class FormGCCode
         Dim m_oPadre As New ComponentesDeServidor.Entidades.Persona
         Try
             'Mostramos los datos
+            If m_frm.GridTareas.CurrentCell.RowIndex > 0 AndAlso m_frm.GridTareas.Item(m_frm.GridTareas.CurrentCell.RowIndex, 1).Text <> "" Then
+                m_dSetAcciones = m_oPadre.SGCGetAccionesIncidencia(CInt(m_frm.GridTareas.Item(m_frm.GridTareas.CurrentCell.RowIndex, 1).Text))
+                Configura_Columnas_Grid_Acciones()
 
-            m_dSetAcciones = m_oPadre.SGCGetAccionesIncidencia(CInt(m_frm.GridTareas.Item(m_frm.GridTareas.CurrentCell.RowIndex, 1).Text))
-            Configura_Columnas_Grid_Acciones()
-
-            m_dSetUsuarios = m_oPadre.SGCGetUsuariosIncidencia(CInt(m_frm.GridTareas.Item(m_frm.GridTareas.CurrentCell.RowIndex, 1).Text))
-            Configura_Columnas_Grid_Usuarios()
+                m_dSetUsuarios = m_oPadre.SGCGetUsuariosIncidencia(CInt(m_frm.GridTareas.Item(m_frm.GridTareas.CurrentCell.RowIndex, 1).Text))
+                Configura_Columnas_Grid_Usuarios()
+            End If
         Catch ocleException As Generic.Log.LogSavedException
             Throw ocleException
         Catch ex As Exception
