@@ -1026,6 +1026,8 @@ Public Class FormGCEdicionCode
             m_frm.textboxCodExpediente.Text = ""
             m_frm.textboxDocumento.Text = ""
             m_frm.textboxcolegiado.Text = ""
+            m_frm.textboxNCRelacionada.Text = ""
+            m_frm.CheckBoxEficaz.Checked = False
 
         Catch ex As LogSavedException
             Throw ex
@@ -2252,7 +2254,7 @@ Public Class FormGCEdicionCode
                     ' spinners keep their previous values.
                     Try
                         If Not g.Item(g.CurrentCell.RowIndex, 8).Text = "" Then
-                            m_frm.NUpDownduracion.Value = g.Item(g.CurrentCell.RowIndex, 8).CellValue / 60
+                            m_frm.NUpDownduracion.Value = g.Item(g.CurrentCell.RowIndex, 8).CellValue \ 60
                             m_frm.NUpDownduracionSeg.Value = g.Item(g.CurrentCell.RowIndex, 8).CellValue Mod 60
                         End If
                     Catch ex As Exception
