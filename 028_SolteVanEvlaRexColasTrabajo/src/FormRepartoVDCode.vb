@@ -292,7 +292,7 @@ Public Class FormRepartoVDCode
                         strPorcentaje = Replace(.Item(i + 1, Columnas.Porcentaje + 1).Text, ".", ",")
 
                         'El valor es numerico (sin decimales) que indica el porcentaje de trabajo
-                        fPorcentaje = CDbl(.Item(i + 1, Columnas.Porcentaje + 1).Text)
+                        fPorcentaje = CDbl(strPorcentaje)
 
                         ' Porcentaje must be between 0 and 100, inclusive. The first row that
                         ' fails stops the loop, is painted red and blocks the whole save.
@@ -307,7 +307,7 @@ Public Class FormRepartoVDCode
                             strPorcentaje = Replace(.Item(i + 1, Columnas.porcentajeRecurso + 1).Text, ".", ",")
 
                             'El valor es numerico (sin decimales) que indica el porcentaje de trabajo
-                            fPorcentaje = CDbl(.Item(i + 1, Columnas.porcentajeRecurso + 1).Text)
+                            fPorcentaje = CDbl(strPorcentaje)
 
                             ' porcentajeRecurso only needs to be zero or more. It has no upper
                             ' limit, unlike Porcentaje.
