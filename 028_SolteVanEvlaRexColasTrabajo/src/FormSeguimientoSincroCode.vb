@@ -202,7 +202,7 @@ Public Class FormSeguimientoSincroCode
                     m_frmSeguimientoSincro.labelDatos.Text = ""
 
                     'si tengo la tabla certificados soy la entidad y lo identifco para poder actuallizar solo los datos del XMl que me interesan
-                    If m_dset.Tables.IndexOf("certificados") > 0 Then
+                    If m_dset.Tables.IndexOf("certificados") >= 0 Then
 
                         ' The labelDatos text doubles as a marker tested below: only
                         ' "DatosRelacionales" shows the sync button. The lower-cased comparison is
@@ -211,7 +211,7 @@ Public Class FormSeguimientoSincroCode
 
                         'en caso del colegiado tengo que sacar los datos relacinales que han sido 
                         'cambiados en su colegio, que no tiene que enviar al servidor central pero que si afectan al mismo
-                    ElseIf m_dset.Tables.IndexOf("actualizaciones_expedientes") > 0 Then
+                    ElseIf m_dset.Tables.IndexOf("actualizaciones_expedientes") >= 0 Then
                         m_frmSeguimientoSincro.labelDatos.Text = "DatosRelacionales"
                     End If
 
@@ -343,9 +343,9 @@ Public Class FormSeguimientoSincroCode
                 ' local copy that was edited.
                 m_dset = arq.DameXmlColegiado(CInt(m_frmSeguimientoSincro.WinDataGridSincroPen.Item(cel.RowIndex, 2).Text))
 
-                MenuVerTablaEnXmlColegiado()
-
                 m_frmSeguimientoSincro.WinDataGridRegistros.Binder.DataSource = Nothing
+
+                MenuVerTablaEnXmlColegiado()
             End If
 
         Catch ex As LogSavedException
@@ -796,8 +796,8 @@ Public Class FormSeguimientoSincroCode
             ' Grid row 0 is the header, so record i is row i + 1. Each distinct id_entidad text is
             ' counted once: rows 7, 7 and 9 give 2.
             For i = 0 To Me.m_frmSeguimientoSincro.WinDataGridDocs.Binder.RecordCount - 1
-                If Not arrColegiados.Contains(Me.m_frmSeguimientoSincro.WinDataGridDocs.Item(i + 1, Columnas.id_entidad).Text) Then
-                    arrColegiados.Add(Me.m_frmSeguimientoSincro.WinDataGridDocs.Item(i + 1, Columnas.id_entidad).Text)
+                If Not arrColegiados.Contains(Me.m_frmSeguimientoSincro.WinDataGridDocs.Item(i + 1, Columnas.id_entidad + 1).Text) Then
+                    arrColegiados.Add(Me.m_frmSeguimientoSincro.WinDataGridDocs.Item(i + 1, Columnas.id_entidad + 1).Text)
                     distinctUsuarios += 1
                 End If
             Next
@@ -870,8 +870,8 @@ Public Class FormSeguimientoSincroCode
         ' one.
         If (m_oThreadRefresh Is Nothing OrElse Not m_oThreadRefresh.IsAlive) Then
             m_oThreadRefresh = New System.Threading.Thread(AddressOf RefreshThread)
-            ' A background thread, so its endless loop does not keep the process alive after the
-            ' form closes.
+            ' A background thread, so its loop does not keep the process alive while it sleeps
+            ' after the form closes.
             m_oThreadRefresh.IsBackground = True
             m_oThreadRefresh.Start()
         End If
@@ -882,17 +882,26 @@ Public Class FormSeguimientoSincroCode
     ''' </summary>
     Private Sub RefreshThread()
         ' Every 180,000 ms (3 * 60 * 1000, so 180 seconds) the range is reset to today, 00:00:00
-        ' to 23:59:59. The loop never exits.
+        ' to 23:59:59. The loop ends once the form is disposed.
         While (True)
 
-            Me.m_frmSeguimientoSincro.WinDateTimePickerFechaEntradaI.Value = CType( _
-                Now.Day & "/" & Now.Month & "/" & Now.Year & " 00:00:00", Date)
-            Me.m_frmSeguimientoSincro.WinDateTimePickerFechaEntradaII.Value = CType( _
-                Now.Day & "/" & Now.Month & "/" & Now.Year & " 23:59:59", Date)
+            If Me.m_frmSeguimientoSincro.IsDisposed Then Exit While
+            Try
+                Me.m_frmSeguimientoSincro.Invoke(New MethodInvoker(AddressOf PonerFechasHoy))
+            Catch ex As InvalidOperationException
+                Exit While
+            End Try
 
 
             Threading.Thread.Sleep(3 * 60 * 1000)
         End While
+    End Sub
+
+    Private Sub PonerFechasHoy()
+        Me.m_frmSeguimientoSincro.WinDateTimePickerFechaEntradaI.Value = CType( _
+            Now.Day & "/" & Now.Month & "/" & Now.Year & " 00:00:00", Date)
+        Me.m_frmSeguimientoSincro.WinDateTimePickerFechaEntradaII.Value = CType( _
+            Now.Day & "/" & Now.Month & "/" & Now.Year & " 23:59:59", Date)
     End Sub
 
     Private Sub Configura_Columnas_Grid_SincroPen(ByVal dtable As DataTable)
