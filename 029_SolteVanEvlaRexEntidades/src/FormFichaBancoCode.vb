@@ -142,7 +142,7 @@ Public Class FormFichaBancoCode
       Try
          ' These editors take the bank ID as a string. The contact lists are reloaded only when
          ' the editor reports True.
-         If m_frmMeFormFichaBanco.IdEntidad <> 0 Then
+         If m_frmMeFormFichaBanco.IdEntidad <> -1 Then
             m_oConfiguracion = New ConfiguracionABMs(m_frmMeFormFichaBanco.TablesManager1)
             If m_oConfiguracion.ABMDomicilios(CStr(m_frmMeFormFichaBanco.IdEntidad), AgrupadoresTipos.Banco) Then
                CargarDataSetDomTelMails()
@@ -165,7 +165,7 @@ Public Class FormFichaBancoCode
    Friend Sub MenuEditarTelefonos()
       Dim m_oConfiguracion As ConfiguracionABMs
       Try
-         If m_frmMeFormFichaBanco.IdEntidad <> 0 Then
+         If m_frmMeFormFichaBanco.IdEntidad <> -1 Then
             m_oConfiguracion = New ConfiguracionABMs(m_frmMeFormFichaBanco.TablesManager1)
             If m_oConfiguracion.ABMTelefonos(CStr(m_frmMeFormFichaBanco.IdEntidad)) Then
                CargarDataSetDomTelMails()
@@ -188,7 +188,7 @@ Public Class FormFichaBancoCode
    Friend Sub MenuEditarMails()
       Dim m_oConfiguracion As ConfiguracionABMs
       Try
-         If m_frmMeFormFichaBanco.IdEntidad <> 0 Then
+         If m_frmMeFormFichaBanco.IdEntidad <> -1 Then
             m_oConfiguracion = New ConfiguracionABMs(m_frmMeFormFichaBanco.TablesManager1)
             If m_oConfiguracion.ABMMails(CStr(m_frmMeFormFichaBanco.IdEntidad)) Then
                CargarDataSetDomTelMails()
@@ -650,7 +650,7 @@ Public Class FormFichaBancoCode
             m_dSetBanco.RejectChanges()
             m_dSetBanco.Dispose()
             m_dSetBanco = Nothing
-            m_frmMeFormFichaBanco.IdEntidad() = 0
+            m_frmMeFormFichaBanco.IdEntidad() = -1
          End If
       Catch ex As LogSavedException
          Throw ex
