@@ -176,8 +176,8 @@ Public Class FormFichaDelegacionCode
     ''' <remarks>No permite si el organismo no está creado</remarks>
     Friend Sub MenuEditarDirecciones()
         Try
-            ' The address, phone and mail editors are refused only when IdEntidad is 0.
-            If m_frmMeFormFichaDelegacion.IdEntidad <> 0 Then
+            ' The address, phone and mail editors are refused when IdEntidad is 0 or -1.
+            If m_frmMeFormFichaDelegacion.IdEntidad <> 0 AndAlso m_frmMeFormFichaDelegacion.IdEntidad <> -1 Then
                 Dim ConfABMs = New ConfiguracionABMs(m_frmMeFormFichaDelegacion.TablesManager1)
                 ' The lists are reloaded only when the dialog returns True. Otherwise the
                 ' current lists stay as they are.
@@ -206,7 +206,7 @@ Public Class FormFichaDelegacionCode
     ''' <remarks>No permite si la entidad no está creada</remarks>
     Friend Sub MenuEditarTelefonos()
         Try
-            If m_frmMeFormFichaDelegacion.IdEntidad <> 0 Then
+            If m_frmMeFormFichaDelegacion.IdEntidad <> 0 AndAlso m_frmMeFormFichaDelegacion.IdEntidad <> -1 Then
                 Dim ConfABMs = New ConfiguracionABMs(m_frmMeFormFichaDelegacion.TablesManager1)
                 If ConfABMs.ABMTelefonos(m_frmMeFormFichaDelegacion.IdEntidad) Then
                     CargarDataSetDomTelMails()
@@ -233,7 +233,7 @@ Public Class FormFichaDelegacionCode
     ''' <remarks>No permite si la entidad no está creada</remarks>
     Friend Sub MenuEditarMails()
         Try
-            If m_frmMeFormFichaDelegacion.IdEntidad <> 0 Then
+            If m_frmMeFormFichaDelegacion.IdEntidad <> 0 AndAlso m_frmMeFormFichaDelegacion.IdEntidad <> -1 Then
                 Dim ConfABMs = New ConfiguracionABMs(m_frmMeFormFichaDelegacion.TablesManager1)
                 If ConfABMs.ABMMails(m_frmMeFormFichaDelegacion.IdEntidad) Then
                     CargarDataSetDomTelMails()
@@ -284,8 +284,8 @@ Public Class FormFichaDelegacionCode
     ''' <remarks>Puede ser Alta o Modificacion</remarks>
     Friend Sub WinButtonAceptar_Click()
         Try
-            'Si el identificador de la Delegacion es distinto de -1, se esta modificando uno preexistente
-            If m_frmMeFormFichaDelegacion.IdEntidad <> -1 Then
+            'Si el identificador de la Delegacion es distinto de -1 y de 0, se esta modificando uno preexistente
+            If m_frmMeFormFichaDelegacion.IdEntidad <> -1 AndAlso m_frmMeFormFichaDelegacion.IdEntidad <> 0 Then
                 'Si el formulario es válido(Comprobación de campos obligatorios) entonces procedemos a Guardar
                 If ComprobarCamposObligatorios() Then
                     If GuardarCambios() Then
@@ -334,9 +334,9 @@ Public Class FormFichaDelegacionCode
     ''' </para></summary>
     Friend Sub WinButtonCancelar_Click()
         Try
-            ' Any IdEntidad other than 0 reloads the last saved values. This includes -1,
-            ' which needs a loaded dataset.
-            If m_frmMeFormFichaDelegacion.IdEntidad <> 0 Then
+            ' Any IdEntidad other than 0 and -1 reloads the last saved values. Those two
+            ' close the form.
+            If m_frmMeFormFichaDelegacion.IdEntidad <> 0 AndAlso m_frmMeFormFichaDelegacion.IdEntidad <> -1 Then
                 'Se dejan los datos como estaban
                 CargarDataSetDelegacionEnControles()
 
@@ -370,7 +370,7 @@ Public Class FormFichaDelegacionCode
     Friend Sub ChangeLanguage()
         Try
             'Si es un Organismo existente entonces recargamos los datos
-            If m_frmMeFormFichaDelegacion.IdEntidad <> -1 Then
+            If m_frmMeFormFichaDelegacion.IdEntidad <> -1 AndAlso m_frmMeFormFichaDelegacion.IdEntidad <> 0 Then
                 'Cargamos los datos de la Delegacion
                 CargarDataSetDelegacionEnControles()
                 'Comprobamos si hay algún registro
