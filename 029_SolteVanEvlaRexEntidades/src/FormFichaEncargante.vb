@@ -542,19 +542,19 @@ Partial Public Class FormFichaEncargante
         Dim enumerator2 As IEnumerator
         Try
             Dim child As Control
-            For Each child In Me.ucDatosOrganismo.Controls
+            For Each child In New System.Collections.ArrayList(Me.ucDatosOrganismo.Controls)
                 If Not child Is Nothing Then
                     child.Dispose()
                     child = Nothing
                 End If
             Next
-            For Each child In Me.ucDatosPersona.Controls
+            For Each child In New System.Collections.ArrayList(Me.ucDatosPersona.Controls)
                 If Not child Is Nothing Then
                     child.Dispose()
                     child = Nothing
                 End If
             Next
-            enumerator2 = Me.Controls.GetEnumerator
+            enumerator2 = New System.Collections.ArrayList(Me.Controls).GetEnumerator
             Do While enumerator2.MoveNext
                 child = CType(enumerator2.Current, Control)
                 If Not child Is Nothing Then
