@@ -428,11 +428,11 @@ Public Class FormFichaEncarganteCode
                     Me.m_frmFichaEncargante.comboEncargantesDocumento.Visible = True
                     Me.m_frmFichaEncargante.comboEncargantesDocumento.SelectedValue = dSetEncargantesDeDocumento.Tables(0).Rows(0)("id_Encargante")
                     Me.m_frmFichaEncargante.comboEncargantesDocumento.Focus()
+                    Me.m_frmFichaEncargante.LabelNumeroExpedientesMunicipio.Visible = False
                 Else
                     Gui.Forms.WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString("TextMessageAñadirRepresentanteSinEncargante"))
                     Me.m_frmFichaEncargante.CheckBoxRepresentante.Checked = False
                 End If
-                Me.m_frmFichaEncargante.LabelNumeroExpedientesMunicipio.Visible = False
             Else
                 Me.m_frmFichaEncargante.comboEncargantesDocumento.Enabled = False
                 Me.m_frmFichaEncargante.comboEncargantesDocumento.CurrentEditionMode = Gui.EditionModes.None
@@ -666,8 +666,10 @@ Public Class FormFichaEncarganteCode
             End If
             oEnc = New ComponentesDeServidor.Entidades.Encargante
             Me.m_dSetDatosEncargante = oEnc.GetEncargante(Me.m_iIdEncargante, Me.m_iTipoOrganismo, Me.m_iIdExpediente, Me.m_iIdDocumento)
-            ' LimpiarForm sets m_bEsNuevoEncargante back to True at its end, so the False must
-            ' come after this call.
+            ' The False is set before LimpiarForm so that CargaComboTipos loads the full list.
+            ' LimpiarForm sets m_bEsNuevoEncargante back to True at its end, so the False is
+            ' set again after this call.
+            Me.m_bEsNuevoEncargante = False
             Me.LimpiarForm()
             Me.m_bEsNuevoEncargante = False
             Me.CargarDatosEncarganteEnControles()
@@ -2454,6 +2456,7 @@ Public Class FormFichaEncarganteCode
         Dim sUrlPrefijo As String
         Dim sExtensionFoto As String
         Dim bCargarFotosAlta As Boolean
+        Dim iIdColegiado As Integer = Me.m_iIdColegiado
         Try
             'Lee la configuración
             sUrlPrefijo = CType(ConfigurationSettings.AppSettings("URLFotosColegiado"), String)
@@ -2465,7 +2468,7 @@ Public Class FormFichaEncarganteCode
             End If
             sBufferRuta = CType(ConfigurationSettings.AppSettings("PrefijoArchivoFoto"), String)
 
-            sUrl = sUrlPrefijo & sBufferRuta & Me.m_iIdColegiado.ToString() & sExtensionFoto
+            sUrl = sUrlPrefijo & sBufferRuta & iIdColegiado.ToString() & sExtensionFoto
 
             'Obtenemos un stream en la url indicada según el nombre del archivo del documento
             oSolicitud = System.Net.WebRequest.Create(sUrl)
@@ -2473,24 +2476,21 @@ Public Class FormFichaEncarganteCode
             oStream = oRespuesta.GetResponseStream()
             frmFoto = New Bitmap(oStream)
 
-            Me.m_frmFichaEncargante.ucDatosPersona.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
-            Me.m_frmFichaEncargante.ucDatosPersona.WinPictureBoxFotoCol.Image = frmFoto
-            Me.m_frmFichaEncargante.ucDatosPersona.WinPictureBoxFotoCol.Cursor = Cursors.Hand
+            Me.m_frmFichaEncargante.BeginInvoke(New MostrarFotoColegiadoDelegate(AddressOf Me.MostrarFotoColegiado), _
+                                                New Object() {frmFoto, Cursors.Hand, iIdColegiado})
 
         Catch ex As System.Net.WebException
             'Excepcion de que no existe la foto en el servidor
             Try
-                Me.m_frmFichaEncargante.ucDatosPersona.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
-                Me.m_frmFichaEncargante.ucDatosPersona.WinPictureBoxFotoCol.Image = Generic.Resources.ResourcesPool.GetBitmap(KEY_IMG_NO_DISPONIBLE)
-                Me.m_frmFichaEncargante.ucDatosPersona.WinPictureBoxFotoCol.Cursor = Cursors.Default
+                Me.m_frmFichaEncargante.BeginInvoke(New MostrarFotoColegiadoDelegate(AddressOf Me.MostrarFotoColegiado), _
+                                                    New Object() {Generic.Resources.ResourcesPool.GetBitmap(KEY_IMG_NO_DISPONIBLE), Cursors.Default, iIdColegiado})
             Catch
             End Try
             Exit Sub
         Catch ex As Generic.Log.LogSavedException
-            Throw ex
+            ' Already logged; nothing is rethrown on the worker thread.
         Catch ex As System.Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
-            Throw New Generic.Log.LogSavedException
         Finally
             If Not oStream Is Nothing Then
                 oStream.Close()
@@ -2506,6 +2506,21 @@ Public Class FormFichaEncarganteCode
                 oSolicitud = Nothing
             End If
         End Try
+    End Sub
+
+    Private Delegate Sub MostrarFotoColegiadoDelegate(ByVal oImagen As Image, ByVal oCursor As Cursor, ByVal iIdColegiado As Integer)
+
+    ''' <summary>
+    ''' Runs on the UI thread. The picture is applied only when it belongs to the member id
+    ''' currently selected.
+    ''' </summary>
+    Private Sub MostrarFotoColegiado(ByVal oImagen As Image, ByVal oCursor As Cursor, ByVal iIdColegiado As Integer)
+        If iIdColegiado <> Me.m_iIdColegiado Then
+            Return
+        End If
+        Me.m_frmFichaEncargante.ucDatosPersona.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
+        Me.m_frmFichaEncargante.ucDatosPersona.WinPictureBoxFotoCol.Image = oImagen
+        Me.m_frmFichaEncargante.ucDatosPersona.WinPictureBoxFotoCol.Cursor = oCursor
     End Sub
 #End Region
 
@@ -2560,10 +2575,10 @@ Public Class FormFichaEncarganteCode
             End If
 
             If Me.m_frmFichaEncargante.WinTextBoxMail.Text <> "" Then
-                ' And, not AndAlso, so CheckMail runs even after the phone failed. When the result
-                ' is False and the phone key is already set, the combined key replaces it.
-                bRetVal = bRetVal And Me.CheckMail(Me.m_frmFichaEncargante.WinTextBoxMail.Text)
-                If Not bRetVal Then
+                ' CheckMail runs even after the phone failed. When the mail fails and the phone
+                ' key is already set, the combined key replaces it.
+                If Not Me.CheckMail(Me.m_frmFichaEncargante.WinTextBoxMail.Text) Then
+                    bRetVal = False
                     If sTextoError = KEY_ERROR_EXPR_TFNO Then
                         sTextoError = KEY_ERROR_EXPR_AMBOS
                     Else
