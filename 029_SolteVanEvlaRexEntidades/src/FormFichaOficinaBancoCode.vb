@@ -128,9 +128,8 @@ Public Class FormFichaOficinaBancoCode
 
     Friend Sub MenuEditarDirecciones()
         Try
-            ' This is parsed as (IdEntidad = 0) = False, that is, allowed for any id other
-            ' than 0.
-            If m_frmMeFormFichaOficinaBanco.IdEntidad = 0 = False Then
+            ' Allowed for any id other than -1, that is, only for a saved branch.
+            If Not m_frmMeFormFichaOficinaBanco.IdEntidad = -1 Then
                 Dim mgrDirecciones As New ConfiguracionABMs(m_frmMeFormFichaOficinaBanco.TablesManager1)
                 ' The id is passed as a string. The lists reload only when the editor returns
                 ' True.
@@ -157,7 +156,7 @@ Public Class FormFichaOficinaBancoCode
 
     Friend Sub MenuEditarTelefonos()
         Try
-            If m_frmMeFormFichaOficinaBanco.IdEntidad = 0 = False Then
+            If Not m_frmMeFormFichaOficinaBanco.IdEntidad = -1 Then
                 Dim mgrTelefonos As New ConfiguracionABMs(m_frmMeFormFichaOficinaBanco.TablesManager1)
                 If mgrTelefonos.ABMTelefonos(CType(m_frmMeFormFichaOficinaBanco.IdEntidad, String)) Then
                     CargarDataSetDomTelMails()
@@ -179,7 +178,7 @@ Public Class FormFichaOficinaBancoCode
 
     Friend Sub MenuEditarMails()
         Try
-            If m_frmMeFormFichaOficinaBanco.IdEntidad = 0 = False Then
+            If Not m_frmMeFormFichaOficinaBanco.IdEntidad = -1 Then
                 Dim mgrMails As New ConfiguracionABMs(m_frmMeFormFichaOficinaBanco.TablesManager1)
                 If mgrMails.ABMMails(CType(m_frmMeFormFichaOficinaBanco.IdEntidad, String)) Then
                     CargarDataSetDomTelMails()
@@ -497,8 +496,8 @@ Public Class FormFichaOficinaBancoCode
 
             dtOficinaBanco.Rows.Add(rwNuevoOficinaBanco)
 
-            ' The loaded dataset is replaced by one holding only the OficinaBancos table, so
-            ' the Nombre_Banco table read during loading is not in it after this point.
+            ' The loaded dataset is replaced by one holding only the OficinaBancos table; a
+            ' Nombre_Banco table built from the bank name on screen is added once the insert succeeds.
             m_dSetOficinaBanco = New DataSet(TABLA_OFICINABANCO)
             m_dSetOficinaBanco.Tables.Add(dtOficinaBanco)
 
@@ -506,9 +505,13 @@ Public Class FormFichaOficinaBancoCode
             intIdNuevoOficinaBanco = objNuevoOficinaBanco.InsertOficinaBanco(m_dSetOficinaBanco, EstadoDeUsuario.UsuarioConectado, m_frmMeFormFichaOficinaBanco.IdBanco)
 
             ' InsertOficinaBanco signals failure with -1. On failure the dataset is dropped
-            ' and IdEntidad set to 0.
+            ' and IdEntidad set to -1.
             If Not intIdNuevoOficinaBanco = -1 Then
                 m_dSetOficinaBanco.Tables(0).Rows(0).Item(CAMPO_ID_ENTIDAD) = intIdNuevoOficinaBanco
+                Dim dtNombreBanco As New DataTable("Nombre_Banco")
+                dtNombreBanco.Columns.Add("nombre", Type.GetType("System.String"))
+                dtNombreBanco.Rows.Add(New Object() {m_frmMeFormFichaOficinaBanco.textBanco.Text})
+                m_dSetOficinaBanco.Tables.Add(dtNombreBanco)
                 m_dSetOficinaBanco.AcceptChanges()
                 m_frmMeFormFichaOficinaBanco.IdEntidad = intIdNuevoOficinaBanco
                 EstablecerPropiedadesFormulario("existente")
@@ -517,7 +520,7 @@ Public Class FormFichaOficinaBancoCode
                 m_dSetOficinaBanco.RejectChanges()
                 m_dSetOficinaBanco.Dispose()
                 m_dSetOficinaBanco = Nothing
-                m_frmMeFormFichaOficinaBanco.IdEntidad = 0
+                m_frmMeFormFichaOficinaBanco.IdEntidad = -1
             End If
 
         Catch exLog As LogSavedException
@@ -536,7 +539,7 @@ Public Class FormFichaOficinaBancoCode
     Private Sub LimpiarControles()
         Try
             '>>Refrescar la vista y poner a cador los controles
-            m_frmMeFormFichaOficinaBanco.IdEntidad = 0
+            m_frmMeFormFichaOficinaBanco.IdEntidad = -1
             m_frmMeFormFichaOficinaBanco.WinTextBoxNIF.Text = ""
             m_frmMeFormFichaOficinaBanco.WinTextBoxNIF.Enabled = True
             m_frmMeFormFichaOficinaBanco.WinTextBoxCodigo.Text = ""
