@@ -372,7 +372,7 @@ Public Class FormFichaOrganismo
 
                 ' The controls inside UcDatosOrganismo are disposed before the form's own
                 ' controls, and UcDatosOrganismo itself is one of those form controls.
-                For Each oControl As System.Windows.Forms.Control In Me.UcDatosOrganismo.Controls
+                For Each oControl As System.Windows.Forms.Control In New System.Collections.ArrayList(Me.UcDatosOrganismo.Controls)
                     If Not oControl Is Nothing Then
 
                         oControl.Dispose()
@@ -383,7 +383,7 @@ Public Class FormFichaOrganismo
 
 
 
-                For Each oControl As System.Windows.Forms.Control In Me.Controls
+                For Each oControl As System.Windows.Forms.Control In New System.Collections.ArrayList(Me.Controls)
                     If Not oControl Is Nothing Then
 
                         oControl.Dispose()
