@@ -335,6 +335,7 @@ Public Class FormFichaOrganismoCode
                     ' Refrescar re-runs the whole load, so a changed NIF is shown and the form
                     ' returns to read-only mode.
                     frmCambioNif.ShowDialog()
+                    frmCambioNif.Dispose()
 
                     'Actualizamos el formulario
                     Me.Refrescar()
@@ -551,7 +552,7 @@ Public Class FormFichaOrganismoCode
                 If Me.m_frmMeFormFichaOrganismo.IdEntidad <> -1 Then
 
                     'Cargamos los DataSets en los controles
-                    Me.CargarDataSetOrganismoEnControles()
+                    If Not Me.m_dSetOrganismo Is Nothing Then Me.CargarDataSetOrganismoEnControles()
 
                     'Cargamos los DataSets en los controles
                     If Not Me.m_dSetDomTelMails Is Nothing Then
@@ -1173,12 +1174,12 @@ Public Class FormFichaOrganismoCode
             Else
                 'Si hemos detectado un NIF o Código Fiscal repetido, anulamos el DataSet.
                 Me.m_dSetOrganismo.RejectChanges()
-                ' On failure the DataSet is dropped and IdEntidad is set to 0. The function
+                ' On failure the DataSet is dropped and IdEntidad is set back to -1. The function
                 ' returns False, so the caller shows TextFalloAltaOrganismo.
                 Me.m_dSetOrganismo.Dispose()
                 Me.m_dSetOrganismo = Nothing
-                'Establecemos que el IdEntidad es igual a cero
-                Me.m_frmMeFormFichaOrganismo.IdEntidad = 0
+                'Establecemos que el IdEntidad es igual a menos uno
+                Me.m_frmMeFormFichaOrganismo.IdEntidad = -1
 
             End If
 
