@@ -82,7 +82,7 @@ Public Class FormFichaPersona
         IdEntidad = ID_ENTIDAD_FICTICIA
         Me.FormId = "Persona" & IdEntidad
 
-        Me.m_bModoAltaUsuario = True
+        Me.m_bModoAltaUsuario = bModoAltaUsuario
 
         DoInit()
     End Sub
@@ -424,13 +424,13 @@ Public Class FormFichaPersona
                 Dim oControl As Control
                 ' The child controls of UcDatosPersona are disposed before the form's own
                 ' controls, which include UcDatosPersona itself.
-                For Each oControl In Me.UcDatosPersona.Controls
+                For Each oControl In New ArrayList(Me.UcDatosPersona.Controls)
                     If Not oControl Is Nothing Then
                         oControl.Dispose()
                         oControl = Nothing
                     End If
                 Next
-                For Each oControl In Me.Controls
+                For Each oControl In New ArrayList(Me.Controls)
                     If Not oControl Is Nothing Then
                         oControl.Dispose()
                         oControl = Nothing
