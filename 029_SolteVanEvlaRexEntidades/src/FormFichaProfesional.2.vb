@@ -492,14 +492,14 @@ Partial Public Class FormFichaProfesional
             ' closing.
             Dim _ctrl As Control, _it As IEnumerator
 
-            For Each _ctrl In Me.ucDatosOrganismo.Controls
+            For Each _ctrl In New System.Collections.ArrayList(Me.ucDatosOrganismo.Controls)
                 If Not _ctrl Is Nothing Then
                     _ctrl.Dispose()
                     _ctrl = Nothing
                 End If
             Next
 
-            For Each _ctrl In Me.ucDatosPersona.Controls
+            For Each _ctrl In New System.Collections.ArrayList(Me.ucDatosPersona.Controls)
                 If Not _ctrl Is Nothing Then
                     _ctrl.Dispose()
                     _ctrl = Nothing
@@ -507,7 +507,7 @@ Partial Public Class FormFichaProfesional
             Next
 
 
-            _it = Me.Controls.GetEnumerator
+            _it = New System.Collections.ArrayList(Me.Controls).GetEnumerator
             While _it.MoveNext
                 _ctrl = _it.Current
                 If Not _ctrl Is Nothing Then
