@@ -601,7 +601,9 @@ Public Class FormFichaProfesionalCode
 
 
                     ' The form is cleared after each save so another professional can be entered
-                    ' in the same document without reopening it.
+                    ' in the same document without reopening it. The flag is set first, so that
+                    ' LimpiarForm loads the types for a new professional.
+                    m_bEsNuevoProfesional = True
                     LimpiarForm()
                     m_frmfichaprofesional.WinButtonCancelar.Focus()
 
@@ -1879,7 +1881,7 @@ Public Class FormFichaProfesionalCode
             End With
 
             'Caso particular visados tortafen estudio: quitamos la notificación de que faltan campos si estamos en el arquitecto
-            If ComponentesDeServidor.Constantes.TORNERA AndAlso m_frmfichaprofesional.ucDatosPersona.WinCheckBoxArquitecto.Checked Then
+            If ComponentesDeServidor.Constantes.TORNERA AndAlso m_frmfichaprofesional.ucDatosPersona.WinCheckBoxArquitecto.Checked AndAlso bIncorrectoPorcentaje Then
                 bCampoRellenado = True    'El método devuelve True si es correcto, False si es incorrecto
             End If
 
@@ -2104,6 +2106,7 @@ Public Class FormFichaProfesionalCode
                     oFirmaDigital.ReemplazaEnInstanciasNuevaFirmasEntidadInexistente(-1, m_frmfichaprofesional.ucDatosPersona.WinTextBoxNIF.Text.Trim(), iIdEntidad, New Object() {EstadoDeUsuario.UsuarioConectado}, Nothing)
                 End If
             Catch ex2 As Exception
+                LogClient.SaveErrorInRemoteLogFile(ex2)
             End Try
 
         Catch slEx As LogSavedException
@@ -2221,6 +2224,8 @@ Public Class FormFichaProfesionalCode
     Private Sub HiloCargarFotoColegiado()
         Dim bCargaFotosAlta As Boolean
         Dim imagen As Bitmap
+        Dim imagenOrigen As Bitmap
+        Dim iIdColegiado As Integer
         Dim stream As Stream
         Dim request As WebRequest
         Dim responseFoto As WebResponse
@@ -2230,6 +2235,7 @@ Public Class FormFichaProfesionalCode
         Dim sUrlFotosColegiados As String
 
         Try
+            iIdColegiado = m_iIdColegiado
             sUrlFotosColegiados = ConfigurationSettings.AppSettings("URLFotosColegiado")
             bCargaFotosAlta = CBool(ConfigurationSettings.AppSettings("CargarFotosAlta"))
 
@@ -2244,23 +2250,22 @@ Public Class FormFichaProfesionalCode
             ' The photo URL is the configured base, then the prefix, then the colegiado id, then
             ' the extension. For example, id 1234 gives base & prefix & "1234" & extension. The
             ' CargarFotosAlta setting selects which extension key is read.
-            sUrlFoto = sUrlFotosColegiados & sPrefijoFoto & m_iIdColegiado.ToString() & sExtensionesFotos
+            sUrlFoto = sUrlFotosColegiados & sPrefijoFoto & iIdColegiado.ToString() & sExtensionesFotos
 
             request = WebRequest.Create(sUrlFoto)
             responseFoto = request.GetResponse()
             stream = responseFoto.GetResponseStream()
-            imagen = New Bitmap(stream)
+            imagenOrigen = New Bitmap(stream)
+            ' The copy does not depend on the response stream, which is closed below.
+            imagen = New Bitmap(imagenOrigen)
+            imagenOrigen.Dispose()
 
             'Establecemos el modo de presentación de la imagen, para que esta sea completamente visible
-            m_frmfichaprofesional.ucDatosPersona.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
-            m_frmfichaprofesional.ucDatosPersona.WinPictureBoxFotoCol.Image = imagen
-            m_frmfichaprofesional.ucDatosPersona.WinPictureBoxFotoCol.Cursor = Cursors.Hand
+            m_frmfichaprofesional.Invoke(New MostrarFotoColegiadoDelegate(AddressOf MostrarFotoColegiado), New Object() {imagen, Cursors.Hand, iIdColegiado})
 
         Catch ex As WebException
             Try
-                m_frmfichaprofesional.ucDatosPersona.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
-                m_frmfichaprofesional.ucDatosPersona.WinPictureBoxFotoCol.Image = ResourcesPool.GetBitmap(KEY_IMG_NO_DISPONIBLE)
-                m_frmfichaprofesional.ucDatosPersona.WinPictureBoxFotoCol.Cursor = Cursors.Default
+                m_frmfichaprofesional.Invoke(New MostrarFotoColegiadoDelegate(AddressOf MostrarFotoColegiado), New Object() {ResourcesPool.GetBitmap(KEY_IMG_NO_DISPONIBLE), Cursors.Default, iIdColegiado})
             Catch ex2 As Exception
             End Try
 
@@ -2268,7 +2273,6 @@ Public Class FormFichaProfesionalCode
             Throw slEx
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
-            Throw New LogSavedException
         Finally
             If Not stream Is Nothing Then
                 stream.Close()
@@ -2284,6 +2288,18 @@ Public Class FormFichaProfesionalCode
                 request = Nothing
             End If
         End Try
+    End Sub
+
+    Private Delegate Sub MostrarFotoColegiadoDelegate(ByVal imagen As Bitmap, ByVal oCursor As Cursor, ByVal iIdColegiado As Integer)
+
+    Private Sub MostrarFotoColegiado(ByVal imagen As Bitmap, ByVal oCursor As Cursor, ByVal iIdColegiado As Integer)
+        ' A photo for a colegiado that is no longer loaded is discarded.
+        If iIdColegiado <> m_iIdColegiado Then
+            Return
+        End If
+        m_frmfichaprofesional.ucDatosPersona.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
+        m_frmfichaprofesional.ucDatosPersona.WinPictureBoxFotoCol.Image = imagen
+        m_frmfichaprofesional.ucDatosPersona.WinPictureBoxFotoCol.Cursor = oCursor
     End Sub
 
     Friend Sub ucdatospersona_FotoClick()
@@ -2350,11 +2366,11 @@ Public Class FormFichaProfesionalCode
 
             'Mail
             If Me.m_frmfichaprofesional.WinTextBoxMail.Text <> "" Then
-                ' bCorrecto is combined with And, so a phone failure is kept while the mail is
+                ' bCorrecto is only cleared here, so a phone failure is kept while the mail is
                 ' checked. When both the phone and the mail are wrong, the message key becomes
                 ' KEY_ERROR_EXPR_AMBOS.
-                bCorrecto = bCorrecto And CheckMail(Me.m_frmfichaprofesional.WinTextBoxMail.Text)
-                If Not bCorrecto Then
+                If Not CheckMail(Me.m_frmfichaprofesional.WinTextBoxMail.Text) Then
+                    bCorrecto = False
                     If ErrorKey = KEY_ERROR_EXPR_TFNO Then
                         ErrorKey = KEY_ERROR_EXPR_AMBOS
                     Else
