@@ -38,6 +38,7 @@ Public Class FormFusionEntidadesCode
     Private Enum iItemsMenuEntidades
         NuevaBusqueda
         BuscarEntidades
+        IraEntidad
         Fusionar
     End Enum
     Private Enum iColumnsEntidades
