@@ -539,20 +539,20 @@ Public Class Formfichaprofesional
         Try
             'Liberamos los controles de usuario que tengamos u objetos complejos, con 
             'la finalidad que no se queden residentes en memoria.
-            For Each ctr As Control In Me.ucDatosOrganismo.Controls
+            For Each ctr As Control In New ArrayList(Me.ucDatosOrganismo.Controls)
                 If Not ctr Is Nothing Then
                     ctr.Dispose()
                     ctr = Nothing
                 End If
             Next
-            For Each ctr As Control In Me.ucDatosPersona.Controls
+            For Each ctr As Control In New ArrayList(Me.ucDatosPersona.Controls)
                 If Not ctr Is Nothing Then
                     ctr.Dispose()
                     ctr = Nothing
                 End If
             Next
 
-            For Each ctr As Control In Me.Controls
+            For Each ctr As Control In New ArrayList(Me.Controls)
                 If Not ctr Is Nothing Then
                     ctr.Dispose()
                     ctr = Nothing
