@@ -44,15 +44,21 @@ Partial Public Class UCDatosOrganismo
 #Region "UIEvents"
 
     Private Sub WinTextBoxNIF_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles WinTextBoxNIF.Leave
-        ' Any exception here, including one from formatting, is swallowed, so ControlLostFocus is
-        ' then not raised for this field.
+        ' A formatting exception is logged and the text is left as typed; ControlLostFocus is
+        ' still raised for this field.
         Try
             WinTextBoxNIF.Text = Utilidades.sFormateaNIF(Me.WinTextBoxNIF.Text)
+        Catch oEx As Generic.Log.LogSavedException
+
+        Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+        End Try
+        Try
             RaiseEvent ControlLostFocus(sender, e)
         Catch oEx As Generic.Log.LogSavedException
 
         Catch ex As Exception
-
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
         End Try
     End Sub
 
