@@ -179,6 +179,8 @@ Public Class FormFichaColegioCode
                 m_frmMeFormFichaColegio.ChangeDisplayMode(Gui.DisplayModes.Edit)
                 ' The NIF box gets its own mode change in addition to the form's.
                 m_frmMeFormFichaColegio.WinTextBoxNIF.ChangeDisplayMode(Gui.DisplayModes.Edit)
+                ' No se modifica la clave primaria de la tabla Colegio
+                m_frmMeFormFichaColegio.WinTextBoxNIF.Enabled = False
                 m_frmMeFormFichaColegio.ResumeLayout()
                 m_frmMeFormFichaColegio.WinRoundPanel1.Enabled = True
             Else
@@ -321,8 +323,8 @@ Public Class FormFichaColegioCode
     Friend Sub WinButtonAceptar_Click()
         Try
             Dim bRes, bRes2 As Boolean
-            ' Both paths check the required fields before saving; after either path, whatever its
-            ' result, the new-branch menu item is enabled.
+            ' Both paths check the required fields before saving; after either path the new-branch
+            ' menu item is enabled only when the record is stored.
             If m_frmMeFormFichaColegio.IdEntidad <> -1 Then
                 bRes = ComprobarCamposObligatorios()
                 If bRes Then
@@ -360,7 +362,7 @@ Public Class FormFichaColegioCode
             End If
 
             ' Permitimos el acceso a insertar nuevas delegaciones
-            m_frmMeFormFichaColegio.WinMenuNuevaDelegacion.Enabled = True
+            m_frmMeFormFichaColegio.WinMenuNuevaDelegacion.Enabled = (m_frmMeFormFichaColegio.IdEntidad <> -1)
         Catch ex As Generic.Log.LogSavedException
             Throw ex
         Catch ex As Exception
@@ -792,9 +794,9 @@ Public Class FormFichaColegioCode
             ' Checks NIF, name and code in that order; the first empty one gets its message and
             ' the focus. Those paths reach the end without a Return, so the function gives the
             ' Boolean default, False.
-            If (m_frmMeFormFichaColegio.WinTextBoxNIF.Text <> "") Then
-                If (m_frmMeFormFichaColegio.WinTextBoxNombre.Text <> "") Then
-                    If (m_frmMeFormFichaColegio.WinTextBoxCodigo.Text <> "") Then
+            If (m_frmMeFormFichaColegio.WinTextBoxNIF.Text.Trim <> "") Then
+                If (m_frmMeFormFichaColegio.WinTextBoxNombre.Text.Trim <> "") Then
+                    If (m_frmMeFormFichaColegio.WinTextBoxCodigo.Text.Trim <> "") Then
                         Return True
                     Else
                         WinMsgForm.ShowError(Generic.Resources.ResourcesPool.GetString("TextCodigoObligatorio"))
