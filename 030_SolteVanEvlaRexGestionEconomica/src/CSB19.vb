@@ -167,6 +167,7 @@ Public Class CSB19
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
+            If Not fileCSB Is Nothing Then fileCSB.Close()
             fileCSB = Nothing
             sCabecera = Nothing
         End Try
