@@ -139,9 +139,10 @@ Public Class DriverDBLogic
                     dbCmd = dbCmdUpdateActualizarCargosAbonosAPendientes(id_colegiado)
                 End If
 
+                dbCmd.Connection = dbConnection
+                dbCmd.Transaction = dbTransaction
                 Database(m_sBaseInteraccion).ExecuteQuery(dbCmd)
 
-                dbCmd.Transaction = dbTransaction
                 dbTransaction.Commit()
 
             End If
@@ -456,6 +457,9 @@ Public Class DriverDBLogic
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Log.LogSavedException
         Finally
+            If Not StreamWriterMovimientos Is Nothing Then
+                StreamWriterMovimientos.Close()
+            End If
             ResumenEconomico = Nothing
             ResumenesEconomicos = Nothing
         End Try
