@@ -147,6 +147,7 @@ Public Class FormAnticiposCode
             m_dSetAnticipos = oCobrosPagos.ActualizaAnticipos(m_oForm.IdResumen, m_dTableAnticipos, EstadoDeUsuario.UsuarioConectado)
             'Hay que volver a cargar el Form
             CompruebaAnticipos()
+            MuestraAnticipos()
 
         Catch ex As LogSavedException
             Throw ex
