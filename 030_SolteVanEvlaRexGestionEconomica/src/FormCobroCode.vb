@@ -455,6 +455,7 @@ Public Class FormCobroCode
             If m_bModoDomiciliacion Then
                 WinMsgForm.ShowError(ResourcesPool.GetString("TextCobrarResumenDomiciliadoError"))
             Else
+                WinMsgForm.ShowError(ResourcesPool.GetString(m_MESSAGE_COBRO_ERROR), excepcionNegocio.Message)
             End If
 
         Catch excp As Generic.Log.LogSavedException
@@ -465,7 +466,7 @@ Public Class FormCobroCode
             End If
         Catch excp As Exception
             LogClient.SaveErrorInRemoteLogFile(excp)
-            If m_bCobroExistente Then
+            If Not m_bCobroExistente Then
                 WinMsgForm.ShowError(ResourcesPool.GetString(m_MESSAGE_COBRO_ERROR))
             Else
                 WinMsgForm.ShowError(ResourcesPool.DefaultError)
@@ -2017,6 +2018,8 @@ Public Class FormCobroCode
                             PrepararParaRetirarDocumento(dTable.Rows(i).Item("id_Expediente"), dTable.Rows(i).Item("id_documento"))
                         End If
                     Next
+                Else
+                    oSeleccionElementos.Dispose()
                 End If
             End If
 
