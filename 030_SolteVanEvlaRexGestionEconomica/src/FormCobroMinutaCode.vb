@@ -362,7 +362,7 @@ Public Class FormCobroMinutaCode
         Catch ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             ' Comprobamos si es por cobro existente para devolver el mensaje asociado o el del codigo
-            If m_bCobroExistente Then
+            If Not m_bCobroExistente Then
                 WinMsgForm.ShowError(ResourcesPool.GetString(m_MESSAGE_COBRO_ERROR))
             Else
                 WinMsgForm.ShowError(ResourcesPool.DefaultError)
@@ -813,6 +813,8 @@ Public Class FormCobroMinutaCode
                         End If
                     Next iContador
 
+                Else
+                    frmSeleccion.Dispose()
                 End If
 
             End If
@@ -1791,7 +1793,7 @@ Public Class FormCobroMinutaCode
                 End If
 
                 ' Miramos si tenemos resúmenes que procesar de los que se han seleccionado
-                If m_dSetResumenes.Tables("Resumenes_Generados").Rows.Count > 0 Then
+                If m_dTableResumenes.Rows.Count > 0 Then
                     Me.m_oForm.Cursor = Cursors.WaitCursor
 
                     m_oForm.Refresh()
@@ -1840,10 +1842,10 @@ Public Class FormCobroMinutaCode
             End If
 
         Catch ex As Generic.Log.LogSavedException
-            m_oForm.Cursor = Cursors.WaitCursor
+            m_oForm.Cursor = Cursors.Default
             Throw ex
         Catch ex As Exception
-            m_oForm.Cursor = Cursors.WaitCursor
+            m_oForm.Cursor = Cursors.Default
 
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException
