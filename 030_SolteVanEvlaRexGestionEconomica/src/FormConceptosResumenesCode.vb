@@ -1071,7 +1071,7 @@ Public Class FormConceptosResumenesCode
 
                 For iBucle = 1 To .Binder.RecordCount
                     'Si están seleccionados EL VALOR POR DEFECTO ES UNO = SELECCIONADO
-                    If CDbl(.Item(iBucle, iColumnsConceptos.id_Expediente + 1).Text) = m_iIdexpediente Then
+                    If .Item(iBucle, iColumnsConceptos.id_Expediente + 1).Text <> "" AndAlso CDbl(.Item(iBucle, iColumnsConceptos.id_Expediente + 1).Text) = m_iIdexpediente Then
                         .Item(iBucle, iColumnsConceptos.Seleccion + 1).CellValue = 1
                     Else
                         .Item(iBucle, iColumnsConceptos.Seleccion + 1).CellValue = 0
@@ -1403,6 +1403,8 @@ Public Class FormConceptosResumenesCode
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
+        Finally
+            m_bLanzarEvento = True
         End Try
 
     End Sub
