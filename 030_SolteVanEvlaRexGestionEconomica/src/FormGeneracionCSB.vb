@@ -96,6 +96,9 @@ Public Class FormGeneracionCSB
 
         Try
 
+            ' Replaces the date fixed in the designer with the current date and time.
+            Me.dtFecha.Value = Now
+
             oGestionCuentas = New ComponentesDeServidor.GestionEconomica.CobrosPagos
 
             dsetCuentas = _
@@ -113,9 +116,6 @@ Public Class FormGeneracionCSB
                 Me.TextBoxDC.Text = dsetCuentas.Tables(0).Rows(0).Item("Valor").ToString.Substring(8, 2)
                 Me.textBoxCuenta.Text = dsetCuentas.Tables(0).Rows(0).Item("Valor").ToString.Substring(10)
             End If
-
-            ' Replaces the date fixed in the designer with the current date and time.
-            Me.dtFecha.Value = Now
 
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
@@ -150,7 +150,7 @@ Public Class FormGeneracionCSB
                 ' For example, a last counter of 7 proposes 8.
                 m_iContadorAnualCsb = oGestionCobrosPagos.dSetGetUltimoContadorCsbAnual(Me.dtFecha.Value) + 1
 
-                oFormInputBox.ResourceKeyForText = ResourcesPool.GetString("TextMenuGestionEconomicaCSBGenerar")
+                oFormInputBox.ResourceKeyForText = "TextMenuGestionEconomicaCSBGenerar"
 
                 oFormInputBox.QuestionText = "Contador CSB"
 
@@ -219,6 +219,8 @@ Public Class FormGeneracionCSB
             Me.Close()
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.GetString("TextGeneracionFicheroCSBError"))
+        Finally
+            oFormInputBox.Dispose()
         End Try
     End Sub
 
