@@ -1047,7 +1047,7 @@ Public Class FormGestionMinutasCode
                         ' empty or unparsable cell and the whole call fails.
                         newRow = m_dTableResumenes.NewRow()
                         newRow.Item("Id_resumen") = CInt(m_oForm.GridResumenes(m_oForm.GridResumenes.CurrentCell.RowIndex, iColumnsResumenes.Id_Entidad_Colegiado).Text)
-                        newRow.Item("Id_Entidad_Colegiado") = CInt(m_oForm.GridResumenes(m_oForm.GridResumenes.CurrentCell.RowIndex, iColumnsResumenes.Id_Entidad_Colegiado).Text)
+                        newRow.Item("Id_Entidad_Colegiado") = CInt(m_oForm.GridResumenes(m_oForm.GridResumenes.CurrentCell.RowIndex, iColumnsResumenes.Id_Entidad_Colegiado + 1).Text)
                         newRow.Item("Id_Colegiado") = m_oForm.GridResumenes(m_oForm.GridResumenes.CurrentCell.RowIndex, iColumnsResumenes.Id_Colegiado + 1).Text
                         newRow.Item("Resumen_Num") = m_oForm.GridResumenes(m_oForm.GridResumenes.CurrentCell.RowIndex, iColumnsResumenes.Resumen_Num + 1).Text
                         newRow.Item(NOMBRE) = m_oForm.GridResumenes(m_oForm.GridResumenes.CurrentCell.RowIndex, iColumnsResumenes.Colegiado + 1).Text
