@@ -1307,7 +1307,7 @@ Public Class FormGestionResumenesCode
                     grid = m_oForm.GridResumenes
                     drPos = m_dTableResumenes.NewRow
                     drPos("Id_resumen") = CInt(grid.Item(grid.CurrentCell.RowIndex, iColumnsResumenes.id_Resumen + 1).Text)
-                    drPos("Id_Entidad_Colegiado") = CInt(grid.Item(grid.CurrentCell.RowIndex, iColumnsResumenes.id_Resumen + 1).Text)
+                    drPos("Id_Entidad_Colegiado") = CInt(grid.Item(grid.CurrentCell.RowIndex, iColumnsResumenes.Id_Entidad_Colegiado + 1).Text)
                     drPos("Id_Colegiado") = grid.Item(grid.CurrentCell.RowIndex, iColumnsResumenes.Id_colegiado + 1).Text
                     drPos("Resumen_Num") = grid.Item(grid.CurrentCell.RowIndex, iColumnsResumenes.Resumen_Num + 1).Text
                     drPos(NOMBRE) = grid.Item(grid.CurrentCell.RowIndex, iColumnsResumenes.Nombre + 1).Text
