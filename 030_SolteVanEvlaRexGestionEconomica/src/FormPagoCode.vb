@@ -361,6 +361,7 @@ Public Class FormPagoCode
                         Me.CompruebaResumenesSeleccionados()
                         'Lanza el componente para la transferencia y devuelve los datos para el grid
                         Me.m_dSetPagos = oCPagos.TransferirResumenesLiquidacion(Me.m_dTableResumenesSeleccionados, Me.m_oForm.textboxCuentaTransferencias.Text, Me.m_oForm.textboxCuentaTalones.Text, Me.m_oForm.dtFecha.Value, CInt(Me.m_oForm.textboxNumTalon.DecimalNumber), EstadoDeUsuario.CodigoDelegacion, EstadoDeUsuario.UsuarioConectado)
+                        Me.EliminarResumenesSeleccionados()
 
                         ' DataSet.Copy gives the summaries grid its own tables, so the selection
                         ' column AñadirColumnaSeleccion adds to them does not appear in
@@ -535,7 +536,6 @@ Public Class FormPagoCode
                     Me.RellenarGridTransferencias(Me.m_dSetPagos.Tables(RESUMENES_TRANSFERIDOS))
                 End If
 
-                frmCsb.Dispose()
             End If
 
 
@@ -545,6 +545,7 @@ Public Class FormPagoCode
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         Finally
+            If Not frmCsb Is Nothing Then frmCsb.Dispose()
             frmCsb = Nothing
             oCPagos = Nothing
             oCPagos2 = Nothing
@@ -585,12 +586,11 @@ Public Class FormPagoCode
             End If
 
         Catch ex As LogSavedException
-            ' Unlike the other menu handlers, errors here go back to the caller instead of being
-            ' shown.
-            Throw ex
+            ' As in the other menu handlers, errors here are shown to the user.
+            Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
-            Throw New Generic.Log.LogSavedException()
+            Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         Finally
             oResumenesEconomicos = Nothing
             aryContenidosImpresion = Nothing
@@ -653,6 +653,7 @@ Public Class FormPagoCode
             If Not IsNothing(Me.m_oForm.gridPagosRealizados.Binder) AndAlso Me.m_oForm.gridPagosRealizados.Binder.RecordCount > 0 Then
                 Me.m_oForm.gridPagosRealizados.Binder.RemoveRecords(0, Me.m_oForm.gridPagosRealizados.Binder.RecordCount - 1)
                 Me.m_dTablePagos.AcceptChanges()
+                If Not IsNothing(Me.m_dSetPagos) Then Me.m_dSetPagos.AcceptChanges()
             End If
             Me.m_oForm.gridPagosRealizados.Refresh()
             Me.m_oForm.textboxLiq.Text = ""
@@ -708,7 +709,7 @@ Public Class FormPagoCode
             GridDatos.SetColHidden(iColumnsResumenes.seleccion + 1, iColumnsResumenes.seleccion + 1, False)
             GridDatos.AllowResizeToFit = False
 
-            GridDatos.SetColWidth(iColumnsResumenes.Nombre + 1, iColumnsResumenes.Nombre + 1, iColumnsPagosWidth.id_Colegiado)
+            GridDatos.SetColWidth(iColumnsResumenes.Id_colegiado + 1, iColumnsResumenes.Id_colegiado + 1, iColumnsResumenesWidth.id_Colegiado)
             GridDatos.SetColWidth(iColumnsResumenes.Nombre + 1, iColumnsResumenes.Nombre + 1, iColumnsResumenesWidth.Nombre)
             GridDatos.SetColWidth(iColumnsResumenes.Resumen_Num + 1, iColumnsResumenes.Resumen_Num + 1, iColumnsResumenesWidth.Resumen_Num)
             GridDatos.SetColWidth(iColumnsResumenes.Fecha + 1, iColumnsResumenes.Fecha + 1, iColumnsResumenesWidth.Fecha)
@@ -895,7 +896,9 @@ Public Class FormPagoCode
             If Not IsNothing(Me.m_oForm.dTableResumenes) Then
                 dTable = Me.m_oForm.dTableResumenes
                 'Suprimir resumenes que ya han pasado a fase liquidada
-                For i = 0 To dTable.Rows.Count - 1
+                ' Walked backwards: the caller's rows are new (Added), and Delete removes such a
+                ' row at once.
+                For i = dTable.Rows.Count - 1 To 0 Step -1
                     If Not IsDBNull(dTable.Rows(i).Item(8)) AndAlso dTable.Rows(i).Item(8) = 1 Then
                         dTable.Rows(i).Delete()
                     End If
