@@ -208,9 +208,11 @@ Public Class FormVisorNav
                 ' Order matters. The old browser is disposed and cleared, InicializaVisorWeb
                 ' assigns a new instance to the same field, and only then can Navigate run on
                 ' it.
+                Dim oBounds As System.Drawing.Rectangle = WinWebBrowser.Bounds
                 WinWebBrowser.Dispose()
                 WinWebBrowser = Nothing
                 Me.InicializaVisorWeb()
+                WinWebBrowser.Bounds = oBounds
                 WinWebBrowser.Navigate(Me.Tag)
             End If
 
@@ -227,6 +229,8 @@ Public Class FormVisorNav
     End Sub
 
     Private Sub InicializaVisorWeb()
+        Dim oClientSize As System.Drawing.Size = Me.ClientSize
+        Dim sText As String = Me.Text
         WinWebBrowser = New Gui.Forms.WinWebBrowser
 
         Me.SuspendLayout()
@@ -238,13 +242,13 @@ Public Class FormVisorNav
         Me.WinWebBrowser.Name = "WinWebBrowser"
         Me.WinWebBrowser.Size = New System.Drawing.Size(936, 656)
         Me.WinWebBrowser.TabIndex = 0
-        ' Rebuilding the browser also resets the form's scale base, ClientSize, Name and Text.
-        ' This overrides the designer's 872x746 client size with 1008x694.
+        ' Rebuilding the browser also resets the form's scale base and Name, and keeps the
+        ' form's current ClientSize and Text.
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
-        Me.ClientSize = New System.Drawing.Size(1008, 694)
+        Me.ClientSize = oClientSize
         Me.Controls.Add(Me.WinWebBrowser)
         Me.Name = "FormVisorNav"
-        Me.Text = "FormVisorNav"
+        Me.Text = sText
         ' Index 0 puts the browser at the front of the z-order, above the designer controls.
         Me.Controls.SetChildIndex(Me.WinWebBrowser, 0)
         Me.ResumeLayout(False)
