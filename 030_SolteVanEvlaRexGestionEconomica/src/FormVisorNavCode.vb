@@ -510,7 +510,7 @@ Public Class FormVisorNavCode
                     End If
                 Else
                     WinMsgForm.ShowMsg(ResourcesPool.GetString("TextFaltanDatos"))
-                    If Not dRelacionProrrateo <= 1.0# Then m_oForm.textBoxImporteTotal.Focus()
+                    If Not (m_oForm.textBoxImporteTotal.DecimalNumber > CANTIDAD_MINIMA_COBRO And m_oForm.textBoxImporteTotal.DecimalNumber <= dImporteSeleccionado) Then m_oForm.textBoxImporteTotal.Focus()
                 End If
             Else
                 WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageFechaMaximaRegistroNavision"))
@@ -647,7 +647,7 @@ Public Class FormVisorNavCode
                 m_oForm.Cursor = Cursors.WaitCursor
                 m_oForm.Refresh()
                 Dim ua As String
-                sPdf = m_oForm.gridFacturas(GridCurrentCell.RowIndex, iColumnsFacturas.pdf + 2).Text
+                sPdf = m_oForm.gridFacturas(GridCurrentCell.RowIndex, iColumnsFacturas.pdf + 1).Text
                 If sPdf = Nothing Then
                     sPdf = m_oForm.gridFacturas(GridCurrentCell.RowIndex, iColumnsFacturas.Importe).Text & "_" & m_oForm.gridFacturas(GridCurrentCell.RowIndex, iColumnsFacturas.Documento).Text & ".pdf"
                 End If
@@ -1224,8 +1224,8 @@ Public Class FormVisorNavCode
     ''' Prorating example: three items of 100.00 with 100.00 paid give a ratio of 0.333…, so each
     ''' item becomes 33.33. The sum of 99.99 is below 100.00, so the last row of the result gets
     ''' 33.34. The correction is a single 0.01 step on the last returned row, whatever the gap. The
-    ''' scaled amounts are written into m_dTableConceptos itself, while the correction only goes
-    ''' into the returned table.
+    ''' scaled amounts are written into m_dTableConceptos itself, and the correction goes into the
+    ''' returned table and into the matching row of m_dTableConceptos.
     ''' </summary>
     Private Function CreaTablaConceptosSeleccionadosConProrrateo(ByVal dRelacion As Double, ByVal dImporteRegistrar As Double) As DataTable
         Dim oLogException As Generic.Log.LogSavedException
@@ -1251,7 +1251,7 @@ Public Class FormVisorNavCode
                         Next
                     End If
                     dioResultado = CrearTablaConceptosSeleccionados(m_dTableConceptos)
-                    If dRelacion < 1.0# Then
+                    If dRelacion < 1.0# AndAlso dioResultado.Rows.Count > 0 Then
                         For i = 0 To dioResultado.Rows.Count - 1
                             dImporteNuevo += Generic.ServiceComponents.Utilities.Round(dioResultado.Rows(i).Item("Importe a Registrar"), 2)
                         Next
@@ -1261,6 +1261,7 @@ Public Class FormVisorNavCode
                             dioResultado.Rows(dioResultado.Rows.Count - 1).Item("Importe a Registrar") = dioResultado.Rows(dioResultado.Rows.Count - 1).Item("Importe a Registrar") + CANTIDAD_MINIMA_COBRO
 
                         End If
+                        .Select("Numero=" & dioResultado.Rows(dioResultado.Rows.Count - 1).Item("Numero"))(0).Item("Importe a Registrar") = dioResultado.Rows(dioResultado.Rows.Count - 1).Item("Importe a Registrar")
                     End If
                 End With
             End If
@@ -1288,7 +1289,7 @@ Public Class FormVisorNavCode
             If Not Information.IsNothing(m_dTableConceptos) Then
                 With m_dTableConceptos
                     For i = 0 To .Rows.Count - 1
-                        If Not Information.IsDBNull(.Rows(i).Item(iColumnsConceptos.Seleccion)) AndAlso .Rows(i).Item(iColumnsConceptos.Seleccion) = 1 Then
+                        If Not Information.IsDBNull(.Rows(i).Item(iColumnsConceptos.Seleccion)) AndAlso .Rows(i).Item(iColumnsConceptos.Seleccion) = 1 AndAlso Not .Rows(i).Item(iColumnsConceptos.Facturado) = "1" Then
                             .Rows(i).Item("Importe Cobrado") += Generic.ServiceComponents.Utilities.Round(.Rows(i).Item("Importe a Registrar"), 2)
                             .Rows(i).Item("Importe a Registrar") = Generic.ServiceComponents.Utilities.Round(.Rows(i).Item("Importe inicial"), 2) - Generic.ServiceComponents.Utilities.Round(.Rows(i).Item("Importe Cobrado"), 2)
                         End If
@@ -1740,7 +1741,7 @@ Public Class FormVisorNavCode
             dTableDocumentosSel.Columns.Add("Id_Expediente")
             dTableDocumentosSel.Columns.Add("Id_Documento")
             For i As Integer = 0 To m_dTableConceptos.Rows.Count - 1
-                If m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Seleccion) = 1 Then
+                If Not Information.IsDBNull(m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Seleccion)) AndAlso m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Seleccion) = 1 Then
                     idocE = m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Id_Expediente)
                     idocC = m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Id_Documento)
                     dRows = dTableDocumentosSel.Select("Id_Expediente = " & idocE & " AND Id_Documento = " & idocC)
@@ -1808,6 +1809,8 @@ Public Class FormVisorNavCode
 
                         If dTable.Columns.Contains(sTextoPrepararParaRetirar) AndAlso dTable.Rows(i).Item(sTextoPrepararParaRetirar) = 1 Then PrepararParaRetirarDocumento(CInt(dTable.Rows(i).Item("id_Expediente")), CInt(dTable.Rows(i).Item("id_documento")))
                     Next
+                Else
+                    oForm.Dispose()
                 End If
             End If
 
@@ -1894,7 +1897,7 @@ Public Class FormVisorNavCode
         Dim iIdDocumento As Integer
         Try
             For i = 0 To m_dTableConceptos.Rows.Count - 1
-                If m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Seleccion) = 1 AndAlso m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Aceptado) = 1 AndAlso m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Retirado) = 0 Then
+                If Not Information.IsDBNull(m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Seleccion)) AndAlso m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Seleccion) = 1 AndAlso m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Aceptado) = 1 AndAlso m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Retirado) = 0 Then
                     iIdExpediente = CInt(m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Id_Expediente))
                     iIdDocumento = CInt(m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Id_Documento))
 
@@ -1950,7 +1953,7 @@ Public Class FormVisorNavCode
         Try
             oComponent = New SolteVan.ComponentesDeServidor.GestionEconomica.Navision
             For i = 0 To m_dTableConceptos.Rows.Count - 1
-                If m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Seleccion) = 1 AndAlso _
+                If Not Information.IsDBNull(m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Seleccion)) AndAlso m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Seleccion) = 1 AndAlso _
                     Not (iValorAceptado = 0 And m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Retirado) = 1) Then
                     oComponent.ActualizaRetiradaAceptadaDeEfectosDocumento(CInt(m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Id_Expediente)), CInt(m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Id_Documento)), iValorAceptado)
                     m_dTableConceptos.Rows(i).Item(iColumnsConceptos.Aceptado) = iValorAceptado
