@@ -257,6 +257,7 @@ Public Class Imprimible
 
 				End If
 			End While
+			oFont.Dispose()
 			'Indicamos si hay mas páginas a procesar o no.
 			If bImprimiendoPagina Then
 
@@ -405,6 +406,9 @@ Public Class Imprimible
 				End If
 
 			Next y
+
+			oFont.Dispose()
+			oFont2.Dispose()
 
 		Catch ex As LogSavedException
 			Throw ex
