@@ -120,7 +120,7 @@ Public Class FormConfiguracionImpresionCode
                 e.Graphics.PageUnit = GraphicsUnit.Millimeter
                 ' Obtenemos las dimensiones de un rectángulo que repesenta el tamaño de la hoja dedestino de impresión.
                 rectImprimible = New Rectangle(2, 2, m_ofrm.NUpDownTamanhoH.Value + 2, m_ofrm.NUpDownTamanhoV.Value + 2)
-                e.Graphics.FillRectangle(New SolidBrush(Color.AliceBlue), rectImprimible)
+                e.Graphics.FillRectangle(Brushes.AliceBlue, rectImprimible)
                 ' Creamos una fuente para escribir los nombres de las entidades que van a ser impresas.
                 Dim strNombreTabla As String = m_ofrm.m_oContenidoImprimible.dSetContenido.Tables(0).TableName
                 ' An empty combo gets its first entry selected, so the Font constructor below
@@ -141,14 +141,15 @@ Public Class FormConfiguracionImpresionCode
                     e.Graphics.PageUnit = GraphicsUnit.Millimeter
                     ' Line i is drawn at TamLetra / dInterlineado * (i + 1) mm. For example, a
                     ' font size of 12 with dInterlineado 4 puts the lines at 3, 6 and 9 mm.
-                    e.Graphics.DrawString(m_ofrm.m_oContenidoImprimible.DameTituloEntidadLinea(strNombreTabla, i), oFontNombre, New SolidBrush(Color.Black), 10, (CDbl(m_ofrm.NupDownTamLetra.Value) / iInterlineado) * (i + 1))
+                    e.Graphics.DrawString(m_ofrm.m_oContenidoImprimible.DameTituloEntidadLinea(strNombreTabla, i), oFontNombre, Brushes.Black, 10, (CDbl(m_ofrm.NupDownTamLetra.Value) / iInterlineado) * (i + 1))
 
                     ' Obtenemos la máxima longitud que tiene el nombre de las entidades de este lote
                     ' para poder alinear el contenido
                     iAjustePosX = ObtenMaximaLongitud(e.Graphics, oFontNombre, i)
                     ' Dibujamos el contenido de la entidad que vamos a imprimir en el rectángulo que representa la hoja.
-                    e.Graphics.DrawString(m_ofrm.m_oContenidoImprimible.DameContenidoEntidadLinea(strNombreTabla, i), oFontNombre, New SolidBrush(Color.Black), 10 + iAjustePosX, (CDbl(m_ofrm.NupDownTamLetra.Value) / iInterlineado) * (i + 1))
+                    e.Graphics.DrawString(m_ofrm.m_oContenidoImprimible.DameContenidoEntidadLinea(strNombreTabla, i), oFontNombre, Brushes.Black, 10 + iAjustePosX, (CDbl(m_ofrm.NupDownTamLetra.Value) / iInterlineado) * (i + 1))
                 Next
+                oFontNombre.Dispose()
             End If
         Catch ex As LogSavedException
             ' LogSavedException is passed on untouched so each error is logged only once. Any
@@ -198,7 +199,7 @@ Public Class FormConfiguracionImpresionCode
 
                 m_bOrientacion = False
                 m_ofrm.radioOrientacionH.Checked = True
-                m_ofrm.radioOrientacionV.Checked = True
+                m_ofrm.radioOrientacionV.Checked = False
 
                 comboTipoPapel_SelectedIndexChanged()
             End If
@@ -317,6 +318,9 @@ Public Class FormConfiguracionImpresionCode
             m_ofrm.panelColocaciones.SuspendLayout()
 
             ' VACIAMOS EL PANEL DE PEGATINAS 
+            For iIndice As Integer = m_ofrm.panelColocaciones.Controls.Count - 1 To 0 Step -1
+                m_ofrm.panelColocaciones.Controls(iIndice).Dispose()
+            Next
             m_ofrm.panelColocaciones.Controls.Clear()
 
             ' Rows are the outer loop, so labels are added row by row, left to right.
@@ -480,10 +484,10 @@ Public Class FormConfiguracionImpresionCode
 
     Friend Sub btImprimir_Click()
         Dim f As FormComboSeleccion
+        Dim printDialogConfig As New PageSetupDialog
         Try
             Dim iCont As Integer
             Dim dsetImpresoras As DataSet
-            Dim printDialogConfig As New PageSetupDialog
             Dim bImpresionDuplex As Boolean
 
 
@@ -563,8 +567,8 @@ Public Class FormConfiguracionImpresionCode
                         printDialogConfig.PrinterSettings.PrinterName = f.sTextoSeleccionado
                         m_ofrm.Refresh()
                         f.Close()
-                        f.Dispose()
                     End If
+                    f.Dispose()
                 End If
 
                 ' Mostramos el diálogo de impresión.
@@ -583,6 +587,7 @@ Public Class FormConfiguracionImpresionCode
             Throw New LogSavedException
         Finally
             f = Nothing
+            printDialogConfig.Dispose()
         End Try
     End Sub
 
