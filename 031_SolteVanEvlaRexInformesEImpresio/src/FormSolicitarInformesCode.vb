@@ -194,7 +194,7 @@ Public Class FormSolicitarInformesCode
                         If Not Directory.Exists(sPath) Then Directory.CreateDirectory(sPath)
                         sPath = sPath & "\"
                         sPathYArchivo = sPath & _
-                                        m_frmMeFormSolicitarInformes.TextNombreFichero.Text & _
+                                        m_frmMeFormSolicitarInformes.TextNombreFichero.Text.Trim() & _
                                         ".pdf"
                         ' An existing PDF with the same name is never overwritten. The user
                         ' must change the file name instead.
@@ -652,9 +652,9 @@ Public Class FormSolicitarInformesCode
             ' The table comes from the client cache in the current interface language.
             m_frmMeFormSolicitarInformes.WinComboBoxGrupos.DataSource = m_dSetTipos.Tables("TIPOS_Informes_Grupos")
             m_frmMeFormSolicitarInformes.WinComboBoxGrupos.DisplayMember = "Nombre"
-            ' ValueMember is qualified with the table name. CargarListaInformesEnGrid converts
+            ' ValueMember is the column name of the bound table. CargarListaInformesEnGrid converts
             ' this value with CInt to filter by id_grupo.
-            m_frmMeFormSolicitarInformes.WinComboBoxGrupos.ValueMember = "TIPOS_Informes_Grupos.Id_Grupo"
+            m_frmMeFormSolicitarInformes.WinComboBoxGrupos.ValueMember = "Id_Grupo"
 
         Catch ex As LogSavedException
             Throw ex
