@@ -277,9 +277,10 @@ Public Class UtilidadesImpresion
                         ' The key is postal code, then street, then "->" and the row index. Postal
                         ' code "28001", street "Mayor" and row 3 give "28001Mayor->3". The index
                         ' keeps the key unique when two rows share postal code and street. If cp
-                        ' is null, the key from the previous row is kept, or "inexistente" on the
-                        ' first row.
-                        sCampoOrderBy = CType(dSetDirecciones.Tables(0).Rows(i).Item("cp"), String) & CType(dSetDirecciones.Tables(0).Rows(i).Item("Calle"), String) & "->" & i.ToString
+                        ' is null, the key is "->" and the row index alone.
+                        sCampoOrderBy = CType(dSetDirecciones.Tables(0).Rows(i).Item("cp"), String) & dSetDirecciones.Tables(0).Rows(i).Item("Calle").ToString & "->" & i.ToString
+                    Else
+                        sCampoOrderBy = "->" & i.ToString
                     End If
                     If dSetDirecciones.Tables("Direcciones").Rows.Count > 0 Then
                         If Not IsDBNull(dSetDirecciones.Tables(0).Rows(i).Item("nombre")) Then
