@@ -15,6 +15,7 @@ Public Class CacheEngine
     Public Shared Function RunThread(ByVal iIdEntidad As Integer)
         Try
             iEntidadUsuario = iIdEntidad
+            bEndTestingThread = False
             Dim oThread As New Threading.Thread(AddressOf TestingThread)
             ' A background thread does not keep the process alive when the application closes.
             oThread.IsBackground = True
