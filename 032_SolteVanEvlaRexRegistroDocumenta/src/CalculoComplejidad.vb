@@ -906,6 +906,7 @@ Public Class CalculoComplejidad
             cCoeficiente_Demolicion_Parcial = 0
             cComplejidadDocumentacionYaVisada = 0
             cComplejidadElementosSingulares = 0
+            ConsultarPropiedadesDocumento()
         Catch ex1 As LogSavedException
             Throw ex1
         Catch ex As Exception
@@ -1009,11 +1010,11 @@ Public Class CalculoComplejidad
                                 dataRow.Item("Ce_Reforma") = (cCe_Reforma * cCo_Reforma + Me.cCoeficiente_Demolicion_Parcial) * dataRow.Item("Cu_Nueva_Planta_mas_Reforma") - ((cCe_Reforma + Me.cCoeficiente_Demolicion_Parcial) * dataRow.Item("Cu_Nueva_Planta") * cCo_Reforma)
                             End If
 
-                            'Calculamos Cu_Nueva_Planta
-                            dataRow.Item("Cu_Nueva_Planta") = cCo_Nueva_Planta * dataRow.Item("Cu_Nueva_Planta")
-
                             'Calculamos Cu_Reforma
                             dataRow.Item("Cu_Reforma") = cCo_Reforma * (dataRow.Item("Cu_Nueva_Planta_mas_Reforma") - dataRow.Item("Cu_Nueva_Planta"))
+
+                            'Calculamos Cu_Nueva_Planta
+                            dataRow.Item("Cu_Nueva_Planta") = cCo_Nueva_Planta * dataRow.Item("Cu_Nueva_Planta")
 
                             'Calculamos Ce_Total_Uso
                             dataRow.Item("Ce_Total_Uso") = dataRow.Item("Ce_Nueva_Planta") + dataRow.Item("Ce_Reforma")
@@ -1153,13 +1154,14 @@ Public Class CalculoComplejidad
                 'Cu(Nueva_Planta)=SumatorioCu(todos los usos con nueva planta)
                 'Cu(Reforma)=SumatorioCu(todos los usos con reforma)
                 'Cu(Nueva_Planta_Mas_Reforma)=SumatorioCu(todos los usos con nueva planta y reforma)
+                Dim dtSuperficies As DataTable = dSetDatosACalcular.Tables("Superficies").Copy()
                 Dim dr_aux As DataRow
-                For Each dr_aux In dSetDatosACalcular.Tables("Superficies").Rows
+                For Each dr_aux In dtSuperficies.Rows
                     ' Any row with more than one floor is raised by
                     ' coef_Multiplicador_Plantas_Repetidas once, whatever the count. With
-                    ' coefficient 0.1, 200 m² becomes 220 for 2 floors and also for 10. The input
-                    ' row is changed in place, so calculating again on the same data compounds it:
-                    ' 220 becomes 242.
+                    ' coefficient 0.1, 200 m² becomes 220 for 2 floors and also for 10. Only a
+                    ' working copy of the input is changed, so calculating again on the same data
+                    ' gives 220 again.
                     If dr_aux.Item("Numero_Plantas") > 1 Then
                         'Multiplicador por numero plantas repetidas
                         dr_aux.Item("Superficie") = dr_aux.Item("Superficie") + dr_aux.Item("Superficie") * Me.coef_Multiplicador_Plantas_Repetidas
@@ -1181,7 +1183,7 @@ Public Class CalculoComplejidad
                 Dim dtUsos As DataTable
                 ' One row per distinct Id_Uso in the input. Each becomes one row of
                 ' Complejidad_Supervision_Uso.
-                dtUsos = New DataView(dSetDatosACalcular.Tables("Superficies")).ToTable(True, "Id_Uso")
+                dtUsos = New DataView(dtSuperficies).ToTable(True, "Id_Uso")
 
                 'Limpiamos la tabla
                 dSetCalculos.Tables("Complejidad_Supervision_Uso").Clear()
@@ -1196,24 +1198,24 @@ Public Class CalculoComplejidad
 
                     'Buscamos los usos de la tabla de superficies en la que no se han marcado como superficie nueva planta
                     'y no se han marcado como reforma (o sea que son obra nueva).
-                    For Each valor As Double In From p In dSetDatosACalcular.Tables("Superficies").AsEnumerable() Where p.Item("Es_Sup_No_Requiere_Rev_Normativa") = 0 And p.Item("Es_Reforma") = 0 And p.Item("Id_Uso") = dataRow.Item("Id_Uso") Group By Es_Reforma = p.Item("Es_Reforma"), Es_Sup_No_Requiere_Rev_Normativa = p.Item("Es_Sup_No_Requiere_Rev_Normativa"), uso = p.Item("Id_Uso") Into Superficie = Sum(Convert.ToDouble(p.Item("Superficie"))) Select Superficie
+                    For Each valor As Double In From p In dtSuperficies.AsEnumerable() Where p.Item("Es_Sup_No_Requiere_Rev_Normativa") = 0 And p.Item("Es_Reforma") = 0 And p.Item("Id_Uso") = dataRow.Item("Id_Uso") Group By Es_Reforma = p.Item("Es_Reforma"), Es_Sup_No_Requiere_Rev_Normativa = p.Item("Es_Sup_No_Requiere_Rev_Normativa"), uso = p.Item("Id_Uso") Into Superficie = Sum(Convert.ToDouble(p.Item("Superficie"))) Select Superficie
                         CaluloCuNuevaPlanta = valor.ToString
                     Next
 
 
                     'Buscamos los usos de la tabla de superficies en la que se ha marcado como reforma
-                    For Each valor As Double In From p In dSetDatosACalcular.Tables("Superficies").AsEnumerable() Where p.Item("Es_Sup_No_Requiere_Rev_Normativa") = 0 And p.Item("Es_Reforma") = 1 And p.Item("Id_Uso") = dataRow.Item("Id_Uso") Group By Es_Reforma = p.Item("Es_Reforma"), Es_Sup_No_Requiere_Rev_Normativa = p.Item("Es_Sup_No_Requiere_Rev_Normativa"), uso = p.Item("Id_Uso") Into Superficie = Sum(Convert.ToDouble(p.Item("Superficie"))) Select Superficie
+                    For Each valor As Double In From p In dtSuperficies.AsEnumerable() Where p.Item("Es_Sup_No_Requiere_Rev_Normativa") = 0 And p.Item("Es_Reforma") = 1 And p.Item("Id_Uso") = dataRow.Item("Id_Uso") Group By Es_Reforma = p.Item("Es_Reforma"), Es_Sup_No_Requiere_Rev_Normativa = p.Item("Es_Sup_No_Requiere_Rev_Normativa"), uso = p.Item("Id_Uso") Into Superficie = Sum(Convert.ToDouble(p.Item("Superficie"))) Select Superficie
                         CaluloCuNuevaPlantaReforma = valor.ToString
                     Next
 
                     'Buscamos los usos de la tabla de superficies sin revisión normativa que no se han marcado como reforma
-                    For Each valor As Double In From p In dSetDatosACalcular.Tables("Superficies").AsEnumerable() Where p.Item("Es_Sup_No_Requiere_Rev_Normativa") = 1 And p.Item("Es_Reforma") = 0 And p.Item("Id_Uso") = dataRow.Item("Id_Uso") Group By Es_Reforma = p.Item("Es_Reforma"), Es_Sup_No_Requiere_Rev_Normativa = p.Item("Es_Sup_No_Requiere_Rev_Normativa"), uso = p.Item("Id_Uso") Into Superficie = Sum(Convert.ToDouble(p.Item("Superficie"))) Select Superficie
+                    For Each valor As Double In From p In dtSuperficies.AsEnumerable() Where p.Item("Es_Sup_No_Requiere_Rev_Normativa") = 1 And p.Item("Es_Reforma") = 0 And p.Item("Id_Uso") = dataRow.Item("Id_Uso") Group By Es_Reforma = p.Item("Es_Reforma"), Es_Sup_No_Requiere_Rev_Normativa = p.Item("Es_Sup_No_Requiere_Rev_Normativa"), uso = p.Item("Id_Uso") Into Superficie = Sum(Convert.ToDouble(p.Item("Superficie"))) Select Superficie
                         CalculoCuReforma = valor.ToString
                     Next
 
                     'Buscamos los usos de la tabla de superficies sin revisión normativa que se han marcado como reforma
 
-                    For Each valor As Double In From p In dSetDatosACalcular.Tables("Superficies").AsEnumerable() Where p.Item("Es_Sup_No_Requiere_Rev_Normativa") = 1 And p.Item("Es_Reforma") = 1 And p.Item("Id_Uso") = dataRow.Item("Id_Uso") Group By Es_Reforma = p.Item("Es_Reforma"), Es_Sup_No_Requiere_Rev_Normativa = p.Item("Es_Sup_No_Requiere_Rev_Normativa"), uso = p.Item("Id_Uso") Into Superficie = Sum(Convert.ToDouble(p.Item("Superficie"))) Select Superficie
+                    For Each valor As Double In From p In dtSuperficies.AsEnumerable() Where p.Item("Es_Sup_No_Requiere_Rev_Normativa") = 1 And p.Item("Es_Reforma") = 1 And p.Item("Id_Uso") = dataRow.Item("Id_Uso") Group By Es_Reforma = p.Item("Es_Reforma"), Es_Sup_No_Requiere_Rev_Normativa = p.Item("Es_Sup_No_Requiere_Rev_Normativa"), uso = p.Item("Id_Uso") Into Superficie = Sum(Convert.ToDouble(p.Item("Superficie"))) Select Superficie
                         CalculoCu_Cf = valor.ToString
                     Next
 
@@ -1455,7 +1457,7 @@ Public Class CalculoComplejidad
             End If
 
             ' The table value is overwritten in place. A second call starts from the already
-            ' scaled figure, so Identificador_Documento must be set again, which reloads it,
+            ' scaled figure, so Reinicia_Parametros_Calculo, which reloads it, must run
             ' before recalculating. Example: a stored 100 on a new document with no modification
             ' becomes 1.
             Me.cTipo_Documento_Cd = cTipo_Documento_Aux / 100
