@@ -291,9 +291,14 @@ Public Class FormABMDepartamentosSecreCode
         Try
 
             Dim numFilas As Integer
-            ' The new id is the presentation row count plus one. For example, with 12 rows the
-            ' new row gets 13. The start date defaults to now.
-            numFilas = m_dSetDatos.Tables(TABLA_PRESENTACION).Rows.Count + 1
+            ' The new id is the highest id in the presentation table plus one. For example, with
+            ' a highest id of 12 the new row gets 13. The start date defaults to now.
+            Dim maxId As Object = m_dSetDatos.Tables(TABLA_PRESENTACION).Compute("Max(" & CAMPO_ID & ")", "")
+            If maxId Is DBNull.Value OrElse maxId Is Nothing Then
+                numFilas = 1
+            Else
+                numFilas = Convert.ToInt32(maxId) + 1
+            End If
             m_frm.GridDepartamento(e.RowIndex, ColumnasTablaPresentacion.Id_Departamento + 1).Text = numFilas.ToString()
             m_frm.GridDepartamento(e.RowIndex, ColumnasTablaPresentacion.Fecha_Inicial + 1).Text = Database.QueryLiteral.FromDate(Now)
         Catch exc As LogSavedException
