@@ -272,9 +272,14 @@ Public Class FormABMDocumentosSecreCode
         With Me
             Try
                 Dim i As Integer
-                ' The new id is the current row count plus one. For example, with 5 rows in the
-                ' presentation table the new row gets 6.
-                i = m_dSetDatos.Tables(TABLA_PRESENTACION).Rows.Count + 1
+                ' The new id is the highest existing id plus one. For example, with ids up to 5 in
+                ' the presentation table the new row gets 6.
+                Dim oMaxId As Object = m_dSetDatos.Tables(TABLA_PRESENTACION).Compute("Max(" & CAMPO_ID & ")", "")
+                If oMaxId Is Nothing OrElse oMaxId Is DBNull.Value Then
+                    i = 1
+                Else
+                    i = CInt(oMaxId) + 1
+                End If
                 .m_frm.GridDocumentos(e.RowIndex, 1).Text = i.ToString
                 ' Grid column 5 is Fecha_Inicial (ordinal 4 + 1). The start date is written as
                 ' text built by QueryLiteral.FromDate.
