@@ -249,8 +249,13 @@ Public Class FormABMRemitDestSecreCode
     Friend Sub gridRemitDest_RowInserting(ByVal sender As System.Object, ByVal e As Syncfusion.Windows.Forms.Grid.GridRowEventArgs)
         Try
             Dim nuevoId As Integer
-            ' The new Id is the current row count plus one, e.g. 12 rows give 13.
-            nuevoId = m_dSetDatos.Tables.Item(TABLA_PRESENTACION).Rows.Count + 1
+            ' The new Id is the highest Id in the table plus one, or 1 when the table is empty.
+            Dim maxId As Object = m_dSetDatos.Tables.Item(TABLA_PRESENTACION).Compute("Max(" & CAMPO_ID & ")", "")
+            If maxId Is Nothing OrElse maxId Is DBNull.Value Then
+                nuevoId = 1
+            Else
+                nuevoId = Convert.ToInt32(maxId) + 1
+            End If
             ' Grid column 1 shows Id and column 5 shows Fecha_Inicial, each one more than its
             ' table ordinal.
             m_frm.GridRemitDest.Item(e.RowIndex, 1).Text = nuevoId.ToString()
