@@ -192,6 +192,8 @@ Public Class FormBajaColegiadoCode
                 Else
                     m_frm.buttonAceptar.Enabled = True
                 End If
+            Else
+                m_frm.buttonAceptar.Enabled = False
             End If
 
         Catch ex As LogSavedException
