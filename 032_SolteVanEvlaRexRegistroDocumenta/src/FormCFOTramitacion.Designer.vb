@@ -333,7 +333,7 @@ Partial Class FormCFOTramitacion
         Me.dtpFechaEmision.AllowChangeColor = False
         Me.dtpFechaEmision.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.dtpFechaEmision.CurrentEditionMode = Gui.EditionModes.None
-        Me.dtpFechaEmision.CustomFormat = "dd/MM/yyyy hh:mm:ss"
+        Me.dtpFechaEmision.CustomFormat = "dd/MM/yyyy HH:mm:ss"
         Me.dtpFechaEmision.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtpFechaEmision.Format = System.Windows.Forms.DateTimePickerFormat.Custom
         Me.dtpFechaEmision.Location = New System.Drawing.Point(645, 78)
@@ -346,7 +346,7 @@ Partial Class FormCFOTramitacion
         Me.dtpFechaSolicitud.AllowChangeColor = False
         Me.dtpFechaSolicitud.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
         Me.dtpFechaSolicitud.CurrentEditionMode = Gui.EditionModes.None
-        Me.dtpFechaSolicitud.CustomFormat = "dd/MM/yyyy hh:mm:ss"
+        Me.dtpFechaSolicitud.CustomFormat = "dd/MM/yyyy HH:mm:ss"
         Me.dtpFechaSolicitud.Font = New System.Drawing.Font("Tahoma", 10.0!)
         Me.dtpFechaSolicitud.Format = System.Windows.Forms.DateTimePickerFormat.Custom
         Me.dtpFechaSolicitud.Location = New System.Drawing.Point(645, 55)
