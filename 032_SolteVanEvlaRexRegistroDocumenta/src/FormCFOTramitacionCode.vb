@@ -575,7 +575,7 @@ Public Class FormCFOTramitacionCode
                             Dim iTipoArchivo As Integer = dView(0)("Id_Tipo_Archivo_CFO")
                             dView = m_dtArchivos.DefaultView
                             dView.RowFilter = "Id_Tipo_Archivo_CFO = " & iTipoArchivo
-                            Dim iIdFichero As Integer = dView(0)("Id_Archivo")
+                            Dim iIdFichero As Integer = dView(m_frmFormCFOTramitacion.ListViewVisado.SelectedIndices(0))("Id_Archivo")
                             objDoc = New ComponentesDeServidor.RegistroDocumental.Documento
                             ' Visado files are removed through EliminarCFOArchivo, not
                             ' EliminarArchivoCategoria as in the main list.
@@ -1158,6 +1158,7 @@ Public Class FormCFOTramitacionCode
 
             'Cargar el Combo de Entidades Diligencia
             With m_frmFormCFOTramitacion.ComboBoxEntidadDiligencia
+                .DataSource = Nothing
                 .Items.Clear()
                 .DataSource = dSetOrganismos.Tables(0)
 
@@ -1178,6 +1179,7 @@ Public Class FormCFOTramitacionCode
 
             'Cargar el Combo de Entidades Trámite
             With m_frmFormCFOTramitacion.ComboBoxEntidadTramite
+                .DataSource = Nothing
                 .Items.Clear()
                 .DataSource = dSetOrganismos.Tables(0)
 
@@ -1195,6 +1197,7 @@ Public Class FormCFOTramitacionCode
 
             'Cargar el Combo de Estados de diligencia.. porSeleccionado
             With m_frmFormCFOTramitacion.ComboBoxEstadoDiligencia
+                .DataSource = Nothing
                 .Items.Clear()
                 .DataSource = m_dtTiposEstatusDiligencia
 
@@ -1451,6 +1454,7 @@ Public Class FormCFOTramitacionCode
         Catch exSaved As Generic.Log.LogSavedException
             Throw exSaved
         Catch ex As Exception
+            LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
             If Not streamFichero Is Nothing Then
@@ -1499,11 +1503,12 @@ Public Class FormCFOTramitacionCode
             ' before the reload starts.
             Application.DoEvents()
             Refrescar()
-            m_frmFormCFOTramitacion.ResumeLayout(True)
         Catch exSaved As Generic.Log.LogSavedException
 
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
+        Finally
+            m_frmFormCFOTramitacion.ResumeLayout(True)
         End Try
     End Sub
     ''' <summary>
