@@ -2127,7 +2127,7 @@ Public Class FormClonadoDocumentoCode
                 ' physical. For example "3,7," lets title 7 through. The restriction applies
                 ' only from the limit date on, only when the list is set, and never to users
                 ' with write permission.
-                If sDocsFisicosPermitidos <> "" AndAlso sDocsFisicosPermitidos.IndexOf(Me.m_frmFormClonado.comboTitulo.SelectedValue & ",") = -1 Then
+                If sDocsFisicosPermitidos <> "" AndAlso ("," & sDocsFisicosPermitidos.Replace(" ", "")).IndexOf("," & Me.m_frmFormClonado.comboTitulo.SelectedValue & ",") = -1 Then
                     If Not Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.EdicionRegistro) Then
                         WinMsgForm.ShowError(ResourcesPool.GetString("TextMessageDocumentoFisicoNoPermitido"))
                         CType(Me.m_frmFormClonado, Windows.Forms.Form).Refresh()
