@@ -165,8 +165,8 @@ Public Class FormClonadoExpedienteCode
                         For d As Integer = 0 To m_frmFormClonado.checkedListDocumentos.CheckedItems.Count - 1
                             sCadena = m_frmFormClonado.checkedListDocumentos.CheckedItems.Item(d).ToString
                             ' The id is the text before the first dot, so dots inside the
-                            ' title do no harm. CShort overflows for ids above 32767.
-                            iId_Doc = CShort(sCadena.Substring(0, sCadena.IndexOf(".")))
+                            ' title do no harm. The id is read as a full Integer.
+                            iId_Doc = CInt(sCadena.Substring(0, sCadena.IndexOf(".")))
                             oListaDoc.Add(iId_Doc)
                         Next
 
