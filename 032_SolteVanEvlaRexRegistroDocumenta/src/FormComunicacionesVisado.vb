@@ -88,6 +88,7 @@ Public Class FormComunicacionesVisado
             m_iIdDocumento = iIdDocumento
             m_bCondicionParaAceptarDisabled = bAceptarEnabled
             m_iIdEstructura = iIdEstructura
+            m_bModoVisadoUrgente = bModoVisadoUrgente
 
             SetResourceKeys()
 
