@@ -126,7 +126,7 @@ Partial Public Class FormDatosEconomicosCode
                 m_iIdTipoFormato = CType(CInt(dt.Rows(0)("id_tratamiento_Formato")), TiposFormatos)
                 ' Keeps the code up to the first comma and appends the form's IdDocumento. For
                 ' example, "E10,3" with IdDocumento 4 gives "E10,4".
-                m_oForm.DocumentoCodigo = m_oForm.DocumentoCodigo.Substring(0, m_oForm.DocumentoCodigo.IndexOf(",")) + "," + m_oForm.IdDocumento.ToString()
+                m_oForm.DocumentoCodigo = If(m_oForm.DocumentoCodigo.IndexOf(",") >= 0, m_oForm.DocumentoCodigo.Substring(0, m_oForm.DocumentoCodigo.IndexOf(",")), m_oForm.DocumentoCodigo) + "," + m_oForm.IdDocumento.ToString()
                 m_oForm.FormId = "DocEco. " + m_oForm.DocumentoCodigo
                 m_oForm.Text = ResourcesPool.GetString("TextDocConceptosEconomicos") + " " + (m_oForm.DocumentoCodigo)
                 ' Refrescar runs last, so the reload uses the ids and caption set above.
@@ -162,7 +162,7 @@ Partial Public Class FormDatosEconomicosCode
                 m_iIdTipoFormato = CType(CInt(dt.Rows(0)("id_tratamiento_Formato")), TiposFormatos)
                 ' Same code rebuild as in MenuSiguiente: the text before the first comma, then the
                 ' form's IdDocumento.
-                m_oForm.DocumentoCodigo = m_oForm.DocumentoCodigo.Substring(0, m_oForm.DocumentoCodigo.IndexOf(",")) + "," + m_oForm.IdDocumento.ToString()
+                m_oForm.DocumentoCodigo = If(m_oForm.DocumentoCodigo.IndexOf(",") >= 0, m_oForm.DocumentoCodigo.Substring(0, m_oForm.DocumentoCodigo.IndexOf(",")), m_oForm.DocumentoCodigo) + "," + m_oForm.IdDocumento.ToString()
                 m_oForm.FormId = "DocEco. " + m_oForm.DocumentoCodigo
                 m_oForm.Text = ResourcesPool.GetString("TextDocConceptosEconomicos") + " " + (m_oForm.DocumentoCodigo)
                 Refrescar()
@@ -374,7 +374,9 @@ Partial Public Class FormDatosEconomicosCode
                 If oCell.ColIndex = 9 Then
                     Dim dr As DataRow()
                     dr = m_dSetTipos.Tables(TIPOS_IRPF).Select("Porcentaje ='" & oCell.Renderer.ControlText & "'")
-                    .Item(oCell.RowIndex, 10).Text = dr(0)(IRPF)
+                    If dr.Length > 0 Then
+                        .Item(oCell.RowIndex, 10).Text = dr(0)(IRPF)
+                    End If
                 End If
             End With
         Catch oExcept As Generic.Log.LogSavedException
