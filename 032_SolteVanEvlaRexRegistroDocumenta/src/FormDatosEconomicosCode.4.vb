@@ -502,7 +502,7 @@ Partial Class FormDatosEconomicosCode
 
     Private Sub CompruebaPorcentajesEncargantes()
         Try
-            Dim sumaPorcentajes As Integer = 0
+            Dim sumaPorcentajes As Double = 0
             Dim i As Integer
 
 
