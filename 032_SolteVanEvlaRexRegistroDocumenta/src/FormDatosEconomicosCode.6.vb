@@ -117,7 +117,6 @@ Partial Public Class FormDatosEconomicosCode
 
                 ' ****************Ajustamos los temas del irpf por defecto
                 ActualizaIrpfColegiadosEncargantes()
-                bRegenerar = False
 
                 If Not (m_bConceptosEconomicosGenerados) Or (m_bConceptosEconomicosGenerados And Not (bRegenerar)) Then
                     ' The full update sends the colegiados, encargantes, editables, honorarios and
@@ -588,9 +587,9 @@ Partial Public Class FormDatosEconomicosCode
             For iIndex = 0 To m_dSetConceptosInfo.Tables("Conceptos_Economicos_Info_Encargantes").Rows.Count - 1
                 If m_dSetConceptosInfo.Tables("Conceptos_Economicos_Info_Encargantes").Rows(iIndex).Item(2) = iIdEntidadEncargante Then
                     m_dSetConceptosInfo.Tables("Conceptos_Economicos_Info_Encargantes").Rows(iIndex).Item(6) = iIdIrpf
-                End If
-                If iIdIrpf <> 0 Then
-                    Exit For
+                    If iIdIrpf <> 0 Then
+                        Exit For
+                    End If
                 End If
             Next
         Catch ex1 As LogSavedException
