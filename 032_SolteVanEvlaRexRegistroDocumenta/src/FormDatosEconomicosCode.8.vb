@@ -302,7 +302,7 @@ Partial Public Class FormDatosEconomicosCode
 
                     If Not IsNumeric(TextoValidar) Then
                         bOk = False
-                    ElseIf CInt(TextoValidar) > ValorMaximo Or CInt(TextoValidar) < ValorMinimo Then
+                    ElseIf Math.Round(CDbl(TextoValidar)) > ValorMaximo Or Math.Round(CDbl(TextoValidar)) < ValorMinimo Then
                         bOk = False
                     End If
 
@@ -536,7 +536,7 @@ Partial Public Class FormDatosEconomicosCode
                         ' approved.
                         If Not Me.m_oForm.WinMenuGenerarConceptos Is Nothing And Not m_bHayEstado And m_bAprobadoTecnico Then
                             Me.m_oForm.WinMenuGenerarConceptos.Enabled = True
-                        Else
+                        ElseIf Not Me.m_oForm.WinMenuGenerarConceptos Is Nothing Then
                             Me.m_oForm.WinMenuGenerarConceptos.Enabled = False
                         End If
                     End If
