@@ -149,7 +149,9 @@ Partial Public Class FormDatosTecnicos
     Private Sub FormDatosTecnicos_Closed(sender As System.Object, e As System.EventArgs) Handles Me.Closed
         Try
 
-            For Each oControl As Windows.Forms.Control In Me.Controls
+            Dim aControls(Me.Controls.Count - 1) As Windows.Forms.Control
+            Me.Controls.CopyTo(aControls, 0)
+            For Each oControl As Windows.Forms.Control In aControls
                 If oControl IsNot Nothing Then
                     oControl.Dispose()
                     oControl = Nothing
