@@ -168,6 +168,7 @@ Partial Public Class FormDatosTecnicos
             ' SetItemCheckState from inside it would raise ItemCheck again. The handler is
             ' detached first so the explicit calls below cannot re-enter this method.
             RemoveHandler checkedListDocumentacionVisada.ItemCheck, AddressOf checkedListDocumentacionVisada_ItemCheck 'Quito y pongo el handler para que no se produzca un bucle
+            Try
             ' The new state is applied explicitly here so the item is already in its final
             ' state when the recalculation below reads the list. Without this,
             ' ActualizarDatosComplejidad would see the value from before the click.
@@ -179,9 +180,11 @@ Partial Public Class FormDatosTecnicos
             ' This runs while the handler is still detached, so any check state the
             ' recalculation changes in the list does not come back into this method.
             If m_oWCMEditarSuperficies.Enabled = False And Me.GroupBoxComplejidad.DisplayMode = DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
+            Finally
             ' The handler must be attached again before returning, or later clicks on the list
             ' will no longer reach the code object.
             AddHandler checkedListDocumentacionVisada.ItemCheck, AddressOf checkedListDocumentacionVisada_ItemCheck
+            End Try
 
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
