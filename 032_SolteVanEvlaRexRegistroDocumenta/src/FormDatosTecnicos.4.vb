@@ -65,6 +65,7 @@ Partial Public Class FormDatosTecnicos
             ' until the new state is written, to keep it from calling itself without end. It
             ' is attached again before the installation list is touched.
             RemoveHandler checkedListReformasParciales.ItemCheck, AddressOf checkedListReformasParciales_ItemCheck
+            Try
 
             ' For document type 53, a change to the list is forced to unchecked while the
             ' selected item is Multiple or OTROS. The test uses the selected item, not the
@@ -91,7 +92,9 @@ Partial Public Class FormDatosTecnicos
             ' always evaluated.
             If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.Edit Then Call m_oFrmCode.ActualizarDatosComplejidad()
 
-            AddHandler checkedListReformasParciales.ItemCheck, AddressOf checkedListReformasParciales_ItemCheck
+            Finally
+                AddHandler checkedListReformasParciales.ItemCheck, AddressOf checkedListReformasParciales_ItemCheck
+            End Try
 
             ''''Activamos/desactivamos la lista de Intalaciones según el Tipo de Reforma seleccionada
             If (checkedListReformasParciales.SelectedItems.Count > 0) AndAlso (checkedListReformasParciales.SelectedValue = DatosTecnicos.TiposReformas.ReformaInterior) AndAlso e.NewValue = CheckState.Checked Then
@@ -256,6 +259,7 @@ Partial Public Class FormDatosTecnicos
             ' Same guard as for partial reforms: SetItemCheckState would otherwise raise this
             ' event again from inside itself.
             RemoveHandler CheckedListTiposInstalaciones.ItemCheck, AddressOf CheckedListTiposInstalaciones_ItemCheck
+            Try
 
             ' The state is stored before the event ends, so the recalculation below sees the
             ' item as the user set it.
@@ -269,7 +273,9 @@ Partial Public Class FormDatosTecnicos
 
             If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode() = Gui.DisplayModes.Edit Then Call m_oFrmCode.ActualizarDatosComplejidad()
 
-            AddHandler CheckedListTiposInstalaciones.ItemCheck, AddressOf CheckedListTiposInstalaciones_ItemCheck
+            Finally
+                AddHandler CheckedListTiposInstalaciones.ItemCheck, AddressOf CheckedListTiposInstalaciones_ItemCheck
+            End Try
         Catch oLogEx As Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oLogEx.Message)
         Catch ex As Exception
