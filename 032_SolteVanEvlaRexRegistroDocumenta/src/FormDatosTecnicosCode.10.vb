@@ -301,6 +301,7 @@ Partial Public Class FormDatosTecnicosCode
             ' The affected dwelling count is required only for a modification that affects the
             ' building while the dwelling count itself is mandatory.
             If Not m_dSetDatosTecnicos Is Nothing AndAlso
+               Not m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_TIPOS_MODIFICACIONES) Is Nothing AndAlso
                m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_TIPOS_MODIFICACIONES).Rows.Count > 0 AndAlso
                CInt(m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_TIPOS_MODIFICACIONES).Rows(0)("Modificaciones")) = 1 AndAlso
                CInt(m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_TIPOS_MODIFICACIONES).Rows(0)("Afectan_Edificacion")) = 1 AndAlso
