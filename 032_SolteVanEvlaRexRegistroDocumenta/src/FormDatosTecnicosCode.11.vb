@@ -188,7 +188,7 @@ Partial Public Class FormDatosTecnicosCode
                     ' list needs a trailing comma, including the last one. For example, "12,53,"
                     ' matches 53 but "12,53" does not. If the key is missing, ToString fails and
                     ' ends up as a LogSavedException.
-                    If sDocumentosQuePermitenElementosSingulares.IndexOf(CStr(Me.m_iIdTipoDocumentoTitulo) & ",") <> -1 Then
+                    If ("," & sDocumentosQuePermitenElementosSingulares).IndexOf("," & CStr(Me.m_iIdTipoDocumentoTitulo) & ",") <> -1 Then
                         If m_oFrm.CheckedListElementosSingulares.CheckedItems.Count = 0 Then
 
                             WinMsgForm.ShowError(Resources.ResourcesPool.GetString("TextErrorElementosSingulares"))
@@ -439,7 +439,7 @@ Partial Public Class FormDatosTecnicosCode
                         For iIndice = 0 To (m_oFrm.checkedListReformasParciales.CheckedItems.Count - 1)
                             iIdReformaParcial = CInt(m_oFrm.checkedListReformasParciales.CheckedItems(iIndice)("Id_Reforma_Parcial"))
                             ' si se han seleccionado Reformas Parciales no Permitidas, se cargan los valores adecuados
-                            If sStrReformasParcialesNoPermitidas.IndexOf(iIdReformaParcial.ToString & ",") <> -1 Then
+                            If ("," & sStrReformasParcialesNoPermitidas).IndexOf("," & iIdReformaParcial.ToString & ",") <> -1 Then
 
                                 bTipoObraMemoriaObrasMenoresCorrecto = False
 
