@@ -616,7 +616,10 @@ Partial Public Class FormDatosTecnicosCode
             oFrmSeleccionElementos.ChangeLanguage(ResourcesPool.Manager)
 
             ' Cancelling leaves the surfaces dataset and grid unchanged.
-            If oFrmSeleccionElementos.ShowDialog <> Windows.Forms.DialogResult.OK Then Exit Sub
+            If oFrmSeleccionElementos.ShowDialog <> Windows.Forms.DialogResult.OK Then
+                oFrmSeleccionElementos.Dispose()
+                Exit Sub
+            End If
 
             ' An empty selection is rejected, because the document must keep at least one use.
             If oFrmSeleccionElementos.dTableSeleccion.Rows.Count > 0 Then
@@ -638,6 +641,7 @@ Partial Public Class FormDatosTecnicosCode
                 ActualizarDatosComplejidad()
             Else
 
+                oFrmSeleccionElementos.Dispose()
                 WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageDebeHaberUnUsoCt"))
 
                 Exit Sub
