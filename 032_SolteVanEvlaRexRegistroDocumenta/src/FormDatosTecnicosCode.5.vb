@@ -275,8 +275,8 @@ Partial Public Class FormDatosTecnicosCode
       CargaDataSetDatosTecnicos()
 
       If Not m_bFormLoad Then
-        ' Plant types are reloaded only on refreshes after the first load, filtered by the
-        ' document's entry date. This needs a document row with a non-null Fecha_Entrada.
+        ' Plant types are loaded only on the first refresh, filtered by the document's entry
+        ' date. This needs a document row with a non-null Fecha_Entrada.
         oCache.DameTablaSelect(m_dSetTipos, TABLA_TIPOS_PLANTAS, dbCmdSelectPlantasVigentesSegunFecha(ResourcesPool.ActualLanguage, CDate(m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO).Rows(0)("Fecha_Entrada"))))
       End If
 
@@ -296,7 +296,7 @@ Partial Public Class FormDatosTecnicosCode
       'debe ser el mismo que al cargar la pantalla por primera vez
       'Como el grid está vacío, el fuera de rango se quedará en 0
       m_iIdSuperficie = 0
-      ' From here on, later refreshes also reload the plant types above.
+      ' From here on, later refreshes skip the plant types load above.
       m_bFormLoad = True
 
     Catch ex As LogSavedException
@@ -552,9 +552,8 @@ Partial Public Class FormDatosTecnicosCode
         ' Without the setting, bEsObligatorio stays False, so the typology never makes the housing
         ' count mandatory.
         If Not TipologiaComparar Is Nothing Then
-          ' If the configured prefix is longer than the joined text, Substring throws and the
-          ' check ends as LogSavedException instead of returning False.
-          If Tipologia0.Substring(0, TipologiaComparar.Length) = TipologiaComparar Then
+          ' If the configured prefix is longer than the joined text, the check returns False.
+          If Tipologia0.StartsWith(TipologiaComparar, StringComparison.Ordinal) Then
             bEsObligatorio = True
           End If
         End If
