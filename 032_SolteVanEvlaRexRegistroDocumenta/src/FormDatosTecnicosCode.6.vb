@@ -469,6 +469,7 @@ Partial Public Class FormDatosTecnicosCode
 		Dim iIdReformaParcial As Integer
 		Dim bCheck As Boolean
 		Dim arDRows() As DataRow
+		Dim iMarcados As Integer = 0
 
 		Try
 
@@ -492,10 +493,9 @@ Partial Public Class FormDatosTecnicosCode
 
                    If arDRows.Length > 0 AndAlso CInt(arDRows(0)("Valor")) = 1 Then
                        m_oFrm.txtTiposInstalaciones.Text &= m_oFrm.CheckedListTiposInstalaciones.Items(i)("Nombre") & ", "
-                       ' The line break depends on the item's list index, not on how many items
-                       ' are checked. If indexes 0, 1 and 3 are checked, the text becomes "A, B,
-                       ' " + CRLF + "D, " + CRLF.
-                       If i Mod 2 <> 0 Then
+                       ' A line break follows every second checked name.
+                       iMarcados += 1
+                       If iMarcados Mod 2 = 0 Then
                            m_oFrm.txtTiposInstalaciones.Text &= Chr(13) & Chr(10)
                        End If
                        bCheck = True
@@ -505,11 +505,12 @@ Partial Public Class FormDatosTecnicosCode
                    m_oFrm.CheckedListTiposInstalaciones.SetItemChecked(i, bCheck)
 
                Next
-               ' Only reached after at least one checked name added text ending in ", " or a line
-               ' break, so the text has at least two characters. The last two are cut from
-               ' whatever the final item appended.
+               ' Only reached after at least one checked name added text ending in ", " or in
+               ' ", " plus a line break. That trailing separator is cut.
                If Not m_oFrm.txtTiposInstalaciones.Text = "" Then
-                   m_oFrm.txtTiposInstalaciones.Text = m_oFrm.txtTiposInstalaciones.Text.Substring(0, m_oFrm.txtTiposInstalaciones.Text.Length - 2)
+                   Dim iCorte As Integer = 2
+                   If m_oFrm.txtTiposInstalaciones.Text.EndsWith(Chr(13) & Chr(10)) Then iCorte = 4
+                   m_oFrm.txtTiposInstalaciones.Text = m_oFrm.txtTiposInstalaciones.Text.Substring(0, m_oFrm.txtTiposInstalaciones.Text.Length - iCorte)
 
                End If
 
