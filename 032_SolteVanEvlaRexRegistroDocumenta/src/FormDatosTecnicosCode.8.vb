@@ -218,7 +218,7 @@ Partial Public Class FormDatosTecnicosCode
                                                 End If
                                                 'Campos por defecto
                                                 For iColFila = 1 To 13
-                                                    If iColFila <> 6 AndAlso iColFila <> 8 AndAlso iColFila <> 13 AndAlso iColFila <> 11 Then
+                                                    If iColFila <> 6 AndAlso iColFila <> 8 AndAlso iColFila <> 13 AndAlso iColFila <> 11 AndAlso iColFila <> 12 Then
                                                         drFila(iColFila) = m_dtDatosTecnicosAdaptado.Rows(iFilaAdaptado).Item(iColFila)
 
                                                     End If
