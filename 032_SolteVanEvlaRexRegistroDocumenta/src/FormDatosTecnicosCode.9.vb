@@ -264,8 +264,8 @@ Partial Public Class FormDatosTecnicosCode
     End Function
 
     ''' <summary>
-    ''' The fixed-price flag decides which final field is required. This test has no Trim, so
-    ''' text made only of spaces passes.
+    ''' The fixed-price flag decides which final field is required. Trim makes text made only
+    ''' of spaces count as empty.
     ''' </summary>
     Private Function ComprobarCamposObligatoriosCalculoComplejidad() As Boolean
 
@@ -273,13 +273,13 @@ Partial Public Class FormDatosTecnicosCode
 
         Try
             If m_bPrecioFijo Then
-                If ComprobarCamposObligatoriosCalculoComplejidad And m_oFrm.txtPrecioFinal.Text = "" Then
+                If ComprobarCamposObligatoriosCalculoComplejidad And m_oFrm.txtPrecioFinal.Text.Trim = "" Then
                     ComprobarCamposObligatoriosCalculoComplejidad = False
                     Gui.Forms.WinMsgForm.ShowError(ResourcesPool.GetString("TextFaltanDatos"))
                     m_oFrm.txtPrecioFinal.Focus()
                 End If
             Else
-                If ComprobarCamposObligatoriosCalculoComplejidad And m_oFrm.txtCdvFinal.Text = "" Then
+                If ComprobarCamposObligatoriosCalculoComplejidad And m_oFrm.txtCdvFinal.Text.Trim = "" Then
                     ComprobarCamposObligatoriosCalculoComplejidad = False
                     Gui.Forms.WinMsgForm.ShowError(ResourcesPool.GetString("TextFaltanDatos"))
                     m_oFrm.txtCdvFinal.Focus()
