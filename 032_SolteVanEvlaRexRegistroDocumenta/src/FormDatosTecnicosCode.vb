@@ -467,7 +467,7 @@ Public Class FormDatosTecnicosCode
         Dim oCurrentCell As Syncfusion.Windows.Forms.Grid.GridCurrentCell
         Try
             ' Row 0 is the header row, so clicks on it never recalculate.
-            If (e.ColIndex = 12 Or e.ColIndex = 12) AndAlso e.RowIndex > 0 Then
+            If (e.ColIndex = 12 Or e.ColIndex = 13) AndAlso e.RowIndex > 0 Then
                 ActualizarDatosComplejidad() ' ajustado para el reset de los datos introducidos por el usuario
             End If
         Catch ex As Generic.Log.LogSavedException
