@@ -130,7 +130,9 @@ Partial Public Class FormDatosTecnicosEdificacion
             Dim osender As System.Windows.Forms.Control
             ' Each child control is disposed directly rather than left to the form's own
             ' disposal.
-            For Each osender In Me.Controls
+            Dim aControles(Me.Controls.Count - 1) As System.Windows.Forms.Control
+            Me.Controls.CopyTo(aControles, 0)
+            For Each osender In aControles
                 If (Not osender Is Nothing) Then
                     osender.Dispose()
                     osender = Nothing
