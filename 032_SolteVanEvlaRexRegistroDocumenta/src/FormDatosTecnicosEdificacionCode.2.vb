@@ -222,9 +222,9 @@ Partial Public Class FormDatosTecnicosEdificacionCode
 
             m_oFrm.WinLabelDetalle.Visible = False
 
-            ' Types 0 and 1 both use the normal calculation here. Type 4 or any other value leaves
+            ' Types 0, 1 and 4 use the normal calculation here. Any other value leaves
             ' the previous result in place, though the detail label is still hidden.
-            If m_iTipoBaremacion = 0 Or m_iTipoBaremacion = 1 Then
+            If m_iTipoBaremacion = 0 Or m_iTipoBaremacion = 1 Or m_iTipoBaremacion = 4 Then
                 BaremacionCalculoNormal()
             ElseIf m_iTipoBaremacion = 2 Then
                 '''MODIFICACION X BASICO
@@ -433,7 +433,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
     Friend Sub TextBaseFinal_LostFocus()
 
         Try
-            If IsNumeric(m_oFrm.textboxHonorariosFinales) Then
+            If IsNumeric(m_oFrm.textboxHonorariosFinales.Text) Then
                 ' A final fee different from the recommended fee makes the reason mandatory and
                 ' clears the previous choice. An equal fee makes it optional again.
                 If m_oFrm.textboxHonorariosFinales.DecimalNumber <> m_oFrm.textboxHonorariosRec.DecimalNumber Then
