@@ -320,6 +320,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
                         WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageDebeHaberUnUsoCt"))
                     End If
                 End If
+                oForm.Dispose()
             End If
 
             ' The plant grid is rebuilt whenever the plant view is active, even after Cancel.
@@ -534,7 +535,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
 
                 ' Column 5 holds the Ct name. Its Valor is copied into column 6, and if no
                 ' Tipos_Ct row matches, column 6 is left as it was.
-                dRowTipoCt = Me.m_dSetTipos.Tables(TIPOS_CT).Select("Nombre ='" & oGridCurrentCell.Renderer.ControlText.Trim & "'")
+                dRowTipoCt = Me.m_dSetTipos.Tables(TIPOS_CT).Select("Nombre ='" & oGridCurrentCell.Renderer.ControlText.Trim.Replace("'", "''") & "'")
                 If dRowTipoCt.GetLength(0) > 0 Then
                     sValorCt = dRowTipoCt(0).Item("Valor")
 
