@@ -125,7 +125,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
     ''' </summary>
     Friend Sub ImportarSuperficies()
         Try
-            Dim FrmImportarSuperficies As New FormDocumentosSuperficiesAnteriores(Me.m_iIdExpediente, Me.m_iIdDocumento, Me.m_oFrm.ExpedienteCodigo, False)
+            Using FrmImportarSuperficies As New FormDocumentosSuperficiesAnteriores(Me.m_iIdExpediente, Me.m_iIdDocumento, Me.m_oFrm.ExpedienteCodigo, False)
             FrmImportarSuperficies.ChangeLanguage(Generic.Resources.ResourcesPool.Manager)
             FrmImportarSuperficies.ChangeColor()
 
@@ -140,7 +140,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
 
             End If
 
-            FrmImportarSuperficies.Dispose()
+            End Using
         Catch gexc As Generic.Log.LogSavedException
             Throw gexc
         Catch ex As Exception
