@@ -229,11 +229,13 @@ Partial Public Class FormDatosTecnicosEdificacionCode
             m_oFrm.WinLabelDetalle.BackColor = System.Drawing.SystemColors.Info
             If m_bDocumentodeDocComplementaria AndAlso m_oFrm.comboMotivo.SelectedValue = 10 Then
                m_oFrm.WinLabelDetalle.Text = "B=" & 300.ToString & "*CA"
+               m_oFrm.WinLabelDetalle.Visible = True
             End If
             ' If the document is both complementary and modified, this assignment runs last and
             ' the 600 text wins.
             If m_bDocumentoDeModificado AndAlso m_oFrm.comboMotivo.SelectedValue = 10 Then
                m_oFrm.WinLabelDetalle.Text = "B=" & 600.ToString & "*CA"
+               m_oFrm.WinLabelDetalle.Visible = True
             End If
          Else
             m_oFrm.WinLabelDetalle.Visible = False
