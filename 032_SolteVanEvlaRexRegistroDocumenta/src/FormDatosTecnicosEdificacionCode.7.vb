@@ -293,6 +293,8 @@ Partial Public Class FormDatosTecnicosEdificacionCode
         Catch ex As Exception
 
             ' Same logging pattern as the save button: log once, then raise LogSavedException.
+            m_dSetDatosTecnicos.Tables(DOCUMENTOS_DATOS_TECNICOS).RejectChanges()
+
             LogClient.SaveErrorInRemoteLogFile(ex)
 
             Throw New LogSavedException
