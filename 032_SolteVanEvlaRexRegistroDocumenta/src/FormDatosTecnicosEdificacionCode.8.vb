@@ -374,7 +374,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
                 Dim rFilas As DataTable = rSuperficiesTemp.GetChanges(DataRowState.Added).Copy
                 intNumCols = rFilas.Columns.Count
                 'eliminamos todas las columnas de las filas añadidas a la tabla origen, excepto los nombres originales
-                For i = m_dSetSuperficies.Tables(TABLA_SUPERFICIES).Columns.Count To intNumCols - 1
+                For i = intNumCols - 1 To m_dSetSuperficies.Tables(TABLA_SUPERFICIES).Columns.Count Step -1
                     rFilas.Columns.Remove(rFilas.Columns(i).ColumnName)
                 Next
                 ' BeginLoadData suspends notifications, index upkeep and constraint checks while
