@@ -182,7 +182,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
                 ' required. A missing setting gives False.
                 sIdsPlanteamientos = IsNull(dSet.Tables(0).Rows(0)(0), "").ToString() & IsNull(dSet.Tables(0).Rows(0)(1), "").ToString() & IsNull(dSet.Tables(0).Rows(0)(2), "").ToString()
                 sIdsPlanteamientosDeComparación = ConfigurationSettings.AppSettings(KEY_TIPOLOGIAS_OBLIGATORIO_VIVIENDAS)
-                If (Not sIdsPlanteamientosDeComparación Is Nothing AndAlso sIdsPlanteamientos.Substring(0, sIdsPlanteamientosDeComparación.Length()) = sIdsPlanteamientosDeComparación) Then
+                If (Not sIdsPlanteamientosDeComparación Is Nothing AndAlso sIdsPlanteamientos.Length() >= sIdsPlanteamientosDeComparación.Length() AndAlso sIdsPlanteamientos.Substring(0, sIdsPlanteamientosDeComparación.Length()) = sIdsPlanteamientosDeComparación) Then
                     Return True
                 End If
             End If
@@ -614,6 +614,7 @@ Partial Public Class FormDatosTecnicosEdificacionCode
             m_bDatosCalculoIniciales = False
             Throw oEx
         Catch oEx As Exception
+            m_bDatosCalculoIniciales = False
             LogClient.SaveErrorInRemoteLogFile(oEx)
             Throw New LogSavedException
         Finally
