@@ -318,19 +318,19 @@ Partial Public Class FormDatosTecnicosEdificacionCode
 
             Try
                 ' This must run after DameDatosTecnicosEdificacion, because it reads row 0 of
-                ' Baremacion_Documentos. The setting is searched for the title id followed by
-                ' a comma, so every id in the list needs a trailing comma, including the last
-                ' one. Example: with "3,7," a title of 7 finds "7,".
-                If ConfigurationSettings.AppSettings("TitulosDocumentosDeDocumentacionComplementaria").IndexOf(m_dSetDatosTecnicos.Tables("Baremacion_Documentos").Rows(0)("Id_Tipo_Documento_Titulo") & ",") >= 0 Then
+                ' Baremacion_Documentos. The setting, with a comma put in front, is searched for
+                ' the title id enclosed in commas, so every id in the list needs a trailing comma,
+                ' including the last one. Example: with "3,7," a title of 7 finds ",7,".
+                If Not IsDBNull(m_dSetDatosTecnicos.Tables("Baremacion_Documentos").Rows(0)("Id_Tipo_Documento_Titulo")) AndAlso ("," & ConfigurationSettings.AppSettings("TitulosDocumentosDeDocumentacionComplementaria")).IndexOf("," & m_dSetDatosTecnicos.Tables("Baremacion_Documentos").Rows(0)("Id_Tipo_Documento_Titulo") & ",") >= 0 Then
                     m_bDocumentodeDocComplementaria = True
                 End If
-                If ConfigurationSettings.AppSettings("TitulosDocumentosDeModificados").IndexOf(m_dSetDatosTecnicos.Tables("Baremacion_Documentos").Rows(0)("Id_Tipo_Documento_Titulo") & ",") >= 0 Then
+                If Not IsDBNull(m_dSetDatosTecnicos.Tables("Baremacion_Documentos").Rows(0)("Id_Tipo_Documento_Titulo")) AndAlso ("," & ConfigurationSettings.AppSettings("TitulosDocumentosDeModificados")).IndexOf("," & m_dSetDatosTecnicos.Tables("Baremacion_Documentos").Rows(0)("Id_Tipo_Documento_Titulo") & ",") >= 0 Then
                     m_bDocumentoDeModificado = True
                 End If
 
             Catch ex As Exception
 
-                ' A missing setting or an empty Baremacion_Documentos table ends up here, and
+                ' An empty Baremacion_Documentos table ends up here, and
                 ' both flags are reset. This includes a flag the first check had already set.
                 m_bDocumentodeDocComplementaria = False
                 m_bDocumentoDeModificado = False
