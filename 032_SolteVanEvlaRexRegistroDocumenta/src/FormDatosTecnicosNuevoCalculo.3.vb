@@ -374,7 +374,9 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
 
         Try
             'Libera todos los objetos contenidos en los distintos paneles
-            For Each ctl As Control In Me.Controls
+            Dim aControles(Me.Controls.Count - 1) As Control
+            Me.Controls.CopyTo(aControles, 0)
+            For Each ctl As Control In aControles
                 If Not ctl Is Nothing Then
                     ctl.Dispose()
                     ctl = Nothing
