@@ -200,6 +200,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
             ' raises ItemCheck again. Detaching the handler here keeps the explicit set below from
             ' re-entering this method.
             RemoveHandler checkedListDocumentacionVisada.ItemCheck, AddressOf checkedListDocumentacionVisada_ItemCheck
+            Try
 
             ' The new state is applied now, ahead of the list's own commit, so the complexity
             ' recomputation that follows reads the ticked items as the user left them. Any value
@@ -213,9 +214,11 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
             'Si no hay CDV en grid de superficies volvemos a actualizar los datos de complejidad
             If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = Gui.DisplayModes.Edit Then m_oFrmCode.ActualizarDatosComplejidad()
 
+            Finally
             ' Reattached only after both the set and the recomputation, so neither can start a
             ' nested ItemCheck on this list.
             AddHandler checkedListDocumentacionVisada.ItemCheck, AddressOf checkedListDocumentacionVisada_ItemCheck
+            End Try
 
         Catch ex As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
