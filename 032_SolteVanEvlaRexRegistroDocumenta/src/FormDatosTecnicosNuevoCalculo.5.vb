@@ -103,6 +103,9 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            RemoveHandler checkedListReformasParciales.ItemCheck, AddressOf checkedListReformasParciales_ItemCheck
+            AddHandler checkedListReformasParciales.ItemCheck, AddressOf checkedListReformasParciales_ItemCheck
         End Try
     End Sub
 
@@ -251,12 +254,13 @@ Partial Public Class FormDatosTecnicosNuevoCalculo
             If Not m_oWCMEditarSuperficies.Enabled And GroupBoxComplejidad.DisplayMode = DisplayModes.View Then
                 m_oFrmCode.ActualizarDatosComplejidad()
             End If
-            AddHandler CheckedListTiposInstalaciones.ItemCheck, AddressOf CheckedListTiposInstalaciones_ItemCheck
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            AddHandler CheckedListTiposInstalaciones.ItemCheck, AddressOf CheckedListTiposInstalaciones_ItemCheck
         End Try
     End Sub
 
