@@ -331,6 +331,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                            oFormInf.ShowGrid = True
                            oFormInf.GridInfo = dTable
                            oFormInf.ShowDialog()
+                           oFormInf.Dispose()
                        End If
                    End If
                End If
