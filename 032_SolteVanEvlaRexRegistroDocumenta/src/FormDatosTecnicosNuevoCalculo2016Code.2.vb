@@ -402,8 +402,11 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                     'Recalculamos la complejidad.
                     ActualizarDatosComplejidad()
                 Else
+                    formSeleccion.Dispose()
                     WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageDebeHaberUnUsoCt"))
                 End If
+            Else
+                formSeleccion.Dispose()
             End If
         Catch ex As LogSavedException
             Throw ex
