@@ -363,10 +363,12 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                     m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0)("Dificultad_Final") <> m_oFrm.txtCdvFinal.DecimalNumber Then
                     m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0)("Dificultad_Final") = m_oFrm.txtCdvFinal.DecimalNumber
                 End If
-                If m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0)("Precio") <> m_oFrm.txtPrecio.DecimalNumber Then
+                If m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0)("Precio") Is DBNull.Value OrElse _
+                    m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0)("Precio") <> m_oFrm.txtPrecio.DecimalNumber Then
                     m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0)("Precio") = m_oFrm.txtPrecio.DecimalNumber
                 End If
-                If m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0)("Precio_Final") <> m_oFrm.txtPrecioFinal.DecimalNumber Then
+                If m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0)("Precio_Final") Is DBNull.Value OrElse _
+                    m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0)("Precio_Final") <> m_oFrm.txtPrecioFinal.DecimalNumber Then
                     m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0)("Precio_Final") = m_oFrm.txtPrecioFinal.DecimalNumber
                 End If
 
