@@ -31,15 +31,23 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
             If m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows.Count > 0 Then
                 If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0).Item("PEM") Is DBNull.Value Then
                     m_oFrm.txtPEM.Text = m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0).Item("PEM")
+                Else
+                    m_oFrm.txtPEM.Text = ""
                 End If
                 If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0).Item("Numero_Viviendas") Is DBNull.Value Then
                     m_oFrm.txtNumeroViviendas.Text = m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0).Item("Numero_Viviendas")
+                Else
+                    m_oFrm.txtNumeroViviendas.Text = ""
                 End If
                 If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0).Item("Numero_Viviendas_Afectadas") Is DBNull.Value Then
                     m_oFrm.txtNumeroViviendasAfectadas.Text = m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0).Item("Numero_Viviendas_Afectadas")
+                Else
+                    m_oFrm.txtNumeroViviendasAfectadas.Text = ""
                 End If
                 If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0).Item("Superficie") Is DBNull.Value Then
                     m_oFrm.txtSuperficie.Text = m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0).Item("Superficie")
+                Else
+                    m_oFrm.txtSuperficie.Text = ""
                 End If
             Else 'PARA QUE NO QUEDEN LOS TEXTBOX CON LOS MISMOS DATOS AL CAMBIAR DE DOCUMENTO
                 ' Clearing the fields stops values from the previously shown document from
