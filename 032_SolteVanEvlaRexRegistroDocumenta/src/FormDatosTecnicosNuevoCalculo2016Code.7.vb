@@ -70,13 +70,13 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                         Dim listaUsosModificados As New ArrayList
                         'Creamos tabla vacia.
                         Dim dTablaNuevas As DataTable = m_dSetDatosTecnicos.Tables(TABLA_SUPERFICIES).Clone
-                        'Miramos las filas que corresponden con la fila modificada del set original y las actualizamos con las columnas de 5 a 17 (numeros de territorio, usos corto, etc)
+                        'Miramos las filas que corresponden con la fila modificada del set original y las actualizamos con las columnas de 5 a 16 (numeros de territorio, usos corto, etc)
                         For Each rFila As DataRow In m_dSetDatosTecnicos.Tables(TABLA_SUPERFICIES).Rows
                             ' All surface rows created from this grid row share its
                             ' Id_Fila_Transformacion.
                             If rFila("Id_Fila_Transformacion") = m_dtDatosTecnicosAdaptado.Rows(i)("Id_Fila_Transformacion") Then
-                                'Ponemos los datos actualizados en las columnas de 5 a 17 (numeros de territorio, usos corto, etc).
-                                For j As Integer = 5 To 17   'Columnas que se supone que no se pueden modificar.
+                                'Ponemos los datos actualizados en las columnas de 5 a 16 (numeros de territorio, usos corto, etc).
+                                For j As Integer = 5 To 16   'Columnas que se supone que no se pueden modificar.
                                     ' Only columns whose grid value differs from the original, or
                                     ' whose original was null, are written over the matching
                                     ' surface row.
