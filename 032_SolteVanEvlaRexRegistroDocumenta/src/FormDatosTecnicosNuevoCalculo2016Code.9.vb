@@ -31,12 +31,12 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
     ''' Oculta o muestra el GroupBox de la selección de tipo de modificación
     ''' </summary>
     Private Sub OcultarMostrarGroupBoxSustancial(ByVal bVisible As Boolean)
-        ' True checks and shows both radios, the municipal checkbox and the group. False clears
+        ' True checks the substantial radio and shows both radios, the municipal checkbox and the group. False clears
         ' both radios before hiding everything.
         Try
             m_oFrm.rbtModificacionesSustanciales.Checked = bVisible
             m_oFrm.rbtModificacionesSustanciales.Visible = bVisible
-            m_oFrm.rbtModificacionesBasicas.Checked = bVisible
+            m_oFrm.rbtModificacionesBasicas.Checked = False
             m_oFrm.rbtModificacionesBasicas.Visible = bVisible
             m_oFrm.CheckBoxRequerimientoMunicipal.Visible = bVisible
             m_oFrm.GroupBoxSustanciales.Visible = bVisible
