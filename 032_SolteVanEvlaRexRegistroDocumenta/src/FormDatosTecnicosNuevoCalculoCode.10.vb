@@ -76,6 +76,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 Else
                     m_oFrm.groupboxsuperfcies.Visible = True
                 End If
+                ModificarEmplazamientosOriginales(iAjusteGroupBoxs)
             Else
 
                 'Problema: Si no hay GroupBoxTiposModif , no hay modifs y los grupoboxs se juntan. 
@@ -161,6 +162,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                             End If
                             If CInt(m_dSetDatosTecnicos.Tables(TABLA_TIPOS_DOCUMENTOS_TITULOS).Rows(0).Item("Permite_Cambio_uso")) = 1 Then
                                 If CInt(m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_TIPO_OBRA).Rows(0).Item("Cambio_uso")) = 1 Then
+                                    m_oFrm.chkCambioUso.Checked = True
                                 Else
                                     m_oFrm.chkCambioUso.Checked = False
                                 End If
