@@ -178,9 +178,9 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                     Else
 
                         'Miramos si el documento permite elementos singulares
-                        If ConfigurationSettings _
-                    .AppSettings.Item(KEY_DOCUMENTOS_PERMITEN_ELEMENTOS_SINGULARES).ToString _
-                    .IndexOf(m_iIdTipoDocumentoTitulo & ",") <> -1 Then
+                        If bIdEnLista(ConfigurationSettings _
+                    .AppSettings.Item(KEY_DOCUMENTOS_PERMITEN_ELEMENTOS_SINGULARES).ToString, _
+                    CStr(m_iIdTipoDocumentoTitulo)) Then
                             'Están en la key, se tiene que comprobar si se ha marcado algún 
                             'elemento singular
                             If Not m_oFrm.CheckedListElementosSingulares.CheckedItems.Count > 0 Then
@@ -377,7 +377,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
 
             If (m_iIdTipoDocumentoTitulo = 53) AndAlso CType(m_oFrm.chkEdificacion.Checked, Boolean) Then
 
-                ' A missing setting leaves Nothing here. IndexOf then fails only if a partial
+                ' A missing setting leaves Nothing here. bIdEnLista then fails only if a partial
                 ' reform is checked, and the error is logged and rethrown as
                 ' LogSavedException.
                 sTipoReformaParcial = ConfigurationSettings.AppSettings( _
@@ -403,7 +403,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                             iTipoReformaParcial = CType(m_oFrm.checkedListReformasParciales. _
                             CheckedItems(i).Item("Id_Reforma_Parcial"), Integer)
                             'comprobamos que la reforma parcial marcada no es una de las no permitidas
-                            If sTipoReformaParcial.IndexOf(iTipoReformaParcial.ToString & ",") <> -1 Then
+                            If bIdEnLista(sTipoReformaParcial, iTipoReformaParcial.ToString) Then
                                 ' The id is searched followed by a comma, so every id in the
                                 ' setting, the last included, must end with a comma. One
                                 ' disallowed reform is enough, and later items never set the
@@ -426,6 +426,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                     m_oFrm.chkObraNueva.Checked = False
                     m_oFrm.chkReformaCompleta.Checked = False
                     m_oFrm.chkDemolicionParcial.Checked = False
+                    m_oFrm.chkCambioUso.Checked = False
                     m_oFrm.chkReformaParcial.Checked = True
                 End If
             End If
@@ -439,6 +440,14 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
 
 
         Return encontrado
+    End Function
+
+    Private Function bIdEnLista(ByVal sLista As String, ByVal sId As String) As Boolean
+        Dim sPartes() As String = sLista.Split(","c)
+        For j As Integer = 0 To sPartes.Length - 2
+            If sPartes(j).Trim() = sId Then Return True
+        Next
+        Return False
     End Function
 
     ''' <summary>
