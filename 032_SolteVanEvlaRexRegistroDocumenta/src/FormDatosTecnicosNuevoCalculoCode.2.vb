@@ -603,6 +603,8 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
+        Finally
+            If oForm IsNot Nothing Then oForm.Dispose()
         End Try
     End Sub
 
