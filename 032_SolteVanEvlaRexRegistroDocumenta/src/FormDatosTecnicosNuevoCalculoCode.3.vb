@@ -107,8 +107,9 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
     End Sub
 
     Friend Sub ImportarSuperficies()
+        Dim FormDocumentoSuperficiesAnteriores As FormDocumentosSuperficiesAnteriores = Nothing
         Try
-            Dim FormDocumentoSuperficiesAnteriores As New FormDocumentosSuperficiesAnteriores(m_iIdExpediente, m_iIdDocumento, m_oFrm.ExpedienteCodigo, True)
+            FormDocumentoSuperficiesAnteriores = New FormDocumentosSuperficiesAnteriores(m_iIdExpediente, m_iIdDocumento, m_oFrm.ExpedienteCodigo, True)
             FormDocumentoSuperficiesAnteriores.ChangeLanguage(ResourcesPool.Manager)
             FormDocumentoSuperficiesAnteriores.ChangeColor()
             If FormDocumentoSuperficiesAnteriores.ShowDialog = Windows.Forms.DialogResult.OK Then
@@ -125,14 +126,17 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                     GuardarCalculoDatosTecnicosComplejidad()
                 End If
             End If
-            ' A form shown with ShowDialog is not disposed when it closes, so it is released here
-            ' whether the import was accepted or cancelled.
-            FormDocumentoSuperficiesAnteriores.Dispose()
         Catch ex As LogSavedException
             Throw ex
         Catch ex As System.Exception
             Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
+        Finally
+            ' A form shown with ShowDialog is not disposed when it closes, so it is released here
+            ' whether the import was accepted or cancelled.
+            If FormDocumentoSuperficiesAnteriores IsNot Nothing Then
+                FormDocumentoSuperficiesAnteriores.Dispose()
+            End If
         End Try
     End Sub
 
