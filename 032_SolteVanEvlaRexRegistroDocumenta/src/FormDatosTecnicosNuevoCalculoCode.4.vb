@@ -256,11 +256,11 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                     m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0).Item("Dificultad_Final") = m_oFrm.txtCdvFinal.DecimalNumber
                 End If
 
-                If m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0).Item("Precio") <> m_oFrm.txtPrecio.DecimalNumber Then
+                If m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0).Item("Precio") Is DBNull.Value OrElse m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0).Item("Precio") <> m_oFrm.txtPrecio.DecimalNumber Then
                     m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0).Item("Precio") = m_oFrm.txtPrecio.DecimalNumber
                 End If
 
-                If m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0).Item("Precio_Final") <> m_oFrm.txtPrecioFinal.DecimalNumber Then
+                If m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0).Item("Precio_Final") Is DBNull.Value OrElse m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0).Item("Precio_Final") <> m_oFrm.txtPrecioFinal.DecimalNumber Then
                     m_dSetDatosTecnicos.Tables(TABLA_DOCUMENTO_HONORARIOS).Rows(0).Item("Precio_Final") = m_oFrm.txtPrecioFinal.DecimalNumber
                 End If
 
