@@ -463,8 +463,8 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                         ' The setting is matched as a prefix of the three joined columns, with
                         ' nulls counting as empty. Example: columns "AB", "C" and null give
                         ' "ABC", which matches a setting of "AB". A joined text shorter than
-                        ' the setting makes Substring throw, ending as LogSavedException.
-                        If sTipologia.Substring(0, sConfig.Length) = sConfig Then
+                        ' the setting does not match.
+                        If sTipologia.Length >= sConfig.Length AndAlso sTipologia.Substring(0, sConfig.Length) = sConfig Then
                             bCompruebaEsObligatorioNumViviendasSegunTipologia = True
                         End If
                     End If
