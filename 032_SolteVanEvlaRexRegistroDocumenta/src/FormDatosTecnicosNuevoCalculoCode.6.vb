@@ -17,8 +17,8 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
 #Region "Funciones Privadas"
 
     ''' <summary>
-    ''' Returns SQL text only. Rows are filtered to the current language and to
-    ''' m_oCalculoComplejidad.ID_VERSION_TIPOS, and ordered by Orden.
+    ''' Returns SQL text only. Rows are filtered to the current language and, unless it is -1, to
+    ''' iIdVersion, and ordered by Orden.
     ''' </summary>
     Private Function sQueryTiposUsos(ByVal iIdVersion As Integer) As String
         Try
@@ -30,9 +30,8 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             sSQL.Append("FROM Tipos_Usos_Supervision_Tecnica ")
             sSQL.Append("INNER JOIN Tipos_Usos_Supervision_Tecnica_Idiomas ON Tipos_Usos_Supervision_Tecnica.Id_Uso = Tipos_Usos_Supervision_Tecnica_Idiomas.Id_Uso ")
             sSQL.Append("WHERE Tipos_Usos_Supervision_Tecnica_Idiomas.Id_Idioma = " & ResourcesPool.ActualLanguage)
-            sSQL.Append(" AND Tipos_Usos_Supervision_Tecnica.id_version =  " & m_oCalculoComplejidad.ID_VERSION_TIPOS)
 
-            ' Passing -1 adds no further version condition.
+            ' Passing -1 adds no version condition.
             If (iIdVersion <> -1) Then
                 sSQL.Append(" AND Tipos_Usos_Supervision_Tecnica.id_version =  " & iIdVersion)
             Else
@@ -483,8 +482,9 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             Next
 
             If Me.m_oFrm.txtTiposInstalaciones.Text <> "" Then
-                ' Drops the last two characters the loop appended. It runs only when something was
-                ' appended, so Substring never gets a negative length.
+                ' Drops any trailing line break and then the last ", " the loop appended. It runs only
+                ' when something was appended, so Substring never gets a negative length.
+                Me.m_oFrm.txtTiposInstalaciones.Text = Me.m_oFrm.txtTiposInstalaciones.Text.TrimEnd(ControlChars.Cr, ControlChars.Lf)
                 Me.m_oFrm.txtTiposInstalaciones.Text = Me.m_oFrm.txtTiposInstalaciones.Text.Substring(0, Me.m_oFrm.txtTiposInstalaciones.Text.Length - 2)
             End If
 
