@@ -292,6 +292,11 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                     End If
                 Next
             Next
+            For i = 14 To m_dtDatosTecnicosAdaptado.Columns.Count - 1
+                If Not aUsosNuevos.Contains(m_dtDatosTecnicosAdaptado.Columns(i).ColumnName) AndAlso Not aUsosAEliminar.Contains(m_dtDatosTecnicosAdaptado.Columns(i).ColumnName) Then
+                    aUsosAEliminar.Add(m_dtDatosTecnicosAdaptado.Columns(i).ColumnName)
+                End If
+            Next
             For i = 0 To aUsosAEliminar.Count - 1
                 m_dtDatosTecnicosAdaptado.Columns.Remove(aUsosAEliminar(i))
                 'Como no lo he podido eliminar lo marco en el origial como iliminado para que no me lo pasa en el "TansformaDataSetSuperficies"
@@ -374,7 +379,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 ' must already hold a row here.
                 If Me.m_bFormLoad Then
                     ' The current motivo is read before m_dSetTipos is refilled so CargarCombo can
-                    ' reselect it. When the form is not loading, iIdMotivo stays 0.
+                    ' reselect it. Before the first Refrescar has loaded the form, iIdMotivo stays 0.
                     iIdMotivo = m_oFrm.comboMotivo.SelectedValue
                     CargaDataSetTipos()
                     'si se está cargando (el formulario), en el change language, cargar las plantas en el grid
