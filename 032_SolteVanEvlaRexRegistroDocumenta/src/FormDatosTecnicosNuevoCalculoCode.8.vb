@@ -230,7 +230,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
 
                                                 'se copian los valores del resto de columnas de datos técnicos (que no son datos de superficies)
                                                 For u = 1 To 13
-                                                    If u <> 6 And u <> 8 And u <> 13 And u <> 11 Then
+                                                    If u <> 6 And u <> 8 And u <> 13 And u <> 11 And u <> 12 Then
                                                         drNuevo.Item(u) = m_dtDatosTecnicosAdaptado.Rows(i).Item(u)
                                                     End If
                                                 Next
@@ -432,9 +432,9 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
     ''' </summary>
     Friend Function EsReformaInstalaciones() As Boolean
         Try
-            ' The Byte counter limits indices to 0 to 255, so the list must hold at most 256
-            ' items.
-            Dim niIndice As Byte
+            ' The Integer counter lets an empty list skip the loop without any conversion
+            ' error.
+            Dim niIndice As Integer
 
             For niIndice = 0 To m_oFrm.checkedListReformasParciales.Items.Count - 1
                 If m_oFrm.checkedListReformasParciales.Items(niIndice)("Id_Reforma_Parcial") = DatosTecnicos.TiposReformasNuevoCalculo.Instalaciones And _
