@@ -467,7 +467,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
             'Cuando clicamos en la columna de reformas parciales (axonometrica), se actualizan los datos de complejidad
             'Dado que desde el form de reformas se recuperan los datos necesarios para la complejidad
             If (e.ColIndex = 12 _
-            Or e.ColIndex = 12) AndAlso e.RowIndex > 0 Then
+            Or e.ColIndex = 13) AndAlso e.RowIndex > 0 Then
 
                 Me.ActualizarDatosComplejidad()
             End If
