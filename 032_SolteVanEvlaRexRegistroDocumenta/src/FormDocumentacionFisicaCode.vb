@@ -855,6 +855,7 @@ Public Class FormDocumentacionFisicaCode
             Throw ex
 
         Catch ex As Exception
+            LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         Finally
             'freeing file handle
@@ -1228,7 +1229,9 @@ Public Class FormDocumentacionFisicaCode
 
         Try
             If Me.m_frm.listViewArchivos.SelectedItems.Count > 0 Then
-                iIdDocumentacionTramitada = CInt(Me.m_frm.chkListTiposDocumentacion.CheckedItems(0).Item("Id_Documentacion"))
+                If Me.m_frm.chkListTiposDocumentacion.CheckedItems.Count > 0 OrElse m_iEstadoForm <> EstadosForm.EdicionNuevo Then
+                    iIdDocumentacionTramitada = CInt(Me.m_frm.chkListTiposDocumentacion.CheckedItems(0).Item("Id_Documentacion"))
+                End If
                 'Creamos la ruta donde están los ficheros en el Servidor
                 sRutaServidor = Path.Combine(Me.m_sRutaDocumentacionServidor, CStr(iIdDocumentacionTramitada)) + "\"
                 sRutaCliente = Path.Combine(Me.m_sRutaDocumentacionCliente, CStr(iIdDocumentacionTramitada)) + "\"
