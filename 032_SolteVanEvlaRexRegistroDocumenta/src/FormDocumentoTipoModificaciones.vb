@@ -440,7 +440,9 @@ Public Class FormDocumentoTipoModificaciones
             AddHandler lbxNivelAfectanEdificacionDescripcion.LinkClicked, AddressOf LinkDescripcion_LinkClicked
             ' Measured with the same font the label is given, so the measured width matches what
             ' is drawn.
-            sDescripcionAfectanEdificacion = TruncarTextoControl(sDescripcionAfectanEdificacion, colTextoCausa.Font, colTextoCausa.Width, lbxNivelAfectanEdificacionDescripcion.CreateGraphics)
+            Using gAfectanEdificacion As System.Drawing.Graphics = lbxNivelAfectanEdificacionDescripcion.CreateGraphics
+                sDescripcionAfectanEdificacion = TruncarTextoControl(sDescripcionAfectanEdificacion, colTextoCausa.Font, colTextoCausa.Width, gAfectanEdificacion)
+            End Using
             lbxNivelAfectanEdificacionDescripcion.Text = sDescripcionAfectanEdificacion
             NodoNivelAfectanEdificacion.SubItems.Add(lbxNivelAfectanEdificacionDescripcion)
             'Sustanciales
@@ -461,7 +463,9 @@ Public Class FormDocumentoTipoModificaciones
             lbxNodoSustancialesDescripcion.Tag = sDescripcionSustanciales
             lbxNodoSustancialesDescripcion.Font = colTextoCausa.Font
             AddHandler lbxNodoSustancialesDescripcion.LinkClicked, AddressOf LinkDescripcion_LinkClicked
-            sDescripcionSustanciales = TruncarTextoControl(sDescripcionSustanciales, colTextoCausa.Font, colTextoCausa.Width, lbxNodoSustancialesDescripcion.CreateGraphics)
+            Using gSustanciales As System.Drawing.Graphics = lbxNodoSustancialesDescripcion.CreateGraphics
+                sDescripcionSustanciales = TruncarTextoControl(sDescripcionSustanciales, colTextoCausa.Font, colTextoCausa.Width, gSustanciales)
+            End Using
             lbxNodoSustancialesDescripcion.Text = sDescripcionSustanciales
             NodoNivelSustanciales.SubItems.Add(lbxNodoSustancialesDescripcion)
             'No sustanciales
@@ -480,7 +484,9 @@ Public Class FormDocumentoTipoModificaciones
             lbxNodoNoSustancialesDescripcion.Tag = sDescripcionNoSustanciales
             lbxNodoNoSustancialesDescripcion.Font = colTextoCausa.Font
             AddHandler lbxNodoNoSustancialesDescripcion.LinkClicked, AddressOf LinkDescripcion_LinkClicked
-            sDescripcionNoSustanciales = TruncarTextoControl(sDescripcionNoSustanciales, colTextoCausa.Font, colTextoCausa.Width, lbxNodoNoSustancialesDescripcion.CreateGraphics)
+            Using gNoSustanciales As System.Drawing.Graphics = lbxNodoNoSustancialesDescripcion.CreateGraphics
+                sDescripcionNoSustanciales = TruncarTextoControl(sDescripcionNoSustanciales, colTextoCausa.Font, colTextoCausa.Width, gNoSustanciales)
+            End Using
             lbxNodoNoSustancialesDescripcion.Text = sDescripcionNoSustanciales
             NodoNivelNoSustanciales.SubItems.Add(lbxNodoNoSustancialesDescripcion)
             'Nodo
@@ -503,7 +509,9 @@ Public Class FormDocumentoTipoModificaciones
             lbxNivelNoAfectanEdificacionDescripcion.Tag = sNivelNoAfectanEdificacionDescripcion
             lbxNivelNoAfectanEdificacionDescripcion.Font = colTextoCausa.Font
             AddHandler lbxNivelNoAfectanEdificacionDescripcion.LinkClicked, AddressOf LinkDescripcion_LinkClicked
-            sNivelNoAfectanEdificacionDescripcion = TruncarTextoControl(sNivelNoAfectanEdificacionDescripcion, colTextoCausa.Font, colTextoCausa.Width, lbxNivelNoAfectanEdificacionDescripcion.CreateGraphics)
+            Using gNoAfectanEdificacion As System.Drawing.Graphics = lbxNivelNoAfectanEdificacionDescripcion.CreateGraphics
+                sNivelNoAfectanEdificacionDescripcion = TruncarTextoControl(sNivelNoAfectanEdificacionDescripcion, colTextoCausa.Font, colTextoCausa.Width, gNoAfectanEdificacion)
+            End Using
             lbxNivelNoAfectanEdificacionDescripcion.Text = sNivelNoAfectanEdificacionDescripcion
             NodoNivelNoAfectanEdificacion.SubItems.Add(lbxNivelNoAfectanEdificacionDescripcion)
             'Nodo
@@ -526,7 +534,9 @@ Public Class FormDocumentoTipoModificaciones
             lbxNivelDocAdicionalEdificacionDescripcion.Tag = sNivelDocAdicionalDescripcion
             lbxNivelDocAdicionalEdificacionDescripcion.Font = colTextoCausa.Font
             AddHandler lbxNivelDocAdicionalEdificacionDescripcion.LinkClicked, AddressOf LinkDescripcion_LinkClicked
-            sNivelDocAdicionalDescripcion = TruncarTextoControl(sNivelDocAdicionalDescripcion, colTextoCausa.Font, colTextoCausa.Width, lbxNivelDocAdicionalEdificacionDescripcion.CreateGraphics)
+            Using gDocAdicional As System.Drawing.Graphics = lbxNivelDocAdicionalEdificacionDescripcion.CreateGraphics
+                sNivelDocAdicionalDescripcion = TruncarTextoControl(sNivelDocAdicionalDescripcion, colTextoCausa.Font, colTextoCausa.Width, gDocAdicional)
+            End Using
             lbxNivelDocAdicionalEdificacionDescripcion.Text = sNivelDocAdicionalDescripcion
             NodoNivelDocAdicional.SubItems.Add(lbxNivelDocAdicionalEdificacionDescripcion)
             'Nodo
