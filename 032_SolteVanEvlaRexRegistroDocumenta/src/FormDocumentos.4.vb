@@ -44,7 +44,7 @@ Partial Public Class FormDocumentos
             ' exceptions fall to the next handler.
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
         Catch ex As Exception
-            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+            Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub
@@ -250,7 +250,7 @@ Partial Public Class FormDocumentos
                     If bEsDocumentoNuevo Then m_oMenuBajaProfesional.Enabled = False Else m_oMenuBajaProfesional.Enabled = bPermisoGestionYRegistroDeDocumentos
                 End If
 
-                WinMenuCFOTramitacion.ResourceKeyForText = "TextDocumentacionCFO"
+                WinMenuCFO.ResourceKeyForText = "TextDocumentacionCFO"
                 ' The CFO menu is built and registered but starts hidden.
                 WinMenuCFO.Visible = False
                 m_WXPContextMenuGroup.AddContextMenu(WinMenuCFO)
@@ -276,7 +276,7 @@ Partial Public Class FormDocumentos
         Catch oLogEx As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
         Catch ex As Exception
-            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+            Client.LogClient.SaveErrorInRemoteLogFile(ex)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub
