@@ -157,7 +157,7 @@ Partial Public Class FormDocumentos
         Try
             ' Each top-level control is disposed when the tab closes. Nested controls are
             ' reached only through their parent's own Dispose.
-            For Each oControl As System.Windows.Forms.Control In Me.Controls
+            For Each oControl As System.Windows.Forms.Control In New System.Collections.ArrayList(Me.Controls)
                 If Not oControl Is Nothing Then
                     oControl.Dispose()
                     oControl = Nothing
@@ -360,7 +360,7 @@ Partial Public Class FormDocumentos
                 End If
                 ' The explorer is notified only when the Documento table has at least one row.
                 ' The codes passed are then the ones read from its first row.
-                If Me.m_oFormDocumentosCode.m_dSetDocumento.Tables("Documento").Rows.Count > 0 Then
+                If Me.m_oFormDocumentosCode.m_dSetDocumento IsNot Nothing AndAlso Me.m_oFormDocumentosCode.m_dSetDocumento.Tables("Documento").Rows.Count > 0 Then
                     RaiseEvent FormDocumentoAExplorador(Me.IdExpediente, Me.IdDocumento, sCodExp, sCodArchivo, m_oFormDocumentosCode.m_dSetDocumento)
                 End If
 
@@ -398,7 +398,7 @@ Partial Public Class FormDocumentos
                     End If
 
                 End If
-                If Me.m_oFormDocumentosCode.m_dSetDocumento.Tables("Documento").Rows.Count > 0 Then
+                If Me.m_oFormDocumentosCode.m_dSetDocumento IsNot Nothing AndAlso Me.m_oFormDocumentosCode.m_dSetDocumento.Tables("Documento").Rows.Count > 0 Then
                     RaiseEvent FormDocumentoAExplorador(Me.IdExpediente, Me.IdDocumento, sCodExp, sCodArchivo, m_oFormDocumentosCode.m_dSetDocumento)
                 End If
 
