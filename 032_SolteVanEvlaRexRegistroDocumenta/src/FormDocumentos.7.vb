@@ -57,7 +57,7 @@ Partial Public Class FormDocumentos
                 End If
                 ' The explorer is only notified when the document row exists, even though a case
                 ' code was computed above.
-                If m_oFormDocumentosCode.m_dSetDocumento.Tables("Documento").Rows.Count > 0 Then
+                If Not m_oFormDocumentosCode.m_dSetDocumento Is Nothing AndAlso m_oFormDocumentosCode.m_dSetDocumento.Tables("Documento").Rows.Count > 0 Then
                     RaiseEvent FormDocumentoAExplorador(IdExpediente, IdDocumento, nExpediente, nExpedienteAlt, m_oFormDocumentosCode.m_dSetDocumento)
                 End If
             Else
@@ -68,7 +68,7 @@ Partial Public Class FormDocumentos
             ' Registration procedures show the registration-date text instead of the approval-date
             ' one.
             If IdDocumento <> -1 Then
-                If Not m_oFormDocumentosCode.m_dSetDocumento.Tables("Documento") Is Nothing Then
+                If Not m_oFormDocumentosCode.m_dSetDocumento Is Nothing AndAlso Not m_oFormDocumentosCode.m_dSetDocumento.Tables("Documento") Is Nothing Then
                     ' Reads Rows(0) with no row-count check; it relies on a loaded document having
                     ' its row.
                     If m_oFormDocumentosCode.m_dSetDocumento.Tables("Documento").Rows(0).Item("id_visado_tramite") = SolteVan.ComponentesDeServidor.Constantes.tiposTramite.Registro Then
