@@ -18,9 +18,10 @@ Partial Public Class FormDocumentosCode
                 If m_dSetDocumento.Tables("Documento").Rows(0).Item("id_tipo_documento_titulo") IsNot DBNull.Value AndAlso m_dSetDocumento.Tables("Documento").Rows(0).Item("id_tipo_documento_titulo") > 0 Then
                     ' The flag is cleared only while the title comes from the loaded row, so code
                     ' gated on m_bLanzarEvento does not treat this as a user selection.
+                    Dim bLanzarEventoPrevio As Boolean = m_bLanzarEvento
                     m_bLanzarEvento = False
                     m_frm.comboTitulo.SelectedValue = m_dSetDocumento.Tables("Documento").Rows(0).Item("id_tipo_documento_titulo")
-                    m_bLanzarEvento = True
+                    m_bLanzarEvento = bLanzarEventoPrevio
                 End If
                 m_frm.comboTipoTramite.SelectedValue = m_dSetDocumento.Tables("Documento").Rows(0).Item("id_visado_tramite")
                 m_frm.comboTrabajoDe.SelectedValue = m_dSetDocumento.Tables("Documento").Rows(0).Item("Id_Tipo_Trabajo")
