@@ -41,6 +41,9 @@ Partial Public Class FormDocumentosCode
                     If dSet.Tables("Tipos_Profesionales").Rows.Count > 0 Then
                         sFuncionesPermitidasProf = dSet.Tables("Tipos_Profesionales").Rows(0)("Funciones_permitidas")
                     End If
+                    If String.IsNullOrEmpty(sFuncionesPermitidasProf) Then
+                        sFuncionesPermitidasProf = "NULL"
+                    End If
                     ' Funciones_permitidas is pasted verbatim inside "in ( ... )", so it must
                     ' already be a comma-separated list of function ids.
                     oCache.DameTablaEnIdioma(dSet, "Tipos_documentos_Funciones_colegiados", "id_Funcion", _
@@ -198,7 +201,7 @@ Partial Public Class FormDocumentosCode
                                 cCode = cCode.Trim
                                 cCode = cCode.Substring(0, cCode.Length - 1)
                                 sidFuncion = sidFuncion.Substring(0, sidFuncion.Length - 1)
-                                m_frm.DataGridColegiadosDocumento.Binder.InternalColumns(2).StyleInfo.ReadOnly = False
+                                m_frm.DataGridColegiadosDocumento.Binder.InternalColumns(5).StyleInfo.ReadOnly = False
                                 m_frm.DataGridColegiadosDocumento(e.RowIndex, e.ColIndex).Text = Space(4) + cCode
                                 m_frm.DataGridColegiadosDocumento(e.RowIndex, e.ColIndex).CellValue = Space(4) + cCode
                                 m_frm.DataGridColegiadosDocumento(e.RowIndex, 15).Text = sidFuncion
