@@ -611,7 +611,6 @@ Partial Public Class FormDocumentosCode
 
             MostrarTextoGroupBoxColegiadosEncargantes()
             ComprobarAplicacionOrigen()
-            m_frm.ResumeLayout(True)
 
         Catch iEx As LogSavedException
             ' Escepcion ya manipulada( Logeada y enviado mensaje al usuario. Relanzamos
@@ -622,6 +621,8 @@ Partial Public Class FormDocumentosCode
             ' Agregamos informacíãn contextual a la misma
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
+        Finally
+            m_frm.ResumeLayout(True)
         End Try
 
     End Sub
