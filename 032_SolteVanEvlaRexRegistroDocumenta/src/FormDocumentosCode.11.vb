@@ -536,7 +536,7 @@ Partial Public Class FormDocumentosCode
             ' The folder is the expediente text up to its first comma, then a backslash and
             ' the document id. For example, "1234,7" with document 55 gives "1234\55". Without
             ' a comma, Substring throws and the error goes through the log path.
-            frmDocumentacion = New FormDocumentacion(ResourcesPool.GetString("TextDocumentacionAsociada") + " " + m_frm.textBoxExpediente.Text.Trim(), sPathConfig, sDocumentacionDescargada, m_frm.textBoxExpediente.Text.Trim.Substring(0, m_frm.textBoxExpediente.Text.IndexOf(",")) + "\" + m_frm.IdDocumento.ToString)
+            frmDocumentacion = New FormDocumentacion(ResourcesPool.GetString("TextDocumentacionAsociada") + " " + m_frm.textBoxExpediente.Text.Trim(), sPathConfig, sDocumentacionDescargada, m_frm.textBoxExpediente.Text.Trim.Substring(0, m_frm.textBoxExpediente.Text.Trim.IndexOf(",")) + "\" + m_frm.IdDocumento.ToString)
 
             RaiseEvent FormShow(frmDocumentacion, True)
 
