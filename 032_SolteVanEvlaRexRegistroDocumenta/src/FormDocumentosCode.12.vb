@@ -62,17 +62,20 @@ Partial Public Class FormDocumentosCode
 
                 m_oDocumento.DameDocumentoInfoIncidencias(m_iIdExpediente, m_iIdDocumento, Me.m_dSetDocumento)
                 m_frm.SuspendLayout()
-                ' The mode is read before the menus and labels are refilled and reapplied after
-                ' them, so the form ends in the mode it had on entry.
-                Dim iMode As Gui.DisplayModes
-                iMode = m_frm.DisplayMode
-                ComprobarMenuIncidencias()
-                RellenarLabelVisador()
-                m_frm.ChangeDisplayMode(iMode)
-                RellenarTituloDocumento()
-                ' ResumeLayout(True) runs one layout pass for all changes made since
-                ' SuspendLayout.
-                m_frm.ResumeLayout(True)
+                Try
+                    ' The mode is read before the menus and labels are refilled and reapplied after
+                    ' them, so the form ends in the mode it had on entry.
+                    Dim iMode As Gui.DisplayModes
+                    iMode = m_frm.DisplayMode
+                    ComprobarMenuIncidencias()
+                    RellenarLabelVisador()
+                    m_frm.ChangeDisplayMode(iMode)
+                    RellenarTituloDocumento()
+                Finally
+                    ' ResumeLayout(True) runs one layout pass for all changes made since
+                    ' SuspendLayout.
+                    m_frm.ResumeLayout(True)
+                End Try
             End If
         Catch ex As LogSavedException
         Catch ex As Exception
