@@ -225,12 +225,13 @@ Partial Public Class FormDocumentosCode
                 Me.m_frm.dtFechaVisado.Visible = False
                 Me.DeshabilitarBotones()
             End If
-            ' Reset even when the block is skipped, so the form no longer counts this sub-form as
-            ' open.
-            Me.m_frm.bEditandoColegiadosNuevoDocumento = False
         Catch ex1 As LogSavedException
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
+        Finally
+            ' Reset even when the block is skipped, so the form no longer counts this sub-form as
+            ' open.
+            Me.m_frm.bEditandoColegiadosNuevoDocumento = False
         End Try
     End Sub
     Friend Sub CerrarAltaEncargantesNuevoDocumento()
@@ -250,13 +251,14 @@ Partial Public Class FormDocumentosCode
                 Me.m_frm.dtFechaVisado.Visible = False
                 Me.DeshabilitarBotones()
             End If
-            ' Clears this sub-form's flag and the colegiados flag.
-            Me.m_frm.bEditandoEncargantesNuevoDocumento = False
-            Me.m_frm.bEditandoColegiadosNuevoDocumento = False
             Me.m_frm.Refresh()
         Catch ex1 As LogSavedException
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
+        Finally
+            ' Clears this sub-form's flag and the colegiados flag.
+            Me.m_frm.bEditandoEncargantesNuevoDocumento = False
+            Me.m_frm.bEditandoColegiadosNuevoDocumento = False
         End Try
     End Sub
     Friend Sub CerrarAltaProfesionalesNuevoDocumento()
