@@ -423,7 +423,7 @@ Partial Public Class FormDocumentosCode
 
                 ' The delivery office is shown only for that prefix, and only for a new
                 ' document or an IdDocumento above 200.
-                If m_frm.TextBoxExpedienteCodigoArchivo.Text.Substring(0, 2).ToUpper = sCodigoEntrega And (m_frm.bEsDocumentoNuevo Or m_frm.IdDocumento > 200) Then
+                If Strings.Left(m_frm.TextBoxExpedienteCodigoArchivo.Text, 2).ToUpper = sCodigoEntrega And (m_frm.bEsDocumentoNuevo Or m_frm.IdDocumento > 200) Then
                     m_frm.ComboBoxEntregadoEn.Visible = True
                     m_frm.labelDelegacionEntrega.Visible = True
                     m_frm.labelDelegacionEntrega.Visible = True
