@@ -284,9 +284,9 @@ Partial Public Class FormDocumentosCode
                 ' used.
                 dateFechaCalculoNuevoDocumento = CDate(ConfigurationSettings.AppSettings("FechaEntradaNuevoCalculo"))
             Catch ex As Exception
-                ' CDate parses this literal with the current culture, so its day and month
-                ' order depends on the machine's regional settings.
-                dateFechaCalculoNuevoDocumento = CDate("01/03/2011")
+                ' The fallback date is built from its parts, so it does not depend on the
+                ' machine's regional settings.
+                dateFechaCalculoNuevoDocumento = New Date(2011, 3, 1)
             End Try
 
             If Not m_dSetDocumento.Tables("ResumenDatosTecnicos") Is Nothing And Not m_frm.listViewDatosTecnicos Is Nothing Then
@@ -514,7 +514,7 @@ Partial Public Class FormDocumentosCode
             Else
                 ' se trata de un documento nuevo, el progressbar se deshabilita
                 m_frm.progressProcesos.TotalNumberOfSteps = 0
-                m_frm.progressCaracteristicas.Refresh()
+                m_frm.progressProcesos.Refresh()
             End If
         Catch exLog As LogSavedException
             Throw exLog
