@@ -722,11 +722,11 @@ Partial Public Class FormDocumentosCode
             ' Documentos_Asignables_DOFICH permission.
             If Date.Compare(m_frm.dtPickerFechaEntrada.Value, dFechaFinFormatoFisico) >= 0 Then
                 If sDocsFisicosPermitidos <> "" Then
-                    ' The list is searched for the title id followed by a comma, so every id in
-                    ' the setting needs a trailing comma. For example, with "12,34," title 34 is
-                    ' found and allowed, while title 5 ("5,") is not. With no title selected, the
-                    ' search string is just ",", and any non-empty list passes.
-                    If sDocsFisicosPermitidos.IndexOf(m_frm.comboTitulo.SelectedValue & ",") = -1 Then
+                    ' The list, with a leading comma added, is searched for the title id between
+                    ' commas, so every id in the setting needs a trailing comma. For example, with
+                    ' "12,34," title 34 is found and allowed, while titles 5 and 4 are not. With no
+                    ' title selected, any non-empty list passes.
+                    If m_frm.comboTitulo.SelectedValue IsNot Nothing AndAlso ("," & sDocsFisicosPermitidos.Replace(" ", "")).IndexOf("," & m_frm.comboTitulo.SelectedValue & ",") = -1 Then
                         'El permiso de Finales de Obra llamado FINALES_OBRA es un permiso especial
                         'que se encuentra dentro del permiso llamado DOCUMENTOS_ASIGNABLES_DOFICH que es muy
                         'general y engloba todo lo que es la edición de documentos.
