@@ -257,8 +257,12 @@ Partial Class FormDocumentosCode
                                     If Me.m_frm.IdDocumento = -1 Then
                                         ' A new document has no Documento row yet, so the
                                         ' delivery delegation goes in a separate one-row
-                                        ' table. Tables.Add fails if a table with this name is
-                                        ' already in the dataset.
+                                        ' table. One left by an earlier save that failed is
+                                        ' removed first, since Tables.Add fails if a table with
+                                        ' this name is already in the dataset.
+                                        If Me.m_dSetDocumento.Tables.Contains("Delegacion_entrega") Then
+                                            Me.m_dSetDocumento.Tables.Remove("Delegacion_entrega")
+                                        End If
                                         Me.m_dSetDocumento.Tables.Add("Delegacion_entrega")
                                         Me.m_dSetDocumento.Tables("Delegacion_entrega").Columns.Add("Id_Delegacion_Entrega")
                                         Me.m_dSetDocumento.Tables("Delegacion_entrega").Rows.Add(Me.m_frm.ComboBoxEntregadoEn.SelectedValue)
@@ -471,8 +475,8 @@ Partial Class FormDocumentosCode
                 RaiseEvent FormShow(CType(frmDatosTecnicos, Gui.Forms.WinForm), True)
             Else
                 m_frm.Refresh()
-                Call m_frm.CerrarAltaDatosTecnicosNuevoDocumento(Nothing, Nothing)
                 Me.m_frm.bEditandoDatosTecnicosNuevoDocumento = True
+                Call m_frm.CerrarAltaDatosTecnicosNuevoDocumento(Nothing, Nothing)
             End If
 
         Catch here As LogSavedException
