@@ -139,6 +139,7 @@ Partial Public Class FormDocumentosCode
 				' An obsolete document whose economic data menu shows no picture gets a
 				' warning instead of the economic data screen.
 				If Not m_frm.WinMenuConceptosEconomicos.PictureVisible AndAlso Utilidades.bCompruebaDocumentoNoVigenteEnSuFechadeAlta(CInt(m_frm.comboTitulo.SelectedValue), m_frm.dtPickerFechaEntrada.Value) Then
+					m_frm.Cursor = Cursors.Default
 					WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageDocumentoObsoletoDebeRetenerse"))
 					m_frm.Refresh()
 				Else
@@ -379,6 +380,7 @@ Partial Public Class FormDocumentosCode
 			Dim objFrmEstadoDocumento As New FormEstadosDocumento(m_iIdExpediente, m_iIdDocumento)
 			' Modal, so the state progress is reloaded only after the screen closes.
 			objFrmEstadoDocumento.ShowDialog()
+			objFrmEstadoDocumento.Dispose()
 			m_frm.Refresh()
 			m_frm.Cursor = Cursors.WaitCursor
 			RecargarProgressEstados()
