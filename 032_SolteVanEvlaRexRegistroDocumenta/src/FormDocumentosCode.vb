@@ -534,7 +534,7 @@ Partial Public Class FormDocumentosCode
             m_frm.WinLinkLabelBajaArquitectos.Enabled = m_frm.WinLinkLabelBajaArquitectos.Visible And m_frm.dataGridColegiadosDocumento.Binder.RecordCount > 0
 
             m_frm.WinLinkLabelAltapromotores.Visible = Not m_frm.m_oMenuAltaEncargante Is Nothing AndAlso m_frm.EnvioCompleto = 0
-            m_frm.WinLinkLabelBajapromotores.Visible = Not m_frm.m_oMenuAltaEncargante Is Nothing AndAlso m_frm.EnvioCompleto = 0
+            m_frm.WinLinkLabelBajapromotores.Visible = Not m_frm.m_oMenuBajaEncargante Is Nothing AndAlso m_frm.EnvioCompleto = 0
 
             m_frm.WinLinkLabelAltapromotores.Enabled = m_frm.WinLinkLabelAltapromotores.Visible
             m_frm.WinLinkLabelBajapromotores.Enabled = m_frm.WinLinkLabelBajapromotores.Visible And m_frm.winDataGridEncargantesDocumento.Binder.RecordCount > 0
