@@ -214,6 +214,9 @@ Public Class FormDocumentosFasesCode
 
                     If aPksRepetidas.Count = 0 Then
                         CType(m_frmFormDocumentosFases.gridfases, WinDataGrid).Refresh()
+                    Else
+                        WinMsgForm.ShowMsg(ResourcesPool.GetString(m_MESSAGE_ERROR_PKS_KEY))
+                        Exit Sub
                     End If
 
                     m_dSetFases.Tables(TABLA_DOCUMENTOS_FASES_EDIFICACION).AcceptChanges()
@@ -223,7 +226,7 @@ Public Class FormDocumentosFasesCode
             End If
 
             ' The form is closed and disposed after every save attempt, whether it saved, was
-            ' refused or had no changes.
+            ' refused or had no changes, unless repeated primary keys were reported.
             buttonCancelar_click()
 
         Catch ex As LogSavedException
