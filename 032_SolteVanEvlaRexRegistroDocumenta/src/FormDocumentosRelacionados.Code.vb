@@ -102,7 +102,7 @@ Public Class FormDocumentosRelacionadosCode
         Try
             m_frm.comboRelaciones.DataSource = m_dSetRelaciones.Tables(0)
             m_frm.comboRelaciones.DisplayMember = "nombre"
-            m_frm.comboRelaciones.ValueMember = "TIPOS_DOCUMENTOS_Relaciones.id_tipo_relacion"
+            m_frm.comboRelaciones.ValueMember = "id_tipo_relacion"
 
         Catch ex As Generic.Log.LogSavedException
             Throw ex
