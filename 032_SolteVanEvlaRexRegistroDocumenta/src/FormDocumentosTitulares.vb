@@ -138,7 +138,7 @@ Partial Public Class FormDocumentosTitulares
         End Try
     End Sub
 
-    Private Sub GridDocumentosTitulares_PrepareViewStyleInfo(ByVal sender As Object, ByVal e As Syncfusion.Windows.Forms.Grid.GridPrepareViewStyleInfoEventArgs)
+    Private Sub GridDocumentosTitulares_PrepareViewStyleInfo(ByVal sender As Object, ByVal e As Syncfusion.Windows.Forms.Grid.GridPrepareViewStyleInfoEventArgs) Handles GridDocumentosTitulares.PrepareViewStyleInfo
         Try
             Call Me.m_oMeFormDocumentosTitularesCode.GridDocumentosTitulares_PrepareViewStyleInfo(e)
 
