@@ -135,7 +135,7 @@ Public Class FormDocumentosTitularesCode
             .Binder.InternalColumns(1).StyleInfo.DataSource = m_dSetDocumentosTitulares.Tables("Documentos")
             .Binder.InternalColumns(1).StyleInfo.DisplayMember = m_dSetDocumentosTitulares.Tables("Documentos").Columns("Titulo").ColumnName
             .Binder.InternalColumns(1).StyleInfo.ValueMember = m_dSetDocumentosTitulares.Tables("Documentos").Columns("id_objeto_unico_Workflow").ColumnName
-            .Binder.InternalColumns(1).StyleInfo.CellValueType = Type.GetType("System.Byte")
+            .Binder.InternalColumns(1).StyleInfo.CellValueType = Type.GetType("System.Int32")
             ' The cell accepts only values from the list.
             .Binder.InternalColumns(1).StyleInfo.ExclusiveChoiceList = True
 
@@ -313,7 +313,9 @@ Public Class FormDocumentosTitularesCode
    End Sub
 
    ''' <summary>
-   ''' A new row with no end date gets today's date in short date format.
+   ''' A new row with no start date gets today's date in short date format. Item takes grid
+   ''' columns, one past the data columns, so Columnas.Fecha_Final here is the Fecha_Inicial cell,
+   ''' which the server needs on every row (Fecha_Final may stay empty).
    ''' </summary>
    Friend Sub Grid_RowInserting(ByVal sender As Object, ByVal e As Syncfusion.Windows.Forms.Grid.GridRowEventArgs)
 
