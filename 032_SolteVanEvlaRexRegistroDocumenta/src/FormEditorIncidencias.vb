@@ -295,12 +295,11 @@ Public Class FormEditorIncidencias
             m_frmCode.btnCancelar_Click()
 
         Catch ex As LogSavedException
-            ' Unlike Aceptar, errors from Cancelar are propagated to the caller instead of being
-            ' shown here.
-            Throw ex
+            ' As with Aceptar, errors from Cancelar are shown here.
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
-            Throw New LogSavedException
+            Gui.Forms.WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub
 
