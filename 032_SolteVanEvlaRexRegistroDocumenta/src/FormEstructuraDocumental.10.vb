@@ -197,7 +197,7 @@ Friend Class COrdenarListview
             ' Both values must be numeric. E.g. "9" sorts before "10", where text order would put
             ' "10" first.
             If IsNumeric(VlValorColumnaX) And IsNumeric(VlValorColumnaY) Then
-                Return (Val(VlValorColumnaX).CompareTo(Val(VlValorColumnaY)))
+                Return (CDbl(VlValorColumnaX).CompareTo(CDbl(VlValorColumnaY)))
             ElseIf IsDate(VlValorColumnaX) And IsDate(VlValorColumnaY) Then
                 ' DateTime.Parse reads with the current culture, as IsDate does.
                 Return (DateTime.Parse(VlValorColumnaX).CompareTo(DateTime.Parse(VlValorColumnaY)))
@@ -206,7 +206,7 @@ Friend Class COrdenarListview
         Else
             ' Descending order swaps the operands instead of negating the result.
             If IsNumeric(VlValorColumnaX) And IsNumeric(VlValorColumnaY) Then
-                Return (Val(VlValorColumnaY).CompareTo(Val(VlValorColumnaX)))
+                Return (CDbl(VlValorColumnaY).CompareTo(CDbl(VlValorColumnaX)))
             ElseIf IsDate(VlValorColumnaX) And IsDate(VlValorColumnaY) Then
                 Return (DateTime.Parse(VlValorColumnaY).CompareTo(DateTime.Parse(VlValorColumnaX)))
             Else : Return (String.Compare(VlValorColumnaY, VlValorColumnaX))
