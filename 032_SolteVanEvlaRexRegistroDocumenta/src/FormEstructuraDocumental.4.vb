@@ -135,6 +135,7 @@ Partial Public Class FormEstructuraDocumental
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
         Finally
             m_bIgnorarEvento = False
+            Me.Cursor = Cursors.Default
         End Try
     End Sub
 
