@@ -71,6 +71,7 @@ Partial Public Class FormEstructuraDocumental
             Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Gui.Forms.WinMsgForm.ShowError(Generic.Resources.ResourcesPool.DefaultError)
         Finally
+            Cursor = Cursors.Default
         End Try
     End Sub
     ''' <summary>
@@ -393,6 +394,7 @@ Partial Public Class FormEstructuraDocumental
                 Dim pt As Point
                 pt = CType(sender, TreeView).PointToClient(New Point(e.X, e.Y))
                 treeEstructuraDocumentalNode = CType(sender, TreeView).GetNodeAt(pt)
+                If treeEstructuraDocumentalNode Is Nothing Then Exit Sub
 
                 Dim seleccionados As ListView.SelectedListViewItemCollection
                 seleccionados = e.Data.GetData(GetType(ListView.SelectedListViewItemCollection))
