@@ -155,6 +155,8 @@ Partial Public Class FormEstructuraDocumentalCode
             m_bErrorMostrandoComunicacionesVisado = True
             Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
+        Finally
+            If Not oFormComVisado Is Nothing Then oFormComVisado.Dispose()
         End Try
     End Function
 
@@ -214,6 +216,8 @@ Partial Public Class FormEstructuraDocumentalCode
             m_bErrorMostrandoComunicacionesVisado = True
             Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
+        Finally
+            If Not oFormComVisado Is Nothing Then oFormComVisado.Dispose()
         End Try
     End Function
 
@@ -290,7 +294,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 ' Comprobamos si es necesaria enviar comunicación de visado
                 iExisteComunicacionVisado = Me.iExisteComunicacionVisadoUrgente(m_frm.treeEstructura.SelectedNode)
 
-                m_frm.m_oMenuComunicacionesVisado.EnabledLinkColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorMenuContextualLabel)
+                m_frm.m_MenuVisadoUrgente.EnabledLinkColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorMenuContextualLabel)
                 If iExisteComunicacionVisado <> 0 And Not ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.Visado) Then
                     If ComponentesDeServidor.Constantes.TORNERA Then
                         m_frm.m_MenuVisadoUrgente.EnabledLinkColor = Color.Red
@@ -312,7 +316,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 ' Comprobamos si es necesaria enviar comunicación de visado
                 iExisteComunicacionVisado = Me.iExisteComunicacionVisadoUrgente(m_frm.treeEstructura.SelectedNode)
 
-                m_frm.m_oMenuComunicacionesVisado.EnabledLinkColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorMenuContextualLabel)
+                m_frm.m_MenuVisadoUrgente.EnabledLinkColor = Utilities.ColorStringToRGB(ColoresDeUsuario.ColorMenuContextualLabel)
                 If iExisteComunicacionVisado <> 0 And Not ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode.Parent, TipoAtributos.Visado) Then
                     ' This branch runs only outside TORNERA, so it always uses the RGB
                     ' colour and never red.
