@@ -204,6 +204,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Finally
             ' Runs even after the early Return, so the wait cursor is always reset.
             If Not oForm Is Nothing Then
+                oForm.Dispose()
                 oForm = Nothing
             End If
             m_frm.Cursor = Cursors.Default
@@ -464,7 +465,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
             'Error
             If sbArchivosTamanhoDemasiadoGrande.ToString() <> String.Empty Then
-                WinMsgForm.ShowError(ResourcesPool.GetString(KEY_TEXTO_FICHERO_DEMASIADO_GRANDE) & ": " & iTamanhoMaximoEnMegas.ToString & " Kb. ")
+                WinMsgForm.ShowError(ResourcesPool.GetString(KEY_TEXTO_FICHERO_DEMASIADO_GRANDE) & ": " & If(ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstructuraIdDocumentacion) = 8, iTamanhoMaximoEnMegas * 3, iTamanhoMaximoEnMegas).ToString & " Kb. ")
                 m_frm.Refresh()
             End If
 
