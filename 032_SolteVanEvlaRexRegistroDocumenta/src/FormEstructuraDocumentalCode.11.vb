@@ -500,6 +500,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Dim oTreeNodeCarpeta As TreeNode
         Dim oAtributos As Hashtable
         Dim i As Integer
+        Dim bActualizando As Boolean = False
 
         Try
 #Region " Recupera la información del expediente, los documentos para generar la estructura "
@@ -562,8 +563,9 @@ Partial Public Class FormEstructuraDocumentalCode
                 m_frm.TextBoxTitulo.Text = m_dSetExpediente.Tables(TAG_EXPEDIENTE).Rows(0).Item("titulo")
 
                 ' Redrawing is suspended while the whole tree is cleared and rebuilt. EndUpdate is
-                ' called only at the end of the success path.
+                ' called at the end of the success path, or in Finally if the build fails.
                 m_frm.treeEstructura.BeginUpdate()
+                bActualizando = True
                 m_frm.treeEstructura.Nodes.Clear()
 
                 oTreeNodeExpediente = m_frm.treeEstructura.Nodes.Add(m_dSetExpediente.Tables(TAG_EXPEDIENTE).Rows(0).Item("expediente_codigo"))
@@ -665,6 +667,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 m_frm.treeEstructura.Refresh()
                 m_frm.treeEstructura.ResumeLayout(True)
                 m_frm.treeEstructura.EndUpdate()
+                bActualizando = False
             Else
                 ' No case rows were found, so the form's case id is cleared to 0.
                 m_frm.m_iIdExpediente = 0
@@ -676,7 +679,7 @@ Partial Public Class FormEstructuraDocumentalCode
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         Finally
-
+            If bActualizando Then m_frm.treeEstructura.EndUpdate()
         End Try
 
 
