@@ -251,7 +251,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 If strDescripcion <> "" Then
                     m_frm.WinLinkLabeInfo.Visible = True
                 Else
-                    m_frm.WinLinkLabeInfo.Visible = True
+                    m_frm.WinLinkLabeInfo.Visible = False
 
                 End If
 
