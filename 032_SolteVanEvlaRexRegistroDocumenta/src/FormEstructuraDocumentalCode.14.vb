@@ -70,7 +70,7 @@ Partial Public Class FormEstructuraDocumentalCode
                         If ResourcesPool.ActualLanguage = LanguagesClass.Languages.Spanish Then m_frm.WinLinkLabelTipoEncomenda.Text = "Encargo"
                         ' With more than one row of this document type in "documentos", the label
                         ' reads "actual: "; with zero or one, it reads " de:".
-                        If m_dSetExpediente.Tables("documentos").Select("id_tipo_documento_titulo=" & (219).ToString).GetLength(0) > 1 Then
+                        If Not m_dSetExpediente Is Nothing AndAlso m_dSetExpediente.Tables("documentos").Select("id_tipo_documento_titulo=" & (219).ToString).GetLength(0) > 1 Then
                             m_frm.WinLinkLabelTipoEncomenda.Text += " actual: "
                         Else
                             m_frm.WinLinkLabelTipoEncomenda.Text += " de:"
