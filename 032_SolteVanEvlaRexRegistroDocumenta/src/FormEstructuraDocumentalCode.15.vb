@@ -383,7 +383,8 @@ Partial Public Class FormEstructuraDocumentalCode
                         m_frm.labelInfoDocumentoEstado.Text = ResourcesPool.GetString("TextFirmasRequeridas")
                         If CBool(Me.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.EstructuraIdGrupoDocumental) IsNot Nothing AndAlso Not Me.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.EstructuraIdGrupoDocumental).isnothing) Then
                             m_frm.TextBoxInfoEstado.Text = MuestraFuncionesCarpetaDescripcion(GetFuncionesCarpeta(Me.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.EstructuraIdGrupoDocumental).value, Me.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.EstructuraIdDocumentacion), Me.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode.Parent, TipoAtributos.DocumentoDeModicacionesDeDocumentacionPreviaVisada), Me.ObtenerValorAtributoEnNodo(elNodo, TipoAtributos.AgentesDocumento), Me.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode.Parent, TipoAtributos.IdVisadoTramite)), Me.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.DocumentoDeModicacionesDeDocumentacionPreviaVisada), Me.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.DirectorioRequiereFirmaTortafen))
-
+                        Else
+                            m_frm.TextBoxInfoEstado.Text = ""
                         End If
                     Else
                         m_frm.labelInfoDocumentoEstado.Text = ""
