@@ -229,6 +229,8 @@ Partial Public Class FormEstructuraDocumentalCode
 
                     oNodoFase = Nothing
 
+                    newNodeAccionName = Nothing
+
                     'Estudia el caso en el que estamos en el modo traza en el que necesitamos situarnos en el lugar donde se crea la estructura que está borrada y que aparece en la entrega actual
                     If m_bActivarTraza Then
                         ' When the row belongs to the same document as oNodo, the target is
@@ -331,6 +333,8 @@ Partial Public Class FormEstructuraDocumentalCode
 
                                     oDataTableAcciones = oEstructuraesDocumental.DameAccionesDeEstructura(CInt(oRow.Item("id_estructura")), SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Restaurar).Tables(0)
 
+                                    newNode = Nothing
+
                                     If oDataTableAcciones.Rows.Count > 0 Then
                                         'Hay que traerse todos los nodos cuya estructura previa sea la de oRow
                                         Dim oRowAccion As DataRow
@@ -342,11 +346,17 @@ Partial Public Class FormEstructuraDocumentalCode
                                             newNodeAccionName = BuscarNodoPorAtributos(oNodo, TipoAtributos.EstructuraIdEstructura, TipoAtributos.ImportadaVersionProcedencia, oRowAccion("id_estructura_anterior"), 1)
                                             If Not newNodeAccionName Is Nothing Then
                                                 newNode = newNodeAccionName.Nodes.Add(oRow("titulo"))
-                                                AsignarAtributoANodo(newNode, "TipoDeNodo", TipoAtributos.TipoNodo, False, GetType(TipoNodo), oTipoNodo)
+                                                AsignarAtributoANodo(newNode, "TipoDeNodo", TipoAtributos.TipoNodo, False, GetType(TipoNodo), TipoNodo.Fichero)
                                                 AnhadirAtributosNodoFichero(newNode, dSetEstructura, oRow)
                                                 PonIconoSegunNodo(newNode)
                                             End If
                                         Next
+                                    End If
+
+                                    If newNode Is Nothing Then
+                                        newNode = oNodo.Nodes.Add(oRow("titulo"))
+                                    Else
+                                        newNodeAccionName = newNode.Parent
                                     End If
                                 Else
                                     newNode = oNodo.Nodes.Add(oRow("titulo"))
