@@ -71,6 +71,7 @@ Partial Public Class FormEstructuraDocumentalCode
                         Generic.Databases.Database.Item("DBCache").ExecuteQuery(comando)
                     Catch ex As System.Data.SqlClient.SqlException
                         Console.WriteLine("No se pudo insertar")
+                        Throw
 
                     End Try
 
