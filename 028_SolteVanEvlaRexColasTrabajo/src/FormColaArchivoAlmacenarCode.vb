@@ -474,6 +474,7 @@ Public Class FormColaArchivoAlmacenarCode
            Dim tablaDocumentosColegiado As DataTable
            Dim tableDocumentosColaArchivoAlmacena As DataTable
            Dim iCount As Integer
+           Dim bEnActualizacion As Boolean
 
            Try
                m_bLanzarEvento = False
@@ -495,6 +496,7 @@ Public Class FormColaArchivoAlmacenarCode
                m_frmMeFormColaArchivoAlmacenar.Refresh()
                m_frmMeFormColaArchivoAlmacenar.GridColaRetirado.SuspendLayout()
                m_frmMeFormColaArchivoAlmacenar.GridColaRetirado.BeginUpdate(Syncfusion.Windows.Forms.BeginUpdateOptions.Invalidate)
+               bEnActualizacion = True
 
                ' On Cancel nothing is filtered, but the grid is still suspended above and resumed
                ' below.
@@ -533,6 +535,7 @@ Public Class FormColaArchivoAlmacenarCode
 
                m_frmMeFormColaArchivoAlmacenar.GridColaRetirado.EndUpdate(True)
                m_frmMeFormColaArchivoAlmacenar.GridColaRetirado.ResumeLayout()
+               bEnActualizacion = False
                m_bLanzarEvento = True
 
            Catch oExc As LogSavedException
@@ -543,6 +546,12 @@ Public Class FormColaArchivoAlmacenarCode
            Finally
                objDoc = Nothing
                tablaDocumentosColegiado = Nothing
+               If bEnActualizacion Then
+                   m_frmMeFormColaArchivoAlmacenar.GridColaRetirado.EndUpdate(True)
+                   m_frmMeFormColaArchivoAlmacenar.GridColaRetirado.ResumeLayout()
+               End If
+               m_bLanzarEvento = True
+               objFormInputBox.Dispose()
                objFormInputBox = Nothing
                m_frmMeFormColaArchivoAlmacenar.Cursor = Cursors.Default
            End Try
