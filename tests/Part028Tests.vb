@@ -176,4 +176,27 @@ Public Class Part028Tests
         Check.AreEqual(0, CInt(Valor(oDatabase, "SELECT COUNT(*) FROM SGC_Incidencias")), "nothing saved")
     End Sub
 
+    ''' <summary>
+    ''' Nuevo after an incidence is saved and shown starts a blank one: the related non-conformity and
+    ''' Eficaz of the one shown are not saved with the new incidence.
+    ''' </summary>
+    <Test>
+    Public Sub NuevaIncidenciaDoesNotTakeTheRelatedNCAndEficazOfTheOneShown()
+        Dim oDatabase As DBProvider = NuevaBase()
+        Using frm As New FormGCEdicion()
+            frm.Show()
+            GuiColores.Esperar()
+            Campo(Of WinTextBox)(frm, "textboxNCRelacionada").Text = "NC 7"
+            Campo(Of CheckBox)(frm, "CheckBoxEficaz").Checked = True
+            Check.AreEqual(0, Alta(frm, "Plano sin firmar", "25"), "no message")
+            Dim oNuevo As MethodInfo = GetType(FormGCEdicion).GetMethod("Nuevo", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Check.AreEqual(0, Mensajes(frm, Sub() oNuevo.Invoke(frm, New Object() {frm, EventArgs.Empty})), "no message")
+            Check.AreEqual(0, Alta(frm, "Falta la hoja de encargo", "26"), "no message")
+            frm.Close()
+        End Using
+        Check.AreEqual(1, CInt(Valor(oDatabase, "SELECT COUNT(*) FROM SGC_Incidencias WHERE Id_Incidencia = 25 AND Nc_Relacionada = 'NC 7' AND Eficaz = 1")), "the first as given")
+        Check.AreEqual(1, CInt(Valor(oDatabase, "SELECT COUNT(*) FROM SGC_Incidencias WHERE Id_Incidencia = 26")), "the new one saved")
+        Check.AreEqual(0, CInt(Valor(oDatabase, "SELECT COUNT(*) FROM SGC_Incidencias WHERE Id_Incidencia = 26 AND (Nc_Relacionada = 'NC 7' OR Eficaz = 1)")), "nothing taken from the first")
+    End Sub
+
 End Class

@@ -81,4 +81,28 @@ Public Class Part031Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Envelopes for three entities (UtilidadesImpresion, on the server's database stand-in): each
+    ''' address gets one of its own, also the two without a postal code and the one without a street.
+    ''' </summary>
+    <Test>
+    Public Sub EachAddressGetsAnEnvelopeOfItsOwn()
+        Dim oDatabase As Generic.Databases.DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO DATOS_Domicilios (id_domicilio, calle, numero, id_municipio) VALUES (1, 'Rua do Principe', '3', 36057);" & vbLf &
+            "INSERT INTO DATOS_Domicilios (id_domicilio, calle, numero, id_municipio) VALUES (2, 'Rua Uruguai', '8', 36057);" & vbLf &
+            "INSERT INTO DATOS_Domicilios (id_domicilio, numero, id_municipio, codigo_postal) VALUES (3, '1', 36057, '36201');" & vbLf)
+        For i As Integer = 1 To 3
+            StandInDatabase.Run(oDatabase,
+                "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad) VALUES (" & i & ", 1);" & vbLf &
+                "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, Sexo) VALUES (" & i & ", 'Persona " & i & "', 'Lois', 'Mato', 'M');" & vbLf &
+                "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio, Id_Tipo_Domicilio) VALUES (" & i & ", " & i & ", 2);" & vbLf)
+        Next
+        Dim oContenido As ContenidoImprimible = New UtilidadesImpresion().LeerContenidoImprimibleSobre(Nothing, New ContenidoImprimible, "1,2,3", SolteVan.ComponentesDeServidor.Constantes.TiposDomicilios.Estudio)
+        Check.AreEqual(3, oContenido.NumeroTablas, "an envelope an address")
+        For Each dTable As DataTable In oContenido.dSetContenido.Tables
+            Check.AreEqual(3, dTable.Rows.Count, "name, street and town of one address")
+        Next
+    End Sub
+
 End Class
