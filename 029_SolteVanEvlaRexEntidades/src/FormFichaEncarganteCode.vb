@@ -591,6 +591,8 @@ Public Class FormFichaEncarganteCode
                         Gui.Forms.WinMsgForm.ShowMsg(Generic.Resources.ResourcesPool.GetString("TextMessageControlNifObraOficial"))
                     End If
 
+                    ' The flag is set first, so that LimpiarForm loads the types for a new encargante.
+                    Me.m_bEsNuevoEncargante = True
                     Me.LimpiarForm()
                     Me.m_frmFichaEncargante.WinButtonCancelar.Focus()
                 End If
