@@ -663,9 +663,11 @@ Public Class FormFichaProfesionalCode
             oEntidadProfesional = New ComponentesDeServidor.Entidades.Encargante()
             m_dSetDatosProfesional = oEntidadProfesional.GetProfesional(m_iIdProfesional, m_iTipoOrganismo, Me.m_iIdExpediente, Me.m_iIdDocumento)
 
+            ' The False is set before LimpiarForm so that CargaComboTipos loads the full list.
             ' LimpiarForm ends by setting m_bEsNuevoProfesional to True, so the False assignment
-            ' below must come after it. If the order were reversed, the save and the NIF check
-            ' would treat the loaded professional as new.
+            ' below must come after it too. Without it, the save and the NIF check would treat
+            ' the loaded professional as new.
+            m_bEsNuevoProfesional = False
             LimpiarForm()
 
             m_bEsNuevoProfesional = False
