@@ -2476,7 +2476,10 @@ Public Class FormFichaEncarganteCode
             oSolicitud = System.Net.WebRequest.Create(sUrl)
             oRespuesta = oSolicitud.GetResponse()
             oStream = oRespuesta.GetResponseStream()
-            frmFoto = New Bitmap(oStream)
+            ' The copy does not depend on the response stream, which is closed below.
+            Using oFotoOrigen As New Bitmap(oStream)
+                frmFoto = New Bitmap(oFotoOrigen)
+            End Using
 
             Me.m_frmFichaEncargante.BeginInvoke(New MostrarFotoColegiadoDelegate(AddressOf Me.MostrarFotoColegiado), _
                                                 New Object() {frmFoto, Cursors.Hand, iIdColegiado})
