@@ -714,9 +714,9 @@ Public Class FormFichaBancoCode
    ''' </summary>
    Private Function ComprobarCamposObligatorios() As Boolean
       Try
-         If m_frmMeFormFichaBanco.WinTextBoxNIF.Text <> "" Then
-            If m_frmMeFormFichaBanco.WinTextBoxNombre.Text <> "" Then
-               If m_frmMeFormFichaBanco.WinTextBoxCodigo.Text <> "" Then
+         If m_frmMeFormFichaBanco.WinTextBoxNIF.Text.Trim <> "" Then
+            If m_frmMeFormFichaBanco.WinTextBoxNombre.Text.Trim <> "" Then
+               If m_frmMeFormFichaBanco.WinTextBoxCodigo.Text.Trim <> "" Then
                   Return True
                Else
                   WinMsgForm.ShowError(ResourcesPool.GetString("TextCodigoObligatorio"))

@@ -726,11 +726,11 @@ Public Class FormFichaDelegacionCode
     Private Function ComprobarCamposObligatorios() As Boolean
         Try
             'Si el Código del NIF del Organismo está vacío, entonces mostramos el Error de NIF obligatorio
-            If m_frmMeFormFichaDelegacion.WinTextBoxNIF.Text <> "" Then
+            If m_frmMeFormFichaDelegacion.WinTextBoxNIF.Text.Trim <> "" Then
                 'Si el campo Nombre está vacío, entonces mostramos el Error de Nombre obligatorio
-                If m_frmMeFormFichaDelegacion.WinTextBoxNombre.Text <> "" Then
+                If m_frmMeFormFichaDelegacion.WinTextBoxNombre.Text.Trim <> "" Then
                     'Si el campo Codigo del Organismo está vacío, entonces mostramos el Error de Código obligatorio
-                    If m_frmMeFormFichaDelegacion.WinTextBoxCodigo.Text <> "" Then
+                    If m_frmMeFormFichaDelegacion.WinTextBoxCodigo.Text.Trim <> "" Then
                         Return True
                     Else
                         WinMsgForm.ShowError(ResourcesPool.GetString("TextCodigoObligatorio"))

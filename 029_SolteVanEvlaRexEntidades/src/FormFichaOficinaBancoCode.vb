@@ -612,12 +612,12 @@ Public Class FormFichaOficinaBancoCode
     Private Function ComprobarCamposObligatorios() As Boolean
         'Comprueba campos obligatrios
         Try
-            ' Tests the untrimmed text, while the save methods trim. Fields are checked in the
+            ' Tests the trimmed text, as the save methods trim. Fields are checked in the
             ' order NIF, name, code, and only the first empty one is reported and focused. In
             ' that case the function returns False.
-            If m_frmMeFormFichaOficinaBanco.WinTextBoxNIF.Text <> "" Then
-                If m_frmMeFormFichaOficinaBanco.WinTextBoxNombre.Text <> "" Then
-                    If m_frmMeFormFichaOficinaBanco.WinTextBoxCodigo.Text <> "" Then
+            If m_frmMeFormFichaOficinaBanco.WinTextBoxNIF.Text.Trim <> "" Then
+                If m_frmMeFormFichaOficinaBanco.WinTextBoxNombre.Text.Trim <> "" Then
+                    If m_frmMeFormFichaOficinaBanco.WinTextBoxCodigo.Text.Trim <> "" Then
                         Return True
                     Else
                         WinMsgForm.ShowError(ResourcesPool.GetString("TextCodigoObligatorio"))
