@@ -121,6 +121,8 @@ Public Class FormFichaBancoCode
             m_frmMeFormFichaBanco.SuspendLayout()
             m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.Edit)
             m_frmMeFormFichaBanco.WinTextBoxNIF.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            ' The tax ID of a saved bank is shown but cannot be changed.
+            m_frmMeFormFichaBanco.WinTextBoxNIF.Enabled = False
             m_frmMeFormFichaBanco.ResumeLayout()
             m_frmMeFormFichaBanco.WinRoundPanel1.Enabled = True
          Else

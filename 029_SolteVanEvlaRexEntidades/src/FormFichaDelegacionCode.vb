@@ -640,6 +640,8 @@ Public Class FormFichaDelegacionCode
                 ' IdEntidad must be set before EstablecerPropiedadesFormulario, which builds
                 ' FormId from it.
                 m_frmMeFormFichaDelegacion.IdEntidad = llTotalFilas
+                ' NIF cannot be changed on a stored record, as after loading one.
+                m_frmMeFormFichaDelegacion.WinTextBoxNIF.Enabled = False
                 EstablecerPropiedadesFormulario("existente")
                 Return True
             Else
