@@ -75,8 +75,16 @@ Public Partial Class UCDatosPersona
         Try
 
             ' The NIF is formatted before ControlLostFocus is raised, so listeners read the
-            ' formatted text.
+            ' formatted text. A formatting exception is logged and the text is left as typed;
+            ' ControlLostFocus is still raised.
             WinTextBoxNIF.Text = Utilidades.sFormateaNIF(WinTextBoxNIF.Text)
+
+        Catch ex As LogSavedException ' Error gestionado
+
+        Catch ex As Exception ' Error no gestionado
+            SaveErrorInRemoteLogFile(ex)
+        End Try
+        Try
 
             'Gestión de eventos
             RaiseEvent ControlLostFocus(sender, e)
@@ -84,7 +92,7 @@ Public Partial Class UCDatosPersona
         Catch ex As LogSavedException ' Error gestionado
 
         Catch ex As Exception ' Error no gestionado
-
+            SaveErrorInRemoteLogFile(ex)
         End Try
     End Sub
 
