@@ -2313,7 +2313,7 @@ Public Class FormFichaEncarganteCode
             'Actualizar nif en instancias nuevas
             Try
                 ' Runs only in TORNERA, and takes the NIF from the person panel. Any
-                ' error here is ignored, so the save result is returned either way.
+                ' error here is logged, and the save result is returned either way.
                 If ComponentesDeServidor.Constantes.TORNERA Then
                     objFirma = New ComponentesDeServidor.Seguridad.FirmaDigital()
                     objFirma.ReemplazaEnInstanciasNuevaFirmasEntidadInexistente(-1, _
@@ -2325,7 +2325,7 @@ Public Class FormFichaEncarganteCode
 
 
             Catch ex As System.Exception
-
+                Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             End Try
 
 
