@@ -123,4 +123,55 @@ Public Class Part029Tests
         End Using
     End Sub
 
+    ''' <summary>Cancelar on a new delegation's ficha closes it, with no error shown.</summary>
+    <Test>
+    Public Sub DelegacionNuevaSeCierraConCancelar()
+        StandInDatabase.Create("DBCentral")
+        Dim iErroresVistos As Integer
+        Using oCierre As New Timer With {.Interval = 100}
+            AddHandler oCierre.Tick, Sub()
+                                         For Each frmAbierto As Form In Application.OpenForms
+                                             If TypeOf frmAbierto Is WinMsgForm Then iErroresVistos += 1 : frmAbierto.Close() : Exit For
+                                         Next
+                                     End Sub
+            oCierre.Start()
+            Using frm As New FormFichaDelegacion()
+                frm.Show()
+                GuiColores.Esperar()
+                Campo(Of Button)(frm, "WinButtonCancelar").PerformClick()
+                GuiColores.Esperar()
+                Check.AreEqual(0, iErroresVistos, "no error shown")
+                Check.IsTrue(frm.IsDisposed, "the ficha is closed")
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>A new college whose name is only spaces is not saved: the ficha says the name is missing.</summary>
+    <Test>
+    Public Sub ColegioConNombreDeEspaciosNoSeGuarda()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        Dim iErroresVistos As Integer
+        Using oCierre As New Timer With {.Interval = 100}
+            AddHandler oCierre.Tick, Sub()
+                                         For Each frmAbierto As Form In Application.OpenForms
+                                             If TypeOf frmAbierto Is WinMsgForm Then iErroresVistos += 1 : frmAbierto.Close() : Exit For
+                                         Next
+                                     End Sub
+            oCierre.Start()
+            Using frm As New FormFichaColegio()
+                frm.Show()
+                GuiColores.Esperar()
+                Campo(Of TextBox)(frm, "WinTextBoxNIF").Text = "Q1500000J"
+                Campo(Of TextBox)(frm, "WinTextBoxNombre").Text = "   "
+                Campo(Of TextBox)(frm, "WinTextBoxCodigo").Text = "15"
+                Campo(Of Button)(frm, "WinButtonAceptar").PerformClick()
+                GuiColores.Esperar()
+                Check.AreEqual(1, iErroresVistos, "missing name shown")
+            End Using
+        End Using
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT COUNT(*) FROM datos_entidades_colegios")
+            Check.AreEqual(0, CInt(oDatabase.GetScalarFromQuery(dbCmd)), "no college row")
+        End Using
+    End Sub
+
 End Class
