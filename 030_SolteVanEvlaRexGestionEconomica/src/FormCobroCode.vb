@@ -749,7 +749,7 @@ Public Class FormCobroCode
                 If m_oForm.GridResumenes.CurrentCell.RowIndex = -1 Then
                     m_oForm.GridResumenes.CurrentCell.SetCurrentCellNoActivate(1, 0)
                 End If
-                If m_dSetResumenes.Tables("Resumenes_Generados").Rows.Count > 0 Then
+                If m_dTableResumenes.Rows.Count > 0 Then
 
                     m_oForm.Cursor = Cursors.WaitCursor
                     m_oForm.Refresh()
