@@ -1045,6 +1045,8 @@ Public Class FormVisorNavCode
         Catch ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException
+        Finally
+            m_bLanzarEvento = True
         End Try
     End Sub
 
