@@ -58,9 +58,6 @@ Public Class Part030Tests
         Dim dSet As DataSet = Datos("Otros", "Importe")
         Check.Throws(Of Generic.Log.LogSavedException)(Sub() Call New CSB19().GenerarArchivoCSB(dSet, New Date(2014, 3, 10), "2080", "0500", "33", "1111111111", 7))
         Check.AreEqual(0, Directory.GetFiles(CARPETA).Length, "no file")
-        ' The failed generation leaves its temporary file open until the writer is collected.
-        GC.Collect()
-        GC.WaitForPendingFinalizers()
     End Sub
 
     ''' <summary>
@@ -113,6 +110,44 @@ Public Class Part030Tests
             Check.AreEqual("1", oRegistros.Text, "member 7's invoices")
             Check.AreEqual("F1", DirectCast(frm.Controls.Find("gridHistorico", True)(0), WinDataGrid)(1, 1).Text, "the invoice")
             frm.Close()
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A provisional minuta's advance saved, then changed again in the grid and saved once more in the
+    ''' same window: the second save stores the second amount, with no error shown.
+    ''' </summary>
+    <Test>
+    Public Sub AnticiposSavedTwiceStoreTheSecondChange()
+        GuiColores.Cargar()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO Resumenes_Economicos (Id_Resumen, Importe, Fecha, Estatus_Resumen, Id_Delegacion) VALUES (5, 300, '2024-05-10 00:00:00', 'P', 1);" & vbLf &
+            "INSERT INTO Anticipos (Id_Anticipo, Id_Resumen, Importe, Fecha) VALUES (1, 5, 100, '2024-05-10 00:00:00');" & vbLf)
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "ana"
+        Dim iMensajes As Integer
+        Using oCierre As New Timer With {.Interval = 100}
+            AddHandler oCierre.Tick, Sub()
+                                         For Each frmAbierto As Form In Application.OpenForms
+                                             If TypeOf frmAbierto Is WinMsgForm Then iMensajes += 1 : frmAbierto.Close() : Exit For
+                                         Next
+                                     End Sub
+            oCierre.Start()
+            Using frm As New FormAnticipos(5, "M1", "P")
+                frm.Show()
+                GuiColores.Esperar()
+                Dim oGrid As WinDataGrid = DirectCast(frm.Controls.Find("GridAnticipos", True)(0), WinDataGrid)
+                Dim oGuardar As Button = DirectCast(frm.Controls.Find("buttonGuardar", True)(0), Button)
+                DirectCast(oGrid.DataSource, DataTable).Rows(0)("Importe") = 150.0
+                oGuardar.PerformClick()
+                DirectCast(oGrid.DataSource, DataTable).Rows(0)("Importe") = 200.0
+                oGuardar.PerformClick()
+                frm.Close()
+            End Using
+        End Using
+        Check.AreEqual(0, iMensajes, "no error shown")
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT Importe FROM Anticipos WHERE Id_Anticipo = 1")
+            Check.AreEqual(200.0, CDbl(oDatabase.GetScalarFromQuery(dbCmd)), "the second amount stored")
         End Using
     End Sub
 
