@@ -261,11 +261,12 @@ Public Class FormABMGruposSecreRegistroCode
     Friend Sub gridGrupos_RowInserting(ByVal sender As Object, ByVal e As Syncfusion.Windows.Forms.Grid.GridRowEventArgs)
 
         Try
-            Dim cantidadFilasTablaPresentacion As Integer = m_dSetDatos.Tables(TABLA_PRESENTACION).Rows.Count
+            Dim maxId As Object = m_dSetDatos.Tables(TABLA_PRESENTACION).Compute("Max(" & CAMPO_ID_GRUPO & ")", "")
             'Damos valor a la primera columna
-            Dim NumOrden As Integer = cantidadFilasTablaPresentacion + 1
-            ' The new row's ID is the number of rows plus one, withdrawn rows included; with 12
-            ' rows the new one gets 13.
+            Dim NumOrden As Integer = 1
+            If maxId IsNot DBNull.Value AndAlso maxId IsNot Nothing Then NumOrden = Convert.ToInt32(maxId) + 1
+            ' The new row's ID is the highest ID plus one, withdrawn rows included; with a highest
+            ' ID of 12 the new one gets 13.
             m_frmFormGrupos.GridGrupos(e.RowIndex, 1).Text = NumOrden.ToString
             ' Grid column 6 is table column 5, the first date column added after the names, so a
             ' new group starts out dated today.
