@@ -425,4 +425,24 @@ Public Class Part032RegistroTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' FormABMDepartamentosSecre with stored ids that have a gap (departments 1 and 3): the new row that the grid's
+    ''' RowInserting numbers takes the id after the highest, 4, not the row count plus one (3, department 3's).
+    ''' </summary>
+    <Test>
+    Public Sub ABMDepartamentosNumbersANewRowAfterTheHighestId()
+        StandInDatabase.Run(BaseRegistro(), String.Join(vbLf, New String() {
+            "INSERT INTO TIPOS_SECRE_Empleados_Departamentos (Id_Departamento, Descripcion, Fecha_Inicial) VALUES (3, 'Archivo', '2020-01-01');",
+            "INSERT INTO TIPOS_SECRE_Empleados_Departamentos_Idiomas (Id_Departamento, Id_Idioma, Nombre) VALUES (3, 1, 'Archivo');",
+            "INSERT INTO TIPOS_SECRE_Empleados_Departamentos_Idiomas (Id_Departamento, Id_Idioma, Nombre) VALUES (3, 2, 'Arquivo');"}))
+        Using frm As New FormABMDepartamentosSecre()
+            Check.AreEqual(0, CerrandoMensajes(Sub() Disparar(frm, "Load", EventArgs.Empty)).Count, "loaded without errors")
+            Dim oGrid As WinDataGrid = Campo(Of WinDataGrid)(frm, "GridDepartamento")
+            Check.AreEqual(2, oGrid.Binder.RecordCount, "the two departments")
+            Dim iNueva As Integer = oGrid.Binder.RecordCount + 1
+            CerrandoMensajes(Sub() Disparar(oGrid, "RowInserting", New Syncfusion.Windows.Forms.Grid.GridRowEventArgs(iNueva)))
+            Check.AreEqual("4", oGrid(iNueva, 1).Text, "the new department's id")
+        End Using
+    End Sub
+
 End Class

@@ -302,4 +302,27 @@ Public Class Part032Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' CalculoComplejidad run twice on the same data, with Reinicia_Parametros_Calculo before each run as the class
+    ''' asks: a new title whose Proporcion_PE is 100, with one singular element of 30, gives a complexity of 30 both
+    ''' times (Cd 1), not a hundredth of it the second time.
+    ''' </summary>
+    <Test>
+    Public Sub CalculoComplejidadGivesTheSameComplexityWhenRunAgain()
+        StandInDatabase.Run(StandInDatabase.Create("DBCache"), String.Join(vbLf, New String() {
+            "ALTER TABLE Tipos_Elementos_Singulares ADD Porcentaje DOUBLE;",
+            "INSERT INTO Tipos_Documentos_Titulos_Complejidad_Valores VALUES (2, 0, 0, 0, 0, 0, 0, 100, 1, 1);",
+            "INSERT INTO Tipos_Elementos_Singulares (Id_Elemento_Singular, Porcentaje) VALUES (1, 30);",
+            "INSERT INTO Tipos_Elementos_Singulares_Idiomas (Id_Elemento_Singular, Id_Idioma, Nombre) VALUES (1, 1, 'Torre');"}))
+        Dim oCalculo As New CalculoComplejidad(2, CalculoComplejidad.Idioma.castellano)
+        oCalculo.Tipo_Documento_Nuevo_Documento = True
+        oCalculo.Tipo_Obra_ElementosSingulares = True
+        oCalculo.dSetDatosCalculo.Tables("ElementosSingulares").Rows.Add(1)
+        For Each sVez As String In New String() {"first run", "second run"}
+            oCalculo.Reinicia_Parametros_Calculo()
+            oCalculo.Calcula_Complejidad_Documento()
+            Check.AreEqual(30.0, oCalculo.Complejidad, sVez)
+        Next
+    End Sub
+
 End Class
