@@ -299,9 +299,9 @@ Public Class wizardBaremacion1
             ' hidden.
             Try
                 ' The setting is a comma-separated list of title type ids, and every id must be
-                ' followed by a comma. For example, with "3,7," the id 7 is found as "7,". An id
+                ' followed by a comma. For example, with "3,7," the id 7 is found as ",7,". An id
                 ' written last without a trailing comma is never matched.
-                If System.Configuration.ConfigurationSettings.AppSettings("TitulosDocumentosDeModificados").IndexOf(m_dSetDatosTecnicos.Tables("Baremacion_Documentos").Rows.Item(0).Item("Id_Tipo_Documento_Titulo") & ",") >= 0 Then
+                If ("," & System.Configuration.ConfigurationSettings.AppSettings("TitulosDocumentosDeModificados")).IndexOf("," & m_dSetDatosTecnicos.Tables("Baremacion_Documentos").Rows.Item(0).Item("Id_Tipo_Documento_Titulo") & ",") >= 0 Then
                     radioReformadoBasico.Visible = True
                     radioReformadoEjecucion.Visible = True
                     radioDireccion.Visible = False
@@ -309,7 +309,7 @@ Public Class wizardBaremacion1
 
                 ' This check runs after the modification check. An id in both lists therefore ends
                 ' up showing Direction and hiding the modifications.
-                If System.Configuration.ConfigurationSettings.AppSettings("TitulosDocumentosDeDireccion").IndexOf(m_dSetDatosTecnicos.Tables("Baremacion_Documentos").Rows.Item(0).Item("Id_Tipo_Documento_Titulo") & ",") >= 0 Then
+                If ("," & System.Configuration.ConfigurationSettings.AppSettings("TitulosDocumentosDeDireccion")).IndexOf("," & m_dSetDatosTecnicos.Tables("Baremacion_Documentos").Rows.Item(0).Item("Id_Tipo_Documento_Titulo") & ",") >= 0 Then
                     radioReformadoBasico.Visible = False
                     radioReformadoEjecucion.Visible = False
                     radioDireccion.Visible = True
