@@ -325,4 +325,35 @@ Public Class Part032Tests
         Next
     End Sub
 
+    ''' <summary>
+    ''' FormDatosTecnicosCode's check of a minor works memo (title 53) that has a partial reform: reform 7
+    ''' is not the not-permitted reform 17 (the setting "17,", App.config), so the check passes.
+    ''' </summary>
+    <Test>
+    Public Sub MemoriaObrasMenoresTellsAReformFromOneEndingLikeIt()
+        StandInDatabase.Create("DBCentral")
+        StandInDatabase.Create("DBCache")
+        Using frm As New FormDatosTecnicos()
+            Dim oCodigo As New FormDatosTecnicosCode(frm)
+            GetType(FormDatosTecnicos).GetProperty("m_oFrmCode", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(frm, oCodigo, Nothing)
+            GetType(FormDatosTecnicosCode).GetField("m_iIdTipoDocumentoTitulo", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(oCodigo, 53)
+            Dim oReformas As CheckedListBox = Campo(Of CheckedListBox)(frm, "checkedListReformasParciales")
+            Dim dtReformas As New DataTable("Reformas")
+            dtReformas.Columns.Add("Id_Reforma_Parcial", GetType(Integer))
+            dtReformas.Columns.Add("Nombre", GetType(String))
+            dtReformas.Rows.Add(7, "Fontaneria")
+            dtReformas.Rows.Add(17, "Fachada")
+            oReformas.DataSource = dtReformas
+            oReformas.DisplayMember = "Nombre"
+            oReformas.ValueMember = "Id_Reforma_Parcial"
+            CerrandoMensajes(Sub()
+                                 Campo(Of WinCheckBox)(frm, "chkEdificacion").Checked = True
+                                 Campo(Of WinCheckBox)(frm, "chkReformaParcial").Checked = True
+                                 oReformas.SetItemChecked(0, True)
+                             End Sub)
+            Check.IsTrue(oReformas.GetItemChecked(0) AndAlso Not oReformas.GetItemChecked(1), "reform 7 checked")
+            Check.IsTrue(CBool(GetType(FormDatosTecnicosCode).GetMethod("bCompruebaMemoriaObrasMenores", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oCodigo, Nothing)), "reform 7 passes")
+        End Using
+    End Sub
+
 End Class
