@@ -502,7 +502,9 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016
     Private Sub FormDatosTecnicos_Closed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Closed
         Try
             'Libera todos los objetos contenidos en los distintos paneles
-            For Each ctl As Control In Me.Controls
+            Dim aControles(Me.Controls.Count - 1) As Control
+            Me.Controls.CopyTo(aControles, 0)
+            For Each ctl As Control In aControles
                 If Not ctl Is Nothing Then
                     ctl.Dispose()
                 End If
