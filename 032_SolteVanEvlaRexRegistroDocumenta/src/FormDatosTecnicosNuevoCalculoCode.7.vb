@@ -37,12 +37,12 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
         Try
             'DOC----------------------
             If m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows.Count > 0 Then
-                ' Only the first row is read. A DBNull field leaves the control's current text as
-                ' it was instead of clearing it.
-                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("PEM") Is DBNull.Value Then m_oFrm.txtPEM.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("PEM"))
-                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas") Is DBNull.Value Then m_oFrm.txtNumeroViviendas.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas"))
-                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas_Afectadas") Is DBNull.Value Then m_oFrm.txtNumeroViviendasAfectadas.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas_Afectadas"))
-                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Superficie") Is DBNull.Value Then m_oFrm.txtSuperficie.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Superficie"))
+                ' Only the first row is read. A DBNull field clears the control, so no value of the
+                ' document shown before stays on screen.
+                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("PEM") Is DBNull.Value Then m_oFrm.txtPEM.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("PEM")) Else m_oFrm.txtPEM.Text = ""
+                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas") Is DBNull.Value Then m_oFrm.txtNumeroViviendas.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas")) Else m_oFrm.txtNumeroViviendas.Text = ""
+                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas_Afectadas") Is DBNull.Value Then m_oFrm.txtNumeroViviendasAfectadas.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas_Afectadas")) Else m_oFrm.txtNumeroViviendasAfectadas.Text = ""
+                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Superficie") Is DBNull.Value Then m_oFrm.txtSuperficie.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Superficie")) Else m_oFrm.txtSuperficie.Text = ""
             Else
                 m_oFrm.txtSuperficie.Text = ""
                 m_oFrm.txtPEM.Text = ""
