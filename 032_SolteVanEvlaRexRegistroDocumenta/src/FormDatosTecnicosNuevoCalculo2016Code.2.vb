@@ -508,8 +508,8 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
 
     'Nos muestra un formulario donde podemos elegir entre los datos técnicos anteriores disponibles, para poder modificar nuestro grid
     Friend Sub ImportarSuperficies()
+        Dim oFormDocumentos As FormDocumentosSuperficiesAnteriores = Nothing
         Try
-            Dim oFormDocumentos As FormDocumentosSuperficiesAnteriores
             oFormDocumentos = New FormDocumentosSuperficiesAnteriores(m_iIdExpediente, m_iIdDocumento, m_oFrm.ExpedienteCodigo, True)
 
             oFormDocumentos.ChangeLanguage(ResourcesPool.Manager)
@@ -537,12 +537,13 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
 
             End If
 
-            oFormDocumentos.Dispose()
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException
+        Finally
+            If oFormDocumentos IsNot Nothing Then oFormDocumentos.Dispose()
         End Try
     End Sub
 
