@@ -400,7 +400,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                     If Not sTipologiasObligatorias Is Nothing Then
                         ' el Numero de viviendas es obligatorio para aquellas aquellos c-campos de las tablas Tipos_Expedientes_Tipologias 
                         ' donde estan lon primeros caracteres 
-                        If sConcatenacionTipologia.Substring(0, sTipologiasObligatorias.Length) = sTipologiasObligatorias Then
+                        If sConcatenacionTipologia.Length >= sTipologiasObligatorias.Length AndAlso sConcatenacionTipologia.Substring(0, sTipologiasObligatorias.Length) = sTipologiasObligatorias Then
                             isObligatorio = True
                         End If
                     End If
