@@ -356,4 +356,33 @@ Public Class Part032Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The 2016 screen's save over a stored fee row whose Precio and Precio_Final are null
+    ''' (ActualizarDatasetDatosTecnicosComplejidad): the prices on screen are written into the row and the save goes on.
+    ''' </summary>
+    <Test>
+    Public Sub NuevoCalculo2016SaveFillsANullPrice()
+        Using frm As FormDatosTecnicosNuevoCalculo2016 = NuevoCalculo2016()
+            Dim oCodigo As FormDatosTecnicosNuevoCalculo2016Code = Campo(Of FormDatosTecnicosNuevoCalculo2016Code)(frm, "m_oFrmCode")
+            Dim dSet As New DataSet
+            Dim dtDatos As DataTable = dSet.Tables.Add("DocumentoDatosTecnicos")
+            For Each sColumna As String In {"Numero_Viviendas", "Numero_Viviendas_Afectadas", "Pem", "Superficie"}
+                dtDatos.Columns.Add(sColumna, GetType(Decimal))
+            Next
+            Dim dtHonorarios As DataTable = dSet.Tables.Add("Honorarios")
+            For Each sColumna As String In {"Id_Expediente", "Id_Documento", "Dificultad", "Dificultad_Final", "Precio", "Precio_Final", "Honorarios_Referencia", "Honorarios_Finales", "Id_Motivo"}
+                dtHonorarios.Columns.Add(sColumna, GetType(Decimal))
+            Next
+            dtHonorarios.Rows.Add(5, 1, 1, 1, DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value)
+            GetType(FormDatosTecnicosNuevoCalculo2016Code).GetField("m_dSetDatosTecnicos", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(oCodigo, dSet)
+            For Each sCaja As String In {"txtNumeroViviendas", "txtNumeroViviendasAfectadas", "txtPEM", "txtSuperficie", "txtCdv", "txtCdvFinal"}
+                Campo(Of WinTextBox)(frm, sCaja).DecimalNumber = 1
+            Next
+            Campo(Of WinTextBox)(frm, "txtPrecio").DecimalNumber = 120
+            Campo(Of WinTextBox)(frm, "txtPrecioFinal").DecimalNumber = 150
+            GetType(FormDatosTecnicosNuevoCalculo2016Code).GetMethod("ActualizarDatasetDatosTecnicosComplejidad", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oCodigo, Nothing)
+            Check.AreEqual("120|150", CStr(CInt(dtHonorarios.Rows(0)("Precio"))) & "|" & CStr(CInt(dtHonorarios.Rows(0)("Precio_Final"))), "the prices on screen in the fee row")
+        End Using
+    End Sub
+
 End Class
