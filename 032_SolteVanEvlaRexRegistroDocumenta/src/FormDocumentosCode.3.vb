@@ -237,11 +237,12 @@ Partial Public Class FormDocumentosCode
                     m_frm.comboTitulo.Text = CType(m_dSetDocumento.Tables("Documento").Rows(0)("titulo"), String)
                 Else
                     ' m_bLanzarEvento is cleared while the selection is set from code and
-                    ' restored right after.
+                    ' restored to its previous value right after.
+                    Dim bLanzarEventoPrevio As Boolean = m_bLanzarEvento
                     m_bLanzarEvento = False
                     m_frm.comboTitulo.SelectedValue = m_dSetDocumento.Tables("Documento").Rows(0)("id_Tipo_Documento_Titulo")
                     m_iIdTituloDocumento = CInt(m_dSetDocumento.Tables("Documento").Rows(0)("id_Tipo_Documento_Titulo"))
-                    m_bLanzarEvento = True
+                    m_bLanzarEvento = bLanzarEventoPrevio
                 End If
             End If
 
