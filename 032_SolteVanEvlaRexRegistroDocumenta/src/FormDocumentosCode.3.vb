@@ -303,10 +303,9 @@ Partial Public Class FormDocumentosCode
                     'Si no tiene número de registro no es tramitado en VD
                     If m_frm.TextBoxExpedienteCodigoArchivo.Text <> "" Then
 
-                        ' Substring(0, 2) throws on a one-character code; the outer Catch logs
-                        ' it and raises LogSavedException. The first two letters are compared
+                        ' The first two letters (all of a one-character code) are compared
                         ' case-insensitively with the code of delegation 9.
-                        If m_frm.TextBoxExpedienteCodigoArchivo.Text.Substring(0, 2).ToUpper = DameCodigoDeIdDelegacion(9).ToUpper Then
+                        If Strings.Left(m_frm.TextBoxExpedienteCodigoArchivo.Text, 2).ToUpper = DameCodigoDeIdDelegacion(9).ToUpper Then
                             ' New document: keep only titles with Tramitacion_Exclusiva_Fisica
                             ' = 1. A DBNull flag counts as not physical-only, so that row is
                             ' deleted.
