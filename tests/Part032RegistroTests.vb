@@ -445,4 +445,58 @@ Public Class Part032RegistroTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' FormDocumentacionFisica, Nuevo: a file queued while no kind is ticked yet (a new entry needs one only at Aceptar) is
+    ''' taken off the list and the queue by Eliminar archivo, its question answered OK, with no other message.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentacionFisicaDropsAQueuedFileOfANewEntry()
+        ' The cache as DocumentacionFisicaMovesAnEntryToAnotherKind has it (the client keeps what it read, test to test).
+        Dim oCache As DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oCache, String.Join(vbLf, New String() {
+            "INSERT INTO datos_entidades_colegios_delegaciones (codigo_delegacion, id_entidad_delegacion) VALUES ('LU', 27);",
+            "INSERT INTO DATOS_ENTIDADES_Organismos (Id_Entidad, Nombre) VALUES (27, 'DELEGACION DE LUGO');",
+            "INSERT INTO TIPOS_Documentos_Grupos_Documentales (Id_Tipo_Documento, Id_Grupo_Documental) VALUES (5, 7);",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Orden, Permite_Anexar_Archivos) VALUES (7, 100, '1', 1);",
+            "INSERT INTO TIPOS_Grupos_Documentales_Documentacion (Id_Grupo_Documental, Id_Documentacion, Orden, Permite_Anexar_Archivos) VALUES (7, 101, '2', 1);",
+            "INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (100, 1, 'Planos en papel');",
+            "INSERT INTO TIPOS_Documentacion_Idiomas (Id_Documentacion, Id_Idioma, Nombre) VALUES (101, 1, 'Memoria en papel');"}))
+        Dim sCarpeta As String = CStr(AppDomain.CurrentDomain.GetData("DataDirectory"))
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        File.Copy(Path.Combine(sCarpeta, "Cache.mdb"), Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb"))
+        StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (1, '2026/0001');",
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Tipo_Documento_Titulo, Titulo) VALUES (1, 1, 5, 'Proyecto básico');"}))
+        Dim sPlanos As String = Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "planos.pdf")
+        File.WriteAllText(sPlanos, "%PDF-1.4")
+        Using frm As New FormDocumentacionFisica(1, 1, 5, "2026/0001")
+            CerrandoMensajes(Sub() frm.Show())
+            CerrandoMensajes(Sub() Disparar(Campo(Of WinButton)(frm, "btnNuevo"), "Click", EventArgs.Empty))
+            ' The file as Archivo queues it (its dialog picks it): the queue and the list drawn from it.
+            Dim oCodigo As Object = Campo(Of Object)(frm, "m_oMeFormCode")
+            Dim oCola As New ArrayList From {sPlanos}
+            oCodigo.GetType().GetField("m_oRutasArchivosSubir", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(oCodigo, oCola)
+            oCodigo.GetType().GetMethod("CargarListArchivos", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {-1, False})
+            Dim lvArchivos As ListView = Campo(Of ListView)(frm, "listViewArchivos")
+            lvArchivos.Items(0).Selected = True
+            Dim asMensajes As New List(Of String)
+            Using oRespuesta As New Timer With {.Interval = 100}
+                AddHandler oRespuesta.Tick, Sub()
+                                                For Each frmAbierto As Form In Application.OpenForms
+                                                    If TypeOf frmAbierto Is WinMsgForm AndAlso frmAbierto.Visible Then
+                                                        asMensajes.Add(frmAbierto.Text)
+                                                        frmAbierto.DialogResult = DialogResult.OK
+                                                        Exit For
+                                                    End If
+                                                Next
+                                            End Sub
+                oRespuesta.Start()
+                Disparar(Campo(Of WinButton)(frm, "btnEliminarArchivo"), "Click", EventArgs.Empty)
+                GuiColores.Esperar()
+            End Using
+            Check.AreEqual(1, asMensajes.Count, "only the question: " & String.Join("|", asMensajes))
+            Check.AreEqual("0 0", Campo(Of ListView)(frm, "listViewArchivos").Items.Count & " " & oCola.Count, "the file off the list and the queue")
+        End Using
+    End Sub
+
 End Class

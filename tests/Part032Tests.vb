@@ -385,4 +385,27 @@ Public Class Part032Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The delivery office of a document outside TorneRa (FormDocumentosCode.ComprobarMostrarDelegacionEntrega, run
+    ''' when a document is filled and when its title changes) for a case file that has no archive code yet: the office
+    ''' combo is hidden and cleared, with no error.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentoSinCodigoArchivoOcultaLaDelegacionDeEntrega()
+        Dim frm As FormDocumentos = Nothing
+        StandInDatabase.Create("DBCentral")
+        Dim oCache As Generic.Databases.DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oCache, "INSERT INTO datos_entidades_colegios_delegaciones (codigo_delegacion, id_entidad_delegacion) VALUES ('PO', 9);" & vbLf)
+        Call New SolteVan.EvlaRex.CacheBDCliente().DameTabla(New DataSet, "DATOS_ENTIDADES_COLEGIOS_DELEGACIONES", False)
+        CerrandoMensajes(Sub() frm = New FormDocumentos(1))
+        Using frm
+            Campo(Of Control)(frm, "TextBoxExpedienteCodigoArchivo").Text = ""
+            Dim oCodigo As Object = Campo(Of Object)(frm, "m_oFormDocumentosCode")
+            For Each sPaso As String In New String() {"RellenarComboDelegaciones", "ComprobarMostrarDelegacionEntrega"}
+                oCodigo.GetType().GetMethod(sPaso, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, Nothing)
+            Next
+            Check.IsTrue(Campo(Of ComboBox)(frm, "ComboBoxEntregadoEn").SelectedValue Is Nothing, "no delivery office chosen")
+        End Using
+    End Sub
+
 End Class
