@@ -302,4 +302,110 @@ Public Class Part032Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' CalculoComplejidad run twice on the same data, with Reinicia_Parametros_Calculo before each run as the class
+    ''' asks: a new title whose Proporcion_PE is 100, with one singular element of 30, gives a complexity of 30 both
+    ''' times (Cd 1), not a hundredth of it the second time.
+    ''' </summary>
+    <Test>
+    Public Sub CalculoComplejidadGivesTheSameComplexityWhenRunAgain()
+        StandInDatabase.Run(StandInDatabase.Create("DBCache"), String.Join(vbLf, New String() {
+            "ALTER TABLE Tipos_Elementos_Singulares ADD Porcentaje DOUBLE;",
+            "INSERT INTO Tipos_Documentos_Titulos_Complejidad_Valores VALUES (2, 0, 0, 0, 0, 0, 0, 100, 1, 1);",
+            "INSERT INTO Tipos_Elementos_Singulares (Id_Elemento_Singular, Porcentaje) VALUES (1, 30);",
+            "INSERT INTO Tipos_Elementos_Singulares_Idiomas (Id_Elemento_Singular, Id_Idioma, Nombre) VALUES (1, 1, 'Torre');"}))
+        Dim oCalculo As New CalculoComplejidad(2, CalculoComplejidad.Idioma.castellano)
+        oCalculo.Tipo_Documento_Nuevo_Documento = True
+        oCalculo.Tipo_Obra_ElementosSingulares = True
+        oCalculo.dSetDatosCalculo.Tables("ElementosSingulares").Rows.Add(1)
+        For Each sVez As String In New String() {"first run", "second run"}
+            oCalculo.Reinicia_Parametros_Calculo()
+            oCalculo.Calcula_Complejidad_Documento()
+            Check.AreEqual(30.0, oCalculo.Complejidad, sVez)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' FormDatosTecnicosCode's check of a minor works memo (title 53) that has a partial reform: reform 7
+    ''' is not the not-permitted reform 17 (the setting "17,", App.config), so the check passes.
+    ''' </summary>
+    <Test>
+    Public Sub MemoriaObrasMenoresTellsAReformFromOneEndingLikeIt()
+        StandInDatabase.Create("DBCentral")
+        StandInDatabase.Create("DBCache")
+        Using frm As New FormDatosTecnicos()
+            Dim oCodigo As New FormDatosTecnicosCode(frm)
+            GetType(FormDatosTecnicos).GetProperty("m_oFrmCode", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(frm, oCodigo, Nothing)
+            GetType(FormDatosTecnicosCode).GetField("m_iIdTipoDocumentoTitulo", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(oCodigo, 53)
+            Dim oReformas As CheckedListBox = Campo(Of CheckedListBox)(frm, "checkedListReformasParciales")
+            Dim dtReformas As New DataTable("Reformas")
+            dtReformas.Columns.Add("Id_Reforma_Parcial", GetType(Integer))
+            dtReformas.Columns.Add("Nombre", GetType(String))
+            dtReformas.Rows.Add(7, "Fontaneria")
+            dtReformas.Rows.Add(17, "Fachada")
+            oReformas.DataSource = dtReformas
+            oReformas.DisplayMember = "Nombre"
+            oReformas.ValueMember = "Id_Reforma_Parcial"
+            CerrandoMensajes(Sub()
+                                 Campo(Of WinCheckBox)(frm, "chkEdificacion").Checked = True
+                                 Campo(Of WinCheckBox)(frm, "chkReformaParcial").Checked = True
+                                 oReformas.SetItemChecked(0, True)
+                             End Sub)
+            Check.IsTrue(oReformas.GetItemChecked(0) AndAlso Not oReformas.GetItemChecked(1), "reform 7 checked")
+            Check.IsTrue(CBool(GetType(FormDatosTecnicosCode).GetMethod("bCompruebaMemoriaObrasMenores", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oCodigo, Nothing)), "reform 7 passes")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The 2016 screen's save over a stored fee row whose Precio and Precio_Final are null
+    ''' (ActualizarDatasetDatosTecnicosComplejidad): the prices on screen are written into the row and the save goes on.
+    ''' </summary>
+    <Test>
+    Public Sub NuevoCalculo2016SaveFillsANullPrice()
+        Using frm As FormDatosTecnicosNuevoCalculo2016 = NuevoCalculo2016()
+            Dim oCodigo As FormDatosTecnicosNuevoCalculo2016Code = Campo(Of FormDatosTecnicosNuevoCalculo2016Code)(frm, "m_oFrmCode")
+            Dim dSet As New DataSet
+            Dim dtDatos As DataTable = dSet.Tables.Add("DocumentoDatosTecnicos")
+            For Each sColumna As String In {"Numero_Viviendas", "Numero_Viviendas_Afectadas", "Pem", "Superficie"}
+                dtDatos.Columns.Add(sColumna, GetType(Decimal))
+            Next
+            Dim dtHonorarios As DataTable = dSet.Tables.Add("Honorarios")
+            For Each sColumna As String In {"Id_Expediente", "Id_Documento", "Dificultad", "Dificultad_Final", "Precio", "Precio_Final", "Honorarios_Referencia", "Honorarios_Finales", "Id_Motivo"}
+                dtHonorarios.Columns.Add(sColumna, GetType(Decimal))
+            Next
+            dtHonorarios.Rows.Add(5, 1, 1, 1, DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value)
+            GetType(FormDatosTecnicosNuevoCalculo2016Code).GetField("m_dSetDatosTecnicos", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(oCodigo, dSet)
+            For Each sCaja As String In {"txtNumeroViviendas", "txtNumeroViviendasAfectadas", "txtPEM", "txtSuperficie", "txtCdv", "txtCdvFinal"}
+                Campo(Of WinTextBox)(frm, sCaja).DecimalNumber = 1
+            Next
+            Campo(Of WinTextBox)(frm, "txtPrecio").DecimalNumber = 120
+            Campo(Of WinTextBox)(frm, "txtPrecioFinal").DecimalNumber = 150
+            GetType(FormDatosTecnicosNuevoCalculo2016Code).GetMethod("ActualizarDatasetDatosTecnicosComplejidad", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oCodigo, Nothing)
+            Check.AreEqual("120|150", CStr(CInt(dtHonorarios.Rows(0)("Precio"))) & "|" & CStr(CInt(dtHonorarios.Rows(0)("Precio_Final"))), "the prices on screen in the fee row")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The delivery office of a document outside TorneRa (FormDocumentosCode.ComprobarMostrarDelegacionEntrega, run
+    ''' when a document is filled and when its title changes) for a case file that has no archive code yet: the office
+    ''' combo is hidden and cleared, with no error.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentoSinCodigoArchivoOcultaLaDelegacionDeEntrega()
+        Dim frm As FormDocumentos = Nothing
+        StandInDatabase.Create("DBCentral")
+        Dim oCache As Generic.Databases.DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oCache, "INSERT INTO datos_entidades_colegios_delegaciones (codigo_delegacion, id_entidad_delegacion) VALUES ('PO', 9);" & vbLf)
+        Call New SolteVan.EvlaRex.CacheBDCliente().DameTabla(New DataSet, "DATOS_ENTIDADES_COLEGIOS_DELEGACIONES", False)
+        CerrandoMensajes(Sub() frm = New FormDocumentos(1))
+        Using frm
+            Campo(Of Control)(frm, "TextBoxExpedienteCodigoArchivo").Text = ""
+            Dim oCodigo As Object = Campo(Of Object)(frm, "m_oFormDocumentosCode")
+            For Each sPaso As String In New String() {"RellenarComboDelegaciones", "ComprobarMostrarDelegacionEntrega"}
+                oCodigo.GetType().GetMethod(sPaso, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, Nothing)
+            Next
+            Check.IsTrue(Campo(Of ComboBox)(frm, "ComboBoxEntregadoEn").SelectedValue Is Nothing, "no delivery office chosen")
+        End Using
+    End Sub
+
 End Class

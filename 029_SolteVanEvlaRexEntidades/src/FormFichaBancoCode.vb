@@ -121,6 +121,8 @@ Public Class FormFichaBancoCode
             m_frmMeFormFichaBanco.SuspendLayout()
             m_frmMeFormFichaBanco.ChangeDisplayMode(Gui.DisplayModes.Edit)
             m_frmMeFormFichaBanco.WinTextBoxNIF.ChangeDisplayMode(Gui.DisplayModes.Edit)
+            ' The tax ID of a saved bank is shown but cannot be changed.
+            m_frmMeFormFichaBanco.WinTextBoxNIF.Enabled = False
             m_frmMeFormFichaBanco.ResumeLayout()
             m_frmMeFormFichaBanco.WinRoundPanel1.Enabled = True
          Else
@@ -142,7 +144,7 @@ Public Class FormFichaBancoCode
       Try
          ' These editors take the bank ID as a string. The contact lists are reloaded only when
          ' the editor reports True.
-         If m_frmMeFormFichaBanco.IdEntidad <> 0 Then
+         If m_frmMeFormFichaBanco.IdEntidad <> -1 Then
             m_oConfiguracion = New ConfiguracionABMs(m_frmMeFormFichaBanco.TablesManager1)
             If m_oConfiguracion.ABMDomicilios(CStr(m_frmMeFormFichaBanco.IdEntidad), AgrupadoresTipos.Banco) Then
                CargarDataSetDomTelMails()
@@ -165,7 +167,7 @@ Public Class FormFichaBancoCode
    Friend Sub MenuEditarTelefonos()
       Dim m_oConfiguracion As ConfiguracionABMs
       Try
-         If m_frmMeFormFichaBanco.IdEntidad <> 0 Then
+         If m_frmMeFormFichaBanco.IdEntidad <> -1 Then
             m_oConfiguracion = New ConfiguracionABMs(m_frmMeFormFichaBanco.TablesManager1)
             If m_oConfiguracion.ABMTelefonos(CStr(m_frmMeFormFichaBanco.IdEntidad)) Then
                CargarDataSetDomTelMails()
@@ -188,7 +190,7 @@ Public Class FormFichaBancoCode
    Friend Sub MenuEditarMails()
       Dim m_oConfiguracion As ConfiguracionABMs
       Try
-         If m_frmMeFormFichaBanco.IdEntidad <> 0 Then
+         If m_frmMeFormFichaBanco.IdEntidad <> -1 Then
             m_oConfiguracion = New ConfiguracionABMs(m_frmMeFormFichaBanco.TablesManager1)
             If m_oConfiguracion.ABMMails(CStr(m_frmMeFormFichaBanco.IdEntidad)) Then
                CargarDataSetDomTelMails()
@@ -650,7 +652,7 @@ Public Class FormFichaBancoCode
             m_dSetBanco.RejectChanges()
             m_dSetBanco.Dispose()
             m_dSetBanco = Nothing
-            m_frmMeFormFichaBanco.IdEntidad() = 0
+            m_frmMeFormFichaBanco.IdEntidad() = -1
          End If
       Catch ex As LogSavedException
          Throw ex
@@ -714,9 +716,9 @@ Public Class FormFichaBancoCode
    ''' </summary>
    Private Function ComprobarCamposObligatorios() As Boolean
       Try
-         If m_frmMeFormFichaBanco.WinTextBoxNIF.Text <> "" Then
-            If m_frmMeFormFichaBanco.WinTextBoxNombre.Text <> "" Then
-               If m_frmMeFormFichaBanco.WinTextBoxCodigo.Text <> "" Then
+         If m_frmMeFormFichaBanco.WinTextBoxNIF.Text.Trim <> "" Then
+            If m_frmMeFormFichaBanco.WinTextBoxNombre.Text.Trim <> "" Then
+               If m_frmMeFormFichaBanco.WinTextBoxCodigo.Text.Trim <> "" Then
                   Return True
                Else
                   WinMsgForm.ShowError(ResourcesPool.GetString("TextCodigoObligatorio"))

@@ -37,12 +37,12 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
         Try
             'DOC----------------------
             If m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows.Count > 0 Then
-                ' Only the first row is read. A DBNull field leaves the control's current text as
-                ' it was instead of clearing it.
-                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("PEM") Is DBNull.Value Then m_oFrm.txtPEM.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("PEM"))
-                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas") Is DBNull.Value Then m_oFrm.txtNumeroViviendas.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas"))
-                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas_Afectadas") Is DBNull.Value Then m_oFrm.txtNumeroViviendasAfectadas.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas_Afectadas"))
-                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Superficie") Is DBNull.Value Then m_oFrm.txtSuperficie.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Superficie"))
+                ' Only the first row is read. A DBNull field clears the control, so no value of the
+                ' document shown before stays on screen.
+                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("PEM") Is DBNull.Value Then m_oFrm.txtPEM.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("PEM")) Else m_oFrm.txtPEM.Text = ""
+                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas") Is DBNull.Value Then m_oFrm.txtNumeroViviendas.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas")) Else m_oFrm.txtNumeroViviendas.Text = ""
+                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas_Afectadas") Is DBNull.Value Then m_oFrm.txtNumeroViviendasAfectadas.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Numero_Viviendas_Afectadas")) Else m_oFrm.txtNumeroViviendasAfectadas.Text = ""
+                If Not m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Superficie") Is DBNull.Value Then m_oFrm.txtSuperficie.Text = CStr(m_dSetDatosTecnicos.Tables(TABLA_DATOS_TECNICOS).Rows(0)("Superficie")) Else m_oFrm.txtSuperficie.Text = ""
             Else
                 m_oFrm.txtSuperficie.Text = ""
                 m_oFrm.txtPEM.Text = ""
@@ -292,6 +292,11 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                     End If
                 Next
             Next
+            For i = 14 To m_dtDatosTecnicosAdaptado.Columns.Count - 1
+                If Not aUsosNuevos.Contains(m_dtDatosTecnicosAdaptado.Columns(i).ColumnName) AndAlso Not aUsosAEliminar.Contains(m_dtDatosTecnicosAdaptado.Columns(i).ColumnName) Then
+                    aUsosAEliminar.Add(m_dtDatosTecnicosAdaptado.Columns(i).ColumnName)
+                End If
+            Next
             For i = 0 To aUsosAEliminar.Count - 1
                 m_dtDatosTecnicosAdaptado.Columns.Remove(aUsosAEliminar(i))
                 'Como no lo he podido eliminar lo marco en el origial como iliminado para que no me lo pasa en el "TansformaDataSetSuperficies"
@@ -374,7 +379,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculoCode
                 ' must already hold a row here.
                 If Me.m_bFormLoad Then
                     ' The current motivo is read before m_dSetTipos is refilled so CargarCombo can
-                    ' reselect it. When the form is not loading, iIdMotivo stays 0.
+                    ' reselect it. Before the first Refrescar has loaded the form, iIdMotivo stays 0.
                     iIdMotivo = m_oFrm.comboMotivo.SelectedValue
                     CargaDataSetTipos()
                     'si se está cargando (el formulario), en el change language, cargar las plantas en el grid
