@@ -773,8 +773,8 @@ Public Class PrepararInformacion
     End Function
 
     ''' <summary>
-    ''' Chooses the literal by runtime type name: String, DateTime, DBNull as " null ", and
-    ''' everything else through FromNumber, including booleans and any other non-string type. Each
+    ''' Chooses the literal by runtime type name: String and TimeSpan through FromString, DateTime,
+    ''' DBNull as " null ", and everything else through FromNumber, including booleans. Each
     ''' literal is padded with a space on both sides so callers can concatenate without separators.
     ''' A Nothing value fails on GetType.
     ''' </summary>

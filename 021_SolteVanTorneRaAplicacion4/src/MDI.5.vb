@@ -37,8 +37,8 @@ Partial Public Class MDI
     End Sub
 
     ''' <summary>
-    ''' Runs after the form has closed. It ends every process found under the application's
-    ''' name, which can include this one.
+    ''' Runs after the form has closed. Of the processes found under the application's name,
+    ''' it ends only this one.
     ''' </summary>
     Private Sub MDI_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
 
@@ -48,8 +48,7 @@ Partial Public Class MDI
             ' that call.
             Me.Tag = "Close"
             Dim procesos() As Process = System.Diagnostics.Process.GetProcessesByName("SolteVan.TorneRa.Aplicacion4")
-            ' The inner Try around each Kill keeps one failed Kill, such as a process that has
-            ' already exited, from skipping the rest of the list.
+            ' The inner Try keeps a failed check or Kill from ending the handler with an error.
             For i = 0 To procesos.GetLength(0) - 1
                 Try
                     If procesos(i).Id = Process.GetCurrentProcess().Id Then procesos(i).Kill()

@@ -236,9 +236,6 @@ Partial Public Class MDICode
                     [Shared].WinMsgForm.ShowMsg(ResourcesPool.GetString("TextDatosAutorizados"))
                 End If
 
-            Else
-                oFrmFichaAutorizado.Dispose()
-                oFrmFichaAutorizado = Nothing
             End If
 
         Catch ex As LogSavedException

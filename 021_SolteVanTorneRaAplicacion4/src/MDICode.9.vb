@@ -171,7 +171,6 @@ Partial Public Class MDICode
     ''' exist at 50 per page, which gives only 2 pages.
     ''' </summary>
     Private Sub frmResultados_PaginarCambioTamanio(ByVal sender As Object, ByVal iRowsPerPage As Integer)
-        Dim iTotalRows As Integer
         Dim iDataOrderColumn As Integer
         Dim iDataOrderType As Integer
 

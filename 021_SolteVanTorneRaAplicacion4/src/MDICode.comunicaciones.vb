@@ -175,9 +175,8 @@ Partial Public Class MDICode
                                 'sincro antigua
                                 oEnviarRecibir = New EnviarRecibir
                                 oEnviarRecibir.Sincronizar(sDDBBPath, sCadenaConexion, sHashCadenaConexion)
+                                EnviarRecibir = True
                             End If
-
-                            If Not bSincroNueva Then EnviarRecibir = True
 
                             Util_EnviarRecibir.CierraInfoProgreso()
                             ' A failure while showing the start panel is discarded, so it cannot

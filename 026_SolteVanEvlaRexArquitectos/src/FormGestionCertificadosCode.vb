@@ -859,7 +859,6 @@ Public Class FormGestionCertificadosCode
                         WinMsgForm.ShowMsg(iIdCer.ToString & " " & ResourcesPool.GetString("TextMessageSoloUnCertificadoVigente") & " " & sCertificadosVig)
                         winDataGrid.CurrentCell.MoveTo(iGrid + 1, 7)
                     End If
-                    iIdCer = winDataGrid.Item(iGrid + 1, 2).Text
                     ' Nothing resets the Integer tally to 0.
                     iCertificadosVigentes = Nothing
                     sCertificadosVig = ""
@@ -883,7 +882,6 @@ Public Class FormGestionCertificadosCode
     End Function
     Private Function CompruebaPfx() As Boolean
         Dim sPfxNoexiste As String
-        Dim iCer As Integer
 
         Dim iGrid As Integer
         Dim sCompletoPfx As String
@@ -901,9 +899,6 @@ Public Class FormGestionCertificadosCode
                 sCompletoPfx = m_sRutacer & "/pfx/" & winDataGrid.Item(iGrid + 1, 8).Text.Trim.Replace(".cer", ".pfx")
                 If Not System.IO.File.Exists(sCompletoPfx) Then
                     sPfxNoexiste = sPfxNoexiste & winDataGrid.Item(iGrid + 1, 8).Text.Trim.Replace(".cer", ".pfx") & "," & vbCrLf
-                    ' Only the index of the last missing row is kept, while the names of all
-                    ' missing files accumulate.
-                    iCer = iGrid
                 End If
                 If iGrid + 1 = winDataGrid.Binder.RecordCount Then
                     ' The message appears when any pfx file is missing and lists every missing
@@ -913,7 +908,6 @@ Public Class FormGestionCertificadosCode
                         WinMsgForm.ShowMsg("Pfx no disponibles " & sPfxNoexiste)
                         winDataGrid.CurrentCell.MoveTo(iGrid + 1, 7)
                     End If
-                    iCer = 0
                 End If
             Next
             winDataGrid = Nothing
@@ -932,7 +926,6 @@ Public Class FormGestionCertificadosCode
 
     Private Function CompruebaCer() As Boolean
         Dim sCerNoexiste As String
-        Dim iCer As Integer
 
         Dim iGrid As Integer
         Dim sCompleto As String
@@ -947,7 +940,6 @@ Public Class FormGestionCertificadosCode
                 sCompleto = m_sRutacer & "/" & winDataGrid.Item(iGrid + 1, 9).Text
                 If Not System.IO.File.Exists(sCompleto) Then
                     sCerNoexiste = sCerNoexiste & winDataGrid.Item(iGrid + 1, 9).Text & "," & vbCrLf
-                    iCer = iGrid
                 End If
                 If iGrid + 1 = winDataGrid.Binder.RecordCount Then
                     ' As in CompruebaPfx, any missing file shows the message with every missing
@@ -957,7 +949,6 @@ Public Class FormGestionCertificadosCode
                         WinMsgForm.ShowMsg("Cer no disponibles  " & sCerNoexiste)
                         winDataGrid.CurrentCell.MoveTo(iGrid + 1, 7)
                     End If
-                    iCer = 0
                 End If
             Next
             winDataGrid = Nothing

@@ -84,28 +84,22 @@ Partial Public Class FormAvisosManualesCode
                     m_dSetAvisosPendientes = New DataSet
                     m_dSetAvisosHistorico = New DataSet
                     Dim strAgenteActual As String
-                    Dim MensajeError As Exception
 
                     strAgenteActual = m_frmMeFormAvisosManuales.comboEntidad.Text.Trim
 
                     ' The notice goes out on the SMS channel in template format, for the
                     ' entity in iEntidad and the expediente and document open in the form.
-                    Try
-                        'gestor de avisos de sistema
-                        oGestorAvisos.GeneraAvisoCanal(iEntidad, _
-                            m_frmMeFormAvisosManuales.Id_Expediente, _
-                            m_frmMeFormAvisosManuales.Id_Documento, _
-                            ComponentesDeServidor.Constantes.ETipoCanal.SMS, _
-                            ComponentesDeServidor.Constantes.ETipoFormatoAviso.Plantilla, _
-                            iIdSerie, _
-                            iPlantilla, _
-                            bEnespera, _
-                            EstadoDeUsuario.UsuarioConectado, _
-                            oValues)
-
-                    Catch MensajeError
-                        Throw
-                    End Try
+                    'gestor de avisos de sistema
+                    oGestorAvisos.GeneraAvisoCanal(iEntidad, _
+                        m_frmMeFormAvisosManuales.Id_Expediente, _
+                        m_frmMeFormAvisosManuales.Id_Documento, _
+                        ComponentesDeServidor.Constantes.ETipoCanal.SMS, _
+                        ComponentesDeServidor.Constantes.ETipoFormatoAviso.Plantilla, _
+                        iIdSerie, _
+                        iPlantilla, _
+                        bEnespera, _
+                        EstadoDeUsuario.UsuarioConectado, _
+                        oValues)
 
                     Refrescar()
 

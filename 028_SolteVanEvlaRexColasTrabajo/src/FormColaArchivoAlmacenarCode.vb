@@ -533,11 +533,6 @@ Public Class FormColaArchivoAlmacenarCode
                    End If
                End If
 
-               m_frmMeFormColaArchivoAlmacenar.GridColaRetirado.EndUpdate(True)
-               m_frmMeFormColaArchivoAlmacenar.GridColaRetirado.ResumeLayout()
-               bEnActualizacion = False
-               m_bLanzarEvento = True
-
            Catch oExc As LogSavedException
                Throw oExc
            Catch oExc2 As Exception

@@ -841,8 +841,6 @@ Public Class FormColaTrabajoRetiradoCode
             bEnActualizacion = False
             m_frmMeFormColaTrabajoRetirado.TextoBoxRegistros.Text = m_frmMeFormColaTrabajoRetirado.GridColaRetirado.Binder.RecordCount
 
-            m_bLanzarEvento = True
-
         Catch ex As LogSavedException
             Throw ex
         Catch oEx As Exception

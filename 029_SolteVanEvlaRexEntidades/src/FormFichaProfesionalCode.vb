@@ -2226,7 +2226,6 @@ Public Class FormFichaProfesionalCode
     Private Sub HiloCargarFotoColegiado()
         Dim bCargaFotosAlta As Boolean
         Dim imagen As Bitmap
-        Dim imagenOrigen As Bitmap
         Dim iIdColegiado As Integer
         Dim stream As Stream
         Dim request As WebRequest
@@ -2257,10 +2256,10 @@ Public Class FormFichaProfesionalCode
             request = WebRequest.Create(sUrlFoto)
             responseFoto = request.GetResponse()
             stream = responseFoto.GetResponseStream()
-            imagenOrigen = New Bitmap(stream)
             ' The copy does not depend on the response stream, which is closed below.
-            imagen = New Bitmap(imagenOrigen)
-            imagenOrigen.Dispose()
+            Using imagenOrigen As New Bitmap(stream)
+                imagen = New Bitmap(imagenOrigen)
+            End Using
 
             'Establecemos el modo de presentación de la imagen, para que esta sea completamente visible
             m_frmfichaprofesional.Invoke(New MostrarFotoColegiadoDelegate(AddressOf MostrarFotoColegiado), New Object() {imagen, Cursors.Hand, iIdColegiado})

@@ -1396,7 +1396,6 @@ Public Class FormConceptosResumenesCode
                     End If
                 End If
             End With
-            m_bLanzarEvento = True
 
         Catch oLogEx As LogSavedException
             Throw oLogEx

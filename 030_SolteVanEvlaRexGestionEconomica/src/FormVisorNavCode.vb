@@ -1038,7 +1038,6 @@ Public Class FormVisorNavCode
                     End If
                 End If
             End With
-            m_bLanzarEvento = True
         Catch ex As Generic.Log.LogSavedException
             Throw ex
 

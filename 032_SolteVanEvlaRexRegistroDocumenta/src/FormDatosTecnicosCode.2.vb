@@ -590,8 +590,8 @@ Partial Public Class FormDatosTecnicosCode
     Friend Sub MenuAnadirUsos()
 
 
+        Dim oFrmSeleccionElementos As FormSeleccionElementos = Nothing
         Try
-            Dim oFrmSeleccionElementos As FormSeleccionElementos
             oFrmSeleccionElementos = New FormSeleccionElementos(m_dSetTipos.Tables(TABLA_TIPOS_USO).Copy, True, ResourcesPool.GetString("TextSeleccionarUsosCu"), New String() {"Activo"})
             oFrmSeleccionElementos.ColumnasOcultas = New String() {"Id_Uso", "Esfuerzo_Minimo", "MsMinimo", "MsMaximo", "Factor_Escala", "Seguridad", "Uso_Edificacion", "Seguridad", "Orden", "Visible", "Fecha_Inicial", "Fecha_Final"}
 
@@ -616,15 +616,11 @@ Partial Public Class FormDatosTecnicosCode
             oFrmSeleccionElementos.ChangeLanguage(ResourcesPool.Manager)
 
             ' Cancelling leaves the surfaces dataset and grid unchanged.
-            If oFrmSeleccionElementos.ShowDialog <> Windows.Forms.DialogResult.OK Then
-                oFrmSeleccionElementos.Dispose()
-                Exit Sub
-            End If
+            If oFrmSeleccionElementos.ShowDialog <> Windows.Forms.DialogResult.OK Then Exit Sub
 
             ' An empty selection is rejected, because the document must keep at least one use.
             If oFrmSeleccionElementos.dTableSeleccion.Rows.Count > 0 Then
                 DTableSeleccionados = oFrmSeleccionElementos.dTableSeleccion
-                oFrmSeleccionElementos.Dispose()
 
 
                 'actualizamos el dataset dSetSuperficies con los usos seleccionados
@@ -641,7 +637,6 @@ Partial Public Class FormDatosTecnicosCode
                 ActualizarDatosComplejidad()
             Else
 
-                oFrmSeleccionElementos.Dispose()
                 WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageDebeHaberUnUsoCt"))
 
                 Exit Sub
@@ -652,6 +647,8 @@ Partial Public Class FormDatosTecnicosCode
         Catch ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
+        Finally
+            If oFrmSeleccionElementos IsNot Nothing Then oFrmSeleccionElementos.Dispose()
         End Try
 
     End Sub

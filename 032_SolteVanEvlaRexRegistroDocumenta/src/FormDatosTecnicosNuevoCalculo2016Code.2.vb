@@ -357,7 +357,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
     End Sub
 
     Friend Sub MenuAnadirUsos()
-        Dim formSeleccion As FormSeleccionElementos
+        Dim formSeleccion As FormSeleccionElementos = Nothing
         Dim aItemsSeleccionados As New ArrayList
         Dim i As Integer
 
@@ -390,7 +390,6 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                 ' The grid is left unchanged.
                 If formSeleccion.dTableSeleccion.Rows.Count > 0 Then
                     Dim dTableSeleccion As DataTable = formSeleccion.dTableSeleccion
-                    formSeleccion.Dispose()
 
                     ' Order matters here. The dataset is updated first, then the grid is reloaded
                     ' from it, then the column visibility is set, and only then is complexity
@@ -402,11 +401,8 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
                     'Recalculamos la complejidad.
                     ActualizarDatosComplejidad()
                 Else
-                    formSeleccion.Dispose()
                     WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageDebeHaberUnUsoCt"))
                 End If
-            Else
-                formSeleccion.Dispose()
             End If
         Catch ex As LogSavedException
             Throw ex
@@ -414,6 +410,7 @@ Partial Public Class FormDatosTecnicosNuevoCalculo2016Code
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
+            If formSeleccion IsNot Nothing Then formSeleccion.Dispose()
         End Try
     End Sub
 

@@ -440,9 +440,7 @@ Public Class FormDocumentoTipoModificaciones
             AddHandler lbxNivelAfectanEdificacionDescripcion.LinkClicked, AddressOf LinkDescripcion_LinkClicked
             ' Measured with the same font the label is given, so the measured width matches what
             ' is drawn.
-            Using gAfectanEdificacion As System.Drawing.Graphics = lbxNivelAfectanEdificacionDescripcion.CreateGraphics
-                sDescripcionAfectanEdificacion = TruncarTextoControl(sDescripcionAfectanEdificacion, colTextoCausa.Font, colTextoCausa.Width, gAfectanEdificacion)
-            End Using
+            sDescripcionAfectanEdificacion = TruncarTextoControl(sDescripcionAfectanEdificacion, colTextoCausa.Font, colTextoCausa.Width, lbxNivelAfectanEdificacionDescripcion)
             lbxNivelAfectanEdificacionDescripcion.Text = sDescripcionAfectanEdificacion
             NodoNivelAfectanEdificacion.SubItems.Add(lbxNivelAfectanEdificacionDescripcion)
             'Sustanciales
@@ -463,9 +461,7 @@ Public Class FormDocumentoTipoModificaciones
             lbxNodoSustancialesDescripcion.Tag = sDescripcionSustanciales
             lbxNodoSustancialesDescripcion.Font = colTextoCausa.Font
             AddHandler lbxNodoSustancialesDescripcion.LinkClicked, AddressOf LinkDescripcion_LinkClicked
-            Using gSustanciales As System.Drawing.Graphics = lbxNodoSustancialesDescripcion.CreateGraphics
-                sDescripcionSustanciales = TruncarTextoControl(sDescripcionSustanciales, colTextoCausa.Font, colTextoCausa.Width, gSustanciales)
-            End Using
+            sDescripcionSustanciales = TruncarTextoControl(sDescripcionSustanciales, colTextoCausa.Font, colTextoCausa.Width, lbxNodoSustancialesDescripcion)
             lbxNodoSustancialesDescripcion.Text = sDescripcionSustanciales
             NodoNivelSustanciales.SubItems.Add(lbxNodoSustancialesDescripcion)
             'No sustanciales
@@ -484,9 +480,7 @@ Public Class FormDocumentoTipoModificaciones
             lbxNodoNoSustancialesDescripcion.Tag = sDescripcionNoSustanciales
             lbxNodoNoSustancialesDescripcion.Font = colTextoCausa.Font
             AddHandler lbxNodoNoSustancialesDescripcion.LinkClicked, AddressOf LinkDescripcion_LinkClicked
-            Using gNoSustanciales As System.Drawing.Graphics = lbxNodoNoSustancialesDescripcion.CreateGraphics
-                sDescripcionNoSustanciales = TruncarTextoControl(sDescripcionNoSustanciales, colTextoCausa.Font, colTextoCausa.Width, gNoSustanciales)
-            End Using
+            sDescripcionNoSustanciales = TruncarTextoControl(sDescripcionNoSustanciales, colTextoCausa.Font, colTextoCausa.Width, lbxNodoNoSustancialesDescripcion)
             lbxNodoNoSustancialesDescripcion.Text = sDescripcionNoSustanciales
             NodoNivelNoSustanciales.SubItems.Add(lbxNodoNoSustancialesDescripcion)
             'Nodo
@@ -509,9 +503,7 @@ Public Class FormDocumentoTipoModificaciones
             lbxNivelNoAfectanEdificacionDescripcion.Tag = sNivelNoAfectanEdificacionDescripcion
             lbxNivelNoAfectanEdificacionDescripcion.Font = colTextoCausa.Font
             AddHandler lbxNivelNoAfectanEdificacionDescripcion.LinkClicked, AddressOf LinkDescripcion_LinkClicked
-            Using gNoAfectanEdificacion As System.Drawing.Graphics = lbxNivelNoAfectanEdificacionDescripcion.CreateGraphics
-                sNivelNoAfectanEdificacionDescripcion = TruncarTextoControl(sNivelNoAfectanEdificacionDescripcion, colTextoCausa.Font, colTextoCausa.Width, gNoAfectanEdificacion)
-            End Using
+            sNivelNoAfectanEdificacionDescripcion = TruncarTextoControl(sNivelNoAfectanEdificacionDescripcion, colTextoCausa.Font, colTextoCausa.Width, lbxNivelNoAfectanEdificacionDescripcion)
             lbxNivelNoAfectanEdificacionDescripcion.Text = sNivelNoAfectanEdificacionDescripcion
             NodoNivelNoAfectanEdificacion.SubItems.Add(lbxNivelNoAfectanEdificacionDescripcion)
             'Nodo
@@ -534,9 +526,7 @@ Public Class FormDocumentoTipoModificaciones
             lbxNivelDocAdicionalEdificacionDescripcion.Tag = sNivelDocAdicionalDescripcion
             lbxNivelDocAdicionalEdificacionDescripcion.Font = colTextoCausa.Font
             AddHandler lbxNivelDocAdicionalEdificacionDescripcion.LinkClicked, AddressOf LinkDescripcion_LinkClicked
-            Using gDocAdicional As System.Drawing.Graphics = lbxNivelDocAdicionalEdificacionDescripcion.CreateGraphics
-                sNivelDocAdicionalDescripcion = TruncarTextoControl(sNivelDocAdicionalDescripcion, colTextoCausa.Font, colTextoCausa.Width, gDocAdicional)
-            End Using
+            sNivelDocAdicionalDescripcion = TruncarTextoControl(sNivelDocAdicionalDescripcion, colTextoCausa.Font, colTextoCausa.Width, lbxNivelDocAdicionalEdificacionDescripcion)
             lbxNivelDocAdicionalEdificacionDescripcion.Text = sNivelDocAdicionalDescripcion
             NodoNivelDocAdicional.SubItems.Add(lbxNivelDocAdicionalEdificacionDescripcion)
             'Nodo
@@ -562,9 +552,10 @@ Public Class FormDocumentoTipoModificaciones
     ''' <summary>
     ''' Shortens sTexto until its measured width fits iAnchoControl pixels. When anything was cut,
     ''' the result ends with "... [+]" to show that the full text opens on click. Text that already
-    ''' fits is returned whole.
+    ''' fits is returned whole. It measures with a Graphics of oControl, released at the end.
     ''' </summary>
-    Private Function TruncarTextoControl(ByVal sTexto As String, ByVal oFuente As Font, ByVal iAnchoControl As Integer, ByVal oControlGrafico As System.Drawing.Graphics) As String
+    Private Function TruncarTextoControl(ByVal sTexto As String, ByVal oFuente As Font, ByVal iAnchoControl As Integer, ByVal oControl As Control) As String
+        Dim oControlGrafico As System.Drawing.Graphics = Nothing
         Dim sTruncarTexto As String = String.Empty
         Dim sizeForma As SizeF
         Dim iCharOrText As Integer = -1
@@ -572,6 +563,7 @@ Public Class FormDocumentoTipoModificaciones
         Dim iRealLengthOrText As Integer
 
         Try
+            oControlGrafico = oControl.CreateGraphics
             'Si no esta inicializada la columna en la que estamos trabajando, lo calculamos
             'Si ya se ha calculado la primera fila, buscamos directamente en la columna actual, y no la recalculamos
             If iCharOrText > 0 AndAlso sTexto.Length > iCharOrText Then
@@ -618,6 +610,8 @@ Public Class FormDocumentoTipoModificaciones
         Catch ex As Exception
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException()
+        Finally
+            If oControlGrafico IsNot Nothing Then oControlGrafico.Dispose()
         End Try
     End Function
 

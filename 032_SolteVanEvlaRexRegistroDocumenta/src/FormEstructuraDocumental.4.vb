@@ -127,7 +127,6 @@ Partial Public Class FormEstructuraDocumental
             m_MenuVistaHistoricoenvios.Enabled = False
             m_MenuVistaHistoricoversions.Text = ResourcesPool.GetString("TextHistoricoversiones")
             labelVista.Text = ResourcesPool.GetString("TextVistaTematica")
-            Me.Cursor = Cursors.Default
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception

@@ -563,7 +563,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 m_frm.TextBoxTitulo.Text = m_dSetExpediente.Tables(TAG_EXPEDIENTE).Rows(0).Item("titulo")
 
                 ' Redrawing is suspended while the whole tree is cleared and rebuilt. EndUpdate is
-                ' called at the end of the success path, or in Finally if the build fails.
+                ' called in Finally, whether the build succeeds or fails.
                 m_frm.treeEstructura.BeginUpdate()
                 bActualizando = True
                 m_frm.treeEstructura.Nodes.Clear()
@@ -666,8 +666,6 @@ Partial Public Class FormEstructuraDocumentalCode
 #End Region
                 m_frm.treeEstructura.Refresh()
                 m_frm.treeEstructura.ResumeLayout(True)
-                m_frm.treeEstructura.EndUpdate()
-                bActualizando = False
             Else
                 ' No case rows were found, so the form's case id is cleared to 0.
                 m_frm.m_iIdExpediente = 0
