@@ -81,7 +81,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 Dim oFirmas As String = ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.FirmasDigitales)
                 sCabeceraFich += " FIRMAARCHIVO=""" & oFirmas & """"
                 Dim idElementoFirmado As Integer
-                If (Not ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado) Is Nothing) Then
+                If (Not ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado) Is Nothing) AndAlso Not ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado) Is DBNull.Value Then
                     idElementoFirmado = CInt(ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado))
                     sCabeceraFich += " IDELEMENTOFIRMADO=""" & idElementoFirmado.ToString() & """"
                 End If
@@ -101,7 +101,7 @@ Partial Public Class FormEstructuraDocumentalCode
             If oTipoFirma Is Nothing OrElse oTipoFirma = TiposFirma.PorFuera Then
                 sCabeceraFich += " TIPOFIRMA=""" & TiposFirma.PorFuera & """"
             Else
-                If Not ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado) Is Nothing Then
+                If oFirmasDigitales Is Nothing AndAlso Not ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado) Is Nothing Then
                     If Not ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado) Is DBNull.Value Then
                         Dim idElementoFirmado As Integer = CInt(ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado))
                         sCabeceraFich += " IDELEMENTOFIRMADO=""" & idElementoFirmado.ToString() & """"
@@ -225,20 +225,20 @@ Partial Public Class FormEstructuraDocumentalCode
                 ' before it. Fields within a row are separated by "$" and rows by "|".
                 sTextoXml += " FIRMASNUEVAS ="""
                 For Each oRowFirma As DataRow In dtFirmasNuevas.Rows
-                    sTextoXml &= oRowFirma("IdEntidad") & "$"
-                    sTextoXml &= oRowFirma("CA") & "$"
-                    sTextoXml &= oRowFirma("NumeroSerie") & "$"
-                    sTextoXml &= oRowFirma("FechaFirma") & "$"
-                    sTextoXml &= oRowFirma("NifEnArchivo") & "$"
-                    sTextoXml &= oRowFirma("NombreEnArchivo") & "$"
-                    sTextoXml &= oRowFirma("NombreCaEnArchivo") & "$"
-                    sTextoXml &= oRowFirma("FechaInicioValidezCertificado") & "$"
-                    sTextoXml &= oRowFirma("FechaFinValidezCertificado") & "|"
+                    sTextoXml &= EscaparValorAtributo(oRowFirma("IdEntidad")) & "$"
+                    sTextoXml &= EscaparValorAtributo(oRowFirma("CA")) & "$"
+                    sTextoXml &= EscaparValorAtributo(oRowFirma("NumeroSerie")) & "$"
+                    sTextoXml &= EscaparValorAtributo(oRowFirma("FechaFirma")) & "$"
+                    sTextoXml &= EscaparValorAtributo(oRowFirma("NifEnArchivo")) & "$"
+                    sTextoXml &= EscaparValorAtributo(oRowFirma("NombreEnArchivo")) & "$"
+                    sTextoXml &= EscaparValorAtributo(oRowFirma("NombreCaEnArchivo")) & "$"
+                    sTextoXml &= EscaparValorAtributo(oRowFirma("FechaInicioValidezCertificado")) & "$"
+                    sTextoXml &= EscaparValorAtributo(oRowFirma("FechaFinValidezCertificado")) & "|"
                 Next
-                ' Removes the "|" after the last row, so this expects at least one row. For
+                ' Removes the "|" after the last row, when there is at least one row. For
                 ' example, two rows give "f1$...$f9|g1$...$g9", with nine "$"-joined fields
                 ' per row.
-                sTextoXml = sTextoXml.Substring(0, sTextoXml.Length - 1)
+                If dtFirmasNuevas.Rows.Count > 0 Then sTextoXml = sTextoXml.Substring(0, sTextoXml.Length - 1)
                 sTextoXml += """"
             End If
             Return sTextoXml
@@ -249,6 +249,10 @@ Partial Public Class FormEstructuraDocumentalCode
             Throw New LogSavedException()
         End Try
 
+    End Function
+
+    Private Function EscaparValorAtributo(ByVal oValor As Object) As String
+        Return System.Security.SecurityElement.Escape(CStr(oValor & ""))
     End Function
 
     ''' <summary>
