@@ -45,8 +45,10 @@ Partial Public Class FormEstructuraDocumentalCode
         Dim arrList As ArrayList
         Dim dtFecha As DateTime
         Dim iRetorno As Byte = 0
+        Dim bCambiosPrevios As Boolean
 
         Try
+            bCambiosPrevios = m_frm.m_bCambiosEstructuraDocumental
 
             oDocumento = New Documento
             ' Declining the question changes nothing and returns 0.
@@ -387,12 +389,12 @@ Partial Public Class FormEstructuraDocumentalCode
                 m_frm.treeEstructura.ResumeLayout(True)
             End If
         Catch ex As BusinessException
-            ' A business rule failure also clears the pending-changes flag, so this attempt is
-            ' not counted as a structure change.
+            ' A business rule failure restores the pending-changes flag to its value before this
+            ' attempt, so this attempt is not counted as a structure change.
             m_frm.m_MenuEnvioCompleto.Checkable = False
             m_frm.m_MenuEnvioCompleto.Checked = False
             m_frm.m_MenuEnvioCompleto.Enabled = True
-            m_frm.m_bCambiosEstructuraDocumental = False
+            m_frm.m_bCambiosEstructuraDocumental = bCambiosPrevios
             Throw ex
         Catch exGL As LogSavedException
             m_frm.m_MenuEnvioCompleto.Checkable = False
