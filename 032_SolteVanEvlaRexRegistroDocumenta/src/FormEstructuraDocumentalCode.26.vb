@@ -135,13 +135,14 @@ Partial Public Class FormEstructuraDocumentalCode
             id_documento = CInt(m_frm.ObtenerValorAtributoEnNodo(m_frm.treeEstructura.SelectedNode, TipoAtributos.IdDocumento))
 
             'Actualizar BD
-            m_frm.m_MenuEnRevision.PictureVisible = Not (m_frm.m_MenuEnRevision.PictureVisible)
+            Dim bEnRevision As Boolean = Not (m_frm.m_MenuEnRevision.PictureVisible)
 
-            ' The picture state toggled just above is the value stored ("1" or "0") and also
-            ' the value copied to the node, which keeps the menu, the database and the tree in
-            ' step.
+            ' The toggled picture state is the value stored ("1" or "0"), and once stored it is
+            ' also shown on the menu and copied to the node, which keeps the menu, the database
+            ' and the tree in step.
             oDoc.UpdateValorCampoEnDocumento(m_frm.m_iIdExpediente, id_documento, "En_Revision", _
-                                                   CStr(IIf(m_frm.m_MenuEnRevision.PictureVisible, "1", "0")), EstadoDeUsuario.UsuarioConectado)
+                                                   CStr(IIf(bEnRevision, "1", "0")), EstadoDeUsuario.UsuarioConectado)
+            m_frm.m_MenuEnRevision.PictureVisible = bEnRevision
 
             'Actualizar Nodo y todos los de su Path
             Dim nodeAux As TreeNode = m_frm.treeEstructura.SelectedNode
