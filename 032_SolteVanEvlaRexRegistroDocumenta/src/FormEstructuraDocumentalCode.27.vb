@@ -138,8 +138,10 @@ Partial Public Class FormEstructuraDocumentalCode
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(Ex)
             Throw New Generic.Log.LogSavedException()
         Finally
-            formFicha.Dispose()
-            formFicha = Nothing
+            If ((Not (formFicha) Is Nothing)) Then
+                formFicha.Dispose()
+                formFicha = Nothing
+            End If
         End Try
     End Sub
 
@@ -180,8 +182,10 @@ Partial Public Class FormEstructuraDocumentalCode
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(Ex)
             Throw New Generic.Log.LogSavedException()
         Finally
-            formFicha.Dispose()
-            formFicha = Nothing
+            If ((Not (formFicha) Is Nothing)) Then
+                formFicha.Dispose()
+                formFicha = Nothing
+            End If
         End Try
     End Sub
 
