@@ -60,6 +60,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
             Else
 
+                objNode = CType(sender, TreeView).GetNodeAt(CType(sender, TreeView).PointToClient(New Point(e.X, e.Y)))
                 sender.selectednode = objNode
                 ' External files are accepted only in study mode, outside the thematic and
                 ' historic views, with the same node rules as above plus the extension check.
@@ -121,12 +122,14 @@ Partial Public Class FormEstructuraDocumentalCode
                     ((((ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Directorio) AndAlso (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) = 1 Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.DirectorioPermiteAnexarArchivos) Is Nothing))) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.Fichero) Or (ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal)) AndAlso ((ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 0) Or (Not ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(objTargetNode, TipoAtributos.EnvioCompleto) = 1))) AndAlso
                     ((ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 0) Or (Not ComponentesDeServidor.Constantes.TORNERA And ObtenerValorAtributoEnNodo(sender.selectednode, TipoAtributos.EnvioCompleto) = 1)) Then
 
-                    ' The ancestor walk runs only when the hovered node changes. Hovering over
-                    ' the current selection goes straight to Move.
+                    ' The target is selected only when the hovered node changes, but the
+                    ' ancestor walk runs on every move, also over the current selection.
                     If objTargetNode IsNot tr.SelectedNode Then
                         ' The target is selected before the cycle check, so a refused folder
                         ' still ends up selected.
                         tr.SelectedNode = objTargetNode
+                    End If
+                    If objTargetNode IsNot Nothing Then
 
                         ' Ahora obtenemos el objeto (TreeNode) arrastrado.
                         Dim objSourceNode As TreeNode = CType(e.Data.GetData("System.Windows.Forms.TreeNode"), _
