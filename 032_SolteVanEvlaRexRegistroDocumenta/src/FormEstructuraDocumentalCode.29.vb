@@ -122,9 +122,9 @@ Partial Public Class FormEstructuraDocumentalCode
 
 
                 Else
-                    ' Refuses a drop onto the node itself, onto its own parent, or onto a sibling.
+                    ' Refuses a drop onto the node itself, onto its own parent, or onto a sibling file.
                     ' A file move therefore always goes to a different folder.
-                    If targetNode IsNot DropNode And targetNode IsNot DropNode.Parent And targetNode.Parent IsNot DropNode.Parent Then
+                    If targetNode IsNot DropNode And targetNode IsNot DropNode.Parent And Not (targetNode.Parent Is DropNode.Parent And ObtenerValorAtributoEnNodo(targetNode, TipoAtributos.TipoNodo) = TipoNodo.Fichero) Then
                         Dim sRutaFicheroOriginalTemporal As String
                         ' GUARDAMOS EN UNA RUTA TEMPORAL EL FICHERO SELECCIONADO PARA PODER INSATACIARLO EN LA RUTA ENVIO  
                         sRutaFicheroOriginalTemporal = Path.Combine(Application.StartupPath, "temp")
@@ -416,6 +416,7 @@ Partial Public Class FormEstructuraDocumentalCode
                         End If
                     End If
 
+                    Dim oNodoPadreOrigen As TreeNode = DropNode.Parent
                     DropNode.Remove()
 
                     If Not targetnode Is Nothing Then
@@ -432,7 +433,7 @@ Partial Public Class FormEstructuraDocumentalCode
                         m_frm.treeEstructura.EndUpdate()
                         ' Order numbers are reassigned in the folder that received the node.
                         ReasignarOrdenCarpeta(tmpNode.Parent)
-                        ReasignarOrdenCarpeta(DropNode.Parent)
+                        ReasignarOrdenCarpeta(oNodoPadreOrigen)
 
                         'Si tenemos que actualizar la ruta del archivo lo hacemos
                         If strRutaRelativaOrigen <> strRutaRelativaDestino Then
