@@ -267,6 +267,9 @@ Partial Public Class FormEstructuraDocumentalCode
                             bTodosLoEstan = False
                         End If
                     End If
+                    If Not bTodosLoEstan Then
+                        Exit For
+                    End If
                 Next iColegiado
 
                 'Comprobamos si queremos comprobar las firmas internas por NIF
@@ -291,6 +294,7 @@ Partial Public Class FormEstructuraDocumentalCode
             ' Si el documento es certificado final de obra y requiere firma de arquitecto técnico
             If bOkFirmaFinObra = True AndAlso ObtenerValorAtributoEnNodo(oNodoFichero, TipoAtributos.RequiereFirmaArqTecnico) = 1 Then
                 'Iteramos buscando las técnicas
+                Dim bOkArquitectos As Boolean = bTodosLoEstan
                 alEntidadesTec = CType(ObtenerValorAtributoEnNodo(oNodoDoc, TipoAtributos.NifsArqTecnicosFirmantes), ArrayList)
                 For Each NifNodo In alEntidadesTec
                     If Not dtFirmas Is Nothing Then
@@ -333,6 +337,11 @@ Partial Public Class FormEstructuraDocumentalCode
                 ' As with architects, an empty technician list means the technician requirement is
                 ' not met.
                 If alEntidadesTec.Count = 0 Then
+                    bTodosLoEstan = False
+                End If
+
+                ' A missing architect signature keeps the file from counting as fully signed.
+                If Not bOkArquitectos Then
                     bTodosLoEstan = False
                 End If
 
