@@ -373,7 +373,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     CompruebaColegiadosPropietariosEnDocumento = True
                     For i = 0 To tNodeSeleccionado.Nodes.Count - 1
                         tNodeDoc = tNodeSeleccionado.Nodes(i)
-                        If Not CompruebaColegiadosDocumento(tNodeDoc) Then
+                        If Not CompruebaColegiadosPropietariosEnDocumento(tNodeDoc) Then
                             CompruebaColegiadosPropietariosEnDocumento = False
                             Exit For
                         End If
