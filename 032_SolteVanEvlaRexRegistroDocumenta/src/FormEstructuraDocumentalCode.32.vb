@@ -107,6 +107,9 @@ Partial Public Class FormEstructuraDocumentalCode
                 If m_frm.m_MenuFirmar IsNot Nothing Then
                     m_frm.m_MenuFirmar.Enabled = False
                 End If
+                If m_frm.m_MenuBorrarDirectorio IsNot Nothing Then
+                    m_frm.m_MenuBorrarDirectorio.Enabled = False
+                End If
                 If m_frm.m_MenuEnvioCompleto IsNot Nothing Then
                     m_frm.m_MenuEnvioCompleto.Enabled = False
                 End If
