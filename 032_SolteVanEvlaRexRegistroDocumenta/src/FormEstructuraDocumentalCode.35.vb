@@ -142,11 +142,11 @@ Partial Public Class FormEstructuraDocumentalCode
 			If TORNERA And _
 			   Not ValoresTrabajoUsuario.TrabajosEnVentanaModal And _
 			   m_bFormLoad And _
-			   m_iCurrentLanguage = ResourcesPool.ActualLanguage And _
+			   m_iCurrentLanguage <> ResourcesPool.ActualLanguage And _
 			   (Not m_frm.Tag = "Closed") Then
 
-				' This reload runs only while the stored language still matches the active one; a
-				' language switch goes through the block further down instead.
+				' This reload runs only when the active language differs from the stored one; the
+				' block further down then stores the new language.
 				estr = New EstructuraDocumental
 				If Not (m_dSetExpediente Is Nothing) Then
 					dsetTemp = estr.DameDatosExpedienteMinimos(m_frm.m_iIdExpediente, _
@@ -411,7 +411,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
 			Else
 				' Seguimos buscando nodos de documento
-				For i = 0 To tNodeActual.Nodes.Count - 1
+				For i = tNodeActual.Nodes.Count - 1 To 0 Step -1
 					' Each child is checked in its own Try, so one failure is logged and the
 					' remaining children are still visited.
 					Try
