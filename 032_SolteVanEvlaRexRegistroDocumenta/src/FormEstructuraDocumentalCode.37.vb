@@ -378,12 +378,15 @@ Partial Public Class FormEstructuraDocumentalCode
                     GetFuncionesCarpetasAFirmar(tnSubNodo, dSetAgentesDocumento, dtFunciones, bNecesitaCumplirPoliticaFirma, bExistePuedefirmar)
 
                     ' ********** Miro carpetas al mismo nivel
-                    For k = 0 To tnSubNodo.Nodes.Count - 1
-                        tnNodo = tnSubNodo.Nodes.Item(k)
-                        If ObtenerValorAtributoEnNodo(tnNodo, TipoAtributos.TipoNodo) = TipoNodo.Directorio Then
-                            GetFuncionesCarpetasAFirmar(tnNodo, dSetAgentesDocumento, dtFunciones, bNecesitaCumplirPoliticaFirma, bExistePuedefirmar)
-                        End If
-                    Next
+                    If ObtenerValorAtributoEnNodo(tnSubNodo, TipoAtributos.TipoNodo) = TipoNodo.Directorio AndAlso _
+                    ObtenerValorAtributoEnNodo(tnSubNodo, TipoAtributos.DirectorioPermiteAnexarArchivos) = 1 Then
+                        For k = 0 To tnSubNodo.Nodes.Count - 1
+                            tnNodo = tnSubNodo.Nodes.Item(k)
+                            If ObtenerValorAtributoEnNodo(tnNodo, TipoAtributos.TipoNodo) = TipoNodo.Directorio Then
+                                GetFuncionesCarpetasAFirmar(tnNodo, dSetAgentesDocumento, dtFunciones, bNecesitaCumplirPoliticaFirma, bExistePuedefirmar)
+                            End If
+                        Next
+                    End If
 
                     tnSubNodo = tnSubNodo.NextNode
                 End While
