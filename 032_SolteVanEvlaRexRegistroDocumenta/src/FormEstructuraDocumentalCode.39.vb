@@ -120,8 +120,8 @@ Partial Public Class FormEstructuraDocumentalCode
                             bFirmasValidas = True
                         End If
                         ' Once a signing agent's signature is present, the result starts invalid
-                        ' and becomes valid as soon as any signing agent holds one of the Firma =
-                        ' 1 functions.
+                        ' and becomes valid as soon as any signing agent holding one of the Firma =
+                        ' 1 functions has a valid signature on the file.
                         If dtGuardarFirmaARchivo.Select("nif in (" & strJoinMiembros & ")").Length > 0 Then
                             bFirmasValidas = False
 
@@ -129,7 +129,7 @@ Partial Public Class FormEstructuraDocumentalCode
 
                                 CA = CInt(drFuncCarpRow("Id_Funcion"))
 
-                                Dim bFirmadoPorTodos As Boolean = True
+                                Dim bFirmadoPorTodos As Boolean = False
                                 Dim stFuncionesEntidad As String
                                 Dim bEncontrado As Boolean = False
                                 For Each tabla As DataTable In dSetAgentes.Tables
@@ -404,7 +404,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Dim bRecapMismosFirmantes As Boolean
         Dim bPrimerRegistro As Boolean
         Try
-            oIdsArchivos = New ArrayList
+            oIdsArchivos = If(oIdsArchivos, New ArrayList)
             idArchivo = 0
             Dim bRecapacionsinFirmantesValido As Boolean = True
             bPrimerRegistro = True
