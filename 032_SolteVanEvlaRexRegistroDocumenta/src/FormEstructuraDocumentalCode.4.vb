@@ -400,6 +400,7 @@ Partial Public Class FormEstructuraDocumentalCode
                             ' itself a file, the selected folder is drained from its last node and
                             ' the outer loop stops.
                             Do While Not (miRecorridoDentro Is Nothing)
+                                oNodoPadre = miRecorridoDentro.PrevNode
                                 If ObtenerValorAtributoEnNodo(miRecorridoDentro, TipoAtributos.TipoNodo) = TipoNodo.Fichero Then
                                     AsignarAtributoANodo(miRecorridoDentro, "IDTIPOACCION", SolteVan.EvlaRex.RegistroDocumental.TipoAtributos.IdTipoAccion, False, GetType(System.Byte), SolteVan.ComponentesDeServidor.Constantes.TiposAcciones.Eliminar)
                                     BorrarNodoFichero(miRecorridoDentro)
@@ -407,7 +408,10 @@ Partial Public Class FormEstructuraDocumentalCode
                                     ' to the caller.
                                     BorrarArchivosCarpeta += 1
                                 End If
-                                If ObtenerValorAtributoEnNodo(miRecorrido, TipoAtributos.TipoNodo) = TipoNodo.Fichero Then
+                                ' A subfolder met while draining is stepped past to its previous sibling.
+                                If ObtenerValorAtributoEnNodo(miRecorridoDentro, TipoAtributos.TipoNodo) <> TipoNodo.Fichero AndAlso miRecorridoDentro IsNot miRecorrido Then
+                                    miRecorridoDentro = oNodoPadre
+                                ElseIf ObtenerValorAtributoEnNodo(miRecorrido, TipoAtributos.TipoNodo) = TipoNodo.Fichero Then
                                     miRecorridoDentro = mNodo.LastNode
                                 Else
                                     miRecorridoDentro = miRecorrido.LastNode
@@ -514,10 +518,10 @@ Partial Public Class FormEstructuraDocumentalCode
             ' that mode every file can be removed. Or evaluates both sides.
             If Not (m_frm.treeEstructura.SelectedNodes Is Nothing) AndAlso Not (oNodoSeleccionado Is Nothing) AndAlso (Not m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EnvioCompleto) = 1 Or Not SolteVan.ComponentesDeServidor.Constantes.TORNERA) Then
 
-                ' Parent and previous sibling are read before removal, from the first selected
+                ' Parent and previous sibling are read before removal, from the removed
                 ' node, so a replacement selection can still be found afterwards.
-                nodoFather = m_frm.treeEstructura.SelectedNodes.Item(0).Parent
-                oNodoPrev = m_frm.treeEstructura.SelectedNodes.Item(0).PrevNode
+                nodoFather = oNodoSeleccionado.Parent
+                oNodoPrev = oNodoSeleccionado.PrevNode
 
                 IntroducirNodosEnListaBorrados(oNodoSeleccionado)
 
