@@ -292,8 +292,9 @@ Partial Public Class FormEstructuraDocumentalCode
                     For Each oTable As DataTable In dSetAgentesDocumento.Tables
                         For Each oRow As DataRow In oTable.Select("Firma = 1")   'es para la funcion de redactor
                             Dim sIdsFunciones As String = CStr(oRow("Ids_Funciones"))
-                            ' Unlike the grouped branch, spaces are not stripped here, so the
-                            ' ids only match when stored without spaces.
+                            ' As in the grouped branch, spaces are stripped so that a list
+                            ' stored as "12, 30" still matches role 30.
+                            sIdsFunciones = sIdsFunciones.Replace(" ", "")
                             If Array.IndexOf(sIdsFunciones.Split(CChar(",")), iIdFuncion.ToString) <> -1 Then 'SI esta entre los de la funcion
                                 sAgentes = sAgentes & oRow("Nombre") & " | "
                                 sNifs = sNifs & oRow("Nif") & "|"
@@ -400,7 +401,7 @@ Partial Public Class FormEstructuraDocumentalCode
                     ' collection. The copy also serves as the list to restore.
                     Dim dtFuncionesGuardar As DataTable = dtFunciones.Copy()
                     For Each oRow As DataRow In dtFuncionesGuardar.Rows
-                        If sSIFsfuncionesTortafen.IndexOf(oRow("id_funcion")) = -1 Then 'Si ese id de funcion no lo tiene la tortafen lo quitamos
+                        If Array.IndexOf(sSIFsfuncionesTortafen.Replace(" ", "").Split(CChar(",")), oRow("id_funcion").ToString) = -1 Then 'Si ese id de funcion no lo tiene la tortafen lo quitamos
                             dtFunciones.Select("id_funcion=" & oRow("id_funcion"))(0).Delete()
                         End If
                     Next
