@@ -282,6 +282,7 @@ Partial Public Class FormEstructuraDocumentalCode
             End If
 
         Catch ex As Exception
+            LogClient.SaveErrorInRemoteLogFile(ex)
 
         Finally
             If Not cmd Is Nothing Then
@@ -551,6 +552,7 @@ Partial Public Class FormEstructuraDocumentalCode
         Catch oEx As LogSavedException
             Throw oEx
         Catch oEx As Exception
+            LogClient.SaveErrorInRemoteLogFile(oEx)
             Throw New LogSavedException()
         End Try
     End Function
