@@ -203,7 +203,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 iGrupoDocumentalDocInexistente = iGrupoDocumentalAComprobar
                 sFltr = "id_funcion= " & iFuncionAComprobar.ToString & " And id_grupo_documental = " & iGrupoDocumentalDocInexistente
                 If Me.m_frm.m_dSetTipos.Tables("TIPOS_Grupos_documentales_documentacion_funciones").Select(sFltr).Length > 0 Then
-                    sFltr = "id_funcion= " & TOP_MINIMO_LISTVIEWDETALLES & " And id_grupo_documental = " & iGrupoDocumentalDocInexistente
+                    sFltr = "id_funcion= " & iFuncionAComprobar.ToString & " And id_grupo_documental = " & iGrupoDocumentalDocInexistente
                     iIdDocumentacion = CInt(Me.m_frm.m_dSetTipos.Tables("TIPOS_Grupos_documentales_documentacion_funciones").Select(sFltr)(0)("id_documentacion"))
                 End If
             End If
@@ -537,7 +537,7 @@ Partial Public Class FormEstructuraDocumentalCode
                 If bComprobacionCarpeta Then
                     oNodoActual = oNodoSeleccionado
                     While Not (Me.m_frm.ObtenerValorAtributoEnNodo(oNodoActual, TipoAtributos.TipoNodo) = TipoNodo.Directorio _
-                                    And Not Me.m_frm.ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal)
+                                    Or Me.m_frm.ObtenerValorAtributoEnNodo(oNodoActual, TipoAtributos.TipoNodo) = TipoNodo.DirectorioFaseTemporal)
                         oNodoActual = oNodoActual.Parent
                     End While
                     Me.m_frm.treeEstructura.BeginUpdate()
