@@ -192,8 +192,8 @@ Partial Public Class FormEstructuraDocumentalCode
                                 GetType(Integer), ObtenerValorAtributoEnNodo(oNodoSeleccionado, TipoAtributos.EstructuraIdEstructura))
 
                             ' This loop reuses oNodoSeleccionado as its variable, so afterwards it
-                            ' holds the last selected node, and every later file in the outer loop
-                            ' reads its attributes from that node instead of SelectedNodes(0).
+                            ' holds the last selected node until it is set back to
+                            ' SelectedNodes(0) once this file's branch ends.
                             For Each oNodoSeleccionado In m_frm.treeEstructura.SelectedNodes
                                 AniadirFilaEnTablaDatosAccionesEstructura(dtDatosAccionesEstructura, _
                                     ObtenerValorAtributoEnNodo(oNodoFichero, TipoAtributos.EstructuraIdEstructura), _
@@ -252,6 +252,7 @@ Partial Public Class FormEstructuraDocumentalCode
                                 GetType(String), ComponentesDeServidor.Constantes.TiposAcciones.Agregar)
                         End If
 
+                        oNodoSeleccionado = m_frm.treeEstructura.SelectedNodes(0)
 
                         ' A file that inherits any trace rows is shown as replacing an imported
                         ' file and keeps one id_estructura_anterior per row, so 2 rows give a
