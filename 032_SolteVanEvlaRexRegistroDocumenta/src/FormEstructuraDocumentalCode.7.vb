@@ -435,10 +435,13 @@ Partial Public Class FormEstructuraDocumentalCode
 
                 ' FileMode.Create creates the file even when no bytes came back.
                 fs = New System.IO.FileStream(sFichero, IO.FileMode.Create, IO.FileAccess.Write)
-                If Not (bytes Is Nothing) Then
-                    fs.Write(bytes, 0, bytes.Length)
+                Try
+                    If Not (bytes Is Nothing) Then
+                        fs.Write(bytes, 0, bytes.Length)
+                    End If
+                Finally
                     fs.Close()
-                End If
+                End Try
             Else
                 sFichero = DameRutaCompendio()
             End If
@@ -481,6 +484,7 @@ Partial Public Class FormEstructuraDocumentalCode
             Throw New LogSavedException
         Finally
             objDocumento = Nothing
+            m_frm.Cursor = Cursors.Default
             ' This clears the class field m_oDocumento, not the local m_oDoc, and does so
             ' every time this runs.
             m_oDocumento = Nothing
