@@ -453,6 +453,8 @@ Partial Public Class FormEstructuraDocumentalCode
                             For Each oDr In dtDocsExpediente.Rows
 
                                 Application.DoEvents()
+                                args(0) = 0
+                                args(1) = ""
                                 ExportarADiscoDocGenerandoCompendio_Click(iIdExpediente, oDr.Item("Id_Documento"), args, bEsCompendioPorCarpetas, fbd.SelectedPath)
 
                             Next
@@ -608,9 +610,10 @@ Partial Public Class FormEstructuraDocumentalCode
 
             sRutaDestino = sRutaDestino & "\" & sNombreDirectorioExpediente & "\" & sNombreDirectorioDocumento
 
-            ' Collapses doubled separators. For example, if the chosen folder is a drive root such
+            ' Collapses doubled separators after the first two characters, so a network path keeps
+            ' its leading pair. For example, if the chosen folder is a drive root such
             ' as "D:\", the path "D:\\Exp_E12\34_Plan" becomes "D:\Exp_E12\34_Plan".
-            sRutaDestino = sRutaDestino.Replace("\\", "\")
+            sRutaDestino = sRutaDestino.Substring(0, 2) & sRutaDestino.Substring(2).Replace("\\", "\")
 
             Me.m_frm.Refresh()
             Me.m_frm.Cursor = Cursors.WaitCursor
