@@ -80,7 +80,7 @@ Partial Public Class FormEstructuraDocumentalCode
             sRutaDestino = sRutaDestino & "\" & sCodigoExpediente & "\" & iIdDocumento.ToString & "\" & sNombreCarpeta
             ' This collapses the doubled separator that appears when the chosen folder already
             ' ends in a backslash, such as a drive root "D:\".
-            sRutaDestino = sRutaDestino.Replace("\\", "\")
+            sRutaDestino = If(sRutaDestino.StartsWith("\\"), "\", "") & sRutaDestino.Replace("\\", "\")
             m_frm.Refresh()
             m_frm.Cursor = Cursors.WaitCursor
 
@@ -402,8 +402,8 @@ Partial Public Class FormEstructuraDocumentalCode
                     sRutaDestino = sRutaDestino & "\" & oFila.Item("Ruta")
                     'Tenemos que extraer la ruta desde la carpeta del documento hasta el nombre de la última subcarpeta
                     sTexto = sRutaDestino.Substring(sRutaDestino.IndexOf(sUltimaEntrega) + sUltimaEntrega.Length + 1)
-                    sRutaSubCarpeta = sTexto.Substring(0, sTexto.IndexOf("\"))
-                    sRutaDestino = sRutaBaseExportacion & "\" & sRutaCarpeta & "\" & sRutaSubCarpeta & "\" & IOUtils.GetFileNameFromPath(oFila.Item("Ruta"))
+                    sRutaSubCarpeta = If(sTexto.Contains("\"), sTexto.Substring(0, sTexto.IndexOf("\")) & "\", "")
+                    sRutaDestino = sRutaBaseExportacion & "\" & sRutaCarpeta & "\" & sRutaSubCarpeta & IOUtils.GetFileNameFromPath(oFila.Item("Ruta"))
                 ElseIf iNivel = 0 Then
                     ' Every file lands in the same folder, so a later file with the same name
                     ' replaces an earlier one.
@@ -423,7 +423,7 @@ Partial Public Class FormEstructuraDocumentalCode
             Next
 
             ' This returns the document folder even when no file was copied.
-            Return (sRutaBaseExportacion + "\" + sRutaCarpeta).Replace("\\", "\")
+            Return If(sRutaBaseExportacion.StartsWith("\\"), "\", "") & (sRutaBaseExportacion + "\" + sRutaCarpeta).Replace("\\", "\")
 
         Catch ex As System.IO.PathTooLongException
             ' A path-too-long error is logged here and rethrown unchanged rather than wrapped.
