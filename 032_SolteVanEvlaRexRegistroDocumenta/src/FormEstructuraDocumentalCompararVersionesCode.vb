@@ -423,7 +423,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                     ' Obtenemos primero la ruta de la estructura documental
                     rutaBase = oEstructuraDocumental.DameRutaBaseEstructuraDocumental & "\"
                     rutafichero = ObtenerValorAtributoEnNodo(oTreeNodeSeleccionado, TipoAtributos.ArchivoRutaServidor)
-                    rutaPdfDestinoFase = rutaBase & "\" & rutafichero
+                    rutaPdfDestinoFase = rutafichero
                     ' For example, if the download folder resolves to C:\Desc and the route is
                     ' A\b.pdf, rutaOrigen is C:\Desc\A\b.pdf and the folder C:\Desc\A is
                     ' created first.
@@ -1936,7 +1936,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                 eTipoNodoPadre = ObtenerValorAtributoEnNodo(oTree.SelectedNodes(0), TipoAtributos.TipoNodo)
 
                 If oTree.SelectedNodes.Count > 1 Then
-                    For i = 0 To oTree.SelectedNodes.Count - 1 Step 1
+                    For i = oTree.SelectedNodes.Count - 1 To 0 Step -1
                         'Si nodo seleccionado es un archivo se mantiene en la selección
                         If ObtenerValorAtributoEnNodo(oTree.SelectedNodes(i), TipoAtributos.TipoNodo) = TipoNodo.Fichero Then
                         Else
