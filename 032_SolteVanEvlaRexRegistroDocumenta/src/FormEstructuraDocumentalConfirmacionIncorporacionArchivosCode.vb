@@ -440,7 +440,7 @@ Public Class FormEstructuraDocumentalConfirmacionIncorporacionArchivosCode
 
                 ' The header shows the remaining count with the colon dropped. For example,
                 ' "Nombre archivo:" with 3 records left becomes "Nombre archivo (3)".
-                WinDataGrid_Archivos.Binder.InternalColumns(1).HeaderText = ResourcesPool.GetString("textcolumnnombre_archivo").ToString.Replace(":", "") & " (" & WinDataGrid_Archivos.Binder.RecordCount & ")"
+                WinDataGrid_Archivos.Binder.InternalColumns(ColumnasArchivos.nombre_archivo).HeaderText = ResourcesPool.GetString("textcolumnnombre_archivo").ToString.Replace(":", "") & " (" & WinDataGrid_Archivos.Binder.RecordCount & ")"
 
                 WinDataGrid_Archivos.Refresh()
 
@@ -450,7 +450,7 @@ Public Class FormEstructuraDocumentalConfirmacionIncorporacionArchivosCode
             'Abrir archivo al hacer click en la columna ColumnasArchivos.nombre_archivo + 1
             If e.RowIndex > 0 AndAlso e.ColIndex = ColumnasArchivos.nombre_archivo + 1 Then
                 ' The path is read from grid column 4, which is the rutacompleta data column.
-                strNombreArchivo = WinDataGrid_Archivos.Item(e.RowIndex + 1, CType(ColumnasArchivos.nombre_archivo + 4, Integer)).Text
+                strNombreArchivo = WinDataGrid_Archivos.Item(e.RowIndex, CType(ColumnasArchivos.nombre_archivo + 4, Integer)).Text
 
                 Me.m_oFrm.Cursor = Cursors.WaitCursor
 
