@@ -333,7 +333,7 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
                 fichero = ObtenerValorAtributoEnNodo(m_oFrm.treeEstructura.SelectedNode, TipoAtributos.ArchivoRutaServidor)
 
                 'OJO a la construccion del path remoto : hay que prescindir de la barra inicial del path elemento 
-                Dim sRutaServidor As String = sRutaBase & "\" & fichero
+                Dim sRutaServidor As String = sRutaBase & fichero.TrimStart("\"c)
 
                 'Remarcar que la carpeta destino no es la configurada directamente para trabajo local
                 'sino la carpeta de ficheros descargados a modo de cache
@@ -344,7 +344,7 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
                 System.IO.Directory.CreateDirectory(sRutaCliente.Substring(0, sRutaCliente.LastIndexOf("\")))
 
                 ' Recuperar los bytes del fichero
-                Dim bytes() As Byte = oDocumentoEstructura.GetBytesFromPdf(sRutaBase & sRutaServidor)
+                Dim bytes() As Byte = oDocumentoEstructura.GetBytesFromPdf(sRutaServidor)
 
                 ' No bytes means the download failed. No local file is written and the node
                 ' keeps its previous client path.
@@ -1249,10 +1249,11 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
                 Else
                     oVerificado = CType(drAccionEstructuraDocumental("id_estatus_verificado"), ComponentesDeServidor.RegistroDocumental.TiposEstadoVerificado)
                 End If
+                AsignarAtributoANodo(oNodotmp, "ArchivoEstatusVerificado", TipoAtributos.ArchivoEstatusVerificado, False, GetType(ComponentesDeServidor.RegistroDocumental.TiposEstadoVerificado), oVerificado)
 
             End If
 
-            If drAccionEstructuraDocumental("ruta") Is DBNull.Value Then
+            If drAccionEstructuraDocumental Is Nothing OrElse drAccionEstructuraDocumental("ruta") Is DBNull.Value Then
                 ' A null route is stored as an empty string, so ArchivoRutaServidor is always
                 ' set.
                 AsignarAtributoANodo(oNodotmp, "ArchivoRutaServidor", TipoAtributos.ArchivoRutaServidor, False, GetType(String), "")
@@ -1376,7 +1377,8 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
                 ' o no estamos en multiseleccion, se accede a este al seleccionar con el boton izquierdo
                 If m_oFrm.treeEstructura.SelectedNodes.Count > 1 Then
 
-                    For indice = 0 To m_oFrm.treeEstructura.SelectedNodes.Count - 1
+                    indice = 0
+                    Do While indice < m_oFrm.treeEstructura.SelectedNodes.Count
 
                         ' With multiselect off, every node in a multiple selection is
                         ' rejected. With it on, only non-file nodes are.
@@ -1394,11 +1396,13 @@ Public Class FormEstructuraDocumentalSeleccionArbolCode
 
                                 'Ponemos el elemento anterior como último elegido
                                 m_oFrm.treeEstructura.SelectedNodeInSelectedNodes = m_oFrm.treeEstructura.SelectedNodes(indice - 1)
+                                indice -= 1
                             End If
 
                         End If
 
-                    Next
+                        indice += 1
+                    Loop
 
                 Else
 
