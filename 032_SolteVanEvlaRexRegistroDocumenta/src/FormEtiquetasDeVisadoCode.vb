@@ -723,6 +723,7 @@ Public Class FormEtiquetasDeVisadoCode
 			m_frmMeFormEtiquetasDeVisado.WinDateTimePickerVisado.Value = m_FechaVisado
 			m_frmMeFormEtiquetasDeVisado.WinTextBoxNumeroPegatinas.Text = 1
 
+			If Not IsDBNull(m_dTableDocumento.Rows(0).Item(CAMPO_OBRA)) Then _
 			m_frmMeFormEtiquetasDeVisado.WinTextBoxObra.Text = m_dTableDocumento.Rows(0).Item(CAMPO_OBRA)
 			If (m_dTableDocumento.Rows(0).Item("Titulo") IsNot DBNull.Value) Then
 				m_frmMeFormEtiquetasDeVisado.WinTextBoxTituloDocumento.Text = m_dTableDocumento.Rows(0).Item("Titulo")
