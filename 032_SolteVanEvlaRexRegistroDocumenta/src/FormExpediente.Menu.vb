@@ -19,8 +19,8 @@ Partial Class FormExpedienteCode
     Friend Sub ChangeDisplayMode(ByVal iMode As Gui.DisplayModes)
         Try
             ' Layout is suspended while many controls change visibility and enabled state, and
-            ' resumed at the end of the try. If an exception is thrown, ResumeLayout is not
-            ' reached.
+            ' resumed in the Finally block, so it is also resumed when an exception is
+            ' thrown.
             Me.m_frmMeFormExpediente.SuspendLayout()
             'Modificamos los controles creados dinamicamente
             If ComponentesDeServidor.Constantes.TORNERA = False Then
@@ -211,8 +211,6 @@ Partial Class FormExpedienteCode
             ' This label is always gray, in both modes.
             Me.m_frmMeFormExpediente.WinLabelTipoObraAutorizacionMunicipal.ForeColor = Color.Gray
 
-            Me.m_frmMeFormExpediente.ResumeLayout()
-
         Catch ex As LogSavedException
             ' A LogSavedException has already been logged, so it is rethrown as is. Any other
             ' exception is logged once and replaced by LogSavedException, so callers higher up
@@ -221,6 +219,8 @@ Partial Class FormExpedienteCode
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
+        Finally
+            Me.m_frmMeFormExpediente.ResumeLayout()
         End Try
 
     End Sub
