@@ -402,6 +402,9 @@ Partial Public Class FormExpedienteCode
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(exception)
             Throw New LogSavedException
         Finally
+            If frm IsNot Nothing Then
+                frm.Dispose()
+            End If
             frm = Nothing
         End Try
     End Sub
