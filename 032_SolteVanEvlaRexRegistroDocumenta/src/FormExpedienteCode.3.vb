@@ -84,6 +84,7 @@ Partial Public Class FormExpedienteCode
             ' This is shown modally instead of through FormShow, so the method returns only
             ' after the dialog closes.
             frmDocumentosTitulares.ShowDialog()
+            frmDocumentosTitulares.Dispose()
 
         Catch e1 As Log.LogSavedException
             Throw e1
@@ -431,7 +432,6 @@ Partial Public Class FormExpedienteCode
                         End If
                     Next
                 End If
-                frm.Dispose()
             Else
                 WinMsgForm.ShowMsg(ResourcesPool.GetString("TextMessageNoHayDocumentosAlmacenadosEnExpediente"))
                 m_frmMeFormExpediente.Refresh()
@@ -443,6 +443,7 @@ Partial Public Class FormExpedienteCode
             Throw New Log.LogSavedException()
         Finally
             doc = Nothing
+            If Not frm Is Nothing Then frm.Dispose()
             ' The wait cursor set inside the loop is restored here on every exit, including
             ' errors.
             Me.m_frmMeFormExpediente.Cursor = Cursors.Default
