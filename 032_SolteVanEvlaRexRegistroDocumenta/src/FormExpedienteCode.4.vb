@@ -493,11 +493,11 @@ Partial Public Class FormExpedienteCode
                                 End If
                             End If
 
-                            ' The first valid row sets the group and authorization. A later
-                            ' valid row replaces them only when it has a fecha_visado. For
+                            ' The first valid new-model row sets the group and authorization. A
+                            ' later valid new-model row replaces them only when it has a fecha_visado. For
                             ' rows A (group 2, no visado), B (group 3, no visado) and C (group
                             ' 5, visado), the result is 5. Without C it would be 2.
-                            If m_bHayDocumentosNuevoModelo And drDoc("anulado") Is DBNull.Value Then
+                            If m_bHayDocumentosNuevoModelo And drDoc("anulado") Is DBNull.Value AndAlso Not drDoc("id_tipo_grupo_obra") Is DBNull.Value Then
                                 If iIdtipogrupotematico = 0 OrElse (CInt(iIdtipogrupotematico) > 0 AndAlso Not drDoc("fecha_visado") Is DBNull.Value) Then
                                     iIdtipogrupotematico = CByte(drDoc("id_tipo_grupo_obra"))
                                     iIdTipotramitacionMunicipal = CInt(drDoc("Id_Tipo_autorizacion_Municipal"))
