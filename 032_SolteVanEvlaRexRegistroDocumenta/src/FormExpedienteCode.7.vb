@@ -614,6 +614,9 @@ Partial  Public Class FormExpedienteCode
             ' load.
             Me.m_frmMeFormExpediente.Refresh()
 
+            If m_oFormAsistenteDocNuevo IsNot Nothing Then
+                m_oFormAsistenteDocNuevo.Dispose()
+            End If
             m_oFormAsistenteDocNuevo = Utilidades.GetWizardDocumentoNuevo2(Me.m_frmMeFormExpediente.IdExpediente, m_dSetDatosAsistente, m_dSetTiposAsistente, m_frmMeFormExpediente.CodigoExpediente, bModoComunicacionEncomendaExclusiva, bModoComunicacionEncomendaYOtrosTrabajos)
 
             m_oFormAsistenteDocNuevo.FormBorderStyle = FormBorderStyle.FixedSingle
