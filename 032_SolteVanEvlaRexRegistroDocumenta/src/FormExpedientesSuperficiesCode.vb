@@ -525,7 +525,7 @@ Public Class FormExpedientesSuperficiesCode
             End If
 
             ' Se comprueba si es necesario introducir algunos valores iniciales en el grid.
-            If m_frmFormExpedientesSuperficies.GridSuperficies.Item(m_oCurrentCell.RowIndex, iColumnasSuperficies.Id_Superficie).Text = "" Then RellenaValoresInicialesEnFilaGridSuperficies(m_oCurrentCell.RowIndex)
+            If m_frmFormExpedientesSuperficies.GridSuperficies.Item(m_oCurrentCell.RowIndex, iColumnasSuperficies.Id_Superficie + 1).Text = "" Then RellenaValoresInicialesEnFilaGridSuperficies(m_oCurrentCell.RowIndex)
 
         Catch ex As LogSavedException
             Throw ex
@@ -646,7 +646,7 @@ Public Class FormExpedientesSuperficiesCode
                 If oCurrentCell.ColIndex = iColumnasSuperficies.Id_Operacion + 1 Then
                     If ((e.KeyCode = Keys.Enter) Or (e.KeyCode = Keys.Tab)) Then
 
-                        m_frmFormExpedientesSuperficies.GridSuperficies.CurrentCell.MoveTo(oCurrentCell.RowIndex + 1, iColumnasSuperficies.Planta)
+                        m_frmFormExpedientesSuperficies.GridSuperficies.CurrentCell.MoveTo(oCurrentCell.RowIndex + 1, iColumnasSuperficies.Planta + 1)
 
                     End If
                 End If
@@ -707,12 +707,14 @@ Public Class FormExpedientesSuperficiesCode
     ''' view at once through its Id_Historico=0 filter.
     ''' </summary>
     Friend Sub AnularSuperficies()
+        Dim bEnActualizacion As Boolean = False
         Try
             Dim iIndice As Integer
 
             ' Nothing changes unless the user answers Yes.
             If WinMsgForm.ShowQuestion(ResourcesPool.GetString("TextMsgAnularSuperficies"), MessageBoxButtons.YesNo) = DialogResult.Yes Then
                 m_frmFormExpedientesSuperficies.GridSuperficies.BeginUpdate()
+                bEnActualizacion = True
 
                 With m_dSetSuperficies.Tables(TABLA_SUPERFICIES)
 
@@ -734,6 +736,7 @@ Public Class FormExpedientesSuperficiesCode
                 End With
 
                 m_frmFormExpedientesSuperficies.GridSuperficies.EndUpdate(True)
+                bEnActualizacion = False
 
 
                 GuardarSuperficies()
@@ -746,7 +749,7 @@ Public Class FormExpedientesSuperficiesCode
             SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         Finally
-            m_frmFormExpedientesSuperficies.GridSuperficies.EndUpdate(True)
+            If bEnActualizacion Then m_frmFormExpedientesSuperficies.GridSuperficies.EndUpdate(True)
         End Try
     End Sub
 
@@ -1736,7 +1739,8 @@ Public Class FormExpedientesSuperficiesCode
         Dim oTablaExpedienteDatosTecnicos As DataTable
         Dim oTablaExpedienteHonorarios As DataTable
 
-        ' With a stored row the boxes show its values, with DBNull as blank text. Without one
+        ' With a stored row the boxes show its values, with DBNull as blank text (0 for the
+        ' area). Without one
         ' they are blank, and the total area defaults to the sum of current surfaces.
         Try
             If m_bHayExpedienteDatosTecnicos Then
@@ -1746,7 +1750,7 @@ Public Class FormExpedientesSuperficiesCode
                 m_frmFormExpedientesSuperficies.textboxPMb.Text = CType(IsNull(oTablaExpedienteDatosTecnicos.Rows(0).Item(PMB), ""), String)
                 m_frmFormExpedientesSuperficies.textboxPEM.Text = CType(IsNull(oTablaExpedienteDatosTecnicos.Rows(0).Item(PEM), ""), String)
                 m_frmFormExpedientesSuperficies.textboxNumeroViviendas.Text = CType(IsNull(oTablaExpedienteDatosTecnicos.Rows(0).Item(NUMERO_VIVIENDAS), ""), String)
-                m_frmFormExpedientesSuperficies.textBoxSuperficie.DecimalNumber = CType(IsNull(oTablaExpedienteDatosTecnicos.Rows(0).Item(SUPERFICIE), ""), Double)
+                m_frmFormExpedientesSuperficies.textBoxSuperficie.DecimalNumber = CType(IsNull(oTablaExpedienteDatosTecnicos.Rows(0).Item(SUPERFICIE), CStr(0)), Double)
 
 
                 oTablaExpedienteDatosTecnicos = Nothing
