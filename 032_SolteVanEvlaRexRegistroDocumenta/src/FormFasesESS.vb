@@ -199,7 +199,7 @@ Partial Public Class FormFasesESS
     Private Sub FormEstudioSeguridadySalud_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
 
-            DoInit()
+            If m_frmFormCode Is Nothing Then DoInit()
 
             '----------------------------- Cargar datos ------------------------------
             Me.m_frmFormCode.FormEstudioSeguridadySalud_Load()
