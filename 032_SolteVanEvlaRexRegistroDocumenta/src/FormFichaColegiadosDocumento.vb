@@ -405,21 +405,21 @@ Public Class FormFichaColegiadosDocumento
     Private Sub FormFicha_Closed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Closed
         Try
             Dim ctrl As Control
-            For Each ctrl In UcDatosOrganismo1.Controls
+            For Each ctrl In New ArrayList(UcDatosOrganismo1.Controls)
                 If ctrl IsNot Nothing Then
                     ctrl.Dispose()
                     ctrl = Nothing
                 End If
             Next
 
-            For Each ctrl In UcDatosPersona1.Controls
+            For Each ctrl In New ArrayList(UcDatosPersona1.Controls)
                 If ctrl IsNot Nothing Then
                     ctrl.Dispose()
                     ctrl = Nothing
                 End If
             Next
 
-            For Each ctrl In Me.Controls
+            For Each ctrl In New ArrayList(Me.Controls)
                 If ctrl IsNot Nothing Then
                     ctrl.Dispose()
                     ctrl = Nothing
