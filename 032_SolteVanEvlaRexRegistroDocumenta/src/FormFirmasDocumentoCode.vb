@@ -171,8 +171,8 @@ Public Class FormFirmasDocumentoCode
 
                         drArchivosDocumento = dTblFirmasColegiados.NewRow()
                         drArchivosDocumento("Carpeta") = drCarpetasDocumento("Titulo")
-                        ' Shown as the member id, " - ", then name and both surnames.
-                        drArchivosDocumento("Col.-Nombre") = drFirmasColegiados("Id_Colegiado_Actual") & " - " & drFirmasColegiados("Nombre") & drFirmasColegiados("Apellido1") & drFirmasColegiados("Apellido2")
+                        ' Shown as the member id, " - ", then name and both surnames, one space apart.
+                        drArchivosDocumento("Col.-Nombre") = drFirmasColegiados("Id_Colegiado_Actual") & " - " & RTrim(drFirmasColegiados("Nombre") & "") & " " & RTrim(drFirmasColegiados("Apellido1") & "") & " " & drFirmasColegiados("Apellido2")
                         drArchivosDocumento("IdCA") = drFirmasColegiados("Id_Entidad_Certificadora")
                         drArchivosDocumento("CA") = drFirmasColegiados("Descripcion")
                         drArchivosDocumento("DNI") = drFirmasColegiados("NIF")
@@ -198,7 +198,7 @@ Public Class FormFirmasDocumentoCode
                         For Each drFirmasColegiados In drFirmasColegiadoRepeticion
                             drArchivosDocumento = dTblFirmasColegiados.NewRow()
                             drArchivosDocumento("Carpeta") = drCarpetasHomogeneasRepeticion("Titulo")
-                            drArchivosDocumento("Col.-Nombre") = drFirmasColegiados("Id_Colegiado_Actual") & " - " & drFirmasColegiados("Nombre") & drFirmasColegiados("Apellido1") & drFirmasColegiados("Apellido2")
+                            drArchivosDocumento("Col.-Nombre") = drFirmasColegiados("Id_Colegiado_Actual") & " - " & RTrim(drFirmasColegiados("Nombre") & "") & " " & RTrim(drFirmasColegiados("Apellido1") & "") & " " & drFirmasColegiados("Apellido2")
                             drArchivosDocumento("IdCA") = drFirmasColegiados("Id_Entidad_Certificadora")
                             drArchivosDocumento("CA") = drFirmasColegiados("Descripcion")
                             drArchivosDocumento("DNI") = drFirmasColegiados("NIF")
@@ -505,6 +505,20 @@ Public Class FormFirmasDocumentoCode
     End Function
 
     ''' <summary>
+    ''' Band colour of a row, counting the value changes in the given column from row 0.
+    ''' </summary>
+    Private Function ColorBanda(ByVal grid As DataGridView, ByVal sColumna As String, ByVal iFila As Integer) As Color
+        Dim bAlternado As Boolean = False
+        For i As Integer = 1 To iFila
+            If Not Object.Equals(grid.Rows(i - 1).Cells(sColumna).Value, grid.Rows(i).Cells(sColumna).Value) Then
+                bAlternado = Not bAlternado
+            End If
+        Next
+        If bAlternado Then Return m_COLOR_ALTERNADO
+        Return m_COLOR_PRINCIPAL
+    End Function
+
+    ''' <summary>
     ''' Valida las firmas del grid
     ''' </summary>
     Private Function ValidarFirmas()
@@ -663,9 +677,11 @@ Public Class FormFirmasDocumentoCode
                 m_oColorActual = m_COLOR_PRINCIPAL
                 m_iFilaActual = 0
             ElseIf e.RowIndex > 0 Then
-                ' The colour flips only when the file changes from the previous row. m_iFilaActual
-                ' stops the several cell events of one row from flipping it more than once. For
+                ' The colour flips only when the file changes from the previous row. The previous
+                ' row's band is recomputed on each event, so repeated events give the same colour. For
                 ' example, files A, A, B, C give main, main, alternate, main.
+                m_oColorActual = ColorBanda(m_frmFormFirmasDocumento.GridFirmasGenerico, "Archivo", e.RowIndex - 1)
+                m_iFilaActual = -1
                 If m_frmFormFirmasDocumento.GridFirmasGenerico.Rows(e.RowIndex - 1).Cells("Archivo").Value <> m_frmFormFirmasDocumento.GridFirmasGenerico.Rows(e.RowIndex).Cells("Archivo").Value AndAlso e.RowIndex <> m_iFilaActual Then
                     m_iFilaActual = e.RowIndex
                     If m_oColorActual = m_COLOR_PRINCIPAL Then
@@ -727,6 +743,8 @@ Public Class FormFirmasDocumentoCode
             ElseIf e.RowIndex > 0 Then
                 ' A change of folder starts a new band; repeated events for the same row do not
                 ' flip it again.
+                m_oColorActual = ColorBanda(m_frmFormFirmasDocumento.gridFirmasColegiados, "Carpeta", e.RowIndex - 1)
+                m_iFilaActual = -1
                 If m_frmFormFirmasDocumento.gridFirmasColegiados.Rows(e.RowIndex - 1).Cells("Carpeta").Value <> m_frmFormFirmasDocumento.gridFirmasColegiados.Rows(e.RowIndex).Cells("Carpeta").Value AndAlso e.RowIndex <> m_iFilaActual Then
                     m_iFilaActual = e.RowIndex
                     If m_oColorActual = m_COLOR_PRINCIPAL Then
