@@ -785,7 +785,7 @@ Public Class FormIncidenciasDocumentoCode
                 m_frm.buttonEliminar.Enabled = True
                 m_frm.buttonActualizar.Enabled = True
                 'Visualizar incidencia en editor-visualizador
-                If Not CType(Me.m_oArrayTextosIncidencias.Item(m_frm.listViewIncidencias.SelectedIndices.Item(0)), String).Substring(0, 7) = "{\rtf1\" Then
+                If Not (CType(Me.m_oArrayTextosIncidencias.Item(m_frm.listViewIncidencias.SelectedIndices.Item(0)), String).Length >= 7 AndAlso CType(Me.m_oArrayTextosIncidencias.Item(m_frm.listViewIncidencias.SelectedIndices.Item(0)), String).Substring(0, 7) = "{\rtf1\") Then
                     ' Texts that start with the RTF header are shown read-only in
                     ' RichTextVisualizador with the edit buttons disabled. Any other text is
                     ' taken as HTML and opened in the editor.
@@ -861,6 +861,7 @@ Public Class FormIncidenciasDocumentoCode
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
+            If Not DialogoFecha Is Nothing Then DialogoFecha.Dispose()
             DialogoFecha = Nothing
         End Try
     End Function
