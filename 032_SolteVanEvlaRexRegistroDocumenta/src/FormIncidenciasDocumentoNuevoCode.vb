@@ -411,6 +411,7 @@ Class FormIncidenciasDocumentoNuevoCode
       m_frm.WinMenuActivarFiltroPorGrupo.Enabled = True
       m_frm.WinMenuDesactivarFiltro.Enabled = False
       m_frm.WinMenuVerCatalogoCompleto.Enabled = True
+      m_bCatalogoCompleto = False
 
       OnLoad()
 
@@ -565,7 +566,7 @@ Class FormIncidenciasDocumentoNuevoCode
       ElseIf e.KeyCode = Keys.F1 Then
         m_frm.UcIncidenciasDocumento.ZoomListView()
       ElseIf e.KeyData = (Keys.Control Or Keys.G) Then
-        If Not (SolteVan.ComponentesDeServidor.Constantes.TORNERA) Then btnAceptar_Click()
+        If Not (SolteVan.ComponentesDeServidor.Constantes.TORNERA) AndAlso Permisos.PermisosUsuario.TienePermisosEdicionDelegacion(m_frm.m_iIdDelegacionTramite) Then btnAceptar_Click()
       ElseIf e.KeyData = (Keys.Control Or Keys.V) Then
         If Not (SolteVan.ComponentesDeServidor.Constantes.TORNERA) Then MenuVisar()
       ElseIf e.KeyCode = Keys.F8 Then
@@ -735,12 +736,11 @@ Class FormIncidenciasDocumentoNuevoCode
     Try
       sb.Append("SELECT g1.Id_Grupo,g1.Id_Grupo_Padre , gi.Texto, gi.Texto_Corto, COUNT(g2.Id_Grupo) AS Num_Hijos ")
       sb.Append("FROM Tipos_Incidencias_Grupos_Tmp_Idiomas gi ")
-      sb.Append("INNER JOIN (Tipos_Incidencias_Grupos_Tmp g1  LEFT OUTER JOIN Tipos_Incidencias_Grupos_Tmp g2 ")
+      sb.Append("INNER JOIN (Tipos_Incidencias_Grupos_Tmp g1  LEFT OUTER JOIN (SELECT Id_Grupo, Id_Grupo_Padre FROM Tipos_Incidencias_Grupos_Tmp WHERE Fecha_Final IS NULL) AS g2 ")
       sb.Append("ON g1.Id_Grupo = g2.Id_Grupo_Padre) ON gi.Id_Grupo = g1.Id_Grupo ")
       sb.Append("WHERE g1.Id_Grupo_Padre = " & Database.Item("DBCache").QueryLiteral.FromNumber(CDbl(iIdGrupo)) & " ")
       sb.Append("AND gi.Id_Idioma = " & Database.Item("DBCache").QueryLiteral.FromNumber(CDbl(iIdioma)) & " ")
       sb.Append("AND g1.Fecha_Final IS NULL ")
-      sb.Append("AND g2.Fecha_Final IS NULL ")
       sb.Append("GROUP BY g1.Id_Grupo, g1.Id_Grupo_Padre ,gi.Texto, gi.Texto_Corto, g1.orden ")
       sb.Append("ORDER BY g1.orden")
 
@@ -1000,6 +1000,7 @@ Class FormIncidenciasDocumentoNuevoCode
       ' whole catalogue of top-level groups is shown instead.
       If oDataRow.Length = 0 Or (m_iIdTipoTitulo = ID_DOCUMENTO_ANTIGUO) Then
         RellenarTreeGruposIncidenciasCompleto()
+        m_frm.treeGrupos.ResumeLayout()
         Exit Sub
       End If
 
