@@ -52,6 +52,7 @@ Public Class FormInformacionAntiguaXml
 
             ' The transformation runs once, at construction; its HTML result is stored like the
             ' HTML passed to the other constructors.
+            m_frmCode = New FormInformacionAntiguaXmlCode(Me, String.Empty)
             Dim sHtml As String = Generic.ServiceComponents.XmlUtils.XSLTransformation(sXml, bXmlEsFichero, sXsl, bXslEsFichero)
             m_frmCode = New FormInformacionAntiguaXmlCode(Me, sHtml)
 
