@@ -285,7 +285,7 @@ Public Class FormLibroDeOrdenesCode
             ' that found no rows.
             If m_bNuevaOrden Then
                 GuardarNuevaOrden()
-                m_iRowIndiceActual = m_iRowIndiceActual + 1
+                m_iRowIndiceActual = m_iNumRows
 
             Else
                 GuardarCambios()
@@ -332,7 +332,7 @@ Public Class FormLibroDeOrdenesCode
                         If IsNumeric(m_frmMeFormLibroDeOrdenes.TextBoxNumero.Text) Then
                             If m_frmMeFormLibroDeOrdenes.TextBoxNumero.Text < 0 Then
                                 'obtengo un número de orden anual definitivo
-                                Call NuevoNumeroOrdenAnual()
+                                Call NuevoNumeroAnual()
                             End If
                         End If
 
