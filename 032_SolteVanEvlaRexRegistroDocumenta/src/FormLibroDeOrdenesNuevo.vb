@@ -712,12 +712,14 @@ Partial Public Class FormLibroDeOrdenesNuevo : Inherits WinForm : Implements IRe
 
     Private Sub SolicitarIXMEVIO_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttonSolicitarLOCSCAE.Click
         Try
-            ' These failures are only written to the remote log and the user sees no message. The
-            ' single catch also takes LogSavedException and logs it again.
+            ' Failures are handled with the same pattern as the other handlers of this form.
             m_oMeFormLibroDeOrdenesCode.SolicitarIxmevio()
 
+        Catch oEx As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, oEx.Message)
         Catch oEx As Exception
             LogClient.SaveErrorInRemoteLogFile(oEx)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
         End Try
     End Sub
 
