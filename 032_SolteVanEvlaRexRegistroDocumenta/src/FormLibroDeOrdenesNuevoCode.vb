@@ -303,9 +303,9 @@ Public Class FormLibroDeOrdenesNuevoCode
                                 m_frmMeFormLibroDeOrdenes.WinMenuEditar.Enabled = (False)
                                 m_frmMeFormLibroDeOrdenes.WinMenuRecepcionar.Enabled = (True)
                                 m_frmMeFormLibroDeOrdenes.WinMenuAnular.Enabled = (True)
-                                ' Marking as printed needs a physical book with Impresion = 0.
+                                ' Marking as printed needs a physical book with Impresion = 0 or empty.
                                 ' Labels are offered for any physical book in these states.
-                                m_frmMeFormLibroDeOrdenes.WinMenuMarcarImpreso.Enabled = CBool((CBool(oRowAuxLibro("Impresion") = 0)) And (Not bFormatoDigital))
+                                m_frmMeFormLibroDeOrdenes.WinMenuMarcarImpreso.Enabled = CBool((oRowAuxLibro("Impresion") Is DBNull.Value OrElse CBool(oRowAuxLibro("Impresion") = 0)) And (Not bFormatoDigital))
                                 m_frmMeFormLibroDeOrdenes.WinMenuImprimirPegatinas.Enabled = Not bFormatoDigital
 
                             Case TiposEstadosLibroOrdenes.Anulado
@@ -319,7 +319,7 @@ Public Class FormLibroDeOrdenesNuevoCode
                                 m_frmMeFormLibroDeOrdenes.WinMenuEditar.Enabled = (False)
                                 m_frmMeFormLibroDeOrdenes.WinMenuRecepcionar.Enabled = (False)
                                 m_frmMeFormLibroDeOrdenes.WinMenuAnular.Enabled = (True)
-                                m_frmMeFormLibroDeOrdenes.WinMenuMarcarImpreso.Enabled = CBool((CBool(oRowAuxLibro("Impresion") = 0)) And (Not bFormatoDigital))
+                                m_frmMeFormLibroDeOrdenes.WinMenuMarcarImpreso.Enabled = CBool((oRowAuxLibro("Impresion") Is DBNull.Value OrElse CBool(oRowAuxLibro("Impresion") = 0)) And (Not bFormatoDigital))
                                 m_frmMeFormLibroDeOrdenes.WinMenuImprimirPegatinas.Enabled = Not bFormatoDigital
 
 
@@ -988,13 +988,17 @@ Public Class FormLibroDeOrdenesNuevoCode
             Dim iNumOrden As Integer
             Dim iDocumento As Integer
             Dim oRowAuxLibro As DataRow
-            ' A Documento cell with a value means the Libro cell holds OrdenLO, and the book
-            ' is found by order number plus document. Otherwise the Libro cell is used as
-            ' Id_Orden.
+            ' A Documento cell with a value means the Libro cell holds OrdenLO, or Id_Orden
+            ' for a book without OrdenLO, and the book is found by order number plus
+            ' document. Otherwise the Libro cell is used as Id_Orden.
             If Not m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("Documento").Value Is DBNull.Value Then
                 iNumOrden = m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("Libro").Value
                 iDocumento = m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("documento").Value
-                oRowAuxLibro = m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & iNumOrden & " And id_documento=" & iDocumento)(0)
+                If m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & iNumOrden & " And id_documento=" & iDocumento).Length > 0 Then
+                    oRowAuxLibro = m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & iNumOrden & " And id_documento=" & iDocumento)(0)
+                Else
+                    oRowAuxLibro = m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & iNumOrden & " And OrdenLO Is Null")(0)
+                End If
 
             Else
                 Dim iIdOrden As Integer
@@ -1342,6 +1346,16 @@ Public Class FormLibroDeOrdenesNuevoCode
     '********************************************************************************
     '********************************************************************************
 
+    Private Function GetIdOrdenSeleccionado() As Integer
+        ' The Libro cell of the selected row holds OrdenLO, or Id_Orden for a book without one.
+        Dim oLibro As Object = m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("Libro").Value
+        Dim oRows() As DataRow = m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & oLibro)
+        If oRows.Length = 0 Then
+            oRows = m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & oLibro & " And OrdenLO Is Null")
+        End If
+        Return CInt(oRows(0)("Id_Orden"))
+    End Function
+
     Private Sub ModificarDatosLibro()
         ' Saves the form's fields onto the selected existing book. Nothing is sent when no row
         ' is selected.
@@ -1349,10 +1363,10 @@ Public Class FormLibroDeOrdenesNuevoCode
         Dim iOrden As Integer
         Try
             If m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows.Count > 0 Then
-                ' The grid's Libro column shows OrdenLO, so the row is looked up by OrdenLO to
-                ' get its Id_Orden. The first match is taken. If nothing matches, indexing (0)
+                ' The grid's Libro column shows OrdenLO, or Id_Orden for a book without one, and
+                ' is resolved to its Id_Orden. If nothing matches, indexing (0)
                 ' throws and the handler converts the error to LogSavedException.
-                iOrden = m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("Libro").Value)(0)("Id_Orden")
+                iOrden = GetIdOrdenSeleccionado()
                 Dim indice As Integer
                 ' The index is captured before Refrescar, because the reload rebinds the grid
                 ' and selects row 0. It must still exist after the reload for the reselection
@@ -1644,16 +1658,20 @@ Public Class FormLibroDeOrdenesNuevoCode
                     Case TiposEstadosForm.EditarNuevoFisico, TiposEstadosForm.EditarNuevoDigital
                         'Almacenar los datos en la tabla de Libro de Ordernes 
                         GuardarNuevoLibro()
+                        ' Reloading returns the form to Consulta, because Load finds at least one book.
+                        Refrescar()
 
                     Case TiposEstadosForm.EditarExistenteFisico, TiposEstadosForm.EditarExistenteDigital
                         'Almacenar los datos en la tabla Libro de Ordernes 
                         ModificarDatosLibro()
 
+                    Case Else
+                        Refrescar()
+
                 End Select
 
-                ' Reloading after either save path returns the form to Consulta, because Load
-                ' finds at least one book.
-                Refrescar()
+                ' ModificarDatosLibro reloads and reselects the edited row itself, so it is
+                ' not reloaded again here.
 
             End If
         Catch ex As LogSavedException
@@ -1799,7 +1817,7 @@ Public Class FormLibroDeOrdenesNuevoCode
         Try
             ' The book is found through the OrdenLO shown in the selected row. A selected row
             ' is required here.
-            iOrden = m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("Libro").Value)(0)("Id_Orden")
+            iOrden = GetIdOrdenSeleccionado()
             Dim indice As Integer
             indice = m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Index
             If m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & iOrden)(0)("Impresion") = 1 Then
@@ -1836,6 +1854,7 @@ Public Class FormLibroDeOrdenesNuevoCode
                 m_frmMeFormLibroDeOrdenes.Cursor = Cursors.WaitCursor
 
                 GuardarNuevoLibro()
+                Refrescar()
 
             End If
         Catch ex As LogSavedException
@@ -1844,6 +1863,7 @@ Public Class FormLibroDeOrdenesNuevoCode
             SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         Finally
+            m_frmMeFormLibroDeOrdenes.Cursor = Cursors.Default
         End Try
     End Sub
 
@@ -1910,7 +1930,7 @@ Public Class FormLibroDeOrdenesNuevoCode
                 Dim bImpreso As Boolean
 
                 dtFechaRecepcion = frmSeleccion.dtValorSeleccionado
-                iOrden = m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("Libro").Value)(0)("Id_Orden")
+                iOrden = GetIdOrdenSeleccionado()
 
                 iIndice = m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Index
 
@@ -1962,7 +1982,7 @@ Public Class FormLibroDeOrdenesNuevoCode
             If frmInput.ShowDialog = Windows.Forms.DialogResult.OK Then
                 Dim sMotivoAnulacion As String
                 sMotivoAnulacion = frmInput.Respuesta.ToString()
-                Dim iOrden As Integer = m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("Libro").Value)(0)("Id_Orden")
+                Dim iOrden As Integer = GetIdOrdenSeleccionado()
                 Dim indice As Integer = m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Index
                 Dim bImpreso As Boolean
                 If m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & iOrden)(0)("Impresion") = 1 Then
@@ -1999,7 +2019,7 @@ Public Class FormLibroDeOrdenesNuevoCode
         Try
             If m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows.Count > 0 Then
                 Dim iOrden As Integer
-                iOrden = m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("Libro").Value)(0)("Id_Orden")
+                iOrden = GetIdOrdenSeleccionado()
 
                 oExpediente = New SolteVan.ComponentesDeServidor.RegistroDocumental.Expediente()
 
@@ -2038,7 +2058,7 @@ Public Class FormLibroDeOrdenesNuevoCode
                 Dim iIndice As Integer
                 Dim iEstadoActual As Integer
 
-                iOrden = m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("Libro").Value)(0)("Id_Orden")
+                iOrden = GetIdOrdenSeleccionado()
 
                 iIndice = m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Index
                 iEstadoActual = m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & iOrden)(0)("Estado")
@@ -2084,7 +2104,7 @@ Public Class FormLibroDeOrdenesNuevoCode
                             Dim iOrden As Integer
                             Dim iIndice As Integer
 
-                            iOrden = m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("Libro").Value)(0)("Id_Orden")
+                            iOrden = GetIdOrdenSeleccionado()
 
                             iIndice = m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Index
                             Dim oExpediente As New SolteVan.ComponentesDeServidor.RegistroDocumental.Expediente()
@@ -2282,7 +2302,7 @@ Public Class FormLibroDeOrdenesNuevoCode
     Friend Sub buttonLOIxmevio()
 
         Dim oExpediente As New SolteVan.ComponentesDeServidor.RegistroDocumental.Expediente
-        Dim iNumOrden As Byte
+        Dim iNumOrden As Integer
         Dim sTextoLOIxmevio As String
 
         Try
@@ -2306,7 +2326,7 @@ Public Class FormLibroDeOrdenesNuevoCode
     ''' </summary>
     Friend Sub SolicitarIxmevio()
         Dim oExpediente As New SolteVan.ComponentesDeServidor.RegistroDocumental.Expediente
-        Dim iNumOrden As Byte
+        Dim iNumOrden As Integer
 
         Try
             iNumOrden = GetIdDocumento()
@@ -2321,6 +2341,8 @@ Public Class FormLibroDeOrdenesNuevoCode
 
         Catch ex As Exception
             'Modificaciones CSAE  26/01/2022
+            SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(ex.Message)
         End Try
     End Sub
 
