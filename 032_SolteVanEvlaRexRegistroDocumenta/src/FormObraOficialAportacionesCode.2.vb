@@ -157,6 +157,8 @@ Partial Public Class FormObraOficialAportacionesCode
         Catch ex As System.Exception
             Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
+        Finally
+            m_bLanzarEventos = True
         End Try
 
     End Sub
