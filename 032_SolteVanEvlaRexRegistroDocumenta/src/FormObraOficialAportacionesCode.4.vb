@@ -344,7 +344,7 @@ Partial Public Class FormObraOficialAportacionesCode
 
     Friend Sub MuestraPmb()
         Try
-            If Not (m_oFrm.textboxPmb.Text = "") Then
+            If Not (m_oFrm.textboxPc.Text = "") Then
                 m_oFrm.textboxPmb.Text = CalcularPmb()
                 m_oFrm.textboxPmb.Refresh()
             End If
