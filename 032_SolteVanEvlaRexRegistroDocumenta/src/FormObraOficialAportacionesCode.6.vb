@@ -116,7 +116,7 @@ Partial Public Class FormObraOficialAportacionesCode
 
                 Select Case Me.m_iTipo
                     Case 1
-                        If Me.m_oFrm.textboxhr.Text.Trim <> "" Then
+                        If Me.m_oFrm.textboxHb.Text.Trim <> "" Then
                             oRow.Item("Hb") = Me.m_oFrm.textboxHb.DecimalNumber
                         Else
                             oRow.Item("Hb") = DBNull.Value
@@ -181,6 +181,7 @@ Partial Public Class FormObraOficialAportacionesCode
             ' Any other error is logged once, then replaced by LogSavedException so callers higher
             ' up do not log it again.
             LogClient.SaveErrorInRemoteLogFile(ex)
+            Me.m_dSetDatosTecnicos.Tables(DOCUMENTOS_DATOS_TECNICOS_OBRAOFICIAL).RejectChanges()
             Throw New Generic.Log.LogSavedException
         Finally
             oDocDatosTec = Nothing
