@@ -111,7 +111,7 @@ Partial Public Class FormObraOficialAportacionesCode
                 If Not cadenaConfig Is Nothing Then
                     ' The length of the configured value sets how many characters, and so how
                     ' many levels, are compared.
-                    If cadena.Substring(0, cadenaConfig.Length) = cadenaConfig Then
+                    If cadena.Length >= cadenaConfig.Length AndAlso cadena.Substring(0, cadenaConfig.Length) = cadenaConfig Then
                         bResultado = True
                     End If
                 End If
