@@ -195,7 +195,7 @@ Partial Public Class FormVisadoCode
 			' disables Aceptar.
 			If Me.m_iIdExpediente > 0 Then
 				odTable = oDoc.ComprobarVisado(Me.m_iIdExpediente, Me.m_iIdDocumento)
-				m_dtFechaEntrada = odTable.Rows(0).Item("Fecha_entrada")
+				If odTable.Rows.Count > 0 Then m_dtFechaEntrada = odTable.Rows(0).Item("Fecha_entrada")
 				If odTable.Rows.Count AndAlso odTable.Rows(0)("Fecha_visado") IsNot DBNull.Value Then
 					If odTable.Rows(0)("id_sello") IsNot DBNull.Value Then m_frm.comboTipoSello.SelectedValue = odTable.Rows(0)("id_sello")
 					m_frm.dateTimePickerVisado.Value = odTable.Rows(0)("Fecha_visado")
@@ -584,6 +584,7 @@ Partial Public Class FormVisadoCode
 						If frmInfo.ShowDialog = Windows.Forms.DialogResult.OK Then
 							bHayAvisos = False
 						End If
+						frmInfo.Dispose()
 					Else
 						WinMsgForm.ShowError(cMensaje2 + ResourcesPool.GetString("TextSancionesColegiado") + ":" + sSancionesEncontradas)
 					End If
@@ -621,8 +622,9 @@ Partial Public Class FormVisadoCode
 						If frmInfo.ShowDialog = Windows.Forms.DialogResult.OK Then
 							bHayAvisos = False
 						End If
+						frmInfo.Dispose()
 					Else
-						WinMsgForm.ShowError(cMensaje2 + ResourcesPool.GetString("TextSancionesColegiado") + ":" + sAvisosEncontrados)
+						WinMsgForm.ShowError(cMensaje2 + ResourcesPool.GetString("TextAvisosColegiado") + ":" + sAvisosEncontrados)
 					End If
 
 				End If
@@ -739,11 +741,12 @@ Partial Public Class FormVisadoCode
 
 				'Control de aviso para tramite sin documento Comunicacio de encargo aprobado
 				If drFila("id_tipo_documento_titulo") = 95 AndAlso dsDatosVisado.Tables("CFO_Diligencia") IsNot Nothing AndAlso _
+				  dsDatosVisado.Tables("CFO_Diligencia").Rows.Count > 0 AndAlso _
 				  dsDatosVisado.Tables("CFO_Diligencia").Rows(0)("Id_Estatus_Diligencia") = TiposEstadosCFODiligencia.Diligenciado AndAlso _
 				  (dsDatosVisado.Tables("CFO_Diligencia").Rows(0)("Delegada") Is DBNull.Value OrElse _
 				  (dsDatosVisado.Tables("CFO_Diligencia").Rows(0)("Delegada") IsNot DBNull.Value AndAlso dsDatosVisado.Tables("CFO_Diligencia").Rows(0)("Delegada") = 0)) Then
 					' Reached for that title type when the diligence is Aprobada but Delegada
-					' is null or 0. Row 0 of CFO_Diligencia must exist.
+					' is null or 0. A CFO_Diligencia table without rows skips this check.
 					bVisadoPendienteDeDelegacion = True
 					WinMsgForm.ShowError(cMensaje2 + ResourcesPool.GetString("TextMessageVisadoPendienteDelegacion"))
 				End If
@@ -961,6 +964,7 @@ Partial Public Class FormVisadoCode
 				If frmSeleccionDocumentos.ShowDialog = Windows.Forms.DialogResult.OK Then
 					m_dTableDocumentosVisarEnExpediente = frmSeleccionDocumentos.dTableSeleccion
 				Else
+					m_dTableDocumentosVisarEnExpediente = Nothing
 					bSaltarDocumento = True
 				End If
 			Else
@@ -970,7 +974,7 @@ Partial Public Class FormVisadoCode
 			frmSeleccionDocumentos.Dispose()
 
 			m_frm.Cursor = Cursors.WaitCursor
-			' Read from the combo once, before the loop over the selected documents.
+			' Read from the combo before the loop, and again for each row that is signed.
 			iIdSello = m_frm.comboTipoSello.SelectedValue
 
 
@@ -993,7 +997,7 @@ Partial Public Class FormVisadoCode
 							If bComprobarVisado(m_dTableDocumentosVisarEnExpediente.Rows(i)("id_expediente"), m_dTableDocumentosVisarEnExpediente.Rows(i)("id_documento")) Then
 								' The signed text is produced before the incidence prompt and
 								' passed to oDoc.Visar together with iIdTransformacion.
-								sObtenerTextoFirmaDeDocumento(EstadoDeUsuario.IdEntidadUsuario, New Object() {EstadoDeUsuario.UsuarioConectado}, m_iIdExpediente, m_iIdDocumento, iIdTransformacion, sFirma, EstadoDeUsuario.CertificadoDigital)
+								sObtenerTextoFirmaDeDocumento(EstadoDeUsuario.IdEntidadUsuario, New Object() {EstadoDeUsuario.UsuarioConectado}, m_dTableDocumentosVisarEnExpediente.Rows(i)("id_expediente"), m_dTableDocumentosVisarEnExpediente.Rows(i)("id_documento"), iIdTransformacion, sFirma, EstadoDeUsuario.CertificadoDigital)
 								m_frm.Refresh()
 								' Only a positive count prompts. Yes closes the open
 								' incidences using the picker date; No keeps this row from
@@ -1005,6 +1009,8 @@ Partial Public Class FormVisadoCode
 									Else
 										bSaltarDocumento = False
 									End If
+								ElseIf iResultadoVerificacion = -1 Then
+									bSaltarDocumento = False
 								End If
 								m_frm.Refresh()
 
@@ -1015,7 +1021,7 @@ Partial Public Class FormVisadoCode
 									'Según DT, sólo Libro Pedidos
 									oExp = New Expediente
 									If oExp.GetFormatoLibroOrdenes(m_dTableDocumentosVisarEnExpediente.Rows(i)("id_expediente"), m_dTableDocumentosVisarEnExpediente.Rows(i)("id_documento")) = TiposFormatos.Digital Then
-										sRespuesta = oExp.SolicitarLOCSCAE(iIdExpediente, iIdDocumento)
+										sRespuesta = oExp.SolicitarLOCSCAE(m_dTableDocumentosVisarEnExpediente.Rows(i)("id_expediente"), m_dTableDocumentosVisarEnExpediente.Rows(i)("id_documento"))
 										If sRespuesta <> "OK" Then
 											WinMsgForm.ShowError("Trab. LO " & m_dTableDocumentosVisarEnExpediente.Rows(i)("id_documento").ToString & " " & sRespuesta)
 											bSaltarDocumento = False
@@ -1024,6 +1030,7 @@ Partial Public Class FormVisadoCode
 								End If
 
 								If bSaltarDocumento Then
+									iIdSello = m_frm.comboTipoSello.SelectedValue
 									' These tramite types override the chosen seal: FinalFase2
 									' uses Certificado and VisadoROC uses ConDobleCara.
 									If m_dTableDocumentosVisarEnExpediente.Rows(i)("id_visado_tramite") = tiposTramite.Normal Then
@@ -1049,7 +1056,7 @@ Partial Public Class FormVisadoCode
 									' and only when that row returned "OK". Failures were
 									' already shown row by row.
 									If i = m_dTableDocumentosVisarEnExpediente.Rows.Count - 1 And sResultado = "OK" Then
-										WinMsgForm.ShowMsg(ResourcesPool.GetString(KEY_VISADO_OK))
+										WinMsgForm.ShowMsg(ResourcesPool.GetString(sKeyMensajeOK))
 									End If
 									' Once any row has gone through oDoc.Visar, Aceptar stays
 									' disabled.
@@ -1420,6 +1427,7 @@ Partial Public Class FormVisadoCode
 			Else
 				bSepuedeGenerarCertificado = False
 				WinMsgForm.ShowError(ResourcesPool.GetString(KEY_TEXT_ERROR_RELLENAR_CAMPOS))
+				Exit Sub
 			End If
 			If EstadoDeUsuario.CertificadoDigital Is Nothing Then
 				Dim oEntidad As New Entidad
@@ -1609,7 +1617,7 @@ Partial Public Class FormVisadoCode
 	End Sub
 
 	''' <summary>
-	''' Builds the text to sign for the form's expediente and document and signs it with oCert.
+	''' Builds the text to sign for the given expediente and document and signs it with oCert.
 	''' The results come back through sFirma and iIdTransformacion.
 	''' </summary>
 	Private Sub sObtenerTextoFirmaDeDocumento(ByVal iIdEntidad As Integer, ByVal oAuditValues() As Object, ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByRef iIdTransformacion As Integer, ByRef sFirma As String, ByVal oCert As System.Security.Cryptography.X509Certificates.X509Certificate2)
@@ -1626,7 +1634,7 @@ Partial Public Class FormVisadoCode
 			oDoc = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
 
 			'   Inicializamos la consulta que nos dará la firma del documento
-			Dim sFiltroDocumento As String = "id_expediente = " & Database("DBCache").QueryLiteral.FromNumber(m_iIdExpediente) & " AND id_documento = " & Database("DBCache").QueryLiteral.FromNumber(m_iIdDocumento)
+			Dim sFiltroDocumento As String = "id_expediente = " & Database("DBCache").QueryLiteral.FromNumber(iIdExpediente) & " AND id_documento = " & Database("DBCache").QueryLiteral.FromNumber(iIdDocumento)
 
 
 			'   Obtenemos la firma del coelgiado  
