@@ -162,6 +162,9 @@ Public Class GestorArchivosPorSubir
                                 ' Events are raised on this worker thread, not the UI thread, so
                                 ' handlers that touch forms must marshal the call themselves.
                                 RaiseEvent ErrorEnSubida(iIdExpediente, iIdDocumento)
+                                SyncLock (GetType(GestorArchivosPorSubir))
+                                    m_bSeguirEjecutandose = False
+                                End SyncLock
                             End If
 
 
