@@ -372,7 +372,7 @@ Public Class IntercambioDatos
                                 For Each sDirectorioArchivos In oListaCarpetas
                                     sIDDocumento = IOUtils.GetLastFolder(sDirectorioArchivos)
                                     If TORNERA OrElse obuffer.SelectSingleNode("ExportacionDatos/Expediente/Documentos/Documento/DatosDocumento[@Id_Documento='" & sIDDocumento & "']").Attributes("EnvioCompleto").Value = "1" Then
-                                        ObtenerListaFicheros(sDirectorioFicheros, sDirectorioFicheros, oListaFicheros, New String() {sDirectorioFicheros & "\" & IOUtils.GetFileNameFromPath(oFicheroTrabajo.FileName) & ".sgn"})
+                                        ObtenerListaFicheros(sDirectorioFicheros, sDirectorioArchivos, oListaFicheros, New String() {sDirectorioFicheros & "\" & IOUtils.GetFileNameFromPath(oFicheroTrabajo.FileName) & ".sgn"})
                                     End If
                                 Next
 
@@ -387,6 +387,8 @@ Public Class IntercambioDatos
                                 Dim sServerFolderPath As String
 
                                 Dim oArrayRutasArchivo As New ArrayList
+
+                                If Not bTodoOk Then oListaFicheros.Clear()
 
                                 For i = 0 To oListaFicheros.Count - 1
 
@@ -987,6 +989,7 @@ Public Class IntercambioDatos
             For Each oAtributoActual In xmlNodeSalida.Attributes
                 Select Case oAtributoActual.Name.ToLower
                     Case ID_EXPEDIENTE, ID_EXPEDIENTE_RELACIONADO, ID_ENTIDAD, ID_ENCARGANTE, ID_REPRESENTANTE, ID_OBJETO_DOMICILIO
+                        If Not IsNumeric(oAtributoActual.Value) Then Continue For
                         lIdVariable = CLng(oAtributoActual.Value)
 
                         iValor = m_oHashIdEntidadesExpedientes(lIdVariable)
@@ -1530,8 +1533,12 @@ Public Class IntercambioDatos
             Dim oStream As New System.IO.StreamReader(sXmlPath, True)
             Dim oSettings As New Xml.XmlReaderSettings
             oSettings.XmlResolver = Nothing
-            Dim xPathDoc As New Xml.XPath.XPathDocument(Xml.XmlReader.Create(oStream, oSettings))
-            oStream.Close()
+            Dim xPathDoc As Xml.XPath.XPathDocument
+            Try
+                xPathDoc = New Xml.XPath.XPathDocument(Xml.XmlReader.Create(oStream, oSettings))
+            Finally
+                oStream.Close()
+            End Try
             Dim xPathNav As Xml.XPath.XPathNavigator = xPathDoc.CreateNavigator()
             Dim xPathExp As Xml.XPath.XPathExpression = xPathNav.Compile("count(//DatosDocumento[@Id_Tratamiento_Formato='" & CStr(2) & "'])")
             iNumDocs = CInt(xPathNav.Evaluate(xPathExp))
