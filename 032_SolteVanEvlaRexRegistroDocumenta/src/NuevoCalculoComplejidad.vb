@@ -141,6 +141,11 @@ Public Class NuevoCalculoComplejidad
     ''' <remarks></remarks>
     Private cTipo_Documento_Cd As Double
     ''' <summary>
+    ''' Porcentaje Cd leído del tipo de documento, sin convertir
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private cTipo_Documento_Cd_Porcentaje As Double
+    ''' <summary>
     ''' Coeficiente Económico
     ''' </summary>
     ''' <remarks></remarks>
@@ -729,6 +734,7 @@ Public Class NuevoCalculoComplejidad
 
                 'Se obtiene el valor del cd del documento en estudio
                 cTipo_Documento_Cd = GetValorTipo("Proporcion_PE", "Tipos_Documentos_Titulos_Complejidad_Valores", oHashClaveValor)
+                cTipo_Documento_Cd_Porcentaje = cTipo_Documento_Cd
 
                 'Se obtiene el valor del precio del documento a clacular
                 cTipo_Documento_Cp = GetValorTipo("Coeficiente_precio", "Tipos_Documentos_Titulos_Complejidad_Valores", oHashClaveValor)
@@ -1512,7 +1518,7 @@ Public Class NuevoCalculoComplejidad
 
             ' A fixed-complexity type gets Cd 0, so only its fixed value counts.
             If cTipo_Documento_EsComplejidad_Fija = False Then
-                dcd = cTipo_Documento_Cd
+                dcd = cTipo_Documento_Cd_Porcentaje
             Else
                 dcd = 0
             End If
@@ -2254,7 +2260,7 @@ Public Class NuevoCalculoComplejidad
                         rRowDestino = dSetTipos.Tables("TIPOS_Reformas_Parciales").Rows(iSubRow)
                         ' A match means the type row lists this old id after a "|" in
                         ' equivalencias_anterior.
-                        If Not IsDBNull(rRowDestino.Item("equivalencias_anterior")) AndAlso rRowDestino.Item("equivalencias_anterior").ToString.Contains("|" & iIdOrigen) Then
+                        If Not IsDBNull(rRowDestino.Item("equivalencias_anterior")) AndAlso Array.IndexOf(rRowDestino.Item("equivalencias_anterior").ToString.Split("|"c), iIdOrigen.ToString) >= 0 Then
                             'As? obtenemos las nuevas
                             If dSetDatosACalcular.Tables("ReformasParciales").Select("id_reforma_parcial='" & rRowDestino.Item("id_reforma_parcial") & "'").Count <= 0 Then
                                 ' The row is renamed in place only when the replacement id is not
@@ -2272,7 +2278,11 @@ Public Class NuevoCalculoComplejidad
 
                 ' Rows are removed only after the scan, so that the index loop above is not
                 ' changed while it runs.
-                For Each iSection In oHashClaveValor.Keys
+                Dim aIndices(oHashClaveValor.Count - 1) As Integer
+                oHashClaveValor.Keys.CopyTo(aIndices, 0)
+                Array.Sort(aIndices)
+                Array.Reverse(aIndices)
+                For Each iSection In aIndices
                     dSetDatosACalcular.Tables("ReformasParciales").Rows.RemoveAt(iSection)
                 Next
 
