@@ -1096,6 +1096,7 @@ Public Class UCCatalogoIncidencias
                 GetDataSetIncidenciasDeCarpetaDeBBDD()
                 If Not m_dSetIncidencias Is Nothing Then
                     GetDataTableIncidencias()
+                    GetDataTableIncidenciasPlegado()
                     CalculaNumeroTotalPaginas()
                     GetDataViewIncidencias()
                     ConfiguraColumnasGridIncidencias()
@@ -1141,6 +1142,7 @@ Public Class UCCatalogoIncidencias
                 GetDataSetIncidenciasDeBBDD()
                 If Not m_dSetIncidencias Is Nothing Then
                     GetDataTableIncidencias()
+                    GetDataTableIncidenciasPlegado()
                     CalculaNumeroTotalPaginas()
                     GetDataViewIncidencias()
                     ConfiguraColumnasGridIncidencias()
@@ -2030,7 +2032,7 @@ Public Class UCCatalogoIncidencias
             ' blocks, page 3 is the last: 250 Mod 114 = 22, plus the 228 entries before it, gives
             ' 250.
             If m_iTotalPaginas = m_iPaginaActual Then
-                If m_iTotalIncidencias = NUMERO_MAXIMO_INCIDENCIAS * NUMERO_COLUMNAS_GRID Then
+                If m_iTotalIncidencias Mod (NUMERO_MAXIMO_INCIDENCIAS * NUMERO_COLUMNAS_GRID) = 0 Then
                     'Pagina anterior llena
                     iOrdenUltimaIncidencia = m_iTotalIncidencias
                 Else
@@ -2053,7 +2055,7 @@ Public Class UCCatalogoIncidencias
 
             ' Orden_1 of a folded row is the 1-based position of its block-1 entry, so this keeps
             ' the rows whose first entry lies on this page. With no entries, page and total are
-            ' both 0, first and last both become -114 in the 3-block layout, and the range is
+            ' both 0, first becomes -114 in the 3-block layout, last becomes 0, and the range is
             ' empty.
             m_dViewIncidencias.RowFilter = "(Orden_1 > " & Database.QueryLiteral.FromNumber(iOrdenPrimeraIncidencia) & ") AND " & _
                                             "(Orden_1 < " & Database.QueryLiteral.FromNumber(iOrdenUltimaIncidencia + 1) & ")"
@@ -2602,7 +2604,7 @@ Public Class UCCatalogoIncidencias
     ''' Returns "" when the dialog is cancelled, and the callers treat that as no search.
     ''' </summary>
     Private Function PedirTextoBusqueda()
-        Dim frmBuscar As FormInputBox
+        Dim frmBuscar As FormInputBox = Nothing
         Dim sFiltro As String = ""
         Try
             frmBuscar = New FormInputBox
@@ -2622,6 +2624,10 @@ Public Class UCCatalogoIncidencias
         Catch ex As Exception
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
+        Finally
+            If Not frmBuscar Is Nothing Then
+                frmBuscar.Dispose()
+            End If
         End Try
 
     End Function
