@@ -467,12 +467,13 @@ Public Class UCIncidenciasDocumento
             ' the server row numbers, not note type ids.
             For iIndice = 0 To m_oArrayIncidenciasBorradas.Count - 1
                 oDocumentosRD.BorrarIncidenciaDocumento(m_iIdExpediente, m_iIdDocumento, CInt(m_oArrayIncidenciasBorradas.Item(iIndice)))
+                m_bControlCambios = True
             Next
 
 
             ' Reload and re-marking happen only while m_bControlCambios is True. It starts True in
-            ' the constructor, AñadirIncidencia clears it, and a successful insert or update sets
-            ' it again.
+            ' the constructor, AñadirIncidencia clears it, and a successful insert, update or
+            ' deletion sets it again.
             If m_bControlCambios Then
                 oDocumentosRD = New ComRegDoc.Documento
                 dTableJustificante = New DataTable
@@ -483,9 +484,9 @@ Public Class UCIncidenciasDocumento
                 Dim sColumns() As String = {"Tipo_Incidencia", "Fecha_Alta", "Fecha_Baja", "Retiene", _
                 "Ultima_Modificacion", "Alta"}
                 Utilities.DeleteColumnsFromTable(dTableJustificante, sColumns)
-                ' Here any note without Fecha_Baja leads to the held-back marking, whatever its
-                ' Retiene value. ComprobarMarcadoDocumento also requires Retiene = 1.
-                oDataRowRetenido = m_dSetIncidenciasDocumento.Tables("Incidencias").Select("fecha_Baja is null ")
+                ' Here, as in ComprobarMarcadoDocumento, only a note without Fecha_Baja and with
+                ' Retiene = 1 leads to the held-back marking.
+                oDataRowRetenido = m_dSetIncidenciasDocumento.Tables("Incidencias").Select("fecha_Baja is null and Retiene = 1")
                 If oDataRowRetenido.GetLength(0) > 0 Then
                     bHayCambiosRetenido = True
                 End If
@@ -510,6 +511,7 @@ Public Class UCIncidenciasDocumento
             m_oArrayTextosIncidencias.Clear()
 
             If Not dTableAux Is Nothing Then
+                m_dTableIncidenciasDocumento = dTableAux
                 For iIndice = 0 To dTableAux.Rows.Count - 1
                     m_oArrayTextosIncidencias.Add(dTableAux.Rows(iIndice).Item("Texto"))
                     m_oArrayIncidenciasGuardadas.Add(dTableAux.Rows(iIndice).Item("id_incidencia"))
@@ -791,13 +793,10 @@ Public Class UCIncidenciasDocumento
                         m_dTableIncidenciasDocumento.Rows(iIndice)(Columnas.FechaBajaIncidencia) = DBNull.Value
                         m_dTableIncidenciasDocumento.Rows(iIndice)(Columnas.Usuario) = EstadoDeUsuario.UsuarioConectado
                         ListViewIncidencias.Items(iIndice).SubItems(ColumnasListView.Usuario).Text = EstadoDeUsuario.UsuarioConectado
-                        ' The note number sent to the server is read from the first table of
-                        ' m_dSetIncidenciasDocumento, not from m_dTableIncidenciasDocumento. This
-                        ' relies on that table being "Incidencias" and on its rows being in the
-                        ' same order as the list. GuardarIncidencias replaces the dataset after
-                        ' saving, so the two stay in step only while rows are neither added nor
-                        ' removed in between.
-                        oDocumentosRD.DarDeAltaIncidenciaDeDocumento(m_iIdExpediente, m_iIdDocumento, CInt(m_dSetIncidenciasDocumento.Tables(0).Rows(iIndice)(Columnas.NumIncidencia)), EstadoDeUsuario.UsuarioConectado)
+                        ' The note number sent to the server is read from
+                        ' m_dTableIncidenciasDocumento, whose rows are in the same order as the
+                        ' list.
+                        oDocumentosRD.DarDeAltaIncidenciaDeDocumento(m_iIdExpediente, m_iIdDocumento, CInt(m_dTableIncidenciasDocumento.Rows(iIndice)(Columnas.NumIncidencia)), EstadoDeUsuario.UsuarioConectado)
                         ' This makes ComprobarMarcadoDocumento recheck the document status. The
                         ' flag is cleared only by GuardarIncidencias.
                         m_bComprobarMarcado = True
@@ -841,11 +840,11 @@ Public Class UCIncidenciasDocumento
                             Else
                                 ListViewIncidencias.Items(iIndice).SubItems(ColumnasListView.FechaBajaIncidencia).Text = sFecha.ToString
                                 oDocumentosRD = New ComRegDoc.Documento
-                                ' The same dependence on the first table of
-                                ' m_dSetIncidenciasDocumento applies here. The deactivation goes
+                                ' The note number is read from m_dTableIncidenciasDocumento here
+                                ' too. The deactivation goes
                                 ' straight to the server, unlike adding, editing or deleting,
                                 ' which wait for GuardarIncidencias.
-                                oDocumentosRD.DarDeBajaIncidenciaDeDocumento(m_iIdExpediente, m_iIdDocumento, CInt(m_dSetIncidenciasDocumento.Tables(0).Rows(iIndice)(Columnas.NumIncidencia)), CDate(sFecha), EstadoDeUsuario.UsuarioConectado)
+                                oDocumentosRD.DarDeBajaIncidenciaDeDocumento(m_iIdExpediente, m_iIdDocumento, CInt(m_dTableIncidenciasDocumento.Rows(iIndice)(Columnas.NumIncidencia)), CDate(sFecha), EstadoDeUsuario.UsuarioConectado)
                                 m_dTableIncidenciasDocumento.Rows(iIndice)(Columnas.FechaBajaIncidencia) = sFecha.ToString
                                 m_dTableIncidenciasDocumento.Rows(iIndice)(Columnas.Usuario) = EstadoDeUsuario.UsuarioConectado
                                 ListViewIncidencias.Items(iIndice).SubItems(ColumnasListView.Usuario).Text = EstadoDeUsuario.UsuarioConectado
