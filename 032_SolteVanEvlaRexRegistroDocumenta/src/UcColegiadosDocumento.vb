@@ -303,7 +303,7 @@ Public Class UcColegiadosDocumento
                                 ' This drops the trailing comma and adds the same four-space
                                 ' prefix used elsewhere for role text. For example, codes A and B
                                 ' become "    A,B".
-                                strFunciones = Space(4) & strFunciones.Substring(0, strFunciones.Length - 1)
+                                strFunciones = Space(4) & If(strFunciones.Length > 0, strFunciones.Substring(0, strFunciones.Length - 1), "")
                                 frwRowColegiado("funcion") = strFunciones
                                 frwRowColegiado("ids_funciones") = strListadoEquivalencias
                             End If
@@ -456,6 +456,9 @@ Public Class UcColegiadosDocumento
                             dataGridColegiadosDocumento.CurrentCell.ConfirmChanges()
                         End If
                     End If
+                    Dim fntGrid As System.Drawing.Font = frmSeleccionFunc.GridElementos.Font
+                    frmSeleccionFunc.Dispose()
+                    fntGrid.Dispose()
                     ' The current cell is moved off the clicked role cell.
                     dataGridColegiadosDocumento.CurrentCell.MoveTo(ColumnasColegiados.id_colegiado, ColumnasColegiados.Nombre)
                     dataGridColegiadosDocumento.Refresh()
