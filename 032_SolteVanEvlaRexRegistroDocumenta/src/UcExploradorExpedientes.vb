@@ -1286,7 +1286,9 @@ Public Class UcExploradorExpedientes
 
         Finally
             rect = Nothing
+            If topGradientBrush IsNot Nothing Then topGradientBrush.Dispose()
             topGradientBrush = Nothing
+            If g IsNot Nothing Then g.Dispose()
             g = Nothing
         End Try
     End Sub
