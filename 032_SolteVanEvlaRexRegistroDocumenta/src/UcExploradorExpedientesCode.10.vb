@@ -130,6 +130,7 @@ Partial Public Class UcExploradorExpedientesCode
                 oNodo = Me.BuscarNodoPorAtributo(m_frm.TreeView.Nodes(i), UcExploradorExpedientes.TipoAtributos.ExpedienteCodigo, sCodExp)
                 If Not oNodo Is Nothing Then Exit For
             Next i
+            If oNodo Is Nothing Then Exit Function
             For i = 0 To oNodo.Nodes.Count - 1
                 oNodoExp = Me.BuscarNodoPorAtributo(oNodo, UcExploradorExpedientes.TipoAtributos.IdDocumento, iIdDocumento)
                 If Not oNodoExp Is Nothing Then
