@@ -401,9 +401,13 @@ Partial Public Class UcExploradorExpedientesCode
                     Next
 
                     'Buscamos el primer documento del expdiente actualizado
-                    oNodoActivo = oNodoEncontradoExp.Nodes(0)
-                    ' oNodoActivo is the case's first child; if the case node has no children,
-                    ' Nodes(0) throws, and the error is logged and rethrown as LogSavedException.
+                    If oNodoEncontradoExp.Nodes.Count > 0 Then
+                        oNodoActivo = oNodoEncontradoExp.Nodes(0)
+                    Else
+                        oNodoActivo = oNodoEncontradoExp
+                    End If
+                    ' oNodoActivo is the case's first child, or the case node itself when it has
+                    ' no children.
                     m_frm.TreeView.SelectedNode = oNodoActivo
                     m_frm.TreeView.SelectedNode.BackColor = Color.LightGray
                     AsignarAtributoANodo(oNodoActivo, "foco", TipoAtributos.Foco, False, GetType(Boolean), True)
