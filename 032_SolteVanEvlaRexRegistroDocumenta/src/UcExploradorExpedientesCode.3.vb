@@ -187,7 +187,7 @@ Partial Public Class UcExploradorExpedientesCode
 
                 m_frm.TreeView.EndUpdate()
             Else
-                m_frm.TreeView.BeginUpdate()
+                m_frm.TreeViewDocs.BeginUpdate()
 
                 For i = 0 To m_frm.TreeViewDocs.Nodes.Count - 1
                     oTreeNodeFoco = BuscarNodoPorAtributo(m_frm.TreeViewDocs.Nodes(i), UcExploradorExpedientes.TipoAtributos.Foco, True)
@@ -273,6 +273,7 @@ Partial Public Class UcExploradorExpedientesCode
         Finally
             'siempre que saMOS del proceso nos aseguramos de que tenemos el comportamiento del treeView
             'activado
+            m_frm.TreeView.EndUpdate()
             m_frm.TreeViewDocs.EndUpdate()
         End Try
     End Sub
