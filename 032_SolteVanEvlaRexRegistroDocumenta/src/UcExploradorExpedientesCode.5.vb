@@ -55,7 +55,7 @@ Partial Class UcExploradorExpedientesCode
                     AsignarAtributoANodo(tNode, "Descargado", TipoAtributos.DocumentoDescargado, False, GetType(Boolean), True)
 
                     Dim iIdExpediente As Integer = CInt(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.IdExpediente))
-                    Dim iIdDocumento As Byte = CByte(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.IdDocumento))
+                    Dim iIdDocumento As Integer = CInt(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.IdDocumento))
                     Dim iFormato As TiposFormatos = CType(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.Formato), TiposFormatos)
                     Dim iIdTipoTrabajo As TiposTrabajos = CType(ObtenerValorAtributoEnNodo(tNode, TipoAtributos.IdTipoTrabajo), TiposTrabajos)
                     ' Stays -99 when the stored title type is DBNull, and that value is passed on
