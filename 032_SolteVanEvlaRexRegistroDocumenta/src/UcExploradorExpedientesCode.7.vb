@@ -88,7 +88,7 @@ Partial Public Class UcExploradorExpedientesCode
                 oFilaV.RowFilter = "id_estructura_padre is null AND titulo LIKE 'ENTREGA'"
                 If oFilaV.Count = 0 Then
                     oFilaV.RowFilter = "id_estructura_padre is null"
-                    If oFilaV.Count > 0 And Not oFilaV(0).Item("titulo") Is DBNull.Value Then
+                    If oFilaV.Count > 0 AndAlso Not oFilaV(0).Item("titulo") Is DBNull.Value Then
 
                         bNombreCadenaDocumentosEntrega = CStr(oFilaV(0).Item("titulo"))
                         For iI = 0 To oFilaV.Count - 1
