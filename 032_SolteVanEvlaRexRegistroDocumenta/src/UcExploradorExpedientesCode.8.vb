@@ -422,11 +422,11 @@ Partial Public Class UcExploradorExpedientesCode
 								FocoEnExpediente(
 									InsertaExpedienteEnTreeView(arrIds(1), sCodigoAntecedenteOPosterior, sCodigoArchivo), bDescargaDoc)
 							Else
-								oNodoExp = BuscarYBorrarNodoDeExpediente(sCodigoAntecedenteOPosterior, False)
-								If oNodoExp IsNot Nothing Then
-									FocoEnExpediente(oNodoExp, bDescargaDoc)
+								oNodo = BuscarYBorrarNodoDeExpediente(sCodigoAntecedenteOPosterior, False)
+								If oNodo IsNot Nothing Then
+									FocoEnExpediente(oNodo, bDescargaDoc)
 								Else
-									FocoEnExpediente(InsertaExpedienteEnTreeView(arrIds(0), sCodExp, sCodigoArchivo), bDescargaDoc)
+									FocoEnExpediente(InsertaExpedienteEnTreeView(arrIds(1), sCodigoAntecedenteOPosterior, sCodigoArchivo), bDescargaDoc)
 								End If
 							End If
 						End If
@@ -504,7 +504,7 @@ Partial Public Class UcExploradorExpedientesCode
 					End If
 				Else
 					If oNodoExp IsNot Nothing Then
-						If Not ObtenerValorAtributoEnNodo(m_frm.TreeView.Nodes(iIndexExp), UcExploradorExpedientes.TipoAtributos.IdExpediente) = -1 Then
+						If Not ObtenerValorAtributoEnNodo(oNodoExp, UcExploradorExpedientes.TipoAtributos.IdExpediente) = -1 Then
 							oNodoExp.Remove()
 						End If
 					End If
