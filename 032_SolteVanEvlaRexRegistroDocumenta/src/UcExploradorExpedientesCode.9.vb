@@ -57,7 +57,7 @@ Partial Public Class UcExploradorExpedientesCode
                     End If
                 End If
 
-                If Not dSetExpediente.Tables(0).Columns.Contains("nombre") Then
+                If Not dSetExpediente.Tables("Expediente").Columns.Contains("nombre") Then
                     dSetExpediente.Tables("Expediente").Columns.Add("nombre")
                     If Not dSetExpediente.Tables("encargantes") Is Nothing AndAlso dSetExpediente.Tables("encargantes").Rows.Count > 0 Then
                         dSetExpediente.Tables("Expediente").Rows(0).Item("nombre") = dSetExpediente.Tables("encargantes").Rows(0).Item("nombre")
