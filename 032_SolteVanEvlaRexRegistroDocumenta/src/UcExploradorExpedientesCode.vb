@@ -21,8 +21,8 @@ Private Const DOCUMENTO_EDITABLE As Integer = 4
 Private Const DOCUMENTO_NO_EDITABLE As Integer = 5
 Private Const DOCUMENTO_RETENIDO_ENVIO_CERRADO As Integer = 6
 Private Const DOCUMENTO_CORREGIDO_ENVIO_CERRADO_INDEX As Integer = 7
-Private Const DOCUMENTO_RETIRADO_INDEX As Integer = 8
-Private Const DOCUMENTO_PREPARADOPARARETIRAR_INDEX As Integer = 9
+Private Const DOCUMENTO_RETIRADO_INDEX As Integer = 9
+Private Const DOCUMENTO_PREPARADOPARARETIRAR_INDEX As Integer = 8
 Private Const FICHERO_INDEX As Integer = 10
 Private Const MEMORIA_INDEX As Integer = 11
 Private Const OTRO_DOCUMENTO_INDEX As Integer = 12
@@ -304,9 +304,9 @@ Friend Sub InicializarImageList()
                     lIndexLast = oArrayRecursosImagenes.Length - 1
                     For lIndex = 0 To lIndexLast
                         ' Crear nuevo icono con el resource
-                        oImage = ResourcesPool.GetBitmap(CStr(oArrayRecursosImagenesTraza(lIndex)))
+                        oImage = ResourcesPool.GetBitmap(CStr(oArrayRecursosImagenes(lIndex)))
                         ' Adicionarlo al imagelist
-                        .Images.Add(CStr(oArrayRecursosImagenesTraza(lIndex)), oImage)
+                        .Images.Add(CStr(oArrayRecursosImagenes(lIndex)), oImage)
                     Next
 
                 End If
