@@ -51,12 +51,12 @@ Public Class WizardColegiadoESS4
                 ' Activar control de desplazamiento circular.
                 RaiseEvent EnablePrevious()
                 ' This step has no Next. Finish starts disabled and is turned on only by
-                ' ChequeaValores, so coming back to this step turns Finish off again until the
-                ' next key release checks the text.
+                ' ChequeaValores, so coming back to this step checks the text already entered.
                 RaiseEvent DisableNext()
                 RaiseEvent DisableFinish()
 
                 Me.Show()
+                ChequeaValores()
             Else
 
                 ' Activar control de desplazamiento circular.
@@ -215,13 +215,13 @@ Public Class WizardColegiadoESS4
     End Function
 
     ''' <summary>
-    ''' This runs on every key release, including arrows and Tab, and passes True so the caret goes
-    ''' back to the end of the text.
+    ''' This runs on every key release, including arrows and Tab, and checks the text without
+    ''' moving the caret.
     ''' </summary>
     Private Sub textBoxPorcentaje_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles textBoxPorcentaje.KeyUp
         Try
             ' Habilitar botones de finalización/siguiente
-            ChequeaValores(True)
+            ChequeaValores(False)
         Catch oExcept As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oExcept.Message)
 
