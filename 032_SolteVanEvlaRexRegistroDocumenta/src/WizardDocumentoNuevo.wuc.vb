@@ -381,9 +381,9 @@ Partial Public Class WizardDocumentoNuevo2
                         sTextoMensaje = ds.Tables(0).Select("TipoMensaje = " & 0)(0).Item("Texto") & "<br><br>"
                     End If
 
-                    ' This takes the first type 2 row. It is not filtered on Aceptacion, so
-                    ' with several type 2 rows it may not be the row counted above.
-                    sTextoMensaje = sTextoMensaje & (ds.Tables(0).Select("TipoMensaje = " & 2)(0).Item("Texto") & "<br><br>")
+                    ' This takes the type 2 row not yet accepted, which is the row counted
+                    ' above.
+                    sTextoMensaje = sTextoMensaje & (ds.Tables(0).Select("TipoMensaje = " & 2 & " AND Aceptacion = 0")(0).Item("Texto") & "<br><br>")
 
                     If ds.Tables(0).Select("TipoMensaje = " & 1).Length = 1 Then
                         sTextoMensaje = sTextoMensaje & ds.Tables(0).Select("TipoMensaje = " & 1)(0).Item("Texto")
@@ -392,9 +392,8 @@ Partial Public Class WizardDocumentoNuevo2
                     oFormInformacion = New FormInformacion(ResourcesPool.GetString("TextAdvertencia"), sTextoMensaje)
                     oFormInformacion.ShowCheck = False
 
-                    ' The restriction type is read from the first row of the whole table,
-                    ' which is not necessarily the type 2 row shown.
-                    tTipoRestriccion = ds.Tables(0).Rows(0).Item("TipoRestriccion")
+                    ' The restriction type is read from the type 2 row shown.
+                    tTipoRestriccion = ds.Tables(0).Select("TipoMensaje = " & 2 & " AND Aceptacion = 0")(0).Item("TipoRestriccion")
 
                     oFormInformacion.ShowCancel = False
                     oFormInformacion.ShowIcon = True
@@ -412,9 +411,9 @@ Partial Public Class WizardDocumentoNuevo2
                         oRes = DialogResult.Cancel
                     End If
 
-                    ' The reset type comes from the same first type 2 row whose text was
+                    ' The reset type comes from the same pending type 2 row whose text was
                     ' shown.
-                    iTipoReset = CInt(ds.Tables(0).Select("TipoMensaje = " & 2)(0).Item("IdTipoReset"))
+                    iTipoReset = CInt(ds.Tables(0).Select("TipoMensaje = " & 2 & " AND Aceptacion = 0")(0).Item("IdTipoReset"))
 
                     ' The control is repainted after the modal dialog closes.
                     Refresh()
