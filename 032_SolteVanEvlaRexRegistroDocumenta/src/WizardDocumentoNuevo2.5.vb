@@ -114,6 +114,12 @@ Partial Public Class WizardDocumentoNuevo2
                     m_bDesplazados = True
                 End If
 
+                If m_bEsPosibleModificacion AndAlso m_bDesplazados Then
+                    grpNuevaDocumentacion.Location = New System.Drawing.Point(grpNuevaDocumentacion.Location.X, grpNuevaDocumentacion.Location.Y + m_iDesplazamiento)
+                    grpDocumentosTecnicos.Location = New System.Drawing.Point(grpDocumentosTecnicos.Location.X, grpDocumentosTecnicos.Location.Y + m_iDesplazamiento)
+                    m_bDesplazados = False
+                End If
+
                 grpNuevaDocumentacion.text = ResourcesPool.GetString("TextPresentaFaseDireccionObra")
 
                 ' With nothing endorsed to modify, new documentation is the only choice, so it is
@@ -122,6 +128,7 @@ Partial Public Class WizardDocumentoNuevo2
                     grpNuevaDocumentacion.Checked = True
                     grpNuevaDocumentacion.enabled = False
                 Else
+                    grpNuevaDocumentacion.enabled = True
                     grpNuevaDocumentacion.Checked = False
                     grpModificaciones.Checked = False
                 End If
@@ -145,11 +152,18 @@ Partial Public Class WizardDocumentoNuevo2
                     m_bDesplazados = True
                 End If
 
+                If m_bEsPosibleModificacion AndAlso m_bDesplazados Then
+                    grpNuevaDocumentacion.Location = New System.Drawing.Point(grpNuevaDocumentacion.Location.X, grpNuevaDocumentacion.Location.Y + m_iDesplazamiento)
+                    grpDocumentosTecnicos.Location = New System.Drawing.Point(grpDocumentosTecnicos.Location.X, grpDocumentosTecnicos.Location.Y + m_iDesplazamiento)
+                    m_bDesplazados = False
+                End If
+
                 grpNuevaDocumentacion.text = ResourcesPool.GetString("TextPresentaFaseDireccionEjecucion")
                 If Not m_bEsPosibleModificacion Then
                     grpNuevaDocumentacion.Checked = True
                     grpNuevaDocumentacion.enabled = False
                 Else
+                    grpNuevaDocumentacion.enabled = True
                     grpNuevaDocumentacion.Checked = False
                     grpModificaciones.Checked = False
                 End If
@@ -173,12 +187,19 @@ Partial Public Class WizardDocumentoNuevo2
                     m_bDesplazados = True
                 End If
 
+                If m_bEsPosibleModificacion AndAlso m_bDesplazados Then
+                    grpNuevaDocumentacion.Location = New System.Drawing.Point(grpNuevaDocumentacion.Location.X, grpNuevaDocumentacion.Location.Y + m_iDesplazamiento)
+                    grpDocumentosTecnicos.Location = New System.Drawing.Point(grpDocumentosTecnicos.Location.X, grpDocumentosTecnicos.Location.Y + m_iDesplazamiento)
+                    m_bDesplazados = False
+                End If
+
                 grpNuevaDocumentacion.text = ResourcesPool.GetString("TextPresentaFaseCoordinacionSS")
 
                 If Not m_bEsPosibleModificacion Then
                     grpNuevaDocumentacion.Checked = True
                     grpNuevaDocumentacion.enabled = False
                 Else
+                    grpNuevaDocumentacion.enabled = True
                     grpNuevaDocumentacion.Checked = False
                     grpModificaciones.Checked = False
                 End If
