@@ -58,6 +58,15 @@ Partial Public Class WizardDocumentoNuevo2
                     ' Setting e.NewValue here is what refuses the click; the item is left
                     ' unchecked once the handler returns.
                     e.NewValue = CheckState.Unchecked
+                    m_iIdTipoDocumentoTituloSeleccionado = -1
+                    m_iIdVersionProcedencia = -1
+                    m_iTipoReset.Variable = ComponentesDeServidor.Constantes.tiposRestriccionesReset.NoReset
+                    chkListDocumentosTecnicos.DataSource = Nothing
+                    chkListDocumentosTecnicos.Items.Clear()
+                    m_iIdTipoDocumentoTecnicoSeleccionado.Clear()
+                    Me.grpDocumentosTecnicos.Checked = False
+                    Me.grpDocumentosTecnicos.Visible = False
+                    chkListDocumentosTecnicos.Visible = False
                     AddHandler chkListDocumentoNuevo.ItemCheck, AddressOf chkListDocumentoNuevo_ItemCheck
                     Exit Sub
                 End If
@@ -95,6 +104,7 @@ Partial Public Class WizardDocumentoNuevo2
                     End If
                 Else
                     e.NewValue = CheckState.Unchecked
+                    m_iIdTipoDocumentoTituloSeleccionado = -1
                 End If
             Else
                 ' Unchecking the new document also drops every technical selection and hides that
@@ -149,6 +159,7 @@ Partial Public Class WizardDocumentoNuevo2
                     For iIndice1 = 0 To chkListDocumentosTecnicos.Items.Count - 1
                         If chkListDocumentosTecnicos.Items(iIndice1)("Id_Tipo_Documento_Titulo") = 16 Then
                             chkListDocumentosTecnicos.SetItemCheckState(iIndice1, CheckState.Unchecked)
+                            m_iIdTipoDocumentoTecnicoSeleccionado.Remove(chkListDocumentosTecnicos.Items(iIndice1)("Id_Tipo_Documento_Titulo"))
                             Exit For
                         End If
                     Next
@@ -159,6 +170,7 @@ Partial Public Class WizardDocumentoNuevo2
                     For iIndice1 = 0 To chkListDocumentosTecnicos.Items.Count - 1
                         If chkListDocumentosTecnicos.Items(iIndice1)("Id_Tipo_Documento_Titulo") = 14 Then
                             chkListDocumentosTecnicos.SetItemCheckState(iIndice1, CheckState.Unchecked)
+                            m_iIdTipoDocumentoTecnicoSeleccionado.Remove(chkListDocumentosTecnicos.Items(iIndice1)("Id_Tipo_Documento_Titulo"))
                             Exit For
                         End If
                     Next
@@ -226,8 +238,7 @@ Partial Public Class WizardDocumentoNuevo2
             End If
             Dim iIdObjetoWorkflow As Integer = CInt(cmbDocumentos.SelectedValue)
             ' The case file's own documents are searched first, then its antecedent documents. If
-            ' neither table has the id, the three selected-document fields keep their previous
-            ' values.
+            ' neither table has the id, the three selected-document fields are reset to -1.
             If m_dSetDatos.Tables("Documentos_Expediente").Select("Id_Objeto_Unico_Workflow = " & iIdObjetoWorkflow).Length > 0 Then
                 m_iIdDocumentoSeleccionadoModificar = m_dSetDatos.Tables("Documentos_Expediente").Select("Id_Objeto_Unico_Workflow = " & iIdObjetoWorkflow)(0).Item("Id_Tipo_Documento_Titulo")
                 m_iIdExpedienteSeleccionado = m_dSetDatos.Tables("Documentos_Expediente").Select("Id_Objeto_Unico_Workflow = " & iIdObjetoWorkflow)(0).Item("Id_Expediente")
@@ -236,6 +247,10 @@ Partial Public Class WizardDocumentoNuevo2
                 m_iIdDocumentoSeleccionadoModificar = m_dSetDatos.Tables("Documentos_Expediente_Antecedente").Select("Id_Objeto_Unico_Workflow = " & iIdObjetoWorkflow)(0).Item("Id_Tipo_Documento_Titulo")
                 m_iIdExpedienteSeleccionado = m_dSetDatos.Tables("Documentos_Expediente_Antecedente").Select("Id_Objeto_Unico_Workflow = " & iIdObjetoWorkflow)(0).Item("Id_Expediente")
                 m_iIdDocumentoSeleccionado = m_dSetDatos.Tables("Documentos_Expediente_Antecedente").Select("Id_Objeto_Unico_Workflow = " & iIdObjetoWorkflow)(0).Item("Id_Documento")
+            Else
+                m_iIdDocumentoSeleccionadoModificar = -1
+                m_iIdExpedienteSeleccionado = -1
+                m_iIdDocumentoSeleccionado = -1
             End If
 
         Catch ex As LogSavedException
