@@ -271,9 +271,9 @@ Partial Public Class WizardDocumentoNuevo3
             If Not hChoices("DOCUMENTONUEVOTIPOSDOCUMENTOSTECNICOSSELECCIONADOS") Is Nothing Then
                 m_iIdTipoDocumentoTecnicoSeleccionado = CType(hChoices("DOCUMENTONUEVOTIPOSDOCUMENTOSTECNICOSSELECCIONADOS"), ArrayList)
             End If
-            ' With no technical types, m_oIdsEstructurasAInsertar is not recomputed. It keeps
-            ' whatever an earlier call left, possibly Nothing, and GetUserChoice passes that
-            ' value on.
+            ' With no technical types, m_oIdsEstructurasAInsertar stays Nothing, and
+            ' GetUserChoice passes that value on.
+            m_oIdsEstructurasAInsertar = Nothing
             If Not m_iIdTipoDocumentoTecnicoSeleccionado Is Nothing AndAlso m_iIdTipoDocumentoTecnicoSeleccionado.Count > 0 Then
                 oDocumentoSet = New Documento()
                 m_oIdsEstructurasAInsertar = New ArrayList()
@@ -351,6 +351,7 @@ Partial Public Class WizardDocumentoNuevo3
                 If m_dSetTipos.Tables("Tipos_Documentos_Titulos").Select(filterExpression)(0)("Requiere_superficies") = 1 Then
                     Me.chkSuperficies.Visible = True
                 Else
+                    Me.chkSuperficies.Checked = False
                     Me.chkSuperficies.Visible = False
                 End If
 
@@ -361,6 +362,7 @@ Partial Public Class WizardDocumentoNuevo3
             If Not m_iIdTituloCambiar = 0 Then
                 Me.chkClonarColegiados.Checked = False
                 Me.chkClonarColegiados.Visible = False
+                Me.chkSuperficies.Checked = False
                 Me.chkSuperficies.Visible = False
             End If
 
