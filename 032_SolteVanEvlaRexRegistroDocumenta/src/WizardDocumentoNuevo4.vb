@@ -309,6 +309,7 @@ Public Class WizardDocumentoNuevo4
             ' Unlike the combo, the list shows every version of the branch, voided ones included,
             ' with their state.
             dVersiones = m_dSetDatos.Tables("Versiones_Trabajo_Profesional").Select("Id_Tipo_Rama = " & iTipoRama)
+            Me.listVersiones.Items.Clear()
             If (dVersiones IsNot Nothing) AndAlso (dVersiones.Length > 0) Then
 
                 dtVersiones = New DataTable
@@ -394,10 +395,18 @@ Public Class WizardDocumentoNuevo4
 
     Private Sub cmbVersiones_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbVersiones.SelectedIndexChanged
         Try
-            ' The list row is picked by the combo's position, not by Id_Version. The range check
-            ' keeps the index within the list's items.
-            If cmbVersiones.SelectedIndex >= 0 AndAlso cmbVersiones.SelectedIndex < Me.listVersiones.Items.Count Then
-                Me.listVersiones.Items(cmbVersiones.SelectedIndex).Selected = True
+            ' The list row is picked by Id_Version, found in the branch's rows in list order. The
+            ' range check keeps the index within the list's items.
+            If cmbVersiones.SelectedIndex >= 0 AndAlso cmbVersiones.SelectedValue IsNot Nothing Then
+                Dim dVersionesRama As DataRow() = m_dSetDatos.Tables("Versiones_Trabajo_Profesional").Select("Id_Tipo_Rama = " & GetTipoRamaSeleccionada())
+                For iIndice As Integer = 0 To dVersionesRama.Length - 1
+                    If dVersionesRama(iIndice)("Id_Version").Equals(cmbVersiones.SelectedValue) Then
+                        If iIndice < Me.listVersiones.Items.Count Then
+                            Me.listVersiones.Items(iIndice).Selected = True
+                        End If
+                        Exit For
+                    End If
+                Next
             End If
         Catch eLogged As LogSavedException
             Throw eLogged
