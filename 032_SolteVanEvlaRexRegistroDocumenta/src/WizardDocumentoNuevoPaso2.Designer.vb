@@ -45,6 +45,7 @@ Partial Class WizardDocumentoNuevoPaso2
         CType(Me.grid, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.picHelp, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.WinPictureFase, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.picHelpClaves, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.GroupBoxTipoEstructura.SuspendLayout()
         Me.SuspendLayout()
         '
