@@ -469,6 +469,7 @@ Partial Public Class WizardDocumentoNuevoPaso2
                 oInfoForm.ChangeColor()
                 oInfoForm.ChangeLanguage(ResourcesPool.Manager)
                 oInfoForm.ShowDialog()
+                oInfoForm.Dispose()
             End If
 
             ' The confirmation summary is skipped in the mode for works whose encomienda
@@ -519,22 +520,25 @@ Partial Public Class WizardDocumentoNuevoPaso2
 
                 If Not m_bVolviendoAtras Then
                     m_dTableDocumentos.TableName = "DocumentosCrear"
-                    ' Only the first copy is stored. Once DocumentosCrear is in m_dSetDatos,
-                    ' later grid edits are not copied again, and the stored table is a
-                    ' snapshot, not the bound one.
-                    If Not m_dSetDatos.Tables.Contains("DocumentosCrear") Then
-                        m_dSetDatos.Tables.Add(m_dTableDocumentos.Copy)
+                    ' Each pass replaces the stored copy with the current grid data. The
+                    ' stored table is a snapshot, not the bound one.
+                    If m_dSetDatos.Tables.Contains("DocumentosCrear") Then
+                        m_dSetDatos.Tables.Remove("DocumentosCrear")
                     End If
+                    m_dSetDatos.Tables.Add(m_dTableDocumentos.Copy)
                 End If
                 hChoices.Item("DOCUMENTOESTRUCTURADOCUMENTALNOGUIADA") = rbtTipoEstructuraNoGuiada.Checked
-                ' Final value per row: 0 or 1 as built in
+                ' Final value per row: 1 when the TipoEstructura parameter is 1 and 0
+                ' otherwise, as built in
                 ' ConstruirLabelYDatatableTrabajosquePermitenVariasModalidadesPresentacion,
-                ' forced to 1 when the TipoEstructura parameter is 1, and set to 2 whenever No
+                ' and set to 2 whenever No
                 ' guiada is checked. The 2 wins because it is applied last. Example: parameter
                 ' 2 with No guiada gives 2, while parameter 2 with Guiada keeps the initial 0.
                 For Each oRow In m_dTableModalidadGuia.Rows
                     If m_iTipoEstructura = 1 Then
                         oRow("Estructura_Documental_No_guiada") = 1
+                    Else
+                        oRow("Estructura_Documental_No_guiada") = 0
                     End If
                     If rbtTipoEstructuraNoGuiada.Checked Then
                         oRow("Estructura_Documental_No_guiada") = 2
@@ -1974,6 +1978,7 @@ Partial Public Class WizardDocumentoNuevoPaso2
                 Ayuda.ColorLabel = Color.Black
                 Ayuda.ShowDialog()
             End If
+            Ayuda.Dispose()
         Catch exc As LogSavedException
             Throw exc
         Catch ex As Exception
