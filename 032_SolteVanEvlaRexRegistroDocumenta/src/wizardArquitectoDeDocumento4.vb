@@ -165,7 +165,7 @@ Public Class wizardArquitectoDeDocumento4
             comboFuncion.ValueMember = "id_funcion"
 
             If hChoices.Item("FUNCION") IsNot Nothing Then
-                comboFuncion.SelectedIndex = CType(hChoices.Item("FUNCION"), Integer)
+                comboFuncion.SelectedValue = hChoices.Item("FUNCION")
             Else
                 comboFuncion.SelectedIndex = 0
             End If
@@ -207,9 +207,13 @@ Public Class wizardArquitectoDeDocumento4
                 WinCheckBoxPorcentajeEquitativo.Checked = True
             End If
 
-            ' Finish is enabled as soon as loading succeeds, without validating the percentage.
-            ' ChequeaValores only re-evaluates it on a key press or when equal share is unchecked.
-            RaiseEvent EnableFinish()
+            ' With equal share checked, Finish is enabled as soon as loading succeeds; otherwise
+            ' ChequeaValores validates the percentage before Finish is enabled.
+            If WinCheckBoxPorcentajeEquitativo.Checked Then
+                RaiseEvent EnableFinish()
+            Else
+                ChequeaValores()
+            End If
         Catch oLogEx As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oLogEx.Message)
         Catch ex As Exception
