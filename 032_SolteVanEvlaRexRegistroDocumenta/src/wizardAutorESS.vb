@@ -150,8 +150,23 @@ Partial Public Class wizardAutorESS
         Try
             RaiseEvent DisablePrevious()
             RaiseEvent DisableNext()
-            RaiseEvent EnableFinish()
+            Me.ComprobarCamposObligatorios()
 
+        Catch ex As LogSavedException
+            WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
+        Catch ex As Exception
+            LogClient.SaveErrorInRemoteLogFile(ex)
+            WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Typing the name or choosing the author type checks the required fields again, so Finish
+    ''' follows what is on screen.
+    ''' </summary>
+    Private Sub CamposObligatorios_Changed(ByVal sender As Object, ByVal e As EventArgs) Handles textNombreAutor.TextChanged, comboTipoAutor.SelectedIndexChanged
+        Try
+            Me.ComprobarCamposObligatorios()
         Catch ex As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, ex.Message)
         Catch ex As Exception
@@ -165,13 +180,14 @@ Partial Public Class wizardAutorESS
             Dim bTodoOK As Boolean
 
 
-            ' Finish is only enabled when both the name and the author type are filled in; an
-            ' empty name raises DisableFinish. bTodoOK stays False unless both checks pass.
-            If Me.textNombreAutor.Text <> ("") Then
+            ' Finish is only enabled when both the name and the author type are filled in;
+            ' otherwise DisableFinish is raised. bTodoOK stays False unless both checks pass.
+            If Me.textNombreAutor.Text.Trim() <> ("") Then
                 If Me.comboTipoAutor.Text <> ("") Then
                     bTodoOK = True
                     RaiseEvent EnableFinish()
-
+                Else
+                    RaiseEvent DisableFinish()
                 End If
 
 
