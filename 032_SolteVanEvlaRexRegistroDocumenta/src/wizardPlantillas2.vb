@@ -382,6 +382,10 @@ Public Class wizardPlantillas2
         Catch eGeneric As Exception
             LogClient.SaveErrorInRemoteLogFile(eGeneric)
             WinMsgForm.ShowError(ResourcesPool.DefaultError)
+        Finally
+            richTextVistaPrevia.ReadOnly = True
+            richTextVistaPrevia.ResumeLayout()
+            rtb.Dispose()
         End Try
     End Sub
 
