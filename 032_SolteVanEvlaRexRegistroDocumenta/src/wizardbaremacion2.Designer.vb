@@ -79,7 +79,7 @@ Partial Class wizardbaremacion2
         Me.GridPresupuestosAnteriores.Name = "GridPresupuestosAnteriores"
         Me.GridPresupuestosAnteriores.Properties.BackgroundColor = System.Drawing.Color.White
         Me.GridPresupuestosAnteriores.ResourceKeyForTooltip = Nothing
-        Me.GridPresupuestosAnteriores.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        Me.GridPresupuestosAnteriores.RightToLeft = System.Windows.Forms.RightToLeft.No
         Me.GridPresupuestosAnteriores.ShowCurrentCellBorderBehavior = CType(4, Syncfusion.Windows.Forms.Grid.GridShowCurrentCellBorder)
         Me.GridPresupuestosAnteriores.ShowHandCursor = False
         Me.GridPresupuestosAnteriores.ShowPopUpForText = False
