@@ -415,14 +415,14 @@ Public Class wizardbaremacion3
     End Sub
 
     ''' <summary>
-    ''' Rebuilds the selected-id list from the whole table, not the filtered view. A ticked row
-    ''' outside the filter would also count.
+    ''' Rebuilds the selected-id list from the filtered view, not the whole table. A ticked row
+    ''' outside the filter does not count.
     ''' </summary>
     Private Sub CompruebaDocumentosSeleccionados()
         Try
             Dim j As Integer
             m_iArraylistDocumentos = New ArrayList
-            With m_dSetDatosTecnicos.Tables.Item(BAREMACION_DOCUMENTOS_PRESUPUESTOS_ANTERIORES)
+            With m_dViewDocumentosBasicos.ToTable()
                 For j = 0 To .Rows.Count - 1
                     'comprobamos que no es nulo
                     If Not IsDBNull(.Rows(j).Item(iColumnasDocumentosPresupuestosAnteriores.seleccion)) Then
@@ -494,14 +494,14 @@ Public Class wizardbaremacion3
     End Sub
 
     ''' <summary>
-    ''' Adds mc_positivo and mc_negativo of every ticked row in the whole table. Unlike the id list,
+    ''' Adds mc_positivo and mc_negativo of every ticked row in the filtered view. Unlike the id list,
     ''' repeated document ids are not collapsed, so each ticked row adds its values.
     ''' </summary>
     Private Function DameSumaMcDocumentosSeleccionados() As Double
         Dim i As Integer
         Dim iSumaMc As Double
         Try
-            With m_dSetDatosTecnicos.Tables.Item(BAREMACION_DOCUMENTOS_PRESUPUESTOS_ANTERIORES)
+            With m_dViewDocumentosBasicos.ToTable()
                 For i = 0 To .Rows.Count - 1
                     'comprobamos que no es nulo
                     If Not IsDBNull(.Rows(i).Item(iColumnasDocumentosPresupuestosAnteriores.seleccion)) Then
