@@ -318,9 +318,8 @@ Public Class Autenticacion
                       (Generic.ServiceComponents.IOUtils.GetLastModifyDateTime(CapicomPath).Year < 2007) _
                    OrElse Not File.Exists(CapicomPath) Then
 
-                        ' This copy has no overwrite flag, so an existing pre-2007 file makes
-                        ' it throw. The exception is logged and Copiado stays False.
-                        File.Copy(Application.StartupPath & "\capicom.dll", CapicomPath)
+                        ' This copy overwrites an existing file.
+                        File.Copy(Application.StartupPath & "\capicom.dll", CapicomPath, True)
                         Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile("Capicom copiada en " & SystemPath)
                         Copiado = True
                     End If
@@ -389,8 +388,8 @@ Public Class Autenticacion
             Dim dFechaFin As DateTime
 
             'Obtenemos la lista de certificados a ciencia cierta.
-            Dim oDs As New DataSet
-            Database.Item("DBCache").GetDataSetFromQuery(Me.dbCmdSelectCertificadosEntidad(iIdEntidad), oDs, "Certificados")
+            Using oDs As New DataSet, oCmd As IDbCommand = Me.dbCmdSelectCertificadosEntidad(iIdEntidad)
+            Database.Item("DBCache").GetDataSetFromQuery(oCmd, oDs, "Certificados")
 
             'Comprobamos que existe algún certificado
             If (SolteVan.ComponentesDeServidor.Constantes.TORNERA = False) And (oDs.Tables(0).Rows.Count = 0) Then
@@ -406,6 +405,7 @@ Public Class Autenticacion
                     iEstadoCertificados = iEstadoCertificados + 1
                 End If
             Next
+            End Using
 
             ' Vemos si hubo día válido
             If iEstadoCertificados = 0 Then
