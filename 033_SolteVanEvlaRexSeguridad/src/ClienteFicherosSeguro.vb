@@ -127,7 +127,7 @@ Public Class ClienteFicherosSeguro
                     bwBuffer.Write(System.Text.Encoding.Unicode.GetBytes(sAuxBuffer))
                     bwBuffer.Flush()
 
-                    abTmp = msBuffer.GetBuffer
+                    abTmp = msBuffer.ToArray
 
                     ' The offset grows by the UTF-16 byte count of the chunk, two bytes per
                     ' character. For example, a 512-character chunk adds 1024.
@@ -136,6 +136,7 @@ Public Class ClienteFicherosSeguro
                 Catch ex As LogSavedException
                     Throw ex
                 Catch ex As Exception
+                    Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
                     Throw New LogSavedException
                 Finally
                     If Not bwBuffer Is Nothing Then
@@ -256,8 +257,10 @@ Public Class ClienteFicherosSeguro
                 ' Suffix n goes to slot n-1, so pieces must be numbered 1 to the count of *_*
                 ' files with no gaps. A non-numeric suffix or any other *_* file in the folder
                 ' makes this or the read loop throw.
-                arrFiles.SetValue(infFile.FullName, CInt(infFile.FullName.Substring(infFile.FullName.LastIndexOf("_") + 1)) - 1)
-                iTotal += 1
+                If String.Compare(infFile.FullName, flArchivo.FullName, True) <> 0 Then
+                    arrFiles.SetValue(infFile.FullName, CInt(infFile.FullName.Substring(infFile.FullName.LastIndexOf("_") + 1)) - 1)
+                    iTotal += 1
+                End If
             Next
 
             System.Windows.Forms.Application.DoEvents()
@@ -344,6 +347,7 @@ Public Class ClienteFicherosSeguro
             Throw ex
 
         Catch ex As Exception
+            Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
             If Not fs Is Nothing Then
