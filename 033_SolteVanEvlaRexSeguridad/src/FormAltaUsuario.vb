@@ -151,8 +151,10 @@ Partial Public Class FormAltaUsuario
             m_oMeFormAltaUsuarioCode.WinButtonAceptar_Click()
 
         Catch ex As Generic.Log.LogSavedException
+            Me.DialogResult = System.Windows.Forms.DialogResult.None
             ShowError(DefaultError, ex.Message)
         Catch ex As Exception
+            Me.DialogResult = System.Windows.Forms.DialogResult.None
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
             ShowError(DefaultError)
         End Try
