@@ -120,11 +120,11 @@ Public Class FormAltaUsuarioCode
             If bCamposObligatorios Then
 
                 ' The name is refused if it already exists or if, once trimmed and lowercased, it
-                ' is "usercoag". The existence check gets the text untrimmed.
+                ' is "usercoag". The existence check gets the trimmed text.
                 csUsuario = New Usuarios()
 
                 'Comprobar que no exista el usuario
-                If (Not csUsuario.ExisteUsuarioByNombreUsuario(Me.m_frmMeFormAltaUsuario.WinTextBoxUsuario.Text) _
+                If (Not csUsuario.ExisteUsuarioByNombreUsuario(Me.m_frmMeFormAltaUsuario.WinTextBoxUsuario.Text.Trim()) _
                     And Not Me.m_frmMeFormAltaUsuario.WinTextBoxUsuario.Text.Trim().ToLower() = "usercoag") Then
 
                     'Comprobar que coinciden las contreseñas
