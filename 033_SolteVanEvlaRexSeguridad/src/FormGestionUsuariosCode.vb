@@ -127,6 +127,8 @@ Public Class FormGestionUsuariosCode
                     'Si no estoy seleccionando el mismo, puedo desactivarlo
                     If Not (m_frmMeFormGestionUsuarios.WinListViewUsuarios.SelectedItems(0).SubItems(0).Text.Trim.ToLower() = EstadoDeUsuario.UsuarioConectado.ToLower()) Then
                         m_frmMeFormGestionUsuarios.m_WinxpMenuDesactivar.Enabled = True
+                    Else
+                        m_frmMeFormGestionUsuarios.m_WinxpMenuDesactivar.Enabled = False
                     End If
                     m_frmMeFormGestionUsuarios.m_WinxpMenuNuevaClave.Enabled = True
                 Else 'Si no esta activado ni desactivado, puedo activarlo
