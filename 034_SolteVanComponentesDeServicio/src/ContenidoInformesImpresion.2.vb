@@ -286,10 +286,10 @@ Partial Public Class ContenidoInformesImpresion
                 ' iResult is never assigned, so it stays 0 and only the first matching case-file
                 ' row supplies the address.
                 sCalle = rows(iResult)("Calle")
-                ' Blank municipio or cp values are skipped after trimming. Municipio is appended
-                ' straight after Calle, and cp after a comma: Calle "Mayor 1", Municipio "", cp
+                ' Blank municipio or cp values are skipped after trimming. Municipio and cp are
+                ' each appended after a comma: Calle "Mayor 1", Municipio "", cp
                 ' "28001" gives "Mayor 1,28001".
-                If Trim(rows(iResult)("Municipio")) <> "" Then sCalle = sCalle & Trim(rows(iResult)("Municipio"))
+                If Trim(rows(iResult)("Municipio")) <> "" Then sCalle = sCalle & "," & Trim(rows(iResult)("Municipio"))
                 If Trim(rows(iResult)("cp")) <> "" Then sCalle = sCalle & "," & Trim(rows(iResult)("cp"))
 
                 ConfiguracionLinea(
