@@ -243,12 +243,12 @@ Partial Public Class ContenidoInformesImpresion
                         m_oLinea.Add(New LineaPintableInformesImpresion(-8, Me.iPosicionX, Me.AContenido, Me.AAnchos, Me.AEstilos, Me.ATamFuentes, Me.ATiposFuentes, Me.AJustify))
                     End If
 
-                    ' Street and municipality are joined with no separator, and the postcode
-                    ' follows a comma. "Mayor 1", "Lugo" and "27001" give "Mayor 1Lugo,27001".
+                    ' Street and municipality are joined with a comma, and the postcode
+                    ' follows a comma. "Mayor 1", "Lugo" and "27001" give "Mayor 1,Lugo,27001".
                     ' Empty municipality or postcode is skipped.
                     strLoc = dtExpedientes.Rows(iIndex).Item("Calle")
                     If Trim(dtExpedientes.Rows(iIndex).Item("Municipio")) <> "" Then
-                        strLoc = strLoc & Trim(dtExpedientes.Rows(iIndex).Item("Municipio"))
+                        strLoc = strLoc & "," & Trim(dtExpedientes.Rows(iIndex).Item("Municipio"))
                     End If
                     If Trim(dtExpedientes.Rows(iIndex).Item("cp")) <> "" Then
                         strLoc = strLoc & "," & Trim(dtExpedientes.Rows(iIndex).Item("cp"))
