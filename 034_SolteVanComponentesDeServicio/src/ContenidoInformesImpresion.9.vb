@@ -67,7 +67,7 @@ Partial Public Class ContenidoInformesImpresion
 
                     ' The total adds amounts already rounded to two decimals, so 1.004 + 1.004
                     ' adds 1.00 + 1.00 = 2.00, not a rounded 2.008 = 2.01.
-                    iImporteTotal += Round(1 * tDomiciliaciones.Rows(i)("Importe"), 2)
+                    iImporteTotal += Round((-1) * tDomiciliaciones.Rows(i)("Importe"), 2)
 
                 Next
 
