@@ -46,7 +46,7 @@ Partial Public Class ContenidoInformesImpresion
             Return m_oImage
         End Get
         Set(ByVal value As Image)
-            oImage = value
+            m_oImage = value
         End Set
     End Property
 
