@@ -146,6 +146,7 @@ Public Class InformesImpresion
             For I = 0 To Linea.ElementosLinea - 1
                 ' The size is in points while the page unit is millimetres, so widths and
                 ' positions are in mm but font sizes are not.
+                If oFont IsNot Nothing Then oFont.Dispose()
                 oFont = New System.Drawing.Font(CStr(Linea.GetTipoFuente(I)), CInt(Linea.GetFuente(I)), CType(Linea.GetEstilo(I), System.Drawing.FontStyle), System.Drawing.GraphicsUnit.Point)
 
                 ' A box whose alignment is Nothing, or a value other than 0 or 1, draws nothing
@@ -179,6 +180,7 @@ Public Class InformesImpresion
             ' The line advances by the height of the last box's font only. The result is rounded
             ' because iPosicionY is an Integer.
             iPosicionY = iPosicionY + oFont.GetHeight()
+            oFont.Dispose()
             iPosicionY = iPosicionY + Linea.RestaY
             Return iPosicionY
         Catch exLogSaved As Log.LogSavedException
@@ -216,6 +218,9 @@ Public Class InformesImpresion
                     End If
                     'Obtenemos el numero de lineas del informe
                     NumeroMaximoLineas = m_AoContenido(iInforme).NumeroLineas
+                    If NumeroMaximoLineas = 0 Then
+                        ComprobarNuevaPagina(e, NumeroMaximoLineas, m_AoContenido.Count)
+                    End If
 
                     While iContadorLineas < NumeroMaximoLineas And bnuevaPagina = False
                         If bnuevaPagina = False Then
