@@ -367,7 +367,7 @@ Public Class Aviso
             m_bEnEspera = bEnEspera
             m_iAcuseRecibo = New Number()
 
-            CommonNew(Nothing, iEnumTipoObjetoAvisable, iTipoPlantillaXSL, Nothing)
+            CommonNew(dbTrans, iEnumTipoObjetoAvisable, iTipoPlantillaXSL, Nothing)
 
         Catch ex As BusinessException
             Throw ex
@@ -803,6 +803,7 @@ Public Class Aviso
                         ' and cutting it again changes nothing.
                         sMensaje = m_sMensaje.Substring(0, m_sMensaje.IndexOf("</BODY></HTML>")) + "</BODY></HTML>"
                         m_sMensaje = sMensaje
+                    End If
                         oSendMail.Message = m_sMensaje
                         oSendMail.MessageType = SendMail.MessageTypes.IdFormatHTML
                         'Si hay adjuntos los cargamos
@@ -859,7 +860,6 @@ Public Class Aviso
                         ' aviso with 6 destinations therefore keeps the caller busy for at least
                         ' 60 seconds.
                         Threading.Thread.Sleep(10000)
-                    End If
 
                 End If
 
