@@ -610,9 +610,9 @@ Module Consultas
                 ' SqlClient path.
                 dbCmd = dbCmdSelectAvisosHistoricoFiltroOleDB(oFiltrosAvisosHistorico, iIdIdioma)
             ElseIf (Database.Item("DBCentral").CurrentDBProvider = Database.SupportedDBProviders.SqlServer) Then
-                ' The delegation number is handed on as text. That builder compares it with the
-                ' first two characters of expediente_codigo.
-                dbCmd = dbCmdSelectAvisosHistoricoObjetoExpedienteFiltroSqlServer(oFiltrosAvisosHistorico, iIdIdioma, CStr(iIdDelegacion))
+                ' The delegation number is handed on as a number. That builder compares it with
+                ' documentos.id_delegacion_tramite.
+                dbCmd = dbCmdSelectAvisosHistoricoObjetoDocumentoFiltroSqlServer(oFiltrosAvisosHistorico, iIdIdioma, iIdDelegacion)
             End If
 
             Return dbCmd
@@ -894,9 +894,8 @@ Module Consultas
                 oStringBuilder.Append(" AND  Histo_Avisos.Fecha_Aviso ")
                 ' The lower bound is the start of Desde's day. ToShortDateString drops the time,
                 ' and CDate reads the text back at midnight using the current culture. SQL Server
-                ' then receives it as dd/mm/yyyy text (style 103) and converts it back to datetime
-                ' under the session date format.
-                oStringBuilder.Append(" >= CONVERT(varchar, CONVERT(datetime, " & Database.Item("DBCentral").QueryLiteral.FromDateTime(CDate(oFiltrosAvisosHistorico.dFechaAvisoDesde.ToShortDateString)) & "), 103) ")
+                ' then receives it as a datetime literal.
+                oStringBuilder.Append(" >=  " & Database.Item("DBCentral").QueryLiteral.FromDateTime(CDate(oFiltrosAvisosHistorico.dFechaAvisoDesde.ToShortDateString)))
                 oStringBuilder.Append(" AND Histo_Avisos.Fecha_Aviso ")
                 ' The upper bound is midnight after Hasta, and it is exclusive, so every hour of
                 ' Hasta's day is included.
@@ -2090,7 +2089,7 @@ Module Consultas
         Try
             oStringBuilder = New System.Text.StringBuilder(251)
             ' Removes the whole queue row, not just its waiting flag.
-            oStringBuilder.Append("Delete * from cola_avisos_pendientes ")
+            oStringBuilder.Append("Delete from cola_avisos_pendientes ")
             oStringBuilder.Append("WHERE id_aviso = ")
             oStringBuilder.Append(iIdAviso)
             oStringBuilder.Append(" ")
@@ -3564,7 +3563,7 @@ Module Consultas
             ' person recipients never appear. The file must have a current address (Fecha_final
             ' NULL). A file with no such address drops out, and one with two current addresses
             ' yields two rows per notice.
-            oStringBuilder.Append("  SELECT      Histo_Avisos.Id_Aviso as Id_Aviso,Histo_Avisos.Id_Entidad, DATOS_ENTIDADES_Organismos.Nombre, Expedientes.Expediente_Codigo, Expedientes..Titulo,  ")
+            oStringBuilder.Append("  SELECT      Histo_Avisos.Id_Aviso as Id_Aviso,Histo_Avisos.Id_Entidad, DATOS_ENTIDADES_Organismos.Nombre, Expedientes.Expediente_Codigo, Expedientes.Titulo,  ")
             oStringBuilder.Append(" Documentos.Id_Documento, Documentos.Titulo, convert(varchar,Documentos.Fecha_Entrada,103) as Fecha_Entrada, convert(varchar,Fecha_Visado,103) as Fecha_Visado, convert(varchar,Fecha_Aviso,103)+' '+convert(varchar,Fecha_Aviso,8) as  Fecha_Envio,  ")
             oStringBuilder.Append(" TIPOS_Series.Descripcion AS Serie, DATOS_ENTIDADES_Organismos.Nombre AS Expr1, DATOS_Objetos_Domicilios.Id_Domicilio,  ")
             oStringBuilder.Append(" DATOS_Domicilios.Calle, ISNULL(DATOS_Domicilios.Numero, '') AS Numero, ISNULL(DATOS_Domicilios.Piso, '') AS Piso,  ")
