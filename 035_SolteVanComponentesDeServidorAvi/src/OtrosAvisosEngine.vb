@@ -566,7 +566,7 @@ Public Class OtrosAvisosEngine
 
 				Threading.Thread.Sleep(m_iMilliSecondsToSleepDiligenciaConforme)
 			Catch ex As Exception
-				Threading.Thread.Sleep(m_iMilliSecondsToSleepDescargasAdministracion)
+				Threading.Thread.Sleep(m_iMilliSecondsToSleepDiligenciaConforme)
 				LogServer.SaveErrorInLogFile(ex, "Error en Hilo aviso diligencia conforme")
 			Finally
 				documento = Nothing
