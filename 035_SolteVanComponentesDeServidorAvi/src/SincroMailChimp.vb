@@ -28,7 +28,8 @@ Public Class SincroMailChimp
             ' above 2 147 483 seconds overflow Integer.
             m_iMilliSecondsToSleepHilo = 1000 * CType(ConfigurationSettings.AppSettings.Get("TiempoEsperaHiloSincroMailChimp"), Integer)
         Catch ex As Exception
-
+            Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
+            m_bProcesar = False
         End Try
 
     End Sub
@@ -158,6 +159,7 @@ Public Class SincroMailChimp
             Try
                 Try
                     sComienzoSinc = Now.ToString
+                    oLogSincro = Nothing
                     ' Removes log files left by earlier passes. Any failure here is swallowed
                     ' so the sync itself still runs.
                     ArrayFicherosBorrar = Directory.GetFiles(System.IO.Path.Combine(IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CompressionPath")))
@@ -224,7 +226,7 @@ Public Class SincroMailChimp
                         ' DataView string comparisons follow the table's CaseSensitive
                         ' setting, which is off by default, so addresses match regardless of
                         ' letter case.
-                        dvBusquedaMember.RowFilter = "email='" & miembroMailChimp.EmailAddress & "'"
+                        dvBusquedaMember.RowFilter = "email='" & miembroMailChimp.EmailAddress.Replace("'", "''") & "'"
                         ' When one email sits on several table rows, sorting ascending makes
                         ' row 0 the lowest id_colegiado. That row alone supplies every value
                         ' compared and sent below.
@@ -358,11 +360,9 @@ Public Class SincroMailChimp
                                     ' column takes the NUMERO merge field already stored on
                                     ' the list.
                                     dTableUsuariosExistentesMailchimp.Rows.Add(New Object() {miembroMailChimp.EmailAddress, "NON_Suscrito_en_TORTAFEN_SI_en_Mailchimp", "desuscrito desde a API", miembroMailChimp.MergeFields("NUMERO")})
-                                End If
-                                If (miembroMailChimp.Status = Models.Status.Cleaned) Then
+                                ElseIf (miembroMailChimp.Status = Models.Status.Cleaned) Then
                                     dTableUsuariosExistentesMailchimp.Rows.Add(New Object() {miembroMailChimp.EmailAddress, "NON_Suscrito_en_TORTAFEN_SI_en_Mailchimp", "cleaned en mailchimp", miembroMailChimp.MergeFields("NUMERO")})
-                                End If
-                                If (miembroMailChimp.Status = Models.Status.Unsubscribed) Then ' estaba suscrito algunha vez pero xa non -- => ex colexiado que nos dou de baixa dos servixios diplomáticamente ;-)
+                                ElseIf (miembroMailChimp.Status = Models.Status.Unsubscribed) Then ' estaba suscrito algunha vez pero xa non -- => ex colexiado que nos dou de baixa dos servixios diplomáticamente ;-)
                                     dTableUsuariosExistentesMailchimp.Rows.Add(New Object() {miembroMailChimp.EmailAddress, "NON_Suscrito_en_TORTAFEN_NON_en_Mailchimp", "estivo suscrito algunha vez", miembroMailChimp.MergeFields("NUMERO")})
                                 End If
                             End If
@@ -385,7 +385,7 @@ Public Class SincroMailChimp
                     dTableUsuariosSinExistenteNoGMesas = dSet.Tables("dTableUsuariosOrigen")
                     For Each RowUsuarioSinExistenteNoGMesas As DataRow In dTableUsuariosSinExistenteNoGMesas.Rows
                         Dim dvBusqueda As DataView = New DataView(dTableUsuariosExistentesMailchimp)
-                        dvBusqueda.RowFilter = "email='" & RowUsuarioSinExistenteNoGMesas("email") & "'"
+                        dvBusqueda.RowFilter = "email='" & RowUsuarioSinExistenteNoGMesas("email").ToString().Replace("'", "''") & "'"
 
                         ' Every list member that matched the table got a row here, whatever
                         ' its status. So a table address that unsubscribed or was cleaned on
@@ -499,6 +499,7 @@ Public Class SincroMailChimp
                 ' when there is one. A failure while mailing is ignored.
                 Generic.Log.Server.LogServer.SaveErrorInLogFile(ex, {"Error sincro mailchimp"})
                 Try
+                    sAbsolutePath = Path.Combine(IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CompressionPath"), "SincroMailChimp_" & Now.Ticks.ToString)
                     If Not oLogSincro Is Nothing Then
                         IOUtils.CreateFile(oLogSincro.ToString, sAbsolutePath)
                     Else
