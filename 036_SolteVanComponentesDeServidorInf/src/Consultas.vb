@@ -215,6 +215,7 @@ Friend Module Consultas
          oStringBuilder.Append("= " & 2 & " ) AND ( id_aviso IN ( ")
          oStringBuilder.Append(ListaDeIdentificadores(sAvisos))
          oStringBuilder.Append(") ")
+         oStringBuilder.Append(" AND ( datos_objetos_domicilios.id_tipo_domicilio = " & iTipoDomicilio & " ) ")
          oStringBuilder.Append(" AND ( datos_objetos_domicilios.Fecha_Final is null) ) ")
 
          dbCmdSelectDireccionesDeAvisos = Database("DBCentral").NewCommand(oStringBuilder.ToString)
@@ -729,7 +730,7 @@ Friend Module Consultas
          oStringBuilder.Append("= datos_entidades_personas.id_entidad ON conceptos_economicos_visado.id_concepto ")
          oStringBuilder.Append("= conceptos_economicos.id_concepto ")
          oStringBuilder.Append("WHERE ( conceptos_economicos.id_entidad_emisora = 0 ) AND ( arq_colegiados.id_colegiado ")
-         oStringBuilder.Append("= $icodigocolegiado ) ")
+         oStringBuilder.Append("= " & Database("DBCentral").QueryLiteral.FromNumber(iCodigocolegiado) & " ) ")
 
          dbCmdSelectSelectConceptosEconómicos = Database("DBCentral").NewCommand(oStringBuilder.ToString)
 
