@@ -134,6 +134,7 @@ Public Class GestorInformes
                     aoParams = oParametros.Item(iMethodId)
                 End If
                 dsDatosInforme = oBDCentral.InvokeMethod(iMethodId, aoParams)
+                sMessage = Generic.ServiceComponents.Utilities.GetSeparatedStringFromDataTable(dsDatosInforme.Tables(0), vbTab, vbCrLf)
                 asData(i) = sMessage
             Next
 
