@@ -63,7 +63,7 @@ Public Class Informes
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
         End Try
     End Function
@@ -81,7 +81,7 @@ Public Class Informes
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
         End Try
     End Function
@@ -99,7 +99,7 @@ Public Class Informes
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
         End Try
     End Function
@@ -120,7 +120,7 @@ Public Class Informes
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
         End Try
     End Function
@@ -138,7 +138,7 @@ Public Class Informes
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
         End Try
     End Function
@@ -159,7 +159,7 @@ Public Class Informes
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
         End Try
     End Function
@@ -178,7 +178,7 @@ Public Class Informes
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
         End Try
     End Function
