@@ -31,7 +31,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try
     End Function
@@ -51,7 +53,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try        
     End Function
@@ -74,7 +78,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try
     End Function
@@ -92,7 +98,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try
     End Function
@@ -112,7 +120,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try
     End Function
@@ -130,7 +140,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try
     End Function
@@ -148,7 +160,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try
     End Function
@@ -170,7 +184,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try
     End Function
@@ -188,7 +204,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try
     End Function
@@ -207,7 +225,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try
     End Function
@@ -224,8 +244,9 @@ Public Class PruebasInformes
             dbCmd = dbCmdSelectColegiadoProyectos(iIdColegiado, dtFechaEntradaIni, dtFechaFinalFin)
             DameColegiadoProyectos = New DataSet
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, DameColegiadoProyectos, "ColegiadoProyectos")
-            ' dbCmd now points to the second command, and that command is the one disposed in
-            ' Finally.
+            ' The first command is disposed here; dbCmd then points to the second command, which
+            ' is disposed in Finally.
+            dbCmd.Dispose()
             dbCmd = dbCmdSelectColegiado(iIdColegiado)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, DameColegiadoProyectos, "Colegiado")
         Catch ex As LogSavedException
@@ -234,7 +255,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try
     End Function
@@ -251,6 +274,7 @@ Public Class PruebasInformes
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, DameColegiadoProyectosITEs, "ColegiadoProyectos")
             ' The same DataSet receives a second table, "Colegiado", with the member's row, as in
             ' DameColegiadoProyectos.
+            dbCmd.Dispose()
             dbCmd = dbCmdSelectColegiado(iIdColegiado)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, DameColegiadoProyectosITEs, "Colegiado")
         Catch ex As LogSavedException
@@ -259,7 +283,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try
     End Function
@@ -280,7 +306,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try
     End Function
@@ -303,7 +331,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try        
     End Function
@@ -325,7 +355,9 @@ Public Class PruebasInformes
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
             dbCmd = Nothing
         End Try
     End Function
