@@ -247,7 +247,7 @@ Partial Public Class ConceptosEconomicos
                 ' The status rules run in a fixed order. Anything not "A", or already invoiced,
                 ' becomes "Facturado" first. OrElse skips the Facturado test when the status is
                 ' not "A".
-                If oFila(ESTATUS_CONCEPTO) <> "A" OrElse oFila("Facturado") = 1 Then
+                If oFila(ESTATUS_CONCEPTO) <> "A" OrElse (oFila("Facturado") IsNot DBNull.Value AndAlso oFila("Facturado") = 1) Then
                     oFila(ESTATUS_CONCEPTO) = "Facturado"
 
                     'Dos caminos para el estado: facturado viejo o pendiente de comprobacion
