@@ -74,6 +74,8 @@ Partial Public Class ConceptosEconomicos
                 ' must list the same members in the same order. The del-eco table needs at
                 ' least as many rows.
                 iIdDelegacionEntidad = m_dSetConceptosEconomicosGeneracionInfo.Tables(CONCEPTOS_ECONOMICOS_INFO_COLEGIADOS_DEL_ECO).Rows(iEntidad).Item(ID_DELEGACION_ECONOMICA)
+                dPorcentajeDescuentoColegio = 0
+                dPorcentajeDescuentoColegiado = 0
 
                 'Para calcular el porcentaje de descuento entre el Colegio y el Colegiado
                 If (Not besOO) Then
@@ -114,8 +116,8 @@ Partial Public Class ConceptosEconomicos
                 End If
 
                 ' Adds share/100 × (colegio + colegiado)/100 for this member. The rates are
-                ' declared outside the loop, so a delegation whose lookup returns no row
-                ' reuses the previous member's value, or 0 on the first pass.
+                ' reset for each member, so a delegation whose lookup returns no row
+                ' contributes 0 for that rate.
                 dSumaTotalPorcDescuentoEnlace = dSumaTotalPorcDescuentoEnlace + ((m_dSetConceptosEconomicosGeneracionInfo.Tables(CONCEPTOS_ECONOMICOS_INFO_COLEGIADOS).Rows(iEntidad).Item("Porcentaje") / 100) * ((dPorcentajeDescuentoColegio + dPorcentajeDescuentoColegiado) / 100))
             Next
 
@@ -197,7 +199,11 @@ Partial Public Class ConceptosEconomicos
             If (Utilities.Round(dImporteDocumento, 2) <> 0) And (dCuotafija <> 0) Then
                 If (Utilities.Round(dImporteDocumento, 2) <> dCuotafija) Then
                     If (m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows.Count > 0) Then
-                        m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows(0).Item(IMPORTE) = m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows(0).Item(IMPORTE) + 0.01
+                        If (Utilities.Round(dImporteDocumento, 2) < dCuotafija) Then
+                            m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows(0).Item(IMPORTE) = m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows(0).Item(IMPORTE) + 0.01
+                        Else
+                            m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows(0).Item(IMPORTE) = m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows(0).Item(IMPORTE) - 0.01
+                        End If
 
                         ' Uses the delegation left in iIdDelegacionEntidad by the last member
                         ' of the loop above. The lookups run in this order: colegio fijo,
