@@ -121,7 +121,7 @@ Partial Public Class ConceptosEconomicos
                 'Ingreso 2007, nosotros también cobramos un porcentaje en los precios fijos
                 dSetDatos = dSetGetInfoDescuentoFromDb(15, dtFechaInicio.Year, iIdDelegacion, iIdTratamientoFormato)
                 If dSetDatos.Tables(TABLA_TIPOS_CONCEPTOS_ECONOMICOS).Rows.Count > 0 Then
-                    dPorcentajeColProv = dSetDatos.Tables(0).Rows(0)("Porcentaje")
+                    dPorcentajeColProv += dSetDatos.Tables(0).Rows(0)("Porcentaje")
                 End If
             Else
                 'solo se da en los TORTAFEN que son como un colegio provincial individual
@@ -138,7 +138,7 @@ Partial Public Class ConceptosEconomicos
                 'Ingreso 2007, nosotros también cobramos un porcentaje en los precios fijos
                 dSetDatos = dSetGetInfoDescuentoFromDb(16, dtFechaInicio.Year, iIdDelegacion, iIdTratamientoFormato)
                 If dSetDatos.Tables(TABLA_TIPOS_CONCEPTOS_ECONOMICOS).Rows.Count > 0 Then
-                    dPorcentajeColProv = dSetDatos.Tables(0).Rows(0)("Porcentaje")
+                    dPorcentajeColProv += dSetDatos.Tables(0).Rows(0)("Porcentaje")
                 End If
             End If
 
@@ -369,12 +369,12 @@ Partial Public Class ConceptosEconomicos
                         dImporteBaseMinutaEncarganteAcumulado = dImporteBaseMinutaEncarganteAcumulado + dImporteBaseMinutaEncargante
                         ' Worked example: a total of 100.00 split over three clients at 33.33%
                         ' gives 33.33 each, which adds up to 99.99. The last client gets the
-                        ' missing 0.01 and ends at 33.34. Only a shortfall is corrected; if
-                        ' rounding overshoots, the excess is left as it is.
+                        ' missing 0.01 and ends at 33.34. If rounding overshoots, the excess is
+                        ' taken off the last client in the same way.
                         If iContadorEncargantes = iNumeroEncargantes - 1 Then
                             'si es el ultimo encargante ajustamos el dImporteBaseMinutaEncargante para que el total de Honorarios Propios
                             'sea igual que la Honorarios Totales calculados en la minuta propuesta
-                            If dImporteBaseMinutaEncarganteAcumulado < dImporteBaseMinutaColegiado Then
+                            If dImporteBaseMinutaEncarganteAcumulado <> dImporteBaseMinutaColegiado Then
                                 dImporteBaseMinutaEncargante = dImporteBaseMinutaEncargante + (dImporteBaseMinutaColegiado - dImporteBaseMinutaEncarganteAcumulado)
                             End If
                         End If
