@@ -562,16 +562,16 @@ Partial Public Class ConceptosEconomicos
                         nRow(ID_ENTIDAD_DESTINO) = dTableColegiados.Rows(f).Item(ID_ENTIDAD)
                         nRow(ID_COLEGIADO) = dTableColegiados.Rows(f).Item(ID_COLEGIADO)
                         If .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows.Count > 0 Then
-                            nRow(ID_CONCEPTO) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(c).Item(ID_CONCEPTO)
-                            nRow("Id_Tipo_concepto") = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(c).Item("Id_Tipo_concepto")
-                            nRow(IMPORTE) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(c).Item(IMPORTE)
-                            nRow("Irpf") = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(c).Item("Importe_Irpf")
-                            nRow(IVA) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(c).Item(IVA)
-                            nRow(FECHA) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(c).Item(FECHA)
-                            nRow(ESTATUS_CONCEPTO) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(c).Item("Estatus_Concepto")
-                            nRow(DESCRIPCION) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(c).Item(DESCRIPCION)
-                            nRow("Id_concepto_relacionado") = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(c).Item("Id_concepto_relacionado")
-                            nRow(ID_DELEGACION_CONCEPTO) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(c).Item(ID_DELEGACION_CONCEPTO)
+                            nRow(ID_CONCEPTO) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(0).Item(ID_CONCEPTO)
+                            nRow("Id_Tipo_concepto") = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(0).Item("Id_Tipo_concepto")
+                            nRow(IMPORTE) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(0).Item(IMPORTE)
+                            nRow("Irpf") = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(0).Item("Importe_Irpf")
+                            nRow(IVA) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(0).Item(IVA)
+                            nRow(FECHA) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(0).Item(FECHA)
+                            nRow(ESTATUS_CONCEPTO) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(0).Item("Estatus_Concepto")
+                            nRow(DESCRIPCION) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(0).Item(DESCRIPCION)
+                            nRow("Id_concepto_relacionado") = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(0).Item("Id_concepto_relacionado")
+                            nRow(ID_DELEGACION_CONCEPTO) = .Tables(CONCEPTOS_ECONOMICOS_IDENTIFICADOR_COLEGIADO).Rows(0).Item(ID_DELEGACION_CONCEPTO)
                             nRow("Expediente_Codigo") = sNumexpedientes
                             nRow(ID_DELEGACION_ECONOMICA) = DBNull.Value
                         Else
