@@ -418,7 +418,7 @@ Partial Public Class ConceptosEconomicos
                 Database.Item("DBCentral").GetDataSetFromQuery(cmdSelectConceptosEconomicosAutomaticos, dtsResult, CONCEPTOS_ECONOMICOS_DOCUMENTO_AUTOMATICOS)
                 'Si no se han calculado generamos las operaciones economicas.
                 If dtsResult.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO_AUTOMATICOS).Rows.Count = 0 Then
-                    dSetGeneraOperacionesEconomicasDocumento(iExpediente, iDocumento, sUsuario)
+                    Return dSetGeneraOperacionesEconomicasDocumento(iExpediente, iDocumento, sUsuario)
                 End If
             End If
 
