@@ -118,7 +118,7 @@ Partial Public Module Consultas
 
         Catch excepcion As Exception
 
-            dbCmdSelectXMLSituacionExpediente.Dispose()
+            If Not (dbCmdSelectXMLSituacionExpediente Is Nothing) Then dbCmdSelectXMLSituacionExpediente.Dispose()
             dbCmdSelectXMLSituacionExpediente = Nothing
 
             Generic.Log.Server.LogServer.SaveErrorInLogFile(excepcion)
@@ -170,7 +170,7 @@ Partial Public Module Consultas
 
         Catch excepcion As Exception
 
-            dbCmdSelectXMLSituacionExpedienteDeObjetoUnicoAvisableEnExpediente.Dispose()
+            If Not (dbCmdSelectXMLSituacionExpedienteDeObjetoUnicoAvisableEnExpediente Is Nothing) Then dbCmdSelectXMLSituacionExpedienteDeObjetoUnicoAvisableEnExpediente.Dispose()
             dbCmdSelectXMLSituacionExpedienteDeObjetoUnicoAvisableEnExpediente = Nothing
 
             Generic.Log.Server.LogServer.SaveErrorInLogFile(excepcion)
@@ -281,7 +281,7 @@ Partial Public Module Consultas
 
         Catch excepcion As Exception
 
-            dbCmdSelectXMLDomiciliosEntidad.Dispose()
+            If Not (dbCmdSelectXMLDomiciliosEntidad Is Nothing) Then dbCmdSelectXMLDomiciliosEntidad.Dispose()
             dbCmdSelectXMLDomiciliosEntidad = Nothing
 
             Generic.Log.Server.LogServer.SaveErrorInLogFile(excepcion)
@@ -327,7 +327,7 @@ Partial Public Module Consultas
 
         Catch excepcion As Exception
 
-            dbCmdSelectXMLDocumento.Dispose()
+            If Not (dbCmdSelectXMLDocumento Is Nothing) Then dbCmdSelectXMLDocumento.Dispose()
             dbCmdSelectXMLDocumento = Nothing
 
             Generic.Log.Server.LogServer.SaveErrorInLogFile(excepcion)
@@ -367,7 +367,7 @@ Partial Public Module Consultas
 
         Catch excepcion As Exception
 
-            dbCmdSelectXMLExpediente.Dispose()
+            If Not (dbCmdSelectXMLExpediente Is Nothing) Then dbCmdSelectXMLExpediente.Dispose()
             dbCmdSelectXMLExpediente = Nothing
 
             Generic.Log.Server.LogServer.SaveErrorInLogFile(excepcion)
