@@ -534,8 +534,10 @@ Partial Public Module Consultas
 
       Catch oEx As Exception
 
-         dbCmdSelectDocumentoSqlServer.Dispose()
-         dbCmdSelectDocumentoSqlServer = Nothing
+         If Not (dbCmdSelectDocumentoSqlServer Is Nothing) Then
+            dbCmdSelectDocumentoSqlServer.Dispose()
+            dbCmdSelectDocumentoSqlServer = Nothing
+         End If
 
          LogServer.SaveErrorInLogFile(oEx)
          Throw New Generic.Log.LogSavedException()
@@ -646,8 +648,10 @@ Partial Public Module Consultas
          Return Database("DBCentral").NewCommand(sb.ToString())
 
       Catch oEx As Exception
-         dbCmdSelectConcellosDocumento.Dispose()
-         dbCmdSelectConcellosDocumento = Nothing
+         If Not (dbCmdSelectConcellosDocumento Is Nothing) Then
+            dbCmdSelectConcellosDocumento.Dispose()
+            dbCmdSelectConcellosDocumento = Nothing
+         End If
 
          LogServer.SaveErrorInLogFile(oEx)
          Throw New Generic.Log.LogSavedException()
@@ -720,8 +724,10 @@ Partial Public Module Consultas
          Return Database("DBCentral").NewCommand(sb.ToString())
 
       Catch oEx As Exception
-         dbCmdSelectDocumentoCertVisado.Dispose()
-         dbCmdSelectDocumentoCertVisado = Nothing
+         If Not (dbCmdSelectDocumentoCertVisado Is Nothing) Then
+            dbCmdSelectDocumentoCertVisado.Dispose()
+            dbCmdSelectDocumentoCertVisado = Nothing
+         End If
 
          LogServer.SaveErrorInLogFile(oEx)
          Throw New Generic.Log.LogSavedException()
@@ -772,8 +778,10 @@ Partial Public Module Consultas
          Return Database("DBCentral").NewCommand(sb.ToString())
 
       Catch oEx As Exception
-         dbCmdSelectDocumentoOleDb.Dispose()
-         dbCmdSelectDocumentoOleDb = Nothing
+         If Not (dbCmdSelectDocumentoOleDb Is Nothing) Then
+            dbCmdSelectDocumentoOleDb.Dispose()
+            dbCmdSelectDocumentoOleDb = Nothing
+         End If
 
          LogServer.SaveErrorInLogFile(oEx)
          Throw New Generic.Log.LogSavedException()
