@@ -108,9 +108,9 @@ Partial Public Module Consultas
             ' Here the plain id_colegiado is aliased as id_colegiado_actual, while the
             ' single-colegiado queries read the real id_colegiado_actual column.
             sbSql.Append("SELECT arq_colegiados.id_colegiado AS id_colegiado_actual  ")
-            ' When there is no organismo name, the name is built from nombre and apellido2
-            ' only, and apellido1 is left out.
-            sbSql.Append(", iif ( isnull(datos_entidades_organismos.nombre), datos_entidades_personas.nombre + ' ' + datos_entidades_personas.apellido2 ")
+            ' When there is no organismo name, the name is built from nombre, apellido1 and
+            ' apellido2.
+            sbSql.Append(", iif ( isnull(datos_entidades_organismos.nombre), datos_entidades_personas.nombre + ' ' + datos_entidades_personas.apellido1 + ' ' + datos_entidades_personas.apellido2 ")
             sbSql.Append(" , datos_entidades_organismos.nombre ")
             sbSql.Append(") AS nombre , ")
             ' The constant columns (Funciones, Funcion, id_Sociedad, id_funcion) only give
@@ -589,8 +589,8 @@ Partial Public Module Consultas
             'Montamos el comando SQL
             sbSql = New System.Text.StringBuilder(2000)
             sbSql.Append("SELECT Documentos_Encargantes.id_Encargante,0 as Id_Representante, ")
-            sbSql.Append(" IIF(Datos_Entidades_Entidades.NIF,Datos_Entidades_Entidades.NIF, ' ') as nif, ")
-            sbSql.Append(" IIf(Datos_Entidades_Organismos.Nombre,Datos_Entidades_Organismos.Nombre, DATOS_ENTIDADES_Personas.Nombre+' '+DATOS_ENTIDADES_Personas.Apellido1+'  '+DATOS_ENTIDADES_Personas.Apellido2) as Nombre, ")
+            sbSql.Append(" IIF(IsNull(Datos_Entidades_Entidades.NIF), ' ', Datos_Entidades_Entidades.NIF) as nif, ")
+            sbSql.Append(" IIf(IsNull(Datos_Entidades_Organismos.Nombre), DATOS_ENTIDADES_Personas.Nombre+' '+DATOS_ENTIDADES_Personas.Apellido1+'  '+DATOS_ENTIDADES_Personas.Apellido2, Datos_Entidades_Organismos.Nombre) as Nombre, ")
             sbSql.Append(" Documentos_Encargantes.porcentaje, ")
             sbSql.Append(" iif(DATOS_ENTIDADES_Personas.Id_Entidad,DATOS_ENTIDADES_Personas.Id_Entidad,DATOS_ENTIDADES_Organismos.Id_Entidad) as id_entidad, ")
             sbSql.Append(" DATOS_ENTIDADES_Organismos.id_tipo_organismo as TipoOrganismo,  documentos_encargantes.Id_Documento ")
@@ -612,7 +612,7 @@ Partial Public Module Consultas
             If Not bsoloencargantes Then
                 sbSql.Append(" union ")
                 sbSql.Append(" SELECT      Encargantes_Representantes.id_Encargante, Encargantes_Representantes.id_Representante,'' as Nif,")
-                sbSql.Append(" 'R-'+IIf(Datos_Entidades_Organismos.Nombre,Datos_Entidades_Organismos.Nombre,DATOS_ENTIDADES_Personas.Nombre+' '+DATOS_ENTIDADES_Personas.Apellido1+'  '+DATOS_ENTIDADES_Personas.Apellido2)+ ' ('+IIF(Datos_Entidades_Entidades_1.NIF,Datos_Entidades_Entidades_1.NIF, ' ')+')'   as Nombre, ")
+                sbSql.Append(" 'R-'+IIf(IsNull(Datos_Entidades_Organismos.Nombre),DATOS_ENTIDADES_Personas.Nombre+' '+DATOS_ENTIDADES_Personas.Apellido1+'  '+DATOS_ENTIDADES_Personas.Apellido2,Datos_Entidades_Organismos.Nombre)+ ' ('+IIF(IsNull(Datos_Entidades_Entidades_1.NIF), ' ', Datos_Entidades_Entidades_1.NIF)+')'   as Nombre, ")
                 sbSql.Append(" 0 as Porcentaje, DATOS_ENTIDADES_ENTIDADES.id_entidad, DATOS_ENTIDADES_Organismos.id_tipo_organismo as TipoOrganismo, Encargantes_Representantes.Id_Documento ")
                 sbSql.Append(" FROM (((Encargantes_Representantes INNER JOIN ")
                 sbSql.Append(" DATOS_ENTIDADES_Entidades AS DATOS_ENTIDADES_Entidades_1 ")
