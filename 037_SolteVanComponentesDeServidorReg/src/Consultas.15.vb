@@ -152,8 +152,10 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
-            dbCmd = Nothing
+            If dbCmd IsNot Nothing Then
+                dbCmd.Dispose()
+                dbCmd = Nothing
+            End If
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
         Finally
