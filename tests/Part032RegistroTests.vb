@@ -499,4 +499,52 @@ Public Class Part032RegistroTests
         End Using
     End Sub
 
+    ''' <summary>A node of the document structure holding the given attributes (pairs of TipoAtributos and value), as its screen keeps them.</summary>
+    Private Shared Function NodoConAtributos(ByVal sTexto As String, ByVal ParamArray aoAtributos() As Object) As TreeNode
+        Dim htAtributos As New Hashtable
+        For i As Integer = 0 To aoAtributos.Length - 1 Step 2
+            htAtributos(aoAtributos(i)) = New AtributoEstructuraDocumental With {.TipoDeAtributo = CType(aoAtributos(i), TipoAtributos), .Valor = aoAtributos(i + 1)}
+        Next
+        Return New TreeNode(sTexto) With {.Tag = htAtributos}
+    End Function
+
+    ''' <summary>
+    ''' FormEstructuraDocumental: the XML sent for a file signed inside (TIPOFIRMA 2) whose signatures are known is well formed, with
+    ''' its signed element once and a signer's name holding an ampersand.
+    ''' </summary>
+    <Test>
+    Public Sub EstructuraDocumentalWritesTheXmlOfASignedFile()
+        Dim dtFirmas As New DataTable
+        For Each sColumna As String In New String() {"IdEntidad", "CA", "NumeroSerie", "FechaFirma", "NifEnArchivo", "NombreEnArchivo", "NombreCaEnArchivo", "FechaInicioValidezCertificado", "FechaFinValidezCertificado"}
+            dtFirmas.Columns.Add(sColumna)
+        Next
+        dtFirmas.Rows.Add("7", "4", "ABC", "2026-01-01", "12345678Z", "Pena & Rios SL", "FNMT", "2025-01-01", "2028-01-01")
+        Dim oNodo As TreeNode = NodoConAtributos("planos.pdf", TipoAtributos.FirmasDigitales, "1", TipoAtributos.ArchivoIdElementoFirmado, 40,
+                                                 TipoAtributos.TipoFirma, 2, TipoAtributos.DatosFirmasArchivo, dtFirmas)
+        Dim oCodigo As Object = System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FormEstructuraDocumentalCode))
+        Dim sXml As String = CStr(GetType(FormEstructuraDocumentalCode).GetMethod("GenerarXMLFichero", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oCodigo, New Object() {oNodo}))
+        Dim oXml As New System.Xml.XmlDocument
+        oXml.LoadXml(sXml)
+        Check.AreEqual("40 7$4$ABC$2026-01-01$12345678Z$Pena & Rios SL$FNMT$2025-01-01$2028-01-01", oXml.DocumentElement.GetAttribute("IDELEMENTOFIRMADO") & " " & oXml.DocumentElement.GetAttribute("FIRMASNUEVAS"))
+    End Sub
+
+    ''' <summary>
+    ''' FormEstructuraDocumental: a file of a document that two members must sign, signed only by the second, is not signed by all.
+    ''' </summary>
+    <Test>
+    Public Sub EstructuraDocumentalFindsAFileNotSignedByAllMembers()
+        Dim dtFirmas As New DataTable
+        dtFirmas.Columns.Add("IdEntidad", GetType(Integer))
+        dtFirmas.Columns.Add("FechaFinValidezCertificado", GetType(Date))
+        dtFirmas.Rows.Add(2, Date.Today.AddYears(2))
+        Dim oDocumento As TreeNode = NodoConAtributos("Proyecto básico", TipoAtributos.TipoNodo, TipoNodo.Documento, TipoAtributos.EntidadesColegiadosFirmantes, New ArrayList From {1, 2})
+        Dim oCarpeta As TreeNode = NodoConAtributos("Planos", TipoAtributos.TipoNodo, TipoNodo.Directorio)
+        Dim oFichero As TreeNode = NodoConAtributos("planos.pdf", TipoAtributos.IdTipoTituloDocumento, 5, TipoAtributos.IdObjetoUnicoWorkflow, -1, TipoAtributos.DatosFirmasArchivo, dtFirmas)
+        oDocumento.Nodes.Add(oCarpeta)
+        oCarpeta.Nodes.Add(oFichero)
+        Dim oCodigo As Object = System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FormEstructuraDocumentalCode))
+        Dim bFirmado As Boolean = CBool(GetType(FormEstructuraDocumentalCode).GetMethod("bFicheroFirmadoPorTodosPorDentro", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oCodigo, New Object() {oFichero, False}))
+        Check.AreEqual(False, bFirmado, "member 1 has not signed")
+    End Sub
+
 End Class
