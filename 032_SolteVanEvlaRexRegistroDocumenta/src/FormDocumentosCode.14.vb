@@ -211,16 +211,16 @@ Partial Public Class FormDocumentosCode
         Try
             m_frm.Cursor = Cursors.WaitCursor
 
-            ' The flag is toggled first, and the stored value is derived from the new state:
-            ' off becomes on and writes "1". If the update fails, the menu keeps the toggled
-            ' state.
-            m_frm.WinMenuInterterritorial.PictureVisible = Not m_frm.WinMenuInterterritorial.PictureVisible
+            ' The stored value is the toggled state: off becomes on and writes "1". The menu
+            ' shows the toggled state only once it is stored.
+            Dim bInterterritorial As Boolean = Not m_frm.WinMenuInterterritorial.PictureVisible
 
             'Insertar el valor que indica en la tabla de Documento el encargo Interterritorial
             'NO SE GUARDAN ACTUALIZACIÓN, NO SE CONTROLA DIRTY NI TIMESTAMP
             deDoc.UpdateValorCampoEnDocumento(Nothing, m_iIdExpediente, m_iIdDocumento, "Interterritorial",
-                                              IIf(m_frm.WinMenuInterterritorial.PictureVisible, "1", "0"),
+                                              IIf(bInterterritorial, "1", "0"),
                                               EstadoDeUsuario.UsuarioConectado)
+            m_frm.WinMenuInterterritorial.PictureVisible = bInterterritorial
 
         Catch ex As LogSavedException
             Throw ex
