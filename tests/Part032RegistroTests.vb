@@ -248,6 +248,54 @@ Public Class Part032RegistroTests
     End Sub
 
     ''' <summary>
+    ''' FormEtiquetasDeVisado on a visaed document whose case file has no title, with no label yet: moving past the last
+    ''' label opens a new one filled from the document (its title), the work left blank, with no message.
+    ''' </summary>
+    <Test>
+    Public Sub EtiquetasDeVisadoOpensANewLabelOfACaseFileWithoutTitle()
+        StandInDatabase.Create("DBCache")
+        Dim sCache As String = Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb")
+        ' The labels' book that the screen reads (schema/Servidor.sql does not hold it).
+        StandInDatabase.Run(StandInDatabase.Create("DBCentral"), "CREATE TABLE Documento_Etiquetas_Visado (Id_Expediente int, Id_Documento int, Id_Etiqueta int, Expediente_Codigo nvarchar(50), " &
+                            "Documento_Codigo nvarchar(50), Fecha_Visado datetime, Num_Pegatinas int, Expediente_Titulo nvarchar(255), Situacion nvarchar(255), Municipio nvarchar(255), " &
+                            "Documento_Titulo nvarchar(255), Superficie nvarchar(50), PEM nvarchar(50), Colegiados nvarchar(255), Encargantes nvarchar(255), Fecha_Alta datetime);")
+        File.Copy(sCache, Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb"))
+        Dim dSetDocumento As New DataSet()
+        Dim dtDocumento As DataTable = dSetDocumento.Tables.Add("Documento")
+        For Each sColumna As String In New String() {"Expediente_Codigo", "Expediente_Titulo", "Titulo", "Titulo_Complementario"}
+            dtDocumento.Columns.Add(sColumna)
+        Next
+        dtDocumento.Columns.Add("fecha_visado", GetType(Date))
+        dtDocumento.Rows.Add("2026/0001", DBNull.Value, "Proyecto básico", DBNull.Value, New Date(2026, 3, 2))
+        dSetDocumento.Tables.Add("Encargantes").Columns.Add("nombre")
+        Dim dtColegiados As DataTable = dSetDocumento.Tables.Add("Colegiados")
+        For Each sColumna As String In New String() {"firma", "id_sociedad", "id_colegiado_actual"}
+            dtColegiados.Columns.Add(sColumna, GetType(Integer))
+        Next
+        Dim dtDatos As DataTable = dSetDocumento.Tables.Add("ResumenDatosTecnicos")
+        dtDatos.Columns.Add("PEM")
+        dtDatos.Columns.Add("Superficie")
+        dtDatos.Rows.Add(DBNull.Value, DBNull.Value)
+        Dim dSetDirecciones As New DataSet()
+        dSetDirecciones.Tables.Add("Direcciones").Columns.Add("Calle")
+        dSetDirecciones.Tables(0).Columns.Add("Municipio")
+        dSetDirecciones.Tables(0).Rows.Add(DBNull.Value, DBNull.Value)
+        ' As in TorneRa, where the screen runs.
+        Dim bTornera As Boolean = SolteVan.ComponentesDeServidor.Constantes.TORNERA
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
+        Try
+            Using frm As New FormEtiquetasDeVisado(1, 1, "2026/0001,1", dSetDocumento, dSetDirecciones)
+                Check.AreEqual(0, CerrandoMensajes(Sub() frm.Show()).Count, "loaded without errors")
+                Dim asMensajes As List(Of String) = CerrandoMensajes(Sub() Disparar(Campo(Of Control)(frm, "RecordNavigationControlEtiquetas"), "CurrentRecordChanged", New Syncfusion.Windows.Forms.CurrentRecordEventArgs(1)))
+                Check.AreEqual(0, asMensajes.Count, "no message: " & String.Join("|", asMensajes))
+                Check.AreEqual("Proyecto básico", Campo(Of Control)(frm, "WinTextBoxTituloDocumento").Text, "the document's title")
+            End Using
+        Finally
+            SolteVan.ComponentesDeServidor.Constantes.TORNERA = bTornera
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' FormDocumentacionFisica on a document: Load lists its paper documentation (kind, office); Editar, another kind
     ''' ticked and Aceptar store the entry under the new kind with its scanned file.
     ''' </summary>
