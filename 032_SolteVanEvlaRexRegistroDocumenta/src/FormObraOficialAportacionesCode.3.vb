@@ -88,6 +88,7 @@ Partial Public Class FormObraOficialAportacionesCode
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
+            m_bLanzarEventos = True
             oDoc = Nothing
             oDatosTecnicos = Nothing
         End Try
