@@ -2295,7 +2295,7 @@ Public Class NuevoCalculoComplejidad
 
                     For iSubRow = 0 To dSetTipos.Tables("TIPOS_Reformas_Parciales_Instalaciones").Rows.Count - 1
                         rRowDestino = dSetTipos.Tables("TIPOS_Reformas_Parciales_Instalaciones").Rows(iSubRow)
-                        If Not IsDBNull(rRowDestino.Item("equivalencias_anterior")) AndAlso rRowDestino.Item("equivalencias_anterior").ToString.Contains("|" & iIdOrigen) Then
+                        If Not IsDBNull(rRowDestino.Item("equivalencias_anterior")) AndAlso Array.IndexOf(rRowDestino.Item("equivalencias_anterior").ToString.Split("|"c), iIdOrigen.ToString) >= 0 Then
                             'As? obtenemos las nuevas
                             If dSetDatosACalcular.Tables("ReformasParcialesInstalaciones").Select("Id_Reforma_Parcial_Instalacion='" & rRowDestino.Item("Id_Reforma_Parcial_Instalacion") & "'").Count <= 0 Then
                                 rRowOrigen.Item("Id_Reforma_Parcial_Instalacion") = rRowDestino.Item("Id_Reforma_Parcial_Instalacion")
@@ -2310,7 +2310,11 @@ Public Class NuevoCalculoComplejidad
 
                 ' The installation items follow the same rules: rename when the new id is free,
                 ' otherwise remove the old row.
-                For Each iSection In oHashClaveValor.Keys
+                aIndices = New Integer(oHashClaveValor.Count - 1) {}
+                oHashClaveValor.Keys.CopyTo(aIndices, 0)
+                Array.Sort(aIndices)
+                Array.Reverse(aIndices)
+                For Each iSection In aIndices
                     dSetDatosACalcular.Tables("ReformasParcialesInstalaciones").Rows.RemoveAt(iSection)
                 Next
 
