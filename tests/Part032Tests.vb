@@ -408,4 +408,27 @@ Public Class Part032Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The whole incidence catalogue (UCCatalogoIncidencias.CargarCatalogoBBDD) that fills exactly two pages of 114 entries
+    ''' (3 blocks of 38 rows): its two group headers and 226 incidences. The second page shows its 38 rows, not none.
+    ''' </summary>
+    <Test>
+    Public Sub CatalogoIncidenciasMuestraSuUltimaPaginaLlena()
+        StandInDatabase.Create("DBCentral")
+        Dim oCache As Generic.Databases.DBProvider = StandInDatabase.Create("DBCache")
+        Dim sAltas As New Text.StringBuilder
+        For i As Integer = 100 To 322
+            sAltas.Append("INSERT INTO Tipos_Incidencias_Incidencias (Id_Incidencia, Retiene, Titulo, Formato, OrdenalIncidencia) VALUES (" & i & ", 0, 'I" & i & "', 2, " & i & ");" & vbLf)
+            sAltas.Append("INSERT INTO Tipos_Incidencias_Incidencias_Idiomas (Id_Incidencia, Id_Idioma, Titulo, Texto) VALUES (" & i & ", 1, 'I" & i & "', 'T');" & vbLf)
+            sAltas.Append("INSERT INTO Tipos_Incidencias_Grupos_Incidencias (Id_Grupo, Id_Incidencia) VALUES (12, " & i & ");" & vbLf)
+        Next
+        StandInDatabase.Run(oCache, sAltas.ToString())
+        Using oCatalogo As New UCCatalogoIncidencias()
+            oCatalogo.Idioma = 1
+            oCatalogo.CargarCatalogoBBDD(New ArrayList)
+            oCatalogo.MostrarPaginaSiguiente()
+            Check.AreEqual(38, Campo(Of DataView)(oCatalogo, "m_dViewIncidencias").Count, "rows on the last page")
+        End Using
+    End Sub
+
 End Class
