@@ -431,4 +431,23 @@ Public Class Part032Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Pmb of a new official-works record (FormObraOficialAportacionesCode.MuestraPmb, run by the Pmb button and by Enter
+    ''' in Pc), its Pmb box cleared (as ResetControles leaves it): Pc 1350, not administrative, no social housing, gives 1350 / 1.35 = 1000.
+    ''' </summary>
+    <Test>
+    Public Sub ObraOficialCalculaLaPmbDeUnRegistroNuevo()
+        StandInDatabase.Create("DBCentral")
+        StandInDatabase.Create("DBCache")
+        Dim frm As FormObraOficialAportaciones = Nothing
+        CerrandoMensajes(Sub() frm = New FormObraOficialAportaciones(1, 1, "1", 1, 1, 0, 1, 1))
+        Using frm
+            Campo(Of WinTextBox)(frm, "textboxPmb").Text = ""
+            Campo(Of WinTextBox)(frm, "textboxPc").Text = "1350"
+            Dim oCodigo As Object = Campo(Of Object)(frm, "m_oFormCode")
+            oCodigo.GetType().GetMethod("MuestraPmb", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, Nothing)
+            Check.AreEqual(1000.0, Campo(Of WinTextBox)(frm, "textboxPmb").DecimalNumber, "Pmb")
+        End Using
+    End Sub
+
 End Class
