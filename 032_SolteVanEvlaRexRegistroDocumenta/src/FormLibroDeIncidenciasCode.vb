@@ -278,12 +278,10 @@ Public Class FormLibroDeIncidenciasCode
                     If m_bNuevaIncidencia Then
                         bGuardadoOk = GuardarNuevaIncidencia()
                         If bGuardadoOk Then
-                            ' The new row is appended at the end of the table. The 1-based
-                            ' index moves one past its old value, which matches the new row
-                            ' when the last record, or no record, was shown before. With 3
-                            ' rows and index 3, the new book is Rows(3) and the index becomes
-                            ' 4. With an empty table, the index goes from 0 to 1.
-                            m_iRowIndiceActual = m_iRowIndiceActual + 1
+                            ' The new row is appended at the end of the table, so the 1-based
+                            ' index moves to the last row, whichever record was shown before.
+                            ' With 3 rows before, the new book is Rows(3) and the index becomes 4.
+                            m_iRowIndiceActual = m_iNumRows
                         End If
                     Else
                         bGuardadoOk = GuardarCambios()
