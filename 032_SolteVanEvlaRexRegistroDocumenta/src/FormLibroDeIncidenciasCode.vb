@@ -323,7 +323,7 @@ Public Class FormLibroDeIncidenciasCode
                         m_frmMeFormLibroDeIncidencias.Refresh()
                         'Asignamos numero oficial
                         If IsNumeric(m_frmMeFormLibroDeIncidencias.WinTextBoxNumero.Text) AndAlso CDbl(m_frmMeFormLibroDeIncidencias.WinTextBoxNumero.Text) < 0 Then
-                            NuevoNumeroOrdenAnual()
+                            NuevoNumeroAnual()
                         End If
                         ' The printed flag is stored as Impresion = 1 through GuardarCambios,
                         ' which updates the row at m_iRowIndiceActual.
