@@ -103,9 +103,7 @@ Partial Public Class FormObraOficialAportacionesCode
             End With
 
         Catch oEx As Generic.Log.LogSavedException
-            ' Undoes the edited or added row so the table matches the server state. This happens
-            ' only for LogSavedException; other exceptions are logged and rethrown without this
-            ' rollback.
+            ' Undoes the edited or added row so the table matches the server state.
             m_dSetDatosTecnicos.Tables("Documentos_Datos_Tecnicos").RejectChanges()
 
             Throw oEx
@@ -114,6 +112,7 @@ Partial Public Class FormObraOficialAportacionesCode
             ' LogSavedException is rethrown as is because it was already logged, so each error is
             ' logged once.
             Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
+            m_dSetDatosTecnicos.Tables("Documentos_Datos_Tecnicos").RejectChanges()
             Throw New Generic.Log.LogSavedException
         Finally
             oDatosTecnicos = Nothing
