@@ -225,7 +225,7 @@ Public Class wizardArquitectoDeDocumento4
 
     Private Sub textBoxPorcentaje_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles textBoxPorcentaje.KeyUp
         Try
-            ChequeaValores(True)
+            ChequeaValores(False)
         Catch oLogEx As Generic.Log.LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oLogEx.Message)
         Catch ex As Exception
