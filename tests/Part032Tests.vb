@@ -450,4 +450,30 @@ Public Class Part032Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The start panel's tree (032 UcExploradorExpedientes) opens the node of a document whose number is above 255, as a
+    ''' document brought from the server has: its sections (the Incidencias node among them) come under it.
+    ''' </summary>
+    <Test>
+    Public Sub ExploradorAbreUnDocumentoDeNumeroAlto()
+        Part021ArchivoTests.EnTorneRa(AddressOf ExploradorDocumentoAlto)
+    End Sub
+
+    Public Shared Sub ExploradorDocumentoAlto()
+        Using frm As SolteVan.TorneRa.Aplicacion4.MDI = Part021ArchivoTests.Ventana()
+            Dim iDocumento As Integer = DocumentoNuevo(frm)
+            ' The document numbered 300, and its structure's rows with it.
+            For Each sTabla As String In New String() {"Documentos", "Estructura_Documental"}
+                StandInDatabase.Run(Generic.Databases.Database.Item("DBCentral"), "UPDATE " & sTabla & " SET Id_Documento = 300 WHERE Id_Expediente = 5 AND Id_Documento = " & iDocumento & ";" & vbLf)
+            Next
+            Dim oExplorador As UcExploradorExpedientes = CType(GetType(SolteVan.TorneRa.Aplicacion4.MDI).GetProperty("UcExploradorExpedientes1", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frm), UcExploradorExpedientes)
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Part021ArchivoTests.Campo(Of Control)(oExplorador, "WinPictureRefrescar"), New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Dim oNodo As TreeNode = oExplorador.TreeViewDocs.Nodes.Cast(Of TreeNode).Single(Function(n) CInt(oExplorador.ObtenerValorAtributoEnNodo(n, UcExploradorExpedientes.TipoAtributos.IdDocumento)) = 300)
+            oNodo.Expand()
+            GuiColores.Esperar()
+            Check.AreEqual(1, oNodo.Nodes.Cast(Of TreeNode).Count(Function(n) CInt(oExplorador.ObtenerValorAtributoEnNodo(n, UcExploradorExpedientes.TipoAtributos.TipoNodo)) = UcExploradorExpedientes.TipoNodo.Incidencias), "the Incidencias node under the document")
+        End Using
+    End Sub
+
 End Class
