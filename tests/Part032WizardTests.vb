@@ -128,6 +128,57 @@ Public Class Part032WizardTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Step 3 of a later document, left with the last surfaces to be cloned for a type that asks for them
+    ''' and entered again for a type that asks for none, clones no surfaces.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentoNuevo3ClonesNoSurfacesForATypeWithoutThem()
+        Dim dTipos As New DataSet
+        Dim dTitulos As DataTable = Tabla(dTipos, "Tipos_Documentos_Titulos", "Tipos_Documentos_Titulos.Id_Tipo_Documento_Titulo", "definicion", "Referencia_Legal", "Articulo", "Requiere_superficies")
+        dTitulos.Rows.Add("25", "Proyecto básico", "", "", "1")
+        dTitulos.Rows.Add("26", "Estudio geotécnico", "", "", "0")
+        Tabla(dTipos, "Tipos_Documentos_Grupos_Documentales", "Id_Tipo_Documento", "Id_Grupo_Documental", "Fecha_Final")
+        Tabla(dTipos, "TIPOS_Grupos_documentales_Documentacion", "Id_Grupo_Documental", "Id_Documentacion", "Orden", "Recurso_Imagen", "Id_Documentacion_Padre")
+        Tabla(dTipos, "Tipos_Wizard_Documentos_Grupos_Tematicos", "Id_Tipo_Grupo_Tematico", "Id_Tipo_Documento_Titulo", "Id_Tipo_Rama")
+        Dim oRecursos As New Generic.Resources.ResourceItem With {.ResourceName = "SolteVan.TorneRa.Recursos"}
+        oRecursos.AddImagesResource("imagenestraza")
+        Generic.Resources.ResourcesPool.AddResourceItem(1, oRecursos)
+
+        Dim oPaso As New WizardDocumentoNuevo3
+        Using frm As FormWizard = Asistente(oPaso, "DOCUMENTONUEVODATOS", DatosExpediente(), "DOCUMENTONUEVOTIPOS", dTipos, "DOCUMENTONUEVOTIPOGRUPOTEMATICO", 1,
+                                            "DOCUMENTONUEVOTIPODOCUMENTOSELECCIONADO", 25, "DOCUMENTONUEVOPRIMERDOCUMENTO", 0, "DOCUMENTONUEVOIDTITULOACAMBIAR", 0)
+            Control(Of CheckBox)(oPaso, "chkSuperficies").Checked = True
+            Dim hChoices As Hashtable = Elecciones(frm, oPaso)
+            Check.AreEqual(1, CInt(hChoices("DOCUMENTONUEVOCOPIARULTIMASUPERFICIES")), "the surfaces cloned")
+            hChoices("DOCUMENTONUEVOTIPODOCUMENTOSELECCIONADO") = 26
+            oPaso.SetUserChoice(hChoices)
+            Check.AreEqual(0, CInt(Elecciones(frm, oPaso)("DOCUMENTONUEVOCOPIARULTIMASUPERFICIES")), "no surfaces for the other type")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The other author's step (Fase de seguridad y salud) lets the wizard finish only once the author's
+    ''' name and type are given.
+    ''' </summary>
+    <Test>
+    Public Sub AutorESSFinishesOnlyWithNameAndType()
+        StandInDatabase.Run(StandInDatabase.Create("DBCache"), String.Join(vbLf, New String() {
+            "CREATE TABLE Tipos_Estudios_Seguridad_Salud_Autores (Id_Tipo_Autor INTEGER NOT NULL PRIMARY KEY, Fecha_Inicial DATETIME, Fecha_Final DATETIME);",
+            "CREATE TABLE Tipos_Estudios_Seguridad_Salud_Autores_Idiomas (Id_Tipo_Autor INTEGER NOT NULL, Id_Idioma INTEGER NOT NULL, Nombre VARCHAR(100));",
+            "INSERT INTO Tipos_Estudios_Seguridad_Salud_Autores (Id_Tipo_Autor, Fecha_Inicial) VALUES (1, '2000-01-01');",
+            "INSERT INTO Tipos_Estudios_Seguridad_Salud_Autores_Idiomas (Id_Tipo_Autor, Id_Idioma, Nombre) VALUES (1, 1, 'Ingeniero');"}))
+        Dim oPaso As New wizardAutorESS(New DataTable)
+        Using frm As FormWizard = Asistente(oPaso)
+            Dim btFinish As Control = frm.Controls.Find("btFinish", True)(0)
+            Check.IsTrue(Not btFinish.Enabled, "no name yet")
+            Control(Of Control)(oPaso, "textNombreAutor").Text = "Xoán Vilar"
+            Control(Of WinComboBox)(oPaso, "comboTipoAutor").SelectedIndex = 0
+            Application.DoEvents()
+            Check.IsTrue(btFinish.Enabled, "name and type given")
+        End Using
+    End Sub
+
     ''' <summary>Step 4 offers to go on with the professional work's last version, and hands that version on.</summary>
     <Test>
     Public Sub DocumentoNuevo4HandsOnTheLastVersion()
