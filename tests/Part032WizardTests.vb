@@ -260,4 +260,42 @@ Public Class Part032WizardTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The document-architect wizard's last step, entered again after a function was chosen, shows that
+    ''' function and the member's collection management (from the local cache's TIPOS_Gestion_Cobro).
+    ''' </summary>
+    <Test>
+    Public Sub ArquitectoDeDocumento4KeepsTheFunctionChosen()
+        ' The cache's file goes beside the server's, in one folder (|DataDirectory|).
+        StandInDatabase.Create("DBCache")
+        Dim sCache As String = Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb")
+        Dim oDatabase As Generic.Databases.DBProvider = StandInDatabase.Create("DBCentral")
+        File.Copy(sCache, Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb"))
+        StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
+            "CREATE TABLE ARQ_Incompatibilidades (Id_Colegiado int NOT NULL, Descripcion nvarchar(255) NULL, Fecha_Final datetime NULL);",
+            "CREATE TABLE ARQ_Sanciones (Id_Colegiado int NOT NULL, Fecha_Inicial datetime NOT NULL, Fecha_Final datetime NULL);",
+            "CREATE TABLE ARQ_Descuentos_Personales (Id_Colegiado int NOT NULL, Identificador_Descuento int NULL, Porcentaje_Descuento float NULL, Fecha_Final datetime NULL);",
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (8, 1, '00000000T');",
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (8, 'Ana', 'Pazos', 'Rey', 1);",
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Colegiado_Actual, Id_Tipo_Colegiado, Id_Gestion_Cobro) VALUES (1234, 8, 1234, 1, 1);",
+            "INSERT INTO TIPOS_Documentos_Funciones_Colegiados_Idiomas (Id_Idioma, Nombre, id_Funcion) VALUES (1, 'Autor', 1);",
+            "INSERT INTO TIPOS_Documentos_Funciones_Colegiados_Idiomas (Id_Idioma, Nombre, id_Funcion) VALUES (1, 'Coautor', 2);"}))
+        Dim dColegiado As New DataTable
+        dColegiado.Columns.Add("Id_Colegiado_Actual", GetType(Integer))
+        dColegiado.Rows.Add(1234)
+        ' A failing step shows its error in a modal message; it is closed so the check below tells.
+        Using oCierre As New Timer With {.Interval = 100}
+            AddHandler oCierre.Tick, Sub() Application.OpenForms.OfType(Of WinMsgForm)().FirstOrDefault()?.Close()
+            oCierre.Start()
+            Dim oPaso As New wizardArquitectoDeDocumento4
+            Using frm As FormWizard = Asistente(oPaso, "ARQUITECTO_SELECCIONADO", New ArrayList(New Object() {dColegiado.Rows(0)}))
+                Dim cboFuncion As WinComboBox = Control(Of WinComboBox)(oPaso, "comboFuncion")
+                cboFuncion.SelectedValue = 1
+                oPaso.SetUserChoice(Elecciones(frm, oPaso))
+                Check.AreEqual("Autor", cboFuncion.Text, "the function chosen")
+                Check.AreEqual("Colegio", Control(Of WinComboBox)(oPaso, "comboGestionCobro").Text, "the member's collection management")
+            End Using
+        End Using
+    End Sub
+
 End Class
