@@ -198,6 +198,27 @@ Public Class Part032WizardTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The assessment's last step, for tipo de baremación 2, offers only the documents with a basic or execution
+    ''' phase, and hands on those of them ticked, not a document ticked before that it does not offer.
+    ''' </summary>
+    <Test>
+    Public Sub Baremacion3HandsOnOnlyTheOfferedDocumentsTicked()
+        Dim dDatos As New DataSet
+        Tabla(dDatos, "Baremacion_Fases_Anteriores", "id_expediente", "id_documento", "id_Fase", "id_Grupo", "instalacion", "porcen", "c", "honorarios", "seleccion").Rows.Add("40", "5", "3", "1", "0", "0", "0", "0", "0")
+        Dim dDocumentos As DataTable = Tabla(dDatos, "Baremacion_Documentos_Presupuestos_Anteriores", "id_expediente", "Expediente_codigo", "id_documento", "fecha_entrada", "fecha_visado", "id_tipo_baremacion",
+                                             "mc_positivo", "mc_negativo", "mc_aplicacion", "id_modulo", "Modulo", "ca", "ca_anual", "PMb", "Pmb_Entrada", "Pmb_Aplicacion", "C", "seleccion")
+        dDocumentos.Rows.Add("40", "E40", "5", "01/01/2024", "01/02/2024", "2", "100", "0", "0", "1", "1", "1", "1", "0", "0", "0", "0", "1")
+        dDocumentos.Rows.Add("40", "E40", "6", "01/01/2024", "01/02/2024", "1", "250", "0", "0", "1", "1", "1", "1", "0", "0", "0", "0", "1")
+
+        Dim oPaso As New wizardbaremacion3
+        Using frm As FormWizard = Asistente(oPaso, "DATOSTECNICOS", dDatos, "TIPO_BAREMACION", 2)
+            Dim hChoices As Hashtable = Elecciones(frm, oPaso)
+            Check.AreEqual("5", String.Join(",", CType(hChoices("DOCUMENTO_MODIFICAR"), ArrayList).ToArray()), "the basic phase's document")
+            Check.AreEqual(100.0, CDbl(hChoices("SUMA_MC")), "its mc")
+        End Using
+    End Sub
+
     ''' <summary>The templates' last step shows the format, file name and folder chosen, and hands on those changed.</summary>
     <Test>
     Public Sub Plantillas3HandsOnFormatNameAndFolder()
