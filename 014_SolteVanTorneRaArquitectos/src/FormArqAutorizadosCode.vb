@@ -926,9 +926,7 @@ Public Class FormArqAutorizadosCode
                     scommand = "regsvr32  /u " & """" & sPathCapicom & """"
                     Generic.ServiceComponents.Utilities.ExecuteCommandLineApp(scommand, True, False)
                     Me.m_oForm.Refresh()
-                    ' With no overwrite flag, Copy throws when capicom.dll already exists. The
-                    ' message is then skipped and the existing file is registered below.
-                    System.IO.File.Copy(Application.StartupPath & "\" & "capicom.dll", sPathCapicom)
+                    System.IO.File.Copy(Application.StartupPath & "\" & "capicom.dll", sPathCapicom, True)
                     Gui.Forms.WinMsgForm.ShowMsg("Capicom copiada en syswow64")
                     Me.m_oForm.Refresh()
                 Catch
