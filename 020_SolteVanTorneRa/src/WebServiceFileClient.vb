@@ -359,6 +359,7 @@ Public Class WebServiceFileClient
         Catch ex As BusinessException
             Throw ex
         Catch ex As Exception
+            SaveErrorInLogFile(ex, "Error al intentar recibir fichero")
             Throw New LogSavedException
         Finally
             If Not oStreamOrigen Is Nothing Then
