@@ -1414,6 +1414,7 @@ Public Class FormArchivosCategoriasTramitacionCode
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
+            LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
         Finally
             If Not fStream Is Nothing Then
