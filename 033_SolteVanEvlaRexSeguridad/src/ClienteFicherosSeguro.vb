@@ -394,11 +394,12 @@ Public Class ClienteFicherosSeguro
                     bwBuffer.Write(System.Text.Encoding.Unicode.GetBytes(sAuxBuffer))
                     bwBuffer.Flush()
 
-                    abTmp = msBuffer.GetBuffer
+                    abTmp = msBuffer.ToArray
                     iOffset += CInt(msBuffer.Length)
                 Catch ex As LogSavedException
                     Throw ex
                 Catch ex As Exception
+                    Generic.Log.Client.LogClient.SaveErrorInRemoteLogFile(ex)
                     Throw New LogSavedException
                 Finally
                     If Not bwBuffer Is Nothing Then
