@@ -22,6 +22,35 @@ Public Class Part034Tests
         Check.AreEqual(2, New ImpresionEnMemoria(New ArrayList() From {oConocido, oDesconocido}).Imprimir(), "pages")
     End Sub
 
+    ''' <summary>The debits list of the delegation: its total has the sign of the amounts printed above it.</summary>
+    <Test>
+    Public Sub DomiciliacionesSumanLosImportesQueImprimen()
+        RecursosDelInforme()
+        Dim dsInforme As DataSet = Transferencias("Banco do Noroeste")
+        dsInforme.DataSetName = "DOMICILIACIONES"
+        dsInforme.Tables("Transferencias").TableName = "Domiciliaciones"
+        dsInforme.Tables("Domiciliaciones").Columns.Add("Factura_Num")
+        Dim oDomiciliaciones As New ContenidoInformesImpresion(dsInforme)
+
+        Dim oTotal As LineaPintableInformesImpresion = Nothing
+        For i As Integer = 0 To oDomiciliaciones.NumeroLineas - 1
+            If oDomiciliaciones(i).ElementosLinea = 4 AndAlso CStr(oDomiciliaciones(i).GetContenido(2)).EndsWith(": ") Then oTotal = oDomiciliaciones(i)
+        Next
+        Check.AreEqual(LineaDe(oDomiciliaciones, "ANA PEREIRA SOUTO").GetContenido(5), oTotal.GetContenido(3), "total of the one debit")
+    End Sub
+
+    ''' <summary>A report without lines (a data set that is no known report) ends its part of the printing: the next report prints on its own page.</summary>
+    <Test>
+    Public Sub InformeSinLineasNoDetieneLaImpresion()
+        RecursosDelInforme()
+        Dim oVacio As New ContenidoInformesImpresion(New DataSet("OTRO"))
+        Dim oImpresion As New ImpresionEnMemoria(New ArrayList() From {oVacio, New ContenidoInformesImpresion(Transferencias("Banco do Noroeste"))})
+
+        Dim tImprimir As System.Threading.Tasks.Task(Of Integer) = System.Threading.Tasks.Task.Run(Function() oImpresion.Imprimir())
+        Check.IsTrue(tImprimir.Wait(30000), "printing ends")
+        Check.AreEqual(2, tImprimir.Result, "pages")
+    End Sub
+
     ''' <summary>
     ''' Prints the document's pages on A4 bitmaps, one after another as a preview does (Mono's
     ''' PrintDocument.Print wants an installed printer first); Imprimir gives the number of pages.
