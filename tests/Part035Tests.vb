@@ -72,6 +72,27 @@ Public Class Part035Tests
         Check.AreEqual(1, Cuenta(oDatabase, "SELECT COUNT(*) FROM HISTO_AVISOS WHERE Id_Aviso = 1 AND Id_Tipo_Canal = 3 AND Fecha_Aviso IS NOT NULL AND Usuario_Registra = 'Sistema'"), "in the history")
     End Sub
 
+    ''' <summary>An aviso whose message is no whole HTML page (the data queued when its series has no template) is mailed as well.</summary>
+    <Test>
+    Public Sub ColaAvisos_EnviaElAvisoSinPaginaHtml()
+        Dim oDatabase As DBProvider = AvisoEnCola("arquitecta@tortafen.test")
+        StandInDatabase.Run(oDatabase, "UPDATE COLA_AVISOS_PENDIENTES SET Mensaje = '<Datos><Documento>Documento registrado</Documento></Datos>' WHERE Id_Aviso = 1;" & vbLf)
+        Using oCorreo As New SmtpStandIn.SmtpServer(2525)
+            ColaAvisos.ProcesadoDeCola = True
+            ColaAvisos.ArrancaHiloProcesadorDeCola()
+            Try
+                Esperar(Function() Cuenta(oDatabase, "SELECT COUNT(*) FROM HISTO_AVISOS") > 0, "the aviso in the history")
+            Finally
+                ColaAvisos.FinalizaHilo()
+                Threading.Thread.Sleep(1500)
+            End Try
+
+            Check.AreEqual(1, oCorreo.Mensajes.Count, "mails")
+            Check.AreEqual("arquitecta@tortafen.test", oCorreo.Mensajes(0).Para(0))
+        End Using
+        Check.AreEqual(0, Cuenta(oDatabase, "SELECT COUNT(*) FROM COLA_AVISOS_DESTINOS_PENDIENTES"), "destinations pending")
+    End Sub
+
     ''' <summary>The mail server refuses the address: support is told, and the aviso and its destination stay queued.</summary>
     <Test>
     Public Sub ColaAvisos_CorreoRechazadoSeQuedaEnLaCola()
