@@ -92,11 +92,11 @@ Partial Public Class ConceptosEconomicos
                         dPorcentajeDescuentoColegiado = CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
                     End If
 
-                    ' When a refundido row exists it replaces the colegiado rate read just
-                    ' above, so the sum then uses colegio + refundido.
+                    ' When a refundido row exists its rate is added to the colegiado rate read
+                    ' just above, as all three are applied below.
                     dSetDescuento = dSetGetInfoDescuentoFromDb(TiposAyudaTramite.DescuentoRefundidoFijo, dtFechaInicialEstado.Year, iIdDelegacionEntidad, iIdTratamientoFormato)
                     If (dSetDescuento.Tables(TABLA_TIPOS_CONCEPTOS_ECONOMICOS).Rows.Count > 0) Then
-                        dPorcentajeDescuentoColegiado = CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
+                        dPorcentajeDescuentoColegiado += CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
                     End If
                 Else
                     dSetDescuento = dSetGetInfoDescuentoFromDb(TiposAyudaTramite.DescuentoColegioOficioOficialFijo, dtFechaInicialEstado.Year, iIdDelegacionEntidad, iIdTratamientoFormato)
@@ -111,7 +111,7 @@ Partial Public Class ConceptosEconomicos
 
                     dSetDescuento = dSetGetInfoDescuentoFromDb(TiposAyudaTramite.DescuentoRefundidoOficioOficialFijo, dtFechaInicialEstado.Year, iIdDelegacionEntidad, iIdTratamientoFormato)
                     If (dSetDescuento.Tables(TABLA_TIPOS_CONCEPTOS_ECONOMICOS).Rows.Count > 0) Then
-                        dPorcentajeDescuentoColegiado = CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
+                        dPorcentajeDescuentoColegiado += CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
                     End If
                 End If
 
@@ -375,6 +375,8 @@ Partial Public Class ConceptosEconomicos
                 ' up the same rates. The sum is then that combined rate × the total of the
                 ' shares.
                 iIdDelegacionEntidad = iIdDelegacionTramite
+                dPorcentajeDescuentoColegio = 0
+                dPorcentajeDescuentoColegiado = 0
 
                 'Para calcular el porcentaje de descuento entre el Colegio y el Colegiado
                 If (Not besOO) Then
@@ -390,7 +392,7 @@ Partial Public Class ConceptosEconomicos
 
                     dSetDescuento = dSetGetInfoDescuentoFromDb(TiposAyudaTramite.DescuentoRefundidoFijo, dtFechaInicialEstado.Year, iIdDelegacionEntidad, iIdTratamientoFormato)
                     If (dSetDescuento.Tables(TABLA_TIPOS_CONCEPTOS_ECONOMICOS).Rows.Count > 0) Then
-                        dPorcentajeDescuentoColegiado = CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
+                        dPorcentajeDescuentoColegiado += CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
                     End If
                 Else
                     dSetDescuento = dSetGetInfoDescuentoFromDb(TiposAyudaTramite.DescuentoColegioOficioOficialFijo, dtFechaInicialEstado.Year, iIdDelegacionEntidad, iIdTratamientoFormato)
@@ -405,7 +407,7 @@ Partial Public Class ConceptosEconomicos
 
                     dSetDescuento = dSetGetInfoDescuentoFromDb(TiposAyudaTramite.DescuentoRefundidoOficioOficialFijo, dtFechaInicialEstado.Year, iIdDelegacionEntidad, iIdTratamientoFormato)
                     If (dSetDescuento.Tables(TABLA_TIPOS_CONCEPTOS_ECONOMICOS).Rows.Count > 0) Then
-                        dPorcentajeDescuentoColegiado = CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
+                        dPorcentajeDescuentoColegiado += CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
                     End If
                 End If
 
