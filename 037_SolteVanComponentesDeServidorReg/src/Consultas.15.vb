@@ -90,11 +90,11 @@ Partial Public Module Consultas
 
             sSQL.Append("SELECT Documentos_Profesionales.id_profesional, ")
             ' A NULL NIF comes back as a single space rather than NULL.
-            sSQL.Append(" IIF(Datos_Entidades_Entidades.NIF,Datos_Entidades_Entidades.NIF, ' ') as nif, TIPOS_Profesionales.Descripcion as Tipo, Profesionales.Id_colegiado as Id_Colegiado, ")
+            sSQL.Append(" IIF(IsNull(Datos_Entidades_Entidades.NIF), ' ', Datos_Entidades_Entidades.NIF) as nif, TIPOS_Profesionales.Descripcion as Tipo, Profesionales.Id_colegiado as Id_Colegiado, ")
             ' The organism name wins when present. Otherwise the given name comes first, with two
             ' spaces before Apellido2, e.g. 'Ana Ruiz  Gil'. So Nombre differs in order and
             ' spacing from the SQL Server query's 'Ruiz Gil, Ana'.
-            sSQL.Append(" IIf(Datos_Entidades_Organismos.Nombre,Datos_Entidades_Organismos.Nombre,DATOS_ENTIDADES_Personas.Nombre+' '+DATOS_ENTIDADES_Personas.Apellido1+'  '+DATOS_ENTIDADES_Personas.Apellido2) as Nombre, ")
+            sSQL.Append(" IIf(IsNull(Datos_Entidades_Organismos.Nombre),DATOS_ENTIDADES_Personas.Nombre+' '+DATOS_ENTIDADES_Personas.Apellido1+'  '+DATOS_ENTIDADES_Personas.Apellido2,Datos_Entidades_Organismos.Nombre) as Nombre, ")
             sSQL.Append("  Documentos_Profesionales.porcentaje, Firma, ")
             sSQL.Append("  DATOS_ENTIDADES_Organismos.id_tipo_organismo as TipoOrganismo,     Documentos_Profesionales.id_Expediente, Documentos_Profesionales.id_documento, profesionales.id_tipo_profesional   ")
 
