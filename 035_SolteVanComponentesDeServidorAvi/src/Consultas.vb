@@ -439,7 +439,7 @@ Module Consultas
             oStringBuilder.Append("AS tipo_canal , tipos_formatos_avisos.nombre AS tipo_formato , cola_avisos_pendientes.En_Espera,")
             ' Jet has no two-argument ISNULL, so iif chooses between the organisation name and the
             ' built person name.
-            oStringBuilder.Append("iif (organismos.nombre ,organismos.nombre , personas.nombre + ' ' ")
+            oStringBuilder.Append("iif (not isnull(organismos.nombre) ,organismos.nombre , personas.nombre + ' ' ")
             oStringBuilder.Append("+ personas.apellido1 + ' ' ")
             oStringBuilder.Append("+ personas.apellido2 ) AS Destinatario , cola_avisos_pendientes.mensaje ")
             oStringBuilder.Append(", tipos_series_idiomas.nombre as Serie ")
@@ -648,7 +648,7 @@ Module Consultas
             oStringBuilder.Append("SELECT histo_avisos.id_aviso , histo_avisos.fecha_aviso  " & " ")
             oStringBuilder.Append(", tipos_canales_idiomas.nombre AS tipo_canal , ")
             oStringBuilder.Append("tipos_series_idiomas.nombre AS tipo_serie , tipos_formatos_avisos.nombre ")
-            oStringBuilder.Append("AS tipo_formato , iif ( datos_entidades_organismos.nombre , datos_entidades_organismos.nombre ")
+            oStringBuilder.Append("AS tipo_formato , iif ( not isnull(datos_entidades_organismos.nombre) , datos_entidades_organismos.nombre ")
             oStringBuilder.Append(", datos_entidades_personas.nombre + ' ' + datos_entidades_personas.apellido1 ")
             oStringBuilder.Append("+ ' ' + datos_entidades_personas.apellido2 ) AS ")
             oStringBuilder.Append("NOMBRE_ENTIDAD , histo_avisos.usuario_registra ")
@@ -705,7 +705,7 @@ Module Consultas
                 'Comparar cadenas con wildcars.
                 oStringBuilder.Append(" AND ")
                 'Nombre (separado por "," ) del organismo o persona jurídica de la entidad
-                oStringBuilder.Append("iif(DATOS_ENTIDADES_Organismos.Nombre,DATOS_ENTIDADES_Organismos.Nombre, " & _
+                oStringBuilder.Append("iif(Not IsNull(DATOS_ENTIDADES_Organismos.Nombre),DATOS_ENTIDADES_Organismos.Nombre, " & _
                 "DATOS_ENTIDADES_Personas.Nombre + ' ' + DATOS_ENTIDADES_Personas.Apellido1 + ' ' + DATOS_ENTIDADES_Personas.Apellido2)")
                 ' Here sEntidad is matched anywhere inside the recipient's display name, with
                 ' wildcards on both sides. The SqlServer builders compare the same field with the
