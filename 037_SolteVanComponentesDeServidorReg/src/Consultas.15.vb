@@ -183,7 +183,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -233,7 +233,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -266,7 +266,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -294,7 +294,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -337,7 +337,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -380,7 +380,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -437,7 +437,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -468,7 +468,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -521,7 +521,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -551,7 +551,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
