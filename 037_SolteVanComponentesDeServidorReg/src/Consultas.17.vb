@@ -50,7 +50,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdInsertColegiadoSociedadesDeDocumentoClonado.Dispose()
+         If Not dbCmdInsertColegiadoSociedadesDeDocumentoClonado Is Nothing Then dbCmdInsertColegiadoSociedadesDeDocumentoClonado.Dispose()
          dbCmdInsertColegiadoSociedadesDeDocumentoClonado = Nothing
          ' The original exception is only written to the log file. Callers receive a
          ' LogSavedException instead, and every builder in this module follows the same pattern.
@@ -92,7 +92,7 @@ Partial Public Module Consultas 'Fase 2
 
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
       Catch oExcept As Exception
-         dbCmdInsertColegiadoEnHistorico.Dispose()
+         If Not dbCmdInsertColegiadoEnHistorico Is Nothing Then dbCmdInsertColegiadoEnHistorico.Dispose()
          dbCmdInsertColegiadoEnHistorico = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -133,7 +133,7 @@ Partial Public Module Consultas 'Fase 2
 
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
       Catch oExcept As Exception
-         dbCmdInsertEntidadDeDocumentoEliminada.Dispose()
+         If Not dbCmdInsertEntidadDeDocumentoEliminada Is Nothing Then dbCmdInsertEntidadDeDocumentoEliminada.Dispose()
          dbCmdInsertEntidadDeDocumentoEliminada = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -179,7 +179,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdUpdateHistoricoColegiadosDocumento.Dispose()
+         If Not dbCmdUpdateHistoricoColegiadosDocumento Is Nothing Then dbCmdUpdateHistoricoColegiadosDocumento.Dispose()
          dbCmdUpdateHistoricoColegiadosDocumento = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -221,7 +221,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdUpdateHistoricoEncargantesDocumento.Dispose()
+         If Not dbCmdUpdateHistoricoEncargantesDocumento Is Nothing Then dbCmdUpdateHistoricoEncargantesDocumento.Dispose()
          dbCmdUpdateHistoricoEncargantesDocumento = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -256,7 +256,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdDeleteEncargantesHistoExpediente.Dispose()
+         If Not dbCmdDeleteEncargantesHistoExpediente Is Nothing Then dbCmdDeleteEncargantesHistoExpediente.Dispose()
          dbCmdDeleteEncargantesHistoExpediente = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -304,7 +304,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdInsertFuncionDeColegiado.Dispose()
+         If Not dbCmdInsertFuncionDeColegiado Is Nothing Then dbCmdInsertFuncionDeColegiado.Dispose()
          dbCmdInsertFuncionDeColegiado = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -345,7 +345,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdInsertFuncionDeColegiadoEnSociedad.Dispose()
+         If Not dbCmdInsertFuncionDeColegiadoEnSociedad Is Nothing Then dbCmdInsertFuncionDeColegiadoEnSociedad.Dispose()
          dbCmdInsertFuncionDeColegiadoEnSociedad = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -380,7 +380,7 @@ Partial Public Module Consultas 'Fase 2
 
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
       Catch oExcept As Exception
-         dbCmdInsertFuncionDeProfesional.Dispose()
+         If Not dbCmdInsertFuncionDeProfesional Is Nothing Then dbCmdInsertFuncionDeProfesional.Dispose()
          dbCmdInsertFuncionDeProfesional = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -418,7 +418,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdDeleteFuncionesDeColegiado.Dispose()
+         If Not dbCmdDeleteFuncionesDeColegiado Is Nothing Then dbCmdDeleteFuncionesDeColegiado.Dispose()
          dbCmdDeleteFuncionesDeColegiado = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -451,7 +451,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdDeleteFuncionesDeProfesional.Dispose()
+         If Not dbCmdDeleteFuncionesDeProfesional Is Nothing Then dbCmdDeleteFuncionesDeProfesional.Dispose()
          dbCmdDeleteFuncionesDeProfesional = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -490,7 +490,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdDeleteFuncionesDeColegiadoEnSociedad.Dispose()
+         If Not dbCmdDeleteFuncionesDeColegiadoEnSociedad Is Nothing Then dbCmdDeleteFuncionesDeColegiadoEnSociedad.Dispose()
          dbCmdDeleteFuncionesDeColegiadoEnSociedad = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -536,7 +536,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdDeleteFuncionesDeColegiado.Dispose()
+         If Not dbCmdDeleteFuncionesDeColegiado Is Nothing Then dbCmdDeleteFuncionesDeColegiado.Dispose()
          dbCmdDeleteFuncionesDeColegiado = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -581,7 +581,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdDeleteFuncionesDeColegiadoEnSociedad.Dispose()
+         If Not dbCmdDeleteFuncionesDeColegiadoEnSociedad Is Nothing Then dbCmdDeleteFuncionesDeColegiadoEnSociedad.Dispose()
          dbCmdDeleteFuncionesDeColegiadoEnSociedad = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -622,7 +622,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdDeleteFuncionesDeProfesional.Dispose()
+         If Not dbCmdDeleteFuncionesDeProfesional Is Nothing Then dbCmdDeleteFuncionesDeProfesional.Dispose()
          dbCmdDeleteFuncionesDeProfesional = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -655,7 +655,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdDeleteColegiadosHistoExpediente.Dispose()
+         If Not dbCmdDeleteColegiadosHistoExpediente Is Nothing Then dbCmdDeleteColegiadosHistoExpediente.Dispose()
          dbCmdDeleteColegiadosHistoExpediente = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -687,7 +687,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdDeleteColegiadosDeDocumento.Dispose()
+         If Not dbCmdDeleteColegiadosDeDocumento Is Nothing Then dbCmdDeleteColegiadosDeDocumento.Dispose()
          dbCmdDeleteColegiadosDeDocumento = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -719,7 +719,7 @@ Partial Public Module Consultas 'Fase 2
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
 
       Catch oExcept As Exception
-         dbCmdDeleteColegiadosSociedadesDeDocumento.Dispose()
+         If Not dbCmdDeleteColegiadosSociedadesDeDocumento Is Nothing Then dbCmdDeleteColegiadosSociedadesDeDocumento.Dispose()
          dbCmdDeleteColegiadosSociedadesDeDocumento = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
@@ -777,7 +777,7 @@ Partial Public Module Consultas 'Fase 2
 
          Return Database("DBCentral").NewCommand(StrSQL.ToString)
       Catch oExcept As Exception
-         dbCmdUpdateColegiadosDeDocumento.Dispose()
+         If Not dbCmdUpdateColegiadosDeDocumento Is Nothing Then dbCmdUpdateColegiadosDeDocumento.Dispose()
          dbCmdUpdateColegiadosDeDocumento = Nothing
          SaveErrorInLogFile(oExcept)
          Throw New Generic.Log.LogSavedException
