@@ -105,7 +105,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -146,7 +146,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -189,7 +189,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -231,7 +231,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -281,7 +281,7 @@ Partial Public Module Consultas
             sbCmd.Append(" order by Documentos_Colegiados_Sociedades_Funciones.id_funcion ")
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -328,7 +328,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -375,7 +375,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -416,7 +416,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -456,7 +456,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -502,7 +502,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -548,7 +548,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -590,7 +590,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -626,7 +626,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -658,7 +658,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -693,7 +693,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
@@ -729,7 +729,7 @@ Partial Public Module Consultas
 
             oDBCmd = Database.Item("DBCentral").NewCommand(sbCmd.ToString)
         Catch ex As Exception
-            oDBCmd.Dispose()
+            If Not oDBCmd Is Nothing Then oDBCmd.Dispose()
             oDBCmd = Nothing
             Dim oEx As Exception = ex
             LogServer.SaveErrorInLogFile(oEx)
