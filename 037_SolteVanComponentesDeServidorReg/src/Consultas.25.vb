@@ -38,7 +38,7 @@ Partial Public Module Consultas
 
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             ' The original exception only goes to the log file. Callers receive a
             ' LogSavedException instead of the provider's exception type.
@@ -78,7 +78,7 @@ Partial Public Module Consultas
 
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -117,7 +117,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -167,7 +167,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -197,7 +197,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -232,7 +232,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -266,7 +266,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -322,7 +322,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -381,7 +381,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
         Catch ex As Exception
 
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -435,7 +435,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
         Catch ex As Exception
 
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -480,7 +480,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -511,7 +511,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -556,7 +556,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -587,7 +587,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
