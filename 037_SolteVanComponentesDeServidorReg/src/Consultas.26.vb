@@ -35,7 +35,7 @@ Partial Public Module Consultas
             sSqlSelectCarpetasDeExpediente.Append("WHERE id_expediente = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
             idbCmdSelectCarpetasDeExpediente = Database.Item("DBCentral").NewCommand(sSqlSelectCarpetasDeExpediente.ToString)
         Catch ex As Exception
-            idbCmdSelectCarpetasDeExpediente.Dispose()
+            If Not idbCmdSelectCarpetasDeExpediente Is Nothing Then idbCmdSelectCarpetasDeExpediente.Dispose()
             idbCmdSelectCarpetasDeExpediente = Nothing
 
             ' The LogSavedException thrown next is built without the caught exception. The
@@ -67,7 +67,7 @@ Partial Public Module Consultas
             sSqlSelectCarpetasDeExpediente.Append(" AND id_documento = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             idbCmdSelectCarpetasDedocumento = Database.Item("DBCentral").NewCommand(sSqlSelectCarpetasDeExpediente.ToString)
         Catch ex As Exception
-            idbCmdSelectCarpetasDedocumento.Dispose()
+            If Not idbCmdSelectCarpetasDedocumento Is Nothing Then idbCmdSelectCarpetasDedocumento.Dispose()
             idbCmdSelectCarpetasDedocumento = Nothing
 
             LogServer.SaveErrorInLogFile(ex)
@@ -100,7 +100,7 @@ Partial Public Module Consultas
             sSqlSelectCarpetasDeExpediente.Append(" AND D.id_documento = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             idbCmdSelectCarpetasDedocumento = Database.Item("DBCentral").NewCommand(sSqlSelectCarpetasDeExpediente.ToString)
         Catch ex As Exception
-            idbCmdSelectCarpetasDedocumento.Dispose()
+            If Not idbCmdSelectCarpetasDedocumento Is Nothing Then idbCmdSelectCarpetasDedocumento.Dispose()
             idbCmdSelectCarpetasDedocumento = Nothing
 
             LogServer.SaveErrorInLogFile(ex)
@@ -129,7 +129,7 @@ Partial Public Module Consultas
             sSqlSelectDocumentosDeCarpeta.Append(" AND id_carpeta = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdCarpeta))
             idbCmdSelectDocumentosDeCarpeta = Database.Item("DBCentral").NewCommand(sSqlSelectDocumentosDeCarpeta.ToString)
         Catch ex As Exception
-            idbCmdSelectDocumentosDeCarpeta.Dispose()
+            If Not idbCmdSelectDocumentosDeCarpeta Is Nothing Then idbCmdSelectDocumentosDeCarpeta.Dispose()
             idbCmdSelectDocumentosDeCarpeta = Nothing
 
             LogServer.SaveErrorInLogFile(ex)
@@ -161,7 +161,7 @@ Partial Public Module Consultas
             sSqlSelectDocumentosDeCarpeta.Append(" AND C.Descripcion = " & Database.Item("DBCentral").QueryLiteral.FromString(sCarpeta))
             idbCmdSelectDocumentosDeCarpeta = Database.Item("DBCentral").NewCommand(sSqlSelectDocumentosDeCarpeta.ToString)
         Catch ex As Exception
-            idbCmdSelectDocumentosDeCarpeta.Dispose()
+            If Not idbCmdSelectDocumentosDeCarpeta Is Nothing Then idbCmdSelectDocumentosDeCarpeta.Dispose()
             idbCmdSelectDocumentosDeCarpeta = Nothing
 
             LogServer.SaveErrorInLogFile(ex)
@@ -227,7 +227,7 @@ Partial Public Module Consultas
             idbCmdUpdateExpedientes = Database.Item("DBCentral").NewCommand(sSqlUpdateExpedientes.ToString)
 
         Catch ex As Exception
-            idbCmdUpdateExpedientes.Dispose()
+            If Not idbCmdUpdateExpedientes Is Nothing Then idbCmdUpdateExpedientes.Dispose()
             idbCmdUpdateExpedientes = Nothing
 
             LogServer.SaveErrorInLogFile(ex)
@@ -268,7 +268,7 @@ Partial Public Module Consultas
             idbCmdUpdateExpedientesTarifas = Database.Item("DBCentral").NewCommand(sSqlUpdateExpedientes.ToString)
 
         Catch ex As Exception
-            idbCmdUpdateExpedientesTarifas.Dispose()
+            If Not idbCmdUpdateExpedientesTarifas Is Nothing Then idbCmdUpdateExpedientesTarifas.Dispose()
             idbCmdUpdateExpedientesTarifas = Nothing
 
             LogServer.SaveErrorInLogFile(ex)
@@ -309,7 +309,7 @@ Partial Public Module Consultas
             idbCmdUpdateExpedientesTipologias = Database.Item("DBCentral").NewCommand(sSqlUpdateExpedientes.ToString)
 
         Catch ex As Exception
-            idbCmdUpdateExpedientesTipologias.Dispose()
+            If Not idbCmdUpdateExpedientesTipologias Is Nothing Then idbCmdUpdateExpedientesTipologias.Dispose()
             idbCmdUpdateExpedientesTipologias = Nothing
 
             LogServer.SaveErrorInLogFile(ex)
@@ -363,7 +363,7 @@ Partial Public Module Consultas
             sSqlSelectFasesDocumento.Append(" )")
             idbCmdSelectFasesDocumento = Database.Item("DBCentral").NewCommand(sSqlSelectFasesDocumento.ToString)
         Catch ex As Exception
-            idbCmdSelectFasesDocumento.Dispose()
+            If Not idbCmdSelectFasesDocumento Is Nothing Then idbCmdSelectFasesDocumento.Dispose()
             idbCmdSelectFasesDocumento = Nothing
 
             LogServer.SaveErrorInLogFile(ex)
@@ -599,7 +599,7 @@ Partial Public Module Consultas
             idbCmdSelectExpedientes = Database.Item("DBCentral").NewCommand(sSqlSelectExpedientes.ToString)
         Catch ex As Exception
 
-            idbCmdSelectExpedientes.Dispose()
+            If Not idbCmdSelectExpedientes Is Nothing Then idbCmdSelectExpedientes.Dispose()
             idbCmdSelectExpedientes = Nothing
 
 
