@@ -188,7 +188,7 @@ Partial Public Module Consultas
 
             Return Database.Item("DBCentral").NewCommand(sSQL.ToString)
         Catch ex As Exception
-            dbCmdSelectMaxIdCarpeta.Dispose()
+            If Not dbCmdSelectMaxIdCarpeta Is Nothing Then dbCmdSelectMaxIdCarpeta.Dispose()
             dbCmdSelectMaxIdCarpeta = Nothing
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Log.LogSavedException
@@ -223,7 +223,7 @@ Partial Public Module Consultas
 
             Return Database.Item("DBCentral").NewCommand(sSQL.ToString)
         Catch ex As Exception
-            dbCmdInsertCarpeta.Dispose()
+            If Not dbCmdInsertCarpeta Is Nothing Then dbCmdInsertCarpeta.Dispose()
             dbCmdInsertCarpeta = Nothing
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Log.LogSavedException
@@ -419,7 +419,7 @@ Partial Public Module Consultas
             sSQL.Append(iIdDocumento)
             Return Database.Item("DBCentral").NewCommand(sSQL.ToString)
         Catch ex As Exception
-            dbCmdSelectMaxIdEtiqueta.Dispose()
+            If Not dbCmdSelectMaxIdEtiqueta Is Nothing Then dbCmdSelectMaxIdEtiqueta.Dispose()
             dbCmdSelectMaxIdEtiqueta = Nothing
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Log.LogSavedException
