@@ -666,7 +666,7 @@ Partial Public Module Consultas
             dbCmdGetOrderDocuments = Database.Item("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            dbCmdGetOrderDocuments.Dispose()
+            If Not dbCmdGetOrderDocuments Is Nothing Then dbCmdGetOrderDocuments.Dispose()
             dbCmdGetOrderDocuments = Nothing
             SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -696,7 +696,7 @@ Partial Public Module Consultas
             dbCmdGetOrderDocuments = Database.Item("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            dbCmdGetOrderDocuments.Dispose()
+            If Not dbCmdGetOrderDocuments Is Nothing Then dbCmdGetOrderDocuments.Dispose()
             dbCmdGetOrderDocuments = Nothing
             SaveErrorInLogFile(ex)
             Throw New LogSavedException
@@ -729,7 +729,7 @@ Partial Public Module Consultas
             dbCmdGetOrderDocuments = Database.Item("DBCentral").NewCommand(sSQL.ToString)
 
         Catch ex As Exception
-            dbCmdGetOrderDocuments.Dispose()
+            If Not dbCmdGetOrderDocuments Is Nothing Then dbCmdGetOrderDocuments.Dispose()
             dbCmdGetOrderDocuments = Nothing
             SaveErrorInLogFile(ex)
             Throw New LogSavedException
