@@ -157,7 +157,7 @@ Partial Public Module Consultas
             sdb.Append(" And e.id_expediente  = d.id_expediente ")
             dbCmd = Database.Item("DBCentral").NewCommand(sdb.ToString)
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Log.LogSavedException
