@@ -570,7 +570,7 @@ Partial Public Module Consultas
 
             dbCmd = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
