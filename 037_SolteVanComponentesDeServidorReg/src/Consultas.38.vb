@@ -50,7 +50,7 @@ Partial Public Module Consultas
 
             dbCmd = Database.Item("DBCentral").NewCommand(sSQL.ToString)
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             ' The original exception stays in the log file, and callers receive only
             ' LogSavedException with no inner exception.
