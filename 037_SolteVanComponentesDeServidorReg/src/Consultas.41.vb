@@ -132,7 +132,7 @@ Partial Public Module Consultas
 
             dbCmdCmd = Database.Item("DBCentral").NewCommand(sbSql.ToString)
         Catch ex As Exception
-            dbCmdCmd.Dispose()
+            If Not dbCmdCmd Is Nothing Then dbCmdCmd.Dispose()
             dbCmdCmd = Nothing
 
             Log.Server.LogServer.SaveErrorInLogFile(ex)
@@ -168,7 +168,7 @@ Partial Public Module Consultas
 
             dbCmdCmd = Database.Item("DBCentral").NewCommand(sbSql.ToString)
         Catch ex As Exception
-            dbCmdCmd.Dispose()
+            If Not dbCmdCmd Is Nothing Then dbCmdCmd.Dispose()
             dbCmdCmd = Nothing
 
             Log.Server.LogServer.SaveErrorInLogFile(ex)
@@ -207,7 +207,7 @@ Partial Public Module Consultas
 
             dbCmdCmd = Database.Item("DBCentral").NewCommand(sbSql.ToString)
         Catch ex As Exception
-            dbCmdCmd.Dispose()
+            If Not dbCmdCmd Is Nothing Then dbCmdCmd.Dispose()
             dbCmdCmd = Nothing
 
             Log.Server.LogServer.SaveErrorInLogFile(ex)
@@ -234,7 +234,7 @@ Partial Public Module Consultas
 
             dbCmdCmd = Database.Item("DBCentral").NewCommand(sbSql.ToString)
         Catch ex As Exception
-            dbCmdCmd.Dispose()
+            If Not dbCmdCmd Is Nothing Then dbCmdCmd.Dispose()
             dbCmdCmd = Nothing
 
             Log.Server.LogServer.SaveErrorInLogFile(ex)
