@@ -306,7 +306,7 @@ Partial Public Module Consultas
 
             dbCmdInsertRenunciasFuncionesDeColegiado = Database.Item("DBCentral").NewCommand(sCmd.ToString)
         Catch ex As Exception
-            dbCmdInsertRenunciasFuncionesDeColegiado.Dispose()
+            If Not dbCmdInsertRenunciasFuncionesDeColegiado Is Nothing Then dbCmdInsertRenunciasFuncionesDeColegiado.Dispose()
             dbCmdInsertRenunciasFuncionesDeColegiado = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
@@ -348,7 +348,7 @@ Partial Public Module Consultas
 
             dbCmdSelectRenunciasFuncionesDeColegiado = Database.Item("DBCentral").NewCommand(sCmd.ToString)
         Catch ex As Exception
-            dbCmdSelectRenunciasFuncionesDeColegiado.Dispose()
+            If Not dbCmdSelectRenunciasFuncionesDeColegiado Is Nothing Then dbCmdSelectRenunciasFuncionesDeColegiado.Dispose()
             dbCmdSelectRenunciasFuncionesDeColegiado = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
@@ -379,7 +379,7 @@ Partial Public Module Consultas
 
             dbCmdDeleteRenunciasFuncionesDeColegiado = Database.Item("DBCentral").NewCommand(sCmd.ToString)
         Catch ex As Exception
-            dbCmdDeleteRenunciasFuncionesDeColegiado.Dispose()
+            If Not dbCmdDeleteRenunciasFuncionesDeColegiado Is Nothing Then dbCmdDeleteRenunciasFuncionesDeColegiado.Dispose()
             dbCmdDeleteRenunciasFuncionesDeColegiado = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
