@@ -44,7 +44,7 @@ Partial Public Module Consultas
 
 
         Catch ex As Exception
-            dbCmdUpdateDocumentoIdVersionProcedencia.Dispose()
+            If Not dbCmdUpdateDocumentoIdVersionProcedencia Is Nothing Then dbCmdUpdateDocumentoIdVersionProcedencia.Dispose()
             dbCmdUpdateDocumentoIdVersionProcedencia = Nothing
             ' The original exception only reaches the log file; callers get a new
             ' LogSavedException built without it. Every builder in this module ends the same
@@ -82,7 +82,7 @@ Partial Public Module Consultas
 
 
         Catch ex As Exception
-            dbCmdSelectTrabajoProfesional.Dispose()
+            If Not dbCmdSelectTrabajoProfesional Is Nothing Then dbCmdSelectTrabajoProfesional.Dispose()
             dbCmdSelectTrabajoProfesional = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -112,7 +112,7 @@ Partial Public Module Consultas
 
             Return Database("DBCentral").NewCommand(oSql.ToString)
         Catch ex As Exception
-            dbCmdSelectTrabajoProfesional.Dispose()
+            If Not dbCmdSelectTrabajoProfesional Is Nothing Then dbCmdSelectTrabajoProfesional.Dispose()
             dbCmdSelectTrabajoProfesional = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -141,7 +141,7 @@ Partial Public Module Consultas
             Return Database("DBCentral").NewCommand(oSql.ToString)
 
         Catch ex As Exception
-            dbCmdSelectExpedientesTrabajoProfesional.Dispose()
+            If Not dbCmdSelectExpedientesTrabajoProfesional Is Nothing Then dbCmdSelectExpedientesTrabajoProfesional.Dispose()
             dbCmdSelectExpedientesTrabajoProfesional = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -171,7 +171,7 @@ Partial Public Module Consultas
             Return Database("DBCentral").NewCommand(oSql.ToString)
 
         Catch ex As Exception
-            dbCmdSelectExpedientes.Dispose()
+            If Not dbCmdSelectExpedientes Is Nothing Then dbCmdSelectExpedientes.Dispose()
             dbCmdSelectExpedientes = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -210,7 +210,7 @@ Partial Public Module Consultas
             Return Database("DBCentral").NewCommand(oSql.ToString)
 
         Catch ex As Exception
-            dbCmdSelectDocumentos.Dispose()
+            If Not dbCmdSelectDocumentos Is Nothing Then dbCmdSelectDocumentos.Dispose()
             dbCmdSelectDocumentos = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -242,7 +242,7 @@ Partial Public Module Consultas
             Return Database("DBCentral").NewCommand(oSql.ToString)
 
         Catch ex As Exception
-            dbCmdSelectDocumentosRamas.Dispose()
+            If Not dbCmdSelectDocumentosRamas Is Nothing Then dbCmdSelectDocumentosRamas.Dispose()
             dbCmdSelectDocumentosRamas = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -311,7 +311,7 @@ Partial Public Module Consultas
             Return Database("DBCentral").NewCommand(oSql.ToString)
 
         Catch ex As Exception
-            dbCmdSelectDocumentosVersionesEstructuraDocumentalArchivos.Dispose()
+            If Not dbCmdSelectDocumentosVersionesEstructuraDocumentalArchivos Is Nothing Then dbCmdSelectDocumentosVersionesEstructuraDocumentalArchivos.Dispose()
             dbCmdSelectDocumentosVersionesEstructuraDocumentalArchivos = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -351,7 +351,7 @@ Partial Public Module Consultas
             Return Database("DBCentral").NewCommand(oSql.ToString)
 
         Catch ex As Exception
-            dbCmdSelectDocumentosColegiados.Dispose()
+            If Not dbCmdSelectDocumentosColegiados Is Nothing Then dbCmdSelectDocumentosColegiados.Dispose()
             dbCmdSelectDocumentosColegiados = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -385,7 +385,7 @@ Partial Public Module Consultas
 
 
         Catch ex As Exception
-            dbCmdSelectTrabajoProfesionalFromCodigoEnvio.Dispose()
+            If Not dbCmdSelectTrabajoProfesionalFromCodigoEnvio Is Nothing Then dbCmdSelectTrabajoProfesionalFromCodigoEnvio.Dispose()
             dbCmdSelectTrabajoProfesionalFromCodigoEnvio = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -418,7 +418,7 @@ Partial Public Module Consultas
 
 
         Catch ex As Exception
-            dbCmdSelectTrabajoProfesionalFromCodigoExpediente.Dispose()
+            If Not dbCmdSelectTrabajoProfesionalFromCodigoExpediente Is Nothing Then dbCmdSelectTrabajoProfesionalFromCodigoExpediente.Dispose()
             dbCmdSelectTrabajoProfesionalFromCodigoExpediente = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -447,7 +447,7 @@ Partial Public Module Consultas
 
             Return Database("DBCentral").NewCommand(oSql.ToString())
         Catch ex As Exception
-            dbCmdSelectRutaArchivo.Dispose()
+            If Not dbCmdSelectRutaArchivo Is Nothing Then dbCmdSelectRutaArchivo.Dispose()
             dbCmdSelectRutaArchivo = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
