@@ -42,7 +42,7 @@ Partial Public Module Consultas
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             ' The original exception is only written to the log file. Callers receive a
             ' LogSavedException in its place and cannot see the original type or message.
@@ -78,7 +78,7 @@ Partial Public Module Consultas
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -109,7 +109,7 @@ Partial Public Module Consultas
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -145,7 +145,7 @@ Partial Public Module Consultas
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -178,7 +178,7 @@ Partial Public Module Consultas
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -211,7 +211,7 @@ Partial Public Module Consultas
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -242,7 +242,7 @@ Partial Public Module Consultas
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -295,7 +295,7 @@ Partial Public Module Consultas
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -343,7 +343,7 @@ Partial Public Module Consultas
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -386,7 +386,7 @@ Partial Public Module Consultas
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -432,7 +432,7 @@ Partial Public Module Consultas
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -463,7 +463,7 @@ Partial Public Module Consultas
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -502,7 +502,7 @@ Partial Public Module Consultas
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
