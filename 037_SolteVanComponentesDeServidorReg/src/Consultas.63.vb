@@ -120,7 +120,7 @@ Partial Public Module Consultas
         Catch ex As Exception
 
 
-            dbCmdSelectExpedientesDePropietarioUniversoWebCe.Dispose()
+            If Not dbCmdSelectExpedientesDePropietarioUniversoWebCe Is Nothing Then dbCmdSelectExpedientesDePropietarioUniversoWebCe.Dispose()
             dbCmdSelectExpedientesDePropietarioUniversoWebCe = Nothing
 
 
@@ -262,7 +262,7 @@ Partial Public Module Consultas
         Catch ex As Exception
 
 
-            dbCmdSelectExpedientesUniversoWebCe.Dispose()
+            If Not dbCmdSelectExpedientesUniversoWebCe Is Nothing Then dbCmdSelectExpedientesUniversoWebCe.Dispose()
             dbCmdSelectExpedientesUniversoWebCe = Nothing
 
 
@@ -414,7 +414,7 @@ Partial Public Module Consultas
         Catch ex As Exception
 
 
-            dbCmdSelectExpedientesTrabajosUniversoWebCe.Dispose()
+            If Not dbCmdSelectExpedientesTrabajosUniversoWebCe Is Nothing Then dbCmdSelectExpedientesTrabajosUniversoWebCe.Dispose()
             dbCmdSelectExpedientesTrabajosUniversoWebCe = Nothing
 
 
