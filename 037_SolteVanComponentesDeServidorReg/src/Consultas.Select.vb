@@ -255,7 +255,7 @@ Partial Public Module Consultas
 
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             ' The error is logged here. The caller receives a LogSavedException that is created
             ' without the original exception.
