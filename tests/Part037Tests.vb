@@ -135,6 +135,27 @@ Public Class Part037Tests
         Check.AreEqual("Arquitecta De Prueba|PRO", CStr(dtColegiados.Rows(0)("nombre")) & "|" & CStr(dtColegiados.Rows(0)("funcion")).Trim(), "her name and function")
     End Sub
 
+    ''' <summary>The members of a document on TorneRa's local file (Access): a person is listed with her given name and both surnames.</summary>
+    <Test>
+    Public Sub ColegiadosDeDocumentoEnTorneRaConSusDosApellidos()
+        Part009Tests.EnTorneRa(AddressOf ColegiadosDeDocumento)
+    End Sub
+
+    Public Shared Sub ColegiadosDeDocumento()
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
+        StandInDatabase.Run(StandInDatabase.Create("DBCentral"),
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (8, 1, '00000000T');" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2) VALUES (8, 'Arquitecta', 'De', 'Prueba');" & vbLf &
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 8, 1);" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo) VALUES (5, 1, 'Proyecto basico');" & vbLf &
+            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (5, 1, 1234);" & vbLf)
+
+        Dim dtColegiados As DataTable = New Documento().DameColegiadosDeDocumento(Nothing, 5, 1, False, 0).Tables("Colegiados")
+
+        Check.AreEqual(1, dtColegiados.Rows.Count, "members")
+        Check.AreEqual("Arquitecta De Prueba", CStr(dtColegiados.Rows(0)("nombre")))
+    End Sub
+
     ''' <summary>Files to approve: one without a signature fails the check, naming the file.</summary>
     <Test>
     Public Sub ArchivoSinFirmaNoPasaLaComprobacion()
