@@ -476,4 +476,43 @@ Public Class Part032Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The case file's type of work (FormExpedienteCode.ComprobarTipoExpedienteEnNuevoModelo, shown when the case
+    ''' file opens) with a new-model document and then an old-model one that has its visado date: the new-model
+    ''' document's group of works names it.
+    ''' </summary>
+    <Test>
+    Public Sub ExpedienteTipoDeObraConDocumentoAntiguoVisado()
+        Dim oCache As Generic.Databases.DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oCache, "INSERT INTO Tipos_Wizard_Grupos_Tematicos (Id_Tipo_Grupo_Tematico, Fecha_Inicial) VALUES (2, '2000-01-01');" & vbLf &
+                                    "INSERT INTO Tipos_Wizard_Grupos_Tematicos_Idiomas (Nombre, Id_Tipo_Grupo_Tematico, Id_Idioma) VALUES ('Edificacion', 2, " & CInt(Generic.Resources.ResourcesPool.ActualLanguage) & ");" & vbLf)
+        CType(GetType(SolteVan.EvlaRex.CacheBDCliente).GetField("oHashResultados", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), System.Collections.Hashtable).Clear()
+        Dim dTable As New DataTable("documentos")
+        For Each sColumna As String In New String() {"id_documento", "anulado", "id_tipo_grupo_obra", "Id_Tipo_autorizacion_Municipal", "fecha_visado"}
+            dTable.Columns.Add(sColumna)
+        Next
+        dTable.Rows.Add(1, DBNull.Value, 2, 0, DBNull.Value)
+        dTable.Rows.Add(2, DBNull.Value, DBNull.Value, DBNull.Value, "01/02/2020")
+        Dim oCodigo As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FormExpedienteCode))
+        GetType(FormExpedienteCode).GetField("m_dSetExpediente", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(oCodigo, New DataSet())
+        CType(GetType(FormExpedienteCode).GetField("m_dSetExpediente", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oCodigo), DataSet).Tables.Add(dTable)
+        Check.AreEqual("Edificacion", CStr(GetType(FormExpedienteCode).GetMethod("ComprobarTipoExpedienteEnNuevoModelo", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, Nothing)))
+    End Sub
+
+    ''' <summary>
+    ''' The incidents screen's tree (FormIncidenciasDocumentoNuevoCode, the children of a group): a group whose only
+    ''' child group has ended is still listed, with no children.
+    ''' </summary>
+    <Test>
+    Public Sub IncidenciasListaElGrupoDeHijosDadosDeBaja()
+        Dim oCache As Generic.Databases.DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oCache, String.Join(vbLf, New String() {
+            "INSERT INTO Tipos_Incidencias_Grupos_Tmp (Id_Grupo, Id_Grupo_Padre, Orden) VALUES (9201, 9200, 1);",
+            "INSERT INTO Tipos_Incidencias_Grupos_Tmp (Id_Grupo, Id_Grupo_Padre, Orden, Fecha_Final) VALUES (9202, 9201, 1, '2020-01-01');",
+            "INSERT INTO Tipos_Incidencias_Grupos_Tmp_Idiomas (Id_Grupo, Id_Idioma, Texto, Texto_Corto) VALUES (9201, " & CInt(Generic.Resources.ResourcesPool.ActualLanguage) & ", 'Estructura', 'EST');", ""}))
+        Dim oTipo As Type = GetType(FormIncidenciasDocumentoNuevo).Assembly.GetType("SolteVan.EvlaRex.RegistroDocumental.FormIncidenciasDocumentoNuevoCode")
+        Dim dSet As DataSet = CType(oTipo.GetMethod("getDataSetHijosDirectos", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Runtime.Serialization.FormatterServices.GetUninitializedObject(oTipo), New Object() {9200}), DataSet)
+        Check.AreEqual("9201 Estructura 0", String.Join("|", dSet.Tables("Tipos_Incidencias_Grupos_Tmp").Rows.Cast(Of DataRow).Select(Function(r) r("Id_Grupo").ToString() & " " & r("Texto").ToString() & " " & r("Num_Hijos").ToString())))
+    End Sub
+
 End Class
