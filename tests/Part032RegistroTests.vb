@@ -248,6 +248,54 @@ Public Class Part032RegistroTests
     End Sub
 
     ''' <summary>
+    ''' FormEtiquetasDeVisado on a visaed document whose case file has no title, with no label yet: moving past the last
+    ''' label opens a new one filled from the document (its title), the work left blank, with no message.
+    ''' </summary>
+    <Test>
+    Public Sub EtiquetasDeVisadoOpensANewLabelOfACaseFileWithoutTitle()
+        StandInDatabase.Create("DBCache")
+        Dim sCache As String = Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb")
+        ' The labels' book that the screen reads (schema/Servidor.sql does not hold it).
+        StandInDatabase.Run(StandInDatabase.Create("DBCentral"), "CREATE TABLE Documento_Etiquetas_Visado (Id_Expediente int, Id_Documento int, Id_Etiqueta int, Expediente_Codigo nvarchar(50), " &
+                            "Documento_Codigo nvarchar(50), Fecha_Visado datetime, Num_Pegatinas int, Expediente_Titulo nvarchar(255), Situacion nvarchar(255), Municipio nvarchar(255), " &
+                            "Documento_Titulo nvarchar(255), Superficie nvarchar(50), PEM nvarchar(50), Colegiados nvarchar(255), Encargantes nvarchar(255), Fecha_Alta datetime);")
+        File.Copy(sCache, Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb"))
+        Dim dSetDocumento As New DataSet()
+        Dim dtDocumento As DataTable = dSetDocumento.Tables.Add("Documento")
+        For Each sColumna As String In New String() {"Expediente_Codigo", "Expediente_Titulo", "Titulo", "Titulo_Complementario"}
+            dtDocumento.Columns.Add(sColumna)
+        Next
+        dtDocumento.Columns.Add("fecha_visado", GetType(Date))
+        dtDocumento.Rows.Add("2026/0001", DBNull.Value, "Proyecto básico", DBNull.Value, New Date(2026, 3, 2))
+        dSetDocumento.Tables.Add("Encargantes").Columns.Add("nombre")
+        Dim dtColegiados As DataTable = dSetDocumento.Tables.Add("Colegiados")
+        For Each sColumna As String In New String() {"firma", "id_sociedad", "id_colegiado_actual"}
+            dtColegiados.Columns.Add(sColumna, GetType(Integer))
+        Next
+        Dim dtDatos As DataTable = dSetDocumento.Tables.Add("ResumenDatosTecnicos")
+        dtDatos.Columns.Add("PEM")
+        dtDatos.Columns.Add("Superficie")
+        dtDatos.Rows.Add(DBNull.Value, DBNull.Value)
+        Dim dSetDirecciones As New DataSet()
+        dSetDirecciones.Tables.Add("Direcciones").Columns.Add("Calle")
+        dSetDirecciones.Tables(0).Columns.Add("Municipio")
+        dSetDirecciones.Tables(0).Rows.Add(DBNull.Value, DBNull.Value)
+        ' As in TorneRa, where the screen runs.
+        Dim bTornera As Boolean = SolteVan.ComponentesDeServidor.Constantes.TORNERA
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
+        Try
+            Using frm As New FormEtiquetasDeVisado(1, 1, "2026/0001,1", dSetDocumento, dSetDirecciones)
+                Check.AreEqual(0, CerrandoMensajes(Sub() frm.Show()).Count, "loaded without errors")
+                Dim asMensajes As List(Of String) = CerrandoMensajes(Sub() Disparar(Campo(Of Control)(frm, "RecordNavigationControlEtiquetas"), "CurrentRecordChanged", New Syncfusion.Windows.Forms.CurrentRecordEventArgs(1)))
+                Check.AreEqual(0, asMensajes.Count, "no message: " & String.Join("|", asMensajes))
+                Check.AreEqual("Proyecto básico", Campo(Of Control)(frm, "WinTextBoxTituloDocumento").Text, "the document's title")
+            End Using
+        Finally
+            SolteVan.ComponentesDeServidor.Constantes.TORNERA = bTornera
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' FormDocumentacionFisica on a document: Load lists its paper documentation (kind, office); Editar, another kind
     ''' ticked and Aceptar store the entry under the new kind with its scanned file.
     ''' </summary>
@@ -497,6 +545,54 @@ Public Class Part032RegistroTests
             Check.AreEqual(1, asMensajes.Count, "only the question: " & String.Join("|", asMensajes))
             Check.AreEqual("0 0", Campo(Of ListView)(frm, "listViewArchivos").Items.Count & " " & oCola.Count, "the file off the list and the queue")
         End Using
+    End Sub
+
+    ''' <summary>A node of the document structure holding the given attributes (pairs of TipoAtributos and value), as its screen keeps them.</summary>
+    Private Shared Function NodoConAtributos(ByVal sTexto As String, ByVal ParamArray aoAtributos() As Object) As TreeNode
+        Dim htAtributos As New Hashtable
+        For i As Integer = 0 To aoAtributos.Length - 1 Step 2
+            htAtributos(aoAtributos(i)) = New AtributoEstructuraDocumental With {.TipoDeAtributo = CType(aoAtributos(i), TipoAtributos), .Valor = aoAtributos(i + 1)}
+        Next
+        Return New TreeNode(sTexto) With {.Tag = htAtributos}
+    End Function
+
+    ''' <summary>
+    ''' FormEstructuraDocumental: the XML sent for a file signed inside (TIPOFIRMA 2) whose signatures are known is well formed, with
+    ''' its signed element once and a signer's name holding an ampersand.
+    ''' </summary>
+    <Test>
+    Public Sub EstructuraDocumentalWritesTheXmlOfASignedFile()
+        Dim dtFirmas As New DataTable
+        For Each sColumna As String In New String() {"IdEntidad", "CA", "NumeroSerie", "FechaFirma", "NifEnArchivo", "NombreEnArchivo", "NombreCaEnArchivo", "FechaInicioValidezCertificado", "FechaFinValidezCertificado"}
+            dtFirmas.Columns.Add(sColumna)
+        Next
+        dtFirmas.Rows.Add("7", "4", "ABC", "2026-01-01", "12345678Z", "Pena & Rios SL", "FNMT", "2025-01-01", "2028-01-01")
+        Dim oNodo As TreeNode = NodoConAtributos("planos.pdf", TipoAtributos.FirmasDigitales, "1", TipoAtributos.ArchivoIdElementoFirmado, 40,
+                                                 TipoAtributos.TipoFirma, 2, TipoAtributos.DatosFirmasArchivo, dtFirmas)
+        Dim oCodigo As Object = System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FormEstructuraDocumentalCode))
+        Dim sXml As String = CStr(GetType(FormEstructuraDocumentalCode).GetMethod("GenerarXMLFichero", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oCodigo, New Object() {oNodo}))
+        Dim oXml As New System.Xml.XmlDocument
+        oXml.LoadXml(sXml)
+        Check.AreEqual("40 7$4$ABC$2026-01-01$12345678Z$Pena & Rios SL$FNMT$2025-01-01$2028-01-01", oXml.DocumentElement.GetAttribute("IDELEMENTOFIRMADO") & " " & oXml.DocumentElement.GetAttribute("FIRMASNUEVAS"))
+    End Sub
+
+    ''' <summary>
+    ''' FormEstructuraDocumental: a file of a document that two members must sign, signed only by the second, is not signed by all.
+    ''' </summary>
+    <Test>
+    Public Sub EstructuraDocumentalFindsAFileNotSignedByAllMembers()
+        Dim dtFirmas As New DataTable
+        dtFirmas.Columns.Add("IdEntidad", GetType(Integer))
+        dtFirmas.Columns.Add("FechaFinValidezCertificado", GetType(Date))
+        dtFirmas.Rows.Add(2, Date.Today.AddYears(2))
+        Dim oDocumento As TreeNode = NodoConAtributos("Proyecto básico", TipoAtributos.TipoNodo, TipoNodo.Documento, TipoAtributos.EntidadesColegiadosFirmantes, New ArrayList From {1, 2})
+        Dim oCarpeta As TreeNode = NodoConAtributos("Planos", TipoAtributos.TipoNodo, TipoNodo.Directorio)
+        Dim oFichero As TreeNode = NodoConAtributos("planos.pdf", TipoAtributos.IdTipoTituloDocumento, 5, TipoAtributos.IdObjetoUnicoWorkflow, -1, TipoAtributos.DatosFirmasArchivo, dtFirmas)
+        oDocumento.Nodes.Add(oCarpeta)
+        oCarpeta.Nodes.Add(oFichero)
+        Dim oCodigo As Object = System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FormEstructuraDocumentalCode))
+        Dim bFirmado As Boolean = CBool(GetType(FormEstructuraDocumentalCode).GetMethod("bFicheroFirmadoPorTodosPorDentro", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oCodigo, New Object() {oFichero, False}))
+        Check.AreEqual(False, bFirmado, "member 1 has not signed")
     End Sub
 
 End Class

@@ -408,4 +408,111 @@ Public Class Part032Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The whole incidence catalogue (UCCatalogoIncidencias.CargarCatalogoBBDD) that fills exactly two pages of 114 entries
+    ''' (3 blocks of 38 rows): its two group headers and 226 incidences. The second page shows its 38 rows, not none.
+    ''' </summary>
+    <Test>
+    Public Sub CatalogoIncidenciasMuestraSuUltimaPaginaLlena()
+        StandInDatabase.Create("DBCentral")
+        Dim oCache As Generic.Databases.DBProvider = StandInDatabase.Create("DBCache")
+        Dim sAltas As New Text.StringBuilder
+        For i As Integer = 100 To 322
+            sAltas.Append("INSERT INTO Tipos_Incidencias_Incidencias (Id_Incidencia, Retiene, Titulo, Formato, OrdenalIncidencia) VALUES (" & i & ", 0, 'I" & i & "', 2, " & i & ");" & vbLf)
+            sAltas.Append("INSERT INTO Tipos_Incidencias_Incidencias_Idiomas (Id_Incidencia, Id_Idioma, Titulo, Texto) VALUES (" & i & ", 1, 'I" & i & "', 'T');" & vbLf)
+            sAltas.Append("INSERT INTO Tipos_Incidencias_Grupos_Incidencias (Id_Grupo, Id_Incidencia) VALUES (12, " & i & ");" & vbLf)
+        Next
+        StandInDatabase.Run(oCache, sAltas.ToString())
+        Using oCatalogo As New UCCatalogoIncidencias()
+            oCatalogo.Idioma = 1
+            oCatalogo.CargarCatalogoBBDD(New ArrayList)
+            oCatalogo.MostrarPaginaSiguiente()
+            Check.AreEqual(38, Campo(Of DataView)(oCatalogo, "m_dViewIncidencias").Count, "rows on the last page")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Pmb of a new official-works record (FormObraOficialAportacionesCode.MuestraPmb, run by the Pmb button and by Enter
+    ''' in Pc), its Pmb box cleared (as ResetControles leaves it): Pc 1350, not administrative, no social housing, gives 1350 / 1.35 = 1000.
+    ''' </summary>
+    <Test>
+    Public Sub ObraOficialCalculaLaPmbDeUnRegistroNuevo()
+        StandInDatabase.Create("DBCentral")
+        StandInDatabase.Create("DBCache")
+        Dim frm As FormObraOficialAportaciones = Nothing
+        CerrandoMensajes(Sub() frm = New FormObraOficialAportaciones(1, 1, "1", 1, 1, 0, 1, 1))
+        Using frm
+            Campo(Of WinTextBox)(frm, "textboxPmb").Text = ""
+            Campo(Of WinTextBox)(frm, "textboxPc").Text = "1350"
+            Dim oCodigo As Object = Campo(Of Object)(frm, "m_oFormCode")
+            oCodigo.GetType().GetMethod("MuestraPmb", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, Nothing)
+            Check.AreEqual(1000.0, Campo(Of WinTextBox)(frm, "textboxPmb").DecimalNumber, "Pmb")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The start panel's tree (032 UcExploradorExpedientes) opens the node of a document whose number is above 255, as a
+    ''' document brought from the server has: its sections (the Incidencias node among them) come under it.
+    ''' </summary>
+    <Test>
+    Public Sub ExploradorAbreUnDocumentoDeNumeroAlto()
+        Part021ArchivoTests.EnTorneRa(AddressOf ExploradorDocumentoAlto)
+    End Sub
+
+    Public Shared Sub ExploradorDocumentoAlto()
+        Using frm As SolteVan.TorneRa.Aplicacion4.MDI = Part021ArchivoTests.Ventana()
+            Dim iDocumento As Integer = DocumentoNuevo(frm)
+            ' The document numbered 300, and its structure's rows with it.
+            For Each sTabla As String In New String() {"Documentos", "Estructura_Documental"}
+                StandInDatabase.Run(Generic.Databases.Database.Item("DBCentral"), "UPDATE " & sTabla & " SET Id_Documento = 300 WHERE Id_Expediente = 5 AND Id_Documento = " & iDocumento & ";" & vbLf)
+            Next
+            Dim oExplorador As UcExploradorExpedientes = CType(GetType(SolteVan.TorneRa.Aplicacion4.MDI).GetProperty("UcExploradorExpedientes1", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(frm), UcExploradorExpedientes)
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Part021ArchivoTests.Campo(Of Control)(oExplorador, "WinPictureRefrescar"), New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Dim oNodo As TreeNode = oExplorador.TreeViewDocs.Nodes.Cast(Of TreeNode).Single(Function(n) CInt(oExplorador.ObtenerValorAtributoEnNodo(n, UcExploradorExpedientes.TipoAtributos.IdDocumento)) = 300)
+            oNodo.Expand()
+            GuiColores.Esperar()
+            Check.AreEqual(1, oNodo.Nodes.Cast(Of TreeNode).Count(Function(n) CInt(oExplorador.ObtenerValorAtributoEnNodo(n, UcExploradorExpedientes.TipoAtributos.TipoNodo)) = UcExploradorExpedientes.TipoNodo.Incidencias), "the Incidencias node under the document")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The case file's type of work (FormExpedienteCode.ComprobarTipoExpedienteEnNuevoModelo, shown when the case
+    ''' file opens) with a new-model document and then an old-model one that has its visado date: the new-model
+    ''' document's group of works names it.
+    ''' </summary>
+    <Test>
+    Public Sub ExpedienteTipoDeObraConDocumentoAntiguoVisado()
+        Dim oCache As Generic.Databases.DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oCache, "INSERT INTO Tipos_Wizard_Grupos_Tematicos (Id_Tipo_Grupo_Tematico, Fecha_Inicial) VALUES (2, '2000-01-01');" & vbLf &
+                                    "INSERT INTO Tipos_Wizard_Grupos_Tematicos_Idiomas (Nombre, Id_Tipo_Grupo_Tematico, Id_Idioma) VALUES ('Edificacion', 2, " & CInt(Generic.Resources.ResourcesPool.ActualLanguage) & ");" & vbLf)
+        CType(GetType(SolteVan.EvlaRex.CacheBDCliente).GetField("oHashResultados", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), System.Collections.Hashtable).Clear()
+        Dim dTable As New DataTable("documentos")
+        For Each sColumna As String In New String() {"id_documento", "anulado", "id_tipo_grupo_obra", "Id_Tipo_autorizacion_Municipal", "fecha_visado"}
+            dTable.Columns.Add(sColumna)
+        Next
+        dTable.Rows.Add(1, DBNull.Value, 2, 0, DBNull.Value)
+        dTable.Rows.Add(2, DBNull.Value, DBNull.Value, DBNull.Value, "01/02/2020")
+        Dim oCodigo As Object = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FormExpedienteCode))
+        GetType(FormExpedienteCode).GetField("m_dSetExpediente", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(oCodigo, New DataSet())
+        CType(GetType(FormExpedienteCode).GetField("m_dSetExpediente", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(oCodigo), DataSet).Tables.Add(dTable)
+        Check.AreEqual("Edificacion", CStr(GetType(FormExpedienteCode).GetMethod("ComprobarTipoExpedienteEnNuevoModelo", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, Nothing)))
+    End Sub
+
+    ''' <summary>
+    ''' The incidents screen's tree (FormIncidenciasDocumentoNuevoCode, the children of a group): a group whose only
+    ''' child group has ended is still listed, with no children.
+    ''' </summary>
+    <Test>
+    Public Sub IncidenciasListaElGrupoDeHijosDadosDeBaja()
+        Dim oCache As Generic.Databases.DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oCache, String.Join(vbLf, New String() {
+            "INSERT INTO Tipos_Incidencias_Grupos_Tmp (Id_Grupo, Id_Grupo_Padre, Orden) VALUES (9201, 9200, 1);",
+            "INSERT INTO Tipos_Incidencias_Grupos_Tmp (Id_Grupo, Id_Grupo_Padre, Orden, Fecha_Final) VALUES (9202, 9201, 1, '2020-01-01');",
+            "INSERT INTO Tipos_Incidencias_Grupos_Tmp_Idiomas (Id_Grupo, Id_Idioma, Texto, Texto_Corto) VALUES (9201, " & CInt(Generic.Resources.ResourcesPool.ActualLanguage) & ", 'Estructura', 'EST');", ""}))
+        Dim oTipo As Type = GetType(FormIncidenciasDocumentoNuevo).Assembly.GetType("SolteVan.EvlaRex.RegistroDocumental.FormIncidenciasDocumentoNuevoCode")
+        Dim dSet As DataSet = CType(oTipo.GetMethod("getDataSetHijosDirectos", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Runtime.Serialization.FormatterServices.GetUninitializedObject(oTipo), New Object() {9200}), DataSet)
+        Check.AreEqual("9201 Estructura 0", String.Join("|", dSet.Tables("Tipos_Incidencias_Grupos_Tmp").Rows.Cast(Of DataRow).Select(Function(r) r("Id_Grupo").ToString() & " " & r("Texto").ToString() & " " & r("Num_Hijos").ToString())))
+    End Sub
+
 End Class

@@ -128,6 +128,57 @@ Public Class Part032WizardTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Step 3 of a later document, left with the last surfaces to be cloned for a type that asks for them
+    ''' and entered again for a type that asks for none, clones no surfaces.
+    ''' </summary>
+    <Test>
+    Public Sub DocumentoNuevo3ClonesNoSurfacesForATypeWithoutThem()
+        Dim dTipos As New DataSet
+        Dim dTitulos As DataTable = Tabla(dTipos, "Tipos_Documentos_Titulos", "Tipos_Documentos_Titulos.Id_Tipo_Documento_Titulo", "definicion", "Referencia_Legal", "Articulo", "Requiere_superficies")
+        dTitulos.Rows.Add("25", "Proyecto básico", "", "", "1")
+        dTitulos.Rows.Add("26", "Estudio geotécnico", "", "", "0")
+        Tabla(dTipos, "Tipos_Documentos_Grupos_Documentales", "Id_Tipo_Documento", "Id_Grupo_Documental", "Fecha_Final")
+        Tabla(dTipos, "TIPOS_Grupos_documentales_Documentacion", "Id_Grupo_Documental", "Id_Documentacion", "Orden", "Recurso_Imagen", "Id_Documentacion_Padre")
+        Tabla(dTipos, "Tipos_Wizard_Documentos_Grupos_Tematicos", "Id_Tipo_Grupo_Tematico", "Id_Tipo_Documento_Titulo", "Id_Tipo_Rama")
+        Dim oRecursos As New Generic.Resources.ResourceItem With {.ResourceName = "SolteVan.TorneRa.Recursos"}
+        oRecursos.AddImagesResource("imagenestraza")
+        Generic.Resources.ResourcesPool.AddResourceItem(1, oRecursos)
+
+        Dim oPaso As New WizardDocumentoNuevo3
+        Using frm As FormWizard = Asistente(oPaso, "DOCUMENTONUEVODATOS", DatosExpediente(), "DOCUMENTONUEVOTIPOS", dTipos, "DOCUMENTONUEVOTIPOGRUPOTEMATICO", 1,
+                                            "DOCUMENTONUEVOTIPODOCUMENTOSELECCIONADO", 25, "DOCUMENTONUEVOPRIMERDOCUMENTO", 0, "DOCUMENTONUEVOIDTITULOACAMBIAR", 0)
+            Control(Of CheckBox)(oPaso, "chkSuperficies").Checked = True
+            Dim hChoices As Hashtable = Elecciones(frm, oPaso)
+            Check.AreEqual(1, CInt(hChoices("DOCUMENTONUEVOCOPIARULTIMASUPERFICIES")), "the surfaces cloned")
+            hChoices("DOCUMENTONUEVOTIPODOCUMENTOSELECCIONADO") = 26
+            oPaso.SetUserChoice(hChoices)
+            Check.AreEqual(0, CInt(Elecciones(frm, oPaso)("DOCUMENTONUEVOCOPIARULTIMASUPERFICIES")), "no surfaces for the other type")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The other author's step (Fase de seguridad y salud) lets the wizard finish only once the author's
+    ''' name and type are given.
+    ''' </summary>
+    <Test>
+    Public Sub AutorESSFinishesOnlyWithNameAndType()
+        StandInDatabase.Run(StandInDatabase.Create("DBCache"), String.Join(vbLf, New String() {
+            "CREATE TABLE Tipos_Estudios_Seguridad_Salud_Autores (Id_Tipo_Autor INTEGER NOT NULL PRIMARY KEY, Fecha_Inicial DATETIME, Fecha_Final DATETIME);",
+            "CREATE TABLE Tipos_Estudios_Seguridad_Salud_Autores_Idiomas (Id_Tipo_Autor INTEGER NOT NULL, Id_Idioma INTEGER NOT NULL, Nombre VARCHAR(100));",
+            "INSERT INTO Tipos_Estudios_Seguridad_Salud_Autores (Id_Tipo_Autor, Fecha_Inicial) VALUES (1, '2000-01-01');",
+            "INSERT INTO Tipos_Estudios_Seguridad_Salud_Autores_Idiomas (Id_Tipo_Autor, Id_Idioma, Nombre) VALUES (1, 1, 'Ingeniero');"}))
+        Dim oPaso As New wizardAutorESS(New DataTable)
+        Using frm As FormWizard = Asistente(oPaso)
+            Dim btFinish As Control = frm.Controls.Find("btFinish", True)(0)
+            Check.IsTrue(Not btFinish.Enabled, "no name yet")
+            Control(Of Control)(oPaso, "textNombreAutor").Text = "Xoán Vilar"
+            Control(Of WinComboBox)(oPaso, "comboTipoAutor").SelectedIndex = 0
+            Application.DoEvents()
+            Check.IsTrue(btFinish.Enabled, "name and type given")
+        End Using
+    End Sub
+
     ''' <summary>Step 4 offers to go on with the professional work's last version, and hands that version on.</summary>
     <Test>
     Public Sub DocumentoNuevo4HandsOnTheLastVersion()
@@ -144,6 +195,27 @@ Public Class Part032WizardTests
             Check.IsTrue(Control(Of RadioButton)(oPaso, "rbtUltimaVersion").Checked, "the last version offered")
             Check.IsTrue(Control(Of RadioButton)(oPaso, "rbtOtrasVersiones").Enabled, "the others can be chosen")
             Check.AreEqual("12", CStr(Elecciones(frm, oPaso)("DOCUMENTONUEVOVERSION")), "the last version handed on")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The assessment's last step, for tipo de baremación 2, offers only the documents with a basic or execution
+    ''' phase, and hands on those of them ticked, not a document ticked before that it does not offer.
+    ''' </summary>
+    <Test>
+    Public Sub Baremacion3HandsOnOnlyTheOfferedDocumentsTicked()
+        Dim dDatos As New DataSet
+        Tabla(dDatos, "Baremacion_Fases_Anteriores", "id_expediente", "id_documento", "id_Fase", "id_Grupo", "instalacion", "porcen", "c", "honorarios", "seleccion").Rows.Add("40", "5", "3", "1", "0", "0", "0", "0", "0")
+        Dim dDocumentos As DataTable = Tabla(dDatos, "Baremacion_Documentos_Presupuestos_Anteriores", "id_expediente", "Expediente_codigo", "id_documento", "fecha_entrada", "fecha_visado", "id_tipo_baremacion",
+                                             "mc_positivo", "mc_negativo", "mc_aplicacion", "id_modulo", "Modulo", "ca", "ca_anual", "PMb", "Pmb_Entrada", "Pmb_Aplicacion", "C", "seleccion")
+        dDocumentos.Rows.Add("40", "E40", "5", "01/01/2024", "01/02/2024", "2", "100", "0", "0", "1", "1", "1", "1", "0", "0", "0", "0", "1")
+        dDocumentos.Rows.Add("40", "E40", "6", "01/01/2024", "01/02/2024", "1", "250", "0", "0", "1", "1", "1", "1", "0", "0", "0", "0", "1")
+
+        Dim oPaso As New wizardbaremacion3
+        Using frm As FormWizard = Asistente(oPaso, "DATOSTECNICOS", dDatos, "TIPO_BAREMACION", 2)
+            Dim hChoices As Hashtable = Elecciones(frm, oPaso)
+            Check.AreEqual("5", String.Join(",", CType(hChoices("DOCUMENTO_MODIFICAR"), ArrayList).ToArray()), "the basic phase's document")
+            Check.AreEqual(100.0, CDbl(hChoices("SUMA_MC")), "its mc")
         End Using
     End Sub
 
@@ -206,6 +278,44 @@ Public Class Part032WizardTests
             Disparar(oBusqueda, "SelectedRow", New ArrayList(New Object() {dPagina.Rows(1)}))
             Dim aElegidos As ArrayList = CType(Elecciones(frm, oPaso2)("ARQUITECTO_SELECCIONADO"), ArrayList)
             Check.AreEqual(6, CInt(CType(aElegidos(0), DataRow)("Id_Colegiado_Actual")), "the member chosen")
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The document-architect wizard's last step, entered again after a function was chosen, shows that
+    ''' function and the member's collection management (from the local cache's TIPOS_Gestion_Cobro).
+    ''' </summary>
+    <Test>
+    Public Sub ArquitectoDeDocumento4KeepsTheFunctionChosen()
+        ' The cache's file goes beside the server's, in one folder (|DataDirectory|).
+        StandInDatabase.Create("DBCache")
+        Dim sCache As String = Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb")
+        Dim oDatabase As Generic.Databases.DBProvider = StandInDatabase.Create("DBCentral")
+        File.Copy(sCache, Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb"))
+        StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
+            "CREATE TABLE ARQ_Incompatibilidades (Id_Colegiado int NOT NULL, Descripcion nvarchar(255) NULL, Fecha_Final datetime NULL);",
+            "CREATE TABLE ARQ_Sanciones (Id_Colegiado int NOT NULL, Fecha_Inicial datetime NOT NULL, Fecha_Final datetime NULL);",
+            "CREATE TABLE ARQ_Descuentos_Personales (Id_Colegiado int NOT NULL, Identificador_Descuento int NULL, Porcentaje_Descuento float NULL, Fecha_Final datetime NULL);",
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (8, 1, '00000000T');",
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, EsArquitecto) VALUES (8, 'Ana', 'Pazos', 'Rey', 1);",
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Colegiado_Actual, Id_Tipo_Colegiado, Id_Gestion_Cobro) VALUES (1234, 8, 1234, 1, 1);",
+            "INSERT INTO TIPOS_Documentos_Funciones_Colegiados_Idiomas (Id_Idioma, Nombre, id_Funcion) VALUES (1, 'Autor', 1);",
+            "INSERT INTO TIPOS_Documentos_Funciones_Colegiados_Idiomas (Id_Idioma, Nombre, id_Funcion) VALUES (1, 'Coautor', 2);"}))
+        Dim dColegiado As New DataTable
+        dColegiado.Columns.Add("Id_Colegiado_Actual", GetType(Integer))
+        dColegiado.Rows.Add(1234)
+        ' A failing step shows its error in a modal message; it is closed so the check below tells.
+        Using oCierre As New Timer With {.Interval = 100}
+            AddHandler oCierre.Tick, Sub() Application.OpenForms.OfType(Of WinMsgForm)().FirstOrDefault()?.Close()
+            oCierre.Start()
+            Dim oPaso As New wizardArquitectoDeDocumento4
+            Using frm As FormWizard = Asistente(oPaso, "ARQUITECTO_SELECCIONADO", New ArrayList(New Object() {dColegiado.Rows(0)}))
+                Dim cboFuncion As WinComboBox = Control(Of WinComboBox)(oPaso, "comboFuncion")
+                cboFuncion.SelectedValue = 1
+                oPaso.SetUserChoice(Elecciones(frm, oPaso))
+                Check.AreEqual("Autor", cboFuncion.Text, "the function chosen")
+                Check.AreEqual("Colegio", Control(Of WinComboBox)(oPaso, "comboGestionCobro").Text, "the member's collection management")
+            End Using
         End Using
     End Sub
 

@@ -74,6 +74,8 @@ Partial Public Class ConceptosEconomicos
                 ' must list the same members in the same order. The del-eco table needs at
                 ' least as many rows.
                 iIdDelegacionEntidad = m_dSetConceptosEconomicosGeneracionInfo.Tables(CONCEPTOS_ECONOMICOS_INFO_COLEGIADOS_DEL_ECO).Rows(iEntidad).Item(ID_DELEGACION_ECONOMICA)
+                dPorcentajeDescuentoColegio = 0
+                dPorcentajeDescuentoColegiado = 0
 
                 'Para calcular el porcentaje de descuento entre el Colegio y el Colegiado
                 If (Not besOO) Then
@@ -90,11 +92,11 @@ Partial Public Class ConceptosEconomicos
                         dPorcentajeDescuentoColegiado = CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
                     End If
 
-                    ' When a refundido row exists it replaces the colegiado rate read just
-                    ' above, so the sum then uses colegio + refundido.
+                    ' When a refundido row exists its rate is added to the colegiado rate read
+                    ' just above, as all three are applied below.
                     dSetDescuento = dSetGetInfoDescuentoFromDb(TiposAyudaTramite.DescuentoRefundidoFijo, dtFechaInicialEstado.Year, iIdDelegacionEntidad, iIdTratamientoFormato)
                     If (dSetDescuento.Tables(TABLA_TIPOS_CONCEPTOS_ECONOMICOS).Rows.Count > 0) Then
-                        dPorcentajeDescuentoColegiado = CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
+                        dPorcentajeDescuentoColegiado += CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
                     End If
                 Else
                     dSetDescuento = dSetGetInfoDescuentoFromDb(TiposAyudaTramite.DescuentoColegioOficioOficialFijo, dtFechaInicialEstado.Year, iIdDelegacionEntidad, iIdTratamientoFormato)
@@ -109,13 +111,13 @@ Partial Public Class ConceptosEconomicos
 
                     dSetDescuento = dSetGetInfoDescuentoFromDb(TiposAyudaTramite.DescuentoRefundidoOficioOficialFijo, dtFechaInicialEstado.Year, iIdDelegacionEntidad, iIdTratamientoFormato)
                     If (dSetDescuento.Tables(TABLA_TIPOS_CONCEPTOS_ECONOMICOS).Rows.Count > 0) Then
-                        dPorcentajeDescuentoColegiado = CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
+                        dPorcentajeDescuentoColegiado += CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
                     End If
                 End If
 
                 ' Adds share/100 × (colegio + colegiado)/100 for this member. The rates are
-                ' declared outside the loop, so a delegation whose lookup returns no row
-                ' reuses the previous member's value, or 0 on the first pass.
+                ' reset for each member, so a delegation whose lookup returns no row
+                ' contributes 0 for that rate.
                 dSumaTotalPorcDescuentoEnlace = dSumaTotalPorcDescuentoEnlace + ((m_dSetConceptosEconomicosGeneracionInfo.Tables(CONCEPTOS_ECONOMICOS_INFO_COLEGIADOS).Rows(iEntidad).Item("Porcentaje") / 100) * ((dPorcentajeDescuentoColegio + dPorcentajeDescuentoColegiado) / 100))
             Next
 
@@ -197,7 +199,11 @@ Partial Public Class ConceptosEconomicos
             If (Utilities.Round(dImporteDocumento, 2) <> 0) And (dCuotafija <> 0) Then
                 If (Utilities.Round(dImporteDocumento, 2) <> dCuotafija) Then
                     If (m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows.Count > 0) Then
-                        m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows(0).Item(IMPORTE) = m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows(0).Item(IMPORTE) + 0.01
+                        If (Utilities.Round(dImporteDocumento, 2) < dCuotafija) Then
+                            m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows(0).Item(IMPORTE) = m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows(0).Item(IMPORTE) + 0.01
+                        Else
+                            m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows(0).Item(IMPORTE) = m_dSetConceptosEconomicosDocumento.Tables(CONCEPTOS_ECONOMICOS_DOCUMENTO).Rows(0).Item(IMPORTE) - 0.01
+                        End If
 
                         ' Uses the delegation left in iIdDelegacionEntidad by the last member
                         ' of the loop above. The lookups run in this order: colegio fijo,
@@ -369,6 +375,8 @@ Partial Public Class ConceptosEconomicos
                 ' up the same rates. The sum is then that combined rate × the total of the
                 ' shares.
                 iIdDelegacionEntidad = iIdDelegacionTramite
+                dPorcentajeDescuentoColegio = 0
+                dPorcentajeDescuentoColegiado = 0
 
                 'Para calcular el porcentaje de descuento entre el Colegio y el Colegiado
                 If (Not besOO) Then
@@ -384,7 +392,7 @@ Partial Public Class ConceptosEconomicos
 
                     dSetDescuento = dSetGetInfoDescuentoFromDb(TiposAyudaTramite.DescuentoRefundidoFijo, dtFechaInicialEstado.Year, iIdDelegacionEntidad, iIdTratamientoFormato)
                     If (dSetDescuento.Tables(TABLA_TIPOS_CONCEPTOS_ECONOMICOS).Rows.Count > 0) Then
-                        dPorcentajeDescuentoColegiado = CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
+                        dPorcentajeDescuentoColegiado += CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
                     End If
                 Else
                     dSetDescuento = dSetGetInfoDescuentoFromDb(TiposAyudaTramite.DescuentoColegioOficioOficialFijo, dtFechaInicialEstado.Year, iIdDelegacionEntidad, iIdTratamientoFormato)
@@ -399,7 +407,7 @@ Partial Public Class ConceptosEconomicos
 
                     dSetDescuento = dSetGetInfoDescuentoFromDb(TiposAyudaTramite.DescuentoRefundidoOficioOficialFijo, dtFechaInicialEstado.Year, iIdDelegacionEntidad, iIdTratamientoFormato)
                     If (dSetDescuento.Tables(TABLA_TIPOS_CONCEPTOS_ECONOMICOS).Rows.Count > 0) Then
-                        dPorcentajeDescuentoColegiado = CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
+                        dPorcentajeDescuentoColegiado += CDbl(dSetDescuento.Tables(0).Rows(0).Item("Porcentaje"))
                     End If
                 End If
 

@@ -90,11 +90,11 @@ Partial Public Module Consultas
 
             sSQL.Append("SELECT Documentos_Profesionales.id_profesional, ")
             ' A NULL NIF comes back as a single space rather than NULL.
-            sSQL.Append(" IIF(Datos_Entidades_Entidades.NIF,Datos_Entidades_Entidades.NIF, ' ') as nif, TIPOS_Profesionales.Descripcion as Tipo, Profesionales.Id_colegiado as Id_Colegiado, ")
+            sSQL.Append(" IIF(IsNull(Datos_Entidades_Entidades.NIF), ' ', Datos_Entidades_Entidades.NIF) as nif, TIPOS_Profesionales.Descripcion as Tipo, Profesionales.Id_colegiado as Id_Colegiado, ")
             ' The organism name wins when present. Otherwise the given name comes first, with two
             ' spaces before Apellido2, e.g. 'Ana Ruiz  Gil'. So Nombre differs in order and
             ' spacing from the SQL Server query's 'Ruiz Gil, Ana'.
-            sSQL.Append(" IIf(Datos_Entidades_Organismos.Nombre,Datos_Entidades_Organismos.Nombre,DATOS_ENTIDADES_Personas.Nombre+' '+DATOS_ENTIDADES_Personas.Apellido1+'  '+DATOS_ENTIDADES_Personas.Apellido2) as Nombre, ")
+            sSQL.Append(" IIf(IsNull(Datos_Entidades_Organismos.Nombre),DATOS_ENTIDADES_Personas.Nombre+' '+DATOS_ENTIDADES_Personas.Apellido1+'  '+DATOS_ENTIDADES_Personas.Apellido2,Datos_Entidades_Organismos.Nombre) as Nombre, ")
             sSQL.Append("  Documentos_Profesionales.porcentaje, Firma, ")
             sSQL.Append("  DATOS_ENTIDADES_Organismos.id_tipo_organismo as TipoOrganismo,     Documentos_Profesionales.id_Expediente, Documentos_Profesionales.id_documento, profesionales.id_tipo_profesional   ")
 
@@ -152,8 +152,10 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
-            dbCmd = Nothing
+            If dbCmd IsNot Nothing Then
+                dbCmd.Dispose()
+                dbCmd = Nothing
+            End If
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
         Finally
@@ -181,7 +183,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -231,7 +233,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -264,7 +266,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -292,7 +294,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -335,7 +337,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -378,7 +380,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -435,7 +437,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -466,7 +468,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -519,7 +521,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
@@ -549,7 +551,7 @@ Partial Public Module Consultas
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch e As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             SaveErrorInLogFile(e)
             Throw New Generic.Log.LogSavedException
