@@ -77,12 +77,13 @@ Partial Public Class FormEstructuraDocumentalCode
                 sCabeceraFich += "False"""
             End If
             Dim oFirmasDigitales As Object = ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.FirmasDigitales)
+            Dim oIdElementoFirmado As Object = ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado)
             If Not oFirmasDigitales Is Nothing Then
                 Dim oFirmas As String = ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.FirmasDigitales)
                 sCabeceraFich += " FIRMAARCHIVO=""" & oFirmas & """"
                 Dim idElementoFirmado As Integer
-                If (Not ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado) Is Nothing) AndAlso Not ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado) Is DBNull.Value Then
-                    idElementoFirmado = CInt(ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado))
+                If oIdElementoFirmado IsNot Nothing AndAlso oIdElementoFirmado IsNot DBNull.Value Then
+                    idElementoFirmado = CInt(oIdElementoFirmado)
                     sCabeceraFich += " IDELEMENTOFIRMADO=""" & idElementoFirmado.ToString() & """"
                 End If
             End If
@@ -101,9 +102,9 @@ Partial Public Class FormEstructuraDocumentalCode
             If oTipoFirma Is Nothing OrElse oTipoFirma = TiposFirma.PorFuera Then
                 sCabeceraFich += " TIPOFIRMA=""" & TiposFirma.PorFuera & """"
             Else
-                If oFirmasDigitales Is Nothing AndAlso Not ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado) Is Nothing Then
-                    If Not ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado) Is DBNull.Value Then
-                        Dim idElementoFirmado As Integer = CInt(ObtenerValorAtributoEnNodo(oNodo, TipoAtributos.ArchivoIdElementoFirmado))
+                If oFirmasDigitales Is Nothing AndAlso oIdElementoFirmado IsNot Nothing Then
+                    If oIdElementoFirmado IsNot DBNull.Value Then
+                        Dim idElementoFirmado As Integer = CInt(oIdElementoFirmado)
                         sCabeceraFich += " IDELEMENTOFIRMADO=""" & idElementoFirmado.ToString() & """"
                     End If
                 End If

@@ -475,8 +475,6 @@ Partial Public Class FormEstructuraDocumentalCode
                 m_frm.Refresh()
             End If
 
-            m_frm.Cursor = Cursors.Default
-
         Catch lsex As LogSavedException
             Throw lsex
         Catch ex As Exception

@@ -423,7 +423,6 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                     ' Obtenemos primero la ruta de la estructura documental
                     rutaBase = oEstructuraDocumental.DameRutaBaseEstructuraDocumental & "\"
                     rutafichero = ObtenerValorAtributoEnNodo(oTreeNodeSeleccionado, TipoAtributos.ArchivoRutaServidor)
-                    rutaPdfDestinoFase = rutafichero
                     ' For example, if the download folder resolves to C:\Desc and the route is
                     ' A\b.pdf, rutaOrigen is C:\Desc\A\b.pdf and the folder C:\Desc\A is
                     ' created first.
@@ -432,7 +431,7 @@ Public Class FormEstructuraDocumentalCompararVersionesCode
                     ' rutaOrigen always contains the "\" added above, so LastIndexOf never
                     ' returns -1. CreateDirectory does nothing when the folder already exists.
                     System.IO.Directory.CreateDirectory(rutaOrigen.Substring(0, rutaOrigen.LastIndexOf("\")))
-                    byBuffer = oDocumento.GetBytesFromPdf(rutaBase & rutaPdfDestinoFase)
+                    byBuffer = oDocumento.GetBytesFromPdf(rutaBase & rutafichero)
                     ' A Nothing buffer means no file is written and the user gets the download
                     ' error text instead.
                     If byBuffer IsNot Nothing Then

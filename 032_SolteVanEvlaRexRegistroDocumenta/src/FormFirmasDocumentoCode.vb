@@ -76,7 +76,6 @@ Public Class FormFirmasDocumentoCode
     ''' grid is formatted.
     ''' </summary>
     Private m_oColorActual As Color
-    Private m_iFilaActual As Integer
 
 #End Region
 
@@ -675,15 +674,12 @@ Public Class FormFirmasDocumentoCode
                 m_frmFormFirmasDocumento.GridFirmasGenerico.Rows(e.RowIndex).DefaultCellStyle.SelectionBackColor = m_COLOR_PRINCIPAL
                 m_frmFormFirmasDocumento.GridFirmasGenerico.Rows(e.RowIndex).DefaultCellStyle.SelectionForeColor = Color.Black
                 m_oColorActual = m_COLOR_PRINCIPAL
-                m_iFilaActual = 0
             ElseIf e.RowIndex > 0 Then
                 ' The colour flips only when the file changes from the previous row. The previous
                 ' row's band is recomputed on each event, so repeated events give the same colour. For
                 ' example, files A, A, B, C give main, main, alternate, main.
                 m_oColorActual = ColorBanda(m_frmFormFirmasDocumento.GridFirmasGenerico, "Archivo", e.RowIndex - 1)
-                m_iFilaActual = -1
-                If m_frmFormFirmasDocumento.GridFirmasGenerico.Rows(e.RowIndex - 1).Cells("Archivo").Value <> m_frmFormFirmasDocumento.GridFirmasGenerico.Rows(e.RowIndex).Cells("Archivo").Value AndAlso e.RowIndex <> m_iFilaActual Then
-                    m_iFilaActual = e.RowIndex
+                If m_frmFormFirmasDocumento.GridFirmasGenerico.Rows(e.RowIndex - 1).Cells("Archivo").Value <> m_frmFormFirmasDocumento.GridFirmasGenerico.Rows(e.RowIndex).Cells("Archivo").Value Then
                     If m_oColorActual = m_COLOR_PRINCIPAL Then
                         m_frmFormFirmasDocumento.GridFirmasGenerico.Rows(e.RowIndex).DefaultCellStyle.BackColor = m_COLOR_ALTERNADO
                         m_frmFormFirmasDocumento.GridFirmasGenerico.Rows(e.RowIndex).DefaultCellStyle.SelectionBackColor = m_COLOR_ALTERNADO
@@ -739,14 +735,11 @@ Public Class FormFirmasDocumentoCode
                 m_frmFormFirmasDocumento.gridFirmasColegiados.Rows(e.RowIndex).DefaultCellStyle.SelectionBackColor = m_COLOR_PRINCIPAL
                 m_frmFormFirmasDocumento.gridFirmasColegiados.Rows(e.RowIndex).DefaultCellStyle.SelectionForeColor = Color.Black
                 m_oColorActual = m_COLOR_PRINCIPAL
-                m_iFilaActual = 0
             ElseIf e.RowIndex > 0 Then
                 ' A change of folder starts a new band; repeated events for the same row do not
                 ' flip it again.
                 m_oColorActual = ColorBanda(m_frmFormFirmasDocumento.gridFirmasColegiados, "Carpeta", e.RowIndex - 1)
-                m_iFilaActual = -1
-                If m_frmFormFirmasDocumento.gridFirmasColegiados.Rows(e.RowIndex - 1).Cells("Carpeta").Value <> m_frmFormFirmasDocumento.gridFirmasColegiados.Rows(e.RowIndex).Cells("Carpeta").Value AndAlso e.RowIndex <> m_iFilaActual Then
-                    m_iFilaActual = e.RowIndex
+                If m_frmFormFirmasDocumento.gridFirmasColegiados.Rows(e.RowIndex - 1).Cells("Carpeta").Value <> m_frmFormFirmasDocumento.gridFirmasColegiados.Rows(e.RowIndex).Cells("Carpeta").Value Then
                     If m_oColorActual = m_COLOR_PRINCIPAL Then
                         m_frmFormFirmasDocumento.gridFirmasColegiados.Rows(e.RowIndex).DefaultCellStyle.BackColor = m_COLOR_ALTERNADO
                         m_frmFormFirmasDocumento.gridFirmasColegiados.Rows(e.RowIndex).DefaultCellStyle.SelectionBackColor = m_COLOR_ALTERNADO

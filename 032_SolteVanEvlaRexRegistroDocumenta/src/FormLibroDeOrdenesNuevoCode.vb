@@ -994,11 +994,9 @@ Public Class FormLibroDeOrdenesNuevoCode
             If Not m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("Documento").Value Is DBNull.Value Then
                 iNumOrden = m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("Libro").Value
                 iDocumento = m_frmMeFormLibroDeOrdenes.GridLibros.SelectedRows(0).Cells("documento").Value
-                If m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & iNumOrden & " And id_documento=" & iDocumento).Length > 0 Then
-                    oRowAuxLibro = m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & iNumOrden & " And id_documento=" & iDocumento)(0)
-                Else
-                    oRowAuxLibro = m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & iNumOrden & " And OrdenLO Is Null")(0)
-                End If
+                Dim oRows() As DataRow = m_dSetDatosLO.Tables("LibrosOrdenes").Select("OrdenLO = " & iNumOrden & " And id_documento=" & iDocumento)
+                If oRows.Length = 0 Then oRows = m_dSetDatosLO.Tables("LibrosOrdenes").Select("Id_Orden = " & iNumOrden & " And OrdenLO Is Null")
+                oRowAuxLibro = oRows(0)
 
             Else
                 Dim iIdOrden As Integer

@@ -974,8 +974,6 @@ Partial Public Class FormVisadoCode
 			frmSeleccionDocumentos.Dispose()
 
 			m_frm.Cursor = Cursors.WaitCursor
-			' Read from the combo before the loop, and again for each row that is signed.
-			iIdSello = m_frm.comboTipoSello.SelectedValue
 
 
 			If m_dTableDocumentosVisarEnExpediente IsNot Nothing AndAlso m_dTableDocumentosVisarEnExpediente.Rows.Count > 0 Then

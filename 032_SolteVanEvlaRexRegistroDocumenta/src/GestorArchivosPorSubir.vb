@@ -162,9 +162,7 @@ Public Class GestorArchivosPorSubir
                                 ' Events are raised on this worker thread, not the UI thread, so
                                 ' handlers that touch forms must marshal the call themselves.
                                 RaiseEvent ErrorEnSubida(iIdExpediente, iIdDocumento)
-                                SyncLock (GetType(GestorArchivosPorSubir))
-                                    m_bSeguirEjecutandose = False
-                                End SyncLock
+                                PararHiloDeArchivos()
                             End If
 
 

@@ -372,7 +372,6 @@ Public Class wizardPlantillas2
                 richTextVistaPrevia.Paste()
             Next
             richTextVistaPrevia.SelectionStart = richTextVistaPrevia.Rtf.Length
-            richTextVistaPrevia.ReadOnly = True
 
             'Guardamos la plantilla actualizada con las secciones en RTF
             m_sTextoRTF = richTextVistaPrevia.Rtf

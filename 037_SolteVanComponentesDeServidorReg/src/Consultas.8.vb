@@ -227,7 +227,7 @@ Partial Public Module Consultas
             'Liberamos el comando por si está creado
             If dbCmd IsNot Nothing Then
                 ' A partly built command is disposed so it is never returned.
-                If Not dbCmd Is Nothing Then dbCmd.Dispose()
+                dbCmd.Dispose()
                 dbCmd = Nothing
             End If
 
