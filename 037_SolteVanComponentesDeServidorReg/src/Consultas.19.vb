@@ -32,8 +32,15 @@ Partial Public Module Consultas
             ' The void text is prefixed to the existing title with a space between. For
             ' example, "ANULADO" and "Plano A" give "ANULADO Plano A". Running the command
             ' twice prefixes it twice.
-            sbCommand.Append("UPDATE documentos SET Anulado=1,titulo_complementario = " & _
-                Database.item("DBCentral").QueryLiteral.FromString(sStringAnulado) & " + ' '+ titulo_Complementario ")
+            ' A null title leaves the void text alone: T-SQL ISNULL on SQL Server, IIf(IsNull()) on
+            ' TorneRa's Access file, which has no COALESCE.
+            If Database.item("DBCentral").CurrentDBProvider = Generic.Databases.Database.SupportedDBProviders.SqlServer Then
+                sbCommand.Append("UPDATE documentos SET Anulado=1,titulo_complementario = " & _
+                    Database.item("DBCentral").QueryLiteral.FromString(sStringAnulado) & " + ISNULL(' '+ titulo_Complementario, '') ")
+            Else
+                sbCommand.Append("UPDATE documentos SET Anulado=1,titulo_complementario = " & _
+                    Database.item("DBCentral").QueryLiteral.FromString(sStringAnulado) & " + IIf(IsNull(titulo_Complementario), '', ' '+ titulo_Complementario) ")
+            End If
             ' sAuditUpdate goes straight after the SET assignments. It must be empty or start
             ' with a comma followed by extra column assignments, or the statement will not
             ' parse.
