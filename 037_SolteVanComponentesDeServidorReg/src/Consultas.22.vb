@@ -535,7 +535,7 @@ Partial Public Module Consultas
         Try
             sb = New StringBuilder(293)
             sb.Append("UPDATE documentos SET id_delegacion_economica = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDelegacionEconomica))
-            sb.Append("WHERE id_expediente = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente) & " AND ")
+            sb.Append(" WHERE id_expediente = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente) & " AND ")
             sb.Append("id_documento = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento) & " ")
 
             oDbcmd = Database.Item("DBCentral").NewCommand(sb.ToString())
