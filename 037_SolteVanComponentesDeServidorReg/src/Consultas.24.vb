@@ -255,7 +255,9 @@ Partial Public Module Consultas
 
         Catch ex As Exception
 
-            Dbcmd.Dispose() : Dbcmd = Nothing
+            If Not (Dbcmd Is Nothing) Then
+                Dbcmd.Dispose() : Dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
@@ -324,7 +326,9 @@ Partial Public Module Consultas
             Dbcmd = Database.Item("DBCentral").NewCommand(oSb.ToString)
 
         Catch ex As Exception
-            Dbcmd.Dispose() : Dbcmd = Nothing
+            If Not (Dbcmd Is Nothing) Then
+                Dbcmd.Dispose() : Dbcmd = Nothing
+            End If
 
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -389,7 +393,9 @@ Partial Public Module Consultas
             Dbcmd = Database.Item("DBCentral").NewCommand(oSb.ToString)
 
         Catch ex As Exception
-            Dbcmd.Dispose() : Dbcmd = Nothing
+            If Not (Dbcmd Is Nothing) Then
+                Dbcmd.Dispose() : Dbcmd = Nothing
+            End If
 
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -509,7 +515,9 @@ Partial Public Module Consultas
             Dbcmd = Database.Item("DBCentral").NewCommand(oSb.ToString)
 
         Catch ex As Exception
-            Dbcmd.Dispose() : Dbcmd = Nothing
+            If Not (Dbcmd Is Nothing) Then
+                Dbcmd.Dispose() : Dbcmd = Nothing
+            End If
 
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
@@ -583,7 +591,9 @@ Partial Public Module Consultas
 
         Catch ex As Exception
 
-            Dbcmd.Dispose() : Dbcmd = Nothing
+            If Not (Dbcmd Is Nothing) Then
+                Dbcmd.Dispose() : Dbcmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
 
