@@ -584,7 +584,7 @@ Partial Public Module Consultas
             End If
 
             If sdtFechaFinal <> "" Then
-                sSQLCommand.Append("And ( estados_documentos.Fecha_final< = ")
+                sSQLCommand.Append("And ( estados_documentos.Fecha_inicial< = ")
                 sSQLCommand.Append(Database("DBCentral").QueryLiteral.FromDateTime(CDate(sdtFechaFinal)))
                 sSQLCommand.Append(" ) ")
             End If
