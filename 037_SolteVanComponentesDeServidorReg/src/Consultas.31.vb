@@ -284,7 +284,7 @@ Partial Public Module Consultas
                          "INNER Join ")
             sbSQL.Append("      TIPOS_Fases_Edificacion  On " & _
                          "Documentos_Fases_Edificacion.Id_Fase = TIPOS_Fases_Edificacion.Id_Fase " & _
-                         "RIGHT OUTER Join  ")
+                         "LEFT OUTER Join  ")
             sbSQL.Append(" Honorarios_Edificacion  On " & _
                          "Documentos_Fases_Edificacion.Id_Fase = " & _
                          "Honorarios_Edificacion.Id_Fase And Documentos_Fases_Edificacion.Id_Expediente " & _
@@ -358,11 +358,11 @@ Partial Public Module Consultas
 
             sbSQL.Append(" ")
             sbSQL.Append("FROM ( documentos ")
-            ' This join matches baremacion on expediente and documento only, without
-            ' id_documento_incluido. Every baremacion row of the document can therefore join, and
-            ' DISTINCT merges rows only when all selected columns agree.
+            ' This join matches baremacion on expediente, documento and id_documento_incluido, so
+            ' only the row in which the document includes itself can join, as in the SQL Server
+            ' form.
             sbSQL.Append("LEFT JOIN baremacion On ( documentos.id_documento = baremacion.id_documento ")
-            sbSQL.Append(") And ( documentos.id_expediente = baremacion.id_expediente ) ) ")
+            sbSQL.Append(") And ( documentos.id_expediente = baremacion.id_expediente ) And ( documentos.id_documento = baremacion.id_documento_incluido ) ) ")
             ' As in the SQL Server form, the address is found through the file id. A file with no
             ' address returns no row at all.
             sbSQL.Append("INNER JOIN ( datos_domicilios ")
