@@ -292,7 +292,7 @@ Partial Public Module Consultas
             sbSQL.Append(" and t.id_modulo = b.id_modulo ")
             sbSQL.Append(" AND d.id_expediente = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
             sbSQL.Append(" AND d.id_documento = " & Databases.Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
-            sbSQL.Append(" AND d.id_documento <>d.id_documento_incluido ") 'Si el incluido es el propio documento
+            sbSQL.Append(" AND b.id_documento <>b.id_documento_incluido ") 'Si el incluido es el propio documento
             dbCmd = Databases.Database.Item("DBCentral").NewCommand(sbSQL.ToString())
         Catch ex As Exception
             If dbCmd IsNot Nothing Then
