@@ -386,12 +386,11 @@ Partial Public Module Consultas
             sb.Append(" Tipos_Trabajos_Usos On Trabajos_Superficies_Supervision_Tecnica.Id_Uso = Tipos_Trabajos_Usos.Id_Tipo_Trabajo_Uso INNER Join ")
             sb.Append(" Expedientes On Trabajos_Superficies_Supervision_Tecnica.Id_Expediente = Expedientes.Id_Expediente INNER Join ")
             sb.Append(" Tipos_Trabajos_Usos_Idiomas On Tipos_Trabajos_Usos.Id_Tipo_Trabajo_Uso = Tipos_Trabajos_Usos_Idiomas.Id_Tipo_Trabajo_Uso LEFT OUTER Join ")
-            sb.Append(" TIPOS_Baremacion_Plantas_Idiomas On Trabajos_Superficies_Supervision_Tecnica.Id_Tipo_Planta = TIPOS_Baremacion_Plantas_Idiomas.Id_Tipo_Planta ")
+            sb.Append(" TIPOS_Baremacion_Plantas_Idiomas On Trabajos_Superficies_Supervision_Tecnica.Id_Tipo_Planta = TIPOS_Baremacion_Plantas_Idiomas.Id_Tipo_Planta And TIPOS_Baremacion_Plantas_Idiomas.Id_Idioma = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdIdioma) & " ")
             sb.Append(" WHERE Trabajos_Superficies_Supervision_Tecnica.Id_Expediente = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
             sb.Append(" And Trabajos_Superficies_Supervision_Tecnica.Id_Documento = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             sb.Append(" And Trabajos_Superficies_Supervision_Tecnica.Fecha_Eliminacion Is NULL")
             sb.Append(" And Tipos_Trabajos_Usos_Idiomas.Id_Idioma = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdIdioma))
-            sb.Append(" And TIPOS_Baremacion_Plantas_Idiomas.Id_Idioma = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdIdioma))
             sb.Append(" ORDER BY Trabajos_Superficies_Supervision_Tecnica.Id_Fila_Transformacion ")
             dbCmd = Database.Item("DBCentral").NewCommand(sb.ToString())
         Catch ex As Exception
