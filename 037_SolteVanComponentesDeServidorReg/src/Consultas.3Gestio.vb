@@ -124,7 +124,7 @@ Partial Public Module Consultas
                 sCommand.Append(" id_visado_tramite as Id_Tipo_Tramite,id_tipo_documento_titulo as Id_Tipo_Trabajo,documentos.id_objeto_unico_workflow, En_Revision, documentos.fecha_entrada as fecha ")
             Else
             sCommand.Append(" Select  DISTINCT ")
-                sCommand.Append(" Expedientes.Id_Expediente,Expedientes.Expediente_Codigo, Expedientes.Expediente_Codigo_Estudio, Antecedente,replace(isnull(convert(varchar,expedientes.Fecha_entrada,102),''),'.','-')  as Fecha_Entrada,Expedientes.Titulo AS Titulo,  ")
+                sCommand.Append(" Expedientes.Id_Expediente,Isnull(Expedientes.Expediente_Codigo,Expedientes.Expediente_Codigo_Estudio) as Expediente_Codigo, Expedientes.Expediente_Codigo_Estudio, Antecedente,replace(isnull(convert(varchar,expedientes.Fecha_entrada,102),''),'.','-')  as Fecha_Entrada,Expedientes.Titulo AS Titulo,  ")
                 sCommand.Append(" DATOS_Domicilios.Calle + ' ' +ltrim(ISNULL(DATOS_Domicilios.Numero + ' ', ''))  + ltrim(ISNULL(DATOS_Domicilios.Piso+ ' ','')) + ISNULL(DATOS_Domicilios.Codigo_Postal, '')  AS Emplazamiento,  TIPOS_Areas_Geograficas_Idiomas.Nombre as Concello, COALESCE(rtrim(DATOS_ENTIDADES_Personas_Profesionales.Apellido1 + ' ' + DATOS_ENTIDADES_Personas_Profesionales.Apellido2) + ', ' + DATOS_ENTIDADES_Personas_Profesionales.Nombre,   DATOS_ENTIDADES_Organismos_Profesionales.Nombre) as Promotor, substring(isnull(expediente_codigo_archivo,''),1,2) as Expediente_Codigo_Delegacion ")
             End If
 
