@@ -498,6 +498,7 @@ Partial Public Module Consultas
             sbSql.Append("WHERE ")
             sbSql.Append(" ID_ESTADO_DOCUMENTO = " & CInt(iEstadoDocumento))
             sbSql.Append(" AND Id_Objeto_Unico_WorkFlow = " & iIdObjetoWorkflow)
+            sbSql.Append(" AND FECHA_FINAL IS NULL ")
             dbCmdUpdateFechaEstadosDocumentos = Database.Item("DBCentral").NewCommand(sbSql.ToString())
         Catch ex As Exception
             If Not dbCmdUpdateFechaEstadosDocumentos Is Nothing Then
