@@ -292,9 +292,9 @@ Partial Public Module Consultas
             sql = New System.Text.StringBuilder(1182)
 
             sql.Append(" Select ")
-            ' DISTINCT inside SUM adds each distinct amount only once, so two concepts of
-            ' 100.00 + 21.00 each give a Total of 121.00, not 242.00.
-            sql.Append(" sum( distinct convert(decimal(12,2), [Importe])+ convert(decimal(12,2), [Importe IVA])) as Total ")
+            ' SUM adds every concept's amount, so two concepts of
+            ' 100.00 + 21.00 each give a Total of 242.00.
+            sql.Append(" sum( convert(decimal(12,2), [Importe])+ convert(decimal(12,2), [Importe IVA])) as Total ")
             sql.Append(" FROM ")
             sql.Append("dynamicsnav..[TORTAFEN$TORTAFEN File Concept]  ")
             sql.Append(" WHERE ")
@@ -543,7 +543,7 @@ Partial Public Module Consultas
             End If
             sql.Append(" AND (Id_objeto_unico_avisable= ")
             sql.Append(Database.Item("DBCentral").QueryLiteral.FromNumber(iIdObjetoUnicoAvisable))
-            sql.Append(" ) Order by Fecha_Generacion ")
+            sql.Append(" ) Order by histo_avisos.fecha_generacion ")
             Return Database.Item("DBCentral").NewCommand(sql.ToString)
         Catch ex As Exception
             If cmd IsNot Nothing Then
@@ -585,7 +585,7 @@ Partial Public Module Consultas
             End If
             sql.Append(" AND (Id_objeto_unico_avisable= ")
             sql.Append(Database.Item("DBCentral").QueryLiteral.FromNumber(iIdObjetoUnicoAvisable))
-            sql.Append(" ) Order by Fecha_Generacion ")
+            sql.Append(" ) Order by cola_avisos_pendientes.fecha_generacion ")
             Return Database.Item("DBCentral").NewCommand(sql.ToString)
         Catch ex As Exception
             If cmd IsNot Nothing Then
