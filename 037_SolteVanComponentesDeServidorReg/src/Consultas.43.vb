@@ -326,8 +326,8 @@ Partial Public Module Consultas
 
             End If
 
-            If Database.Item("DBCentral").QueryLiteral.fromNumber(itipotramitacion) > -99 Then
-                query.Append("AND ted.id_estado_documento = ")
+            If Database.Item("DBCentral").QueryLiteral.fromNumber(iestadovisado) > -99 Then
+                query.Append("AND (SELECT top 1 EDO.Id_Estado_Documento FROM Estados_Documentos EDO WHERE doc.id_objeto_unico_workflow=edo.id_objeto_unico_workflow order by EDO.ultima_modificacion_fecha desc) = ")
                 query.Append(Database.Item("DBCentral").QueryLiteral.fromNumber(iestadovisado))
 
             End If
@@ -556,14 +556,14 @@ Partial Public Module Consultas
 
 
             If iIdTipoCanal <> -1 Then
-                query.Append(" AND ( id_tipo_canal = ")
+                query.Append(" AND ( Histo_Avisos.Id_Tipo_Canal = ")
                 query.Append(Database.Item("DBCentral").QueryLiteral.fromNumber(iIdTipoCanal))
                 query.Append(") ")
             End If
 
 
             If iIdTipoSerie <> -1 Then
-                query.Append(" AND ( id_tipo_serie = ")
+                query.Append(" AND ( Histo_Avisos.Id_Tipo_Serie = ")
                 query.Append(Database.Item("DBCentral").QueryLiteral.fromNumber(iIdTipoSerie))
                 query.Append(" ) ")
             End If
