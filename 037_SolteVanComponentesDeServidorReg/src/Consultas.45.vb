@@ -222,7 +222,7 @@ Partial Public Module Consultas
             sSQL.Append("SELECT Id_Agente, Id_Entidad, Descripcion, Contraseña, Query, Activo ")
             sSQL.Append("FROM SEI_Agentes_Externos ")
             sSQL.Append("WHERE (Id_Entidad = " & Database("DBCentral").QueryLiteral.FromNumber(iIdEntidad))
-            sSQL.Append(" OR charindex('" & iIdEntidad.ToString & "',Entidades_Vinculadas)>0 ) And Activo =1 And avisos_Activos=1")
+            sSQL.Append(" OR charindex('," & iIdEntidad.ToString & ",',',' + replace(Entidades_Vinculadas,' ','') + ',')>0 ) And Activo =1 And avisos_Activos=1")
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
         Catch ex As Exception
@@ -243,7 +243,7 @@ Partial Public Module Consultas
             sSQL.Append("SELECT Id_Agente, Id_Entidad, Descripcion  ")
             sSQL.Append("FROM SEI_Agentes_Externos_cliente ")
             sSQL.Append("WHERE (Id_Entidad = " & Database("DBCentral").QueryLiteral.FromNumber(iIdEntidad))
-            sSQL.Append(" OR INSTR(Entidades_Vinculadas," & iIdEntidad.ToString() & ")>0 )")
+            sSQL.Append(" OR INSTR(',' & Entidades_Vinculadas & ',', '," & iIdEntidad.ToString() & ",')>0 )")
             sSQL.Append("AND Activo = 1")
             dbCmd = Database("DBCentral").NewCommand(sSQL.ToString())
 
