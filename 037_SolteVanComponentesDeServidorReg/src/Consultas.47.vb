@@ -414,7 +414,7 @@ Partial Public Module Consultas
 
     ''' <summary>
     ''' This returns the localized name through TIPOS_Archivos_Categorias_Idiomas, joined on
-    ''' Id_Tipo_Archivo_Categoria. The language filter picks a single translation.
+    ''' Id_Tipo_Archivo and Id_Tipo_Archivo_Categoria. The language filter picks a single translation.
     ''' </summary>
     Public Function dbCmdSelectNombreArchivoCategorias(ByVal iIdTipoArchivo As Int32, ByVal iIdIdioma As Integer, ByVal iIdTipoCategoriaArchivo As TiposCategoriasArchivos) As IDbCommand
         Dim oSelect As StringBuilder
@@ -424,8 +424,8 @@ Partial Public Module Consultas
             oSelect = New StringBuilder
             oSelect.Append("Select ai.Nombre ")
             oSelect.Append("FROM TIPOS_Archivos a ")
-            oSelect.Append("INNER JOIN TIPOS_Archivos_Categorias_Idiomas ai On a.Id_Tipo_Archivo_Categoria = ai.Id_Tipo_Archivo_Categoria ")
-            oSelect.Append("WHERE a.Id_Tipo_Archivo_Categoria = " & Database("DBCentral").QueryLiteral.FromNumber(iIdTipoArchivo))
+            oSelect.Append("INNER JOIN TIPOS_Archivos_Categorias_Idiomas ai On a.Id_Tipo_Archivo = ai.Id_Tipo_Archivo And a.Id_Tipo_Archivo_Categoria = ai.Id_Tipo_Archivo_Categoria ")
+            oSelect.Append("WHERE a.Id_Tipo_Archivo = " & Database("DBCentral").QueryLiteral.FromNumber(iIdTipoArchivo))
             oSelect.Append(" And Id_Idioma = " & Database("DBCentral").QueryLiteral.FromNumber(iIdIdioma))
             oSelect.Append(" And ai.Id_tipo_archivo_categoria = " & Database("DBCentral").QueryLiteral.FromNumber(iIdTipoCategoriaArchivo))
             oSelect.Append(" And a.Id_tipo_archivo_categoria = " & Database("DBCentral").QueryLiteral.FromNumber(iIdTipoCategoriaArchivo))
