@@ -254,7 +254,7 @@ Partial Public Module Consultas
                 oStrSql.Append("Codigo_BELLAREX = " & Database.Item("DBCentral").QueryLiteral.FromString(sCodigoBELLAREX))
             End If
             '26-03-2013  Sólo hay un idExpediente e iDocumentoOriginales
-            If iIdExpediente <> -1 And iIdDocumento <> -1 Then
+            If iIdExpedienteOriginal <> -1 And iIdDocumentoOriginal <> -1 Then
                 If (dPrecio > -1 OrElse iRevisionTORTAFEN > -1) Or sCodigoBELLAREX <> "" Then
                     oStrSql.Append(", ")
                 End If
