@@ -39,7 +39,7 @@ Partial Public Module Consultas
             eSqlBuilder.Append("Valor = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iValor))
             eSqlBuilder.Append(sSqlAuditUpdate)
 
-            eSqlBuilder.Append("WHERE id_expediente = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
+            eSqlBuilder.Append(" WHERE id_expediente = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
             eSqlBuilder.Append(" And id_documento = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             eSqlBuilder.Append(" And id_elemento_singular = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdElementoSingular))
 
@@ -386,7 +386,11 @@ Partial Public Module Consultas
             End If
 
             If iImportadaVersionProcedencia <> -1 Then
-                eSqlBuilder.Append(" ,Importada_Version_Procedencia = " & iImportadaVersionProcedencia.ToString & "")
+                If iOrden <> -1 OrElse iIdEstructuraOriginal <> -1 Then
+                    eSqlBuilder.Append(" ,Importada_Version_Procedencia = " & iImportadaVersionProcedencia.ToString & "")
+                Else
+                    eSqlBuilder.Append(" Importada_Version_Procedencia = " & iImportadaVersionProcedencia.ToString & "")
+                End If
             End If
 
             ' The audit fragment goes after every optional column and before WHERE. It stays empty
