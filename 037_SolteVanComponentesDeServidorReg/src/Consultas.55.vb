@@ -211,8 +211,10 @@ Partial Public Module [Consultas]
             qryCommand = Database.Item("DBCentral").NewCommand(oBuilder.ToString)
 
         Catch ex As Exception
-            qryCommand.Dispose()
-            qryCommand = Nothing
+            If Not qryCommand Is Nothing Then
+                qryCommand.Dispose()
+                qryCommand = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
@@ -300,8 +302,10 @@ Partial Public Module [Consultas]
             dbCommand = Database.Item("DBCentral").NewCommand(oQueryBuilder.ToString)
 
         Catch ex As Exception
-            dbCommand.Dispose()
-            dbCommand = Nothing
+            If Not dbCommand Is Nothing Then
+                dbCommand.Dispose()
+                dbCommand = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
@@ -367,8 +371,10 @@ Partial Public Module [Consultas]
             dbCommand = Database.Item("DBCentral").NewCommand(oBuilder.ToString)
 
         Catch ex As Exception
-            dbCommand.Dispose()
-            dbCommand = Nothing
+            If Not dbCommand Is Nothing Then
+                dbCommand.Dispose()
+                dbCommand = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
@@ -425,7 +431,10 @@ Partial Public Module [Consultas]
         Catch ex As Exception
 
             ' Errors raised inside the provider-specific builders are logged there before they
-            ' arrive here as LogSavedException.
+            ' arrive here as LogSavedException. Any other error is logged here.
+            If Not TypeOf ex Is LogSavedException Then
+                LogServer.SaveErrorInLogFile(ex)
+            End If
             Throw New LogSavedException
 
         Finally
@@ -473,15 +482,24 @@ Partial Public Module [Consultas]
                 ' versions that have already ended are listed too.
                 oBuilderSQL.Append(" AND TP_Versiones.fecha_final is null ")
             End If
+            If bExcluirsinEfecto Then
+                oBuilderSQL.Append(" AND TP_Versiones.sin_efecto=0")
+            End If
 
-            oBuilderSQL.Append(" ORDER BY TP_Versiones.Id_Version ")
+            If iOrden = 0 Then
+                oBuilderSQL.Append(" ORDER BY TP_Versiones.Id_Version ")
+            Else
+                oBuilderSQL.Append(" ORDER BY TP_Versiones.Id_Version DESC")
+            End If
 
 
             oQumQuery = Database.Item("DBCentral").NewCommand(oBuilderSQL.ToString)
 
         Catch ex As Exception
-            oQumQuery.Dispose()
-            oQumQuery = Nothing
+            If Not oQumQuery Is Nothing Then
+                oQumQuery.Dispose()
+                oQumQuery = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
@@ -548,8 +566,10 @@ Partial Public Module [Consultas]
             oQumQuery = Database.Item("DBCentral").NewCommand(oBuilderSQL.ToString)
 
         Catch ex As Exception
-            oQumQuery.Dispose()
-            oQumQuery = Nothing
+            If Not oQumQuery Is Nothing Then
+                oQumQuery.Dispose()
+                oQumQuery = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
@@ -585,8 +605,10 @@ Partial Public Module [Consultas]
             oBuilderSQL.Append("WHERE Tipos_TP_Secciones_Documentos.Fecha_Final IS NULL")
             oQumQuery = Database.Item("DBCentral").NewCommand(oBuilderSQL.ToString)
         Catch ex As Exception
-            oQumQuery.Dispose()
-            oQumQuery = Nothing
+            If Not oQumQuery Is Nothing Then
+                oQumQuery.Dispose()
+                oQumQuery = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
@@ -843,8 +865,10 @@ Partial Public Module [Consultas]
             oCommand = Database.Item("DBCentral").NewCommand(oBuilderSQL.ToString)
 
         Catch ex As Exception
-            oCommand.Dispose()
-            oCommand = Nothing
+            If Not oCommand Is Nothing Then
+                oCommand.Dispose()
+                oCommand = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
