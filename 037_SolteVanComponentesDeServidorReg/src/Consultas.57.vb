@@ -405,7 +405,7 @@ Partial Public Module Consultas
 			sbSql.Append("Estructura_Documental_Archivos INNER JOIN Archivos ON Estructura_Documental_Archivos.Id_Archivo = Archivos.Id_Archivo ON ")
 			sbSql.Append("Estructura_Documental.Id_Estructura = Estructura_Documental_Archivos.Id_Estructura LEFT OUTER JOIN ")
 			sbSql.Append("Archivos_Proteccion ON Archivos.Id_Archivo = Archivos_Proteccion.Id_Archivo ")
-			sbSql.Append("WHERE Expedientes.Id_Estructura_Padre IN " & ComprobarListaIds(sIdsEstructurasPadre).ToString())
+			sbSql.Append("WHERE Estructura_Documental.Id_Estructura_Padre IN " & ComprobarListaIds(sIdsEstructurasPadre).ToString())
 			sbSql.Append(" ORDER BY Estructura_Documental.Id_Estructura_Padre")
 			sbSql.Append(", Estructura_Documental.Orden")
 
