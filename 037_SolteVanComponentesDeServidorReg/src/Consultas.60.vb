@@ -501,7 +501,7 @@ Partial Public Module Consultas
             ' The subquery maps each work to its members' current id and entity, so every
             ' co-member of the work is listed.
             sbSQL.Append(" INNER JOIN (Select DISTINCT Id_Colegiado_Actual As Id_Colegiado, Id_Entidad As Id_Entidad_Colegiado,  Id_Documento, Id_Expediente FROM ARQ_Colegiados ")
-            sbSQL.Append(" INNER JOIN Documentos_Colegiados On Documentos_Colegiados.Id_Colegiado = ARQ_Colegiados.Id_Colegiado_Actual ) As Colegiados_Expediente On ")
+            sbSQL.Append(" INNER JOIN Documentos_Colegiados On Documentos_Colegiados.Id_Colegiado = ARQ_Colegiados.Id_Colegiado ) As Colegiados_Expediente On ")
             sbSQL.Append(" Colegiados_Expediente.Id_Documento = Documentos_Colegiados.Id_Documento And Colegiados_Expediente.Id_Expediente = Documentos_Colegiados.Id_Expediente  ")
             sbSQL.Append(" WHERE Documentos_Colegiados.Id_Colegiado = " & pIdPropietario.ToString & " And Municipios.Id_Idioma =  " & iIdIdioma.ToString)
             sbSQL.Append(" GROUP BY Expedientes.Titulo, DATOS_Domicilios.Piso, DATOS_Domicilios.Numero, DATOS_Domicilios.Calle, DATOS_Domicilios.Codigo_Postal, ")
