@@ -488,8 +488,9 @@ Partial Public Module Consultas
 #Region "dbCmdSelectExpedienteCeWeb"
 
 	''' <summary>
-	''' The left joins keep the expediente even when it has no owner or observations; those
-	''' columns then come back NULL. One row is returned per matching owner row.
+	''' The left joins keep the expediente even when the given owner has no owner row on it
+	''' (callers let in entities that hold one of its works) or it has no observations;
+	''' only the given owner's row is joined, so other owners add no rows.
 	''' </summary>
 	Friend Function dbCmdSelectExpedientesCeweb(ByVal iIdExpediente As Integer, ByVal iIdEntidadPropietario As Integer) As IDbCommand
 		Dim oSB As StringBuilder = Nothing
@@ -501,7 +502,7 @@ Partial Public Module Consultas
 			oSB.Append("Select e.Id_Expediente , Expediente_Codigo , Expediente_Codigo_Estudio , e.Antecedente ")
 			oSB.Append(",  Fecha_Entrada ,  Titulo , o.Observaciones, Id_Objeto_Unico_Avisable as Id_Objeto_Avisable ")
 
-			oSB.Append("FROM expedientes  e left outer join  expedientes_propietarios  p On e.id_expediente=p.id_expediente " &
+			oSB.Append("FROM expedientes  e left outer join  expedientes_propietarios  p On e.id_expediente=p.id_expediente And p.id_entidad_propietario = " & Database("DBCentral").QueryLiteral.FromNumber(iIdEntidadPropietario) & " " &
 			"left outer join expedientes_observaciones_estudio o On e.id_expediente=o.id_expediente ")
 
 
