@@ -109,7 +109,7 @@ Partial Public Module Consultas
             Else
 
                 sCommand.Append(" Select  DISTINCT ")
-                sCommand.Append(" Expedientes.Id_Expediente,Expedientes.Expediente_Codigo, Expedientes.Expediente_Codigo_Estudio, Antecedente,replace(isnull(convert(varchar,expedientes.Fecha_entrada,102),''),'.','-')  as Fecha_Entrada,Expedientes.Titulo AS Titulo,  ")
+                sCommand.Append(" Expedientes.Id_Expediente,Isnull(Expedientes.Expediente_Codigo,Expedientes.Expediente_Codigo_Estudio) as Expediente_Codigo, Expedientes.Expediente_Codigo_Estudio, Antecedente,replace(isnull(convert(varchar,expedientes.Fecha_entrada,102),''),'.','-')  as Fecha_Entrada,Expedientes.Titulo AS Titulo,  ")
                 sCommand.Append(" DATOS_Domicilios.Calle + ' ' +ltrim(ISNULL(DATOS_Domicilios.Numero + ' ', ''))  + ltrim(ISNULL(DATOS_Domicilios.Piso+ ' ','')) + ISNULL(DATOS_Domicilios.Codigo_Postal, '')  AS Emplazamiento,  TIPOS_Areas_Geograficas_Idiomas.Nombre as Concello, COALESCE(rtrim(DATOS_ENTIDADES_Personas_encargantes.Apellido1 + ' ' + DATOS_ENTIDADES_Personas_encargantes.Apellido2) + ', ' + DATOS_ENTIDADES_Personas_encargantes.Nombre,   DATOS_ENTIDADES_Organismos_encargantes.Nombre) as Promotor, substring(isnull(expediente_codigo_archivo,''),1,2) as Expediente_Codigo_Delegacion ")
             End If
 
