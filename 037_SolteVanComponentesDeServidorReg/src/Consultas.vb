@@ -147,7 +147,12 @@ Partial Public Module Consultas
                         lEntidadesValidas.Add(iEntidad.ToString())
                     End If
                 Next
-                oSQL.Append(" AND (workflow_titularidad_objetos.Id_entidad_visador IN  ( " & String.Join(",", lEntidadesValidas) & ") )")
+                If lEntidadesValidas.Count > 0 Then
+                    oSQL.Append(" AND (workflow_titularidad_objetos.Id_entidad_visador IN  ( " & String.Join(",", lEntidadesValidas) & ") )")
+                Else
+                    ' No entry parsed as an integer, so no entity matches and no rows are returned.
+                    oSQL.Append(" AND (1 = 0) ")
+                End If
             End If
 
             oSQL.Append(" AND (Estructura_Documental.Titulo <> 'ENTREGA') ")
