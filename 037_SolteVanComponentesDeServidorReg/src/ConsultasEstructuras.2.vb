@@ -100,10 +100,8 @@ Partial Friend Module ConsultasEstructuras
             stSQL.Append("WHERE ( ( ( documentos_colegiados.id_expediente ) = ")
             stSQL.Append(iIdExpediente)
             stSQL.Append(") ")
-            ' An iIdDocumento of 0 drops the document filter in this first SELECT only, returning
-            ' certificates for every document of the expediente in documentos_colegiados. The
-            ' second SELECT always filters on iIdDocumento, so with 0 it matches only rows whose
-            ' id_documento is 0.
+            ' An iIdDocumento of 0 drops the document filter in both SELECTs, returning
+            ' certificates for every document of the expediente.
             If iIdDocumento <> 0 Then
                 stSQL.Append(" AND ( ( documentos_colegiados.id_documento ) = ")
                 stSQL.Append(iIdDocumento)
@@ -132,7 +130,9 @@ Partial Friend Module ConsultasEstructuras
             stSQL.Append("INNER JOIN documentos_colegiados_sociedades ON arq_colegiados.id_colegiado ")
             stSQL.Append("= documentos_colegiados_sociedades.id_colegiado ")
             stSQL.Append("WHERE ( ( ( documentos_colegiados_sociedades.id_expediente ) = " & Database("DBCentral").QueryLiteral.FromNumber(iIdExpediente) & " ")
-            stSQL.Append(") AND ( ( documentos_colegiados_sociedades.id_documento ) = " & Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento) & " ")
+            If iIdDocumento <> 0 Then
+                stSQL.Append(") AND ( ( documentos_colegiados_sociedades.id_documento ) = " & Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento) & " ")
+            End If
             stSQL.Append(") AND ( ( documentos_colegiados_sociedades.firma ) = ")
             stSQL.Append(Database("DBCentral").QueryLiteral.FromNumber(1))
             stSQL.Append(") ) ")
