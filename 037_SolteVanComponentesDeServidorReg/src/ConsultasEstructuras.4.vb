@@ -64,8 +64,10 @@ Partial Friend Module ConsultasEstructuras
 
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -114,8 +116,10 @@ Partial Friend Module ConsultasEstructuras
    End If
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -141,8 +145,10 @@ Partial Friend Module ConsultasEstructuras
    sql.Append(" AND  ED.id_estructura_padre = " & Database("DBCentral").QueryLiteral.FromNumber(iIdEstructuraPadre) & " ")
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -203,8 +209,10 @@ Partial Friend Module ConsultasEstructuras
    sql.Append("AND fecha_final IS NULL ")
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -228,8 +236,10 @@ Partial Friend Module ConsultasEstructuras
 
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -255,8 +265,10 @@ Partial Friend Module ConsultasEstructuras
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
 
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -279,8 +291,10 @@ Partial Friend Module ConsultasEstructuras
    sql.Append(" WHERE id_estructura_anterior = " & Database("DBCentral").QueryLiteral.FromNumber(iIdEstructuraAnterior) & " ")
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -302,8 +316,10 @@ Partial Friend Module ConsultasEstructuras
    sql.Append(" WHERE id_estructura= " & Database("DBCentral").QueryLiteral.FromNumber(iIdEstructura) & " ")
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -324,8 +340,10 @@ Partial Friend Module ConsultasEstructuras
    sql.Append(" WHERE id_version= " & Database("DBCentral").QueryLiteral.FromNumber(iIdVersion) & " ")
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -348,8 +366,10 @@ Partial Friend Module ConsultasEstructuras
    sql.Append(" and id_documento= " & Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento) & " ")
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -371,8 +391,10 @@ Partial Friend Module ConsultasEstructuras
    sql.Append(" WHERE id_version= " & Database("DBCentral").QueryLiteral.FromNumber(iIdVersion) & " ")
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -396,8 +418,10 @@ Partial Friend Module ConsultasEstructuras
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
 
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -422,8 +446,10 @@ Partial Friend Module ConsultasEstructuras
 
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -530,8 +556,10 @@ Partial Friend Module ConsultasEstructuras
    sql.Append(" and id_elemento_firmado = " & Database("DBCentral").QueryLiteral.FromNumber(iIdElementoFirmado) & " ")
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -554,8 +582,10 @@ Partial Friend Module ConsultasEstructuras
    sql.Append(" and id_elemento_firmado = " & Database("DBCentral").QueryLiteral.FromNumber(iIdElementoFirmado) & " ")
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
@@ -578,8 +608,10 @@ Partial Friend Module ConsultasEstructuras
    sql.Append(" and id_elemento_firmado = " & Database("DBCentral").QueryLiteral.FromNumber(iIdElementoFirmado) & " ")
    oCmd = Database("DBCentral").NewCommand(sql.ToString)
   Catch ex As Exception
-   oCmd.Dispose()
-   oCmd = Nothing
+   If (Not oCmd Is Nothing) Then
+    oCmd.Dispose()
+    oCmd = Nothing
+   End If
    SaveErrorInLogFile(ex)
    Throw New LogSavedException
   Finally
