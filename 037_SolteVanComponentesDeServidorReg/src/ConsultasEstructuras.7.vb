@@ -198,8 +198,10 @@ Partial Friend Module ConsultasEstructuras
             dbCmdSelectArchivoCVE = Database.Item("DBCentral").NewCommand(oSbCmd.ToString)
 
         Catch oEx As Exception
-            dbCmdSelectArchivoCVE.Dispose()
-            dbCmdSelectArchivoCVE = Nothing
+            If Not dbCmdSelectArchivoCVE Is Nothing Then
+                dbCmdSelectArchivoCVE.Dispose()
+                dbCmdSelectArchivoCVE = Nothing
+            End If
 
             'Inserta la pila de errores en el log
             Call LogServer.SaveErrorInLogFile(oEx)
@@ -232,8 +234,10 @@ Partial Friend Module ConsultasEstructuras
             dbCmdSelectArchivosCVE = Database.Item("DBCentral").NewCommand(oSbCmd.ToString)
 
         Catch oEx As Exception
-            dbCmdSelectArchivosCVE.Dispose()
-            dbCmdSelectArchivosCVE = Nothing
+            If Not dbCmdSelectArchivosCVE Is Nothing Then
+                dbCmdSelectArchivosCVE.Dispose()
+                dbCmdSelectArchivosCVE = Nothing
+            End If
 
             'Inserta la pila de errores en el log
             Call LogServer.SaveErrorInLogFile(oEx)
@@ -581,8 +585,10 @@ Partial Friend Module ConsultasEstructuras
             dbCmdSelectEsEstructuraImportada = Database.Item("DBCentral").NewCommand(oSbCmd.ToString)
 
         Catch oEx As Exception
-            dbCmdSelectEsEstructuraImportada.Dispose()
-            dbCmdSelectEsEstructuraImportada = Nothing
+            If Not dbCmdSelectEsEstructuraImportada Is Nothing Then
+                dbCmdSelectEsEstructuraImportada.Dispose()
+                dbCmdSelectEsEstructuraImportada = Nothing
+            End If
 
             'Inserta la pila de errores en el log
             Call LogServer.SaveErrorInLogFile(oEx)
@@ -746,8 +752,10 @@ Partial Friend Module ConsultasEstructuras
             dbCmdUpdateEstructuraDocumentalIdEstructuraPadreIdDocumentacion = Database.Item("DBCentral").NewCommand(oSbSql.ToString)
 
         Catch oEx As Exception
-            dbCmdUpdateEstructuraDocumentalIdEstructuraPadreIdDocumentacion.Dispose()
-            dbCmdUpdateEstructuraDocumentalIdEstructuraPadreIdDocumentacion = Nothing
+            If Not dbCmdUpdateEstructuraDocumentalIdEstructuraPadreIdDocumentacion Is Nothing Then
+                dbCmdUpdateEstructuraDocumentalIdEstructuraPadreIdDocumentacion.Dispose()
+                dbCmdUpdateEstructuraDocumentalIdEstructuraPadreIdDocumentacion = Nothing
+            End If
 
             'Inserta la pila de errores en el log
             Call LogServer.SaveErrorInLogFile(oEx)
@@ -795,8 +803,10 @@ Partial Friend Module ConsultasEstructuras
             dbCmdUpdateEstructuraDocumentalIdEstructuraPadre = Database.Item("DBCentral").NewCommand(oSbSql.ToString)
 
         Catch oEx As Exception
-            dbCmdUpdateEstructuraDocumentalIdEstructuraPadre.Dispose()
-            dbCmdUpdateEstructuraDocumentalIdEstructuraPadre = Nothing
+            If Not dbCmdUpdateEstructuraDocumentalIdEstructuraPadre Is Nothing Then
+                dbCmdUpdateEstructuraDocumentalIdEstructuraPadre.Dispose()
+                dbCmdUpdateEstructuraDocumentalIdEstructuraPadre = Nothing
+            End If
 
             'Inserta la pila de errores en el log
             Call LogServer.SaveErrorInLogFile(oEx)
