@@ -45,7 +45,7 @@ Partial Module ConsultasEstructuras
             dbCmd = Database("DBCentral").NewCommand(sSql.ToString())
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException()
@@ -72,7 +72,7 @@ Partial Module ConsultasEstructuras
             dbCmd = Database("DBCentral").NewCommand(sSql.ToString())
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException()
@@ -102,7 +102,7 @@ Partial Module ConsultasEstructuras
 
         Catch ex As Exception
 
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException()
@@ -297,7 +297,7 @@ Partial Module ConsultasEstructuras
 
         Catch ex As Exception
 
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException()
@@ -330,7 +330,7 @@ Partial Module ConsultasEstructuras
 
         Catch ex As Exception
 
-            dbCmd.Dispose()
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException()
