@@ -30,8 +30,10 @@ Partial Friend Module ConsultasEstructuras
 
             Return Database.Item("DBCentral").NewCommand(sb.ToString)
         Catch ex As Exception
-            dbCmdSelectEstructurasCarpetasDeVersion.Dispose()
-            dbCmdSelectEstructurasCarpetasDeVersion = Nothing
+            If dbCmdSelectEstructurasCarpetasDeVersion IsNot Nothing Then
+                dbCmdSelectEstructurasCarpetasDeVersion.Dispose()
+                dbCmdSelectEstructurasCarpetasDeVersion = Nothing
+            End If
             ' Every builder here logs the error first and then throws LogSavedException, so
             ' callers should not log the same failure again. The original exception is not
             ' attached to the new one.
@@ -58,8 +60,10 @@ Partial Friend Module ConsultasEstructuras
             sb.Append(" WHERE Id_Estructura = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdEstructura))
             Return Database.Item("DBCentral").NewCommand(sb.ToString)
         Catch ex As Exception
-            dbCmdUpdateOrdenEstructura.Dispose()
-            dbCmdUpdateOrdenEstructura = Nothing
+            If dbCmdUpdateOrdenEstructura IsNot Nothing Then
+                dbCmdUpdateOrdenEstructura.Dispose()
+                dbCmdUpdateOrdenEstructura = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
@@ -85,8 +89,10 @@ Partial Friend Module ConsultasEstructuras
             sb.Append(" WHERE Id_Estructura = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdEstructura))
             Return Database.Item("DBCentral").NewCommand(sb.ToString)
         Catch ex As Exception
-            dbCmdUpdateTituloEstructura.Dispose()
-            dbCmdUpdateTituloEstructura = Nothing
+            If dbCmdUpdateTituloEstructura IsNot Nothing Then
+                dbCmdUpdateTituloEstructura.Dispose()
+                dbCmdUpdateTituloEstructura = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
@@ -121,8 +127,10 @@ Partial Friend Module ConsultasEstructuras
 
             Return Database.Item("DBCentral").NewCommand(sb.ToString)
         Catch ex As Exception
-            dbCmdSelectTpTiposDocumentacionDeTipoRama.Dispose()
-            dbCmdSelectTpTiposDocumentacionDeTipoRama = Nothing
+            If dbCmdSelectTpTiposDocumentacionDeTipoRama IsNot Nothing Then
+                dbCmdSelectTpTiposDocumentacionDeTipoRama.Dispose()
+                dbCmdSelectTpTiposDocumentacionDeTipoRama = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
@@ -279,8 +287,10 @@ Partial Friend Module ConsultasEstructuras
             sb.Append(" WHERE     Estructura_Documental.id_expediente = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente) & " ")
             Return Database.Item("DBCentral").NewCommand(sb.ToString)
         Catch ex As Exception
-            dbCmdUpdateIdAlmacenEnArchivosDeExpediente.Dispose()
-            dbCmdUpdateIdAlmacenEnArchivosDeExpediente = Nothing
+            If dbCmdUpdateIdAlmacenEnArchivosDeExpediente IsNot Nothing Then
+                dbCmdUpdateIdAlmacenEnArchivosDeExpediente.Dispose()
+                dbCmdUpdateIdAlmacenEnArchivosDeExpediente = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
@@ -307,8 +317,10 @@ Partial Friend Module ConsultasEstructuras
             sb.Append(" AND     Estructura_Documental.id_documento = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento) & " ")
             Return Database.Item("DBCentral").NewCommand(sb.ToString)
         Catch ex As Exception
-            dbCmdUpdateIdAlmacenEnArchivosDeDocumento.Dispose()
-            dbCmdUpdateIdAlmacenEnArchivosDeDocumento = Nothing
+            If dbCmdUpdateIdAlmacenEnArchivosDeDocumento IsNot Nothing Then
+                dbCmdUpdateIdAlmacenEnArchivosDeDocumento.Dispose()
+                dbCmdUpdateIdAlmacenEnArchivosDeDocumento = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
