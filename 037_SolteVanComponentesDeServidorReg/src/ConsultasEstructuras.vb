@@ -839,7 +839,7 @@ Partial Friend Module ConsultasEstructuras
 
         Catch exc As Exception
 
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
 
             LogServer.SaveErrorInLogFile(exc)
@@ -895,7 +895,7 @@ Partial Friend Module ConsultasEstructuras
 
         Catch exc As Exception
 
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
 
             LogServer.SaveErrorInLogFile(exc)
