@@ -72,7 +72,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             ' The original exception is written to the log file and replaced by a new
@@ -126,7 +126,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -190,7 +190,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -238,7 +238,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -307,7 +307,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -366,7 +366,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -413,7 +413,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -454,7 +454,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -498,7 +498,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -542,7 +542,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -580,7 +580,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -639,7 +639,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -693,7 +693,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -741,7 +741,7 @@ Partial Module ConsultasEstructuras
             dbCmdReturn = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -785,7 +785,7 @@ Partial Module ConsultasEstructuras
             dbCmdReturn = Database.Item("DBCentral").NewCommand(sbSQL.ToString)
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -834,7 +834,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -871,7 +871,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -907,7 +907,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
@@ -945,7 +945,7 @@ Partial Module ConsultasEstructuras
 
         Catch error_al_obtener_comando As System.Exception
 
-            dbCmdReturn.Dispose()
+            If dbCmdReturn IsNot Nothing Then dbCmdReturn.Dispose()
             dbCmdReturn = Nothing
 
             LogServer.SaveErrorInLogFile(error_al_obtener_comando)
