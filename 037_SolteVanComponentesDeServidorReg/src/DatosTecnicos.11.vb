@@ -57,6 +57,7 @@ Partial Public Class DatosTecnicos
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsData, "TiposModificaciones")
 
             'DocumentacionParcialVisada
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdSelectDocumentoDocumentacionParcialVisada(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsData, "DocumentacionParcialVisada")
             ' Only rows with Valor=1 are kept, so later steps see only the checked items.
@@ -68,10 +69,12 @@ Partial Public Class DatosTecnicos
             dsData.Tables.Add(dvQuery.ToTable)
 
             'Tipo Obra
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdSelectDocumentosTipoObra(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsData, "TipoObra")
 
             'ElementosSingulares
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdSelectDocumentoElementosSingulares(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsData, "ElementosSingulares")
             dvQuery = New DataView(dsData.Tables("ElementosSingulares"))
@@ -80,6 +83,7 @@ Partial Public Class DatosTecnicos
             dsData.Tables.Add(dvQuery.ToTable)
 
             'ReformasParciales
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdSelectDocumentosReformasParciales(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsData, "ReformasParciales")
             dvQuery = New DataView(dsData.Tables("ReformasParciales"))
@@ -88,6 +92,7 @@ Partial Public Class DatosTecnicos
             dsData.Tables.Add(dvQuery.ToTable)
 
             'ReformasParcialesInstalaciones
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdSelectDocumentosReformasParcialesInstalaciones(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsData, "ReformasParcialesInstalaciones")
             dvQuery = New DataView(dsData.Tables("ReformasParcialesInstalaciones"))
@@ -96,6 +101,7 @@ Partial Public Class DatosTecnicos
             dsData.Tables.Add(dvQuery.ToTable)
 
             'superficies
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdSelectDocumentoSuperficies(iIdExpediente, iIdDocumento, iIdIdioma)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsData, "DocumentoSuperficies")
             dTableSuperficies = WebCeTransformaDataSetSuperficies(dsData.Tables("DocumentoSuperficies"))
@@ -103,13 +109,16 @@ Partial Public Class DatosTecnicos
             dsData.Tables.Add(dTableSuperficies.Copy)
 
             'DocumentoDatosTecnicos
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdSelectDatosTecnicos(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsData, "DocumentoDatosTecnicos")
 
             '3. honorarios
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdSelectDocumentoHonorarios(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsData, "honorarios")
 
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.Baremado})
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsData, BAREMACION_CONFIRMACION)
             ' This reads the first column of the first row. If the document has no Baremado
@@ -267,13 +276,15 @@ Partial Public Class DatosTecnicos
                     dc.ColumnName = dc.ColumnName.Replace("_", " ")
                 Next
             Next
-            ' A dataset without fee rows loses its calculation-type row as well. This step
-            ' expects both tables to be present.
-            If dset.Tables("Honorarios").Rows.Count = 0 Then
+            ' A dataset without fee rows loses its calculation-type row as well. The edificacion
+            ' baremo view has no Honorarios table (its fees are Baremacion_Honorarios) and keeps it.
+            If dset.Tables.Contains("Honorarios") AndAlso dset.Tables("Honorarios").Rows.Count = 0 Then
                 dset.Tables("Tipo_Calculo").Rows.Clear()
             End If
             dset.AcceptChanges()
         Catch ex As Exception
+            LogServer.SaveErrorInLogFile(ex)
+            Throw New LogSavedException
         End Try
     End Sub
 
