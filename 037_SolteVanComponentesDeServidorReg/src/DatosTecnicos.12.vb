@@ -600,7 +600,7 @@ Partial Public Class DatosTecnicos
 
                 Else
 
-                    SeleccionaUsoenDrowParaTransformacion(dtrowEducida("id_uso"), dtrowEducida("superficie"), dtroNuevaLineaImpar)
+                    SeleccionaUsoenDrowParaTransformacion(dtrowEducida("id_uso"), Serv.Utilities.Round(dtrowEducida("superficie"), 2), dtroNuevaLineaImpar)
 
                 End If
 
