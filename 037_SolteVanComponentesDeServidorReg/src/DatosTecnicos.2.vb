@@ -62,28 +62,37 @@ Partial Public Class DatosTecnicos
             'CELDAS DEL POPUP DE EDICION DE OTROSTRABAJOS (con calculo baremacion)
             dbCmd = Consultas.dbCmdSelectDocumentos(iIdExpediente, CStr(iIdDocumento))
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, TABLA_DOCUMENTOS)
+            dbCmd.Dispose()
             '****************** PARAMETROS DE CALCULO *************************
             dbCmd = Consultas.dbCmdSelectDocumentoOtrosTrabajosParametros(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, TABLA_BAREMACION_OTROSTRABAJOS_PARAMETROS)
+            dbCmd.Dispose()
             '********************************
             'Honorarios baremacion CELDAS del POPUP OTROSTRABAJOS y recuadro de valores de honorarios modificables
             dbCmd = Consultas.dbCmdSelectDocumentoOtrosTrabajos(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, TABLA_BAREMACION_OTROSTRABAJOS)
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdSelectDocumentoHonorarios(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, "Honorarios")
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdSelectDocumentoHonorariosOtrosTrabajos(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, TABLA_HONORARIOS_OTROSTRABAJOS)
+            dbCmd.Dispose()
             'CELDAS DEL FORMULARIO DE EDICION DE OTROSTRABAJOS --> VALORES POR DEFECTO
             dbCmd = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.Baremado})
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, BAREMACION_CONFIRMACION)
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.Tramitado})
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, DOCUMENTO_TRAMITADO)
+            dbCmd.Dispose()
 
             dbCmd = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.AprobadoTecnico})
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, DOCUMENTO_VISADO)
+            dbCmd.Dispose()
 
             dbCmd = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.DatosEconomicosIntroducidos})
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, DOCUMENTO_DATOSECONOMICOS_INTRODUCIDOS)
+            dbCmd.Dispose()
             '*****************************
             'Datos tecnicos (Pem, superficie,...)
             dbCmd = Consultas.dbCmdSelectDocumentoDatosTecnicos(iIdExpediente, CStr(iIdDocumento))
@@ -155,7 +164,7 @@ Partial Public Class DatosTecnicos
             If dsetDatosTecnicos.Tables(TABLA_BAREMACION_OTROSTRABAJOS).Rows.Count > 0 Then
                 drDatosTecnicos = dsetDatosTecnicos.Tables(TABLA_BAREMACION_OTROSTRABAJOS).Rows(0)
                 ' The expediente and documento read here also key the parameter delete further
-                ' down. If this table has no rows, both stay 0.
+                ' down. If this table has no rows, they come from the first parameter row, if any.
                 iIdExpediente = CInt(drDatosTecnicos.Item(ID_EXPEDIENTE))
                 iIdDocumento = CInt(drDatosTecnicos.Item(ID_DOCUMENTO))
                 If drDatosTecnicos.RowState = DataRowState.Added Then
@@ -206,6 +215,10 @@ Partial Public Class DatosTecnicos
             ' Parameters are not merged. All stored ones are deleted and every row in the
             ' table is reinserted whatever its RowState, so after the commit the stored set is
             ' exactly the table's rows. An empty table leaves no parameters.
+            If dsetDatosTecnicos.Tables(TABLA_BAREMACION_OTROSTRABAJOS).Rows.Count = 0 AndAlso dsetDatosTecnicos.Tables(TABLA_BAREMACION_OTROSTRABAJOS_PARAMETROS).Rows.Count > 0 Then
+                iIdExpediente = CInt(dsetDatosTecnicos.Tables(TABLA_BAREMACION_OTROSTRABAJOS_PARAMETROS).Rows(0).Item(ID_EXPEDIENTE))
+                iIdDocumento = CInt(dsetDatosTecnicos.Tables(TABLA_BAREMACION_OTROSTRABAJOS_PARAMETROS).Rows(0).Item(ID_DOCUMENTO))
+            End If
             dbCmdOtrosTrabajosParametrosDelete = Consultas.dbCmdDeleteDocumentoOtrosTrabajosParametros(iIdExpediente, iIdDocumento)
             aComandosTransaccion.Add(dbCmdOtrosTrabajosParametrosDelete)
             ' With zero rows this gives an empty array (upper bound -1), and the loop below
@@ -231,6 +244,7 @@ Partial Public Class DatosTecnicos
             aComandosTransaccion.CopyTo(aComandosTransaccionArray)
             '*******************************************
             Database.Item("DBCentral").ExecuteTransaction(aComandosTransaccionArray)
+            Return True
         Catch exGenLog As Log.LogSavedException
             Throw exGenLog
         Catch ex As Exception
@@ -242,6 +256,11 @@ Partial Public Class DatosTecnicos
                 dbCmdDocumentoTrabajos = Nothing
             End If
             If dbCmdOtrosTrabajosParametrosParaInsert IsNot Nothing Then
+                For i = 0 To dbCmdOtrosTrabajosParametrosParaInsert.Length - 1
+                    If dbCmdOtrosTrabajosParametrosParaInsert(i) IsNot Nothing Then
+                        dbCmdOtrosTrabajosParametrosParaInsert(i).Dispose()
+                    End If
+                Next i
                 dbCmdOtrosTrabajosParametrosParaInsert = Nothing
             End If
             If dbCmdOtrosTrabajosParametrosDelete IsNot Nothing Then
@@ -323,6 +342,26 @@ Partial Public Class DatosTecnicos
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Log.LogSavedException
         Finally
+            If dbCmdOtrosTrabajosUpdate IsNot Nothing Then
+                dbCmdOtrosTrabajosUpdate.Dispose()
+                dbCmdOtrosTrabajosUpdate = Nothing
+            End If
+            If dbCmdOtrosTrabajosInsert IsNot Nothing Then
+                dbCmdOtrosTrabajosInsert.Dispose()
+                dbCmdOtrosTrabajosInsert = Nothing
+            End If
+            If dbCmdOtrosTrabajosParametrosDelete IsNot Nothing Then
+                dbCmdOtrosTrabajosParametrosDelete.Dispose()
+                dbCmdOtrosTrabajosParametrosDelete = Nothing
+            End If
+            If dbCmdOtrosTrabajosParametrosInsertArray IsNot Nothing Then
+                For i = 0 To dbCmdOtrosTrabajosParametrosInsertArray.Length - 1
+                    If dbCmdOtrosTrabajosParametrosInsertArray(i) IsNot Nothing Then
+                        dbCmdOtrosTrabajosParametrosInsertArray(i).Dispose()
+                    End If
+                Next i
+                dbCmdOtrosTrabajosParametrosInsertArray = Nothing
+            End If
             If aComandosTransaccion IsNot Nothing Then
                 aComandosTransaccion = Nothing
             End If
