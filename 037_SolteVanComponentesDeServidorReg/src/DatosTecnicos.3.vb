@@ -122,6 +122,9 @@ Partial Public Class DatosTecnicos
         Dim dbCmdDelegacion As IDbCommand
         Dim dbCmdFasesAnteriores As IDbCommand
         Dim dbCmdTramitacion As IDbCommand
+        Dim dbCmdTipologia As IDbCommand
+        Dim dbCmdEstados As IDbCommand
+        Dim dbCmdVPO As IDbCommand
         Dim dSetDatosTecnicos As DataSet
 
         Try
@@ -157,34 +160,39 @@ Partial Public Class DatosTecnicos
             dbCmdDatosTecnicos = Consultas.dbCmdSelectDocumentoDatosTecnicos(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDatosTecnicos, dSetDatosTecnicos, DOCUMENTOS_DATOS_TECNICOS)
             'DTDinem
+            dbCmdDatosTecnicos.Dispose()
             dbCmdDatosTecnicos = Consultas.dbCmdSelectDocumentoDatosTecnicosAnteriores(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDatosTecnicos, dSetDatosTecnicos, DOCUMENTOS_DATOS_TECNICOS_ANTERIORES)
 
             'Tramitar Documento
-            Dim dbCmdTipologia = Consultas.dbCmdSelectTipologiaExpediente(iIdExpediente)
+            dbCmdTipologia = Consultas.dbCmdSelectTipologiaExpediente(iIdExpediente)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdTipologia, dSetDatosTecnicos, EXPEDIENTE_TIPOLOGIA)
 
             dbCmdMcs = Consultas.dbCmdSelectBaremacionEdificacionMcs(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdMcs, dSetDatosTecnicos, BAREMACION_DOCUMENTO_MCs)
 
+            dbCmdMcs.Dispose()
             dbCmdMcs = Consultas.dbCmdSelectBaremacionEdificacionMcsAnteriores(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdMcs, dSetDatosTecnicos, BAREMACION_DOCUMENTOS_ANTERIORES_MCs)
 
             ' Each state is queried on its own into its own table, so rows of one state never
             ' mix with another's.
-            Dim dbCmdEstados As IDbCommand = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, {EstadosDocumento.Baremado})
+            dbCmdEstados = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, {EstadosDocumento.Baremado})
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdEstados, dSetDatosTecnicos, BAREMACION_CONFIRMACION)
 
+            dbCmdEstados.Dispose()
             dbCmdEstados = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, {EstadosDocumento.Tramitado})
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdEstados, dSetDatosTecnicos, DOCUMENTO_TRAMITADO)
 
+            dbCmdEstados.Dispose()
             dbCmdEstados = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, {EstadosDocumento.AprobadoTecnico})
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdEstados, dSetDatosTecnicos, DOCUMENTO_VISADO)
 
+            dbCmdEstados.Dispose()
             dbCmdEstados = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, {EstadosDocumento.DatosEconomicosIntroducidos})
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdEstados, dSetDatosTecnicos, DOCUMENTO_DATOSECONOMICOS_INTRODUCIDOS)
 
-            Dim dbCmdVPO As IDbCommand = Consultas.dbCmdSelectExpedienteAtributoValor(iIdExpediente, 1)
+            dbCmdVPO = Consultas.dbCmdSelectExpedienteAtributoValor(iIdExpediente, 1)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdVPO, dSetDatosTecnicos, EXPEDIENTE_VPO)
 
             'Conceptos confirmados
@@ -256,6 +264,26 @@ Partial Public Class DatosTecnicos
             If dbCmdTramitacion IsNot Nothing Then
                 dbCmdTramitacion.Dispose()
                 dbCmdTramitacion = Nothing
+            End If
+            If dbCmdDatosTecnicos IsNot Nothing Then
+                dbCmdDatosTecnicos.Dispose()
+                dbCmdDatosTecnicos = Nothing
+            End If
+            If dbCmdTipologia IsNot Nothing Then
+                dbCmdTipologia.Dispose()
+                dbCmdTipologia = Nothing
+            End If
+            If dbCmdMcs IsNot Nothing Then
+                dbCmdMcs.Dispose()
+                dbCmdMcs = Nothing
+            End If
+            If dbCmdEstados IsNot Nothing Then
+                dbCmdEstados.Dispose()
+                dbCmdEstados = Nothing
+            End If
+            If dbCmdVPO IsNot Nothing Then
+                dbCmdVPO.Dispose()
+                dbCmdVPO = Nothing
             End If
         End Try
 
