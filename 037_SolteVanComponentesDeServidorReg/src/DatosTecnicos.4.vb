@@ -369,11 +369,13 @@ Partial Public Class DatosTecnicos
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            ' Only the phases command is disposed here. The confirmation command is just
-            ' released.
+            ' Both the phases command and the confirmation command are disposed here.
             If Not dbcmdSelectBaremacionFases Is Nothing Then
                 dbcmdSelectBaremacionFases.Dispose()
                 dbcmdSelectBaremacionFases = Nothing
+            End If
+            If Not dbCmdConfirmacion Is Nothing Then
+                dbCmdConfirmacion.Dispose()
             End If
             dbCmdConfirmacion = Nothing
         End Try
