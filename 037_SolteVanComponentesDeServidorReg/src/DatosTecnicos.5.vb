@@ -36,38 +36,47 @@ Partial Public Class DatosTecnicos
             ' Seleccionar el documento
             cmdTransaccion = Consultas.dbCmdSelectDocumento(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "Documento")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar las superficies del documento
             cmdTransaccion = Consultas.dbCmdSelectDocumentoSuperficies(iIdExpediente, iIdDocumento, iIdIdioma)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "DocumentoSuperficies")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar los datos técnicos del documento
             cmdTransaccion = Consultas.dbCmdSelectDatosTecnicos(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "DocumentoDatosTecnicos")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar los elementos singulares del documento
             cmdTransaccion = Consultas.dbCmdSelectDocumentoElementosSingulares(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "ElementosSingulares")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar los tipos de modificaciones del documento
             cmdTransaccion = Consultas.dbCmdSelectDocumentoTiposModificaciones(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "TiposModificaciones")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar los tipos de obras del documento
             cmdTransaccion = Consultas.dbCmdSelectDocumentosTipoObra(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "TipoObra")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar la documentación parcial visada
             cmdTransaccion = Consultas.dbCmdSelectDocumentoDocumentacionParcialVisada(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "DocumentacionParcialVisada")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar las reformas parciales del documento
             cmdTransaccion = Consultas.dbCmdSelectDocumentosReformasParciales(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "ReformasParciales")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar las reformas parciales de instalaciones del documento
             cmdTransaccion = Consultas.dbCmdSelectDocumentosReformasParcialesInstalaciones(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "ReformasParcialesInstalaciones")
+            cmdTransaccion.Dispose()
 
             ' Obtener las superficies para cada tipo de trabajo
             ' Seleccionar los tipos de documento del documento identificador en la versión de cálculo indicada
@@ -82,6 +91,7 @@ Partial Public Class DatosTecnicos
                 cmdTransaccion = Consultas.dbCmdSelectDocumentoTipoDocumento(iIdExpediente, iIdDocumento)
                 Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "DocumentosTitulos")
             End If
+            cmdTransaccion.Dispose()
 
             ' Seleccionar los tipos de documento del documento identificador junto con su multiplicador de complejidad en la versión 
             ' de cálculo indicada. Para obtener el multiplicador de complejidad, sólo nos interesa la fecha de entrada del documento
@@ -101,15 +111,18 @@ Partial Public Class DatosTecnicos
                 ' query.
                 Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "DocumentosTitulosMultiplicadorComplejidad")
             End If
+            cmdTransaccion.Dispose()
 
             ' Seleccionar los honorarios del documento
             cmdTransaccion = Consultas.dbCmdSelectDocumentoHonorarios(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "honorarios")
+            cmdTransaccion.Dispose()
 
             ' Traer la tipología del expediente. Esta información es necesaria para traer los tipos de tasas correspondientes a la
             ' tipología del expediente en el documento que se está visando
             cmdTransaccion = Consultas.dbCmdSelectTipologiaExpediente(iIdExpediente)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, EXPEDIENTE_TIPOLOGIA)
+            cmdTransaccion.Dispose()
 
             ' No hay que olvidarse de traer la transición en la que entró en estado visado el documento identificador. Esta información
             ' es necesaria para saber si hay datos económicos introducidos para poder facturar o si hay que usar el código antiguo
@@ -119,28 +132,34 @@ Partial Public Class DatosTecnicos
             ' different states never mix in one table. Callers tell them apart only by these
             ' names.
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, DOCUMENTO_VISADO)
+            cmdTransaccion.Dispose()
 
             ' Traer la transición en la que entró en estado datos económicos introducidos el documento identificador
             cmdTransaccion = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.DatosEconomicosIntroducidos})
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, DOCUMENTO_DATOSECONOMICOS_INTRODUCIDOS)
+            cmdTransaccion.Dispose()
 
             ' Traer la transición en la que entró en estado baremado el documento identificador
             cmdTransaccion = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.Baremado})
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, BAREMACION_CONFIRMACION)
+            cmdTransaccion.Dispose()
 
             ' Traer la transición en la que se creó el documento identificador o la transición en la que se creó su último complementario
             ' o rectificación
             cmdTransaccion = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.Tramitado})
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, DOCUMENTO_TRAMITADO)
+            cmdTransaccion.Dispose()
 
             ' Traer la transición en la que se creó el documento identificador o la transición en la que se creó su último complementario
             ' o rectificación
             cmdTransaccion = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.EnTramite})
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, DOCUMENTO_ENTRAMITE)
+            cmdTransaccion.Dispose()
 
             ' Obtener los datos técnicos necesarios para si se trata de una modificación mayor
             cmdTransaccion = Consultas.dbCmdSelectDocumentoDatosTecnicosAnteriores(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, DOCUMENTOS_DATOS_TECNICOS_ANTERIORES)
+            cmdTransaccion.Dispose()
 
             ' Traer si el documento tiene conceptos cobrados cuando no tiene datos económicos introducidos.
             ' No traer un dataset (que igual podría no ser muy grande) podemos pasarnos con esto, ya que y varía dependiendo de los 
@@ -221,83 +240,101 @@ Partial Public Class DatosTecnicos
             ' Seleccionar el documento
             cmdTransaccion = Consultas.dbCmdSelectDocumento(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "Documento")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar las superficies del documento agrupadas por tipo de uso y tipo de planta para su uso en el nuevo cálculo
             cmdTransaccion = Consultas.dbCmdSelectDocumentoSuperficiesNuevoCalculo(iIdExpediente, iIdDocumento, iIdIdioma)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "TrabajosSuperficies")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar los datos técnicos del documento
             cmdTransaccion = Consultas.dbCmdSelectDatosTecnicos(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "DocumentoDatosTecnicos")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar los datos introducidos de un ancho para el cálculo de "Otros trabajos"
             cmdTransaccion = Consultas.dbCmdSelectDocumentoOtrosTrabajosParametros(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, TABLA_BAREMACION_OTROSTRABAJOS_PARAMETROS)
+            cmdTransaccion.Dispose()
 
             ' Seleccionar la documentación parcial visada
             cmdTransaccion = Consultas.dbCmdSelectDocumentoDocumentacionParcialVisada(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "DocumentacionParcialVisada")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar los elementos singulares del documento
             cmdTransaccion = Consultas.dbCmdSelectDocumentoElementosSingulares(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "ElementosSingulares")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar los tipos de modificaciones del documento
             cmdTransaccion = Consultas.dbCmdSelectDocumentoTiposModificaciones(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "TiposModificaciones")
+            cmdTransaccion.Dispose()
 
             ' Obtener las superficies para cada tipo de trabajo
             ' Seleccionar los tipos de documento del documento identificador
             cmdTransaccion = Consultas.dbCmdSelectDocumentoTipoDocumento(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "DocumentosTitulos")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar los tipos de documento del documento identificador junto con su multiplicador de complejidad 
             ' Para obtener el multiplicador de complejidad, sólo nos interesa la fecha de entrada del documento
             cmdTransaccion = Consultas.dbCmdSelectDocumentoTipoDocumentoMultiplicadorComplejidad(iIdExpediente, iIdDocumento, dtsSuperficies.Tables("Documento").Rows(0).Item("fecha_entrada"), -1)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "DocumentosTitulosMultiplicadorComplejidad")
+            cmdTransaccion.Dispose()
 
             ' Seleccionar los honorarios del documento
             cmdTransaccion = Consultas.dbCmdSelectDocumentoHonorarios(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, "honorarios")
+            cmdTransaccion.Dispose()
 
             ' Traer la tipología del expediente. Esta información es necesaria para traer los tipos de tasas correspondientes a la
             ' tipología del expediente en el documento que se está visando
             cmdTransaccion = Consultas.dbCmdSelectTipologiaExpediente(iIdExpediente)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, EXPEDIENTE_TIPOLOGIA)
+            cmdTransaccion.Dispose()
 
             ' No hay que olvidarse de traer la transición en la que entró en estado visado el documento identificador. Esta información
             ' es necesaria para saber si hay datos económicos introducidos para poder facturar o si hay que usar el código antiguo
             ' consistente en utilizar la función DameFechaConceptosCobrados de Facturacion.vb
             cmdTransaccion = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.AprobadoTecnico})
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, DOCUMENTO_VISADO)
+            cmdTransaccion.Dispose()
 
             ' Traer la transición en la que entró en estado datos económicos introducidos el documento identificador
             cmdTransaccion = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.DatosEconomicosIntroducidos})
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, DOCUMENTO_DATOSECONOMICOS_INTRODUCIDOS)
+            cmdTransaccion.Dispose()
 
             ' Traer la transición en la que entró en estado baremado el documento identificador
             cmdTransaccion = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.Baremado})
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, BAREMACION_CONFIRMACION)
+            cmdTransaccion.Dispose()
 
             ' Traer la transición en la que se creó el documento identificador o la transición en la que se creó su último complementario
             ' o rectificación
             cmdTransaccion = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.Tramitado})
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, DOCUMENTO_TRAMITADO)
+            cmdTransaccion.Dispose()
 
             ' Traer la transición en la que se creó el documento identificador o la transición en la que se creó su último complementario
             ' o rectificación
             cmdTransaccion = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.EnTramite})
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, DOCUMENTO_ENTRAMITE)
+            cmdTransaccion.Dispose()
 
             ' Obtener los datos técnicos necesarios para si se trata de una modificación mayor
             cmdTransaccion = Consultas.dbCmdSelectDocumentoDatosTecnicosAnteriores(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, DOCUMENTOS_DATOS_TECNICOS_ANTERIORES)
+            cmdTransaccion.Dispose()
 
             ' Seleccionar los documentos anteriores.
             cmdTransaccion = Consultas.dbCmdSelectDocumentos(iIdExpediente)
             ' Unlike GetDocumentoSuperficies, this also returns every document of the
             ' expediente, under TABLA_DOCUMENTOS.
             Database.Item("DBCentral").GetDataSetFromQuery(cmdTransaccion, dtsSuperficies, TABLA_DOCUMENTOS)
+            cmdTransaccion.Dispose()
 
             ' Traer si el documento tiene conceptos cobrados cuando no tiene datos económicos introducidos.
             ' No traer un dataset (que igual podría no ser muy grande) podemos pasarnos con esto, ya que y varía dependiendo de los 
