@@ -31,6 +31,7 @@ Partial Public Class DatosTecnicos
     ''' </summary>
     Public Sub GuardarDatosSupervisionTecnica(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal dSetDatos As DataSet, ByVal sUsuario As String)
         Dim dbTrans As IDbTransaction
+        Dim bConfirmada As Boolean = False
         Dim dbCmd As IDbCommand
         Dim dbCon As IDbConnection
         Dim DatosTecnico As DatosTecnicos
@@ -186,6 +187,7 @@ Partial Public Class DatosTecnicos
             ' The commit comes before the fee adjustment, so only the loops and the surfaces
             ' update above belong to the transaction.
             dbTrans.Commit()
+            bConfirmada = True
 
             ' The difficulty and price are filled in only when the title type is 91 or 96, the
             ' first modifications row has Modificaciones = 1, and both difficulty values are still
@@ -211,14 +213,14 @@ Partial Public Class DatosTecnicos
             DatosTecnico.ActualizaHonorarios(dSetDatos.Tables("Honorarios"), sUsuario)
 
         Catch ex As BusinessException
-            If Not dbTrans Is Nothing Then dbTrans.Rollback()
+            If Not dbTrans Is Nothing AndAlso Not bConfirmada Then dbTrans.Rollback()
             Server.LogServer.SaveErrorInLogFile(ex)
             Throw ex
         Catch ex As LogSavedException
-            If Not dbTrans Is Nothing Then dbTrans.Rollback()
+            If Not dbTrans Is Nothing AndAlso Not bConfirmada Then dbTrans.Rollback()
             Throw ex
         Catch ex As Exception
-            If Not dbTrans Is Nothing Then dbTrans.Rollback()
+            If Not dbTrans Is Nothing AndAlso Not bConfirmada Then dbTrans.Rollback()
             Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
@@ -238,6 +240,7 @@ Partial Public Class DatosTecnicos
     ''' </summary>
     Public Sub GuardarDatosSupervisionTecnicaTrabajos(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal dSetDatos As DataSet, ByVal sUsuario As String)
         Dim dbTrans As IDbTransaction
+        Dim bConfirmada As Boolean = False
         Dim dbCmd As IDbCommand
         Dim dbCon As IDbConnection
         Dim DatosTecnico As DatosTecnicos
@@ -322,6 +325,7 @@ Partial Public Class DatosTecnicos
                 End Select
             Next
             dbTrans.Commit()
+            bConfirmada = True
 
             ' The parameter recalculation runs only when that table has rows. It runs after the
             ' commit and receives no transaction. The table must exist in the dataset, even if it
@@ -343,14 +347,14 @@ Partial Public Class DatosTecnicos
             DatosTecnico.ActualizaHonorarios(dSetDatos.Tables("Honorarios"), sUsuario)
 
         Catch ex As BusinessException
-            If Not dbTrans Is Nothing Then dbTrans.Rollback()
+            If Not dbTrans Is Nothing AndAlso Not bConfirmada Then dbTrans.Rollback()
             Server.LogServer.SaveErrorInLogFile(ex)
             Throw ex
         Catch ex As LogSavedException
-            If Not dbTrans Is Nothing Then dbTrans.Rollback()
+            If Not dbTrans Is Nothing AndAlso Not bConfirmada Then dbTrans.Rollback()
             Throw ex
         Catch ex As Exception
-            If Not dbTrans Is Nothing Then dbTrans.Rollback()
+            If Not dbTrans Is Nothing AndAlso Not bConfirmada Then dbTrans.Rollback()
             Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
@@ -375,16 +379,19 @@ Partial Public Class DatosTecnicos
             dbCmd.Transaction = dbtrans
             Database.Item("DBCentral").ExecuteQuery(dbCmd)
 
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdInsertDocumentosElementosSingularesDeDocumentoEnOtro(iIdExpedienteOriginal, iIdDocumentoOriginal, iIdExpedienteNuevo, iIdDocumentoNuevo, _
                                                                  oAuditValues)
             dbCmd.Transaction = dbtrans
             Database.Item("DBCentral").ExecuteQuery(dbCmd)
 
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdInsertDocumentosReformasParcialesDeDocumentoEnOtro(iIdExpedienteOriginal, iIdDocumentoOriginal, iIdExpedienteNuevo, iIdDocumentoNuevo, _
                                                                  oAuditValues)
             dbCmd.Transaction = dbtrans
             Database.Item("DBCentral").ExecuteQuery(dbCmd)
 
+            dbCmd.Dispose()
             dbCmd = Consultas.dbCmdInsertDocumentosReformasParcialesInstalacionesDeDocumentoEnOtro(iIdExpedienteOriginal, iIdDocumentoOriginal, iIdExpedienteNuevo, iIdDocumentoNuevo, _
                                                                  oAuditValues)
             dbCmd.Transaction = dbtrans
@@ -396,6 +403,7 @@ Partial Public Class DatosTecnicos
             Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
+            If Not dbCmd Is Nothing Then dbCmd.Dispose()
         End Try
     End Sub
 
