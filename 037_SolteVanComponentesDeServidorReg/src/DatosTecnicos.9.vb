@@ -421,7 +421,7 @@ Partial Public Class DatosTecnicos
                     sValor = scTipos.DameValorEnTablaDeTipos("Tipos_wizard_documentos_Grupos_Tematicos", "Rexistro", stringWhere)
                 End If
                 ' A nonzero Visado or Rexistro value leaves the method empty, so it ends as "0".
-                If sValor = 0 Then
+                If sValor <> "" AndAlso sValor = 0 Then
                     sMetodoCalculo = scTipos.DameValorEnTablaDeTipos("Tipos_wizard_documentos_Grupos_Tematicos", "Id_metodo_Calculo", stringWhere)
                 End If
 
