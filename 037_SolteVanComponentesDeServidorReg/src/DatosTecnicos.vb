@@ -208,6 +208,7 @@ Partial Public Class DatosTecnicos
         Dim dbCommand As IDbCommand = Nothing
 
         Dim dbCommandHonorarios As IDbCommand = Nothing
+        Dim dbCommandTitulosDocumento As IDbCommand = Nothing
 
         Try
 
@@ -221,7 +222,6 @@ Partial Public Class DatosTecnicos
             dbCommandHonorarios = Consultas.dbCmdSelectExpedienteHonorarios(iIdExpediente)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCommandHonorarios, dSetGetExpedienteDatosTecnicos, DatosTecnicos.EXPEDIENTE_HONORARIOS)
 
-            Dim dbCommandTitulosDocumento As IDbCommand = Nothing
             dbCommandTitulosDocumento = Consultas.dbCmdSelectNumeroYTituloDeDocumentosEnExpediente(iIdExpediente)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCommandTitulosDocumento, dSetGetExpedienteDatosTecnicos, TABLA_DOCUMENTOS)
         Catch ex As LogSavedException
@@ -237,6 +237,10 @@ Partial Public Class DatosTecnicos
             If Not dbCommandHonorarios Is Nothing Then
                 dbCommandHonorarios.Dispose()
                 dbCommandHonorarios = Nothing
+            End If
+            If Not dbCommandTitulosDocumento Is Nothing Then
+                dbCommandTitulosDocumento.Dispose()
+                dbCommandTitulosDocumento = Nothing
             End If
         End Try
     End Function
@@ -403,8 +407,18 @@ Partial Public Class DatosTecnicos
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbCommand = Nothing
-            dbCommandEstados = Nothing
+            If Not dbCommand Is Nothing Then
+                dbCommand.Dispose()
+                dbCommand = Nothing
+            End If
+            If Not dbCommandFases Is Nothing Then
+                dbCommandFases.Dispose()
+                dbCommandFases = Nothing
+            End If
+            If Not dbCommandEstados Is Nothing Then
+                dbCommandEstados.Dispose()
+                dbCommandEstados = Nothing
+            End If
             oDocumento = Nothing
         End Try
     End Function
