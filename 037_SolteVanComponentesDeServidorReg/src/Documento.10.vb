@@ -280,10 +280,12 @@ Partial Public Class Documento
 			End If
 			' Deleted rows are removed before the share check, so ComprobarPorcentajesAgentes and
 			' the rebalance work only on the remaining members.
-			dTableColegiadosInfoEconomica.AcceptChanges()
-			If Not ComprobarPorcentajesAgentes(dTableColegiadosInfoEconomica) Then
-				' Shares are redistributed only when ComprobarPorcentajesAgentes returns False.
-				ActualizaPorcentajeEquitativoColegiados(dbtrans, iIdExpediente, iIdDocumento, "sa", dTableColegiadosInfoEconomica)
+			If dTableColegiadosInfoEconomica IsNot Nothing Then
+				dTableColegiadosInfoEconomica.AcceptChanges()
+				If Not ComprobarPorcentajesAgentes(dTableColegiadosInfoEconomica) Then
+					' Shares are redistributed only when ComprobarPorcentajesAgentes returns False.
+					ActualizaPorcentajeEquitativoColegiados(dbtrans, iIdExpediente, iIdDocumento, "sa", dTableColegiadosInfoEconomica)
+				End If
 			End If
 		Catch ex As LogSavedException
 			Throw ex
@@ -418,9 +420,9 @@ Partial Public Class Documento
 					Next
 
 					'Ahora hacemos si es necesario borrados
-					sIdsFunciones = sIdsFunciones & ","
+					sIdsFunciones = "," & sIdsFunciones.Replace(" ", "") & ","
 					For i = 0 To dsFuncion.Tables("FuncionesColegiado").Rows.Count - 1
-						If sIdsFunciones.IndexOf(dsFuncion.Tables("FuncionesColegiado").Rows(i).Item("id_funcion").ToString & ",") = -1 Then
+						If sIdsFunciones.IndexOf("," & dsFuncion.Tables("FuncionesColegiado").Rows(i).Item("id_funcion").ToString & ",") = -1 Then
 							dbCmdFunc = Consultas.dbCmdDeleteFuncionesDeColegiado(iIdExpediente, iIdDocumento, iIdColegiado,
 																				CByte(dsFuncion.Tables("FuncionesColegiado").Rows(i).Item("id_funcion")), Now, sUsuario)
 							dbCmdFunc.Transaction = dbTrans
@@ -432,11 +434,10 @@ Partial Public Class Documento
 			Else
 				PreparaTablaConFuncionesDeColegiado(dbTrans, dsFuncion.Tables("FuncionesColegiado"))
 				If sIdsFunciones <> "" Then
-					If dsFuncion.Tables("FuncionesColegiado").Rows.Count > 0 Then
-						' This is an exact string comparison with the list built by
-						' PreparaTablaConFuncionesDeColegiado. The same ids in a different order
-						' still trigger a full delete and reinsert.
-						If dsFuncion.Tables("FuncionesColegiado").Rows(0).Item("ids_funciones") <> sIdsFunciones Then
+					' This is an exact string comparison with the list built by
+					' PreparaTablaConFuncionesDeColegiado. The same ids in a different order
+					' still trigger a full delete and reinsert.
+					If dsFuncion.Tables("FuncionesColegiado").Rows.Count = 0 OrElse dsFuncion.Tables("FuncionesColegiado").Rows(0).Item("ids_funciones") <> sIdsFunciones Then
 							sIdsFuncs = sIdsFunciones.Split(CChar(","))
 							dbCmdFunc = Consultas.dbCmdDeleteFuncionesDeColegiado(iIdExpediente, iIdDocumento, iIdColegiado)
 							dbCmdFunc.Transaction = dbTrans
@@ -450,7 +451,6 @@ Partial Public Class Documento
 									bRespuesta = True
 								End If
 							Next
-						End If
 					End If
 				End If
 			End If
@@ -513,9 +513,9 @@ Partial Public Class Documento
 				Next
 
 				'Ahora hacemos si es necesario borrados
-				sidsFunciones = sidsFunciones & ","
+				sidsFunciones = "," & sidsFunciones.Replace(" ", "") & ","
 				For i = 0 To dsFuncion.Tables("FuncionesColegiadoSociedades").Rows.Count - 1
-					If sidsFunciones.IndexOf(dsFuncion.Tables("FuncionesColegiadoSociedades").Rows(i).Item("id_funcion").ToString() & ",") = -1 Then
+					If sidsFunciones.IndexOf("," & dsFuncion.Tables("FuncionesColegiadoSociedades").Rows(i).Item("id_funcion").ToString() & ",") = -1 Then
 						dbCmd = Consultas.dbCmdDeleteFuncionesDeColegiadoEnSociedad(iIdExpediente, iIdDocumento, iIdSociedad, iIdColegiado, _
 																										CByte(dsFuncion.Tables("FuncionesColegiadoSociedades").Rows(i).Item("id_funcion")), Now, sUsuario)
 						dbCmd.Transaction = dbTrans
