@@ -281,6 +281,10 @@ Partial Public Class Documento
                 If SolteVan.ComponentesDeServidor.Constantes.TORNERA And iIdEncargante < 0 Then
                     'hemos de borrar su dato en entidades
                     If dbTransGlobal Is Nothing Then
+                        item("DBCentral").CloseTransaction(dbTrans)
+                        item("DBCentral").CloseConnection(dbCon)
+                        dbTrans = Nothing
+                        dbCon = Nothing
                         dbTrans = item("DBCentral").OpenTransaction
                         dbCon = dbTrans.Connection
                     Else
@@ -416,6 +420,12 @@ Partial Public Class Documento
             If SolteVan.ComponentesDeServidor.Constantes.TORNERA And iIdProfesional < 0 Then
                 'hemos de borrar su dato en entidades
                 If dbTransGlobal Is Nothing Then
+                    If Not dbTrans Is Nothing Then
+                        item("DBCentral").CloseTransaction(dbTrans)
+                        item("DBCentral").CloseConnection(dbCon)
+                        dbTrans = Nothing
+                        dbCon = Nothing
+                    End If
                     dbTrans = item("DBCentral").OpenTransaction
                     dbCon = dbTrans.Connection
                 Else
