@@ -136,7 +136,7 @@ Partial Public Class Documento
 
                     Case False
                         'Si está firmado y lo firmamos con otro certificado, creamos tantos asientos en la tabla firma como sea necesario
-                        oFirmaDigital.GuardaOtraFirmaSobreElementoFirmadoConOtroCertificado(iIdElementoFirmado, iIdCertificado, sFirma, oAuditValues, Nothing)
+                        oFirmaDigital.GuardaOtraFirmaSobreElementoFirmadoConOtroCertificado(iIdElementoFirmado, iIdCertificado, sFirma, oAuditValues, dbTrans)
 
 
                 End Select
