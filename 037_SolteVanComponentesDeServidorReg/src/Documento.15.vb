@@ -177,7 +177,7 @@ Partial Public Class Documento
                 For i = 0 To .Rows.Count - 1
                     If (Not (.Rows(i)("Ids_Tipos_Titulos_Documentos_Afectados") IsNot DBNull.Value AndAlso _
                         (.Rows(i)("Ids_Tipos_Titulos_Documentos_Afectados") Is DBNull.Value OrElse Not .Rows(i)("Ids_Tipos_Titulos_Documentos_Afectados") = "")) OrElse _
-                            Not .Rows(i)("Ids_Tipos_Titulos_Documentos_Afectados").ToString().IndexOf(iIdTipoDocumentoTitulo.ToString() + ",") = -1) Then
+                            Not ("," & .Rows(i)("Ids_Tipos_Titulos_Documentos_Afectados").ToString()).IndexOf("," & iIdTipoDocumentoTitulo.ToString() + ",") = -1) Then
                         dbCmd = Consultas.dbCmdInsertAtributosDocumento(iIdExpediente, iIdDocumento, ds.Tables("atributos").Rows(i)("Id_Atributo") _
                                                             , IIf(ds.Tables("atributos").Rows(i)("Valor") Is DBNull.Value, "", ds.Tables("atributos").Rows(i)("Valor")), oAuditValues)
                         If Not dbtrans Is Nothing Then dbCmd.Transaction = dbtrans
