@@ -162,6 +162,8 @@ Partial Public Class Documento
             ' Workflow_Procesos is added to the same DataSet after the document rows.
             dbCmd = Consultas.dbCmdSelectWorkflowProcesos()
             Database.item("DBCentral").GetDataSetFromQuery(dbCmd, dsDocumentos, "Workflow_Procesos")
+            dbCmd.Dispose()
+            dbCmd = Nothing
 
             ' The document state types are added as a third table so callers can resolve state ids
             ' without another round trip.
@@ -174,6 +176,8 @@ Partial Public Class Documento
         Catch ex As Exception
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Log.LogSavedException
+        Finally
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
         End Try
     End Function
 
@@ -457,6 +461,8 @@ Partial Public Class Documento
             ' This table is named "Documentos", whereas the workflow queries name theirs
             ' "Documento". Code that reads tables by name must use the right one.
             Database.item("DBCentral").GetDataSetFromQuery(dbCmd, dsDocumentos, "Documentos")
+            dbCmd.Dispose()
+            dbCmd = Nothing
 
             ' The state type lookup goes in the same DataSet as a second table,
             ' "Estados_Documento".
@@ -642,8 +648,8 @@ Partial Public Class Documento
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function TieneTodosLosEstadosActivosEnWorkflow(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer) As Boolean
+        Dim id As System.Data.IDbCommand
         Try
-            Dim id As System.Data.IDbCommand
             Dim li As Integer
 
 
@@ -661,6 +667,8 @@ Partial Public Class Documento
             ' traced from the log alone.
             Log.Server.LogServer.SaveErrorInLogFile(ex, {iIdExpediente.ToString, iIdDocumento.ToString})
             Throw New Log.LogSavedException
+        Finally
+            If id IsNot Nothing Then id.Dispose()
         End Try
     End Function
 
