@@ -462,11 +462,12 @@ Partial Public Class Documento
         Try
             cmd = Consultas.dbCmdUpdateWorkflowEntidadVisadorObjetos(iIdEntidadVisadorOriginal, iIdObjetoWorkflow, iIdEntidadVisador, dtFechaInicial, dtFechaFinal, oAuditValues)
             Try
-                ' A failure of this update is absorbed by the inner block and never reaches
-                ' the caller.
+                ' A failure of this update is logged by the inner block and reaches the
+                ' caller as LogSavedException.
                 Database.Item("DBCentral").ExecuteQuery(cmd)
             Catch ex As Exception
-
+                Log.Server.LogServer.SaveErrorInLogFile(ex)
+                Throw New LogSavedException
             End Try
 
         Catch lse As LogSavedException
@@ -617,7 +618,7 @@ Partial Public Class Documento
             ' If the list of current reviewers is not configured, every reviewer is treated as
             ' not current.
             If Not sEntidadesVISDigVigentes Is Nothing Then
-                If sEntidadesVISDigVigentes.IndexOf(iIdEntidadVisador.ToString) >= 0 Then
+                If Array.IndexOf(System.Text.RegularExpressions.Regex.Split(sEntidadesVISDigVigentes, "\D+"), iIdEntidadVisador.ToString) >= 0 Then
                     bRet = True
                 End If
             End If
