@@ -139,6 +139,8 @@ Partial Public Class Documento
                         'buscamos si el colegiado es arquitecto, y esta habilitado, y comprobamos la fecha de actualizacion de su habilitacion IXMEVIO
 
                         Arquitecto = New Arquitectos.Arquitecto
+                        sFechaValidezRegConsolidado = ""
+                        bErrorWsRegConsolidado = False
                         ' The consolidated-registry web service is called only for professionals
                         ' of type 1.
                         If Arquitecto.DameTipoColegiado(id_colegiado) = 1 Then
@@ -531,6 +533,7 @@ Partial Public Class Documento
             cmdInsert.Transaction = dbTrans
 
             Dim IdWorkFlow As Integer = Database.Item("DBCentral").GetScalarFromQuery(cmdInsert)
+            cmdInsert.Dispose()
 
             cmdInsert = Consultas.dbCmdSelectEstadosDocumentos(IdWorkFlow, New Constantes.EstadosDocumento() {iIdEstadoDocumento})
             cmdInsert.Transaction = dbTrans
@@ -538,6 +541,7 @@ Partial Public Class Documento
 
             'Si no existe el estado, se inserta
             If IdEstadoDocumentoExistente = 0 Then
+                cmdInsert.Dispose()
                 cmdInsert = Consultas.dbCmdInsertEstadoDocumento(iIdEstadoDocumento, IdWorkFlow, oAuditValues)
                 cmdInsert.Transaction = dbTrans
                 Database.Item("DBCentral").ExecuteQuery(cmdInsert)
@@ -585,6 +589,7 @@ Partial Public Class Documento
         Finally
             Database.Item("DBCentral").CloseTransaction(dbtrans)
             Database.Item("DBCentral").CloseConnection(dbCon)
+            If Not (cmdInsert Is Nothing) Then cmdInsert.Dispose()
         End Try
         Return Result
     End Function
