@@ -49,6 +49,7 @@ Partial Public Class Documento
         Dim dTableInfoAdicional As DataTable
         Dim dRowInfoAdicional As DataRow
         Dim bNoMinutas As Boolean
+        Dim bTransConfirmada As Boolean
 
         Try
             cmdDocumento = Consultas.dbCmdSelectXMLDocumento(iObjetoUnico)
@@ -210,6 +211,7 @@ Partial Public Class Documento
                 ' Commits only the transaction opened here. A transaction passed by the caller is
                 ' never committed or rolled back in this method.
                 dbTransSig.Commit()
+                bTransConfirmada = True
             End If
 
             If Not bNoMinutas Then
@@ -239,12 +241,12 @@ Partial Public Class Documento
         Catch ex As Generic.Log.LogSavedException
             ' An exception that was already logged is rethrown as it is, so it is not logged a
             ' second time.
-            If Not dbTransSig Is Nothing Then dbTransSig.Rollback()
+            If Not dbTransSig Is Nothing AndAlso Not bTransConfirmada Then dbTransSig.Rollback()
             Throw ex
         Catch ex As System.Exception
             ' Only the transaction opened here is rolled back. Any other error is logged once and
             ' replaced with LogSavedException, so callers do not log it again.
-            If Not dbTransSig Is Nothing Then dbTransSig.Rollback()
+            If Not dbTransSig Is Nothing AndAlso Not bTransConfirmada Then dbTransSig.Rollback()
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
@@ -296,6 +298,7 @@ Partial Public Class Documento
 
         Dim dTableInfoAdicional As DataTable
         Dim dRowInfoAdicional As DataRow
+        Dim bTransConfirmada As Boolean
 
         Try
             cmdDatosXMLRet = Consultas.dbCmdSelectDatosXMLRetencion(iObjetoUnico)
@@ -398,7 +401,7 @@ Partial Public Class Documento
                 cmdDatosIncidencias.Transaction = dbTransSig
                 Database.Item("DBCentral").GetDataSetFromQuery(cmdDatosIncidencias, dSetResult, "Incidencias")
                 'Obtenemos datos Observaciones
-                cmdDatosObservaciones.Transaction = dbTrans
+                cmdDatosObservaciones.Transaction = dbTransSig
                 Database.Item("DBCentral").GetDataSetFromQuery(cmdDatosObservaciones, dSetResult, "Observaciones")
                 'Datos Nombre entidad
                 cmdDatosNombresEntidad.Transaction = dbTransSig
@@ -413,7 +416,7 @@ Partial Public Class Documento
                 cmdDatosFaxes.Transaction = dbTransSig
                 Database.Item("DBCentral").GetDataSetFromQuery(cmdDatosFaxes, dSetResult, "Faxes")
                 'Datos Encargantes
-                cmdEncargantes.Transaction = dbTrans
+                cmdEncargantes.Transaction = dbTransSig
                 Database.Item("DBCentral").GetDataSetFromQuery(cmdEncargantes, dSetResult, "Encargantes")
                 'Obtenemos datos Delegación documento
                 cmdEntidadTel = Consultas.dbCmdSelectXMLNifEntidad(idDelegacion)
@@ -444,6 +447,7 @@ Partial Public Class Documento
                 ' Commits only this method's own transaction. Every read above must finish before
                 ' this point.
                 dbTransSig.Commit()
+                bTransConfirmada = True
             End If
 
             'Rellenamos tabla informacion parametros
@@ -496,12 +500,12 @@ Partial Public Class Documento
 
         Catch ex As Generic.Log.LogSavedException
             ' An exception that was already logged is rethrown without logging it again.
-            If Not dbTransSig Is Nothing Then dbTransSig.Rollback()
+            If Not dbTransSig Is Nothing AndAlso Not bTransConfirmada Then dbTransSig.Rollback()
             Throw ex
         Catch ex As System.Exception
             ' Only this method's own transaction is rolled back. The error is logged once and
             ' replaced with LogSavedException.
-            If Not dbTransSig Is Nothing Then dbTransSig.Rollback()
+            If Not dbTransSig Is Nothing AndAlso Not bTransConfirmada Then dbTransSig.Rollback()
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
