@@ -49,6 +49,7 @@ Partial Public Class Documento
         Dim oCmdConfiguracionDelegacion As IDbCommand
         Dim oCmdFuncionesRenuncia As IDbCommand
         Dim oTransDiligencia As IDbTransaction
+        Dim bTransDiligenciaConfirmada As Boolean
         Dim oConDiligencia As IDbConnection
 
         ' Variables del Expediente
@@ -184,7 +185,7 @@ Partial Public Class Documento
                 oCmdFaxes.Transaction = oTransDiligencia
                 Database.Item("DBCentral").GetDataSetFromQuery(oCmdFaxes, dSetResult, "Faxes")
 
-                oCmdDatosEncargados.Transaction = dbTrans
+                oCmdDatosEncargados.Transaction = oTransDiligencia
                 Database.Item("DBCentral").GetDataSetFromQuery(oCmdDatosEncargados, dSetResult, "Encargantes")
 
 
@@ -229,6 +230,7 @@ Partial Public Class Documento
                 ' Commit happens only on the transaction opened here. A transaction the caller
                 ' passes in is left for the caller to commit or roll back.
                 oTransDiligencia.Commit()
+                bTransDiligenciaConfirmada = True
             End If
 
             'PASAR AHORA EL XML DE LA DELEGACION PERO DESPUES DE VER SI HAY QUE HACER ALGUNA DILIGENCIA
@@ -256,13 +258,13 @@ Partial Public Class Documento
             dSetResult.Tables.Add(oTableAdicional)
 
         Catch oLogEx As Generic.Log.LogSavedException
-            If Not (oTransDiligencia Is Nothing) Then
+            If Not (oTransDiligencia Is Nothing) AndAlso Not bTransDiligenciaConfirmada Then
                 oTransDiligencia.Rollback()
             End If
             Throw oLogEx
 
         Catch ex As Exception
-            If Not (oTransDiligencia Is Nothing) Then
+            If Not (oTransDiligencia Is Nothing) AndAlso Not bTransDiligenciaConfirmada Then
                 oTransDiligencia.Rollback()
             End If
             LogServer.SaveErrorInLogFile(ex)
@@ -435,7 +437,7 @@ Partial Public Class Documento
                 oCmdFaxes.Transaction = oTransDiligencia
                 Database.Item("DBCentral").GetDataSetFromQuery(oCmdFaxes, dSetResult, "Faxes")
 
-                oCmdDatosEncargados.Transaction = dbTrans
+                oCmdDatosEncargados.Transaction = oTransDiligencia
                 Database.Item("DBCentral").GetDataSetFromQuery(oCmdDatosEncargados, dSetResult, "Encargantes")
 
                 oCmdDatosNif = dbCmdSelectXMLNifEntidad(iIdDelegacion)
