@@ -29,6 +29,7 @@ Partial Public Class Documento
 		' dbTrans is used when given; otherwise the method opens, commits and closes its own
 		' transaction.
 		Dim dbCmdCatalogo As IDbCommand = Nothing
+		Dim bTransLocalConfirmada As Boolean = False
 		Dim dbCmdCatalogoEncargantes As IDbCommand = Nothing
 		Dim dbCmdSituacion As IDbCommand = Nothing
 		Dim dbCmdTelefonos, dbCmdDirecciones, dbCmdFax, dbCmdDelegacion, dbCmdDireccionDelegacion, dbCmdTelefonoDelegacion, dbCmdConfiguracionDelegacion As IDbCommand
@@ -129,7 +130,7 @@ Partial Public Class Documento
 				dbCmdFax.Transaction = dbTransLocal
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdFax, dSetResult, "Faxes")
 
-				dbCmdCatalogoEncargantes.Transaction = dbTrans
+				dbCmdCatalogoEncargantes.Transaction = dbTransLocal
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdCatalogoEncargantes, dSetResult, "Encargantes")
 
 				dbCmdDelegacion = Consultas.dbCmdSelectXMLNifEntidad(iIdDelegacionTramite)
@@ -165,6 +166,7 @@ Partial Public Class Documento
 				' The commit comes only after every read has succeeded. Any exception before
 				' it ends in the Rollback of one of the Catch blocks.
 				dbTransLocal.Commit()
+				bTransLocalConfirmada = True
 			End If
 
 			' InfoAdicional is built only after all queries, so it is the last table added to
@@ -201,7 +203,7 @@ Partial Public Class Documento
 		Catch ex As Exception
 			' Any other exception is logged once here and replaced by LogSavedException. The
 			' caller never receives the original exception.
-			If dbTransLocal IsNot Nothing Then dbTransLocal.Rollback()
+			If dbTransLocal IsNot Nothing AndAlso Not bTransLocalConfirmada Then dbTransLocal.Rollback()
 			LogServer.SaveErrorInLogFile(ex)
 			Throw New LogSavedException
 		Finally
@@ -234,6 +236,7 @@ Partial Public Class Documento
 		Dim dbCmdProfesionalDocumento, dbCmdSituacion, dbCmdCatalogoEncargantes As IDbCommand
 		Dim dbCmdColegiadosDocumento As IDbCommand
 		Dim dbTransLocal As IDbTransaction = Nothing : Dim dbConnection As IDbConnection = Nothing
+		Dim bTransLocalConfirmada As Boolean = False
 
 		Dim iIdDelegacionTramite As Integer
 		Dim iIdExpediente, iIdDocumento As Integer
@@ -341,7 +344,7 @@ Partial Public Class Documento
 				dbCmdFax.Transaction = dbTransLocal
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdFax, dSetResult, "Faxes")
 
-				dbCmdCatalogoEncargantes.Transaction = dbTrans
+				dbCmdCatalogoEncargantes.Transaction = dbTransLocal
 				Database.Item("DBCentral").GetDataSetFromQuery(dbCmdCatalogoEncargantes, dSetResult, "Encargantes")
 
 				dbCmdDelegacion = Consultas.dbCmdSelectXMLNifEntidad(iIdDelegacionTramite)
@@ -379,6 +382,7 @@ Partial Public Class Documento
 				' The commit comes only after every table is loaded. A failure in any query
 				' ends in the Rollback of one of the Catch blocks.
 				dbTransLocal.Commit()
+				bTransLocalConfirmada = True
 			End If
 
 			Dim dt As New System.Data.DataTable("InfoAdicional")
@@ -419,10 +423,10 @@ Partial Public Class Documento
 		Catch ex As LogSavedException
 			' A LogSavedException has already been logged, so only the local transaction is
 			' undone before rethrowing.
-			If dbTransLocal IsNot Nothing Then dbTransLocal.Rollback()
+			If dbTransLocal IsNot Nothing AndAlso Not bTransLocalConfirmada Then dbTransLocal.Rollback()
 			Throw ex
 		Catch ex As Exception
-			If dbTransLocal IsNot Nothing Then dbTransLocal.Rollback()
+			If dbTransLocal IsNot Nothing AndAlso Not bTransLocalConfirmada Then dbTransLocal.Rollback()
 			LogServer.SaveErrorInLogFile(ex)
 			Throw New LogSavedException
 		Finally
