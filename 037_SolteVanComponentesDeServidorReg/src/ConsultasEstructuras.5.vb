@@ -54,8 +54,10 @@ Partial Friend Module ConsultasEstructuras
 
         Catch ex As Exception
 
-            dbCmd.Dispose()
-            dbCmd = Nothing
+            If Not (dbCmd Is Nothing) Then
+                dbCmd.Dispose()
+                dbCmd = Nothing
+            End If
 
             ' Only the log file keeps the original exception. Callers receive a
             ' LogSavedException built without it.
@@ -608,8 +610,10 @@ Partial Friend Module ConsultasEstructuras
             dbCmd = Database.Item("DBCentral").NewCommand(dbSentence.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
-            dbCmd = Nothing
+            If Not (dbCmd Is Nothing) Then
+                dbCmd.Dispose()
+                dbCmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
@@ -642,8 +646,10 @@ Partial Friend Module ConsultasEstructuras
             dbCmd = Database.Item("DBCentral").NewCommand(dbSentence.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
-            dbCmd = Nothing
+            If Not (dbCmd Is Nothing) Then
+                dbCmd.Dispose()
+                dbCmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
@@ -676,8 +682,10 @@ Partial Friend Module ConsultasEstructuras
             dbCmd = Database.Item("DBCentral").NewCommand(dbSentence.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
-            dbCmd = Nothing
+            If Not (dbCmd Is Nothing) Then
+                dbCmd.Dispose()
+                dbCmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
@@ -713,8 +721,10 @@ Partial Friend Module ConsultasEstructuras
             dbCmd = Database.Item("DBCentral").NewCommand(dbSentence.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
-            dbCmd = Nothing
+            If Not (dbCmd Is Nothing) Then
+                dbCmd.Dispose()
+                dbCmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
@@ -747,8 +757,10 @@ Partial Friend Module ConsultasEstructuras
             dbCmd = Database.Item("DBCentral").NewCommand(dbSentence.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
-            dbCmd = Nothing
+            If Not (dbCmd Is Nothing) Then
+                dbCmd.Dispose()
+                dbCmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
@@ -781,8 +793,10 @@ Partial Friend Module ConsultasEstructuras
             dbCmd = Database.Item("DBCentral").NewCommand(dbSentence.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
-            dbCmd = Nothing
+            If Not (dbCmd Is Nothing) Then
+                dbCmd.Dispose()
+                dbCmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
@@ -821,8 +835,10 @@ Partial Friend Module ConsultasEstructuras
             dbCmd = Database.Item("DBCentral").NewCommand(dbSentence.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
-            dbCmd = Nothing
+            If Not (dbCmd Is Nothing) Then
+                dbCmd.Dispose()
+                dbCmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
@@ -860,8 +876,10 @@ Partial Friend Module ConsultasEstructuras
             dbCmd = Database.Item("DBCentral").NewCommand(dbSentence.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
-            dbCmd = Nothing
+            If Not (dbCmd Is Nothing) Then
+                dbCmd.Dispose()
+                dbCmd = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
