@@ -1114,8 +1114,10 @@ Public Module Consultas
             sb.Append(sAuditInsertValues & " ) ")
             Return Database.Item("DBCentral").NewCommand(sb.ToString)
         Catch ex As Exception
-            dbCmdInsertNuevoAtributoColegiado.Dispose()
-            dbCmdInsertNuevoAtributoColegiado = Nothing
+            If Not dbCmdInsertNuevoAtributoColegiado Is Nothing Then
+                dbCmdInsertNuevoAtributoColegiado.Dispose()
+                dbCmdInsertNuevoAtributoColegiado = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
@@ -1146,8 +1148,10 @@ Public Module Consultas
 
             Return Database.Item("DBCentral").NewCommand(sb.ToString)
         Catch ex As Exception
-            dbCmdInsertEstatusColegial.Dispose()
-            dbCmdInsertEstatusColegial = Nothing
+            If Not dbCmdInsertEstatusColegial Is Nothing Then
+                dbCmdInsertEstatusColegial.Dispose()
+                dbCmdInsertEstatusColegial = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
@@ -1174,8 +1178,10 @@ Public Module Consultas
 
             Return Database.Item("DBCentral").NewCommand(sb.ToString)
         Catch ex As Exception
-            dbCmdInsertEstatusLaboral.Dispose()
-            dbCmdInsertEstatusLaboral = Nothing
+            If Not dbCmdInsertEstatusLaboral Is Nothing Then
+                dbCmdInsertEstatusLaboral.Dispose()
+                dbCmdInsertEstatusLaboral = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
@@ -1202,8 +1208,10 @@ Public Module Consultas
 
             Return Database.Item("DBCentral").NewCommand(sb.ToString)
         Catch ex As Exception
-            dbCmdInsertEstatusPagos.Dispose()
-            dbCmdInsertEstatusPagos = Nothing
+            If Not dbCmdInsertEstatusPagos Is Nothing Then
+                dbCmdInsertEstatusPagos.Dispose()
+                dbCmdInsertEstatusPagos = Nothing
+            End If
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
