@@ -581,7 +581,7 @@ Public Class CacheBDCliente
             dbCmd = Database.Item("DBCache").NewCommand(sQueryInsert & sbSQL.ToString & " ) ")
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
@@ -1045,7 +1045,7 @@ Public Class CacheBDCliente
 
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
@@ -1132,7 +1132,7 @@ Public Class CacheBDCliente
             dbCmd = Database.Item("DBCache").NewCommand(sbHeader.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
@@ -1166,7 +1166,7 @@ Public Class CacheBDCliente
 
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
@@ -1216,7 +1216,7 @@ Public Class CacheBDCliente
             dbCmd = Database.Item("DBCache").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
 
             LogClient.SaveErrorInRemoteLogFile(ex)
@@ -1262,7 +1262,7 @@ Public Class CacheBDCliente
             dbCmdSelect = Database.Item("DBCache").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbCmdSelect.Dispose()
+            If dbCmdSelect IsNot Nothing Then dbCmdSelect.Dispose()
             dbCmdSelect = Nothing
 
             LogClient.SaveErrorInRemoteLogFile(ex)
@@ -1326,7 +1326,7 @@ Public Class CacheBDCliente
             dbCmdSelect = Database.Item("DBCache").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbCmdSelect.Dispose()
+            If dbCmdSelect IsNot Nothing Then dbCmdSelect.Dispose()
             dbCmdSelect = Nothing
 
             LogClient.SaveErrorInRemoteLogFile(ex)
@@ -1376,7 +1376,7 @@ Public Class CacheBDCliente
             dbCmdSelect = Database.Item("DBCache").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbCmdSelect.Dispose()
+            If dbCmdSelect IsNot Nothing Then dbCmdSelect.Dispose()
             dbCmdSelect = Nothing
 
             LogClient.SaveErrorInRemoteLogFile(ex)
@@ -1421,7 +1421,7 @@ Public Class CacheBDCliente
             dbCmdSelect = Database.Item("DBCache").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbCmdSelect.Dispose()
+            If dbCmdSelect IsNot Nothing Then dbCmdSelect.Dispose()
             dbCmdSelect = Nothing
 
             LogClient.SaveErrorInRemoteLogFile(ex)
@@ -1454,7 +1454,7 @@ Public Class CacheBDCliente
             dbCmd = Database.Item("DBCache").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
 
             LogClient.SaveErrorInRemoteLogFile(ex)
@@ -1479,7 +1479,7 @@ Public Class CacheBDCliente
             dbCmd = Database.Item("DBCache").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
 
             LogClient.SaveErrorInRemoteLogFile(ex)
@@ -1512,7 +1512,7 @@ Public Class CacheBDCliente
             End Try
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
@@ -1546,7 +1546,7 @@ Public Class CacheBDCliente
                 ActualizaValorDeAtributo = Database.Item("DBCache").ExecuteQuery(dbCmd)
             End If
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
@@ -1570,7 +1570,7 @@ Public Class CacheBDCliente
                 InsertarAtributoPreferencias = Database.Item("DBCache").ExecuteQuery(dbCmd)
             End If
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
@@ -1597,7 +1597,7 @@ Public Class CacheBDCliente
             End Try
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
@@ -1623,7 +1623,7 @@ Public Class CacheBDCliente
             dbCmd = Database.Item("DBCache").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
@@ -1648,7 +1648,7 @@ Public Class CacheBDCliente
             dbCmd = Database.Item("DBCache").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
@@ -1671,7 +1671,7 @@ Public Class CacheBDCliente
 
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
@@ -1693,7 +1693,7 @@ Public Class CacheBDCliente
             dbCmd = Database.Item("DBCache").NewCommand(sbSQL.ToString)
 
         Catch ex As Exception
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException
