@@ -111,8 +111,10 @@ Partial Public Module Consultas
             Return dbCmClausulas
 
         Catch erError As Exception
-            dbCmClausulas.Dispose()
-            dbCmClausulas = Nothing
+            If Not dbCmClausulas Is Nothing Then
+                dbCmClausulas.Dispose()
+                dbCmClausulas = Nothing
+            End If
             LogServer.SaveErrorInLogFile(erError)
             Throw New LogSavedException()
         Finally
@@ -539,8 +541,10 @@ Partial Public Module Consultas
             Return dbCmClausulas
 
         Catch erError As Exception
-            dbCmClausulas.Dispose()
-            dbCmClausulas = Nothing
+            If Not dbCmClausulas Is Nothing Then
+                dbCmClausulas.Dispose()
+                dbCmClausulas = Nothing
+            End If
             LogServer.SaveErrorInLogFile(erError)
             Throw New LogSavedException()
         Finally
