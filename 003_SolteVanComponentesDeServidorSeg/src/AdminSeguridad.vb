@@ -63,8 +63,10 @@ Public Class AdminSeguridad
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
-            dSet.Dispose()
-            dSet = Nothing
+            If Not dSet Is Nothing Then
+                dSet.Dispose()
+                dSet = Nothing
+            End If
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException("Error al recuperar los idiomas")
         Finally
@@ -87,8 +89,10 @@ Public Class AdminSeguridad
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
-            dSet.Dispose()
-            dSet = Nothing
+            If Not dSet Is Nothing Then
+                dSet.Dispose()
+                dSet = Nothing
+            End If
             Log.Server.LogServer.SaveErrorInLogFile(ex, iId_Idioma)
             Throw New LogSavedException("Error al recuperar las funcionalidades.")
         Finally
