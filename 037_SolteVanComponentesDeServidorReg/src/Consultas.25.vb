@@ -290,7 +290,7 @@ Partial Public Module Consultas
 
             ' The columns come from left joins. visaADM, Tramite and the fee columns are NULL
             ' when the document has no matching row.
-            sSQL.Append("SELECT d.id_expediente, d.id_documento, TIPOS_Documentos_Titulos.visaADM , d.titulo + ' ' + d.titulo_complementario as titulo, d.fecha_entrada ")
+            sSQL.Append("SELECT d.id_expediente, d.id_documento, TIPOS_Documentos_Titulos.visaADM , d.titulo + ' ' + ISNULL(d.titulo_complementario, '') as titulo, d.fecha_entrada ")
             sSQL.Append(", d.fecha_visado, d.Id_Tipo_Documento_Titulo, TIPOS_Documentos_VisadoTramite_idiomas.Nombre as Tramite, d.id_visado_tramite, d.id_doc_encomenda, Precio_final, interterritorial ")
 
             sSQL.Append(" FROM Documentos d LEFT OUTER JOIN ")
