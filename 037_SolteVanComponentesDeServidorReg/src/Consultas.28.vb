@@ -34,9 +34,9 @@ Partial Public Module Consultas
             If CDbl(Configuration.ConfigurationSettings.AppSettings.Get("ActivarTraza")) = 1 Then
                 If bExcluirConsolidados = True Then
                     ' In SQL a NULL Importada_Version_Procedencia does not satisfy "<> 1", so
-                    ' structures with no value are left out here as well. The whole-expediente
-                    ' overload keeps them with an explicit Is null test.
-                    sSQL.Append(" And estructura_documental.Importada_Version_Procedencia <> 1 ")
+                    ' structures with no value are kept with an explicit Is null test, as in
+                    ' the whole-expediente overload.
+                    sSQL.Append(" And (estructura_documental.Importada_Version_Procedencia <> 1 Or estructura_documental.Importada_Version_Procedencia Is null) ")
                 End If
             End If
             dbCmd = Database.Item("DBCentral").NewCommand(sSQL.ToString)
@@ -594,7 +594,7 @@ Partial Public Module Consultas
         Try
             sSQL = New StringBuilder(274)
 
-            sSQL.Append("Select id_agrupacion, Descripcion ")
+            sSQL.Append("Select a.id_agrupacion, Descripcion ")
             sSQL.Append(" FROM Superficies_Agrupaciones a, Expedientes_Superficies s")
             sSQL.Append(" WHERE id_expediente = " & Database.Item("DBCentral").QueryLiteral.FromNumber(CDbl(idExpediente)))
             sSQL.Append(" And a.id_agrupacion = s.id_agrupacion ")
