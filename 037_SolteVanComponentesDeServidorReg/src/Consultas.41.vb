@@ -495,7 +495,7 @@ Partial Public Module Consultas
             ' The inner join to the withholding table leaves out document members whose
             ' Id_Irpf has no row there.
             sbSql.Append("  TIPOS_Conceptos_Economicos_Irpf AS ti ON d.Id_Irpf = ti.Id_Irpf ON Conceptos_Economicos_Visado.Id_Expediente = d.Id_Expediente AND  ")
-            sbSql.Append("  Conceptos_Economicos_Visado.Id_Documento = d.Id_Documento LEFT OUTER JOIN ")
+            sbSql.Append("  Conceptos_Economicos_Visado.Id_Documento = d.Id_Documento AND d.Id_Colegiado = c.Id_Colegiado LEFT OUTER JOIN ")
             sbSql.Append("  DATOS_ENTIDADES_Personas AS e ON c.Id_Entidad = e.Id_Entidad LEFT OUTER JOIN ")
             sbSql.Append("  DATOS_ENTIDADES_Organismos AS o ON c.Id_Entidad = o.Id_Entidad ")
 
