@@ -223,7 +223,7 @@ Partial Public Module Consultas
             sSql.Append("SELECT CFO_Tramite.Id_Expediente, CFO_Tramite.Id_Documento, CFO_Tramite.OK_Tortafen, CFO_Diligencias.Id_Estatus_Diligencia ")
             sSql.Append("FROM CFO_Tramite LEFT OUTER JOIN CFO_Diligencias ON CFO_Tramite.Id_Expediente = CFO_Diligencias.Id_Expediente AND ")
             sSql.Append("CFO_Tramite.Id_Documento = CFO_Diligencias.Id_Documento ")
-            sSql.Append("WHERE Id_Estatus_Diligencia <> " & 4 & " AND " & sFiltroWhere)
+            sSql.Append("WHERE (Id_Estatus_Diligencia IS NULL OR Id_Estatus_Diligencia <> " & 4 & ") AND " & sFiltroWhere)
 
             dbCmdSelectCFOPropiedades = Database.Item("DBCentral").NewCommand(sSql.ToString)
         Catch ex As Exception
