@@ -296,7 +296,7 @@ Partial Public Module Consultas
             oSql.Append(" Archivos On Estructura_Documental_Archivos.Id_Archivo = Archivos.Id_Archivo On Estructura_Documental.Id_Estructura = Estructura_Documental_Archivos.Id_Estructura LEFT OUTER Join ")
             oSql.Append(" TP_Versiones INNER Join ")
             oSql.Append(" TP_Versiones_Estructura_Documental On TP_Versiones.Id_Version = TP_Versiones_Estructura_Documental.Id_Version On  ")
-            oSql.Append(" Estructura_Documental_Padre.Id_Estructura = TP_Versiones_Estructura_Documental.Id_Estructura And Estructura_Documental.Id_Estructura = TP_Versiones_Estructura_Documental.Id_Estructura LEFT OUTER JOIN ")
+            oSql.Append(" Estructura_Documental.Id_Estructura = TP_Versiones_Estructura_Documental.Id_Estructura LEFT OUTER JOIN ")
             oSql.Append(" TIPOS_Grupos_Documentales_Documentacion On Estructura_Documental.Id_Grupo_documental = TIPOS_Grupos_Documentales_Documentacion.Id_Grupo_Documental And  ")
             oSql.Append(" Estructura_Documental.Id_Documentacion = TIPOS_Grupos_Documentales_Documentacion.Id_Documentacion On Archivos_Proteccion.Id_Archivo = Archivos.Id_Archivo On  ")
             oSql.Append(" Instancias_Nuevas_Firmas.Id_Elemento_Firmado = Archivos.Id_Elemento_Firmado ")
