@@ -297,7 +297,7 @@ Partial Public Module Consultas
             sSQL.Append("  TIPOS_Documentos_Titulos ON d.Id_Tipo_Documento_Titulo = TIPOS_Documentos_Titulos.Id_Tipo_Documento_Titulo ")
 
             sSQL.Append("  Left OUTER JOIN ")
-            sSQL.Append("  TIPOS_Documentos_VisadoTramite_idiomas ON d.Id_Visado_Tramite = TIPOS_Documentos_VisadoTramite_idiomas.Id_Visado_Tramite ")
+            sSQL.Append("  TIPOS_Documentos_VisadoTramite_idiomas ON d.Id_Visado_Tramite = TIPOS_Documentos_VisadoTramite_idiomas.Id_Visado_Tramite AND TIPOS_Documentos_VisadoTramite_idiomas.id_idioma= 2 ")
             sSQL.Append("  Left OUTER JOIN ")
             sSQL.Append("  Honorarios  ON d.Id_expediente = Honorarios.id_expediente  and d.Id_documento = Honorarios.id_documento ")
             sSQL.Append(" WHERE   d.id_expediente = " & Database("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
@@ -312,9 +312,6 @@ Partial Public Module Consultas
             ' one (>=), not only that document.
             If iIdDocumento <> -1 Then sSQL.Append(" AND d.id_documento>=" & Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             sSQL.Append(" AND d.anulado is null ")
-            ' Because this condition sits in WHERE, documents with no matching tramite row for
-            ' this language are dropped, even though the join is an outer join.
-            sSQL.Append(" AND TIPOS_Documentos_VisadoTramite_idiomas.id_idioma= 2 ")
             ' The constant is appended after AND, so it must hold a complete boolean condition
             ' on its own.
             sSQL.Append(" AND " & SolteVan.ComponentesDeServidor.Constantes.FILTRO_EXCLUIR_BORRADORES_WEBCE)
