@@ -389,6 +389,22 @@ Partial Public Class DatosTecnicos
                 oCmdComboTipoModulos.Dispose()
                 oCmdComboTipoModulos = Nothing
             End If
+            If Not oCmdSuperficies Is Nothing Then
+                oCmdSuperficies.Dispose()
+                oCmdSuperficies = Nothing
+            End If
+            If Not oCmdDatosTecnicos Is Nothing Then
+                oCmdDatosTecnicos.Dispose()
+                oCmdDatosTecnicos = Nothing
+            End If
+            If Not oCmdConfirmacion Is Nothing Then
+                oCmdConfirmacion.Dispose()
+                oCmdConfirmacion = Nothing
+            End If
+            If Not oCmdVPO Is Nothing Then
+                oCmdVPO.Dispose()
+                oCmdVPO = Nothing
+            End If
         End Try
     End Function
     ''' <summary>
@@ -413,20 +429,24 @@ Partial Public Class DatosTecnicos
 #Region "BAREMACION_OTROSTRABAJOS "
             oCmd = Consultas.dbCmdSelectDocumentoOtrosTrabajosAntesGuiaWebCe(iIdExpediente, iIdDocumento, iIdIdioma)
             Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDSet, TABLA_BAREMACION_OTROSTRABAJOS)
+            oCmd.Dispose()
 #End Region
 #Region "BAREMACION_OTROSTRABAJOS_Parámetros"
             oCmd = Consultas.dbCmdSelectDocumentoOtrosTrabajosAntesGuiaParametrosWebCe(iIdExpediente, iIdDocumento, iIdIdioma)
             Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDSet, TABLA_BAREMACION_OTROSTRABAJOS_PARAMETROS)
+            oCmd.Dispose()
 #End Region
 
 #Region "Query Confirmación"
             oCmd = Consultas.dbCmdSelectEstadosDocumentos(iIdExpediente, iIdDocumento, New Constantes.EstadosDocumento() {Constantes.EstadosDocumento.Baremado})
             Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDSet, BAREMACION_CONFIRMACION)
+            oCmd.Dispose()
 #End Region
 
 #Region "Query Datos Técnicos"
             oCmd = Consultas.dbCmdSelectDocumentoDatosTecnicos(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDSet, DOCUMENTOS_DATOS_TECNICOS)
+            oCmd.Dispose()
 #End Region
             oCmd = Consultas.dbCmdSelectDocumentoHonorarios(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDSet, "Honorarios")
