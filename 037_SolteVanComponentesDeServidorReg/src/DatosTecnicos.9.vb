@@ -375,6 +375,7 @@ Partial Public Class DatosTecnicos
 
             cmdCommand = dbCmdSelectDatosTecnicosWebCe(iIdExpediente, iIdTrabajo)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdCommand, dSet, "DatosEstadisticos")
+            cmdCommand.Dispose()
             If dSet.Tables("DatosEstadisticos").Rows.Count = 0 Then
                 ' Guarantees that row 0 exists; the added row holds column defaults or DBNull.
                 dSet.Tables("DatosEstadisticos").Rows.Add()
@@ -392,7 +393,7 @@ Partial Public Class DatosTecnicos
             Server.LogServer.SaveErrorInLogFile(ex2)
             Throw New Log.LogSavedException
         Finally
-
+            If Not cmdCommand Is Nothing Then cmdCommand.Dispose()
         End Try
     End Sub
 
