@@ -87,7 +87,7 @@ Public Class Part032RegistroTests
     ''' configuration (not saved) takes the place of the one it holds; once System.Web has put its own in its place,
     ''' the settings that one keeps are written.
     ''' </summary>
-    Private Shared Sub Traza(ByVal sValor As String)
+    Friend Shared Sub Traza(ByVal sValor As String)
         Dim oSistema As Object = GetType(System.Configuration.ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
         Dim oCampo As FieldInfo = oSistema.GetType().GetField("cfg", BindingFlags.NonPublic Or BindingFlags.Instance)
         If oCampo IsNot Nothing Then

@@ -156,6 +156,131 @@ Public Class Part037Tests
         Check.AreEqual("Arquitecta De Prueba", CStr(dtColegiados.Rows(0)("nombre")))
     End Sub
 
+    ''' <summary>
+    ''' A member put on a document with no functions yet (the server, without tracing) gets the functions listed.
+    ''' </summary>
+    <Test>
+    Public Sub ColegiadoSinFuncionesRecibeLasFuncionesDadas()
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = False
+        Dim oDatabase As DBProvider = ConColegiadoEnDocumento()
+
+        Check.IsTrue(New Documento().ActualizarColegiadoDeDocumento(Nothing, 1, 2, 1234, "3", 100, -1, 1, "prueba"), "functions written")
+        Check.AreEqual("3", FuncionesEnVigor(oDatabase), "functions in force")
+    End Sub
+
+    ''' <summary>
+    ''' On TorneRa's local file, function 1 of a member changed for function 11 is closed, though "11" holds a 1.
+    ''' </summary>
+    <Test>
+    Public Sub FuncionQuitadaDelColegiadoEnTorneRaSeCierra()
+        Part009Tests.EnTorneRa(AddressOf FuncionQuitadaDelColegiado)
+    End Sub
+
+    Public Shared Sub FuncionQuitadaDelColegiado()
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
+        Dim oDatabase As DBProvider = ConColegiadoEnDocumento()
+        StandInDatabase.Run(oDatabase, "INSERT INTO Documentos_Colegiados_Funciones (Id_Expediente, Id_Documento, Id_Colegiado, Id_Funcion, Fecha_Inicial) VALUES (1, 2, 1234, 1, '2026-01-01 09:00:00');" & vbLf)
+
+        Call New Documento().ActualizarColegiadoDeDocumento(Nothing, 1, 2, 1234, "11", 100, -1, 1, "prueba")
+        Check.AreEqual("11", FuncionesEnVigor(oDatabase), "functions in force")
+    End Sub
+
+    ''' <summary>Member 1234 on document 2 of expediente 1, and the member functions 1, 3 and 11.</summary>
+    Private Shared Function ConColegiadoEnDocumento() As DBProvider
+        Dim oDatabase As DBProvider = ConDocumento()
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (8, 1, '00000000T');" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2) VALUES (8, 'Arquitecta', 'De', 'Prueba');" & vbLf &
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 8, 1);" & vbLf &
+            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado, Porcentaje, Firma) VALUES (1, 2, 1234, 100, 1);" & vbLf &
+            "INSERT INTO Tipos_Documentos_Funciones_Colegiados (id_Funcion, Codigo) VALUES (1, 'F1');" & vbLf &
+            "INSERT INTO Tipos_Documentos_Funciones_Colegiados (id_Funcion, Codigo) VALUES (3, 'F3');" & vbLf &
+            "INSERT INTO Tipos_Documentos_Funciones_Colegiados (id_Funcion, Codigo) VALUES (11, 'F11');" & vbLf)
+        Return oDatabase
+    End Function
+
+    Private Shared Function FuncionesEnVigor(ByVal oDatabase As DBProvider) As String
+        Return String.Join(",", Tabla(oDatabase, "SELECT Id_Funcion FROM Documentos_Colegiados_Funciones WHERE Id_Colegiado = 1234 AND Fecha_Final IS NULL ORDER BY Id_Funcion").Rows.Cast(Of DataRow)().Select(Function(oRow) oRow(0).ToString()))
+    End Function
+
+    ''' <summary>The versions of a branch (032's structure asks for them without the void ones, newest first).</summary>
+    <Test>
+    Public Sub VersionesDeRamaSinLasAnuladasYDescendentes()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO TP_Ramas (Id_Rama, Numero_Rama) VALUES (1, 1);" & vbLf &
+            "INSERT INTO TP_Ramas_Documentos (Id_Rama, Id_Expediente, Id_Documento) VALUES (1, 5, 1);" & vbLf &
+            "INSERT INTO TP_Versiones (Id_Version, Id_Rama, Numero_Version, Sin_Efecto, Fecha_Consolidacion) VALUES (10, 1, 1, 0, '2024-01-01 10:00:00');" & vbLf &
+            "INSERT INTO TP_Versiones (Id_Version, Id_Rama, Numero_Version, Sin_Efecto, Fecha_Consolidacion) VALUES (11, 1, 2, 1, '2024-02-01 10:00:00');" & vbLf &
+            "INSERT INTO TP_Versiones (Id_Version, Id_Rama, Numero_Version, Sin_Efecto, Fecha_Consolidacion) VALUES (12, 1, 3, 0, '2024-03-01 10:00:00');" & vbLf)
+
+        Dim dtVersiones As DataTable = New Documento().DameVersionesDeRama(Nothing, 1, True, True, 1).Tables("VersionesDeRama")
+
+        Check.AreEqual("12,10", String.Join(",", dtVersiones.Rows.Cast(Of DataRow)().Select(Function(oRow) oRow("Id_Version").ToString())), "versions in force, newest first")
+    End Sub
+
+    ''' <summary>
+    ''' A document's deletion on the traced server lists the file of a structure never imported (no import flag) to be
+    ''' removed, as the whole case file's deletion does; not a consolidated one.
+    ''' </summary>
+    <Test>
+    Public Sub BorradoDeDocumentoListaLosArchivosNoImportados()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Tipo_Estructura, Titulo, Importada_Version_Procedencia) VALUES (10, 1, 1, 4, 'propio.pdf', NULL);" & vbLf &
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Tipo_Estructura, Titulo, Importada_Version_Procedencia) VALUES (11, 1, 1, 4, 'importado.pdf', 1);" & vbLf &
+            "INSERT INTO Archivos (Id_Archivo, Ruta) VALUES (1, 'propio.pdf');" & vbLf &
+            "INSERT INTO Archivos (Id_Archivo, Ruta) VALUES (2, 'importado.pdf');" & vbLf &
+            "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo) VALUES (10, 1);" & vbLf &
+            "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo) VALUES (11, 2);" & vbLf)
+        Part032RegistroTests.Traza("1")
+        Try
+            Dim dtDocumento As DataTable = New Documento().ObtenerRutasFicherosFisicos(1, 1, 1).Tables("Rutas")
+            Dim dtExpediente As DataTable = New Documento().ObtenerRutasFicherosFisicos(1, 2).Tables("Rutas")
+            Check.AreEqual("propio.pdf", String.Join("|", dtDocumento.Rows.Cast(Of DataRow)().Select(Function(oRow) CStr(oRow("ruta")))), "document's deletion")
+            Check.AreEqual("propio.pdf", String.Join("|", dtExpediente.Rows.Cast(Of DataRow)().Select(Function(oRow) CStr(oRow("ruta")))), "case file's deletion")
+        Finally
+            Part032RegistroTests.Traza("0")
+        End Try
+    End Sub
+
+    ''' <summary>Closing a document's state closes only its open row: the earlier closing date stays in the history.</summary>
+    <Test>
+    Public Sub CerrarEstadoConservaElCierreAnterior()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        Dim sEstado As String = CInt(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.EnTramite).ToString()
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO TIPOS_ESTADOS_DOCUMENTO (Id_Estado_Documento) VALUES (" & sEstado & ");" & vbLf &
+            "INSERT INTO ESTADOS_DOCUMENTOS (Id_Estado_Documento, Id_Objeto_Unico_WorkFlow, Fecha_Inicial, Fecha_Final) VALUES (" & sEstado & ", 70, '2024-01-01 09:00:00', '2024-01-02 09:00:00');" & vbLf &
+            "INSERT INTO ESTADOS_DOCUMENTOS (Id_Estado_Documento, Id_Objeto_Unico_WorkFlow, Fecha_Inicial) VALUES (" & sEstado & ", 70, '2024-03-01 09:00:00');" & vbLf)
+
+        Using dbCmd As IDbCommand = SolteVan.ComponentesDeServidor.RegistroDocumental.Consultas.dbCmdUpdateFechaEstadosDocumentos(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.EstadosDocumento.EnTramite, 70, New Object() {"prueba"})
+            oDatabase.ExecuteQuery(dbCmd)
+        End Using
+
+        Dim dtEstados As DataTable = Tabla(oDatabase, "SELECT Fecha_Final FROM ESTADOS_DOCUMENTOS WHERE Id_Objeto_Unico_WorkFlow = 70 ORDER BY Fecha_Inicial")
+        Check.AreEqual(New Date(2024, 1, 2, 9, 0, 0), CDate(dtEstados.Rows(0)(0)), "earlier closing kept")
+        Check.IsTrue(Not IsDBNull(dtEstados.Rows(1)(0)), "open state closed")
+    End Sub
+
+    ''' <summary>
+    ''' The calculation method of a work whose procedure is neither Visado nor Rexistro (Visado urgente) is "0": no method
+    ''' applies, and the works list and the price calculation that read it go on.
+    ''' </summary>
+    <Test>
+    Public Sub MetodoCalculoDeTrabajoNiVisadoNiRexistroEsCero()
+        StandInDatabase.Create("DBCentral")
+        Dim dtTrabajos As New DataTable("Trabajos")
+        For Each sColumna As String In New String() {"Id_tipo_Trabajo", "id_tipo_grupo_tematico", "id_tipo_autorizacion_municipal", "id_tipo_tramite", "es_trabajo_modificado_correcion_basica"}
+            dtTrabajos.Columns.Add(sColumna, GetType(Integer))
+        Next
+        Dim drTrabajo As DataRow = dtTrabajos.Rows.Add(1, 3, 1, 1, 0)
+
+        Dim oMetodo As Object = GetType(DatosTecnicos).GetMethod("WebceDameMetodoCalculoGuia", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(New DatosTecnicos(), New Object() {drTrabajo})
+
+        Check.AreEqual("0", CStr(oMetodo), "no method applies")
+    End Sub
+
     ''' <summary>Files to approve: one without a signature fails the check, naming the file.</summary>
     <Test>
     Public Sub ArchivoSinFirmaNoPasaLaComprobacion()
