@@ -58,6 +58,7 @@ Partial Public Class Documento
         Dim dbCmdColegiade As IDbCommand
 
         Dim dbTransInterno As IDbTransaction
+        Dim bTransInternoConfirmada As Boolean
         Dim dbCnxInterno As IDbConnection
 
 
@@ -170,7 +171,7 @@ Partial Public Class Documento
                 dbCmdFax.Transaction = dbTransInterno
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdFax, dSetResult, "Faxes")
 
-                dbCmdEncargante.Transaction = dbTrans
+                dbCmdEncargante.Transaction = dbTransInterno
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdEncargante, dSetResult, "Encargantes")
 
                 dbCmdNifEntidad = Consultas.dbCmdSelectXMLNifEntidad(iIdDelegacion)
@@ -204,7 +205,7 @@ Partial Public Class Documento
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDatosComplementarios, dSetResult, "DatosComplementariosObraOficial")
 
                 dbCmdDatosEcoFases = Consultas.dbCmdSelectDatosComplementariosObraOficialEcoFases(iIdExpediente, iIdDocumento, iIdEntidad.Value)
-                dbCmdDatosEcoFases.Transaction = dbTrans
+                dbCmdDatosEcoFases.Transaction = dbTransInterno
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDatosEcoFases, dSetResult, "Conceptos")
 
                 dbCmdDomicilios = Consultas.dbCmdSelectXMLDomiciliosEntidad(iIdDelegacion, TiposDomicilios.Profesional)
@@ -222,6 +223,7 @@ Partial Public Class Documento
                 ' The commit comes after the last read. Any failure before it reaches a catch,
                 ' which rolls back only this internal transaction.
                 dbTransInterno.Commit()
+                bTransInternoConfirmada = True
             End If
 
             'Ahora añadimos una tabla con un par de datos que faltan en el XML
@@ -253,13 +255,13 @@ Partial Public Class Documento
             dSetResult.Tables.Add(dtTabla)
 
         Catch ex As LogSavedException
-            If dbTransInterno IsNot Nothing Then
+            If dbTransInterno IsNot Nothing AndAlso Not bTransInternoConfirmada Then
                 dbTransInterno.Rollback()
             End If
 
             Throw ex
         Catch ex As Exception
-            If dbTransInterno IsNot Nothing Then
+            If dbTransInterno IsNot Nothing AndAlso Not bTransInternoConfirmada Then
                 dbTransInterno.Rollback()
             End If
             Log.Server.LogServer.SaveErrorInLogFile(ex)
@@ -301,6 +303,7 @@ Partial Public Class Documento
 
 
         Dim dbTransInterno As IDbTransaction
+        Dim bTransInternoConfirmada As Boolean
         Dim dbCnxInterno As IDbConnection
 
 
@@ -431,7 +434,7 @@ Partial Public Class Documento
                 dbCmdFax.Transaction = dbTransInterno
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdFax, dSetResult, "Faxes")
 
-                dbCmdEncargante.Transaction = dbTrans
+                dbCmdEncargante.Transaction = dbTransInterno
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdEncargante, dSetResult, "Encargantes")
 
                 dbCmdNifEntidad = Consultas.dbCmdSelectXMLNifEntidad(iIdDelegacion)
@@ -469,6 +472,7 @@ Partial Public Class Documento
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdFuncionesRenuncia, dSetResult, "FuncionesRenuncia")
 
                 dbTransInterno.Commit()
+                bTransInternoConfirmada = True
 
             End If
 
@@ -522,13 +526,13 @@ Partial Public Class Documento
             dSetResult.Tables.Add(dtTabla)
 
         Catch ex As LogSavedException
-            If dbTransInterno IsNot Nothing Then
+            If dbTransInterno IsNot Nothing AndAlso Not bTransInternoConfirmada Then
                 dbTransInterno.Rollback()
             End If
 
             Throw ex
         Catch ex As Exception
-            If dbTransInterno IsNot Nothing Then
+            If dbTransInterno IsNot Nothing AndAlso Not bTransInternoConfirmada Then
                 dbTransInterno.Rollback()
             End If
             Log.Server.LogServer.SaveErrorInLogFile(ex)
