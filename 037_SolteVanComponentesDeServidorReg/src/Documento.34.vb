@@ -39,6 +39,7 @@ Partial Public Class Documento
     ''' <remarks></remarks>
     Public Function BorrarDocumento(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, Optional ByVal bBorrarSinComprobar As Boolean = False) As Integer
         Dim dbTrans As IDbTransaction = Nothing
+        Dim bTransConfirmada As Boolean = False
         Dim dbCnx As IDbConnection = Nothing
         Dim dbCmd As System.Data.IDbCommand
         Dim iDo As Integer
@@ -133,6 +134,7 @@ Partial Public Class Documento
                 ' The commit is reached only if every step succeeded; otherwise the Catch
                 ' blocks roll back.
                 dbTrans.Commit()
+                bTransConfirmada = True
             End If
 
             'version asincrona
@@ -149,7 +151,7 @@ Partial Public Class Documento
         Catch exLog As LogSavedException
             ' The rollback comes first so the connection is not left in an open transaction
             ' when Finally closes it.
-            If Not dbTrans Is Nothing Then
+            If Not dbTrans Is Nothing AndAlso Not bTransConfirmada Then
                 dbTrans.Rollback()
             End If
 
@@ -158,7 +160,7 @@ Partial Public Class Documento
             Throw exLog
         Catch ex As Exception
 
-            If Not dbTrans Is Nothing Then
+            If Not dbTrans Is Nothing AndAlso Not bTransConfirmada Then
                 dbTrans.Rollback()
             End If
 
