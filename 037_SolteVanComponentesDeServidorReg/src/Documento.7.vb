@@ -166,6 +166,7 @@ Partial Public Class Documento
         Const CLASS_NAME = CLASS_NAME_BASE & "Documento.ActualizarDocumento"
         Dim dbCmd As IDbCommand
         Dim dbTrans As IDbTransaction = Nothing
+        Dim bTransConfirmada As Boolean = False
         Dim dbConn As IDbConnection = Nothing
 
         Dim iIdTipoDocumentoTituloActual As Integer = iIdTipoDocumentoTitulo
@@ -316,6 +317,7 @@ Partial Public Class Documento
             bProfesionalesAAAtualizar = ActualizarProfesionalesDeDocumento(iIdExpediente, iIdDocumento, dSetDocumento.Tables("profesionales"), CStr(oAuditValues(0)))
 
             dbTrans.Commit()
+            bTransConfirmada = True
 
             If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
                 ' Only a change in members or professionals marks the document. The result of the
@@ -331,12 +333,12 @@ Partial Public Class Documento
             ' A LogSavedException has already been logged lower down, so it is rethrown without
             ' logging again. Any other exception is logged once and replaced by a
             ' LogSavedException, which carries none of the original detail.
-            If Not dbTrans Is Nothing Then
+            If Not dbTrans Is Nothing AndAlso Not bTransConfirmada Then
                 dbTrans.Rollback()
             End If
             Throw ex
         Catch ex As Exception
-            If Not dbTrans Is Nothing Then dbTrans.Rollback()
+            If Not dbTrans Is Nothing AndAlso Not bTransConfirmada Then dbTrans.Rollback()
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
