@@ -272,7 +272,7 @@ Partial Public Class Documento
                 If dSetresp.Tables("Tipos_Documentos_Titulos").Rows.Count > 0 AndAlso _
                     dSetresp.Tables("Tipos_Documentos_Titulos").Rows(0)("Valido_En_Municipios") IsNot DBNull.Value AndAlso _
                     Not (dSetresp.Tables("Tipos_Documentos_Titulos").Rows(0)("Valido_En_Municipios") = "") AndAlso _
-                    dSetresp.Tables("Tipos_Documentos_Titulos").Rows(0)("Valido_En_Municipios").ToString.IndexOf(drEmplazamiento("id_municipio") & ",") = -1 _
+                    ("," & dSetresp.Tables("Tipos_Documentos_Titulos").Rows(0)("Valido_En_Municipios").ToString).IndexOf("," & drEmplazamiento("id_municipio") & ",") = -1 _
                     Then
                     bEsValido = False
                 End If
