@@ -290,14 +290,14 @@ Partial Public Module Consultas
 
             ' The columns come from left joins. visaADM, Tramite and the fee columns are NULL
             ' when the document has no matching row.
-            sSQL.Append("SELECT d.id_expediente, d.id_documento, TIPOS_Documentos_Titulos.visaADM , d.titulo + ' ' + d.titulo_complementario as titulo, d.fecha_entrada ")
+            sSQL.Append("SELECT d.id_expediente, d.id_documento, TIPOS_Documentos_Titulos.visaADM , d.titulo + ' ' + ISNULL(d.titulo_complementario, '') as titulo, d.fecha_entrada ")
             sSQL.Append(", d.fecha_visado, d.Id_Tipo_Documento_Titulo, TIPOS_Documentos_VisadoTramite_idiomas.Nombre as Tramite, d.id_visado_tramite, d.id_doc_encomenda, Precio_final, interterritorial ")
 
             sSQL.Append(" FROM Documentos d LEFT OUTER JOIN ")
             sSQL.Append("  TIPOS_Documentos_Titulos ON d.Id_Tipo_Documento_Titulo = TIPOS_Documentos_Titulos.Id_Tipo_Documento_Titulo ")
 
             sSQL.Append("  Left OUTER JOIN ")
-            sSQL.Append("  TIPOS_Documentos_VisadoTramite_idiomas ON d.Id_Visado_Tramite = TIPOS_Documentos_VisadoTramite_idiomas.Id_Visado_Tramite ")
+            sSQL.Append("  TIPOS_Documentos_VisadoTramite_idiomas ON d.Id_Visado_Tramite = TIPOS_Documentos_VisadoTramite_idiomas.Id_Visado_Tramite AND TIPOS_Documentos_VisadoTramite_idiomas.id_idioma= 2 ")
             sSQL.Append("  Left OUTER JOIN ")
             sSQL.Append("  Honorarios  ON d.Id_expediente = Honorarios.id_expediente  and d.Id_documento = Honorarios.id_documento ")
             sSQL.Append(" WHERE   d.id_expediente = " & Database("DBCentral").QueryLiteral.FromNumber(iIdExpediente))
@@ -312,9 +312,6 @@ Partial Public Module Consultas
             ' one (>=), not only that document.
             If iIdDocumento <> -1 Then sSQL.Append(" AND d.id_documento>=" & Database("DBCentral").QueryLiteral.FromNumber(iIdDocumento))
             sSQL.Append(" AND d.anulado is null ")
-            ' Because this condition sits in WHERE, documents with no matching tramite row for
-            ' this language are dropped, even though the join is an outer join.
-            sSQL.Append(" AND TIPOS_Documentos_VisadoTramite_idiomas.id_idioma= 2 ")
             ' The constant is appended after AND, so it must hold a complete boolean condition
             ' on its own.
             sSQL.Append(" AND " & SolteVan.ComponentesDeServidor.Constantes.FILTRO_EXCLUIR_BORRADORES_WEBCE)

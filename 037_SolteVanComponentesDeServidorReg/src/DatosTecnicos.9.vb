@@ -375,6 +375,7 @@ Partial Public Class DatosTecnicos
 
             cmdCommand = dbCmdSelectDatosTecnicosWebCe(iIdExpediente, iIdTrabajo)
             Database.Item("DBCentral").GetDataSetFromQuery(cmdCommand, dSet, "DatosEstadisticos")
+            cmdCommand.Dispose()
             If dSet.Tables("DatosEstadisticos").Rows.Count = 0 Then
                 ' Guarantees that row 0 exists; the added row holds column defaults or DBNull.
                 dSet.Tables("DatosEstadisticos").Rows.Add()
@@ -392,7 +393,7 @@ Partial Public Class DatosTecnicos
             Server.LogServer.SaveErrorInLogFile(ex2)
             Throw New Log.LogSavedException
         Finally
-
+            If Not cmdCommand Is Nothing Then cmdCommand.Dispose()
         End Try
     End Sub
 
@@ -421,7 +422,7 @@ Partial Public Class DatosTecnicos
                     sValor = scTipos.DameValorEnTablaDeTipos("Tipos_wizard_documentos_Grupos_Tematicos", "Rexistro", stringWhere)
                 End If
                 ' A nonzero Visado or Rexistro value leaves the method empty, so it ends as "0".
-                If sValor = 0 Then
+                If sValor <> "" AndAlso sValor = 0 Then
                     sMetodoCalculo = scTipos.DameValorEnTablaDeTipos("Tipos_wizard_documentos_Grupos_Tematicos", "Id_metodo_Calculo", stringWhere)
                 End If
 
