@@ -203,7 +203,7 @@ Public Class Part037Tests
         Return String.Join(",", Tabla(oDatabase, "SELECT Id_Funcion FROM Documentos_Colegiados_Funciones WHERE Id_Colegiado = 1234 AND Fecha_Final IS NULL ORDER BY Id_Funcion").Rows.Cast(Of DataRow)().Select(Function(oRow) oRow(0).ToString()))
     End Function
 
-    ''' <summary>The versions of a branch (032's structure asks for them without the void ones, newest first).</summary>
+    ''' <summary>The versions of a branch without the void ones (as 032's structure asks for them), newest first.</summary>
     <Test>
     Public Sub VersionesDeRamaSinLasAnuladasYDescendentes()
         Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
@@ -265,7 +265,7 @@ Public Class Part037Tests
 
     ''' <summary>
     ''' The calculation method of a work whose procedure is neither Visado nor Rexistro (Visado urgente) is "0": no method
-    ''' applies, and the works list and the price calculation that read it go on.
+    ''' applies, and no error is raised.
     ''' </summary>
     <Test>
     Public Sub MetodoCalculoDeTrabajoNiVisadoNiRexistroEsCero()

@@ -327,7 +327,7 @@ Partial Public Module Consultas
             End If
 
             If Database.Item("DBCentral").QueryLiteral.fromNumber(iestadovisado) > -99 Then
-                query.Append("AND (SELECT top 1 EDO.Id_Estado_Documento FROM Estados_Documentos EDO WHERE doc.id_objeto_unico_workflow=edo.id_objeto_unico_workflow order by EDO.ultima_modificacion_fecha desc) = ")
+                query.Append(" AND (SELECT top 1 EDO.Id_Estado_Documento FROM Estados_Documentos EDO WHERE doc.id_objeto_unico_workflow=edo.id_objeto_unico_workflow order by EDO.ultima_modificacion_fecha desc) = ")
                 query.Append(Database.Item("DBCentral").QueryLiteral.fromNumber(iestadovisado))
 
             End If

@@ -425,8 +425,8 @@ Partial Public Class Documento
                     nNumReg = Database.Item("DBCentral").ExecuteQuery(dbCmd)
 
                 Catch ex As Exception
-                    ' Logged, not rethrown: the approval's consolidation (Documento.68) passes entities without
-                    ' an address (id_concello null), and the document must still be approved.
+                    ' Logged, not rethrown, as in the client's version above: the document's approval
+                    ' goes on.
                     Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
                 End Try
             End If

@@ -198,7 +198,7 @@ Partial Public Class Documento
 		Catch ex As LogSavedException
 			' A LogSavedException has already been logged, so it is rethrown without logging
 			' again.
-			If dbTransLocal IsNot Nothing Then dbTransLocal.Rollback()
+			If dbTransLocal IsNot Nothing AndAlso Not bTransLocalConfirmada Then dbTransLocal.Rollback()
 			Throw ex
 		Catch ex As Exception
 			' Any other exception is logged once here and replaced by LogSavedException. The
