@@ -316,6 +316,9 @@ Partial Public Class Documento
             If (Not cmdIncidencias Is Nothing) Then
                 cmdIncidencias.Dispose()
             End If
+            If (Not cmdPendMod Is Nothing) Then
+                cmdPendMod.Dispose()
+            End If
         End Try
 
         Return dstIncidencias
@@ -512,6 +515,12 @@ Partial Public Class Documento
             SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
+            If (Not cmdDocumentoAceptado Is Nothing) Then
+                cmdDocumentoAceptado.Dispose()
+            End If
+            If (Not cmdDocumentoAceptadoInsert Is Nothing) Then
+                cmdDocumentoAceptadoInsert.Dispose()
+            End If
         End Try
 
         ' The result is always the empty DataSet created above. The acceptance change is the
@@ -547,7 +556,9 @@ Partial Public Class Documento
             SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            dbcmdDocumentoAceptado = Nothing
+            If (Not dbcmdDocumentoAceptado Is Nothing) Then
+                dbcmdDocumentoAceptado.Dispose()
+            End If
 
             dst = Nothing
         End Try
@@ -840,6 +851,9 @@ Partial Public Class Documento
             Throw New LogSavedException
         Finally
 
+            If (Not cmdFaseMaxima Is Nothing) Then
+                cmdFaseMaxima.Dispose()
+            End If
         End Try
         Return iIdFase
     End Function
