@@ -263,9 +263,9 @@ Partial Public Class Documento
                 dsVersionAFirmarVersionAbierta.Tables("Archivos").AcceptChanges()
 
                 Dim FirmaDigital As New FirmaDigital
-                ' Both structures are read before the transaction opens. Per-file errors are
-                ' caught below, so only failures outside that catch roll back every copied
-                ' signature.
+                ' Both structures are read before the transaction opens. A file with no match
+                ' in the open delivery is caught below and skipped, and any other failure rolls
+                ' back every copied signature.
                 odbTrans = Database.Item("DBCentral").OpenTransaction
                 odbCon = odbTrans.Connection
 
@@ -275,6 +275,7 @@ Partial Public Class Documento
                     ' sides. For example, "Plan d'obra" is matched as Titulo='Plan d-obra'. With
                     ' duplicate titles the first match wins.
                     sCriterioSeleccion = "Titulo='" & dr("titulo").ToString.Replace("'", "-") & "'"
+                    If Firmas Is Nothing OrElse Firmas.GetLength(0) = 0 Then Continue For
                     Try
                         ' With no match, indexing the empty result throws. The catch below logs
                         ' the title and skips only this file, and iIdArchivo then still holds the
@@ -297,7 +298,7 @@ Partial Public Class Documento
                             FirmaDigital.ActualizaEnInstanciasFirmasElementoFirmadoParaEnvioForzado(odbTrans, iIdElementoFirmado, Firmas(i, 0))
                         Next
                         EstructuraDocumental.FirmarArchivo(odbTrans, iIdArchivo, iIdElementoFirmado, New Object() {"sa"})
-                    Catch ex As Exception
+                    Catch ex As IndexOutOfRangeException
                         LogServer.SaveErrorInLogFile("No se encuentra id_archivo en nueva carpeta para " & dr("titulo") & " " & iIdArchivo.ToString)
                     End Try
                 Next
