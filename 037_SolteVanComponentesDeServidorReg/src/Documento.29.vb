@@ -567,8 +567,9 @@ Partial Public Class Documento
                    Database.Item("DBCentral").GetDataSetFromQuery(dbcmd, dsDocumentBatch, "Documentos")
                End If
 
-               ' Abre y rellena con los documentos que hay que reenviar
-               dbcmd = Consultas.dbCmdSelectDocumentosReSincronizar(iIdExpediente, -1, dtFechaInicial, Nothing)
+               ' Abre y rellena con los documentos que hay que reenviar. A final date of
+               ' Date.MinValue (#12:00:00 AM#, as the resync screen passes) leaves the range open.
+               dbcmd = Consultas.dbCmdSelectDocumentosReSincronizar(iIdExpediente, -1, dtFechaInicial, If(dtFechaFinal = Date.MinValue, Nothing, CObj(dtFechaFinal)))
                Database.Item("DBCentral").GetDataSetFromQuery(dbcmd, dsDocumentBatch, "DocumentosReSincronizar")
 
                ' The state list has no filters and is always added, even when no documents need
