@@ -277,6 +277,7 @@ Partial Public Class Documento
         Dim bSellar As Boolean
         Dim sCodigoCertificadoFinalObra As String
         Dim sFechaCodigoCertificadoFinalObra As String
+        Dim bTransaccionConfirmada As Boolean
 
         Try
             ' Tipo de carpeta
@@ -345,7 +346,7 @@ Partial Public Class Documento
                     ' Anulación de CVE '
                     ''''''''''''''''''
                     ' Actualizamos en la BD el estado del archivo en 'anulado'
-                    AnularArchivoCVE(iIdArchivoPadre, "Archivo anulado y sustituído", TiposAnulacionArchivoCVE.AnuladoSensometido, iIdArchivo, "", Date.MinValue, oAuditValues)
+                    AnularArchivoCVE(dbTrans, iIdArchivoPadre, "Archivo anulado y sustituído", TiposAnulacionArchivoCVE.AnuladoSensometido, iIdArchivo, "", Date.MinValue, oAuditValues)
                 End If
 
                 ' Obtenemos la estructura del documento a visar
@@ -355,8 +356,9 @@ Partial Public Class Documento
                 iIdTituloDocumento = iDameIdTituloDocumento(dbTrans, iIdExpediente, iIdDocumento)
                 ' The commit happens before any file work. Protection, signing and the two
                 ' date updates below run after it, so a failure there leaves the new index PDF
-                ' and its CVE committed. AnularArchivoCVE is not passed dbTrans.
+                ' and its CVE committed. AnularArchivoCVE runs in dbTrans above.
                 dbTrans.Commit()
+                bTransaccionConfirmada = True
 
                 ' Si el dataset está relleno
                 If Not dsArchivos.Tables("Archivos") Is Nothing AndAlso dsArchivos.Tables("Archivos").Rows.Count > 0 Then
@@ -393,12 +395,12 @@ Partial Public Class Documento
             End If
 
         Catch ex1 As Generic.Log.LogSavedException
-            If Not dbTrans Is Nothing Then dbTrans.Rollback()
+            If Not dbTrans Is Nothing AndAlso Not bTransaccionConfirmada Then dbTrans.Rollback()
             Throw ex1
         Catch ex As Exception
             ' Exceptions other than LogSavedException are logged here and not rethrown, so the
             ' method returns normally after a failed regeneration.
-            If Not dbTrans Is Nothing Then dbTrans.Rollback()
+            If Not dbTrans Is Nothing AndAlso Not bTransaccionConfirmada Then dbTrans.Rollback()
             SaveErrorInLogFile(ex)
         Finally
             If Not dbTrans Is Nothing Then
@@ -432,9 +434,9 @@ Partial Public Class Documento
             sRutaBase = IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("RemoteDocTestSelladorPath")
             'Aviso si no existe ni el directorio de Documentación ni el de expediente
             If EstaDentroDeRutaBase(sRutaBase, sRutaBase & "\" & sExpediente) AndAlso EstaDentroDeRutaBase(sRutaBase & "\" & sExpediente, sRutaBase & "\" & sExpediente & "\" & sIdDocumento) AndAlso Directory.Exists(sRutaBase & "\" & sExpediente & "\" & sIdDocumento) Then
-                ' The base test folder is passed, not the document folder, and SellarPDFsTest
-                ' copies from that base.
-                SellarPDFsTest(sRutaBase, sExpediente, sIdDocumento, dtFechaVisado, bBackground, irotation, bNuevoFirmador, bEstampar, bFirmar, bProteger)
+                ' The document test folder is passed, and SellarPDFsTest copies from that
+                ' folder.
+                SellarPDFsTest(sRutaBase & "\" & sExpediente & "\" & sIdDocumento, sExpediente, sIdDocumento, dtFechaVisado, bBackground, irotation, bNuevoFirmador, bEstampar, bFirmar, bProteger)
                 SellarTest = 1
                 If sExpediente <> "" Then
                     ' After sealing, the whole expediente folder under the test path is
@@ -588,9 +590,8 @@ Partial Public Class Documento
                 End If
                 'copiamos la estructura del documento.
                 IOUtils.CopyDirectories(sRuta, sFileSellado)
-                ' Directory.GetFiles is not recursive, so only PDFs directly in the results
-                ' folder are collected or signed, not those in subfolders.
-                For Each sFile In Directory.GetFiles(sFileSellado)
+                ' PDFs in the results folder and its subfolders are collected or signed.
+                For Each sFile In Directory.GetFiles(sFileSellado, "*", SearchOption.AllDirectories)
                     If IOUtils.GetFileExtension(sFile).ToLower = ".pdf" Then
                         If File.Exists(sFile) Then
                             oArrayPaths.Add(sFile)
