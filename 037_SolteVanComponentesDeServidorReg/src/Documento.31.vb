@@ -673,7 +673,7 @@ Partial Public Class Documento
                 ' Everything below runs only when the title type's Proporcion_Pe is above
                 ' zero. Otherwise the result stays False. Only the first row returned by
                 ' Select is read. If no row matches the type, indexing (0) throws and the
-                ' inner catch returns False.
+                ' error is logged and raised as LogSavedException.
                 If dsDatosTecnicos.Tables("DocumentosTitulos").Select("Id_Tipo_Documento_Titulo = " & Id_Tipo_Documento_Titulo)(0).Item("Proporcion_Pe") > 0 Then
 
                     '2.- Obtenemos los datos de constructivo si el documento requiere superficies
@@ -782,7 +782,7 @@ Partial Public Class Documento
                 End If
 
             Catch ex As Exception
-                bRequiereSuperficies = False
+                Throw
             End Try
 
             Return bRequiereSuperficies
