@@ -345,9 +345,9 @@ Partial Public Class Documento
 
             ' Only row 0 and only three flags are compared. EsNuevo and iEnvioAdministracion
             ' play no part in choosing 0, 1 or 2.
-            If EsCorreccionBasica <> oDs.Tables("Tipos_Modificaciones").Rows(0).Item("modificaciones") _
+            If EsCorreccionBasica <> oDs.Tables("Tipos_Modificaciones").Rows(0).Item("no_afectan_edificacion") _
                Or EsCorreccionSustancial <> oDs.Tables("Tipos_Modificaciones").Rows(0).Item("afectan_edificacion") _
-               Or EsRequeridoAdministracion <> oDs.Tables("Tipos_Modificaciones").Rows(0).Item("requerido_administracion") Then
+               Or (oDs.Tables("Tipos_Modificaciones").Rows(0).Item("requerido_administracion") Is DBNull.Value OrElse EsRequeridoAdministracion <> oDs.Tables("Tipos_Modificaciones").Rows(0).Item("requerido_administracion")) Then
 
                 'Comprobamos que ha estado al menos una vez con el estado de Visado en la tabla estados_documentos para aplicar los cambios
                 'Sino ha estado e importe es 0, se podra cambiar su estado
@@ -366,7 +366,9 @@ Partial Public Class Documento
                     EsNuevo = oDs.Tables("Tipos_Modificaciones").Rows(0).Item("nuevo_documento")
                     EsCorreccionSustancial = oDs.Tables("Tipos_Modificaciones").Rows(0).Item("afectan_edificacion")
                     EsCorreccionBasica = oDs.Tables("Tipos_Modificaciones").Rows(0).Item("No_Afectan_Edificacion")
-                    EsRequeridoAdministracion = oDs.Tables("Tipos_Modificaciones").Rows(0).Item("requerido_administracion")
+                    If Not oDs.Tables("Tipos_Modificaciones").Rows(0).Item("requerido_administracion") Is DBNull.Value Then
+                        EsRequeridoAdministracion = oDs.Tables("Tipos_Modificaciones").Rows(0).Item("requerido_administracion")
+                    End If
                     Return 0
                 Else
                     'Aun no ha pasado por visado y se permite el cambio
@@ -692,7 +694,7 @@ Partial Public Class Documento
 
             'obtenemos los colegiados relacionados con el documento
             'Si existe nos devuelve con el alias DocumentoColegiados
-            oDsColegiados.Tables.Add(DameColegiadosDeDocumento(Nothing, iIdExpediente, iIdDocumento).Tables(0).Copy)
+            oDsColegiados.Tables.Add(DameColegiadosDeDocumento(dbtrans, iIdExpediente, iIdDocumento).Tables(0).Copy)
             oDsColegiados.Tables("Colegiados").TableName = "DocumentoColegiados"
 
             'Comprobamos que el Documento tenga colegiados habilitados
