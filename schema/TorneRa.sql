@@ -1951,11 +1951,15 @@ CREATE TABLE TIPOS_Expedientes_Relacion_Idiomas (
 );
 CREATE TABLE Estudios_Seguridad_Salud_Colegiados (
     Id_Expediente INTEGER,
+    Id_Fase_SS INTEGER,
+    Num_Orden INTEGER,
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
 CREATE TABLE Estudios_Seguridad_Salud_Autores (
     Id_Expediente INTEGER,
+    Id_Fase_SS INTEGER,
+    Num_Orden INTEGER,
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );

@@ -122,10 +122,12 @@ Partial Public Class Documento
                     ' This works as an upsert. The update runs first, and the insert below
                     ' runs only when no resynchronisation row matched.
                     dbCmd = Consultas.dbCmdUpdateDocumentosResincronizar(iIdExpediente, iIdDocumento, iIdExpediente, iIdDocumento, 0, Now, Nothing, New Object() {"sa"})
+                    dbCmd.Transaction = dbTrans
 
                     If Database.Item("DBCentral").ExecuteQuery(dbCmd) = 0 Then
                         'no existia el doc en la tabla. insertamos
                         dbCmd = Consultas.dbCmdInsertDocumentosResincronizar(iIdExpediente, iIdDocumento, 0, Now, Nothing, New Object() {"sa"})
+                        dbCmd.Transaction = dbTrans
                         Database.Item("DBCentral").ExecuteQuery(dbCmd)
                     End If
                 End If
@@ -228,11 +230,13 @@ Partial Public Class Documento
                     ' This is the same update-then-insert resync as in the other overload,
                     ' with the row count kept in iRows.
                     dbCmd = Consultas.dbCmdUpdateDocumentosResincronizar(iIdExpediente, iIdDocumento, iIdExpediente, iIdDocumento, 0, Now, Nothing, New Object() {"sa"})
+                    dbCmd.Transaction = dbTrans
                     iRows = Database.Item("DBCentral").ExecuteQuery(dbCmd)
 
                     If iRows = 0 Then
                         'no existia el doc en la tabla. insertamos
                         dbCmd = Consultas.dbCmdInsertDocumentosResincronizar(iIdExpediente, iIdDocumento, 0, Now, Nothing, New Object() {"sa"})
+                        dbCmd.Transaction = dbTrans
                         Database.Item("DBCentral").ExecuteQuery(dbCmd)
                     End If
                 End If
@@ -391,11 +395,10 @@ Partial Public Class Documento
             'Borramos los colegiados que identifican al documento
             EjecutaDelete(iIdExpediente, iIdDocumento, "Documentos_Colegiados", dbTrans)
             'Borramos los estudios de seguridad y salud y sus anejos
-            Utilidades.EjecutaDelete(iIdExpediente, "Estudios_Seguridad_Salud_Autores", "Id_Expediente", dbTrans)
-            ' These two deletes filter on Id_Expediente alone, so they clear the
-            ' health-and-safety author and member rows of the whole case file, not just of
-            ' this document.
-            Utilidades.EjecutaDelete(iIdExpediente, "Estudios_Seguridad_Salud_Colegiados", "Id_Expediente", dbTrans)
+            ' These two tables have no Id_Documento: their rows are matched to this document's
+            ' studies, so they must be deleted before Estudios_Seguridad_Salud below.
+            EjecutaDeleteAnejoEstudioSeguridadSalud(iIdExpediente, iIdDocumento, "Estudios_Seguridad_Salud_Autores", dbTrans)
+            EjecutaDeleteAnejoEstudioSeguridadSalud(iIdExpediente, iIdDocumento, "Estudios_Seguridad_Salud_Colegiados", dbTrans)
             EjecutaDelete(iIdExpediente, iIdDocumento, "Estudios_Seguridad_Salud", dbTrans)
             'Varios tipos de modificaciones de documentos. Tabla
             EjecutaDelete(iIdExpediente, iIdDocumento, "Documentos_Tipos_Modificaciones", dbTrans)
@@ -520,7 +523,9 @@ Partial Public Class Documento
 
                     ' Counters are removed only in TORNERA mode, and errors are
                     ' ignored.
-                    Database.Item("DBCentral").ExecuteQuery(Consultas.dbCmdDeleteDocumentoContadores(iIdExpediente, iIdDocumento))
+                    dbCmd = Consultas.dbCmdDeleteDocumentoContadores(iIdExpediente, iIdDocumento)
+                    dbCmd.Transaction = dbTrans
+                    Database.Item("DBCentral").ExecuteQuery(dbCmd)
                 End If
 
             Catch ex As Exception
@@ -867,6 +872,31 @@ Partial Public Class Documento
         Catch ex As Exception
             ' The case file, document and table name are logged so the failing step of a long
             ' delete sequence can be identified.
+            LogServer.SaveErrorInLogFile(ex, CStr(iIdExpediente), CStr(iIdDocumento), sNombreTabla)
+            Throw New LogSavedException()
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Deletes the author or member rows (sNombreTabla) of the document's health-and-safety studies. Those
+    ''' tables carry no Id_Documento, so a row is matched to its study by case file, phase and order number.
+    ''' </summary>
+    Private Sub EjecutaDeleteAnejoEstudioSeguridadSalud(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal sNombreTabla As String, ByRef dbTrans As IDbTransaction)
+        Dim cmd As System.Data.IDbCommand
+
+        Try
+            cmd = Database.Item("DBCentral").NewCommand("DELETE FROM " & sNombreTabla & " WHERE Id_Expediente = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdExpediente) & _
+                " AND EXISTS (SELECT * FROM Estudios_Seguridad_Salud WHERE Estudios_Seguridad_Salud.Id_Expediente = " & sNombreTabla & ".Id_Expediente" & _
+                " AND Estudios_Seguridad_Salud.Id_Fase_SS = " & sNombreTabla & ".Id_Fase_SS AND Estudios_Seguridad_Salud.ID_Orden = " & sNombreTabla & ".Num_Orden" & _
+                " AND Estudios_Seguridad_Salud.Id_Documento = " & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdDocumento) & ")")
+            cmd.Transaction = dbTrans
+            Database.Item("DBCentral").ExecuteQuery(cmd)
+
+        Catch exLog As LogSavedException
+            Throw exLog
+
+        Catch ex As Exception
             LogServer.SaveErrorInLogFile(ex, CStr(iIdExpediente), CStr(iIdDocumento), sNombreTabla)
             Throw New LogSavedException()
         End Try
