@@ -324,7 +324,7 @@ Public Class Navision
 
     ''' <summary>The satisfied economic requirements of the documents ('expediente,documento' values for an IN list).</summary>
     Public Function dTableDocumentoRequisitosEcoSatisfechos(ByVal sIdExpedienteIdDocumento As String) As DataTable
-        Return LlenaDataSetDe(Consultas.dbCmdSelectDocumentosRequisitosEcoSatisfechos(sIdExpedienteIdDocumento), "Requisitos_Eco_Satisfechos").Tables(0)
+        Return LlenaDataSetDe(Consultas.dbCmdSelectDocumentosRequisitosEcoSatisfechos(sIdExpedienteIdDocumento), "RequisitosEconomicosDocumentoSatisfechos").Tables(0)
     End Function
 
     ''' <summary>Records today as the date the document's satisfied requirements were registered in the management system.</summary>

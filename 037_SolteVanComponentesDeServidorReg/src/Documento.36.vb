@@ -278,6 +278,8 @@ Partial Public Class Documento
                         DBRowDocumento("F") = RowsEF(0).Item("F")
                     End If
                 Catch ex As Exception
+                    LogServer.SaveErrorInLogFile(ex)
+                    Throw New LogSavedException()
                 End Try
 
             Next
@@ -306,6 +308,8 @@ Partial Public Class Documento
                     ' effects.
                     If DBRowDocumento("Importe Inicial") = 0 Then DBRowDocumento("S") = 1
                 Catch ex As Exception
+                    LogServer.SaveErrorInLogFile(ex)
+                    Throw New LogSavedException()
                 End Try
             Next
 
@@ -437,6 +441,7 @@ Partial Public Class Documento
 
             ' Reached only when every Visar call has returned without an exception.
             dbtrans.Commit()
+            VisarGrupoDocumentos = True
 
         Catch exBS As BusinessException
             ' Every failure path rolls back. A BusinessException is rethrown unchanged so its
