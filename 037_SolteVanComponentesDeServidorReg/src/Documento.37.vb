@@ -41,6 +41,7 @@ Partial Public Class Documento
         Dim dbConn As IDbConnection
         Dim documento As String
         Dim estadoDocErrores As String
+        Dim bConfirmado As Boolean
         Try
             estrDoc.MoverExpedienteaAlmacenActual(iIdExpediente)
             Dim ultimoArchivo() As Object
@@ -297,7 +298,8 @@ Partial Public Class Documento
                 ' Only work done through comm is committed here. The calls below run without
                 ' the transaction, so a failure after this point leaves the committed rows in
                 ' place.
-                comm.Commit()
+                If comm IsNot Nothing Then comm.Commit()
+                bConfirmado = True
 
                 ' Runs after the commit and before the final states are written.
                 RealizarAccionesDocumentosEspeciales(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.AprobadoTecnico, CType(oAuditValues(0), String))
@@ -329,18 +331,18 @@ Partial Public Class Documento
 
         Catch ex As Generic.ServiceComponents.BusinessException
             'Si ha habido error, borrar la copia añadida
-            estrDoc.RollBackUltimaEntrega(iIdExpediente, iIdDocumento, sVersion, False)
+            If Not bConfirmado Then estrDoc.RollBackUltimaEntrega(iIdExpediente, iIdDocumento, sVersion, False)
             ' The transaction is rolled back only if it was opened. The backup copy is removed
-            ' on every failure path.
-            If comm IsNot Nothing Then comm.Rollback()
+            ' and the transaction rolled back only while nothing has been committed.
+            If comm IsNot Nothing AndAlso Not bConfirmado Then comm.Rollback()
             Throw ex
         Catch ex As LogSavedException
-            estrDoc.RollBackUltimaEntrega(iIdExpediente, iIdDocumento, sVersion, False)
-            If comm IsNot Nothing Then comm.Rollback()
+            If Not bConfirmado Then estrDoc.RollBackUltimaEntrega(iIdExpediente, iIdDocumento, sVersion, False)
+            If comm IsNot Nothing AndAlso Not bConfirmado Then comm.Rollback()
             Throw ex
         Catch ex As Exception
-            estrDoc.RollBackUltimaEntrega(iIdExpediente, iIdDocumento, sVersion, False)
-            If comm IsNot Nothing Then comm.Rollback()
+            If Not bConfirmado Then estrDoc.RollBackUltimaEntrega(iIdExpediente, iIdDocumento, sVersion, False)
+            If comm IsNot Nothing AndAlso Not bConfirmado Then comm.Rollback()
             Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
