@@ -395,14 +395,18 @@ Partial Public Class Documento
                 ' Only Retirada removes the live CVE rows here. Other annulment types leave
                 ' them in place after copying them to the annex table.
                 If iTipoAnulacion = ComponentesDeServidor.Constantes.TiposAnulacionArchivoCVE.Retirada Then
-                    ' With no rows the loop never assigns dtrwArchivoOriginal. This count
-                    ' guard keeps the next line from reading a Nothing row.
+                    ' With no rows there is nothing to delete.
                     If oDset.Tables("Archivos").Rows.Count > 0 Then
-                        ' After the loop, dtrwArchivoOriginal holds the last row visited. This
-                        ' check therefore reads only that row's importada_version_procedencia,
-                        ' while the delete below covers the whole "Archivos" table.
-                        If dtrwArchivoOriginal("importada_version_procedencia") Is DBNull.Value OrElse dtrwArchivoOriginal("importada_version_procedencia") = 0 Then
-                            oDbCmd = ConsultasEstructuras.dbCmdDeleteArchivosCVE(oDset.Tables("Archivos"))
+                        ' Only the rows copied to the annex table above (those not imported)
+                        ' are deleted.
+                        Dim dtArchivosNoImportados As DataTable = oDset.Tables("Archivos").Clone()
+                        For Each dtrwArchivo As DataRow In oDset.Tables("Archivos").Rows
+                            If dtrwArchivo("importada_version_procedencia") Is DBNull.Value OrElse dtrwArchivo("importada_version_procedencia") = 0 Then
+                                dtArchivosNoImportados.ImportRow(dtrwArchivo)
+                            End If
+                        Next
+                        If dtArchivosNoImportados.Rows.Count > 0 Then
+                            oDbCmd = ConsultasEstructuras.dbCmdDeleteArchivosCVE(dtArchivosNoImportados)
                             Database.Item("DBCentral").ExecuteQuery(oDbCmd)
                         End If
                     End If
