@@ -487,9 +487,9 @@ Partial Public Class Documento
         Dim iRetorno As Integer = 0
         Try
 
-            ' The insert, like the update below, is given Nothing instead of dbtrans; only the
-            ' title lookups and the visa query join the caller's transaction.
-            InsertarCFOTramite(Nothing, iIdExpediente, iIdDocumento, 0, "", sUsuario)
+            ' The insert, like the update below, the title lookups and the visa query, joins the
+            ' caller's transaction.
+            InsertarCFOTramite(dbtrans, iIdExpediente, iIdDocumento, 0, "", sUsuario)
 
             'si el documento actual es un CFO. buscamos el exp de diligencia que visa ese cfo. actualizando el epx asociado (CFODiligencia) 
             ' con ese cfo, en la tabla de cfo_tramte
@@ -499,7 +499,7 @@ Partial Public Class Documento
                 ' Only the first visaed CFO document found is linked.
                 If dataset.Tables(0).Rows.Count > 0 Then
                     'Actualizamos el expediente cfo asociado a la tabla cfo_tramite
-                    ActualizarCFOTramite(Nothing, iIdExpediente, iIdDocumento, -1, -1, "", CInt(dataset.Tables(0).Rows(0).Item("id_expediente")), CInt(dataset.Tables(0).Rows(0).Item("id_documento")), sUsuario)
+                    ActualizarCFOTramite(dbtrans, iIdExpediente, iIdDocumento, -1, -1, "", CInt(dataset.Tables(0).Rows(0).Item("id_expediente")), CInt(dataset.Tables(0).Rows(0).Item("id_documento")), sUsuario)
                 End If
 
             End If
