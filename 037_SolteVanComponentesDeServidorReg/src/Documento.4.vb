@@ -21,6 +21,10 @@ Partial Public Class Documento
                                                          ByVal iIdDocumento As Integer) As DataSet
 
         Dim dbCmd As IDbCommand = Nothing
+        Dim dbCmdEncargantes As IDbCommand = Nothing
+        Dim dbCmdCarpetas As IDbCommand = Nothing
+        Dim dbCmdAtributosDocumento As IDbCommand = Nothing
+        Dim dbCmdFases As IDbCommand = Nothing
 
         Try
             Dim dsResult As New DataSet
@@ -28,13 +32,13 @@ Partial Public Class Documento
             ' Every command is given dbTrans, so all reads run inside the caller's
             ' transaction.
             dbCmd.Transaction = dbTrans
-            Dim dbCmdEncargantes As IDbCommand = Consultas.dbCmdSelectEncargantesDocumento(iIdExpediente, iIdDocumento, False)
+            dbCmdEncargantes = Consultas.dbCmdSelectEncargantesDocumento(iIdExpediente, iIdDocumento, False)
             dbCmdEncargantes.Transaction = dbTrans
-            Dim dbCmdCarpetas As IDbCommand = Consultas.dbCmdSelectCarpetas(iIdExpediente, iIdioma)
+            dbCmdCarpetas = Consultas.dbCmdSelectCarpetas(iIdExpediente, iIdioma)
             dbCmdCarpetas.Transaction = dbTrans
-            Dim dbCmdAtributosDocumento As IDbCommand = Consultas.dbCmdSelectAtributosDocumento(iIdioma, iIdDocumento, iIdExpediente)
+            dbCmdAtributosDocumento = Consultas.dbCmdSelectAtributosDocumento(iIdioma, iIdDocumento, iIdExpediente)
             dbCmdAtributosDocumento.Transaction = dbTrans
-            Dim dbCmdFases As IDbCommand = Consultas.dbCmdSelectFasesDocumento(iIdioma, iIdExpediente, iIdDocumento)
+            dbCmdFases = Consultas.dbCmdSelectFasesDocumento(iIdioma, iIdExpediente, iIdDocumento)
             dbCmdFases.Transaction = dbTrans
 
 
@@ -64,6 +68,10 @@ Partial Public Class Documento
             Throw New LogSavedException
         Finally
             If dbCmd IsNot Nothing Then dbCmd.Dispose()
+            If dbCmdEncargantes IsNot Nothing Then dbCmdEncargantes.Dispose()
+            If dbCmdCarpetas IsNot Nothing Then dbCmdCarpetas.Dispose()
+            If dbCmdAtributosDocumento IsNot Nothing Then dbCmdAtributosDocumento.Dispose()
+            If dbCmdFases IsNot Nothing Then dbCmdFases.Dispose()
         End Try
 
     End Function
@@ -241,13 +249,14 @@ Partial Public Class Documento
                     dbCmd.Transaction = dbtrans
                     Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsFunciones, "Funciones")
                 End If
+                dbCmd.Dispose()
 
                 For Each rowf In dsFunciones.Tables("Funciones").Rows
-                    If Funciones.IndexOf(rowf("id_funcion") & ",") = -1 Then
+                    If ("," & Funciones).IndexOf("," & rowf("id_funcion") & ",") = -1 Then
                         Funciones = Funciones & (rowf("id_funcion") & ",")
-                        If equivalencia_nuevas_funciones_codigo.IndexOf(rowf("equivalencia_nuevas_funciones_codigo") & ",") = -1 Then equivalencia_nuevas_funciones_codigo = equivalencia_nuevas_funciones_codigo & (rowf("equivalencia_nuevas_funciones_codigo") & ", ")
+                        If (", " & equivalencia_nuevas_funciones_codigo).IndexOf(", " & rowf("equivalencia_nuevas_funciones_codigo") & ",") = -1 Then equivalencia_nuevas_funciones_codigo = equivalencia_nuevas_funciones_codigo & (rowf("equivalencia_nuevas_funciones_codigo") & ", ")
 
-                        If equivalencia_nuevas_funciones.IndexOf(rowf("equivalencia_nuevas_funciones") & ",") = -1 Then equivalencia_nuevas_funciones = equivalencia_nuevas_funciones & (rowf("equivalencia_nuevas_funciones") & ",")
+                        If ("," & equivalencia_nuevas_funciones).IndexOf("," & rowf("equivalencia_nuevas_funciones") & ",") = -1 Then equivalencia_nuevas_funciones = equivalencia_nuevas_funciones & (rowf("equivalencia_nuevas_funciones") & ",")
 
                     End If
                 Next
@@ -346,10 +355,11 @@ Partial Public Class Documento
                     dbCmd.Transaction = dbtrans
                     Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsFunciones, "Funciones")
                 End If
+                dbCmd.Dispose()
 
                 For Each rowf In dsFunciones.Tables("Funciones").Rows
-                    If Funciones.IndexOf(rowf("equivalencia_nuevas_funciones") & ",") = -1 Then Funciones = Funciones & (rowf("equivalencia_nuevas_funciones") & ",")
-                    If equivalencia_nuevas_funciones_codigo.IndexOf(rowf("equivalencia_nuevas_funciones_codigo") & ", ") = -1 Then equivalencia_nuevas_funciones_codigo = equivalencia_nuevas_funciones_codigo & (rowf("equivalencia_nuevas_funciones_codigo") & ", ")
+                    If ("," & Funciones).IndexOf("," & rowf("equivalencia_nuevas_funciones") & ",") = -1 Then Funciones = Funciones & (rowf("equivalencia_nuevas_funciones") & ",")
+                    If (", " & equivalencia_nuevas_funciones_codigo).IndexOf(", " & rowf("equivalencia_nuevas_funciones_codigo") & ", ") = -1 Then equivalencia_nuevas_funciones_codigo = equivalencia_nuevas_funciones_codigo & (rowf("equivalencia_nuevas_funciones_codigo") & ", ")
                 Next
 
 
@@ -441,9 +451,10 @@ Partial Public Class Documento
                 dbCmd = Consultas.dbCmdSelectFuncionesProfesionalesEnDocumento(CInt(row("id_expediente")), iddocumento, idprofesional)
                 dbCmd.Transaction = dbtrans
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsFunciones, "Funciones")
+                dbCmd.Dispose()
 
                 For Each rowf In dsFunciones.Tables("Funciones").Rows
-                    If Funciones.IndexOf(rowf("id_funcion") & ",") = -1 Then
+                    If ("," & Funciones).IndexOf("," & rowf("id_funcion") & ",") = -1 Then
                         Funciones = Funciones & (rowf("id_funcion") & ",")
                         ' Functions are deduplicated by id_funcion. Their names are joined
                         ' with "," and no space.
