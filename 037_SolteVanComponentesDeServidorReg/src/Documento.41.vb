@@ -304,6 +304,7 @@ Partial Public Class Documento
 
             Catch ex3 As Exception
 
+                LogServer.SaveErrorInLogFile(ex3)
 
             End Try
 
