@@ -419,8 +419,7 @@ Partial Public Class Documento
 
     ''' <summary>
     ''' Declared without a return type, so it returns Object. It returns False when any step
-    ''' fails, and Nothing after a successful commit, because no other Return is reached.
-    ''' Callers must not expect True on success.
+    ''' fails, and True after a successful commit.
     ''' </summary>
     Public Function SolicitarDiligenciaCFO(ByVal iIdExpediente As Integer, _
                                            ByVal iIdDocumento As Integer, _
@@ -501,6 +500,7 @@ Partial Public Class Documento
             ' The commit happens only after every step above succeeds. Any exception before it
             ' leads to a rollback of the work done through tTrans.
             tTrans.Commit()
+            Return True
 
         Catch ex As LogSavedException
             ' This error is already logged, so it is only rolled back and reported as False.
