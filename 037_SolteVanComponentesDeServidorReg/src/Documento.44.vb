@@ -535,14 +535,14 @@ Partial Public Class Documento
 
 
             'Obtenemos los documentos  CFO iniciales y finales visados. ||SOLO RECUPERAMOS LOS CFO_Previsados, NO RECUPERAMOS LOS PREVISADOS CON OBSERVACIONES. Por lo que el usuario no verá esta información en la provisional.
-            IdDocumentos = ENUM_DOCUMENTO_GENERICO.CFOInicialPrevisado91.ToString & "," & _
+            IdDocumentos = CStr(ENUM_DOCUMENTO_GENERICO.CFOInicialPrevisado91) & "," & _
                 CStr(ENUM_DOCUMENTO_GENERICO.CFOFinalPrevisado96) & "," & _
                 CStr(ENUM_DOCUMENTO_GENERICO.CFOFinalPrevisado97)
 
             ' The title list is a comma-separated string handed to
             ' dbCmdSelectDocumentosPreviosVisados. It is built once and reused for every case
             ' queried below.
-            IdDocumentos &= "," & ENUM_DOCUMENTO_GENERICO.ECFOInicialVisado213.ToString & "," & _
+            IdDocumentos &= "," & CStr(ENUM_DOCUMENTO_GENERICO.ECFOInicialVisado213) & "," & _
                CStr(ENUM_DOCUMENTO_GENERICO.PetDiligenciaVisadoCFOFinalVerifObras215) & "," & _
                CStr(ENUM_DOCUMENTO_GENERICO.ECFOFINALVisado214)
 
