@@ -444,7 +444,7 @@ Partial Public Class Documento
                                                                         CByte(IIf(oRowDocumentoNuevo.Item("Nuevo documento") Is DBNull.Value, 0, oRowDocumentoNuevo.Item("Nuevo documento"))),
                                                                         CByte(IIf(oRowDocumentoNuevo.Item("correccion sustancial") Is DBNull.Value, 0, oRowDocumentoNuevo.Item("correccion sustancial"))),
                                                                         CByte(IIf(oRowDocumentoNuevo.Item("correccion basica") Is DBNull.Value, 0, oRowDocumentoNuevo.Item("correccion basica"))),
-                                                                        CByte(oRowDocumentoNuevo.Item("requerido_administracion")))
+                                                                        CByte(IIf(oRowDocumentoNuevo.Item("requerido_administracion") Is DBNull.Value, 0, oRowDocumentoNuevo.Item("requerido_administracion"))))
                 Else ' Ha llegado por el apartado de subsanar
                     dTiposModificacion = ActualizarInfoTiposDocumentoModificaciones(iIdExpediente,
                                                                         1,
