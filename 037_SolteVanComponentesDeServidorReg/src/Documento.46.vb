@@ -171,7 +171,7 @@ Partial Public Class Documento
                         nResultado = -1
                         ' The first rejected deletion stops the loop; works deleted before it stay
                         ' deleted.
-                        Exit For
+                        Return nResultado
                     End If
 
                 End If
