@@ -104,9 +104,9 @@ Partial Public Class Documento
                         Try
                             If Not (dsColegiados_Colegiado.Tables("InfoIncompatibilidades").Rows.Count <> 0 OrElse dsColegiados_Colegiado.Tables("InfoSanciones").Rows.Count <> 0 _
                                    OrElse (Not (TORNERA And dsColegiados_Colegiado.Tables("Colegiados").Rows(0).Item("id_Estatus_colegial") Is DBNull.Value) _
-                                           AndAlso Not (dsColegiados_Colegiado.Tables("Colegiados").Rows(0).Item("id_Estatus_colegial") <> TiposEstatusColegial.Colegiado)) _
+                                           AndAlso (dsColegiados_Colegiado.Tables("Colegiados").Rows(0).Item("id_Estatus_colegial") = TiposEstatusColegial.Baja)) _
                                    OrElse (Not (TORNERA And dsColegiados_Colegiado.Tables("Colegiados").Rows(0).Item("id_Estatus_laboral") Is DBNull.Value) _
-                                           AndAlso Not (dsColegiados_Colegiado.Tables("Colegiados").Rows(0).Item("id_Estatus_laboral") = TiposEstatusLaboral.BajaLaboral Or dsColegiados_Colegiado.Tables("Colegiados").Rows(0).Item("id_Estatus_laboral") = TiposEstatusLaboral.BajaTemporal)) _
+                                           AndAlso (dsColegiados_Colegiado.Tables("Colegiados").Rows(0).Item("id_Estatus_laboral") = TiposEstatusLaboral.BajaLaboral Or dsColegiados_Colegiado.Tables("Colegiados").Rows(0).Item("id_Estatus_laboral") = TiposEstatusLaboral.BajaTemporal)) _
                                    OrElse Not esTorneRa()) _
                                 OrElse (Not TORNERA AndAlso dsColegiados_Colegiado.Tables("VisadoBloqueadoTesoreria").Rows.Count = 0) Then
                                 bPuedeEstarFirmadoPorDigital = True
@@ -392,7 +392,7 @@ Partial Public Class Documento
             dbcmd = Consultas.dbCmdSelectRamaDeDocumento(iIdExpediente, iIdDocumento)
             dbcmd.Transaction = dbtrans
             iRama = Database.Item("DBCentral").GetScalarFromQuery(dbcmd)
-
+            Return iRama
         Catch ExcepcionLog As Log.LogSavedException
             Throw ExcepcionLog
         Catch ex As Exception
