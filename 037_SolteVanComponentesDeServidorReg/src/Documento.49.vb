@@ -365,10 +365,9 @@ Partial Public Class Documento
 
 
 
-            ' After this loop the flag is True only when GetDocumentosFiltradoRelacion
-            ' returned no rows. Every row resets it to False, and a match adds one message and
-            ' resets it again. So a non-empty list with no match still skips every later
-            ' stage.
+            ' After this loop the flag is True when no row matched, including when
+            ' GetDocumentosFiltradoRelacion returned no rows. A match adds one message and
+            ' resets it to False, which skips every later stage.
             For Each drFila In drAux2
                 bNoMostrarAviso = False
 
@@ -417,6 +416,7 @@ Partial Public Class Documento
                     ' A stage adds at most one row, and the first matching row wins.
                     Exit For
                 End If
+                bNoMostrarAviso = True
             Next
 
 
@@ -468,13 +468,14 @@ Partial Public Class Documento
 
                         Exit For
                     End If
+                    bNoMostrarAviso = True
                 Next
             End If
 
             'Obtenemos los tipos de documentos que no pueden coincidir en el expediente
             If bNoMostrarAviso Then
 
-                ' Reached only when relations 0 and 1 both returned no rows.
+                ' Reached only when relations 0 and 1 both returned no matching rows.
                 drAux2 = GetDocumentosFiltradoRelacion(dtDocumentosExpediente, 2, -1)
 
                 For Each drFila In drAux2
@@ -520,13 +521,14 @@ Partial Public Class Documento
 
                         Exit For
                     End If
+                    bNoMostrarAviso = True
                 Next
             End If
 
             'Si no lo hemos encontrado el mensaje lo buscamos por los demas casos
             If bNoMostrarAviso Then
                 ' These tables are read only when relations 0, 1 and 2 all returned no
-                ' case-file rows.
+                ' matching case-file rows.
                 oTablasTipos.DameTabla(ds, "Tipos_Wizard_Documentos_Restricciones")
                 oTablasTipos.DameTabla(ds, "Tipos_Wizard_Restricciones_Mensajes")
                 oTablasTipos.DameTabla(ds, "Tipos_Wizard_Restricciones_Mensajes_Idiomas")
