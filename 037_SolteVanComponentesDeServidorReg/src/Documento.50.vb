@@ -376,9 +376,8 @@ Partial Public Class Documento
             aoDataRow = dSet.Tables("Tipos_Grupos_Documentales_Documentacion").Select(sFiltroSelect, "OrdenInt")
             ' Highest top-level OrdenInt, used to place the extra entry after all the others.
             ' For example, top-level orders 1, 2 and 7 give 7, and the extra entry gets 8.
-            ' Select(...)(0) throws when the group has no open top-level rows, so that case
-            ' ends in a LogSavedException.
-            iOrden = CInt(dSet.Tables("Tipos_Grupos_Documentales_Documentacion").Select(sFiltroSelect, "OrdenInt DESC")(0).Item("OrdenInt"))
+            ' When the group has no open top-level rows, iOrden stays 0.
+            If aoDataRow.Length > 0 Then iOrden = CInt(dSet.Tables("Tipos_Grupos_Documentales_Documentacion").Select(sFiltroSelect, "OrdenInt DESC")(0).Item("OrdenInt"))
 
             For Each oDataRowPrimero In aoDataRow
                 sFiltroSelect = "Id_Documentacion = " & oDataRowPrimero.Item("Id_Documentacion")
@@ -501,8 +500,8 @@ Partial Public Class Documento
     ''' </summary>
     Public Function DameNombreDocumentacion(ByVal iIdDocumentacion As Integer, ByVal iIdGrupoDocumental As Integer, ByVal iIdioma As Byte) As String
         ' iIdioma is a Byte, so Integer arguments outside 0–255 fail when converted at the
-        ' call. The group's overwritten name is taken from the first matching row, whatever
-        ' its language. Otherwise the name for the language is used, and Nothing is returned
+        ' call. The group's overwritten name for the requested language is used when it
+        ' exists. Otherwise the name for the language is used, and Nothing is returned
         ' if neither exists.
         Dim oTablas_Tipos As TablasTipos
         Dim dSet As DataSet
@@ -518,7 +517,8 @@ Partial Public Class Documento
             oTablas_Tipos.DameTabla(dSet, "Tipos_Grupos_Documentales_Documentacion_Idiomas")
 
             sFiltroSelect = "Id_documentacion=" & iIdDocumentacion.ToString & " And " &
-                            "id_grupo_documental=" & iIdGrupoDocumental.ToString
+                            "id_grupo_documental=" & iIdGrupoDocumental.ToString & " AND " &
+                            "Id_Idioma = " & iIdioma
             aDataRow = dSet.Tables("Tipos_Grupos_Documentales_Documentacion_Idiomas").Select(sFiltroSelect)
             If aDataRow.Length > 0 Then
                 If Not aDataRow(0).Item("Nombre_Documentacion_SobreEscrito") Is DBNull.Value Then
