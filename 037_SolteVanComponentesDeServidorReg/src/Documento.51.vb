@@ -268,6 +268,10 @@ Partial Public Class Documento
                     ReDim Preserve oArgs(0)
                     oArgs(0) = iIdColegiado
 
+                    Database.Item(DataBaseEnum.DBCentral).CloseTransaction(dbTrans)
+                    Database.Item(DataBaseEnum.DBCentral).CloseConnection(dbCon)
+                    dbTrans = Nothing
+                    dbCon = Nothing
                     dbTrans = Database.Item(DataBaseEnum.DBCentral).OpenTransaction()
                     dbCon = dbTrans.Connection
 
