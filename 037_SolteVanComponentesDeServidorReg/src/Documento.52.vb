@@ -127,7 +127,7 @@ Partial Public Class Documento
                     sRutaRelativa = System.IO.Path.Combine(System.IO.Path.Combine(sExpedienteCodigo, System.IO.Path.Combine(sDirectorioDocumentacion, sClasificador)), sNombreArchivo)
                 Else
                     If iIdTipoArchivoCategoria <> TiposCategoriasArchivos.DocumentacionRenuncia Then
-                        sRutaRelativa = System.IO.Path.Combine(System.IO.Path.Combine(sExpedienteCodigo, sDirectorioDocumentacion), iIdColegiado.ToString() + "\" + sNombreArchivo)
+                        sRutaRelativa = System.IO.Path.Combine(System.IO.Path.Combine(sExpedienteCodigo, sDirectorioDocumentacion), System.IO.Path.Combine(System.IO.Path.Combine(iIdColegiado.ToString(), If(sClasificador, "")), sNombreArchivo))
                     Else
 
                         sRutaRelativa = System.IO.Path.Combine(System.IO.Path.Combine(sExpedienteCodigo, sDirectorioDocumentacion), sNombreArchivo)
@@ -389,7 +389,7 @@ Partial Public Class Documento
                             ' A null id_almacen or a value of 200 selects the
                             ' DocumentacionDocumentos root. Any other value selects
                             ' DocumentacionalmacenDocumentos.
-                            If dsDocumentos.Tables("Archivos_Tramitacion_Colegiados").Rows(0)("id_almacen") Is DBNull.Value OrElse dsDocumentos.Tables(0).Rows(0)("id_almacen") = 200 Then
+                            If dtrDocumentosDeTituloEnTramitacion("id_almacen") Is DBNull.Value OrElse dtrDocumentosDeTituloEnTramitacion("id_almacen") = 200 Then
                                 sRutaAEmplear = CType(oEntidad.GetPathConfig("DocumentacionDocumentos"), String)
                             Else
                                 sRutaAEmplear = CType(oEntidad.GetPathConfig("DocumentacionalmacenDocumentos"), String)
