@@ -189,7 +189,7 @@ Partial Public Class Documento
             iIdExpediente = oExpediente.GetIdExpedienteCodigo(sExpedienteCodigo)
             If iIdExpediente = 0 Then
                 bDocAInsertar = False
-                sError = " Expediente inexistente " & sExpedienteCodigo & "."
+                sError = sError & " Expediente inexistente " & sExpedienteCodigo & "."
             End If
             'Buscamos si el colegiado existe
             If (sCodCol <> "") Then
@@ -349,6 +349,7 @@ Partial Public Class Documento
 
 
             Catch ex As Exception
+                Throw
             End Try
 
             byResultado = 1
@@ -357,7 +358,6 @@ Partial Public Class Documento
             Throw oEx
         Catch oEx As Exception
             If tran IsNot Nothing AndAlso tran.Connection IsNot Nothing Then
-                tran.Rollback()
                 tran.Rollback()
             End If
             LogServer.SaveErrorInLogFile(oEx)
