@@ -66,8 +66,9 @@ Partial Public Class Documento
             WebCeMensajesProcesadoError(dTableErrores, eLogSaved.Message)
         Catch ex As Exception
             ' Unlike the read methods below, this method does not rethrow: the exception is
-            ' logged, no message row is added, and the caller receives only the messages
+            ' logged, an error message row is added, and the caller receives the messages
             ' gathered so far.
+            WebCeMensajesProcesadoError(dTableErrores, ex.Message)
             LogServer.SaveErrorInLogFile(ex)
         Finally
             ' This runs on success and on failure, so the returned dataset always carries the
@@ -108,6 +109,7 @@ Partial Public Class Documento
         Catch eLogSaved As LogSavedException
             WebCeMensajesProcesadoError(dTableErrores, eLogSaved.Message)
         Catch ex As Exception
+            WebCeMensajesProcesadoError(dTableErrores, ex.Message)
             LogServer.SaveErrorInLogFile(ex)
         Finally
             dSet.Tables.Add(dTableErrores.Copy)
@@ -385,6 +387,15 @@ Partial Public Class Documento
                     End If
 
                 Next
+
+                If dTableData Is Nothing Then
+                    dTableData = New DataTable("Facturas")
+                    dTableData.Columns.Add("Id_Colegiado")
+                    dTableData.Columns.Add("Factura")
+                    dTableData.Columns.Add("Descripcion")
+                    dTableData.Columns.Add("Fecha", Type.GetType("System.DateTime"))
+                    dTableData.Columns.Add("Importe", Type.GetType("System.Double"))
+                End If
 
                 dSet.Tables.Add(dTableColegiados.Copy)
                 ' Added as built, not copied, unlike the member table above.
