@@ -48,7 +48,7 @@ Partial Public Class Documento
         Dim drterColegiado As DataRow
 
         Try
-            Call Utilidades.CargarRecursosEnIdioma(7)
+            Call Utilidades.CargarRecursosEnIdioma(IdIdioma)
             ' If loading resources throws before this line, Finally still adds the empty table
             ' created in the declaration, so the response always has a messages table.
             dTableMensajes = Utilidades.WebCeMensajesProcesadoGenerarTabla
@@ -534,10 +534,10 @@ Partial Public Class Documento
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
-            ' Other exceptions are logged and not rethrown. The loop stops at the failing row,
-            ' the caller receives the value left by the last BorrarDocumento call, and nothing
-            ' here rolls back dbtrans.
+            ' Other exceptions are logged and replaced by LogSavedException. The loop stops at
+            ' the failing row, and nothing here rolls back dbtrans; the caller handles it.
             Call LogServer.SaveErrorInLogFile(ex)
+            Throw New Generic.Log.LogSavedException
         Finally
             oEstructuraDocumental = Nothing
         End Try
