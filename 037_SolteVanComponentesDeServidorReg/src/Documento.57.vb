@@ -41,7 +41,7 @@ Partial Public Class Documento
     ''' Brings the architects and clients stored for the commission in line with the submitted
     ''' tables. Current rows missing from the new tables are removed, new rows are added and
     ''' matching rows are updated. A LogSavedException is passed up; any other exception is
-    ''' written to the log and not rethrown.
+    ''' written to the log and a LogSavedException is thrown in its place.
     ''' </summary>
     Private Function WebCeActualizarAgentesEncomenda( _
                             ByVal dbtrans As System.Data.IDbTransaction, _
@@ -260,6 +260,7 @@ Partial Public Class Documento
 
         Catch ex As Exception
             Log.Server.LogServer.SaveErrorInLogFile(ex)
+            Throw New Log.LogSavedException
         Finally
             oEntidades = Nothing
             oArquitectos = Nothing
@@ -283,8 +284,8 @@ Partial Public Class Documento
     Private Function WebceComprobarNifTieneTrabajos(ByVal dbtrans As System.Data.IDbTransaction, ByVal sNif As String, ByVal iIdEntidadColegiado As Integer) As Boolean
         ' Starts False and becomes True only when the first table of the search for this nif
         ' and architect entity has rows. If the search throws anything other than a
-        ' LogSavedException, the error is logged and the function ends without a Return, so it
-        ' yields False.
+        ' LogSavedException, the error is logged and a LogSavedException is thrown in its
+        ' place.
         Dim bresult As Boolean
 
         Dim oExpediente As New Expediente
@@ -300,6 +301,7 @@ Partial Public Class Documento
             Throw ex
         Catch e As Exception
             Log.Server.LogServer.SaveErrorInLogFile(e)
+            Throw New Log.LogSavedException
         Finally
         End Try
 
@@ -581,7 +583,7 @@ Partial Public Class Documento
                     ' Buscamos los trabajos posteriores a encomienda
                     For Each dRowTrabajoAbierto As DataRow In dSetEncomendaActual.Tables("TrabajosEnEncomendaActual").Rows
                         If dRowTrabajoAbierto("id_trabajo") > iIdTrabajoEncomenda And dRowTrabajoAbierto("sepuede_eliminar") = 1 Then
-                            sMensajeIncidenciasNoConfirmacion &= " <li>" & dRowTrabajoAbierto("id_Trabajo") & " - " & dRowTrabajoAbierto("Titulo") & "</li>"
+                            sMensajeIncidenciasNoConfirmacion &= " <li>" & dRowTrabajoAbierto("id_Trabajo") & " - " & HttpUtility.HtmlEncode(dRowTrabajoAbierto("Titulo").ToString) & "</li>"
                         End If
                     Next
 
