@@ -31,6 +31,7 @@ Partial Public Class Documento
                                                       ByVal sUsuario As String) As Boolean
         Dim DBTransGlobal As IDbTransaction = Nothing
         Dim Dbconexion As IDbConnection
+        Dim bCommitted As Boolean = False
         Try
             Dim dSetDocumentoEntrada As DataSet
             Dim bResult As Boolean = False
@@ -70,6 +71,7 @@ Partial Public Class Documento
                     End If
                     bResult = True
                     DBTransGlobal.Commit()
+                    bCommitted = True
                     ' This runs after the commit, so it is not part of the transaction.
                     MarcarDocumentoParaResincronizar(iIdExpediente, iIdTrabajoInicial, sUsuario)
 
@@ -90,6 +92,7 @@ Partial Public Class Documento
                     ' WebCeInsertTrabajo is not given this transaction, so a failed or empty
                     ' insert does not undo them.
                     DBTransGlobal.Commit()
+                    bCommitted = True
 
                     dSetDocumentoEntrada = WebCeInsertTrabajo(iIdExpediente, dtFechaEntrada, iIdTipoGrupoObra, iIdTipoTramiteMunicipal, IdTipoFase, IdTipoTramite, 219, "", 1, 0, 0, 0, iEnvioAdministracion, dTableColegiados, dTablePromotores, dTableProfesionales, iIdEntidadPropietario, iIdioma, True, sUsuario)
                     ' Success depends only on the returned set having a "trabajos" table.
@@ -103,10 +106,10 @@ Partial Public Class Documento
 
             Return bResult
         Catch ex As Generic.Log.LogSavedException
-            If DBTransGlobal Is Nothing = False Then DBTransGlobal.Rollback()
+            If DBTransGlobal Is Nothing = False AndAlso Not bCommitted Then DBTransGlobal.Rollback()
             Throw ex
         Catch ex As Exception
-            If DBTransGlobal Is Nothing = False Then DBTransGlobal.Rollback()
+            If DBTransGlobal Is Nothing = False AndAlso Not bCommitted Then DBTransGlobal.Rollback()
             Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
@@ -242,7 +245,7 @@ Partial Public Class Documento
                                     ' The current row is found by id_colegiado alone, and its
                                     ' first match is used. Spaces are removed on both sides, so
                                     ' "1, 2" equals "1,2".
-                                    If drNEwColegiado("ids_funciones").replace(" ", "").trim <> dTableColegiadosEncomendaActual.Select("id_colegiado=" & drNEwColegiado("id_colegiado"))(0)("ids_funciones").replace(" ", "").trim Then
+                                    If drNEwColegiado("ids_funciones").replace(" ", "").trim <> dTableColegiadosEncomendaActual.Select("id_colegiado=" & drNEwColegiado("id_colegiado"))(0)("ids_funciones").ToString.replace(" ", "").trim Then
                                         sDevets = Resources.ResourcesPool.GetStringServidor("TextCambioencargo", iidioma) & " Función distinta"
                                         bHemosSalidoporCambioFuncion = True
                                         Return sDevets
@@ -421,17 +424,18 @@ Partial Public Class Documento
 
 
             If dbtransGlobal Is Nothing Then dbtrans.Commit()
+            Return idPromotor
 
 
         Catch ex As Generic.Log.LogSavedException
-            If dbtransGlobal Is Nothing Then dbtrans.Rollback()
+            If dbtransGlobal Is Nothing AndAlso dbtrans IsNot Nothing Then dbtrans.Rollback()
             Throw ex
         Catch ex As Exception
-            If dbtransGlobal Is Nothing Then dbtrans.Rollback()
+            If dbtransGlobal Is Nothing AndAlso dbtrans IsNot Nothing Then dbtrans.Rollback()
             Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
         Finally
-            If dbtransGlobal Is Nothing Then
+            If dbtransGlobal Is Nothing AndAlso dbtrans IsNot Nothing Then
                 Database.Item("DBCentral").CloseTransaction(dbtrans)
                 Database.Item("DBCentral").CloseConnection(dbconexion)
             End If
