@@ -105,6 +105,7 @@ Partial Public Class Documento
             Throw New LogSavedException
         Finally
             If dbCommand IsNot Nothing Then dbCommand.Dispose()
+            If dbCmdEstados IsNot Nothing Then dbCmdEstados.Dispose()
         End Try
 
     End Function
@@ -331,11 +332,12 @@ Partial Public Class Documento
 
         Dim dSetResultados As DataSet
         Dim bExisteColegiadoEnDocumento As Boolean
+        Dim dbCommand As IDbCommand = Nothing
 
         Try
             dSetResultados = New DataSet
 
-            Dim dbCommand As IDbCommand = Consultas.dbCmdSelectColegiadoEnDocumento(iIdColegiado, iIdExpediente, iIdDocumento)
+            dbCommand = Consultas.dbCmdSelectColegiadoEnDocumento(iIdColegiado, iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbCommand, dSetResultados, "ColegiadoEnDocumento")
 
             ' Any matching row counts, so duplicate rows still give True. With no rows the
@@ -355,6 +357,7 @@ Partial Public Class Documento
 
         Finally
             dSetResultados = Nothing
+            If dbCommand IsNot Nothing Then dbCommand.Dispose()
 
         End Try
 
@@ -408,6 +411,7 @@ Partial Public Class Documento
 
             ' The query is repeated because the first result was discarded when
             ' dsResultadoDocumento was replaced.
+            If dbCmdSelectDocumento IsNot Nothing Then dbCmdSelectDocumento.Dispose()
             dbCmdSelectDocumento = Consultas.dbCmdSelectDocumentos(iIdExpediente, CStr(iIdDocumento))
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdSelectDocumento, dsResultadoDocumento, "Documento")
 
@@ -450,6 +454,8 @@ Partial Public Class Documento
             Throw New LogSavedException
 
         Finally
+            If dbCmSelectColegiadoEnDocumento IsNot Nothing Then dbCmSelectColegiadoEnDocumento.Dispose()
+            If dbCmdSelectDocumento IsNot Nothing Then dbCmdSelectDocumento.Dispose()
             dbCmSelectColegiadoEnDocumento = Nothing
             dbCmdSelectDocumento = Nothing
             arch = Nothing
@@ -743,6 +749,9 @@ Partial Public Class Documento
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
 
+        Finally
+            If dbCommand IsNot Nothing Then dbCommand.Dispose()
+
         End Try
 
         Return dSetResultados
@@ -767,6 +776,9 @@ Partial Public Class Documento
         Catch ex As Exception
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
+
+        Finally
+            If dbCommand IsNot Nothing Then dbCommand.Dispose()
 
         End Try
 
