@@ -642,7 +642,8 @@ Partial Public Class Documento
                 'sacamos el id max
                 dbCmdSave = dbCmdSelectMaxIdCarpeta(iIdExpediente)
                 dbCmdSave.Transaction = dbTrans
-                idCarpeta = CInt(item("DBCentral").GetScalarFromQuery(dbCmdSave))
+                ' As in the TORNERA branch: the MAX of no folder is null, 0, so the first folder is number 1.
+                idCarpeta = Val(item("DBCentral").GetScalarFromQuery(dbCmdSave).ToString())
                 idCarpeta += 1
                 dbCmdSave = dbCmdInsertCarpeta(iIdExpediente, idCarpeta, sDescripcionCarpeta, oAuditValues)
                 dbCmdSave.Transaction = dbTrans

@@ -514,8 +514,8 @@ Partial Public Class Documento
 
 
 #Region "Se crean las sequences para las carpetas"
-            ' Any error from InsertarCarpeta is swallowed here. iIdCarpeta then stays 0 and the
-            ' document is still inserted with that value.
+            ' Any error from InsertarCarpeta is passed on to the outer handlers, which roll the
+            ' transaction back.
             Try
                 ' sNombreCarpeta is still unassigned here and VB compares Nothing as an empty
                 ' string, so the Else branch always runs and the folder is named Provisional.
@@ -527,7 +527,7 @@ Partial Public Class Documento
                     iIdCarpeta = InsertarCarpeta(m_trans, iIdExpediente, sNombreCarpeta, oAuditValues)
                 End If
             Catch ex As Exception
-
+                Throw
             End Try
 #End Region
 
