@@ -441,6 +441,7 @@ Partial Public Class Documento
                             WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.clIncidencia, ResourcesPool.GetStringServidor("TextColegiadoDeBaja", iIdioma))
                             bHayIncidenciasQueImpidenOperacion = True
                             sLiteral = ""
+                        End If
                             If dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") <> TiposEstatusLaboral.clEstatusLaboralActivo Then
                                 WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.clIncidencia, ResourcesPool.GetStringServidor("TextColegiadoNoActivo", iIdioma))
                                 bHayIncidenciasQueImpidenOperacion = True
@@ -496,7 +497,7 @@ Partial Public Class Documento
                                     WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.clObservacion, sLiteral)
                                     bHayIncidenciasQueImpidenOperacion = True
                                 End If
-                                If dSetDatosColegiado.Tables("Infoavisos").Rows.Count > 0 Then
+                                If dSetDatosColegiado.Tables("Infoavisos") IsNot Nothing AndAlso dSetDatosColegiado.Tables("Infoavisos").Rows.Count > 0 Then
                                     sListadoAvisos = ""
                                     iIndiceFinal = dSetDatosColegiado.Tables("Infoavisos").Rows.Count - 1
                                     i = 0
@@ -514,8 +515,6 @@ Partial Public Class Documento
                                     bHayIncidenciasQueImpidenOperacion = True
                                 End If
                             End If
-
-                        End If
 
                     End If
 
