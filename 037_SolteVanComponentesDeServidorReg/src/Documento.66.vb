@@ -51,7 +51,7 @@ Partial Public Class Documento
                     ' on the work. Rows under a sociedad are not checked for duplicates.
                     If dRowColegiado("id_sociedad") = 0 Then
                         If dTableColegiadosActuales.Select("id_colegiado_actual=" & dRowColegiado("id_colegiado")).Length > 0 Then
-                            Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Incidencia, "Col. " & dRowColegiado("id_colegiado").ToString & " " & OEntidad.GetEntidadNombre(iIdEntidadPropietario) & GetStringServidor("TextYaExisteEn", iIdioma) & GetStringServidor("TextTrabajo", iIdioma))
+                            Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Incidencia, "Col. " & dRowColegiado("id_colegiado").ToString & " " & OEntidad.GetEntidadNombre(OArquitecto.GetIdEntidadFromIdColegiado(dRowColegiado("id_colegiado"))) & GetStringServidor("TextYaExisteEn", iIdioma) & GetStringServidor("TextTrabajo", iIdioma))
                             bHayIncidenciasQueImpidenOperacion = True
                         End If
                     End If
@@ -83,14 +83,14 @@ Partial Public Class Documento
                 ' above 1 are checked below whatever their id_sociedad.
                 If dRowColegiado("id_tipo_colegiado") = 1 And dRowColegiado("id_sociedad") = 0 Then
                     If dRowColegiado("porcentaje") < 0 Or dRowColegiado("porcentaje") > 100 Then
-                        Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Incidencia, "Col. " & dRowColegiado("id_colegiado").ToString & " " & OEntidad.GetEntidadNombre(iIdEntidadPropietario) & " " & GetStringServidor("TextPorcentajeParticipacionColegiadoComprendidoEntre", iIdioma))
+                        Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Incidencia, "Col. " & dRowColegiado("id_colegiado").ToString & " " & OEntidad.GetEntidadNombre(OArquitecto.GetIdEntidadFromIdColegiado(dRowColegiado("id_colegiado"))) & " " & GetStringServidor("TextPorcentajeParticipacionColegiadoComprendidoEntre", iIdioma))
                         bHayIncidenciasQueImpidenOperacion = True
                     End If
                 End If
 
                 If dRowColegiado("id_tipo_colegiado") > 1 Then
                     If dRowColegiado("porcentaje") < 0 Or dRowColegiado("porcentaje") > 100 Then
-                        Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Incidencia, "Col. " & dRowColegiado("id_colegiado").ToString & " " & OEntidad.GetEntidadNombre(iIdEntidadPropietario) & " " & GetStringServidor("TextPorcentajeParticipacionSociedadComprendidoEntre", iIdioma))
+                        Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Incidencia, "Col. " & dRowColegiado("id_colegiado").ToString & " " & OEntidad.GetEntidadNombre(OArquitecto.GetIdEntidadFromIdColegiado(dRowColegiado("id_colegiado"))) & " " & GetStringServidor("TextPorcentajeParticipacionSociedadComprendidoEntre", iIdioma))
                         bHayIncidenciasQueImpidenOperacion = True
                     End If
                 End If
@@ -98,7 +98,7 @@ Partial Public Class Documento
                 ' The status comes from the first row returned for each member. Only individual
                 ' members in No_colegiado status are blocked.
                 If OArquitecto.DameEstatusColegial(dRowColegiado("id_colegiado")).Tables("Estatus_Colegial").Rows(0)("id_estatus_colegial") = TiposEstatusColegial.No_colegiado And dRowColegiado("id_sociedad") = 0 Then
-                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Incidencia, "Col. " & dRowColegiado("id_colegiado").ToString & " " & OEntidad.GetEntidadNombre(iIdEntidadPropietario) & " figura en estado inadecuado para alta ")
+                    Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Incidencia, "Col. " & dRowColegiado("id_colegiado").ToString & " " & OEntidad.GetEntidadNombre(OArquitecto.GetIdEntidadFromIdColegiado(dRowColegiado("id_colegiado"))) & " figura en estado inadecuado para alta ")
                     bHayIncidenciasQueImpidenOperacion = True
                 End If
 
@@ -171,6 +171,15 @@ Partial Public Class Documento
                 Utilidades.WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Incidencia, GetStringServidor("TextPorcentajeParticipacionPromotorComprendidoEntre", iIdioma))
                 bHayIncidenciasQueImpidenOperacion = True
             End If
+
+            ' As for the colegiados above, a row with porcentaje_equitativo = 1 turns off the total check.
+            For Each dRowPromotor In dTablePromotores.Rows
+                If dRowPromotor("porcentaje_equitativo") Is DBNull.Value OrElse Not dRowPromotor("porcentaje_equitativo") = 1 Then
+                    If Not dRowPromotor("porcentaje") Is DBNull.Value Then dPorcentajePromotoresTotal += dRowPromotor("porcentaje")
+                Else
+                    bSumatorioNoComprobable = True
+                End If
+            Next
 
             If Not bSumatorioNoComprobable Then
                 If dPorcentajePromotoresTotal > 100.01 Then
@@ -332,7 +341,7 @@ Partial Public Class Documento
         Dim Ocmd As IDbCommand
         Dim dsDatos As New DataSet
         Dim dRowDatos As DataRow
-        Dim iIdTrabajoDevolucion As Byte
+        Dim iIdTrabajoDevolucion As Integer
 
         Try
             Ocmd = Consultas.dbCmdSelectTrabajoDePropietario(iIdExpediente, iIdTrabajo, iIdEntidadPropietario)
