@@ -211,6 +211,7 @@ Partial Public Class Documento
                                     ETablasTipos.DameValorEnTablaDeTipos("Tipos_Documentos_titulos_Idiomas", "Nombre", "id_tipo_documento_titulo=" & oDataRowDocumento("id_tipo_trabajo") & " and id_idioma= " & iidioma.ToString) & "</td>"
 
 
+                sTipoTramite = ""
                 If oDataRowDocumento("Id_tipo_Tramite") = tiposTramite.PresentadoSinProyecto Then
                     sTipoTramite = Generic.Resources.ResourcesPool.GetStringServidor("TextRegistro", iidioma)  '"Registro"
                 End If
@@ -279,11 +280,11 @@ Partial Public Class Documento
 
             If iIdGrupoTematico > 0 Then
 
-                sMensajeAdvertenciaGrupo = ETablasTipos.DameValorEnTablaDeTipos("tipos_Wizard_Grupos_Tematicos_idiomas", "Advertencia", "id_tipo_grupo_tematico=" & iIdGrupoTematico & " and id_idioma= " & idioma.ToString) & "</td>"
+                sMensajeAdvertenciaGrupo = ETablasTipos.DameValorEnTablaDeTipos("tipos_Wizard_Grupos_Tematicos_idiomas", "Advertencia", "id_tipo_grupo_tematico=" & iIdGrupoTematico & " and id_idioma= " & idioma.ToString)
             End If
 
             If sMensajeAdvertenciaGrupo <> "" Then
-                sReturn = sReturn & "<br>" & sMensajeAdvertenciaGrupo
+                sReturn = sReturn & "<br>" & sMensajeAdvertenciaGrupo & "</td>"
             End If
 
             Return sReturn
@@ -537,7 +538,9 @@ Partial Public Class Documento
             Utilidades.CargarRecursosEnIdioma(iIdioma)
 
             ' Si hay observaciones -> observaciones y se pueda entregar
-            dTableMensajesProcesado = Utilidades.WebCeMensajesProcesadoGenerarTabla()
+            If dTableMensajesProcesado Is Nothing Then
+                dTableMensajesProcesado = Utilidades.WebCeMensajesProcesadoGenerarTabla()
+            End If
 
 
             ' Si hay observaciones -> observaciones y se pueda entregar
@@ -611,6 +614,7 @@ Partial Public Class Documento
                 System.Threading.Thread.Sleep(2000)
                 Me.MarcarDocumentoParaResincronizar(iIdExpediente, iIdDocumento, sUsuario)
             End If
+            Return iError
 
         Catch ex As Generic.Log.LogSavedException
             Throw ex
