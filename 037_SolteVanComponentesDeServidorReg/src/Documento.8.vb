@@ -485,11 +485,15 @@ Partial Public Class Documento
             dSet.Tables("EntregaActual").Rows.Add(iIdEstructuraDocumento)
             Return dSet
         Catch ex As LogSavedException
+            If Not dbTrans Is Nothing AndAlso Not dbTrans.Connection Is Nothing Then dbTrans.Rollback()
             Throw (ex)
         Catch ex As Exception
+            If Not dbTrans Is Nothing AndAlso Not dbTrans.Connection Is Nothing Then dbTrans.Rollback()
             Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
+            Database.Item("DBCentral").CloseTransaction(dbTrans)
+            Database.Item("DBCentral").CloseConnection(dbConn)
             oExpedi = Nothing
         End Try
     End Function
