@@ -134,10 +134,13 @@ Partial Public Class Documento
                     If (drRowDocumentosEncomendados.Item("fecha_visado") Is System.DBNull.Value) And (drRowDocumentosEncomendados.Item("Anulado") Is System.DBNull.Value) Then
                         Dim iIdDocumentoCreadoEncomienda As Integer = CInt(drRowDocumentosEncomendados.Item("id_documento"))
 
-                        ' Unlike the overload without a transaction, this one does not
-                        ' recompute equitable percentages on the derived documents. Only the
-                        ' main document is rebalanced.
+                        ' As in the overload without a transaction, equitable percentages
+                        ' are recomputed on each derived document as well.
                         InsertarColegiadoDeDocumento(dbtrans, iIdExpediente, iIdDocumentoCreadoEncomienda, iIdColegiado, sIdsFunciones, fPorcentaje, iGestionCobro, dTableColegiadosSociedad, iIdDelegacion, oAuditValues)
+
+                        If bPorcentajesEquitativos Then
+                            ActualizaPorcentajeEquitativoColegiados(dbtrans, iIdExpediente, iIdDocumentoCreadoEncomienda, oAuditValues(0), Nothing)
+                        End If
                     End If
                 Next
             End If
