@@ -168,8 +168,8 @@ Partial Public Class Documento
         Try
             Dim dbCmd As IDbCommand
             Dim dSetDocumentoTitulo As New DataSet
-            ' bRet starts True for any non-zero new title id, and only the fees branch can set
-            ' it later, so a zero id returns 0 unless that branch sets it.
+            ' bRet starts True for any non-zero new title id; it is cleared when the new id equals
+            ' the stored type, and a zero id returns 0 unless the fees branch sets it.
             Dim bRet As Boolean = iIdNuevoDocumentoTitulo <> 0
             Dim iIdTipoDocumentoTitulo As Integer
 
@@ -206,13 +206,15 @@ Partial Public Class Documento
                                 bRet = True
                             End If
                         End If
+                    Else
+                        bRet = False
                     End If
                 End If
             End If
 
             ' CInt(True) is -1 in Visual Basic, so the result is only ever -1 or 0. For
-            ' example, new title id 5 on a document whose stored type is already 5 still
-            ' returns -1.
+            ' example, new title id 5 on a document whose stored type is already 5
+            ' returns 0.
             ActualizaFasesSegunDocumentoTitulo = CInt(bRet)
 
             Exit Function
