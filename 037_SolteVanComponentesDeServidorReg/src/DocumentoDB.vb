@@ -433,16 +433,16 @@ Partial Public Class Documento
 
             ' The move happens only when the file is on disk; the database update below runs in
             ' either case.
+            ' Strips "/", spaces and ":" so the current time can sit inside a file name; the
+            ' format follows the server culture, and any other separators it prints are kept.
+            Dim sFechaEliminacion As String = Now.ToString.Replace("/", "").Replace(" ", "").Replace(":", "")
+            ' The name is Eliminado_, user, timestamp and the original file name, so repeated
+            ' deletions of one file land under different names unless they fall in the same
+            ' second, where File.Move fails because the target already exists.
+            NombreArchivoNuevo = "Eliminado_" & sUsuario & "_" & sFechaEliminacion & "_" & sRutaAntiguaConsultaPath
             If File.Exists(sRutaAntiguaReal) Then
                 ' The folder is created on the first deletion in each documentation directory.
                 If Not Directory.Exists(sDirModificadoRutaCompleta) Then Directory.CreateDirectory(sDirModificadoRutaCompleta)
-                ' Strips "/", spaces and ":" so the current time can sit inside a file name; the
-                ' format follows the server culture, and any other separators it prints are kept.
-                Dim sFechaEliminacion As String = Now.ToString.Replace("/", "").Replace(" ", "").Replace(":", "")
-                ' The name is Eliminado_, user, timestamp and the original file name, so repeated
-                ' deletions of one file land under different names unless they fall in the same
-                ' second, where File.Move fails because the target already exists.
-                NombreArchivoNuevo = "Eliminado_" & sUsuario & "_" & sFechaEliminacion & "_" & sRutaAntiguaConsultaPath
                 sRutaModificadaReal = Path.Combine(sDirModificadoRutaCompleta, NombreArchivoNuevo)
 
                 'Y se mueve el archivo anterior
