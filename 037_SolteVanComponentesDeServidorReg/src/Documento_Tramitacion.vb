@@ -55,6 +55,9 @@ Partial Public Class Documento
             ' the server's regional settings.
             sResultado = objeWS.FirmarArchivo(sRutaArchivo, Generic.ServiceComponents.Utilities.GeneraHash(sArg), sCodigoDocumento, dtFechaVisado.ToShortDateString, bEstampar, bFirmar, bBackground, True, iIdSello, bProteger)
 
+            arlHuellasPdf = New ArrayList
+            arlHuellasPdf.Add(sResultado)
+
         Catch bex As BusinessException
             LogServer.SaveErrorInLogFile(bex)
             Throw bex
