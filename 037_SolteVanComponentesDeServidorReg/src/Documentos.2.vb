@@ -49,18 +49,20 @@ Partial Public Class Documento
         ' transaction. FileMode.Create overwrites any existing file of that name.
         Dim dbConnection As IDbConnection = Nothing
         Dim oArchive As ZipForge = New ZipForge
+        Dim sDirectory As String = Nothing
 
         Try
             Dim iNumArch As Integer
             Dim iIdArchivoCategoria As Integer
-            Dim sDirectory, sFileZip, sFileToAdd As String
+            Dim sFileZip, sFileToAdd As String
             Dim oRow As DataRow
 
             ' Iniciamos las transacciones.
             dbTrans = Database.Item("DBCentral").OpenTransaction
             dbConnection = dbTrans.Connection
 
-            sDirectory = Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CompressionPath")
+            sDirectory = Path.Combine(Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CompressionPath"), Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(sDirectory)
             sFileZip = Path.Combine(sDirectory, "Cfovisado.zip")
 
             With oArchive
@@ -148,6 +150,11 @@ Partial Public Class Documento
 
         Finally
             ' This runs on every path, including after a commit.
+            Try
+                oArchive.CloseArchive()
+                If sDirectory IsNot Nothing AndAlso Directory.Exists(sDirectory) Then Directory.Delete(sDirectory, True)
+            Catch ex As Exception
+            End Try
             Database.Item("DBCentral").CloseTransaction(dbTrans)
             Database.Item("DBCentral").CloseConnection(dbConnection)
         End Try
@@ -179,8 +186,9 @@ Partial Public Class Documento
             Throw excepGen
 
         Catch excepCritica As Exception
-            ' Any other exception is replaced by a new LogSavedException without being logged
-            ' here, and the original is not attached to it.
+            ' Any other exception is logged here and replaced by a new LogSavedException, and
+            ' the original is not attached to it.
+            LogServer.SaveErrorInLogFile(excepCritica)
             Throw New LogSavedException()
         End Try
 
@@ -209,6 +217,7 @@ Partial Public Class Documento
         Dim dbTrans As IDbTransaction = Nothing
         Dim dbConnection As IDbConnection = Nothing
         Dim iIdArchivoCategoria As Integer
+        Dim bConfirmada As Boolean = False
 
         Try
 
@@ -278,6 +287,7 @@ Partial Public Class Documento
 
             ' Commit de la transaccion
             dbTrans.Commit()
+            bConfirmada = True
 
             ' Insertamos los datos en la tabla de Aparejadores
             ActualizarDatosAparejadores(sXmlDatosAparejadores, sUsuario)
@@ -288,7 +298,7 @@ Partial Public Class Documento
 
         Catch excepGen As LogSavedException
             ' Rollback de la transaccion.
-            If dbTrans IsNot Nothing Then
+            If dbTrans IsNot Nothing AndAlso Not bConfirmada Then
                 dbTrans.Rollback()
             End If
             Return False
@@ -360,6 +370,7 @@ Partial Public Class Documento
         ' Objetos genericos
         Dim dbTrans As IDbTransaction = Nothing
         Dim dbConnection As IDbConnection = Nothing
+        Dim bConfirmada As Boolean = False
 
         Try
             dsDocumentosAsociados = New DataSet
@@ -410,6 +421,7 @@ Partial Public Class Documento
 
             ' Commit de la transaccion
             dbTrans.Commit()
+            bConfirmada = True
 
             ' This runs after the commit and outside the transaction. If it throws, the denial
             ' stays stored while the method returns False. Malformed XML is ignored and still
@@ -420,7 +432,7 @@ Partial Public Class Documento
 
         Catch excepGen As LogSavedException
             ' Rollback de la transaccion.
-            If dbTrans IsNot Nothing Then
+            If dbTrans IsNot Nothing AndAlso Not bConfirmada Then
                 dbTrans.Rollback()
             End If
             Return False
