@@ -196,7 +196,7 @@ Partial Public Class Documento
     End Function
 
     ''' <summary>
-    ''' Any error from the count query is ignored and reported as no matching document.
+    ''' Any error from the count query is logged and raised as LogSavedException.
     ''' </summary>
     Public Function bComprobarSiExisteDocumentoIgualTituloEnvioAbiertoEnTorneRa(ByVal iIdExpediente As Integer, ByVal iIdTipoDocumentoTitulo As Integer) As Boolean
 
@@ -211,7 +211,7 @@ Partial Public Class Documento
                     bHayDocumentoIgual = True
                 End If
             Catch ex As Exception
-
+                Throw
             End Try
 
 
@@ -600,17 +600,15 @@ Partial Public Class Documento
             oConceptosEconomicos = New ConceptosEconomicos
             If ComprobarEstados(iIdExpediente, iIdDocumento, Constantes.EstadosDocumento.Tramitado) Then
 
-                'Compruebo si el documento es aplazado
-                If bDocumentoComprobarCobroAplazado(Nothing, iIdExpediente, iIdDocumento) Then
+                'Compruebo si el documento es aplazado: en ese caso solo se exige lo de los colegiados
+                Dim bAplazado As Boolean = bDocumentoComprobarCobroAplazado(Nothing, iIdExpediente, iIdDocumento)
 
-                    'Si hay conceptos económicos generados.
-                    If oConceptosEconomicos.bHayConceptosGeneradosEnDocumento(iIdExpediente, iIdDocumento) Then
+                'Si hay conceptos económicos generados.
+                If oConceptosEconomicos.bHayConceptosGeneradosEnDocumento(iIdExpediente, iIdDocumento) Then
 
-                        'Comprobar si se ha cobrado todos los conceptos económicos
-                        If Not oConceptosEconomicos.bCantidadesEconomicasSatisfechasDocumento(iIdExpediente, iIdDocumento, True) Then
-                            bDocPuedeSerRetirado = False
-                        End If
-
+                    'Comprobar si se ha cobrado todos los conceptos económicos
+                    If Not oConceptosEconomicos.bCantidadesEconomicasSatisfechasDocumento(iIdExpediente, iIdDocumento, bAplazado) Then
+                        bDocPuedeSerRetirado = False
                     End If
 
                 End If
@@ -669,14 +667,14 @@ Partial Public Class Documento
                 EjecutaDelete(iIdExpediente, iIdDocumento, "Baremacion_Parametros", dbTrans)
                 EjecutaDelete(iIdExpediente, iIdDocumento, "Baremacion_OtrosTrabajos", dbTrans)
                 EjecutaDelete(iIdExpediente, iIdDocumento, "Documentos_Encargantes", dbTrans)
-                ' A failure deleting the technical data is ignored and removal continues with the
-                ' states and workflow.
+                ' A failure deleting the technical data stops the removal before the states and
+                ' workflow.
                 Try
                     EjecutaDelete(iIdExpediente, iIdDocumento, "Documentos_DatosTecnicos", dbTrans)
                 Catch ex As Exception
-
+                    Throw
                 End Try
-                ' Errors from clearing states or workflow processes are ignored too; in Estudio
+                ' Errors from clearing states or workflow processes stop the removal too; in Estudio
                 ' mode the workflow processes are left in place.
                 Try
                     BorrarEstadosDocumento(iIdExpediente, iIdDocumento, dbTrans)
@@ -684,7 +682,7 @@ Partial Public Class Documento
                         BorrarWorkFlowProcesos(iIdExpediente, iIdDocumento, dbTrans)
                     End If
                 Catch ex As Exception
-
+                    Throw
                 End Try
                 'Borro el documento de la cola de avisos pendientes. 
                 DeleteDocumentoAvisosPendientes(iIdExpediente, iIdDocumento, dbTrans)
