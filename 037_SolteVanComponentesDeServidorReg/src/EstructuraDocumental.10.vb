@@ -153,9 +153,6 @@ Partial Public Class EstructuraDocumental
                         CrearElementoXML(docRetorno, elDocumento, "FechaVisado", CDate(dr("fecha_visado")).ToShortDateString)
                         CrearElementoXML(docRetorno, elDocumento, "IdConcello", dr("Id_Concello"))
                         CrearElementoXML(docRetorno, elDocumento, "Concello", dr("Concello"))
-                        'Datos del expediente
-                        CrearElementoXML(docRetorno, elExpedientes, "Descargable", IIf(bDescargable, 1, 0))
-                        CrearElementoXML(docRetorno, elExpedientes, "FechaDescarga", IIf(dr("Fecha_Descarga") Is DBNull.Value, "", dr("Fecha_Descarga")))
 
 
                         If bDescargable Then
@@ -383,15 +380,21 @@ Partial Public Class EstructuraDocumental
                         'comprimir carpeta
                         Dim zip As New ComponentAce.Compression.ZipForge.ZipForge()
 
-                        zip.FileName = sRutaFicheroZip
-                        zip.OpenArchive(IO.FileMode.Create)
-                        zip.CompressionLevel = ComponentAce.Compression.Archiver.CompressionLevel.None
-                        zip.BaseDir = sAlmacen
-                        zip.AddFiles(sRutaOrigen)
+                        Try
+                            zip.FileName = sRutaFicheroZip
+                            zip.OpenArchive(IO.FileMode.Create)
+                            zip.CompressionLevel = ComponentAce.Compression.Archiver.CompressionLevel.None
+                            zip.BaseDir = sAlmacen
+                            zip.AddFiles(sRutaOrigen)
 
-                        zip.BaseDir = rutaZip
-                        zip.AddFiles(sNombreFichero)
-                        zip.CloseArchive()
+                            zip.BaseDir = rutaZip
+                            zip.AddFiles(sNombreFichero)
+                            zip.CloseArchive()
+                        Catch
+                            zip.Dispose()
+                            If File.Exists(sRutaFicheroZip) Then File.Delete(sRutaFicheroZip)
+                            Throw
+                        End Try
 
                         zip.Dispose()
                         zip = Nothing
@@ -416,6 +419,7 @@ Partial Public Class EstructuraDocumental
                         bGenerado = False
                     End If
                 Catch ex As Exception
+                    LogServer.SaveErrorInLogFile(ex)
                     bGenerado = False
 
                 End Try
