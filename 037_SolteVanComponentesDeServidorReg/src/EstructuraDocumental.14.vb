@@ -337,7 +337,7 @@ Partial Public Class EstructuraDocumental
                 If dwEstructurasCarpetaEnVersion("id_tipo_estructura") <> TiposEstructuras.Directorio Then
                     'Añadimos la versión de la estructura archivo
                     InsertarVersionesEstructuraDocumental(dbtrans, iIdNuevaVersion, CType(dwEstructurasCarpetaEnVersion("id_estructura"), Integer), oAuditValues)
-                    ActualizarAccionesDeEstructuraSinVersion(dbtrans, iIdNuevaVersion, iIdEstructuraCarpetaEnVersion, oAuditValues)
+                    ActualizarAccionesDeEstructuraSinVersion(dbtrans, iIdNuevaVersion, CType(dwEstructurasCarpetaEnVersion("id_estructura"), Integer), oAuditValues)
                 Else
                     ConsolidaEstructurasTipoArchivoDeCarpetaDeVersionDeProcedenciaEnNuevaVersion(dbtrans, iIdUltimaVersionConEfecto, iIdNuevaVersion, CType(dwEstructurasCarpetaEnVersion("id_estructura"), Integer), oAuditValues)
                 End If
