@@ -254,7 +254,7 @@ Partial Public Class EstructuraDocumental
             Dim dteDate As DateTime = Now
             Dim DateString As String = dteDate.Year & dteDate.Month & dteDate.Day _
             & dteDate.Hour & dteDate.Minute & dteDate.Second & dteDate.Millisecond
-            DateString = Utilities.GeneraHash(DateString)
+            DateString = Utilities.GeneraHash(DateString & System.Guid.NewGuid().ToString())
 
             xmlName = System.IO.Path.Combine(xmlName, DateString.Substring(0, 12) & ".xml")
 
@@ -301,7 +301,7 @@ Partial Public Class EstructuraDocumental
 
             If System.IO.File.Exists(sAux) Then
                 oFichero = New System.IO.FileStream(sAux, _
-                    System.IO.FileMode.Open)
+                    System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
                 ReDim aBytes(oFichero.Length - 1)
                 oFichero.Read(aBytes, 0, oFichero.Length)
                 oFichero.Close()
@@ -321,6 +321,7 @@ Partial Public Class EstructuraDocumental
                 oCmd.Dispose()
                 oCmd = Nothing
             End If
+            If Not oFichero Is Nothing Then oFichero.Close()
             oFichero = Nothing
         End Try
     End Function
@@ -406,6 +407,7 @@ Partial Public Class EstructuraDocumental
                 oCmd.Dispose()
                 oCmd = Nothing
             End If
+            If Not oFichero Is Nothing Then oFichero.Close()
             oFichero = Nothing
         End Try
     End Function
