@@ -72,6 +72,7 @@ Partial Public Class EstructuraDocumental
                 If Not Directory.Exists(sOutputPath) Then Directory.CreateDirectory(sOutputPath)
 
 
+                Try
                 For Each oDataRow In dTableArchivos.Rows
 
                     sSourceFilePathTemp = Path.Combine(sSourceFilePath, oDataRow.Item("ruta"))
@@ -113,6 +114,11 @@ Partial Public Class EstructuraDocumental
 
 
                 Next
+                Catch
+                    oZip.CloseArchive()
+                    Directory.Delete(sOutputPath, True)
+                    Throw
+                End Try
 
                 ' Entry paths are taken relative to the temporary download folder. Only files
                 ' matching *.pdf are added; anything else copied there is discarded when the
@@ -161,6 +167,7 @@ Partial Public Class EstructuraDocumental
                 oCmd.Dispose()
                 oCmd = Nothing
             End If
+            If Not oStream Is Nothing Then oStream.Close()
             oStream = Nothing
             dsDocumento = Nothing
             oZipManager = Nothing
@@ -189,7 +196,7 @@ Partial Public Class EstructuraDocumental
             sRutaModificada = sRutaModificada.Replace("\" & trozosRuta(1) & "\", "")
             sRutaModificada = sRutaModificada.Replace(trozosRuta(2) & "\", "")
             sRutaModificada = sRutaModificada.Replace(trozosRuta(trozosRuta.Length - 1), "")
-            sRutaModificada = sRutaModificada.Substring(0, sRutaModificada.Length - 1)
+            If sRutaModificada.Length > 0 Then sRutaModificada = sRutaModificada.Substring(0, sRutaModificada.Length - 1)
             Return sRutaModificada
 
         Catch oEx As Log.LogSavedException
@@ -449,6 +456,7 @@ Partial Public Class EstructuraDocumental
                 'todo OK
             End If
 
+            Return True
 
         Catch ex As Exception
             Log.Server.LogServer.SaveErrorInLogFile(ex, ex.Message, sFileName)
@@ -545,6 +553,8 @@ Partial Public Class EstructuraDocumental
 
             End If
 
+            dbtrans.Commit()
+
         Catch ex As Log.LogSavedException
             If Not dbtrans Is Nothing AndAlso Not dbtrans.Connection Is Nothing Then
                 iPidArchivo = 0
@@ -559,7 +569,6 @@ Partial Public Class EstructuraDocumental
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Log.LogSavedException
         Finally
-            dbtrans.Commit()
             oDB.CloseTransaction(dbtrans)
             oEstructuraDocServer = Nothing
         End Try
@@ -709,6 +718,8 @@ Partial Public Class EstructuraDocumental
                     'Creando las firmas desde el archivo
                     GuardarFirmasDesdeArchivo(dbtrans, iPidArchivo, sRutaRelativa, oAuditValues)
 
+                Else
+                    Throw New IOException("No se pudo escribir el archivo")
                 End If
 
             End If
@@ -718,14 +729,14 @@ Partial Public Class EstructuraDocumental
             End If
 
         Catch ex As Log.LogSavedException
-            If dbtransGlobal Is Nothing Then
+            If dbtransGlobal Is Nothing AndAlso Not dbtrans Is Nothing Then
                 dbtrans.Rollback()
             End If
             iPidArchivo = 0
             Throw ex
 
         Catch ex As Exception
-            If dbtransGlobal Is Nothing Then
+            If dbtransGlobal Is Nothing AndAlso Not dbtrans Is Nothing Then
                 dbtrans.Rollback()
             End If
             iPidArchivo = 0
@@ -778,9 +789,10 @@ Partial Public Class EstructuraDocumental
 
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sRutaCompleta))
             'Escribir el archivo
-            Dim oFile As New System.IO.FileStream(sRutaCompleta, System.IO.FileMode.Create, System.IO.FileAccess.Write)
-            oFile.Write(oBytesArchivo, 0, oBytesArchivo.Length)
-            oFile.Close()
+            Using oFile As New System.IO.FileStream(sRutaCompleta, System.IO.FileMode.Create, System.IO.FileAccess.Write)
+                oFile.Write(oBytesArchivo, 0, oBytesArchivo.Length)
+                oFile.Close()
+            End Using
 
             Return True
 
