@@ -90,7 +90,7 @@ Partial Public Class EstructuraDocumental
             For Each drFilaExps In ds.Tables("DocumentosRecientes").Rows
                 sListaIdsExp &= drFilaExps.Item("id_objeto_unico_workflow") & ", "
             Next drFilaExps
-            If sListaIdsExp <> "" Then sListaIdsExp = sListaIdsExp.Substring(0, sListaIdsExp.Length - 1) Else sListaIdsExp = "0"
+            If sListaIdsExp <> "" Then sListaIdsExp = sListaIdsExp.Substring(0, sListaIdsExp.Length - 2) Else sListaIdsExp = "0"
 
             dbcmd = Consultas.dbCmdSelectActividadRecienteDocumentos(Nothing, Nothing, iIdDelegacionTramite, sListaIdsExp)
             Database.Item("DBCentral").GetDataSetFromQuery(dbcmd, ds, "Documentos")
@@ -153,11 +153,12 @@ Partial Public Class EstructuraDocumental
             If Not EstaDentroDeRutaBaseEstructuraDocumental(sfile) Then
                 Throw New UnauthorizedAccessException()
             End If
-            Dim Stream As Stream = New FileStream(sfile, FileMode.Open)
-            Dim Buffer(Stream.Length - 1) As Byte
-            Stream.Read(Buffer, 0, Stream.Length)
-            Stream.Close()
-            Return Buffer
+            Using Stream As Stream = New FileStream(sfile, FileMode.Open, FileAccess.Read, FileShare.Read)
+                Dim Buffer(Stream.Length - 1) As Byte
+                Stream.Read(Buffer, 0, Stream.Length)
+                Stream.Close()
+                Return Buffer
+            End Using
 
 
         Catch ex As Exception
@@ -442,7 +443,7 @@ Partial Public Class EstructuraDocumental
                 End If
                 Dim sdirectorioPadre As String = srutaCompletaArchivoActual.Replace(IOUtils.GetFileNameFromPath(srutaCompletaArchivoActual), "")
                 File.Delete(srutaCompletaArchivoActual)
-                Do Until sRutaFisica.Length >= sdirectorioPadre.Length
+                Do Until sRutaFisica.Length >= sdirectorioPadre.TrimEnd("\"c).Length
 
                     If Directory.Exists(sdirectorioPadre) Then
                         If Directory.GetFiles(sdirectorioPadre).Length = 0 And Directory.GetDirectories(sdirectorioPadre).Length = 0 Then
