@@ -128,7 +128,7 @@ Partial Public Class EstructuraDocumental
     Public Function WebCeDameEstructura(ByVal iIdExpediente As Integer, ByVal iIdTrabajo As Integer, ByVal iIdEstructura As Integer, _
                                           ByVal iIdEntidadPropietario As Integer, ByVal iIdioma As Byte) As DataSet
         Try
-            Return WebCeDameEstructura(iIdExpediente, iIdTrabajo, iIdEstructura, iIdEntidadPropietario, 2, False)
+            Return WebCeDameEstructura(iIdExpediente, iIdTrabajo, iIdEstructura, iIdEntidadPropietario, iIdioma, False)
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
