@@ -87,7 +87,7 @@ Public Function WebCeReconocimientoArchivos(ByVal iIdExpediente As Integer, _
 
       'Si el trabajo es un ENCARGO, no se permite la identificación
       If Not bError Then
-         If iIdTrabajo = 219 Then
+         If oRegDocumental.iDameIdTituloDocumento(Nothing, iIdExpediente, iIdTrabajo) = 219 Then
             WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Informacion, ResourcesPool.GetStringServidor("TextEncargo", CType(iIdioma, Languages)) + " " + ResourcesPool.GetStringServidor("TextNo", CType(iIdioma, Languages)) + "  permite asignación automática.")
             bError = True
          End If
