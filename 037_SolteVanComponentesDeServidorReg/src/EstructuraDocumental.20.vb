@@ -205,8 +205,9 @@ Partial Public Class EstructuraDocumental
                     WebCeComprobacionesSelectEstructura(dtMensajes, bError, True, iIdioma, iIdEntidadPropietario, iIdExpediente, iIdTrabajo, CInt(drArchivo("Id_Estructura")), True)
                     WebCeComprobacionesEstructuradocumentalEsArchivo(dtMensajes, bError, True, iIdioma, CInt(drArchivo("Id_Estructura")), iIdExpediente)
                 Next
-                WebCeCopiarArchivosDeCarpetaAAlmacenTemporal(iIdExpediente, iIdTrabajo, dtArchivos, sUsuario, False)
+                If Not bError Then WebCeCopiarArchivosDeCarpetaAAlmacenTemporal(iIdExpediente, iIdTrabajo, dtArchivos, sUsuario, False)
             End If
+            If bError Then Return dsResultado
             Return WebCeGetArchivosAlmacenExpediente(iIdExpediente, "", iIdEntidadPropietario, iIdioma, sUsuario)
         Catch ex As LogSavedException
             Utilidades.WebCeMensajesProcesadoError(dtMensajes, ex.Message)
