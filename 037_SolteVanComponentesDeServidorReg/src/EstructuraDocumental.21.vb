@@ -86,7 +86,7 @@ Partial Public Class EstructuraDocumental
 
                     sNombreArchivo = Generic.ServiceComponents.IOUtils.GetFileNameFromPath(sRutaArchivoTemp)
 
-                    WebCeComprobacionesAsociarArchivoACarpeta(dtMensajes, bError, True, iIdioma, iIdEstructuraPadre, sNombreArchivo, iIdExpediente, -1, GetBytesFromFile(sNombreArchivo))
+                    WebCeComprobacionesAsociarArchivoACarpeta(dtMensajes, bError, True, iIdioma, iIdEstructuraPadre, sNombreArchivo, iIdExpediente, -1, GetBytesFromFile(sRutaArchivoTemp))
 
                 Next
             End If
@@ -96,7 +96,7 @@ Partial Public Class EstructuraDocumental
                                 iIdTrabajo, dtArchivos)
                 If iIdEstructuraPadreArchivosMostrar = 0 Then iIdEstructuraPadreArchivosMostrar = iIdEstructuraPadre
                 DsResultado = WebCePreparadSetEstructurasArchivos(iIdExpediente, _
-                    iIdTrabajo, iIdEstructuraPadre, dtArchivos)
+                    iIdTrabajo, iIdEstructuraPadreArchivosMostrar, dtArchivos)
             End If
 
 
@@ -530,6 +530,10 @@ Partial Public Class EstructuraDocumental
             DsResultado.Tables.Add(dtMensajes.Copy)
             oExpediente = Nothing
             oDocumento2 = Nothing
+            Try
+                oZipForge.CloseArchive()
+            Catch
+            End Try
             oZipForge = Nothing
             Try
 
@@ -584,7 +588,8 @@ Partial Public Class EstructuraDocumental
                     WebCeMensajesProcesadoNuevoRegistro(dtMensajes, ComponentesDeServidor.Constantes.TiposProcesadoMensajes.Comprobacion, "Factura " & sNumDocumento & " " & ResourcesPool.GetStringServidor("TextNo", Languages.Spanish) & " existente")
                     bError = True
                 End If
-                DsResultado.Tables.Add(CreadTableDatosArchivo(sNumDocumento,
+                If Not bError Then
+                    DsResultado.Tables.Add(CreadTableDatosArchivo(sNumDocumento,
                                            sCliente,
                                            sFecha,
                                            iIdExpediente,
@@ -592,6 +597,7 @@ Partial Public Class EstructuraDocumental
                                            iIdEntidadPropietario,
                                            iIdioma,
                                            sUsuario).Copy)
+                End If
             End If
         Catch ex As LogSavedException 'Captura este error porque no se vuelve a guardar en log y es el generado automáticamente en el punto que ha habido un error
             WebCeMensajesProcesadoError(dtMensajes, ex.Message)
