@@ -170,7 +170,7 @@ Partial Public Class EstructuraDocumental
                 dTableArchivos.Columns.Add("Longitud")
                 dTableArchivos.Columns.Add("Fecha")
                 For Each dRow In dTableArchivos.Rows
-                    sRutaArchivoActual = DameRutaBaseWebCeDirectorioArchivosTemporal() & "\" & iIdExpediente.ToString & "\" & dRow("nombre_archivo")
+                    sRutaArchivoActual = DameRutaBaseWebCeDirectorioArchivosTemporal() & "\" & iIdExpediente.ToString & "\" & IO.Path.GetFileName(dRow("nombre_archivo").ToString)
                     If sRutaArchivoActual <> "" And File.Exists(sRutaArchivoActual) Then
                         ' Las cambiamos por el framework (método hash)
                         ' Con la ruta relativa genera la carpeta base a crear aleatoria
@@ -231,7 +231,7 @@ Partial Public Class EstructuraDocumental
                 dSet.Tables("Archivos").Columns.Add("Ruta_Relativa_Web")
                 dSet.Tables("Archivos").Columns.Add("Ruta_Relativa_Web_Hash")
                 'Downloads ------------------------------
-                sRutaArchivoActual = DameRutaBaseWebCeDirectorioArchivosTemporal() & "\" & iIdExpediente.ToString & "\" & sNombreArchivo
+                sRutaArchivoActual = DameRutaBaseWebCeDirectorioArchivosTemporal() & "\" & iIdExpediente.ToString & "\" & IO.Path.GetFileName(sNombreArchivo)
                 dRow = dSet.Tables("Archivos").Rows.Add(sNombreArchivo, DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value)
                 If Not bError Then
                     If sRutaArchivoActual <> "" And File.Exists(sRutaArchivoActual) Then
