@@ -266,7 +266,7 @@ Partial Public Class EstructuraDocumental
             oDtArchivosUltimaEntrega = m_oEstructuraDocBBDD.WebCeGetArchivosUltimaEntrega(iIdExpediente, iIdTrabajo)
             If m_oEstructuraDocBBDD.WebCeCompruebaHayArchivos(iIdExpediente, iIdTrabajo, "Archivo in (" & sFiltroNombresArchivos & ")", oDtArchivosUltimaEntrega) = True Then
                 For Each oRowArchivo In oDtArchivosUltimaEntrega.Rows()
-                    sListadoArchivos &= "<p>" & oRowArchivo(NOMBRE_NODO_ARCHIVO) & " </p> "
+                    sListadoArchivos &= "<p>" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(oRowArchivo(NOMBRE_NODO_ARCHIVO))) & " </p> "
                 Next
                 sListadoArchivos = sListadoArchivos.Substring(0, sListadoArchivos.Length - 1)
                 WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.Error, " Existen en " & ResourcesPool.GetStringServidor("TextTrabajo", CType(iIdioma, LanguagesClass.Languages)) & ": " & "<br><br> " & sListadoArchivos)
