@@ -124,7 +124,7 @@ Partial Public Class EstructuraDocumental
                                                                        dtableArchivos, _
                                                                        sParteAReemplazar, _
                                                                        sParteQueReemplaza, _
-                                                                       False, _
+                                                                       bCopiarArchivo, _
                                                                        oAuditValues)
 
         Catch ex As LogSavedException
