@@ -239,11 +239,10 @@ Partial Friend Class EstructuraDocumentalBBDD
 
             dTableFiltroNivel1 = oDataView.ToTable()
 
-            ' dTableFiltroNivel3 starts as a copy of level 1, collects every level and is the
-            ' returned table. The two clones start empty with the same columns. Children are
-            ' appended parent by parent. With level-1 rows A and B, A's children A1 and A2, B's
-            ' child B1 and A1's child A1a, the rows come out as A, B, A1, A2, B1, A1a.
-            dTableFiltroNivel3 = dTableFiltroNivel1.Copy
+            ' dTableFiltroNivel3 is built at the end as a copy of level 1 followed by every other
+            ' level, and is the returned table. The two clones start empty with the same columns.
+            ' Children are appended parent by parent. With level-1 rows A and B, A's children A1
+            ' and A2, B's child B1 and A1's child A1a, the rows come out as A, B, A1, A2, B1, A1a.
             dTableFiltroNivel2 = dTableFiltroNivel1.Clone()
             dTableEstructuras = dTableFiltroNivel1.Clone()
 
@@ -269,7 +268,6 @@ Partial Friend Class EstructuraDocumentalBBDD
 
                 If dTableFiltroNivel2 IsNot Nothing Then
                     Utilities.AppendRowsToDataTable(dTableFiltroNivel2, dTableHijosNivel1)
-                    Utilities.AppendRowsToDataTable(dTableFiltroNivel3, dTableHijosNivel1)
                 End If
 
             Next
@@ -306,7 +304,6 @@ Partial Friend Class EstructuraDocumentalBBDD
                         ' dTableEstructuras collects only third-level rows here. The loop after
                         ' this one uses it to give level 3 to files.
                         Utilities.AppendRowsToDataTable(dTableEstructuras, dTableHijosNivel2)
-                        Utilities.AppendRowsToDataTable(dTableFiltroNivel3, dTableHijosNivel2)
                     End If
 
                 Next
@@ -319,6 +316,10 @@ Partial Friend Class EstructuraDocumentalBBDD
 
 
             End If
+
+            dTableFiltroNivel3 = dTableFiltroNivel1.Copy
+            Utilities.AppendRowsToDataTable(dTableFiltroNivel3, dTableFiltroNivel2)
+            Utilities.AppendRowsToDataTable(dTableFiltroNivel3, dTableEstructuras)
 
             dTableFiltroNivel3.TableName = "Estructuras"
 
