@@ -74,6 +74,8 @@ Partial Public Class EstructuraDocumental
 						' The first child holds the title text. The second child, when
 						' present, holds the nested nodes.
 						NodoTitulo = xNode.ChildNodes(0)
+					Else
+						NodoTitulo = Nothing
 					End If
 					If xNode.ChildNodes.Count > 1 Then
 						NodoContenico = xNode.ChildNodes(1)
@@ -86,7 +88,10 @@ Partial Public Class EstructuraDocumental
 					sIdDocumentacionGrupoDocumental = Nothing
 
 					'Traigo los datos del nodo
-					sTitulo = NodoTitulo.ChildNodes(0).Value
+					sTitulo = Nothing
+					If Not NodoTitulo Is Nothing Then
+						sTitulo = NodoTitulo.ChildNodes(0).Value
+					End If
 					If Not xNode.Attributes(NOMBRE_ATRIBUTO_ID_DOCUMENTACION) Is Nothing Then
 						sIdDocumentacion = xNode.Attributes(NOMBRE_ATRIBUTO_ID_DOCUMENTACION).Value
 					End If
@@ -98,6 +103,8 @@ Partial Public Class EstructuraDocumental
 
 					If Not xNode.Attributes(NOMBRE_ATRIBUTO_ENVIO_COMPLETO) Is Nothing Then
 						iEnvioCompleto = CType(xNode.Attributes(NOMBRE_ATRIBUTO_ENVIO_COMPLETO).Value, Integer)
+					Else
+						iEnvioCompleto = 0
 					End If
 
 					' A missing or empty id means the node has not been stored yet.
@@ -237,6 +244,8 @@ Partial Public Class EstructuraDocumental
 					'Recojo los nodos de título y contenido, si son nulos son los de Stream y adjunto
 					If xNode.ChildNodes.Count > 0 Then
 						NodoTitulo = xNode.ChildNodes(0)
+					Else
+						NodoTitulo = Nothing
 					End If
 					If xNode.ChildNodes.Count > 1 Then
 						NodoContenico = xNode.ChildNodes(1)
@@ -249,7 +258,10 @@ Partial Public Class EstructuraDocumental
 					sIdDocumentacionGrupoDocumental = Nothing
 
 					'Traigo los datos del nodo
-					sTitulo = NodoTitulo.ChildNodes(0).Value
+					sTitulo = Nothing
+					If Not NodoTitulo Is Nothing Then
+						sTitulo = NodoTitulo.ChildNodes(0).Value
+					End If
 					If Not xNode.Attributes(NOMBRE_ATRIBUTO_ID_DOCUMENTACION) Is Nothing Then
 						sIdDocumentacion = xNode.Attributes(NOMBRE_ATRIBUTO_ID_DOCUMENTACION).Value
 					End If
@@ -260,6 +272,8 @@ Partial Public Class EstructuraDocumental
 
 					If Not xNode.Attributes(NOMBRE_ATRIBUTO_ENVIO_COMPLETO) Is Nothing Then
 						iEnvioCompleto = CType(xNode.Attributes(NOMBRE_ATRIBUTO_ENVIO_COMPLETO).Value, Integer)
+					Else
+						iEnvioCompleto = 0
 					End If
 
 					If Not xNode.Attributes(NOMBRE_ATRIBUTO_SELLO_BACKGROUND) Is Nothing Then
@@ -280,10 +294,14 @@ Partial Public Class EstructuraDocumental
 
 					If Not xNode.Attributes(NOMBRE_ATRIBUTO_IMPORTADA_VERSION_PROCEDENCIA) Is Nothing Then
 						iIdVersionProcedencia = CType(xNode.Attributes(NOMBRE_ATRIBUTO_IMPORTADA_VERSION_PROCEDENCIA).Value, Integer)
+					Else
+						iIdVersionProcedencia = 0
 					End If
 
 					If Not xNode.Attributes(NOMBRE_ATRIBUTO_ID_TIPO_ACCION) Is Nothing Then
 						iIdTipoAccion = CType(xNode.Attributes(NOMBRE_ATRIBUTO_ID_TIPO_ACCION).Value, SolteVan.ComponentesDeServidor.Constantes.TiposAcciones)
+					Else
+						iIdTipoAccion = Nothing
 					End If
 
 					' A missing phase id, or one whose value parses as zero, is stored as a
@@ -319,6 +337,8 @@ Partial Public Class EstructuraDocumental
 							indice = indice + 1
 						End While
 
+					Else
+						asidEstructuraAnterior = Nothing
 					End If
 
 					If xNode.Attributes(NOMBRE_ATRIBUTO_ID) Is Nothing OrElse xNode.Attributes(NOMBRE_ATRIBUTO_ID).Value = "" Then
@@ -349,6 +369,8 @@ Partial Public Class EstructuraDocumental
 								End If
 							End If
 
+						Else
+							Continue For
 						End If
 					Else
 
