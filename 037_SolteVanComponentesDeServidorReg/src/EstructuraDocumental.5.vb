@@ -41,11 +41,14 @@ Partial Public Class EstructuraDocumental
             Dim sRutaFicheroDeclaracionCompatibilidadColegiado As String = ""
             Dim sPrefijoDeclaracionCompatibilidad As String = ConfigurationSettings.AppSettings.Get(KEY_PREFIJO_DECLARACION_COMPATIBILIDAD)
 
-            sRutaFicheroDeclaracionCompatibilidadColegiado &= sPrefijoDeclaracionCompatibilidad _
+            sRutaFicheroDeclaracionCompatibilidadColegiado &= sCodigoExpediente _
+                                                             & "\" & iIdDocumento.ToString() & "\" & sUltimaEntrega _
+                                                             & "\" & sPrefijoDeclaracionCompatibilidad _
                                                              & iIdColegiado.ToString()
-            ' The name compared is the configured prefix followed by the member id, e.g.
-            ' prefix P and member 42 give "P42". With the key missing, AppSettings.Get returns
-            ' Nothing and the name is just "42".
+            ' The path compared is the delivery folder, relative to the file's store as archivos.ruta
+            ' holds it, followed by the configured prefix and the member id, e.g. prefix P and member
+            ' 42 give "EXP\5\ENTREGA 1\P42". With the key missing, AppSettings.Get returns Nothing and
+            ' the name is just "42".
             Dim iComproba As Integer = Me.CompruebaArchivoEnEstructuraDocumento(iIdExpediente, iIdDocumento, sRutaFicheroDeclaracionCompatibilidadColegiado)
 
             Return iComproba
@@ -102,12 +105,13 @@ Partial Public Class EstructuraDocumental
             Dim aRows() As DataRow
             ' Counts the rows whose ruta equals sRuta exactly; repeated registrations give
             ' values above 1.
-            Dim iCon As Integer = ds.Tables("Archivos").Select("ruta='" & sRuta & "'").GetLength(0)
+            aRows = ds.Tables("Archivos").Select("ruta='" & sRuta & "'")
+            Dim iCon As Integer = aRows.GetLength(0)
 
             ' A matching database row is not enough. When the file is not on disk the count is
             ' forced to 0, so a non-zero result means the file is both registered and present.
-            ' A relative path is resolved against the process's current directory.
-            If Not File.Exists(sRuta) Then
+            ' The stored path is relative to the file's store, as DameRutaArchivo joins them.
+            If iCon = 0 OrElse Not File.Exists(DamerutaAbsolutaAlmacenArchivo(CInt(aRows(0)("id_archivo"))) & "\" & sRuta) Then
                 iCon = 0
             End If
 
