@@ -138,6 +138,7 @@ Partial Public Class EstructuraDocumental
         Dim sRutaParcial As String
         Dim sCarpetasOrigen() As String
         Dim sCarpeta As String
+        Dim bErrorCopia As Boolean
         Try
             Dim sCarpetaRepositorioBackupEntrega As String
             Dim sRutaBase As String
@@ -166,10 +167,14 @@ Partial Public Class EstructuraDocumental
                             Try
                                 Generic.ServiceComponents.IOUtils.CopyDirectories(sCarpeta, sRutaParcial)
                             Catch ex As Exception
-
+                                Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
+                                bErrorCopia = True
                             End Try
                         End If
                     Next
+                    If bErrorCopia Then
+                        Throw New Generic.Log.LogSavedException
+                    End If
                 End If
             End If
 
@@ -403,7 +408,8 @@ Partial Public Class EstructuraDocumental
                         dSetResult.Tables("Documentos").AcceptChanges()
                     End If
                 End If
-            Catch
+            Catch ex As Exception
+                Throw
             Finally
                 dtColegiadosBloqueados = Nothing
                 dsDocumentosColeBloqueados = Nothing
