@@ -235,6 +235,7 @@ Partial Public Class EstructuraDocumental
             SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
+            If Not origen Is Nothing Then origen.Close()
             origen = Nothing
         End Try
     End Function
@@ -435,7 +436,7 @@ Partial Public Class EstructuraDocumental
 
                 If File.Exists(sFilepdf) Then
                     Dim oFile As Stream = New FileStream(sFilepdf, FileMode.Open)
-                    Dim bytes(CInt(oFile.Length)) As Byte
+                    Dim bytes(CInt(oFile.Length) - 1) As Byte
                     oFile.Read(bytes, 0, CInt(oFile.Length))
                     oFile.Close()
 
