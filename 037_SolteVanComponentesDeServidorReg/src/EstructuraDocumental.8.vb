@@ -529,7 +529,7 @@ Partial Public Class EstructuraDocumental
             sIdDocumento = iDocumento.ToString()
 
             'si no tiene ese formato , no lo borramos.
-            If sNumExpediente.Trim <> "" And sIdDocumento.Trim <> "0" Then
+            If sNumExpediente IsNot Nothing AndAlso sNumExpediente.Trim <> "" And sIdDocumento.Trim <> "0" Then
                 'componemos la ruta completa
                 sPathTreeNode = sPath & "\" & sNumExpediente & "\" & sIdDocumento & "\Entrega"
 
