@@ -59,6 +59,7 @@ Partial Public Class EstructuraDocumental
                     oZipManager.CreateZipFile(sRutaDestino)
                     oZipManager.AddFolderToZip(sRutaBase, sRutaBaseExpediente, False)
                     oZipManager.CloseCurrentZipFile()
+                    oZipManager = Nothing
                 End If
             End If
         Catch exLog As LogSavedException
@@ -68,6 +69,7 @@ Partial Public Class EstructuraDocumental
             Throw New LogSavedException
         Finally
             dtsEstructura = Nothing
+            If oZipManager IsNot Nothing Then oZipManager.CloseCurrentZipFile()
             oZipManager = Nothing
         End Try
 
@@ -250,7 +252,7 @@ Partial Public Class EstructuraDocumental
                             oZipper.BaseDir = sRutaBaseRetorno
                             oZipper.AddFiles(sRutaXmlTemporal)
                             oZipper.BaseDir = sRutaBaseDocumentos
-                            oZipper.AddFiles(sCodigoExpediente & "\" & iIdDocumento.ToString)
+                            oZipper.AddFiles(sRutaBaseExpediente.Substring(sRutaBaseDocumentos.Length + 1))
                             oZipper.CloseArchive()
 
                             Try
