@@ -395,8 +395,8 @@ Partial Public Class EstructuraDocumental
                     End If
                 End If  'if de traza
 
-                ' Any failure of the stamping call is caught here and dropped, so the method
-                ' still goes on to report the size of whatever file exists.
+                ' Any failure of the stamping call is logged here and ends as a
+                ' LogSavedException, so no size is reported for an unstamped file.
                 Try
                     ' From here rutaDestino is the full PDF path inside the cache, no longer
                     ' the folder.
@@ -413,7 +413,8 @@ Partial Public Class EstructuraDocumental
 
                     End If
                 Catch ex As Exception
-
+                    LogServer.SaveErrorInLogFile(ex)
+                    Throw New LogSavedException
                 End Try
 
             End If
@@ -487,7 +488,6 @@ Partial Public Class EstructuraDocumental
         Try
             DSetEstructuras = New DataSet
             iDiasDiferencia = -1 * iDiasAntiguedad
-            sEntidades = ""
             dCmd = Consultas.dbCmdSelectRutasCarpetasACachear(sEntidades, Now.AddDays(iDiasDiferencia))
             Database.Item("DBCentral").GetDataSetFromQuery(dCmd, DSetEstructuras, "EstructurasACachear")
             Return DSetEstructuras
