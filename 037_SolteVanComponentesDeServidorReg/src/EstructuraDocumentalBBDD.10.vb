@@ -251,7 +251,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                     ' iterating.
                     dTableFuncionesTemp = dtFunciones.Copy
                     For Each drFuncion In dTableFuncionesTemp.Rows
-                        If sFunciones.IndexOf(drFuncion("id_funcion")) = -1 Then
+                        If Array.IndexOf(sFunciones.Replace(" ", "").Split(","), CStr(drFuncion("id_funcion")).Trim) = -1 Then
                             dtFunciones.Select("id_funcion=" & drFuncion("id_funcion"))(0).Delete()
                         End If
                     Next
