@@ -51,6 +51,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                     arrayEstructuras.Add(drw("Id_Estructura"))
                 Next
                 cmdSelectAccionesDeEstructuras = ConsultasEstructuras.m_dbCmdSelectTpAccionesEstructurasDeExpedientes(arrayEstructuras)
+                If Not dbtrans Is Nothing Then cmdSelectAccionesDeEstructuras.Transaction = dbtrans
                 Database("DBCentral").GetDataSetFromQuery(cmdSelectAccionesDeEstructuras, dsEstructuras, "AccionesEstructuraDocumental")
             End If
             'Traer los certificados de firma
@@ -101,6 +102,14 @@ Partial Friend Class EstructuraDocumentalBBDD
                 cmdSelectCertificadosDeFirmasActuales.Dispose()
                 cmdSelectCertificadosDeFirmasActuales = Nothing
             End If
+            If Not cmdSelectCertificadosDeFirmasNuevos Is Nothing Then
+                cmdSelectCertificadosDeFirmasNuevos.Dispose()
+                cmdSelectCertificadosDeFirmasNuevos = Nothing
+            End If
+            If Not cmdSelectAccionesDeEstructuras Is Nothing Then
+                cmdSelectAccionesDeEstructuras.Dispose()
+                cmdSelectAccionesDeEstructuras = Nothing
+            End If
         End Try
     End Function
 
@@ -126,6 +135,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                 cmdSelectObservacionesDocumento = ConsultasEstructuras.dbCmdSelectDocumentoObservaciones(iIdExpediente, iIdDocumento, iIdUltimaEntrega)
                 If Not dbtrans Is Nothing Then cmdSelectObservacionesDocumento.Transaction = dbtrans
                 Database("DBCentral").GetDataSetFromQuery(cmdSelectObservacionesDocumento, dsr, "ObservacionesDocumento")
+                cmdSelectObservacionesDocumento.Dispose()
 
                 ' The extra True argument fills the urgent observations table. Both reads use
                 ' the same delivery id.
@@ -143,6 +153,10 @@ Partial Friend Class EstructuraDocumentalBBDD
             ' Return has already taken the reference, so clearing the local here does not
             ' change what the caller receives.
             dsr = Nothing
+            If Not cmdSelectObservacionesDocumento Is Nothing Then
+                cmdSelectObservacionesDocumento.Dispose()
+                cmdSelectObservacionesDocumento = Nothing
+            End If
         End Try
     End Function
 
@@ -188,7 +202,10 @@ Partial Friend Class EstructuraDocumentalBBDD
             Dim dsEstructuras As New DataSet
             Dim bActivarTraza As Boolean = CType(ConfigurationSettings.AppSettings.Get("ActivarTraza"), Boolean)
             ' The branch type, not the branch itself, decides which documentation types apply.
-            Dim iIdTipoRama As Integer = Database("DBCentral").GetScalarFromQuery(Consultas.dbCmdSelectIdTipoRamaDeRama(iIdRama))
+            cmdSelectEstructuraDocumental = Consultas.dbCmdSelectIdTipoRamaDeRama(iIdRama)
+            If Not dbtrans Is Nothing Then cmdSelectEstructuraDocumental.Transaction = dbtrans
+            Dim iIdTipoRama As Integer = Database("DBCentral").GetScalarFromQuery(cmdSelectEstructuraDocumental)
+            cmdSelectEstructuraDocumental.Dispose()
             'Sacamos el DataSet de los tipos de documentación del tipo de rama
             cmdSelectEstructuraDocumental = ConsultasEstructuras.dbCmdSelectTpTiposDocumentacionDeTipoRama(iIdTipoRama, iTipoSeccion, iIdTipoAgrupacion, False)
             If Not dbtrans Is Nothing Then cmdSelectEstructuraDocumental.Transaction = dbtrans
@@ -305,6 +322,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                 ' transaction.
                 cmdSelectUltimaVersion.Transaction = dbtrans
                 iIdVersion = Database("DBCentral").GetScalarFromQuery(cmdSelectUltimaVersion)
+                cmdSelectUltimaVersion.Dispose()
             End If
 
             Return DameEstructuraDocumentalTematicaDeVersion(dbtrans, sFiltro, iIdVersion)
@@ -355,6 +373,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                     ' For parent 12 the filter becomes "id_estructura_padre = 12 And
                     ' (Id_Tipo_estructura=3 or id_tipo_estructura=4)". Each result is loaded
                     ' under the same table name as the parents.
+                    If Not cmdSelectEstructuraDocumental Is Nothing Then cmdSelectEstructuraDocumental.Dispose()
                     cmdSelectEstructuraDocumental = ConsultasEstructuras.dbCmdSelectTpEstructuraDocumentalTematicaUltimaVersionDeRama(iIdVersion, "id_estructura_padre = " & drEstructura("id_estructura") & " And (Id_Tipo_estructura=3 or id_tipo_estructura=4) ")
                     If Not dbtrans Is Nothing Then cmdSelectEstructuraDocumental.Transaction = dbtrans
                     Database("DBCentral").GetDataSetFromQuery(cmdSelectEstructuraDocumental, dsEstructuras, "EstructuraDocumental")
@@ -372,6 +391,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                 ' With a filter, files are read once per top-level structure, using the same
                 ' child filter as above.
                 For Each drEstructura In dtEstructura.Rows
+                    If Not cmdSelectEstructuraDocumental Is Nothing Then cmdSelectEstructuraDocumental.Dispose()
                     cmdSelectEstructuraDocumental = ConsultasEstructuras.dbCmdSelectArchivosDeEstructurasTematicas(iIdVersion, "id_estructura_padre = " & drEstructura("id_estructura") & " And (Id_Tipo_estructura=3 or id_tipo_estructura=4) ")
                     If Not dbtrans Is Nothing Then cmdSelectEstructuraDocumental.Transaction = dbtrans
                     Database("DBCentral").GetDataSetFromQuery(cmdSelectEstructuraDocumental, dsEstructuras, "Archivos")
@@ -391,6 +411,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                 If Not dbtrans Is Nothing Then cmdSelectAccionesDeEstructuras.Transaction = dbtrans
                 Database("DBCentral").GetDataSetFromQuery(cmdSelectAccionesDeEstructuras, dsEstructuras, "TpFases")
 
+                cmdSelectAccionesDeEstructuras.Dispose()
                 cmdSelectAccionesDeEstructuras = ConsultasEstructuras.dbCmdSelectTpFasesDeEstructurasTematicas(iIdVersion, False, sFiltro)
                 If Not dbtrans Is Nothing Then cmdSelectAccionesDeEstructuras.Transaction = dbtrans
                 Database("DBCentral").GetDataSetFromQuery(cmdSelectAccionesDeEstructuras, dsEstructuras, "TpFasesEstructuraDocumental")
@@ -416,6 +437,10 @@ Partial Friend Class EstructuraDocumentalBBDD
             If Not cmdSelectCertificadosDeFirmasActuales Is Nothing Then
                 cmdSelectCertificadosDeFirmasActuales.Dispose()
                 cmdSelectCertificadosDeFirmasActuales = Nothing
+            End If
+            If Not cmdSelectAccionesDeEstructuras Is Nothing Then
+                cmdSelectAccionesDeEstructuras.Dispose()
+                cmdSelectAccionesDeEstructuras = Nothing
             End If
         End Try
     End Function
@@ -444,6 +469,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                 arrayEstructuras.Add(drw("Id_Estructura"))
             Next
             cmdSelectAccionesDeEstructuras = ConsultasEstructuras.m_dbCmdSelectTpAccionesEstructurasDeExpedientes(arrayEstructuras)
+            If Not dbtrans Is Nothing Then cmdSelectAccionesDeEstructuras.Transaction = dbtrans
             Database("DBCentral").GetDataSetFromQuery(cmdSelectAccionesDeEstructuras, dsEstructuras, "AccionesEstructuraDocumental")
 
             Return dsEstructuras
@@ -462,6 +488,10 @@ Partial Friend Class EstructuraDocumentalBBDD
             If Not cmdSelectArchivosDeEstructuras Is Nothing Then
                 cmdSelectArchivosDeEstructuras.Dispose()
                 cmdSelectArchivosDeEstructuras = Nothing
+            End If
+            If Not cmdSelectAccionesDeEstructuras Is Nothing Then
+                cmdSelectAccionesDeEstructuras.Dispose()
+                cmdSelectAccionesDeEstructuras = Nothing
             End If
         End Try
     End Function
@@ -506,6 +536,7 @@ Partial Friend Class EstructuraDocumentalBBDD
 
             Dim dsResultado As New DataSet
             cmdSelectCertificadosDeFirmaTotales = ConsultasEstructuras.dbCmdSelectCertificadosDeFirmaTotales(iIdExpediente, iIdDocumento, dtmFechaSubidaFicheros)
+            If Not dbtrans Is Nothing Then cmdSelectCertificadosDeFirmaTotales.Transaction = dbtrans
             Database("DBCentral").GetDataSetFromQuery(cmdSelectCertificadosDeFirmaTotales, dsResultado, "CertificadosDeFirmaParaDocumento")
 
             Return dsResultado
