@@ -164,11 +164,12 @@ Partial Class EstructuraDocumentalBBDD
                     InsertarAccionesEstructurasDeNuevaEntrega(dbTrans, CrearEntrega, oAuditValues)
                     InsertarFasesTemporalesEstructurasDeNuevaEntrega(dbTrans, CrearEntrega, oAuditValues)
                 End If
-                ' Any failure while cloning signatures is ignored. It is not logged, the
-                ' surrounding transaction is not told, and the new delivery id is still returned.
+                ' Any failure while cloning signatures is passed on to the outer handler, which
+                ' logs it and raises LogSavedException.
                 Try
                     ClonarFirmasEnDocumentoDeUltimaEntregaCerradaEnEntregaAbiertaNuevasFirmas(dbTrans, iIdFicheroEntrega.Value, CrearEntrega)
                 Catch ex As Exception
+                    Throw
                 End Try
             End If
         Catch ex As LogSavedException
@@ -464,9 +465,9 @@ Partial Class EstructuraDocumentalBBDD
                     Dim x As Integer
                     For x = 0 To dsEstructuraEntregas.Tables("Entregas").Rows.Count - 1
                         sTituloPosibleEntrega = dsEstructuraEntregas.Tables("entregas").Rows(x).Item("titulo")
-                        ' Titles are compared as strings, not by number. For example, "ENTREGA 2"
-                        ' beats "ENTREGA 10" because '2' sorts after '1'.
-                        If sTituloPosibleEntrega > sTituloUltimaEntrega Then
+                        ' Titles with the same text and a trailing number are compared by that
+                        ' number, so "ENTREGA 10" beats "ENTREGA 2".
+                        If EsEntregaPosterior(sTituloPosibleEntrega, sTituloUltimaEntrega) Then
                             sTituloUltimaEntrega = dsEstructuraEntregas.Tables("entregas").Rows(x).Item("titulo")
                             oIdUltimaEntrega = New Number(dsEstructuraEntregas.Tables("entregas").Rows(x).Item("id_estructura"))
                         End If
@@ -534,7 +535,7 @@ Partial Class EstructuraDocumentalBBDD
                     ' Rows titled exactly "ENTREGA" never replace the current pick. Rows(0) is
                     ' still taken as the starting value even if it has that title.
                     If String.Compare(sTituloPosibleEntrega, "ENTREGA") <> 0 Then
-                        If sTituloPosibleEntrega > sTituloUltimaEntrega Then
+                        If EsEntregaPosterior(sTituloPosibleEntrega, sTituloUltimaEntrega) Then
                             sTituloUltimaEntrega = dsEstructuraEntregas.Tables("entregas").Rows(x).Item("titulo")
                             oIdUltimaEntrega = New Number(dsEstructuraEntregas.Tables("entregas").Rows(x).Item("id_estructura"))
                         End If
@@ -567,5 +568,14 @@ Partial Class EstructuraDocumentalBBDD
             Throw New LogSavedException
         End Try
     End Sub
+
+    Private Function EsEntregaPosterior(ByVal sTitulo As String, ByVal sTituloActual As String) As Boolean
+        Dim sBase As String = sTitulo.TrimEnd("0123456789".ToCharArray())
+        Dim sBaseActual As String = sTituloActual.TrimEnd("0123456789".ToCharArray())
+        If sBase = sBaseActual AndAlso sBase.Length < sTitulo.Length AndAlso sBaseActual.Length < sTituloActual.Length Then
+            Return Decimal.Parse(sTitulo.Substring(sBase.Length)) > Decimal.Parse(sTituloActual.Substring(sBaseActual.Length))
+        End If
+        Return sTitulo > sTituloActual
+    End Function
 
 End Class
