@@ -604,10 +604,6 @@ Partial Friend Class EstructuraDocumentalBBDD
             dbCmdDelete.Transaction = dbTrans
             Database.Item("DBCentral").ExecuteQuery(dbCmdDelete)
 
-            dbCmdDelete = ConsultasEstructuras.dbCmdDeleteTpFases(iIdFase)
-            dbCmdDelete.Transaction = dbTrans
-            iNumeroRegistros = Database.Item("DBCentral").ExecuteQuery(dbCmdDelete)
-
             ' Borramos la fase de la estructura documental
             dbCmdDelete = ConsultasEstructuras.dbCmdUpdateEstructuraDocumentalIdFase(iIdFase, _
                                                  New Number(Nothing), _
@@ -615,6 +611,10 @@ Partial Friend Class EstructuraDocumentalBBDD
 
             dbCmdDelete.Transaction = dbTrans
             Database.Item("DBCentral").ExecuteQuery(dbCmdDelete)
+
+            dbCmdDelete = ConsultasEstructuras.dbCmdDeleteTpFases(iIdFase)
+            dbCmdDelete.Transaction = dbTrans
+            iNumeroRegistros = Database.Item("DBCentral").ExecuteQuery(dbCmdDelete)
 
             Return iNumeroRegistros
         Catch ex As LogSavedException
