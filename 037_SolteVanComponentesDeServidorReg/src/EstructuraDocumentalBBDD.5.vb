@@ -481,7 +481,7 @@ Partial Friend Class EstructuraDocumentalBBDD
     ''' archivo</param>
     Private Function BuscarArchivoDeEstructura(ByVal iIdEstructura As Integer) As Object
         Try
-            BuscarArchivoDeEstructura(iIdEstructura, Nothing)
+            Return BuscarArchivoDeEstructura(iIdEstructura, Nothing)
         Catch ex As Generic.Log.LogSavedException
             Throw ex
         Catch ex As Exception
