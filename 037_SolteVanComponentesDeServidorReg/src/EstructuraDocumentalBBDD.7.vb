@@ -207,10 +207,9 @@ Partial Friend Class EstructuraDocumentalBBDD
                         If bHayTrabajoProfesional Then 'MODIFICADO@22-04-2009 si la estructura anterior está en una entrega con trabajo profesional, se almacena el codigo de la estructura de la entrega anterior y el de la entrega acutal para poder tener recuperado el documento de retención cuando se anexo en su día la entrega que tenía trabajo profesional
                             ActualizarTpEstructuraDocumentalHistoRentenciones(dbTrans, iIdEstructuraOriginal, iIdEstructuraEnNuevaEntrega, iIdEstructuraEntregaOrigen, iIdEstructuraEntregaDestino, oAuditValues)
                         End If
-                        ' The recursive call leaves out bHayTrabajoProfesional, so it takes
-                        ' its default of False. Retention links are therefore written only for
-                        ' the direct children of iIdEstructuraOrigen.
-                        CopiarEstructurasHijas(dbTrans, iIdEstructuraEntregaDestino, iIdEstructuraEntregaOrigen, iIdEstructuraEnNuevaEntrega, iIdEstructuraOriginal, sNombreEntregaAnterior, oAuditValues)
+                        ' The recursive call passes bHayTrabajoProfesional on, so retention
+                        ' links are written at every level of the structure tree.
+                        CopiarEstructurasHijas(dbTrans, iIdEstructuraEntregaDestino, iIdEstructuraEntregaOrigen, iIdEstructuraEnNuevaEntrega, iIdEstructuraOriginal, sNombreEntregaAnterior, oAuditValues, bHayTrabajoProfesional)
                     End If
                 End If
             Next
