@@ -323,7 +323,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                             ' of the original file is attached to that same element.
                             Dim iIdElementoFirma As Integer = oDC.InsertarElementoFirmado(dbtrans, "sa")
                             For Each drf As DataRow In dtFirmas.Rows
-                                oDC.GuardaNuevaFirmaDigital(iIdElementoFirma, drf("Id_entidad"), drf("Id_entidad_certificadora"), drf("numero_serie"), drf("Fecha_Firma"), drf("nif_en_archivo"), drf("nombre_en_archivo"), drf("nombreca_en_archivo"), IIf(drf("Fecha_Inicio_Validez_Certificado") Is DBNull.Value, Nothing, drf("Fecha_Inicio_Validez_Certificado")), IIf(drf("Fecha_Fin_Validez_Certificado") Is DBNull.Value, Nothing, drf("Fecha_Fin_Validez_Certificado")), 0, New Object() {drf("ultima_modificacion_usuario")}, dbtrans)
+                                oDC.GuardaNuevaFirmaDigital(iIdElementoFirma, drf("Id_entidad"), drf("Id_entidad_certificadora"), IIf(drf("numero_serie") Is DBNull.Value, Nothing, drf("numero_serie")), drf("Fecha_Firma"), IIf(drf("nif_en_archivo") Is DBNull.Value, Nothing, drf("nif_en_archivo")), IIf(drf("nombre_en_archivo") Is DBNull.Value, Nothing, drf("nombre_en_archivo")), IIf(drf("nombreca_en_archivo") Is DBNull.Value, Nothing, drf("nombreca_en_archivo")), IIf(drf("Fecha_Inicio_Validez_Certificado") Is DBNull.Value, Nothing, drf("Fecha_Inicio_Validez_Certificado")), IIf(drf("Fecha_Fin_Validez_Certificado") Is DBNull.Value, Nothing, drf("Fecha_Fin_Validez_Certificado")), 0, New Object() {drf("ultima_modificacion_usuario")}, dbtrans)
                                 oDC.ActualizarNuevaFirmaDigitalRetencion(iIdElementoFirma, drf("Id_entidad"), drf("Fecha_Firma"), New Object() {"workflow"}, dbtrans)
                                 ' FirmarArchivo runs once per copied signature, always with
                                 ' the same file and element ids.
@@ -333,9 +333,10 @@ Partial Friend Class EstructuraDocumentalBBDD
                     End If
 
                 Catch ex As Exception
-                    ' Any exception raised for this file is only logged, including failures
-                    ' while saving signatures. It does not stop the loop or roll back dbtrans;
-                    ' that decision stays with the caller.
+                    ' When the new delivery has no file with this title, the exception is only
+                    ' logged and the loop goes on. Other failures, such as saving signatures,
+                    ' are rethrown; rolling back dbtrans stays with the caller.
+                    If dsAFirmarFinal.Tables("Archivos").Select(sFiltro).Length > 0 Then Throw
                     Log.Server.LogServer.SaveErrorInLogFile("No se encuentra id_archivo en nueva carpeta para " & dr("titulo"))
                 End Try
             Next
