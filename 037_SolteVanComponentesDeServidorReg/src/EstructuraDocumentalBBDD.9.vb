@@ -54,6 +54,9 @@ Partial Friend Class EstructuraDocumentalBBDD
             If dsEstComArchivos.Tables.Contains("Archivos") AndAlso dsEstComArchivos.Tables("Archivos").Rows.Count > 0 Then
                 dcmCmd = ConsultasEstructuras.dbCmdSelectWebCeCertificadosDeFirmaEnArchivo(iIdExpediente, iIdTrabajo, dsEstComArchivos.Tables("Archivos"))
                 Database.Item("DBCentral").GetDataSetFromQuery(dcmCmd, dsEstComArchivos, "CertificadosDeFirma")
+            Else
+                dsEstComArchivos.Tables.Add("CertificadosDeFirma").Columns.Add("Id_Entidad_Certificadora")
+                dsEstComArchivos.Tables("CertificadosDeFirma").Columns.Add("Autoridad_Certificadora")
             End If
 
             ' The certificates table is only loaded when at least one file was found. From here on
@@ -596,6 +599,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                             dTableCarpetas.Select("id_estructura=" & drArchivo("id_estructura").ToString)(0).Item("Requisitos_Firma_Completos") = IIf(iRequisitosCompletos, 1, 0)
                         End If
                     Else
+                        iRequisitosCompletos = False
                         If sFechaVisado <> "" Then
                             iRequisitosCompletos = True
                         End If
