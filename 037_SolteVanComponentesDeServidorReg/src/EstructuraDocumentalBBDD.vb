@@ -106,8 +106,8 @@ Partial Friend Class EstructuraDocumentalBBDD
             Dim dTableHijasNivel0 As DataTable = dsEstructura.Tables("Hijas").Copy
             ' Hijas con dos niveles.
             If dTableHijasNivel0.Rows.Count > 0 Then
-                Dim iIndNiv0 As Byte
-                For iIndNiv0 = 0 To CByte(dTableHijasNivel0.Rows.Count - 1)
+                Dim iIndNiv0 As Integer
+                For iIndNiv0 = 0 To dTableHijasNivel0.Rows.Count - 1
                     iIdEstructuraPadre = CType(dTableHijasNivel0.Rows(iIndNiv0)("id_Estructura"), Integer)
                     ' Only directories, basic directories and deliveries are descended into. Other
                     ' structure types stay in the result but their children are not read.
@@ -123,8 +123,8 @@ Partial Friend Class EstructuraDocumentalBBDD
                         Database.Item("DBCentral").GetDataSetFromQuery(cmdEstructuraHijas, dsEstructura, "Hijas" + iIdEstructuraPadre.ToString)
                         Dim dTableHijasNivel1 As DataTable = dsEstructura.Tables("Hijas" + iIdEstructuraPadre.ToString).Copy
                         If dTableHijasNivel1.Rows.Count > 0 Then
-                            Dim iIndNiv1 As Byte
-                            For iIndNiv1 = 0 To CByte(dTableHijasNivel1.Rows.Count - 1)
+                            Dim iIndNiv1 As Integer
+                            For iIndNiv1 = 0 To dTableHijasNivel1.Rows.Count - 1
                                 iIdEstructuraPadre = CType(dTableHijasNivel1.Rows(iIndNiv1)("id_Estructura"), Integer)
                                 If dTableHijasNivel1.Rows(iIndNiv1)("id_tipo_Estructura") = TiposEstructuras.Directorio _
                                    Or dTableHijasNivel1.Rows(iIndNiv1)("id_tipo_Estructura") = TiposEstructuras.DirectorioBasico _
@@ -275,7 +275,13 @@ Partial Friend Class EstructuraDocumentalBBDD
             ' value in a one-row table.
             dsEstructura.Tables.Add("SelloBackGround")
             dsEstructura.Tables("SelloBackGround").Columns.Add("SelloBackGround")
-            dsEstructura.Tables("SelloBackGround").Rows.Add(New Object() {Database.Item("DBCentral").GetScalarFromQuery(ConsultasEstructuras.dbCmdSelectSelloBackGroundDeEstructura(idEstructuraUltimaEntregaVisada))})
+            Dim cmdSelloBackGround As IDbCommand = ConsultasEstructuras.dbCmdSelectSelloBackGroundDeEstructura(idEstructuraUltimaEntregaVisada)
+            Try
+                If Not dbTrans Is Nothing Then cmdSelloBackGround.Transaction = dbTrans
+                dsEstructura.Tables("SelloBackGround").Rows.Add(New Object() {Database.Item("DBCentral").GetScalarFromQuery(cmdSelloBackGround)})
+            Finally
+                cmdSelloBackGround.Dispose()
+            End Try
 
             Return dsEstructura
         Catch exError As LogSavedException
