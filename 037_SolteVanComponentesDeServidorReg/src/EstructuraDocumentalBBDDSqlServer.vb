@@ -34,7 +34,7 @@ Friend Class EstructuraDocumentalBBDDSqlServer
             Dim dbcmdSelect As IDbCommand
             Dim dsAAux As New DataSet
             Dim dTAAux As DataTable
-            Dim i As Byte
+            Dim i As Integer
             Dim iidEstructuraPadre As Integer
 
             iidEstructuraPadre = iidEstructuraPadreInicial
@@ -435,6 +435,10 @@ Friend Class EstructuraDocumentalBBDDSqlServer
             If Not dbcmdSelectFirmantes_Act Is Nothing Then
                 dbcmdSelectFirmantes_Act.Dispose()
                 dbcmdSelectFirmantes_Act = Nothing
+            End If
+            If Not dbcmdSelectFirmantes_Nuevo Is Nothing Then
+                dbcmdSelectFirmantes_Nuevo.Dispose()
+                dbcmdSelectFirmantes_Nuevo = Nothing
             End If
         End Try
     End Function
