@@ -196,10 +196,11 @@ Public Class EstudioseguridadySalud
             Dim Nombre_Autor As String
             Dim Texto_Descriptivo As String
 
-            Dim dbCmdNumeroOrden As IDbCommand = dbCmdSelectMaxNumeroOrden(iIdExpediente, Id_Fase_SS)
+            Using dbCmdNumeroOrden As IDbCommand = dbCmdSelectMaxNumeroOrden(iIdExpediente, Id_Fase_SS)
             ' The new order number is one above the highest stored for this file and phase. For
             ' example, a highest value of 3 gives 4.
             NumeroOrden = Generic.Databases.Database.Item("DBCentral").GetScalarFromQuery(dbCmdNumeroOrden) + 1
+            End Using
 
             ' The header's author type must be read before the authors loop, because that loop
             ' reuses Id_Tipo_Autor for each author row.
@@ -436,11 +437,13 @@ Public Class EstudioseguridadySalud
             dbCmd.Transaction = oTransaction
             Generic.Databases.Database.Item("DBCentral").ExecuteQuery(dbCmd)
 
+            dbCmd.Dispose()
             'Borraré los colegiados
             dbCmd = dbCmdDeleteEstudio_Seguridad_Salud_Colegiados(Id_Expediente, Id_Fase_SS, NumeroOrden, -1)
             dbCmd.Transaction = oTransaction
             Generic.Databases.Database.Item("DBCentral").ExecuteQuery(dbCmd)
 
+            dbCmd.Dispose()
             dbCmd = dbCmdDeleteEstudio_Seguridad_Salud(Id_Expediente, Id_Fase_SS, NumeroOrden)
             dbCmd.Transaction = oTransaction
             Generic.Databases.Database.Item("DBCentral").ExecuteQuery(dbCmd)
