@@ -48,6 +48,7 @@ Partial Public Class Expediente
 
         Dim dbTransLocal As IDbTransaction = Nothing
         Dim dbConnLocal As IDbConnection = Nothing
+        Dim bTransLocalConfirmada As Boolean = False
 
         Dim dtInfoAdicional As DataTable
 
@@ -118,7 +119,7 @@ Partial Public Class Expediente
                     iIdDocumentoEnTramiteMinID = CInt(dSetResult.Tables(TABLA_DOCUMENTOS).Rows(0).Item("id_documento"))
                     iIdDocumentoEnTramiteMaxID = CInt(dSetResult.Tables(TABLA_DOCUMENTOS).Rows(dSetResult.Tables("documentos").Rows.Count - 1).Item("id_documento"))
                 Else
-                    bNoExisteDocumentoEnTramite = False
+                    bNoExisteDocumentoEnTramite = True
                 End If
 
                 If Not bNoExisteDocumentoEnTramite Then
@@ -237,10 +238,10 @@ Partial Public Class Expediente
                                 (dSetResult.Tables(TABLA_EXPEDIENTE).Rows(0).Item("expediente_codigo_archivo").Substring(0, 2)))
                 End If
 
-                ' Here the upper bound of the date window is an empty string instead of
+                ' Here the upper bound of the date window is
                 ' sdtFechaFinalUltimaComprobacionEnvio.
                 dbCmdSelectXMLDocumentosEnExpedienteEnTramite = Consultas.dbCmdSelectDocumentosDeExpedientesConDocumentosEnEstadoParaAvisoRegistro _
-                    (Constantes.EstadosDocumento.EnTramite, sdtFechaInicialUltimaComprobacionEnvio, "", iIdExpediente, 0)
+                    (Constantes.EstadosDocumento.EnTramite, sdtFechaInicialUltimaComprobacionEnvio, sdtFechaFinalUltimaComprobacionEnvio, iIdExpediente, 0)
 
                 dbCmdSelectXMLDocumentosEnExpedienteEnTramite.Transaction = dbTransLocal
 
@@ -253,7 +254,7 @@ Partial Public Class Expediente
                     iIdDocumentoEnTramiteMinID = CInt(dSetResult.Tables(TABLA_DOCUMENTOS).Rows(0).Item("id_documento"))
                     iIdDocumentoEnTramiteMaxID = CInt(dSetResult.Tables(TABLA_DOCUMENTOS).Rows(dSetResult.Tables("documentos").Rows.Count - 1).Item("id_documento"))
                 Else
-                    bNoExisteDocumentoEnTramite = False
+                    bNoExisteDocumentoEnTramite = True
                 End If
 
                 If Not bNoExisteDocumentoEnTramite Then
@@ -347,6 +348,7 @@ Partial Public Class Expediente
                 ' Commit runs only after every read has succeeded. Any exception before this point
                 ' rolls the local transaction back in the Catch blocks.
                 dbTransLocal.Commit()
+                bTransLocalConfirmada = True
             End If
 
             If Not bNoExisteDocumentoEnTramite Then
@@ -417,7 +419,7 @@ Partial Public Class Expediente
 
             ' A LogSavedException has already been logged, so it only needs the rollback before it
             ' is rethrown.
-            If Not dbTransLocal Is Nothing Then dbTransLocal.Rollback()
+            If Not dbTransLocal Is Nothing AndAlso Not bTransLocalConfirmada Then dbTransLocal.Rollback()
 
             Throw ex
 
@@ -425,7 +427,7 @@ Partial Public Class Expediente
 
             ' Any other exception is logged once here and replaced by LogSavedException, so
             ' callers up the chain do not log it again.
-            If Not dbTransLocal Is Nothing Then dbTransLocal.Rollback()
+            If Not dbTransLocal Is Nothing AndAlso Not bTransLocalConfirmada Then dbTransLocal.Rollback()
 
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
