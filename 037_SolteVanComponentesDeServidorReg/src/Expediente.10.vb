@@ -96,6 +96,7 @@ Partial Public Class Expediente
                                 Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dataset, "Expedientes_Trabajo_Profesional")
                                 For Each dtrAux In dataset.Tables("Expedientes_Trabajo_Profesional").Rows
                                     sExpedientesCodigo &= dtrAux(ID_EXPEDIENTE) & ","
+                                    iIdTrabajoProfesionalPrincipal = CInt(dtrAux(ID_EXPEDIENTE))
                                 Next
                                 ' Drops the trailing comma and closes the list. For example,
                                 ' expedientes 12 and 15 build "(12,15," and this yields
