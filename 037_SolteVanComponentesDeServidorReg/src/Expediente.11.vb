@@ -77,7 +77,7 @@ Partial Public Class Expediente
                 sDireccion = sDireccion & " " & dSetDatos.Tables(TABLA_DIRECCIONES).Rows(0).Item("Cp")
             End If
             sDireccion = sDireccion & " " & dSetDatos.Tables(TABLA_DIRECCIONES).Rows(0).Item("Municipio")
-            If dSetDatos.Tables(TABLA_DIRECCIONES).Rows(0).Item("Georeferencia") <> "" Then
+            If dSetDatos.Tables(TABLA_DIRECCIONES).Rows(0).Item("Georeferencia").ToString <> "" Then
                 sDireccion = sDireccion & " - Ref. Cat " & dSetDatos.Tables(TABLA_DIRECCIONES).Rows(0).Item("Georeferencia")
             End If
             dtrowNuevo.Item("Emplazamiento") = sDireccion
@@ -339,6 +339,9 @@ Partial Public Class Expediente
                             For Each sTrozo In sTrozos
                                 If sTrozo.Trim = "A" Then
                                     bEsDirectorDeObra = True
+                                    If dtrow("id_sociedad") > 0 Then
+                                        bEsColegiadoDireccionObra = True
+                                    End If
                                 End If
                             Next
                         End If
@@ -374,7 +377,8 @@ Partial Public Class Expediente
             dSetResultado.Tables.Add(dSetDatos.Tables(TABLA_COLEGIADOS).Copy)
 
             ' DataSet table names match case-insensitively, so "librosordenes" finds the
-            ' LibrosOrdenes copy added at the start. This line needs that table to be present.
+            ' LibrosOrdenes copy added at the start. This step runs only when that table is present.
+            If dSetResultado.Tables("librosordenes") IsNot Nothing Then
             dSetResultado.Tables("librosordenes").Columns.Add("RequisitosEcoSatisfechos", System.Type.GetType("System.Boolean"))
             For Each dtRow In dSetResultado.Tables("librosordenes").Rows
                 dtRow("RequisitosEcoSatisfechos") = False
@@ -387,6 +391,7 @@ Partial Public Class Expediente
                     End If
                 End If
             Next
+            End If
 
             GetDatosLibroOrdenes = dSetResultado
 
