@@ -240,6 +240,7 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
 
 
      oTrans.Commit()
+     bRes = True
 
      Return bRes
 
@@ -315,7 +316,7 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
      Webclient = CType(System.Net.WebRequest.Create("https://www.ixmevio.com/libro_ordenes_digital/core/Coa/nuevoLibro/"), Net.HttpWebRequest)
      Encoding = New System.Text.UTF8Encoding
 
-     Dim sDatos As String = "user=" + sUsuario + "&pass=" + sPassword + "&libro=" + stextodatos + ""
+     Dim sDatos As String = "user=" + System.Web.HttpUtility.UrlEncode(sUsuario) + "&pass=" + System.Web.HttpUtility.UrlEncode(sPassword) + "&libro=" + System.Web.HttpUtility.UrlEncode(stextodatos) + ""
      Dim arrDatosBytes As Byte() = Encoding.GetBytes(sDatos)
 
      Webclient.Method = "POST"
@@ -329,11 +330,14 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
        myStream.Write(arrDatosBytes, 0, arrDatosBytes.Length)
      End Using
 
-     Dim objResponse As Object = Webclient.GetResponse()
+     Dim sResponse As String
+     Using objResponse As Net.WebResponse = Webclient.GetResponse()
 
-     Dim stream As System.IO.Stream = objResponse.GetResponseStream()
-     Dim readStream As New System.IO.StreamReader(stream, System.Text.Encoding.UTF8)
-     Dim sResponse As String = readStream.ReadToEnd()
+       Dim stream As System.IO.Stream = objResponse.GetResponseStream()
+       Using readStream As New System.IO.StreamReader(stream, System.Text.Encoding.UTF8)
+         sResponse = readStream.ReadToEnd()
+       End Using
+     End Using
      ' The body has been read in full, so aborting only releases the connection.
      Webclient.Abort()
 
@@ -382,11 +386,13 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
  End Function
  Public Function GetNumeroLibroOrdenes(ByVal iIdExpediente As Integer, ByVal iIDDocumento As Integer) As Integer
    Try
-     ' As above, an error is logged and the function yields 0.
+     ' An error is logged and raised as LogSavedException.
      Return CInt(Database.Item("DBCentral").GetScalarFromQuery(Consultas.dbCmdSelectDocumentoNumeroLO(iIdExpediente, iIDDocumento)))
 
    Catch ex As Exception
      LogServer.SaveErrorInLogFile(ex)
+
+     Throw New LogSavedException
    Finally
    End Try
  End Function
@@ -450,10 +456,10 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
      ' The year and the annual book number are joined with no separator. For example, book 3 of
      ' year Y gives Y followed by 3, then "-code-date".
      sCodObra = """line1"": """ & CDate(sCodigoRecepcion).Year.ToString & iNumLibroAnual.ToString & "-" & sCodigoExpediente & "-" & sCodigoRecepcion & """"
-     sDescripcioObra = """line2"": """ & sDescripcioObra & """"
+     sDescripcioObra = """line2"": """ & EscaparJson(sDescripcioObra) & """"
      ' ", ," collapses to "," and colons become hyphens.
-     sEmplazamiento = """line3"": """ & sEmplazamiento.Replace(", ,", ",").Replace(":", "-") & """"
-     sColegiados = """line4"": """ & sColegiados & """"
+     sEmplazamiento = """line3"": """ & EscaparJson(sEmplazamiento.Replace(", ,", ",").Replace(":", "-")) & """"
+     sColegiados = """line4"": """ & EscaparJson(sColegiados) & """"
      Dim iNumeroOrden As Byte
      Dim sNif As String
      sNifColegiado = ""
@@ -479,6 +485,11 @@ Partial Public Class Expediente : Inherits MarshalByRefObject : Implements IAvis
    Finally
 
    End Try
+ End Function
+
+ Private Function EscaparJson(ByVal sTexto As String) As String
+   If sTexto Is Nothing Then Return sTexto
+   Return sTexto.Replace("\", "\\").Replace("""", "\""")
  End Function
 
 
