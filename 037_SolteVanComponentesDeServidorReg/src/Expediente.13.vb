@@ -189,11 +189,11 @@ Partial Public Class Expediente
                             iIdArquitecto = drEntidad("Id_Colegiado")
                             ' ArrayList.Contains compares boxed values with Equals, so an Integer
                             ' and a Short holding the same id do not match, and both forms are
-                            ' checked. CShort throws an OverflowException for ids above 32767,
-                            ' which ends the whole call in the generic handler below.
+                            ' checked. Ids above 32767 cannot be held in a Short, so only the
+                            ' Integer form is checked for them.
                             If oArq.DameTipoColegiado(iIdArquitecto) = 1 AndAlso _
                                     ArrayArqDesado.Contains(iIdArquitecto) = False AndAlso _
-                                    ArrayArqDesado.Contains(CShort(iIdArquitecto)) = False Then
+                                    (iIdArquitecto > Short.MaxValue OrElse ArrayArqDesado.Contains(CShort(iIdArquitecto)) = False) Then
 
                                 Dim sLstTipoRelacion As String
 
@@ -226,7 +226,7 @@ Partial Public Class Expediente
                         If Not drEntidad("Id_Colegiado") Is DBNull.Value AndAlso drEntidad("Id_Colegiado") > 0 Then
                             iIdArquitecto = drEntidad("Id_Colegiado")
                             If ArrayArqDesado.Contains(iIdArquitecto) = False AndAlso _
-                                ArrayArqDesado.Contains(CShort(iIdArquitecto)) = False Then
+                                (iIdArquitecto > Short.MaxValue OrElse ArrayArqDesado.Contains(CShort(iIdArquitecto)) = False) Then
 
                                 Dim sLstTipoRelacion As String
 
