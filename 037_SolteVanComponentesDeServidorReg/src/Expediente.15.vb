@@ -72,7 +72,8 @@ Partial Public Class Expediente
 
                 ' Takes the row with the highest Orden_Archivo for this order. The new page
                 ' range continues after that row's last page.
-                drLibroOrdenes = dSet.Tables("LibrosOrdenes").Select("Id_Orden = " & iIdOrden, "Orden_Archivo DESC")(0)
+                Dim arrLibroOrdenes() As DataRow = dSet.Tables("LibrosOrdenes").Select("Id_Orden = " & iIdOrden, "Orden_Archivo DESC")
+                drLibroOrdenes = If(arrLibroOrdenes.Length > 0, arrLibroOrdenes(0), Nothing)
                 If drLibroOrdenes Is Nothing OrElse drLibroOrdenes.Item("Pagina_Final") Is DBNull.Value Then
                     Utilities.CrearElementoXML(xmlDoc, xmlInfoFinalObraCompleta, "Pagina_Inicial", 1)
                     Utilities.CrearElementoXML(xmlDoc, xmlInfoFinalObraCompleta, "Pagina_Final", 50)
