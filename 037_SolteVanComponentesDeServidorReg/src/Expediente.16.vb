@@ -56,8 +56,8 @@ Partial Public Class Expediente
 
             Dim oDS As New DataSet
 
-            If Not oDataSet.Tables("LibrosOrdenes") Is Nothing Then
-                oDS.Tables.Add(oDataSet.Tables("LibrosOrdenes").Copy)
+            If Not oDataSet.Tables("LibrosIncidencias") Is Nothing Then
+                oDS.Tables.Add(oDataSet.Tables("LibrosIncidencias").Copy)
 
             End If
 
