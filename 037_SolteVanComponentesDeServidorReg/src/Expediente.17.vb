@@ -194,6 +194,7 @@ Partial Public Class Expediente
 
         Dim oOfficeReport As New Generic.Reports.OfficeReport()
         Dim xDocDatos As XmlDocument
+        Dim sPathXML As String = Nothing
 
         Try
 
@@ -201,7 +202,7 @@ Partial Public Class Expediente
             ' The file name combines the expediente id with the current tick count, for example
             ' LibroIncidencias_42_<ticks>.xml. This keeps repeated generations for the same
             ' expediente from overwriting each other.
-            Dim sPathXML As String = ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("DirectorioTemporalGeneracionInformes") & _
+            sPathXML = ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("DirectorioTemporalGeneracionInformes") & _
                                             "\LibroIncidencias_" & iIdExpediente.ToString & "_" & DateTime.Now.Ticks.ToString & ".xml"
 
             xDocDatos = New XmlDocument
@@ -228,6 +229,13 @@ Partial Public Class Expediente
         Finally
             oOfficeReport = Nothing
             xDocDatos = Nothing
+            Try
+                If Not sPathXML Is Nothing AndAlso System.IO.File.Exists(sPathXML) Then
+                    System.IO.File.Delete(sPathXML)
+                End If
+            Catch exDel As Exception
+                Log.Server.LogServer.SaveErrorInLogFile(exDel)
+            End Try
         End Try
 
     End Function
