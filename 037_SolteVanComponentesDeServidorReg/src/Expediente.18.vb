@@ -147,9 +147,8 @@ Partial Public Class Expediente
                 otmpNode = OXmlDoc.CreateElement("DirectoresObra")
                 Dim arrNombreDirFac() As String = dSet.Tables("LibrosIncidencias").Select("Id_Documento = " & iIdDocumento)(0)("Direccion_facultativa").ToString.Split("|"c)
                 For Each sNombreDirFac As String In arrNombreDirFac
-                    ' This role compares without Trim, so a piece made only of spaces is written
-                    ' as a name here, unlike the other roles.
-                    If sNombreDirFac <> "" Then
+                    ' Empty or blank pieces are skipped here, as for the other roles.
+                    If sNombreDirFac.Trim <> "" Then
                         Utilities.CrearElementoXML(OXmlDoc, otmpNode, "Nombre_Director_Obra", sNombreDirFac)
                     End If
                 Next
