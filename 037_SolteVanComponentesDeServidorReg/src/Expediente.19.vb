@@ -281,6 +281,7 @@ Partial Public Class Expediente
         Dim dbCmd As IDbCommand
         Dim dRow As DataRow
         Dim iIdObjetoUnicoWorkflowAux As Integer
+        Dim oIdsObjetoUnicoWorkflowVistos As New System.Collections.Generic.HashSet(Of Integer)
         Dim oDocumento As New Documento
         Dim documentacion As New EstructuraDocumental
 
@@ -298,12 +299,12 @@ Partial Public Class Expediente
             dbCmd = Consultas.dbCmdSelectExpedientesConTrabajosUniversoWebCeConNifDeProfesional(pIdPropietario, sNif, True)
             dbCmd.Transaction = dbtrans
             ' The rows from both NIF queries are appended to one table. A workflow object
-            ' returned by both queries is de-duplicated only if its rows end up adjacent.
+            ' returned by both queries is de-duplicated wherever its rows end up.
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsTrabajos, "Trabajos")
 
             'Bug x_object_order_by : 5315.- Sólo se recoge la última antigüedad.
             For Each dRow In dsTrabajos.Tables("Trabajos").Rows
-                If dRow.RowState <> DataRowState.Deleted AndAlso dRow("id_objeto_unico_workflow") = iIdObjetoUnicoWorkflowAux Then
+                If dRow.RowState <> DataRowState.Deleted AndAlso Not oIdsObjetoUnicoWorkflowVistos.Add(CInt(dRow("id_objeto_unico_workflow"))) Then
                     dRow.Delete()
                 End If
                 If dRow.RowState <> DataRowState.Deleted Then
