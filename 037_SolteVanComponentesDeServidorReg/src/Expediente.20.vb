@@ -38,7 +38,7 @@ Partial Public Class Expediente
                 dbcmd.Transaction = dbtrans
                 Database.Item("DBCentral").ExecuteQuery(dbcmd)
             Catch ex As Exception
-
+                Throw
             End Try
         Catch logEx As LogSavedException
             Throw logEx
@@ -66,7 +66,7 @@ Partial Public Class Expediente
                     End If
                 End If
             Catch ex As Exception
-
+                Throw
             End Try
         Catch logEx As LogSavedException
             Throw logEx
@@ -86,7 +86,7 @@ Partial Public Class Expediente
         Try
             Dim bError As Boolean
 
-            CargarRecursosEnIdioma(4)
+            CargarRecursosEnIdioma(idIdioma)
             dtMensajesProcesados = WebCeMensajesProcesadoGenerarTabla()
 
             ' The checks record messages and set bError, and the note is saved only if none of
