@@ -60,6 +60,7 @@ Partial Public Class Expediente
                 ' Id_Domicilio makes CInt throw and fails the whole call.
                 mdbDataComand2 = ComponentesDeServidor.Consultas.dbCmdSelectDatosGeoreferencias(CInt(dr("Id_Domicilio")))
                 Database.Item("DBCentral").GetDataSetFromQuery(mdbDataComand2, dsResultado, "Georeferencias")
+                mdbDataComand2.Dispose()
                 If dsResultado.Tables("Georeferencias").Rows.Count > 0 Then
                     ' Database nulls become "", so callers see an empty string rather than
                     ' DBNull.
@@ -107,7 +108,7 @@ Partial Public Class Expediente
                     If Integer.TryParse(sId.Trim, iId) Then lIds.Add(iId.ToString)
                 Next
                 Dim dvDatos As DataView
-                dvDatos = New DataView(dsResultado.Tables("Emplazamientos"), "id_emplazamiento in (" & String.Join(",", lIds) & ")", "", DataViewRowState.CurrentRows)
+                dvDatos = New DataView(dsResultado.Tables("Emplazamientos"), If(lIds.Count = 0, "1 = 0", "id_emplazamiento in (" & String.Join(",", lIds) & ")"), "", DataViewRowState.CurrentRows)
                 ' DataView.ToTable keeps the source table's name, so the unfiltered table must
                 ' leave the set first or the filtered one would clash on the name
                 ' "Emplazamientos".
