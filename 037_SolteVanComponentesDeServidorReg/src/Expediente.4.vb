@@ -29,6 +29,7 @@ Partial Public Class Expediente
         Dim dbCmdSelectXmlExpediente, dbCmdSelectXmlDocumentos, dbCmdSelectXmlColegiado, dbCmdSelectXMLDocumentacionDeObjetosUnicosDeExpediente, dbCmdSelectXMLDireccionesColegiado, dbCmdSelectXMLSituacionExpediente, dbCmdSelectXMLEncargados, dbCmdSelectXMLFacultativosColaboradores, dbCmdSelectXMLCoordinadores, dbCmdPrincipales, dbCmdSecundarios, dbCmdSelectXMLOpcionesMenu, dbCmdSelectXMLDireccionesEntidad As IDbCommand
 
         Dim dbTransLocal As IDbTransaction
+        Dim bTransLocalConfirmada As Boolean
         Dim dbConn As IDbConnection
         Dim dtDelegacionExpediente As DataTable
         Dim iIdEntidadDelegacion As Integer
@@ -220,6 +221,7 @@ Partial Public Class Expediente
                 ' Only the local transaction is committed here. A caller's transaction stays
                 ' open for the caller.
                 dbTransLocal.Commit()
+                bTransLocalConfirmada = True
             End If
 
             'INFORMACION ADICIONAL EXCLUSIVA DE COAATs (fecha de aviso para pagos del seguro, cuota de visado proporcional...):
@@ -276,14 +278,14 @@ Partial Public Class Expediente
         Catch exLog As Generic.Log.LogSavedException
             ' Only a locally opened transaction is rolled back. A caller's transaction is left
             ' for the caller to handle.
-            If Not dbTransLocal Is Nothing Then
+            If Not dbTransLocal Is Nothing AndAlso Not bTransLocalConfirmada Then
                 dbTransLocal.Rollback()
             End If
             Throw exLog
         Catch ex As Exception
             ' Any exception not yet logged is logged once and replaced by LogSavedException,
             ' so callers always see that one type.
-            If Not dbTransLocal Is Nothing Then
+            If Not dbTransLocal Is Nothing AndAlso Not bTransLocalConfirmada Then
                 dbTransLocal.Rollback()
             End If
             Log.Server.LogServer.SaveErrorInLogFile(ex)
@@ -559,6 +561,7 @@ Partial Public Class Expediente
 
     Public Function BorrarExpediente(ByVal iIdExpediente As Integer) As Integer
         Dim dbTrans As IDbTransaction
+        Dim bTransConfirmada As Boolean
         Dim dbConn As IDbConnection
 
         Dim iResultado As Integer
@@ -587,6 +590,7 @@ Partial Public Class Expediente
                 If iResultado = 1 Then
                     'Commit
                     dbTrans.Commit()
+                    bTransConfirmada = True
 
                     'CreaPerfiles= True DispositivoTrabajo = 2 (Expedientes) y Tipo = 1 (Trabajando)
                     If sCodExpediente <> "" Then
@@ -606,12 +610,12 @@ Partial Public Class Expediente
         Catch exLog As Generic.Log.LogSavedException
             ' Rollback runs only when the transaction was opened, which it is not when the
             ' dependency check throws.
-            If Not dbTrans Is Nothing Then
+            If Not dbTrans Is Nothing AndAlso Not bTransConfirmada Then
                 dbTrans.Rollback()
             End If
             Throw exLog
         Catch ex As Exception
-            If Not dbTrans Is Nothing Then
+            If Not dbTrans Is Nothing AndAlso Not bTransConfirmada Then
                 dbTrans.Rollback()
             End If
             Log.Server.LogServer.SaveErrorInLogFile(ex)
