@@ -99,6 +99,8 @@ Partial Public Class Expediente
                 ' Each insert runs on its own, outside any transaction. A failure part-way leaves
                 ' the attributes already inserted in place and the rest missing.
                 Database.Item("DBCentral").ExecuteQuery(dbcomand2)
+                dbcomand2.Dispose()
+                dbcomand2 = Nothing
             Next
         Catch SavedExcep As Generic.Log.LogSavedException
             Throw SavedExcep
