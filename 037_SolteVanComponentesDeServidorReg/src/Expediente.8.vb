@@ -95,7 +95,7 @@ Partial Public Class Expediente
             ' Timestamp components are joined without zero padding; for example, month 1 and day
             ' 11 give the same "111" as month 11 and day 1. The text only seeds the file name hash
             ' below.
-            firmaEstructuraXML = marcaTiempoFecha.Year & marcaTiempoFecha.Month & marcaTiempoFecha.Day & marcaTiempoFecha.Hour & marcaTiempoFecha.Minute & marcaTiempoFecha.Second & marcaTiempoFecha.Millisecond
+            firmaEstructuraXML = marcaTiempoFecha.Year & marcaTiempoFecha.Month & marcaTiempoFecha.Day & marcaTiempoFecha.Hour & marcaTiempoFecha.Minute & marcaTiempoFecha.Second & marcaTiempoFecha.Millisecond & Guid.NewGuid().ToString("N")
 
             rutaDirectorioCompresionXML = Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CompressionPathConcellos")
 
@@ -116,8 +116,8 @@ Partial Public Class Expediente
             rutaDirectorioCompresionXML = Path.Combine(rutaDirectorioCompresionXML, Utilities.GeneraHash(firmaEstructuraXML).Substring(0, 12) & ".xml")
 
             serializador = New XmlSerializer(GetType(Expediente.Trabajo_Profesional))
-            ' The temporary file exists from this point on. It is removed only after its content
-            ' has been read back.
+            ' The temporary file exists from this point on. It is removed once its content has
+            ' been read back, or in Finally when the call ends early.
             streamwriter = New StreamWriter(rutaDirectorioCompresionXML)
 
             listaHash = New ArrayList
@@ -326,11 +326,11 @@ Partial Public Class Expediente
                         End If
                         If dsExpedientes.Tables(TABLA_DOCUMENTOS).Columns.IndexOf("Id_Tipo_Rama") <> -1 AndAlso Not drDocumento.Item("Id_Tipo_Rama") Is DBNull.Value Then
                             oNodoDocumento.Identificador_Tipo_Rama = CInt(drDocumento.Item("Id_Tipo_Rama"))
-                            ' The branch name here comes from the first Documentos_Ramas row, so a
-                            ' document with Id_Tipo_Rama in this branch needs at least one such
-                            ' row or indexing throws. Values other than 1, 2 and 3 leave Tipo_Rama
+                            ' The branch name here comes from the first Documentos_Ramas row, or
+                            ' from the document's own Id_Tipo_Rama when there is no such row.
+                            ' Values other than 1, 2 and 3 leave Tipo_Rama
                             ' unset.
-                            Select Case adrDocumentosRama(0).Item("Id_Tipo_Rama")
+                            Select Case If(adrDocumentosRama.Length > 0, adrDocumentosRama(0).Item("Id_Tipo_Rama"), drDocumento.Item("Id_Tipo_Rama"))
                                 Case 1
                                     oNodoDocumento.Tipo_Rama = ComponentesDeServidor.Constantes.TiposRamas.Arquitectura.ToString()
                                 Case 2
@@ -681,12 +681,11 @@ Partial Public Class Expediente
                                     If bEsDescargable Then
                                         listaHash.Add(oArchivo.Hash)
                                         tipoRama = oNodoDocumento.Identificador_Tipo_Rama
-                                        If oTrabajoProfesional.Trazabilidad Then
+                                        If oTrabajoProfesional.Trazabilidad AndAlso tipoRama > 0 Then
                                             ' hashRama is indexed by tipoRama - 1, so
                                             ' Identificador_Tipo_Rama must lie between 1 and
-                                            ' NUM_RAMAS. A document with branch 0 gives index -1,
-                                            ' which throws and ends up logged and rethrown as
-                                            ' LogSavedException.
+                                            ' NUM_RAMAS. A document with branch 0 is not
+                                            ' compared and reports its files as unmodified.
                                             oArchivo.Modificado_Version_Anterior = Not hashRama(tipoRama - 1).Contains(oArchivo.Hash)
                                             oArchivo.Version_Anterior_Comparada = documentosRamas(tipoRama - 1)
                                         Else
@@ -796,7 +795,7 @@ Partial Public Class Expediente
                                             If bEsDescargable Then
                                                 listaHash.Add(oArchivo.Hash)
                                                 tipoRama = oNodoDocumento.Identificador_Tipo_Rama
-                                                If oTrabajoProfesional.Trazabilidad Then
+                                                If oTrabajoProfesional.Trazabilidad AndAlso tipoRama > 0 Then
                                                     oArchivo.Modificado_Version_Anterior = Not hashRama(tipoRama - 1).Contains(oArchivo.Hash)
                                                     oArchivo.Version_Anterior_Comparada = documentosRamas(tipoRama - 1)
                                                 Else
@@ -862,22 +861,24 @@ SiguienteElemento:
                     iIndiceDocumentos = iIndiceDocumentos + 1
 
                     nuevoDocumento = Not bResumen AndAlso bEsDescargable AndAlso oTrabajoProfesional.Trazabilidad
+                    tipoRama = oNodoDocumento.Identificador_Tipo_Rama
 
-                    ' After each downloadable document in a traceable work, the set for its branch
+                    ' After each downloadable document with a branch in a traceable work, the set for its branch
                     ' is replaced with this document's hashes and its version, so the next
                     ' document of the same branch compares against this one. The set is not reset
                     ' between expedientes, so the result depends on the order in which
                     ' GetInfoTrabajoProfesionalBBDD returns the rows.
-                    If nuevoDocumento Then
+                    If nuevoDocumento AndAlso tipoRama > 0 Then
 
                         hashRama(tipoRama - 1).Clear()
                         ' Clear followed by AddRange copies the hashes into the branch set, so
-                        ' clearing listaHash on the next line leaves that set intact.
+                        ' clearing listaHash below leaves that set intact; it is cleared after every
+                        ' document, so a document without a branch passes no hashes on.
                         hashRama(tipoRama - 1).AddRange(listaHash)
-                        listaHash.Clear()
                         documentosRamas(tipoRama - 1) = infoVersion
 
                     End If
+                    listaHash.Clear()
 
                 Next
 
@@ -900,7 +901,7 @@ SiguienteElemento:
             xmldoc.Load(rutaDirectorioCompresionXML)
 
             estructuraXML = xmldoc.OuterXml
-            ' If anything throws before this line, the file stays in the directory.
+            ' If anything throws before this line, Finally removes the file.
             File.Delete(rutaDirectorioCompresionXML)
 
             ' "00" in sResultado marks success.
@@ -925,6 +926,12 @@ SiguienteElemento:
         Finally
 
             serializador = Nothing
+            If streamwriter IsNot Nothing Then
+                streamwriter.Close()
+            End If
+            If rutaDirectorioCompresionXML IsNot Nothing AndAlso File.Exists(rutaDirectorioCompresionXML) Then
+                File.Delete(rutaDirectorioCompresionXML)
+            End If
             streamwriter = Nothing
             xmldoc = Nothing
             dsExpedientes = Nothing
