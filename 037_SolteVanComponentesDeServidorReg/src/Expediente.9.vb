@@ -86,7 +86,7 @@ Partial Public Class Expediente
         Try
 
             Dim ahora As DateTime = Now
-            Dim nombreFichero_Temporal As String = ahora.Year & ahora.Month & ahora.Day & ahora.Hour & ahora.Minute & ahora.Second & ahora.Millisecond
+            Dim nombreFichero_Temporal As String = ahora.Year & ahora.Month & ahora.Day & ahora.Hour & ahora.Minute & ahora.Second & ahora.Millisecond & Guid.NewGuid().ToString()
             nombreFichero = Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CompressionPathConcellos")
 
             If Not Directory.Exists(nombreFichero) Then
@@ -247,7 +247,7 @@ Partial Public Class Expediente
 
                             NodoDocumento_C.Identificador_Tipo_Rama = rDocumento("Id_Tipo_Rama")
 
-                            Select Case CInt(rRamas(0)("Id_Tipo_Rama"))
+                            Select Case CInt(If(rRamas.Length > 0, rRamas(0)("Id_Tipo_Rama"), rDocumento("Id_Tipo_Rama")))
                                 Case 1
                                     NodoDocumento_C.Tipo_Rama = TiposRamas.Proyecto.ToString()
                                 Case 2
@@ -334,11 +334,11 @@ Partial Public Class Expediente
                         envioAdministracion.Descargable = bDescargable
 
                         envioAdministracion.Descargado = True
-                        envioAdministracion.Fecha_Ultima_Descarga = DateTime.Parse("2011/09/27 1355:21")
+                        envioAdministracion.Fecha_Ultima_Descarga = Nothing
                     Else
-                        envioAdministracion.Autorizado = True
+                        envioAdministracion.Autorizado = False
                         envioAdministracion.Fecha_Autorizacion = Nothing
-                        envioAdministracion.Descargable = True
+                        envioAdministracion.Descargable = bDescargable
 
                         envioAdministracion.Descargado = False
                         envioAdministracion.Fecha_Ultima_Descarga = Nothing
@@ -371,10 +371,14 @@ Partial Public Class Expediente
                         dvVistaDeRamas.RowFilter = strSubcarpetas
                         dvVistaDeRamas.Sort = "Titulo DESC"
 
-                        Dim iIdEstructura As Integer = dvVistaDeRamas(0)("Id_Estructura")
-                        strSubcarpetas = "Id_Expediente = " & vidExpediente & " And Id_Documento = " & viCodigoDocumento & " And Id_Estructura_Padre = " & iIdEstructura
+                        If dvVistaDeRamas.Count > 0 Then
+                            Dim iIdEstructura As Integer = dvVistaDeRamas(0)("Id_Estructura")
+                            strSubcarpetas = "Id_Expediente = " & vidExpediente & " And Id_Documento = " & viCodigoDocumento & " And Id_Estructura_Padre = " & iIdEstructura
 
-                        rSubcarpetas = datos.Tables("Versiones_Estructuras_Archivos").Select(strSubcarpetas)
+                            rSubcarpetas = datos.Tables("Versiones_Estructuras_Archivos").Select(strSubcarpetas)
+                        Else
+                            rSubcarpetas = New DataRow() {}
+                        End If
 
 
                         iEst = 0
@@ -458,7 +462,7 @@ Partial Public Class Expediente
                                     If bDescargable Then
                                         lista.Add(Archivo.Hash)
                                         iIndiceTipoRama = NodoDocumento_C.Identificador_Tipo_Rama
-                                        If tp.Trazabilidad Then
+                                        If tp.Trazabilidad AndAlso iIndiceTipoRama > 0 Then
                                             Archivo.Modificado_Version_Anterior = Not listas_archivos_ramas(iIndiceTipoRama - 1).Contains(Archivo.Hash)
                                             Archivo.Version_Anterior_Comparada = sNumerosVersionAtras(iIndiceTipoRama - 1)
                                         Else
@@ -519,7 +523,7 @@ Partial Public Class Expediente
                                             If bDescargable Then
                                                 lista.Add(Archivo.Hash)
                                                 iIndiceTipoRama = NodoDocumento_C.Identificador_Tipo_Rama
-                                                If tp.Trazabilidad Then
+                                                If tp.Trazabilidad AndAlso iIndiceTipoRama > 0 Then
                                                     Archivo.Modificado_Version_Anterior = Not listas_archivos_ramas(iIndiceTipoRama - 1).Contains(Archivo.Hash)
                                                     Archivo.Version_Anterior_Comparada = sNumerosVersionAtras(iIndiceTipoRama - 1)
                                                 Else
@@ -555,13 +559,14 @@ Partial Public Class Expediente
                     NodosDocumento_C(iDoc) = NodoDocumento_C
                     iDoc += 1
 
-                    If bDescargable AndAlso tp.Trazabilidad AndAlso Not bResumen Then
+                    iIndiceTipoRama = NodoDocumento_C.Identificador_Tipo_Rama
+                    If bDescargable AndAlso tp.Trazabilidad AndAlso Not bResumen AndAlso iIndiceTipoRama > 0 Then
                         listas_archivos_ramas(iIndiceTipoRama - 1).Clear()
                         listas_archivos_ramas(iIndiceTipoRama - 1).AddRange(lista)
 
-                        lista.Clear()
                         sNumerosVersionAtras(iIndiceTipoRama - 1) = sNumeroVersionActual
                     End If
+                    lista.Clear()
 
                 Next
                 NodoExpediente_C.Documentos = NodosDocumento_C
@@ -593,6 +598,12 @@ Partial Public Class Expediente
         Finally
             oEAD = Nothing
             xmlser = Nothing
+            If Not escribir Is Nothing Then
+                escribir.Close()
+            End If
+            If Not nombreFichero Is Nothing AndAlso File.Exists(nombreFichero) Then
+                File.Delete(nombreFichero)
+            End If
             escribir = Nothing
             oXML = Nothing
             datos = Nothing
