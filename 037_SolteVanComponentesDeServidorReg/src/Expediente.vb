@@ -193,11 +193,13 @@ Partial Public Class Expediente
                 If bSecuencia Then
                     Try
                         ' The sequence is named by the prefix, so each office and two-digit year
-                        ' pair has its own counter. Any failure here gives counter 0, for example
-                        ' "0324" & "0000".
+                        ' pair has its own counter. If reading fails, the sequence is created at
+                        ' 0 and advanced once more, so the first code ends in 1, and a second
+                        ' failure goes to the outer handler.
                         iContador = Database.Item("DBCentral").Sequences.GetNextSequence(sPrefijo)
                     Catch exSecuencia As Exception
-                        iContador = 0
+                        Database.Item("DBCentral").Sequences.InitializeSequence(sPrefijo, 0)
+                        iContador = Database.Item("DBCentral").Sequences.GetNextSequence(sPrefijo)
                     End Try
                 Else
                     dbCmdUltimoCodigo = Consultas.dbCmdSelectUltimoCodigoDelegacion(sPrefijo)
@@ -549,12 +551,13 @@ Partial Public Class Expediente
     End Function
 
     ''' <summary>
-    ''' The dbTrans argument is overwritten by a new transaction opened here, so this insert commits
-    ''' or rolls back on its own, apart from any transaction the caller holds. The server date is
-    ''' passed as Date.MinValue.
+    ''' When dbTrans is given, the insert runs inside it and the caller commits or rolls back. When it
+    ''' is Nothing, a new transaction is opened here, so this insert commits or rolls back on its own.
+    ''' The server date is passed as Date.MinValue.
     ''' </summary>
     Public Function InsertarActualizacionExpediente(ByVal dbTrans As IDbTransaction, ByVal iIdExpediente As Integer, ByVal dFechaActualizacion As Date, ByVal bEsperandoImportacion As Boolean) As Integer
         Dim dbConn As IDbConnection = Nothing
+        If Not dbTrans Is Nothing Then Return InsertarActualizacionExpediente(dbTrans, iIdExpediente, dFechaActualizacion, bEsperandoImportacion, Date.MinValue)
         Try
             dbTrans = Database.Item("DBCentral").OpenTransaction()
             dbConn = dbTrans.Connection
@@ -605,8 +608,9 @@ Partial Public Class Expediente
     End Function
 
     Public Function ExpedienteEsperandoImportacion(ByVal iIdExpediente As Integer) As Boolean
+        Dim dbCmd As IDbCommand = Nothing
         Try
-            Dim dbCmd As IDbCommand = Consultas.dbCmdSelectEsperandoImportacionExpediente(iIdExpediente)
+            dbCmd = Consultas.dbCmdSelectEsperandoImportacionExpediente(iIdExpediente)
             Dim oResultado As Object = Database.Item("DBCentral").GetScalarFromQuery(dbCmd)
             Dim bEsperando As Boolean = False
             ' Only a result equal to 1 counts as waiting. No row, shown as Nothing, gives False.
@@ -618,6 +622,10 @@ Partial Public Class Expediente
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+                dbCmd = Nothing
+            End If
         End Try
     End Function
 End Class
