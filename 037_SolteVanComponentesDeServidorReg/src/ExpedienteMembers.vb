@@ -520,7 +520,7 @@ Partial Public Class Expediente
                 Next dr
 
                 'Si la borrador es la primera y posterior a la iniciada, no dejamos crear otra
-                If iIdEncomendaBorrador = iIdExpedienteEncomenda Then
+                If iIdEncomendaBorrador <> 0 AndAlso iIdEncomendaBorrador = iIdExpedienteEncomenda Then
                     bCrearNuevoTrabjo = False
                 End If
             End If
