@@ -286,8 +286,10 @@ Partial Public Class Expediente
                     ' repeats are queried again and left to the distinct step below. Because
                     ' the tracker starts at 0, a member id of 0 is never queried.
                     If pintNumColegiado <> drcolegiado("id_colegiado") Then
+                        If Not oCmd Is Nothing Then oCmd.Dispose()
                         oCmd = Consultas.dbCmdEncuentraExpedientesDeColegiado(drcolegiado.Item("id_colegiado"), ScodigoExpediente, iIdioma, stiposituacion, ssituacion, imunicipio, itipotrabajo, iclaseencargo, iestado, stipotitulo, stitulo, stiponombrepromotor, snombrepromotor, stiponifpromotor, snifpromotor, sentrefechaentrada, syfechaentrada, snumreg)
                         Database.Item("DBCentral").GetDataSetFromQuery(oCmd, ods, TABLA_EXPEDIENTE)
+                        oCmd.Dispose()
                         oCmd = Consultas.dbCmdEncuentraExpedientesDeColegiadoEnSociedad(drcolegiado.Item("id_colegiado"), ScodigoExpediente, iIdioma, stiposituacion, ssituacion, imunicipio, itipotrabajo, iclaseencargo, iestado, stipotitulo, stitulo, stiponombrepromotor, snombrepromotor, stiponifpromotor, snifpromotor, sentrefechaentrada, syfechaentrada, snumreg)
                         Database.Item("DBCentral").GetDataSetFromQuery(oCmd, ods, TABLA_EXPEDIENTE)
                         pintNumColegiado = drcolegiado.Item("id_colegiado")
@@ -302,6 +304,7 @@ Partial Public Class Expediente
                 ' A zero or self-referencing earlier id is not queried, which avoids loading
                 ' the same cases twice.
                 If iCodigoColegiadoPrincipal <> 0 And iCodigoColegiadoPrincipal <> iCodigoColegiado Then
+                    oCmd.Dispose()
                     oCmd = Consultas.dbCmdEncuentraExpedientesDeColegiado(iCodigoColegiadoPrincipal, ScodigoExpediente, iIdioma, stiposituacion, ssituacion, imunicipio, itipotrabajo, iclaseencargo, iestado, stipotitulo, stitulo, stiponombrepromotor, snombrepromotor, stiponifpromotor, snifpromotor, sentrefechaentrada, syfechaentrada, snumreg)
                     Database.Item("DBCentral").GetDataSetFromQuery(oCmd, ods, TABLA_EXPEDIENTE)
                 End If
@@ -558,7 +561,7 @@ Partial Public Class Expediente
     ''' visible. Returns 0 when no professional work is found.
     ''' </summary>
     Public Function DameTrabajoProfesionalDeExpediente(ByVal dbtrans As IDbTransaction, ByVal iIdExpediente As Integer) As Integer
-        Dim oCmd As IDbCommand
+        Dim oCmd As IDbCommand = Nothing
         Dim oDs As DataSet = New DataSet
         Dim iIdTrabajoProfesional As Integer
 
@@ -566,9 +569,11 @@ Partial Public Class Expediente
             oCmd = Consultas.dbCmdSelectDocumentos(iIdExpediente)
             oCmd.Transaction = dbtrans
             Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Documentos_Expediente")
+            oCmd.Dispose()
             oCmd = Consultas.dbCmdSelectExpediente(iIdExpediente)
             oCmd.Transaction = dbtrans
             Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Expediente")
+            oCmd.Dispose()
             oCmd = Consultas.dbCmdSelectTrabajoProfesionalExpediente(iIdExpediente)
             oCmd.Transaction = dbtrans
             Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Trabajo_Profesional_Expediente")
@@ -597,6 +602,7 @@ Partial Public Class Expediente
             Throw New LogSavedException
         Finally
             oDs = Nothing
+            If Not oCmd Is Nothing Then oCmd.Dispose()
 
         End Try
 
@@ -604,7 +610,7 @@ Partial Public Class Expediente
 
 
     Public Function DameTrabajoProfesionalDeExpedienteAntecedente(ByVal dbtrans As IDbTransaction, ByVal sCodigoExpediente As String) As Integer
-        Dim oCmd As IDbCommand
+        Dim oCmd As IDbCommand = Nothing
         Dim oDs As DataSet = New DataSet
         Dim iIdExpediente As Integer
 
@@ -616,6 +622,7 @@ Partial Public Class Expediente
             oCmd = Consultas.dbCmdSelectExpediente(iIdExpediente)
             oCmd.Transaction = dbtrans
             Database.Item("DBCentral").GetDataSetFromQuery(oCmd, oDs, "Expediente_Antecedente")
+            oCmd.Dispose()
 
             oCmd = Consultas.dbCmdSelectTrabajoProfesionalExpediente(iIdExpediente)
             oCmd.Transaction = dbtrans
@@ -634,6 +641,7 @@ Partial Public Class Expediente
             Throw New LogSavedException
         Finally
             oDs = Nothing
+            If Not oCmd Is Nothing Then oCmd.Dispose()
 
         End Try
 
