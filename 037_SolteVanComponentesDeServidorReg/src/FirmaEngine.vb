@@ -104,8 +104,8 @@ Partial Public Class FirmaEngine
         Dim dsDocumentosPendientesdeFirmar As DataSet
         Dim oEstructuraDoc As EstructuraDocumental
 
-        ' Thread.Sleep sits inside the Try, so any failure that reaches the outer Catch starts
-        ' the next pass at once, with no wait.
+        ' Thread.Sleep also runs in the outer Catch, so a failure that reaches it waits
+        ' before the next pass.
         While bEndTestingThread = False
             Try
                 Try
@@ -123,11 +123,9 @@ Partial Public Class FirmaEngine
                     ' during processing do not affect the enumeration.
                     For Each rowExpedienteDocumento As DataRow In Vista.ToTable().Copy().Rows
                         Dim dsEstructura As DataSet = Nothing
-                        ' A VB local declared inside a loop keeps its value between
-                        ' iterations, so if a failure happens before sCodExp is set, the mail
-                        ' carries the previous document's code, or nothing on the first
-                        ' document.
-                        Dim sCodExp As String
+                        ' sCodExp starts as "<id_Expediente>,<id_documento>" so that a failure
+                        ' before the code is obtained still names the current document.
+                        Dim sCodExp As String = rowExpedienteDocumento("id_Expediente").ToString() & "," & rowExpedienteDocumento("id_documento").ToString()
                         Try
                             ' Documents with physical handling are skipped entirely; no state
                             ' is inserted for them.
@@ -206,6 +204,7 @@ Partial Public Class FirmaEngine
                     Thread.Sleep(m_iTiempoRefrescoHilo)
                 Catch ex As Exception
                     LogServer.SaveErrorInLogFile(ex)
+                    Thread.Sleep(m_iTiempoRefrescoHilo)
                 End Try
             Finally
                 'lo meto en el Finally para que se ejecute siempre
@@ -280,10 +279,9 @@ Partial Public Class FirmaEngine
             'Recorremos las filas para ir mostrando todos los documentos asociados.
             Dim Documentacion = vbCrLf & vbCrLf & "Documentación afectada:" & vbCrLf
             For Each drowDocumento As DataRow In dsDocsConCertificadoIncorrectoAAnular.Tables(0).Rows
-                ' The check is a substring match against all the text built so far. A title
-                ' that already appears inside an earlier title or the header is skipped, not
-                ' only exact duplicates.
-                If Not Documentacion.Contains(drowDocumento("titulo")) Then
+                ' The check matches a whole line of the text built so far, so only titles
+                ' already listed are skipped.
+                If Not Documentacion.Contains(vbCrLf & " - " & drowDocumento("titulo") & vbCrLf) Then
                     Documentacion &= (" - " & drowDocumento("titulo") & vbCrLf)
                 End If
             Next
