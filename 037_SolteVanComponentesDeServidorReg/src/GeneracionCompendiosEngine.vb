@@ -74,6 +74,8 @@ Public Class GeneracionCompendiosEngine
       oEstructuras = New DataSet()
 
       Try
+        ' IntervaloCacheado is in minutes. The sleep below turns 15 into 900000 ms.
+        iTiempoRefresco = ConfigurationSettings.AppSettings("IntervaloCacheado")
         LogServer.SaveEventInLogFile("Inicio de Cacheado de estructuras doctales realizado a las: " & System.DateTime.Now.ToString)
         LogClient.SaveEventInRemoteLogFile("Inicio de Cacheado de estructuras doctales realizado a las: " & System.DateTime.Now.ToString)
         oEstructuraDocumental = New EstructuraDocumental
@@ -133,8 +135,6 @@ Public Class GeneracionCompendiosEngine
           Next
 
         End If
-        ' IntervaloCacheado is in minutes. The sleep below turns 15 into 900000 ms.
-        iTiempoRefresco = ConfigurationSettings.AppSettings("IntervaloCacheado")
         LogServer.SaveEventInLogFile("Fin Cacheado de estructuras doctales realizado a las: " & System.DateTime.Now.ToString)
         LogClient.SaveEventInRemoteLogFile("Cacheado de estructuras doctales realizado a las: " & System.DateTime.Now.ToString)
         DirBase = New DirectoryInfo(Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("DirectoryCache"))
@@ -149,7 +149,6 @@ Public Class GeneracionCompendiosEngine
 					DirEntrega.Delete(True)
 				End If
 			Next
-		System.Threading.Thread.Sleep(1000 * iTiempoRefresco * 60) 
 
 		Catch ex As LogSavedException
 
@@ -161,6 +160,7 @@ Public Class GeneracionCompendiosEngine
           oAccesoDatos = Nothing
         End If
       End Try
+      System.Threading.Thread.Sleep(1000 * iTiempoRefresco * 60)
     End While
   End Sub
 
