@@ -91,6 +91,7 @@ Public Class IntercambioDatos
             sXMLExportacion.Append("<Expediente>")
             sXMLExportacion.Append(DatosExpediente(iIdExpediente, True))
             sXMLExportacion.Append(DomiciliosDeExpediente(iIdExpediente, sXMLDomicilios))
+            sXMLExportacion.Append(ExpedientesRelacionados(iIdExpediente, sXMLExpRelacionados))
             sXMLExportacion.Append(AtributosDeExpediente(iIdExpediente))
             sXMLExportacion.Append(TarifasDeExpediente(iIdExpediente))
             sXMLExportacion.Append(TipologiasDeExpediente(iIdExpediente))
@@ -168,6 +169,7 @@ Public Class IntercambioDatos
                         dtsDomiciliosExpediente.Tables("DomiciliosExpediente")) & """"))
                 iIdDomicilio = CInt(dtsDomiciliosExpediente.Tables("DomiciliosExpediente").Rows.Item(iIndice).Item(ID_DOMICILIO))
                 dbCmdDomicilio = ConsultasIntercambioDatos.dbCmdSelectDomicilio(iIdDomicilio)
+                dtsDomicilio.Clear()
                 Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDomicilio, dtsDomicilio, "Domicilio")
                 If dtsDomicilio.Tables("Domicilio").Rows.Count > 0 Then
                     sXMLDomicilios.Append(Generic.ServiceComponents.XmlUtils.GetXMLFromDataRow(dtsDomicilio.Tables("Domicilio").Rows.Item(0), _
@@ -2004,7 +2006,7 @@ Public Class IntercambioDatos
                     Else
                         oValor = ensambladorSR.Attributes(iIndice).Value
                         If IsNumeric(oValor) Then
-                            sCamposInsert.Append(Database.Item("DBCentral").QueryLiteral.FromLong(CLng(oValor)))
+                            sCamposInsert.Append(Database.Item("DBCentral").QueryLiteral.FromNumber(oValor))
                         Else
                             If IsDate(oValor) Then
                                 sCamposInsert.Append(Database.Item("DBCentral").QueryLiteral.FromDateTime(CType(oValor, Date)))
