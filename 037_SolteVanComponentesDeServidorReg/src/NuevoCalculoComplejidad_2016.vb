@@ -857,6 +857,10 @@ Public Class NuevoCalculoComplejidad_2016
                         ' Traballo column is DBNull.
                         Dim tiene_complejidad_variable As Boolean
 
+                        If Not IsDBNull(fila("Id_traballo")) Then
+                            id_traballo = CType(fila("Id_traballo"), String)
+                        End If
+
                         Dim traballo As String
                         If Not IsDBNull(fila("Traballo")) Then
                             traballo = CType(fila("Traballo"), String)
@@ -1027,10 +1031,10 @@ Public Class NuevoCalculoComplejidad_2016
                             Dim Instalaciones As Boolean
                             Dim Acabados As Boolean
 
-                            Dim id_uso As Integer
-                            Dim Z_superficie As Double
+                            Dim id_uso As Integer = 0
+                            Dim Z_superficie As Double = 0
 
-                            Dim Fu_factor_uso As Double
+                            Dim Fu_factor_uso As Double = 0
                             Dim Fo_factor_obra As Double
 
                             'cada fila representa una planta
@@ -1150,7 +1154,11 @@ Public Class NuevoCalculoComplejidad_2016
                     ' Sr = Sr_superficie_reducida(S.c)
                     Sr_superficie_reducida = GetSr_Superficie_Reducida(Sc_superficie_calculo)
                     ' C= Sc*fo*fu*Sr/Sc
-                    C_complexidade_variable_total = Sc_superficie_calculo * DERRUBO_fo * DERRUBO_fu * Sr_superficie_reducida / Sc_superficie_calculo
+                    If Sc_superficie_calculo > 0 Then
+                        C_complexidade_variable_total = Sc_superficie_calculo * DERRUBO_fo * DERRUBO_fu * Sr_superficie_reducida / Sc_superficie_calculo
+                    Else
+                        C_complexidade_variable_total = 0
+                    End If
                     ' Sc cancels out, so C = 0.09 * Sr: Sr 280 gives 25.2.
                     EngadeParametroaCalculo(ParametrosCalculo.Superficie_de_referencia_Sr, Math.Round(Sr_superficie_reducida, 2).ToString)
                     EngadeParametroaCalculo(ParametrosCalculo.Fo_Global, Math.Round(DERRUBO_fo, 2).ToString)
@@ -1193,7 +1201,11 @@ Public Class NuevoCalculoComplejidad_2016
                     'Trabajos 19, 20: S.r.= Sreducida(S.c)
                     Sr_superficie_reducida = GetSr_Superficie_Reducida(Sc_superficie_calculo)
                     'C= Sc * fo * fu * Sr / Sc
-                    C_complexidade_variable_total = Sc_superficie_calculo * oFactor_fo * oFactor_fu * Sr_superficie_reducida / Sc_superficie_calculo
+                    If Sc_superficie_calculo > 0 Then
+                        C_complexidade_variable_total = Sc_superficie_calculo * oFactor_fo * oFactor_fu * Sr_superficie_reducida / Sc_superficie_calculo
+                    Else
+                        C_complexidade_variable_total = 0
+                    End If
                     EngadeParametroaCalculo(ParametrosCalculo.Superficie_de_referencia_Sr, Math.Round(Sr_superficie_reducida, 2).ToString)
                     EngadeParametroaCalculo(ParametrosCalculo.Fo_Global, Math.Round(oFactor_fo, 2).ToString)
                     EngadeParametroaCalculo(ParametrosCalculo.Fu_Global, Math.Round(oFactor_fu, 2).ToString)
@@ -2243,7 +2255,7 @@ Public Class NuevoCalculoComplejidad_2016
         For Each row As DataRow In dTable.Rows
             sHTMLBody.Append("<tr>")
             For i As Integer = 0 To dTable.Columns.Count - 1
-                sHTMLBody.AppendFormat("<td>{0}</td>", row(i))
+                sHTMLBody.AppendFormat("<td>{0}</td>", System.Net.WebUtility.HtmlEncode(row(i).ToString))
             Next
             sHTMLBody.Append("</tr>")
         Next
