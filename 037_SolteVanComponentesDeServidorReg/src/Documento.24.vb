@@ -506,7 +506,7 @@ Partial Public Class Documento
 
             'Hay que buscar ahora la dirección en la que se hizo el aviso original
             dbCmdDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(New Number(iIdEntidadOriginal), TiposDomicilios.Fiscal)
-            dbCmdDirecciones.Transaction = dbTransInterno
+            dbCmdDirecciones.Transaction = dbTrans
             Database.Item("DBCentral").GetDataSetFromQuery(dbCmdDirecciones, dSetResult, "DireccionesEntidadAvisoOriginal")
 
 
