@@ -38,9 +38,9 @@ Partial Friend Class EstructuraDocumentalBBDD
                     ' String.Compare here is case-sensitive, so only a title spelled exactly
                     ' "ENTREGA" is passed over as a candidate.
                     If Not String.Compare(sNombreEntrega, "ENTREGA") = 0 Then
-                        ' This is a text comparison, not a numeric one: between "A9" and "A10",
-                        ' "A9" wins because "9" sorts after "1".
-                        If sNombreEntrega > sNombreUltimaEntrega Then
+                        ' Titles with the same text and a trailing number compare by that number,
+                        ' so "A10" wins over "A9" (EsEntregaPosterior).
+                        If EsEntregaPosterior(sNombreEntrega, sNombreUltimaEntrega) Then
                             sNombreUltimaEntrega = dsEntregas.Tables("entregas").Rows(i)("titulo")
                             nNumeroEntrega = New Number(dsEntregas.Tables("entregas").Rows(i)("id_estructura"))
                         End If
@@ -103,7 +103,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                 For i = 0 To dsEntregas.Tables("Entregas").Rows.Count - 1
                     sNombreEntrega = dsEntregas.Tables("entregas").Rows(i)("titulo")
                     If Not String.Compare(sNombreEntrega, "ENTREGA") = 0 Then
-                        If sNombreEntrega > sNombreUltimaEntrega Then
+                        If EsEntregaPosterior(sNombreEntrega, sNombreUltimaEntrega) Then
                             sNombreUltimaEntrega = dsEntregas.Tables("entregas").Rows(i)("titulo")
                             nNumeroEntrega = New Number(dsEntregas.Tables("entregas").Rows(i)("id_estructura"))
                         End If
