@@ -221,7 +221,7 @@ Partial Public Class Documento
             dbCmd = SolteVan.ComponentesDeServidor.Consultas.dbCmdSelectDomicilios(iIdExpediente, 2)
             Generic.Databases.Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSetresp, "Emplazamiento")
             Try
-                ' Any failure while walking the sites is swallowed here, so the result
+                ' Any failure while walking the sites is logged here, and the result
                 ' reflects only the sites checked before the failure.
                 For Each drEmplazamiento In dSetresp.Tables("Emplazamiento").Rows
                     ' In the study environment the client variant of the external-agent query
@@ -237,6 +237,7 @@ Partial Public Class Documento
                     If dSetresp.Tables("Convenio").Rows.Count > 0 Then bExisteConvenio = True
                 Next
             Catch ex As Exception
+                LogServer.SaveErrorInLogFile(ex)
             End Try
             Return bExisteConvenio
         Catch ex As Log.LogSavedException
@@ -272,7 +273,7 @@ Partial Public Class Documento
                 If dSetresp.Tables("Tipos_Documentos_Titulos").Rows.Count > 0 AndAlso _
                     dSetresp.Tables("Tipos_Documentos_Titulos").Rows(0)("Valido_En_Municipios") IsNot DBNull.Value AndAlso _
                     Not (dSetresp.Tables("Tipos_Documentos_Titulos").Rows(0)("Valido_En_Municipios") = "") AndAlso _
-                    ("," & dSetresp.Tables("Tipos_Documentos_Titulos").Rows(0)("Valido_En_Municipios").ToString).IndexOf("," & drEmplazamiento("id_municipio") & ",") = -1 _
+                    ("," & dSetresp.Tables("Tipos_Documentos_Titulos").Rows(0)("Valido_En_Municipios").ToString & ",").IndexOf("," & drEmplazamiento("id_municipio") & ",") = -1 _
                     Then
                     bEsValido = False
                 End If
