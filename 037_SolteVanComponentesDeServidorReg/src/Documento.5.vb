@@ -142,6 +142,7 @@ Partial Public Class Documento
                     End If
                 Catch ex As Exception
                     ' si falla el método de Obtener el Estado de la Documentacion dejamos el estado por defecto 0
+                    LogServer.SaveErrorInLogFile(ex)
                 End Try
             End If
 

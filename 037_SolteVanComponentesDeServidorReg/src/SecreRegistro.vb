@@ -179,7 +179,7 @@ Public Class SecreRegistro
                     ds.Tables(TABLA_REGISTRO).Rows(0)("DocumentacionNumero") = pathSERVER.GetDocumentacionNumeroFicheros(sRutaDel, sRutaAl)
                 End If
             Catch ex As Exception
-
+                LogServer.SaveErrorInLogFile(ex)
             End Try
 
             Return ds
