@@ -485,7 +485,7 @@ Partial Public Class Expediente
                         oNodoEnvio.Fecha_Autorizacion = dtFechaAutorizacion
                         oNodoEnvio.Descargable = bEsDescargable
                         oNodoEnvio.Descargado = True
-                        oNodoEnvio.Fecha_Ultima_Descarga = #9/27/2011 1:55:21 PM#
+                        oNodoEnvio.Fecha_Ultima_Descarga = Nothing
                     Else
                         oNodoEnvio.Autorizado = False
                         oNodoEnvio.Fecha_Autorizacion = Nothing
