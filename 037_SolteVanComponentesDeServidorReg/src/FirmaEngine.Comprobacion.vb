@@ -36,6 +36,7 @@ Partial Public Class FirmaEngine
                 Thread.Sleep(m_iTiempoRefrescoHilo)
             Catch ex As Exception
                 LogServer.SaveErrorInLogFile(ex)
+                Thread.Sleep(m_iTiempoRefrescoHilo)
             End Try
         End While
     End Sub
