@@ -1174,6 +1174,8 @@ Public Class NuevoCalculoComplejidad_2021
                         'Coge todos los grupos di tipo de tramitación para el idioma - fase - grupo obra (de con xuntas - a subestacion de electricidad)  y tipo tramitación ( usualmente visado)
                         For Each fila As DataRow In dSet_Grupos_Tramitacions_Traballos.Tables("Tipos_Wizard_Documentos_Grupos_Tematicos").Rows
 
+                            If Not IsDBNull(fila("Id_traballo")) Then id_traballo = CType(fila("Id_traballo"), String)
+
                             'RECOGE EL NOMBRE DEL TIPO DE TRABAJO PARA EL IDIOMA
                             If Not IsDBNull(fila("Traballo")) Then nome_tipo_traballo = fila("Traballo")
 
@@ -1449,14 +1451,14 @@ Public Class NuevoCalculoComplejidad_2021
                                 'segun las obras realizadas en el nivel se consulta cual es el factor obra
                                 'Determina el ID del ID_caso_fo a aplicar encada caso según el tipo de obras realizar en ese nivel
                                 Dim id_caso_fo As fo_Casos = Get_ID_Caso_Fo_Factor_Obra(Edificacion, Mayor_Estructura, Mayor_Envolvente, Mayor_Reforma_Interior, Instalaciones, Acabados)
-                                Dim id_tipo_trabajo_uso As Int32
-                                Dim fu_factor_uso As Double
+                                Dim id_tipo_trabajo_uso As Int32 = 0
+                                Dim fu_factor_uso As Double = 0
                                 If Not IsDBNull(fila("Id_Uso")) Then
                                     id_tipo_trabajo_uso = fila("Id_Uso")
                                     fu_factor_uso = GetFu_Factor_Uso(id_tipo_trabajo_uso)
                                 End If
 
-                                Dim superficie As Double
+                                Dim superficie As Double = 0
 
                                 If Not IsDBNull(fila("superficie")) Then
                                     ' The level surface is multiplied by its number of floors, so
@@ -1572,7 +1574,11 @@ Public Class NuevoCalculoComplejidad_2021
                     ' Sc is multiplied and then divided out again, so whenever Sc is not zero the
                     ' result equals DERRUBO_fo × DERRUBO_fu × Sr = 0.09 × Sr. Sc only chooses the
                     ' interval that Sr comes from.
-                    C_complexidade_variable_total = Sc_superficie_calculo * DERRUBO_fo * DERRUBO_fu * Sr_superficie_reducida / Sc_superficie_calculo
+                    If Sc_superficie_calculo > 0 Then
+                        C_complexidade_variable_total = Sc_superficie_calculo * DERRUBO_fo * DERRUBO_fu * Sr_superficie_reducida / Sc_superficie_calculo
+                    Else
+                        C_complexidade_variable_total = 0
+                    End If
                     'Añade los paramétros que se usan para el calculo
                     EngadeParametroaCalculo(ParametrosCalculo.Superficie_Referencia, Math.Round(Sr_superficie_reducida, 2).ToString)
                     EngadeParametroaCalculo(ParametrosCalculo.Fo_Global, Math.Round(DERRUBO_fo, 2).ToString)
@@ -1624,7 +1630,11 @@ Public Class NuevoCalculoComplejidad_2021
                     Sr_superficie_reducida = GetSr_Superficie_Reducida(Sc_superficie_calculo)
                     ' As in demolition, Sc cancels out, so C equals fc × fu × Sr. Planeamento
                     ' gives 0.25 × 0.6 = 0.15 × Sr, and Urbanizacion gives 0.5 × 0.6 = 0.30 × Sr.
-                    C_complexidade_variable_total = Sc_superficie_calculo * fc_factor_complexidade * fu_factor_uso * Sr_superficie_reducida / Sc_superficie_calculo
+                    If Sc_superficie_calculo > 0 Then
+                        C_complexidade_variable_total = Sc_superficie_calculo * fc_factor_complexidade * fu_factor_uso * Sr_superficie_reducida / Sc_superficie_calculo
+                    Else
+                        C_complexidade_variable_total = 0
+                    End If
 
                     EngadeParametroaCalculo(ParametrosCalculo.Superficie_Referencia, Math.Round(Sr_superficie_reducida, 2).ToString)
                     EngadeParametroaCalculo(ParametrosCalculo.Complexidade_Variable_Calculada, Math.Round(C_complexidade_variable_total, 2).ToString)
@@ -2973,7 +2983,7 @@ Public Class NuevoCalculoComplejidad_2021
         For Each row As DataRow In dTable.Rows
             tbody.Append("<tr>")
             For i As Integer = 0 To dTable.Columns.Count - 1
-                tbody.AppendFormat("<td>{0}</td>", row(i))
+                tbody.AppendFormat("<td>{0}</td>", System.Net.WebUtility.HtmlEncode(row(i).ToString))
             Next
             tbody.Append("</tr>")
         Next
