@@ -329,6 +329,7 @@ Partial Public Class Expediente
         ' template. The generator is given file paths, not the XML string.
         Dim frGenerator As OfficeReport = New OfficeReport()
         Dim oXmlDoc As XmlDocument
+        Dim sFileXML As String = Nothing
         Try
 
             Dim sXML As String = GetXmlDatosLibroOrdenes(iIdExpediente, iIdDocumento, iIdOrden, dSetDatos, bBorrador)
@@ -336,7 +337,7 @@ Partial Public Class Expediente
             ' For expediente 1234 this gives LibroOrdenes_1234_<ticks>.xml in the configured
             ' temporary directory. The tick count separates repeated generations for the same
             ' expediente.
-            Dim sFileXML As String = Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("DirectorioTemporalGeneracionInformes") & "\LibroOrdenes_" & iIdExpediente.ToString & "_" & System.DateTime.Now.Ticks.ToString & ".xml"
+            sFileXML = Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("DirectorioTemporalGeneracionInformes") & "\LibroOrdenes_" & iIdExpediente.ToString & "_" & System.DateTime.Now.Ticks.ToString & ".xml"
 
             oXmlDoc = New XmlDocument()
             ' LoadXml parses the string first, so malformed XML throws before any file is written.
@@ -368,6 +369,13 @@ Partial Public Class Expediente
         Finally
             frGenerator = Nothing
             oXmlDoc = Nothing
+            Try
+                If Not sFileXML Is Nothing AndAlso System.IO.File.Exists(sFileXML) Then
+                    System.IO.File.Delete(sFileXML)
+                End If
+            Catch exDel As Exception
+                LogServer.SaveErrorInLogFile(exDel)
+            End Try
 
         End Try
 

@@ -264,9 +264,9 @@ Partial Public Class PdfManager
     ''' registered here.
     ''' </summary>
     Public Function GenerarCertificadoColegiación(ByVal iIdColegiado As Integer, ByVal iIdIdioma As Integer, ByVal iIdDelegacion As Integer) As Byte()
+        Dim rutaCertificadoTemporal As String = Nothing
         Try
             Dim sRutaCertificado As String
-            Dim rutaCertificadoTemporal As String
 
             Dim dSetColegiado As New DataSet
 
@@ -292,11 +292,6 @@ Partial Public Class PdfManager
 
             oImagen = oInforme.oGetBytesInformeXslFo(rutaCertificadoTemporal, sRutaCertificado)
 
-            ' Deletion runs only after the report call returns. If that call throws, the XML stays
-            ' in the temporary directory.
-            If File.Exists(rutaCertificadoTemporal) Then
-                File.Delete(rutaCertificadoTemporal)
-            End If
             Return oImagen
         Catch exLog As LogSavedException
             Throw exLog
@@ -304,7 +299,14 @@ Partial Public Class PdfManager
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
         Finally
-
+            ' The temporary XML is removed whether the report call returned or threw.
+            Try
+                If Not rutaCertificadoTemporal Is Nothing AndAlso File.Exists(rutaCertificadoTemporal) Then
+                    File.Delete(rutaCertificadoTemporal)
+                End If
+            Catch exDel As Exception
+                LogServer.SaveErrorInLogFile(exDel)
+            End Try
         End Try
     End Function
 
