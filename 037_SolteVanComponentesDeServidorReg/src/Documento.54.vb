@@ -258,8 +258,7 @@ Partial Public Class Documento
         Dim obrArquitecto As New SolteVan.ComponentesDeServidor.Arquitectos.Arquitecto
         Try
 
-            ' Resources are loaded for language 4 whatever iIdioma says.
-            CargarRecursosEnIdioma(4)
+            CargarRecursosEnIdioma(iIdioma)
 
             dtableMensajesProcesado = WebCeMensajesProcesadoGenerarTabla()
 
@@ -469,7 +468,7 @@ Partial Public Class Documento
         Dim bTrabajoModificado As Boolean
         Dim dSetResult As New DataSet
         Try
-            CargarRecursosEnIdioma(4)
+            CargarRecursosEnIdioma(IdIdioma)
             dTableMensajesProcesado = WebCeMensajesProcesadoGenerarTabla()
             ' The data is updated only if neither the selection check nor the already-processed
             ' check flags the work.

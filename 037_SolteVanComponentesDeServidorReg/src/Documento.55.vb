@@ -31,7 +31,7 @@ Partial Public Class Documento
         Dim bError As Boolean
 
         Try
-            Utilidades.CargarRecursosEnIdioma(4)
+            Utilidades.CargarRecursosEnIdioma(IdIdioma)
             dTableErrores = WebCeMensajesProcesadoGenerarTabla()
 
             'Compueba que existe el Trabajo
@@ -88,7 +88,7 @@ Partial Public Class Documento
         Dim iResultadoBorrarTrabajo As Integer
 
         Try
-            Utilidades.CargarRecursosEnIdioma(4)
+            Utilidades.CargarRecursosEnIdioma(IdIdioma)
             dTableErrores = WebCeMensajesProcesadoGenerarTabla()
 
             'Compueba que existe el Trabajo
