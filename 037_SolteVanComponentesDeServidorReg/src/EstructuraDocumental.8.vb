@@ -661,6 +661,7 @@ Partial Public Class EstructuraDocumental
             Throw New LogSavedException
         Finally
             ds = Nothing
+            If m_clsZip IsNot Nothing Then m_clsZip.CloseCurrentZipFile()
             m_clsZip = Nothing
         End Try
     End Function
