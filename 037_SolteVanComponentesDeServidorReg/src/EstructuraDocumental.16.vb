@@ -170,6 +170,7 @@ Partial Public Class EstructuraDocumental
             If Not oStream Is Nothing Then oStream.Close()
             oStream = Nothing
             dsDocumento = Nothing
+            If oZip IsNot Nothing Then oZip.Dispose()
             oZipManager = Nothing
         End Try
 
