@@ -466,14 +466,14 @@ Partial Public Class EstructuraDocumental
                     ' reported as two separate messages.
                     If File.Exists(strRutaControl) Then
                         If Not oEstructDoc.CompruebaStampFile(strRutaControl) Then
-                            strMensajeError = strMensajeError & "<li> " & Generic.ServiceComponents.IOUtils.GetFileNameFromPath(strRutaControl) & "</li> "
+                            strMensajeError = strMensajeError & "<li> " & System.Web.HttpUtility.HtmlEncode(Generic.ServiceComponents.IOUtils.GetFileNameFromPath(strRutaControl)) & "</li> "
                             bHayIncidenciasQueImpidenOperacion = True
                         End If
                     Else
                         ' A file that cannot be found blocks the close just as an unstamped one
                         ' does.
                         bHayIncidenciasQueImpidenOperacion = True 'No encuentra el archivo sellado, no debería cerrar el trabajo.
-                        strMensajeErrorFicheroNoEncontrado = strMensajeErrorFicheroNoEncontrado & "<li> " & Generic.ServiceComponents.IOUtils.GetFileNameFromPath(strRutaControl) & "</li> "
+                        strMensajeErrorFicheroNoEncontrado = strMensajeErrorFicheroNoEncontrado & "<li> " & System.Web.HttpUtility.HtmlEncode(Generic.ServiceComponents.IOUtils.GetFileNameFromPath(strRutaControl)) & "</li> "
                     End If
                 End If
             Next
