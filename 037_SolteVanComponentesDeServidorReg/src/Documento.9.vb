@@ -147,10 +147,10 @@ Partial Public Class Documento
 
             If dbTransGlobal Is Nothing Then dbtrans.Commit()
         Catch ex As LogSavedException
-            If dbTransGlobal Is Nothing Then dbtrans.Rollback()
+            If dbTransGlobal Is Nothing AndAlso dbtrans IsNot Nothing Then dbtrans.Rollback()
             Throw ex
         Catch exc As Exception
-            If dbTransGlobal Is Nothing Then dbtrans.Rollback()
+            If dbTransGlobal Is Nothing AndAlso dbtrans IsNot Nothing Then dbtrans.Rollback()
             LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException
         Finally
