@@ -507,7 +507,7 @@ Private Function WebCeEsExpedienteDeIdEntidadParaConsulta(ByVal iIdExpediente As
 
 			'Comprobamos si el trabajo es tratado por el colegio, en cuyo caso es válido para la entidad
 
-			Dim iResultadoTrabajoTratadoColegio As Byte
+			Dim iResultadoTrabajoTratadoColegio As Integer
 			iResultadoTrabajoTratadoColegio = oDocumento.WebCeComprobacionesPermisosEsTrabajoDeIdEntidad(iIdExpediente, 0, iIdEntidad)
 
 			If iResultadoTrabajoTratadoColegio > 0 Then iResult = 1
@@ -542,8 +542,8 @@ Public Function WebCeComprobacionesPermisosEsExpedienteDeIdEntidadParaOperar(ByV
 	Dim dbcmd As IDbCommand
 	Dim dSetDeConsulta As New DataSet
 	Dim iResult As Byte
-	Dim iResultadoExisteResultado As Byte
-	Dim iResultadoEsTrabajoDeIdEntidad As Byte
+	Dim iResultadoExisteResultado As Integer
+	Dim iResultadoEsTrabajoDeIdEntidad As Integer
 
 	Dim oDocumento As New Documento
 
@@ -605,7 +605,7 @@ Public Function WebCeComprobacionesPermisosEsExpedienteDeIdEntidadParaOperar(ByV
 		Else
 
 
-			Dim iResultadoTrabajoTratadoColegio As Byte
+			Dim iResultadoTrabajoTratadoColegio As Integer
 			'Verifica si es un trabajo tratado porel colegio
 			iResultadoTrabajoTratadoColegio = oDocumento.WebCeComprobacionesPermisosEsTrabajoDeIdEntidad(iIdExpediente, iResultadoExisteResultado, iIdEntidad)
 
