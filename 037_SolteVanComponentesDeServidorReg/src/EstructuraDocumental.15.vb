@@ -374,7 +374,7 @@ Partial Public Class EstructuraDocumental
 
             If System.IO.File.Exists(sRutaAbsArchivo) Then
                 oFichero = New System.IO.FileStream(sRutaAbsArchivo, _
-                    System.IO.FileMode.Open)
+                    System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
 
                 ' Calculo el tamaño de la parte que debo mandar
                 Dim iTamMax As Integer = iSizeParte * 1024 * 1024

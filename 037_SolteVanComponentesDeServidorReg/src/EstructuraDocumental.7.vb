@@ -435,12 +435,13 @@ Partial Public Class EstructuraDocumental
             If iID <> -1 Then   ' primer caso no existe el certificado
 
                 If File.Exists(sFilepdf) Then
-                    Dim oFile As Stream = New FileStream(sFilepdf, FileMode.Open)
-                    Dim bytes(CInt(oFile.Length) - 1) As Byte
-                    oFile.Read(bytes, 0, CInt(oFile.Length))
-                    oFile.Close()
+                    Using oFile As Stream = New FileStream(sFilepdf, FileMode.Open, FileAccess.Read, FileShare.Read)
+                        Dim bytes(CInt(oFile.Length) - 1) As Byte
+                        oFile.Read(bytes, 0, CInt(oFile.Length))
+                        oFile.Close()
 
-                    Return bytes
+                        Return bytes
+                    End Using
 
                 End If
 
