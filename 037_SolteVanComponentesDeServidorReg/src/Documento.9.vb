@@ -634,14 +634,14 @@ Partial Public Class Documento
                 If (Not Constantes.TORNERA) And (Not bIgnorarResincro) Then MarcarDocumentoParaResincronizar(iIdExpediente, iIdDocumento, oAuditValues)
             End If
         Catch ex As LogSavedException
-            If dbtransCentralNav IsNot Nothing Then dbtransCentralNav.Rollback()
+            If dbtransCentralNav IsNot Nothing AndAlso dbtransCentralNav.Connection IsNot Nothing Then dbtransCentralNav.Rollback()
             ' A caller's transaction is never rolled back here, so the caller must roll it
             ' back after catching LogSavedException.
-            If dbtransGlobal Is Nothing Then If dbtrans IsNot Nothing Then dbtrans.Rollback()
+            If dbtransGlobal Is Nothing Then If dbtrans IsNot Nothing AndAlso dbtrans.Connection IsNot Nothing Then dbtrans.Rollback()
             Throw ex
         Catch exc As Exception
-            If dbtransCentralNav IsNot Nothing Then dbtransCentralNav.Rollback()
-            If dbtransGlobal Is Nothing Then If dbtrans IsNot Nothing Then dbtrans.Rollback()
+            If dbtransCentralNav IsNot Nothing AndAlso dbtransCentralNav.Connection IsNot Nothing Then dbtransCentralNav.Rollback()
+            If dbtransGlobal Is Nothing Then If dbtrans IsNot Nothing AndAlso dbtrans.Connection IsNot Nothing Then dbtrans.Rollback()
             LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException
         Finally
