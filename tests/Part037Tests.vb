@@ -325,4 +325,184 @@ Public Class Part037Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Issue 70, Documento.4.vb: a member's equivalences "14" then "4" (functions 1 and 2 in order) both reach
+    ''' ids_funciones; "4" is not taken for a part of "14,".
+    ''' </summary>
+    <Test>
+    Public Sub FuncionesDeColegiadoConEquivalenciaSufijoDeOtra()
+        Dim oDatabase As DBProvider = ConDocumento()
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO Tipos_Documentos_Funciones_Colegiados (id_Funcion, Codigo, Equivalencia_Nuevas_Funciones, Equivalencia_Nuevas_Funciones_Codigo) VALUES (1, 'F1', '14', 'N14');" & vbLf &
+            "INSERT INTO Tipos_Documentos_Funciones_Colegiados (id_Funcion, Codigo, Equivalencia_Nuevas_Funciones, Equivalencia_Nuevas_Funciones_Codigo) VALUES (2, 'F2', '4', 'N4');" & vbLf &
+            "INSERT INTO Documentos_Colegiados_Funciones (Id_Expediente, Id_Documento, Id_Colegiado, Id_Funcion, Fecha_Inicial) VALUES (1, 2, 1234, 1, '2024-01-01');" & vbLf &
+            "INSERT INTO Documentos_Colegiados_Funciones (Id_Expediente, Id_Documento, Id_Colegiado, Id_Funcion, Fecha_Inicial) VALUES (1, 2, 1234, 2, '2024-01-01');" & vbLf)
+        Dim dtColegiados As New DataTable("Colegiados")
+        dtColegiados.Columns.Add("id_expediente", GetType(Integer))
+        dtColegiados.Columns.Add("id_documento", GetType(Integer))
+        dtColegiados.Columns.Add("id_colegiado", GetType(Integer))
+        dtColegiados.Rows.Add(1, 2, 1234)
+
+        Call New Documento().PreparaTablaConFuncionesDeColegiado(Nothing, dtColegiados)
+
+        Check.AreEqual("14,4", dtColegiados.Rows(0)("ids_funciones").ToString(), "equivalences of both functions")
+    End Sub
+
+    ''' <summary>
+    ''' An owner entity with no members gets an empty invoice list (Documento.55 WebCeGetListadoFacturas): the "Facturas"
+    ''' table stays Nothing otherwise, and adding it to the data set throws.
+    ''' </summary>
+    <Test>
+    Public Sub ListadoDeFacturasDeEntidadSinColegiadosEsVacio()
+        ConDocumento()
+
+        Dim dSet As DataSet = New Documento().WebCeGetListadoFacturas(New Date(2026, 1, 1), New Date(2026, 12, 31), 10, 1, "prueba")
+
+        Check.IsTrue(dSet.Tables("Facturas") IsNot Nothing, "invoice table")
+        Check.AreEqual(0, dSet.Tables("Facturas").Rows.Count, "no invoices")
+    End Sub
+
+    ''' <summary>
+    ''' A member may operate on his case file whose work is number 300 (Documento.66 WebCeComprobacionesPermisosEsTrabajoDeIdEntidad
+    ''' and its callers in Expediente.21): a work id above 255 overflowed a Byte and the check failed.
+    ''' </summary>
+    <Test>
+    Public Sub ColegiadoOperaEnSuTrabajoDeNumeroMayorQue255()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase, "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (8, 1, '00000000T');" & vbLf &
+                                       "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 8, 1);" & vbLf &
+                                       "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, TITULO) VALUES (5, '2600005', 'Casa');" & vbLf &
+                                       "INSERT INTO Documentos (Id_Expediente, Id_Documento) VALUES (5, 300);" & vbLf &
+                                       "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (5, 300, 1234);" & vbLf)
+
+        Check.IsTrue(New Expediente().WebCeComprobacionesPermisosEsExpedienteDeIdEntidadParaOperar(5, 8), "his case file")
+    End Sub
+
+    ''' <summary>
+    ''' Attaching CFO files where a row cannot be written (a row with content and no name) returns -1 and leaves
+    ''' nothing behind in the compression folder: no zip held open, no temporary folder.
+    ''' </summary>
+    <Test>
+    Public Sub ArchivosCFOFallidosNoDejanNadaEnCompresion()
+        ConDocumento()
+        Dim sCompresion As String = Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CompressionPath")
+        IO.Directory.CreateDirectory(sCompresion)
+        Dim iAntes As Integer = IO.Directory.GetFileSystemEntries(sCompresion).Length
+        Dim dtArchivos As New DataTable
+        dtArchivos.Columns.Add("nombre", GetType(String))
+        dtArchivos.Columns.Add("Content", GetType(Byte()))
+        dtArchivos.Rows.Add(DBNull.Value, New Byte() {1, 2, 3})
+
+        Check.AreEqual(-1, New Documento().AsociarArchivosCFOTramite(1, 2, 1, dtArchivos, "prueba"), "refused")
+        Check.AreEqual(iAntes, IO.Directory.GetFileSystemEntries(sCompresion).Length, "entries left in the compression folder")
+    End Sub
+
+    ''' <summary>
+    ''' With no open delivery, the latest of numbered deliveries is the highest number: "ENTREGA 10" comes after
+    ''' "ENTREGA 2" (EstructuraDocumentalBBDD.3 BuscarUltimaEntrega compared the titles as text).
+    ''' </summary>
+    <Test>
+    Public Sub UltimaEntregaNumeradaSeComparaPorNumero()
+        Dim oDatabase As DBProvider = ConDocumento()
+        StandInDatabase.Run(oDatabase, "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Tipo_Estructura, Titulo, Fecha_Inicial) VALUES (20, 1, 2, 5, 'ENTREGA 2', '2020-01-01');" & vbLf &
+                                       "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Id_Tipo_Estructura, Titulo, Fecha_Inicial) VALUES (21, 1, 2, 5, 'ENTREGA 10', '2021-01-01');" & vbLf)
+
+        Check.AreEqual("ENTREGA 10", New EstructuraDocumental().DameUltimaEntrega(1, 2), "latest delivery")
+    End Sub
+
+    ''' <summary>
+    ''' Expediente.12: an IXMEVIO order book issued without an order yet (-1) commits its transaction and reports success.
+    ''' </summary>
+    <Test>
+    Public Sub LibroOrdenesIxmevioEmitidoDevuelveExito()
+        StandInDatabase.Create("DBCentral")
+
+        Check.IsTrue(New Expediente().EmitirLibroOrdenesIXMEVIO(1, 1, -1, New DataSet(), "prueba"), "issued")
+    End Sub
+
+    ''' <summary>
+    ''' Archive codes of a new office and year (no sequence yet) on the server: the sequence is made on the first call,
+    ''' so the codes count 0001, 0002 and do not all end in zeros (Expediente.GetCodigoArchivoNuevoExpediente).
+    ''' </summary>
+    <Test>
+    Public Sub CodigoDeArchivoNuevoCuentaDesdeUno()
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = False
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase, "INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion) VALUES (5, '03');" & vbLf)
+        Dim oExpediente As New Expediente()
+
+        Dim sPrimero As String = oExpediente.GetCodigoArchivoNuevoExpediente(Nothing, New Date(2024, 3, 1), 5, True)
+        Dim sSegundo As String = oExpediente.GetCodigoArchivoNuevoExpediente(Nothing, New Date(2024, 3, 1), 5, True)
+
+        Check.AreEqual("03240001|03240002", sPrimero & "|" & sSegundo, "codes of office 03, 2024")
+    End Sub
+
+    ''' <summary>
+    ''' A case file with two addresses exports each address's own data once (IntercambioDatos.DomiciliosDeExpediente),
+    ''' not the first address twice.
+    ''' </summary>
+    <Test>
+    Public Sub ExportacionLlevaCadaDomicilioDelExpediente()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO DATOS_Domicilios (id_domicilio, calle) VALUES (71, 'Rua Primeira');" & vbLf &
+            "INSERT INTO DATOS_Domicilios (id_domicilio, calle) VALUES (72, 'Rua Segunda');" & vbLf &
+            "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio, Id_Tipo_Domicilio) VALUES (5, 71, 3);" & vbLf &
+            "INSERT INTO DATOS_Objetos_Domicilios (id_objeto_con_domicilio, id_domicilio, Id_Tipo_Domicilio) VALUES (5, 72, 3);" & vbLf)
+        Dim sDomicilios As New Text.StringBuilder
+
+        GetType(IntercambioDatos).GetMethod("DomiciliosDeExpediente", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(New IntercambioDatos(), New Object() {5, sDomicilios})
+
+        Dim sXml As String = sDomicilios.ToString()
+        Check.IsTrue(sXml.Contains("Rua Primeira") AndAlso sXml.Contains("Rua Segunda"), "both addresses: " & sXml)
+    End Sub
+
+    ''' <summary>
+    ''' On TorneRa's local file, a case file with no commission yet (no document 219) may have its first one created
+    ''' (Expediente.ComprobarSiEsPosibleCrearNuevaEncargo).
+    ''' </summary>
+    <Test>
+    Public Sub PrimerEncargoDeExpedienteEnTorneRaSePuedeCrear()
+        Part009Tests.EnTorneRa(AddressOf PrimerEncargoDeExpediente)
+    End Sub
+
+    Public Shared Sub PrimerEncargoDeExpediente()
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
+        StandInDatabase.Run(StandInDatabase.Create("DBCentral"),
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, TITULO) VALUES (5, '2600005', 'Casa');" & vbLf)
+
+        Check.IsTrue(New Expediente().ComprobarSiEsPosibleCrearNuevaEncargo(5), "first commission allowed")
+    End Sub
+
+    ''' <summary>
+    ''' Deleting one document on TorneRa's local file removes the health-and-safety authors and members of that
+    ''' document's studies alone; the other document's stay (Documento.34 BorrarDocumentoTablas).
+    ''' </summary>
+    <Test>
+    Public Sub BorrarDocumentoEnTorneRaConservaLosAutoresDeOtroDocumento()
+        Part009Tests.EnTorneRa(AddressOf BorrarDocumentoConEstudiosDeSeguridad)
+    End Sub
+
+    Public Shared Sub BorrarDocumentoConEstudiosDeSeguridad()
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (5, '2600005');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Carpeta) VALUES (5, 1, 1);" & vbLf &
+            "INSERT INTO Carpetas (Id_Expediente, Id_Carpeta, Id_Documento) VALUES (5, 1, 1);" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Carpeta) VALUES (5, 2, 2);" & vbLf &
+            "INSERT INTO Carpetas (Id_Expediente, Id_Carpeta, Id_Documento) VALUES (5, 2, 2);" & vbLf &
+            "INSERT INTO Estudios_Seguridad_Salud (Id_Expediente, Id_Documento, Id_Fase_SS, ID_Orden) VALUES (5, 1, 1, 1);" & vbLf &
+            "INSERT INTO Estudios_Seguridad_Salud (Id_Expediente, Id_Documento, Id_Fase_SS, ID_Orden) VALUES (5, 2, 1, 2);" & vbLf &
+            "INSERT INTO Estudios_Seguridad_Salud_Autores (Id_Expediente, Id_Fase_SS, Num_Orden) VALUES (5, 1, 1);" & vbLf &
+            "INSERT INTO Estudios_Seguridad_Salud_Autores (Id_Expediente, Id_Fase_SS, Num_Orden) VALUES (5, 1, 2);" & vbLf &
+            "INSERT INTO Estudios_Seguridad_Salud_Colegiados (Id_Expediente, Id_Fase_SS, Num_Orden) VALUES (5, 1, 2);" & vbLf)
+
+        Call New Documento().BorrarDocumento(5, 1, True)
+
+        Dim sQuedan As String = String.Join(",", Tabla(oDatabase, "SELECT Num_Orden FROM Estudios_Seguridad_Salud_Autores").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString())) & "|" &
+                                String.Join(",", Tabla(oDatabase, "SELECT Num_Orden FROM Estudios_Seguridad_Salud_Colegiados").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()))
+        Check.AreEqual("2|2", sQuedan, "the other document's author and member")
+    End Sub
+
 End Class
