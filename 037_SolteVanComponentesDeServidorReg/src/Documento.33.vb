@@ -362,7 +362,8 @@ Partial Public Class Documento
                 ' sent them.
                 If bConVisado Or bConBaremado Then
                     ' The caller's ByRef values are overwritten with the stored ones, so on
-                    ' result 0 the caller holds the database values, not the requested ones.
+                    ' result 0 the caller holds the database values, not the requested ones. A null
+                    ' requerido_administracion leaves the caller's value in place.
                     EsNuevo = oDs.Tables("Tipos_Modificaciones").Rows(0).Item("nuevo_documento")
                     EsCorreccionSustancial = oDs.Tables("Tipos_Modificaciones").Rows(0).Item("afectan_edificacion")
                     EsCorreccionBasica = oDs.Tables("Tipos_Modificaciones").Rows(0).Item("No_Afectan_Edificacion")

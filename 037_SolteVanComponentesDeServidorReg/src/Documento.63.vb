@@ -402,9 +402,9 @@ Partial Public Class Documento
     Friend Sub WebCeComprobacionesAltaColegiadoEnTrabajo(ByRef dTableMensajesProcesado As DataTable, ByRef bHayIncidenciasQueImpidenOperacion As Boolean, ByVal bIgnorarObservaciones As Boolean, _
                                     ByVal iIdioma As Byte, ByVal iIdEntidadPropietario As Integer, ByVal iIdExpediente As Integer, ByVal iIdTrabajo As Integer, ByVal dSetDatosColegiado As DataSet)
         ' These are checks before adding a member to a document. dSetDatosColegiado must hold the
-        ' tables read below: Colegiados, ColegiadoEnDocumento, InfoSanciones, MailVisadosTortafen,
-        ' InfoIncompatibilidades and Infoavisos. A missing table throws and ends in
-        ' LogSavedException.
+        ' tables read below: Colegiados, ColegiadoEnDocumento, InfoSanciones, MailVisadosTortafen
+        ' and InfoIncompatibilidades. A missing table throws and ends in LogSavedException.
+        ' Infoavisos is optional: without it no warnings are listed.
         Dim i As Integer
         Dim sLiteral As String
         Dim oExpediente As New Expediente

@@ -431,8 +431,6 @@ Partial Public Class Documento
             Dim sRutaAntiguaConsultaPath As String = IOUtils.GetFileNameFromPath(sRutaArchivoAntiguo)
             sRutaAntiguaReal = Path.Combine(sRutaDocumentacion, sRutaAntiguaConsultaPath)
 
-            ' The move happens only when the file is on disk; the database update below runs in
-            ' either case.
             ' Strips "/", spaces and ":" so the current time can sit inside a file name; the
             ' format follows the server culture, and any other separators it prints are kept.
             Dim sFechaEliminacion As String = Now.ToString.Replace("/", "").Replace(" ", "").Replace(":", "")
@@ -440,6 +438,8 @@ Partial Public Class Documento
             ' deletions of one file land under different names unless they fall in the same
             ' second, where File.Move fails because the target already exists.
             NombreArchivoNuevo = "Eliminado_" & sUsuario & "_" & sFechaEliminacion & "_" & sRutaAntiguaConsultaPath
+            ' The move happens only when the file is on disk; the database update below runs in
+            ' either case.
             If File.Exists(sRutaAntiguaReal) Then
                 ' The folder is created on the first deletion in each documentation directory.
                 If Not Directory.Exists(sDirModificadoRutaCompleta) Then Directory.CreateDirectory(sDirModificadoRutaCompleta)

@@ -117,6 +117,7 @@ Partial Public Class EstructuraDocumental
                 Catch
                     oZip.CloseArchive()
                     Directory.Delete(sOutputPath, True)
+                    If File.Exists(sOutputFile) Then File.Delete(sOutputFile)
                     Throw
                 End Try
 
@@ -792,7 +793,6 @@ Partial Public Class EstructuraDocumental
             'Escribir el archivo
             Using oFile As New System.IO.FileStream(sRutaCompleta, System.IO.FileMode.Create, System.IO.FileAccess.Write)
                 oFile.Write(oBytesArchivo, 0, oBytesArchivo.Length)
-                oFile.Close()
             End Using
 
             Return True

@@ -156,7 +156,6 @@ Partial Public Class EstructuraDocumental
             Using Stream As Stream = New FileStream(sfile, FileMode.Open, FileAccess.Read, FileShare.Read)
                 Dim Buffer(Stream.Length - 1) As Byte
                 Stream.Read(Buffer, 0, Stream.Length)
-                Stream.Close()
                 Return Buffer
             End Using
 

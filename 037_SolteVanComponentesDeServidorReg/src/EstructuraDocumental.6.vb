@@ -408,8 +408,6 @@ Partial Public Class EstructuraDocumental
                         dSetResult.Tables("Documentos").AcceptChanges()
                     End If
                 End If
-            Catch ex As Exception
-                Throw
             Finally
                 dtColegiadosBloqueados = Nothing
                 dsDocumentosColeBloqueados = Nothing

@@ -438,7 +438,6 @@ Partial Public Class EstructuraDocumental
                     Using oFile As Stream = New FileStream(sFilepdf, FileMode.Open, FileAccess.Read, FileShare.Read)
                         Dim bytes(CInt(oFile.Length) - 1) As Byte
                         oFile.Read(bytes, 0, CInt(oFile.Length))
-                        oFile.Close()
 
                         Return bytes
                     End Using

@@ -453,7 +453,7 @@ Partial Class EstructuraDocumentalBBDD
             dbCmd.Transaction = dbTrans
             Call Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dsEstructuraEntregas, "Entregas")
             ' An open delivery found by dbCmdSelectEntrega wins outright. Only when there is none
-            ' are all deliveries scanned for the greatest title.
+            ' are all deliveries scanned for the latest title.
             If dsEstructuraEntregas.Tables("Entregas").Rows.Count > 0 Then
                 oIdUltimaEntrega = New Number(dsEstructuraEntregas.Tables("entregas").Rows(0).Item("id_estructura"))
             Else

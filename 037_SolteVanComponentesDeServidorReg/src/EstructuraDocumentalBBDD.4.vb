@@ -7,7 +7,7 @@ Imports System.Data
 Partial Friend Class EstructuraDocumentalBBDD
 
     ''' <summary>
-    ''' Finds the delivery whose title sorts highest and returns it through the ByRef array as
+    ''' Finds the latest delivery by title (EsEntregaPosterior) and returns it through the ByRef array as
     ''' {Number of id_estructura, title}, reading inside the caller's transaction. With no
     ''' deliveries the pair is an empty Number and a Nothing title.
     ''' </summary>
@@ -28,7 +28,7 @@ Partial Friend Class EstructuraDocumentalBBDD
 
             If dsEntregas.Tables("Entregas").Rows.Count > 0 Then
                 ' The first row seeds the result before any title is checked, so it stays the
-                ' answer when no later title sorts higher. "entregas" finds the "Entregas" table
+                ' answer when no later title ranks higher. "entregas" finds the "Entregas" table
                 ' because DataSet table lookup ignores case when only one table matches.
                 sNombreUltimaEntrega = dsEntregas.Tables("entregas").Rows(0)("titulo")
                 nNumeroEntrega = New Number(dsEntregas.Tables("entregas").Rows(0)("id_estructura"))

@@ -59,8 +59,8 @@ Partial Friend Class EstructuraDocumentalBBDD
                 dsEstComArchivos.Tables("CertificadosDeFirma").Columns.Add("Autoridad_Certificadora")
             End If
 
-            ' The certificates table is only loaded when at least one file was found. From here on
-            ' the code expects it to exist.
+            ' The certificates table is loaded when at least one file was found, and added empty
+            ' otherwise, so it exists from here on.
             dsEstComArchivos.Tables("CertificadosDeFirma").Columns("Id_Entidad_Certificadora").AllowDBNull = True
 
             ' Once MaxLength is set, assigning a longer authority name to a row raises an

@@ -238,8 +238,7 @@ Partial Public Class Expediente
                                 (dSetResult.Tables(TABLA_EXPEDIENTE).Rows(0).Item("expediente_codigo_archivo").Substring(0, 2)))
                 End If
 
-                ' Here the upper bound of the date window is
-                ' sdtFechaFinalUltimaComprobacionEnvio.
+                ' Same EnTramite query and date window as in the branch above.
                 dbCmdSelectXMLDocumentosEnExpedienteEnTramite = Consultas.dbCmdSelectDocumentosDeExpedientesConDocumentosEnEstadoParaAvisoRegistro _
                     (Constantes.EstadosDocumento.EnTramite, sdtFechaInicialUltimaComprobacionEnvio, sdtFechaFinalUltimaComprobacionEnvio, iIdExpediente, 0)
 

@@ -280,7 +280,6 @@ Partial Public Class Expediente
         Dim dsTrabajos As New DataSet
         Dim dbCmd As IDbCommand
         Dim dRow As DataRow
-        Dim iIdObjetoUnicoWorkflowAux As Integer
         Dim oIdsObjetoUnicoWorkflowVistos As New System.Collections.Generic.HashSet(Of Integer)
         Dim oDocumento As New Documento
         Dim documentacion As New EstructuraDocumental
@@ -306,9 +305,6 @@ Partial Public Class Expediente
             For Each dRow In dsTrabajos.Tables("Trabajos").Rows
                 If dRow.RowState <> DataRowState.Deleted AndAlso Not oIdsObjetoUnicoWorkflowVistos.Add(CInt(dRow("id_objeto_unico_workflow"))) Then
                     dRow.Delete()
-                End If
-                If dRow.RowState <> DataRowState.Deleted Then
-                    iIdObjetoUnicoWorkflowAux = dRow("id_objeto_unico_workflow")
                 End If
             Next
 

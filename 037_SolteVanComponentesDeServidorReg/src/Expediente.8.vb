@@ -92,9 +92,9 @@ Partial Public Class Expediente
         Try
 
             marcaTiempoFecha = Now
-            ' Timestamp components are joined without zero padding; for example, month 1 and day
-            ' 11 give the same "111" as month 11 and day 1. The text only seeds the file name hash
-            ' below.
+            ' Timestamp components are joined without zero padding, and a new GUID is appended so
+            ' that calls in the same millisecond get different names. The text only seeds the
+            ' file name hash below.
             firmaEstructuraXML = marcaTiempoFecha.Year & marcaTiempoFecha.Month & marcaTiempoFecha.Day & marcaTiempoFecha.Hour & marcaTiempoFecha.Minute & marcaTiempoFecha.Second & marcaTiempoFecha.Millisecond & Guid.NewGuid().ToString("N")
 
             rutaDirectorioCompresionXML = Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CompressionPathConcellos")
@@ -111,7 +111,7 @@ Partial Public Class Expediente
                 sCodigo = " - "
             End If
 
-            ' The file name is the first 12 characters of GeneraHash over the timestamp text, so
+            ' The file name is the first 12 characters of GeneraHash over the timestamp and GUID text, so
             ' GeneraHash must return at least 12 characters or Substring throws.
             rutaDirectorioCompresionXML = Path.Combine(rutaDirectorioCompresionXML, Utilities.GeneraHash(firmaEstructuraXML).Substring(0, 12) & ".xml")
 

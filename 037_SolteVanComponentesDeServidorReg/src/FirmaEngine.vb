@@ -187,8 +187,8 @@ Partial Public Class FirmaEngine
                             'Capar la excepcion para que siga ejecutando todos los expedientes
                             LogServer.SaveErrorInLogFile(ex)
                             ' If sending this mail throws, the exception reaches the outer
-                            ' Catch. The rest of the batch is abandoned and the sleep is
-                            ' skipped for that pass.
+                            ' Catch. The rest of the batch is abandoned, and that Catch sleeps
+                            ' before the next pass.
                             Dim oMail As SendMail
                             oMail = New SendMail
                             oMail.From = ConfigurationSettings.AppSettings.Get("CuentaCorreoFromSincro")
