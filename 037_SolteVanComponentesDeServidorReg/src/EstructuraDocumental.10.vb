@@ -342,7 +342,7 @@ Partial Public Class EstructuraDocumental
                     If Not Directory.Exists(rutaZip) Then Directory.CreateDirectory(rutaZip)
                     Dim dtNow As Date = Now
                     Dim sNowName As String = dtNow.Year & dtNow.Month & dtNow.Day & dtNow.Hour & dtNow.Minute & dtNow.Second & dtNow.Millisecond
-                    sIdDescarga = Utilities.GeneraHash(sNowName).Substring(0, 12)
+                    sIdDescarga = Utilities.GeneraHash(sNowName & System.Guid.NewGuid().ToString()).Substring(0, 12)
                     sNombreFichero = Path.Combine(rutaZip, sIdDescarga & ".xml")
                     ds.WriteXml(sNombreFichero, XmlWriteMode.WriteSchema)
                     'generar la ruta que hay que comprimir:

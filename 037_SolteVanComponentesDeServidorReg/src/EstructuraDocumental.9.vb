@@ -230,7 +230,7 @@ Partial Public Class EstructuraDocumental
                         dtmNow = Now
                         sTime = dtmNow.Year & dtmNow.Month & dtmNow.Day & dtmNow.Hour & dtmNow.Minute & dtmNow.Second & dtmNow.Millisecond
                         ' Hash limitado a 12 caracteres
-                        sFichero = Utilities.GeneraHash(sTime).Substring(0, 12)
+                        sFichero = Utilities.GeneraHash(sTime & System.Guid.NewGuid().ToString()).Substring(0, 12)
                         sRutaXmlTemporal = System.IO.Path.Combine(sRutaBaseRetorno, sFichero & ".xml")
 
                         ' Escribimos el fichero XML
