@@ -2049,6 +2049,17 @@ CREATE TABLE Archivos_Por_Subir (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
+-- The external agents that hold an agreement for a municipality, the study's copy (037 Documento.5
+-- bCompruebaDocumentoConvenioAdministracion through Consultas.45 dbCmdSelectAgenteExternoEntidadCliente, at a document's save).
+CREATE TABLE SEI_Agentes_Externos_cliente (
+    Id_Agente INTEGER,
+    Id_Entidad INTEGER,
+    Descripcion VARCHAR(255),
+    Entidades_Vinculadas VARCHAR(255),
+    Activo INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
 ALTER TABLE Minutas ADD Id_Entidad INTEGER;
 ALTER TABLE Expedientes ADD Expediente_Codigo_Archivo VARCHAR(50);
 -- The documents' states (the server's table) and their names per language, as the document form's list reads them
