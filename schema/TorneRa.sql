@@ -1951,11 +1951,15 @@ CREATE TABLE TIPOS_Expedientes_Relacion_Idiomas (
 );
 CREATE TABLE Estudios_Seguridad_Salud_Colegiados (
     Id_Expediente INTEGER,
+    Id_Fase_SS INTEGER,
+    Num_Orden INTEGER,
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
 CREATE TABLE Estudios_Seguridad_Salud_Autores (
     Id_Expediente INTEGER,
+    Id_Fase_SS INTEGER,
+    Num_Orden INTEGER,
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
@@ -2042,6 +2046,17 @@ CREATE TABLE Archivos_Por_Subir (
     Id_Estructura INTEGER,
     Ruta VARCHAR(255),
     Id_Tipo_Archivo INTEGER,
+    Ultima_Modificacion_Usuario VARCHAR(50),
+    Ultima_Modificacion_Fecha DATETIME
+);
+-- The external agents that hold an agreement for a municipality, the study's copy (037 Documento.5
+-- bCompruebaDocumentoConvenioAdministracion through Consultas.45 dbCmdSelectAgenteExternoEntidadCliente, at a document's save).
+CREATE TABLE SEI_Agentes_Externos_cliente (
+    Id_Agente INTEGER,
+    Id_Entidad INTEGER,
+    Descripcion VARCHAR(255),
+    Entidades_Vinculadas VARCHAR(255),
+    Activo INTEGER,
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );

@@ -402,9 +402,9 @@ Partial Public Class Documento
     Friend Sub WebCeComprobacionesAltaColegiadoEnTrabajo(ByRef dTableMensajesProcesado As DataTable, ByRef bHayIncidenciasQueImpidenOperacion As Boolean, ByVal bIgnorarObservaciones As Boolean, _
                                     ByVal iIdioma As Byte, ByVal iIdEntidadPropietario As Integer, ByVal iIdExpediente As Integer, ByVal iIdTrabajo As Integer, ByVal dSetDatosColegiado As DataSet)
         ' These are checks before adding a member to a document. dSetDatosColegiado must hold the
-        ' tables read below: Colegiados, ColegiadoEnDocumento, InfoSanciones, MailVisadosTortafen,
-        ' InfoIncompatibilidades and Infoavisos. A missing table throws and ends in
-        ' LogSavedException.
+        ' tables read below: Colegiados, ColegiadoEnDocumento, InfoSanciones, MailVisadosTortafen
+        ' and InfoIncompatibilidades. A missing table throws and ends in LogSavedException.
+        ' Infoavisos is optional: without it no warnings are listed.
         Dim i As Integer
         Dim sLiteral As String
         Dim oExpediente As New Expediente
@@ -441,6 +441,7 @@ Partial Public Class Documento
                             WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.clIncidencia, ResourcesPool.GetStringServidor("TextColegiadoDeBaja", iIdioma))
                             bHayIncidenciasQueImpidenOperacion = True
                             sLiteral = ""
+                        End If
                             If dSetDatosColegiado.Tables("Colegiados").Rows(0)("id_Estatus_laboral") <> TiposEstatusLaboral.clEstatusLaboralActivo Then
                                 WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.clIncidencia, ResourcesPool.GetStringServidor("TextColegiadoNoActivo", iIdioma))
                                 bHayIncidenciasQueImpidenOperacion = True
@@ -496,7 +497,7 @@ Partial Public Class Documento
                                     WebCeMensajesProcesadoNuevoRegistro(dTableMensajesProcesado, TiposProcesadoMensajes.clObservacion, sLiteral)
                                     bHayIncidenciasQueImpidenOperacion = True
                                 End If
-                                If dSetDatosColegiado.Tables("Infoavisos").Rows.Count > 0 Then
+                                If dSetDatosColegiado.Tables("Infoavisos") IsNot Nothing AndAlso dSetDatosColegiado.Tables("Infoavisos").Rows.Count > 0 Then
                                     sListadoAvisos = ""
                                     iIndiceFinal = dSetDatosColegiado.Tables("Infoavisos").Rows.Count - 1
                                     i = 0
@@ -514,8 +515,6 @@ Partial Public Class Documento
                                     bHayIncidenciasQueImpidenOperacion = True
                                 End If
                             End If
-
-                        End If
 
                     End If
 

@@ -134,20 +134,23 @@ Partial Public Class Documento
                     If (drRowDocumentosEncomendados.Item("fecha_visado") Is System.DBNull.Value) And (drRowDocumentosEncomendados.Item("Anulado") Is System.DBNull.Value) Then
                         Dim iIdDocumentoCreadoEncomienda As Integer = CInt(drRowDocumentosEncomendados.Item("id_documento"))
 
-                        ' Unlike the overload without a transaction, this one does not
-                        ' recompute equitable percentages on the derived documents. Only the
-                        ' main document is rebalanced.
+                        ' As in the overload without a transaction, equitable percentages
+                        ' are recomputed on each derived document as well.
                         InsertarColegiadoDeDocumento(dbtrans, iIdExpediente, iIdDocumentoCreadoEncomienda, iIdColegiado, sIdsFunciones, fPorcentaje, iGestionCobro, dTableColegiadosSociedad, iIdDelegacion, oAuditValues)
+
+                        If bPorcentajesEquitativos Then
+                            ActualizaPorcentajeEquitativoColegiados(dbtrans, iIdExpediente, iIdDocumentoCreadoEncomienda, oAuditValues(0), Nothing)
+                        End If
                     End If
                 Next
             End If
 
             If dbTransGlobal Is Nothing Then dbtrans.Commit()
         Catch ex As LogSavedException
-            If dbTransGlobal Is Nothing Then dbtrans.Rollback()
+            If dbTransGlobal Is Nothing AndAlso dbtrans IsNot Nothing Then dbtrans.Rollback()
             Throw ex
         Catch exc As Exception
-            If dbTransGlobal Is Nothing Then dbtrans.Rollback()
+            If dbTransGlobal Is Nothing AndAlso dbtrans IsNot Nothing Then dbtrans.Rollback()
             LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException
         Finally
@@ -631,14 +634,14 @@ Partial Public Class Documento
                 If (Not Constantes.TORNERA) And (Not bIgnorarResincro) Then MarcarDocumentoParaResincronizar(iIdExpediente, iIdDocumento, oAuditValues)
             End If
         Catch ex As LogSavedException
-            If dbtransCentralNav IsNot Nothing Then dbtransCentralNav.Rollback()
+            If dbtransCentralNav IsNot Nothing AndAlso dbtransCentralNav.Connection IsNot Nothing Then dbtransCentralNav.Rollback()
             ' A caller's transaction is never rolled back here, so the caller must roll it
             ' back after catching LogSavedException.
-            If dbtransGlobal Is Nothing Then If dbtrans IsNot Nothing Then dbtrans.Rollback()
+            If dbtransGlobal Is Nothing Then If dbtrans IsNot Nothing AndAlso dbtrans.Connection IsNot Nothing Then dbtrans.Rollback()
             Throw ex
         Catch exc As Exception
-            If dbtransCentralNav IsNot Nothing Then dbtransCentralNav.Rollback()
-            If dbtransGlobal Is Nothing Then If dbtrans IsNot Nothing Then dbtrans.Rollback()
+            If dbtransCentralNav IsNot Nothing AndAlso dbtransCentralNav.Connection IsNot Nothing Then dbtransCentralNav.Rollback()
+            If dbtransGlobal Is Nothing Then If dbtrans IsNot Nothing AndAlso dbtrans.Connection IsNot Nothing Then dbtrans.Rollback()
             LogServer.SaveErrorInLogFile(exc)
             Throw New LogSavedException
         Finally

@@ -72,6 +72,7 @@ Partial Public Class EstructuraDocumental
                 If Not Directory.Exists(sOutputPath) Then Directory.CreateDirectory(sOutputPath)
 
 
+                Try
                 For Each oDataRow In dTableArchivos.Rows
 
                     sSourceFilePathTemp = Path.Combine(sSourceFilePath, oDataRow.Item("ruta"))
@@ -113,6 +114,12 @@ Partial Public Class EstructuraDocumental
 
 
                 Next
+                Catch
+                    oZip.CloseArchive()
+                    Directory.Delete(sOutputPath, True)
+                    If File.Exists(sOutputFile) Then File.Delete(sOutputFile)
+                    Throw
+                End Try
 
                 ' Entry paths are taken relative to the temporary download folder. Only files
                 ' matching *.pdf are added; anything else copied there is discarded when the
@@ -161,8 +168,10 @@ Partial Public Class EstructuraDocumental
                 oCmd.Dispose()
                 oCmd = Nothing
             End If
+            If Not oStream Is Nothing Then oStream.Close()
             oStream = Nothing
             dsDocumento = Nothing
+            If oZip IsNot Nothing Then oZip.Dispose()
             oZipManager = Nothing
         End Try
 
@@ -189,7 +198,7 @@ Partial Public Class EstructuraDocumental
             sRutaModificada = sRutaModificada.Replace("\" & trozosRuta(1) & "\", "")
             sRutaModificada = sRutaModificada.Replace(trozosRuta(2) & "\", "")
             sRutaModificada = sRutaModificada.Replace(trozosRuta(trozosRuta.Length - 1), "")
-            sRutaModificada = sRutaModificada.Substring(0, sRutaModificada.Length - 1)
+            If sRutaModificada.Length > 0 Then sRutaModificada = sRutaModificada.Substring(0, sRutaModificada.Length - 1)
             Return sRutaModificada
 
         Catch oEx As Log.LogSavedException
@@ -449,6 +458,7 @@ Partial Public Class EstructuraDocumental
                 'todo OK
             End If
 
+            Return True
 
         Catch ex As Exception
             Log.Server.LogServer.SaveErrorInLogFile(ex, ex.Message, sFileName)
@@ -545,6 +555,8 @@ Partial Public Class EstructuraDocumental
 
             End If
 
+            dbtrans.Commit()
+
         Catch ex As Log.LogSavedException
             If Not dbtrans Is Nothing AndAlso Not dbtrans.Connection Is Nothing Then
                 iPidArchivo = 0
@@ -559,7 +571,6 @@ Partial Public Class EstructuraDocumental
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Log.LogSavedException
         Finally
-            dbtrans.Commit()
             oDB.CloseTransaction(dbtrans)
             oEstructuraDocServer = Nothing
         End Try
@@ -709,6 +720,8 @@ Partial Public Class EstructuraDocumental
                     'Creando las firmas desde el archivo
                     GuardarFirmasDesdeArchivo(dbtrans, iPidArchivo, sRutaRelativa, oAuditValues)
 
+                Else
+                    Throw New IOException("No se pudo escribir el archivo")
                 End If
 
             End If
@@ -718,14 +731,14 @@ Partial Public Class EstructuraDocumental
             End If
 
         Catch ex As Log.LogSavedException
-            If dbtransGlobal Is Nothing Then
+            If dbtransGlobal Is Nothing AndAlso Not dbtrans Is Nothing Then
                 dbtrans.Rollback()
             End If
             iPidArchivo = 0
             Throw ex
 
         Catch ex As Exception
-            If dbtransGlobal Is Nothing Then
+            If dbtransGlobal Is Nothing AndAlso Not dbtrans Is Nothing Then
                 dbtrans.Rollback()
             End If
             iPidArchivo = 0
@@ -778,9 +791,9 @@ Partial Public Class EstructuraDocumental
 
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sRutaCompleta))
             'Escribir el archivo
-            Dim oFile As New System.IO.FileStream(sRutaCompleta, System.IO.FileMode.Create, System.IO.FileAccess.Write)
-            oFile.Write(oBytesArchivo, 0, oBytesArchivo.Length)
-            oFile.Close()
+            Using oFile As New System.IO.FileStream(sRutaCompleta, System.IO.FileMode.Create, System.IO.FileAccess.Write)
+                oFile.Write(oBytesArchivo, 0, oBytesArchivo.Length)
+            End Using
 
             Return True
 

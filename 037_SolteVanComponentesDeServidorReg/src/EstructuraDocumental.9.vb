@@ -59,6 +59,7 @@ Partial Public Class EstructuraDocumental
                     oZipManager.CreateZipFile(sRutaDestino)
                     oZipManager.AddFolderToZip(sRutaBase, sRutaBaseExpediente, False)
                     oZipManager.CloseCurrentZipFile()
+                    oZipManager = Nothing
                 End If
             End If
         Catch exLog As LogSavedException
@@ -68,6 +69,7 @@ Partial Public Class EstructuraDocumental
             Throw New LogSavedException
         Finally
             dtsEstructura = Nothing
+            If oZipManager IsNot Nothing Then oZipManager.CloseCurrentZipFile()
             oZipManager = Nothing
         End Try
 
@@ -228,7 +230,7 @@ Partial Public Class EstructuraDocumental
                         dtmNow = Now
                         sTime = dtmNow.Year & dtmNow.Month & dtmNow.Day & dtmNow.Hour & dtmNow.Minute & dtmNow.Second & dtmNow.Millisecond
                         ' Hash limitado a 12 caracteres
-                        sFichero = Utilities.GeneraHash(sTime).Substring(0, 12)
+                        sFichero = Utilities.GeneraHash(sTime & System.Guid.NewGuid().ToString()).Substring(0, 12)
                         sRutaXmlTemporal = System.IO.Path.Combine(sRutaBaseRetorno, sFichero & ".xml")
 
                         ' Escribimos el fichero XML
@@ -250,7 +252,7 @@ Partial Public Class EstructuraDocumental
                             oZipper.BaseDir = sRutaBaseRetorno
                             oZipper.AddFiles(sRutaXmlTemporal)
                             oZipper.BaseDir = sRutaBaseDocumentos
-                            oZipper.AddFiles(sCodigoExpediente & "\" & iIdDocumento.ToString)
+                            oZipper.AddFiles(sRutaBaseExpediente.Substring(sRutaBaseDocumentos.Length + 1))
                             oZipper.CloseArchive()
 
                             Try

@@ -7,7 +7,7 @@ Imports System.Data
 Partial Friend Class EstructuraDocumentalBBDD
 
     ''' <summary>
-    ''' Finds the delivery whose title sorts highest and returns it through the ByRef array as
+    ''' Finds the latest delivery by title (EsEntregaPosterior) and returns it through the ByRef array as
     ''' {Number of id_estructura, title}, reading inside the caller's transaction. With no
     ''' deliveries the pair is an empty Number and a Nothing title.
     ''' </summary>
@@ -28,7 +28,7 @@ Partial Friend Class EstructuraDocumentalBBDD
 
             If dsEntregas.Tables("Entregas").Rows.Count > 0 Then
                 ' The first row seeds the result before any title is checked, so it stays the
-                ' answer when no later title sorts higher. "entregas" finds the "Entregas" table
+                ' answer when no later title ranks higher. "entregas" finds the "Entregas" table
                 ' because DataSet table lookup ignores case when only one table matches.
                 sNombreUltimaEntrega = dsEntregas.Tables("entregas").Rows(0)("titulo")
                 nNumeroEntrega = New Number(dsEntregas.Tables("entregas").Rows(0)("id_estructura"))
@@ -38,9 +38,9 @@ Partial Friend Class EstructuraDocumentalBBDD
                     ' String.Compare here is case-sensitive, so only a title spelled exactly
                     ' "ENTREGA" is passed over as a candidate.
                     If Not String.Compare(sNombreEntrega, "ENTREGA") = 0 Then
-                        ' This is a text comparison, not a numeric one: between "A9" and "A10",
-                        ' "A9" wins because "9" sorts after "1".
-                        If sNombreEntrega > sNombreUltimaEntrega Then
+                        ' Titles with the same text and a trailing number compare by that number,
+                        ' so "A10" wins over "A9" (EsEntregaPosterior).
+                        If EsEntregaPosterior(sNombreEntrega, sNombreUltimaEntrega) Then
                             sNombreUltimaEntrega = dsEntregas.Tables("entregas").Rows(i)("titulo")
                             nNumeroEntrega = New Number(dsEntregas.Tables("entregas").Rows(i)("id_estructura"))
                         End If
@@ -103,7 +103,7 @@ Partial Friend Class EstructuraDocumentalBBDD
                 For i = 0 To dsEntregas.Tables("Entregas").Rows.Count - 1
                     sNombreEntrega = dsEntregas.Tables("entregas").Rows(i)("titulo")
                     If Not String.Compare(sNombreEntrega, "ENTREGA") = 0 Then
-                        If sNombreEntrega > sNombreUltimaEntrega Then
+                        If EsEntregaPosterior(sNombreEntrega, sNombreUltimaEntrega) Then
                             sNombreUltimaEntrega = dsEntregas.Tables("entregas").Rows(i)("titulo")
                             nNumeroEntrega = New Number(dsEntregas.Tables("entregas").Rows(i)("id_estructura"))
                         End If
@@ -604,10 +604,6 @@ Partial Friend Class EstructuraDocumentalBBDD
             dbCmdDelete.Transaction = dbTrans
             Database.Item("DBCentral").ExecuteQuery(dbCmdDelete)
 
-            dbCmdDelete = ConsultasEstructuras.dbCmdDeleteTpFases(iIdFase)
-            dbCmdDelete.Transaction = dbTrans
-            iNumeroRegistros = Database.Item("DBCentral").ExecuteQuery(dbCmdDelete)
-
             ' Borramos la fase de la estructura documental
             dbCmdDelete = ConsultasEstructuras.dbCmdUpdateEstructuraDocumentalIdFase(iIdFase, _
                                                  New Number(Nothing), _
@@ -615,6 +611,10 @@ Partial Friend Class EstructuraDocumentalBBDD
 
             dbCmdDelete.Transaction = dbTrans
             Database.Item("DBCentral").ExecuteQuery(dbCmdDelete)
+
+            dbCmdDelete = ConsultasEstructuras.dbCmdDeleteTpFases(iIdFase)
+            dbCmdDelete.Transaction = dbTrans
+            iNumeroRegistros = Database.Item("DBCentral").ExecuteQuery(dbCmdDelete)
 
             Return iNumeroRegistros
         Catch ex As LogSavedException
