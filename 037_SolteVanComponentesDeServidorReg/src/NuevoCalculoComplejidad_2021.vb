@@ -997,7 +997,7 @@ Public Class NuevoCalculoComplejidad_2021
 
             sInstruccion.Append("Select ")
             sInstruccion.Append(" Tipos_Wizard_Documentos_Grupos_Tematicos.Id_Tipo_Fase, Tipos_Wizard_Documentos_Grupos_Tematicos.Id_Tipo_Grupo_Tematico, Tipos_Wizard_Documentos_Grupos_Tematicos.id_tipo_autorizacion_Municipal, ")
-            ' Id_traballo is selected here, but Calcula does not read it from the row.
+            ' Calcula reads Id_traballo from each row as the work id of its Traballos line.
             sInstruccion.Append(" Tipos_Wizard_Documentos_Grupos_Tematicos.id_tipo_documento_titulo, TIPOS_Documentos_Titulos.id_tipo_documento_titulo AS Id_traballo, ")
             sInstruccion.Append(" Tipos_Wizard_Documentos_Grupos_Tematicos.rexistro, Tipos_Wizard_Documentos_Grupos_Tematicos.visado, ")
             sInstruccion.Append(" Tipos_Wizard_Documentos_Grupos_Tematicos.orden, Tipos_Wizard_Documentos_Grupos_Tematicos.visado_obrigatorio, ")
@@ -1170,6 +1170,7 @@ Public Class NuevoCalculoComplejidad_2021
                         'Variables de calculo complejidad variable
                         Dim Ca_Ca As Double
                         Dim cr_cr As Double
+                        Dim C_variable_calculada As Double
 
                         'Coge todos los grupos di tipo de tramitación para el idioma - fase - grupo obra (de con xuntas - a subestacion de electricidad)  y tipo tramitación ( usualmente visado)
                         For Each fila As DataRow In dSet_Grupos_Tramitacions_Traballos.Tables("Tipos_Wizard_Documentos_Grupos_Tematicos").Rows
@@ -1222,6 +1223,7 @@ Public Class NuevoCalculoComplejidad_2021
 
                                                     'si el trabajo es nuevo se calcula complejidad variable
                                                     Calcula_Complejidad_Variable()
+                                                    C_variable_calculada = C_complexidade_variable_total
                                                 End If
                                             End If
                                         End If
@@ -1241,7 +1243,7 @@ Public Class NuevoCalculoComplejidad_2021
                                                     ' The documental factor scales the variable
                                                     ' complexity. For example, fd 0.6 on 250 units gives
                                                     ' 150.
-                                                    Ca_Ca = fila("fd") * C_complexidade_variable_total
+                                                    Ca_Ca = fila("fd") * C_variable_calculada
 
                                                     'IDENTIFICA Y GUARDA LA MULTIPIcación DEL FACTOR DOCUMENTAL POR COMPLEJIDAD FIJA
                                                     If fila("fd") <> 1 Then
@@ -1805,7 +1807,7 @@ Public Class NuevoCalculoComplejidad_2021
                         ' filter by entry date can only match rows valid both on that date and
                         ' now. A use with no matching row gives fu 0, and so its group contributes
                         ' no complexity.
-                        dView.RowFilter = "id_tipo_trabajo_uso='" & id_tipo_trabajo_uso.ToString & "' AND Fecha_Inicio_Aplicacion<='" & dtFechaEntradaTraballo & "' and Fecha_Fin_Aplicacion>='" & dtFechaEntradaTraballo & "'"
+                        dView.RowFilter = "id_tipo_trabajo_uso='" & id_tipo_trabajo_uso.ToString & "' AND Fecha_Inicio_Aplicacion<='" & dtFechaEntradaTraballo & "' and (Fecha_Fin_Aplicacion>='" & dtFechaEntradaTraballo & "' OR Fecha_Fin_Aplicacion IS NULL)"
                     Else
                         'traballo sin fecha final sobre la fecha entrada del traballo
                         dView.RowFilter = "id_tipo_trabajo_uso='" & id_tipo_trabajo_uso.ToString & "' "
@@ -1908,14 +1910,15 @@ Public Class NuevoCalculoComplejidad_2021
                     'Comprueba que exitse un tipo documento con la misma clave distinto al tipo documento
                     Dim dView As New DataView(dSetTipos.Tables("Tipos_Documentos_Titulos"))
                     ' Titles whose id is at most ID_DOCUMENTOS_TITULOS_MIN_NUEVO_METODO (200
-                    ' included) are handled by the old method. The flag is only ever set to True,
-                    ' and neither this method nor Reinicia_Parametros_Calculo sets it back to
-                    ' False.
+                    ' included) are handled by the old method. The flag is set on every call
+                    ' from the current title.
                     dView.RowFilter = "id_tipo_documento_titulo='" & id_tipo_documento_titulo & "' AND id_tipo_documento_titulo<='" & ID_DOCUMENTOS_TITULOS_MIN_NUEVO_METODO & "'"
 
                     'Si hay alguno devuelvo ese valor
                     If dView.Count > 0 Then
                         bDocumentoComplejidadAnterior = True
+                    Else
+                        bDocumentoComplejidadAnterior = False
                     End If
                 End If
             End If
