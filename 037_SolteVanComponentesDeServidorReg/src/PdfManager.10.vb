@@ -251,6 +251,7 @@ Partial Public Class PdfManager
     Private Function InsertCVEPdf(ByVal sourceFile As String, ByVal outputFile As String, ByVal sCVE As String, ByVal iIdIdioma As Integer) As Date
         Dim reader As PdfReader = Nothing
         Dim stamper As PdfStamper
+        Dim fsSalida As FileStream = Nothing
         Dim cb As PdfContentByte = Nothing
         Dim template As PdfTemplate
         Dim rBaseFont As BaseFont
@@ -282,8 +283,9 @@ Partial Public Class PdfManager
             'Leemos el Pdf
             reader = New PdfReader(sourceFile)
             ' FileMode.Create overwrites an existing outputFile; stamper.Close writes the
-            ' result and closes this stream.
-            stamper = New PdfStamper(reader, New FileStream(outputFile, FileMode.Create))
+            ' result, and the Finally closes this stream (the served iTextSharp leaves it open).
+            fsSalida = New FileStream(outputFile, FileMode.Create)
+            stamper = New PdfStamper(reader, fsSalida)
 
             'Por cada página
             For iPage = 1 To reader.NumberOfPages
@@ -329,6 +331,7 @@ Partial Public Class PdfManager
             ' The reader is closed only after the stamper has finished, because the stamper
             ' reads page content from it while writing the output.
             reader.Close()
+            reader = Nothing
 
             Return dFecha
 
@@ -339,12 +342,15 @@ Partial Public Class PdfManager
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Log.LogSavedException
 
+        Finally
+            If Not fsSalida Is Nothing Then fsSalida.Close()
+            If Not reader Is Nothing Then reader.Close()
         End Try
     End Function
 
     Private Function GetPdfFromBytes(ByVal odatos As Byte()) As String
         Dim sRuta As String
-        Dim oFicheroFS As FileStream
+        Dim oFicheroFS As FileStream = Nothing
 
         Try
 
@@ -367,6 +373,8 @@ Partial Public Class PdfManager
             Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Log.LogSavedException
 
+        Finally
+            If Not oFicheroFS Is Nothing Then oFicheroFS.Close()
         End Try
     End Function
 
