@@ -49,7 +49,7 @@ Partial Public Class PdfManager
             sFecha = sFecha.Replace("mayo", "maio")
             sFecha = sFecha.Replace("junio", "xuño")
             sFecha = sFecha.Replace("julio", "xullo")
-            sFecha = sFecha.Replace("septiembre", "septembro")
+            sFecha = sFecha.Replace("septiembre", "setembro")
             sFecha = sFecha.Replace("octubre", "outubro")
             sFecha = sFecha.Replace("noviembre", "novembro")
             sFecha = sFecha.Replace("diciembre", "decembro")
