@@ -252,6 +252,7 @@ Partial Public Class PdfManager
             Else
                 iIdDocumentoArbol = iIdDocumento
             End If
+            cmd.Dispose()
             cmd = Consultas.dbCmdSelectDatosDocumentacionFisica(iIdExpediente, iIdDocumentoArbol, Constantes.Idiomas.Castellano)
             cmd.Transaction = dbtrans
             ' The physical-documentation table is added to the same dataset as the files, under
@@ -342,6 +343,7 @@ Partial Public Class PdfManager
             dsDatos = New DataSet()
 
             Database.Item("DBCentral").GetDataSetFromQuery(cmd, dsDatos, "DatosDocumentacion")
+            cmd.Dispose()
             If Not dsDatos Is Nothing AndAlso dsDatos.Tables.Count = 1 AndAlso dsDatos.Tables(0).Rows.Count > 0 Then
                 If Not dsDatos.Tables(0).Rows(0).Item("Titulo_Certificado") Is DBNull.Value Then
                     sNombre = dsDatos.Tables(0).Rows(0).Item("Titulo_Certificado")
@@ -405,10 +407,12 @@ Partial Public Class PdfManager
                 End If
             End If
             bytes = informe1.oGetBytesInformeXslFo(sRutaXmlDatosInformeTrabajos, sPlantilla)
-            ' Empty output is only logged. CreateFile is still called with the same bytes.
-            If bytes Is Nothing OrElse bytes.Length = 0 Then LogServer.SaveErrorInLogFile("No se creó " & sRutaCertificadoInformeVisado & " Contenido vacío o longitud cero trás generar pdf")
-
-            IOUtils.CreateFile(bytes, sRutaCertificadoInformeVisado)
+            ' Empty output is logged and no file is written.
+            If bytes Is Nothing OrElse bytes.Length = 0 Then
+                LogServer.SaveErrorInLogFile("No se creó " & sRutaCertificadoInformeVisado & " Contenido vacío o longitud cero trás generar pdf")
+            Else
+                IOUtils.CreateFile(bytes, sRutaCertificadoInformeVisado)
+            End If
 
         Catch ex As Exception
             informe1 = Nothing
