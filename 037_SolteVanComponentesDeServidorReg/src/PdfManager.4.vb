@@ -63,7 +63,7 @@ Partial Public Class PdfManager
             _parrafo = New Paragraph(New Phrase(LEADING, "O devandito labor de indubidable interese xeral, polo ", GetFuente(TipoLetra.Arial_Normal, 7, colorFuente.negro)))
             _parrafo.Add(New Phrase(LEADING, "servizo que se presta ao propio profesional; polas garantías e seguridade ao consumidor final", GetFuente(TipoLetra.Arial_Bold, 7, colorFuente.negro)))
             _parrafo.Add(New Phrase(LEADING, "; como ", GetFuente(TipoLetra.Arial_Normal, 7, colorFuente.negro)))
-            _parrafo.Add(New Phrase(LEADING, "iTextSharp.text.Fonte estatística e indicador económico da actividade construtiva; de rexistro, arquivo e custodia dos traballos profesionais; e de colaboración e unificación de criterios coas Administracións públicas", GetFuente(TipoLetra.Arial_Bold, 7, colorFuente.negro)))
+            _parrafo.Add(New Phrase(LEADING, "Fonte estatística e indicador económico da actividade construtiva; de rexistro, arquivo e custodia dos traballos profesionais; e de colaboración e unificación de criterios coas Administracións públicas", GetFuente(TipoLetra.Arial_Bold, 7, colorFuente.negro)))
             _parrafo.Add(New Phrase(LEADING, ", en especial a Local e a Autonómica; consígnase nunha longa serie de ", GetFuente(TipoLetra.Arial_Normal, 7, colorFuente.negro)))
             _parrafo.Add(New Phrase(LEADING, "disposicións xerais estatais e autonómicas vixentes, ", GetFuente(TipoLetra.Arial_Bold, 7, colorFuente.negro)))
             _parrafo.Add(New Phrase(LEADING, "que a xeito de recordatorio se relaciona a continuación:", GetFuente(TipoLetra.Arial_Normal, 7, colorFuente.negro)))
