@@ -49,9 +49,9 @@ Partial Public Class PdfManager
             Documento.AddSubject("Certificado de Visado")
             Documento.AddKeywords("Certificado, Registro; Documento; Expediente; Colexio; Arquitecto; TORTAFEN")
             If Not Directory.Exists(m_sDirectorioTemporal) Then Directory.CreateDirectory(m_sDirectorioTemporal)
-            ' The file name joins unpadded time parts with no separators. FileMode.Create below
+            ' The file name is unique for each call. FileMode.Create below
             ' overwrites any file that already has that name.
-            Dim sNombreArchivo As String = Path.Combine(m_sDirectorioTemporal, Now.Year & Now.Month & Now.Day & Now.Hour & Now.Minute & Now.Second & Now.Millisecond & ".pdf")
+            Dim sNombreArchivo As String = Path.Combine(m_sDirectorioTemporal, Guid.NewGuid().ToString("N") & ".pdf")
 
             wr = PdfWriter.GetInstance(Documento, New FileStream(sNombreArchivo, FileMode.Create))
             wr.PageEvent = New EventsCertRegistro(m_iIdExpediente, m_iIdDocumento)
@@ -198,6 +198,7 @@ Partial Public Class PdfManager
             m_dtDirecciones = dsDocumento.Tables("Direcciones").Copy()
             m_dtExpediente = dsDocumento.Tables("Expediente").Copy()
             m_dtDocumento = dsDocumento.Tables("Documento").Copy()
+            m_dtTiposModificaciones = dsDocumento.Tables("Documento_Tipos_Modificaciones").Copy()
             m_dtColegiados = dsDocumento.Tables("Colegiados").Copy()
             m_dtEncargantes = dsDocumento.Tables("Encargantes").Copy()
 
@@ -403,7 +404,8 @@ Partial Public Class PdfManager
         ' bytes. A missing template is logged and gives Nothing instead of an exception.
         Dim sRutaPlantillaPdfEstudios As String = ""
         Dim sDirectorioTemporal As String = ""
-        Dim oPdfReader As iTextSharp.text.pdf.PdfReader
+        Dim oPdfReader As iTextSharp.text.pdf.PdfReader = Nothing
+        Dim fsSalida As IO.FileStream = Nothing
         Dim oPdfStamper As iTextSharp.text.pdf.PdfStamper
         Dim pdfFormFields As iTextSharp.text.pdf.AcroFields
         Dim dsDatos As DataSet
@@ -430,12 +432,13 @@ Partial Public Class PdfManager
             ' Directorio de salida del artefacto
             sDirectorioTemporal = Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CompressionPath")
             If Not Directory.Exists(sDirectorioTemporal) Then Directory.CreateDirectory(sDirectorioTemporal)
-            ' The output name is fixed. Every call writes, signs and deletes the same
-            ' "Diligencia.pdf" in this folder.
-            sDirectorioTemporal = IO.Path.Combine(sDirectorioTemporal, "Diligencia.pdf")
+            ' Every call writes, signs and deletes its own uniquely named
+            ' file in this folder.
+            sDirectorioTemporal = IO.Path.Combine(sDirectorioTemporal, "Diligencia" & Guid.NewGuid().ToString("N") & ".pdf")
 
             oPdfReader = New iTextSharp.text.pdf.PdfReader(sRutaPlantillaPdfEstudios)
-            oPdfStamper = New iTextSharp.text.pdf.PdfStamper(oPdfReader, New IO.FileStream(sDirectorioTemporal, FileMode.Create))
+            fsSalida = New IO.FileStream(sDirectorioTemporal, FileMode.Create)
+            oPdfStamper = New iTextSharp.text.pdf.PdfStamper(oPdfReader, fsSalida)
             pdfFormFields = oPdfStamper.AcroFields
 
             ' The field names must match the template's full form names exactly. SetField returns
@@ -466,10 +469,12 @@ Partial Public Class PdfManager
             ' Flattening turns the fields into fixed page content. It must be set before the
             ' stamper closes.
             oPdfStamper.FormFlattening = True
-            ' Closing the stamper writes the file and releases it. This must happen before the
-            ' signing service opens it.
+            ' Closing the stamper writes the file; the served iTextSharp leaves its stream open,
+            ' so the stream is closed too. This must happen before the signing service opens it.
             oPdfStamper.Close()
+            fsSalida.Close()
             oPdfReader.Close()
+            oPdfReader = Nothing
 
 
             'Firmar la Diligencia
@@ -490,6 +495,8 @@ Partial Public Class PdfManager
             Throw New Log.LogSavedException()
         Finally
             dsDatos = Nothing
+            If fsSalida IsNot Nothing Then fsSalida.Close()
+            If oPdfReader IsNot Nothing Then oPdfReader.Close()
         End Try
 
     End Function
