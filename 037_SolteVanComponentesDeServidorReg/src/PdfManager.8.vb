@@ -71,7 +71,6 @@ Partial Public Class PdfManager
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         Finally
-            GetDatosDiligencia = Nothing
         End Try
     End Function
 #End Region
@@ -114,6 +113,7 @@ Partial Public Class PdfManager
 
         Dim ZipMng As Generic.ServiceComponents.ZipManager
         Dim DocLogic = New Documento
+        Dim fsDestino As FileStream = Nothing
         Try
 
             dtCFOArchivos = New DataSet
@@ -158,7 +158,8 @@ Partial Public Class PdfManager
 
 
                     Documento = New Document(PageSize.A4)
-                    copy = New PdfCopy(Documento, New FileStream(sRutaArchivoDestino, FileMode.Create))
+                    fsDestino = New FileStream(sRutaArchivoDestino, FileMode.Create)
+                    copy = New PdfCopy(Documento, fsDestino)
                     Documento.Open()
                     ' A path is recorded before its existence is checked. A path listed twice is
                     ' then tried once, whether or not it exists.
@@ -188,11 +189,18 @@ Partial Public Class PdfManager
                     Next
 
                     Try
-                        ' The Document must be closed before the PdfCopy. If closing fails, the
-                        ' method returns Nothing instead of raising a logged exception.
+                        ' The Document must be closed before the PdfCopy. If closing fails, for
+                        ' example when no page was added, the temporary file is deleted and the
+                        ' method returns Nothing instead of raising a logged exception. The served
+                        ' iTextSharp leaves fsDestino open, so it is closed before the file is read.
                         Documento.Close()
                         copy.Close()
+                        fsDestino.Close()
                     Catch ex3 As Exception
+                        fsDestino.Close()
+                        If File.Exists(sRutaArchivoDestino) Then
+                            File.Delete(sRutaArchivoDestino)
+                        End If
                         Return Nothing
                     End Try
 
@@ -247,6 +255,9 @@ Partial Public Class PdfManager
             Throw New LogSavedException
         Finally
             DocLogic = Nothing
+            If fsDestino IsNot Nothing Then
+                fsDestino.Close()
+            End If
         End Try
     End Function
 
@@ -261,6 +272,7 @@ Partial Public Class PdfManager
                                            Optional ByVal bComprobarRevisado As Boolean = True)
 
         Dim sFicheroAnexo As String
+        Dim fsCompendio As FileStream = Nothing
         Try
             ' Must run first, because the loop relies on m_sRutaEstructuraDocumental,
             ' m_sRutaArchivoError and m_sRutaArchivoEntregaVacia.
@@ -287,7 +299,8 @@ Partial Public Class PdfManager
             ' trailing "\" gives the name ".pdf".
             sFicheroAnexo = sPath.Substring(sPath.LastIndexOf("\") + 1)
             nombreArchivoFinal = sFicheroAnexo & ".pdf"
-            copy = New PdfCopy(Documento, New FileStream(System.IO.Path.Combine(sRutaCompendio, nombreArchivoFinal), FileMode.Create))
+            fsCompendio = New FileStream(System.IO.Path.Combine(sRutaCompendio, nombreArchivoFinal), FileMode.Create)
+            copy = New PdfCopy(Documento, fsCompendio)
             ' Makes viewers open the file with the bookmark panel shown.
             copy.ViewerPreferences = PdfWriter.PageModeUseOutlines
             Documento.Open()
@@ -405,6 +418,10 @@ Partial Public Class PdfManager
         Catch ex As Exception
             Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
+        Finally
+            If fsCompendio IsNot Nothing Then
+                fsCompendio.Close()
+            End If
         End Try
     End Sub
 
