@@ -37,6 +37,7 @@ Partial Public Class PdfManager
         Dim oEstructuraDocumental As EstructuraDocumental
         Dim bExisteEntregableSub As Boolean
         Dim sFiltroSelectDataTable As String
+        Dim oFsCompendio As FileStream = Nothing
 
         oEstructuraDocumental = New EstructuraDocumental()
         Try
@@ -58,7 +59,8 @@ Partial Public Class PdfManager
                 ' "C:\out\EXP12\EXP12.pdf". Without a backslash, LastIndexOf returns -1 and
                 ' the whole string is used.
                 NombreArch = sRutaCompendio.Substring(sRutaCompendio.LastIndexOf("\") + 1) & ".pdf"
-                copy = New PdfCopy(Documento, New FileStream(Path.Combine(sRutaCompendio, NombreArch), FileMode.Create))
+                oFsCompendio = New FileStream(Path.Combine(sRutaCompendio, NombreArch), FileMode.Create)
+                copy = New PdfCopy(Documento, oFsCompendio)
                 copy.ViewerPreferences = PdfWriter.PageModeUseOutlines
                 Documento.Open()
 
@@ -102,7 +104,8 @@ Partial Public Class PdfManager
                         ' file is closed at the end of the same iteration.
                         Documento = New Document(PageSize.A4)
                         NombreArch = sRutaCompendio.Substring(sRutaCompendio.LastIndexOf("\") + 1) & "_" & dRowCarpetas("Nombre_Carpeta").ToUpper & ".pdf"
-                        copy = New PdfCopy(Documento, New FileStream(Path.Combine(sRutaCompendio, NombreArch), FileMode.Create))
+                        oFsCompendio = New FileStream(Path.Combine(sRutaCompendio, NombreArch), FileMode.Create)
+                        copy = New PdfCopy(Documento, oFsCompendio)
                         copy.ViewerPreferences = PdfWriter.PageModeUseOutlines
                         Documento.Open()
                         AñadirMarcador(Nothing, sDocTitulo, BaseColor.BLACK, 1)
@@ -176,6 +179,7 @@ Partial Public Class PdfManager
                 If bGenerarCompendioPorCarpeta And bCarpetaNoVacia Then
                     Documento.Close()
                     copy.Close()
+                    oFsCompendio.Close()
                 End If
             Next
 
@@ -190,14 +194,17 @@ Partial Public Class PdfManager
 
                 Documento.Close()
                 copy.Close()
+                oFsCompendio.Close()
             End If
 
         Catch oEx As Log.LogSavedException
             ' Exceptions that were already logged are re-thrown as they are. Any other
             ' exception is logged once and replaced by LogSavedException, so callers only ever
             ' see that type.
+            If oFsCompendio IsNot Nothing Then oFsCompendio.Close()
             Throw oEx
         Catch oEx As Exception
+            If oFsCompendio IsNot Nothing Then oFsCompendio.Close()
             LogServer.SaveErrorInLogFile(oEx)
             Throw New Log.LogSavedException()
         Finally
@@ -344,6 +351,7 @@ Partial Public Class PdfManager
             pdfReader.Close()
             Return True
         Catch oEx As BadPdfFormatException
+            If pdfReader IsNot Nothing Then pdfReader.Close()
             LogServer.SaveErrorInLogFile(oEx)
         Catch oEx As Log.LogSavedException
             Throw oEx
@@ -421,6 +429,7 @@ Partial Public Class PdfManager
         Catch oEx As Log.LogSavedException
             Throw oEx
         Catch oEx As Exception
+            If pdfReader IsNot Nothing Then pdfReader.Close()
             LogServer.SaveErrorInLogFile(oEx)
             Throw New Log.LogSavedException()
         End Try
@@ -455,6 +464,7 @@ Partial Public Class PdfManager
         Dim sRutaArchivoTemp As String
         Dim reader As PdfReader = Nothing
         Dim stamper As PdfStamper = Nothing
+        Dim oFsMarco As FileStream = Nothing
         Dim ContentByte As PdfContentByte = Nothing
         Dim rect As iTextSharp.text.Rectangle = Nothing
         Dim NumberOfPages As Integer = 0
@@ -472,7 +482,8 @@ Partial Public Class PdfManager
             'se crea el stamper que se usara para escribir los datos
             rect = reader.GetPageSizeWithRotation(1)
 
-            stamper = New PdfStamper(reader, New FileStream(sRutaArchivoTemp, FileMode.Create))
+            oFsMarco = New FileStream(sRutaArchivoTemp, FileMode.Create)
+            stamper = New PdfStamper(reader, oFsMarco)
 
             NumberOfPages = reader.NumberOfPages
             For cont As Integer = 1 To NumberOfPages
@@ -489,16 +500,19 @@ Partial Public Class PdfManager
             Next
 
             stamper.Close()
+            oFsMarco.Close()
             reader.Close()
 
             ' The stamper writes to a separate temp file, which replaces sRutaArchivo only
-            ' after both stamper and reader are closed.
+            ' after the stamper, its stream and the reader are closed.
             File.Copy(sRutaArchivoTemp, sRutaArchivo, True)
             File.Delete(sRutaArchivoTemp)
 
         Catch oEx As Log.LogSavedException
             Throw oEx
         Catch oEx As Exception
+            If oFsMarco IsNot Nothing Then oFsMarco.Close()
+            If reader IsNot Nothing Then reader.Close()
             LogServer.SaveErrorInLogFile(oEx)
             Throw New Log.LogSavedException()
         End Try
