@@ -75,12 +75,16 @@ Public Class RestUtils
 
             oResponse = oRequest.GetResponse
 
-            Dim sr As New StreamReader(oResponse.GetResponseStream)
-            Return sr.ReadToEnd
+            Using oResponse
+                Using sr As New StreamReader(oResponse.GetResponseStream)
+                    Return sr.ReadToEnd
+                End Using
+            End Using
 
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
+            Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         End Try
 
@@ -95,8 +99,12 @@ Public Class RestUtils
             oRequest.Credentials = New NetworkCredential(sUsuarioAlfresco, sContrasinalAlfresco)
             oResponse = oRequest.GetResponse
 
-            Dim sr As New StreamReader(oResponse.GetResponseStream, Encoding.Default)
-            Dim postData As String = sr.ReadToEnd
+            Dim postData As String
+            Using oResponse
+                Using sr As New StreamReader(oResponse.GetResponseStream, Encoding.Default)
+                    postData = sr.ReadToEnd
+                End Using
+            End Using
             ' After Write, the stream position is at its end, so callers must rewind it before
             ' reading.
             Dim postStream As New MemoryStream()
@@ -175,7 +183,7 @@ Public Class RestUtils
 
                     fileinfo.AppendFormat("--{0}", sGuid)
                     fileinfo.AppendFormat(vbCrLf)
-                    fileinfo.AppendFormat("Content-Disposition: form-data; name=" + Chr(34) + sIdRestCampo + Chr(34) + "; filename=" + Chr(34) + sValorCampo + Chr(34))
+                    fileinfo.Append("Content-Disposition: form-data; name=" + Chr(34) + sIdRestCampo + Chr(34) + "; filename=" + Chr(34) + sValorCampo + Chr(34))
                     fileinfo.AppendFormat(vbCrLf)
                     fileinfo.AppendFormat("Content-Type:  " + sTipoMIMEficha & "")
                     fileinfo.AppendFormat(vbCrLf)
@@ -195,7 +203,7 @@ Public Class RestUtils
                     sb.AppendFormat("Content-Disposition: form-data; name=" + Chr(34) + sIdRestCampo + Chr(34))
                     sb.AppendFormat(vbCrLf)
                     sb.AppendFormat(vbCrLf)
-                    sb.AppendFormat(slCampos.GetByIndex(Contador))
+                    sb.Append(CStr(slCampos.GetByIndex(Contador)))
                     sb.AppendFormat(vbCrLf)
                 Next
             End If
@@ -224,14 +232,16 @@ Public Class RestUtils
             oRequest.ContentLength = byteArrayOfPostData.Length
 
             ' Enviar Datos
-            Dim postStream As Stream = oRequest.GetRequestStream()
-            postStream.Write(byteArrayOfPostData, 0, byteArrayOfPostData.Length)
+            Using postStream As Stream = oRequest.GetRequestStream()
+                postStream.Write(byteArrayOfPostData, 0, byteArrayOfPostData.Length)
+            End Using
 
             ' GetResponse throws on an error status, so True is returned only after a successful
             ' response.
-            Dim oResponse As HttpWebResponse = CType(oRequest.GetResponse(), HttpWebResponse)
+            Using oResponse As HttpWebResponse = CType(oRequest.GetResponse(), HttpWebResponse)
 
-            Dim sr As New StreamReader(oResponse.GetResponseStream)
+                Dim sr As New StreamReader(oResponse.GetResponseStream)
+            End Using
 
             enviarPOSTAlfresco = True
 
@@ -318,9 +328,10 @@ Public Class RestUtils
             ' response is read.
             postStream.Close()
 
-            Dim oResponse As HttpWebResponse = CType(oRequest.GetResponse(), HttpWebResponse)
+            Using oResponse As HttpWebResponse = CType(oRequest.GetResponse(), HttpWebResponse)
 
-            sRespuesta = oResponse.StatusCode.ToString
+                sRespuesta = oResponse.StatusCode.ToString
+            End Using
 
             If sRespuesta = "OK" Then
                 enviarPUTAlfresco = True
