@@ -244,6 +244,7 @@ Public Class SecreRegistro
                                                         Remitente_Destinatario_Interno, _
                                                         sUsuario)
             Database.Item("DBCentral").ExecuteQuery(dbCmd)
+            dbCmd.Dispose()
 
             'Marcado de la Revisión del Registro:
             '   Hay que poner a False todas las revisiones anteriores de ese registro
@@ -262,6 +263,10 @@ Public Class SecreRegistro
         Catch ex As Exception
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
+        Finally
+            If Not dbCmd Is Nothing Then
+                dbCmd.Dispose()
+            End If
         End Try
         Return iIdRegistro
     End Function
@@ -342,6 +347,16 @@ Public Class SecreRegistro
         Catch ex As Exception
             LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
+        Finally
+            If Not dbComando Is Nothing Then
+                dbComando.Dispose()
+            End If
+            If Not dbComando2 Is Nothing Then
+                dbComando2.Dispose()
+            End If
+            If Not dbComando3 Is Nothing Then
+                dbComando3.Dispose()
+            End If
         End Try
     End Function
 
