@@ -449,14 +449,15 @@ Public Class SuperficiesTransformacion
 
             'Recalculamos el orden ante eliminaciones
             ArrayTipos = dTableTiposCu.Select("Orden>0")
-            For i = 0 To dTableTiposCu.Rows.Count - 1
-                If Not dTableTiposCu.Rows(i).Item(ORDEN) Is DBNull.Value AndAlso dTableTiposCu.Rows(i).Item(ORDEN) < 0 Then
+            Dim ArrayEliminados() As DataRow = dTableTiposCu.Select("Orden<0", "Orden ASC")
+            For i = 0 To ArrayEliminados.GetLength(0) - 1
+                If Not ArrayEliminados(i).Item(ORDEN) Is DBNull.Value AndAlso ArrayEliminados(i).Item(ORDEN) < 0 Then
                     For j = 0 To ArrayTipos.GetLength(0) - 1
-                        If Math.Abs(CShort(dTableTiposCu.Rows(i).Item(ORDEN))) < ArrayTipos(j).Item(ORDEN) Then
+                        If Math.Abs(CShort(ArrayEliminados(i).Item(ORDEN))) < ArrayTipos(j).Item(ORDEN) Then
                             ArrayTipos(j).Item(ORDEN) = IIf(ArrayTipos(j).Item(ORDEN) > 0, ArrayTipos(j).Item(ORDEN) - 1, ArrayTipos(j).Item(ORDEN) + 1)
                         End If
                     Next
-                    dTableTiposCu.Rows(i).Item(ORDEN) = DBNull.Value
+                    ArrayEliminados(i).Item(ORDEN) = DBNull.Value
                 End If
             Next
 
@@ -946,12 +947,12 @@ Public Class SuperficiesTransformacion
                         'Si tenemos Fila es que el registro existe
                         If Not IsDBNull(dTableFinal.Rows(i).Item(FILA)) Then
                             ' Buscamos el registro en la tabla intermedia
-                            CuFilaExistenteToTablaInicial(dTableFinal.Rows(i).Item(FILA), j - OFFSETCOLUMNSCU, dTableFinal.Rows(i).Item(j))
+                            CuFilaExistenteToTablaInicial(dTableFinal.Rows(i).Item(FILA), j - OFFSETCOLUMNSCU, IIf(IsDBNull(dTableFinal.Rows(i).Item(j)), 0, dTableFinal.Rows(i).Item(j)))
                         Else
                             ' CuFilaNuevaToTablaInicial sets this grid row's Fila on its first
                             ' non-zero cell, so the remaining cells of the same row take the
                             ' existing-row branch.
-                            CuFilaNuevaToTablaInicial(i, j - OFFSETCOLUMNSCU, dTableFinal.Rows(i).Item(j))
+                            CuFilaNuevaToTablaInicial(i, j - OFFSETCOLUMNSCU, IIf(IsDBNull(dTableFinal.Rows(i).Item(j)), 0, dTableFinal.Rows(i).Item(j)))
                         End If
 
                     Next
@@ -1084,9 +1085,9 @@ Public Class SuperficiesTransformacion
 
     ''' <summary>
     ''' Zero cells create nothing. A non-zero cell creates one intermediate row and one initial row.
-    ''' The new Identificador_Cu is one above the highest non-negative one in the intermediate
-    ''' table, or 0 when there is none. drowUsoCu(0) needs a Cu type with Orden = IdColumnaCu, and
-    ''' drowTipoCT(0) needs a Ct type with the row's Ct id.
+    ''' The new Identificador_Cu is one above the highest non-negative one in the initial table,
+    ''' rows stamped deleted included, or 0 when there is none. drowUsoCu(0) needs a Cu type with
+    ''' Orden = IdColumnaCu, and drowTipoCT(0) needs a Ct type with the row's Ct id.
     ''' </summary>
     Private Sub CuFilaNuevaToTablaInicial(ByVal idFila As Integer, ByVal IdColumnaCu As Integer, ByVal ValorSuperficie As Double)
 
@@ -1095,7 +1096,7 @@ Public Class SuperficiesTransformacion
             If ValorSuperficie <> 0 Then
 
 
-                Dim iMaxidentificador As Integer = IsNull(Me.m_dSet.Tables(TABLAINTERMEDIA).Compute("max(IDENTIFICADOR_CU)", "Identificador_Cu>=0"), -1)
+                Dim iMaxidentificador As Integer = IsNull(Me.m_dSet.Tables(m_sTablaInicial).Compute("max(IDENTIFICADOR_CU)", "Identificador_Cu>=0"), -1)
 
                 Dim rowIntermedio As DataRow = Me.m_dSet.Tables(TABLAINTERMEDIA).NewRow
                 Dim rowInicial As DataRow
@@ -1110,7 +1111,7 @@ Public Class SuperficiesTransformacion
                     rowIntermedio.Item(ID_TIPO_PLANTA) = .Rows(idFila).Item(ID_TIPO_PLANTA)
                     rowIntermedio.Item(ID_COEFICIENTE_USO_CT) = .Rows(idFila).Item(ID_COEFICIENTE_USO_CT)
                     rowIntermedio.Item(ID_TIPO_SUPERFICIE) = .Rows(idFila).Item(ID_TIPO_SUPERFICIE)
-                    rowIntermedio.Item(CT) = .Rows(idFila).Item(ID_COEFICIENTE_USO_CT)
+                    rowIntermedio.Item(CT) = .Rows(idFila).Item(CT)
                     rowIntermedio.Item(SUPERFICIE) = ValorSuperficie
                     rowIntermedio.Item(ID_COEFICIENTE_USO_CU) = drowUsoCu(0).Item(ID_COEFICIENTE_USO)
                     rowIntermedio.Item(FILA) = idFila
