@@ -117,7 +117,9 @@ Public Class AdminWorflowEngine
 
                 ' The sleep sits inside the Try, so a failed pass skips it and the next pass
                 ' starts at once.
-                System.Threading.Thread.Sleep(m_iTiempoRefrescoHilo)
+                SyncLock GetType(AdminWorflowEngine)
+                    If Not bEndTestingThread Then Monitor.Wait(GetType(AdminWorflowEngine), m_iTiempoRefrescoHilo)
+                End SyncLock
 
             Catch ex As Exception
 
