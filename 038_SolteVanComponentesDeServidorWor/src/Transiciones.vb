@@ -1722,6 +1722,8 @@ Public Class Transiciones
 
                 bTransicion = Utilidad.ComprobarEstados(dbTrans, iIdObjetoWorkflow, EstadosDocumento.Almacenado)
 
+                iTipoDocumento = objDocumento.iDameIdTituloDocumento(dbTrans, iIdObjetoWorkflow)
+
                 If iTipoDocumento = 44 Then '--> Si se trata de un documento tipo Ficha Oficial.
 
                     'Si ha sido CREADO Telemáticamente por un INTERESADO se permite la transición.
