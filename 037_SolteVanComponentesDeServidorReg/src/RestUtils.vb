@@ -118,6 +118,7 @@ Public Class RestUtils
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
+            Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         End Try
 
@@ -248,6 +249,7 @@ Public Class RestUtils
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
+            Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException
         End Try
 
@@ -340,6 +342,7 @@ Public Class RestUtils
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception
+            Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
             Throw New Generic.Log.LogSavedException
         End Try
 
