@@ -356,6 +356,7 @@ Partial Public Class PdfManager
         Catch oEx As Log.LogSavedException
             Throw oEx
         Catch oEx As Exception
+            If pdfReader IsNot Nothing Then pdfReader.Close()
             LogServer.SaveErrorInLogFile(oEx)
             Throw New Log.LogSavedException()
         End Try
@@ -382,6 +383,7 @@ Partial Public Class PdfManager
         Catch oEx As Log.LogSavedException
             Throw oEx
         Catch oEx As Exception
+            If pdfReader IsNot Nothing Then pdfReader.Close()
             LogServer.SaveErrorInLogFile(oEx)
             Throw New Log.LogSavedException()
         End Try
