@@ -52,6 +52,7 @@ Partial Public Class PdfManager
         Dim oListaAux As iTextSharp.text.List
         Dim oListaAux2 As iTextSharp.text.List
         Dim writer As iTextSharp.text.pdf.PdfWriter = Nothing
+        Dim fsCertificado As IO.FileStream = Nothing
 
         Try
             m_iIdExpediente = iIdExpediente
@@ -80,10 +81,11 @@ Partial Public Class PdfManager
             Documento.AddKeywords("Certificado, Visado; Documento; Expediente; Colexio; Arquitecto; TORTAFEN")
 
             'Cear a instancia para poder meter eventos
-            writer = iTextSharp.text.pdf.PdfWriter.GetInstance(Documento, New IO.FileStream(m_sRutaCertificado, IO.FileMode.Create))
+            fsCertificado = New IO.FileStream(m_sRutaCertificado, IO.FileMode.Create)
+            writer = iTextSharp.text.pdf.PdfWriter.GetInstance(Documento, fsCertificado)
             ' The page event must be attached before Documento.Open, or the open-document and
-            ' first-page events are not raised. The writer owns the FileStream created on the
-            ' line above, and closing the writer releases it.
+            ' first-page events are not raised. The served iTextSharp's writer leaves the
+            ' FileStream created above open; the Finally closes it.
             writer.PageEvent = New EventsCertVisado(m_iIdExpediente, m_iIdDocumento, m_iIdEntidad, dtFechaVisado, m_bDocumentoCustodiaIteVigo, m_dbtrans)
             ' Margins are in points (left, right, top, bottom). They only apply to the first
             ' page if they are set before Open.
@@ -460,6 +462,7 @@ Partial Public Class PdfManager
             If Not writer Is Nothing Then
                 writer.Close()
             End If
+            If Not fsCertificado Is Nothing Then fsCertificado.Close()
         End Try
     End Sub
 

@@ -27,6 +27,7 @@ Partial Public Class PdfManager
     ''' </summary>
     Public Function GenerarCertificadoRegistro(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer) As Byte()
         Dim wr As PdfWriter = Nothing
+        Dim fsCertificado As FileStream = Nothing
         Try
             'Inicializar Información de dirección del registro
             m_iIdExpediente = iIdExpediente
@@ -53,7 +54,8 @@ Partial Public Class PdfManager
             ' overwrites any file that already has that name.
             Dim sNombreArchivo As String = Path.Combine(m_sDirectorioTemporal, Guid.NewGuid().ToString("N") & ".pdf")
 
-            wr = PdfWriter.GetInstance(Documento, New FileStream(sNombreArchivo, FileMode.Create))
+            fsCertificado = New FileStream(sNombreArchivo, FileMode.Create)
+            wr = PdfWriter.GetInstance(Documento, fsCertificado)
             wr.PageEvent = New EventsCertRegistro(m_iIdExpediente, m_iIdDocumento)
             ' Margins are 50 left and right, 22 top and 25 bottom points. They are set before Open
             ' so the first page already uses them.
@@ -138,9 +140,11 @@ Partial Public Class PdfManager
             wr.SetFullCompression()
 
 
-            ' Closing the document also closes the writer and its FileStream. The file must be
-            ' complete on disk before the signing service reads it.
+            ' Closing the document also closes the writer; the served iTextSharp leaves its
+            ' FileStream open, so it is closed here. The file must be complete on disk and
+            ' released before the signing service reads it.
             Documento.Close()
+            fsCertificado.Close()
 
             Dim objService As New TortafenWSEstampadorSelloNuevo.Service
             ' The bytes are read only after this call. Whatever the service leaves at
@@ -166,6 +170,7 @@ Partial Public Class PdfManager
         Finally
             If Me.Documento IsNot Nothing Then Me.Documento.Close()
             If wr IsNot Nothing Then wr.Close()
+            If fsCertificado IsNot Nothing Then fsCertificado.Close()
         End Try
     End Function
 
