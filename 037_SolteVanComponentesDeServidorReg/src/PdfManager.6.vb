@@ -439,6 +439,7 @@ Partial Public Class PdfManager
     Private Sub AddWatermarkImage(ByVal sourceFile As String, ByVal outputFile As String, ByVal watermarkImage As String, Optional ByVal sProteccion As String = "")
         Dim reader As PdfReader = Nothing
         Dim stamper As PdfStamper = Nothing
+        Dim fs As FileStream = Nothing
         Dim wImage As Image = Nothing
         Dim cb As PdfContentByte = Nothing
         Dim rect As Rectangle = Nothing
@@ -460,7 +461,8 @@ Partial Public Class PdfManager
             ' every page. Pages of another size get the same offsets.
             rect = reader.GetPageSizeWithRotation(1)
             ' FileMode.Create replaces any existing outputFile.
-            stamper = New PdfStamper(reader, New FileStream(outputFile, FileMode.Create))
+            fs = New FileStream(outputFile, FileMode.Create)
+            stamper = New PdfStamper(reader, fs)
 
             wImage = Image.GetInstance(watermarkImage)
 
@@ -484,16 +486,21 @@ Partial Public Class PdfManager
                 cb = stamper.GetUnderContent(index)
                 cb.AddImage(wImage)
             Next
-            ' Closing the stamper writes the output PDF and closes its FileStream. It reads from
-            ' the reader while doing so, so it must come before reader.Close.
+            ' Closing the stamper writes the output PDF; the served iTextSharp leaves its
+            ' FileStream open, and the Finally closes it. The stamper reads from the reader
+            ' while writing, so it must come before reader.Close.
             stamper.Close()
             reader.Close()
+            reader = Nothing
         Catch exLog As LogSavedException
             Throw exLog
 
         Catch ex As Exception
             LogServer.SaveErrorInLogFile(ex)
             Throw New LogSavedException()
+        Finally
+            If fs IsNot Nothing Then fs.Close()
+            If reader IsNot Nothing Then reader.Close()
         End Try
     End Sub
 
