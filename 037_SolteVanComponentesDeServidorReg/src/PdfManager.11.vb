@@ -113,8 +113,8 @@ Public Class EventsCertVisado
 #Region "Constantes, variables globales y enumerados"
 
     'Constantes
-    Private Const TIPO_FUENTE As String = "C:\WINDOWS\iTextSharp.text.Fonts\GOTHIC.TTF"
-    Private Const TIPO_FUENTE_BOLD As String = "C:\WINDOWS\iTextSharp.text.Fonts\GOTHICB.TTF"
+    Private Const TIPO_FUENTE As String = "C:\WINDOWS\Fonts\GOTHIC.TTF"
+    Private Const TIPO_FUENTE_BOLD As String = "C:\WINDOWS\Fonts\GOTHICB.TTF"
 
     Private Const ID_IDIOMA_GALLEGO As Integer = 2
     Private Const TAMAÑO_LETRA As Double = 8.5 'Letra Certificado
@@ -411,8 +411,8 @@ Public Class EventsCertRegistro
 #Region "Constantes, variables globales y enumerados"
 
     'Constantes
-    Private Const TIPO_FUENTE As String = "C:\WINDOWS\iTextSharp.text.Fonts\GOTHIC.TTF"
-    Private Const TIPO_FUENTE_BOLD As String = "C:\WINDOWS\iTextSharp.text.Fonts\GOTHICB.TTF"
+    Private Const TIPO_FUENTE As String = "C:\WINDOWS\Fonts\GOTHIC.TTF"
+    Private Const TIPO_FUENTE_BOLD As String = "C:\WINDOWS\Fonts\GOTHICB.TTF"
 
     Private Const ID_IDIOMA_GALLEGO As Integer = 2
     Private Const TAMAÑO_LETRA As Double = 8.5 'Letra Certificado
