@@ -95,8 +95,8 @@ Public Class NuevoCalculoComplejidad_2016
     Private id_tipo_documento_titulo As String
     Private id_tipo_tramitacion As NuevoCalculoComplejidad_2016.TipoTramitacion
     ''' <summary>
-    ''' CompruebaSiEsDocumentoComplejidadAnterior only ever sets this to True, and
-    ''' Reinicia_Parametros_Calculo leaves it as is; only the property can clear it.
+    ''' CompruebaSiEsDocumentoComplejidadAnterior sets it from the current title on every Calcula;
+    ''' Reinicia_Parametros_Calculo leaves it as is.
     ''' </summary>
     Private bDocumentoComplejidadAnterior As Boolean
 
@@ -848,6 +848,7 @@ Public Class NuevoCalculoComplejidad_2016
                 dSetTipos_Paso = GetdSet_Grupos_Tramitacions_Traballos(DBPROVIDER_KEY_ACCESS, NuevoCalculoComplejidad_2016.Idioma.galego) 'hay que añadir id_Tipo_Grupo_Obra, id_Tipo_Tramitacion_Municipal, id_Fase
 
                 If dSetTipos_Paso IsNot Nothing AndAlso dSetTipos_Paso.Tables.Contains("Tipos_Wizard_Documentos_Grupos_Tematicos") Then
+                    Dim C_variable_calculada As Double
                     For Each fila As DataRow In dSetTipos_Paso.Tables("Tipos_Wizard_Documentos_Grupos_Tematicos").Rows
                         ' Visual Basic keeps the value of a local declared inside a loop body
                         ' without an initializer from one pass to the next. Once a row sets this
@@ -896,6 +897,7 @@ Public Class NuevoCalculoComplejidad_2016
                                                 obCalculoNecesitaDatosTecnicos = True
 
                                                 Calcula_Complejidad_Variable()
+                                                C_variable_calculada = Me.C_complexidade_variable_total
                                             End If
                                         End If
                                     End If
@@ -910,7 +912,7 @@ Public Class NuevoCalculoComplejidad_2016
                                                 ' 0.2 and C 200 give 40, which the minimum below
                                                 ' raises to 60. An fd of exactly 1 is not listed
                                                 ' among the parameters.
-                                                complexidad_visado = (fila("fd") * Me.C_complexidade_variable_total)
+                                                complexidad_visado = (fila("fd") * C_variable_calculada)
                                                 If Not fila("fd") = 1 Then
                                                     EngadeParametroaCalculo(ParametrosCalculo.Complexidade_Factor_Traballo, System.Math.Round(fila("fd"), 2).ToString)
                                                 End If
@@ -1435,7 +1437,7 @@ Public Class NuevoCalculoComplejidad_2016
     End Sub
 
     ''' <summary>
-    ''' Only ever raises the flag; see bDocumentoComplejidadAnterior.
+    ''' Sets the flag from the current title; see bDocumentoComplejidadAnterior.
     ''' </summary>
     Private Sub CompruebaSiEsDocumentoComplejidadAnterior()
         Try
@@ -1444,6 +1446,8 @@ Public Class NuevoCalculoComplejidad_2016
                 DatosDocumentoFila.RowFilter = "id_tipo_documento_titulo='" & id_tipo_documento_titulo & "' AND id_tipo_documento_titulo<='" & ID_DOCUMENTOS_TITULOS_MIN_NUEVO_METODO & "'"
                 If DatosDocumentoFila.Count > 0 Then
                     bDocumentoComplejidadAnterior = True
+                Else
+                    bDocumentoComplejidadAnterior = False
                 End If
             End If
         Catch ex As Generic.Log.LogSavedException
