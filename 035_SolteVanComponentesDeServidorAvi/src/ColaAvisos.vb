@@ -151,9 +151,13 @@ Public Class ColaAvisos
 						End If
 					End If
 				Next
-				Thread.Sleep(m_iMilliSecondsToSleep)
+				SyncLock GetType(ColaAvisos)
+					If ProcesadoDeCola Then Monitor.Wait(GetType(ColaAvisos), m_iMilliSecondsToSleep)
+				End SyncLock
 			Catch ex As Exception
-				Thread.Sleep(m_iMilliSecondsToSleep)
+				SyncLock GetType(ColaAvisos)
+					If ProcesadoDeCola Then Monitor.Wait(GetType(ColaAvisos), m_iMilliSecondsToSleep)
+				End SyncLock
 				LogServer.SaveErrorInLogFile(ex)
 			End Try
 		End While
@@ -161,8 +165,7 @@ Public Class ColaAvisos
 
 	Public Shared Sub FinalizaHilo()
 		Try
-			' The loop reads this flag only between passes, so it stops only after the current
-			' sleep ends.
+			' The loop reads this flag between passes; the pulse ends the current wait.
 			ProcesadoDeCola = False
 			SyncLock GetType(ColaAvisos)
 				Threading.Monitor.PulseAll(GetType(ColaAvisos))

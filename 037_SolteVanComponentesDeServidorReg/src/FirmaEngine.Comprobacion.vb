@@ -8,7 +8,7 @@ Partial Public Class FirmaEngine
     ''' The certificate-checking thread: on each pass, the signatures of documents presented in the last year
     ''' and not yet checked (EstructuraDocumental.dSetFirmasDigitalesEnDocumentosPresentados) are checked by
     ''' OCSP at their checking date. A certificate that is not valid raises incidence 490 on its document and
-    ''' is mailed; a valid one clears that incidence. Then the thread sleeps TiempoEsperaHiloFirmaTortafen.
+    ''' is mailed; a valid one clears that incidence. Then the thread waits TiempoEsperaHiloFirmaTortafen.
     ''' </summary>
     Private Shared Sub CompruebaValidezCertificadosArchivos()
         While bEndTestingThread = False
@@ -33,10 +33,14 @@ Partial Public Class FirmaEngine
                         LogServer.SaveErrorInLogFile(ex)
                     End Try
                 Next
-                Thread.Sleep(m_iTiempoRefrescoHilo)
+                SyncLock GetType(FirmaEngine)
+                    If Not bEndTestingThread Then Monitor.Wait(GetType(FirmaEngine), m_iTiempoRefrescoHilo)
+                End SyncLock
             Catch ex As Exception
                 LogServer.SaveErrorInLogFile(ex)
-                Thread.Sleep(m_iTiempoRefrescoHilo)
+                SyncLock GetType(FirmaEngine)
+                    If Not bEndTestingThread Then Monitor.Wait(GetType(FirmaEngine), m_iTiempoRefrescoHilo)
+                End SyncLock
             End Try
         End While
     End Sub

@@ -24,7 +24,7 @@ Partial Public Class FirmaEngine
     Shared Sub New()
         Dim dbcommand As IDbCommand
 
-        ' The setting is in seconds and is stored in milliseconds for Thread.Sleep, so 30
+        ' The setting is in seconds and is stored in milliseconds for the wait, so 30
         ' becomes 30000. A missing or non-numeric value makes CInt throw; since this is a
         ' Shared constructor, every later use of the class then fails with
         ' TypeInitializationException.
@@ -104,7 +104,7 @@ Partial Public Class FirmaEngine
         Dim dsDocumentosPendientesdeFirmar As DataSet
         Dim oEstructuraDoc As EstructuraDocumental
 
-        ' Thread.Sleep also runs in the outer Catch, so a failure that reaches it waits
+        ' The wait also runs in the outer Catch, so a failure that reaches it waits
         ' before the next pass.
         While bEndTestingThread = False
             Try
@@ -201,10 +201,14 @@ Partial Public Class FirmaEngine
                         End Try
                     Next
                     '3) Dormir el hilo unos segundos
-                    Thread.Sleep(m_iTiempoRefrescoHilo)
+                    SyncLock GetType(FirmaEngine)
+                        If Not bEndTestingThread Then Monitor.Wait(GetType(FirmaEngine), m_iTiempoRefrescoHilo)
+                    End SyncLock
                 Catch ex As Exception
                     LogServer.SaveErrorInLogFile(ex)
-                    Thread.Sleep(m_iTiempoRefrescoHilo)
+                    SyncLock GetType(FirmaEngine)
+                        If Not bEndTestingThread Then Monitor.Wait(GetType(FirmaEngine), m_iTiempoRefrescoHilo)
+                    End SyncLock
                 End Try
             Finally
                 'lo meto en el Finally para que se ejecute siempre

@@ -67,8 +67,8 @@ Public Class GeneracionCompendiosEngine
     Dim sw As New Generic.ServiceComponents.Stopwatch
     Dim sw2 As New Generic.ServiceComponents.Stopwatch
 
-    ' The flag is read only at the start of each pass, so a stop request waits for the current
-    ' pass to finish.
+    ' The flag is read at the start of each pass and before the wait, so a stop request waits for
+    ' the current pass to finish; its pulse ends the wait.
     While Not bEndTestingThread
 
       oEstructuras = New DataSet()
@@ -160,7 +160,9 @@ Public Class GeneracionCompendiosEngine
           oAccesoDatos = Nothing
         End If
       End Try
-      System.Threading.Thread.Sleep(1000 * iTiempoRefresco * 60)
+      SyncLock GetType(GeneracionCompendiosEngine)
+        If Not bEndTestingThread Then Threading.Monitor.Wait(GetType(GeneracionCompendiosEngine), 1000 * iTiempoRefresco * 60)
+      End SyncLock
     End While
   End Sub
 

@@ -64,8 +64,8 @@ Public Class ReqDocEcoSatisfechosEngine
     End Sub
     Private Shared Sub TestingThread()
 
-        ' The stop flag is read only here, so FinalizaHilo takes effect once the current pass and
-        ' its sleep have finished.
+        ' The stop flag is read here and before each wait, so FinalizaHilo takes effect once the
+        ' current pass has finished; its pulse ends the wait.
         Do While (bEndTestingThread <> True)
             Try
 
@@ -115,11 +115,15 @@ Public Class ReqDocEcoSatisfechosEngine
                     co = Nothing
                     oNav = Nothing
 
-                    System.Threading.Thread.Sleep(m_iTiempoRefrescoHilo)
+                    SyncLock GetType(ReqDocEcoSatisfechosEngine)
+                        If Not bEndTestingThread Then System.Threading.Monitor.Wait(GetType(ReqDocEcoSatisfechosEngine), m_iTiempoRefrescoHilo)
+                    End SyncLock
                 Catch ex As Exception
                     ' The loop sleeps on failure as well, so a repeating error does not spin the
                     ' loop.
-                    System.Threading.Thread.Sleep(m_iTiempoRefrescoHilo)
+                    SyncLock GetType(ReqDocEcoSatisfechosEngine)
+                        If Not bEndTestingThread Then System.Threading.Monitor.Wait(GetType(ReqDocEcoSatisfechosEngine), m_iTiempoRefrescoHilo)
+                    End SyncLock
                     Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
 
                 End Try
