@@ -505,4 +505,137 @@ Public Class Part037Tests
         Check.AreEqual("2|2", sQuedan, "the other document's author and member")
     End Sub
 
+    ''' <summary>
+    ''' The Cu and Ct coefficient types that SuperficiesTransformacion loads (language 2), on a new server
+    ''' database: Ct 5 (Valor 1.2), and the given Cu uses as "id,Nombre,Orden" (Nombre_Corto is the Nombre).
+    ''' The surfaces sequence is there for rows the grid adds.
+    ''' </summary>
+    Private Shared Sub TiposSuperficiesPorUso(ByVal ParamArray sUsos() As String)
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        Dim sScript As String =
+            "CREATE TABLE Tipos_Baremacion_Coeficientes_Uso_Valores (Id_Tipo_Coeficiente_Uso int, Id_Coeficiente_Uso int, Valor nvarchar(20), Orden int);" & vbLf &
+            "CREATE TABLE Tipos_Baremacion_Coeficientes_Uso_Valores_Idiomas (Id_Tipo_Coeficiente_Uso int, Id_Coeficiente_Uso int, Id_Idioma int, Nombre nvarchar(50), Nombre_Corto nvarchar(20));" & vbLf &
+            "INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (191, 'Documentos_Superficies_Baremar', 500);" & vbLf &
+            "INSERT INTO Tipos_Baremacion_Coeficientes_Uso_Valores VALUES (1, 5, '1.2', NULL);" & vbLf &
+            "INSERT INTO Tipos_Baremacion_Coeficientes_Uso_Valores_Idiomas VALUES (1, 5, 2, 'Nova', 'N');" & vbLf
+        For Each sUso As String In sUsos
+            Dim s() As String = sUso.Split(","c)
+            sScript &= "INSERT INTO Tipos_Baremacion_Coeficientes_Uso_Valores VALUES (2, " & s(0) & ", '1', " & s(2) & ");" & vbLf &
+                       "INSERT INTO Tipos_Baremacion_Coeficientes_Uso_Valores_Idiomas VALUES (2, " & s(0) & ", 2, '" & s(1) & "', '" & s(1) & "');" & vbLf
+        Next
+        StandInDatabase.Run(oDatabase, sScript)
+    End Sub
+
+    ''' <summary>
+    ''' The stored surfaces of a document as the data-technique screens hold them (table Superficies), one
+    ''' row per "Cu,Superficie" given, all on floor 1 with Ct 5, so that they form one grid row.
+    ''' </summary>
+    Private Shared Function SuperficiesDeDocumento(ByVal ParamArray sFilas() As String) As DataSet
+        Dim dTable As New DataTable("Superficies")
+        For Each sColumna As String In New String() {"Id_Superficie", "Id_Expediente", "Id_Documento", "Planta", "Id_Tipo_Planta", "Id_Tipo_Superficie", "Id_Coeficiente_Uso_Ct", "Numero_Plantas", "Id_Coeficiente_Uso_Cu"}
+            dTable.Columns.Add(sColumna, GetType(Integer))
+        Next
+        dTable.Columns.Add("Ct", GetType(String))
+        dTable.Columns.Add("Cu", GetType(String))
+        dTable.Columns.Add("Superficie", GetType(Double))
+        dTable.Columns.Add("Fecha_Eliminacion", GetType(Date))
+        For i As Integer = 0 To sFilas.Length - 1
+            Dim s() As String = sFilas(i).Split(","c)
+            dTable.Rows.Add(i + 1, 1, 2, 1, 1, 1, 5, 1, CInt(s(0)), "1.2", "1", CDbl(s(1)), DBNull.Value)
+        Next
+        Dim dSet As New DataSet
+        dSet.Tables.Add(dTable)
+        dSet.AcceptChanges()
+        Return dSet
+    End Function
+
+    Private Shared Function VistaPorUsos(ByVal dSet As DataSet) As SuperficiesTransformacion
+        Dim oSt As New SuperficiesTransformacion(dSet, CByte(2), "DBCentral")
+        oSt.NombreTablaInicial = "Superficies"
+        oSt.IdExpediente = 1
+        oSt.IdDocumento = 2
+        oSt.TransformaVistaSuperficies(CByte(2))
+        Return oSt
+    End Function
+
+    ''' <summary>
+    ''' Removing the first two of three uses at once leaves the third as use 1, in column 1.
+    ''' </summary>
+    <Test>
+    Public Sub SuperficiesTransformacion_QuitarDosUsosNoDejaHueco()
+        TiposSuperficiesPorUso("1,A,1", "2,B,1", "3,C,1")
+        Dim oSt As SuperficiesTransformacion = VistaPorUsos(SuperficiesDeDocumento("1,10", "2,20", "3,30"))
+        Dim dSeleccion As New DataTable
+        dSeleccion.Columns.Add("Id_coeficiente_Uso", GetType(Integer))
+        dSeleccion.Rows.Add(3)
+
+        oSt.GestionaSeleccionUsosCu(dSeleccion)
+
+        Check.AreEqual("1", oSt.DameListaCoeficientesCu().Select("Id_coeficiente_Uso=3")(0)("Orden").ToString(), "Orden of use C")
+        Check.AreEqual("1", oSt.dTableIntermedio.Select("Id_Coeficiente_Uso_Cu=3")(0)("Columna").ToString(), "Columna of use C")
+    End Sub
+
+    ''' <summary>A surface cleared in the grid is written back as no surface: its stored row is stamped deleted.</summary>
+    <Test>
+    Public Sub SuperficiesTransformacion_CeldaVaciadaBorraLaSuperficie()
+        TiposSuperficiesPorUso("1,Viv,2", "2,Gar,1")
+        Dim dSet As DataSet = SuperficiesDeDocumento("1,100", "2,40")
+        Dim oSt As SuperficiesTransformacion = VistaPorUsos(dSet)
+        oSt.dTableFinal.Rows(0)("Viv") = DBNull.Value
+
+        oSt.PreparaVistaPlantasParaGuardar()
+
+        Check.IsTrue(Not IsDBNull(dSet.Tables("Superficies").Rows(0)("Fecha_Eliminacion")), "cleared surface stamped deleted")
+        Check.IsTrue(IsDBNull(dSet.Tables("Superficies").Rows(1)("Fecha_Eliminacion")), "other surface kept")
+        Check.AreEqual(40.0, dSet.Tables("Superficies").Rows(1)("Superficie"), "other surface")
+    End Sub
+
+    ''' <summary>
+    ''' A surface entered in a new grid row, next to a stored surface already stamped deleted, gets a row
+    ''' of its own: changing it afterwards changes that row, not the deleted one.
+    ''' </summary>
+    <Test>
+    Public Sub SuperficiesTransformacion_SuperficieNuevaNoTocaLaBorrada()
+        TiposSuperficiesPorUso("1,Viv,1")
+        Dim dSet As DataSet = SuperficiesDeDocumento("1,100", "1,50")
+        dSet.Tables("Superficies").Rows(1)("Fecha_Eliminacion") = New Date(2026, 1, 1)
+        Dim oSt As SuperficiesTransformacion = VistaPorUsos(dSet)
+        oSt.dTableFinal.Rows.Add(DBNull.Value, 2, 1, 1, 5, "1.2", 1, 30.0)
+        oSt.PreparaVistaPlantasParaGuardar()
+
+        oSt.dTableFinal.Rows(1)("Viv") = 35.0
+        oSt.PreparaVistaPlantasParaGuardar()
+
+        Dim dInicial As DataTable = dSet.Tables("Superficies")
+        Check.AreEqual(3, dInicial.Rows.Count, "stored rows")
+        Check.AreEqual(50.0, dInicial.Rows(1)("Superficie"), "deleted surface")
+        Check.AreEqual(35.0, dInicial.Rows(2)("Superficie"), "new surface")
+    End Sub
+
+    ''' <summary>
+    ''' PdfManager.8 GetDatosDiligencia: the data of document 2's CFO diligence comes back loaded (expediente and
+    ''' document rows); the Finally set the result to Nothing after the Return, so GenerarDiligenciaCFO got Nothing.
+    ''' The stand-in's tables get the columns that the four queries name.
+    ''' </summary>
+    <Test>
+    Public Sub PdfManager_DatosDiligenciaDevuelveLosDatosCargados()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        Dim sColumnas As String = "Expedientes:Id_Clase_Encargo,Id_Trabajo,Id_Estatus,Fecha_Cierre,Observaciones,Id_Delegacion_Almacen,Antecedente;" &
+                                  "Documentos:Numero_Viviendas_Afectadas,Id_Visador,Id_Delegacion_Economica,Observaciones,Titulo_Complementario,Id_Sello,Envio_Administracion,Id_Delegacion_Entrega,Id_Tipo_Fase,Id_Aplicacion_Origen;" &
+                                  "Carpetas:Fecha"
+        For Each sTabla As String In sColumnas.Split(";"c)
+            For Each sColumna As String In sTabla.Split(":"c)(1).Split(","c)
+                StandInDatabase.Run(oDatabase, "ALTER TABLE " & sTabla.Split(":"c)(0) & " ADD " & sColumna & " nvarchar(50) NULL;" & vbLf)
+            Next
+        Next
+        StandInDatabase.Run(oDatabase, "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Titulo) VALUES (1, '2600001', 'Casa');" & vbLf &
+                                       "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Objeto_Unico_Avisable) VALUES (1, 2, 40);" & vbLf)
+
+        Dim dSet As DataSet = CType(GetType(PdfManager).GetMethod("GetDatosDiligencia", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(New PdfManager(), New Object() {1, 2}), DataSet)
+
+        Check.IsTrue(dSet IsNot Nothing, "diligence data returned")
+        Check.AreEqual("2600001", CStr(dSet.Tables("Expediente").Rows(0)("expediente_codigo")), "expediente")
+        Check.AreEqual(1, dSet.Tables("Documento").Rows.Count, "document rows")
+    End Sub
+
 End Class

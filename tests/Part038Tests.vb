@@ -123,4 +123,19 @@ Public Class Part038Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A physical (Id_Tratamiento_Formato 1) Ficha Oficial, title 44, created by an Interesado (Id_Aplicacion_Origen 6) may be
+    ''' stored without the Almacenado state recorded, as in the other rules of Transiciones for title 44.
+    ''' </summary>
+    <Test>
+    Public Sub Transiciones_Titulo44DeInteresadoSeAlmacena()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "ALTER TABLE Documentos ADD Interterritorial int NULL;" & vbLf &
+            "ALTER TABLE Documentos ADD Id_Aplicacion_Origen int NULL;" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Objeto_Unico_WorkFlow, Id_Tipo_Documento_Titulo, Id_Tratamiento_Formato, Id_Aplicacion_Origen) VALUES (1, 1, 38, 44, 1, 6);" & vbLf)
+
+        Check.AreEqual(True, New Transiciones().EsperandoAAlmacenar_Almacenado(Nothing, OBJETO), "title 44 from an Interesado may be stored")
+    End Sub
+
 End Class
