@@ -33,14 +33,10 @@ Partial Public Class FirmaEngine
                         LogServer.SaveErrorInLogFile(ex)
                     End Try
                 Next
-                SyncLock GetType(FirmaEngine)
-                    If Not bEndTestingThread Then Monitor.Wait(GetType(FirmaEngine), m_iTiempoRefrescoHilo)
-                End SyncLock
+                EsperaSiguientePasada()
             Catch ex As Exception
                 LogServer.SaveErrorInLogFile(ex)
-                SyncLock GetType(FirmaEngine)
-                    If Not bEndTestingThread Then Monitor.Wait(GetType(FirmaEngine), m_iTiempoRefrescoHilo)
-                End SyncLock
+                EsperaSiguientePasada()
             End Try
         End While
     End Sub

@@ -99,6 +99,15 @@ Partial Public Class FirmaEngine
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The wait of both threads between passes, m_iTiempoRefrescoHilo; FinalizaHilo's pulse ends it.
+    ''' </summary>
+    Private Shared Sub EsperaSiguientePasada()
+        SyncLock GetType(FirmaEngine)
+            If Not bEndTestingThread Then Monitor.Wait(GetType(FirmaEngine), m_iTiempoRefrescoHilo)
+        End SyncLock
+    End Sub
+
     Private Shared Sub TestingThread()
         Dim oDocumento As Documento
         Dim dsDocumentosPendientesdeFirmar As DataSet
@@ -187,7 +196,7 @@ Partial Public Class FirmaEngine
                             'Capar la excepcion para que siga ejecutando todos los expedientes
                             LogServer.SaveErrorInLogFile(ex)
                             ' If sending this mail throws, the exception reaches the outer
-                            ' Catch. The rest of the batch is abandoned, and that Catch sleeps
+                            ' Catch. The rest of the batch is abandoned, and that Catch waits
                             ' before the next pass.
                             Dim oMail As SendMail
                             oMail = New SendMail
@@ -201,14 +210,10 @@ Partial Public Class FirmaEngine
                         End Try
                     Next
                     '3) Dormir el hilo unos segundos
-                    SyncLock GetType(FirmaEngine)
-                        If Not bEndTestingThread Then Monitor.Wait(GetType(FirmaEngine), m_iTiempoRefrescoHilo)
-                    End SyncLock
+                    EsperaSiguientePasada()
                 Catch ex As Exception
                     LogServer.SaveErrorInLogFile(ex)
-                    SyncLock GetType(FirmaEngine)
-                        If Not bEndTestingThread Then Monitor.Wait(GetType(FirmaEngine), m_iTiempoRefrescoHilo)
-                    End SyncLock
+                    EsperaSiguientePasada()
                 End Try
             Finally
                 'lo meto en el Finally para que se ejecute siempre

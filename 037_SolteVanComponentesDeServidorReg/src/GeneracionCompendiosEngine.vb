@@ -74,7 +74,7 @@ Public Class GeneracionCompendiosEngine
       oEstructuras = New DataSet()
 
       Try
-        ' IntervaloCacheado is in minutes. The sleep below turns 15 into 900000 ms.
+        ' IntervaloCacheado is in minutes. The wait below turns 15 into 900000 ms.
         iTiempoRefresco = ConfigurationSettings.AppSettings("IntervaloCacheado")
         LogServer.SaveEventInLogFile("Inicio de Cacheado de estructuras doctales realizado a las: " & System.DateTime.Now.ToString)
         LogClient.SaveEventInRemoteLogFile("Inicio de Cacheado de estructuras doctales realizado a las: " & System.DateTime.Now.ToString)

@@ -201,13 +201,12 @@ Partial Public Class PdfManager
             ' Exceptions that were already logged are re-thrown as they are. Any other
             ' exception is logged once and replaced by LogSavedException, so callers only ever
             ' see that type.
-            If oFsCompendio IsNot Nothing Then oFsCompendio.Close()
             Throw oEx
         Catch oEx As Exception
-            If oFsCompendio IsNot Nothing Then oFsCompendio.Close()
             LogServer.SaveErrorInLogFile(oEx)
             Throw New Log.LogSavedException()
         Finally
+            If oFsCompendio IsNot Nothing Then oFsCompendio.Close()
             oEstructuraDocumental = Nothing
         End Try
     End Sub

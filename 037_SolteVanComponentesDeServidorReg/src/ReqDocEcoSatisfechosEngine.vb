@@ -119,7 +119,7 @@ Public Class ReqDocEcoSatisfechosEngine
                         If Not bEndTestingThread Then System.Threading.Monitor.Wait(GetType(ReqDocEcoSatisfechosEngine), m_iTiempoRefrescoHilo)
                     End SyncLock
                 Catch ex As Exception
-                    ' The loop sleeps on failure as well, so a repeating error does not spin the
+                    ' The loop waits on failure as well, so a repeating error does not spin the
                     ' loop.
                     SyncLock GetType(ReqDocEcoSatisfechosEngine)
                         If Not bEndTestingThread Then System.Threading.Monitor.Wait(GetType(ReqDocEcoSatisfechosEngine), m_iTiempoRefrescoHilo)

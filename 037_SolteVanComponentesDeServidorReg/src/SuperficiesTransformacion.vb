@@ -451,14 +451,12 @@ Public Class SuperficiesTransformacion
             ArrayTipos = dTableTiposCu.Select("Orden>0")
             Dim ArrayEliminados() As DataRow = dTableTiposCu.Select("Orden<0", "Orden ASC")
             For i = 0 To ArrayEliminados.GetLength(0) - 1
-                If Not ArrayEliminados(i).Item(ORDEN) Is DBNull.Value AndAlso ArrayEliminados(i).Item(ORDEN) < 0 Then
-                    For j = 0 To ArrayTipos.GetLength(0) - 1
-                        If Math.Abs(CShort(ArrayEliminados(i).Item(ORDEN))) < ArrayTipos(j).Item(ORDEN) Then
-                            ArrayTipos(j).Item(ORDEN) = IIf(ArrayTipos(j).Item(ORDEN) > 0, ArrayTipos(j).Item(ORDEN) - 1, ArrayTipos(j).Item(ORDEN) + 1)
-                        End If
-                    Next
-                    ArrayEliminados(i).Item(ORDEN) = DBNull.Value
-                End If
+                For j = 0 To ArrayTipos.GetLength(0) - 1
+                    If Math.Abs(CShort(ArrayEliminados(i).Item(ORDEN))) < ArrayTipos(j).Item(ORDEN) Then
+                        ArrayTipos(j).Item(ORDEN) = IIf(ArrayTipos(j).Item(ORDEN) > 0, ArrayTipos(j).Item(ORDEN) - 1, ArrayTipos(j).Item(ORDEN) + 1)
+                    End If
+                Next
+                ArrayEliminados(i).Item(ORDEN) = DBNull.Value
             Next
 
             Dim lstColumnsCu As ArrayList

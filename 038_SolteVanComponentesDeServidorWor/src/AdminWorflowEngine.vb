@@ -115,7 +115,7 @@ Public Class AdminWorflowEngine
                     End Select
                 Next
 
-                ' The sleep sits inside the Try, so a failed pass skips it and the next pass
+                ' The wait sits inside the Try, so a failed pass skips it and the next pass
                 ' starts at once.
                 SyncLock GetType(AdminWorflowEngine)
                     If Not bEndTestingThread Then Monitor.Wait(GetType(AdminWorflowEngine), m_iTiempoRefrescoHilo)
