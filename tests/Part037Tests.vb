@@ -364,7 +364,7 @@ Public Class Part037Tests
 
     ''' <summary>
     ''' A member may operate on his case file whose work is number 300 (Documento.66 WebCeComprobacionesPermisosEsTrabajoDeIdEntidad
-    ''' and its callers in Expediente.21): a work id above 255 overflowed a Byte and the check failed.
+    ''' and its callers in Expediente.WebCeCrearYComprobaciones): a work id above 255 overflowed a Byte and the check failed.
     ''' </summary>
     <Test>
     Public Sub ColegiadoOperaEnSuTrabajoDeNumeroMayorQue255()
@@ -411,7 +411,7 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
-    ''' Expediente.12: an IXMEVIO order book issued without an order yet (-1) commits its transaction and reports success.
+    ''' Expediente.EmisionLibroOrdenes: an IXMEVIO order book issued without an order yet (-1) commits its transaction and reports success.
     ''' </summary>
     <Test>
     Public Sub LibroOrdenesIxmevioEmitidoDevuelveExito()
