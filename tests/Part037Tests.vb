@@ -399,7 +399,7 @@ Public Class Part037Tests
 
     ''' <summary>
     ''' With no open delivery, the latest of numbered deliveries is the highest number: "ENTREGA 10" comes after
-    ''' "ENTREGA 2" (EstructuraDocumentalBBDD.3 BuscarUltimaEntrega compared the titles as text).
+    ''' "ENTREGA 2" (EstructuraDocumentalBBDD.EntregasYAlmacen BuscarUltimaEntrega compared the titles as text).
     ''' </summary>
     <Test>
     Public Sub UltimaEntregaNumeradaSeComparaPorNumero()
