@@ -2049,7 +2049,7 @@ CREATE TABLE Archivos_Por_Subir (
     Ultima_Modificacion_Usuario VARCHAR(50),
     Ultima_Modificacion_Fecha DATETIME
 );
--- The external agents that hold an agreement for a municipality, the study's copy (037 Documento.5
+-- The external agents that hold an agreement for a municipality, the study's copy (037 Documento.InfoDocumento
 -- bCompruebaDocumentoConvenioAdministracion through Consultas.45 dbCmdSelectAgenteExternoEntidadCliente, at a document's save).
 CREATE TABLE SEI_Agentes_Externos_cliente (
     Id_Agente INTEGER,
@@ -2110,7 +2110,7 @@ ALTER TABLE Tipos_Conceptos_Economicos ADD Editable BIT;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Id_Delegacion INTEGER;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Automatico INTEGER;
 -- The year's fee concept that a member's fee takes its VAT and its text from (037 ConceptosEconomicos, dSetGetInfoDescuentoFromDb(5, year, delegation)),
--- for the economic delegation a new document takes: 9, the digital one, when TIPOS_Municipios_Delegaciones names none (037 Documento.13).
+-- for the economic delegation a new document takes: 9, the digital one, when TIPOS_Municipios_Delegaciones names none (037 Documento.FirmaDigital).
 ALTER TABLE Tipos_Conceptos_Economicos ADD Ano INTEGER;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Signo INTEGER;
 ALTER TABLE Tipos_Conceptos_Economicos ADD Porcentaje DOUBLE;

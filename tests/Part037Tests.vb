@@ -326,7 +326,7 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
-    ''' Issue 70, Documento.4.vb: a member's equivalences "14" then "4" (functions 1 and 2 in order) both reach
+    ''' Issue 70, Documento.FuncionesDeColegiado.vb: a member's equivalences "14" then "4" (functions 1 and 2 in order) both reach
     ''' ids_funciones; "4" is not taken for a part of "14,".
     ''' </summary>
     <Test>
@@ -349,7 +349,7 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
-    ''' An owner entity with no members gets an empty invoice list (Documento.55 WebCeGetListadoFacturas): the "Facturas"
+    ''' An owner entity with no members gets an empty invoice list (Documento.WebCeTrabajo WebCeGetListadoFacturas): the "Facturas"
     ''' table stays Nothing otherwise, and adding it to the data set throws.
     ''' </summary>
     <Test>
@@ -363,7 +363,7 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
-    ''' A member may operate on his case file whose work is number 300 (Documento.66 WebCeComprobacionesPermisosEsTrabajoDeIdEntidad
+    ''' A member may operate on his case file whose work is number 300 (Documento.WebCeComprobacionesAgentes WebCeComprobacionesPermisosEsTrabajoDeIdEntidad
     ''' and its callers in Expediente.WebCeCrearYComprobaciones): a work id above 255 overflowed a Byte and the check failed.
     ''' </summary>
     <Test>
@@ -476,7 +476,7 @@ Public Class Part037Tests
 
     ''' <summary>
     ''' Deleting one document on TorneRa's local file removes the health-and-safety authors and members of that
-    ''' document's studies alone; the other document's stay (Documento.34 BorrarDocumentoTablas).
+    ''' document's studies alone; the other document's stay (Documento.Borrado BorrarDocumentoTablas).
     ''' </summary>
     <Test>
     Public Sub BorrarDocumentoEnTorneRaConservaLosAutoresDeOtroDocumento()

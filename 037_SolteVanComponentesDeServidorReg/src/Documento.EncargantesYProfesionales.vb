@@ -364,7 +364,7 @@ Partial Public Class Documento
                     nNumReg = Database.Item("DBCentral").ExecuteQuery(dbCmd)
 
                 Catch ex As Exception
-                    ' Logged, not rethrown: the approval's consolidation (Documento.68) passes entities without
+                    ' Logged, not rethrown: the approval's consolidation (Documento.WebCeCierreYAgentes) passes entities without
                     ' an address (id_concello null), and the document must still be approved.
                     Generic.Log.Server.LogServer.SaveErrorInLogFile(ex)
                 End Try
