@@ -613,7 +613,7 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
-    ''' PdfManager.8 GetDatosDiligencia: the data of document 2's CFO diligence comes back loaded (expediente and
+    ''' PdfManager.Compendio GetDatosDiligencia: the data of document 2's CFO diligence comes back loaded (expediente and
     ''' document rows); the Finally set the result to Nothing after the Return, so GenerarDiligenciaCFO got Nothing.
     ''' The stand-in's tables get the columns that the four queries name.
     ''' </summary>
