@@ -1,7 +1,7 @@
 Imports System.Runtime.CompilerServices
 Imports Generic.Databases
 
-' The pieces Consultas.8 builds its WHERE clauses from: a condition on one column of a table,
+' The pieces Consultas.AportacionesYMinutas builds its WHERE clauses from: a condition on one column of a table,
 ' joined with WHERE or AND and compared with = or <>, written through the database's QueryLiteral.
 
 ''' <summary>How a condition joins the query: as its WHERE or as one more AND.</summary>
