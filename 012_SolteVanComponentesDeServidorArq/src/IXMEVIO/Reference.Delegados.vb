@@ -1,4 +1,4 @@
-' Delegates of the WScscae proxy's completion events (Reference.2.vb), as the proxy generator writes them.
+' Delegates of the WScscae proxy's completion events (Reference.WScscae.vb), as the proxy generator writes them.
 Option Strict Off
 Option Explicit On
 
