@@ -46,7 +46,7 @@ Public Class UcExploradorExpedientes
     End Enum
 
     ''' <summary>
-    ''' Values are explicit, so inserting a member does not shift the others. Keep them unique (IdExpedienteDigital is IdExpediente's other name, and the names below MDICode.13 reads).
+    ''' Values are explicit, so inserting a member does not shift the others. Keep them unique (IdExpedienteDigital is IdExpediente's other name, and the names below MDICode.DatosTecnicosYDocumentoNuevo reads).
     ''' </summary>
     Enum TipoAtributos
         TipoNodo = 0
@@ -124,7 +124,7 @@ Public Class UcExploradorExpedientes
         RequiereVisadoresto = 71
         ExisteCalculo = 72
         ColgAportaciones = 73
-        ' The names TorneRa's main window reads on a document's section node (MDICode.13, as 023 FormExplorador reads the
+        ' The names TorneRa's main window reads on a document's section node (MDICode.DatosTecnicosYDocumentoNuevo, as 023 FormExplorador reads the
         ' same node): the case file, the format, the title and the processing office the node holds.
         IdTipoExpediente = IdExpediente
         NumeroCopias = Formato
