@@ -2050,7 +2050,7 @@ CREATE TABLE Archivos_Por_Subir (
     Ultima_Modificacion_Fecha DATETIME
 );
 -- The external agents that hold an agreement for a municipality, the study's copy (037 Documento.InfoDocumento
--- bCompruebaDocumentoConvenioAdministracion through Consultas.45 dbCmdSelectAgenteExternoEntidadCliente, at a document's save).
+-- bCompruebaDocumentoConvenioAdministracion through Consultas.AgenteExternoYAutorizaciones dbCmdSelectAgenteExternoEntidadCliente, at a document's save).
 CREATE TABLE SEI_Agentes_Externos_cliente (
     Id_Agente INTEGER,
     Id_Entidad INTEGER,
