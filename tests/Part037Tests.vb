@@ -326,7 +326,7 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
-    ''' Issue 70, Documento.FuncionesDeColegiado.vb: a member's equivalences "14" then "4" (functions 1 and 2 in order) both reach
+    ''' Documento.FuncionesDeColegiado.vb: a member's equivalences "14" then "4" (functions 1 and 2 in order) both reach
     ''' ids_funciones; "4" is not taken for a part of "14,".
     ''' </summary>
     <Test>

@@ -1,5 +1,5 @@
-' The delegates and event argument classes that go with the proxy in Reference.vb: the generated
-' part of the web reference that the proxy names and that is not in the files.
+' The delegates that go with the proxy in Reference.vb: the generated part of the web reference
+' that the proxy names and that is not in the files (its event argument classes are in Reference.EventArgs.vb).
 Imports System.ComponentModel
 
 Namespace TortafenWsEstampadorRexistro
