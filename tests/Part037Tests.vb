@@ -326,7 +326,7 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
-    ''' Issue 70, Documento.4.vb: a member's equivalences "14" then "4" (functions 1 and 2 in order) both reach
+    ''' Documento.FuncionesDeColegiado.vb: a member's equivalences "14" then "4" (functions 1 and 2 in order) both reach
     ''' ids_funciones; "4" is not taken for a part of "14,".
     ''' </summary>
     <Test>
@@ -349,7 +349,7 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
-    ''' An owner entity with no members gets an empty invoice list (Documento.55 WebCeGetListadoFacturas): the "Facturas"
+    ''' An owner entity with no members gets an empty invoice list (Documento.WebCeTrabajo WebCeGetListadoFacturas): the "Facturas"
     ''' table stays Nothing otherwise, and adding it to the data set throws.
     ''' </summary>
     <Test>
@@ -363,8 +363,8 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
-    ''' A member may operate on his case file whose work is number 300 (Documento.66 WebCeComprobacionesPermisosEsTrabajoDeIdEntidad
-    ''' and its callers in Expediente.21): a work id above 255 overflowed a Byte and the check failed.
+    ''' A member may operate on his case file whose work is number 300 (Documento.WebCeComprobacionesAgentes WebCeComprobacionesPermisosEsTrabajoDeIdEntidad
+    ''' and its callers in Expediente.WebCeCrearYComprobaciones): a work id above 255 overflowed a Byte and the check failed.
     ''' </summary>
     <Test>
     Public Sub ColegiadoOperaEnSuTrabajoDeNumeroMayorQue255()
@@ -399,7 +399,7 @@ Public Class Part037Tests
 
     ''' <summary>
     ''' With no open delivery, the latest of numbered deliveries is the highest number: "ENTREGA 10" comes after
-    ''' "ENTREGA 2" (EstructuraDocumentalBBDD.3 BuscarUltimaEntrega compared the titles as text).
+    ''' "ENTREGA 2" (EstructuraDocumentalBBDD.EntregasYAlmacen BuscarUltimaEntrega compared the titles as text).
     ''' </summary>
     <Test>
     Public Sub UltimaEntregaNumeradaSeComparaPorNumero()
@@ -411,7 +411,7 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
-    ''' Expediente.12: an IXMEVIO order book issued without an order yet (-1) commits its transaction and reports success.
+    ''' Expediente.EmisionLibroOrdenes: an IXMEVIO order book issued without an order yet (-1) commits its transaction and reports success.
     ''' </summary>
     <Test>
     Public Sub LibroOrdenesIxmevioEmitidoDevuelveExito()
@@ -476,7 +476,7 @@ Public Class Part037Tests
 
     ''' <summary>
     ''' Deleting one document on TorneRa's local file removes the health-and-safety authors and members of that
-    ''' document's studies alone; the other document's stay (Documento.34 BorrarDocumentoTablas).
+    ''' document's studies alone; the other document's stay (Documento.Borrado BorrarDocumentoTablas).
     ''' </summary>
     <Test>
     Public Sub BorrarDocumentoEnTorneRaConservaLosAutoresDeOtroDocumento()
@@ -613,7 +613,7 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
-    ''' PdfManager.8 GetDatosDiligencia: the data of document 2's CFO diligence comes back loaded (expediente and
+    ''' PdfManager.Compendio GetDatosDiligencia: the data of document 2's CFO diligence comes back loaded (expediente and
     ''' document rows); the Finally set the result to Nothing after the Return, so GenerarDiligenciaCFO got Nothing.
     ''' The stand-in's tables get the columns that the four queries name.
     ''' </summary>
