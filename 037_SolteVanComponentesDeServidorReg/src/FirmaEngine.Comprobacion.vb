@@ -19,14 +19,14 @@ Partial Public Class FirmaEngine
                 For Each drow As DataRow In dsFirmas.Tables("DocsConCertificadosParaComprobar").Rows
                     Try
                         Dim oRespuestaOCSP As Byte() = Nothing
-                        Dim res As ComponentesDeServidor.Constantes.TipoRespuestaOCSP = _
+                        Dim eRespuesta As ComponentesDeServidor.Constantes.TipoRespuestaOCSP = _
                             oCertificado.ComprobarOCSP(drow("NumeroSerie"), drow("NombreCa"), drow("FechaFinValidezCertificado"), drow("FechaComprobacion"), _
                                                        oRespuestaOCSP, False, True, drow("Nif"))
-                        If res = ComponentesDeServidor.Constantes.TipoRespuestaOCSP.Valido Then
+                        If eRespuesta = ComponentesDeServidor.Constantes.TipoRespuestaOCSP.Valido Then
                             DesactivarIncidenciaCertificadoNoValido(drow)
                         Else
-                            GenerarIncidenciaCertificadoNoValido(res, drow)
-                            NotificaMail(res, drow, "CERTIFICADO NO VÁLIDO")
+                            GenerarIncidenciaCertificadoNoValido(eRespuesta, drow)
+                            NotificaMail(eRespuesta, drow, "CERTIFICADO NO VÁLIDO")
                         End If
                     Catch ex As Exception
                         ' One signature that cannot be checked does not stop the others.
