@@ -118,8 +118,7 @@ Partial Public Class Arquitecto
     ''' </summary>
     Public Function sDameFechaDeActualizacionRegistroDeArquitectoHabilitado(ByVal sNif As String) As String
         Try
-            Dim oCsae As New IXMEVIO.WScscae
-            Return oCsae.DameFechaDeActualizacionRegistroDeArquitectoHabilitado(sNif)
+            Return New IXMEVIO.WScscae().DameFechaDeActualizacionRegistroDeArquitectoHabilitado(sNif)
         Catch oLogEx As LogSavedException
             Throw oLogEx
         Catch ex As Exception
