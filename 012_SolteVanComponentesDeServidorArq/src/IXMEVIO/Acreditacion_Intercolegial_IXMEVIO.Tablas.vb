@@ -19,7 +19,7 @@ Partial Public Class Acreditacion_Intercolegial_IXMEVIO
         End Sub
 
         Friend Sub New(ByVal table As DataTable)
-            MyBase.New(CType(table.TableName, String))
+            MyBase.New(table.TableName)
             If table.CaseSensitive <> table.DataSet.CaseSensitive Then
                 Me.CaseSensitive = table.CaseSensitive
             End If
