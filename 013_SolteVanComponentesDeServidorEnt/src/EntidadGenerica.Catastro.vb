@@ -11,8 +11,8 @@ Imports Generic.Databases
 Partial Public Class EntidadGenerica
 
     ''' <summary>Id_Ambito_Area of the provinces and the towns in TIPOS_Areas_Geograficas.</summary>
-    Private Const AMBITO_PROVINCIA As Integer = 3
-    Private Const AMBITO_MUNICIPIO As Integer = 4
+    Private Const AMBITO_PROVINCIA As Integer = SolteVan.ComponentesDeServidor.Constantes.AmbitosAreasGeograficas.Provincia
+    Private Const AMBITO_MUNICIPIO As Integer = SolteVan.ComponentesDeServidor.Constantes.AmbitosAreasGeograficas.Municipio
 
     ''' <summary>
     ''' Address of a map placed on a cadastral reference (the explorer and the expediente screen open it
