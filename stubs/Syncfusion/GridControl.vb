@@ -1380,10 +1380,8 @@ Namespace Syncfusion.Windows.Forms.Grid
         End Sub
 
         Friend Sub OnCurrentCellDeactivatedInternal(ByVal iRow As Integer, ByVal iCol As Integer)
-            Dim oRenderer As GridCellRendererBase = Nothing
             If iRow >= 0 AndAlso iCol >= 0 Then
-                oRenderer = GetCellRenderer(iRow, iCol)
-                oRenderer.PerformDeactivate()
+                GetCellRenderer(iRow, iCol).PerformDeactivate()
             End If
             OnCurrentCellDeactivated(New GridCurrentCellDeactivatedEventArgs(iRow, iCol))
         End Sub
@@ -1535,8 +1533,7 @@ Namespace Syncfusion.Windows.Forms.Grid
             If TypeOf m_oView.Columns(e.ColumnIndex) Is DataGridViewCheckBoxColumn Then
                 Dim oStyle As GridStyleInfo = m_oModel.GetCellStyle(iRow, iCol, False)
                 Dim sValue As String = If(CBool(e.Value), oStyle.CheckBoxOptions.CheckedValue, oStyle.CheckBoxOptions.UncheckedValue)
-                Dim oCurrent As Object = oStyle.CellValue
-                If TypeOf oCurrent Is Boolean Then
+                If TypeOf oStyle.CellValue Is Boolean Then
                     StoreEditedValue(iRow, iCol, CBool(e.Value))
                 Else
                     StoreEditedValue(iRow, iCol, sValue)
@@ -1683,8 +1680,7 @@ Namespace Syncfusion.Windows.Forms.Grid
         Private Sub m_oView_CellMouseClick(ByVal sender As Object, ByVal e As DataGridViewCellMouseEventArgs) Handles m_oView.CellMouseClick
             Dim iRow As Integer = e.RowIndex + 1
             Dim iCol As Integer = e.ColumnIndex + 1
-            Dim oMouse As New MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta)
-            Dim oArgs As New GridCellClickEventArgs(iRow, iCol, oMouse)
+            Dim oArgs As New GridCellClickEventArgs(iRow, iCol, New MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta))
             OnCellClick(oArgs)
             If oArgs.Cancel Then Return
             If e.RowIndex = -1 AndAlso e.ColumnIndex >= 0 Then
