@@ -11,11 +11,13 @@ if [ -n "$need" ]; then
     apt-get update -q && apt-get install -y -q $need
 fi
 dotnet build TorneRa.slnx -nologo -v q -clp:ErrorsOnly
-# libgdiplus now and then aborts the process natively (a double free when it deletes a font): such a run, ended by
-# a signal rather than by the runner, is made once more.
+# libgdiplus (when it deletes a font) and SQLite (when the finalizer thread finalizes a statement) now and then abort
+# the process natively with a double free: such a run, ended by a signal rather than by the runner, is made once more.
+# MONO_DEBUG=no-gdb-backtrace keeps Mono's crash reporter from summarizing the threads, which can hang the process;
+# a run that hangs all the same is ended after 45 minutes (a whole run takes about 30) and made once more.
 for intento in 1 2; do
     rc=0
-    MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono tests/bin/Debug/TorneRa.Tests.exe "$@" || rc=$?
+    MONO_DEBUG=no-gdb-backtrace MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" timeout -s KILL 2700 mono tests/bin/Debug/TorneRa.Tests.exe "$@" || rc=$?
     [ "$rc" -lt 128 ] && break
 done
 exit "$rc"
