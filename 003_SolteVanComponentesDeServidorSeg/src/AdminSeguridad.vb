@@ -460,6 +460,8 @@ Public Class AdminSeguridad
 
     Public Function ValidateActiveDirectoryLogin(ByVal Domain As String, ByVal Username As String, ByVal Password As String) As Boolean
         Dim Success As Boolean = False
+        'Sin contraseña el directorio admite un enlace anónimo, que no valida al usuario
+        If Password = "" Then Return False
         Dim Entry As New DirectoryEntry("LDAP://" & Domain, Username, Password)
         Dim Search As New DirectorySearcher(Entry)
         Search.SearchScope = System.DirectoryServices.SearchScope.OneLevel
