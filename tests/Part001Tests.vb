@@ -15,6 +15,8 @@ Imports iTextSharp.text.pdf
 ''' </summary>
 Public Class Part001Tests
 
+    Private Const URL_OCSP As String = "http://127.0.0.1:18001/"
+
     Private ReadOnly m_sCarpeta As String
 
     Public Sub New()
@@ -24,8 +26,8 @@ Public Class Part001Tests
     End Sub
 
     ''' <summary>
-    ''' Writes the CE2Config (Helvetica, a 60x30 seal from a PNG, two literals, printing and assembly allowed)
-    ''' where CE2RutaCE2Config points.
+    ''' Writes the CE2Config (Helvetica, a 60x30 seal from a PNG, two literals, printing and assembly allowed, the
+    ''' OCSP responder of "CA Prueba OCSP" at URL_OCSP) where CE2RutaCE2Config points.
     ''' </summary>
     Private Sub EscribirConfiguracion()
         Dim sRutaSello As String = Path.Combine(m_sCarpeta, "sello.png")
@@ -49,6 +51,7 @@ Public Class Part001Tests
             New ParametrosEstampadoTextoLiteral("3", "False", "VISADO", "30", "5", "Red")})
         oConfig.firmado = New ParametrosFirmado("SHA1", "Razon", "Contacto", "Localizacion")
         oConfig.protegido = New ParametrosProtegido(String.Empty, New ArrayList() From {"AllowPrinting", "AllowAssembly"})
+        oConfig.certificado = New ParametrosCertificado(New ArrayList() From {New ParametrosCertificadoOCSP("CA Prueba OCSP", "CA Prueba OCSP", URL_OCSP)})
         ' CE2 reads the file named by CE2RutaCE2Config (tests/App.config); Serializar adds ".Serializado.xml".
         Dim sRutaConfig As String = ConfigurationManager.AppSettings.Get("CE2RutaCE2Config")
         Directory.CreateDirectory(Path.GetDirectoryName(sRutaConfig))
@@ -192,6 +195,50 @@ Public Class Part001Tests
         Dim exDanado As Exception = Check.Throws(Of Exception)(Sub() oFirmador.FirmarEstamparProtegerPdfServidor(sDanado, sDanado, oCert, "", False, False, SelloOrganizacion.Encima, -1, "", Now, "", True))
         Check.IsTrue(exDanado.Message.Contains("PDF"), "the reader's error: " & exDanado.Message)
     End Sub
+
+    ''' <summary>A "good" OCSP answer counts only for the certificate asked about and while current: for another serial number or past its next update it is Desconocido.</summary>
+    <Test>
+    Public Sub ComprobarCertificadosOSCP_SoloValeLaRespuestaDelCertificadoYVigente()
+        Dim oEmisor As X509Certificate2 = CrearCertificado("CN=CA Prueba OCSP", 1)
+        Dim oCert As X509Certificate2 = CrearCertificado(lSerie:=1002, sEmisor:="CN=CA Prueba OCSP")
+        Dim oFirmador As New CE2()
+        Dim fComprobar As Func(Of TipoRespuestaOCSP) = Function() oFirmador.ComprobarCertificadosOSCP(oCert, oEmisor)
+
+        Check.AreEqual(TipoRespuestaOCSP.Valido, ResponderOcsp(oEmisor, 0, DateTime.UtcNow.AddDays(1), fComprobar), "its own current answer")
+        Check.AreEqual(TipoRespuestaOCSP.Desconocido, ResponderOcsp(oEmisor, 1, DateTime.UtcNow.AddDays(1), fComprobar), "another certificate's answer")
+        Check.AreEqual(TipoRespuestaOCSP.Desconocido, ResponderOcsp(oEmisor, 0, DateTime.UtcNow.AddDays(-1), fComprobar), "an answer past its next update")
+    End Sub
+
+    ''' <summary>
+    ''' Runs fComprobar while URL_OCSP answers one request "good", signed by the issuer, echoing the nonce, for the serial
+    ''' number asked plus iOtraSerie, updated a day before dSiguiente.
+    ''' </summary>
+    Private Shared Function ResponderOcsp(ByVal oEmisor As X509Certificate2, ByVal iOtraSerie As Integer, ByVal dSiguiente As DateTime, ByVal fComprobar As Func(Of TipoRespuestaOCSP)) As TipoRespuestaOCSP
+        Dim oEmisorBc As Org.BouncyCastle.X509.X509Certificate = Org.BouncyCastle.Security.DotNetUtilities.FromX509Certificate(oEmisor)
+        Dim oClave As Org.BouncyCastle.Crypto.AsymmetricKeyParameter = Org.BouncyCastle.Security.DotNetUtilities.GetRsaKeyPair(CType(oEmisor.PrivateKey, RSA)).Private
+        Using oServidor As New Net.HttpListener()
+            oServidor.Prefixes.Add(URL_OCSP)
+            oServidor.Start()
+            Dim oHilo As New Threading.Thread(
+                Sub()
+                    Dim oContexto As Net.HttpListenerContext = oServidor.GetContext()
+                    Dim oPeticion As New Org.BouncyCastle.Ocsp.OcspReq(oContexto.Request.InputStream)
+                    Dim oId As Org.BouncyCastle.Ocsp.CertificateID = oPeticion.GetRequestList()(0).GetCertID()
+                    Dim oGenerador As New Org.BouncyCastle.Ocsp.BasicOcspRespGenerator(New Org.BouncyCastle.Ocsp.RespID(oEmisorBc.SubjectDN))
+                    oGenerador.AddResponse(New Org.BouncyCastle.Ocsp.CertificateID(Org.BouncyCastle.Ocsp.CertificateID.HashSha1, oEmisorBc, oId.SerialNumber.Add(Org.BouncyCastle.Math.BigInteger.ValueOf(iOtraSerie))),
+                                           Org.BouncyCastle.Ocsp.CertificateStatus.Good, dSiguiente.AddDays(-1), dSiguiente, Nothing)
+                    oGenerador.SetResponseExtensions(oPeticion.RequestExtensions)
+                    Dim aRespuesta() As Byte = New Org.BouncyCastle.Ocsp.OcspRespGenerator().Generate(Org.BouncyCastle.Ocsp.OcspRespGenerator.Successful,
+                        oGenerador.Generate(New Org.BouncyCastle.Crypto.Operators.Asn1SignatureFactory("SHA256WITHRSA", oClave), Nothing, DateTime.UtcNow)).GetEncoded()
+                    oContexto.Response.ContentLength64 = aRespuesta.Length
+                    oContexto.Response.OutputStream.Write(aRespuesta, 0, aRespuesta.Length)
+                    oContexto.Response.Close()
+                End Sub)
+            oHilo.IsBackground = True
+            oHilo.Start()
+            Return fComprobar()
+        End Using
+    End Function
 
     <Test>
     Public Sub FirmaDatos_DaUnaFirmaPkcs7DelTexto()

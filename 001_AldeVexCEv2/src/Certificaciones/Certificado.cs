@@ -652,7 +652,7 @@ namespace AldeVex.CEv2.Certificaciones
                                         // The request holds a single CertificateID, so exactly one
                                         // single response is expected. Any other count falls
                                         // through to Desconocido.
-                                        if (responses.Length == 1)
+                                        if (responses.Length == 1 && RespuestaCorresponde(request, basic, responses[0]))
                                         {
                                             Org.BouncyCastle.Ocsp.SingleResp singleResp = responses[0];
                                             object status = singleResp.GetCertStatus();
@@ -684,7 +684,8 @@ namespace AldeVex.CEv2.Certificaciones
                 }
 
                 // This is reached for an unsuccessful OCSP status, a response failing signature
-                // verification, an unexpected answer count or an unrecognised status.
+                // verification, an unexpected answer count, an answer for another certificate or
+                // request or out of date, or an unrecognised status.
                 return TipoRespuestaOCSP.Desconocido;
             }
             catch (Exception ex)
@@ -792,7 +793,7 @@ namespace AldeVex.CEv2.Certificaciones
 
                                         // Exactly one answer is expected for the single
                                         // CertificateID that was sent.
-                                        if (responses.Length == 1)
+                                        if (responses.Length == 1 && RespuestaCorresponde(request, basic, responses[0]))
                                         {
                                             Org.BouncyCastle.Ocsp.SingleResp singleResp = responses[0];
                                             object status = singleResp.GetCertStatus();
@@ -836,9 +837,9 @@ namespace AldeVex.CEv2.Certificaciones
                     }
                 }
 
-                // This is reached for an unsuccessful OCSP status, an unverified signature or an
-                // unexpected answer count. In those cases respuestaOcsp stays null unless
-                // verification passed.
+                // This is reached for an unsuccessful OCSP status, an unverified signature, an
+                // unexpected answer count or an answer for another certificate or request or out
+                // of date. In those cases respuestaOcsp stays null unless verification passed.
                 return TipoRespuestaOCSP.Desconocido;
             }
             catch (Exception ex)
@@ -934,7 +935,7 @@ namespace AldeVex.CEv2.Certificaciones
 
                                         // Exactly one answer is expected for the single
                                         // CertificateID that was sent.
-                                        if (responses.Length == 1)
+                                        if (responses.Length == 1 && RespuestaCorresponde(request, basic, responses[0]))
                                         {
                                             Org.BouncyCastle.Ocsp.SingleResp singleResp = responses[0];
                                             object status = singleResp.GetCertStatus();
@@ -971,8 +972,9 @@ namespace AldeVex.CEv2.Certificaciones
                     }
                 }
 
-                // This is reached for an unsuccessful OCSP status, an unverified signature or an
-                // unexpected answer count.
+                // This is reached for an unsuccessful OCSP status, an unverified signature, an
+                // unexpected answer count or an answer for another certificate or request or out
+                // of date.
                 return TipoRespuestaOCSP.Desconocido;
             }
             catch (Exception ex)
@@ -1136,6 +1138,21 @@ namespace AldeVex.CEv2.Certificaciones
             // No direct issuer signature and no authorized embedded responder could verify the
             // response.
             return false;
+        }
+
+        /// <summary>
+        /// Comprueba que la respuesta OCSP es la del certificado y la petición enviados (CertID y nonce) y que está vigente
+        /// </summary>
+        private static bool RespuestaCorresponde(OcspReq request, BasicOcspResp basic, SingleResp singleResp)
+        {
+            // A responder that does not echo the nonce is accepted; the update times allow five
+            // minutes between the clocks, as OpenSSL does.
+            Org.BouncyCastle.Asn1.Asn1OctetString nonce = basic.GetExtensionValue(Org.BouncyCastle.Asn1.Ocsp.OcspObjectIdentifiers.PkixOcspNonce);
+            DateTime dAhora = DateTime.UtcNow;
+            return singleResp.GetCertID().Equals(request.GetRequestList()[0].GetCertID())
+                && (nonce == null || nonce.Equals(request.GetExtensionValue(Org.BouncyCastle.Asn1.Ocsp.OcspObjectIdentifiers.PkixOcspNonce)))
+                && singleResp.ThisUpdate <= dAhora.AddMinutes(5)
+                && (singleResp.NextUpdate == null || singleResp.NextUpdate.Value >= dAhora.AddMinutes(-5));
         }
 
         /// <summary>
