@@ -240,6 +240,23 @@ Public Class Part001Tests
         End Using
     End Function
 
+    ''' <summary>As CertificadoTORTAFEN.BorrarFirmasArchivo (033) calls it: the output is a copy of the signed file made beforehand.</summary>
+    <Test>
+    Public Sub BorrarCertificadosDocumento_QuitaLasFirmasSobreUnaCopiaDelArchivo()
+        Dim sPdf As String = CrearPdf("firmado.pdf", 1)
+        Dim oFirmador As New CE2()
+        oFirmador.FirmarEstamparProtegerPdfServidor(sPdf, sPdf, CrearCertificado(), "", False, False, SelloOrganizacion.Encima, -1, "", Now, "", True)
+        Dim sCopia As String = Path.Combine(m_sCarpeta, "copia.pdf")
+        File.Copy(sPdf, sCopia)
+
+        Check.IsTrue(oFirmador.BorrarCertificadosDocumento(sPdf, sCopia), "removed")
+
+        Dim oReader As New PdfReader(sCopia)
+        Check.AreEqual(0, oReader.AcroFields.GetSignatureNames().Count, "signatures")
+        Check.AreEqual(1, oReader.NumberOfPages, "pages")
+        oReader.Close()
+    End Sub
+
     <Test>
     Public Sub FirmaDatos_DaUnaFirmaPkcs7DelTexto()
         Dim oCert As X509Certificate2 = CrearCertificado()

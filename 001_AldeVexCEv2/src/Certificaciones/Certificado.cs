@@ -355,7 +355,7 @@ namespace AldeVex.CEv2.Certificaciones
             
             try
             {
-                fos = new FileStream(sRutaDocumentoSalida, FileMode.OpenOrCreate, FileAccess.Write);
+                fos = new FileStream(sRutaDocumentoSalida, FileMode.Create, FileAccess.Write);
 
                 // The owner password is encoded as ASCII bytes so that an encrypted document can
                 // be opened for modification.
