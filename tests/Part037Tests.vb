@@ -638,4 +638,22 @@ Public Class Part037Tests
         Check.AreEqual(1, dSet.Tables("Documento").Rows.Count, "document rows")
     End Sub
 
+    ''' <summary>
+    ''' GetArchivoParte by path gives the part of a file in the document structure folder (RemoteDocStructPath),
+    ''' and Nothing for a file outside it.
+    ''' </summary>
+    <Test>
+    Public Sub ArchivoPorPartesSoloDeLaEstructuraDocumental()
+        Dim oEstructura As New EstructuraDocumental()
+        Dim sDentro As String = IO.Path.Combine(oEstructura.DameRutaBaseEstructuraDocumental(), "EXP1")
+        IO.Directory.CreateDirectory(sDentro)
+        sDentro = IO.Path.Combine(sDentro, "plano.pdf")
+        IO.File.WriteAllText(sDentro, "PLANO")
+        Dim sFuera As String = IO.Path.Combine(IO.Path.GetTempPath(), "Part037Fuera.txt")
+        IO.File.WriteAllText(sFuera, "FUERA")
+
+        Check.AreEqual("PLANO", System.Text.Encoding.ASCII.GetString(oEstructura.GetArchivoParte(sDentro, 1, 1)), "file in the folder")
+        Check.IsTrue(oEstructura.GetArchivoParte(sFuera, 1, 1) Is Nothing, "file outside the folder")
+    End Sub
+
 End Class

@@ -372,7 +372,7 @@ Partial Public Class EstructuraDocumental
         Try
             ' Controlar que la ruta es la correcta
 
-            If System.IO.File.Exists(sRutaAbsArchivo) Then
+            If RutaDentroDeCarpeta(DameRutaBaseEstructuraDocumental(), sRutaAbsArchivo) AndAlso System.IO.File.Exists(sRutaAbsArchivo) Then
                 oFichero = New System.IO.FileStream(sRutaAbsArchivo, _
                     System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
 
