@@ -656,4 +656,25 @@ Public Class Part037Tests
         Check.IsTrue(oEstructura.GetArchivoParte(sFuera, 1, 1) Is Nothing, "file outside the folder")
     End Sub
 
+    ''' <summary>
+    ''' The download of document 2, signed by member 1234: member 99, not among its signers, gets False and no
+    ''' authorization is recorded; member 1234's is.
+    ''' </summary>
+    <Test>
+    Public Sub AutorizacionDeDescargaSoloDeUnFirmante()
+        Dim oDatabase As DBProvider = ConDocumento()
+        StandInDatabase.Run(oDatabase,
+            "CREATE TABLE SEI_Autorizaciones (Id_Colegiado int, Id_Expediente int, Id_Documento int, Autorizacion int, Ultima_Modificacion_Usuario nvarchar(50), Ultima_Modificacion_Fecha datetime);" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (8, 1, '00000000T');" & vbLf &
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 8, 1);" & vbLf &
+            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado, Firma) VALUES (1, 2, 1234, 1);" & vbLf)
+        Dim oEstructura As New EstructuraDocumental()
+
+        Check.IsTrue(Not oEstructura.AutorizarDescargaDocumento(99, 1, 2, 1, "prueba"), "not a signer")
+        Check.IsTrue(oEstructura.AutorizarDescargaDocumento(1234, 1, 2, 1, "prueba"), "the signer")
+        Dim dtAutorizaciones As DataTable = Tabla(oDatabase, "SELECT Id_Colegiado FROM SEI_Autorizaciones")
+        Check.AreEqual(1, dtAutorizaciones.Rows.Count, "authorizations")
+        Check.AreEqual(1234, CInt(dtAutorizaciones.Rows(0)(0)), "the signer's")
+    End Sub
+
 End Class

@@ -422,7 +422,7 @@ Partial Public Class EstructuraDocumental
             oDatasetColDoc = New DataSet
             oQuery = Consultas.dbCmdSelectColegiadosDeDocumento(iIdExpediente, iIdDocumento, True)
             Database.item("DBCentral").GetDataSetFromQuery(oQuery, oDatasetColDoc, "Colegiado_Documento")
-            If Not oDatasetColDoc Is Nothing AndAlso oDatasetColDoc.Tables(0).Rows.Count > 0 Then
+            If Not oDatasetColDoc Is Nothing AndAlso oDatasetColDoc.Tables(0).Select("Id_Colegiado_Actual = " & iIdColegiado).Length > 0 Then
 
                 'Miramos si el colegiado ha emitido o no autorizacion sobre el documento (Sí o No)
                 oDatasetAutorizacion = New DataSet
@@ -476,7 +476,7 @@ Partial Public Class EstructuraDocumental
             oDatasetColDoc = New DataSet
             oQuery = Consultas.dbCmdSelectColegiadosDeDocumento(iIdExpediente, iIdDocumento, True)
             Database.item("DBCentral").GetDataSetFromQuery(oQuery, oDatasetColDoc, "Colegiado_Documento")
-            If Not oDatasetColDoc Is Nothing AndAlso oDatasetColDoc.Tables(0).Rows.Count > 0 Then
+            If Not oDatasetColDoc Is Nothing AndAlso oDatasetColDoc.Tables(0).Select("Id_Colegiado_Actual = " & iIdColegiado).Length > 0 Then
 
                 'Miramos si el colegiado ha emitido o no autorizacion sobre el documento (Sí o No)
                 oDatasetAutorizacion = New DataSet
