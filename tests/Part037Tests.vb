@@ -677,4 +677,20 @@ Public Class Part037Tests
         Check.AreEqual(1234, CInt(dtAutorizaciones.Rows(0)(0)), "the signer's")
     End Sub
 
+    ''' <summary>
+    ''' External agent 1 tied to the addresses "10.0.0.12, 10.0.0.13": each of them is let in with the password;
+    ''' 10.0.0.1, which is not in the list, is not.
+    ''' </summary>
+    <Test>
+    Public Sub AgenteSoloDesdeSusDirecciones()
+        StandInDatabase.Run(StandInDatabase.Create("DBCentral"),
+            "CREATE TABLE SEI_Agentes_Externos (Id_Agente int, Id_Entidad int, Descripcion nvarchar(50), Contraseña nvarchar(50), Query nvarchar(50), Activo int, ips_vinculadas nvarchar(100));" & vbLf &
+            "INSERT INTO SEI_Agentes_Externos VALUES (1, 8, 'Concello', 'clave', '', 1, '10.0.0.12, 10.0.0.13');" & vbLf)
+        Dim oEstructura As New EstructuraDocumental()
+
+        Check.IsTrue(oEstructura.bTienePermisosAgente(1, "clave", "10.0.0.12"), "first address")
+        Check.IsTrue(oEstructura.bTienePermisosAgente(1, "clave", "10.0.0.13"), "second address")
+        Check.IsTrue(Not oEstructura.bTienePermisosAgente(1, "clave", "10.0.0.1"), "address not in the list")
+    End Sub
+
 End Class

@@ -230,7 +230,7 @@ Partial Public Class EstructuraDocumental
 
                 'Comprobar la IP
                 If sIp <> "" Then
-                    If Not String.IsNullOrEmpty(oDatasetAgentes.Tables("Agente").Rows(0)("ips_vinculadas").ToString) AndAlso oDatasetAgentes.Tables("Agente").Rows(0)("ips_vinculadas").ToString.IndexOf(sIp) = -1 Then
+                    If Not String.IsNullOrEmpty(oDatasetAgentes.Tables("Agente").Rows(0)("ips_vinculadas").ToString) AndAlso Array.IndexOf(oDatasetAgentes.Tables("Agente").Rows(0)("ips_vinculadas").ToString.Replace(" ", "").Split(","c), sIp) = -1 Then
                         'No autorizada la IP
                         Return False
                     End If
