@@ -595,4 +595,30 @@ Public Class Part032RegistroTests
         Check.AreEqual(False, bFirmado, "member 1 has not signed")
     End Sub
 
+    ''' <summary>
+    ''' FormEstructuraDocumental: outside TorneRa a user with no rights gets neither the undo-retention nor the delete-delivery item;
+    ''' in TorneRa, with no rights loaded, the menu is built with its file items.
+    ''' </summary>
+    <Test>
+    Public Sub EstructuraDocumentalMenuOffersTheDeliveryItemsOnlyWithTheirRights()
+        Dim oPermisos As Object = System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(SolteVan.EvlaRex.Seguridad.Permisos))
+        GetType(SolteVan.EvlaRex.Seguridad.Permisos).GetField("m_bPermisos", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(oPermisos, New ArrayList From {False})
+        Dim bTornera As Boolean = SolteVan.ComponentesDeServidor.Constantes.TORNERA
+        Dim oGuardados As SolteVan.EvlaRex.Seguridad.Permisos = SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario
+        Try
+            For Each bEnTornera As Boolean In New Boolean() {False, True}
+                SolteVan.ComponentesDeServidor.Constantes.TORNERA = bEnTornera
+                SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario = If(bEnTornera, Nothing, CType(oPermisos, SolteVan.EvlaRex.Seguridad.Permisos))
+                Dim frm As FormEstructuraDocumental = CType(System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FormEstructuraDocumental)), FormEstructuraDocumental)
+                Dim oCodigo As Object = System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FormEstructuraDocumentalCode))
+                GetType(FormEstructuraDocumentalCode).GetField("m_frm", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(oCodigo, frm)
+                GetType(FormEstructuraDocumentalCode).GetMethod("BuildContextMenu", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oCodigo, Nothing)
+                Check.AreEqual(bEnTornera & " False False", (frm.m_MenuAniadirFichero IsNot Nothing) & " " & (frm.m_MenuDeshacerRetencion IsNot Nothing) & " " & (frm.m_MenuBorrarEntrega IsNot Nothing), "TorneRa " & bEnTornera)
+            Next
+        Finally
+            SolteVan.ComponentesDeServidor.Constantes.TORNERA = bTornera
+            SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario = oGuardados
+        End Try
+    End Sub
+
 End Class

@@ -345,14 +345,14 @@ Partial Public Class FormEstructuraDocumentalCode
 
 
             'Borrado de entrega 
-            If Not ComponentesDeServidor.Constantes.TORNERA And _
-                    (Permisos.Funcionalidades.Visado Or Permisos.Funcionalidades.GestorDocumental) Then
+            If Not ComponentesDeServidor.Constantes.TORNERA AndAlso _
+                    (Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.Visado) Or Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestorDocumental)) Then
 
                 m_frm.m_MenuDeshacerRetencion = oGroupSituacionYEnvio.AddMenuItem("TextMenuDeshacerRetencion", AddressOf m_frm.m_MenuCerrarEntrega_Click)
                 m_frm.m_MenuDeshacerRetencion.Enabled = False
             End If
 
-            If Not ComponentesDeServidor.Constantes.TORNERA And Permisos.Funcionalidades.GestorDocumental Then
+            If Not ComponentesDeServidor.Constantes.TORNERA AndAlso Permisos.PermisosUsuario.TienePermisosPara(Permisos.Funcionalidades.GestorDocumental) Then
                 m_frm.m_MenuBorrarEntrega = oGroupSituacionYEnvio.AddMenuItem("TextMenuBorrarEntrega", AddressOf m_frm.m_MenuBorrarEntrega_Click)
                 m_frm.m_MenuBorrarEntrega.Enabled = False
             End If
