@@ -3,7 +3,7 @@ Imports SolteVan.TorneRa.Avisos
 
 ''' <summary>
 ''' 008 SolteVan.TorneRa.Avisos: in TorneRa an aviso's confirmation shows the aviso's message and
-''' data for reading only.
+''' data for reading only, with its accept and confirm buttons enabled as its caller asks.
 ''' </summary>
 Public Class Part008Tests
 
@@ -22,7 +22,7 @@ Public Class Part008Tests
                                          Next
                                      End Sub
             oCierre.Start()
-            Using frm As New FormConfirmacionAvisado(5, "colegiado@tortafen.test", "Visados", "Correo", 3, "<p>Visado listo</p>", True, True)
+            Using frm As New FormConfirmacionAvisado(5, "colegiado@tortafen.test", "Visados", "Correo", 3, "<p>Visado listo</p>", True, False)
                 frm.Show()
                 GuiColores.Esperar()
                 Check.AreEqual(0, iMensajes, "no error shown")
@@ -30,6 +30,7 @@ Public Class Part008Tests
                 Check.IsTrue(frm.UcHtmlMensaje.DocumentHTML.Contains("Visado listo"), "message")
                 Check.IsTrue(Not frm.UcHtmlMensaje.Enabled, "message not editable")
                 Check.IsTrue(Not frm.WinLabelPuedeEditarElAviso.Visible, "no edit notice")
+                Check.AreEqual("True False", frm.Controls.Find("buttonAceptar", True)(0).Enabled & " " & frm.WinButtonConfirmar.Enabled, "accept and confirm as the caller asks")
             End Using
         End Using
     End Sub

@@ -9,7 +9,7 @@ Public Class FormConfirmacionAvisado
     Friend m_oMeFormConfirmacionAvisado As FormConfirmacionAvisadoCode
 
     Public Sub New(ByVal iIdAviso As Integer, ByVal sDestinatario As String, ByVal sTipoSerie As String, ByVal sTipoCanal As String, ByVal iCanal As Integer, ByRef sMensaje As String, ByVal bEnabledAceptar As Boolean, ByVal bEnabledConfirmar As Boolean)
-        MyBase.New(iIdAviso, sDestinatario, sTipoSerie, sTipoCanal, sMensaje)
+        MyBase.New(iIdAviso, sDestinatario, sTipoSerie, sTipoCanal, iCanal, sMensaje, bEnabledAceptar, bEnabledConfirmar)
         Try
             ' Errors are shown here and not rethrown, so the dialog is still built even if
             ' this setup fails.
