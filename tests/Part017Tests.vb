@@ -1,9 +1,9 @@
 Imports Generic.UtilityForms
 
 ''' <summary>
-''' 017 Generic.UtilityForms: a wizard moves to the next step only when the step's data are right,
-''' the splash screen shows its status with moving dots, and the pending-changes dialog answers
-''' with the button pressed.
+''' 017 Generic.UtilityForms: a wizard moves to the next step or finishes only when the step's data
+''' are right, the splash screen shows its status with moving dots, and the pending-changes dialog
+''' answers with the button pressed.
 ''' </summary>
 Public Class Part017Tests
 
@@ -83,6 +83,27 @@ Public Class Part017Tests
             oPaso1.bDatosCorrectos = True
             Pulsar(frm, "btNext")
             Check.IsTrue(oPaso2.Visible AndAlso Not oPaso1.Visible, "right data go on to the second step")
+        End Using
+    End Sub
+
+    ''' <summary>Finish on a step whose data are wrong gives no choices and keeps the wizard open; once they are right it gives them.</summary>
+    <Test>
+    Public Sub WizardFinishesOnlyWhenStepDataAreRight()
+        Dim oPaso As New Paso("Datos", 1)
+        Dim iElecciones As Integer
+        Using frm As New FormWizard
+            AddHandler frm.UserChoice, Sub(hChoice As Hashtable) iElecciones += 1
+            frm.AddWizardable(1, oPaso)
+            frm.Show()
+            Application.DoEvents()
+
+            Pulsar(frm, "btFinish")
+            Check.AreEqual(0, iElecciones, "no choices for wrong data")
+            Check.IsTrue(frm.Visible, "the wizard stays open")
+
+            oPaso.bDatosCorrectos = True
+            Pulsar(frm, "btFinish")
+            Check.AreEqual(1, iElecciones, "the choices once the data are right")
         End Using
     End Sub
 

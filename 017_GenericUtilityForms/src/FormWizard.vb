@@ -323,11 +323,11 @@ Public Class FormWizard
     Private Sub btFinish_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btFinish.Click
 
         Try
-            m_oFormWizardCode.btFinish_Click(sender, e)
-
-            ' This is raised only if the helper's Finish handling returned without throwing. An
+            ' This is raised only if the helper's Finish handling accepted the step's data. An
             ' exception in a UserChoice handler ends up in the Catch clauses below.
-            RaiseEvent UserChoice(Me.hChoices)
+            If m_oFormWizardCode.btFinish_Click(sender, e) Then
+                RaiseEvent UserChoice(Me.hChoices)
+            End If
 
         Catch oEx As LogSavedException
             WinMsgForm.ShowError(ResourcesPool.DefaultError, oEx.Message)

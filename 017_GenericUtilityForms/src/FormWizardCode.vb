@@ -270,16 +270,18 @@ Friend Class FormWizardCode
             Throw New LogSavedException()
         End Try
     End Sub
-    Friend Sub btFinish_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Friend Function btFinish_Click(ByVal sender As Object, ByVal e As System.EventArgs) As Boolean
         Try
-            ' If validation fails, nothing happens and the dialog stays open.
+            ' If validation fails, nothing happens, the dialog stays open and False is returned.
             If m_form.m_iWizardable.ComprobarDatos() Then
                 m_form.m_iWizardable.GetUserChoice(m_form.hChoices)
                 m_form.Close()
                 If m_form.m_dlgFinalizingAction IsNot Nothing Then
                     m_form.m_dlgFinalizingAction.Invoke()
                 End If
+                Return True
             End If
+            Return False
         Catch ex As LogSavedException
 
             Throw ex
@@ -287,7 +289,7 @@ Friend Class FormWizardCode
             LogClient.SaveErrorInRemoteLogFile(ex)
             Throw New LogSavedException()
         End Try
-    End Sub
+    End Function
     Friend Sub btNext_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             If m_form.m_iWizardable.ComprobarDatos() Then
