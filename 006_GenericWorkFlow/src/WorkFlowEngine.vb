@@ -283,9 +283,11 @@ Public Class WorkFlowEngine
                     'wait until objects are increased
                     SyncLock GetType(WorkFlowEngine)
                         ' Empty queue: sleep until InsertObjectInTestedQueue or EndThread
-                        ' pulses, unless an insert was recorded since the last wait.
+                        ' pulses, unless an insert was recorded since the last wait. The pulse
+                        ' comes before the inserting transaction commits, so the queue is
+                        ' read again after 5 seconds at most.
                         If Not bQueueChanged Then
-                            Monitor.Wait(GetType(WorkFlowEngine))
+                            Monitor.Wait(GetType(WorkFlowEngine), TimeSpan.FromSeconds(5))
                         End If
                         bQueueChanged = False
                     End SyncLock
