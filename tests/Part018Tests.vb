@@ -4,8 +4,8 @@ Imports Generic.ServiceComponents
 ''' <summary>
 ''' 018 Gui.Forms: the grid shows the rows it is bound to, a number box refuses text that is no
 ''' number and shows a stored one formatted, a combo finds values, a read-only radio button stays
-''' shown, a list stays shown after a failed bind, and the MDI's tab strip shows the form of the
-''' selected tab.
+''' shown, a list stays shown after a failed bind, the MDI's tab strip shows the form of the
+''' selected tab, and a context menu keeps its header with no items.
 ''' </summary>
 Public Class Part018Tests
 
@@ -157,6 +157,19 @@ Public Class Part018Tests
             Check.IsTrue(Not bZeroTabs, "one tab is still there")
             oTabs.RemoveTab(DirectCast(oTabs.TabPages(0), WinTabPage))
             Check.IsTrue(bZeroTabs, "ZeroTabsLeft after the last tab")
+        End Using
+    End Sub
+
+    ''' <summary>A context menu whose last item is taken out loses that item's row and keeps its header.</summary>
+    <Test>
+    Public Sub WinXPContextMenuKeepsHeaderWithoutItems()
+        Using frm As New Form, oMenu As New WinXPContextMenu
+            frm.Controls.Add(oMenu)
+            frm.Show()
+            oMenu.AddMenuItem("TextVacio", Nothing)
+            Dim iConUno As Integer = oMenu.Height
+            oMenu.RemoveMenuItemAt(0)
+            Check.AreEqual(iConUno - 18, oMenu.Height, "the item's row less")
         End Using
     End Sub
 

@@ -589,13 +589,12 @@ Public Class WinXPContextMenu
                 oItem.Location = New Point(Me.m_panelLeft.Width + 2, (Me.m_panelTop.Height + iPosY * (oItem.Height + 2)) + 4)
                 iPosY += 1
 
-                ' This must match the height formula in AddMenuItem. The 18-pixel pitch equals the
-                ' 16-pixel item height plus the 2-pixel gap, so changing the item height breaks
-                ' this. With no items the loop never runs, and iNewHeight keeps its starting value
-                ' of 0.
-                iNewHeight = Me.m_panelBottom.Height + Me.m_panelTop.Height + (iPosY * 18) + 4
-
             Next
+
+            ' This must match the height formula in AddMenuItem. The 18-pixel pitch equals the
+            ' 16-pixel item height plus the 2-pixel gap, so changing the item height breaks this.
+            ' With no items iPosY is 0, and the header and borders keep their height.
+            iNewHeight = Me.m_panelBottom.Height + Me.m_panelTop.Height + (iPosY * 18) + 4
 
             ' NeedRelocation is raised only when the height really changes, so containers relayout
             ' only when needed.
