@@ -5,7 +5,7 @@ Imports Generic.ServiceComponents
 ''' 018 Gui.Forms: the grid shows the rows it is bound to, a number box refuses text that is no
 ''' number and shows a stored one formatted, a combo finds values, a read-only radio button stays
 ''' shown, a list stays shown after a failed bind, the MDI's tab strip shows the form of the
-''' selected tab, and a context menu keeps its header with no items.
+''' selected tab, a group box can be disabled, and a context menu keeps its header with no items.
 ''' </summary>
 Public Class Part018Tests
 
@@ -157,6 +157,19 @@ Public Class Part018Tests
             Check.IsTrue(Not bZeroTabs, "one tab is still there")
             oTabs.RemoveTab(DirectCast(oTabs.TabPages(0), WinTabPage))
             Check.IsTrue(bZeroTabs, "ZeroTabsLeft after the last tab")
+        End Using
+    End Sub
+
+    ''' <summary>A group box set not enabled is disabled, and enabled again when set so.</summary>
+    <Test>
+    Public Sub WinGroupBoxCanBeDisabled()
+        Using frm As New Form, oBox As New WinGroupBox
+            frm.Controls.Add(oBox)
+            frm.Show()
+            oBox.enabled = False
+            Check.IsTrue(Not oBox.Enabled, "disabled")
+            oBox.enabled = True
+            Check.IsTrue(oBox.Enabled, "enabled again")
         End Using
     End Sub
 

@@ -406,12 +406,9 @@ Public Class WinGroupBox
         End Get
         Set(ByVal value As Boolean)
             Try
-                ' Only True is applied. Setting False leaves both the box and the label unchanged.
-                If value = True Then
-                    MyBase.Enabled = value
-                    If m_UseLabelTitle = True Then
-                        m_labelReadOnly.Enabled = value
-                    End If
+                MyBase.Enabled = value
+                If m_UseLabelTitle = True Then
+                    m_labelReadOnly.Enabled = value
                 End If
             Catch ex As LogSavedException
                 Throw ex
