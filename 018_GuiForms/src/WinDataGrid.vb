@@ -1327,13 +1327,19 @@ Public Class WinDataGrid
         Try
             System.Threading.Thread.Sleep(150)
 
-            'No se invoca entre hilos (Me.Invoke) porque en este caso
-            'provocaba un comportamiento extraño inconsistente en el Windows Event Log.
-
-            If Me.IsDisposed = False Then
-                Me.VScrollBehavior = GridScrollbarMode.Automatic
-                Me.HScrollBehavior = GridScrollbarMode.Automatic
-                Me.UpdateScrollBars()
+            ' Once the grid has its window the scroll bars are changed on the grid's own thread;
+            ' before that no thread owns it and they are changed here.
+            Dim oMostrar As New MethodInvoker(Sub()
+                                                  If Me.IsDisposed = False Then
+                                                      Me.VScrollBehavior = GridScrollbarMode.Automatic
+                                                      Me.HScrollBehavior = GridScrollbarMode.Automatic
+                                                      Me.UpdateScrollBars()
+                                                  End If
+                                              End Sub)
+            If Me.IsHandleCreated Then
+                Me.BeginInvoke(oMostrar)
+            Else
+                oMostrar()
             End If
         Catch ex As LogSavedException
             Throw ex
