@@ -154,6 +154,33 @@ Public Class Part011Tests
         Check.AreEqual(6, CInt(Escalar(oDatabase, "SELECT [Id Tipo Concepto] FROM [TORTAFEN$TORTAFEN File Concept] WHERE [Id Concepto Económico] = 51")), "concept type")
     End Sub
 
+    ''' <summary>In TorneRa (TORNERA) a document's new concept stays in Navision's concept table once the update ends.</summary>
+    <Test>
+    Public Sub CalculatedConceptKeptInTorneRa()
+        Dim oDatabase As DBProvider = NuevaBaseEconomica()
+        StandInDatabase.Run(oDatabase, "INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (103, 'Conceptos_Economicos', 60);" & vbLf)
+        Dim oNavision As DBProvider = Database.Item("DBCentralNavision")
+        StandInDatabase.Run(oNavision, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema", "Servidor.sql")))
+        ' The columns of Navision's concept table that the schema leaves out and the insert writes.
+        For Each sColumna As String In "Id Informativo|Importe inicial|Cantidad|ID Común|Forma de pago|Factura registrada|Delegación proyecto|Gestión cobro|Descripción 2|Minuta Num_|Cobro a Encargante|Req_ Eq_ Satisfechos|CIF_NIF Encargante|Nombre Encargante|Reseña|Expediente Código|Importe No Facturado|Fecha registro|Delegación cobro|Usuario NA|Importe Cobrado|Liquidable|Importe Liquidable|Facturable|Liquidar|Usuario CX|Retirado|Retirada aceptada|Cobrado|Facturado|Id Irpf|Editable|Porcentaje cuota|Nombre Colegiado|Tipo Entidad|Expediente Código BELLAREX|Tipo servicio".Split("|"c)
+            StandInDatabase.Run(oNavision, "ALTER TABLE [TORTAFEN$TORTAFEN File Concept] ADD [" & sColumna & "] nvarchar(250) NULL;" & vbLf)
+        Next
+        Dim dTable As New DataTable
+        For Each sColumna As String In New String() {"Id_Concepto", "Id_Tipo_Concepto", "Id_Expediente", "Id_Documento", "Id_Entidad_Destino", "Importe", "Estatus", "Automatico", "Identificador", "Id_Informacion"}
+            dTable.Columns.Add(sColumna)
+        Next
+        dTable.Rows.Add(DBNull.Value, 5, 5, 1, 10, 100, "A", 0, 0, 0)
+        Dim bTornera As Boolean = SolteVan.ComponentesDeServidor.Constantes.TORNERA
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
+        Try
+            Call New ResumenesEconomicos().ActualizaConceptosEconomicosCalculadosDocumento(5, 1, dTable, Nothing, True, "test")
+        Finally
+            SolteVan.ComponentesDeServidor.Constantes.TORNERA = bTornera
+        End Try
+
+        Check.AreEqual(1, CInt(Escalar(oNavision, "SELECT COUNT(*) FROM [TORTAFEN$TORTAFEN File Concept] WHERE [Id Concepto Económico] = 61")), "concept in Navision")
+    End Sub
+
     ''' <summary>Navision's treasury flags of its customers: cash payment by NIF, blocked visa by member.</summary>
     <Test>
     Public Sub NavisionTreasuryChecks()

@@ -410,8 +410,8 @@ Partial Public Class ResumenesEconomicos
                 If iDocInfo > 0 Then CheckDeleteInfoId(dbtrans, iDocInfo)
             End If
 
+            dbtrans.Commit()
             If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA Then
-                dbtrans.Commit()
                 dbtransGES.Commit()
             End If
 
