@@ -56,4 +56,24 @@ Public Class Part012Tests
         Check.AreEqual(0, Contar(oDatabase, "SELECT COUNT(*) FROM DATOS_ENTIDADES_Entidades WHERE NIF = '32000222L'"), "second entity")
     End Sub
 
+    ''' <summary>The Navision synchronisation of a member changed in the period whose number is above 32767 runs to its end.</summary>
+    <Test>
+    Public Sub SincroNavisionColegiadoNumeroAlto()
+        Dim oDatabase As DBProvider = NuevaBase()
+        Dim oArquitecto As New Arquitecto()
+        Alta(oArquitecto, 40000, "32000111K")
+        ' The columns of the members' data that the export reads and the schema leaves out.
+        StandInDatabase.Run(oDatabase,
+            "ALTER TABLE DATOS_Domicilios ADD Ultima_Modificacion_Fecha datetime NULL;" & vbLf &
+            "ALTER TABLE DATOS_Objetos_Domicilios ADD Ultima_Modificacion_Fecha datetime NULL;" & vbLf &
+            "ALTER TABLE ARQ_Especialista ADD Ultima_Modificacion_Fecha datetime NULL;" & vbLf &
+            "ALTER TABLE DATOS_ENTIDADES_Mail ADD Ultima_Modificacion_Fecha datetime NULL;" & vbLf &
+            "ALTER TABLE DATOS_ENTIDADES_Entidades_Mail ADD Ultima_Modificacion_Fecha datetime NULL;" & vbLf &
+            "ALTER TABLE DATOS_ENTIDADES_Telefonos ADD Ultima_Modificacion_Fecha datetime NULL;" & vbLf &
+            "ALTER TABLE DATOS_ENTIDADES_Entidades_Telefonos ADD Ultima_Modificacion_Fecha datetime NULL;" & vbLf &
+            "INSERT INTO ARQ_Colegiados_Ultima_Modificacion (Id_Colegiado, Ultima_Modificacion_Fecha) VALUES (40000, '2014-03-05');" & vbLf)
+
+        oArquitecto.GeneraXmlSincrolCols(New Date(2014, 3, 1), New Date(2014, 3, 10))
+    End Sub
+
 End Class

@@ -2776,9 +2776,7 @@ Public Class Arquitecto
             Database("DBCentral").GetDataSetFromQuery(dbCmd, dsSincro, TABLA_COLEGIADOS)
 
             dtTable = New Data.DataTable(TABLA_COLEGIADOS)
-            ' Int16 holds values up to 32767. A current member number above that cannot be
-            ' stored in this column, and the Add that fails ends the whole run.
-            dtTable.Columns.Add("Id_Colegiado_Actual", Type.GetType("System.Int16"))
+            dtTable.Columns.Add("Id_Colegiado_Actual", Type.GetType("System.Int32"))
             ' Extraemos la lista de colegiados actuales cambiados, sin repetir
             For Each oRow In dsSincro.Tables(TABLA_COLEGIADOS).Rows
                 ' Keeps each number once, however many of the six queries returned it.
