@@ -133,6 +133,22 @@ Public Class Part011Tests
         Check.AreEqual(41, CInt(dTable.Rows(0)("Id_Concepto")), "the member's concept")
     End Sub
 
+    ''' <summary>A member's pending concepts of a document visado on channel 8 (web) are those of that channel.</summary>
+    <Test>
+    Public Sub PendingConceptsOfDocumentByChannel()
+        Dim oDatabase As DBProvider = NuevaBaseEconomica()
+        StandInDatabase.Run(oDatabase,
+            "ALTER TABLE Documentos_Colegiados ADD Id_Canal int NULL;" & vbLf &
+            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado, Id_Canal) VALUES (5, 1, 7, 8);" & vbLf &
+            "INSERT INTO Conceptos_Economicos (Id_Concepto, Id_Tipo_Concepto, Id_Entidad_Emisora, Id_Entidad_Destino, Importe, Estatus_Concepto, Id_Delegacion) VALUES (71, 5, 20, 10, 100, 'A', 1);" & vbLf &
+            "INSERT INTO Conceptos_Economicos_Visado (Id_Concepto, Id_Expediente, Id_Documento) VALUES (71, 5, 1);" & vbLf)
+
+        Dim dTable As DataTable = New ResumenesEconomicos().dSetGetConceptosEconomicosEntidadDocumentoPendientes(10, 5, 1, 1, 8, "test").Tables(0)
+
+        Check.AreEqual(1, dTable.Rows.Count, "concepts on channel 8")
+        Check.AreEqual(71, CInt(dTable.Rows(0)("Id_Concepto")), "the document's concept")
+    End Sub
+
     ''' <summary>An edited concept in status A: its new type reaches Navision's concept table.</summary>
     <Test>
     Public Sub EditedConceptTypeReachesNavision()

@@ -199,7 +199,7 @@ Partial Public Module Consultas
         Try
             ' Passing Nothing for both dates leaves the query with no date bounds. Passing -1
             ' for expediente and documento leaves out the pair filter.
-            Return dbCmdSelectConceptosEconomicosEntidadDestino(iIdEntidad, Nothing, Nothing, iIdDelegacion, sEStatus, 0, -1, -1)
+            Return dbCmdSelectConceptosEconomicosEntidadDestino(iIdEntidad, Nothing, Nothing, iIdDelegacion, sEStatus, 4, -1, -1)
         Catch eExc As Exception
             LogServer.SaveErrorInLogFile(eExc)
             Throw New LogSavedException
@@ -288,7 +288,7 @@ Partial Public Module Consultas
             End If
 
             If iIdCanal <> -1 Then
-                sbSQL.Append(" AND documentos_colegiados.id_canal=" & Database.Item("DBCentral").QueryLiteral.FromNumber(4))
+                sbSQL.Append(" AND documentos_colegiados.id_canal=" & Database.Item("DBCentral").QueryLiteral.FromNumber(iIdCanal))
             End If
 
             ' The expediente and documento filters go in only when both are different from -1.
@@ -337,7 +337,7 @@ Partial Public Module Consultas
         Try
             ' Passing -1 for the office removes the office filter, so charges from every
             ' office are returned.
-            Return dbCmdSelectConceptosEconomicosEntidadDestino(iIdEntidad, dtFechaInicial, dtFechaFinal, -1, sEstatus, CInt(Not bDomiciliados), -1, -1)
+            Return dbCmdSelectConceptosEconomicosEntidadDestino(iIdEntidad, dtFechaInicial, dtFechaFinal, -1, sEstatus, If(bDomiciliados, 4, -1), -1, -1)
         Catch eExc As Exception
             LogServer.SaveErrorInLogFile(eExc)
             Throw New LogSavedException
