@@ -451,11 +451,13 @@ Partial Public Class ResumenesEconomicos
         Dim dbtransConexion As IDbConnection
         Dim dbtrans As IDbTransaction
         Dim dbtransNav As IDbTransaction
+        Dim dbtransNavConexion As IDbConnection
 
         Try
             dbtrans = Database.Item("DBCentral").OpenTransaction()
             dbtransConexion = dbtrans.Connection
             dbtransNav = Database.Item("DBCentral").OpenTransaction()
+            dbtransNavConexion = dbtransNav.Connection
 
             For i As Integer = 0 To dTableConceptosEditables.Rows.Count - 1
 
@@ -550,6 +552,7 @@ Partial Public Class ResumenesEconomicos
 
             If Not dbtransNav Is Nothing Then
                 Database.Item("DBCentral").CloseTransaction(dbtransNav)
+                Database.Item("DBCentral").CloseConnection(dbtransNavConexion)
             End If
 
             If Not dbtrans Is Nothing Then
