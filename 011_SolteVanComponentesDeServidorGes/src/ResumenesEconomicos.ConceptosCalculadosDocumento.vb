@@ -426,8 +426,8 @@ Partial Public Class ResumenesEconomicos
             Throw New LogSavedException
         Finally
             If Not dbtransGES Is Nothing Then
-                Database.Item("DBCentral").CloseTransaction(dbtrans)
-                Database.Item("DBCentral").CloseConnection(dbc)
+                Database.Item("DBCentral").CloseTransaction(dbtransGES)
+                Database.Item("DBCentral").CloseConnection(dbcGES)
                 dbtransGES.Dispose()
                 dbtransGES = Nothing
             End If
@@ -571,8 +571,8 @@ Partial Public Class ResumenesEconomicos
             Throw New LogSavedException
         Finally
             If Not dbtransGES Is Nothing Then
-                Database.Item("DBCentral").CloseTransaction(dbtrans)
-                Database.Item("DBCentral").CloseConnection(dbc)
+                Database.Item("DBCentral").CloseTransaction(dbtransGES)
+                Database.Item("DBCentral").CloseConnection(dbcGES)
                 dbtransGES.Dispose()
                 dbtransGES = Nothing
             End If
