@@ -965,8 +965,8 @@ Public Class Part021ArchivoTests
     End Sub
 
     ''' <summary>
-    ''' The start panel's Últimos documentos lists, once a synchronisation has run, the case file's document; a click on it
-    ''' opens the case file's document structure.
+    ''' The start panel's Últimos documentos lists, once a synchronisation has run, the case file's document; a click on it,
+    ''' or Enter, opens the case file's document structure.
     ''' </summary>
     <Test>
     Public Sub UltimosDocumentosAbreLaEstructura()
@@ -990,6 +990,17 @@ Public Class Part021ArchivoTests
             oArbol.SelectedNode = oArbol.Nodes(0).Nodes(0)
             GuiColores.Esperar()
             Check.AreEqual(0, s_iMensajes, "no message: " & s_sMensajes)
+            ' Enter on the recent document, selected again once the tabs are closed, opens its structure once.
+            CerrarPestanias(frm)
+            Dim oPanel As PanelInicio = frm.Controls.OfType(Of PanelInicio)().Single()
+            Dim iAbiertos As Integer
+            AddHandler oPanel.FormShow, Sub(f, b) iAbiertos += 1
+            Dim oLista As ListView = Campo(Of ListView)(oPanel, "WinListViewDocumentos")
+            oLista.Items(0).Selected = True
+            GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oLista, New Object() {New KeyEventArgs(Keys.Enter)})
+            GuiColores.Esperar()
+            Check.AreEqual(1, iAbiertos, "forms opened by Enter")
+            Check.AreEqual(1, Pestanias(frm).Count, "the structure's tab")
         End Using
     End Sub
 

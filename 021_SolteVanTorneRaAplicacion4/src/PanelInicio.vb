@@ -251,7 +251,6 @@ Partial Public Class PanelInicio
                 Me.Controls.Add(WinListViewDocumentos)
 
                 AddHandler WinListViewDocumentos.ItemDblClick, AddressOf WinListViewDocumentos_ItemDblClick
-                AddHandler WinListViewDocumentos.KeyDown, AddressOf WinListViewDocumentos_KeyDown
 
             End If
         Catch ex As Exception
