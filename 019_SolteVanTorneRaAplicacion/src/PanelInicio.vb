@@ -133,8 +133,8 @@ Partial Public Class PanelInicio
                 Me.labelTexto.Visible = True
                 Me.labelTexto.ForeColor = Generic.ServiceComponents.Utilities.ColorStringToRGB(ColoresDeUsuario.ColorLabel)
 
-                ' The list view is built only once. Later reloads reuse it, so the handlers
-                ' below are attached a single time.
+                ' The list view is built only once. Later reloads reuse it, so its handlers
+                ' are attached a single time.
                 If WinListViewDocumentos Is Nothing Then
                     WinListViewDocumentos = New WinListView
                     WinListViewDocumentos.AllowColumnReorder = True
@@ -153,7 +153,6 @@ Partial Public Class PanelInicio
                     WinListViewDocumentos.Visible = False
                     Me.Controls.Add(WinListViewDocumentos)
                     AddHandler WinListViewDocumentos.ItemDblClick, AddressOf WinListViewDocumentos_ItemDblClick
-                    AddHandler WinListViewDocumentos.KeyDown, AddressOf WinListViewDocumentos_KeyDown
                 End If
             Catch ex As Exception
             End Try
