@@ -651,6 +651,12 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 					' uploaded in this pass.
 					m_frm.AsignarAtributoANodo(nodo, "IdEstructura", TipoAtributos.EstructuraIdEstructura, False, GetType(System.Int32), iIdEstructura)
 					If m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.ArchivoSubirAServidor) = True Then
+						valNulo = m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.IdArchivoAbsoluto)
+						If valNulo Is Nothing OrElse valNulo Is DBNull.Value Then
+							iAbsoluta = -1
+						Else
+							iAbsoluta = CType(valNulo, Integer)
+						End If
 						' Se mueve el documento a la ruta definitiva en tortafen
 						iIdExpedFondo = CType(m_frm.ObtenerValorAtributoEnNodo(nodo, TipoAtributos.IdDocumento), Integer)
 						origen = oEstructuraDocumental.DameRutaDeFichero(m_frm.m_iIdExpediente, iIdExpedFondo, iIdEstructura)
