@@ -164,6 +164,31 @@ Public Class Part028Tests
         Check.AreEqual(1, New ConfiguracionColaTrabajo().CountPendienteModificacionesTecnicas(New Generic.ServiceComponents.Number(), "", "", 0), "counted")
     End Sub
 
+    ''' <summary>
+    ''' Documents dragged from the in-process queue onto the technical-approval or the grading queue get that
+    ''' queue's state (pending technical approval, pending grading).
+    ''' </summary>
+    <Test>
+    Public Sub DocumentoArrastradoTomaElEstadoDeLaColaDestino()
+        Dim oDatabase As DBProvider = NuevaBase()
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO TIPOS_ESTADOS_DOCUMENTO (Id_Estado_Documento, Descripcion) VALUES (6, 'Pendiente aprobado tecnico');" & vbLf &
+            "INSERT INTO TIPOS_ESTADOS_DOCUMENTO (Id_Estado_Documento, Descripcion) VALUES (10, 'Pendiente baremacion');" & vbLf &
+            "INSERT INTO TIPOS_ESTADOS_DOCUMENTO (Id_Estado_Documento, Descripcion) VALUES (68, 'Pendiente datos economicos');" & vbLf &
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (40, 'E40');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Objeto_Unico_WorkFlow, Titulo) VALUES (40, 1, 71, 'Proyecto');" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Objeto_Unico_WorkFlow, Titulo) VALUES (40, 2, 72, 'Anexo');" & vbLf)
+        Generic.WorkFlow.WorkFlowEngine.dbProvider = "DBCentral"
+        Using frm As New FormColasTrabajo(New ColaTrabajo() {}, New ColaTrabajo() {})
+            Dim oCodigo As Object = GetType(FormColasTrabajo).GetField("m_oMeFormColasTrabajoCode", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm)
+            Dim oMover As MethodInfo = oCodigo.GetType().GetMethod("MoverDocumento", BindingFlags.Instance Or BindingFlags.NonPublic)
+            oMover.Invoke(oCodigo, New Object() {40, 1, ColasDeTrabajo.PendienteEnTramite, ColasDeTrabajo.PendienteAprobadoTecnico})
+            oMover.Invoke(oCodigo, New Object() {40, 2, ColasDeTrabajo.PendienteEnTramite, ColasDeTrabajo.PendienteBaremar})
+        End Using
+        Check.AreEqual(6, CInt(Valor(oDatabase, "SELECT Id_Estado_Documento FROM ESTADOS_DOCUMENTOS WHERE Id_Objeto_Unico_WorkFlow = 71")), "pending technical approval")
+        Check.AreEqual(10, CInt(Valor(oDatabase, "SELECT Id_Estado_Documento FROM ESTADOS_DOCUMENTOS WHERE Id_Objeto_Unico_WorkFlow = 72")), "pending grading")
+    End Sub
+
     ''' <summary>Without a description the incidence is not saved.</summary>
     <Test>
     Public Sub IncidenciaWithoutDescripcionIsNotSaved()

@@ -1220,11 +1220,11 @@ Friend Class FormColasTrabajoCode
 
                     'Pendientes de aprobado técnico
                 Case ColasDeTrabajo.PendienteAprobadoTecnico
-                    oAction = EstadosDocumento.PendienteDatosEconomicosIntroducidos
+                    oAction = EstadosDocumento.PendienteAprobadoTecnico
 
                     'Pendientes de baremar
                 Case ColasDeTrabajo.PendienteBaremar
-                    oAction = EstadosDocumento.PendienteDatosEconomicosIntroducidos
+                    oAction = EstadosDocumento.PendienteBaremacion
 
                     'Finales Retirados
                 Case ColasDeTrabajo.RetiradoFinal
