@@ -99,6 +99,32 @@ Public Class Part025Tests
         Check.AreEqual("00000000T", oDatabase.GetScalarFromQuery(oDatabase.NewCommand("SELECT NIF FROM DATOS_ENTIDADES_Entidades WHERE Id_Entidad = 7")), "NIF kept")
     End Sub
 
+    ''' <summary>
+    ''' A user of the digital delegation searches a case file's archive code with an additional filter set: a case
+    ''' file with that code is found only within the additional filter.
+    ''' </summary>
+    <Test>
+    Public Sub CodigoArchivoDelegacionDigitalKeepsTheAdditionalFilter()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        Dim iDelegacion As Integer = SolteVan.EvlaRex.EstadoDeUsuario.CodigoDelegacion
+        Dim sDelegacion As String = SolteVan.EvlaRex.EstadoDeUsuario.DelegacionCodigo
+        SolteVan.EvlaRex.EstadoDeUsuario.CodigoDelegacion = CInt(System.Configuration.ConfigurationManager.AppSettings("CodDelegacionDigital"))
+        SolteVan.EvlaRex.EstadoDeUsuario.DelegacionCodigo = "DD"
+        Dim sCodigo As String = "DD" & Now.Year.ToString("0000").Substring(2) & "00037"
+        StandInDatabase.Run(oDatabase, "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo_Archivo, Id_Tipo_Encargante) VALUES (1, '" & sCodigo & "', 2);" & vbLf &
+                                       "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo_Archivo, Id_Tipo_Encargante) VALUES (2, '" & sCodigo & "', 1);" & vbLf)
+        Try
+            Using oPanel As New SolteVan.EvlaRex.PanelBusquedaSencilla
+                oPanel.FiltroAdicional = "Id_Tipo_Encargante = 1"
+                Dim sFiltro As String = CStr(GetType(SolteVan.EvlaRex.PanelBusquedaSencilla).GetMethod("ConstruyeWhereCodigoArchivoExpediente", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oPanel, New Object() {"Expediente_Codigo_Archivo", "37"}))
+                Check.AreEqual(1, CInt(oDatabase.GetScalarFromQuery(oDatabase.NewCommand("SELECT COUNT(*) FROM Expedientes WHERE " & sFiltro))), "found by: " & sFiltro)
+            End Using
+        Finally
+            SolteVan.EvlaRex.EstadoDeUsuario.CodigoDelegacion = iDelegacion
+            SolteVan.EvlaRex.EstadoDeUsuario.DelegacionCodigo = sDelegacion
+        End Try
+    End Sub
+
     Private Shared Function Control(Of T As Control)(ByVal frm As Form, ByVal sNombre As String) As T
         Return DirectCast(frm.Controls.Find(sNombre, True)(0), T)
     End Function

@@ -1011,7 +1011,7 @@ Public Class PanelBusquedaSencilla
                     Else
                         sCodigoArchivoExpediente = sValorABuscar
                     End If
-                    sFiltro = sFiltro & " OR " & sNombreCampo & " = " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromString(sCodigoArchivoExpediente)
+                    sFiltro = "(" & sFiltro & " OR " & sNombreCampo & " = " & Generic.Databases.Database.Item("DBCentral").QueryLiteral.FromString(sCodigoArchivoExpediente) & ")"
                 End If
 
             Else
