@@ -125,6 +125,28 @@ Public Class Part025Tests
         End Try
     End Sub
 
+    ''' <summary>A token put in while the token check runs is reported: the inserted event comes and the state says so.</summary>
+    <Test>
+    Public Sub GestorTokenReportsTheInsertedToken()
+        Dim oGestor As New SolteVan.EvlaRex.GestorToken
+        Dim bIntroducido As Boolean
+        AddHandler oGestor.TokenIntroducido, Sub() bIntroducido = True
+        oGestor.IniciarComprobacion()
+        Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "TorneRa.Tests"))
+        Dim oCert As Security.Cryptography.X509Certificates.X509Certificate2 = Part021MenusTests.EnAlmacen(bEnToken:=True)
+        Try
+            Dim dtLimite As Date = Date.Now.AddSeconds(5)
+            Do Until bIntroducido OrElse Date.Now > dtLimite
+                Threading.Thread.Sleep(100)
+            Loop
+            Check.IsTrue(bIntroducido, "inserted event")
+            Check.AreEqual(SolteVan.EvlaRex.GestorToken.EstadoToken.Introducido, oGestor.EstadoDelToken, "state")
+        Finally
+            oGestor.TerminarComprobacion()
+            Part021MenusTests.FueraDelAlmacen(oCert)
+        End Try
+    End Sub
+
     Private Shared Function Control(Of T As Control)(ByVal frm As Form, ByVal sNombre As String) As T
         Return DirectCast(frm.Controls.Find(sNombre, True)(0), T)
     End Function

@@ -90,7 +90,7 @@ Public Class GestorToken
             Do While Me.m_bSeguirComprobando
 
                 SyncLock GetType(GestorToken)
-                    Me.m_iEstadoTokenActual = EstadoToken.Extraido
+                    Me.m_iEstadoTokenActual = If(Me.m_oAuthentication.IsTokenInserted(), EstadoToken.Introducido, EstadoToken.Extraido)
 
                     Me.m_bCertificadoPropiedadesLeidasAnterior = False
                 End SyncLock
