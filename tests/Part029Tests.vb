@@ -111,6 +111,30 @@ Public Class Part029Tests
         End Using
     End Sub
 
+    ''' <summary>A person stored without NIF, edited and saved, keeps no NIF: the box's placeholder is not stored.</summary>
+    <Test>
+    Public Sub PersonaSinNifSeGuardaSinNif()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (10, 1, '');" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2, Sexo, EsEmpleado, EsArquitecto, EsEncargante) VALUES (10, 'Ana', 'Pazos', 'Rial', 'M', 0, 0, 0);" & vbLf)
+        Using frm As New FormFichaPersona(10)
+            frm.Show()
+            GuiColores.Esperar()
+            Dim oFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            GetType(Control).GetMethod("OnClick", oFlags).Invoke(GetType(FormFichaPersona).GetProperty("WinMenuEditarDatos", oFlags).GetValue(frm), New Object() {EventArgs.Empty})
+            Campo(Of TextBox)(frm, "WinTextBoxNombre").Text = "Ana Maria"
+            Campo(Of Button)(frm, "WinButtonAceptar").PerformClick()
+            GuiColores.Esperar()
+        End Using
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT Nombre FROM DATOS_ENTIDADES_Personas WHERE Id_Entidad = 10")
+            Check.AreEqual("Ana Maria", CStr(oDatabase.GetScalarFromQuery(dbCmd)), "saved name")
+        End Using
+        Using dbCmd As IDbCommand = oDatabase.NewCommand("SELECT NIF FROM DATOS_ENTIDADES_Entidades WHERE Id_Entidad = 10")
+            Check.AreEqual("", CStr(oDatabase.GetScalarFromQuery(dbCmd)), "still no NIF")
+        End Using
+    End Sub
+
     ''' <summary>Without the first surname the ficha says data are missing and saves nothing.</summary>
     <Test>
     Public Sub PersonaFichaWithoutSurnameIsNotSaved()

@@ -863,10 +863,10 @@ Public Class FormFichaPersonaCode
                 End If
                 'completar el resto de datos
                 oPersona = New ComponentesDeServidor.Entidades.Persona
-                ' The NIF comes from the read-only box unchanged; it is changed only through
-                ' FormCambioNif.
+                ' The NIF is the stored one unchanged, not the box's text, which shows TextSinNIF
+                ' for a blank NIF; it is changed only through FormCambioNif.
                 oPersona.UpdatePersona(m_frmMeFormFichaPersona.IdEntidad, _
-                                       m_frmMeFormFichaPersona.UcDatosPersona.WinTextBoxNIF.Text.Trim, _
+                                       CStr(oRow.Item(CAMPO_NIF)).Trim, _
                                        m_frmMeFormFichaPersona.UcDatosPersona.WinTextBoxNombre.Text.Trim, _
                                        m_frmMeFormFichaPersona.UcDatosPersona.WinTextBoxPApellido.Text.Trim, _
                                        m_frmMeFormFichaPersona.UcDatosPersona.WinTextBoxSApellido.Text.Trim, _
