@@ -28,7 +28,7 @@ Public Class Part026Tests
         Return DirectCast(frm.Controls.Find(sNombre, True)(0), T)
     End Function
 
-    ''' <summary>The ficha opened by the member's number shows the number, NIF and name it loads, and no error.</summary>
+    ''' <summary>The ficha opened by the member's number shows the number, NIF and name it loads, and no error, also with no permission set loaded.</summary>
     <Test>
     Public Sub FichaArquitectoLoadsMember()
         Dim oDatabase As DBProvider = BaseConColegiado()
@@ -63,6 +63,14 @@ Public Class Part026Tests
                 Check.AreEqual("10000000A", Campo(Of TextBox)(ucPersona, "WinTextBoxNIF").Text, "NIF")
                 Check.AreEqual("Ana", Campo(Of TextBox)(ucPersona, "WinTextBoxNombre").Text, "name")
                 Check.AreEqual("Pazos", Campo(Of TextBox)(ucPersona, "WinTextBoxPApellido").Text, "first surname")
+            End Using
+            ' With no permission set loaded it opens as well, its menu built to the last group.
+            SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario = Nothing
+            Using frm As New FormFichaArquitecto(7)
+                frm.Show()
+                GuiColores.Esperar()
+                Check.AreEqual(0, iErrores, "no error shown without permissions")
+                Check.AreEqual(1, frm.WinContextMenu.Controls.Find("WinXPContextMenuItemTextRefrescar", True).Length, "the Otros group")
             End Using
         End Using
     End Sub

@@ -250,10 +250,9 @@ Partial Public Class FormFichaArquitecto
         WinMenuColegiadoAnterior.PictureVisible = True
 
         'Acceso al test
-        If Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.AdministradorGlobal) Then
-            ' Unlike CargarPermisos, this check reads PermisosUsuario with no Nothing test, so the
-            ' menu can only be built once a permission set is loaded. The test item is not kept in
-            ' a field, so nothing can enable, disable or remove it later.
+        If Seguridad.Permisos.PermisosUsuario IsNot Nothing AndAlso Seguridad.Permisos.PermisosUsuario.TienePermisosPara(Seguridad.Permisos.Funcionalidades.AdministradorGlobal) Then
+            ' As in CargarPermisos, with no permission set loaded the test item is left out. The
+            ' test item is not kept in a field, so nothing can enable, disable or remove it later.
             WXPMenuOtros.AddMenuItem("TextFormTest", AddressOf Test)
         End If
 
