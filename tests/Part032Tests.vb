@@ -235,6 +235,34 @@ Public Class Part032Tests
     End Sub
 
     ''' <summary>
+    ''' TorneRa's document card of a document of the new work model, of a group of works (its root Obras), as the college
+    ''' sends one: opened by Buscar > Documento, it is in edit mode with no message (TorneRa builds no professional items).
+    ''' </summary>
+    <Test>
+    Public Sub DocumentoDeObrasSeAbreEnEdicion()
+        Part021ArchivoTests.EnTorneRa(AddressOf DocumentoDeObras)
+    End Sub
+
+    Public Shared Sub DocumentoDeObras()
+        Using frm As SolteVan.TorneRa.Aplicacion4.MDI = Part021ArchivoTests.Ventana()
+            Dim iDocumento As Integer = DocumentoNuevo(frm)
+            StandInDatabase.Run(Generic.Databases.Database.Item("DBCentral"), String.Join(vbLf, New String() {
+                "INSERT INTO Tipos_Wizard_Grupos_Tematicos (Id_Tipo_Grupo_Tematico, Fecha_Inicial) VALUES (2, '2000-01-01');",
+                "INSERT INTO Tipos_Wizard_Grupos_Tematicos_Idiomas (Nombre, Id_Tipo_Grupo_Tematico, Id_Idioma) VALUES ('Edificacion', 2, " & CInt(Generic.Resources.ResourcesPool.ActualLanguage) & ");",
+                "INSERT INTO Tipos_Wizard_Grupos_Raiz_Tematicos (Id_Tipo_Grupo_Raiz, Id_Tipo_Grupo_Tematico) VALUES (1, 2);",
+                "UPDATE Documentos SET Id_Tipo_Autorizacion_Municipal = 1, Id_Tipo_Grupo_Obra = 2 WHERE Id_Expediente = 5 AND Id_Documento = " & iDocumento & ";", ""}))
+            CType(GetType(SolteVan.EvlaRex.CacheBDCliente).GetField("oHashResultados", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), System.Collections.Hashtable).Clear()
+            Part021ArchivoTests.s_sMensajes = ""
+            Part021ArchivoTests.Menu(frm, "MenuArchivoBuscarDocumento")
+            Part021ArchivoTests.Buscar(frm, "Proyecto básico")
+            Dim frmDocumento As SolteVan.TorneRa.RegistroDocumental.FormDocumento = Part021ArchivoTests.Pestanias(frm).OfType(Of SolteVan.TorneRa.RegistroDocumental.FormDocumento).Single()
+            Check.AreEqual("2", CStr(Part021ArchivoTests.Campo(Of WinComboBox)(frmDocumento, "comboTipoGrupoObra").SelectedValue), "its group of works")
+            Check.AreEqual("", Part021ArchivoTests.s_sMensajes, "no message")
+            Check.IsTrue(frmDocumento.DisplayMode = Gui.DisplayModes.Edit, "in edit mode")
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Situaciones incidencias of a document: from the card's side menu and from the start panel's tree (the Incidencias
     ''' node under the document in its last documents, MDICode.TreeWiewIrAIncidencias_Click), the incidents screen opens for
     ''' that document of that case file with no message, and its tree shows the catalogue that the local file holds.

@@ -226,15 +226,15 @@ Partial Public Class FormDocumentosCode
 
                         End If
 
-                    ElseIf m_bNuevoModeloTrabajos = True Then
+                    ElseIf m_bNuevoModeloTrabajos = True And Not Me.m_frm.m_oMenuAltaProfesional Is Nothing Then
                         If CompruebaEsDocumentoTipoObras(m_frm.comboTipoGrupoObra.SelectedValue) = True Then
                             Me.m_frm.m_oMenuAltaProfesional.Enabled = True
                         End If
                     End If
 
-                    ' These two titles always get the alta menu, whatever the checks above
-                    ' decided.
-                    If m_frm.IdTituloDocumento = TiposDocumentoTitulo.CodigoTecnicoContratado Or m_frm.IdTituloDocumento = TiposDocumentoTitulo.CertificadoParcialDeObra Then
+                    ' These two titles always get the alta menu where it is built, whatever the
+                    ' checks above decided.
+                    If (m_frm.IdTituloDocumento = TiposDocumentoTitulo.CodigoTecnicoContratado Or m_frm.IdTituloDocumento = TiposDocumentoTitulo.CertificadoParcialDeObra) And Not Me.m_frm.m_oMenuAltaProfesional Is Nothing Then
                         Me.m_frm.m_oMenuAltaProfesional.Enabled = True
                     End If
 
