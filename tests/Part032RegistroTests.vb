@@ -596,6 +596,32 @@ Public Class Part032RegistroTests
     End Sub
 
     ''' <summary>
+    ''' FormEstructuraDocumental: a file whose signed element has a stored certificate, while the new certificates read are
+    ''' another element's, keeps its stored signature (signed outside, with its data).
+    ''' </summary>
+    <Test>
+    Public Sub EstructuraDocumentalKeepsTheStoredSignatureOfAFile()
+        Dim dtActuales As New DataTable
+        Dim dtNuevos As New DataTable
+        For Each dtFirmas As DataTable In New DataTable() {dtActuales, dtNuevos}
+            For Each sColumna As String In New String() {"idelementofirmado", "id_Certificado", "Nombre", "NombreCa", "NumeroSerie", "IdEntidad", "CA", "Nif", "FechaFirma", "NifEnArchivo", "NombreEnArchivo", "NombreCaEnArchivo"}
+                dtFirmas.Columns.Add(sColumna)
+            Next
+        Next
+        dtActuales.Rows.Add(40, 7, "Ana Pena Rios")
+        dtNuevos.Rows.Add(41, 8, "Luis Sanz")
+        Dim dtArchivo As New DataTable
+        dtArchivo.Columns.Add("id_elemento_firmado", GetType(Integer))
+        dtArchivo.Rows.Add(40)
+        Dim oNodo As New TreeNode("planos.pdf")
+        Dim oCodigo As Object = System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FormEstructuraDocumentalCode))
+        GetType(FormEstructuraDocumentalCode).GetMethod("AnadirInformacionDeFirmaANodoArchivoDesdeBd", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oCodigo, New Object() {oNodo, dtArchivo.DefaultView(0), dtActuales, dtNuevos})
+        Dim htAtributos As Hashtable = CType(oNodo.Tag, Hashtable)
+        Dim dtDatos As DataTable = CType(CType(htAtributos(TipoAtributos.DatosFirmasArchivo), AtributoEstructuraDocumental).Valor, DataTable)
+        Check.AreEqual("1 Ana Pena Rios", CStr(CType(htAtributos(TipoAtributos.TipoFirma), AtributoEstructuraDocumental).Valor) & " " & If(dtDatos Is Nothing, "no data", String.Join("|", dtDatos.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Nombre"))))))
+    End Sub
+
+    ''' <summary>
     ''' FormEstructuraDocumental: outside TorneRa a user with no rights gets neither the undo-retention nor the delete-delivery item;
     ''' in TorneRa, with no rights loaded, the menu is built with its file items.
     ''' </summary>

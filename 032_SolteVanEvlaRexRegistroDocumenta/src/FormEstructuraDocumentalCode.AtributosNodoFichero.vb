@@ -471,16 +471,15 @@ Partial Public Class FormEstructuraDocumentalCode
                 'los certificados de firma asociados a cada archivo del nodo o bien aparecen firmas nuevas ligadas al archivo, caso de tener que actualizar
                 'el método tras sustituir una entrada para ser modificados los estados o versiones de firma pertenecientes al anterior de cada estructura o archivos,
                 'o no aprece nada resultante de la búsqueda de firmas nuevas asociadas al elemento firmado.
-                If iFichero > 0 AndAlso dTableCertificadosDeFirmaNuevos.Rows.Count = 0 Then
+                If iFichero > 0 AndAlso dTableCertificadosDeFirmaNuevos.Select("idelementofirmado = " & drowArchivo("id_elemento_firmado")).Length = 0 Then
                     'Si se ha encontrado el elemento firmado definido por el parámetro de entrada drowArchivo("id_elemento_firmado") y tiene certificados asociados
                     'y no hay ninguna firma nueva acudimos al dviewCertificadosDeFirmaFiltrados que representa datos de firmas supervivientes ya almacenadas en una entrada anterior.
                     dtDatosFirmasArchivo = Me.CreaTablaFirmasDesdeBd(dviewCertificadosDeFirmaFiltrados)
 
                     ' Taken only when this element has current certificates (iFichero counts
-                    ' them) and the new-certificates table has no rows at all. If that table
-                    ' has rows, even for other elements, only the new certificates of this
-                    ' element decide the type. With none of them, the type is Ninguno and
-                    ' DatosFirmasArchivo is Nothing, whatever the current certificates are.
+                    ' them) and no new certificate of its own. If it has new ones, only those
+                    ' decide the type. With neither, the type is Ninguno and DatosFirmasArchivo
+                    ' is Nothing.
                     AsignarAtributoANodo(oNodoTmp, "TipoFirma", TipoAtributos.TipoFirma, False, _
                           GetType(Integer), SolteVan.ComponentesDeServidor.Constantes.TiposFirma.PorFuera)
                     AsignarAtributoANodo(oNodoTmp, "DatosFirmasArchivo", TipoAtributos.DatosFirmasArchivo, False, GetType(DataTable), dtDatosFirmasArchivo)
