@@ -543,4 +543,22 @@ Public Class Part032Tests
         Check.AreEqual("9201 Estructura 0", String.Join("|", dSet.Tables("Tipos_Incidencias_Grupos_Tmp").Rows.Cast(Of DataRow).Select(Function(r) r("Id_Grupo").ToString() & " " & r("Texto").ToString() & " " & r("Num_Hijos").ToString())))
     End Sub
 
+    ''' <summary>
+    ''' CacheEngine's loop on a server database it cannot read (an empty one), whose pass fails: it waits before the next
+    ''' pass, so in a second it starts one pass, not hundreds.
+    ''' </summary>
+    <Test>
+    Public Sub CacheEngineWaitsAfterAFailedPass()
+        Dim sVacia As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "db-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sVacia)
+        AppDomain.CurrentDomain.SetData("DataDirectory", sVacia)
+        Dim Pasadas As Func(Of Integer) = Function() Text.RegularExpressions.Regex.Matches(Generic.Log.Server.LogServer.ReadClientLogOnError(), "Inicio de Cacheado").Count
+        Dim iAntes As Integer = Pasadas()
+        CacheEngine.RunThread(1)
+        Threading.Thread.Sleep(1000)
+        CacheEngine.EndThread()
+        ' Each pass logs its start twice (the local and the remote log are one file here).
+        Check.AreEqual(2, Pasadas() - iAntes, "the starts logged")
+    End Sub
+
 End Class

@@ -153,8 +153,11 @@ Public Class CacheEngine
                     End If
                 Next
             Catch ex As LogSavedException
+                ' A failed pass waits a minute as well, so a lasting error does not restart the loop at once.
+                Threading.Thread.Sleep(60000)
             Catch ex As Exception
                 SaveErrorInLogFile(ex)
+                Threading.Thread.Sleep(60000)
             Finally
                 If oD IsNot Nothing Then
                     oD.Dispose()
