@@ -194,11 +194,11 @@ Public Class FormDatosTecnicosOtrosTrabajosCode
     Friend Sub MenuRefrescar()
         Try
             m_bLanzarEvento = False
+            ' As in Load, the previous job's rows and grid are cleared before the document is read
+            ' again, so its saved parameter values stay.
+            OperacionesPreviasCambioTrabajo()
             DameDocumentoOtrosTrabajosDatosTecnicos()
             CargarTipos()
-            ' This runs after the document is read, so the refreshed grid starts without the saved
-            ' parameter values. Load clears first and reads afterwards.
-            OperacionesPreviasCambioTrabajo()
             ComprobarConfirmacionBaremacion()
             CargaComboConMetodosBaremacion()
             m_bCalculaPrecioyNoBases = bCompruebaCalculaPrecioYNoBases(m_iIdTrabajo)
