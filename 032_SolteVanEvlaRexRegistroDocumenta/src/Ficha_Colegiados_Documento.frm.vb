@@ -593,8 +593,8 @@ Public Class FormFichaColegiadosDocumentoCode
                 Next
 
                 If msgFunciones = "" Then
-                    msgFunciones = "PRO"
-                    Me.m_iIdsFunciones = 30
+                    msgFunciones = "PRO,"
+                    Me.m_iIdsFunciones = "30,"
                 End If
 
                 If msgFunciones <> "" Then
