@@ -353,6 +353,21 @@ Public Class Part021EnviarRecibirTests
     End Sub
 
     ''' <summary>
+    ''' Two synchronisations by one MejoraEnviarRecibir: the first takes a new case file to the server's id, the second stops
+    ''' at its start. The case file's folder under the server's id, live since the first, stays with its file.
+    ''' </summary>
+    <Test>
+    Public Sub EnviarRecibir_UnaSegundaQueFallaConLaMismaInstanciaConservaLaCarpetaRecibida()
+        Using oEntorno As New Entorno()
+            ExpedienteNuevo(oEntorno, 1)
+            Dim sResultados As String = oEntorno.EnTorneRa("DosSincronizacionesConUnaInstancia", "8", CStr(COLEGIADO))
+            Check.IsTrue(sResultados.StartsWith("True || "), "the first ends well: " & sResultados)
+            Dim sId As String = CStr(oEntorno.ConsultaServidor("SELECT Id_Expediente FROM Expedientes WHERE Expediente_Codigo_Estudio = 'NUEVO-1'").Tables(0).Rows(0)(0))
+            Check.AreEqual("%PDF-1.4 NUEVO-1", oEntorno.ArchivoLocal(sId & "\1\Documentacion\-10\Memoria.pdf"), "the case file's file under the server's id")
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' A server database with the member, the web-service stand-in serving it, TorneRa's local file with its owner and
     ''' TorneRa's configuration pointed at both (TorneRa runs in a process of its own with it).
     ''' </summary>
@@ -568,6 +583,34 @@ Public Class TorneRaEnProceso
         Dim sPrimera As String = EnviarRecibir(sIdEntidad, sUsuario)
         Database.Item("DBCentral").ExecuteQuery(Database.Item("DBCentral").NewCommand("DROP TRIGGER Falla"))
         Return sPrimera & " || " & EnviarRecibir(sIdEntidad, sUsuario)
+    End Function
+
+    ''' <summary>
+    ''' Two synchronisations by one MejoraEnviarRecibir, as MDICode.EnviarRecibir starts one, the message boxes closed as they
+    ''' open: one, then one that a write to TorneRa's database stops at its start (the trigger Falla on Preferencias).
+    ''' </summary>
+    Public Shared Function DosSincronizacionesConUnaInstancia(ByVal sIdEntidad As String, ByVal sUsuario As String) As String
+        Part021InicioTests.CargarRecursos()
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
+        SolteVan.EvlaRex.EstadoDeUsuario.IdEntidadUsuario = sIdEntidad
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = sUsuario
+        Dim sRuta As String = Configuration.ConfigurationManager.AppSettings("DDBB Local Path")
+        Dim oSincro As New SolteVan.TorneRa.MejoraEnviarRecibir()
+        Using oCierre As New Timer With {.Interval = 100}
+            AddHandler oCierre.Tick, Sub()
+                                         For Each frmAbierto As Form In Application.OpenForms
+                                             If TypeOf frmAbierto Is Gui.Forms.WinMsgForm Then frmAbierto.Close() : Exit For
+                                         Next
+                                     End Sub
+            oCierre.Start()
+            Dim sPrimera As String = CStr(oSincro.Sincronizar(sRuta, "firma", Generic.ServiceComponents.Utilities.GeneraHash("firma")))
+            Database.Item("DBCentral").ExecuteQuery(Database.Item("DBCentral").NewCommand("CREATE TRIGGER Falla BEFORE INSERT ON Preferencias BEGIN SELECT RAISE(ABORT, 'falla'); END"))
+            Try
+                Return sPrimera & " || " & CStr(oSincro.Sincronizar(sRuta, "firma", Generic.ServiceComponents.Utilities.GeneraHash("firma")))
+            Catch ex As Exception
+                Return sPrimera & " || " & ex.GetType().Name
+            End Try
+        End Using
     End Function
 
 End Class

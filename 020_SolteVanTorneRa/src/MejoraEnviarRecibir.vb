@@ -28,8 +28,8 @@ Imports SolteVan.ComponentesDeServidor.Arquitectos
 
 ''' <summary>
 ''' Runs the send/receive cycle with the central server, plus certificate table sync, certificate
-''' download and renewal, and update checks. Directory lists and the serial number/token pair are
-''' kept per instance between calls.
+''' download and renewal, and update checks. The serial number/token pair is kept per instance
+''' between calls; the directory lists hold the current sync's only.
 ''' </summary>
 Public Class MejoraEnviarRecibir
     Implements System.IDisposable
@@ -155,6 +155,9 @@ Public Class MejoraEnviarRecibir
         Dim sResult As String
 
         oBackupPreSinc = New BackUp
+        ' The Finally block deletes folders from these lists, so they start empty for each sync.
+        oArrayDirectoriosAntiguos = Nothing
+        oArrayDirectoriosNuevos = Nothing
         Try
             ' The backup is taken before any other step, so both Catch blocks can restore it
             ' whatever stage failed.
@@ -292,9 +295,9 @@ Public Class MejoraEnviarRecibir
             ' failure and backup restore the newly received directories are deleted instead.
             If bEquivalecia = True Then
                 ' The directory lists are instance fields passed to RecibirInformacion both in
-                ' Sincronizar and in ComprobarEstadoUltimaSincronizacion, so they persist across
-                ' calls on the same instance. Directory.Delete with True removes each folder
-                ' recursively and throws if the folder no longer exists.
+                ' Sincronizar and in ComprobarEstadoUltimaSincronizacion; Sincronizar clears them
+                ' when it starts. Directory.Delete with True removes each folder recursively and
+                ' throws if the folder no longer exists.
                 If Not oArrayDirectoriosAntiguos Is Nothing Then
                     For i As Integer = 0 To oArrayDirectoriosAntiguos.Count - 1
                         Directory.Delete(sRutaBaseEstructuraDocumental & "\" & oArrayDirectoriosAntiguos(i), True)
