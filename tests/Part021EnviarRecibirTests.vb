@@ -368,6 +368,17 @@ Public Class Part021EnviarRecibirTests
     End Sub
 
     ''' <summary>
+    ''' A new document of a case file with a professional work asks the college whether to synchronise first: with the version
+    ''' file picking the old synchronisation for this user, the college's answer comes all the same (1, no later version there).
+    ''' </summary>
+    <Test>
+    Public Sub Trazabilidad_ConLaSincronizacionAntiguaDaLaRespuestaDelColegio()
+        Using oEntorno As New Entorno()
+            Check.AreEqual("1", oEntorno.EnTorneRa("TrazabilidadConLaSincronizacionAntigua", "8"), "may synchronise")
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' A server database with the member, the web-service stand-in serving it, TorneRa's local file with its owner and
     ''' TorneRa's configuration pointed at both (TorneRa runs in a process of its own with it).
     ''' </summary>
@@ -611,6 +622,14 @@ Public Class TorneRaEnProceso
                 Return sPrimera & " || " & ex.GetType().Name
             End Try
         End Using
+    End Function
+
+    ''' <summary>Util_EnviarRecibir.TrazabilidadComprobarProcedeSincronizacion (work 1, version 1) with the version file (its copy here) picking the old synchronisation.</summary>
+    Public Shared Function TrazabilidadConLaSincronizacionAntigua(ByVal sIdEntidad As String) As String
+        Part021InicioTests.CargarRecursos()
+        SolteVan.EvlaRex.EstadoDeUsuario.IdEntidadUsuario = sIdEntidad
+        File.WriteAllText(Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("ConfigXmlVersionSincro"), "<Sincronizacion><Version><Sincro>0</Sincro><Cols></Cols></Version></Sincronizacion>")
+        Return CStr(SolteVan.TorneRa.Util_EnviarRecibir.TrazabilidadComprobarProcedeSincronizacion(1, 1, 700, 2, 0))
     End Function
 
 End Class

@@ -439,12 +439,13 @@ Public Module Util_EnviarRecibir
         End Try
     End Sub
     ''' <summary>
-    ''' Any exception other than LogSavedException is logged and not raised, so the caller then
-    ''' receives 0. The progress window is always closed.
+    ''' The check goes through the improved service whichever CompruebaNuevaSincro selects, as the
+    ''' old one has no such call. Any exception other than LogSavedException is logged and not raised,
+    ''' so the caller then receives 0. The progress window is always closed.
     ''' </summary>
     Public Function TrazabilidadComprobarProcedeSincronizacion(ByVal iIdTrabajoProfesional As Integer, ByVal iIdVersion As Integer, ByVal iIdExpediente As Integer, ByVal iIdUltimoDocumento As Integer, ByVal iNumEstructurasEnVersion As Integer) As Integer
         Dim oEnviarRecibir As EnviarRecibir
-        Dim oMejoraEnviarRecibir As MejoraEnviarRecibir
+        Dim oMejoraEnviarRecibir As New MejoraEnviarRecibir
         Dim bMejora As Boolean
         Try
             ActualizaInfoProgreso(Generic.Resources.ResourcesPool.GetString("TextComprobandoDatos"), True, True)
