@@ -378,6 +378,22 @@ Public Class Part021EnviarRecibirTests
         End Using
     End Sub
 
+    ''' <summary>A file the college gives without a signature check (as the member's certificate comes, zipped): written in place, and the download says so.</summary>
+    <Test>
+    Public Sub RecibirFicheroSinFirma_LoEscribeYDevuelveTrue()
+        Using oEntorno As New Entorno()
+            Using oMemoria As New MemoryStream()
+                Using oZip As New IO.Compression.ZipArchive(oMemoria, IO.Compression.ZipArchiveMode.Create, True)
+                    Using oEscritor As New StreamWriter(oZip.CreateEntry("1234.pfx").Open())
+                        oEscritor.Write("certificado")
+                    End Using
+                End Using
+                oEntorno.ArchivoServidor("1234.zip", oMemoria.ToArray())
+            End Using
+            Check.AreEqual("True certificado", oEntorno.EnTorneRa("RecibirFicheroSinFirma", "1234.zip"), "what the download says, and the file")
+        End Using
+    End Sub
+
     ''' <summary>
     ''' A server database with the member, the web-service stand-in serving it, TorneRa's local file with its owner and
     ''' TorneRa's configuration pointed at both (TorneRa runs in a process of its own with it).
@@ -465,6 +481,13 @@ Public Class Part021EnviarRecibirTests
             Dim sFichero As String = Path.Combine(m_sCarpeta, "Servidor", "Documentos", sRuta.Replace("\"c, Path.DirectorySeparatorChar))
             Directory.CreateDirectory(Path.GetDirectoryName(sFichero))
             File.WriteAllText(sFichero, sContenido)
+        End Sub
+
+        ''' <summary>A file with these bytes in the server's documents' folder.</summary>
+        Public Sub ArchivoServidor(ByVal sRuta As String, ByVal abContenido() As Byte)
+            Dim sFichero As String = Path.Combine(m_sCarpeta, "Servidor", "Documentos", sRuta.Replace("\"c, Path.DirectorySeparatorChar))
+            Directory.CreateDirectory(Path.GetDirectoryName(sFichero))
+            File.WriteAllBytes(sFichero, abContenido)
         End Sub
 
         ''' <summary>The content of a file in the server's documents' folder, or "" when there is none.</summary>
@@ -630,6 +653,17 @@ Public Class TorneRaEnProceso
         SolteVan.EvlaRex.EstadoDeUsuario.IdEntidadUsuario = sIdEntidad
         File.WriteAllText(Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("ConfigXmlVersionSincro"), "<Sincronizacion><Version><Sincro>0</Sincro><Cols></Cols></Version></Sincronizacion>")
         Return CStr(SolteVan.TorneRa.Util_EnviarRecibir.TrazabilidadComprobarProcedeSincronizacion(1, 1, 700, 2, 0))
+    End Function
+
+    ''' <summary>
+    ''' The college's file downloaded without a signature check (WebServiceFileClient.UnSecureReceiveFile) into this folder, its
+    ''' zip folder there as TorneRa's first calls leave it: what the download says, and the file.
+    ''' </summary>
+    Public Shared Function RecibirFicheroSinFirma(ByVal sRutaServidor As String) As String
+        Directory.CreateDirectory(Generic.ServiceComponents.IOUtils.GetAbsoluteDirectoryFromRelativePathInConfig("CompressionPath"))
+        Dim sDestino As String = Directory.GetCurrentDirectory() & "\Recibido\1234.pfx"
+        Dim bRecibido As Boolean = New SolteVan.TorneRa.WebServiceFileClient().UnSecureReceiveFile(sDestino, sRutaServidor)
+        Return bRecibido & " " & File.ReadAllText(sDestino)
     End Function
 
 End Class

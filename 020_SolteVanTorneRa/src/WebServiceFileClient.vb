@@ -291,6 +291,7 @@ Public Class WebServiceFileClient
 
                 oBinaryWriter.Flush()
                 oBinaryWriter.Close()
+                bReturn = True
             Else
                 Throw (New BusinessException(ResourcesPool.GetString("TextFicheroRecibidoNoValido") & ": " & sFullPathToRead))
             End If
@@ -353,6 +354,7 @@ Public Class WebServiceFileClient
                 oStreamOrigen = Nothing
             End If
             ComponentesDeServidor.Utilidades.UnzipResponse(sPathDirectorioDestino, sFullPathToWrite)
+            bReturn = True
 
         Catch ex As LogSavedException
             Throw ex
