@@ -29,6 +29,21 @@ Public Class Part020Tests
         Part009Tests.EnTorneRa(AddressOf EncargantesNuevos)
     End Sub
 
+    ''' <summary>Outside a debugger both proxies of the college's web services wait at most 200 s for an answer.</summary>
+    <Test>
+    Public Sub ProxiesDelColegioConLimiteDeTiempoSinDepurador()
+        Part009Tests.EnTorneRa(AddressOf ProxiesConLimiteDeTiempo)
+    End Sub
+
+    Public Shared Sub ProxiesConLimiteDeTiempo()
+        Check.IsTrue(Not System.Diagnostics.Debugger.IsAttached, "no debugger")
+        For Each oClase As Type In {GetType(MejoraAccesoWebService), GetType(AccesoWebService)}
+            oClase.GetMethod("ObtenerConexionConfigurada", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+            Dim oProxy As Object = oClase.GetField("m_oEnviarRecibirServidor", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+            Check.AreEqual(200000, CInt(oProxy.Timeout), oClase.Name)
+        Next
+    End Sub
+
     ''' <summary>An upload of more than 2 GB in all gets its time estimate (50 minutes for 3 GB at 1 MB/s).</summary>
     <Test>
     Public Sub EstimacionDeSubidaDeMasDe2GB()

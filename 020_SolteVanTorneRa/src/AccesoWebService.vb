@@ -110,9 +110,9 @@ Public Class AccesoWebService
             m_oEnviarRecibirServidor = New SolteVan.TorneRa.ServiciowebTortafen.ServicioWebTortafen
 
             'Evitamos timeout si en modo debug
-            If Diagnostics.Debug.Listeners.Count > 0 Then
-                ' A timeout of -1 means no limit. It applies whenever Debug.Listeners holds
-                ' any listener; otherwise the limit is 200 s.
+            If Diagnostics.Debugger.IsAttached Then
+                ' A timeout of -1 means no limit. It applies only while a debugger is attached;
+                ' otherwise the limit is 200 s.
                 m_oEnviarRecibirServidor.Timeout = -1
             Else
                 m_oEnviarRecibirServidor.Timeout = TIMEOUT_PRODUCCION

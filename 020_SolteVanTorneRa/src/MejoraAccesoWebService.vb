@@ -106,9 +106,9 @@ Public Class MejoraAccesoWebService
             End If
             m_oEnviarRecibirServidor = New MejoraServicioWebTortafenWse
             Dim VSCodeDebugging As Boolean
-            ' Any registered Debug listener sets Timeout to -1, which means no limit. Otherwise
-            ' the limit is 200000 ms, which is 200 s.
-            VSCodeDebugging = (System.Diagnostics.Debug.Listeners.Count > 0)
+            ' An attached debugger sets Timeout to -1, which means no limit. Otherwise the limit
+            ' is 200000 ms, which is 200 s.
+            VSCodeDebugging = System.Diagnostics.Debugger.IsAttached
             If VSCodeDebugging Then
                 m_oEnviarRecibirServidor.Timeout = -1
             Else
