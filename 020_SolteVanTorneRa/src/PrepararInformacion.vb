@@ -284,7 +284,10 @@ Public Class PrepararInformacion
                     Try
                         ' Passing Nothing runs these writes outside any transaction. If the reply
                         ' lacks this table, ActualizaTabla does nothing. Errors while writing it
-                        ' are ignored and do not change the result.
+                        ' are ignored and do not change the result. As for Certificados, the key
+                        ' gives each UPDATE its WHERE.
+                        If dsNuevosCertificados.Tables("Tipos_Entidades_Certificadoras") IsNot Nothing Then dsNuevosCertificados.Tables("Tipos_Entidades_Certificadoras").PrimaryKey = _
+                                {dsNuevosCertificados.Tables("Tipos_Entidades_Certificadoras").Columns("Id_Entidad_Certificadora")}
                         ActualizaTabla(dsNuevosCertificados.Tables("Tipos_Entidades_Certificadoras"), Nothing)
 
                     Catch ex As Exception
