@@ -57,6 +57,10 @@ Partial Public Class EnviarRecibir
         Dim oCacheBDClienteTorneRa As CacheBDClienteTorneRa
         Dim sResultadoPreSincro As String
         Dim sError As String
+        ' The Finally blocks of Enviar and ConsolidarDatos delete folders from these lists, so they
+        ' start empty for each sync.
+        oArrayDirectoriosAntiguos = Nothing
+        oArrayDirectoriosNuevos = Nothing
         Try
             Util_EnviarRecibir.ActualizaInfoProgreso(ResourcesPool.GetString("TextComprobarConexion"), True, False)
             ' The backup is taken and the "ConBakcup" preference is set before anything else. Only
