@@ -445,7 +445,7 @@ Public Module Util_EnviarRecibir
     ''' </summary>
     Public Function TrazabilidadComprobarProcedeSincronizacion(ByVal iIdTrabajoProfesional As Integer, ByVal iIdVersion As Integer, ByVal iIdExpediente As Integer, ByVal iIdUltimoDocumento As Integer, ByVal iNumEstructurasEnVersion As Integer) As Integer
         Dim oEnviarRecibir As EnviarRecibir
-        Dim oMejoraEnviarRecibir As New MejoraEnviarRecibir
+        Dim oMejoraEnviarRecibir As MejoraEnviarRecibir
         Dim bMejora As Boolean
         Try
             ActualizaInfoProgreso(Generic.Resources.ResourcesPool.GetString("TextComprobandoDatos"), True, True)
@@ -454,6 +454,7 @@ Public Module Util_EnviarRecibir
                 oMejoraEnviarRecibir = New MejoraEnviarRecibir
             Else
                 oEnviarRecibir = New EnviarRecibir
+                oMejoraEnviarRecibir = New MejoraEnviarRecibir
             End If
             Application.DoEvents()
             Dim iRetorno As Integer
