@@ -51,8 +51,10 @@ Public Class Part021RecursosTests
         Next
         ' The arrays of keys that a reader takes by index (CStr(array(i))).
         Dim oArrays As New Dictionary(Of String, List(Of String))(StringComparer.OrdinalIgnoreCase)
+        ' This search begins at its literal, and the column search below runs only on the files that name TablesManagerColumn:
+        ' Mono tries a leading (\w+) at every character of the sources, which took minutes.
         For Each sFuente As String In oFuentes
-            For Each m As Match In Regex.Matches(sFuente, "(\w+)\s+As\s+String\(\)\s*=\s*New\s+String\(\)\s*\{([^}]*)\}", RegexOptions.IgnoreCase)
+            For Each m As Match In Regex.Matches(sFuente, "(?<=\b(\w+)\s+)As\s+String\(\)\s*=\s*New\s+String\(\)\s*\{([^}]*)\}", RegexOptions.IgnoreCase)
                 oArrays(m.Groups(1).Value) = Regex.Matches(m.Groups(2).Value, """([^""]*)""").Cast(Of Match)().Select(Function(c) c.Groups(1).Value).ToList()
             Next
         Next
@@ -113,15 +115,17 @@ Public Class Part021RecursosTests
                     Comprobar(sClave, "Text")
                 Next
             Next
-            For Each m As Match In rColumna.Matches(sFuente)
-                Dim sMiembro As String = "(?:\b" & m.Groups(1).Value & "|^\s*)\."
-                If Regex.IsMatch(m.Groups(2).Value, sMiembro & "Visibility\s*=\s*\S*Hidden", RegexOptions.Multiline Or RegexOptions.IgnoreCase) Then Continue For
-                Dim mNombre As Match = Regex.Match(m.Groups(2).Value, sMiembro & "ColumnAlias\s*=\s*(""[^""]*""|[\w.]+)", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
-                If Not mNombre.Success Then mNombre = Regex.Match(m.Groups(2).Value, sMiembro & "ColumnName\s*=\s*(""[^""]*""|[\w.]+)", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
-                For Each sColumna As String In Claves(mNombre.Groups(1).Value)
-                    Comprobar("TextColumn" & sColumna, "Text")
+            If sFuente.IndexOf("TablesManagerColumn", StringComparison.OrdinalIgnoreCase) >= 0 Then
+                For Each m As Match In rColumna.Matches(sFuente)
+                    Dim sMiembro As String = "(?:\b" & m.Groups(1).Value & "|^\s*)\."
+                    If Regex.IsMatch(m.Groups(2).Value, sMiembro & "Visibility\s*=\s*\S*Hidden", RegexOptions.Multiline Or RegexOptions.IgnoreCase) Then Continue For
+                    Dim mNombre As Match = Regex.Match(m.Groups(2).Value, sMiembro & "ColumnAlias\s*=\s*(""[^""]*""|[\w.]+)", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+                    If Not mNombre.Success Then mNombre = Regex.Match(m.Groups(2).Value, sMiembro & "ColumnName\s*=\s*(""[^""]*""|[\w.]+)", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
+                    For Each sColumna As String In Claves(mNombre.Groups(1).Value)
+                        Comprobar("TextColumn" & sColumna, "Text")
+                    Next
                 Next
-            Next
+            End If
             For Each m As Match In rPropiedad.Matches(sFuente)
                 Dim sTipo As String = If(Regex.IsMatch(m.Groups(1).Value, "Picture|Image|Tick", RegexOptions.IgnoreCase), "Image", "Text")
                 For Each sClave As String In Claves(m.Groups(2).Value)
