@@ -430,6 +430,9 @@ Public Class Part021EnviarRecibirTests
             ' takes its assemblies from here (TorneRa runs in that process, with that configuration).
             Dim sConfig As String = File.ReadAllText(Path.Combine(m_sRaiz, "021_SolteVanTorneRaAplicacion4", "src", "App.config")).Replace("localhost:18021", "localhost:" & PUERTO)
             sConfig = sConfig.Replace("|DataDirectory|\..\Datos\mdb\TorneRa.mdb", BaseLocal())
+            ' Now and then Mono's client waits on a streamed upload that the stand-in has received, until the binding's
+            ' sendTimeout: a minute here, not ten, before the sync sends the file again.
+            sConfig = sConfig.Replace("sendTimeout=""00:10:00""", "sendTimeout=""00:01:00""")
             sConfig = sConfig.Replace("key=""LogPath"" value=""Log""", "key=""LogPath"" value=""" & Path.Combine(m_sCarpeta, "Log") & """")
             File.WriteAllText(Path.Combine(m_sCarpeta, "TorneRa.config"), "<TorneRa><Config><AppFolderName>TorneRa</AppFolderName></Config></TorneRa>")
             File.Copy(GetType(Runner).Assembly.Location, Path.Combine(m_sCarpeta, "TorneRa", "TorneRa.Tests.exe"))

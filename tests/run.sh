@@ -14,7 +14,7 @@ dotnet build TorneRa.slnx -nologo -v q -clp:ErrorsOnly
 # libgdiplus (when it deletes a font) and SQLite (when the finalizer thread finalizes a statement) now and then abort
 # the process natively with a double free: such a run, ended by a signal rather than by the runner, is made once more.
 # MONO_DEBUG=no-gdb-backtrace keeps Mono's crash reporter from summarizing the threads, which can hang the process;
-# a run that hangs all the same (no line for 10 minutes, where a test takes under a minute) is ended and made once more.
+# a run that hangs all the same (no line for 15 minutes, where a test takes under a minute) is ended and made once more.
 # A slow machine's run goes on to its end.
 salida=$(mktemp)
 pidmono=$(mktemp)
@@ -26,8 +26,8 @@ for intento in 1 2; do
     tail -n +1 -f --pid=$pid "$salida" &
     while kill -0 $pid 2>/dev/null; do
         sleep 15
-        if [ $(( $(date +%s) - $(stat -c %Y "$salida") )) -ge 600 ]; then
-            echo "tests/run.sh: no line for 10 minutes; the run is ended"
+        if [ $(( $(date +%s) - $(stat -c %Y "$salida") )) -ge 900 ]; then
+            echo "tests/run.sh: no line for 15 minutes; the run is ended"
             kill -KILL "$(cat "$pidmono")" 2>/dev/null || true
         fi
     done
