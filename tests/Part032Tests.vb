@@ -561,4 +561,46 @@ Public Class Part032Tests
         Check.AreEqual(2, Pasadas() - iAntes, "the starts logged")
     End Sub
 
+    ''' <summary>
+    ''' The other works' technical data (FormDatosTecnicosOtrosTrabajos) of a document with a saved assessment (job 12) and two
+    ''' saved parameter values, opened as the program opens it and refreshed (Refrescar, MenuRefrescar): the form still holds
+    ''' both saved values, which the next save updates rather than inserts again. (No template file: the grid stays empty.)
+    ''' </summary>
+    <Test>
+    Public Sub OtrosTrabajosRefrescarConservaLosParametrosGuardados()
+        Dim oCache As Generic.Databases.DBProvider = StandInDatabase.Create("DBCache")
+        ' The job's id also under the name Access gives it in the screen's joins of the job tables (Table.Column).
+        StandInDatabase.Run(oCache, String.Join(vbLf, New String() {
+            "CREATE TABLE TIPOS_Baremacion_OtrosTrabajos (Id_Trabajo INTEGER, [Tipos_Baremacion_OtrosTrabajos.Id_Trabajo] INTEGER, Apartado_Baremo VARCHAR(20), Plantilla VARCHAR(50), Fecha_Final DATETIME);",
+            "CREATE TABLE TIPOS_Baremacion_OtrosTrabajos_Idiomas (Id_Trabajo INTEGER, Id_Idioma INTEGER, Nombre VARCHAR(255));",
+            "CREATE TABLE Tipos_Baremacion_OtrosTrabajos_Parametros (Id_Trabajo INTEGER, Id_Parametro INTEGER, Fecha_Final DATETIME);",
+            "CREATE TABLE Tipos_Baremacion_OtrosTrabajos_Parametros_Idiomas (Id_Parametro INTEGER, Id_Idioma INTEGER, Nombre VARCHAR(255));",
+            "INSERT INTO TIPOS_Baremacion_OtrosTrabajos (Id_Trabajo, [Tipos_Baremacion_OtrosTrabajos.Id_Trabajo], Apartado_Baremo, Plantilla) VALUES (12, 12, 'A1', 'OT12');",
+            "INSERT INTO TIPOS_Baremacion_OtrosTrabajos_Idiomas (Id_Trabajo, Id_Idioma, Nombre) VALUES (12, " & CInt(Generic.Resources.ResourcesPool.ActualLanguage) & ", 'Informe');", ""}))
+        ' The server's and Navision's databases beside the cache's (Navision's concepts with their Facturado flag).
+        Dim sServidor As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema", "Servidor.sql"))
+        StandInDatabase.Run(Generic.Databases.Database.Item("DBCentralNavision"), sServidor & "ALTER TABLE [TORTAFEN$TORTAFEN File Concept] ADD Facturado INTEGER;" & vbLf)
+        StandInDatabase.Run(Generic.Databases.Database.Item("DBCentral"), sServidor & String.Join(vbLf, New String() {
+            "CREATE TABLE Baremacion_OtrosTrabajos (Id_Expediente int, Id_Documento int, Id_Trabajo int);",
+            "CREATE TABLE Baremacion_Parametros (Id_Expediente int, Id_Documento int, Id_Parametro int, Valor float);",
+            "CREATE TABLE Honorarios_OtrosTrabajos (Id_Expediente int, Id_Documento int, Id_Trabajo int, Honorarios float);",
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Tipo_Documento_Titulo, Titulo, Fecha_Entrada, Id_Tratamiento_Formato, Id_Tipo_Trabajo, EnvioCompleto) VALUES (1, 1, 5, 'Informe', '2026-03-01', 1, 2, 0);",
+            "INSERT INTO Baremacion_OtrosTrabajos (Id_Expediente, Id_Documento, Id_Trabajo) VALUES (1, 1, 12);",
+            "INSERT INTO Baremacion_Parametros (Id_Expediente, Id_Documento, Id_Parametro, Valor) VALUES (1, 1, 3, 250);",
+            "INSERT INTO Baremacion_Parametros (Id_Expediente, Id_Documento, Id_Parametro, Valor) VALUES (1, 1, 4, 2);", ""}))
+        Dim frm As FormDatosTecnicosOtrosTrabajos = Nothing
+        ' As the program opens it: its lists in the user's language, then shown (Load).
+        CerrandoMensajes(Sub()
+                             frm = New FormDatosTecnicosOtrosTrabajos(1, 1, "E-1, 1", 2, SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.Tramitado, 0, 5, 1)
+                             frm.ChangeLanguage(Generic.Resources.ResourcesPool.Manager)
+                             frm.Show()
+                         End Sub)
+        Using frm
+            Dim Guardados As Func(Of String) = Function() String.Join("|", Campo(Of DataSet)(Campo(Of Object)(frm, "m_oFrmCode"), "m_dSet").Tables("Baremacion_Parametros").Rows.Cast(Of DataRow).Select(Function(r) r("Id_Parametro").ToString() & "=" & r("Valor").ToString()))
+            Check.AreEqual("3=250|4=2", Guardados(), "the saved parameter values when opened")
+            CerrandoMensajes(Sub() GetType(FormDatosTecnicosOtrosTrabajos).GetMethod("MenuRefrescar", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, New Object() {frm, EventArgs.Empty}))
+            Check.AreEqual("3=250|4=2", Guardados(), "the saved parameter values after the refresh")
+        End Using
+    End Sub
+
 End Class
