@@ -647,4 +647,23 @@ Public Class Part032RegistroTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' FormEstructuraDocumental: listed with invalid paths painted, a file whose path is invalid shows in red in the
+    ''' detail list, over the color its node keeps.
+    ''' </summary>
+    <Test>
+    Public Sub EstructuraDocumentalListsAFileOfAnInvalidPathInRed()
+        Dim frm As FormEstructuraDocumental = CType(System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FormEstructuraDocumental)), FormEstructuraDocumental)
+        frm.listViewDetalles = New WinListView
+        GetType(FormEstructuraDocumental).GetProperty("ListViewModoArchivos", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(frm, New WinListView, Nothing)
+        For i As Integer = 1 To 3
+            frm.listViewDetalles.Columns.Add("Columna " & i)
+        Next
+        Dim oCodigo As Object = System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FormEstructuraDocumentalCode))
+        GetType(FormEstructuraDocumentalCode).GetField("m_frm", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(oCodigo, frm)
+        Dim oNodo As TreeNode = NodoConAtributos("planos.pdf", TipoAtributos.TipoNodo, TipoNodo.Fichero, TipoAtributos.ArchivoRutaInvalida, True, TipoAtributos.ForeColor, System.Drawing.Color.Black)
+        GetType(FormEstructuraDocumentalCode).GetMethod("MostrarHijosEnListView", BindingFlags.Instance Or BindingFlags.NonPublic, Nothing, New Type() {GetType(TreeNode), GetType(Boolean)}, Nothing).Invoke(oCodigo, New Object() {oNodo, True})
+        Check.AreEqual(System.Drawing.Color.Red, frm.listViewDetalles.Items(0).ForeColor, "the file of an invalid path")
+    End Sub
+
 End Class

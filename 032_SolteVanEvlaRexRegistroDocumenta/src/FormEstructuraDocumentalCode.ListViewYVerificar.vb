@@ -69,8 +69,8 @@ Partial Public Class FormEstructuraDocumentalCode
 
                 m_frm.listViewDetalles.Items.Add(oListViewItem)
                 ' This color is taken from the current node's ForeColor attribute and is applied
-                ' after the item has been added to the list.
-                oListViewItem.ForeColor = CType(ObtenerValorAtributoEnNodo(oNodoActual, TipoAtributos.ForeColor), System.Drawing.Color)
+                ' after the item has been added to the list, unless the item is painted red above.
+                If oListViewItem.ForeColor <> Drawing.Color.Red Then oListViewItem.ForeColor = CType(ObtenerValorAtributoEnNodo(oNodoActual, TipoAtributos.ForeColor), System.Drawing.Color)
                 ' This runs once for every file row. The widths depend only on screen width, so
                 ' repeated calls give the same result.
                 Call EstablecerAnchoColumnasListViewArchivos()
