@@ -666,4 +666,63 @@ Public Class Part032RegistroTests
         Check.AreEqual(System.Drawing.Color.Red, frm.listViewDetalles.Items(0).ForeColor, "the file of an invalid path")
     End Sub
 
+    ''' <summary>The types of a folder (group 7, documentation 100) whose files must be signed, with the functions' signing rows.</summary>
+    Private Shared Function TiposDeCarpeta(ByVal ParamArray aiFuncionFirma() As Integer) As DataSet
+        Dim dSetTipos As New DataSet
+        Dim dtDocumentacion As DataTable = dSetTipos.Tables.Add("Tipos_Grupos_Documentales_Documentacion")
+        For Each sColumna As String In New String() {"Id_Grupo_Documental", "Id_Documentacion", "Permitir_Archivos_No_Firmados", "Necesita_Cumplir_Politica_Firma"}
+            dtDocumentacion.Columns.Add(sColumna, GetType(Integer))
+        Next
+        dtDocumentacion.Rows.Add(7, 100, 0, 0)
+        Dim dtFunciones As DataTable = dSetTipos.Tables.Add("Tipos_Grupos_Documentales_Documentacion_Funciones")
+        For Each sColumna As String In New String() {"Id_Grupo_Documental", "Id_Documentacion", "Id_Funcion", "Firma", "aplicacion_modificados"}
+            dtFunciones.Columns.Add(sColumna, GetType(Integer))
+        Next
+        dtFunciones.Columns.Add("Fecha_final", GetType(Date))
+        Dim dtNombres As DataTable = dSetTipos.Tables.Add("Tipos_Documentos_Funciones_Colegiados")
+        dtNombres.Columns.Add("Tipos_Documentos_Funciones_Colegiados.Id_Funcion", GetType(Integer))
+        dtNombres.Columns.Add("Nombre")
+        dtNombres.Columns.Add("Codigo")
+        For i As Integer = 0 To aiFuncionFirma.Length - 1 Step 2
+            dtFunciones.Rows.Add(7, 100, aiFuncionFirma(i), aiFuncionFirma(i + 1), 0)
+            dtNombres.Rows.Add(aiFuncionFirma(i), "Funcion " & aiFuncionFirma(i), "F" & aiFuncionFirma(i))
+        Next
+        Return dSetTipos
+    End Function
+
+    ''' <summary>The structure's screen code over a screen holding only the types given.</summary>
+    Private Shared Function CodigoConTipos(ByVal dSetTipos As DataSet) As Object
+        Dim frm As FormEstructuraDocumental = CType(System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FormEstructuraDocumental)), FormEstructuraDocumental)
+        frm.m_dSetTipos = dSetTipos
+        Dim oCodigo As Object = System.Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(FormEstructuraDocumentalCode))
+        GetType(FormEstructuraDocumentalCode).GetField("m_frm", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(oCodigo, frm)
+        Return oCodigo
+    End Function
+
+    ''' <summary>
+    ''' FormEstructuraDocumental, Firmar: a file of a new-model folder whose function the signing agent holds, where the
+    ''' function's row says it may not sign, is listed unsigned as the agent lacking the required function.
+    ''' </summary>
+    <Test>
+    Public Sub EstructuraDocumentalGivesAFileItsAgentMayNotSignTheReason()
+        StandInDatabase.Create("DBCentral")
+        Dim oCodigo As Object = CodigoConTipos(TiposDeCarpeta(30, SolteVan.ComponentesDeServidor.Constantes.TiposRequerimientosFirmaAchivosFuncion.NoPuede))
+        Dim oCarpeta As TreeNode = NodoConAtributos("Planos", TipoAtributos.TipoNodo, TipoNodo.Directorio, TipoAtributos.EstructuraIdGrupoDocumental, New Generic.ServiceComponents.Number(7), TipoAtributos.DocumentoNuevoModelo, True)
+        Dim oFichero As TreeNode = NodoConAtributos("planos.pdf", TipoAtributos.TipoNodo, TipoNodo.Archivo, TipoAtributos.EstructuraIdDocumentacion, 100, TipoAtributos.ArchivoIdArchivo, 40)
+        oCarpeta.Nodes.Add(oFichero)
+        Dim dSetFunciones As New DataSet
+        dSetFunciones.Tables.Add("FuncionesColegiado").Columns.Add("Id_Funcion", GetType(Integer))
+        dSetFunciones.Tables("FuncionesColegiado").Rows.Add(30)
+        Dim dtArchivos As New DataTable
+        dtArchivos.Columns.Add("Id_Archivo", GetType(Integer))
+        For Each sColumna As String In New String() {"Ruta", "Carpeta", "Archivo", "Valor_Firmar", "Valor_Firmar_Mostrar"}
+            dtArchivos.Columns.Add(sColumna)
+        Next
+        dtArchivos.Columns.Add("Resultado_firma", GetType(Integer))
+        Dim aoArgumentos() As Object = {oFichero, 7, dSetFunciones, dtArchivos}
+        GetType(FormEstructuraDocumentalCode).GetMethod("GetArchivosAFirmar", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oCodigo, aoArgumentos)
+        dtArchivos = CType(aoArgumentos(3), DataTable)
+        Check.AreEqual("0 " & CInt(SolteVan.ComponentesDeServidor.Constantes.TiposResultadosFirma.AgenteSinFuncionRequerida), dtArchivos.Rows(0)("Valor_Firmar") & " " & dtArchivos.Rows(0)("Resultado_firma"))
+    End Sub
+
 End Class

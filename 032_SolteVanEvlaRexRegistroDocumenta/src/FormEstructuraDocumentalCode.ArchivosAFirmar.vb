@@ -186,6 +186,7 @@ Partial Public Class FormEstructuraDocumentalCode
                                     If filaFuncion.Item("Firma") = TiposRequerimientosFirmaAchivosFuncion.NoPuede Then
                                         'ese elemento está firmado
                                         valorFirmar = TiposRequerimientosFirmaAchivosFuncion.NoPuede
+                                        resultadofirma = TiposResultadosFirma.AgenteSinFuncionRequerida
                                         Exit For
                                     ElseIf filaFuncion.Item("Firma") = TiposRequerimientosFirmaAchivosFuncion.DebenTodosConAlmenosUnaFuncion Then 'esta en fase de aprobacion
                                         valorFirmar = TiposRequerimientosFirmaAchivosFuncion.DebenTodosConAlmenosUnaFuncion
