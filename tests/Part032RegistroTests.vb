@@ -725,4 +725,42 @@ Public Class Part032RegistroTests
         Check.AreEqual("0 " & CInt(SolteVan.ComponentesDeServidor.Constantes.TiposResultadosFirma.AgenteSinFuncionRequerida), dtArchivos.Rows(0)("Valor_Firmar") & " " & dtArchivos.Rows(0)("Resultado_firma"))
     End Sub
 
+    ''' <summary>
+    ''' FormEstructuraDocumental, Envío completo's check of the functions' signatures: a file that lacks the signature of a
+    ''' mandatory function fails, though an optional function is signed, whichever of the two rows comes first.
+    ''' </summary>
+    <Test>
+    Public Sub EstructuraDocumentalFailsAFileWithoutItsMandatorySignature()
+        Dim iObligatoria As Integer = SolteVan.ComponentesDeServidor.Constantes.TiposRequerimientosFirmaAchivosFuncion.FirmaObligatoria
+        Dim iOpcional As Integer = SolteVan.ComponentesDeServidor.Constantes.TiposRequerimientosFirmaAchivosFuncion.Puede
+        For Each aiFilas As Integer() In New Integer()() {New Integer() {1, iObligatoria, 2, iOpcional}, New Integer() {2, iOpcional, 1, iObligatoria}}
+            Dim oCodigo As Object = CodigoConTipos(TiposDeCarpeta(aiFilas))
+            Dim dSet As New DataSet
+            Dim dtFirmas As DataTable = dSet.Tables.Add("Firmas")
+            For Each sColumna As String In New String() {"Id_Tipo_Estructura", "Id_Estructura", "Id_Estructura_Padre", "Id_Grupo_Documental", "Id_Documentacion", "Permitir_Archivos_No_Firmados", "Id_Archivo", "Id_Entidad", "Id_Entidad_Certificadora", "Id_Funcion", "Firma", "aplicacion_modificados"}
+                dtFirmas.Columns.Add(sColumna, GetType(Integer))
+            Next
+            dtFirmas.Columns.Add("nif_en_archivo")
+            dtFirmas.Columns.Add("Fecha_Fin_Validez_Certificado", GetType(Date))
+            dtFirmas.Columns.Add("Titulo")
+            ' The folder's rows, one per function in the order given, and its file, signed by the optional function's member.
+            For i As Integer = 0 To aiFilas.Length - 1 Step 2
+                dtFirmas.Rows.Add(2, 10, DBNull.Value, 7, 100, 0, DBNull.Value, DBNull.Value, DBNull.Value, aiFilas(i), aiFilas(i + 1), 0, DBNull.Value, DBNull.Value, "Planos")
+            Next
+            dtFirmas.Rows.Add(5, 20, 10, DBNull.Value, DBNull.Value, DBNull.Value, 40, 8, 2, DBNull.Value, DBNull.Value, DBNull.Value, "22222222B", Date.Today.AddYears(2), "planos.pdf")
+            For Each sTabla As String In New String() {"Colegiados", "Profesionales", "Encargantes"}
+                Dim dtAgentes As DataTable = dSet.Tables.Add(sTabla)
+                dtAgentes.Columns.Add("firma", GetType(Integer))
+                dtAgentes.Columns.Add("Id_Entidad", GetType(Integer))
+                dtAgentes.Columns.Add("Ids_Funciones")
+                dtAgentes.Columns.Add("nif")
+            Next
+            dSet.Tables("Colegiados").Rows.Add(1, 7, "1", "11111111A")
+            dSet.Tables("Colegiados").Rows.Add(1, 8, "2", "22222222B")
+            Dim aoArgumentos() As Object = {dSet, New ArrayList From {10}, Nothing, False, SolteVan.ComponentesDeServidor.Constantes.tiposTramite.Registro, Date.Now}
+            Dim bFirmado As Boolean = CBool(GetType(FormEstructuraDocumentalCode).GetMethod("ComprobarCondicionesFirmaFunciones", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oCodigo, aoArgumentos))
+            Check.AreEqual("False 1", bFirmado & " " & CType(aoArgumentos(2), DataTable).Rows.Count, "rows " & String.Join(",", aiFilas))
+        Next
+    End Sub
+
 End Class

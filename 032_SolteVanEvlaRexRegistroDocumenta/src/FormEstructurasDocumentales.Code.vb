@@ -336,6 +336,7 @@ Partial Public Class FormEstructuraDocumentalCode
             Dim sObservaciones As String
 
             Dim bExisteCondicionFuncionResultado As Boolean
+            Dim bFaltaFirmaObligatoria As Boolean
 
             bResult = True
 
@@ -364,6 +365,7 @@ Partial Public Class FormEstructuraDocumentalCode
                         For Each fila In filas
                             'Bucle para cada archivo
                             sObservaciones = ""
+                            bFaltaFirmaObligatoria = False
                             iId_Archivo = fila("Id_Archivo")
                             ' A file already judged under another folder is not judged again, so
                             ' it gets at most one result row.
@@ -404,7 +406,9 @@ Partial Public Class FormEstructuraDocumentalCode
 
                                         End If
 
-                                        aFilasFirmas = dSet.Tables("Firmas").Select(sCadena)
+                                        ' Mandatory functions come first, so a satisfied optional
+                                        ' function cannot end the loop before they are checked.
+                                        aFilasFirmas = dSet.Tables("Firmas").Select(sCadena, "Firma DESC")
 
                                         ' Under the Visarse procedure, functions missing from the
                                         ' folder's function table are skipped entirely.
@@ -513,16 +517,17 @@ Partial Public Class FormEstructuraDocumentalCode
 
                                             ' A satisfied optional function accepts the file at
                                             ' once and ends the function loop, overriding failures
-                                            ' found on earlier rows. The outcome therefore depends
-                                            ' on the order of aFilasFirmas.
+                                            ' found on earlier rows, unless a mandatory function
+                                            ' has failed.
                                             If bResultFuncion Then
-                                                If filaFirma("firma") = TiposRequerimientosFirmaAchivosFuncion.Puede Then
+                                                If filaFirma("firma") = TiposRequerimientosFirmaAchivosFuncion.Puede AndAlso Not bFaltaFirmaObligatoria Then
                                                     bFirmadoArchivo = True
                                                     Exit For
                                                 End If
 
                                             Else
                                                 bFirmadoArchivo = False
+                                                If filaFirma("firma") = TiposRequerimientosFirmaAchivosFuncion.FirmaObligatoria Then bFaltaFirmaObligatoria = True
                                                 ' Collects the code of each failed function, e.g. "
                                                 ' A,  B, " for two failures. The function must be in
                                                 ' oDtFunciones or the (0) index throws.
