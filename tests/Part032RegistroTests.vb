@@ -763,4 +763,96 @@ Public Class Part032RegistroTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' FormEstructuraDocumental, Firmar on a folder of TorneRa's structure with the member's certificate on the token: the
+    ''' token's PIN (TokenPIN) asked and given, the folder's file is signed.
+    ''' </summary>
+    <Test>
+    Public Sub EstructuraDocumentalSignsWithTheTokensCertificateOnceItsPinIsGiven()
+        Part021ArchivoTests.EnTorneRa(AddressOf FirmaConElToken)
+    End Sub
+
+    Public Shared Sub FirmaConElToken()
+        Using frm As SolteVan.TorneRa.Aplicacion4.MDI = Part021ArchivoTests.Ventana()
+            Part021ArchivoTests.ArquitectoEncarganteYExpediente()
+            Dim oDb As DBProvider = Database.Item("DBCentral")
+            Dim iArquitecta As Integer = CInt(oDb.GetScalarFromQuery(oDb.NewCommand("SELECT id_entidad FROM ARQ_Colegiados WHERE id_colegiado = 1234")))
+            ' The member's certificate (the college's authority) in the user's store and on the token.
+            Dim oCert As Security.Cryptography.X509Certificates.X509Certificate2 = Part021MenusTests.EnAlmacen("CN=BERTA LOIS MATO, SERIALNUMBER=32000222T", 7302, "CN=COLEXIO ARQUITECTOS GALICIA-CA, O=COLEXIO ARQUITECTOS GALICIA", True)
+            ' The owner, the digital document's delivery, its folder and its PDF, as saving leaves them.
+            StandInDatabase.Run(oDb, "INSERT INTO ARQ_Autorizados (id_entidad, id_colegiado, EsPropietario) VALUES (" & iArquitecta & ", 1234, 1);" & vbLf &
+                "INSERT INTO CARPETAS (Id_Expediente, Id_Carpeta) VALUES (5, 1);" & vbLf &
+                "UPDATE Documentos SET Id_Carpeta = 1, EnvioCompleto = 0, Id_Tipo_Trabajo = 1, Id_Tratamiento_Formato = 2 WHERE Id_Expediente = 5;" & vbLf &
+                "UPDATE Documentos_Colegiados SET Firma = 1, Porcentaje = 100 WHERE Id_Expediente = 5;" & vbLf &
+                "INSERT INTO Documentos_Colegiados_Funciones (Id_Expediente, Id_Documento, Id_Colegiado, Id_Funcion, Fecha_Inicial) VALUES (5, 1, 1234, 30, '2024-03-01 09:00:00');" & vbLf &
+                "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Tipo_Estructura, Titulo, Envio_Completo) VALUES (5, 1, 1, 5, 'ENTREGA', 0);" & vbLf &
+                "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Envio_Completo, Id_Documentacion, Id_Grupo_Documental) VALUES (5, 1, 2, 1, 2, 'Memoria', 0, 1, 205);" & vbLf &
+                "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura, Id_Estructura_Padre, Id_Tipo_Estructura, Titulo, Envio_Completo, Id_Documentacion, Id_Grupo_Documental) VALUES (5, 1, 3, 2, 4, 'memoria.pdf', 0, 1, 205);" & vbLf &
+                "INSERT INTO Archivos (Id_Archivo, Ruta, Id_Estado_Informatico, Id_Tipo_Archivo) VALUES (1, '2400005\1\memoria.pdf', 0, 1);" & vbLf &
+                "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo) VALUES (3, 1);" & vbLf &
+                "INSERT INTO Certificados (Id_Certificado, Id_Entidad, Numero_Serie, Id_Autoridad_Certificacion) VALUES (1, " & iArquitecta & ", '" & oCert.SerialNumber & "', 1);" & vbLf)
+            Dim sFichero As String = Path.Combine(Configuration.ConfigurationManager.AppSettings("RemoteDocStructPath"), "2400005", "1", "memoria.pdf")
+            Directory.CreateDirectory(Path.GetDirectoryName(sFichero))
+            Using fs As New FileStream(sFichero, FileMode.Create)
+                Dim oPdf As New iTextSharp.text.Document(iTextSharp.text.PageSize.A4)
+                iTextSharp.text.pdf.PdfWriter.GetInstance(oPdf, fs)
+                oPdf.Open()
+                oPdf.Add(New iTextSharp.text.Paragraph("Memoria"))
+                oPdf.Close()
+            End Using
+            Dim oConfiguracionCE2 As New Part001Tests()   ' CE2's configuration, which signing reads
+            ' The start panel's recent document opens the case file's structure.
+            Dim oMDI As Object = GetType(SolteVan.TorneRa.Aplicacion4.MDI).GetField("m_oMDI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+            oMDI.GetType().GetMethod("MuestraPanelInicioExploradorTrasEnviarRecibir", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oMDI, Nothing)
+            GuiColores.Esperar()
+            Dim oLista As ListView = Campo(Of ListView)(frm.Controls.OfType(Of SolteVan.TorneRa.Aplicacion4.PanelInicio)().Single(), "WinListViewDocumentos")
+            oLista.Items(0).Selected = True
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oLista, New Object() {EventArgs.Empty})
+            GuiColores.Esperar()
+            Dim frmEstructura As SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental = DirectCast(Part021ArchivoTests.Pestanias(frm).Single(), SolteVan.TorneRa.RegistroDocumental.FormEstructuraDocumental)
+            frmEstructura.treeEstructura.SelectedNode = frmEstructura.treeEstructura.Nodes(0)
+            GuiColores.Esperar()
+            Dim oDocumento As TreeNode = frmEstructura.treeEstructura.Nodes(0).Nodes(0)
+            frmEstructura.treeEstructura.SelectedNode = oDocumento
+            GuiColores.Esperar()
+            ' Firmar on the folder Memoria, the member's certificate chosen and the token's PIN given.
+            oDocumento.ExpandAll()
+            Dim oMemoria As TreeNode = oDocumento
+            While oMemoria.Text <> "Memoria"
+                oMemoria = If(oMemoria.Nodes.Count > 0, oMemoria.Nodes(0), oMemoria.NextNode)
+            End While
+            frmEstructura.treeEstructura.SelectedNode = oMemoria
+            GuiColores.Esperar()
+            Dim frmCertificados As Form = Nothing
+            Dim bPin As Boolean = False
+            Try
+                Using oFirma As New Timer With {.Interval = 200}
+                    AddHandler oFirma.Tick, Sub()
+                                                Dim f As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(o) o.Modal AndAlso Not TypeOf o Is WinMsgForm)
+                                                If TypeOf f Is SolteVan.EvlaRex.Seguridad.FormCertificadosCliente Then
+                                                    frmCertificados = f
+                                                    Part021MenusTests.Elegir(f, oCert)
+                                                ElseIf TypeOf f Is SolteVan.EvlaRex.FormInputBox Then
+                                                    If Not bPin Then
+                                                        bPin = True
+                                                        f.Controls.Find("TextBoxRespuesta", True)(0).Text = "0000"
+                                                        Dim oAceptar As Button = DirectCast(f.Controls.Find("WinButtonAceptar", True)(0), Button)
+                                                        oAceptar.BeginInvoke(New MethodInvoker(AddressOf oAceptar.PerformClick))
+                                                    End If
+                                                ElseIf f IsNot Nothing Then
+                                                    f.Close()
+                                                End If
+                                            End Sub
+                    oFirma.Start()
+                    frmEstructura.m_MenuFirmar_Click(Nothing, EventArgs.Empty)
+                End Using
+            Finally
+                Part021MenusTests.SinRefresco(frmCertificados)
+                Part021MenusTests.FueraDelAlmacen(oCert)
+            End Try
+            Check.IsTrue(bPin, "the token's PIN asked: " & Part021ArchivoTests.s_sMensajes)
+            Check.AreEqual(1, New AldeVex.CEv2.CE2().ObtenerCertificadosDocumento(sFichero, False).Count, "the file signed: " & Part021ArchivoTests.s_sMensajes)
+        End Using
+    End Sub
+
 End Class

@@ -575,6 +575,11 @@ Partial Public Class FormEstructuraDocumentalCode
             Me.m_frm.Refresh()
 
             If bResult Then
+                authentication = New Generic.Security.Authentication
+                ids = authentication.TokenOpen()
+                If authentication.CheckPIN(prueba, ids) Then Return True
+                WinMsgForm.ShowMsg(ResourcesPool.GetString("TextPinIncorrecto"))
+                Return False
             Else
                 Return False
             End If

@@ -525,7 +525,7 @@ Partial Public Class FormEstructuraDocumentalCode
                         m_frm.Refresh()
 
                         If bEstaEnToken Then
-
+                            bContinuarFirma = ConfirmarPin()
                         Else
                             'Si no ha puesto Certificado y faltan pulsar Botones tenemos Problemas.
                             'Volver a pulsar sobre el Botón de Firmar.
@@ -544,9 +544,8 @@ Partial Public Class FormEstructuraDocumentalCode
                         End Try
 
                         ' Signing needs a certificate, bContinuarFirma set and lErrorMsg still
-                        ' 1. bContinuarFirma is set only for a certificate that is not on a
-                        ' token, so a token certificate never reaches FirmarEstructura on this
-                        ' path.
+                        ' 1. bContinuarFirma is set for a certificate that is not on a token,
+                        ' and for a token certificate once its PIN is confirmed.
                         If If(oCert Is Nothing, False, bContinuarFirma) And lErrorMsg = 1 Then
 
                             Me.m_frm.Cursor = Cursors.WaitCursor : Me.m_frm.Refresh()
