@@ -603,4 +603,36 @@ Public Class Part032Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The explorer window (FormExplorador): a double click on a notice node of its documents tree opens the notice's
+    ''' screen once.
+    ''' </summary>
+    <Test>
+    Public Sub ExploradorDobleClicEnDocumentosAbreUnaPantalla()
+        StandInDatabase.Create("DBCentral")
+        StandInDatabase.Create("DBCache")
+        Dim frm As FormExplorador = Nothing
+        CerrandoMensajes(Sub() frm = New FormExplorador())
+        Using frm
+            Dim iPantallas As Integer
+            AddHandler frm.FormShow, Sub(f As WinForm, b As Boolean, i As Integer)
+                                         iPantallas += 1
+                                         f.Dispose()
+                                     End Sub
+            Dim oExplorador As UcExploradorExpedientes = Campo(Of UcExploradorExpedientes)(frm, "UcExploradorExpedientes1")
+            Dim oAtributos As New Hashtable
+            For Each oPar As KeyValuePair(Of UcExploradorExpedientes.TipoAtributos, Object) In New Dictionary(Of UcExploradorExpedientes.TipoAtributos, Object) From {
+                    {UcExploradorExpedientes.TipoAtributos.TipoNodo, UcExploradorExpedientes.TipoNodo.Aviso}, {UcExploradorExpedientes.TipoAtributos.IdAviso, 1},
+                    {UcExploradorExpedientes.TipoAtributos.Destinatario, "D"}, {UcExploradorExpedientes.TipoAtributos.sSerie, "S"},
+                    {UcExploradorExpedientes.TipoAtributos.sCanal, "C"}, {UcExploradorExpedientes.TipoAtributos.Mensaje, "M"}}
+                oAtributos(oPar.Key) = New UcExploradorExpedientesCode.AtributoExploradorExpedientes With {.TipoDeAtributo = oPar.Key, .Valor = oPar.Value}
+            Next
+            Dim oNodo As New TreeNode("Aviso") With {.Tag = oAtributos}
+            oExplorador.TreeViewDocs.Nodes.Add(oNodo)
+            oExplorador.TreeViewDocs.SelectedNode = oNodo
+            CerrandoMensajes(Sub() Disparar(oExplorador.TreeViewDocs, "DoubleClick", EventArgs.Empty))
+            Check.AreEqual(1, iPantallas, "screens opened")
+        End Using
+    End Sub
+
 End Class

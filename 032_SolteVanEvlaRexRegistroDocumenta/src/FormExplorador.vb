@@ -204,7 +204,7 @@ Public Class FormExplorador
     End Sub
 
 
-    Protected Friend Overridable Sub UcExploradorExpedientesTreeViewDocs_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UcExploradorExpedientes1.TreeViewDocsDoubleClick
+    Protected Friend Overridable Sub UcExploradorExpedientesTreeViewDocs_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             TreeWiewDocsClick()
         Catch excepcionGestionada As LogSavedException
