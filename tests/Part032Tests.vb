@@ -635,4 +635,29 @@ Public Class Part032Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The official-works screen (FormObraOficialAportacionesCode.MenuSiguiente and MenuAnterior) of a final-works
+    ''' certificate, whose next and previous documents are of another work type (they open in the other works' screen):
+    ''' the screen keeps its own document's id, work type, format, delivery, title and delegation.
+    ''' </summary>
+    <Test>
+    Public Sub ObraOficialSiguienteDeOtroTrabajoConservaSuDocumento()
+        StandInDatabase.Create("DBCache")
+        Dim sServidor As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema", "Servidor.sql"))
+        StandInDatabase.Run(Generic.Databases.Database.Item("DBCentral"), sServidor & String.Join(vbLf, New String() {
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Tipo_Documento_Titulo, Titulo, Id_Delegacion_Tramite, Fecha_Entrada, Id_Tratamiento_Formato, Id_Tipo_Trabajo, EnvioCompleto) VALUES (1, 1, 9, 'Informe', 4, '2026-03-01', 2, 2, 0);",
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Tipo_Documento_Titulo, Titulo, Id_Delegacion_Tramite, Fecha_Entrada, Id_Tratamiento_Formato, Id_Tipo_Trabajo, EnvioCompleto) VALUES (1, 3, 9, 'Informe', 4, '2026-03-01', 2, 2, 0);", ""}))
+        Dim frm As FormObraOficialAportaciones = Nothing
+        CerrandoMensajes(Sub() frm = New FormObraOficialAportaciones(1, 2, "E-1, 2", SolteVan.ComponentesDeServidor.Constantes.TiposTrabajos.CERTIFICADOS_FINALES_OBRA, SolteVan.ComponentesDeServidor.Constantes.TiposFormatos.Fisico, 1, 5, 1))
+        Using frm
+            AddHandler frm.FormShow, Sub(f As WinForm, b As Boolean, i As Integer) f.Dispose()
+            Dim oCodigo As Object = Campo(Of Object)(frm, "m_oFormCode")
+            Dim sPropio As String = String.Join(",", frm.IdDocumento, frm.IdTipoTrabajo, CInt(frm.TipoFormato), frm.EnvioCompleto, frm.IdTituloDocumento, frm.DelegacionTramite)
+            For Each sPaso As String In New String() {"MenuSiguiente", "MenuAnterior"}
+                CerrandoMensajes(Sub() oCodigo.GetType().GetMethod(sPaso, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {frm, EventArgs.Empty}))
+                Check.AreEqual(sPropio, String.Join(",", frm.IdDocumento, frm.IdTipoTrabajo, CInt(frm.TipoFormato), frm.EnvioCompleto, frm.IdTituloDocumento, frm.DelegacionTramite), sPaso)
+            Next
+        End Using
+    End Sub
+
 End Class

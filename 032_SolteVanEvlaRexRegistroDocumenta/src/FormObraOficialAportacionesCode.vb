@@ -358,6 +358,8 @@ Partial Public Class FormObraOficialAportacionesCode
         Dim oDoc As SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
         Dim dtbSigDoc As DataTable
         Dim iIdDocumento As Integer
+        Dim iIdEnvioCompleto, iIdTipoTrabajoDocumento, iIdTituloDocumento, iIdDelegacionTramite As Integer
+        Dim iIdTipoFormato As TiposFormatos
         Dim oFrmDocumento As FormDatosTecnicosOtrosTrabajos
 
         Try
@@ -365,6 +367,11 @@ Partial Public Class FormObraOficialAportacionesCode
             ' Saved before the lookup so that this screen can be restored to its own document when
             ' the next one opens in a different form.
             iIdDocumento = Me.m_iIdDocumento
+            iIdEnvioCompleto = Me.m_iIdEnvioCompleto
+            iIdTipoTrabajoDocumento = Me.m_iIdTipoTrabajoDocumento
+            iIdTituloDocumento = Me.m_iIdTituloDocumento
+            iIdTipoFormato = Me.m_iIdTipoFormato
+            iIdDelegacionTramite = Me.m_iIdDelegacionTramite
             dtbSigDoc = oDoc.CompruebaDocumentoSiguienteDatos(Me.m_oFrm.IdExpediente, Me.m_oFrm.IdDocumento)
 
             ' With no adjacent document the query returns no rows, and every field and the title
@@ -398,8 +405,13 @@ Partial Public Class FormObraOficialAportacionesCode
                     oFrmDocumento = New FormDatosTecnicosOtrosTrabajos(m_oFrm.IdExpediente, m_oFrm.IdDocumento, m_oFrm.ExpedienteCodigo, m_oFrm.IdTipoTrabajo, m_oFrm.TipoFormato, m_oFrm.EnvioCompleto, m_oFrm.IdTituloDocumento, m_oFrm.DelegacionTramite)
                     RaiseEvent FormShow(oFrmDocumento, True)
 
-                    '' Al finalizar depues de crear el carta-exposicion, recuperamos la propiedad de la instancia
+                    '' Al finalizar depues de crear el carta-exposicion, recuperamos las propiedades de la instancia
                     Me.m_iIdDocumento = iIdDocumento
+                    Me.m_iIdEnvioCompleto = iIdEnvioCompleto
+                    Me.m_iIdTipoTrabajoDocumento = iIdTipoTrabajoDocumento
+                    Me.m_iIdTituloDocumento = iIdTituloDocumento
+                    Me.m_iIdTipoFormato = iIdTipoFormato
+                    Me.m_iIdDelegacionTramite = iIdDelegacionTramite
                     '' Volvemos a coger el codigo del documento que hemos modificado anteriormente
                     '' para poder mostrar en pantalla el código del expediente-documento correspondiente a este formulario.
                     m_oFrm.ExpedienteCodigo = m_oFrm.ExpedienteCodigo.Substring(0, m_oFrm.ExpedienteCodigo.IndexOf(",")) & ", " & m_oFrm.IdDocumento.ToString()
@@ -421,11 +433,18 @@ Partial Public Class FormObraOficialAportacionesCode
         Dim oDoc As SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
         Dim dtbAntDoc As DataTable
         Dim iIdDocumento As Integer
+        Dim iIdEnvioCompleto, iIdTipoTrabajoDocumento, iIdTituloDocumento, iIdDelegacionTramite As Integer
+        Dim iIdTipoFormato As TiposFormatos
         Dim oFrmDocumento As FormDatosTecnicosOtrosTrabajos
 
         Try
             oDoc = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
             iIdDocumento = Me.m_iIdDocumento
+            iIdEnvioCompleto = Me.m_iIdEnvioCompleto
+            iIdTipoTrabajoDocumento = Me.m_iIdTipoTrabajoDocumento
+            iIdTituloDocumento = Me.m_iIdTituloDocumento
+            iIdTipoFormato = Me.m_iIdTipoFormato
+            iIdDelegacionTramite = Me.m_iIdDelegacionTramite
             dtbAntDoc = oDoc.CompruebaDocumentoAnteriorDatos(Me.m_oFrm.IdExpediente, Me.m_oFrm.IdDocumento)
 
             If dtbAntDoc.Rows.Count > 0 Then
@@ -455,8 +474,13 @@ Partial Public Class FormObraOficialAportacionesCode
                     oFrmDocumento = New FormDatosTecnicosOtrosTrabajos(m_oFrm.IdExpediente, m_oFrm.IdDocumento, m_oFrm.ExpedienteCodigo, m_oFrm.IdTipoTrabajo, m_oFrm.TipoFormato, m_oFrm.EnvioCompleto, m_oFrm.IdTituloDocumento, m_oFrm.DelegacionTramite)
                     RaiseEvent FormShow(oFrmDocumento, True)
 
-                    '' Al finalizar depues de crear el carta-exposicion, recuperamos la propiedad de la instancia
+                    '' Al finalizar depues de crear el carta-exposicion, recuperamos las propiedades de la instancia
                     Me.m_iIdDocumento = iIdDocumento
+                    Me.m_iIdEnvioCompleto = iIdEnvioCompleto
+                    Me.m_iIdTipoTrabajoDocumento = iIdTipoTrabajoDocumento
+                    Me.m_iIdTituloDocumento = iIdTituloDocumento
+                    Me.m_iIdTipoFormato = iIdTipoFormato
+                    Me.m_iIdDelegacionTramite = iIdDelegacionTramite
                     '' Volvemos a coger el codigo del documento que hemos modificado anteriormente
                     '' para poder mostrar en pantalla el código del expediente-documento correspondiente a este formulario.
                     m_oFrm.ExpedienteCodigo = m_oFrm.ExpedienteCodigo.Substring(0, m_oFrm.ExpedienteCodigo.IndexOf(",")) & ", " & m_oFrm.IdDocumento.ToString()
