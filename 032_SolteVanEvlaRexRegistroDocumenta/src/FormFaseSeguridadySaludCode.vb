@@ -166,7 +166,7 @@ Public Class FormFaseSeguridadySaludCode
         Dim Rowcursor(4) As Object
 
         Try
-            Rowcursor(Columnas_Fase.id_orden) = (m_frmFormFases.IdFase = -1)
+            Rowcursor(Columnas_Fase.id_orden) = m_frmFormFases.NumeroOrden
             Rowcursor(Columnas_Fase.id_fase_ss) = m_frmFormFases.comboTipoFase.SelectedValue
             Rowcursor(Columnas_Fase.id_documento) = m_frmFormFases.IdDocumento
             Rowcursor(Columnas_Fase.id_tipo_autor) = m_frmFormFases.comboResponsable.SelectedValue
