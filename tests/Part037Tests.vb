@@ -693,4 +693,23 @@ Public Class Part037Tests
         Check.IsTrue(Not oEstructura.bTienePermisosAgente(1, "clave", "10.0.0.1"), "address not in the list")
     End Sub
 
+    ''' <summary>
+    ''' Closing the new-signature instances of a serial for document 3 of case file 2600005 (all its deliveries)
+    ''' leaves those of document 30 open (EstructuraDocumental.ActualizarFechaFinalInstanciasNuevasFirmas).
+    ''' </summary>
+    <Test>
+    Public Sub CierreDeInstanciasDeDocumentoNoCierraLasDeOtroDocumento()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO Archivos (Id_Archivo, Ruta, Id_Elemento_Firmado) VALUES (1, '2600005\3\1\plano.pdf', 11);" & vbLf &
+            "INSERT INTO Archivos (Id_Archivo, Ruta, Id_Elemento_Firmado) VALUES (2, '2600005\30\1\plano.pdf', 12);" & vbLf &
+            "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Numero_Serie, Fecha_Firma) VALUES (11, 8, 'SERIE', '2026-01-01 09:00:00');" & vbLf &
+            "INSERT INTO Instancias_Nuevas_Firmas (Id_Elemento_Firmado, Id_Entidad, Numero_Serie, Fecha_Firma) VALUES (12, 8, 'SERIE', '2026-01-01 09:00:00');" & vbLf)
+
+        Check.AreEqual(1, New EstructuraDocumental().ActualizarFechaFinalInstanciasNuevasFirmas("2600005", 3, "", "SERIE", New Object() {"prueba"}), "instances closed")
+        Dim dtAbiertas As DataTable = Tabla(oDatabase, "SELECT Id_Elemento_Firmado FROM Instancias_Nuevas_Firmas WHERE Fecha_Final IS NULL")
+        Check.AreEqual(1, dtAbiertas.Rows.Count, "instances left open")
+        Check.AreEqual(12, CInt(dtAbiertas.Rows(0)(0)), "document 30's")
+    End Sub
+
 End Class

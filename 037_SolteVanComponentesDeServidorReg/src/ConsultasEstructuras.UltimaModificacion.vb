@@ -40,12 +40,12 @@ Partial Friend Module ConsultasEstructuras
             dbSentence.Append(" where numero_serie= " & Database.Item("DBCentral").QueryLiteral.FromString(sNumeroSerie) & " ")
             ' With no delivery the path prefix stops at the document, so instances under every
             ' delivery of that document are closed. For example, case file "E1", document 3
-            ' and delivery "2" give the pattern "E1\3\2%"; without a delivery the pattern is
-            ' "E1\3%".
+            ' and delivery "2" give the pattern "E1\3\2\%"; without a delivery the pattern is
+            ' "E1\3\%".
             If sEntrega <> "" Then
-                dbSentence.Append(" and ruta like " & Database.Item("DBCentral").QueryLiteral.FromString(sExpediente & "\" & iIdDocumento.ToString & "\" & sEntrega & "%"))
+                dbSentence.Append(" and ruta like " & Database.Item("DBCentral").QueryLiteral.FromString(sExpediente & "\" & iIdDocumento.ToString & "\" & sEntrega & "\%"))
             Else
-                dbSentence.Append(" and ruta like " & Database.Item("DBCentral").QueryLiteral.FromString(sExpediente & "\" & iIdDocumento.ToString & "%"))
+                dbSentence.Append(" and ruta like " & Database.Item("DBCentral").QueryLiteral.FromString(sExpediente & "\" & iIdDocumento.ToString & "\%"))
             End If
 
             ' The command is returned without being executed, and disposing it is left to the

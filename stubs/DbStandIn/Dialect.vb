@@ -454,6 +454,26 @@ Friend Class Dialect
             End If
         Next
         If iFrom < 0 Then Return
+        ' FROM t INNER JOIN u ON c: u is SQLite's FROM, and c goes to the WHERE
+        Dim iSource As Integer = SqlTokens.NextSolid(oTokens, iFrom + 1)
+        Dim iInner As Integer = If(iSource >= 0 AndAlso iSource < iEnd, SqlTokens.NextSolid(oTokens, iSource + 1), -1)
+        If iInner >= 0 AndAlso iInner < iEnd AndAlso oTokens(iInner).IsWord("INNER") _
+            AndAlso String.Equals(oTokens(iSource).Value.Trim("["c, "]"c), sTarget, StringComparison.OrdinalIgnoreCase) Then
+            Dim iJoin As Integer = SqlTokens.NextSolid(oTokens, iInner + 1)
+            Dim iOn As Integer = -1
+            For j As Integer = iJoin + 1 To iEnd - 1
+                If oTokens(j).IsWord("JOIN") Then Return
+                If iOn < 0 AndAlso oTokens(j).IsWord("ON") Then iOn = j
+            Next
+            If iJoin < 0 OrElse Not oTokens(iJoin).IsWord("JOIN") OrElse iOn < 0 Then Return
+            oTokens(iSource).Value = ""
+            oTokens(iInner).Value = ""
+            oTokens(iJoin).Value = ""
+            oTokens(iOn).Value = "WHERE ("
+            If iEnd < oTokens.Count Then oTokens(iEnd).Value = ") AND ("
+            oTokens(oTokens.Count - 1).Value &= ")"
+            Return
+        End If
         ' the items of the list, token ranges between commas
         Dim iStart As Integer = iFrom + 1
         iDepth = 0
