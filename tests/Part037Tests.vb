@@ -712,4 +712,18 @@ Public Class Part037Tests
         Check.AreEqual(12, CInt(dtAbiertas.Rows(0)(0)), "document 30's")
     End Sub
 
+    ''' <summary>
+    ''' The negative building surfaces of document 2 (-40 m2, 2 floors, ct and cu 1) give 80, whatever its
+    ''' positive ones (DatosTecnicos.dGetBaremacionEdificacionMcNegativo).
+    ''' </summary>
+    <Test>
+    Public Sub McNegativoSumaLasSuperficiesNegativas()
+        StandInDatabase.Run(ConDocumento(),
+            "CREATE TABLE Documentos_Superficies_Baremar (Id_Expediente int, Id_Documento int, Ct float, Cu float, Numero_Plantas int, Superficie float, Fecha_Eliminacion datetime);" & vbLf &
+            "INSERT INTO Documentos_Superficies_Baremar VALUES (1, 2, 1, 1, 2, -40, NULL);" & vbLf &
+            "INSERT INTO Documentos_Superficies_Baremar VALUES (1, 2, 1, 1, 1, 150, NULL);" & vbLf)
+
+        Check.AreEqual(80.0, New DatosTecnicos().dGetBaremacionEdificacionMcNegativo(1, 2), "Mc negativo")
+    End Sub
+
 End Class

@@ -482,7 +482,7 @@ Partial Public Class DatosTecnicos
         Dim dbcmdSelectBaremacionFasesMcNegativo As IDbCommand
         Try
             dSet = New DataSet
-            dbcmdSelectBaremacionFasesMcNegativo = Consultas.dbCmdSelectBaremacionEdificacionMcPositivo(iIdExpediente, iIdDocumento)
+            dbcmdSelectBaremacionFasesMcNegativo = Consultas.dbCmdSelectBaremacionEdificacionMcNegativo(iIdExpediente, iIdDocumento)
             Database.Item("DBCentral").GetDataSetFromQuery(dbcmdSelectBaremacionFasesMcNegativo, dSet, "MCNEGATIVO")
             ' This has the same failure behaviour as dGetBaremacionEdificacionMcPositivo: no
             ' rows or a null value ends in a LogSavedException.
