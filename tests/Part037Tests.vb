@@ -694,6 +694,34 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
+    ''' The members and firm members of a document on TorneRa's local file (OLE DB), asked for member 1234: only
+    ''' his row comes back, not member 5678's (Consultas.dbCmdSelectColegiadosDeDocumento).
+    ''' </summary>
+    <Test>
+    Public Sub ColegiadoPedidoDeDocumentoEnTorneRaSoloEl()
+        Part009Tests.EnTorneRa(AddressOf ColegiadoPedidoDeDocumento)
+    End Sub
+
+    Public Shared Sub ColegiadoPedidoDeDocumento()
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
+        StandInDatabase.Run(StandInDatabase.Create("DBCentral"),
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (8, 1, '00000000T');" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2) VALUES (8, 'Arquitecta', 'De', 'Prueba');" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad, NIF) VALUES (9, 1, '11111111H');" & vbLf &
+            "INSERT INTO DATOS_ENTIDADES_Personas (Id_Entidad, Nombre, Apellido1, Apellido2) VALUES (9, 'Outro', 'Arquitecto', 'Mais');" & vbLf &
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (1234, 8, 1);" & vbLf &
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Tipo_Colegiado) VALUES (5678, 9, 1);" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Titulo) VALUES (5, 1, 'Proyecto basico');" & vbLf &
+            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (5, 1, 1234);" & vbLf &
+            "INSERT INTO Documentos_Colegiados (Id_Expediente, Id_Documento, Id_Colegiado) VALUES (5, 1, 5678);" & vbLf)
+
+        Dim dtColegiados As DataTable = New Documento().DameColegiadosDeDocumento(Nothing, 5, 1, True, 1234).Tables("Colegiados")
+
+        Check.AreEqual(1, dtColegiados.Rows.Count, "members")
+        Check.AreEqual(1234, CInt(dtColegiados.Rows(0)("id_colegiado_actual")), "the member asked for")
+    End Sub
+
+    ''' <summary>
     ''' Closing the new-signature instances of a serial for document 3 of case file 2600005 (all its deliveries)
     ''' leaves those of document 30 open (EstructuraDocumental.ActualizarFechaFinalInstanciasNuevasFirmas).
     ''' </summary>

@@ -256,8 +256,8 @@ Partial Public Module Consultas
     End Function
 
     ''' <summary>
-    ''' Only the SQL Server path applies iIdColegiado. The OLE DB builder for firms does not receive
-    ''' it, so on that provider every member of the document is returned.
+    ''' Both providers' builders for firms apply iIdColegiado; 0 or less returns every member of the
+    ''' document.
     ''' </summary>
     Public Function dbCmdSelectColegiadosDeDocumento(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal bDameColegiadosSociedades As Boolean, ByVal iIdColegiado As Integer) As IDbCommand
         Try
@@ -277,7 +277,7 @@ Partial Public Module Consultas
                 If bDameColegiadosSociedades = False Then
                     Return dbCmdSelectColegiadosDeDocumentoOleDB(iIdExpediente, iIdDocumento)
                 Else
-                    Return dbCmdSelectColegiadosSociedadesDeDocumentoOleDB(iIdExpediente, iIdDocumento)
+                    Return dbCmdSelectColegiadosSociedadesDeDocumentoOleDB(iIdExpediente, iIdDocumento, iIdColegiado)
                 End If
             End If
 
@@ -309,7 +309,7 @@ Partial Public Module Consultas
                 If bDameColegiadosSociedades = False Then
                     Return dbCmdSelectColegiadosDeDocumentoOleDB(iIdExpediente, iIdDocumento)
                 Else
-                    Return dbCmdSelectColegiadosSociedadesDeDocumentoOleDB(iIdExpediente, iIdDocumento)
+                    Return dbCmdSelectColegiadosSociedadesDeDocumentoOleDB(iIdExpediente, iIdDocumento, 0)
                 End If
             End If
 

@@ -309,7 +309,7 @@ Partial Public Module Consultas
 #End Region
 
 #Region "Colegiados y sociedades de documento"
-    Friend Function dbCmdSelectColegiadosSociedadesDeDocumentoOleDB(ByVal iIdExpediente As Integer, ByVal iidDocumento As Integer) As IDbCommand
+    Friend Function dbCmdSelectColegiadosSociedadesDeDocumentoOleDB(ByVal iIdExpediente As Integer, ByVal iidDocumento As Integer, ByVal iIdColegiado As Integer) As IDbCommand
         Dim strSQL As System.Text.StringBuilder
         Dim dbOleDbCmdSelect As IDbCommand
 
@@ -334,6 +334,9 @@ Partial Public Module Consultas
                 strSQL.Append(" AND documentos.id_documento = ")
                 strSQL.Append(iidDocumento)
             End If
+            If iIdColegiado > 0 Then
+                strSQL.Append(" AND documentos_colegiados.id_colegiado = ?")
+            End If
 
             strSQL.Append(" UNION ")
             strSQL.Append("SELECT documentos_colegiados_sociedades.id_colegiado  ")
@@ -355,9 +358,21 @@ Partial Public Module Consultas
                 strSQL.Append(" AND Documentos_Colegiados.id_documento = ")
                 strSQL.Append(iidDocumento)
             End If
+            If iIdColegiado > 0 Then
+                strSQL.Append(" AND Documentos_Colegiados.id_colegiado = ?")
+            End If
             strSQL.Append(" order by id_sociedad,id_colegiado_actual,id_funcion ")
 
             dbOleDbCmdSelect = Database.Item("DBCentral").NewCommand(strSQL.ToString)
+            ' The member id of each branch's ?, in their order
+            If iIdColegiado > 0 Then
+                For Each sNombre As String In New String() {"@id_colegiado_1", "@id_colegiado_2"}
+                    Dim oParam As IDbDataParameter = dbOleDbCmdSelect.CreateParameter()
+                    oParam.ParameterName = sNombre
+                    oParam.Value = iIdColegiado
+                    dbOleDbCmdSelect.Parameters.Add(oParam)
+                Next
+            End If
 
             Return dbOleDbCmdSelect
         Catch ex As Exception
