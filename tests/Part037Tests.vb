@@ -39,6 +39,41 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
+    ''' The retention notice (series 3) of a document lists its retaining incidences as Incidencias and the
+    ''' others as Observaciones, and counts each.
+    ''' </summary>
+    <Test>
+    Public Sub AvisoDeRetencionSeparaIncidenciasDeObservaciones()
+        Dim oDatabase As DBProvider = ConDocumento()
+        StandInDatabase.Run(oDatabase,
+            "ALTER TABLE Documentos ADD Id_Aplicacion_Origen int NULL;" & vbLf &
+            "ALTER TABLE Tipos_Documentos_Titulos ADD Custodia int NULL;" & vbLf &
+            "ALTER TABLE Tipos_Documentos_Titulos ADD Visado int NULL;" & vbLf &
+            "ALTER TABLE Documentos_Encargantes ADD IRPF float NULL;" & vbLf &
+            "ALTER TABLE Tipos_Telefonos ADD Descripcion nvarchar(100) NULL;" & vbLf &
+            "ALTER TABLE Incidencias_Documentos ADD Id_Incidencia int NULL;" & vbLf &
+            "ALTER TABLE Incidencias_Documentos ADD Texto nvarchar(255) NULL;" & vbLf &
+            "ALTER TABLE Incidencias_Documentos ADD Fecha_Alta datetime NULL;" & vbLf &
+            "CREATE TABLE Tipos_Incidencias_Incidencias (Id_Incidencia int NOT NULL PRIMARY KEY, Retiene int NULL);" & vbLf &
+            "CREATE TABLE Tipos_Incidencias_Incidencias_Idiomas (Id_Incidencia int NOT NULL, Id_Idioma int NOT NULL, Titulo nvarchar(255) NULL);" & vbLf &
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Titulo) VALUES (1, 'E1', 'Obra');" & vbLf &
+            "UPDATE Documentos SET Id_Objeto_Unico_Avisable = 50, Id_Delegacion_Tramite = 0, Titulo = 'Proyecto' WHERE Id_Documento = 2;" & vbLf &
+            "INSERT INTO Tipos_Incidencias_Incidencias (Id_Incidencia, Retiene) VALUES (5, 1);" & vbLf &
+            "INSERT INTO Tipos_Incidencias_Incidencias (Id_Incidencia, Retiene) VALUES (6, 0);" & vbLf &
+            "INSERT INTO Tipos_Incidencias_Incidencias_Idiomas (Id_Incidencia, Id_Idioma, Titulo) VALUES (5, 2, 'Retiene');" & vbLf &
+            "INSERT INTO Tipos_Incidencias_Incidencias_Idiomas (Id_Incidencia, Id_Idioma, Titulo) VALUES (6, 2, 'Observa');" & vbLf &
+            "INSERT INTO Incidencias_Documentos (Id_Expediente, Id_Documento, Num_Incidencia, Id_Incidencia, Texto, Fecha_Alta) VALUES (1, 2, 1, 5, 'FALTA EL PLANO', '2024-01-01 10:00:00');" & vbLf &
+            "INSERT INTO Incidencias_Documentos (Id_Expediente, Id_Documento, Num_Incidencia, Id_Incidencia, Texto, Fecha_Alta) VALUES (1, 2, 2, 6, 'REVISE LA COTA', '2024-01-01 10:00:00');" & vbLf)
+
+        Dim dSet As DataSet = New Documento().DameDatosParaAviso(50, New Generic.ServiceComponents.Number(3), New Generic.ServiceComponents.Number(7))
+
+        Dim fTextos As Func(Of String, String) = Function(sTabla) String.Join("|", dSet.Tables(sTabla).Rows.Cast(Of DataRow)().Select(Function(dRow) dRow("texto").ToString()).ToArray())
+        Check.AreEqual("FALTA EL PLANO", fTextos("Incidencias"), "incidences")
+        Check.AreEqual("REVISE LA COTA", fTextos("Observaciones"), "observations")
+        Check.AreEqual("1|1", dSet.Tables("InfoAdicional").Rows(0)("NumeroIncidencias").ToString() & "|" & dSet.Tables("InfoAdicional").Rows(0)("NumeroObservaciones").ToString(), "counts")
+    End Sub
+
+    ''' <summary>
     ''' The first signature creates the signed element and links the document to it; the same certificate
     ''' again replaces its signature; another certificate adds one after it.
     ''' </summary>

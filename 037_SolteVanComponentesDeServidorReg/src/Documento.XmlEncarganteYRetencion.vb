@@ -302,8 +302,8 @@ Partial Public Class Documento
 
         Try
             cmdDatosXMLRet = Consultas.dbCmdSelectDatosXMLRetencion(iObjetoUnico)
-            cmdDatosIncidencias = Consultas.dbCmdSelectDatosXMLIncidencias(iObjetoUnico, ClsDocumento.Observaciones)
-            cmdDatosObservaciones = Consultas.dbCmdSelectDatosXMLIncidencias(iObjetoUnico, ClsDocumento.Incidencias)
+            cmdDatosIncidencias = Consultas.dbCmdSelectDatosXMLIncidencias(iObjetoUnico, ClsDocumento.Incidencias)
+            cmdDatosObservaciones = Consultas.dbCmdSelectDatosXMLIncidencias(iObjetoUnico, ClsDocumento.Observaciones)
             cmdDatosTelefonos = Consultas.dbCmdSelectDatosXMLTelefonos(iIdEntidad)
             cmdDatosDirecciones = Consultas.dbCmdSelectDatosXMLDirecciones(iIdEntidad)
             cmdDatosNombresEntidad = Consultas.dbCmdSelectDatosXMLNombreEntidad(iIdEntidad)

@@ -8,9 +8,10 @@ Public Enum BooleanInteger
     [True] = 1
 End Enum
 
+' The Retiene value that dbCmdSelectDatosXMLIncidencias filters on: incidences retain, observations do not.
 Public Enum ClsDocumento
-    Observaciones = 1
-    Incidencias = 2
+    Observaciones = 0
+    Incidencias = 1
 End Enum
 
 ''' <summary>Names of ConstantesConfiguracion.</summary>
