@@ -74,6 +74,27 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
+    ''' Two deletions saved in one structure: the first records its previous structure as an action; the second,
+    ''' with no action type, is only deleted and records nothing.
+    ''' </summary>
+    <Test>
+    Public Sub BorradoSinTipoDeAccionNoTomaLaAccionDelAnterior()
+        Dim oDatabase As DBProvider = ConDocumento()
+        StandInDatabase.Run(oDatabase,
+            "CREATE TABLE Archivos_Historico_Envios (Id_Archivo int NULL, Fecha_Baja datetime NULL);" & vbLf &
+            "INSERT INTO Secuencias (Id_Secuencia, Descripcion_Secuencia, Cuenta_Actual) VALUES (103, 'tp_acciones_por_estructura', 0);" & vbLf &
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Titulo) VALUES (40, 1, 2, 'A');" & vbLf &
+            "INSERT INTO Estructura_Documental (Id_Estructura, Id_Expediente, Id_Documento, Titulo) VALUES (41, 1, 2, 'B');" & vbLf)
+
+        Call New EstructuraDocumental().ConsolidaEstructuraDocumental("<Expediente ID=""1""><Borrado ID=""40"" IDTIPOACCION=""2"" IDESTRUCTURAANTERIOR0=""30"" /><Borrado ID=""41"" /></Expediente>", New Object() {"prueba"})
+
+        Dim dtAcciones As DataTable = Tabla(oDatabase, "SELECT Id_Estructura, Id_Estructura_Anterior FROM TP_Acciones_Estructura_Documental ORDER BY Id_Accion")
+        Check.AreEqual(1, dtAcciones.Rows.Count, "actions")
+        Check.AreEqual("40|30", dtAcciones.Rows(0)(0).ToString() & "|" & dtAcciones.Rows(0)(1).ToString(), "action of the first deletion")
+        Check.IsTrue(Not IsDBNull(Tabla(oDatabase, "SELECT Fecha_Final FROM Estructura_Documental WHERE Id_Estructura = 41").Rows(0)(0)), "second structure deleted")
+    End Sub
+
+    ''' <summary>
     ''' The first signature creates the signed element and links the document to it; the same certificate
     ''' again replaces its signature; another certificate adds one after it.
     ''' </summary>

@@ -374,6 +374,11 @@ Partial Public Class EstructuraDocumental
 
                 ElseIf documento.Name = NOMBRE_NODO_BORRADO Then
                     iIdEstructura = CType(documento.Attributes.ItemOf(NOMBRE_ATRIBUTO_ID).Value, Integer)
+                    ' Each deletion node starts with no action type, origin or previous structures of
+                    ' its own: what an earlier node set does not carry over.
+                    iIdTipoAccion = 0
+                    iIdVersionProcedencia = 0
+                    asEstructurasAnterioresABorrar = Nothing
                     If documento.Attributes.ItemOf(NOMBRE_ATRIBUTO_ID_TIPO_ACCION) IsNot Nothing Then
                         iIdTipoAccion = CType(documento.Attributes.ItemOf(NOMBRE_ATRIBUTO_ID_TIPO_ACCION).Value, Integer)
                     End If
