@@ -71,6 +71,33 @@ Public Class Part037Tests
         Check.AreEqual("FALTA EL PLANO", fTextos("Incidencias"), "incidences")
         Check.AreEqual("REVISE LA COTA", fTextos("Observaciones"), "observations")
         Check.AreEqual("1|1", dSet.Tables("InfoAdicional").Rows(0)("NumeroIncidencias").ToString() & "|" & dSet.Tables("InfoAdicional").Rows(0)("NumeroObservaciones").ToString(), "counts")
+
+        ' Given the transaction of a caller that added an incidence and has not committed it, the notice is read
+        ' in that transaction (on another thread, which the stand-in takes for another session): it lists it.
+        Dim dbTrans As IDbTransaction = oDatabase.OpenTransaction()
+        Dim dbConn As IDbConnection = dbTrans.Connection
+        Try
+            Using dbCmd As IDbCommand = oDatabase.NewCommand("INSERT INTO Incidencias_Documentos (Id_Expediente, Id_Documento, Num_Incidencia, Id_Incidencia, Texto, Fecha_Alta) VALUES (1, 2, 3, 5, 'FALTA LA FIRMA', '2024-01-02 10:00:00')")
+                dbCmd.Transaction = dbTrans
+                oDatabase.ExecuteQuery(dbCmd)
+            End Using
+            Dim oError As Exception = Nothing
+            Dim oHilo As New Threading.Thread(Sub()
+                                                  Try
+                                                      dSet = New Documento().DameDatosParaAviso(dbTrans, 50, New Generic.ServiceComponents.Number(3), New Generic.ServiceComponents.Number(7))
+                                                  Catch ex As Exception
+                                                      oError = ex
+                                                  End Try
+                                              End Sub)
+            oHilo.Start()
+            oHilo.Join()
+            Check.IsTrue(oError Is Nothing, "read in the caller's transaction")
+            Check.AreEqual("FALTA EL PLANO|FALTA LA FIRMA", fTextos("Incidencias"), "the uncommitted incidence")
+        Finally
+            dbTrans.Rollback()
+            oDatabase.CloseTransaction(dbTrans)
+            oDatabase.CloseConnection(dbConn)
+        End Try
     End Sub
 
     ''' <summary>

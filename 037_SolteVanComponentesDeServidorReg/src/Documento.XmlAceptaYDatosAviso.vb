@@ -373,7 +373,7 @@ Partial Public Class Documento
 
     Function DameDatosParaAviso(ByVal dbTrans As IDbTransaction, ByVal iIdObjetoUnicoAvisable As Integer, ByVal iIdSerie As Number, ByVal iIdEntidad As Number) As DataSet Implements IAvisable.DameDatosParaAviso
         Try
-            Return DameDatosParaAviso(Nothing, iIdObjetoUnicoAvisable, iIdSerie, iIdEntidad, Nothing)
+            Return DameDatosParaAviso(dbTrans, iIdObjetoUnicoAvisable, iIdSerie, iIdEntidad, Nothing)
         Catch ex As LogSavedException
             Throw ex
         Catch ex As Exception

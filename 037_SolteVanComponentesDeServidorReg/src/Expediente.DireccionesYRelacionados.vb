@@ -439,7 +439,7 @@ Partial Public Class Expediente
         Try
             ' oValues is always Nothing here, so series 31 uses the default date range and
             ' series 42 comes back empty.
-            Return DameDatosParaAviso(Nothing, iIdObjetoUnicoAvisable, iIdSerie, iIdEntidad, Nothing)
+            Return DameDatosParaAviso(dbTrans, iIdObjetoUnicoAvisable, iIdSerie, iIdEntidad, Nothing)
 
         Catch ex As LogSavedException
             Throw ex
