@@ -289,10 +289,11 @@ Partial Public Class Documento
                 ActualizarDocumentoTiposModificaciones(dbTrans, iIdExpediente, iIdDocumento, dSetDocumento.Tables("tipos_modificaciones"), oAuditValues)
             End If
 
-            ' Members, client and professionals are updated with only the audit user and are
-            ' passed no dbTrans. The returned flag records whether members changed, and it drives
-            ' both the copy to derived documents and the resync marking after the commit.
-            bDocumentosDeColegiadosAAAtualizar = ActualizarColegiadosDeDocumento(iIdExpediente, iIdDocumento, dSetDocumento, CStr(oAuditValues(0)))
+            ' Members are updated in dbTrans; client and professionals are updated with only the
+            ' audit user and are passed no dbTrans. The returned flag records whether members
+            ' changed, and it drives both the copy to derived documents and the resync marking
+            ' after the commit.
+            bDocumentosDeColegiadosAAAtualizar = ActualizarColegiadosDeDocumento(dbTrans, iIdExpediente, iIdDocumento, dSetDocumento.Tables("Colegiados"), CStr(oAuditValues(0)))
 
             'En el caso de que el documento sea una encomienda de colegiación, queremos tambien actualizar los colegiados de 
             'los documentos de solicitud de visado que se hayan creado a partir de ésta encomienda
@@ -303,7 +304,7 @@ Partial Public Class Documento
                     ' Only derived documents with neither a fecha_visado nor an Anulado value
                     ' receive this document's members. Visaed or annulled ones keep theirs.
                     If dRow("fecha_visado") Is DBNull.Value And dRow("Anulado") Is DBNull.Value Then
-                        ActualizarColegiadosDeDocumento(iIdExpediente, CInt(dRow("id_documento")), dSetDocumento, CStr(oAuditValues(0)))
+                        ActualizarColegiadosDeDocumento(dbTrans, iIdExpediente, CInt(dRow("id_documento")), dSetDocumento.Tables("Colegiados"), CStr(oAuditValues(0)))
                         ' Derived documents are marked for resync here, before the commit. The
                         ' edited document is marked only after Commit.
                         If Not SolteVan.ComponentesDeServidor.Constantes.TORNERA Then MarcarDocumentoParaResincronizar(iIdExpediente, CInt(dRow("id_documento")), oAuditValues)
