@@ -123,11 +123,14 @@ Partial Public Class FirmaDigital
         End Try
     End Sub
 
-    ''' <summary>True when this certificate has already signed the element.</summary>
-    Public Function ElementoYaFirmadoPorCertificado(ByVal iIdElementoFirmado As Integer, ByVal iIdCertificado As Integer) As Boolean
+    ''' <summary>True when this certificate has already signed the element (read in dbTrans when one is given).</summary>
+    Public Function ElementoYaFirmadoPorCertificado(ByVal iIdElementoFirmado As Integer, ByVal iIdCertificado As Integer, Optional ByVal dbTrans As IDbTransaction = Nothing) As Boolean
         Dim dSet As New DataSet
+        Dim dbCmd As IDbCommand
         Try
-            Database.Item("DBCentral").GetDataSetFromQuery(Consultas.dbCmdSelectInstanciasFirmas(iIdElementoFirmado, iIdCertificado), dSet, "Instancias_Firmas")
+            dbCmd = Consultas.dbCmdSelectInstanciasFirmas(iIdElementoFirmado, iIdCertificado)
+            dbCmd.Transaction = dbTrans
+            Database.Item("DBCentral").GetDataSetFromQuery(dbCmd, dSet, "Instancias_Firmas")
             Return dSet.Tables("Instancias_Firmas").Rows.Count > 0
         Catch ex As LogSavedException
             Throw ex

@@ -452,8 +452,8 @@ Partial Friend Class EstructuraDocumentalBBDD
                                         ByVal sFirma As String, ByVal iIdCertificado As Integer, ByVal oAuditValues() As Object) As Integer
         Try
             Dim eFirma As New SolteVan.ComponentesDeServidor.Seguridad.FirmaDigital
-            ' This check receives no transaction, unlike the two writes below it.
-            If eFirma.ElementoYaFirmadoPorCertificado(iIdElementoFirmado, iIdCertificado) Then
+            ' The check reads in the same transaction as the two writes below it.
+            If eFirma.ElementoYaFirmadoPorCertificado(iIdElementoFirmado, iIdCertificado, dbTrans) Then
                 ' Each certificate keeps one signature per element. An existing one is
                 ' replaced; otherwise a new one is added.
                 eFirma.ReemplazaFirmaDeElementoFirmado(iIdElementoFirmado, iIdCertificado, sFirma, oAuditValues, dbTrans)

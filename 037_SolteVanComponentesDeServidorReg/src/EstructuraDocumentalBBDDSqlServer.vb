@@ -1935,7 +1935,7 @@ Friend Class EstructuraDocumentalBBDDSqlServer
 
             ' An element keeps at most one signature per certificate: an existing signature is
             ' replaced, otherwise a new one is added.
-            If oFirmaDigital.ElementoYaFirmadoPorCertificado(iIdElementoFirmado, iIdCertificado) Then
+            If oFirmaDigital.ElementoYaFirmadoPorCertificado(iIdElementoFirmado, iIdCertificado, dbTrans) Then
                 Call oFirmaDigital.ReemplazaFirmaDeElementoFirmado(iIdElementoFirmado, iIdCertificado, sFirma, oAuditValues, dbTrans)
             Else
                 Call oFirmaDigital.GuardaFirmaDigital(iIdElementoFirmado, iIdCertificado, 1, sFirma, oAuditValues, dbTrans)
