@@ -288,7 +288,7 @@ Partial Public Class Documento
                             ' (btObra = 1); any other type leaves 0.
                             If iIdTipoDocumentoTitulo.Value = 53 Then btObra = 1
                             For i = 0 To dTableSuperficiesSupervision.Rows.Count - 1
-                                oDatosTecnicos.InsertarSuperficieSupervisionTecnica(CInt(dTableSuperficiesSupervision.Rows(i)("Id_Expediente")), iIdDocumentoNuevo, CStr(dTableSuperficiesSupervision.Rows(i)("Nivel")), btObra, 0, CInt(dTableSuperficiesSupervision.Rows(i)("Id_Tipo_Planta")), CInt(dTableSuperficiesSupervision.Rows(i)("Id_Fila_Transformacion")), CInt(dTableSuperficiesSupervision.Rows(i)("Numero_Plantas")), CInt(dTableSuperficiesSupervision.Rows(i)("Id_Uso")), CDbl(dTableSuperficiesSupervision.Rows(i)("Superficie")), CStr(oAuditValues(0)), oTransaccion)
+                                oDatosTecnicos.InsertarSuperficieSupervisionTecnica(iIdExpedienteNuevo, iIdDocumentoNuevo, CStr(dTableSuperficiesSupervision.Rows(i)("Nivel")), btObra, 0, CInt(dTableSuperficiesSupervision.Rows(i)("Id_Tipo_Planta")), CInt(dTableSuperficiesSupervision.Rows(i)("Id_Fila_Transformacion")), CInt(dTableSuperficiesSupervision.Rows(i)("Numero_Plantas")), CInt(dTableSuperficiesSupervision.Rows(i)("Id_Uso")), CDbl(dTableSuperficiesSupervision.Rows(i)("Superficie")), CStr(oAuditValues(0)), oTransaccion)
                             Next
                         End If
                     End If
