@@ -421,7 +421,7 @@ Partial Public Class Documento
     ''' Creates one document for a batch of copies of a single expediente, attaches their files
     ''' and marks each copy Procesada.
     ''' </summary>
-    Public Function ProcesarDocumentoCopiaAutenticada(ByVal dtCopiasEnExp As DataTable) As Byte
+    Public Function ProcesarDocumentoCopiaAutenticada(ByVal dtCopiasEnExp As DataTable) As Integer
         Dim oExpediente As New Expediente
         Dim oEstructura As New EstructuraDocumental
         Dim dtTiposModi As New DataTable("tipos_modificaciones")
