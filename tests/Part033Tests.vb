@@ -107,4 +107,59 @@ Public Class Part033Tests
         Check.IsTrue(Not oPermisos.TienePermisosPara(Permisos.Funcionalidades.RecursosHumanos), "above the highest right")
     End Sub
 
+    ''' <summary>
+    ''' The certificate list (FormCertificadosCliente) refreshes itself every two seconds: a certificate put into the user's
+    ''' store while the screen is open is listed, the timed refresh touching the screen's controls on the screen's thread only
+    ''' (the framework's cross-thread check on). The refresh thread ends once the screen closes.
+    ''' </summary>
+    <Test>
+    Public Sub CertificadosRefrescoListaElCertificadoNuevo()
+        StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(Database.Item("DBCentral"), File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema", "Servidor.sql")))
+        ' The screen's images: TorneRa's shared images, registered as the program does.
+        Dim oRecursos As New Generic.Resources.ResourceItem With {.ResourceName = "SolteVan.TorneRa.Recursos"}
+        oRecursos.AddImagesResource("imagenestraza")
+        Generic.Resources.ResourcesPool.AddResourceItem(1, oRecursos)
+        Dim bComprobar As Boolean = Control.CheckForIllegalCrossThreadCalls
+        Dim oCert As Security.Cryptography.X509Certificates.X509Certificate2 = Nothing
+        Dim frm As New FormCertificadosCliente
+        Dim oCodigo As Object = GetType(FormCertificadosCliente).GetProperty("m_frmCertificadosClienteCode", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm)
+        Dim oHilo As Threading.Thread = Nothing
+        Dim iMensajes As Integer
+        Dim oCierre As New Timer With {.Interval = 100}
+        AddHandler oCierre.Tick, Sub()
+                                     For Each frmAbierto As Form In Application.OpenForms
+                                         If TypeOf frmAbierto Is Gui.Forms.WinMsgForm Then iMensajes += 1 : frmAbierto.Close() : Exit For
+                                     Next
+                                 End Sub
+        oCierre.Start()
+        Control.CheckForIllegalCrossThreadCalls = True
+        Try
+            frm.Show()
+            GuiColores.Esperar()
+            oCert = Part021MenusTests.EnAlmacen()
+            Dim oLista As ListView = DirectCast(frm.Controls.Find("listViewCertificados", True)(0), ListView)
+            Dim Listado As Func(Of Boolean) = Function() oLista.Items.Cast(Of ListViewItem)().Any(Function(o) o.SubItems(3).Text = oCert.GetSerialNumberString())
+            Dim dtFin As Date = Date.Now.AddSeconds(10)
+            Do While Not Listado() AndAlso Date.Now < dtFin
+                Application.DoEvents()
+                Threading.Thread.Sleep(50)
+            Loop
+            Check.IsTrue(Listado(), "the certificate put into the store is listed")
+        Finally
+            oHilo = CType(oCodigo.GetType().GetField("m_oThreadRefresh", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oCodigo), Threading.Thread)
+            frm.Close()
+            Dim dtFin As Date = Date.Now.AddSeconds(10)
+            Do While oHilo IsNot Nothing AndAlso oHilo.IsAlive AndAlso Date.Now < dtFin
+                Application.DoEvents()
+                Threading.Thread.Sleep(50)
+            Loop
+            oCierre.Dispose()
+            Control.CheckForIllegalCrossThreadCalls = bComprobar
+            If oCert IsNot Nothing Then Part021MenusTests.FueraDelAlmacen(oCert)
+        End Try
+        Check.IsTrue(Not oHilo.IsAlive, "the refresh thread ended with the screen")
+        Check.AreEqual(0, iMensajes, "no error shown")
+    End Sub
+
 End Class

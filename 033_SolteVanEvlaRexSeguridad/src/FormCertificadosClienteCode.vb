@@ -1030,7 +1030,8 @@ Public Class FormCertificadosClienteCode
                 ' starting the thread, so the first timed refresh comes one interval later.
                 If Not primeraVuelta Then
                     Try
-                        Me.RefrescarCertificados(False)
+                        ' RefrescarCertificados touches the form's controls, so it runs on the form's thread.
+                        m_MefrmFormCertificadosCliente.Invoke(New Action(Of Boolean)(AddressOf Me.RefrescarCertificados), False)
                     Catch ex As Exception
                     End Try
                 End If
