@@ -138,4 +138,23 @@ Public Class Part038Tests
         Check.AreEqual(True, New Transiciones().EsperandoAAlmacenar_Almacenado(Nothing, OBJETO), "title 44 from an Interesado may be stored")
     End Sub
 
+    ''' <summary>
+    ''' Whether a book had physical handling is read from its own book: a document that is entry of a physical (1) incidents
+    ''' book and of an electronic (2) orders book.
+    ''' </summary>
+    <Test>
+    Public Sub Utilidad_TratamientoFisicoDeCadaLibro()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "CREATE TABLE Libro_Incidencias (Id_Incidencia int NOT NULL PRIMARY KEY, Id_Expediente int NULL, Id_Documento int NULL, Id_Tipo_Formato int NULL);" & vbLf &
+            "CREATE TABLE Libro_Ordenes (Id_Orden int NOT NULL PRIMARY KEY, Id_Expediente int NULL, Id_Documento int NULL, Id_Tipo_Formato int NULL);" & vbLf &
+            "INSERT INTO Documentos (Id_Expediente, Id_Documento, Id_Objeto_Unico_WorkFlow) VALUES (1, 1, 38);" & vbLf &
+            "INSERT INTO Libro_Incidencias (Id_Incidencia, Id_Expediente, Id_Documento, Id_Tipo_Formato) VALUES (1, 1, 1, 1);" & vbLf &
+            "INSERT INTO Libro_Ordenes (Id_Orden, Id_Expediente, Id_Documento, Id_Tipo_Formato) VALUES (1, 1, 1, 2);" & vbLf)
+        Dim oUtilidad As Type = GetType(AccionesEstados).Assembly.GetType("SolteVan.ComponentesDeServidor.Workflow.Utilidad")
+
+        Check.AreEqual(True, CBool(oUtilidad.GetMethod("ComprobarTratamientoFisicoLibroIncidencias").Invoke(Nothing, New Object() {Nothing, OBJETO})), "incidents book")
+        Check.AreEqual(False, CBool(oUtilidad.GetMethod("ComprobarTratamientoFisicoLibroOrdenes").Invoke(Nothing, New Object() {Nothing, OBJETO})), "orders book")
+    End Sub
+
 End Class

@@ -555,7 +555,7 @@ Friend Module Utilidad
             Dim bResultado As Boolean
             bResultado = False
 
-            Dim cmdSelect As IDbCommand = RegistroDocumental.dbCmdSelectTratamientoFisicoLibroOrdenes(iIdObjetoWorkflow)
+            Dim cmdSelect As IDbCommand = RegistroDocumental.dbCmdSelectTratamientoFisicoLibroIncidencias(iIdObjetoWorkflow)
             If dbTrans IsNot Nothing Then
                 cmdSelect.Transaction = dbTrans
             End If
