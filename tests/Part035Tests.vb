@@ -51,6 +51,16 @@ Public Class Part035Tests
         Loop
     End Sub
 
+    ''' <summary>An aviso whose move to the history fails (its id is there already) is not confirmed: the caller is told, and it stays queued.</summary>
+    <Test>
+    Public Sub ConfirmarAviso_SiNoPasaAlHistoricoFalla()
+        Dim oDatabase As DBProvider = AvisoEnCola("arquitecta@tortafen.test")
+        StandInDatabase.Run(oDatabase, "INSERT INTO HISTO_AVISOS (Id_Aviso) VALUES (1);" & vbLf)
+
+        Check.Throws(Of Generic.Log.LogSavedException)(Sub() Call New GestorAvisos().ConfirmarAviso(AVISO, "registro"))
+        Check.AreEqual(1, Cuenta(oDatabase, "SELECT COUNT(*) FROM COLA_AVISOS_PENDIENTES"), "queued")
+    End Sub
+
     ''' <summary>One pass of the queue's loop: the aviso is mailed from the delegation's address and moves to the history.</summary>
     <Test>
     Public Sub ColaAvisos_EnviaElAvisoYLoPasaAlHistorico()

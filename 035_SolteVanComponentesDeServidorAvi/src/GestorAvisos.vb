@@ -128,6 +128,7 @@ Public Class GestorAvisos
                         ' either moves or stays queued.
                         Database("DBCentral").ExecuteTransaction(cmds)
                     Catch ex As Exception
+                        Throw
                     End Try
                 End If
 
