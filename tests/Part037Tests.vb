@@ -521,6 +521,38 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
+    ''' A new case file on the server through the short Expediente.InsertExpediente (no antecedent, no archive code), in a year
+    ''' at or past that of the new codes (no AnoEntradaNuevoCodigoExpediente here: year 0): the office is read from the code
+    ''' given, as the antecedent overload does, and the case file is stored with the next archive code of office 03 in 2024.
+    ''' </summary>
+    <Test>
+    Public Sub ExpedienteNuevoSinCodigoDeArchivoSeGuarda()
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = False
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        StandInDatabase.Run(oDatabase,
+            "INSERT INTO DATOS_ENTIDADES_Colegios_Delegaciones (Id_Entidad_Delegacion, Codigo_Delegacion) VALUES (5, '03');" & vbLf &
+            "ALTER TABLE Expedientes ADD Id_Clase_Encargo int NULL;" & vbLf &
+            "ALTER TABLE Expedientes ADD Id_Trabajo int NULL;" & vbLf &
+            "ALTER TABLE Expedientes ADD Id_Estatus int NULL;" & vbLf &
+            "ALTER TABLE Expedientes ADD Fecha_Cierre datetime NULL;" & vbLf &
+            "ALTER TABLE Expedientes ADD Observaciones nvarchar(255) NULL;" & vbLf &
+            "ALTER TABLE Expedientes ADD Id_Delegacion_Almacen int NULL;" & vbLf &
+            "ALTER TABLE Expedientes ADD Antecedente nvarchar(50) NULL;" & vbLf &
+            "ALTER TABLE Expedientes ADD Id_Objeto_Unico_Avisable int NULL;" & vbLf &
+            "CREATE TABLE Expedientes_Tarifas (Id_Expediente int, Id_Tarifa int, Ultima_Modificacion_Usuario nvarchar(50), Ultima_Modificacion_Fecha datetime);" & vbLf &
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo, Expediente_Codigo_Archivo) VALUES (900, '2400006', '03240006');" & vbLf)
+        Dim dtAtributos As New DataTable("Atributos")
+        dtAtributos.Columns.Add("id_Atributo", GetType(Integer))
+        dtAtributos.Columns.Add("valor", GetType(String))
+
+        Dim iIdExpediente As Integer = New Expediente().InsertExpediente("03240001", "", 1, New Generic.ServiceComponents.Number(1), 1, New Date(2024, 3, 1), Nothing, "Casa", "", "1", 10, 1, dtAtributos, New Object() {"prueba"})
+
+        Dim dtExpediente As DataTable = Tabla(oDatabase, "SELECT Expediente_Codigo_Archivo, Titulo FROM Expedientes WHERE Id_Expediente = " & iIdExpediente)
+        Check.AreEqual(1, dtExpediente.Rows.Count, "case file stored")
+        Check.AreEqual("03240007|Casa", CStr(dtExpediente.Rows(0)(0)) & "|" & CStr(dtExpediente.Rows(0)(1)), "its archive code and title")
+    End Sub
+
+    ''' <summary>
     ''' A case file with two addresses exports each address's own data once (IntercambioDatos.DomiciliosDeExpediente),
     ''' not the first address twice.
     ''' </summary>

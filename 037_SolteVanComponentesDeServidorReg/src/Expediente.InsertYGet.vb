@@ -63,11 +63,11 @@ Partial Public Class Expediente
 
         Try
 
-            ' This calls the full overload directly with entity 0, an empty antecedent code and an
-            ' empty archive code. So unlike the antecedent overload, the archive code here does
-            ' not default to the general code.
+            ' This calls the full overload directly with entity 0 and an empty antecedent code. As
+            ' in the antecedent overload, the archive code defaults to the general code outside
+            ' TORNERA and to an empty string inside it.
             Return InsertExpediente(sCodigoExpediente, sCodigoExpedienteEstudio, iIdClaseEncargo, iIdTrabajo, iIdEstatus, dtFechaEntrada, dtFechaCierre, _
-                                    sTitulo, sObservaciones, iIdTipoEncargante, iIdTarifa, iIdTipologia, dTableAtributos, 0, "", "", oAuditValues)
+                                    sTitulo, sObservaciones, iIdTipoEncargante, iIdTarifa, iIdTipologia, dTableAtributos, 0, "", IIf(Not Constantes.TORNERA, sCodigoExpediente, ""), oAuditValues)
 
         Catch ex As LogSavedException
 
