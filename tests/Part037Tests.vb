@@ -869,4 +869,36 @@ Public Class Part037Tests
         Check.AreEqual(80.0, New DatosTecnicos().dGetBaremacionEdificacionMcNegativo(1, 2), "Mc negativo")
     End Sub
 
+    ''' <summary>
+    ''' The official-work data of document 2 with no cancellation reason (Anulado_Razon null): the insert stores it paid,
+    ''' and the update then stores it unpaid and cancelled (DatosTecnicos InsertDocumentoDatosTecnicosObraOficial and
+    ''' UpdateDocumentoDatosTecnicosObraOficial); the status fields are not left out.
+    ''' </summary>
+    <Test>
+    Public Sub ObraOficialSinRazonDeAnulacionGuardaSuEstado()
+        Dim oDatabase As DBProvider = ConDocumento()
+        StandInDatabase.Run(oDatabase,
+            "CREATE TABLE Documentos_DatosTecnicos_ObraOficial (Id_Expediente int, Id_Documento int, Id_Tipo int, Pc float, Hb float, Fecha datetime, Vivienda_Social int, Expediente_Admin int, Porcen_Vivienda_Social float, Porcen_Expediente_Admin float, " &
+            "Cobrado int, Anulado int, Pendiente_Confirmar int, Error_Objetivo int, Recalculo int, Anulado_Razon nvarchar(255), Ultima_Modificacion_Usuario nvarchar(50), Ultima_Modificacion_Fecha datetime);" & vbLf)
+        Dim dtDatos As New DataTable("Documentos_DatosTecnicos_ObraOficial")
+        For Each sColumna As String In New String() {"Id_Expediente", "Id_Documento", "Id_Tipo", "Vivienda_Social", "Expediente_Admin", "Cobrado", "Anulado", "Pendiente_Confirmar", "Error_objetivo", "Recalculo"}
+            dtDatos.Columns.Add(sColumna, GetType(Integer))
+        Next
+        For Each sColumna As String In New String() {"Pc", "Hb", "Porcen_Vivienda_Social", "Porcen_Expediente_Admin"}
+            dtDatos.Columns.Add(sColumna, GetType(Double))
+        Next
+        dtDatos.Columns.Add("FECHA", GetType(Date))
+        dtDatos.Columns.Add("Anulado_Razon", GetType(String))
+        Dim drDatos As DataRow = dtDatos.Rows.Add(1, 2, 2, 0, 0, 1, 0, 0, 0, 0, 1000.0, DBNull.Value, 16.0, 0.0, New Date(2026, 1, 1), DBNull.Value)
+        Dim fEstado As Func(Of String) = Function() String.Join("|", Tabla(oDatabase, "SELECT Cobrado, Anulado FROM Documentos_DatosTecnicos_ObraOficial").Rows(0).ItemArray.Select(Function(o) o.ToString()))
+
+        Call New DatosTecnicos().InsertDocumentoDatosTecnicosObraOficial(dtDatos, "prueba")
+        Check.AreEqual("1|0", fEstado(), "inserted paid")
+
+        drDatos("Cobrado") = 0
+        drDatos("Anulado") = 1
+        Call New DatosTecnicos().UpdateDocumentoDatosTecnicosObraOficial(dtDatos, "prueba")
+        Check.AreEqual("0|1", fEstado(), "updated unpaid and cancelled")
+    End Sub
+
 End Class

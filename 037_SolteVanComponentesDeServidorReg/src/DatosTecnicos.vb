@@ -543,13 +543,12 @@ Partial Public Class DatosTecnicos
         Try
             Dim iNumRegistros As Integer
             Dim dRowDocumentoDatosTecnicos As DataRow = dTableDocumentoDatosTecnicos.Rows(0)
-            ' The first attempt passes all sixteen row fields. If any of the six trailing
-            ' status columns is missing from the table, or a value cannot be converted (for
-            ' example a DBNull in Anulado_Razon reaching CStr), the Catch rebuilds the command
-            ' with only the first ten fields.
+            ' The first attempt passes all sixteen row fields, a null Anulado_Razon as no text.
+            ' If any of the six trailing status columns is missing from the table, or a value
+            ' cannot be converted, the Catch rebuilds the command with only the first ten fields.
             Try
                 ' campos de los datos de la obra oficial al final 
-                dbCommand = Consultas.dbCmdInsertDocumentoDatosTecnicosObraOficial(dRowDocumentoDatosTecnicos(ID_EXPEDIENTE), dRowDocumentoDatosTecnicos(ID_DOCUMENTO), dRowDocumentoDatosTecnicos(IDTIPO), New Number(dRowDocumentoDatosTecnicos(PC)), New Number(dRowDocumentoDatosTecnicos(HB)), CDate(dRowDocumentoDatosTecnicos(FECHA)), New Number(dRowDocumentoDatosTecnicos(VIVIENDA_SOCIAL)), New Number(dRowDocumentoDatosTecnicos(EXPEDIENTE_ADMIN)), New Number(dRowDocumentoDatosTecnicos(PORCEN_VIVIENDA_SOCIAL)), New Number(dRowDocumentoDatosTecnicos(PORCEN_EXPEDIENTE_ADMIN)), New Number(dRowDocumentoDatosTecnicos(OO_COBRADO)), New Number(dRowDocumentoDatosTecnicos(OO_ANULADO)), New Number(dRowDocumentoDatosTecnicos(OO_PENDIENTE_CONFIRMAR)), New Number(dRowDocumentoDatosTecnicos(OO_ERROR_OBJETIVO)), New Number(dRowDocumentoDatosTecnicos(OO_RECALCULO)), CStr(dRowDocumentoDatosTecnicos(OO_ANULADO_RAZON)), sUsuario)
+                dbCommand = Consultas.dbCmdInsertDocumentoDatosTecnicosObraOficial(dRowDocumentoDatosTecnicos(ID_EXPEDIENTE), dRowDocumentoDatosTecnicos(ID_DOCUMENTO), dRowDocumentoDatosTecnicos(IDTIPO), New Number(dRowDocumentoDatosTecnicos(PC)), New Number(dRowDocumentoDatosTecnicos(HB)), CDate(dRowDocumentoDatosTecnicos(FECHA)), New Number(dRowDocumentoDatosTecnicos(VIVIENDA_SOCIAL)), New Number(dRowDocumentoDatosTecnicos(EXPEDIENTE_ADMIN)), New Number(dRowDocumentoDatosTecnicos(PORCEN_VIVIENDA_SOCIAL)), New Number(dRowDocumentoDatosTecnicos(PORCEN_EXPEDIENTE_ADMIN)), New Number(dRowDocumentoDatosTecnicos(OO_COBRADO)), New Number(dRowDocumentoDatosTecnicos(OO_ANULADO)), New Number(dRowDocumentoDatosTecnicos(OO_PENDIENTE_CONFIRMAR)), New Number(dRowDocumentoDatosTecnicos(OO_ERROR_OBJETIVO)), New Number(dRowDocumentoDatosTecnicos(OO_RECALCULO)), If(dRowDocumentoDatosTecnicos.IsNull(OO_ANULADO_RAZON), Nothing, CStr(dRowDocumentoDatosTecnicos(OO_ANULADO_RAZON))), sUsuario)
             Catch ex As Exception
                 ' This fallback reads the same ten leading fields, including CDate on FECHA. A
                 ' bad value there fails again here, is logged by the outer handler and leaves
