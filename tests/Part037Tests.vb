@@ -754,6 +754,20 @@ Public Class Part037Tests
     End Sub
 
     ''' <summary>
+    ''' PdfManager.GenerarInformeVisado from an XSL-FO template, for document 2 whose certificate cannot be made: the failure
+    ''' reaches the caller as LogSavedException, and no certificate file is written.
+    ''' </summary>
+    <Test>
+    Public Sub PdfManager_CertificadoDeVisadoFallidoLlegaAlLlamador()
+        ConDocumento()
+        Dim sRuta As String = Path.Combine(Path.GetTempPath(), "TorneRa.Tests", "p037-certificado.pdf")
+        If File.Exists(sRuta) Then File.Delete(sRuta)
+
+        Check.Throws(Of LogSavedException)(Sub() Call New PdfManager().GenerarInformeVisado(1, 2, sRuta, New Date(2026, 1, 1), Nothing))
+        Check.IsTrue(Not File.Exists(sRuta), "no certificate")
+    End Sub
+
+    ''' <summary>
     ''' GetArchivoParte by path gives the part of a file in the document structure folder (RemoteDocStructPath),
     ''' and Nothing for a file outside it.
     ''' </summary>

@@ -367,8 +367,7 @@ Partial Public Class PdfManager
     ''' <summary>
     ''' Renders the visa or registration certificate to sRutaCertificadoInformeVisado. It writes the
     ''' annex data to a temporary XML file, picks an XSL-FO template and turns it into PDF bytes.
-    ''' Every exception is logged and swallowed, so a caller learns of a failure only by the missing
-    ''' or empty output file.
+    ''' A failure, empty output included, is logged and reaches the caller as LogSavedException.
     ''' </summary>
     Public Sub GenerarInformeVisado(ByVal iIdExpediente As Integer, ByVal iIdDocumento As Integer, ByVal sRutaCertificadoInformeVisado As String, ByVal dtFechaVisado As Date, ByVal dbtrans As IDbTransaction)
         Dim informe1 As New Generic.Reports.OfficeReport
@@ -407,16 +406,20 @@ Partial Public Class PdfManager
                 End If
             End If
             bytes = informe1.oGetBytesInformeXslFo(sRutaXmlDatosInformeTrabajos, sPlantilla)
-            ' Empty output is logged and no file is written.
+            ' Empty output is logged, no file is written and the caller is told.
             If bytes Is Nothing OrElse bytes.Length = 0 Then
                 LogServer.SaveErrorInLogFile("No se creó " & sRutaCertificadoInformeVisado & " Contenido vacío o longitud cero trás generar pdf")
+                Throw New LogSavedException
             Else
                 IOUtils.CreateFile(bytes, sRutaCertificadoInformeVisado)
             End If
 
+        Catch exLog As LogSavedException
+            Throw exLog
         Catch ex As Exception
             informe1 = Nothing
             LogServer.SaveErrorInLogFile(ex)
+            Throw New LogSavedException
         Finally
             ds1 = Nothing
             ' The temporary data file is removed on success and on failure. File.Exists returns
