@@ -319,7 +319,6 @@ Partial Public Class Expediente
                     NodoDocumento_C.Arquitectos_Participantes = ArquitectosDocumento_C
                     '-------------------------------------------------------------------------
                     bDescargable = oEE.bDocumentoDescargable(NodoExpediente_C.Codigo_Expediente, viCodigoDocumento)
-                    bDescargable = True
                     Dim envioAdministracion As New Expediente.EnvioAdministracion
                     If rVersiones.Length > 0 Then
                         envioAdministracion.Codigo_Envio = IIf(rVersiones(0)("Codigo_Envio") Is DBNull.Value, rExpediente(EXPEDIENTE_CODIGO) & "-" & rDocumento("Id_Documento"), rVersiones(0)("Codigo_Envio"))
