@@ -208,4 +208,34 @@ Public Class Part017Tests
         End Using
     End Sub
 
+    ''' <summary>OK hands back through GridInfo the rows ticked: a row ticked at load for its Valor_Firmar 1 and then unticked comes back 0.</summary>
+    <Test>
+    Public Sub InformacionSelectionReturnsTheRowsTicked()
+        Dim dTable As New DataTable
+        dTable.Columns.Add("Id_Archivo", GetType(Integer))
+        dTable.Columns.Add("Archivo")
+        dTable.Columns.Add("Valor_Firmar")
+        dTable.Rows.Add(1, "memoria.pdf", "1")
+        dTable.Rows.Add(2, "planos.pdf", "1")
+        dTable.Rows.Add(3, "anexo.pdf", "0")
+        Using frm As New FormInformacion("Firmar", "")
+            frm.ShowGrid = True
+            frm.GridInfo = dTable
+            frm.ShowCheckGridSeleccion = True
+            frm.GridNombreColumnaSeleccion = "Firmar"
+            frm.GridColumnasNoVisibles = New ArrayList(New String() {"Id_Archivo", "Valor_Firmar"})
+            Using oAceptar As New Timer With {.Interval = 200}
+                AddHandler oAceptar.Tick, Sub()
+                                              If Not frm.Visible Then Return
+                                              oAceptar.Stop()
+                                              DirectCast(frm.Controls.Find("GridInformacion", True)(0), DataGridView).Rows(1).Cells("Firmar").Value = False
+                                              Pulsar(frm, "btnAceptar")
+                                          End Sub
+                oAceptar.Start()
+                Check.AreEqual(DialogResult.OK, frm.ShowDialog())
+            End Using
+            Check.AreEqual("1 0 0", String.Join(" ", frm.GridInfo.Rows.Cast(Of DataRow)().Select(Function(oFila) CStr(oFila("Valor_Firmar")))))
+        End Using
+    End Sub
+
 End Class

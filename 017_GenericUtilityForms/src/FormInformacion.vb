@@ -442,15 +442,14 @@ Public Class FormInformacion
             If Me.m_bMostrarGrid AndAlso Me.m_bMostrarCheckGridSeleccion Then
 
                 For Each Row In Me.GridInformacion.Rows
-                    ' The DBNull test runs first, and AndAlso skips the comparison for an empty
-                    ' cell.
-                    If Row.Cells(Me.m_sNombreColumnaSeleccion).Value IsNot DBNull.Value AndAlso _
-                        Row.Cells(Me.m_sNombreColumnaSeleccion).Value = 1 Then
-                        ' Ticked rows write Valor_Firmar = 1 into the form's own copy of the
-                        ' table, which callers read back through GridInfo. Rows are matched by
-                        ' Id_Archivo, so that column must exist and each id must find a row, or
-                        ' (0) throws. Unticked rows are not written here.
-                        Me.m_dtInfoGrid.Select("Id_Archivo = " & Row.Cells.Item("Id_Archivo").Value)(0).Item("Valor_Firmar") = 1
+                    ' An empty cell writes nothing.
+                    If Row.Cells(Me.m_sNombreColumnaSeleccion).Value IsNot DBNull.Value Then
+                        ' Each row writes its tick into Valor_Firmar of the form's own copy of
+                        ' the table, which callers read back through GridInfo: 1 for a ticked
+                        ' row, 0 for an unticked one, also one that Load had ticked. Rows are
+                        ' matched by Id_Archivo, so that column must exist and each id must find a
+                        ' row, or (0) throws.
+                        Me.m_dtInfoGrid.Select("Id_Archivo = " & Row.Cells.Item("Id_Archivo").Value)(0).Item("Valor_Firmar") = If(CBool(Row.Cells(Me.m_sNombreColumnaSeleccion).Value), 1, 0)
                     End If
                 Next
             End If
