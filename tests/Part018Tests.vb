@@ -13,7 +13,7 @@ Public Class Part018Tests
         GuiColores.Cargar()
     End Sub
 
-    ''' <summary>The grid bound to a table hands its rows back as text, a line per row under the header line.</summary>
+    ''' <summary>The grid bound to a table hands its rows back as text, a line per row under the header line; hiding it tells its VisibleChanged subscribers.</summary>
     <Test>
     Public Sub WinDataGridShowsBoundRows()
         Dim dTable As New DataTable("Colegiados")
@@ -32,6 +32,11 @@ Public Class Part018Tests
             Check.AreEqual(3, asLines.Length, "header and two rows")
             Check.AreEqual("Ana" & vbTab & "101", asLines(1))
             Check.AreEqual("Luis" & vbTab & "102", asLines(2))
+
+            Dim iCambios As Integer
+            AddHandler oGrid.VisibleChanged, Sub(sender As Object, e As EventArgs) iCambios += 1
+            oGrid.Visible = False
+            Check.AreEqual(1, iCambios, "VisibleChanged when hidden")
         End Using
     End Sub
 

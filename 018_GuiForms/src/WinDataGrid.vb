@@ -1302,6 +1302,7 @@ Public Class WinDataGrid
     ''' <remarks></remarks>
     Protected Overrides Sub OnVisibleChanged(ByVal e As System.EventArgs)
         Try
+            MyBase.OnVisibleChanged(e)
             If Me.Visible Then
                 ' Scrollbars are turned off at once when the grid is shown, and a background
                 ' thread switches them back to Automatic 150 ms later.
