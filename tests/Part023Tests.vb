@@ -97,6 +97,35 @@ Public Class Part023Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' After a save, the case file's routes under the program's folder become relative, also those that
+    ''' the query lists after a file without a route; that one keeps no route.
+    ''' </summary>
+    <Test>
+    Public Sub ActualizarRutasAbsolutasPasaLasRutasNulas()
+        Dim oCache As Generic.Databases.DBProvider = StandInDatabase.Create("DBCache")
+        Dim oCentral As Generic.Databases.DBProvider = Generic.Databases.Database.Item("DBCentral")
+        StandInDatabase.Run(oCentral, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema", "Servidor.sql")))
+        Dim sArchivos As String = "INSERT INTO Archivos (Id_Archivo, Ruta) VALUES (1, NULL);" & vbLf &
+                                  "INSERT INTO Archivos (Id_Archivo, Ruta) VALUES (2, '" & Application.StartupPath & "\docs\memoria.pdf');" & vbLf
+        StandInDatabase.Run(oCentral, sArchivos)
+        StandInDatabase.Run(oCache, sArchivos &
+                                    "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura) VALUES (40, 1, 5);" & vbLf &
+                                    "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo) VALUES (5, 1);" & vbLf &
+                                    "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo) VALUES (5, 2);" & vbLf)
+
+        Using frm As New FormEstructuraDocumental()
+            frm.m_iIdExpediente = 40
+            GetType(FormEstructuraDocumentalCode).GetMethod("ActualizarRutasAbsolutas", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(New FormEstructuraDocumentalCode(frm), Nothing)
+        End Using
+        Using dbCmd As IDbCommand = oCentral.NewCommand("SELECT Ruta FROM Archivos WHERE Id_Archivo = 2")
+            Check.AreEqual("docs\memoria.pdf", CStr(oCentral.GetScalarFromQuery(dbCmd)), "relative route")
+        End Using
+        Using dbCmd As IDbCommand = oCentral.NewCommand("SELECT COUNT(*) FROM Archivos WHERE Id_Archivo = 1 AND Ruta IS NULL")
+            Check.AreEqual(1, CInt(oCentral.GetScalarFromQuery(dbCmd)), "no route")
+        End Using
+    End Sub
+
     Private Class Profesional
         Implements SolteVan.EvlaRex.Entidades.IProfesional
         Public ReadOnly Property IdProfesional() As Integer Implements SolteVan.EvlaRex.Entidades.IProfesional.IdProfesional

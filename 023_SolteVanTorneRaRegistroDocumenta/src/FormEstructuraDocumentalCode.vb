@@ -1107,6 +1107,8 @@ Namespace SolteVan.TorneRa.RegistroDocumental
 				dbCmdArchivos = dbCmdSelectArchivosDeExpedienteConRuta(m_frm.m_iIdExpediente, Application.StartupPath & "\")
 				Database.Item("DBCache").GetDataSetFromQuery(dbCmdArchivos, ColRutasAbsolutas, "Archivos")
 				For i = 0 To ColRutasAbsolutas.Tables(0).Rows.Count - 1
+					' The query also returns the rows without a route, which have nothing to rewrite.
+					If IsDBNull(ColRutasAbsolutas.Tables(0).Rows(i).Item("ruta")) Then Continue For
 					iIdArchivoAbsoluto = ColRutasAbsolutas.Tables(0).Rows(i).Item("id_archivo")
 					strRuta = ColRutasAbsolutas.Tables(0).Rows(i).Item("ruta").Replace(Application.StartupPath & "\", "")
 					' Single quotes are doubled so that the route stays a single SQL string
