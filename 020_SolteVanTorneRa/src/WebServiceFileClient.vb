@@ -287,7 +287,6 @@ Public Class WebServiceFileClient
                 oStreamOrigen = New System.IO.FileStream(sFullPathToWrite, IO.FileMode.Create)
                 oBinaryWriter = New System.IO.BinaryWriter(oStreamOrigen)
                 oBinaryWriter.Write(Encoding.Unicode.GetBytes(sFullPathSinFirmas))
-                oBinaryWriter.Write(CType(0, Byte))
 
                 oBinaryWriter.Flush()
                 oBinaryWriter.Close()
