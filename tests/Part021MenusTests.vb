@@ -383,9 +383,13 @@ Public Class Part021MenusTests
         Directory.CreateDirectory(Path.Combine(sDatos, "mdb"))
         Directory.CreateDirectory(Path.Combine(sDatos, "Documentos", "E-1"))
         File.WriteAllText(Path.Combine(sDatos, "Documentos", "E-1", "plano.pdf"), "%PDF-1.4")
+        ' The program runs from its folder, as the launcher starts it: the restore clears the configured folders from there.
+        Dim sActual As String = Directory.GetCurrentDirectory()
+        Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory)
         Try
             EnElPrograma(AddressOf CopiaDeSeguridadEn, AppDomain.CurrentDomain.BaseDirectory)
         Finally
+            Directory.SetCurrentDirectory(sActual)
             Directory.Delete(sDatos, True)
         End Try
     End Sub
@@ -419,8 +423,12 @@ Public Class Part021MenusTests
         Check.AreEqual("ana", CStr(Valor("SELECT Id_Nombre_Usuario FROM Usuarios")), "the database read after the backup")
         ' The database open across the restore, as the connection of an ended transaction stays open.
         Dim dbConexion As IDbConnection = Database.Item("DBCentral").OpenConnection()
+        ' A file saved in the documents folder after the copy: the restore clears the folder before it copies the backup's.
+        Dim sPosterior As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "Datos", "Documentos", "E-1", "posterior.pdf")
+        File.WriteAllText(sPosterior, "%PDF-1.4")
         oVistas = Pulsar(frm, "MenuHerramientasRestore", Carpeta(asCopias(0), ResourcesPool.GetString("TextPreguntaRestoreCopiaSeguridad")))
         Check.IsTrue(oVistas.Exists(Function(s) s.Contains(ResourcesPool.GetString("TextRestauracionCopiaDeSeguridadFinalizada"))), "restored: " & String.Join(" / ", oVistas))
+        Check.IsTrue(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "Datos", "Documentos", "E-1", "plano.pdf")) AndAlso Not File.Exists(sPosterior), "the documents folder as the copy holds it")
         Check.AreEqual("ana", CStr(Valor("SELECT Id_Nombre_Usuario FROM Usuarios")), "the database back")
         ' The program goes on writing to it (the restore copies over the open database, as it must on Windows).
         StandInDatabase.Run(Database.Item("DBCentral"), "UPDATE Usuarios SET activado = 0 WHERE Id_Nombre_Usuario = 'ana';")
