@@ -44,6 +44,38 @@ Public Class Part020Tests
         Next
     End Sub
 
+    <Test>
+    Public Sub RutasAbsolutasPasanLasNulasYHacenRelativasLasDemas()
+        Part009Tests.EnTorneRa(AddressOf RutasAbsolutas)
+    End Sub
+
+    ''' <summary>
+    ''' The synchronisation's ActualizarRutasAbsolutas makes the routes under the program's folder relative, also
+    ''' those that the query lists after a file without a route; that one keeps no route.
+    ''' </summary>
+    Public Shared Sub RutasAbsolutas()
+        Dim oCentral As Generic.Databases.DBProvider = StandInDatabase.Create("DBCentral")
+        Dim oCache As Generic.Databases.DBProvider = Generic.Databases.Database.Item("DBCache")
+        StandInDatabase.Run(oCache, IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema", "TorneRa.sql")))
+        Dim sArchivos As String = "INSERT INTO Archivos (Id_Archivo, Ruta) VALUES (1, NULL);" & vbLf &
+                                  "INSERT INTO Archivos (Id_Archivo, Ruta) VALUES (2, '" & Application.StartupPath & "\docs\memoria.pdf');" & vbLf
+        StandInDatabase.Run(oCentral, sArchivos)
+        StandInDatabase.Run(oCache, sArchivos &
+                                    "INSERT INTO Estructura_Documental (Id_Expediente, Id_Documento, Id_Estructura) VALUES (40, 1, 5);" & vbLf &
+                                    "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo) VALUES (5, 1);" & vbLf &
+                                    "INSERT INTO Estructura_Documental_Archivos (Id_Estructura, Id_Archivo) VALUES (5, 2);" & vbLf)
+
+        GetType(MejoraEnviarRecibir).GetMethod("ActualizarRutasAbsolutas", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(New MejoraEnviarRecibir(), Nothing)
+
+        Using dbCmd As IDbCommand = oCentral.NewCommand("SELECT Ruta FROM Archivos WHERE Id_Archivo = 2")
+            Dim sRuta As String = CStr(oCentral.GetScalarFromQuery(dbCmd))
+            Check.IsTrue(sRuta.EndsWith("docs\memoria.pdf") AndAlso Not sRuta.StartsWith(Application.StartupPath), "relative route: " & sRuta)
+        End Using
+        Using dbCmd As IDbCommand = oCentral.NewCommand("SELECT COUNT(*) FROM Archivos WHERE Id_Archivo = 1 AND Ruta IS NULL")
+            Check.AreEqual(1, CInt(oCentral.GetScalarFromQuery(dbCmd)), "no route")
+        End Using
+    End Sub
+
     ''' <summary>An upload of more than 2 GB in all gets its time estimate (50 minutes for 3 GB at 1 MB/s).</summary>
     <Test>
     Public Sub EstimacionDeSubidaDeMasDe2GB()

@@ -1161,6 +1161,8 @@ Public Class MejoraEnviarRecibir
             Database.Item("DBCache").GetDataSetFromQuery(dbCmd, dsDatosMdbServidor, "Archivos")
 
             For i = 0 To dsDatosMdbServidor.Tables(0).Rows.Count - 1
+                ' The query also returns the rows without a route, which have nothing to rewrite.
+                If IsDBNull(dsDatosMdbServidor.Tables(0).Rows(i).Item("ruta")) Then Continue For
                 iIdArchivo = dsDatosMdbServidor.Tables(0).Rows(i).Item("id_archivo")
 
                 ' Replace removes every occurrence of the folder text, not only the leading one.
@@ -1179,6 +1181,7 @@ Public Class MejoraEnviarRecibir
             For i = 0 To dsDatosMdbServidor.Tables(0).Rows.Count - 1
                 iIdArchivo = dsDatosMdbServidor.Tables(0).Rows(i).Item("id_archivo")
                 'Si la ruta es nula lo paso también.
+                If IsDBNull(dsDatosMdbServidor.Tables(0).Rows(i).Item("ruta")) Then Continue For
                 sRutaActualizada = dsDatosMdbServidor.Tables(0).Rows(i).Item("ruta").Replace(Application.StartupPath, "")
                 sSql = "UPDATE ARCHIVOS SET RUTA='" & sRutaActualizada.Replace("'", "''") & "' where id_archivo =" & iIdArchivo.ToString
                 dbCmd = Database.Item("DBCentral").NewCommand()
