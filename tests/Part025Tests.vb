@@ -40,6 +40,40 @@ Public Class Part025Tests
     End Sub
 
     ''' <summary>
+    ''' A sync whose new table is created and committed, and whose later table then fails, reports the logged failure
+    ''' (LogSavedException); the new table stays.
+    ''' </summary>
+    <Test>
+    Public Sub CacheSyncFailingAfterANewTableReportsTheLoggedFailure()
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oDatabase, "INSERT INTO Tipos_Ultimas_Modificaciones (Id_Nombre_Tabla, Ultima_Modificacion) VALUES ('TablaPerdida', '2000-01-01');" & vbLf)
+        Dim dsServidor As New DataSet
+        Dim dtNueva As DataTable = dsServidor.Tables.Add("TablaNueva")
+        dtNueva.Columns.Add("Id", GetType(Integer))
+        dtNueva.PrimaryKey = New DataColumn() {dtNueva.Columns("Id")}
+        dtNueva.Rows.Add(1)
+        ' Known to the cache's dates, missing from the cache: its update fails.
+        Dim dtPerdida As DataTable = dsServidor.Tables.Add("TablaPerdida")
+        dtPerdida.Columns.Add("Id", GetType(Integer))
+        dtPerdida.Rows.Add(1)
+
+        Check.Throws(Of Generic.Log.LogSavedException)(Sub() Call New CacheConRespuesta(dsServidor).CompruebaTablas())
+        Check.AreEqual(1, CInt(oDatabase.GetScalarFromQuery(oDatabase.NewCommand("SELECT COUNT(*) FROM TablaNueva"))), "new table kept")
+    End Sub
+
+    ''' <summary>The cache of a client whose server answers with the tables given.</summary>
+    Private Class CacheConRespuesta
+        Inherits SolteVan.EvlaRex.CacheBDCliente
+        Private ReadOnly m_dsServidor As DataSet
+        Public Sub New(ByVal dsServidor As DataSet)
+            m_dsServidor = dsServidor
+        End Sub
+        Protected Overrides Function LlamadaServidor(ByVal dSet As DataSet) As DataSet
+            Return m_dsServidor
+        End Function
+    End Class
+
+    ''' <summary>
     ''' A filter on the members' number is built from the field list, saved under a name, and, once
     ''' picked from the list of saved filters, searched with: the search gets the saved query.
     ''' </summary>

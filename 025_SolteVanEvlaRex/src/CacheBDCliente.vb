@@ -398,6 +398,8 @@ Public Class CacheBDCliente
                         dbTran.Commit()
                         Database.Item("DBCache").CloseTransaction(dbTran)
                         Database.Item("DBCache").CloseConnection(dbConnect)
+                        ' Committed and closed: a later failure has nothing of this table to roll back.
+                        dbTran = Nothing
                         bExisteTabla = False
                     Else
                         bExisteTabla = True
