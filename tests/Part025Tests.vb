@@ -112,6 +112,52 @@ Public Class Part025Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A new predefined text saved, then saved again from its editor, is updated; so is one moved to another type
+    ''' and saved again. No message comes and the text is stored once, under its last type.
+    ''' </summary>
+    <Test>
+    Public Sub TextoPredefinidoNuevoGuardadoDosVecesSeActualiza()
+        ' Both databases in one folder: the cache's, and the server's beside it.
+        Dim oCache As DBProvider = StandInDatabase.Create("DBCache")
+        Dim oCentral As DBProvider = Database.Item("DBCentral")
+        StandInDatabase.Run(oCentral, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "schema", "Servidor.sql")))
+        StandInDatabase.Run(oCache, "CREATE TABLE TIPOS_Textos_Predefinidos (Id_Tipo_Texto INTEGER, Fecha_Inicial DATETIME, Fecha_Final DATETIME);" & vbLf &
+            "CREATE TABLE TIPOS_Textos_Predefinidos_Idiomas (Id_Tipo_Texto INTEGER, Id_Idioma INTEGER, Nombre VARCHAR(100));" & vbLf &
+            "INSERT INTO TIPOS_Textos_Predefinidos VALUES (1, '2000-01-01 00:00:00', NULL);" & vbLf &
+            "INSERT INTO TIPOS_Textos_Predefinidos VALUES (2, '2000-01-01 00:00:00', NULL);" & vbLf &
+            "INSERT INTO TIPOS_Textos_Predefinidos_Idiomas VALUES (1, " & CInt(Generic.Resources.ResourcesPool.ActualLanguage) & ", 'Avisos');" & vbLf &
+            "INSERT INTO TIPOS_Textos_Predefinidos_Idiomas VALUES (2, " & CInt(Generic.Resources.ResourcesPool.ActualLanguage) & ", 'Cartas');" & vbLf)
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "ana"
+        Dim oGuardar As Reflection.MethodInfo = GetType(SolteVan.EvlaRex.FormEditorTextosPredefinidos).GetMethod("GuardarTexto", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Dim iMensajes As Integer
+        Using oCierre As New Timer With {.Interval = 100}
+            AddHandler oCierre.Tick, Sub()
+                                         For Each frmAbierto As Form In Application.OpenForms
+                                             If TypeOf frmAbierto Is Gui.Forms.WinMsgForm Then iMensajes += 1 : frmAbierto.Close() : Exit For
+                                         Next
+                                     End Sub
+            oCierre.Start()
+            Using frm As New SolteVan.EvlaRex.FormEditorTextosPredefinidos
+                frm.Show()
+                Control(Of TextBox)(frm, "WinTextBoxNombre").Text = "Aviso de visado"
+                Control(Of Gui.Forms.WinComboBox)(frm, "WinComboBoxTipos").SelectedValue = 1
+                frm.SetHTML("<html><body>Listo.</body></html>")
+                oGuardar.Invoke(frm, New Object() {frm, EventArgs.Empty})
+                frm.SetHTML("<html><body>Su visado ya puede recogerse.</body></html>")
+                oGuardar.Invoke(frm, New Object() {frm, EventArgs.Empty})
+                Control(Of Gui.Forms.WinComboBox)(frm, "WinComboBoxTipos").SelectedValue = 2
+                oGuardar.Invoke(frm, New Object() {frm, EventArgs.Empty})
+                oGuardar.Invoke(frm, New Object() {frm, EventArgs.Empty})
+            End Using
+        End Using
+        Check.AreEqual(0, iMensajes, "messages")
+        Check.AreEqual(1, CInt(oCentral.GetScalarFromQuery(oCentral.NewCommand("SELECT COUNT(*) FROM Textos_Predefinidos"))), "texts")
+        Check.AreEqual(1, CInt(oCentral.GetScalarFromQuery(oCentral.NewCommand("SELECT COUNT(*) FROM Textos_Tipos_Textos"))), "type links")
+        Check.AreEqual("Su visado ya puede recogerse.", CStr(oCentral.GetScalarFromQuery(oCentral.NewCommand("SELECT Texto FROM Textos_Predefinidos"))), "the one text, updated")
+        Check.AreEqual(2, CInt(oCentral.GetScalarFromQuery(oCentral.NewCommand("SELECT Id_Tipo_Texto FROM Textos_Tipos_Textos"))), "the one type link, the last type")
+    End Sub
+
     ''' <summary>A new NIF of blanks is a missing NIF: the box says so and the entity keeps its NIF.</summary>
     <Test>
     Public Sub CambioNifEnBlancoNoSeGuarda()

@@ -38,6 +38,14 @@ Partial Public Class FormEditorTextosPredefinidos
             Return Me.m_Id_Formato
         End Get
     End Property
+
+    ''' <summary>
+    ''' The text as the last save stored it: later saves update it, under this id and type.
+    ''' </summary>
+    Friend Sub TextoGuardado(ByVal iIdTexto As Integer, ByVal iIdTipoTexto As Integer)
+        m_Id_Texto = iIdTexto
+        m_Id_Tipo_Texto = iIdTipoTexto
+    End Sub
 #End Region
 
 #Region "Implementación IContextMenuProvider"

@@ -81,6 +81,10 @@ Public Class FormEditorTextosPredefinidosCode
                         ' A new text is only saved when no text with that name exists for the
                         ' selected type.
                         oTexto.GrabarNuevoTexto(m_frm.WinTextBoxNombre.Text, sTexto, CInt(m_frm.WinComboBoxTipos.SelectedValue), CType(iFormato, ComponentesDeServidor.TiposFormatoTexto), EstadoDeUsuario.UsuarioConectado)
+                        ' From now on the form edits the stored text (its name is unique within the type).
+                        For Each dRow As DataRow In oTexto.GetNombreDeTextosPredefinidos(CInt(m_frm.WinComboBoxTipos.SelectedValue)).Tables("Textos").Rows
+                            If dRow("nombre").ToString() = m_frm.WinTextBoxNombre.Text Then m_frm.TextoGuardado(CInt(dRow("id_texto")), CInt(m_frm.WinComboBoxTipos.SelectedValue))
+                        Next
                     Else
                         WinMsgForm.ShowError("Introduzca otro nombre de texto, ese ya existe.")
                     End If
@@ -93,6 +97,7 @@ Public Class FormEditorTextosPredefinidosCode
                     ' Both the stored type and the selected type are passed, with the flag, so
                     ' a change of type is saved along with the text.
                     oTexto.ActualizaTextoPredefinido(CInt(m_frm.IdTexto), m_frm.WinTextBoxNombre.Text, sTexto, CType(iFormato, ComponentesDeServidor.TiposFormatoTexto), CInt(m_frm.IdTipoTexto), CInt(m_frm.WinComboBoxTipos.SelectedValue), bModificaTipo)
+                    m_frm.TextoGuardado(CInt(m_frm.IdTexto), CInt(m_frm.WinComboBoxTipos.SelectedValue))
 
                 End If
             End If
