@@ -205,6 +205,23 @@ Public Class Part025Tests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Case files whose criteria have no numeric default: a first character that picks no criterion, typed in
+    ''' the search box, is taken like any other.
+    ''' </summary>
+    <Test>
+    Public Sub ExpedienteSinCriterioNumericoPorDefectoAdmitePrimerCaracter()
+        StandInDatabase.Run(StandInDatabase.Create("DBCentral"),
+            "INSERT INTO TIPOS_Criterios_Entidades_Buscables (Id_Criterio_Busqueda, Nombre_Campo_Real, EsNumerico) VALUES (1, 'Expediente_Codigo', 0);" & vbLf &
+            "INSERT INTO TIPOS_Entidades_Criterios (Id_Entidad, Id_Criterio_Busqueda, Valido_En_Busqueda_Sencilla) VALUES (1, 1, 1);" & vbLf)
+        Using oPanel As New SolteVan.EvlaRex.PanelBusquedaSencilla
+            oPanel.EntidadABuscar = TiposEntidadesBuscables.Expedientes
+            Dim oTexto As Control = oPanel.Controls.Find("textBoxBusqueda", True)(0)
+            oTexto.Text = "-"
+            Check.AreEqual("-", oTexto.Text, "typed")
+        End Using
+    End Sub
+
     ''' <summary>A token put in while the token check runs is reported: the inserted event comes and the state says so.</summary>
     <Test>
     Public Sub GestorTokenReportsTheInsertedToken()

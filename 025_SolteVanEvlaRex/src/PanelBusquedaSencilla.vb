@@ -651,8 +651,8 @@ Public Class PanelBusquedaSencilla
                     winRadioButton.Checked = True
                 End If
                 ' For case files, a first character that picked nothing, such as "-", also
-                ' falls back to the numeric default.
-                If (m_iEntidadABuscar = ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Expedientes) And (bHayAlgunRadioButtonSeleccionado() = False) Then
+                ' falls back to the numeric default, where the entity has one.
+                If (m_iEntidadABuscar = ComponentesDeServidor.Constantes.TiposEntidadesBuscables.Expedientes) And (m_iIndiceSeleccionNumerica > -1) AndAlso (bHayAlgunRadioButtonSeleccionado() = False) Then
                     winRadioButton = DirectCast(m_arrayListRadioButtonCriterios(m_iIndiceSeleccionNumerica), WinRadioButton)
                     winRadioButton.Checked = True
                 End If
