@@ -189,6 +189,24 @@ Public Class Part028Tests
         Check.AreEqual(10, CInt(Valor(oDatabase, "SELECT Id_Estado_Documento FROM ESTADOS_DOCUMENTOS WHERE Id_Objeto_Unico_WorkFlow = 72")), "pending grading")
     End Sub
 
+    ''' <summary>The synchronisations' follow-up screen opens without a message where the installation holds no warm-up data file.</summary>
+    <Test>
+    Public Sub SeguimientoSincroOpensWithoutTheWarmUpFile()
+        NuevaBase()
+        Check.IsTrue(Not File.Exists(Path.Combine(Application.StartupPath, "datosrelacionales.xml")), "no warm-up file")
+        ' The screen reads its dates as day/month/year, in the college's culture.
+        Dim oCultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Try
+            Using frm As New FormSeguimientoSincro()
+                Check.AreEqual(0, Mensajes(frm, Sub() frm.Show()), "no message")
+                frm.Close()
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oCultura
+        End Try
+    End Sub
+
     ''' <summary>Without a description the incidence is not saved.</summary>
     <Test>
     Public Sub IncidenciaWithoutDescripcionIsNotSaved()

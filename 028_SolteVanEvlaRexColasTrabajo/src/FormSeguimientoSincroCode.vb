@@ -590,10 +590,11 @@ Public Class FormSeguimientoSincroCode
             Me.m_frmSeguimientoSincro.textboxEntidad.Text = ""
 
             'Esta llamada a mejoraSincro la hago para forzar a cargar en memoria la librería y ganar velocidad
+            ' (only where the installation holds its data file: without it there is nothing to warm up with).
             Dim mejorsincro As MejoraEnviarRecibirServidor = New MejoraEnviarRecibirServidor
             Dim dssincro As DataSet = New DataSet
 
-            mejorsincro.SincronizaInformacionEnServidor(XmlUtils.GetDataSetFromXmlString(Generic.ServiceComponents.IOUtils.sStringFromFile(Application.StartupPath & "\" & "datosrelacionales.xml")), dssincro, 0, 0, CDate("24/11/2014"), 54584, "sa", 0, "", "")
+            If IO.File.Exists(Application.StartupPath & "\" & "datosrelacionales.xml") Then mejorsincro.SincronizaInformacionEnServidor(XmlUtils.GetDataSetFromXmlString(Generic.ServiceComponents.IOUtils.sStringFromFile(Application.StartupPath & "\" & "datosrelacionales.xml")), dssincro, 0, 0, CDate("24/11/2014"), 54584, "sa", 0, "", "")
 
 
         Catch ex As LogSavedException
