@@ -660,4 +660,78 @@ Public Class Part032Tests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' TorneRa's architect box of a document (FormFichaColegiadosDocumento) loading an architect with a photo: the photo
+    ''' thread that the box's clear starts (id -1, not found, answered after hers) and hers both end; the box shows her photo.
+    ''' </summary>
+    <Test>
+    Public Sub FichaColegiadosDocumentoMuestraLaFotoDelArquitectoCargado()
+        Part021ArchivoTests.EnTorneRa(AddressOf FichaColegiadosDocumentoFoto)
+    End Sub
+
+    Public Shared Sub FichaColegiadosDocumentoFoto()
+        Part021InicioTests.CargarRecursos()
+        SolteVan.ComponentesDeServidor.Constantes.TORNERA = True
+        StandInDatabase.Create("DBCentral")
+        ' The architect, not yet on the document.
+        Part021ArchivoTests.ArquitectoEncarganteYExpediente()
+        StandInDatabase.Run(Generic.Databases.Database.Item("DBCentral"), "DELETE FROM Documentos_Colegiados;" & vbLf)
+        Dim aFoto() As Byte
+        Using oFoto As New Drawing.Bitmap(7, 5), oMemoria As New MemoryStream()
+            oFoto.Save(oMemoria, Drawing.Imaging.ImageFormat.Png)
+            aFoto = oMemoria.ToArray()
+        End Using
+        Dim oSuya As New Threading.ManualResetEvent(False)
+        Dim oOtra As New Threading.ManualResetEvent(False)
+        Dim asPedidas As New Concurrent.ConcurrentQueue(Of String)
+        Using oServidor As New Net.HttpListener()
+            oServidor.Prefixes.Add(System.Configuration.ConfigurationManager.AppSettings("URLFotosColegiado"))
+            oServidor.Start()
+            Dim oHilo As New Threading.Thread(
+                Sub()
+                    Try
+                        Do
+                            Dim oContexto As Net.HttpListenerContext = oServidor.GetContext()
+                            asPedidas.Enqueue(oContexto.Request.Url.AbsolutePath)
+                            If oContexto.Request.Url.AbsolutePath.EndsWith("/foto1234.jpg") Then
+                                oContexto.Response.ContentLength64 = aFoto.Length
+                                oContexto.Response.OutputStream.Write(aFoto, 0, aFoto.Length)
+                                oContexto.Response.Close()
+                                oSuya.Set()
+                            Else
+                                Threading.ThreadPool.QueueUserWorkItem(Sub(o)
+                                                                           oSuya.WaitOne(10000)
+                                                                           Threading.Thread.Sleep(300)
+                                                                           oContexto.Response.StatusCode = 404
+                                                                           oContexto.Response.Close()
+                                                                           oOtra.Set()
+                                                                       End Sub)
+                            End If
+                        Loop
+                    Catch ex As Exception
+                    End Try
+                End Sub) With {.IsBackground = True}
+            oHilo.Start()
+            Dim frm As FormFichaColegiadosDocumento = Nothing
+            Check.AreEqual(0, CerrandoMensajes(Sub() frm = New FormFichaColegiadosDocumento(5, 1, "2400005")), "built without a message")
+            Using frm
+                Check.AreEqual(0, CerrandoMensajes(Sub() frm.Show()), "shown without a message")
+                Dim oCodigo As Object = Campo(Of Object)(frm, "m_frmCode")
+                oCodigo.GetType().GetField("m_iIdColegiado", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(oCodigo, 1234)
+                Check.AreEqual(0, CerrandoMensajes(Sub() oCodigo.GetType().GetMethod("MostrarColegiado", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oCodigo, New Object() {1234})), "loaded without a message")
+                Dim dtFin As Date = Date.Now.AddSeconds(10)
+                Do While Not oOtra.WaitOne(0) AndAlso Date.Now < dtFin
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(20)
+                Loop
+                GuiColores.Esperar()
+                GuiColores.Esperar()
+                Check.AreEqual("/fotos/foto-1.jpg|/fotos/foto1234.jpg", String.Join("|", asPedidas.OrderBy(Function(s) s)), "the photos asked for")
+                Dim oImagen As Drawing.Image = Campo(Of PictureBox)(Campo(Of Object)(frm, "UcDatosPersona1"), "WinPictureBoxFotoCol").Image
+                Check.AreEqual("7x5", If(oImagen Is Nothing, "none", oImagen.Width & "x" & oImagen.Height), "her photo shown")
+            End Using
+            oServidor.Stop()
+        End Using
+    End Sub
+
 End Class

@@ -1716,6 +1716,10 @@ Public Class FormFichaColegiadosDocumentoCode
         Dim ImagenStream As IO.Stream = Nothing
         Dim Peticion As System.Net.WebRequest = Nothing
         Dim MyWebResponse As System.Net.WebResponse = Nothing
+        ' The architect this thread loads the photo of. The form clear (-1) and the architect
+        ' loaded after it each start a thread, so a photo is shown only while its id is the
+        ' form's.
+        Dim iIdColegiado As Integer = m_iIdColegiado
 
         Try
 
@@ -1731,7 +1735,7 @@ Public Class FormFichaColegiadosDocumentoCode
             PrefijoArchivo = System.Configuration.ConfigurationSettings.AppSettings("PrefijoArchivoFoto")
             ' For id 1234 the address is URLFotosColegiado, then PrefijoArchivoFoto, then
             ' "1234", then the extension, all joined with nothing in between.
-            ArchivoFoto = URLFotos & PrefijoArchivo & m_iIdColegiado.ToString & ExtensionArchivo
+            ArchivoFoto = URLFotos & PrefijoArchivo & iIdColegiado.ToString & ExtensionArchivo
 
             Peticion = System.Net.WebRequest.Create(ArchivoFoto)
             MyWebResponse = Peticion.GetResponse
@@ -1739,14 +1743,25 @@ Public Class FormFichaColegiadosDocumentoCode
 
             Dim ImagenBitmap As New System.Drawing.Bitmap(ImagenStream)
 
-            m_frm.UcDatosPersona1.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
-            m_frm.UcDatosPersona1.WinPictureBoxFotoCol.Image = ImagenBitmap
-            m_frm.UcDatosPersona1.WinPictureBoxFotoCol.Cursor = System.Windows.Forms.Cursors.Hand
+            ' The picture box is set on the form's thread. A form closed meanwhile has nothing
+            ' to show it on.
+            Try
+                m_frm.Invoke(New MethodInvoker(Sub()
+                                                   If iIdColegiado <> m_iIdColegiado Then Return
+                                                   m_frm.UcDatosPersona1.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
+                                                   m_frm.UcDatosPersona1.WinPictureBoxFotoCol.Image = ImagenBitmap
+                                                   m_frm.UcDatosPersona1.WinPictureBoxFotoCol.Cursor = System.Windows.Forms.Cursors.Hand
+                                               End Sub))
+            Catch exCerrado As InvalidOperationException
+            End Try
         Catch ex As System.Net.WebException
             Try
-                m_frm.UcDatosPersona1.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
-                m_frm.UcDatosPersona1.WinPictureBoxFotoCol.Image = ResourcesPool.GetBitmap(KEY_IMG_NO_DISPONIBLE)
-                m_frm.UcDatosPersona1.WinPictureBoxFotoCol.Cursor = System.Windows.Forms.Cursors.Default
+                m_frm.Invoke(New MethodInvoker(Sub()
+                                                   If iIdColegiado <> m_iIdColegiado Then Return
+                                                   m_frm.UcDatosPersona1.WinPictureBoxFotoCol.SizeMode = PictureBoxSizeMode.StretchImage
+                                                   m_frm.UcDatosPersona1.WinPictureBoxFotoCol.Image = ResourcesPool.GetBitmap(KEY_IMG_NO_DISPONIBLE)
+                                                   m_frm.UcDatosPersona1.WinPictureBoxFotoCol.Cursor = System.Windows.Forms.Cursors.Default
+                                               End Sub))
             Catch exRecovery As Exception
                 ' En caso de que no se encuentre la imagen asociada al colegiado, dejamos el cuadro de foto
                 ' en blanco
