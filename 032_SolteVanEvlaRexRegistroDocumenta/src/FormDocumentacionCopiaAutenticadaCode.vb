@@ -259,7 +259,7 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 
 					' Procesar copia cuya siguiente tramitación es tramitación total
 					If m_dSetDatosPendientes.Tables(0).Select(" (tipo ='LO' or tipo='LI') and id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Ta)).Length > 0 Then
-						dTable = m_dSetDatosPendientes.Tables(0).Select("id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Ta)).CopyToDataTable
+						dTable = m_dSetDatosPendientes.Tables(0).Select("(tipo ='LO' or tipo='LI') and id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Ta)).CopyToDataTable
 						If dTable.Rows.Count > 0 Then
 							oGestorDocumento = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
 							iIdCopia = oGestorDocumento.ProcesarDocumentoCopiaAutenticada(dTable)
@@ -273,7 +273,7 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 
 					' Procesar copias de tipo RA y CP
 					If m_dSetDatosPendientes.Tables(0).Select(" (tipo ='RA' or tipo='CP') and id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Ta)).Length > 0 Then
-						dTable = m_dSetDatosPendientes.Tables(0).Select("id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Ta)).CopyToDataTable
+						dTable = m_dSetDatosPendientes.Tables(0).Select("(tipo ='RA' or tipo='CP') and id_expediente =" + iIdExpediente.ToString + " And id_tipo_tramitacion=" + CStr(SolteVan.ComponentesDeServidor.RegistroDocumental.Constantes.CopiaAutenticadaTramites.Ta)).CopyToDataTable
 						If dTable.Rows.Count > 0 Then
 							oGestorDocumento = New SolteVan.ComponentesDeServidor.RegistroDocumental.Documento
 							iIdCopia = oGestorDocumento.ProcesarDocumentoCopiaAutenticada(dTable)
