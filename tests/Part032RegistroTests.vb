@@ -422,6 +422,46 @@ Public Class Part032RegistroTests
     End Sub
 
     ''' <summary>
+    ''' FormDocumentacionCopiaAutenticada: Procesar on the row of a verified copy whose next step is the sending to the AEAT takes
+    ''' that row's expediente and gives the copy's file its final name (type, expediente code, time), with no message.
+    ''' </summary>
+    <Test>
+    Public Sub CopiaAutenticadaProcessesAVerifiedCopy()
+        Dim sCarpeta As String = System.Configuration.ConfigurationManager.AppSettings("CopiaAutenticadaPath")
+        If Directory.Exists(sCarpeta) Then Directory.Delete(sCarpeta, True)
+        Dim sLeidos As String = System.Configuration.ConfigurationManager.AppSettings("CopiaAutenticadaPdfsLeidosPath")
+        Directory.CreateDirectory(sLeidos)
+        File.WriteAllText(Path.Combine(sLeidos, "lo.pdf"), "%PDF-1.4")
+        Dim oCache As DBProvider = StandInDatabase.Create("DBCache")
+        StandInDatabase.Run(oCache, String.Join(vbLf, New String() {
+            "INSERT INTO Tipos_Copia_Autenticada (Id_Tipo, Nombre) VALUES (1, 'LO');",
+            "INSERT INTO Tipos_Copia_Autenticada_Tramitaciones (Id_Tipo_Tramitacion, Nombre) VALUES (4, 'Envío AEAT');",
+            "INSERT INTO Tipos_Copia_Autenticada_Estados (Id_Estado_Copia, Nombre) VALUES (2, 'A procesar');"}))
+        Dim sCache As String = Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb")
+        Dim oDatabase As DBProvider = StandInDatabase.Create("DBCentral")
+        File.Copy(sCache, Path.Combine(CStr(AppDomain.CurrentDomain.GetData("DataDirectory")), "Cache.mdb"))
+        StandInDatabase.Run(oDatabase, String.Join(vbLf, New String() {
+            "INSERT INTO Expedientes (Id_Expediente, Expediente_Codigo) VALUES (1, '2600001');",
+            "INSERT INTO Tipos_Copia_Autenticada (Id_Tipo, Nombre) VALUES (1, 'LO');",
+            "INSERT INTO Tipos_Copia_Autenticada_Estados (Id_Estado_Copia, Nombre) VALUES (2, 'A procesar');",
+            "INSERT INTO DATOS_ENTIDADES_Entidades (Id_Entidad, Id_Tipo_Entidad) VALUES (10, 1);",
+            "INSERT INTO ARQ_Colegiados (Id_Colegiado, Id_Entidad, Id_Colegiado_Actual, Id_Tipo_Colegiado) VALUES (123, 10, 123, 1);",
+            "INSERT INTO TIPOS_SEG_Funcionalidades (Id_Funcionalidad, Descripcion, ClavePotenciaDeDos) VALUES (1, 'Arquitectos', 2);",
+            "INSERT INTO SEG_Usuarios (Id_Nombre_Usuario, Contrasena, Activo, Id_Entidad) VALUES ('ana', '', 1, 10);",
+            "INSERT INTO SEG_Permisos (Id_Nombre_Usuario, Id_Funcionalidad) VALUES ('ana', 1);",
+            "INSERT INTO Documentacion_Copia_Autenticada (Id_Copia, Id_Tipo, Id_Tipo_Tramitacion, Id_Expediente, Expediente_Codigo, Cod_Col, Nombre, Nombre_Registrado, Usuario_Centro, Hash, Verificado, Fecha_Registro, Id_Estado_Copia) VALUES (5, 1, 4, 1, '2600001', '123', 'lo.pdf', 'lo.pdf', 'lugo', 'H1', 1, '2026-03-01', 2);"}))
+        SolteVan.EvlaRex.EstadoDeUsuario.UsuarioConectado = "ana"
+        SolteVan.EvlaRex.Seguridad.Permisos.PermisosUsuario = New SolteVan.EvlaRex.Seguridad.Permisos("ana")
+        Using frm As New FormDocumentacionCopiaAutenticada()
+            Check.AreEqual(0, CerrandoMensajes(Sub() frm.Show()).Count, "loaded without errors")
+            Campo(Of WinDataGrid)(frm, "GridPendientes").CurrentCell.MoveTo(1, 2)
+            Dim oProcesar As MethodInfo = GetType(FormDocumentacionCopiaAutenticada).GetMethod("MenuProcesar", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Check.AreEqual("", String.Join("|", CerrandoMensajes(Sub() oProcesar.Invoke(frm, New Object() {Nothing, EventArgs.Empty}))), "processed without a message")
+        End Using
+        Check.AreEqual(1, Directory.GetFiles(sLeidos, "LO_2600001 *.pdf").Length, "the copy's file under its final name")
+    End Sub
+
+    ''' <summary>
     ''' FormEstructuraDocumentalCompararVersiones: Load shows the document's structure (its delivery's folder and file) beside the
     ''' last version of its branch.
     ''' </summary>

@@ -193,7 +193,7 @@ Public Class FormDocumentacionCopiaAutenticadaCode
 				' value.
 				Me.m_frm.GridPendientes.CurrentCell.ConfirmChanges()
 				' mueve la selección de modo que se quite la selección de la columna de verificar
-				Me.m_frm.GridPendientes.CurrentCell.MoveTo(0, CInt(columnas.Expediente_Codigo) + 1)
+				Me.m_frm.GridPendientes.CurrentCell.MoveTo(Me.m_frm.GridPendientes.CurrentCell.RowIndex, CInt(columnas.Expediente_Codigo) + 1)
 				If Me.m_frm.GridPendientes(Me.m_frm.GridPendientes.CurrentCell.RowIndex, CInt(columnas.Verificado) + 1).Text = "0" Then
 					WinMsgForm.ShowError("Os datos vinculados a Copia autenticada deben ser verificados")
 					bPrimerDia = False
